@@ -1,0 +1,98 @@
+Namespace NTFSAUDITOR
+Partial Public Class frmPowerSearchWizard
+    Inherits System.Windows.Forms.Form
+
+#Region "Designer Section"
+    ''' <summary>
+    ''' Every control here is WithEvents, so renaming or removing a field breaks each Handles clause
+    ''' that names it.
+    ''' </summary>
+    Friend WithEvents PreviewPictureLeft As System.Windows.Forms.PictureBox
+    Friend WithEvents PreviewPictureRight As System.Windows.Forms.PictureBox
+    Friend WithEvents PreviewLabel As System.Windows.Forms.Label
+    ''' <summary>
+    ''' Public fields can be read and replaced from outside this assembly, unlike the Friend fields.
+    ''' A caller that assigns a new control to one moves this form's Handles clauses for that field
+    ''' to the new control.
+    ''' </summary>
+    Public WithEvents cmdClose As System.Windows.Forms.Button
+    Public WithEvents cmdOK As System.Windows.Forms.Button
+    Public WithEvents cmdCancel As System.Windows.Forms.Button
+    Friend WithEvents SeparatorLayoutPanel As System.Windows.Forms.TableLayoutPanel
+    Public WithEvents pnlFolders As System.Windows.Forms.Panel
+    Public WithEvents cmdImportFolderUNCPathFromFile As System.Windows.Forms.Button
+    Public WithEvents chkHideIdenticalPermissions As System.Windows.Forms.CheckBox
+    Public WithEvents chkSelectAllFolders As System.Windows.Forms.CheckBox
+    Public WithEvents cmdEditFolderSettings As System.Windows.Forms.Button
+    Public WithEvents txtFolderPath As System.Windows.Forms.TextBox
+    Public WithEvents cmdAddFolder As System.Windows.Forms.Button
+    Public WithEvents lvwFolders As System.Windows.Forms.ListView
+    Public WithEvents Label1 As System.Windows.Forms.Label
+    Public WithEvents lblBanner As System.Windows.Forms.Label
+    Friend WithEvents AddServerButton As System.Windows.Forms.Button
+    Friend WithEvents FolderToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents PathToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents ShowAllCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents InnerPanel As System.Windows.Forms.Panel
+    Friend WithEvents OptionsGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents ExtraCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents RecursiveCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents ReadOnlyCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents SecondaryPanel As System.Windows.Forms.Panel
+    Friend WithEvents FolderNameTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents DescriptionTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents DescriptionLabel As System.Windows.Forms.Label
+    Friend WithEvents StatusLabel As System.Windows.Forms.Label
+    Friend WithEvents ButtonLayoutPanel As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents FolderTreeView As System.Windows.Forms.TreeView
+    Public WithEvents pnlAccountsSelection As System.Windows.Forms.Panel
+    Friend WithEvents AccountComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents AddAccountButton As System.Windows.Forms.Button
+    Friend WithEvents ClearAccountsButton As System.Windows.Forms.Button
+    Friend WithEvents AccountNameTextBox As System.Windows.Forms.TextBox
+    Public WithEvents lvwSelectedAccounts As System.Windows.Forms.ListView
+    Public WithEvents ListView3 As System.Windows.Forms.ListView
+    Public WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents MoveUpButton As System.Windows.Forms.Button
+    Friend WithEvents MoveDownButton As System.Windows.Forms.Button
+    Friend WithEvents SearchButton As System.Windows.Forms.Button
+    Friend WithEvents AccountTreeView As System.Windows.Forms.TreeView
+    Friend WithEvents FullAccessRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents ReadAccessRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents WriteAccessRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents ExecuteAccessRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents NoAccessRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents PermissionsGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents ReportButton As System.Windows.Forms.Button
+    Friend WithEvents ExportButton As System.Windows.Forms.Button
+    Friend WithEvents ImportButton As System.Windows.Forms.Button
+    Friend WithEvents TitleLabel As System.Windows.Forms.Label
+    Friend WithEvents SubtitleLabel As System.Windows.Forms.Label
+    Friend WithEvents NoteLabel As System.Windows.Forms.Label
+    Friend WithEvents HintToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents ContentPanel As System.Windows.Forms.Panel
+    Friend WithEvents ResetButton As System.Windows.Forms.Button
+    Public WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents SortComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents FooterPanel As System.Windows.Forms.Panel
+    Friend WithEvents IncludeSubfoldersCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents HeaderPanel As System.Windows.Forms.Panel
+    Friend WithEvents ScopeGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents ScopeFolderRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents ScopeAccountRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents ScopeDomainRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents ShowInheritedCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents ShowDeniedCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents InheritanceGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents InheritanceTreeView As System.Windows.Forms.TreeView
+    Friend WithEvents ExpandAllCheckBox As System.Windows.Forms.CheckBox
+#End Region
+
+    ''' <summary>
+    ''' Declared WithEvents so methods can handle its events with Handles clauses. Assigning a new
+    ''' reporter to this field moves those handlers to the new instance. Setting it to Nothing
+    ''' detaches them, so a discarded reporter no longer reaches this form through those clauses.
+    ''' </summary>
+    Private WithEvents mobjProcessingDialog As ReportScheduling.ProgressReporter
+End Class
+End Namespace

@@ -1,0 +1,528 @@
+Option Strict Off
+Option Explicit On
+Imports NTFSAuditorManager.cGlobClass
+Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorCommon.mGlob
+Imports NTFSSecurityAuditorCommon
+Imports Pelvera.DirectoryServices
+Imports Microsoft.Win32
+Imports NTFSSecurityAuditorDomainScanner
+Namespace ReportScheduling
+Partial Module DatabaseHelper
+    ''' <summary>
+    ''' Stores one row of picks per mainitem in ReferenceSelecteddetails.xml. With IsPresentAlready
+    ''' set, existing rows for mainitem are removed before the new row is added; otherwise the row
+    ''' is simply added. An empty subitems list adds no row. Any exception is swallowed, so callers
+    ''' get no sign of a failed save.
+    ''' </summary>
+    Public Sub SaveSelectedItems(ByVal mainitem As String, ByVal subitems As List(Of String), Optional ByVal IsPresentAlready As Boolean = False)
+        Dim datas As DataSet = New DataSet("ReferenceSelection")
+        Dim select1 As DataTable = New DataTable("Selecteddetails")
+        Dim dr As DataRow
+        Dim subcount, count As Integer
+        Dim frsd As String
+        Dim dre As DataRow()
+        Dim editdr, co2 As DataRow
+        Dim cou, co As Integer
+        Dim ex As Exception
+        Try
+            If Not IsPresentAlready = True Then
+                If Not subitems.Count = 0 Then
+                    CheckCreateTempFileForReference()
+                    ' The whole file is read and written back, so the SelectedReportdetails table
+                    ' kept in the same file survives a save of item picks.
+                    datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+                    If Not select1.Columns.Contains("mainitem") = True Then
+                        select1.Columns.Add("mainitem")
+                    End If
+                    If Not select1.Columns.Contains("itemcount") = True Then
+                        select1.Columns.Add("itemcount")
+                    End If
+                    ' Column names start at selecteditem2 so they line up with row indexes; with 3
+                    ' subitems the row is mainitem, itemcount, selecteditem2, selecteditem3,
+                    ' selecteditem4 at indexes 0 to 4. Values are written and read by index, so
+                    ' mainitem and itemcount must stay the first two columns.
+                    For count = 1 To subitems.Count
+                        If Not select1.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
+                            select1.Columns.Add("selecteditem" + (count + 1).ToString())
+                        End If
+                    Next
+                    dr = select1.NewRow()
+                    dr(0) = mainitem
+                    ' Columns added by name are string columns, so the count is stored and read
+                    ' back as text.
+                    dr(1) = subitems.Count
+                    For subcount = 0 To subitems.Count - 1
+                        dr(subcount + 2) = subitems(subcount).ToString()
+                    Next
+                    select1.Rows.Add(dr)
+                    dr = Nothing
+                    If datas.Tables.Contains(select1.TableName) = False Then
+                        datas.Tables.Add(select1)
+                    Else
+                        ' Merge appends the new row to the Selecteddetails table read from the
+                        ' file and adds any selecteditem columns that table lacks. With no primary
+                        ' key, an existing row for the same mainitem is kept, so a second save
+                        ' here leaves two rows that are both read back.
+                        datas.Merge(select1)
+                    End If
+                    datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+                End If
+            Else
+
+                frsd = String.Empty
+                datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+
+                ' Single quotes are doubled for the DataTable.Select filter, so a'b gives
+                ' [mainitem] ='a''b' and matches the text a'b exactly.
+                frsd = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
+                dre = datas.Tables("Selecteddetails").[Select](frsd)
+                ' Earlier rows for this mainitem are dropped before the new list is added, so a
+                ' re-save replaces the previous picks instead of adding another row.
+                For Each editdr In dre
+                    datas.Tables("Selecteddetails").Rows.Remove(editdr)
+                Next
+
+                If Not subitems.Count = 0 Then
+                    CheckCreateTempFileForReference()
+
+                    If Not select1.Columns.Contains("mainitem") = True Then
+                        select1.Columns.Add("mainitem")
+                    End If
+                    If Not select1.Columns.Contains("itemcount") = True Then
+                        select1.Columns.Add("itemcount")
+                    End If
+                    For cou = 1 To subitems.Count
+                        If Not select1.Columns.Contains("selecteditem" + (cou + 1).ToString()) = True Then
+                            select1.Columns.Add("selecteditem" + (cou + 1).ToString())
+                        End If
+                    Next
+                    co2 = select1.NewRow()
+                    co2(0) = mainitem
+                    co2(1) = subitems.Count
+                    For co = 0 To subitems.Count - 1
+                        co2(co + 2) = subitems(co).ToString
+                    Next
+                    select1.Rows.Add(co2)
+                    co2 = Nothing
+                    If datas.Tables.Contains(select1.TableName) = False Then
+                        datas.Tables.Add(select1)
+                    Else
+                        datas.Merge(select1)
+                    End If
+                    datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+                End If
+            End If
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Appends to selecteditems without clearing it, taking the values from every row whose
+    ''' mainitem matches, in file order. A missing file or table ends it quietly with whatever was
+    ''' collected so far.
+    ''' </summary>
+    Public Sub GetPreviousSelectedItems(ByVal mainitem As String, ByRef selecteditems As List(Of String))
+        Dim spreddat As DataSet = New DataSet("ReferenceSelection")
+        Dim strname As String = String.Empty
+        Dim count As Integer
+        Dim no As Integer
+        Dim dr As DataRow
+        Dim ex As Exception
+        Dim ad As DataRow()
+        Try
+            spreddat.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+            strname = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
+            ad = spreddat.Tables("Selecteddetails").[Select](strname)
+            For Each dr In ad
+                ' With Option Strict Off the stored text converts to Integer here; a non-numeric
+                ' value throws and ends the loop, leaving any items already added in the list.
+                count = dr(1).ToString
+                ' itemcount, not the column count, limits the read, because the merged table is as
+                ' wide as the longest list ever saved; a row with 2 items in a table sized for 5
+                ' has its last three columns empty.
+                For no = 0 To count - 1
+                    selecteditems.Add(dr(no + 2).ToString())
+                Next
+            Next
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Same as GetPreviousSelectedItems, but reads the SelectedReportdetails table from the same
+    ''' file.
+    ''' </summary>
+    Public Sub GetPreviousSelectedReportItems(ByVal mainitem As String, ByRef selecteditems As List(Of String))
+        Dim spreddat As DataSet = New DataSet("ReferenceReportSelection")
+        Dim strname As String = String.Empty
+        Dim count As Integer
+        Dim no As Integer
+        Dim dr As DataRow
+        Dim ex As Exception
+        Dim ad As DataRow()
+        Try
+            spreddat.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+            strname = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
+            ad = spreddat.Tables("SelectedReportdetails").[Select](strname)
+            For Each dr In ad
+                count = dr(1).ToString
+                For no = 0 To count - 1
+                    selecteditems.Add(dr(no + 2).ToString())
+                Next
+            Next
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Only checks items, never unchecks, so checks already set stay. Matching is exact and
+    ''' case-sensitive on the item text, and every item with matching text is checked. Setting
+    ''' Checked can raise the ListView's ItemCheck and ItemChecked events.
+    ''' </summary>
+    Public Sub SelectPreviousItems(ByVal items As List(Of String), ByVal displayarea As ListView)
+        Dim forumss As String
+        Dim ide As ListViewItem
+        Dim ex As Exception
+        Try
+            For Each forumss In items
+                For Each ide In displayarea.Items
+                    If String.Equals(forumss, ide.Text) Then
+                        ide.Checked = True
+                    End If
+                Next
+            Next
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Same matching as SelectPreviousItems, across all items of displayarea.
+    ''' </summary>
+    Public Sub SelectPreviousItemsbygroup(ByVal items As List(Of String), ByVal displayarea As ListView, ByVal groupname As ListViewGroup)
+        Dim forumss As String
+        Dim ide As ListViewItem
+        Dim ex As Exception
+        Try
+            For Each forumss In items
+                For Each ide In displayarea.Items
+                    If String.Equals(forumss, ide.Text) Then
+                        ide.Checked = True
+                    End If
+                Next
+            Next
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Clears grp, then fills it with the distinct root categories of the reports in the first
+    ''' table of the export settings file, in first-seen order. Column 1 holds the report name. On
+    ''' failure grp keeps what was added before the error.
+    ''' </summary>
+    Public Sub GetArchiveRootCategory(ByRef grp As List(Of String))
+        Dim ds As New DataSet("Test")
+        Dim path As String = String.Empty
+        Dim dre As DataRow()
+        Dim dr As DataRow
+        Dim rootgroup As String
+        Dim ex As Exception
+        Try
+            grp.Clear()
+            ds.ReadXml(NTFSAuditorCommon.mGlob.CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True))
+            dre = ds.Tables(0).[Select]()
+
+            For Each dr In dre
+                rootgroup = String.Empty
+                GetRootCategoryForStandardReports(dr(1).ToString, rootgroup)
+                If Not grp.Contains(rootgroup) Then
+                    grp.Add(rootgroup)
+                End If
+            Next
+
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Clears grp and fills it with the distinct report names from column 1 of the export settings
+    ''' file, in file order.
+    ''' </summary>
+    Public Sub GetArchiveReports(ByRef grp As List(Of String))
+        Dim ds As New DataSet("Test")
+        Dim path As String = String.Empty
+        Dim dre As DataRow()
+        Dim dr As DataRow
+        Dim rootgroup As String
+        Dim ex As Exception
+        Try
+            grp.Clear()
+            ds.ReadXml(NTFSAuditorCommon.mGlob.CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True))
+            dre = ds.Tables(0).[Select]()
+
+            For Each dr In dre
+                rootgroup = String.Empty
+                If Not grp.Contains(dr(1).ToString) Then
+                    grp.Add(dr(1).ToString)
+                End If
+            Next
+
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' As SaveSelectedItems, but for report picks in the SelectedReportdetails table.
+    ''' </summary>
+    Public Sub SaveSelectedItemsbyreports(ByVal mainitem As String, ByVal subitems As List(Of String), Optional ByVal IsPresentAlready As Boolean = False)
+        Dim datas As DataSet = New DataSet("ReferenceReportSelection")
+        Dim select1 As DataTable = New DataTable("SelectedReportdetails")
+        Dim dr As DataRow
+        Dim subcount, count As Integer
+        Dim frsd As String
+        Dim dre As DataRow()
+        Dim editdr, co2 As DataRow
+        Dim cou, co As Integer
+        Dim ex As Exception
+        Try
+            If Not IsPresentAlready = True Then
+                If Not subitems.Count = 0 Then
+                    CheckCreateTempFileForReference()
+                    datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+                    If Not select1.Columns.Contains("mainitem") = True Then
+                        select1.Columns.Add("mainitem")
+                    End If
+                    If Not select1.Columns.Contains("itemcount") = True Then
+                        select1.Columns.Add("itemcount")
+                    End If
+                    For count = 1 To subitems.Count
+                        If Not select1.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
+                            select1.Columns.Add("selecteditem" + (count + 1).ToString())
+                        End If
+                    Next
+                    dr = select1.NewRow()
+                    dr(0) = mainitem
+                    dr(1) = subitems.Count
+                    For subcount = 0 To subitems.Count - 1
+                        dr(subcount + 2) = subitems(subcount).ToString()
+                    Next
+                    select1.Rows.Add(dr)
+                    dr = Nothing
+                    If datas.Tables.Contains(select1.TableName) = False Then
+                        datas.Tables.Add(select1)
+                    Else
+                        datas.Merge(select1)
+                    End If
+                    ' This table shares ReferenceSelecteddetails.xml with Selecteddetails; reading
+                    ' the whole file first keeps the item picks when report picks are written.
+                    datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+                End If
+            Else
+
+                frsd = String.Empty
+                datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+
+                frsd = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
+                dre = datas.Tables("SelectedReportdetails").[Select](frsd)
+                For Each editdr In dre
+                    datas.Tables("SelectedReportdetails").Rows.Remove(editdr)
+                Next
+
+                If Not subitems.Count = 0 Then
+                    CheckCreateTempFileForReference()
+
+                    If Not select1.Columns.Contains("mainitem") = True Then
+                        select1.Columns.Add("mainitem")
+                    End If
+                    If Not select1.Columns.Contains("itemcount") = True Then
+                        select1.Columns.Add("itemcount")
+                    End If
+                    For cou = 1 To subitems.Count
+                        If Not select1.Columns.Contains("selecteditem" + (cou + 1).ToString()) = True Then
+                            select1.Columns.Add("selecteditem" + (cou + 1).ToString())
+                        End If
+                    Next
+                    co2 = select1.NewRow()
+                    co2(0) = mainitem
+                    co2(1) = subitems.Count
+                    For co = 0 To subitems.Count - 1
+                        co2(co + 2) = subitems(co).ToString
+                    Next
+                    select1.Rows.Add(co2)
+                    co2 = Nothing
+                    If datas.Tables.Contains(select1.TableName) = False Then
+                        datas.Tables.Add(select1)
+                    Else
+                        datas.Merge(select1)
+                    End If
+                    datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+                End If
+            End If
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Creates the file only when absent, so existing compared picks are never overwritten here.
+    ''' </summary>
+    Public Sub CheckCreateTempFileForCompared()
+        Dim d As New DataSet("ComparedSelection")
+        Try
+            If Not System.IO.File.Exists(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml")) Then
+                d.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+            End If
+        Catch ex As Exception
+        End Try
+    End Sub
+    ''' <summary>
+    ''' As SaveSelectedItems, but the Selecteddetails table lives in ComparedSelecteddetails.xml,
+    ''' apart from the reference picks.
+    ''' </summary>
+    Public Sub SaveSelectedItems_Compared(ByVal mainitem As String, ByVal subitems As List(Of String), Optional ByVal IsPresentAlready As Boolean = False)
+        Dim datas As DataSet = New DataSet("ComparedSelection")
+        Dim select1 As DataTable = New DataTable("Selecteddetails")
+        Dim dr As DataRow
+        Dim subcount, count As Integer
+        Dim frsd As String
+        Dim dre As DataRow()
+        Dim editdr, co2 As DataRow
+        Dim cou, co As Integer
+        Dim ex As Exception
+        Try
+            If Not IsPresentAlready = True Then
+                If Not subitems.Count = 0 Then
+                    CheckCreateTempFileForReference()
+                    datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+                    If Not select1.Columns.Contains("mainitem") = True Then
+                        select1.Columns.Add("mainitem")
+                    End If
+                    If Not select1.Columns.Contains("itemcount") = True Then
+                        select1.Columns.Add("itemcount")
+                    End If
+                    For count = 1 To subitems.Count
+                        If Not select1.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
+                            select1.Columns.Add("selecteditem" + (count + 1).ToString())
+                        End If
+                    Next
+                    dr = select1.NewRow()
+                    dr(0) = mainitem
+                    dr(1) = subitems.Count
+                    For subcount = 0 To subitems.Count - 1
+                        dr(subcount + 2) = subitems(subcount).ToString()
+                    Next
+                    select1.Rows.Add(dr)
+                    dr = Nothing
+                    If datas.Tables.Contains(select1.TableName) = False Then
+                        datas.Tables.Add(select1)
+                    Else
+                        datas.Merge(select1)
+                    End If
+                    datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+                End If
+            Else
+
+                frsd = String.Empty
+                datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+
+                frsd = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
+                dre = datas.Tables("Selecteddetails").[Select](frsd)
+                For Each editdr In dre
+                    datas.Tables("Selecteddetails").Rows.Remove(editdr)
+                Next
+
+                If Not subitems.Count = 0 Then
+                    CheckCreateTempFileForReference()
+
+                    If Not select1.Columns.Contains("mainitem") = True Then
+                        select1.Columns.Add("mainitem")
+                    End If
+                    If Not select1.Columns.Contains("itemcount") = True Then
+                        select1.Columns.Add("itemcount")
+                    End If
+                    For cou = 1 To subitems.Count
+                        If Not select1.Columns.Contains("selecteditem" + (cou + 1).ToString()) = True Then
+                            select1.Columns.Add("selecteditem" + (cou + 1).ToString())
+                        End If
+                    Next
+                    co2 = select1.NewRow()
+                    co2(0) = mainitem
+                    co2(1) = subitems.Count
+                    For co = 0 To subitems.Count - 1
+                        co2(co + 2) = subitems(co).ToString
+                    Next
+                    select1.Rows.Add(co2)
+                    co2 = Nothing
+                    If datas.Tables.Contains(select1.TableName) = False Then
+                        datas.Tables.Add(select1)
+                    Else
+                        datas.Merge(select1)
+                    End If
+                    datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+                End If
+            End If
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' True when at least one row for mainitem exists. A missing file, or a file without a
+    ''' Selecteddetails table, gives False; the latter through the swallowed exception.
+    ''' </summary>
+    Public Function IsAlreadySelected_Compared(ByVal mainitem As String) As Boolean
+        Dim ronvg As New DataSet("ComparedSelection")
+        Dim strrde As String = String.Empty
+        Dim stringse As Boolean = False
+        Dim dre As DataRow()
+        Dim dr As DataRow
+        Dim ex As Exception
+        Try
+            ronvg.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+            strrde = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
+            ' A file holding only its root element reads back with no tables.
+            If ronvg.Tables.Count > 0 Then
+                dre = ronvg.Tables("Selecteddetails").[Select](strrde)
+                For Each dr In dre
+                    stringse = True
+                Next
+                If Not stringse Then
+                    stringse = False
+                End If
+            End If
+        Catch ex
+        End Try
+        Return stringse
+    End Function
+    Public Sub GetPreviousSelectedItems_Compared(ByVal mainitem As String, ByRef selecteditems As List(Of String))
+        Dim spreddat As DataSet = New DataSet("ComparedSelection")
+        Dim strname As String = String.Empty
+        Dim count As Integer
+        Dim no As Integer
+        Dim dr As DataRow
+        Dim ex As Exception
+        Dim ad As DataRow()
+        Try
+            spreddat.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+            strname = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
+            ad = spreddat.Tables("Selecteddetails").[Select](strname)
+            For Each dr In ad
+                count = dr(1).ToString
+                For no = 0 To count - 1
+                    selecteditems.Add(dr(no + 2).ToString())
+                Next
+            Next
+        Catch ex
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Adds each .csv file name without its extension, skipping names already in grp. grp is not
+    ''' cleared, and a missing folder leaves it unchanged. Only the top folder is searched.
+    ''' </summary>
+    Public Sub LoadFiles(ByVal path As String, ByRef grp As List(Of String))
+        Dim fil As String
+        Dim ex As Exception
+        Try
+            If System.IO.Directory.Exists(path) Then
+                ' A three-letter extension pattern in Directory.GetFiles also matches longer
+                ' extensions that start with csv.
+                For Each fil In System.IO.Directory.GetFiles(path, "*.csv")
+                    If Not grp.Contains(System.IO.Path.GetFileNameWithoutExtension(fil)) Then
+                        grp.Add(System.IO.Path.GetFileNameWithoutExtension(fil))
+                    End If
+                Next
+            End If
+        Catch ex
+        End Try
+    End Sub
+End Module
+End Namespace

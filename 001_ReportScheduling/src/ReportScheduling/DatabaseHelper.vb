@@ -1,0 +1,153 @@
+Imports NTFSAuditorCommon
+
+Namespace ReportScheduling
+    Partial Module DatabaseHelper
+
+        'Constants used for DB QUeries
+        Public Const NTFS_MDB_DOMAIN_QUERY As String = "Select * from [tblDomains]"
+
+        Public TreeLastRefreshed As Date
+
+        Public Function GetDomains(ByRef ATree As Windows.Forms.TreeView, ByRef ABOnlyDomains As Boolean, ByRef ABWithRoot As Boolean, ByRef AStr_SelPict As String, ByRef ABForced As Boolean) As Boolean
+            'This function gets the domains and constructs the tree
+            On Error GoTo L1
+            Dim localOpenConnection As Object = Nothing
+            Dim localFindRecordSet As Object = Nothing
+            Dim arkInfo As Object
+            Dim dbStarted As Boolean
+            Dim rsExist As Boolean
+            Dim TempNode As New TreeNode
+
+            Dim StrCriteria As String = String.Empty
+            Dim TempConnection As Object
+            Dim tempRecordset As Object
+
+            TempConnection = Nothing
+            tempRecordset = Nothing
+
+            dbStarted = False
+            rsExist = False
+            GetDomains = True
+
+            'Set the SQL Query to be used
+            If ABForced Then
+                ' A forced refresh empties both the domain and server tables, so the HasData check
+                ' below finds nothing and the cache is rebuilt.
+                If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+                    Call Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
+                    Call Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
+                    StrCriteria = NTFS_MDB_DOMAIN_QUERY
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+                    ZapSQLTable("[MainDBtblDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
+                    ZapSQLTable("[MainDBtblServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
+                    StrCriteria = "Select * from [MainDBtblDomains]"
+                End If
+            Else
+                If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+                    StrCriteria = NTFS_MDB_DOMAIN_QUERY
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+                    StrCriteria = "Select * from [MainDBtblDomains]"
+                End If
+            End If
+
+            'Check if the file is already populated or not
+            If Not HasData(StrCriteria, IIf(ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server, "NTFSSecurityAuditor-" & My.Computer.Name, CurrentPath("ARKMain.lst", True))) Then
+                ' TreeLastRefreshed is stamped only when the cache is rebuilt and the caller
+                ' passes the "greencomputer" picture.
+                If AStr_SelPict = "greencomputer" Then TreeLastRefreshed = Now
+                'Call the support component to populate the file.
+                arkInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
+                arkInfo.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
+
+                If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+                    arkInfo.IsMDB = True
+                Else
+                    arkInfo.IsMDB = False
+                    ' The "where 1=2" filter returns no rows, giving the component an empty
+                    ' recordset with the table's columns to fill. If it cannot be opened, the
+                    ' function returns True without filling the tree.
+                    If Not GetSQLRecordSet(TempConnection, tempRecordset, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblDomains] where 1=2") Then Exit Function
+                    arkInfo.rsSQLConnct = tempRecordset
+                End If
+
+                arkInfo.GetDomainList(CurrentPath("ARKMain.lst", True))
+
+                If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+                    Call CloseRecordsetEx(tempRecordset)
+                    Call CloseDBConnectionEx(TempConnection)
+                End If
+                arkInfo = Nothing
+            End If
+
+            'Open the db now. Use the same database to  populate the tree as well
+            'as used for other stuff
+            If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+                ' From here on, localFindRecordSet holds the connection and localOpenConnection
+                ' holds the recordset, and they are passed that way to every call below.
+                localFindRecordSet = CreateObject("ADODB.Connection")
+                localOpenConnection = CreateObject("ADODB.Recordset")
+
+                'Call OpenConnection for Connection ONLY
+                dbStarted = OpenConnection(localFindRecordSet, GObj_DataHandler.DbName("DomainList"))
+
+                If dbStarted Then
+                    rsExist = OpenRecordSet(localOpenConnection, NTFS_MDB_DOMAIN_QUERY, localFindRecordSet, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                End If
+
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+                dbStarted = OpenDBConnectionEx(localFindRecordSet, GObj_DataHandler.SingleSQLDbName("DomainList"))
+                If dbStarted Then rsExist = OpenRecordsetEx(localFindRecordSet, localOpenConnection, "Select * from [MainDBtblDomains]")
+            End If
+
+            'Do only if db is connected
+            If dbStarted Then
+                If rsExist Then
+                    Do While localOpenConnection.EOF = False
+                        ' With a root, the tree must already have a node at index 0; otherwise the
+                        ' error handler takes over.
+                        If ABWithRoot Then
+                            ' If the domain is already present, TempNode keeps the node from an
+                            ' earlier row (or the initial unattached node), and the steps below
+                            ' act on that node.
+                            If ATree.Nodes.Item(0).Nodes.ContainsKey(localOpenConnection("Domain Name").Value) = False Then TempNode = ATree.Nodes.Item(0).Nodes.Add(localOpenConnection("Domain Name").Value, localOpenConnection("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                        Else
+                            ' Without a root, the node is added with an empty key, so this check
+                            ' only finds it once its Name has been set below.
+                            If ATree.Nodes.ContainsKey(localOpenConnection("Domain Name").Value) = False Then TempNode = ATree.Nodes.Add("", localOpenConnection("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                        End If
+                        If ABOnlyDomains = False Then
+                            ' A placeholder child gives the domain node an expand marker.
+                            If Not TempNode.Nodes.ContainsKey("Searching computers...") Then TempNode.Nodes.Add("Searching computers...", "Searching computers...")
+                            ' On frmChooseComputers domain names get a "D" prefix, e.g. "CORP"
+                            ' becomes "DCORP".
+                            If ATree.FindForm.Name = "frmChooseComputers" Then TempNode.Name = "D" & TempNode.Text
+                        Else
+                            TempNode.Name = TempNode.Text
+                        End If
+                        localOpenConnection.MoveNext()
+                    Loop
+                End If
+            End If
+
+L0:
+            If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+                Call CloseRecordset(localOpenConnection, True)
+                Call CloseConnection(localFindRecordSet)
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+                'Close RecordSet
+                Call CloseRecordsetEx(localOpenConnection)
+
+                'Close Connection
+                Call CloseDBConnectionEx(localFindRecordSet)
+            End If
+
+            Exit Function
+' Any runtime error is logged and control resumes at the cleanup, so the function still returns
+' True.
+L1:
+            WriteToLog(Err.Number, Err.Description, "mGlob", "GetDomains")
+            Resume L0
+        End Function
+
+    End Module
+End Namespace

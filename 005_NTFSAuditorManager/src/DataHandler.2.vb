@@ -1,0 +1,172 @@
+Option Strict Off
+Option Explicit On
+
+Imports App.SystemReport
+Imports NTFSAuditorCommon
+
+Partial Public Class DataHandler
+
+    ''' <summary>
+    ''' Rewrites every schedule row in place, in three passes: "All" rows become one row per domain,
+    ''' domain rows become one row per server, then the remaining fields are normalised.
+    ''' </summary>
+    Private Sub SyncSchedules(ByRef aFileName As String)
+        On Error GoTo ErrHandler
+        Dim domRS As Object
+        Dim res As Object
+        Dim DomainFull As Boolean
+        Dim saCmd As Object
+        Dim ARep As Reports
+        Dim DBConnect As Object
+        Dim domList As Object
+        Dim domRes As Object
+        Dim TaskName As String
+        Dim TaskDomainName As String
+        Dim DomainName As String
+        Dim RLevelName As String
+
+        DBConnect = CreateObject("ADODB.Connection")
+        Call DBConnect.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & aFileName)
+
+        res = CreateObject("ADODB.Connection")
+        Call res.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & DbName("DomainList"))
+
+        ' Clearing the stored servers means the first domain-level task per domain reloads that
+        ' domain's computers.
+        Call Zap("tblServers", DbName("ServerList"), "")
+        Call Zap("tblDomains", DbName("ServerList"), "")
+
+        If DBConnect.State Then
+            ' Rows tagged "Single" are removed outright before anything is expanded.
+            DBConnect.execute("Delete from [tblSchedules] where [Option] = " & Quotes("Single"))
+            domRS = CreateObject("ADODB.Recordset")
+            domRS.CursorLocation = 3
+
+            saCmd = CreateObject("ADODB.Recordset")
+            saCmd.CursorLocation = 3
+            Call domRS.Open("Select * from tblSchedules where [Option] = " & Quotes("All"), DBConnect, 0, 1)
+            If domRS.State Then
+                If Not domRS.EOF Then
+                    ' The domain list is fetched only when at least one "All" task exists.
+                    If Not HasData("Select * from tblDomains", DbName("DomainList")) Then Call EnsureDomainList(True)
+                End If
+                Do While Not domRS.EOF
+                    RLevelName = vbNullString
+                    TaskDomainName = vbNullString
+                    DomainName = domRS("Src Name").Value
+                    TaskName = domRS("TaskName").Value
+                    ' Reopened for each task because it is closed after each pass over the
+                    ' domains.
+                    Call saCmd.Open("Select * from tblDomains", res, 0, 1)
+                    If saCmd.State Then
+                        Do While Not saCmd.EOF
+                            ' RLevel carries the domain name, and STab is left empty, so the
+                            ' second pass treats these new rows as domain tasks.
+                            Call DBConnect.execute("Insert into tblSchedules ([TaskName],[Src Name],[RLevel],[Option]) Values (" & Quotes(TaskName) & "," & Quotes(DomainName) & "," & Quotes(saCmd("Domain Name").Value) & "," & Quotes("Selected") & ")")
+                            Call saCmd.MoveNext()
+                        Loop
+                        Call saCmd.Close()
+                    End If
+                    Call DBConnect.execute("Delete from tblSchedules where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & " And [Option] = " & Quotes("All"))
+                    Call domRS.MoveNext()
+                Loop
+                Call domRS.Close()
+                Call res.Close()
+            End If
+            ' A NULL Option does not match "<>", so rows without an Option are left to the final
+            ' updates.
+            Call domRS.Open("Select * from tblSchedules where [Option] <> " & Quotes("All"), DBConnect, 0, 1)
+            If domRS.State Then
+                Do While Not domRS.EOF
+                    RLevelName = vbNullString
+                    TaskDomainName = vbNullString
+                    DomainName = domRS("Src Name").Value
+                    TaskName = domRS("TaskName").Value
+                    TaskDomainName = Nvl(CObj(domRS("STab").Value), "")
+                    ' With no STab, RLevel holds the domain name that the task targets.
+                    If ISEmpty(TaskDomainName) Then RLevelName = domRS("RLevel").Value
+                    If Not ISEmpty(TaskDomainName) Then
+                        ' Swaps Src Name and STab, for example Src "A" with STab "B" becomes Src
+                        ' "B" with STab "A".
+                        Call DBConnect.execute("Update tblSchedules Set [Src Name] = " & Quotes(TaskDomainName) & ", [STab] = " & Quotes(DomainName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & "And [STab] = " & Quotes(TaskDomainName), , 128)
+                    Else
+                        DomainFull = False
+                        ARep = New Reports
+                        ' A domain-only report keeps a single row for the domain instead of one
+                        ' row per server.
+                        DomainFull = ARep.IsOnlyDomainReport(DomainName)
+
+                        If DomainFull Then
+                            Call DBConnect.execute("Update tblSchedules Set [Src Name] = " & Quotes(RLevelName) & ", [STab] = " & Quotes(DomainName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & " And [RLevel] = " & Quotes(RLevelName), , 128)
+                        Else
+                            If Not HasData("Select * from tblServers where [Domain name]=" & Quotes(RLevelName), DbName("ServerList")) Then Call LoadDomainComputers(RLevelName)
+                            domList = CreateObject("ADODB.Connection")
+                            Call domList.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & DbName("ServerList"))
+                            If domList.State Then
+                                domRes = CreateObject("ADODB.Recordset")
+                                Call domRes.Open("Select * from tblServers where [Domain Name]= " & Quotes(RLevelName), domList, 0, 1)
+                                If domRes.State Then
+                                    Do While Not domRes.EOF
+                                        ' Domain "CORP" with host "SRV1" gives Src Name
+                                        ' "DCORP\SRV1".
+                                        Call DBConnect.execute("Insert into tblSchedules ([TaskName],[Src Name],[RLevel],[STab],[Option]) Values (" & Quotes(TaskName) & "," & Quotes("D" & domRes("Domain Name").Value & "\" & domRes("Host Name").Value) & "," & Quotes("Reports") & "," & Quotes(DomainName) & "," & Quotes("Selected") & ")")
+                                        Call domRes.MoveNext()
+                                    Loop
+                                    Call domRes.Close()
+                                End If
+                                ' The domain row is deleted only after its server rows exist, and
+                                ' only if the server database opened.
+                                Call DBConnect.execute("Delete from tblSchedules where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & " And [RLevel] = " & Quotes(RLevelName))
+                                Call domList.Close()
+                            End If
+                        End If
+                    End If
+                    Call domRS.MoveNext()
+                Loop
+                Call domRS.Close()
+            End If
+            Call DBConnect.execute("Update tblSchedules set [Option] = " & Quotes("Selected") & " where [Option] is not null", , 128)
+            Call DBConnect.execute("Update tblSchedules Set [Rlevel] = " & Quotes("Reports") & " Where [Option] is not null", , 128)
+            ' This only touches rows with a NULL Option, so the two updates above do not affect
+            ' it.
+            Call DBConnect.execute("Update tblSchedules Set [Src Name] = 'D' & [Src Name] Where [Option] is null and [RLevel] <> 'Domains'", , 128)
+            Call DBConnect.Close()
+        End If
+CleanUp:
+        domRS = Nothing
+        domRes = Nothing
+        DBConnect = Nothing
+        domList = Nothing
+        Exit Sub
+ErrHandler:
+        ' Any error shows its text and skips every remaining step.
+        MsgBox(Err.Description, MsgBoxStyle.OkOnly)
+        Resume CleanUp
+    End Sub
+
+    Private Sub LoadDomainComputers(ByRef DomainName As String)
+        Dim ARKinfoLocal As Object
+        Dim rsSQLConnct As Object = Nothing
+        Dim SQLMDB As Object = Nothing
+
+        ARKinfoLocal = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
+        ARKinfoLocal.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
+        If ADConnectionManager.BackEndDatabase = BEDatabaseType.Access Then
+            ARKinfoLocal.IsMDB = True
+        ElseIf ADConnectionManager.BackEndDatabase = BEDatabaseType.MSSQL Then
+            ARKinfoLocal.IsMDB = False
+            ' "1=2" returns no rows, only the table's columns; if that fails, no computers are
+            ' loaded.
+            If Not GetSQLRecordSet(rsSQLConnct, SQLMDB, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") Then Exit Sub
+            ARKinfoLocal.rsSQLConnct = SQLMDB
+        End If
+        If ADConnectionManager.BackEndDatabase = BEDatabaseType.MSSQL Then
+            Call CloseRecordsetEx(SQLMDB)
+            Call CloseDBConnectionEx(rsSQLConnct)
+        End If
+
+        ' Writes the domain's computers into the ServerList database.
+        Call ARKinfoLocal.GetComputersInDomain(DomainName, DbName("ServerList"))
+        ARKinfoLocal = Nothing
+    End Sub
+End Class

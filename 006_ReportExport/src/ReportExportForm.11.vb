@@ -1,0 +1,180 @@
+Partial Friend Class ReportExportForm
+	Inherits System.Windows.Forms.Form
+	Private Sub LoadReportCriteria()
+		Dim Str As Short
+		Dim db As Object = Nothing
+		Dim Tcd As Object = Nothing
+		Dim Tcd2 As Object = Nothing
+		Dim temp As String = String.Empty
+		If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+			db = CreateObject("ADODB.Connection")
+			Tcd = CreateObject("ADODB.Connection")
+			Tcd2 = CreateObject("ADODB.Recordset")
+			db.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True))
+			Tcd.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
+		Else
+			If ScheduleHelpers.OpenDBConnectionEx(db, "NTFSSecurityAuditor-" & AppHost.Computer.Name) = True Then
+				ScheduleHelpers.OpenDBConnectionEx(Tcd, _dataHandler.SingleSQLDbName("Reports"))
+			End If
+		End If
+		If db.State Then
+			' The name must be "Report" followed by a number, which becomes the type code. For
+			' example, "Report150" gives 150.
+			Str = Replace(_dbRecordset("Report Name").value, "Report", "")
+			If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+				Tcd2.Open("Select * from tblCriteria2 where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), db, 0, 1)
+			Else
+				ScheduleHelpers.OpenRecordsetEx(db, Tcd2, "Select * from [InfotblCriteria2] where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value))
+			End If
+			If Tcd2.State Then
+				Do Until Tcd2.eof
+					' Codes below 100 copy the criterion as stored. Codes from 101 to 299 drop a
+					' leading ".." or everything up to the first backslash.
+					If Str < 100 Then
+						temp = Tcd2("Criteria2").value
+					ElseIf Str > 100 And Str < 300 Then
+						If Strings.Left(Tcd2("Criteria2").value, 2) = ".." Then
+							temp = Mid(Tcd2("Criteria2").value, 3)
+						Else
+							' InStr returns 0 when there is no backslash, so Mid starts at 1 and
+							' keeps the whole value. For example, "C:\Data\X" gives "Data\X".
+							temp = Mid(Tcd2("Criteria2").value, InStr(Tcd2("Criteria2").value, "\") + 1)
+						End If
+					End If
+					' Rows go into the report config table whose name is prefixed by
+					' Gstr_TableTimeStamp.
+					Tcd.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail) values (" & ScheduleHelpers.Quotes(_taskName) & "," & ScheduleHelpers.Quotes(Tcd2("ReportID").value) & "," & ScheduleHelpers.Quotes(temp) & ")")
+					Tcd2.movenext()
+				Loop
+				Tcd2.Close()
+			End If
+			db.Close()
+		End If
+		Tcd.Close()
+		db = Nothing
+		Tcd2 = Nothing
+		Tcd = Nothing
+	End Sub
+	Private Sub AutoSizeGridColumns(ByRef grid As Object)
+		Dim widths() As Double
+		ReDim widths(grid.Cols)
+		Dim textWidth As Short
+		Dim baseHeight As Short
+		Dim row As Short
+		Dim col As Short
+		With grid
+			If .Rows = 0 Then
+				Exit Sub
+			End If
+			For row = 0 To .Rows - 1
+				' Column 0 is never measured or resized.
+				For col = 1 To .Cols - 1
+					' Text is measured in the parent form's font with four spaces of padding. Bold
+					' cells are measured again in bold with five.
+					textWidth = grid.Parent.TextWidth(grid.get_TextMatrix(row, col) & "    ")
+					' Row and Col must point at the cell before CellFontBold reads it.
+					.Row = row
+					.Col = col
+					If .CellFontBold Then
+						grid.Parent.FontBold = True
+						textWidth = grid.Parent.TextWidth(grid.get_TextMatrix(row, col) & "     ")
+						grid.Parent.FontBold = False
+					End If
+					If widths(col) < textWidth Then
+						widths(col) = textWidth
+					End If
+				Next
+			Next row
+			baseHeight = .get_RowHeight(0)
+			For col = 1 To .Cols - 1
+				' Columns wider than half the grid are capped at half and each row below the first
+				' at base height is doubled. For example, a grid 6000 wide caps a 4000 column at
+				' 3000.
+				If widths(col) > (.Width / 2) Then
+					.set_ColWidth(col, .Width / 2)
+					For row = 1 To .Rows - 1
+						If .get_RowHeight(row) = baseHeight Then
+							.set_RowHeight(row, baseHeight * 2)
+						End If
+					Next
+				Else
+					grid.set_ColWidth(col, widths(col))
+				End If
+			Next
+		End With
+	End Sub
+	Private Sub RefreshDomainList(Optional ByRef resetCache As Boolean = False)
+		' Errors are ignored and execution resumes at the next statement.
+		On Error GoTo L0
+		Dim conn As Object
+		Dim arkInfo As Object
+		If resetCache = True Then
+			conn = CreateObject("ADODB.Connection")
+			conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
+			conn.Execute("Delete from tblDomains")
+			conn.Execute("Delete from tblServers")
+			conn.Close()
+			conn = Nothing
+		End If
+		' The domain list is fetched only when tblDomains is empty, so resetCache forces a refetch
+		' by clearing it.
+		If Me.RecordExists("Select * from tblDomains", CStr(IIf(ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess, _dataHandler.DbName("Reports"), _dataHandler.SingleSQLDbName("Reports")))) = False Then
+			arkInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
+			arkInfo.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
+			arkInfo.GetDomainList(_dataHandler.DbName("Reports"))
+			arkInfo = Nothing
+		End If
+		Exit Sub
+L0:
+		Resume Next
+	End Sub
+	Private Sub LoadComputersInDomain(ByRef domainName As String)
+		Dim arkInfo As Object = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
+		arkInfo.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
+		arkInfo.GetComputersInDomain(domainName, _dataHandler.DbName("Reports"))
+		arkInfo = Nothing
+	End Sub
+	Private Function RecordExists(ByRef query As String, ByRef dbPath As String) As Boolean
+		' Any error jumps to the cleanup with the result still False.
+		On Error GoTo L0
+		Dim conn As Object = Nothing
+		Dim rs As Object = Nothing
+		RecordExists = False
+		If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+			conn = CreateObject("ADODB.Connection")
+			rs = CreateObject("ADODB.Recordset")
+			conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & dbPath)
+			rs.Open(query, conn, 0, 1)
+		Else
+			If ScheduleHelpers.OpenDBConnectionEx(conn, dbPath) = True Then
+				ScheduleHelpers.OpenRecordsetEx(conn, rs, query)
+			End If
+		End If
+		RecordExists = Not rs.EOF
+' Success also falls through here, so the recordset and connection are closed either way.
+L0:
+		If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+			ScheduleHelpers.CloseRecordset(rs)
+		Else
+			ScheduleHelpers.CloseRecordsetEx(rs)
+		End If
+		If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+			ScheduleHelpers.CloseConnection(conn)
+		Else
+			ScheduleHelpers.CloseDBConnectionEx(conn)
+		End If
+	End Function
+
+	Private Function CountOccurrences(ByVal text As String, ByVal find As String) As Short
+		Dim count As Short = 0
+		Dim position As Short = 0
+		Do
+			position = InStr(position + 1, text, find)
+			' The last pass counts the failed search, hence the minus one. For example, "a\b\c"
+			' with "\" gives 2.
+			count = count + 1
+		Loop While position <> 0
+		CountOccurrences = CShort(count - 1)
+	End Function
+
+End Class

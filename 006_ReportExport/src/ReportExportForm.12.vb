@@ -1,0 +1,251 @@
+Imports NTFSAuditorManager
+Imports NTFSAuditorCommon
+Partial Friend Class ReportExportForm
+    Inherits System.Windows.Forms.Form
+    Private Function GetDomainControllerName(ByRef domainName As String) As String
+        Dim DF As Object = Nothing
+        Dim Dd As Object = Nothing
+        Dim hostName As String = ""
+        Dim arkInfo As Object
+        Dim SQLQuery As String
+        ' Doubling apostrophes lets a domain name such as O'Brien sit inside the quoted SQL
+        ' literal.
+        SQLQuery = "Select * from tblServers where [Domain Name]='" & Replace(domainName, "'", "''") & "'"
+        ' If ArkMain.lst has no servers for this domain, the domain's computers are enumerated
+        ' into it first, so the controller lookup below has rows to search.
+        If RecordExists(SQLQuery, CurrentPath("ArkMain.lst", True)) = False Then
+            arkInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
+            With arkInfo
+                .ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
+                .GetComputersInDomain(domainName, CurrentPath("ArkMain.lst", True))
+            End With
+            arkInfo = Nothing
+        End If
+        DF = CreateObject("ADODB.Connection")
+        Dd = CreateObject("ADODB.Recordset")
+        DF.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & My.Application.Info.DirectoryPath & "\" & "ArkMain.lst")
+        If DF.State Then
+            ' Cursor type 0 and lock type 1 give a forward-only, read-only recordset, which is
+            ' enough for reading one row.
+            Dd.Open("Select * from tblServers where [Domain Name]='" & Replace(domainName, "'", "''") & "' and [Server Type] = " & "'" & "DC" & "'", DF, 0, 1)
+            If Dd.State Then
+                ' Only the first controller row is used. If the domain has none, an empty string
+                ' is returned.
+                If Not Dd.EOF Then
+                    hostName = Dd("Host Name").value
+                End If
+                Dd.Close()
+                Dd = Nothing
+            End If
+            DF.Close()
+            DF = Nothing
+        End If
+        Return hostName
+    End Function
+    ''' <summary>
+    ''' Copies the host rows stored for the current _taskName and domain into the report's own
+    ''' database. A BackEndDatabase of 0 means Jet files are used; any other value means SQL Server,
+    ''' where the target table name carries the Gstr_TableTimeStamp prefix.
+    ''' </summary>
+    Private Sub SaveDomainSummaryHosts(ByVal domainName As String, ByVal reportName As String)
+        ' Any runtime error jumps to the cleanup block and is not reported. Rows inserted before
+        ' the error stay in the target.
+        On Error GoTo ErrLine
+        Dim DD As Object = Nothing
+        Dim targetConnection As Object = Nothing
+        Dim DD0 As Object = Nothing
+        Dim DDB As String = String.Empty
+        If ISEmpty(domainName) = False And ISEmpty(reportName) = False Then
+            If BackEndDatabase = 0 Then
+                DD = CreateObject("ADODB.Connection")
+                targetConnection = CreateObject("ADODB.Connection")
+                DD0 = CreateObject("ADODB.Recordset")
+                DD.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
+
+                targetConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName(reportName))
+                DDB = "tblDomainSummaryHostsList"
+            Else
+                If OpenDBConnectionEx(DD, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
+                    OpenDBConnectionEx(targetConnection, _dataHandler.SingleSQLDbName(reportName))
+                    DDB = "[" & _dataHandler.Gstr_TableTimeStamp & "tblDomainSummaryHostsList" & "]"
+                End If
+            End If
+            If DD.State Then
+                If BackEndDatabase = 0 Then
+                    ' Both sides are lowercased, so task and domain names match regardless of
+                    ' case.
+                    DD0.Open("Select * from tblDomainSummaryHostsList where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)), DD, 0, 1)
+                Else
+                    OpenRecordsetEx(DD, DD0, "Select * from " & "[Infot" & "blDomainSummaryHostsList" & "]" & " where LOWER(TaskName) = " & LCase(Quotes(_taskName)) & " and LOWER([Domain Name]) = " & Quotes(LCase(domainName)))
+                End If
+                If DD0.State Then
+                    If targetConnection.State Then
+                        Do While Not DD0.EOF
+                            ' The target table is neither cleared nor checked first, so each call
+                            ' appends one row per source row.
+                            targetConnection.Execute("Insert into " & DDB & "([Domain Name],[Host Name]) values (" & Quotes(DD0("Domain Name").value) & "," & Quotes(DD0("Host Name").value) & ")")
+                            DD0.MoveNext()
+                        Loop
+                    End If
+                    DD0.Close()
+                End If
+                DD.Close()
+            End If
+        End If
+' Both the normal path and the error path end here. Each object is closed only if it is still
+' open, because the main path may already have closed it.
+Continue_Renamed:
+        If Not DD0 Is Nothing Then
+            If DD0.State Then
+                DD0.Close()
+            End If
+        End If
+        If Not DD Is Nothing Then
+            If DD.State Then
+                DD.Close()
+            End If
+        End If
+        If Not targetConnection Is Nothing Then
+            If targetConnection.State Then
+                targetConnection.Close()
+            End If
+        End If
+        DD = Nothing
+        DD0 = Nothing
+        targetConnection = Nothing
+        Exit Sub
+ErrLine:
+        ' Resume clears the error state before the cleanup runs.
+        Resume Continue_Renamed
+    End Sub
+    ''' <summary>
+    ''' Returns 0 when the connection does not open or no matching row exists, because scanOption
+    ''' keeps its Short default.
+    ''' </summary>
+    Private Function GetScanOption(ByRef domainName As String, ByRef reportName As String, ByVal reserved As String) As Short
+        Dim scanConnection As Object = Nothing
+        Dim scanRecordset As Object = Nothing
+        Dim scanOption As Short
+        If BackEndDatabase = 0 Then
+            scanConnection = CreateObject("ADODB.Connection")
+            scanConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
+        Else
+            OpenDBConnectionEx(scanConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
+        End If
+        If scanConnection.State Then
+            If BackEndDatabase = 0 Then
+                scanRecordset = CreateObject("ADODB.Recordset")
+                scanRecordset.Open("Select * from tblDomainScanOption Where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)) & " and lcase([Report Name]) = " & Quotes(reportName), scanConnection, 0, 1)
+            Else
+                OpenRecordsetEx(scanConnection, scanRecordset, "Select * from " & "[Infot" & "blDomainScanOption]" & " Where LOWER(TaskName) = " & LCase(Quotes(_taskName)) & " and LOWER([Domain Name]) = " & Quotes(LCase(domainName)) & " and LOWER([Report Name]) = " & Quotes(reportName))
+            End If
+            If scanRecordset.State Then
+                If Not scanRecordset.EOF Then
+                    scanOption = scanRecordset("Scan Option").Value
+                End If
+                scanRecordset.Close()
+            End If
+            scanConnection.Close()
+        End If
+        GetScanOption = scanOption
+        scanRecordset = Nothing
+        scanConnection = Nothing
+    End Function
+    ''' <summary>
+    ''' Only the first report of the task, ordered by Report Name, decides the outputs. An optional
+    ''' output is written only when the caller passes a non-Nothing object for it.
+    ''' </summary>
+    Private Sub LoadScheduledReportSelections(ByRef taskName As String, ByRef reportName As String, Optional ByRef reportCategory As Object = Nothing, Optional ByRef usersListRequired As Object = Nothing, Optional ByRef sharesListRequired As Object = Nothing)
+        Dim DB As Object = Nothing
+        Dim reportsManager As NTFSAuditorManager.Reports
+        Dim Drs As Object = Nothing
+        Try
+            If BackEndDatabase = 0 Then
+                DB = CreateObject("ADODB.Connection")
+                DB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
+            Else
+                OpenDBConnectionEx(DB, "NTFSSecurityAuditor-" & My.Computer.Name)
+            End If
+            If DB.State Then
+                If BackEndDatabase = 0 Then
+                    Drs = CreateObject("ADODB.Recordset")
+                    Drs.Open("Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]", DB, 0, 1)
+                Else
+                    OpenRecordsetEx(DB, Drs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from " & "[Infot" & "blScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]")
+                End If
+
+                If Drs.State Then
+
+                    If Not Drs.EOF Then
+                        reportsManager = New NTFSAuditorManager.Reports
+
+
+                        ADConnectionManager.BackEndDatabase = BackEndDatabase
+                        ADConnectionManager.SQLServerName = SQLServerName
+                        ADConnectionManager.SQLServerUserName = SQLServerUserName
+                        ADConnectionManager.SQLServerUserPassword = SQLServerUserPassword
+                        ADConnectionManager.CurrentAuthMode = CurrentAuthMode
+                        Dim Ari As BuiltinReportCategory
+
+                        Ari = BuiltinReportCategory.BuiltinReportCategory_Unknown
+
+                        Ari = reportsManager.GetReportCategoryIDForReport(Drs("Report Name").Value)
+
+                        If Not IsNothing(reportCategory) Then
+                            reportCategory = Ari
+                        End If
+
+                        ' Unknown reports and domain user resource reports never need a users or
+                        ' shares selection, so both flags are forced to False.
+                        If (Ari = BuiltinReportCategory.BuiltinReportCategory_Unknown) Or (Ari = BuiltinReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS) Then
+
+                            If Not IsNothing(usersListRequired) Then
+                                usersListRequired = False
+                            End If
+                            If Not IsNothing(sharesListRequired) Then
+                                sharesListRequired = False
+
+                            End If
+                        Else
+
+                            If Not IsNothing(usersListRequired) Then
+                                ' The flag is set to False first, so it stays False if the lookup
+                                ' throws and control moves to Catch.
+                                usersListRequired = False
+                                usersListRequired = reportsManager.IsUsersListSelectionRequired(Drs("Report Name").Value)
+                            End If
+                            If Not IsNothing(sharesListRequired) Then
+                                sharesListRequired = False
+                                sharesListRequired = reportsManager.IsSharesListSelectionRequired(Drs("Report Name").Value)
+                            End If
+
+                        End If
+                        reportsManager = Nothing
+                    End If
+
+                    Drs.Close()
+                End If
+                DB.Close()
+            End If
+
+        Catch ex As Exception
+            ' The error is logged but not rethrown. Outputs keep whatever values were set before
+            ' the failure.
+            WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Mglob", "GetScheduledReportUserAndShareListSelectionProperties", "")
+        Finally
+            ' Finally closes anything the Try block left open, including after an exception.
+            If Not Drs Is Nothing Then
+                If Drs.State Then
+                    Drs.Close()
+                End If
+                Drs = Nothing
+            End If
+            If DB.State Then
+                DB.Close()
+            End If
+            DB = Nothing
+            reportsManager = Nothing
+        End Try
+
+    End Sub
+End Class

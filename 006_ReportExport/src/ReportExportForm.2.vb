@@ -1,0 +1,253 @@
+Imports Microsoft.Win32
+Imports System.GC
+Imports System.Security.Principal
+Imports NTFSAuditorManager
+Imports NTFSAuditorCommon.ADConnectionManager
+Imports System.DirectoryServices
+Imports System.xml
+
+Partial Friend Class ReportExportForm
+    Inherits System.Windows.Forms.Form
+
+#Region "Methods"
+    Private Sub RunReportExport(ByVal sendMail As String, ByVal mailServer As String, ByVal mailTo As String, ByVal mailCc As String, ByVal mailBody As String, ByVal mailFrom As String, ByVal mailSubject As String, ByVal sendPasswordFlag As String)
+        ' Any failing statement is skipped and execution continues with the next one, so a failure
+        ' here never stops the task or reaches the caller.
+        On Error Resume Next
+        Dim criteriaRequired As Boolean
+        Dim printerFound As Boolean
+        Dim rsCriteria As Object, conn As Object, report As Object, rsSchedule As Object, printer As Object
+        Dim serverName As String, sourceName As String, criteria As String, selectedPrinter As String
+        Dim displayName As String, query As String, criteriaPrefix As String, reportDbName As String
+        Dim localSources() As Object, criteriaList() As Object, servers() As Object
+        ' Start as empty arrays, not Nothing, so the loops can grow them from index 0 and
+        ' CollectReport receives an empty list when there are no sources.
+        ReDim localSources(-1)
+        ReDim servers(-1)
+        sourceName = ""
+        rsSchedule = Nothing
+        conn = Nothing
+        rsCriteria = Nothing
+        selectedPrinter = ""
+        query = ""
+
+        If _printerName <> "" Then
+            printerFound = False
+            For Each printer In System.Drawing.Printing.PrinterSettings.InstalledPrinters
+                If printer = _printerName Then
+                    selectedPrinter = printer
+                    printerFound = True
+                    Exit For
+                End If
+            Next
+            ' A printer name that is set but not installed ends the task before any database work.
+            ' With no name set, selectedPrinter stays empty.
+            If printerFound = False Then Exit Sub
+        End If
+
+        With _dataHandler
+            .GFrm.ReportGrid.ColumnCount = 0
+            .GStr_Resource = "Reports"
+            ' A value of 0 means the Jet database file. Any other value means SQL Server, where
+            ' table names carry the Gstr_TableTimeStamp prefix.
+            If BackEndDatabase = 0 Then
+                .CheckDb(".")
+                conn = CreateObject("ADODB.Connection")
+                conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
+            Else
+                .CheckScheduleSQLDB(".", _dataHandler.Gstr_TableTimeStamp)
+                OpenDBConnectionEx(conn, _dataHandler.SingleSQLDbName("Reports"))
+            End If
+            ' Removes this task's earlier config rows so that a rerun records only the sources of
+            ' the current run.
+            conn.Execute("Delete from [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] where TaskName = " & Quotes(_taskName))
+            CreateReportConfig()
+            LoadReportCriteria()
+            If BackEndDatabase = 0 Then
+                rsSchedule = CreateObject("ADODB.RecordSet")
+                ' 3 is adUseClient. The Open arguments 2 and 3 are adOpenDynamic and
+                ' adLockOptimistic.
+                rsSchedule.CursorLocation = 3
+                rsSchedule.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(_taskName)) & _
+                            " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+            Else
+                OpenRecordsetEx_WithLocation(_connection, rsSchedule, "Select * from [InfotblSchedules] Where LOWER(TaskName)=" & Quotes(LCase(_taskName)) & _
+                            " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), CursorLocation.adUseClient)
+            End If
+            report = New Reports
+            report.gobj_DataHandler = _dataHandler
+            ' Copies the back-end connection settings into ADConnectionManager before any
+            ' collection runs.
+            NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = ScheduleHelpers.BackEndDatabase
+            NTFSAuditorCommon.ADConnectionManager.SQLServerName = ScheduleHelpers.SQLServerName
+            NTFSAuditorCommon.ADConnectionManager.SQLServerUserName = ScheduleHelpers.SQLServerUserName
+            NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword = ScheduleHelpers.SQLServerUserPassword
+            NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = ScheduleHelpers.CurrentAuthMode
+            If Not rsSchedule.EOF Then
+                LblStatus.Text = "Collecting report settings..."
+                Refresh()
+                .GStr_Tab = "Reports-" & _dbRecordset("Report Name").value
+                _pageCount = 0
+                _copyCount = 0
+                Do While Not rsSchedule.EOF
+                    ' A "Src Name" containing a backslash is a server. Only the text after the
+                    ' first backslash is kept, so "DOM\FS01" becomes "\\FS01" and "FS01" is
+                    ' stored. Nvl keeps a null name on the local branch.
+                    If InStr(Nvl(rsSchedule("Src Name").value, ""), "\") <> 0 Then
+                        ' _pageCount counts servers and _copyCount counts local sources. Each one
+                        ' is also the length of its array.
+                        _pageCount = _pageCount + 1
+                        ReDim Preserve servers(_pageCount - 1)
+                        serverName = Mid(rsSchedule("Src Name").value, InStr(rsSchedule("Src Name").value, "\") + 1)
+                        servers(_pageCount - 1) = "\\" & serverName
+                        conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
+                                      "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(serverName) & ")")
+                    Else
+                        _copyCount = _copyCount + 1
+                        ReDim Preserve localSources(_copyCount - 1)
+                        localSources(_copyCount - 1) = rsSchedule("Src Name").value
+                        ' Only local sources set sourceName, so a schedule with only servers
+                        ' leaves it empty for export and mail.
+                        sourceName = rsSchedule("Src Name").value
+                        conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
+                                    "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(sourceName) & ")")
+                    End If
+                    rsSchedule.MoveNext()
+                Loop
+            End If
+            .GStr_Tab = "Reports-" & _dbRecordset("Report Name").value
+            LblStatus.Text = "Collecting report..."
+            Refresh()
+            criteriaRequired = report.IsCriteriaRequiredToCollect(_dbRecordset("Report Name").value)
+            If criteriaRequired Then
+                If BackEndDatabase = 0 Then
+                    rsCriteria = CreateObject("ADODB.Recordset")
+                    rsCriteria.Open("Select Criteria2 from [tblCriteria2] where TaskName =" & Quotes(_taskName) _
+                    & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+                Else
+                    OpenRecordsetEx_WithLocation(_connection, rsCriteria, "Select Criteria2 from [InfotblCriteria2] where TaskName =" & Quotes(_taskName) _
+                        & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), CursorLocation.adUseClient)
+                End If
+                Do While Not rsCriteria.EOF
+                    ' Each criterion is collected on its own, with a single-entry criteria list.
+                    ReDim criteriaList(0)
+                    ' The first two characters are a prefix. ".." values are passed whole.
+                    ' Otherwise the text after the first backslash follows the prefix, so
+                    ' "ABsrv\dir" gives "ABdir".
+                    criteriaPrefix = Microsoft.VisualBasic.Left(rsCriteria("Criteria2").value, 2)
+                    If criteriaPrefix = ".." Then
+                        criteria = rsCriteria("Criteria2").value
+                    Else
+                        criteria = criteriaPrefix & Mid(rsCriteria("Criteria2").value, InStr(rsCriteria("Criteria2").value, "\") + 1)
+                    End If
+                    criteriaList(0) = criteria
+                    ' For "D" and "S" prefixes, the characters between the prefix and the first
+                    ' backslash name the target. The target replaces the schedule's sources and
+                    ' counts for this criterion. Any other prefix reuses the lists left by the
+                    ' previous criterion or by the schedule.
+                    If Microsoft.VisualBasic.Left(criteriaPrefix, CInt("1")) = "D" Then
+                        _copyCount = 0
+                        _pageCount = 0
+                        sourceName = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
+                        sourceName = GetDomainControllerName(sourceName)
+                        ' If no domain controller name comes back, the raw name is used as a local
+                        ' source instead.
+                        If CInt(Len(Trim(sourceName))) <> 0 Then
+                            _pageCount = 1
+                            _copyCount = 0
+                            ReDim servers(0)
+                            servers(0) = "\\" & sourceName
+                            conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
+                                    "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(sourceName) & ")")
+                        Else
+                            _copyCount = 1
+                            _pageCount = 0
+                            ReDim localSources(_copyCount)
+                            localSources(0) = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
+                            conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
+                                        "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(localSources(0)) & ")")
+                        End If
+                    ElseIf Microsoft.VisualBasic.Left(criteriaPrefix, CInt("1")) = "S" Then
+                        _copyCount = 0
+                        _pageCount = 1
+                        ReDim servers(0)
+                        servers(0) = "\\" & Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
+                        sourceName = Mid(servers(0), 3)
+                        conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
+                                    "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(sourceName) & ")")
+                    End If
+                    ' Collection runs once per saved criterion, each time with that criterion's
+                    ' target lists.
+                    CollectReport(report, True, localSources, servers, criteriaList)
+                    rsCriteria.MoveNext()
+                Loop
+
+                rsCriteria.Close()
+                rsCriteria = Nothing
+            Else
+                ' Without criteria, all schedule sources are collected in a single call.
+                CollectReport(report, False, localSources, servers, Nothing)
+            End If
+            ' The grid and export read the report data through their own database name, so this
+            ' connection is no longer needed.
+            conn.Close()
+            conn = Nothing
+            _progressControl.Increment()
+            LblStatus.Text = "Exporting report..."
+            Refresh()
+            query = report.Query
+            ' The grid header also serves as the title passed to export and mail.
+            _scheduleName = report.GetGridHeader
+            FillDGrid(.GGrid, query, IIf(BackEndDatabase = 0, .DbName("."), .SingleSQLDbName(".")), report.GetGridHeader(), False, True)
+            .GStr_Tab = report.GetReportName(_dbRecordset("Report Name").value)
+
+            If _dbRecordset("Export").value = "Y" Then
+                ' The display name is the part of the last sourceName after its first backslash,
+                ' or the whole name if there is none.
+                If InStr(sourceName, "\") = 0 Then
+                    displayName = sourceName
+                Else
+                    displayName = Mid(sourceName, InStr(sourceName, "\") + 1)
+                End If
+                reportDbName = String.Empty
+                If BackEndDatabase = 0 Then
+                    reportDbName = .DbName(".")
+                Else
+                    reportDbName = .SingleSQLDbName(".")
+                End If
+                ShowReportViewerEX(.GStr_Tab, query, reportDbName, .Gstr_ExportPath,
+                .Gstr_ExportFormat, displayName, _dbRecordset("Print").value, selectedPrinter, _scheduleName, .GStr_Tab)
+            End If
+            ' This status is shown even when no mail is sent.
+            LblStatus.Text = "Emailing report..."
+            If sendMail = "Y" Then
+                If InStr(sourceName, "\") = 0 Then
+                    displayName = sourceName
+                Else
+                    displayName = Mid(sourceName, InStr(sourceName, "\") + 1)
+                End If
+                Dim sendPassword As Boolean
+                If sendPasswordFlag = "Y" Then
+                    sendPassword = True
+                Else
+                    sendPassword = False
+                End If
+                Dim mailDbName As String
+                mailDbName = String.Empty
+                If BackEndDatabase = 0 Then
+                    mailDbName = .DbName(".")
+                Else
+                    mailDbName = .SingleSQLDbName(".")
+                End If
+                SendPowerMail(.Gstr_ExportPath, mailTo, mailCc, mailSubject, mailBody, mailFrom, mailServer, sendPassword, displayName, _
+                           .GStr_Tab, query, mailDbName, True, _scheduleName, False, Nothing)
+            End If
+            _progressControl.Increment()
+            Refresh()
+            report = Nothing
+            rsSchedule.Close()
+            rsSchedule = Nothing
+        End With
+    End Sub
+#End Region
+End Class

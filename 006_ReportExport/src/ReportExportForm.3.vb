@@ -1,0 +1,323 @@
+Partial Friend Class ReportExportForm
+    Inherits System.Windows.Forms.Form
+
+    Private Sub ExecuteScheduledReport(ByVal Str_SendMail As String, ByVal FromAddress As String, ByVal Toaddress As String, ByVal Subject As String, ByVal ccAddress As String, ByVal bccAddress As String, ByVal Attachement As String, ByVal ZipReport As String, ByVal ProfileName As String, ByVal ArgProfileType As ScheduleHelpers.ProfileType2, ByVal ArgHostOption As ScheduleHelpers.HostInputOption)
+        ' A failing statement is skipped and the next one runs, so a failed open or query does not
+        ' stop the collect, export and mail steps.
+        On Error Resume Next
+        Dim IsCriteriaRequired As Boolean
+        Dim CriteriaFlag As Short
+        Dim PrinterExists As Boolean = False
+        Dim rsCriteria As Object = Nothing
+        Dim RSconn As Object = Nothing
+        Dim ObjRecordSet As Object
+        Dim rsTemp As Object = Nothing
+        Dim varPrinter As Object
+        Dim QuestionText As String
+        Dim DomainName As String = ""
+        Dim rsProfile As Object = Nothing
+        Dim RstProfileList As Object = Nothing
+        Dim CriteriaValue As String
+        Dim PrinterName As String = ""
+        Dim ReportSuffix As String
+        Dim Query As String = ""
+        Dim CriteriaPrefix As String
+        Dim DomainList() As Object = {}
+        Dim CriteriaItem() As Object
+        Dim ComputerList() As Object = {}
+        Dim HasHostConfig, HasDomainConfig As Boolean
+        Dim IsSingleDomainLimit As Boolean = False
+
+        ' The printer check only runs when a printer name is set. If that printer is not
+        ' installed, the run stops before any database work, export or mail.
+        If _printerName <> "" Then
+            For Each varPrinter In Drawing.Printing.PrinterSettings.InstalledPrinters
+
+                'Printer Name may not be found
+                If varPrinter = _printerName Then
+
+                    PrinterName = varPrinter
+                    PrinterExists = True
+
+                    Exit For
+
+                End If
+
+            Next
+
+            If PrinterExists = False Then
+
+                'Stop further execution as printer not exist
+                Exit Sub
+
+            End If
+
+        End If
+
+        Dim DataHandler As NTFSAuditorManager.DataHandler = _dataHandler
+        ' Columns are cleared so FillDGrid below builds the grid from this report's header alone.
+        DataHandler.GFrm.ReportGrid.ColumnCount = 0
+        DataHandler.GStr_Resource = ("Reports") 'the database type is not known yet, so the Reports resource is used for both MS Access and SQL
+        If BackEndDatabase = 0 Then
+            DataHandler.CheckDb(".")
+            RSconn = CreateObject("ADODB.Connection")
+            RSconn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
+        Else
+            DataHandler.CheckScheduleSQLDB(".", _dataHandler.Gstr_TableTimeStamp)
+            Call OpenDBConnectionEx(RSconn, _dataHandler.SingleSQLDbName("Reports"))
+        End If
+        ' This clears earlier target rows for this task, so the inserts below hold only this run's
+        ' hosts or domains. It must run before CreateReportConfig and the inserts.
+        RSconn.Execute("Delete from [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] where TaskName = " & Quotes(_taskName))
+
+        CreateReportConfig()
+
+        LoadReportCriteria()
+
+        If BackEndDatabase = 0 Then
+            rsTemp = CreateObject("ADODB.RecordSet")
+            rsTemp.CursorLocation = 3 'adUseClient
+            rsTemp.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+        Else
+            Call OpenRecordsetEx_WithLocation(_connection, rsTemp, "Select * from [InfotblSchedules] Where LOWER(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), ScheduleHelpers.CursorLocation.adUseClient)
+        End If
+        ObjRecordSet = New NTFSAuditorManager.Reports()
+        ObjRecordSet.gobj_DataHandler = _dataHandler
+        NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackEndDatabase
+        NTFSAuditorCommon.ADConnectionManager.SQLServerName = SQLServerName
+        NTFSAuditorCommon.ADConnectionManager.SQLServerUserName = SQLServerUserName
+        NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword = SQLServerUserPassword
+        NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = CurrentAuthMode
+
+        ' Profile targets are read only when a schedule row matches this task (compared in lower
+        ' case) and this report tab.
+        If Not rsTemp.EOF Then
+            LblStatus.Text = "Collecting report settings..."
+            Me.Refresh()
+            DataHandler.GStr_Tab = "Reports-" & _dbRecordset("Report Name").value
+
+            _pageCount = 0
+
+            _copyCount = 0
+            Call EnsureProfileComputerLists(IIf(BackEndDatabase = 0, _dataHandler.DbName("Reports"), _dataHandler.SingleSQLDbName("Reports")), _dbRecordset("Report Name").value, ArgHostOption, ProfileName, ArgProfileType)
+            HasHostConfig = False
+            HasDomainConfig = False
+            If BackEndDatabase = 0 Then
+                RstProfileList = CreateObject("ADODB.Connection")
+                rsProfile = CreateObject("ADODB.Recordset")
+                HasHostConfig = OpenConnection(RstProfileList, _dataHandler.DbName("Reports"))
+            Else
+                HasHostConfig = OpenDBConnectionEx(RstProfileList, _dataHandler.SingleSQLDbName("Reports"))
+            End If
+
+            ' HasHostConfig holds whether the connection opened and HasDomainConfig whether the
+            ' profile query opened. Rows are read only when both are True.
+            If HasHostConfig = True Then
+                If BackEndDatabase = 0 Then
+                    HasDomainConfig = OpenRecordSet(rsProfile, "SELECT * FROM [tblProfileComputerList] WHERE [Profile Name] = " & Quotes(ProfileName), RstProfileList, ScheduleHelpers.CursorType.adOpenForwardOnly, ScheduleHelpers.LockType.adLockReadOnly, ScheduleHelpers.CursorLocation.adUseServer)
+                Else
+                    HasDomainConfig = OpenRecordsetEx(RstProfileList, rsProfile, "SELECT * FROM [" & _dataHandler.Gstr_TableTimeStamp & "tblProfileComputerList] WHERE [Profile Name] = " & Quotes(ProfileName))
+                End If
+                If HasDomainConfig = True Then
+
+                    Dim StrDomainNameAr As String = String.Empty
+
+                    Dim CheckedDomainArray As New System.Collections.Generic.List(Of String)()
+
+                    While Not rsProfile.EOF
+
+                        If IsSingleDomainLimit = False Then
+
+                            ' Host reports add one "\\host" entry per profile row, counted by
+                            ' _pageCount. Domain-only reports add each domain once, counted by
+                            ' _copyCount. Rows (A,d1),(B,d1),(C,d2) give three computers or two
+                            ' domains.
+                            If Not IsOnlyDomainReport(_dbRecordset("Report Name").value) Then
+                                _pageCount = _pageCount + 1
+                                ' ReDim Preserve grows the array by one and keeps earlier entries,
+                                ' so the new entry goes at index count - 1.
+                                ReDim Preserve ComputerList(_pageCount - 1)
+                                ComputerList(_pageCount - 1) = "\\" & rsProfile("Host Name").Value
+                                RSconn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsProfile("Host Name").Value) & ")")
+                            Else
+                                ' List.Contains compares strings exactly and case-sensitively, so
+                                ' "CORP" and "corp" are kept as separate domains.
+                                If Not CheckedDomainArray.Contains(rsProfile("Domain Name").Value) Then
+                                    CheckedDomainArray.Add(rsProfile("Domain Name").Value)
+                                    _copyCount = _copyCount + 1
+                                    ReDim Preserve DomainList(_copyCount - 1)
+                                    DomainList(_copyCount - 1) = rsProfile("Domain Name").Value
+                                    RSconn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsProfile("Domain Name").Value) & ")")
+                                End If
+                            End If
+
+                        Else
+
+                            Call WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), 0, "This evaluation version of NTFS Security Auditor generates reports for a single domain only. This version generates reports only for the " & Quotes(StrDomainNameAr) & " domain (based on the domain you had selected during the first run of the application", "Schedule", "CollectBuiltinReportDataForScanProfile", rsProfile("Domain Name").Value)
+
+                        End If
+                        rsProfile.MoveNext()
+                    End While
+
+                End If
+
+            End If
+
+        End If
+
+        DataHandler.GStr_Tab = "Reports-" & _dbRecordset("Report Name").value
+        LblStatus.Text = "Collecting report..."
+        Me.Refresh()
+        IsCriteriaRequired = ObjRecordSet.IsCriteriaRequiredToCollect(_dbRecordset("Report Name").value)
+        If IsCriteriaRequired = True Then
+            CriteriaFlag = 0
+
+            'collect the type of target computer criteria and the value by which the report will be generated
+            If BackEndDatabase = 0 Then
+                rsCriteria = CreateObject("ADODB.Recordset")
+                rsCriteria.Open("Select Criteria2 from tblCriteria2 where TaskName =" & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+            Else
+                Call OpenRecordsetEx_WithLocation(_connection, rsCriteria, "Select Criteria2 from [InfotblCriteria2] where TaskName =" & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), ScheduleHelpers.CursorLocation.adUseClient)
+            End If
+
+            While Not rsCriteria.EOF
+                CriteriaItem = New Object(0) {}
+                ' Criteria2 values are read as two prefix characters, a name ending at the first
+                ' backslash, then the rest. For "DXcorp\abc" this gives CriteriaValue "DXabc" and
+                ' the name "corp". A value starting with ".." is passed on unchanged.
+                CriteriaPrefix = Microsoft.VisualBasic.Left(rsCriteria("Criteria2").value, 2)
+                If CriteriaPrefix = ".." Then
+                    CriteriaValue = rsCriteria("Criteria2").value
+                Else
+                    CriteriaValue = CriteriaPrefix & Mid(rsCriteria("Criteria2").value, InStr(rsCriteria("Criteria2").value, "\") + 1)
+                End If
+
+                CriteriaItem(0) = CriteriaValue
+
+                ' Only the first prefix letter is tested. "D" resolves the domain to a controller
+                ' and "S" targets the named host. Each criteria row replaces the target lists and
+                ' counts built from the profile.
+                If Microsoft.VisualBasic.Left(CriteriaPrefix, CInt("1")) = "D" Then 'for all domain selected
+                    _copyCount = 0
+                    _pageCount = 0
+                    DomainName = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
+                    DomainName = GetDomainControllerName(DomainName)
+
+                    ' If a controller name is found, the report runs against that controller as a
+                    ' single computer. Otherwise the bare domain name is used as a domain target.
+                    If Len(Trim(DomainName)) <> 0 Then
+                        _pageCount = 1
+                        _copyCount = 0
+                        ReDim ComputerList(0)
+                        ComputerList(0) = "\\" & DomainName
+                        RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainName) & ")")
+
+                    Else
+                        _copyCount = 1
+                        _pageCount = 0
+                        ReDim DomainList(_copyCount)
+                        DomainList(0) = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
+                        RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainList(0)) & ")")
+                    End If
+
+                ElseIf Microsoft.VisualBasic.Left(CriteriaPrefix, CInt("1")) = "S" Then ' particular domain selected
+
+                    _copyCount = 0
+                    _pageCount = 1
+                    ReDim ComputerList(0)
+                    ComputerList(0) = "\\" & Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
+                    ' Starting at character 3 drops the leading "\\" again, so the config row and
+                    ' the report suffix hold the plain name.
+                    DomainName = Mid(CStr(ComputerList(0)), 3)
+                    RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainName) & ")")
+                End If
+
+                ' Collection runs once per criteria row, using the lists as that row left them.
+                Call CollectReport(ObjRecordSet, True, DomainList, ComputerList, CriteriaItem)
+
+                rsCriteria.MoveNext()
+            End While
+
+            rsCriteria.Close()
+
+            rsCriteria = Nothing
+        Else
+
+            Call CollectReport(ObjRecordSet, False, DomainList, ComputerList, Nothing)
+        End If
+        RSconn.Close()
+        RSconn = Nothing
+        ' Progress moves once after collection and once after delivery.
+        _progressControl.Increment()
+
+        LblStatus.Text = "Exporting report..."
+
+        Me.Refresh()
+
+        Query = ObjRecordSet.Query
+        _scheduleName = ObjRecordSet.GetGridHeader
+        FillDGrid(DataHandler.GGrid, Query, IIf(BackEndDatabase = 0, DataHandler.DbName("."), DataHandler.SingleSQLDbName(".")), ObjRecordSet.GetGridHeader, False, True)
+
+        DataHandler.GStr_Tab = ObjRecordSet.GetReportName(_dbRecordset("Report Name").value)
+
+        ' This is the only call here that receives the Print value and printer name, so they take
+        ' effect only when Export is "Y".
+        If _dbRecordset("Export").value = "Y" Then
+            ' The suffix is the text after the first backslash in DomainName. DomainName is set
+            ' only by criteria rows, so it stays "" when no criteria apply.
+            If InStr(DomainName, "\") = 0 Then
+                ReportSuffix = DomainName
+            Else
+                ReportSuffix = Mid(DomainName, InStr(DomainName, "\") + 1)
+            End If
+
+            Dim strDbNameExport As String = String.Empty
+            If BackEndDatabase = 0 Then
+                strDbNameExport = DataHandler.DbName(".")
+            Else
+                strDbNameExport = DataHandler.SingleSQLDbName(".")
+            End If
+
+            ShowReportViewerEX(DataHandler.GStr_Tab, Query, strDbNameExport, DataHandler.Gstr_ExportPath, DataHandler.Gstr_ExportFormat, ReportSuffix, _dbRecordset("Print").value, PrinterName, _scheduleName, DataHandler.GStr_Tab)
+        End If
+        LblStatus.Text = "Emailing report..."
+        ' Only an exact "Y" sends mail. Likewise only an exact "Y" in ZipReport zips the
+        ' attachment.
+        If Str_SendMail = "Y" Then
+            If InStr(DomainName, "\") = 0 Then
+                ReportSuffix = DomainName
+            Else
+                ReportSuffix = Mid(DomainName, InStr(DomainName, "\") + 1)
+            End If
+
+            Dim blnZipReport As Boolean
+
+            If ZipReport = "Y" Then
+                blnZipReport = True
+            Else
+                blnZipReport = False
+            End If
+
+            Dim strDbNameMail As String = String.Empty
+            If BackEndDatabase = 0 Then
+                strDbNameMail = DataHandler.DbName(".")
+            Else
+                strDbNameMail = DataHandler.SingleSQLDbName(".")
+            End If
+            Call SendPowerMail(DataHandler.Gstr_ExportPath, Toaddress, Subject, Attachement, ccAddress, bccAddress, FromAddress, blnZipReport, ReportSuffix, DataHandler.GStr_Tab, Query, strDbNameMail, True, _scheduleName, False, Nothing)
+        End If
+        _progressControl.Increment()
+
+        Me.Refresh()
+
+        QuestionText = ""
+        ObjRecordSet = Nothing
+
+        ' rsTemp stays open through the whole run and is closed only here.
+        rsTemp.Close()
+        rsTemp = Nothing
+
+        DataHandler = Nothing
+    End Sub
+
+End Class
