@@ -39,6 +39,7 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             If Style <> "" AndAlso TypeOf Expression Is Date Then
                 Return CDate(Expression).ToString(DateStyle(Style))
             End If
+            If TypeOf Expression Is String AndAlso Not IsNumeric(Expression) Then Return CStr(Expression)
             Return Strings.Format(Expression, Style)
         End Function
 
