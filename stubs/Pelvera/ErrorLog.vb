@@ -17,6 +17,8 @@ Namespace Pelvera.Office.Application.Logging
         Property ErrorLogPath As String
         ''' <summary>Appends a line: time, module, procedure and the details, tab separated.</summary>
         Sub WriteToLog(ByVal moduleName As String, ByVal procedureName As String, ByVal ParamArray details() As String)
+        ''' <summary>Appends the exception's message and stack trace.</summary>
+        Sub WriteToLog(ByVal moduleName As String, ByVal procedureName As String, ByVal exception As Exception)
     End Interface
 
     Public NotInheritable Class ErrorLog
@@ -72,6 +74,10 @@ Namespace Pelvera.Office.Application.Logging
                     ' A log that cannot be written must not break the caller's error path.
                 Catch ex As UnauthorizedAccessException
                 End Try
+            End Sub
+
+            Public Sub WriteToLog(ByVal moduleName As String, ByVal procedureName As String, ByVal exception As Exception) Implements IErrorLogWriter.WriteToLog
+                WriteToLog(moduleName, procedureName, exception.Message, exception.StackTrace)
             End Sub
         End Class
     End Class
