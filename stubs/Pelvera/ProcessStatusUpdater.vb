@@ -64,6 +64,7 @@ Namespace Pelvera.Office.Application.UI
         Private _window As StatusWindow
         Private _canCancel As Boolean
         Private _marqueeStyle As Boolean
+        Private _showProgressBar As Boolean = True
         Private _processName As String = String.Empty
         Private _cancelled As Boolean
 
@@ -95,6 +96,16 @@ Namespace Pelvera.Office.Application.UI
             End Set
         End Property
 
+        Public Property ShowProgressBar() As Boolean
+            Get
+                Return _showProgressBar
+            End Get
+            Set(ByVal value As Boolean)
+                _showProgressBar = value
+                If _window IsNot Nothing Then _window.Bar.Visible = value
+            End Set
+        End Property
+
         ''' <summary>The status window of the running process (owner for dialogs the process shows).</summary>
         Public ReadOnly Property UpdaterUI() As Form
             Get
@@ -113,6 +124,7 @@ Namespace Pelvera.Office.Application.UI
             _cancelled = False
             window.CancelButton.Enabled = _canCancel
             window.Bar.Style = If(_marqueeStyle, ProgressBarStyle.Marquee, ProgressBarStyle.Continuous)
+            window.Bar.Visible = _showProgressBar
             AddHandler window.CancelButton.Click, AddressOf OnCancelClick
             AddHandler window.Shown,
                 Sub()
