@@ -97,7 +97,7 @@ Namespace Pelvera.ReportViewer.Manager
             For Each row As DataRow In Table.Rows
                 lines.Add(String.Join(",", row.ItemArray.Select(quote)))
             Next
-            File.WriteAllLines(fileName, lines, System.Text.Encoding.UTF8)
+            File.WriteAllLines(fileName, lines, New System.Text.UTF8Encoding(False))
         End Sub
 
         Private Sub WriteHtml(ByVal fileName As String, ByVal reportName As String)

@@ -155,8 +155,8 @@ Namespace Pelvera.ReportViewer.Manager
         End Sub
 
         Protected Overrides Sub OnShown(ByVal e As EventArgs)
-            MyBase.OnShown(e)
             If _subject.Text = "" Then _subject.Text = ReportName
+            MyBase.OnShown(e)
         End Sub
 
         Private Sub OnSend(ByVal sender As Object, ByVal e As EventArgs)
