@@ -33,6 +33,7 @@ Namespace ADODB
     <ProgId("ADODB.Connection")>
     Public Class Connection
         Friend Db As SqliteConnection
+        Friend TSql As Boolean ' a "sqloledb" connection to the SQL Server stand-in
         Public Property ConnectionString As String = ""
         Public Property Provider As String = "MSDASQL"
         Public Property CursorLocation As Integer = CursorLocationEnum.adUseServer
@@ -56,6 +57,15 @@ Namespace ADODB
             End If
             Dim parts As Dictionary(Of String, String) = JetSql.ParseConnectionString(Me.ConnectionString)
             If parts.ContainsKey("Provider") Then Provider = parts("Provider")
+            If Provider.StartsWith("sqloledb", StringComparison.OrdinalIgnoreCase) Then
+                Try
+                    Db = SqlServer.Connect(Me.ConnectionString)
+                Catch ex As SqlClient.SqlException
+                    Throw JetSql.AdoError(If(ex.Number = 18456, -2147217843, JetSql.E_FAIL), ex.Message)
+                End Try
+                TSql = True
+                Return
+            End If
             If Not Provider.StartsWith("Microsoft.Jet.OLEDB", StringComparison.OrdinalIgnoreCase) Then
                 Throw JetSql.AdoError(JetSql.E_FAIL, "Provider cannot be found. It may not be properly installed. (" & Provider & ")")
             End If
@@ -79,7 +89,7 @@ Namespace ADODB
         Friend Function Run(ByVal sql As String, ByVal params As IList(Of Object), ByRef RecordsAffected As Object, ByVal Options As Integer) As Object
             If Db Is Nothing Then Throw JetSql.AdoError(JetSql.E_FAIL, "Operation is not allowed when the object is closed.")
             If Options <> -1 AndAlso (Options And 128) = 128 OrElse Not JetSql.ReturnsRows(sql) Then
-                RecordsAffected = JetSql.ExecuteNonQuery(Db, sql, params)
+                RecordsAffected = JetSql.ExecuteNonQuery(Db, sql, params, TSql)
                 If Options <> -1 AndAlso (Options And 128) = 128 Then Return Nothing
                 Return New Recordset()
             End If
@@ -183,13 +193,19 @@ Namespace ADODB
             ActiveConnection = cn
             Source = sql
             _params = params
-            Dim text As String = JetSql.Translate(sql)
+            Dim text As String
+            Try
+                text = JetSql.Prepare(cn.Db, sql, cn.TSql)
+            Catch ex As SqliteException
+                Throw JetSql.JetError(ex)
+            End Try
             Dim blanked As String = Regex.Replace(text, "'([^']|'')*'", "''")
-            Dim m As Match = SingleTable.Match(blanked)
+            Dim m As Match = SingleTable.Match(text)
             _table = Nothing
-            If m.Success AndAlso Not Regex.IsMatch(blanked, "\b(distinct|group|union|join|having|count|max|min|sum)\b", RegexOptions.IgnoreCase) Then
+            If m.Success AndAlso SingleTable.IsMatch(blanked) AndAlso Not Regex.IsMatch(blanked, "\b(distinct|group|union|join|having|count|max|min|sum)\b", RegexOptions.IgnoreCase) Then
+                ' The rowid goes last, so that ORDER BY 1 still means the first column.
                 _table = m.Groups(2).Value
-                text = Regex.Replace(text, "^\s*select\s", "SELECT rowid AS [__rowid__], ", RegexOptions.IgnoreCase)
+                text = "SELECT " & m.Groups(1).Value & ", rowid AS [__rowid__] FROM " & text.Substring(m.Groups(2).Index)
             End If
             Names.Clear() : DeclTypes.Clear() : _rows.Clear() : _rowIds.Clear() : _deleted.Clear()
             Try
@@ -197,18 +213,18 @@ Namespace ADODB
                     cmd.CommandText = text
                     JetSql.AddParameters(cmd, params)
                     Using r As SqliteDataReader = cmd.ExecuteReader()
-                        Dim first As Integer = If(_table Is Nothing, 0, 1)
-                        For k As Integer = first To r.FieldCount - 1
+                        Dim last As Integer = If(_table Is Nothing, r.FieldCount, r.FieldCount - 1)
+                        For k As Integer = 0 To last - 1
                             Names.Add(r.GetName(k))
                             DeclTypes.Add(r.GetDataTypeName(k))
                         Next
                         While r.Read()
                             Dim row(Names.Count - 1) As Object
                             For k As Integer = 0 To row.Length - 1
-                                row(k) = ReadValue(r, k + first)
+                                row(k) = ReadValue(r, k)
                             Next
                             _rows.Add(row)
-                            _rowIds.Add(If(first = 1, Convert.ToInt64(r.GetValue(0)), -1L))
+                            _rowIds.Add(If(_table Is Nothing, -1L, Convert.ToInt64(r.GetValue(last))))
                             _deleted.Add(False)
                         End While
                     End Using

@@ -71,11 +71,14 @@ Friend Module JetSql
         Return cn
     End Function
 
-    ''' <summary>Runs a statement that returns no rows; returns the rows affected.</summary>
-    Friend Function ExecuteNonQuery(ByVal cn As SqliteConnection, ByVal sql As String, Optional ByVal params As IList(Of Object) = Nothing) As Integer
+    ''' <summary>Runs a statement that returns no rows; returns the rows affected. tsql: the
+    ''' statement is SQL Server's (stand-in 3), not Jet's.</summary>
+    Friend Function ExecuteNonQuery(ByVal cn As SqliteConnection, ByVal sql As String, Optional ByVal params As IList(Of Object) = Nothing, Optional ByVal tsql As Boolean = False) As Integer
         Try
+            Dim text As String = Prepare(cn, sql, tsql)
+            If text Is Nothing Then Return 0
             Using cmd As SqliteCommand = cn.CreateCommand()
-                cmd.CommandText = Translate(sql)
+                cmd.CommandText = text
                 AddParameters(cmd, params)
                 Return cmd.ExecuteNonQuery()
             End Using
@@ -84,9 +87,20 @@ Friend Module JetSql
         End Try
     End Function
 
+    ''' <summary>The statement as SQLite runs it; Nothing when it was a server statement that is
+    ''' done already (CREATE/DROP/ALTER DATABASE).</summary>
+    Friend Function Prepare(ByVal cn As SqliteConnection, ByVal sql As String, ByVal tsql As Boolean) As String
+        If tsql Then
+            sql = SqlServer.Prepare(cn, sql)
+            If sql Is Nothing Then Return Nothing
+        End If
+        Return Translate(sql, tsql)
+    End Function
+
     Friend Sub AddParameters(ByVal cmd As SqliteCommand, ByVal params As IList(Of Object))
         If params Is Nothing Then Return
         For Each v As Object In params
+            If TypeOf v Is SqliteParameter Then cmd.Parameters.Add(v) : Continue For
             cmd.Parameters.Add(New SqliteParameter With {.Value = If(v, DBNull.Value)})
         Next
     End Sub
@@ -103,7 +117,7 @@ Friend Module JetSql
 
     ''' <summary>Jet SQL as SQLite reads it: '&amp;' joins, "strings", #dates#, lcase/ucase, text
     ''' column types, and ALTER COLUMN (Jet only widens Text there: SQLite text has no width).</summary>
-    Friend Function Translate(ByVal sql As String) As String
+    Friend Function Translate(ByVal sql As String, Optional ByVal tsql As Boolean = False) As String
         Dim m As Match = AlterColumn.Match(sql)
         ' Still fails, as Jet does, when the table or column is missing.
         If m.Success Then Return "SELECT " & m.Groups(2).Value & " FROM " & m.Groups(1).Value & " WHERE 0"
@@ -113,8 +127,11 @@ Friend Module JetSql
         Dim i As Integer = 0
         While i < sql.Length
             Dim c As Char = sql(i)
-            If c = "'"c OrElse c = """"c OrElse c = "["c OrElse c = "#"c Then
-                sb.Append(TranslatePlain(plain.ToString(), isDdl)) : plain.Clear()
+            If c = "'"c OrElse (c = """"c AndAlso Not tsql) OrElse c = "["c OrElse (c = "#"c AndAlso Not tsql) Then
+                Dim before As String = TranslatePlain(plain.ToString(), isDdl)
+                ' SQL Server joins strings with '+': next to a string literal it is a join.
+                If tsql AndAlso c = "'"c AndAlso before.TrimEnd().EndsWith("+") Then before = before.TrimEnd().TrimEnd("+"c) & " || "
+                sb.Append(before) : plain.Clear()
                 Dim close As Char = If(c = "["c, "]"c, c)
                 Dim j As Integer = i + 1
                 Dim body As New StringBuilder()
@@ -139,6 +156,13 @@ Friend Module JetSql
                     Case Else : sb.Append("'").Append(body.ToString().Replace("'", "''")).Append("'")
                 End Select
                 i = j + 1
+                If tsql AndAlso c = "'"c Then
+                    Dim k As Integer = i
+                    While k < sql.Length AndAlso Char.IsWhiteSpace(sql(k))
+                        k += 1
+                    End While
+                    If k < sql.Length AndAlso sql(k) = "+"c Then sb.Append(" || ") : i = k + 1
+                End If
             Else
                 plain.Append(c) : i += 1
             End If
