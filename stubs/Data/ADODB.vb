@@ -180,8 +180,8 @@ Namespace ADODB
                 Me.ActiveConnection = cn
             End If
             Dim sql As String = CStr(Me.Source)
-            ' A bare table name (adCmdTable) reads the whole table.
-            If Not sql.Trim().Contains(" ") AndAlso Not JetSql.ReturnsRows(sql) Then sql = "SELECT * FROM [" & sql.Trim().Trim("["c, "]"c) & "]"
+            ' A table name (adCmdTable 2, adCmdTableDirect 512, or a bare word) reads the whole table.
+            If Options = 2 OrElse Options = 512 OrElse Not sql.Trim().Contains(" ") AndAlso Not JetSql.ReturnsRows(sql) Then sql = "SELECT * FROM [" & sql.Trim().Trim("["c, "]"c) & "]"
             Load(sql, CType(Me.ActiveConnection, Connection), Nothing)
         End Sub
 
