@@ -20,6 +20,9 @@ Namespace Pelvera.Office.Application.UI
 
         Private _navigator As NavigatorBase
 
+        ''' <summary>The page's error provider (pages' designers initialise it).</summary>
+        Protected Friend FormViewError As ErrorProvider
+
         Public Sub New()
             Me.New(String.Empty)
         End Sub
@@ -27,6 +30,7 @@ Namespace Pelvera.Office.Application.UI
         Public Sub New(ByVal viewName As String)
             MyBase.New()
             Me.ViewName = viewName
+            FormViewError = New ErrorProvider(Me)
         End Sub
 
         Public Property ViewName As String
