@@ -4,6 +4,7 @@
 ' names (IsMDB) or into the recordsets the caller hands over (SQL Server).
 Imports System.IO
 Imports System.Security.AccessControl
+Imports WindowsNetwork
 
 Namespace NTFSSecurityAuditorSupport
 

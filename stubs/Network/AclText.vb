@@ -2,6 +2,7 @@
 ' the text a report shows for an access control entry read from the network file's SDDL.
 Imports System.IO
 Imports System.Security.AccessControl
+Imports WindowsNetwork
 
 Friend Module CollectorCommon
 

@@ -7,6 +7,8 @@ Imports System.IO
 Imports System.Security.AccessControl
 Imports System.Security.Principal
 
+Namespace WindowsNetwork
+
 Public Module NetworkHost
 
     Public Const NetworkFileVariable As String = "SECURITY_NETWORK_FILE"
@@ -421,3 +423,5 @@ Public Module NetworkHost
 #End Region
 
 End Module
+
+End Namespace

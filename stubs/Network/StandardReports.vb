@@ -5,6 +5,7 @@
 ' with DomainName " " and its bare name, a domain source with the domain and each computer's name.
 Imports System.IO
 Imports System.Security.AccessControl
+Imports WindowsNetwork
 
 Public MustInherit Class ReportCollector
 
