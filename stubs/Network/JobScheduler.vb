@@ -74,6 +74,31 @@ Namespace NTFSSecAudScheduleMgr
             Return New Job(t)
         End Function
 
+        ''' <summary>True when a task of that name is saved.</summary>
+        Public Function TaskExists(ByVal taskName As String) As Boolean
+            Return Find(Load(), taskName) IsNot Nothing
+        End Function
+
+        ''' <summary>True while a process runs the task's program with its parameters (read from /proc on this machine).</summary>
+        Public Function IsTaskRunning(ByVal taskName As String) As Boolean
+            Dim t As XElement = Find(Load(), taskName)
+            If t Is Nothing OrElse Not Directory.Exists("/proc") Then Return False
+            Dim app As String = Path.GetFileName(If(CStr(t.Attribute("application")), "").Replace("\"c, "/"c))
+            Dim params As String = If(CStr(t.Attribute("parameters")), "")
+            If app = "" Then Return False
+            For Each p As Process In Process.GetProcesses()
+                Dim cmdFile As String = "/proc/" & p.Id & "/cmdline"
+                Try
+                    If Not File.Exists(cmdFile) Then Continue For
+                    Dim args() As String = File.ReadAllText(cmdFile).Split(Chr(0))
+                    If args.Any(Function(a) a.EndsWith(app, StringComparison.OrdinalIgnoreCase)) AndAlso (params = "" OrElse String.Join(" ", args).Contains(params)) Then Return True
+                Catch ex As IOException
+                Catch ex As UnauthorizedAccessException
+                End Try
+            Next
+            Return False
+        End Function
+
         ''' <summary>Names of the saved tasks as the Tasks folder shows them ("name.job").</summary>
         Public Function GetTasks(Optional ByRef varTasks As Object = Nothing) As Object()
             Dim names() As Object = Load().Root.Elements("Task").Select(Function(t) CObj(CStr(t.Attribute("name")) & ".job")).ToArray()
