@@ -362,6 +362,7 @@ Namespace NTFSSecurityAuditorSupport
                     Dim visit As Action(Of String, String, Integer) = Nothing
                     visit = Sub(localDir As String, winDir As String, depth As Integer)
                                 Dim sddl As String = NetworkHost.GetSddl(winDir, host)
+                                If sddl = "" AndAlso withSecurity Then WriteError(s, h, key, 5, winDir, "Access is denied.")
                                 Dim own As Boolean = depth = 0 OrElse Not hideIdentical OrElse HasOwnEntry(sddl)
                                 Dim name As String = If(depth = 0, pair(0), Path.GetFileName(localDir))
                                 If own Then

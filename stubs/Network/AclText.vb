@@ -64,6 +64,7 @@ Friend Module CollectorCommon
     ''' <summary>One row per ACE of a descriptor: account, rights text, inherited, apply to, deny, SID.</summary>
     Friend Function AceRows(ByVal sddl As String, ByVal isFolder As Boolean) As List(Of String())
         Dim rows As New List(Of String())
+        If sddl = "" Then Return rows
         Dim sd As New RawSecurityDescriptor(sddl)
         If sd.DiscretionaryAcl Is Nothing Then Return rows
         For Each ace As GenericAce In sd.DiscretionaryAcl
@@ -79,6 +80,7 @@ Friend Module CollectorCommon
 
     ''' <summary>Owner of a descriptor as "AUTHORITY\name".</summary>
     Friend Function OwnerOf(ByVal sddl As String) As String
+        If sddl = "" Then Return ""
         Dim sd As New RawSecurityDescriptor(sddl)
         If sd.Owner Is Nothing Then Return ""
         Return NetworkHost.SidDisplayName(sd.Owner.Value)

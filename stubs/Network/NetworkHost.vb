@@ -309,15 +309,14 @@ Public Module NetworkHost
 
     ''' <summary>
     ''' The SDDL of a network or local path under a share: the Security entry for that path, else the
-    ''' one of its parent made inheritable to it. "" when the path is under no share.
+    ''' one of its parent made inheritable to it. "" when the path is under no share or the file gives
+    ''' no descriptor for it or a folder above it.
     ''' </summary>
     Public Function GetSddl(ByVal anyPath As String, Optional ByVal computerName As String = Nothing) As String
         Dim share As XElement = Nothing, rest As String = ""
         If Not FindShareOfPath(anyPath, computerName, share, rest) Then Return ""
         Dim parts As List(Of String) = rest.Split(New Char() {"\"c, "/"c}, StringSplitOptions.RemoveEmptyEntries).ToList()
         Dim sd As String = SecurityEntry(share, "")
-        If sd = "" Then sd = Attr(share, "folderSddl")
-        If sd = "" Then sd = "O:BAG:SYD:(A;OICI;FA;;;BA)(A;OICI;FA;;;SY)(A;OICI;0x1200a9;;;BU)"
         Dim local As String = ShareFolder(share)
         For i As Integer = 0 To parts.Count - 1
             Dim rel As String = String.Join("\", parts.Take(i + 1))
@@ -325,7 +324,7 @@ Public Module NetworkHost
             Dim own As String = SecurityEntry(share, rel)
             If own <> "" Then
                 sd = own
-            Else
+            ElseIf sd <> "" Then
                 sd = Inherit(sd, Not File.Exists(local))
             End If
         Next

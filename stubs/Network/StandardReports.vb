@@ -291,6 +291,7 @@ Namespace NTFSSecurityAuditorRPT
                     Dim visit As Action(Of String, String, Integer) = Nothing
                     visit = Sub(localDir As String, netDir As String, depth As Integer)
                                 Dim sddl As String = NetworkHost.GetSddl(netDir)
+                                If sddl = "" Then LogError(ErrorLogFileName, 5, "Access is denied: " & netDir, "Resources.GetFolderPermissions")
                                 Dim name As String = netDir.TrimEnd("\"c).Substring(netDir.TrimEnd("\"c).LastIndexOf("\"c) + 1)
                                 If files Then
                                     s.Add(propTable, "Host Name", "\\" & host, "Share Name", share, "Folder/File Name", name, "Folder/File Type", "Folder", "Folder/File Path", netDir, "Owner", OwnerOf(sddl))
