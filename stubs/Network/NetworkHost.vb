@@ -149,7 +149,14 @@ Public Module NetworkHost
         End If
         If share Is Nothing Then Return networkPath
         Dim f As String = ShareFolder(share)
-        If rest <> "" Then f = Path.Combine(f, rest.Replace("\"c, Path.DirectorySeparatorChar))
+        For Each part As String In rest.Split(New Char() {"\"c, "/"c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim exact As String = Path.Combine(f, part)
+            If Not Directory.Exists(exact) AndAlso Not File.Exists(exact) AndAlso Directory.Exists(f) Then
+                Dim found As String = Directory.GetFileSystemEntries(f).FirstOrDefault(Function(e) Same(Path.GetFileName(e), part))
+                If found IsNot Nothing Then exact = found
+            End If
+            f = exact
+        Next
         Return f
     End Function
 
@@ -298,6 +305,48 @@ Public Module NetworkHost
         Return Doc.Root.Descendants("Account").Where(Function(g) IsGroup(g) AndAlso Members(g).Contains(account)).ToList()
     End Function
 
+    ''' <summary>
+    ''' True when an account is a member, directly or through nested groups, of a group: Everyone and
+    ''' Authenticated Users hold every account; a BUILTIN SID (S-1-5-32-...) means that group of the
+    ''' computer named (or of any computer, when none is).
+    ''' </summary>
+    Public Function IsMemberOf(ByVal accountSid As String, ByVal groupSid As String, Optional ByVal computerName As String = Nothing) As Boolean
+        If Same(groupSid, "S-1-1-0") OrElse Same(groupSid, "S-1-5-11") Then Return True
+        Dim account As XElement = FindAccountBySid(accountSid)
+        If account Is Nothing Then Return False
+        Dim groups As IEnumerable(Of XElement) = Doc.Root.Descendants("Account").Where(Function(g) IsGroup(g) AndAlso Same(Attr(g, "sid"), groupSid))
+        If Not String.IsNullOrEmpty(computerName) AndAlso groupSid.StartsWith("S-1-5-32-") Then groups = groups.Where(Function(g) Same(AuthorityOf(g), BareName(computerName)))
+        Dim seen As New HashSet(Of XElement)
+        Dim pending As New Queue(Of XElement)(groups)
+        While pending.Count > 0
+            Dim g As XElement = pending.Dequeue()
+            If Not seen.Add(g) Then Continue While
+            For Each m As XElement In Members(g)
+                If m Is account OrElse Same(Attr(m, "sid"), accountSid) Then Return True
+                If IsGroup(m) Then pending.Enqueue(m)
+            Next
+        End While
+        Return False
+    End Function
+
+    ''' <summary>Sub-folders of a network folder ("\\HOST\Share\a"), as network paths; Directory.GetDirectories on the share's local folder.</summary>
+    Public Function GetDirectories(ByVal networkPath As String) As String()
+        Return Directory.GetDirectories(LocalPath(networkPath)).Select(Function(d) networkPath.TrimEnd("\"c) & "\" & Path.GetFileName(d)).ToArray()
+    End Function
+
+    ''' <summary>Files of a network folder, as network paths.</summary>
+    Public Function GetFiles(ByVal networkPath As String) As String()
+        Return Directory.GetFiles(LocalPath(networkPath)).Select(Function(f) networkPath.TrimEnd("\"c) & "\" & Path.GetFileName(f)).ToArray()
+    End Function
+
+    Public Function FileExists(ByVal networkPath As String) As Boolean
+        Return File.Exists(LocalPath(networkPath))
+    End Function
+
+    Public Function DirectoryExists(ByVal networkPath As String) As Boolean
+        Return Directory.Exists(LocalPath(networkPath))
+    End Function
+
     ''' <summary>"AUTHORITY\name" of an account.</summary>
     Public Function FullAccountName(ByVal account As XElement) As String
         Return AuthorityOf(account) & "\" & Attr(account, "name")
@@ -317,15 +366,14 @@ Public Module NetworkHost
         If Not FindShareOfPath(anyPath, computerName, share, rest) Then Return ""
         Dim parts As List(Of String) = rest.Split(New Char() {"\"c, "/"c}, StringSplitOptions.RemoveEmptyEntries).ToList()
         Dim sd As String = SecurityEntry(share, "")
-        Dim local As String = ShareFolder(share)
+        Dim targetIsFile As Boolean = File.Exists(LocalPath(anyPath, computerName))
         For i As Integer = 0 To parts.Count - 1
             Dim rel As String = String.Join("\", parts.Take(i + 1))
-            local = Path.Combine(local, parts(i))
             Dim own As String = SecurityEntry(share, rel)
             If own <> "" Then
                 sd = own
             ElseIf sd <> "" Then
-                sd = Inherit(sd, Not File.Exists(local))
+                sd = Inherit(sd, i < parts.Count - 1 OrElse Not targetIsFile)
             End If
         Next
         Return sd
