@@ -158,10 +158,10 @@ Partial Public Class ADConnectionManager
         ' ABForced empties the saved domain and server tables before the list is loaded and
         ' read.
         If ABForced Then
-            If BackEndDatabase = eDatabaseType.mMDB Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
                 Zap("tblADServers", CurrentPath("ARKMain.lst", True), "")
-            ElseIf BackEndDatabase = eDatabaseType.mSQL Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' The SQL database name is per machine, e.g. "NTFSSecurityAuditor-PC01", and
                 ' its tables carry the "MainDB" prefix.
                 ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
@@ -172,24 +172,24 @@ Partial Public Class ADConnectionManager
         Dim tblprefix = String.Empty
 
         ' The prefix applies only to the SQL table names; the MDB tables are unprefixed.
-        If BackEndDatabase = eDatabaseType.mSQL Then
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
             tblprefix = "MainDB"
         End If
 
 
         LoadADDomainList()
-        If BackEndDatabase = eDatabaseType.mMDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mStr_ProgConString = CreateObject("ADODB.Connection")
             mObjRs = CreateObject("ADODB.Recordset")
 
             mstatus1 = OpenConnection(mStr_ProgConString, CurrentPath("ArkMain.lst", True))
-        ElseIf BackEndDatabase = eDatabaseType.mSQL Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             mstatus1 = OpenDBConnectionEx(mStr_ProgConString, "NTFSSecurityAuditor-" & My.Computer.Name)
         End If
         If mstatus1 Then
-            If BackEndDatabase = eDatabaseType.mMDB Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mstatus = OpenRecordSet(mObjRs, "Select distinct * from tblADDomains", mStr_ProgConString, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly, CursorLocationEnum.adUseClient)
-            ElseIf BackEndDatabase = eDatabaseType.mSQL Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 mstatus = OpenRecordsetEx(mStr_ProgConString, mObjRs, "Select distinct * from [" & tblprefix & "tblADDomains]")
             End If
             If mstatus Then
@@ -251,12 +251,12 @@ Partial Public Class ADConnectionManager
 ' Reached on both the normal path and the error path. The recordset is closed before its
 ' connection, and the close calls must match the backend that opened them.
 L0:
-        If BackEndDatabase = eDatabaseType.mMDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseRecordset(mObjRs, True)
         Else
             CloseRecordsetEx(mObjRs)
         End If
-        If BackEndDatabase = eDatabaseType.mMDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseConnection(mStr_ProgConString)
         Else
             CloseDBConnectionEx(mStr_ProgConString)
@@ -634,36 +634,36 @@ Public Class ConnectAsInfo
 
         Select Case PropertyName
 
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRConnectionName
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyConnectionID
 
                 PropValue = ConnectionName
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRConnectionType
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyHostName
 
                 PropValue = ConnectionType
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRUsername
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyUserName
 
                 PropValue = Username
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRPassword
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyPassword
 
                 PropValue = Password
 
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRConnectionStatusEnum
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyConnectionStatus
 
                 PropValue = ConnectionStatus
 
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRUseCurDosCred
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyLoginCanceled
 
                 PropValue = UseCurDosCred
 
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRDomain
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyDomainName
 
                 PropValue = Domain
 
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRConnectionState
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyLastConnectionError
 
                 PropValue = ConnectionState
 
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRUserDescription
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyLastConnectionErrorDesc
                 PropValue = UserDescription
         End Select
 
@@ -678,31 +678,31 @@ Public Class ConnectAsInfo
 
         Select Case PropertyName
 
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRConnectionName
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyConnectionID
 
                 ConnectionName = CStr(varPropValue)
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRConnectionType
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyHostName
 
                 ConnectionType = CStr(varPropValue)
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRUsername
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyUserName
 
                 Username = CStr(varPropValue)
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRPassword
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyPassword
 
                 Password = CStr(varPropValue)
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRConnectionStatusEnum
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyConnectionStatus
 
                 ConnectionStatus = CType(varPropValue, ConnectionManager.ConMGRConnectionStatusEnum)
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRUseCurDosCred
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyLoginCanceled
 
                 UseCurDosCred = CBool(varPropValue)
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRDomain
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyDomainName
 
                 Domain = CStr(varPropValue)
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRConnectionState
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyLastConnectionError
 
                 ConnectionState = CInt(varPropValue)
-            Case ConnectionManager.ConMGRPropertyEnum.ConMGRUserDescription
+            Case ConnectionManager.ConMGRPropertyEnum.ConMgrPropertyLastConnectionErrorDesc
 
                 UserDescription = CStr(varPropValue)
         End Select

@@ -192,8 +192,8 @@ L1:
             BSuccess = True
 
 
-            frmMain.OnProcessStatusUpdate("Enumerating servers....")
-            frmMain.OnProcessStatusUpdate("Enumerating servers in domain" & Space(1) & str_Domain)
+            processupdater.OnProcessStatusUpdate("Enumerating servers....")
+            processupdater.OnProcessStatusUpdate("Enumerating servers in domain" & Space(1) & str_Domain)
 
 
 
@@ -220,7 +220,7 @@ L1:
             End If
 
 
-            frmMain.OnProcessStatusUpdate("Loading computers...")
+            processupdater.OnProcessStatusUpdate("Loading computers...")
 
 
         Catch ex As Exception
@@ -262,7 +262,7 @@ L1:
 
         Try
 
-            frmMain.OnProcessStatusUpdate("Binding to domain:" & Space(1) & strDomainName)
+            processupdater.OnProcessStatusUpdate("Binding to domain:" & Space(1) & strDomainName)
             strDomainController = mGlob.GetPDCName(strDomainName, False)
             If Not IsLocalBinding Then
                 If Not String.IsNullOrEmpty(strDomainController) Then
@@ -428,7 +428,7 @@ L1:
                 If ASuccess Then
                     For Each AStr In dcComputerItems.Keys
 
-                        frmMain.OnProcessStatusUpdate("Loading computers...")
+                        processupdater.OnProcessStatusUpdate("Loading computers...")
                         strServerType = String.Empty
 
                         ' The key comes from Keys, so the lookup always finds a value.
@@ -498,8 +498,8 @@ L1:
 
         GetADComputersInDomainsEx = True
 
-        frmMain.OnProcessStatusUpdate("Enumerating servers....")
-        frmMain.OnProcessStatusUpdate("Enumerating servers in" & Space(1) & str_Domain)
+        processupdater.OnProcessStatusUpdate("Enumerating servers....")
+        processupdater.OnProcessStatusUpdate("Enumerating servers in" & Space(1) & str_Domain)
 
         Dim PrefixBackendTable As Object = String.Empty
         If BackEndDatabase = 1 Then

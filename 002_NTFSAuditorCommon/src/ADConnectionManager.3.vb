@@ -11,7 +11,6 @@ Partial Public Class ADConnectionManager
 
 
 #Region " Variables "
-    Public Const [MODULE_NAME] As String = "NTFSAUDITOR-Main-ADConnectionManager"
 
 #End Region
 
@@ -320,14 +319,14 @@ Partial Public Class ADConnectionManager
                 'No connection is present so try to open binding in invisible mode
                 'with current login information
                 If IslogonContext = True Then
-                    If MakeBindingInvisibleMode(strDomainName, ServerEnumUserName, ServerEnumPassword, True, DirectCast(ParentContainer.UpdaterUI, Form)) Then
+                    If MakeBindingInvisibleMode(strDomainName, ServerEnumUserName, ServerEnumPassword, True, DirectCast(processupdater.UpdaterUI, Form)) Then
                         makebindingForDomain = False
                     End If
                 Else
                     Dim profilename As String = String.Empty
                     If ProfileManagment.IsProfileExists(ServerEnumUserName) Then
                         ServerEnumPassword = ProfileManagment.GetPasswordForProfile(ServerEnumUserName)
-                        If MakeBindingInvisibleMode(strDomainName, ServerEnumUserName, ServerEnumPassword, False, DirectCast(ParentContainer.UpdaterUI, Form)) Then
+                        If MakeBindingInvisibleMode(strDomainName, ServerEnumUserName, ServerEnumPassword, False, DirectCast(processupdater.UpdaterUI, Form)) Then
                             UpdateConnectionTable(strDomainName, "Connected")
                             makebindingForDomain = False
                         End If
@@ -501,7 +500,7 @@ Partial Public Class ADConnectionManager
         Try
             Dim objPasswordReq As New frmEnumeration
             objPasswordReq.Text = "Add domain"
-            objPasswordReq.OperationMode = ServerEditType.LDAP
+            objPasswordReq.OperationMode = frmEnumeration.Mode.Create
             ' The grid is refreshed only when the add-domain dialog returns OK.
             If objPasswordReq.ShowDialog() = DialogResult.OK Then
                 LoadExistingConnection(dgGrid)
@@ -517,8 +516,8 @@ Partial Public Class ADConnectionManager
         Dim returnvalue As Boolean
         Dim isconnected As Boolean = False
         Try
-            ParentContainer.OnProcessStatusUpdate("Connecting...")
-            ParentContainer.OnProcessStatusUpdate("Initializing connection....")
+            processupdater.OnProcessStatusUpdate("Connecting...")
+            processupdater.OnProcessStatusUpdate("Initializing connection....")
             ' The shared credentials are cleared first so that values from a previously
             ' selected domain cannot be used for this one.
             ServerEnumUserName = String.Empty
@@ -535,14 +534,14 @@ Partial Public Class ADConnectionManager
                     ' cell and the connection table directly.
                     If ProfileManagment.IsProfileExists(selectedusername) = True Then
                         strpwd = ProfileManagment.GetPasswordForProfile(selectedusername)
-                        If MakeBinding(selectedDomain, selectedusername, strpwd, False, ParentContainer.UpdaterUI) = True Then
-                            ParentContainer.OnProcessStatusUpdate("Binding to domain:" & Space(1) & selectedDomain)
+                        If MakeBinding(selectedDomain, selectedusername, strpwd, False, processupdater.UpdaterUI) = True Then
+                            processupdater.OnProcessStatusUpdate("Binding to domain:" & Space(1) & selectedDomain)
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Value = "Connected"
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.BackColor = Color.Green
 
                             ServerEnumUserName = selectedusername
                             ServerEnumPassword = strpwd
-                            ParentContainer.OnProcessStatusUpdate("Updating connection information....")
+                            processupdater.OnProcessStatusUpdate("Updating connection information....")
                             UpdateConnectionTable(selectedDomain, "Connected")
                             isconnected = True
                         Else
@@ -578,7 +577,7 @@ Partial Public Class ADConnectionManager
                             If String.IsNullOrEmpty(ServerEnumPassword) Then
                                 Dim objPasswordReq As New frmPasswordConnect(selectedDomain, selectedusername)
 
-                                If objPasswordReq.ShowDialog(ParentContainer.UpdaterUI) = Windows.Forms.DialogResult.OK Then
+                                If objPasswordReq.ShowDialog(processupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ServerEnumUserName = selectedusername
                                     ServerEnumPassword = objPasswordReq.txtPassword.Text.Trim()
                                 End If
@@ -587,10 +586,10 @@ Partial Public Class ADConnectionManager
 
                         If isLogonContext = False Then
                             If Not String.IsNullOrEmpty(ServerEnumUserName) AndAlso Not String.IsNullOrEmpty(ServerEnumPassword) Then
-                                ConnectToServer(selectedDomain, isLogonContext, ParentContainer.UpdaterUI, dgConnectEntries)
+                                ConnectToServer(selectedDomain, isLogonContext, processupdater.UpdaterUI, dgConnectEntries)
                             End If
                         Else
-                            ConnectToServer(selectedDomain, isLogonContext, ParentContainer.UpdaterUI, dgConnectEntries)
+                            ConnectToServer(selectedDomain, isLogonContext, processupdater.UpdaterUI, dgConnectEntries)
                         End If
                     End If
                 End If

@@ -46,7 +46,7 @@ Partial Public Class ADConnectionManager
         strComputerName = String.Empty
 
 
-        If BackEndDatabase = DB_TYPE_MSDE2K Then
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strMainDB = "MainDB"
         End If
 
@@ -59,7 +59,7 @@ Partial Public Class ADConnectionManager
 
         '-----------------------
         If Not mGlob.HasData(strSQL, _
-               IIf(BackEndDatabase = DB_TYPE_MDB, mGlob.CurrentPath("ARKMain.lst", True), _
+               IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), _
                 "NTFSSecurityAuditor-" & My.Computer.Name)) Then
             '-----------------------
 
@@ -72,16 +72,16 @@ Partial Public Class ADConnectionManager
             Call ADConnectionManager.StoredADComputersForDomain(strDomainName, penumComputerList)
         End If
 
-        If BackEndDatabase = DB_TYPE_MDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call mGlob.Zap("tblADServers", strDatabaseName, "[Domain Name]=" & mGlob.Quotes(strDomainName))
-        ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             Call mGlob.ZapSQLTable("[" & strMainDB & "tblADServers]", strDatabaseName, "[Domain Name]=" & mGlob.Quotes(strDomainName))
         End If
 
         '----------------------------------------
         'Remove entries previous entries for domain from the tblDomainSummaryHostsList
         '----------------------------------------
-        If BackEndDatabase = DB_TYPE_MDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strTableName = "tblDomainSummaryHostsList"
             ' Both sides are lowercased so that "CORP" and "corp" match the same rows.
             strWhere = "lcase([Domain Name]) = " & LCase(mGlob.Quotes(strDomainName))
@@ -90,7 +90,7 @@ Partial Public Class ADConnectionManager
             ' for the domain, while ARKInfo.src keeps rows that carry a TaskName.
             strWhere &= " And TaskName is null"
             Call mGlob.Zap(strTableName, mGlob.CurrentPath("ARKInfo.src", True), strWhere)
-        ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strTableName = "[" & strResName & "tblDomainSummaryHostsList" & "]"
             strWhere = "LOWER([Domain Name]) = " & LCase(mGlob.Quotes(strDomainName))
             Call mGlob.ZapSQLTable(strTableName, "NTFSSecurityAuditor-" & My.Computer.Name, strWhere)
@@ -101,26 +101,26 @@ Partial Public Class ADConnectionManager
         End If
 
         'Store computer names
-        If BackEndDatabase = DB_TYPE_MDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ConnObject = CreateObject("ADODB.Connection")
             blnConnected = mGlob.OpenConnection(ConnObject, mGlob.CurrentPath("ARKInfo.src", True))
-        ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnConnected = mGlob.OpenDBConnectionEx(ConnObject, "NTFSSecurityAuditor-" & My.Computer.Name)
         End If
 
 
         If blnConnected Then
-            If BackEndDatabase = DB_TYPE_MDB Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Connection = CreateObject("ADODB.Connection")
                 blnDomainConnected = mGlob.OpenConnection(Connection, mGlob.CurrentPath("ArkDom.ark", True))
-            ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnDomainConnected = mGlob.OpenDBConnectionEx(Connection, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
 
             If blnDomainConnected Then
 
 
-                If BackEndDatabase = DB_TYPE_MDB Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     DomainRecordSet = CreateObject("ADODB.Recordset")
                     ' strTableName was set by the delete step above, so on MDB it names
                     ' tblDomainSummaryHostsList. WHERE 1=2 returns no rows, giving an empty
@@ -130,7 +130,7 @@ Partial Public Class ADConnectionManager
                                         ConnObject, mGlob.CursorTypeEnum.adOpenDynamic, _
                                         mGlob.LockTypeEnum.adLockPessimistic, mGlob.CursorLocationEnum.adUseClient)
 
-                ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     blnDomainRecordSetOpened = mGlob.OpenRecordsetEx(ConnObject, DomainRecordSet, "SELECT * FROM [InfotblDomainSummaryHostsList] WHERE 1=2")
                 End If
 
@@ -149,7 +149,7 @@ Partial Public Class ADConnectionManager
                         DomainRecordSet.Update()
 
                         Dim DBname As String = String.Empty
-                        If BackEndDatabase = DB_TYPE_MSDE2K Then
+                        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
                             ' On MSDE both connections open the same database, so the "Dom"
                             ' prefix selects the domain copy of the table. On MDB that table
                             ' lives in ArkDom.ark.
@@ -173,26 +173,26 @@ Partial Public Class ADConnectionManager
 
                     Next
                     '-----------------------
-                    If BackEndDatabase = DB_TYPE_MDB Then
+                    If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(DomainRecordSet, True)
-                    ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+                    ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         CloseRecordsetEx(DomainRecordSet)
                     End If
                     '-----------------------
 
                 End If
 
-                If BackEndDatabase = DB_TYPE_MDB Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(Connection)
-                ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     CloseDBConnectionEx(Connection)
                 End If
 
             End If
 
-            If BackEndDatabase = DB_TYPE_MDB Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(ConnObject)
-            ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 CloseDBConnectionEx(ConnObject)
             End If
 
@@ -201,21 +201,21 @@ Partial Public Class ADConnectionManager
 ' Reached both on the normal path and through Resume CleanUp, so every object is closed here even
 ' after an error. Objects already closed above pass through these calls a second time.
 CleanUp:
-        If BackEndDatabase = DB_TYPE_MDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseRecordset(DomainRecordSet, True)
-        ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             CloseRecordsetEx(DomainRecordSet)
         End If
 
-        If BackEndDatabase = DB_TYPE_MDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseConnection(Connection)
-        ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             CloseDBConnectionEx(Connection)
         End If
 
-        If BackEndDatabase = DB_TYPE_MDB Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseConnection(ConnObject)
-        ElseIf BackEndDatabase = DB_TYPE_MSDE2K Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             CloseDBConnectionEx(ConnObject)
         End If
 
@@ -262,14 +262,14 @@ ErrHandler:
             If ConnectionTable.Rows.Count <= 0 Then
                 Exit Sub
             End If
-            Call OnProcessStatusUpdate("Collecting existing connection information...")
+            Call processupdater.OnProcessStatusUpdate("Collecting existing connection information...")
             rowCurrent = ConnectionTable.Select("[Domain Name]=" & mGlob.Quotes(strDomainName))
 
             Dim dataRow As Data.DataRow
             Dim index As Integer
             For Each dataRow In rowCurrent
 
-                Call OnProcessStatusUpdate("Loading connection information...")
+                Call processupdater.OnProcessStatusUpdate("Loading connection information...")
                 cnToEdit.OperationMode = 1
 
                 ' Column 2 drives two flags: "1" chooses the domain-selection mode and "True"
@@ -498,7 +498,7 @@ ErrHandler:
         Dim strSQL As String
         Dim strMainDB As Object = String.Empty
 
-        If BackEndDatabase = DB_TYPE_MSDE2K Then
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strMainDB = "MainDB"
         End If
         Try
@@ -506,7 +506,7 @@ ErrHandler:
 
             '-----------------------
             blnRecordSetOpened = (mGlob.HasData(strSQL, _
-                IIf(BackEndDatabase = DB_TYPE_MDB, mGlob.CurrentPath("ARKMain.lst", True), _
+                IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), _
                 "NTFSSecurityAuditor-" & My.Computer.Name)))
             '-----------------------
 
@@ -534,7 +534,7 @@ ErrHandler:
         Dim strSQL As String
         Dim strMainDB As Object = String.Empty
 
-        If BackEndDatabase = DB_TYPE_MSDE2K Then
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strMainDB = "MainDB"
         End If
         Try
@@ -542,7 +542,7 @@ ErrHandler:
 
             '-----------------------
             blnRecordSetOpened = (mGlob.HasData(strSQL, _
-                IIf(BackEndDatabase = DB_TYPE_MDB, mGlob.CurrentPath("ARKMain.lst", True), _
+                IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), _
                 "NTFSSecurityAuditor-" & My.Computer.Name)))
             '-----------------------
 

@@ -32,36 +32,36 @@ Partial Public Class ADConnectionManager
         '>>>>>> (Back-End changes):Remove the Domain and Server List text file and create a table to save the list
 
         If ABForced Then
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Zap("tblADDomains", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"))
                 Zap("tblADServers", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"))
-            ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
-                ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name)
-                ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name)
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
+                ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" + My.Computer.Name)
+                ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" + My.Computer.Name)
             End If
         End If
 
 
         ' The Mdb back end prefixes its table names. For example, tblADDomains becomes
         ' MainDBtblADDomains there, while Ldb uses the plain name.
-        If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strFilter = "MainDB"
         End If
         strSQL = "Select * from [" & strFilter & "tblADDomains]"
         ' HasData is given the list file path for Ldb and the per-machine connection name for Mdb.
         ' IIf evaluates both arguments, so both are always built.
-        If Not (HasData(strSQL, IIf(BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"), "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name))) Then
+        If Not (HasData(strSQL, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"), "NTFSSecurityAuditor-" + My.Computer.Name))) Then
             LoadADDomainList()
         End If
 
-        If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
 
             connection = CreateObject("ADODB.Connection")
             Recordset = CreateObject("ADODB.Recordset")
             ret = NTFSAuditorCommon.mGlob.OpenConnection(connection, NTFSAuditorCommon.mGlob.CurrentPath("ArkMain.lst"))
-        ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
-            ret = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name)
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
+            ret = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, "NTFSSecurityAuditor-" + My.Computer.Name)
         End If
 
 
@@ -69,12 +69,12 @@ Partial Public Class ADConnectionManager
         If ret Then
 
 
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 dbRet = OpenRecordSet(Recordset, "Select distinct * from tblADDomains", connection, _
                 CursorTypeEnum.adOpenForwardOnly, _
                 LockTypeEnum.adLockReadOnly, CursorLocationEnum.adUseClient)
 
-            ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                 dbRet = OpenRecordsetEx(connection, Recordset, "Select distinct * from [" & strFilter & "tblADDomains]")
 
@@ -103,20 +103,20 @@ Partial Public Class ADConnectionManager
 ExitHandler:
         ' Cleanup runs after both success and error, so the close helpers may receive objects that
         ' were never opened.
-        If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             NTFSAuditorCommon.mGlob.CloseRecordset(Recordset)
-        ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             NTFSAuditorCommon.mGlob.CloseConnection(connection)
-        ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
         End If
         ' This Exit keeps normal flow from falling into ErrHandler and logging an empty error.
         Exit Function
 ErrHandler:
-        WriteToLog(Err.Number, Err.Description)
+        WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetDomainsComboAD")
         ' Resume clears the error and runs the same cleanup as the normal path.
         Resume ExitHandler
 
@@ -165,17 +165,17 @@ ErrHandler:
                 strDomainName = AStr_DomainName
             End If
             bReturn = True
-            ProcessStatusWindow.OnProcessStatusUpdate("Enumerating servers....")
-            ProcessStatusWindow.OnProcessStatusUpdate("Enumerating servers in domain" & Space(1) & strDomainName)
+            processupdater.OnProcessStatusUpdate("Enumerating servers....")
+            processupdater.OnProcessStatusUpdate("Enumerating servers in domain" & Space(1) & strDomainName)
 
             strFilter = String.Empty
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
+            If BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strFilter = "MainDB"
             End If
             ' Single quotes are doubled for the SQL literal. For example, a'b becomes 'a''b'.
             strSQL = "Select * from " & _
                      "[" & strFilter & "tblADServers] where [Domain Name]=" & "'" & Replace(strDomainName, "'", "''") & "'"
-            blnNoData = Not HasData(strSQL, IIf(BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"), "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name))
+            blnNoData = Not HasData(strSQL, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"), "NTFSSecurityAuditor-" + My.Computer.Name))
             'It will get the computers from the selected domain and save in database table. this table will read when ever user clicking the domain node and view computer objects.
             If blnNoData Then
                 dictComputers = EnumerateComputersTreeNode(strDomainName, UserName, Password, LocalBinding)
@@ -187,13 +187,13 @@ ErrHandler:
                 dictComputers = Nothing
             End If
 
-            ProcessStatusWindow.OnProcessStatusUpdate("Loading computers...")
+            processupdater.OnProcessStatusUpdate("Loading computers...")
 
 
         Catch ex As Exception
             ' The error is only logged. bReturn is already True at this point, so callers still
             ' see success.
-            WriteToLog(Err.Number, Err().Description)
+            WriteToLog(Err.Number, Err().Description, MODULE_NAME, "GetADComputersInDomainForCombo")
         End Try
 
         Return bReturn
@@ -220,17 +220,17 @@ ErrHandler:
 
             strXMLPath = System.IO.Path.Combine(mGlob.CurrentPath("Settings", True), "ConnectionDetails.xml")
 
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
                 connection = CreateObject("ADODB.Connection")
                 Recordset = CreateObject("ADODB.Recordset")
                 ret = NTFSAuditorCommon.mGlob.OpenConnection(connection, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True))
-            ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
-                ret = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name)
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
+                ret = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, "NTFSSecurityAuditor-" + My.Computer.Name)
             End If
 
             If ret Then
-                If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' The where 1=2 filter opens an empty, updatable recordset that is used only
                     ' for AddNew. No existing rows are read through it, so existence is checked
                     ' separately with HasData for each name.
@@ -238,7 +238,7 @@ ErrHandler:
                     CursorTypeEnum.adOpenForwardOnly, _
                     LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
 
-                ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                     dbRet = OpenRecordsetEx(connection, Recordset, "select * from [" & "MainDBtblADDomains" & "] where 1=2")
 
@@ -254,13 +254,13 @@ ErrHandler:
                         ' current user and domain.
                         strDomainNameNetbios = GetNetBiosDomainName(dmn.Name.ToString, String.Empty, String.Empty, String.Empty, Nothing)
 
-                        If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             ' The existence check compares the upper-cased name.
                             strPartialSQL = "Select * from [" & "tblADDomains" & "] where [Domain Name]=" & Quotes(strDomainNameNetbios.ToUpper)
                         Else
                             strPartialSQL = "Select * from [" & "MainDBtblADDomains" & "] where [Domain Name]=" & Quotes(strDomainNameNetbios.ToUpper)
                         End If
-                        blnNoData = Not HasData(strPartialSQL, IIf(BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name))
+                        blnNoData = Not HasData(strPartialSQL, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" + My.Computer.Name))
                         If blnNoData Then
                             If Not String.IsNullOrEmpty(strDomainNameNetbios) Then
                                 Recordset.Addnew()
@@ -286,12 +286,12 @@ ErrHandler:
                         DomainDataRow = ConnectionTable.Select("[Domain Name]<>''")
                         For Each dtrDomain In DomainDataRow
                             strDomainName = dtrDomain("Domain Name")
-                            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                 strPartialSQL = "Select * from [" & "tblADDomains" & "] where [Domain Name]=" & Quotes(strDomainName.ToUpper)
                             Else
                                 strPartialSQL = "Select * from [" & "MainDBtblADDomains" & "] where [Domain Name]=" & Quotes(strDomainName.ToUpper)
                             End If
-                            blnNoData = Not HasData(strPartialSQL, IIf(BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name))
+                            blnNoData = Not HasData(strPartialSQL, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" + My.Computer.Name))
                             If blnNoData Then
                                 If Not String.IsNullOrEmpty(strDomainName) Then
                                     Recordset.Addnew()
@@ -307,14 +307,14 @@ ErrHandler:
                 End If
 
                 'Close the Recordset
-                If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
                 Else
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
                 End If
             End If
             'Close the connection
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
@@ -343,22 +343,22 @@ ErrHandler:
 
         Try
 
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
                 connection = CreateObject("ADODB.Connection")
                 Recordset = CreateObject("ADODB.Recordset")
                 ret = NTFSAuditorCommon.mGlob.OpenConnection(connection, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True))
-            ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
-                ret = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name)
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
+                ret = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, "NTFSSecurityAuditor-" + My.Computer.Name)
             End If
 
             If ret Then
-                If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     dbRet = OpenRecordSet(Recordset, "select * from [" & "tblADDomains" & "] where 1=2", connection, _
                     CursorTypeEnum.adOpenForwardOnly, _
                     LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
 
-                ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                     dbRet = OpenRecordsetEx(connection, Recordset, "select * from [" & "MainDBtblADDomains" & "] where 1=2")
 
@@ -372,12 +372,12 @@ ErrHandler:
                         strDomainName = String.Empty
                         strDomainName = GetNetBiosDomainName(dmn.Name.ToString, String.Empty, String.Empty, String.Empty, Nothing)
 
-                        If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             strSQL = "Select * from [" & "tblADDomains" & "] where [Domain Name]=" & Quotes(strDomainName)
                         Else
                             strSQL = "Select * from [" & "MainDBtblADDomains" & "] where [Domain Name]=" & Quotes(strDomainName)
                         End If
-                        blnNoData = Not HasData(strSQL, IIf(BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name))
+                        blnNoData = Not HasData(strSQL, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" + My.Computer.Name))
                         If blnNoData Then
                             If Not String.IsNullOrEmpty(strDomainName) Then
                                 Recordset.Addnew()
@@ -395,14 +395,14 @@ ErrHandler:
 
                 End If
                 'Close the recordset
-                If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
                 Else
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
                 End If
             End If
             'Close the connection
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
@@ -430,29 +430,29 @@ ErrHandler:
             ' The table is emptied before the forest is contacted. If the forest lookup below then
             ' fails, the cache stays empty until the next load.
             If blnCleanUp Then
-                If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Zap("tblADDomains", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
                 Else
-                    ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name, "")
+                    ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" + My.Computer.Name, "")
                 End If
             End If
             'This code is added to connect through availableForest.
             'And read and add the all domains of forest 
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
                 Recordset = CreateObject("ADODB.Recordset")
                 ret = NTFSAuditorCommon.mGlob.OpenConnection(connection, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True))
-            ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
-                ret = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, "NTFSSecurityAuditor-" + Pelvera.Win32.WindowsManagement.Computer.Name)
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
+                ret = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, "NTFSSecurityAuditor-" + My.Computer.Name)
             End If
 
             If ret Then
-                If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     dbRet = OpenRecordSet(Recordset, "select * from [" & "tblADDomains" & "] where 1=2", connection, _
                     CursorTypeEnum.adOpenForwardOnly, _
                     LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
 
-                ElseIf BackEndDatabase = NTFSAuditorCommon.ConnectionType.Mdb Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                     dbRet = OpenRecordsetEx(connection, Recordset, "select * from [" & "MainDBtblADDomains" & "] where 1=2")
 
@@ -505,14 +505,14 @@ ErrHandler:
 
                 End If
                 'Close the recordset
-                If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
                 Else
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
                 End If
             End If
             'Close the connection
-            If BackEndDatabase = NTFSAuditorCommon.ConnectionType.Ldb Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)

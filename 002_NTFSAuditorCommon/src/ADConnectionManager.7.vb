@@ -110,7 +110,7 @@ Partial Public Class ADConnectionManager
     Public Shared Sub MakeNewForestConnection(ByVal dgGrid As DataGridView)
         Try
             Dim frm As New frmForestEnumeration
-            frm.OperationMode = mdlGeneral.OperationMode.Add
+            frm.OperationMode = frmForestEnumeration.Mode.Create
             If frm.ShowDialog = DialogResult.OK Then
                 LoadExistingForestConnection(dgGrid)
             End If
@@ -425,20 +425,20 @@ Partial Public Class ADConnectionManager
         Dim bCreate As Boolean = False
         Dim strsql As String = String.Empty
         Try
-            If BackEndDatabase = DataBaseType.AccessDB Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 oConnection = CreateObject("ADODB.Connection")
                 oRecordSet = CreateObject("ADODB.Recordset")
                 Success = OpenConnection(oConnection, CurrentPath("ARKMain.lst", True))
-            ElseIf BackEndDatabase = DataBaseType.SqlServerDB Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 Success = OpenDBConnectionEx(oConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
 
             If Success Then
-                If BackEndDatabase = DataBaseType.AccessDB Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' The "where 1=2" condition returns no rows and opens an empty recordset over
                     ' the table's columns, used only to append new records.
                     bCreate = OpenRecordSet(oRecordSet, "select * from [tblADDomains] where 1=2", oConnection, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
-                ElseIf BackEndDatabase = DataBaseType.SqlServerDB Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     bCreate = OpenRecordsetEx(oConnection, oRecordSet, "select * from [MainDBtblADDomains] where 1=2")
                 End If
 
@@ -454,7 +454,7 @@ Partial Public Class ADConnectionManager
                         Dim CurrentDomainName As String = String.Empty
                         CurrentDomainName = GetNetBiosDomainName(Domain.Name.ToString, String.Empty, String.Empty, String.Empty)
                         Dim strQuery As String = String.Empty
-                        If BackEndDatabase = DataBaseType.AccessDB Then
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             strQuery = "Select * from [tblADDomains] where [Domain Name]=" & Quotes(CurrentDomainName)
                         Else
                             strQuery = "Select * from [MainDBtblADDomains] where [Domain Name]=" & Quotes(CurrentDomainName)
@@ -463,7 +463,7 @@ Partial Public Class ADConnectionManager
                         ' Existence is checked through HasData for each domain, so domains already
                         ' in the table are not added twice. Empty names from failed lookups are
                         ' skipped.
-                        If Not HasData(strQuery, IIf(BackEndDatabase = DataBaseType.AccessDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+                        If Not HasData(strQuery, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
                             If Not String.IsNullOrEmpty(CurrentDomainName) Then
                                 oRecordSet.Addnew()
                                 oRecordSet("Domain Name") = CurrentDomainName
@@ -475,14 +475,14 @@ Partial Public Class ADConnectionManager
                     Next Domain
                 End If
 
-                If BackEndDatabase = DataBaseType.AccessDB Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(oRecordSet, True)
                 Else
                     CloseRecordsetEx(oRecordSet)
                 End If
             End If
 
-            If BackEndDatabase = DataBaseType.AccessDB Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(oConnection)
             Else
                 CloseDBConnectionEx(oConnection)

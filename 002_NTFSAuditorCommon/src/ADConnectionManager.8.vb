@@ -41,7 +41,7 @@ Partial Public Class ADConnectionManager
                 If BackEndDatabase = 0 Then
                     Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
                 Else
-                    ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & lMyComputer.Computer.Name, "")
+                    ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
 
                 End If
 
@@ -52,7 +52,7 @@ Partial Public Class ADConnectionManager
                 RsADBase = CreateObject("ADODB.Recordset")
                 blnDbCreated = OpenConnection(ArkADConnection, CurrentPath("ARKMain.lst", True))
             ElseIf BackEndDatabase = 1 Then
-                blnDbCreated = OpenDBConnectionEx(ArkADConnection, "NTFSSecurityAuditor-" & lMyComputer.Computer.Name)
+                blnDbCreated = OpenDBConnectionEx(ArkADConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
 
             If blnDbCreated = True Then
@@ -117,7 +117,7 @@ Partial Public Class ADConnectionManager
                         ' A NetBIOS name already in the domain table is skipped, so running this
                         ' again adds only newly found domains. The check compares the upper-cased
                         ' name, while the row stores the name as returned.
-                        If HasData(strConData, IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & lMyComputer.Computer.Name)) = False Then
+                        If HasData(strConData, IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
                             ' A domain whose NetBIOS name comes back empty is not stored.
                             If Not String.IsNullOrEmpty(strNetBiosName) Then
                                 RsADBase.AddNew()
@@ -254,8 +254,8 @@ Partial Public Class ADConnectionManager
         Dim blnResult As Boolean = False
         Dim IsLocal As Boolean = False
         Try
-            ClsMain.OnProcessStatusUpdate("Connecting...")
-            ClsMain.OnProcessStatusUpdate("Initializing connection....")
+            processupdater.OnProcessStatusUpdate("Connecting...")
+            processupdater.OnProcessStatusUpdate("Initializing connection....")
             ' The shared credentials are cleared first so values from an earlier DC are never
             ' reused for this one.
             ForestEnumUserName = String.Empty
@@ -275,13 +275,13 @@ Partial Public Class ADConnectionManager
                     ' directly and no prompt is shown.
                     If ProfileManagment.IsProfileExists(strUserName) = True Then
                         strPassword = ProfileManagment.GetPasswordForProfile(strUserName)
-                        If MakeForestBinding(strDCName, strUserName, strPassword, False, ClsMain.UpdaterUI) = True Then
-                            ClsMain.OnProcessStatusUpdate("Binding to domain controller:" & Space(1) & strDCName)
+                        If MakeForestBinding(strDCName, strUserName, strPassword, False, processupdater.UpdaterUI) = True Then
+                            processupdater.OnProcessStatusUpdate("Binding to domain controller:" & Space(1) & strDCName)
                             dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Value = "Connected"
                             dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Style.BackColor = Color.Green
                             ForestEnumUserName = strUserName
                             ForestEnumPassword = strPassword
-                            ClsMain.OnProcessStatusUpdate("Updating connection information....")
+                            processupdater.OnProcessStatusUpdate("Updating connection information....")
                             UpdateForestConnectionTable(strDCName, "Connected")
                             blnResult = True
                         Else
@@ -316,7 +316,7 @@ Partial Public Class ADConnectionManager
                             If String.IsNullOrEmpty(ForestEnumPassword) Then
                                 Dim objfrmLogin As frmPasswordConnect = New frmPasswordConnect(strDCName, strUserName)
                                 objfrmLogin.IsForestEnum = True
-                                If objfrmLogin.ShowDialog(ClsMain.UpdaterUI) = Windows.Forms.DialogResult.OK Then
+                                If objfrmLogin.ShowDialog(processupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ForestEnumUserName = strUserName
                                     ForestEnumPassword = objfrmLogin.txtPassword.Text.Trim()
                                 End If
@@ -326,10 +326,10 @@ Partial Public Class ADConnectionManager
                             ' If the prompt was cancelled or left the password empty, no
                             ' connection is attempted and the grid row is unchanged.
                             If Not String.IsNullOrEmpty(ForestEnumUserName) AndAlso Not String.IsNullOrEmpty(ForestEnumPassword) Then
-                                ConnectToForest(strDCName, IsLocal, ClsMain.UpdaterUI, dgConnectEntries)
+                                ConnectToForest(strDCName, IsLocal, processupdater.UpdaterUI, dgConnectEntries)
                             End If
                         Else
-                            ConnectToForest(strDCName, IsLocal, ClsMain.UpdaterUI, dgConnectEntries)
+                            ConnectToForest(strDCName, IsLocal, processupdater.UpdaterUI, dgConnectEntries)
                         End If
                     End If
                 End If
@@ -375,10 +375,10 @@ Partial Public Class ADConnectionManager
         Dim frmEdit As New frmForestEnumeration
         Try
             If ForestConnectionTable.Rows.Count <= 0 Then Exit Sub
-            ClsMain.OnProcessStatusUpdate("Collecting existing connection information...")
+            processupdater.OnProcessStatusUpdate("Collecting existing connection information...")
             drArrSelectedRows = ForestConnectionTable.Select("[DC Name]=" & Quotes(strDCName))
             For Each drSelectedRow In drArrSelectedRows
-                ClsMain.OnProcessStatusUpdate("Loading connection information...")
+                processupdater.OnProcessStatusUpdate("Loading connection information...")
                 connectSelectionInfo.OperationMode = 1 'edit mode
 
                 ' The DC name is passed to the form only when column 1 is not "1".
@@ -437,7 +437,7 @@ Partial Public Class ADConnectionManager
                         strPassword = drConValues.Item(4).ToString
                         blnStoreApplet = CBool(drConValues.Item(5).ToString)
                         If blnConnected = True Then
-                            MakeBindingInvisibleMode(strDCName, strPassword, q, True, ClsMain.UpdaterUI)
+                            MakeBindingInvisibleMode(strDCName, strPassword, q, True, processupdater.UpdaterUI)
                         Else
                             If blnStoreApplet = True Then
                                 Dim strActualPassword As String = String.Empty
@@ -445,7 +445,7 @@ Partial Public Class ADConnectionManager
                                 ' password.
                                 If ProfileManagment.IsProfileExists(strPassword) = True Then
                                     strActualPassword = ProfileManagment.GetPasswordForProfile(strPassword)
-                                    If MakeBindingInvisibleMode(strDCName, strPassword, strActualPassword, False, ClsMain.UpdaterUI) = True Then
+                                    If MakeBindingInvisibleMode(strDCName, strPassword, strActualPassword, False, processupdater.UpdaterUI) = True Then
                                         UpdateConnectionTable(strDCName, "Connected")
                                     End If
                                 End If
@@ -509,7 +509,7 @@ Partial Public Class ADConnectionManager
                         strUserName = drConValues.Item(3).ToString
                         blnStoreApplet = CBool(drConValues.Item(4).ToString)
                         If blnConnected = True Then
-                            MakeForestBindingInvisibleMode(strDCName, strUserName, q, True, ClsMain.UpdaterUI)
+                            MakeForestBindingInvisibleMode(strDCName, strUserName, q, True, processupdater.UpdaterUI)
                         Else
                             If blnStoreApplet = True Then
                                 Dim strActualPassword As String = String.Empty
@@ -517,7 +517,7 @@ Partial Public Class ADConnectionManager
                                 ' successful bind marks the row "Connected".
                                 If ProfileManagment.IsProfileExists(strUserName) = True Then
                                     strActualPassword = ProfileManagment.GetPasswordForProfile(strUserName)
-                                    If MakeForestBindingInvisibleMode(strDCName, strUserName, strActualPassword, False, ClsMain.UpdaterUI) = True Then
+                                    If MakeForestBindingInvisibleMode(strDCName, strUserName, strActualPassword, False, processupdater.UpdaterUI) = True Then
                                         UpdateForestConnectionTable(strDCName, "Connected")
                                     End If
                                 End If

@@ -222,7 +222,7 @@ ErrLabs:
 
     Public Shared Sub ShowStatusForExistingBindings()
         Try
-            ky.StartProcess(Nothing, "IVMODE", Nothing)
+            processupdater.StartProcess(Nothing, "IVMODE", Nothing)
         Catch ex As System.Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "ShowStatusForExistingBindings")
         End Try
@@ -231,7 +231,7 @@ ErrLabs:
 
     Public Shared Sub ShowStatusForDomainEnumeration()
         Try
-            ky.StartProcess(Nothing, "DOMENUM", Nothing)
+            processupdater.StartProcess(Nothing, "DOMENUM", Nothing)
         Catch ex As System.Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "ShowStatusForDomainEnumeration")
         End Try
@@ -241,9 +241,9 @@ ErrLabs:
         Try
             ' If LoadADDomainList throws, the finishing status message is skipped and only the log
             ' entry remains.
-            ky.OnProcessStatusUpdate("Initializing domain enumeration....")
+            processupdater.OnProcessStatusUpdate("Initializing domain enumeration....")
             Call LoadADDomainList()
-            ky.OnProcessStatusUpdate("Finishing domain enumeration....")
+            processupdater.OnProcessStatusUpdate("Finishing domain enumeration....")
         Catch ex As System.Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "MakeDomainEnumeration")
         End Try

@@ -99,7 +99,7 @@ Public Class ProfileManagment
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function AddProfile(ByRef userName As String, ByRef password As String) As Boolean
-        Dim pass As Security.SecureString = Nothing
+        Dim pass As System.Security.SecureString = Nothing
         Dim credentials As StoredCredential = Nothing
         Dim bRetValue As Boolean = False
         Try
@@ -113,7 +113,7 @@ Public Class ProfileManagment
             ' Re-checked so nothing is saved, and False is returned, if the entry is still
             ' present.
             If Not Pelvera.Office.Application.WindowsManagement.StoredCredential.Exists(userName, Pelvera.Office.Application.WindowsManagement.StoredCredentialType.Generic) Then
-                pass = New Security.SecureString()
+                pass = New System.Security.SecureString()
                 ' password is ByRef, so after the call the caller's variable holds the encrypted
                 ' text.
                 password = Cryptographer.RijndaelEncrypt(password, Global_Salt, KEY_PROFILE, KEY_PROFILES_ITRATION_COUNT, KEY_PROFILES_PASSPHRASE, KEY_PROFILE_SIZE)

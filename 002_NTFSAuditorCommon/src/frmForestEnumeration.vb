@@ -68,9 +68,8 @@ Public Class frmForestEnumeration
     End Property
 
     ''' <summary>
-    ''' Load and the user-name handler test edit mode with this enum, while MakeEditSelection,
-    ''' LoadEditPassword and ConnectToDCWithUpdater test the same field against Operation_Mode.Edit,
-    ''' so both must carry the same Edit value.
+    ''' Load, the user-name handler, MakeEditSelection, LoadEditPassword and ConnectToDCWithUpdater
+    ''' test edit mode with this enum.
     ''' </summary>
     Public Enum Mode
         Create
@@ -388,7 +387,7 @@ Public Class frmForestEnumeration
         Try
             ' In edit mode the DC name is read-only, so the connection being edited keeps the same
             ' key.
-            If (Me.ConnectInfo.OperationMode = Operation_Mode.Edit) Then
+            If (Me.ConnectInfo.OperationMode = Mode.Edit) Then
                 txtDomainName.Text = Me.ConnectInfo.DCName
                 txtDomainName.ReadOnly = True
                 ' bReturn is never set above, so the DC label is always disabled here.
@@ -488,7 +487,7 @@ Public Class frmForestEnumeration
                 If CheckandCreateForestConnectionSettings(System.IO.Path.Combine(CurrentPath("Settings", True), "ForestConnectionDetails.xml"), sd, nPort, bCurrent, sUsername, bStoreApp, sStatus) Then
                     bstorenewpassword = False
                     If Not Me.ConnectInfo Is Nothing Then
-                        If Me.ConnectInfo.OperationMode = Operation_Mode.Edit Then
+                        If Me.ConnectInfo.OperationMode = Mode.Edit Then
                             ' True only when an existing connection is being edited.
                             bstorenewpassword = True
                         End If
@@ -541,7 +540,7 @@ Public Class frmForestEnumeration
                     Else
                         If ADConnectionManager.ForestTempProfileTable.Rows.Count > 0 Then
                             dr = Nothing
-                            If ConnectInfo.OperationMode = Operation_Mode.Edit Then
+                            If ConnectInfo.OperationMode = Mode.Edit Then
                                 dr = ADConnectionManager.ForestTempProfileTable.Rows.Find(ConnectInfo.DCName)
                             End If
                             If Not dr Is Nothing Then

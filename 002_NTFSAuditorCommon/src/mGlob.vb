@@ -323,8 +323,19 @@ Public Module mGlob
 
 #Region "Declare for common folders"
 
-    <DllImport("shell32.dll")> _
+    ''' <summary>
+    ''' shell32 cannot be loaded here, so the folder comes from .NET: the common application data
+    ''' folder where the data folder can be created in it, else the user's application data folder.
+    ''' </summary>
     Private Function SHGetFolderPath(ByVal hwndOwner As IntPtr, ByVal nFolder As Integer, ByVal hToken As IntPtr, ByVal dwFlags As Integer, ByVal lpszPath As StringBuilder) As Integer
+        Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
+        Try
+            Directory.CreateDirectory(Path.Combine(folder, APPDATA_FOLDER))
+        Catch ex As Exception
+            folder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
+        End Try
+        lpszPath.Append(folder)
+        Return 0
     End Function
 
     Private Enum DsAddressType As UInteger
@@ -507,6 +518,13 @@ Public Module mGlob
             ' read go back to the InstallState file.
             If String.IsNullOrEmpty(strCommonAppDataPath) Then
                 strCommonAppDataPath = RetrieveDataFromInstallState("ProgramData")
+                ' Created when missing; where the common folder can't be written, the user's is used.
+                Try
+                    Directory.CreateDirectory(strCommonAppDataPath)
+                Catch ex As Exception
+                    strCommonAppDataPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Pelvera\" & APPDATA_FOLDER)
+                    Directory.CreateDirectory(strCommonAppDataPath)
+                End Try
             End If
             Return strCommonAppDataPath
         End Get
@@ -874,6 +892,37 @@ Public Module mGlob
             End If
         Catch ex As Exception
             MessageBox.Show("Unable to create evaluation component", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Reads the licence state from 008's LicenseManager into gVssEvalType, gblnEvalExpired,
+    ''' GB_FullVersion, gstrLicenseType and the evaluation day counts; with showDialog the licence
+    ''' key dialog is shown first. A copy without a licence or evaluation counts as expired.
+    ''' </summary>
+    Public Sub CheckEval(ByVal showDialog As Boolean)
+        Try
+            Dim licenser As New Activation.LicenseManager
+            licenser.ApplicationTitle = gstrProductLongName
+            licenser.ProductCode = gstrProductShortName
+            licenser.ProductVersion = VersionNumber
+            licenser.SetLicenseFolder(CommonAppDataPath)
+            If showDialog Then licenser.ConfigureLicense()
+            Select Case licenser.CheckLicense(gstrProductLongName, gstrProductShortName, 1)
+                Case Activation.LicenseManager.LicenseKind.None
+                    gVssEvalType = VSSEvalType.VSSEvalTypeExpired
+                Case Activation.LicenseManager.LicenseKind.Trial
+                    gVssEvalType = VSSEvalType.VssEvalTypeEval
+                Case Else
+                    gVssEvalType = VSSEvalType.VssEvalTypeFull
+            End Select
+            gblnEvalExpired = (gVssEvalType = VSSEvalType.VSSEvalTypeExpired)
+            GB_FullVersion = (gVssEvalType = VSSEvalType.VssEvalTypeFull)
+            gstrLicenseType = licenser.LicenseType
+            giMaxEvalDays = licenser.GetEvaluationDays()
+            giNthEvalDay = licenser.GetUsageCount()
+        Catch ex As Exception
+            WriteToLog(Err.Number, Err.Description, "Common", "CheckEval")
         End Try
     End Sub
 
