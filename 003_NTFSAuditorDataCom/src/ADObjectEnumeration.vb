@@ -33,7 +33,7 @@ Public Class ADObjectEnumeration
 
     ' specifies if report collection is complete
     Private mblnReportCollectionComplete As Boolean
-    Private WithEvents objProcessingDlg As NTFSAuditorAD.frmProgressDialog
+    Private WithEvents objProcessingDlg As ProcessingDialog
 
     'specifies the collection method for active directory
     Private mstrCollectionMethod As String = String.Empty
@@ -271,8 +271,8 @@ Public Class ADObjectEnumeration
 
         ' PrepareReport reads this method and the server, domain and credentials stored above.
         mstrCollectionMethod = "DCGROUPS"
-        objProcessingDlg = New NTFSAuditorAD.frmProgressDialog
-        Dim frmNew As New NTFSAuditorAD.frmID
+        objProcessingDlg = New ProcessingDialog
+        Dim frmNew As New frmProgressDialog
         frmNew.Text = "Working"
         objProcessingDlg.ProgressDialog = frmNew
         objProcessingDlg.ShowProgressBar(False)

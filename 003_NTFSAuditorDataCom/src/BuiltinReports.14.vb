@@ -34,6 +34,7 @@ Partial Public Class BuiltinReports
     ''' build the folder rows. AllowUserBasicSB, AllowUserSpecialSB, ServerName and Replace are not
     ''' written in this sub; they are passed on ByRef to the assigner.
     ''' </summary>
+#If False Then ' repeat: fuller SeperateBasicandSpecialPermFromAceListForFolder in BuiltinReports.27.vb
     Private Sub SeperateBasicandSpecialPermFromAceListForFolder(ByRef AllowUserBasicSB As String, ByRef AllowUserSpecialSB As String, _
                                                                  ByRef FolderPath As String, ByRef ServerName As String, _
                                                                  ByRef Replace As String)
@@ -535,6 +536,7 @@ Partial Public Class BuiltinReports
             sDomainName = Nothing
         End Try
     End Sub
+#End If
 
 #End Region
 

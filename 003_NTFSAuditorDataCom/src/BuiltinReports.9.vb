@@ -6,8 +6,10 @@ Imports System.Runtime.InteropServices
 Imports System.Collections.Generic
 Imports System.Text
 Partial Public Class BuiltinReports
+#If False Then ' repeats: field-backed AssignedServerName/AssignedDomainName in BuiltinReports.vb
     Public Property AssignedServerName As String
     Public Property AssignedDomainName As String
+#End If
 
     ''' <summary>
     ''' Stores the effective permission for NTFS object in access control lists(ACL)
@@ -307,6 +309,7 @@ Partial Public Class BuiltinReports
     ''' Case-insensitive containment test; a Nothing argument is logged by the Catch and yields
     ''' False.
     ''' </summary>
+#If False Then ' repeat: fuller IsFormattedPath in BuiltInReports.4.vb
     Private Function IsFormattedPath(ByRef strName As String, ByRef strtrusteeName As String) As Boolean
         Dim blnResult As Boolean = False
         Dim strUpperName As String = String.Empty
@@ -327,6 +330,7 @@ Partial Public Class BuiltinReports
         End Try
         Return blnResult
     End Function
+#End If
 
     ''' <summary>
     ''' The domain test comes first, so any name containing the assigned domain name is not local
@@ -457,6 +461,7 @@ Partial Public Class BuiltinReports
     ''' returns True at the first match, with groupnames holding the "-&gt;" chain down to it. Local
     ''' groups are skipped.
     ''' </summary>
+#If False Then ' repeat: fuller FilterOnlyGroupsFromGivenGroup in BuiltinReports.25.vb
     Private Function FilterOnlyGroupsFromGivenGroup(ByVal strPath As String, ByVal StrSamAccount As String, ByRef groupnames As String, ByRef arrgroups As List(Of String)) As Boolean
         Dim intGroupType As Integer
         Dim blnResult As Boolean = False
@@ -523,6 +528,7 @@ Partial Public Class BuiltinReports
         End Try
         Return blnResult
     End Function
+#End If
 
     ''' <summary>
     ''' For every SID in dicvals, merges into dictrustees the entries of each trustee it inherits

@@ -415,7 +415,7 @@ Partial Public Class BuiltinReports
     ''' <summary>
     ''' The domain controller information returned in p5 must be released with NetApiBufferFree.
     ''' </summary>
-    Private Declare Auto Function getDCName Lib "Netapi32.dll" Alias "DsGetDcName" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, ByVal p3 As String, ByVal p4 As DSGETDCNAME_FLAGS, ByRef p5 As IntPtr) As Integer
+    Private Declare Auto Function getDCName Lib "Netapi32.dll" Alias "DsGetDcName" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, ByVal p3 As String, ByVal p4 As DS_FLAGS, ByRef p5 As IntPtr) As Integer
     ''' <summary>
     ''' The group list returned in p4 must be released with NetApiBufferFree.
     ''' </summary>
@@ -536,7 +536,7 @@ Partial Public Class BuiltinReports
 
         'Create Processing Dialog
         objProcessingDlg = New ProcessingDialog
-        Dim frmProgress As New frmWorking
+        Dim frmProgress As New frmProgressDialog
         frmProgress.Text = "Working"
 
         'Assign the progress window to the Processing Dialog

@@ -3,7 +3,7 @@
 
 #End Region
 
-Namespace NTFSAuditorDomainScanner
+Namespace Global.NTFSAuditorDomainScanner
 Public Class frmProgressDialog
 
 #Region "Private Variables"

@@ -1,4 +1,4 @@
-Namespace NTFSAuditorDomainScanner
+Namespace Global.NTFSAuditorDomainScanner
 ''' <summary>
 ''' Wraps a frmProgressDialog. Each update or query does nothing, or returns 0, Nothing or "", until
 ''' a form has been assigned and ShowDialog has marked it active, and again after CloseDialog.
@@ -130,7 +130,7 @@ Public Class ProcessingDialog
         If Not objProgressDlg Is Nothing Then
             '''modified on 18th dec 06 WEB27CANEXPT
             RaiseEvent onReportCollectionCanceled()
-            Global.DomainTreeForms.DomainScanFunctions.isReportCancelled = True
+            Global.NTFSAuditorCommon.mGlob.isReportCancelled = True
             SetCancel()
         End If
     End Sub

@@ -1,4 +1,4 @@
-Namespace NTFSAuditorDomainScanner
+Namespace Global.NTFSAuditorDomainScanner
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Class frmProgressDialog
     Inherits System.Windows.Forms.Form
 
