@@ -199,10 +199,10 @@ Public Class ADObjectEnumeration
             Return mstrAppPath
         End Get
         Set(ByVal Value As String)
-            ' Classes that read ADGlobals.gstrAppPath see the same path.
+            ' Classes that read modGlobal.gstrAppPath see the same path.
             mstrAppPath = Value
             ' store the same in the global settings
-            ADGlobals.gstrAppPath = Value
+            modGlobal.gstrAppPath = Value
         End Set
     End Property
 
@@ -318,7 +318,7 @@ ErrHandler:
         ' Access, or a database named after this computer for SQL Server.
         SetReportStatusForEnumeration("\\" & mstrSearchServerName, _
                     "", "Enumeration-UserGroupsDC", _
-                    IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), _
+                    IIf(ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), _
                     strStatusCode)
 EndSub:
         Cursor.Current = Cursors.WaitCursor
@@ -396,8 +396,8 @@ ErrHandler:
             ' Groups are enumerated before users, and both write to the same table. The database
             ' name must match the one PrepareReport stamps with the status. If Cancel is pressed
             ' during groups, the user loop exits on its first result.
-            Me.EnumerateGroups(strServerName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), strDomainName)
-            Me.EnumerateUsers(strServerName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), strDomainName)
+            Me.EnumerateGroups(strServerName, IIf(ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), strDomainName)
+            Me.EnumerateUsers(strServerName, IIf(ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), strDomainName)
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, cstrModuleName, "EnumerateObjects")
@@ -462,7 +462,7 @@ ErrHandler:
             End If
             ' A database connection is opened and closed for every search result, so each account
             ' costs one connect and disconnect.
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 blnResult = OpenConnection(objCOMdbConnection, strDataBaseName)
             Else
                 blnResult = OpenDBConnectionEx(objCOMdbConnection, strDataBaseName)
@@ -471,13 +471,13 @@ ErrHandler:
             If blnResult Then
                 ' open the adodb recordset
 
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     ' WHERE 1=2 matches no rows. It opens an empty updatable recordset whose only
                     ' use is AddNew. Access and SQL Server use different table names for the same
                     ' columns.
                     strSQL = "SELECT * FROM [tblDCAllAccounts] WHERE 1=2"
-                    blnIsRecordsetOpen = OpenRecordSet(objCOMUserPath, strSQL, objCOMdbConnection, ADGlobals.AdoOpenConst.adOpenForwardOnly, _
-                                                  ADGlobals.AdoLockConst.adLockOptimistic, ADGlobals.AdoCommandConst.adUseServer)
+                    blnIsRecordsetOpen = OpenRecordSet(objCOMUserPath, strSQL, objCOMdbConnection, modGlobal.CursorTypeEnum.adOpenForwardOnly, _
+                                                  modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer)
                 Else
                     strSQL = "SELECT * FROM [EnumerationtblDCAllAccounts] WHERE 1=2"
                     blnIsRecordsetOpen = OpenRecordsetEx(objCOMdbConnection, objCOMUserPath, strSQL)
@@ -600,7 +600,7 @@ ErrHandler:
             If mblnCancelEnumeration = True Then
                 Exit For
             End If
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 blnResult = OpenConnection(objCOMdbConnection, strDataBaseName)
             Else
                 blnResult = OpenDBConnectionEx(objCOMdbConnection, strDataBaseName)
@@ -609,10 +609,10 @@ ErrHandler:
             If blnResult Then
                 ' open the adodb recordset
 
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     strSQL = "SELECT * FROM [tblDCAllAccounts] WHERE 1=2"
-                    blnIsRecordsetOpen = OpenRecordSet(objCOMUserPath, strSQL, objCOMdbConnection, ADGlobals.AdoOpenConst.adOpenForwardOnly, _
-                                                  ADGlobals.AdoLockConst.adLockOptimistic, ADGlobals.AdoCommandConst.adUseServer)
+                    blnIsRecordsetOpen = OpenRecordSet(objCOMUserPath, strSQL, objCOMdbConnection, modGlobal.CursorTypeEnum.adOpenForwardOnly, _
+                                                  modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer)
                 Else
                     strSQL = "SELECT * FROM [EnumerationtblDCAllAccounts] WHERE 1=2"
                     blnIsRecordsetOpen = OpenRecordsetEx(objCOMdbConnection, objCOMUserPath, strSQL)

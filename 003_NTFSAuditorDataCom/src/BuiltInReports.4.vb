@@ -44,11 +44,11 @@ Partial Public Class BuiltinReports
                 'THis function checks if this user is member of this group name. 
                 'It first binds to the Domain controller and then gets the group memebers.
 
-                co(GroupPath1, tempgroup)
+                GetGroupPathInDomainController(GroupPath1, tempgroup)
 
                 If fsTfN = False Then
                     If Not String.IsNullOrEmpty(tempgroup) Then
-                        cp(userpath, domaincontroller)
+                        GetUserPathInDomainController(userpath, domaincontroller)
                         'Calculate the groups Primary RID token 
                         'i.e the RID of the group to which other members are to be added.
                         If Not String.IsNullOrEmpty(domaincontroller) Then
@@ -88,7 +88,7 @@ Partial Public Class BuiltinReports
 
                                 ' A fresh l_DCPaths list is passed on each call, so paths
                                 ' collected in one call do not carry over to the next.
-                                GMember = Tbp7lZ(tempgroup, domaincontroller, dctraversedpath, l_DCPaths)
+                                GMember = FilterOnlyGroupsFromGivenGroup(tempgroup, domaincontroller, dctraversedpath, l_DCPaths)
 
                                 If GMember = True Then
                                     Exit Try
@@ -262,10 +262,10 @@ Partial Public Class BuiltinReports
                     Exit Try
                 End If
             End If
-            If Not ndnz(tempgroup, AssignedDomainController) Then
+            If Not IsFormattedPathForDC(tempgroup, AssignedDomainController) Then
                 tempgroup = AssignedDomainController & "/" & tempgroup
             End If
-            If Not df(tempgroup, "LDAP://") Then
+            If Not IsFormattedPathForLDAP(tempgroup, "LDAP://") Then
                 tempgroup = "LDAP://" & tempgroup
             End If
             If yASZeZ = True Then
@@ -698,7 +698,7 @@ Partial Public Class BuiltinReports
                 ' The "Full Control" entry itself is never kept. It is handed to cn together with
                 ' the fixed sequence, and its own slot is blanked.
                 If value = "Full Control" Then
-                    cn(sequence, mylist)
+                    AddSplittedEntries(sequence, mylist)
                     value = Nothing
                 End If
                 ' In VB an empty string compares equal to Nothing. This skips both the blanked
@@ -711,7 +711,7 @@ Partial Public Class BuiltinReports
             RemoveRepeatedPermissionFromList(mylist)
             For Each value In sArrayofPermissions2
                 If value = "Full Control" Then
-                    cn(sequence, mystringArray)
+                    AddSplittedEntries(sequence, mystringArray)
                     value = Nothing
                 End If
                 If Not mystringArray.Contains(value) And value <> Nothing Then

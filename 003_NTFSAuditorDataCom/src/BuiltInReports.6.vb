@@ -457,7 +457,7 @@ Partial Public Class BuiltinReports
         Dim sSql As String = String.Empty
         Dim msgtext As String = String.Empty
         Try
-            If ADConnectionManager.BackEndDatabase = BuiltInDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 ' msgtext is filled from the path and stored as the path column in the Access
                 ' branch. The SQL branch gets pstrFolderFilePath unchanged.
                 Call GetInstance(pstrFolderFilePath, msgtext)
@@ -526,7 +526,7 @@ Partial Public Class BuiltinReports
         Dim rc As Boolean
         Dim msgtext As String = String.Empty
         Try
-            If ADConnectionManager.BackEndDatabase = BuiltInDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 ' The stored path comes from pstrDispFile through msgtext. The SQL branch gets
                 ' pstrDispFile unchanged.
                 Call GetInstance(pstrDispFile, msgtext)

@@ -29,9 +29,9 @@ Partial Public Class BuiltinReports
                 Else
                     dbPath = CurrentPath("ARKBR.ark")
                 End If
-                If mFunctions.OpenConnection(conn, dbPath) = True Then
-                    strSQL = "SELECT * FROM  [tblAccountsList] Where [ReportID]=" & mFunctions.Quotes(ReportId)
-                    If mFunctions.OpenRecordSet(rs, strSQL, conn, ADOConstants.CursorTypeEnum.adOpenForwardOnly, ADOConstants.LockTypeEnum.adLockReadOnly, ADOConstants.CursorLocationEnum.adUseServer) = True Then
+                If mGlob.OpenConnection(conn, dbPath) = True Then
+                    strSQL = "SELECT * FROM  [tblAccountsList] Where [ReportID]=" & mGlob.Quotes(ReportId)
+                    If mGlob.OpenRecordSet(rs, strSQL, conn, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockReadOnly, modGlobal.CursorLocationEnum.adUseServer) = True Then
                         Do While Not rs.Eof
                             ' A repeated account name keeps only the server from its first row;
                             ' later rows for that name are skipped.
@@ -44,19 +44,19 @@ Partial Public Class BuiltinReports
                             rs.movenext()
                         Loop
                     End If
-                    mFunctions.CloseRecordset(rs, True)
+                    mGlob.CloseRecordset(rs, True)
                 End If
-                mFunctions.CloseConnection(conn)
+                mGlob.CloseConnection(conn)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 If ReportId = "Report255" Then
                     dbPath = "NTFSSecurityAuditor-" & My.Computer.Name
                 Else
                     dbPath = "NTFSSecurityAuditor-" & My.Computer.Name
                 End If
-                If mFunctions.OpenDBConnectionEx(conn, dbPath) = True Then
+                If mGlob.OpenDBConnectionEx(conn, dbPath) = True Then
                     ' Only this back end adds the TimeStampName prefix to the table name.
-                    strSQL = "SELECT * FROM  [" & TimeStampName & "tblAccountsList] Where [ReportID]=" & mFunctions.Quotes(ReportId)
-                    If mFunctions.OpenRecordsetEx(conn, rs, strSQL) = True Then
+                    strSQL = "SELECT * FROM  [" & TimeStampName & "tblAccountsList] Where [ReportID]=" & mGlob.Quotes(ReportId)
+                    If mGlob.OpenRecordsetEx(conn, rs, strSQL) = True Then
                         Do While Not rs.Eof
                             If Not accounts.ContainsKey(CStr(rs("Account Name").value)) Then
                                 serverListEx = New List(Of String)
@@ -67,9 +67,9 @@ Partial Public Class BuiltinReports
                             rs.movenext()
                         Loop
                     End If
-                    mFunctions.CloseRecordsetEx(rs)
+                    mGlob.CloseRecordsetEx(rs)
                 End If
-                mFunctions.CloseDBConnectionEx(conn)
+                mGlob.CloseDBConnectionEx(conn)
             End If
         Catch ex As Exception
             ' On error, the accounts read so far are still returned.
@@ -100,13 +100,13 @@ Partial Public Class BuiltinReports
             ' The first call runs with a zero pointer and zero sizes. The allocation and the
             ' second call use whatever sizes it leaves in cbSid and cchDomainName, so these steps
             ' must stay in this order.
-            status = y2Dzu(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
+            status = LookupAccountName(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
             szDomainName = Marshal.AllocHGlobal(cbSid)
             sBulid.EnsureCapacity(cchDomainName)
             ' szDomainName is the buffer this call fills and ConvertSidToStringSid then reads as a
             ' SID. Only a True status leads to the string conversion; otherwise strSid stays
             ' empty.
-            status = y2Dzu(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
+            status = LookupAccountName(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
             If status = True Then
                 status = ConvertSidToStringSid(szDomainName, pSID)
                 If status Then
@@ -126,14 +126,14 @@ Partial Public Class BuiltinReports
             ' repeated. An empty string is returned when every attempt fails or an exception is
             ' logged.
             If strSid = "" Then
-                status = mFunctions.CheckSessionStatus(systemname, IsInteractive)
+                status = CheckSessionStatus(systemname, IsInteractive)
                 If status = True Then
-                    status = mFunctions.IsRegistryAccessAllowed(systemname, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
+                    status = New CredentialManager.CredUI().IsRegistryAccessAllowed(systemname, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
                     If status = True Then
-                        status = y2Dzu(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
+                        status = LookupAccountName(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
                         szDomainName = Marshal.AllocHGlobal(cbSid)
                         sBulid.EnsureCapacity(cchDomainName)
-                        status = y2Dzu(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
+                        status = LookupAccountName(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
                         If status = True Then
                             status = ConvertSidToStringSid(szDomainName, pSID)
                             If status Then

@@ -188,16 +188,16 @@ Partial Public Class BuiltinReports
         Dim totalitr As Integer
         Dim Isuser As Boolean = False
         Try
-            result = cJmiQ(ServerName, GroupName, 0, _
+            result = GetNetGroupUsers(ServerName, GroupName, 0, _
             bufptr, -1, entriesread, totalentries, GRBYREF)
             ' Result 5 triggers one retry with the same arguments, but only when both the session
             ' check and the registry access check on the server pass; otherwise the method returns
             ' False.
             If result = 5 Then
-                If HfayH.HYMIw.CheckSessionStatus(ServerName, Me.IsInteractive) Then
-                    If HfayH.HYMIw.IsRegistryAccessAllowed(ServerName, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
+                If CheckSessionStatus(ServerName, Me.IsInteractive) Then
+                    If New CredentialManager.CredUI().IsRegistryAccessAllowed(ServerName, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
                         itr = 0
-                        result = cJmiQ(ServerName, GroupName, 0, _
+                        result = GetNetGroupUsers(ServerName, GroupName, 0, _
                         bufptr, -1, entriesread, totalentries, GRBYREF)
                         If result = 0 Then
                             ' Entries sit back to back in the buffer, so each step advances by the
@@ -217,13 +217,13 @@ Partial Public Class BuiltinReports
                             Next
                         End If
 
-                        br(bufptr)
+                        NetApiBufferFree(bufptr)
                     End If
                 End If
             Else
                 ' Any result other than 0 leaves Isuser False.
                 totalitr = 0
-                result = cJmiQ(ServerName, GroupName, 0, _
+                result = GetNetGroupUsers(ServerName, GroupName, 0, _
                 bufptr, -1, entriesread, totalentries, GRBYREF)
                 If result = 0 Then
                     For i As Integer = 0 To entriesread - 1 Step 1
@@ -238,7 +238,7 @@ Partial Public Class BuiltinReports
                         End If
                     Next
                 End If
-                br(bufptr)
+                NetApiBufferFree(bufptr)
             End If
 
         Catch ex As Exception
@@ -260,14 +260,14 @@ Partial Public Class BuiltinReports
         Dim i As Integer = 0
         Dim Isuser As Boolean = False
         Try
-            result = bq(Servername, username, 0, 1, bufptr, _
+            result = GetNetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
             1024, entriesRead, totalEntries)
 
             ' Same retry rule as in CheckLocalCustomGroupMemberhip.
             If result = 5 Then
-                If HfayH.HYMIw.CheckSessionStatus(Servername, Me.IsInteractive) Then
-                    If HfayH.HYMIw.IsRegistryAccessAllowed(Servername, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
-                        result = bq(Servername, username, 0, 1, bufptr, _
+                If CheckSessionStatus(Servername, Me.IsInteractive) Then
+                    If New CredentialManager.CredUI().IsRegistryAccessAllowed(Servername, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
+                        result = GetNetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
                        1024, entriesRead, totalEntries)
                         If result = 0 Then
                             ' Users returns True before the buffer is walked.
@@ -296,12 +296,12 @@ Partial Public Class BuiltinReports
                                     Exit For
                                 End If
                             Next
-                            br(bufptr)
+                            NetApiBufferFree(bufptr)
                         End If
                     End If
                 End If
             Else
-                result = bq(Servername, username, 0, 1, bufptr, _
+                result = GetNetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
                 1024, entriesRead, totalEntries)
                 If result = 0 Then
                     If tempgroupname = "Users" Then
@@ -325,7 +325,7 @@ Partial Public Class BuiltinReports
                             Exit For
                         End If
                     Next
-                    br(bufptr)
+                    NetApiBufferFree(bufptr)
                 End If
 
             End If
@@ -367,10 +367,10 @@ Partial Public Class BuiltinReports
             ' The check runs only when the audited server name equals the domain controller name;
             ' otherwise the result is False.
             If AssignedServerName = AssignedDomainController Then
-                Call ViKQ2(CurrentGroupSID, AssignedServerName, GroupName)
-                Call co("BUILTIN/ADMINISTRATORS", AdminPath)
+                Call TranslateAccountSidwithouttype(CurrentGroupSID, AssignedServerName, GroupName)
+                Call GetGroupPathInDomainController("BUILTIN/ADMINISTRATORS", AdminPath)
                 If Not AdminPath = "" Then
-                    Call co(GroupName, GroupPath)
+                    Call GetGroupPathInDomainController(GroupName, GroupPath)
                     If Not GroupPath = "" Then
                         GetGroupTokenFrompath(AdminPath, AdminToken)
                         GetGroupTokenFrompath(GroupPath, GroupToken)
@@ -468,11 +468,11 @@ Partial Public Class BuiltinReports
         Dim sqlcmd As SqlCommand
         Dim SQLconn As SqlConnection = New SqlConnection
         Try
-            Call cy(folderpath, tempfolderpath)
+            Call GetSharePathFromUNCPathForStoring(folderpath, tempfolderpath)
 
 
             ' If the connection cannot be opened, the function returns its default, False.
-            If HfayH.HYMIw.OpenSQLConnection(SQLconn, "Master") Then
+            If mGlob.OpenSQLConnection(SQLconn, "Master") Then
                 ' The connection is opened on master, so the table is named with its full database
                 ' path. No column list is given, so the table must take exactly these five values
                 ' in this order.
@@ -492,7 +492,7 @@ Partial Public Class BuiltinReports
                 End If
                 StoreFolderPropertiesInSQL = True
             End If
-            HfayH.HYMIw.CloseSQLConnection(SQLconn, True)
+            mGlob.CloseSQLConnection(SQLconn, True)
         Catch ex As Exception
             StoreFolderPropertiesInSQL = False
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreFolderPropertiesInSQL")
@@ -511,11 +511,11 @@ Partial Public Class BuiltinReports
         Dim SqlConn As New SqlConnection
         Dim strTemp As String = String.Empty
         Try
-            Call cy(folderpath, strTemp)
+            Call GetSharePathFromUNCPathForStoring(folderpath, strTemp)
 
             ' This connection opens the auditor database directly, yet the insert still names it
             ' in full.
-            If HfayH.HYMIw.OpenSQLConnection(SqlConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+            If mGlob.OpenSQLConnection(SqlConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 ' ownername fills [User/Group Name], auditingentries fills [Effective Permissions]
                 ' and permissionapplicablily fills [Type (Inherited & Explicit)].
                 sqlstring = "Insert into [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & tablename & "([Host Name],[SecShareName],[SecFolderName],[SecFolderPath],[User/Group Name],[Effective Permissions] ,[Type (Inherited & Explicit)]) values (@p0,@p1,@p2,@p3,@p4,@p5,@p6 )"
@@ -536,7 +536,7 @@ Partial Public Class BuiltinReports
                 ' flag stays False if the connection cannot be opened or an exception is thrown.
                 flag = True
             End If
-            HfayH.HYMIw.CloseSQLConnection(SqlConn, True)
+            mGlob.CloseSQLConnection(SqlConn, True)
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreFolderSecuritySQL")
         Finally
@@ -553,11 +553,11 @@ Partial Public Class BuiltinReports
         Dim strTemp As String = String.Empty
 
         Try
-            Call cy(folderpath, strTemp)
+            Call GetSharePathFromUNCPathForStoring(folderpath, strTemp)
 
 
             ' If the connection cannot be opened, the function returns its default, False.
-            If HfayH.HYMIw.OpenSQLConnection(SqlConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+            If mGlob.OpenSQLConnection(SqlConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 sqlstring = "Insert into [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & tablename & "([Host Name],[Share Name],[Folder/File Name],[Folder/File Type],[Folder/File Path],[Owner] ) values (@p0,@p1,@p2,@p3,@p4,@p5 )"
                 sqlcmd = New SqlCommand(sqlstring, SqlConn)
                 ' Nothing becomes an empty string, so the columns receive '' rather than NULL.
@@ -575,7 +575,7 @@ Partial Public Class BuiltinReports
                 End If
                 StoreFilePropertiesInSQL = True
             End If
-            HfayH.HYMIw.CloseSQLConnection(SqlConn, True)
+            mGlob.CloseSQLConnection(SqlConn, True)
         Catch ex As Exception
             StoreFilePropertiesInSQL = False
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreFilePropertiesSQL")

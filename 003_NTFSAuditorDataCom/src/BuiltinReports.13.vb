@@ -88,7 +88,7 @@ Partial Public Class BuiltinReports
 
                 ' ----------------------------------------------------------------------------------
 
-                ch(rule.IdentityReference, strServerName, strLogonName, strIdentityType)
+                TranslateAccountSid(rule.IdentityReference, strServerName, strLogonName, strIdentityType)
 
                 ' Reset for each rule, like the flag below, so text from the previous rule cannot
                 ' carry over.
@@ -97,7 +97,7 @@ Partial Public Class BuiltinReports
                 ' local declared in a loop without one keeps its value from the previous pass,
                 ' which would let one rule's combined flag carry into the next.
                 Dim bln_IsCumulativePermission As Boolean = False
-                strAccessType = UPSUV(rule.FileSystemRights, bln_IsCumulativePermission, strRetvalFromParseFileSystemRights)
+                strAccessType = InterpretAccessMaskBasicRights(rule.FileSystemRights, bln_IsCumulativePermission, strRetvalFromParseFileSystemRights)
 
                 strItemType = strAccessType
 
@@ -532,9 +532,9 @@ Partial Public Class BuiltinReports
             ' Catch with no report. If it holds any entry, all nine tables go to dz; otherwise
             ' they go to ec, with the same arguments.
             If dic_IdentitiesWithSameName.Count > 0 Then
-                dz(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
+                SearchForSpecificUsersPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
             Else
-                ec(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
+                SearchAllItemsPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
             End If
 
 

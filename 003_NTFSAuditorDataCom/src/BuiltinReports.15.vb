@@ -68,11 +68,11 @@ Partial Public Class BuiltinReports
                 ' identityType is declared outside the loop, so it keeps the previous entry's
                 ' value unless ch sets it for this entry. Any value other than "Alias", "Group",
                 ' "User" or "Well Known Sid" means the entry is stored in no dictionary at all.
-                ch(DirectCast(accessRule.IdentityReference, SecurityIdentifier), serverName, identityName, identityType)
+                TranslateAccountSid(DirectCast(accessRule.IdentityReference, SecurityIdentifier), serverName, identityName, identityType)
                 Dim sidstring As String = String.Empty
                 Dim rightsFlag As Boolean = False
-                principalCSVList = dv(accessRule.FileSystemRights, rightsFlag, sidstring)
-                permissionSum = cj(accessRule.FileSystemRights)
+                principalCSVList = InterpretAccessMaskBasicRights_Special(accessRule.FileSystemRights, rightsFlag, sidstring)
+                permissionSum = InterpretAccesMaskEffectiveRightsSearch(accessRule.FileSystemRights)
                 permissionPrincipalList = principalCSVList
                 ' From here sidstring holds the result of cj, replacing whatever it held after the
                 ' dv call. This value feeds every special-permission dictionary, while
@@ -455,9 +455,9 @@ Partial Public Class BuiltinReports
             ' bh sends the results to dz, otherwise they go to ec. Both receive the same nine
             ' dictionaries, the ByRef report strings and TYPE_FILE.
             If bh.Count > 0 Then
-                dz(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
+                SearchForSpecificUsersPermissionFromDictionary(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
             Else
-                ec(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
+                SearchAllItemsPermissionFromDictionary(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
             End If
         Catch ex As Exception
             ' Any failure ends here, including a missing file or an unreadable security descriptor

@@ -373,7 +373,7 @@ Partial Public Class BuiltinReports
             '''''Interpret the access mask to retrieve the ACE rights
             strBasicAclRightsDecodedAllowed = String.Empty
             If String.IsNullOrEmpty(strBasicAclRightsDecodedAllowed) Then
-                strBasicAclRightsDecodedAllowed = InterpretAccessMaskBasicRights(strAceRigths)
+                strBasicAclRightsDecodedAllowed = InterpretAccessMask(strAceRigths)
                 strBasicAclRightsDecodedAllowed = GetBasicCategory(strBasicAclRightsDecodedAllowed, blnIsSpecialAce, strSpecialAceControlString)
             End If
 
@@ -389,7 +389,7 @@ Partial Public Class BuiltinReports
             '''''Interpret the access mask to retrieve the ACE rights
             strBasicAclRightsDecodedAllowed = String.Empty
             If String.IsNullOrEmpty(strBasicAclRightsDecodedAllowed) Then
-                strBasicAclRightsDecodedAllowed = InterpretAccessMaskBasicRights(strAceRigths)
+                strBasicAclRightsDecodedAllowed = InterpretAccessMask(strAceRigths)
                 strBasicAclRightsDecodedAllowed = GetBasicCategorySpecial(strBasicAclRightsDecodedAllowed, blnIsSpecialAce, strSpecialAceControlString)
                 ' An empty return here covers both a special rule and a logged failure.
                 If blnIsSpecialAce = True Then strBasicAclRightsDecodedAllowed = String.Empty
@@ -411,7 +411,7 @@ Partial Public Class BuiltinReports
             '''''Interpret the access mask to retrieve the ACE rights
             strBasicAclRightsDecodedAllowed = String.Empty
             If String.IsNullOrEmpty(strBasicAclRightsDecodedAllowed) Then
-                strBasicAclRightsDecodedAllowed = InterpretAccessMaskBasicRights(strAceRigths)
+                strBasicAclRightsDecodedAllowed = InterpretAccessMask(strAceRigths)
                 strBasicAclRightsDecodedAllowed = GetBasicCategory(strBasicAclRightsDecodedAllowed, blnIsSpecialAce, strSpecialAceControlString)
                 If blnIsSpecialAce = True Then strBasicAclRightsDecodedAllowed = String.Empty
             End If

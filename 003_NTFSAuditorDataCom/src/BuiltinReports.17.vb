@@ -94,7 +94,7 @@ Partial Public Class BuiltinReports
                                     ' advanced and extra lists may be empty.
                                     If PresentBaseInheritedPermissions.Count > 0 Or PresentAdvacedPermissions.Count > 0 Then
 
-                                        Me.ReportDataStorage( _
+                                        Me.StoreSearchCompactedPermissions( _
                                                          Username, _
                                                          strShareName, _
                                                          strShareFolderName, _
@@ -136,7 +136,7 @@ Partial Public Class BuiltinReports
                         ' When AdvancedPermissions is empty or no advanced entry exists for this
                         ' SID, this is the only "I" row written. Its advanced lists are then
                         ' empty.
-                        Me.ReportDataStorage( _
+                        Me.StoreSearchCompactedPermissions( _
                                          Username, _
                                          strShareName, _
                                          strShareFolderName, _
@@ -190,7 +190,7 @@ Partial Public Class BuiltinReports
                                 ' which runs for modes 0 and 1.
                                 If (thisIsInheritedItem Or thisIsInheritedDirectSubFolder) Then
                                     If PresentBaseNotInheritedPermissions.Count > 0 Or PresentAdvacedPermissions.Count > 0 Then
-                                        Me.ReportDataStorage( _
+                                        Me.StoreSearchCompactedPermissions( _
                                                          Username, _
                                                          strShareName, _
                                                          strShareFolderName, _
@@ -227,7 +227,7 @@ Partial Public Class BuiltinReports
                     If (thisIsInheritedItem Or thisIsInheritedDirectSubFolder) _
                                         AndAlso PresentBaseNotInheritedPermissions.Count > 0 _
                                         AndAlso BasicmatchFound = False Then
-                        ReportDataStorage( _
+                        StoreSearchCompactedPermissions( _
                                          Username, _
                                          strShareName, _
                                          strShareFolderName, _
@@ -271,7 +271,7 @@ Partial Public Class BuiltinReports
 
                                 If (thisIsInheritedItem Or thisIsNotInheritedItem) Then
                                     If PresentBaseInheritedPermissions.Count > 0 Or PresentAdvacedPermissions.Count > 0 Then
-                                        Me.ReportDataStorage( _
+                                        Me.StoreSearchCompactedPermissions( _
                                                          Username, _
                                                          strShareName, _
                                                          strShareFolderName, _
@@ -303,7 +303,7 @@ Partial Public Class BuiltinReports
                     If (thisIsInheritedItem Or thisIsNotInheritedItem) _
                          AndAlso PresentBaseInheritedPermissions.Count > 0 _
                          AndAlso AdvancedmatchFound = False Then
-                        Me.ReportDataStorage( _
+                        Me.StoreSearchCompactedPermissions( _
                                          Username, _
                                          strShareName, _
                                          strShareFolderName, _
@@ -348,7 +348,7 @@ Partial Public Class BuiltinReports
 
                                 If (thisIsInheritedItem Or thisIsInheritedDirectSubFolder) Then
                                     If PresentBaseNotInheritedPermissions.Count > 0 Or PresentAdvacedPermissions.Count > 0 Then
-                                        Me.ReportDataStorage( _
+                                        Me.StoreSearchCompactedPermissions( _
                                                          Username, _
                                                          strShareName, _
                                                          strShareFolderName, _
@@ -379,7 +379,7 @@ Partial Public Class BuiltinReports
                     If (thisIsInheritedItem Or thisIsInheritedDirectSubFolder) _
                          AndAlso PresentBaseNotInheritedPermissions.Count > 0 _
                          AndAlso BasicmatchFound = False Then
-                        Me.ReportDataStorage( _
+                        Me.StoreSearchCompactedPermissions( _
                                          Username, _
                                          strShareName, _
                                          strShareFolderName, _
@@ -519,19 +519,19 @@ Partial Public Class BuiltinReports
         Dim IsClosed As Boolean
         Try
 
-            If ADConnectionManager.BackEndDatabase = eBackEnd.mAccess Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
 
                 ' The folder path is normalised before storing. Only the Access branch uses
                 ' strFolderPath here, because the SQL branch normalises FolderPath itself.
                 Call PasstoStandardForm(FolderPath, strFolderPath)
 
-                If DBOperations.OpenConnection(CNSearchStore, CurrentPath("PowerSearch.dat")) = True Then
+                If mGlob.OpenConnection(CNSearchStore, CurrentPath("PowerSearch.dat")) = True Then
 
                     ' "1=2" matches no rows, so the recordset opens empty with the table's column
                     ' layout, ready for AddNew without reading existing data.
                     strQRYSearch = "SELECT * FROM " & TableName & " Where 1=2"
 
-                    If DBOperations.OpenRecordSet(RSSearchStore, strQRYSearch, CNSearchStore, ADOConstants.CursorTypeEnum.adOpenForwardOnly, ADOConstants.LockTypeEnum.adLockOptimistic, ADOConstants.CursorLocationEnum.adUseServer) = True Then
+                    If mGlob.OpenRecordSet(RSSearchStore, strQRYSearch, CNSearchStore, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer) = True Then
 
                         ' These field names, including the spaces and the slash, must match the
                         ' Access table columns exactly.
@@ -557,9 +557,9 @@ Partial Public Class BuiltinReports
 
                     End If
                     IsClosed = True
-                    DBOperations.CloseRecordset(RSSearchStore, IsClosed)
+                    mGlob.CloseRecordset(RSSearchStore, IsClosed)
                 End If
-                DBOperations.CloseConnection(CNSearchStore)
+                mGlob.CloseConnection(CNSearchStore)
             Else
 
                 ' The folder path goes over unnormalised because SaveSearchTodbSQL calls
@@ -609,7 +609,7 @@ Partial Public Class BuiltinReports
 
             ' The connection opens on Master, and the three-part name below reaches the auditor
             ' database without switching database.
-            If DBOperations.OpenSQLConnection(CNSearchStore, "Master") = True Then
+            If mGlob.OpenSQLConnection(CNSearchStore, "Master") = True Then
 
                 ' The insert has no column list, so the table must have exactly these six columns
                 ' in this order: task name, host name, share name, folder name, folder path,
@@ -642,7 +642,7 @@ Partial Public Class BuiltinReports
                 SaveSearchTodbSQL = True
             End If
 
-            DBOperations.CloseSQLConnection(CNSearchStore, True)
+            mGlob.CloseSQLConnection(CNSearchStore, True)
         Catch ex As Exception
             SaveSearchTodbSQL = False
             Call mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreSearchPropertiesInSQL")

@@ -174,7 +174,7 @@ Partial Public Class BuiltinReports
                                 If ((includeInheritance Or lstadvancednoinheritedperms_Denys) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse lstpresentexactadvancedperms.Count > 0)) Then
                                     ' "I" with YES marks the row as inherited. The not-inherited
                                     ' calls pass NOTINHERITED with NO.
-                                    GetNTFSPrincipalFilesOrFoldersReports(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                     lstadvancedinheritedperms_Allows = True
                                 End If
                             End If
@@ -185,7 +185,7 @@ Partial Public Class BuiltinReports
                     ' basic inherited rights were found. The flag keeps the same row from being
                     ' written twice.
                     If (includeInheritance Or lstadvancednoinheritedperms_Denys) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso Not lstadvancedinheritedperms_Allows Then
-                        If Not lstadvancedinheritedperms_Allows Then GetNTFSPrincipalFilesOrFoldersReports(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        If Not lstadvancedinheritedperms_Allows Then StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
                     ' SearchForEqualityPermissions fills these lists and only clears them on a
                     ' match, so they are emptied here or inherited results would leak into the
@@ -203,14 +203,14 @@ Partial Public Class BuiltinReports
                             If Not String.IsNullOrEmpty(strHoldingPermissions) Then
                                 SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strHoldingPermissions, lstpresentexactadvancedperms, lstpresentextraadvancedperms)
                                 If ((includeNoinheritance Or lstadvancednoinheritedperms_Denys) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse lstpresentexactadvancedperms.Count > 0)) Then
-                                    GetNTFSPrincipalFilesOrFoldersReports(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                     lstadvancednoinheritedperms_Allows = True
                                 End If
                             End If
                         End If
                     End If
                     If ((includeNoinheritance Or lstadvancednoinheritedperms_Denys) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not lstadvancednoinheritedperms_Allows) Then
-                        GetNTFSPrincipalFilesOrFoldersReports(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
 
                 Case "Deny"
@@ -220,7 +220,7 @@ Partial Public Class BuiltinReports
                             If Not String.IsNullOrEmpty(strHoldingPermissions) Then
                                 SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strHoldingPermissions, lstpresentexactadvancedperms, lstpresentextraadvancedperms)
                                 If ((includeInheritance Or lstadvancednoinheritedperms_Denys) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse lstpresentexactadvancedperms.Count > 0)) Then
-                                    GetNTFSPrincipalFilesOrFoldersReports(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                     ' The allow-named flag is reused for inherited denies. It only
                                     ' has to stop the fallback below.
                                     lstadvancedinheritedperms_Allows = True
@@ -229,7 +229,7 @@ Partial Public Class BuiltinReports
                         End If
                     End If
                     If ((includeInheritance Or lstadvancednoinheritedperms_Denys) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso Not lstadvancedinheritedperms_Allows) Then
-                        GetNTFSPrincipalFilesOrFoldersReports(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
                     ' Same reset as in the allow branch, before the not-inherited deny lookup.
                     lstpresentexactadvancedperms.Clear()
@@ -243,14 +243,14 @@ Partial Public Class BuiltinReports
                             If Not String.IsNullOrEmpty(strHoldingPermissions) Then
                                 SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strHoldingPermissions, lstpresentexactadvancedperms, lstpresentextraadvancedperms)
                                 If ((includeNoinheritance Or lstadvancednoinheritedperms_Denys) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse lstpresentexactadvancedperms.Count > 0)) Then
-                                    GetNTFSPrincipalFilesOrFoldersReports(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                     lstadvancednoinheritedperms_Allows = True
                                 End If
                             End If
                         End If
                     End If
                     If ((includeNoinheritance Or lstadvancednoinheritedperms_Denys) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not lstadvancednoinheritedperms_Allows) Then
-                        GetNTFSPrincipalFilesOrFoldersReports(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, lstpresentexactadvancedperms, lstpresentextraadvancedperms, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
             End Select
 
@@ -395,6 +395,7 @@ Partial Public Class BuiltinReports
     ''' ToCompareList, with extras taken from ToCompareList. To get the result of
     ''' IsListMatchesExactly, pass the selected list first and the present list second.
     ''' </summary>
+#If False Then ' repeat (_BACK copy of IsListMatchesExactly)
     Public Function IsListMatchesExactly_BACK(ByVal ReferenceList As List(Of String), ByVal ToCompareList As List(Of String), ByRef IsExtraPermissionsPresent As Boolean, ByRef ExtraPermissionsList As List(Of String)) As Boolean
         Dim permsExists As Boolean = False
         Try
@@ -425,4 +426,5 @@ Partial Public Class BuiltinReports
         End Try
         Return permsExists
     End Function
+#End If
 End Class

@@ -37,12 +37,12 @@ Partial Public Class BuiltinReports
         Try
             ' Only the two known back ends are handled; any other value returns an empty
             ' dictionary.
-            If ADConnectionManager.BackEndDatabase = BackEndDB.OLEDB Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 '' Open the Connection
                 strDatabase = Me.CurrentPath("PowerSearch.dat")
-                If HfayH.HYMIw.OpenConnection(dbconn, strDatabase) Then
-                    strQuery = "SELECT * FROM  [tblAccountsList] Where [TaskName]=" & HfayH.HYMIw.Quotes(strReportTitle)
-                    If HfayH.HYMIw.OpenRecordSet(recset, strQuery, dbconn, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CursorLocationEnum.adUseServer) Then
+                If mGlob.OpenConnection(dbconn, strDatabase) Then
+                    strQuery = "SELECT * FROM  [tblAccountsList] Where [TaskName]=" & mGlob.Quotes(strReportTitle)
+                    If mGlob.OpenRecordSet(recset, strQuery, dbconn, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockReadOnly, ADODB.CursorLocationEnum.adUseServer) Then
                         ' Only the first row for each account name is kept, so each list holds one
                         ' server and later rows for that account are ignored.
                         Do While Not recset.Eof
@@ -60,17 +60,17 @@ Partial Public Class BuiltinReports
                             recset.movenext()
                         Loop
                     End If
-                    Call HfayH.HYMIw.CloseRecordset(recset, True)
+                    Call mGlob.CloseRecordset(recset, True)
                 End If
                 '' Close the connection
-                Call HfayH.HYMIw.CloseConnection(dbconn)
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDB.MsSQL Then
+                Call mGlob.CloseConnection(dbconn)
+            ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                 ' The SQL database name includes the local computer name, so results are read from
                 ' this machine's database.
                 strDatabase = "NTFSSecurityAuditor-" & My.Computer.Name
-                If HfayH.HYMIw.OpenDBConnectionEx(dbconn, strDatabase) Then
-                    strQuery = "SELECT * FROM  [" & Me.TimeStampName & "tblAccountsList] Where [TaskName]=" & HfayH.HYMIw.Quotes(strReportTitle)
-                    If HfayH.HYMIw.OpenRecordsetEx(dbconn, recset, strQuery) Then
+                If mGlob.OpenDBConnectionEx(dbconn, strDatabase) Then
+                    strQuery = "SELECT * FROM  [" & Me.TimeStampName & "tblAccountsList] Where [TaskName]=" & mGlob.Quotes(strReportTitle)
+                    If mGlob.OpenRecordsetEx(dbconn, recset, strQuery) Then
                         Do While Not recset.Eof
                             ' If accounts collection does not contain the account name, create a new one
                             If Not lsta.ContainsKey(recset("Account Name").value) Then
@@ -86,10 +86,10 @@ Partial Public Class BuiltinReports
                             recset.movenext()
                         Loop
                     End If
-                    Call HfayH.HYMIw.CloseRecordsetEx(recset)
+                    Call mGlob.CloseRecordsetEx(recset)
                 End If
                 '' Close the connection
-                Call HfayH.HYMIw.CloseDBConnectionEx(dbconn)
+                Call mGlob.CloseDBConnectionEx(dbconn)
             End If
         Catch ex As Exception
             ' Errors are logged and not rethrown; the caller gets whatever accounts were read
@@ -143,18 +143,18 @@ Partial Public Class BuiltinReports
             Next
             ' Nothing is stored when both lists are empty.
             If lstSpecialPermissions.Count > 0 Or lstExtraPermissions.Count > 0 Then
-                If ADConnectionManager.BackEndDatabase = BackEndDB.OLEDB Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     'Open the Connection
-                    blnConnectionOpen = HfayH.HYMIw.OpenConnection(dbconn, Me.CurrentPath("PowerSearch.dat"))
+                    blnConnectionOpen = mGlob.OpenConnection(dbconn, Me.CurrentPath("PowerSearch.dat"))
                     'Get the folder path of the folder
-                    Call cy(strFolderName, strFolderPath)
+                    Call GetSharePathFromUNCPathForStoring(strFolderName, strFolderPath)
                     If blnConnectionOpen Then
                         ' "Where 1=2" returns no rows, so this opens an empty recordset that has
                         ' the table's columns and is used only for AddNew.
                         strQuery = "SELECT * FROM  [tblFolders-PowerSearch-Security] Where 1=2"
                         ' An optimistic lock is used because a read-only recordset cannot take
                         ' AddNew and Update.
-                        blnRecordsetOpen = HfayH.HYMIw.OpenRecordSet(recset, strQuery, dbconn, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockOptimistic, ADODB.CursorLocationEnum.adUseServer)
+                        blnRecordsetOpen = mGlob.OpenRecordSet(recset, strQuery, dbconn, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockOptimistic, ADODB.CursorLocationEnum.adUseServer)
                         If blnRecordsetOpen Then
                             recset.AddNew()
                             recset("TaskName") = Me.ReportName
@@ -179,11 +179,11 @@ Partial Public Class BuiltinReports
                             blnResult = True
                         End If
                         'Close Recordset
-                        Call HfayH.HYMIw.CloseRecordset(recset, True)
+                        Call mGlob.CloseRecordset(recset, True)
                     End If
                     'Close the connection
-                    Call HfayH.HYMIw.CloseConnection(dbconn)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDB.MsSQL Then
+                    Call mGlob.CloseConnection(dbconn)
+                ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                     Dim AllFileNames As New List(Of String)
                     Dim strFileNames As String = String.Empty
                     If AllFileNames.Count > 0 Then
@@ -211,7 +211,7 @@ Partial Public Class BuiltinReports
         Dim strFolderPath As String = String.Empty
         strInsertQuery = String.Empty
         Try
-            Call cy(strFolderName, strFolderPath)
+            Call GetSharePathFromUNCPathForStoring(strFolderName, strFolderPath)
             strSelectQuery = "SELECT * FROM [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
             ' The two modes write different column sets. When exact permissions are off,
             ' strNTFSPermissions goes to Permissions and strPermissions goes to Special
@@ -219,10 +219,10 @@ Partial Public Class BuiltinReports
             If blnExactPermissions = False Then
                 ' The value list must stay in the same order as the column list, 14 in each; the
                 ' table name is inserted unquoted, so it must already be a valid identifier.
-                strInsertQuery = "Insert into [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & "([TaskName],[Host Name],[SecShareName],[SecFolder/FileName],[SecFolder/FilePath],[User/Group Name],[Permissions],[Extra Permissions],[Special Permissions],[Special Extra Permissions],[SID],[Access Control Type],[Inherited],[Object Type]) values (" & HfayH.HYMIw.Quotes(Me.ReportName) & "," & HfayH.HYMIw.Quotes(strHostName) & "," & HfayH.HYMIw.Quotes(strShareName) & "," & HfayH.HYMIw.Quotes(strFileName) & "," & HfayH.HYMIw.Quotes(strFolderPath) & "," & HfayH.HYMIw.Quotes(strUserName) & "," & HfayH.HYMIw.Quotes(strNTFSPermissions) & "," & HfayH.HYMIw.Quotes(strExtraPermissions) & "," & HfayH.HYMIw.Quotes(strPermissions) & "," & HfayH.HYMIw.Quotes(strAdditionalPermissions) & "," & HfayH.HYMIw.Quotes(strSID) & "," & HfayH.HYMIw.Quotes(strACEType) & "," & HfayH.HYMIw.Quotes(strIsInherited) & "," & HfayH.HYMIw.Quotes(strObjectType) & " )"
+                strInsertQuery = "Insert into [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & "([TaskName],[Host Name],[SecShareName],[SecFolder/FileName],[SecFolder/FilePath],[User/Group Name],[Permissions],[Extra Permissions],[Special Permissions],[Special Extra Permissions],[SID],[Access Control Type],[Inherited],[Object Type]) values (" & mGlob.Quotes(Me.ReportName) & "," & mGlob.Quotes(strHostName) & "," & mGlob.Quotes(strShareName) & "," & mGlob.Quotes(strFileName) & "," & mGlob.Quotes(strFolderPath) & "," & mGlob.Quotes(strUserName) & "," & mGlob.Quotes(strNTFSPermissions) & "," & mGlob.Quotes(strExtraPermissions) & "," & mGlob.Quotes(strPermissions) & "," & mGlob.Quotes(strAdditionalPermissions) & "," & mGlob.Quotes(strSID) & "," & mGlob.Quotes(strACEType) & "," & mGlob.Quotes(strIsInherited) & "," & mGlob.Quotes(strObjectType) & " )"
             Else
                 ' Twelve columns and twelve values; keep both lists in step when adding a column.
-                strInsertQuery = "Insert into [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & "([TaskName],[Host Name],[SecShareName],[SecFolder/FileName],[SecFolder/FilePath],[User/Group Name],[Permissions],[Additional Permissions],[SID],[Access Control Type],[Inherited],[Object Type]) values (" & HfayH.HYMIw.Quotes(Me.ReportName) & "," & HfayH.HYMIw.Quotes(strHostName) & "," & HfayH.HYMIw.Quotes(strShareName) & "," & HfayH.HYMIw.Quotes(strFileName) & "," & HfayH.HYMIw.Quotes(strFolderPath) & "," & HfayH.HYMIw.Quotes(strUserName) & "," & HfayH.HYMIw.Quotes(strPermissions) & "," & HfayH.HYMIw.Quotes(strAdditionalPermissions) & "," & HfayH.HYMIw.Quotes(strSID) & "," & HfayH.HYMIw.Quotes(strACEType) & "," & HfayH.HYMIw.Quotes(strIsInherited) & "," & HfayH.HYMIw.Quotes(strObjectType) & " )"
+                strInsertQuery = "Insert into [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & "([TaskName],[Host Name],[SecShareName],[SecFolder/FileName],[SecFolder/FilePath],[User/Group Name],[Permissions],[Additional Permissions],[SID],[Access Control Type],[Inherited],[Object Type]) values (" & mGlob.Quotes(Me.ReportName) & "," & mGlob.Quotes(strHostName) & "," & mGlob.Quotes(strShareName) & "," & mGlob.Quotes(strFileName) & "," & mGlob.Quotes(strFolderPath) & "," & mGlob.Quotes(strUserName) & "," & mGlob.Quotes(strPermissions) & "," & mGlob.Quotes(strAdditionalPermissions) & "," & mGlob.Quotes(strSID) & "," & mGlob.Quotes(strACEType) & "," & mGlob.Quotes(strIsInherited) & "," & mGlob.Quotes(strObjectType) & " )"
             End If
             ' The statement is only queued here; the caller must execute the list.
             lstQueries.Add(strInsertQuery)
@@ -245,7 +245,7 @@ Partial Public Class BuiltinReports
             strSelectQuery = "SELECT * FROM [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
             ' The database name includes the local computer name, so the statement runs against
             ' this machine's database.
-            If HfayH.HYMIw.OpenSQLConnection(sqlConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+            If mGlob.OpenSQLConnection(sqlConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 sqlCmd = New SqlCommand(strQuery, sqlConn)
                 ' strQuery is run as one batch, so several statements joined with ";" go to the
                 ' server in one call.
@@ -257,7 +257,7 @@ Partial Public Class BuiltinReports
                 End If
                 blnResult = True
             End If
-            Call HfayH.HYMIw.CloseSQLConnection(sqlConn, True)
+            Call mGlob.CloseSQLConnection(sqlConn, True)
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "InsertSearchBulkFolderSecuritySQL")
         Finally
@@ -338,8 +338,8 @@ Partial Public Class BuiltinReports
             '' get the access rules from the method call, we now have all the users access on this given file
             objRules = objFileSecurity.GetAccessRules(True, True, GetType(SecurityIdentifier))
             '' GET THE USER ACCOUNT NAME WHICH IS GROUP OR USER NAME
-            Call cf(objFileSecurity, strHostName, strAccountName)
-            Call cx(strFilePath, strObjectType)
+            Call GetFileOwnerName(objFileSecurity, strHostName, strAccountName)
+            Call CheckResourceType(strFilePath, strObjectType)
             'Get Share Folder Name
             strShareName = GetShareFolderNameFromUNCPath(hw)
             ' Keeps only the last path segment, for example server\Share gives Share.
@@ -372,8 +372,8 @@ Partial Public Class BuiltinReports
                 End If
             End If
             '' ONLY ADD THE CURRENT ACE TO OUR LIST IF THE CURRENT ACE IS DIFFERENT FROM PARENT ACE
-            If cb(strFilePath) = False Then
-                If ea(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
+            If IsEqualACE_File(strFilePath) = False Then
+                If InsertDataIntoTable1(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
                     '' check whether the current traversed item is a file , if so add it to list of file permissions
                     If strObjectType = TYPE_FILE Then
                         Call dt(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
@@ -388,7 +388,7 @@ Partial Public Class BuiltinReports
                     strParentPermission = SAME_AS_PARENT
                     strInherited = YES
                     ' The result of ea is not checked here, so dy runs whether or not ea succeeds.
-                    ea(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
+                    InsertDataIntoTable1(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
                     dy(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
                 End If
             End If
@@ -424,7 +424,7 @@ Partial Public Class BuiltinReports
         Try
             '' Change the share folder to Global variable
             ax = strShareFolder
-            bx(ax, ax, "")
+            AddSubPathName(ax, ax, "")
             ' The share root is always processed first, whatever the sub folder level.
             GetFileListedPermission(strHostName, ax, blnHideIdenticalPermissions)
             ' A level of 0 hands the whole tree to ProcessDirectoryWithFile; any other level walks
@@ -432,10 +432,10 @@ Partial Public Class BuiltinReports
             If lngSubFolderLevel = 0 Then
                 ProcessDirectoryWithFile(ax, strHostName, blnHideIdenticalPermissions, blnEnumShareFolder)
             Else
-                kwgAh(strShareFolder, lngSubFolderLevel, lstSubFolders)
+                TraverseSubFolders(strShareFolder, lngSubFolderLevel, lstSubFolders)
                 For Each strSubFolder As String In lstSubFolders
                     ' bx is called for every listed folder, including one equal to the share root.
-                    bx(ax, System.IO.Path.GetFileName(strSubFolder), "")
+                    AddSubPathName(ax, System.IO.Path.GetFileName(strSubFolder), "")
                     'Call method to get the Permissions for the sub folder
                     If Not String.Equals(ax, strSubFolder) Then
                         GetFileListedPermission(strHostName, strSubFolder, blnHideIdenticalPermissions)

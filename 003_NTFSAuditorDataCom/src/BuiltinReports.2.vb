@@ -46,7 +46,7 @@ Partial Public Class BuiltinReports
             For i As Integer = 0 To scanDepth - 1
                 workingListFolders = New List(Of String)
                 For Each strCurrentFolder As String In lastListFolders
-                    CollectFolders(strCurrentFolder, workingListFolders)
+                    subCollectFolders(strCurrentFolder, workingListFolders)
                 Next
 
                 ' This append must stay after the For Each ends. On the first pass lastListFolders
@@ -207,7 +207,7 @@ ShowError:
                         conObject = Nothing
                     End If
                     If Not loginStatus = ConMGRProperty.ConMGRPropertyLoginCanceled Then
-                        Me.bConnected = ConnectionHelper.ConnectToComputer(Me.ConManager, Me.AssignedDomainName, Me.AssignedDomainController, _
+                        Me.bConnected = ConnectToComputer(Me.ConManager, Me.AssignedDomainName, Me.AssignedDomainController, _
                                                           "root\cimv2", _
                                                           Me.username, Me.password, wmiObject, bfoundDC, _
                                                           Me.MainWindowHandle, conStatus, bSucceeded, objError)
@@ -391,7 +391,7 @@ ShowError:
                         conObject = Nothing
                     End If
                     If Not loginStatus = ConMGRProperty.ConMGRPropertyLoginCanceled Then
-                        Me.bConnected = ConnectionHelper.ConnectToComputer(Me.ConManager, Me.AssignedDomainName, Me.AssignedDomainController, "root\cimv2", Me.username, Me.password, wmiObject, bfoundDC, Me.MainWindowHandle, conStatus, bSucceeded, objError)
+                        Me.bConnected = ConnectToComputer(Me.ConManager, Me.AssignedDomainName, Me.AssignedDomainController, "root\cimv2", Me.username, Me.password, wmiObject, bfoundDC, Me.MainWindowHandle, conStatus, bSucceeded, objError)
 
                         If bSucceeded Then
                             If ConManager.GetConnectionObject(AssignedDomainName, conInfoObject) = True Then

@@ -89,7 +89,7 @@ Partial Public Class BuiltinReports
                     ' UPSUV sets the flag that picks the target. False stores perm in the plain
                     ' dictionaries and True stores permNI in the NI dictionaries. Each entry goes
                     ' to at most one of the two, and the other string is not kept.
-                    perm = UPSUV(filePermission.FileSystemRights, IsAppReportType_ActualAppRpt, permNI)
+                    perm = InterpretAccessMaskBasicRights(filePermission.FileSystemRights, IsAppReportType_ActualAppRpt, permNI)
                     fileAppReportType = perm
 
 

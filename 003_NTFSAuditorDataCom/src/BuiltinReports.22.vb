@@ -99,10 +99,10 @@ Partial Public Class BuiltinReports
 			' Nothing is stored, and no connection is opened, when all six lists are empty.
 			If (Permissions.Count > 0 OrElse SpecialPermissions.Count > 0 OrElse InheritedOnlyDiffPermissions.Count > 0 OrElse SpecialInheritedOnlyDiffPermissions.Count > 0) Or _
 			   (InheritedSpecialPermissions.Count > 0) OrElse InheritedPermissions.Count > 0 Then
-				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackEndDatabaseType.PowerSearch Then
+				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
 					' Opens PowerSearch.dat under CurrentPath; the recordset steps run only if
 					' this succeeds.
-					bPRSCreated = DataAccess.PowerSearch.OpenConnection(mPRS, CurrentPath("PowerSearch.dat"))
+					bPRSCreated = mGlob.OpenConnection(mPRS, CurrentPath("PowerSearch.dat"))
 
 					' The stored path is the converted value in strConnictve, not strFolderPath
 					' itself.
@@ -113,7 +113,7 @@ Partial Public Class BuiltinReports
 						' The condition 1=2 matches no rows, so the recordset opens empty and
 						' serves only as the column layout for AddNew.
 						StrSql = "SELECT * FROM  " & strTableName & " Where 1=2"
-						bIsPRSOpen = DataAccess.PowerSearch.OpenRecordSet(mRS, StrSql, mPRS, DataAccess.AdoConstants.CursorTypeEnum.adOpenForwardOnly, DataAccess.AdoConstants.LockTypeEnum.adLockOptimistic, DataAccess.AdoConstants.CommandTypeEnum.adUseServer)
+						bIsPRSOpen = mGlob.OpenRecordSet(mRS, StrSql, mPRS, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer)
 
 						If bIsPRSOpen = True Then
 
@@ -172,11 +172,11 @@ Partial Public Class BuiltinReports
 						End If
 						' The recordset is closed only if the connection opened, but the
 						' connection close is always called.
-						DataAccess.PowerSearch.CloseRecordset(mRS, True)
+						mGlob.CloseRecordset(mRS, True)
 					End If
-					Call DataAccess.PowerSearch.CloseConnection(mPRS)
+					Call mGlob.CloseConnection(mPRS)
 
-				ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Regfiles Then
+				ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
 					Dim lstReports As New List(Of String)
 
 					Dim strNIPerms As String = String.Empty
@@ -219,6 +219,7 @@ Partial Public Class BuiltinReports
 	''' InheritanceType, and records every equal permission, and every extra one when
 	''' ExactPermissions is False, with Inherited set to "Yes".
 	''' </summary>
+#If False Then ' repeat (_BACK copy of SearchForAdvancedPermissions)
 	Public Function SearchForAdvancedPermissions_BACK(ByRef HoldingAdvancePerms As Dictionary(Of String, String), ByVal Username As String, ByVal strFolderPath As String, ByVal strCurrentSID As String, ByVal InheritanceType As String, ByVal strShareName As String, ByVal strShareFolderName As String, ByVal strServerName As String, ByVal ItemObejectType As String) As Boolean
 		Dim lstEqual As New List(Of String)
 		Dim lstExtraPermissions As New List(Of String)
@@ -276,11 +277,13 @@ Partial Public Class BuiltinReports
 
 
 	End Function
+#End If
 
 	''' <summary>
 	''' Same as the lookup above, but also checks the NI key for the same access type and records
 	''' those matches with Inherited set to "No".
 	''' </summary>
+#If False Then ' repeat (_backup copy of SearchForAdvancedPermissions)
 	Public Function SearchForAdvancedPermissions_backup(ByVal PresentBaseInheritedPermissions As List(Of String), ByVal PresentBaseNotInheritedPermissions As List(Of String), ByRef HoldingAdvancePerms As Dictionary(Of String, String), ByVal Username As String, ByVal strFolderPath As String, ByVal strCurrentSID As String, ByVal InheritanceType As String, ByVal strShareName As String, ByVal strShareFolderName As String, ByVal strServerName As String, ByVal ItemObejectType As String) As Boolean
 		Dim lstEqual As New List(Of String)
 		Dim lstExtraPermissions As New List(Of String)
@@ -389,6 +392,7 @@ Partial Public Class BuiltinReports
 
 
 	End Function
+#End If
 
 
 #End Region

@@ -17,6 +17,7 @@ Partial Public Class BuiltinReports
     ''' Permission strings are keyed by SID plus a suffix: "$Allow", "$AllowNI", "$Deny" or
     ''' "$DenyNI". An InheritanceType other than ALLOW_ONLY or DENY_ONLY matches nothing.
     ''' </summary>
+#If False Then ' repeat (_BACK copy of SearchAllItemsForAdvancedPermissions)
     Public Function SearchAllItemsForAdvancedPermissions_BACK(ByRef HoldingAdvancePerms As Generic.Dictionary(Of String, String), _
                                                         ByVal Username As String, _
                                                         ByVal strFolderPath As String, _
@@ -82,6 +83,7 @@ Partial Public Class BuiltinReports
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "SearchAlItemsForAdvancedPermissions")
         End Try
     End Function
+#End If
 
 #Region "Methods to Identify Basic Pemissions not Used by Advanced Permissions"
 
@@ -205,7 +207,7 @@ Partial Public Class BuiltinReports
         Dim objcmobj As Object
         Dim lngErr As Boolean
         Dim strReturnStatus As Object
-        Dim Objected As ConnectionConstants.ConnectionStatus
+        Dim Objected As ConMGRConnectionStatus
         Dim objConnect As Object = Nothing
         Dim objConnect2 As Object = Nothing
         Dim objConnectInfo As Object = Nothing
@@ -263,7 +265,7 @@ Partial Public Class BuiltinReports
 DoTraversalWithoutAdditionalInfo:
 
             If IncludeMembership Then
-                Objected = ConnectionConstants.ConnectionStatus.ConMGRConnectionStatusNotConnected
+                Objected = ConMGRConnectionStatus.ConMGRConnectionStatusNotConnected
 
                 blnUsingStoredCredentials = True
                 If IsInteractive = "Y" Then
@@ -285,18 +287,18 @@ DoTraversalWithoutAdditionalInfo:
 
                         If xW9ZbZ.GetConnectionObject(AssignedDomainName, objcmobj) = True Then
 
-                            Me.OnDZoZ = objcmobj.GetInfo(ConnectionConstants.ConnectionProperty.ConMGRPropertyUserName)
-                            Me.LfNrPZ = objcmobj.GetInfo(ConnectionConstants.ConnectionProperty.ConMGRPropertyPassword)
+                            Me.OnDZoZ = objcmobj.GetInfo(ConMGRProperty.ConMGRPropertyUserName)
+                            Me.LfNrPZ = objcmobj.GetInfo(ConMGRProperty.ConMGRPropertyPassword)
 
                             objcmobj = Nothing
                         End If
 
                         ' No connection is attempted if the login was cancelled. OnDZoZ and LfNrPZ
                         ' then keep whatever GetConnectionObject gave them.
-                        If Not strReturnStatus = ConnectionConstants.ConnectionProperty.ConMGRPropertyLoginCanceled Then
+                        If Not strReturnStatus = ConMGRProperty.ConMGRPropertyLoginCanceled Then
 
 
-                            bStHM = ConnectionHelper.ConnectToComputer(xW9ZbZ, AssignedDomainName, AssignedDomainController, "root\cimv2", OnDZoZ, LfNrPZ, objConnect2, blnUsingStoredCredentials, MainWindowHandle, Objected, lngErr, objConnectInfo)
+                            bStHM = ConnectToComputer(xW9ZbZ, AssignedDomainName, AssignedDomainController, "root\cimv2", OnDZoZ, LfNrPZ, objConnect2, blnUsingStoredCredentials, MainWindowHandle, Objected, lngErr, objConnectInfo)
 
                             ' When ConnectToComputer sets lngErr, OnDZoZ and LfNrPZ are read again
                             ' from the connection object held for the domain.
@@ -304,8 +306,8 @@ DoTraversalWithoutAdditionalInfo:
 
                                 If xW9ZbZ.GetConnectionObject(AssignedDomainName, objConnect) Then
 
-                                    Me.OnDZoZ = objConnect.GetInfo(ConnectionConstants.ConnectionProperty.ConMGRPropertyUserName)
-                                    Me.LfNrPZ = objConnect.GetInfo(ConnectionConstants.ConnectionProperty.ConMGRPropertyPassword)
+                                    Me.OnDZoZ = objConnect.GetInfo(ConMGRProperty.ConMGRPropertyUserName)
+                                    Me.LfNrPZ = objConnect.GetInfo(ConMGRProperty.ConMGRPropertyPassword)
 
                                     objConnect = Nothing
                                 End If
@@ -333,7 +335,7 @@ DoTraversalWithoutAdditionalInfo:
             End If
             ' The root folder is always written first. The per-level loop below skips it so it is
             ' not written twice.
-            StructureForFolderPermissions(ax, ax, "")
+            AddSubPathName(ax, ax, "")
             ReadAndWriteSubFolderSecurity(strServerName, ax, lbhidesamperm, StrDomainName)
             ' A level of zero walks the whole tree, or only the first level if blnTraverseTree is
             ' False. Any other level writes only the folders FindSubFolderLevel collects.
@@ -344,7 +346,7 @@ DoTraversalWithoutAdditionalInfo:
                 Dim path As String
 
                 For Each path In strSubFolders
-                    StructureForFolderPermissions(ax, System.IO.Path.GetFileName(path), "")
+                    AddSubPathName(ax, System.IO.Path.GetFileName(path), "")
                     If Not String.Equals(path, ax) Then
                         ReadAndWriteSubFolderSecurity(strServerName, path, lbhidesamperm, StrDomainName)
                     End If
@@ -484,7 +486,7 @@ DoTraversalWithoutAdditionalInfo:
                     If Not fsTfN Then
                         ' Depth first: each folder is written before its own subfolders are
                         ' visited.
-                        StructureForFolderPermissions(ax, Path.GetFileName(fileName), String.Empty)
+                        AddSubPathName(ax, Path.GetFileName(fileName), String.Empty)
                         ReadAndWriteSubFolderSecurity(StrServerName, fileName, lbhidesamperm, Me.AssignedDomainName)
                         If blnEnumSubFolder Then
                             ' Recurse into subdirectories of this directory.

@@ -23,11 +23,11 @@ Partial Public Class BuiltinReports
             ' value sends the row to SQL Server.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                 FormatFolderPath(strFolderPath, strLocalPath)
-                If mDBFunctions.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
+                If mGlob.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
                     ' The condition 1=2 returns no rows. The recordset is opened only for its
                     ' schema, so that AddNew can append one record.
                     strSQL = "SELECT * FROM " & strTableName & " Where 1=2"
-                    If mDBFunctions.OpenRecordSet(objRecordSet, strSQL, objConnection, GlobCon.CursorTypeEnum.adOpenForwardOnly, GlobCon.LockTypeEnum.adLockOptimistic, GlobCon.CursorLocationEnum.adUseServer) Then
+                    If mGlob.OpenRecordSet(objRecordSet, strSQL, objConnection, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer) Then
                         objRecordSet.AddNew()
                         objRecordSet("Host Name") = strHostName
                         objRecordSet("Share Name") = strShareName
@@ -44,9 +44,9 @@ Partial Public Class BuiltinReports
                         objRecordSet.Update()
                         blnResult = True
                     End If
-                    mDBFunctions.CloseRecordset(objRecordSet, True)
+                    mGlob.CloseRecordset(objRecordSet, True)
                 End If
-                mDBFunctions.CloseConnection(objConnection)
+                mGlob.CloseConnection(objConnection)
             Else
                 blnResult = StoreBasicFolderPropertiesInSQL(strTableName, strHostName, strShareName, strSubFolders, strFolderPath, strOwner, strSecurity, strInherited)
             End If
@@ -80,7 +80,7 @@ Partial Public Class BuiltinReports
             ' This connects to master, but the insert uses the three-part name
             ' [NTFSSecurityAuditor-<computer name>].dbo, so the row still lands in the auditor
             ' database.
-            If mDBFunctions.OpenSQLConnection(objConnection, "Master") Then
+            If mGlob.OpenSQLConnection(objConnection, "Master") Then
                 ' No column list is given, so the table must have exactly five columns in this
                 ' order: host, share, sub-folders, path, owner. Adding or reordering a column
                 ' breaks this insert.
@@ -101,7 +101,7 @@ Partial Public Class BuiltinReports
                 End If
                 blnResult = True
             End If
-            mDBFunctions.CloseSQLConnection(objConnection, True)
+            mGlob.CloseSQLConnection(objConnection, True)
         Catch ex As Exception
             blnResult = False
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreBasicFolderPropertiesInSQL")
@@ -130,11 +130,11 @@ Partial Public Class BuiltinReports
             ' file, anything else goes to SQL Server.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                 FormatFolderPath(strFolderPath, strLocalPath)
-                If mDBFunctions.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
+                If mGlob.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
                     ' The recordset is opened empty, as in StoreBasicFolderProperties, so AddNew
                     ' appends exactly one permission row per call.
                     strSQL = "SELECT * FROM " & strTableName & " Where 1=2"
-                    If mDBFunctions.OpenRecordSet(objRecordSet, strSQL, objConnection, GlobCon.CursorTypeEnum.adOpenForwardOnly, GlobCon.LockTypeEnum.adLockOptimistic, GlobCon.CursorLocationEnum.adUseServer) Then
+                    If mGlob.OpenRecordSet(objRecordSet, strSQL, objConnection, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer) Then
                         objRecordSet.AddNew()
                         objRecordSet("Host Name") = strHostName
                         objRecordSet("SecShareName") = strShareName
@@ -158,9 +158,9 @@ Partial Public Class BuiltinReports
                         objRecordSet.Update()
                         blnResult = True
                     End If
-                    mDBFunctions.CloseRecordset(objRecordSet, True)
+                    mGlob.CloseRecordset(objRecordSet, True)
                 End If
-                mDBFunctions.CloseConnection(objConnection)
+                mGlob.CloseConnection(objConnection)
             Else
                 blnResult = StoreBasicFolderSecuritySQL(strTableName, strHostName, strShareName, strFolderName, strFolderPath, strUserName, strSecurity, strInherited, strApplyTo, strAccountType, strAccessType, strSID, strMemberOf)
             End If
@@ -196,7 +196,7 @@ Partial Public Class BuiltinReports
             strSQL = "SELECT * FROM [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
             ' This connects directly to the auditor database for this computer, unlike the folder
             ' insert, which connects through master.
-            If mDBFunctions.OpenSQLConnection(objConnection, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+            If mGlob.OpenSQLConnection(objConnection, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 ' Unlike the folder insert, this names every column, so the table's physical
                 ' column order does not matter. Only these twelve names must exist.
                 strInsertSQL = "Insert into [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & "([Host Name],[SecShareName],[SecFolderName],[SecFolderPath],[User Name],[Security] ,[Inherited],[Apply To],[Access Type],[SID],[Account Type],[Member of]) values (@HostName,@ShareName,@FolderName,@FolderPath,@UserName,@Security,@Inherited,@ApplyTo,@AccessType,@SID,@AccountType,@MemberOf )"
@@ -221,7 +221,7 @@ Partial Public Class BuiltinReports
                 End If
                 blnResult = True
             End If
-            mDBFunctions.CloseSQLConnection(objConnection, True)
+            mGlob.CloseSQLConnection(objConnection, True)
         Catch ex As Exception
             ' An exception returns False because blnResult starts as False.
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreBasicFolderSecuritySQL")
@@ -279,7 +279,7 @@ Partial Public Class BuiltinReports
         Dim blnIsConnected As Boolean
         Dim blnIsFirstTime, blnSameDomain As Boolean
         Dim strdomainPart As String
-        Dim intStatus As GlobCon.ConnectionStatus
+        Dim intStatus As modGlobal.ConMGRConnectionStatus
         Dim objConnAsInfo, objWMIObjects As Object
         Dim colFolderList As New List(Of String)
         blnIsFirstTime = False
@@ -354,7 +354,7 @@ Partial Public Class BuiltinReports
                 If Not (String.IsNullOrEmpty(Me.AssignedDomainName)) Then
                     NTFSAuditorCommon.ADConnectionManager.GetUserNamePasswordForDomain(Me.AssignedDomainName, Me.OnDZoZ, Me.LfNrPZ)
                 End If
-                intStatus = GlobCon.ConnectionStatus.ConMGRConnectionStatusNotConnected
+                intStatus = modGlobal.ConMGRConnectionStatus.ConMGRConnectionStatusNotConnected
                 blnIsFirstTime = True
                 If (Me.IsInteractive = "Y") Then
                     If (Not HasRights()) And String.IsNullOrEmpty(Me.OnDZoZ) And String.IsNullOrEmpty(Me.LfNrPZ) Then
@@ -362,23 +362,23 @@ Partial Public Class BuiltinReports
                         varConnectionStatus = Me.xW9ZbZ.GetConnectionStatus(Me.AssignedDomainName)
                         objConnAs = Nothing
                         If (Me.xW9ZbZ.GetConnectionObject(Me.AssignedDomainName, objConnAs)) Then
-                            Me.OnDZoZ = objConnAs.GetInfo(GlobCon.ConMGRProperty.ConMGRPropertyUserName)
-                            Me.LfNrPZ = objConnAs.GetInfo(GlobCon.ConMGRProperty.ConMGRPropertyPassword)
+                            Me.OnDZoZ = objConnAs.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyUserName)
+                            Me.LfNrPZ = objConnAs.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyPassword)
                             objConnAs = Nothing
                         End If
 
                         ' When the status reports the login as cancelled, no connection is
                         ' attempted. The credentials taken from the connection object above are
                         ' kept.
-                        If Not (varConnectionStatus = GlobCon.ConMGRProperty.ConMGRPropertyLoginCanceled) Then
-                            Me.bStHM = mDBFunctions.ConnectToComputer(Me.xW9ZbZ, Me.AssignedDomainName, Me.AssignedDomainController, "root\cimv2", Me.OnDZoZ, Me.LfNrPZ, objWMIObjects, blnIsFirstTime, Me.MainWindowHandle, intStatus, blnIsConnected, objError)
+                        If Not (varConnectionStatus = modGlobal.ConMGRProperty.ConMGRPropertyLoginCanceled) Then
+                            Me.bStHM = ConnectToComputer(Me.xW9ZbZ, Me.AssignedDomainName, Me.AssignedDomainController, "root\cimv2", Me.OnDZoZ, Me.LfNrPZ, objWMIObjects, blnIsFirstTime, Me.MainWindowHandle, intStatus, blnIsConnected, objError)
                             If (blnIsConnected = True) Then
                                 ' After a successful connection, the user name and password are
                                 ' read again from the connection object. The values used later
                                 ' then match the connection that succeeded.
                                 If (Me.xW9ZbZ.GetConnectionObject(Me.AssignedDomainName, objConnAsInfo)) Then
-                                    Me.OnDZoZ = objConnAsInfo.GetInfo(GlobCon.ConMGRProperty.ConMGRPropertyUserName)
-                                    Me.LfNrPZ = objConnAsInfo.GetInfo(GlobCon.ConMGRProperty.ConMGRPropertyPassword)
+                                    Me.OnDZoZ = objConnAsInfo.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyUserName)
+                                    Me.LfNrPZ = objConnAsInfo.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyPassword)
                                     objConnAsInfo = Nothing
                                 End If
                             End If
@@ -396,7 +396,7 @@ Partial Public Class BuiltinReports
                 End If
             End If
             'Insert folder name and path for traversing later
-            InsertFileFinder(Me.ax, Me.ax, "")
+            AddSubPathName(Me.ax, Me.ax, "")
             StoreFolderPermissions(strServerName, Me.ax, blnHideIdenticalPermissons)
 
             ' Zero means a full traversal of folders and their files. Any other value limits the
@@ -410,7 +410,7 @@ Partial Public Class BuiltinReports
                 'Loop through the collection object to get the folder list to be searched.
                 For Each strFolder In colFolderList
                     'Inserts the folders name in SQL table for later traversing
-                    InsertFileFinder(Me.ax, Path.GetFileName(strFolder), "")
+                    AddSubPathName(Me.ax, Path.GetFileName(strFolder), "")
 
                     ' The top folder was already stored before the branch. String.Equals is
                     ' ordinal and case-sensitive, so a listed path that differs from Me.ax only in

@@ -441,7 +441,7 @@ Partial Public Class BuiltinReports
                                     ' put something into iExtraPermissons. A count in
                                     ' nExtraPermissions alone never causes a write.
                                     If PresentBaseInheritedPermissions.Count > 0 OrElse iExtraPermissons.Count > 0 Then
-                                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                         ' This flag stops the basic-only write below from adding a
                                         ' second inherited row once the advanced comparison has
                                         ' already written one for this SID and type.
@@ -457,7 +457,7 @@ Partial Public Class BuiltinReports
                     ' basic matches to force a write. It needs at least one selected basic
                     ' permission present on the inherited entry.
                     If (AllAdvancedGood Or InheritedAdvanceGood) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso PolicyAdvancedGood = False Then
-                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
 
                     ' The extra lists are filled by the inherited comparison, so they are emptied
@@ -474,7 +474,7 @@ Partial Public Class BuiltinReports
                                 Call SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strExistingPermissions, iExtraPermissons, nExtraPermissions)
                                 If (AllAdvancedGood Or NotInherietedAdvancedGood) Then
                                     If PresentBaseNotInheritedPermissions.Count > 0 OrElse iExtraPermissons.Count > 0 Then
-                                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                         NotPolicyAdvancedGood = True
                                     End If
                                 End If
@@ -485,7 +485,7 @@ Partial Public Class BuiltinReports
                     ' This fallback does the same for the not-inherited row, using
                     ' NotPolicyAdvancedGood so that the not-inherited row is not written twice.
                     If (AllAdvancedGood Or NotInherietedAdvancedGood) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso NotPolicyAdvancedGood = False Then
-                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
 
                 Case FAILURE
@@ -496,7 +496,7 @@ Partial Public Class BuiltinReports
                                 Call SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strExistingPermissions, iExtraPermissons, nExtraPermissions)
                                 If (AllAdvancedGood Or InheritedAdvanceGood) Then
                                     If PresentBaseInheritedPermissions.Count > 0 OrElse iExtraPermissons.Count > 0 Then
-                                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                         PolicyAdvancedGood = True
                                     End If
                                 End If
@@ -505,7 +505,7 @@ Partial Public Class BuiltinReports
                     End If
 
                     If (AllAdvancedGood Or InheritedAdvanceGood) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso PolicyAdvancedGood = False Then
-                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
 
                     iExtraPermissons.Clear()
@@ -519,7 +519,7 @@ Partial Public Class BuiltinReports
 
                                 If (AllAdvancedGood Or NotInherietedAdvancedGood) Then
                                     If PresentBaseNotInheritedPermissions.Count > 0 OrElse iExtraPermissons.Count > 0 Then
-                                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                         NotPolicyAdvancedGood = True
                                     End If
                                 End If
@@ -528,7 +528,7 @@ Partial Public Class BuiltinReports
                     End If
 
                     If (AllAdvancedGood Or NotInherietedAdvancedGood) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso NotPolicyAdvancedGood = False Then
-                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
 
                 Case ALL
@@ -540,7 +540,7 @@ Partial Public Class BuiltinReports
 
                                 If (AllAdvancedGood Or InheritedAdvanceGood) Then
                                     If PresentBaseInheritedPermissions.Count > 0 OrElse iExtraPermissons.Count > 0 Then
-                                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                         PolicyAdvancedGood = True
                                     End If
                                 End If
@@ -549,7 +549,7 @@ Partial Public Class BuiltinReports
                     End If
 
                     If (AllAdvancedGood Or InheritedAdvanceGood) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso PolicyAdvancedGood = False Then
-                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                     iExtraPermissons.Clear()
                     nExtraPermissions.Clear()
@@ -563,7 +563,7 @@ Partial Public Class BuiltinReports
 
                                 If (AllAdvancedGood Or NotInherietedAdvancedGood) Then
                                     If PresentBaseNotInheritedPermissions.Count > 0 OrElse iExtraPermissons.Count > 0 Then
-                                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                         NotPolicyAdvancedGood = True
                                     End If
                                 End If
@@ -572,7 +572,7 @@ Partial Public Class BuiltinReports
                     End If
 
                     If (AllAdvancedGood Or NotInherietedAdvancedGood) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso NotPolicyAdvancedGood = False Then
-                        Call WriteBuiltReportAuditLog(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Call StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, iExtraPermissons, nExtraPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
             End Select
         Catch ex As Exception

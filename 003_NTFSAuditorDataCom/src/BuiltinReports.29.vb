@@ -537,7 +537,7 @@ Partial Public Class BuiltinReports
 
                                     ' The last argument is True on every call in this method. "I"
                                     ' and YES mark the row as inherited.
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY,
                                         YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -560,7 +560,7 @@ Partial Public Class BuiltinReports
 
                         If Not IsBaseFound Then
 
-                            DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                            StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                 strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                 PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY,
                                 YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -594,7 +594,7 @@ Partial Public Class BuiltinReports
                                 ' the fallback below.
                                 If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY,
                                         NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -616,7 +616,7 @@ Partial Public Class BuiltinReports
                     ' one row.
                     If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not IsNIBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY,
                             NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -639,7 +639,7 @@ Partial Public Class BuiltinReports
                                 ' FAILURE_ONLY.
                                 If (IsSearchBoth Or IsSearchInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY,
                                         YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -658,7 +658,7 @@ Partial Public Class BuiltinReports
 
                     If (IsSearchBoth Or IsSearchInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 AndAlso Not IsBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY,
                             YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -689,7 +689,7 @@ Partial Public Class BuiltinReports
                                 ' This mirrors the Success case for the not-inherited failure row.
                                 If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY,
                                         NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -710,7 +710,7 @@ Partial Public Class BuiltinReports
                     ' row.
                     If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not IsNIBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY,
                             NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -737,7 +737,7 @@ Partial Public Class BuiltinReports
                                 ' ALL_ONLY.
                                 If (IsSearchBoth Or IsSearchInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY,
                                         YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -758,7 +758,7 @@ Partial Public Class BuiltinReports
                     ' written above.
                     If (IsSearchBoth Or IsSearchInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 AndAlso Not IsBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY,
                             YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -788,7 +788,7 @@ Partial Public Class BuiltinReports
                                 ' This mirrors the Success case for the not-inherited ALL row.
                                 If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY,
                                         NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -809,7 +809,7 @@ Partial Public Class BuiltinReports
                     ' row was written above.
                     If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not IsNIBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY,
                             NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,

@@ -780,6 +780,7 @@ Partial Public Class BuiltinReports
     ''' Old function is still used for search because the user to search for 
     ''' is not determined as of now.
     ''' </remarks>
+#If False Then ' repeat (test copy of GetMembershipForLocalGroups)
     Public Function GetMembershipForLocalGroupstestcode(ByRef GroupPath As String, ByVal userpath As String, ByRef strtraversedpath As String) As Boolean
         ' Add condition statement if the local groups path contains the domain name structure 
         ' remove it and build the path in the format of machinename/localgroup 
@@ -831,6 +832,7 @@ Partial Public Class BuiltinReports
 
         Return bGetMembershipForLocalGroups
     End Function
+#End If
     ''' <summary>
     ''' Gets the membership for a given local group or build in
     ''' </summary>

@@ -202,7 +202,7 @@ Partial Public Class BuiltinReports
                             ' entries are non-empty. IsInheritEqual records that so the fallback
                             ' below does not write the same row twice.
                             If (isAll Or isNone) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse AdvancedpermsHolding.Count > 0) Then
-                                Me.FinalFileReportTextFile(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                Me.StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsInheritEqual = True
                             End If
                         End If
@@ -211,7 +211,7 @@ Partial Public Class BuiltinReports
                     ' "$Success". The holding lists are still empty here, so the row carries only
                     ' the basic permissions.
                     If (isAll Or isNone) AndAlso (PresentBaseInheritedPermissions.Count > 0 AndAlso Not IsInheritEqual) Then
-                        Me.FinalFileReportTextFile(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Me.StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                     ' Clearing is required so inherited advanced entries do not show up on the
                     ' not-inherited row. The fallback at the end of this case also relies on the
@@ -226,13 +226,13 @@ Partial Public Class BuiltinReports
                             ' Not-inherited rows are allowed in modes 0 and 2. Mode 1 suppresses
                             ' them, even when entries exist.
                             If (isAll Or isThis) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse AdvancedpermsHolding.Count > 0) Then
-                                Me.FinalFileReportTextFile(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                Me.StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsNotInheritEqual = True
                             End If
                         End If
                     End If
                     If (isAll Or isThis) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not IsNotInheritEqual) Then
-                        Me.FinalFileReportTextFile(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Me.StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                 Case FAILURE
                     ' Inherited failure entries are read under the "$Deny" suffix and
@@ -246,13 +246,13 @@ Partial Public Class BuiltinReports
                             ' advanced entries exist, and set the flag so the fallback below stays
                             ' silent.
                             If (isAll Or isNone) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse AdvancedpermsHolding.Count > 0) Then
-                                Me.FinalFileReportTextFile(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                Me.StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsInheritEqual = True
                             End If
                         End If
                     End If
                     If (isAll Or isNone) AndAlso (PresentBaseInheritedPermissions.Count > 0 AndAlso Not IsInheritEqual) Then
-                        Me.FinalFileReportTextFile(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Me.StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                     ' This has the same reason as in the success case: inherited failure entries
                     ' must not carry over into the not-inherited failure row.
@@ -264,13 +264,13 @@ Partial Public Class BuiltinReports
                         If Not String.IsNullOrEmpty(StrPerminsMain) Then
                             Me.SearchForAllEqualityPermissions(AdvancedPermissions, strCurrentSID, StrPerminsMain, AdvancedpermsHolding, BasicPermsHolding)
                             If (isAll Or isThis) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse AdvancedpermsHolding.Count > 0) Then
-                                Me.FinalFileReportTextFile(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                Me.StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsNotInheritEqual = True
                             End If
                         End If
                     End If
                     If (isAll Or isThis) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not IsNotInheritEqual) Then
-                        Me.FinalFileReportTextFile(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        Me.StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, AdvancedpermsHolding, BasicPermsHolding, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
             End Select
 

@@ -29,11 +29,11 @@ Partial Public Class BuiltinReports
             ' At most one flag is set. BothInheritedNotInheritedACEInOneColumnSet lets both
             ' inherited ("I", Yes) and not-inherited (NI, No) rows through, while the other two
             ' modes each allow one kind. Any other mode sets no flag, and no rows are written.
-            If Me.AuditReportInfoSelection.InheritanceMode = Common.NTFSAuditorCommon.AuditReportInheritanceModeEnum.BothInheritedNotInheritedACEInOneColumnSet Then
+            If Me.AuditReportInfoSelection.InheritanceMode = AuditReportInheritanceModeEnum.BothInheritedNotInheritedACEInOneColumnSet Then
                 BothInheritedEnabled = True
-            ElseIf Me.AuditReportInfoSelection.InheritanceMode = Common.NTFSAuditorCommon.AuditReportInheritanceModeEnum.InheritedACESeparateColumnSetEnabled Then
+            ElseIf Me.AuditReportInfoSelection.InheritanceMode = AuditReportInheritanceModeEnum.InheritedACESeparateColumnSetEnabled Then
                 InheritedEnabled = True
-            ElseIf Me.AuditReportInfoSelection.InheritanceMode = Common.NTFSAuditorCommon.AuditReportInheritanceModeEnum.NotInheritedACESeparateColumnSetEnabled Then
+            ElseIf Me.AuditReportInfoSelection.InheritanceMode = AuditReportInheritanceModeEnum.NotInheritedACESeparateColumnSetEnabled Then
                 NonInheritedEnabled = True
             End If
             Select Case InheritanceType
@@ -46,7 +46,7 @@ Partial Public Class BuiltinReports
                             ' at least one base permission or one strExtraPermissionsCat1 item.
                             ' Items in strExtraPermissionsCat2 alone never produce a row.
                             If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 ' Despite the name, True means the inherited row has already been
                                 ' written. It stops the fallback below from writing a second one.
                                 IsBaseInheritedEmpty = True
@@ -59,7 +59,7 @@ Partial Public Class BuiltinReports
                     ' lists. Example: base inherited ["Read"] and no "$Success" key gives one row
                     ' with Read and no extras.
                     If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso IsBaseInheritedEmpty = False Then
-                        PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                     ' Cleared before the not-inherited lookup. Otherwise extras found for the
                     ' inherited entry would appear on the not-inherited row and could satisfy its
@@ -74,7 +74,7 @@ Partial Public Class BuiltinReports
                         If String.IsNullOrEmpty(strPermissionString) = False Then
                             SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                             If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsBaseNotInheritedEmpty = True
                             End If
                         End If
@@ -82,7 +82,7 @@ Partial Public Class BuiltinReports
                     ' Not-inherited fallback. It only runs when no usable "$SuccessNI" entry was
                     ' found, so its extra lists are empty.
                     If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso IsBaseNotInheritedEmpty = False Then
-                        PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                 Case FAILURE
                     If HoldingAdvancePerms.ContainsKey(strCurrentSID & FAILURE) = True Then
@@ -90,14 +90,14 @@ Partial Public Class BuiltinReports
                         If String.IsNullOrEmpty(strPermissionString) = False Then
                             SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                             If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsBaseInheritedEmpty = True
                             End If
                         End If
                     End If
                     ' Same fallback rule as the Success branch, keyed on "$Failure".
                     If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso IsBaseInheritedEmpty = False Then
-                        PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                     strExtraPermissionsCat1.Clear()
                     strExtraPermissionsCat2.Clear()
@@ -107,13 +107,13 @@ Partial Public Class BuiltinReports
                         If String.IsNullOrEmpty(strPermissionString) = False Then
                             SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                             If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsBaseNotInheritedEmpty = True
                             End If
                         End If
                     End If
                     If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso IsBaseNotInheritedEmpty = False Then
-                        PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                 Case ALL
                     If HoldingAdvancePerms.ContainsKey(strCurrentSID & ALL) = True Then
@@ -121,14 +121,14 @@ Partial Public Class BuiltinReports
                         If String.IsNullOrEmpty(strPermissionString) = False Then
                             SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                             If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsBaseInheritedEmpty = True
                             End If
                         End If
                     End If
                     ' Same fallback rule as the Success branch, keyed on "$ALL".
                     If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso IsBaseInheritedEmpty = False Then
-                        PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                     strExtraPermissionsCat1.Clear()
                     strExtraPermissionsCat2.Clear()
@@ -138,13 +138,13 @@ Partial Public Class BuiltinReports
                         If String.IsNullOrEmpty(strPermissionString) = False Then
                             SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                             If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsBaseNotInheritedEmpty = True
                             End If
                         End If
                     End If
                     If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso IsBaseNotInheritedEmpty = False Then
-                        PopulateDatatable(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
             End Select
         Catch ex As Exception
@@ -311,11 +311,11 @@ Partial Public Class BuiltinReports
         Try
             ' Same mode mapping as the audit method. A mode matching none of the three writes no
             ' rows.
-            If InheritanceMode = Common.NTFSAuditorCommon.AuditReportInheritanceModeEnum.BothInheritedNotInheritedACEInOneColumnSet Then
+            If InheritanceMode = AuditReportInheritanceModeEnum.BothInheritedNotInheritedACEInOneColumnSet Then
                 BothInheritedEnabled = True
-            ElseIf InheritanceMode = Common.NTFSAuditorCommon.AuditReportInheritanceModeEnum.InheritedACESeparateColumnSetEnabled Then
+            ElseIf InheritanceMode = AuditReportInheritanceModeEnum.InheritedACESeparateColumnSetEnabled Then
                 InheritedEnabled = True
-            ElseIf InheritanceMode = Common.NTFSAuditorCommon.AuditReportInheritanceModeEnum.NotInheritedACESeparateColumnSetEnabled Then
+            ElseIf InheritanceMode = AuditReportInheritanceModeEnum.NotInheritedACESeparateColumnSetEnabled Then
                 NonInheritedEnabled = True
             End If
 
@@ -329,7 +329,7 @@ Partial Public Class BuiltinReports
                             If String.IsNullOrEmpty(strPermissionString) = False Then
                                 SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                                 If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                    PopulateDatatable(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                    StoreSearchCompactedPermissions(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                     IsInheritedEmpty = True
                                 End If
                             End If
@@ -339,7 +339,7 @@ Partial Public Class BuiltinReports
                     ' skipped, so the flag stays False and this writes the basic-only row whenever
                     ' inherited base permissions exist.
                     If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso IsInheritedEmpty = False Then
-                        PopulateDatatable(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        StoreSearchCompactedPermissions(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
                     ' Cleared so inherited extras do not carry into the not-inherited row or its
                     ' strExtraPermissionsCat1 count check.
@@ -353,7 +353,7 @@ Partial Public Class BuiltinReports
                             If String.IsNullOrEmpty(strPermissionString) = False Then
                                 SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                                 If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                    PopulateDatatable(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                    StoreSearchCompactedPermissions(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                     IsNotInheritedEmpty = True
                                 End If
                             End If
@@ -363,7 +363,7 @@ Partial Public Class BuiltinReports
                     ' Not-inherited allow fallback. Like the inherited one, it runs whatever
                     ' IsBasic is, and it carries empty extra lists.
                     If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso IsNotInheritedEmpty = False Then
-                        PopulateDatatable(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        StoreSearchCompactedPermissions(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
 
                 Case DENY_ONLY
@@ -373,7 +373,7 @@ Partial Public Class BuiltinReports
                             If String.IsNullOrEmpty(strPermissionString) = False Then
                                 SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                                 If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                    PopulateDatatable(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                    StoreSearchCompactedPermissions(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                     IsInheritedEmpty = True
                                 End If
                             End If
@@ -384,7 +384,7 @@ Partial Public Class BuiltinReports
                     ' advanced SID & "$Deny" entry, even if DenyInheritedPerms is not empty.
                     If IsBasic = True Then
                         If (BothInheritedEnabled Or InheritedEnabled) = True AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso IsInheritedEmpty = False Then
-                            PopulateDatatable(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                            StoreSearchCompactedPermissions(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                         End If
                     End If
                     strExtraPermissionsCat1.Clear()
@@ -396,7 +396,7 @@ Partial Public Class BuiltinReports
                             If String.IsNullOrEmpty(strPermissionString) = False Then
                                 SearchForAllEqualityPermissions(Me.AdvancedPermissions, strCurrentSID, strPermissionString, strExtraPermissionsCat1, strExtraPermissionsCat2)
                                 If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse strExtraPermissionsCat1.Count > 0) Then
-                                    PopulateDatatable(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                    StoreSearchCompactedPermissions(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                     IsNotInheritedEmpty = True
                                 End If
                             End If
@@ -406,7 +406,7 @@ Partial Public Class BuiltinReports
                     ' SID & "$DenyNI" entry can produce one.
                     If IsBasic = True Then
                         If (BothInheritedEnabled Or NonInheritedEnabled) = True AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso IsNotInheritedEmpty = False Then
-                            PopulateDatatable(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                            StoreSearchCompactedPermissions(strUsername, strShareName, strShareFolderName, strFolderPath, strServerName, strExtraPermissionsCat1, strExtraPermissionsCat2, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                         End If
                     End If
             End Select

@@ -193,7 +193,7 @@ Partial Public Class BuiltinReports
                                         ' not-inherited rows pass NO with NOTINHERITED. Across all
                                         ' GCvuWZ calls, only these two values and the Allow/Deny
                                         ' constant change.
-                                        GCvuWZ(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                         blnIsFoundinheritedPermission = True
                                     End If
                                 End If
@@ -208,7 +208,7 @@ Partial Public Class BuiltinReports
                     If (blnReportProcessedA Or blnReportProcessedIN) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso _
                         Not blnIsFoundinheritedPermission Then
                         If Not blnIsFoundinheritedPermission Then
-                            GCvuWZ(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                            StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                         End If
                     End If
 
@@ -226,7 +226,7 @@ Partial Public Class BuiltinReports
                                 SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strExistingAdvancedPermBSID, ExistingAdvancedPermissions, ExtraAdvancedPermissions)
                                 If (blnReportProcessedA Or blnReportProcessedDNI) Then
                                     If PresentBaseNotInheritedPermissions.Count > 0 OrElse ExistingAdvancedPermissions.Count > 0 Then
-                                        GCvuWZ(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                         blnIsFoundNotinheritedPermission = True
                                     End If
                                 End If
@@ -236,7 +236,7 @@ Partial Public Class BuiltinReports
 
                     If (blnReportProcessedA Or blnReportProcessedDNI) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso _
                         Not blnIsFoundNotinheritedPermission Then
-                        GCvuWZ(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
 
                     '''''''''Deny
@@ -248,7 +248,7 @@ Partial Public Class BuiltinReports
                                 SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strExistingAdvancedPermBSID, ExistingAdvancedPermissions, ExtraAdvancedPermissions)
                                 If (blnReportProcessedA Or blnReportProcessedIN) Then
                                     If PresentBaseInheritedPermissions.Count > 0 OrElse ExistingAdvancedPermissions.Count > 0 Then
-                                        GCvuWZ(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                         blnIsFoundinheritedPermission = True
                                     End If
                                 End If
@@ -258,7 +258,7 @@ Partial Public Class BuiltinReports
 
                     If (blnReportProcessedA Or blnReportProcessedIN) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso _
                         Not blnIsFoundinheritedPermission Then
-                        GCvuWZ(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
 
                     ' Same reset as in the Allow case, before the not-inherited Deny pass.
@@ -272,7 +272,7 @@ Partial Public Class BuiltinReports
                                 SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strExistingAdvancedPermBSID, ExistingAdvancedPermissions, ExtraAdvancedPermissions)
                                 If (blnReportProcessedA Or blnReportProcessedDNI) Then
                                     If PresentBaseNotInheritedPermissions.Count > 0 OrElse ExistingAdvancedPermissions.Count > 0 Then
-                                        GCvuWZ(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                         blnIsFoundNotinheritedPermission = True
                                     End If
                                 End If
@@ -282,7 +282,7 @@ Partial Public Class BuiltinReports
 
                     If (blnReportProcessedA Or blnReportProcessedDNI) AndAlso PresentBaseNotInheritedPermissions.Count > 0 _
                         AndAlso Not blnIsFoundNotinheritedPermission Then
-                        GCvuWZ(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY, NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                     End If
             End Select
         Catch ex As Exception
@@ -342,16 +342,16 @@ Partial Public Class BuiltinReports
         Dim strDomainName As String = String.Empty
         Try
             ax = strShareFolderPAth
-            bx(ax, ax, "")
+            AddSubPathName(ax, ax, "")
             GetSharefolderPermissions(strServerName, ax, blnHideIdenticalPermissons)
             ' Only 0 takes this path. Any other value, negative included, collects folders with
             ' kwgAh instead.
             If varSubFolderlevel = 0 Then
                 ProcessDirectoryWithFileForAudit(ax, strServerName, blnHideIdenticalPermissons, blnIsEnumFolderslevel)
             Else
-                kwgAh(strShareFolderPAth, varSubFolderlevel, allfolders)
+                TraverseSubFolders(strShareFolderPAth, varSubFolderlevel, allfolders)
                 For Each folder As String In allfolders
-                    bx(ax, IO.Path.GetFileName(folder), "")
+                    AddSubPathName(ax, IO.Path.GetFileName(folder), "")
                     ' The root was already reported above, so if kwgAh returned it, it is skipped
                     ' to avoid a duplicate row.
                     If Not String.Equals(ax, folder) Then
@@ -400,8 +400,8 @@ Partial Public Class BuiltinReports
             ' True, True returns both explicit and inherited rules, with identities as SIDs rather
             ' than account names.
             objFileAccesscontrol = FSsecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
-            cf(FSsecurity, strServerName, strDomainName)
-            cx(strShareFolderPAth, strFolderType)
+            GetFileOwnerName(FSsecurity, strServerName, strDomainName)
+            CheckResourceType(strShareFolderPAth, strFolderType)
             strShareName = GetShareFolderNameFromUNCPath(hw)
             strShareName = IO.Path.GetFileName(strShareName)
             ' If cx yields neither type, strShareFolderName stays empty.
@@ -426,7 +426,7 @@ Partial Public Class BuiltinReports
 
             If Not tDySi(strShareFolderPAth) Then
 
-                If ea(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
+                If InsertDataIntoTable1(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
                     If strFolderType = TYPE_FILE Then
                         ex(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
                     Else
@@ -443,7 +443,7 @@ Partial Public Class BuiltinReports
                     strFoldersAllowInheritedAccessRight = SAME_AS_PARENT
                     strFoldersNOTInheritedAccessRight = SAME_AS_PARENT
                     strInheritedFrom = YES
-                    ea(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
+                    InsertDataIntoTable1(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
                     dy(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
                 End If
 

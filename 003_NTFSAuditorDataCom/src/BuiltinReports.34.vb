@@ -325,11 +325,11 @@ Partial Public Class BuiltinReports
             ' This folder and files below it selects the inherited side only. This folder only
             ' selects the directly set side only. Current folder, subfolders and files selects
             ' both. Any other mode leaves all three flags False, and no rows are produced.
-            If AuditReportInfoSelection.InheritanceMode = NTFSAuditorCommon.InheritanceMode.AuditEntriesAppliedToSubFoldersAndFiles Then
+            If AuditReportInfoSelection.InheritanceMode = NTFSAuditorDataCom.InheritanceMode.AuditEntriesAppliedToSubFoldersAndFiles Then
                 IsAllInherited = True
-            ElseIf AuditReportInfoSelection.InheritanceMode = NTFSAuditorCommon.InheritanceMode.AuditEntriesAppliedToThisFolderOnly Then
+            ElseIf AuditReportInfoSelection.InheritanceMode = NTFSAuditorDataCom.InheritanceMode.AuditEntriesAppliedToThisFolderOnly Then
                 IsAllNotInherited = True
-            ElseIf AuditReportInfoSelection.InheritanceMode = NTFSAuditorCommon.InheritanceMode.AuditEntryAppliedToCurrentFolderSubFoldersAndFiles Then
+            ElseIf AuditReportInfoSelection.InheritanceMode = NTFSAuditorDataCom.InheritanceMode.AuditEntryAppliedToCurrentFolderSubFoldersAndFiles Then
                 IsFullControlPermitNotInherited = True
             End If
 
@@ -349,7 +349,7 @@ Partial Public Class BuiltinReports
                             ' Either inherited basic rights or advanced rights left after matching
                             ' is enough to produce the inherited row.
                             If (IsAllInherited Or IsFullControlPermitNotInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse SearchedRemainingPermissions.Count > 0) Then
-                                SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsAdvanceListAdded = True
                             End If
                         End If
@@ -359,7 +359,7 @@ Partial Public Class BuiltinReports
                     ' Fallback for inherited basic rights with no advanced entry under this key:
                     ' the row is still produced, with empty advanced lists.
                     If (IsAllInherited Or IsFullControlPermitNotInherited) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso IsAdvanceListAdded = False Then
-                        SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                     ' Cleared so the directly set search starts empty. Without this, inherited
                     ' advanced rights would be reported again on the NI row.
@@ -375,7 +375,7 @@ Partial Public Class BuiltinReports
                             If (IsAllNotInherited Or IsFullControlPermitNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse SearchedRemainingPermissions.Count > 0) Then
                                 ' NO with NOTINHERITED marks the directly set row. The inherited
                                 ' call above passes YES with "I".
-                                SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsAdvanceListNotInheritedAdded = True
                             End If
                         End If
@@ -383,7 +383,7 @@ Partial Public Class BuiltinReports
                     ' Fallback for directly set basic rights when no NI advanced entry produced a
                     ' row.
                     If (IsAllNotInherited Or IsFullControlPermitNotInherited) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso IsAdvanceListNotInheritedAdded = False Then
-                        SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                 ' The same steps as the SUCCESS branch, with FAILURE keys and the FAILURE_ONLY
                 ' label.
@@ -393,13 +393,13 @@ Partial Public Class BuiltinReports
                         If Not String.IsNullOrEmpty(strAdvancedpermissions) Then
                             SearchForAllEqualityPermissions(AdvancedPermissions, strCurrentSID, strAdvancedpermissions, SearchedRemainingPermissions, SearchedPermissions)
                             If (IsAllInherited Or IsFullControlPermitNotInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse SearchedRemainingPermissions.Count > 0) Then
-                                SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsAdvanceListAdded = True
                             End If
                         End If
                     End If
                     If (IsAllInherited Or IsFullControlPermitNotInherited) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso IsAdvanceListAdded = False Then
-                        SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                     ' Cleared so the failure NI search does not carry over inherited failure
                     ' rights.
@@ -413,13 +413,13 @@ Partial Public Class BuiltinReports
                         If Not String.IsNullOrEmpty(strAdvancedpermissions) Then
                             SearchForAllEqualityPermissions(AdvancedPermissions, strCurrentSID, strAdvancedpermissions, SearchedRemainingPermissions, SearchedPermissions)
                             If (IsAllNotInherited Or IsFullControlPermitNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse SearchedRemainingPermissions.Count > 0) Then
-                                SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsAdvanceListNotInheritedAdded = True
                             End If
                         End If
                     End If
                     If (IsAllNotInherited Or IsFullControlPermitNotInherited) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso IsAdvanceListNotInheritedAdded = False Then
-                        SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                     End If
                 ' The same steps as the SUCCESS branch, with ALL keys and the ALL_ONLY label.
                 Case ALL
@@ -429,13 +429,13 @@ Partial Public Class BuiltinReports
                         If Not String.IsNullOrEmpty(strAdvancedpermissions) Then
                             SearchForAllEqualityPermissions(AdvancedPermissions, strCurrentSID, strAdvancedpermissions, SearchedRemainingPermissions, SearchedPermissions)
                             If (IsAllInherited Or IsFullControlPermitNotInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse SearchedRemainingPermissions.Count > 0) Then
-                                SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsAdvanceListAdded = True
                             End If
                         End If
                     End If
                     If (IsAllInherited Or IsFullControlPermitNotInherited) AndAlso PresentBaseInheritedPermissions.Count > 0 AndAlso IsAdvanceListAdded = False Then
-                        SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, YES, ItemObejectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
 
                     End If
                     ' Cleared so the NI search for ALL starts from empty lists.
@@ -449,13 +449,13 @@ Partial Public Class BuiltinReports
                         If Not String.IsNullOrEmpty(strAdvancedpermissions) Then
                             SearchForAllEqualityPermissions(AdvancedPermissions, strCurrentSID, strAdvancedpermissions, SearchedRemainingPermissions, SearchedPermissions)
                             If (IsAllNotInherited Or IsFullControlPermitNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse SearchedRemainingPermissions.Count > 0) Then
-                                SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                                StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
                                 IsAdvanceListNotInheritedAdded = True
                             End If
                         End If
                     End If
                     If (IsAllNotInherited Or IsFullControlPermitNotInherited) AndAlso PresentBaseNotInheritedPermissions.Count > 0 AndAlso IsAdvanceListNotInheritedAdded = False Then
-                        SearchForBaseAdvancePerms(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, SearchedRemainingPermissions, SearchedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY, NO, ItemObejectType, NOTINHERITED, PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, True)
 
                     End If
             End Select

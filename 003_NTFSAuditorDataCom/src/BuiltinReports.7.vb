@@ -102,7 +102,7 @@ Partial Public Class BuiltinReports
             ' "Read#Write#" gives "Read", "Write" and "", and the loops below skip the empty one.
             ' Only the MS Access and SQL Server back ends write records; any other value writes
             ' nothing.
-            If ADConnectionManager.BackEndDatabase = BackEnd.MS_Access Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 'If the effective permission is contains "No Permission" record add it
                 If CheckForNoAccess(arrPermissionSplitVariable) = True Then
                     ' A blank permission marks the account as having no access on this item. This
@@ -125,7 +125,7 @@ Partial Public Class BuiltinReports
                     Next
 
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = BackEnd.SQL_Server Then
+            ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
 
                 If CheckForNoAccess(arrPermissionSplitVariable) = True Then
                     ' Only the SQL Server overload receives listOfDeletedAccount, and the
@@ -150,7 +150,7 @@ Partial Public Class BuiltinReports
             End If
 
             'Create entry for deleted account
-            If ADConnectionManager.BackEndDatabase = BackEnd.SQL_Server Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                 strDeletedAccounts = String.Empty
                 If listOfDeletedAccount.Count > 0 Then
                     ' Entries are joined with ";", so three entries a, b and c become "a;b;c".
@@ -237,7 +237,7 @@ Partial Public Class BuiltinReports
 
                 'Split the effective permission now
                 arrPermissionSplitVariable = Split(strEffectivePermission, "#")
-                If ADConnectionManager.BackEndDatabase = BackEnd.MS_Access Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
 
                     'If the effective permission is contains "No Permission" record add it
                     If CheckForNoAccess(arrPermissionSplitVariable) = True Then
@@ -259,7 +259,7 @@ Partial Public Class BuiltinReports
 
                     End If
 
-                ElseIf ADConnectionManager.BackEndDatabase = BackEnd.SQL_Server Then
+                ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
 
                     'If the effective permission is contains "No Permission" record add it
                     If CheckForNoAccess(arrPermissionSplitVariable) = True Then
@@ -285,7 +285,7 @@ Partial Public Class BuiltinReports
             Next
 
             'Create entry for deleted account
-            If ADConnectionManager.BackEndDatabase = BackEnd.SQL_Server Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                 ' listOfDeletedAccount collects entries over all accounts in the loop, so one
                 ' entry covers the whole item.
                 strDeletedAccounts = String.Empty

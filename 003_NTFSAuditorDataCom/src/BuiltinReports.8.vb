@@ -57,8 +57,8 @@ Partial Public Class BuiltinReports
                             GetType(SecurityIdentifier))
 
             For Each rule In rules
-                ch(rule.IdentityReference, serverName, accountName, accountType)
-                rights = ci(rule.FileSystemRights)
+                TranslateAccountSid(rule.IdentityReference, serverName, accountName, accountType)
+                rights = InterpretAccesMaskEffectiveRights(rule.FileSystemRights)
 
                 lastRights = rights
                 If rule.AccessControlType = AccessControlType.Allow Then
@@ -323,7 +323,7 @@ Partial Public Class BuiltinReports
                         ' this constructor throws, the outer Catch ends the whole loop, and dg is
                         ' never reached.
                         groupsid = New SecurityIdentifier(UserAccountName)
-                        ch(groupsid, domainName, translatedacctname, TranslatedAcctType)
+                        TranslateAccountSid(groupsid, domainName, translatedacctname, TranslatedAcctType)
                         If (String.Equals(translatedacctname, UNKNOWN_ACCOUNT, StringComparison.InvariantCultureIgnoreCase)) Then
                             Dim ErrorVal As Integer = Err.Number
                             mGlob.WriteToLog(ErrorVal, "Unable to translate the account" & Space(1) & strGroupSid & Space(1) & "on" & Space(1) & domainName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionary")
@@ -364,7 +364,7 @@ Partial Public Class BuiltinReports
                     End If
 
                 Next
-                dg(users, userPermissions, groups, groupPermissions, wellKnownSids, wellKnownPermissions, reportName, reportCaption, folderPath, domainName, optionValue)
+                GetUsersEffectivePermissionFromDictionary(users, userPermissions, groups, groupPermissions, wellKnownSids, wellKnownPermissions, reportName, reportCaption, folderPath, domainName, optionValue)
             End If
 
         Catch ex As Exception
@@ -419,9 +419,9 @@ Partial Public Class BuiltinReports
                     If groups.Count > 0 Then
                         For Each groupSid In groups.Keys
                             membership = String.Empty
-                            If ck(userSid, groupSid, membership) Then
+                            If CheckNestedGroupMemberShip(userSid, groupSid, membership) Then
                                 inheritedFrom.Add(membership)
-                                dc(groupSid, userSid, groupPermissions, userPermissions)
+                                MergeGroupPermissionsIntoUser(groupSid, userSid, groupPermissions, userPermissions)
                             End If
                         Next
                         For Each wellKnownSid In wellKnownSids.Keys
@@ -430,13 +430,13 @@ Partial Public Class BuiltinReports
                                 ' accounts are left out of it.
                                 If wellKnownSid = "S-1-5-11" Then
                                     inheritedFrom.Add("Authenticated Users")
-                                    dc(wellKnownSid, userSid, wellKnownPermissions, userPermissions)
+                                    MergeGroupPermissionsIntoUser(wellKnownSid, userSid, wellKnownPermissions, userPermissions)
                                 End If
                             End If
                             ' S-1-1-0 is the well-known Everyone SID. It applies to every user,
                             ' including guests, but it is not added as an "Inherited from" source.
                             If wellKnownSid = "S-1-1-0" Then
-                                dc(wellKnownSid, userSid, wellKnownPermissions, userPermissions)
+                                MergeGroupPermissionsIntoUser(wellKnownSid, userSid, wellKnownPermissions, userPermissions)
                             End If
                         Next
 
@@ -445,18 +445,18 @@ Partial Public Class BuiltinReports
                             If Not IsGuestAccount(userSid) Then
                                 If wellKnownSid = "S-1-5-11" Then
                                     inheritedFrom.Add("Authenticated Users")
-                                    dc(wellKnownSid, userSid, wellKnownPermissions, userPermissions)
+                                    MergeGroupPermissionsIntoUser(wellKnownSid, userSid, wellKnownPermissions, userPermissions)
                                 End If
                             End If
                             If wellKnownSid = "S-1-1-0" Then
-                                dc(wellKnownSid, userSid, wellKnownPermissions, userPermissions)
+                                MergeGroupPermissionsIntoUser(wellKnownSid, userSid, wellKnownPermissions, userPermissions)
                             End If
                         Next
                     End If
 
                     ' Each source gives one line. For example, two matching groups A and B give
                     ' "Inherited from: A", "Inherited from: B" and then "Explicitly assigned".
-                    For Each source In inheritedFrom
+                    For Each source As String In inheritedFrom
 
                         If Not description.ToString() = "" Then
 
@@ -483,8 +483,8 @@ Partial Public Class BuiltinReports
             End If
 
             ' These calls run even when there are no users.
-            db(groupPermissions, groups, reportName, reportCaption, folderPath)
-            db(wellKnownPermissions, wellKnownSids, reportName, reportCaption, folderPath)
+            StoreGroupEffectivePermissions(groupPermissions, groups, reportName, reportCaption, folderPath)
+            StoreGroupEffectivePermissions(wellKnownPermissions, wellKnownSids, reportName, reportCaption, folderPath)
 
         Catch ex As Exception
             ' An exception for one user skips the remaining users and both group and well-known
@@ -527,24 +527,24 @@ Partial Public Class BuiltinReports
             permissions.TryGetValue(accountSid & "$AllowNI", allowExplicit)
             permissions.TryGetValue(accountSid & "$DenyNI", denyExplicit)
 
-            allowInherited = MkTdbZ(allowInherited)
-            denyInherited = MkTdbZ(denyInherited)
-            allowExplicit = MkTdbZ(allowExplicit)
-            denyExplicit = MkTdbZ(denyExplicit)
+            allowInherited = RemoveRepeatedPermissionsFromString(allowInherited)
+            denyInherited = RemoveRepeatedPermissionsFromString(denyInherited)
+            allowExplicit = RemoveRepeatedPermissionsFromString(allowExplicit)
+            denyExplicit = RemoveRepeatedPermissionsFromString(denyExplicit)
 
 
             ' Inherited deny is paired only with inherited allow, and explicit deny is paired with
             ' explicit allow plus that first result. An inherited deny therefore never meets an
             ' explicit allow. Reordering these three lines changes which deny applies to which
             ' allow.
-            AZUR7(allowInherited, denyInherited, combined)
+            InterSectGrouprights(allowInherited, denyInherited, combined)
             ' This is also appended without a separator, so the same trailing "#" rule applies.
             allowExplicit += combined
-            AZUR7(allowExplicit, denyExplicit, result)
-            result = MkTdbZ(result)
+            InterSectGrouprights(allowExplicit, denyExplicit, result)
+            result = RemoveRepeatedPermissionsFromString(result)
             combined = ""
             combined += result
-            combined = MkTdbZ(combined)
+            combined = RemoveRepeatedPermissionsFromString(combined)
 
             ' accountSid must be a SID string, or this throws and nothing is stored for the
             ' account.
@@ -553,7 +553,7 @@ Partial Public Class BuiltinReports
             Dim accountType As String = String.Empty
             ' This depends on AssignedServerName having been set by
             ' SeperateUserAndGroupsFromAceListUsingDictionary.
-            ch(sid, AssignedServerName, accountName, accountType)
+            TranslateAccountSid(sid, AssignedServerName, accountName, accountType)
             If accountType = "User" Then
                 ' Members of the administrators group always get these two rights added, in the
                 ' same "#"-terminated form.
@@ -562,55 +562,55 @@ Partial Public Class BuiltinReports
                 End If
 
             End If
-            combined = MkTdbZ(combined)
+            combined = RemoveRepeatedPermissionsFromString(combined)
             ' A trailing "#" gives an empty last element; for example, "Read#Write#" splits into
             ' "Read", "Write" and "". Empty elements are skipped when rows are written.
             rightsArray = Split(combined, "#")
             ' Only the Access and SQL Server backends write rows; any other backend value stores
             ' nothing.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.database.Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 ' When cl is true, a row with an empty right is written first. The rows below may
                 ' still follow it.
-                If cl(rightsArray) Then
-                    Call HvlfW(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText)
+                If IsEmptyList(rightsArray) Then
+                    Call StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText)
                 End If
                 ' When uqT7lZ is true, a single "Full control" row stands in for all the
                 ' individual rights.
-                If uqT7lZ(rightsArray) Then
-                    Call HvlfW(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText)
+                If IsFullControl(rightsArray) Then
+                    Call StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText)
                 Else
                     For accessIndex = 0 To rightsArray.Length - 1
 
                         If Not rightsArray(accessIndex) = "" Then
-                            HvlfW(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(accessIndex), "", "", sourceText)
+                            StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(accessIndex), "", "", sourceText)
                         End If
                     Next
                 End If
 
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.database.SQLServer Then
-                If cl(rightsArray) Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
+                If IsEmptyList(rightsArray) Then
                     ' dp also receives permissionList, and that list is joined and sent after all
                     ' rows are written.
-                    Call dp(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText, permissionList)
+                    Call StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText, permissionList)
                 End If
-                If uqT7lZ(rightsArray) Then
-                    dp(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText, permissionList)
+                If IsFullControl(rightsArray) Then
+                    StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText, permissionList)
                 Else
                     For sqlIndex = 0 To rightsArray.Length - 1
                         If Not String.IsNullOrEmpty(rightsArray(sqlIndex)) Then
-                            dp(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(sqlIndex), "", "", sourceText, permissionList)
+                            StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(sqlIndex), "", "", sourceText, permissionList)
                         End If
                     Next
                 End If
             End If
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.database.SQLServer Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                 Dim joinedPermissions As String = String.Empty
                 If (permissionList.Count > 0) Then
                     joinedPermissions = String.Join(";", permissionList.ToArray)
                 End If
                 ' dq is called even when no rights were collected, and then receives an empty
                 ' string.
-                dq(MtFKiZ, joinedPermissions)
+                InsertBulkFolderSecuritySQL(MtFKiZ, joinedPermissions)
             End If
 
         Catch ex As Exception

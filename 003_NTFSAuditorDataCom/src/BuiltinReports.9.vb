@@ -16,6 +16,7 @@ Partial Public Class BuiltinReports
     ''' </summary>
     ''' <param name="dicvals">Dictionary for NTFS ACL</param>
     ''' <param name="dictrustees">Dictionary containing the all trustee for SID</param>
+#If False Then ' repeat (bkp copy of the effective ACL store)
     Private Sub StoreEffectiveACLbkp(ByVal dicvals As Dictionary(Of String, String), ByRef dictrustees As Dictionary(Of String, String), ByRef strtenantid As String, ByRef strauditid As String, ByRef straducode As String)
         Dim mygroups As New List(Of String)
         Dim strsummaaryarray() As String
@@ -71,7 +72,7 @@ Partial Public Class BuiltinReports
                 ' "Read Permissions#Change Permissions#" gives three elements, the last empty,
                 ' which the loops below skip.
                 strsummaaryarray = Split(strSummaryAllowedPermission, "#")
-                If ADConnectionManager.BackEndDatabase = DataStoreType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     ' This check is independent of IsFullControl below, so a trustee can get both
                     ' a row with an empty permission and a "Full control" row.
                     If IsFullControlForLocalGroupOrUser(strsummaaryarray) = True Then
@@ -88,7 +89,7 @@ Partial Public Class BuiltinReports
                             End If
                         Next
                     End If
-                ElseIf ADConnectionManager.BackEndDatabase = DataStoreType.SQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                     If IsFullControlForLocalGroupOrUser(strsummaaryarray) = True Then
                         StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "", "", "", "Explicitly assigned group", mygroups)
                     End If
@@ -105,7 +106,7 @@ Partial Public Class BuiltinReports
             Next
             ' Groups are written once, after all trustees, joined with ";" (e.g. "A;B"), and only
             ' when the list is non-empty.
-            If (ADConnectionManager.BackEndDatabase = DataStoreType.SQLServer) Then
+            If (ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL) Then
                 Dim strgroups As String = String.Empty
                 If (mygroups.Count > 0) Then
                     strgroups = String.Join(";", mygroups.ToArray)
@@ -117,6 +118,7 @@ Partial Public Class BuiltinReports
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreEffectivePermission")
         End Try
     End Sub
+#End If
 
     ''' <summary>
     ''' For each of the four suffixes, the GroupName entry in dictInheritACE becomes the

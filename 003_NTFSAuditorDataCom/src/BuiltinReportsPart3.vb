@@ -12,9 +12,9 @@ Imports System.Security.Policy
 Imports System.Security.Permissions
 Imports NTFSAuditorCommon
 Imports NTFSAuditorCommon.mGlob
-Imports NTFSSecurityAuditorSupport.ADOConstants.CursorTypeEnum
-Imports NTFSSecurityAuditorSupport.ADOConstants.LockTypeEnum
-Imports NTFSSecurityAuditorSupport.ADOConstants.CursorLocationEnum
+Imports modGlobal.CursorTypeEnum
+Imports modGlobal.LockTypeEnum
+Imports modGlobal.CursorLocationEnum
 
 Partial Public Class BuiltinReports
 
@@ -292,7 +292,7 @@ Partial Public Class BuiltinReports
 
         'Check for Data in ARKBR.ark
         'Server Type = DC indicates that the server is a DC
-        If NTFSSecurityAuditorSupport.ARKInfo.HasData("Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", CurrentPath("ARKBR.ark")) = False Then
+        If mGlob.HasData("Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", CurrentPath("ARKBR.ark")) = False Then
             Dim objImportARk
             objImportARk = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             objImportARk.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log")
@@ -303,9 +303,9 @@ Partial Public Class BuiltinReports
         adoconn = CreateObject("ADODB.Connection")
         adorecset = CreateObject("ADODB.Recordset")
 
-        If NTFSSecurityAuditorSupport.ARKInfo.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
+        If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
             adorecset.CursorLocation = 3 '3 is adUseclient const
-            If NTFSSecurityAuditorSupport.ARKInfo.OpenRecordSet(adorecset, "Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "' and [Server Type] = 'DC'", adoconn, adOpenDynamic, adLockPessimistic, adUseServer) = True Then
+            If mGlob.OpenRecordSet(adorecset, "Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "' and [Server Type] = 'DC'", adoconn, adOpenDynamic, adLockPessimistic, adUseServer) = True Then
                 ' With no DC row, the function logs the domain and returns an empty string.
                 If Not adorecset.EOF Then
                     ' Only the first DC row is used when the domain has several.
@@ -315,10 +315,10 @@ Partial Public Class BuiltinReports
                     'This happens sometimes when ADSI fails
                     WriteToLog(995, strDomainName & " : Could not find domain controller for this domain.", "frmARKBuiltinReport", "GetDCName")
                 End If
-                NTFSSecurityAuditorSupport.ARKInfo.CloseRecordset(adorecset)
+                mGlob.CloseRecordset(adorecset)
             End If
 
-            NTFSSecurityAuditorSupport.ARKInfo.CloseConnection(adoconn)
+            mGlob.CloseConnection(adoconn)
         End If
 
         adorecset = Nothing
@@ -351,19 +351,19 @@ Partial Public Class BuiltinReports
         Dim adorecset As Object = Nothing
 
         Try
-            If (NTFSSecurityAuditorSupport.ARKInfo.OpenConnection(adoconn, CurrentPath("ARKBR.ark"))) Then
+            If (mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark"))) Then
                 ' The host name is upper-cased before quoting, so matching relies on names being
                 ' stored in upper case.
-                If (NTFSSecurityAuditorSupport.ARKInfo.OpenRecordSet(adorecset, "Select [Domain Name] from [tblservers1] where [Host Name]=" & NTFSSecurityAuditorSupport.ARKInfo.Quotes(strServerName.ToUpper), adoconn, adOpenForwardOnly, adLockReadOnly, adUseServer)) Then
+                If (mGlob.OpenRecordSet(adorecset, "Select [Domain Name] from [tblservers1] where [Host Name]=" & mGlob.Quotes(strServerName.ToUpper), adoconn, adOpenForwardOnly, adLockReadOnly, adUseServer)) Then
                     If Not adorecset.Eof Then
                         ' strDomainName is left unchanged by the caller when no row matches or the
                         ' database cannot be opened.
                         strDomainName = adorecset("Domain Name").value
                     End If
                 End If
-                NTFSSecurityAuditorSupport.ARKInfo.CloseRecordset(adorecset)
+                mGlob.CloseRecordset(adorecset)
             End If
-            NTFSSecurityAuditorSupport.ARKInfo.CloseConnection(adoconn)
+            mGlob.CloseConnection(adoconn)
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetDomainNameFromServerName")
@@ -402,14 +402,14 @@ Partial Public Class BuiltinReports
         Dim strShareFolderPath As String = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.Data_Access_Provider Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 GetSecFolderName(strSecFolderName, strShareFolderPath)
-                If NTFSSecurityAuditorSupport.ARKInfo.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
+                If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
                     ' "Where 1=2" matches no rows. It opens an empty recordset that still carries
                     ' the table's columns, so AddNew can build a row without reading existing
                     ' data.
                     strSQL = "SELECT * FROM " & strTablename & " Where 1=2"
-                    If (NTFSSecurityAuditorSupport.ARKInfo.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
+                    If (mGlob.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
                         adorecset.AddNew()
                         adorecset("Host Name") = strHostName
                         adorecset("SecShareName") = strShareName
@@ -433,10 +433,10 @@ Partial Public Class BuiltinReports
                         ' failure or an exception leaves the default False.
                         StoreFolderSecuritywithDataBase = True
                     End If
-                    NTFSSecurityAuditorSupport.ARKInfo.CloseRecordset(adorecset)
+                    mGlob.CloseRecordset(adorecset)
                 End If
 
-                NTFSSecurityAuditorSupport.ARKInfo.CloseConnection(adoconn)
+                mGlob.CloseConnection(adoconn)
             Else
                 ' Back ends other than Data_Access_Provider take their own storage path, with
                 ' every argument passed through unchanged.
@@ -478,11 +478,11 @@ Partial Public Class BuiltinReports
         Dim strFldPath As String = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.Data_Access_Provider Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 GetSecFolderName(strSecFolderName, strFldPath)
-                If NTFSSecurityAuditorSupport.ARKInfo.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
+                If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
                     strSQL = "SELECT * FROM " & strTablename & " Where 1=2"
-                    If (NTFSSecurityAuditorSupport.ARKInfo.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
+                    If (mGlob.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
                         adorecset.AddNew()
                         adorecset("Host Name") = strHostName
                         adorecset("Share Name") = strShareName
@@ -501,10 +501,10 @@ Partial Public Class BuiltinReports
                         adorecset.Update()
                         StoreFolderProperties = True
                     End If
-                    NTFSSecurityAuditorSupport.ARKInfo.CloseRecordset(adorecset)
+                    mGlob.CloseRecordset(adorecset)
                 End If
 
-                NTFSSecurityAuditorSupport.ARKInfo.CloseConnection(adoconn)
+                mGlob.CloseConnection(adoconn)
             Else
                 ' Back ends other than Data_Access_Provider are handled by
                 ' StoreFolderPropertiesInDatabase with the same arguments.

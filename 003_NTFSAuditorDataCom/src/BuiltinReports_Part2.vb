@@ -5,7 +5,7 @@ Imports System.Security.Principal
 Imports NTFSAuditorCommon
 Imports NTFSAuditorCommon.mGlob
 
-Imports opends = HfayH.oBU8f
+Imports opends = HfayH.modGlobal
 Imports HfayH
 
 Partial Public Class BuiltinReports
@@ -48,9 +48,9 @@ Partial Public Class BuiltinReports
 
             objTempList = security.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            cf(security, StrServerName, strOwner)
+            GetFileOwnerName(security, StrServerName, strOwner)
 
-            cx(strFileObject, sidType)
+            CheckResourceType(strFileObject, sidType)
 
             shareFolder = GetShareFolderNameFromUNCPath(hw)
             shareFolder = IO.Path.GetFileName(shareFolder)
@@ -82,7 +82,7 @@ Partial Public Class BuiltinReports
 
             ' The access-rule rows are written only after the main row insert reports success, so
             ' this call never leaves security rows without their main row.
-            If Not cb(strFileObject) Then
+            If Not IsEqualACE_File(strFileObject) Then
                 If AddDataToAdoRecordSet(MainTable, StrServerName, shareFolder, shareFolderType, sidType, strFileObject, strOwner) Then
                     'Storing User/Group Permission on File/Folder
                     ProcessFileAceList(isFolderData, shareFolder, shareFolderType, strFileObject, StrServerName)
@@ -156,7 +156,7 @@ Partial Public Class BuiltinReports
                 End If
                 If Not (fileName = System.String.Empty) Then
                     If Not (fsTfN) Then
-                        bx(ax, IO.Path.GetFileName(fileName), "")
+                        AddSubPathName(ax, IO.Path.GetFileName(fileName), "")
                         GetFileObjectPermission(StrServerName, fileName, lbhidesamperm)
                     End If
                 End If
@@ -177,7 +177,7 @@ Partial Public Class BuiltinReports
                 If Not (subdirectory = System.String.Empty) Then
 
                     If Not (fsTfN) Then
-                        bx(ax, IO.Path.GetFileName(subdirectory), "")
+                        AddSubPathName(ax, IO.Path.GetFileName(subdirectory), "")
                         GetFileObjectPermission(StrServerName, subdirectory, lbhidesamperm)
                         ' Recursion depth follows folder depth, and each level repeats the stop
                         ' check before doing any work.
@@ -216,14 +216,14 @@ Partial Public Class BuiltinReports
         Dim strFolderPath As String = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEndDatabase.Access Then
-                cy(strFileObject, strFolderPath)
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
+                GetSharePathFromUNCPathForStoring(strFileObject, strFolderPath)
                 ' The Access branch opens a new connection to ARKBR.ark for every row it writes.
-                If HYMIw.OpenConnection(cnConnFile, CurrentPath("ARKBR.ark")) Then
+                If mGlob.OpenConnection(cnConnFile, CurrentPath("ARKBR.ark")) Then
                     ' "Where 1=2" matches no rows, so the recordset carries only the table's
                     ' columns and AddNew appends without reading existing data.
                     strsql = "SELECT * FROM " & Maintable & " Where 1=2"
-                    If HYMIw.OpenRecordSet(rsRecordSetFile, strsql, cnConnFile, opends.q.adOpenForwardOnly, opends.r.adLockOptimistic, opends.kj09S.adUseServer) Then
+                    If mGlob.OpenRecordSet(rsRecordSetFile, strsql, cnConnFile, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer) Then
                         rsRecordSetFile.AddNew()
                         rsRecordSetFile("Host Name") = StrServerName
                         rsRecordSetFile("Share Name") = shareFolder
@@ -239,9 +239,9 @@ Partial Public Class BuiltinReports
                         rsRecordSetFile.Update()
                         blnReturn = True
                     End If
-                    HYMIw.CloseRecordset(rsRecordSetFile, True)
+                    mGlob.CloseRecordset(rsRecordSetFile, True)
                 End If
-                HYMIw.CloseConnection(cnConnFile)
+                mGlob.CloseConnection(cnConnFile)
             Else
                 ' SQL Server stores the same six columns under the same names, so reports read
                 ' either back end alike.
@@ -281,13 +281,13 @@ Partial Public Class BuiltinReports
         strsql = String.Empty
 
         Try
-            cy(strFileObject, strFolderPath)
+            GetSharePathFromUNCPathForStoring(strFileObject, strFolderPath)
 
             ' The database name is built from the local machine name, e.g. on a computer named
             ' FS01 the table becomes [NTFSSecurityAuditor-FS01].dbo.<Maintable>.
             strSelectSql = "SELECT * FROM [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & Maintable & " Where 1=2"
 
-            If HYMIw.OpenSQLConnection(cnConnFile, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+            If mGlob.OpenSQLConnection(cnConnFile, "NTFSSecurityAuditor-" & My.Computer.Name) Then
 
                 ' The table name is joined into the text because identifiers cannot be sent as
                 ' parameters, so Maintable must be a plain table name; all values go through
@@ -316,7 +316,7 @@ Partial Public Class BuiltinReports
                 ' was written; False comes only from a failed connection or the Catch.
                 blnReturn = True
             End If
-            HYMIw.CloseSQLConnection(cnConnFile, True)
+            mGlob.CloseSQLConnection(cnConnFile, True)
 
         Catch ex As System.Exception
             blnReturn = False
@@ -350,13 +350,13 @@ Partial Public Class BuiltinReports
         Dim strFolderPath As String = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEndDatabase.Access Then
-                cy(strFileObject, strFolderPath)
-                If HYMIw.OpenConnection(cnConnFile, CurrentPath("ARKBR.ark")) Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
+                GetSharePathFromUNCPathForStoring(strFileObject, strFolderPath)
+                If mGlob.OpenConnection(cnConnFile, CurrentPath("ARKBR.ark")) Then
                     ' Same empty-schema recordset as in AddDataToAdoRecordSet; one connection is
                     ' opened per security row.
                     strsql = "SELECT * FROM " & Maintable & " Where 1=2"
-                    If HYMIw.OpenRecordSet(rsRecordSetFile, strsql, cnConnFile, opends.q.adOpenForwardOnly, opends.r.adLockOptimistic, opends.kj09S.adUseServer) Then
+                    If mGlob.OpenRecordSet(rsRecordSetFile, strsql, cnConnFile, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer) Then
                         rsRecordSetFile.AddNew()
                         rsRecordSetFile("Host Name") = StrServerName
                         rsRecordSetFile("SecShareName") = shareFolder
@@ -378,9 +378,9 @@ Partial Public Class BuiltinReports
                         rsRecordSetFile.Update()
                         blnReturn = True
                     End If
-                    HYMIw.CloseRecordset(rsRecordSetFile, True)
+                    mGlob.CloseRecordset(rsRecordSetFile, True)
                 End If
-                HYMIw.CloseConnection(cnConnFile)
+                mGlob.CloseConnection(cnConnFile)
             Else
                 blnReturn = AddFileSecurityDataToAdoRecordSetSQL(Maintable, StrServerName, shareFolder, shareFolderType, strFileObject, strUserName, strSecurity, strInherited, strApplyTo, strAccountType, StrAccessType, strSID, strMemberOf)
             End If
@@ -414,11 +414,11 @@ Partial Public Class BuiltinReports
         strsql = String.Empty
 
         Try
-            cy(strFileObject, strFolderPath)
+            GetSharePathFromUNCPathForStoring(strFileObject, strFolderPath)
 
             strSelectSql = "SELECT * FROM [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & Maintable & " Where 1=2"
 
-            If HYMIw.OpenSQLConnection(cnConnFile, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+            If mGlob.OpenSQLConnection(cnConnFile, "NTFSSecurityAuditor-" & My.Computer.Name) Then
 
                 ' Twelve columns and twelve parameters must stay in the same order; adding a
                 ' column means adding both the column name and its parameter.
@@ -450,7 +450,7 @@ Partial Public Class BuiltinReports
 
                 blnReturn = True
             End If
-            HYMIw.CloseSQLConnection(cnConnFile, True)
+            mGlob.CloseSQLConnection(cnConnFile, True)
 
         Catch ex As System.Exception
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreBasicFileSecuirtySQL")
@@ -486,7 +486,6 @@ Partial Public Class BuiltinReports
         Dim gstrPermCollection, bInheritedAur As String
         Dim objAceSID As String = String.Empty
         Dim ObjAceName As String = String.Empty
-        Dim strServerName As String = String.Empty
         gstrPermCollection = String.Empty
         strPermission = String.Empty
         createPermission = False
@@ -519,9 +518,9 @@ Partial Public Class BuiltinReports
 
             For Each tempAcl As FileSystemAccessRule In objTempList
                 'Get the account name and its type
-                ch(tempAcl.IdentityReference, strServerName, ObjAceName, objAceSID)
+                TranslateAccountSid(tempAcl.IdentityReference, strServerName, ObjAceName, objAceSID)
 
-                strPermission = dw(tempAcl.FileSystemRights, createPermission, gstrPermCollection)
+                strPermission = InterpretAccessMaskBasicRightsForDefaultreports(tempAcl.FileSystemRights, createPermission, gstrPermCollection)
 
                 strAccessType = GetApplyTo(tempAcl.InheritanceFlags, tempAcl.PropagationFlags, strFileobject)
                 If tempAcl.IsInherited Then

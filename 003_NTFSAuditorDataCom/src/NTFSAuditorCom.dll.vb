@@ -31,7 +31,7 @@ Partial Public Class BuiltinReports
             ' The backend decides both how the connection is opened here and which close helpers
             ' run below. BackEndDatabase is read again at each step, so it must not change while
             ' this call runs.
-            If ADConnectionManager.BackEndDatabase = DBType.ACCESS_DATABASE Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 dbConnection = OpenConnection(cnReportData, CurrentPath("PowerSearch.dat"))
             Else
                 dbConnection = OpenDBConnectionEx(cnReportData, "NTFSSecurityAuditor-" + My.Computer.Name)
@@ -48,7 +48,7 @@ Partial Public Class BuiltinReports
                 ' stored name of "[T]" would otherwise become "[[T]]".
                 strTableName = strTableName.Replace("[", "").Trim
                 strTableName = strTableName.Replace("]", "").Trim
-                If ADConnectionManager.BackEndDatabase = DBType.ACCESS_DATABASE Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     ' The "1=2" filter returns no rows. The recordset is opened only to get the
                     ' table's columns, so AddNew can append one row without reading existing data.
                     strSqlValue = "SELECT * FROM  [" & strTableName & "] Where 1=2"
@@ -93,7 +93,7 @@ Partial Public Class BuiltinReports
                 End If
                 ' The recordset is closed whenever the connection opened, whether or not the
                 ' recordset itself opened.
-                If ADConnectionManager.BackEndDatabase = DBType.ACCESS_DATABASE Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     CloseRecordset(rsReportData, True)
                 Else
 
@@ -102,7 +102,7 @@ Partial Public Class BuiltinReports
             End If
 
 
-            If ADConnectionManager.BackEndDatabase = DBType.ACCESS_DATABASE Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 CloseConnection(cnReportData)
             Else
                 CloseDBConnectionEx(cnReportData)
