@@ -48,8 +48,8 @@ Partial Public Class BuiltinReports
             For Each objFileSystemAccessRule In rules
                 ' The bucketing below keys on strAccountType. A rule whose type is none of
                 ' "Alias", "Group", "User" or "Well Known Sid" is dropped.
-                ResolveAccount(CType(objFileSystemAccessRule.IdentityReference, SecurityIdentifier), strForignAccountHostName, strAccountName, strAccountType)
-                strFileSystemRights = GetFileSystemRights(objFileSystemAccessRule.FileSystemRights)
+                TranslateAccountSid(CType(objFileSystemAccessRule.IdentityReference, SecurityIdentifier), strForignAccountHostName, strAccountName, strAccountType)
+                strFileSystemRights = InterpretAccesMaskEffectiveRights(objFileSystemAccessRule.FileSystemRights)
                 strTempFileSystemRights = strFileSystemRights
                 ' AccessControlType has only Allow and Deny, so the Else branch handles every deny
                 ' rule.
@@ -298,7 +298,7 @@ Partial Public Class BuiltinReports
                     If Not String.IsNullOrEmpty(strAceName) Then
                         ' New SecurityIdentifier throws on text that is not a SID string. The
                         ' outer Catch then ends the loop for every remaining account.
-                        ResolveAccount(New SecurityIdentifier(strAceName), pstrForignAccountHostName, strResolvedAccountName, strTaccountType)
+                        TranslateAccountSid(New SecurityIdentifier(strAceName), pstrForignAccountHostName, strResolvedAccountName, strTaccountType)
                         ' An unresolved account is logged but not skipped. It is still left out
                         ' below, because its name will not match.
                         If String.Equals(strResolvedAccountName, BuiltinReports.UNKNOWN_ACCOUNT, System.StringComparison.InvariantCultureIgnoreCase) Then
@@ -339,7 +339,7 @@ Partial Public Class BuiltinReports
 
                     End If
                 Next
-                SeperateAllUserAndGroupsForFileDirDesired(dctUsers, dctUserPermissions, dctAliasGroups, dctAliasGroupPermissions, dctWellknownSids, dctWellknownSidPermissions, pstrAccountListForInformation, pstrAccountListForDenying, pstrFolderPath)
+                GetUsersEffectivePermissionFromDictionary_File(dctUsers, dctUserPermissions, dctAliasGroups, dctAliasGroupPermissions, dctWellknownSids, dctWellknownSidPermissions, pstrAccountListForInformation, pstrAccountListForDenying, pstrFolderPath)
             End If
         Catch ex As Exception
             ' Swallowed here, so any rows stored before the failure stay, and the rest of this
@@ -376,7 +376,7 @@ Partial Public Class BuiltinReports
                             ' Reset before each call so a name from the previous group cannot
                             ' carry over.
                             strGroupName = String.Empty
-                            If IsUserMemberOfGroup(strUser, strGroup, strGroupName) Then
+                            If CheckNestedGroupMemberShip(strUser, strGroup, strGroupName) Then
                                 lstGroups.Add(strGroupName)
                                 MergeGroupPermissionsIntoUser(strGroup, strUser, dctAliasGroupPermissions, dctUserPermissions)
                             End If
@@ -420,7 +420,7 @@ Partial Public Class BuiltinReports
                     Next
                     ' Always appended last, even when the user has no explicit rule.
                     colGroups.Append("Explicitly assigned")
-                    StoreUserEffectivePermissions(dctUserPermissions, strUser, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName, colGroups.ToString)
+                    StoreEffectivePermissionForUser(dctUserPermissions, strUser, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName, colGroups.ToString)
                     ' Clearing here keeps each user's source list to that user's own groups.
                     lstGroups.Clear()
                     colGroups.Length = 0
@@ -460,7 +460,7 @@ Partial Public Class BuiltinReports
             If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 ' msgtext is filled from the path and stored as the path column in the Access
                 ' branch. The SQL branch gets pstrFolderFilePath unchanged.
-                Call GetInstance(pstrFolderFilePath, msgtext)
+                Call GetSharePathFromUNCPathForStoring(pstrFolderFilePath, msgtext)
                 If OpenConnection(cn, CurrentPath("ARKBR.ark")) Then
                     ' 1=2 matches no rows. The recordset only supplies the table's columns for
                     ' AddNew, so no existing rows are read.
@@ -496,7 +496,7 @@ Partial Public Class BuiltinReports
                 ' Runs whether or not the connection opened.
                 Call CloseConnection(cn)
             Else
-                rc = StoreFileDirUserGroupEffectivePermissions_SQL(pstrTableName, pstrHostName, pstrShareName, _
+                rc = StoreFolderSecuritySQL(pstrTableName, pstrHostName, pstrShareName, _
                                                                    pstrFolderFileName, pstrFolderFilePath, pstrAccountName, _
                                                                    pstrFileSystemRights, pstrAccountType, pstrDomainName, pstrInheritanceAndExplicitAssignment)
             End If
@@ -529,7 +529,7 @@ Partial Public Class BuiltinReports
             If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 ' The stored path comes from pstrDispFile through msgtext. The SQL branch gets
                 ' pstrDispFile unchanged.
-                Call GetInstance(pstrDispFile, msgtext)
+                Call GetSharePathFromUNCPathForStoring(pstrDispFile, msgtext)
                 If OpenConnection(cn, CurrentPath("ARKBR.ark")) Then
                     sSql = "SELECT * FROM " & pstrTName & " Where 1=2"
                     If OpenRecordSet(rs, sSql, cn, adOpenForwardOnly, adLockOptimistic, adUseServer) Then
@@ -553,7 +553,7 @@ Partial Public Class BuiltinReports
                 End If
                 Call CloseConnection(cn)
             Else
-                rc = StoreFileProperties_SQL(pstrTName, pstrServerName, _
+                rc = StoreFilePropertiesInSQL(pstrTName, pstrServerName, _
                                          pstrShareName, pstrFileorDirectoryName, _
                                          pstrType, pstrDispFile, pstrUserName)
 

@@ -183,26 +183,26 @@ Partial Public Class BuiltinReports
             dict.TryGetValue(Sid & DENY, specificpermissionDeny)
             dict.TryGetValue(Sid & "$AllowNI", specificpermissionAllowNI)
             dict.TryGetValue(Sid & "$DenyNI", specificpermissionDenyNI)
-            specificpermissionAllow = CheckPermissionWithSpace(specificpermissionAllow)
-            specificpermissionDeny = CheckPermissionWithSpace(specificpermissionDeny)
-            specificpermissionAllowNI = CheckPermissionWithSpace(specificpermissionAllowNI)
-            specificpermissionDenyNI = CheckPermissionWithSpace(specificpermissionDenyNI)
+            specificpermissionAllow = RemoveRepeatedPermissionsFromString(specificpermissionAllow)
+            specificpermissionDeny = RemoveRepeatedPermissionsFromString(specificpermissionDeny)
+            specificpermissionAllowNI = RemoveRepeatedPermissionsFromString(specificpermissionAllowNI)
+            specificpermissionDenyNI = RemoveRepeatedPermissionsFromString(specificpermissionDenyNI)
             ' The combined result of the $Allow/$Deny pair is appended to the $AllowNI list before
             ' the second call. The $DenyNI list is therefore the deny input for both sets, while
             ' $Deny is only ever paired with $Allow.
-            CalculateEffectivePermission(specificpermissionAllow, specificpermissionDeny, permissionForUser)
+            InterSectGrouprights(specificpermissionAllow, specificpermissionDeny, permissionForUser)
             specificpermissionAllowNI = specificpermissionAllowNI + permissionForUser
-            CalculateEffectivePermission(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
-            allowalldenyNonInerit = CheckPermissionWithSpace(allowalldenyNonInerit)
+            InterSectGrouprights(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
+            allowalldenyNonInerit = RemoveRepeatedPermissionsFromString(allowalldenyNonInerit)
             finalEffectivePermissionsNonInrit = ""
             finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit + allowalldenyNonInerit
-            finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+            finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
             ' SecurityIdentifier throws on a malformed SID string. The catch below logs it and no
             ' row is stored for this account.
             sidobject = New SecurityIdentifier(Sid)
             User = String.Empty
             group = String.Empty
-            GetAccType(sidobject, AssignedServerName, User, group)
+            TranslateAccountSid(sidobject, AssignedServerName, User, group)
             ' Only accounts reported as "User" get the extra entries; groups and other account
             ' types keep the computed list as it is.
             Select Case (group)
@@ -214,20 +214,20 @@ Partial Public Class BuiltinReports
                         finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit & "Read Permissions#Change Permissions#"
                     End If
             End Select
-            finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+            finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
             ' For example, Split("Read#Write#", "#") gives {"Read", "Write", ""}.
             specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
             ' An account with no permissions still gets one row, with blank permission text.
-            If IsEmptyPermission(specificpermission) = True Then
-                EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
+            If IsEmptyList(specificpermission) = True Then
+                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
             End If
             ' Full control is stored as a single row instead of one row per permission.
-            If IsFullControlPermission(specificpermission) = True Then
-                EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
+            If IsFullControl(specificpermission) = True Then
+                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
             Else
                 For i As Integer = 0 To specificpermission.Length - 1
                     If specificpermission(i) <> "" Then
-                        EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
+                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
                     End If
                 Next
             End If
@@ -266,42 +266,42 @@ Partial Public Class BuiltinReports
                 dict.TryGetValue(Sid & DENY, specificpermissionDeny)
                 dict.TryGetValue(Sid & "$AllowNI", specificpermissionAllowNI)
                 dict.TryGetValue(Sid & "$DenyNI", specificpermissionDenyNI)
-                specificpermissionAllow = CheckPermissionWithSpace(specificpermissionAllow)
-                specificpermissionDeny = CheckPermissionWithSpace(specificpermissionDeny)
-                specificpermissionAllowNI = CheckPermissionWithSpace(specificpermissionAllowNI)
-                specificpermissionDenyNI = CheckPermissionWithSpace(specificpermissionDenyNI)
+                specificpermissionAllow = RemoveRepeatedPermissionsFromString(specificpermissionAllow)
+                specificpermissionDeny = RemoveRepeatedPermissionsFromString(specificpermissionDeny)
+                specificpermissionAllowNI = RemoveRepeatedPermissionsFromString(specificpermissionAllowNI)
+                specificpermissionDenyNI = RemoveRepeatedPermissionsFromString(specificpermissionDenyNI)
                 ' The combined result of the $Allow/$Deny pair joins the $AllowNI list, so $DenyNI
                 ' is the deny input for both sets.
-                CalculateEffectivePermission(specificpermissionAllow, specificpermissionDeny, permissionForUser)
+                InterSectGrouprights(specificpermissionAllow, specificpermissionDeny, permissionForUser)
                 specificpermissionAllowNI = specificpermissionAllowNI + permissionForUser
-                CalculateEffectivePermission(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
-                allowalldenyNonInerit = CheckPermissionWithSpace(allowalldenyNonInerit)
+                InterSectGrouprights(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
+                allowalldenyNonInerit = RemoveRepeatedPermissionsFromString(allowalldenyNonInerit)
                 finalEffectivePermissionsNonInrit = ""
                 finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit + allowalldenyNonInerit
-                finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+                finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
                 ' A malformed SID throws here, and the catch sits outside the loop, so all
                 ' remaining SIDs are skipped.
                 sidobject = New SecurityIdentifier(Sid)
                 User = String.Empty
                 group = String.Empty
-                GetAccType(sidobject, AssignedServerName, User, group)
+                TranslateAccountSid(sidobject, AssignedServerName, User, group)
                 Select Case (group)
                     Case "User"
                         If IsMemberOfAdminstrator(User) = True Then
                             finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit & "Read Permissions#Change Permissions#"
                         End If
                 End Select
-                finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+                finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
                 specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
-                If IsEmptyPermission(specificpermission) = True Then
-                    EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
+                If IsEmptyList(specificpermission) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
                 End If
-                If IsFullControlPermission(specificpermission) = True Then
-                    EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
+                If IsFullControl(specificpermission) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
                 Else
                     For i As Integer = 0 To specificpermission.Length - 1
                         If specificpermission(i) <> "" Then
-                            EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
+                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
                         End If
                     Next
                 End If
@@ -334,11 +334,11 @@ Partial Public Class BuiltinReports
                             groupsid = String.Empty
                             ' A True result from CreateGroupSid makes gSID count as one of Sid's
                             ' groups, and groupsid is the name added to the source text.
-                            If CreateGroupSid(Sid, gSID, groupsid) = True Then
+                            If CheckNestedGroupMemberShip(Sid, gSID, groupsid) = True Then
                                 usergroups.Add(groupsid)
                                 ' Group permissions must be merged into ugsDict before
                                 ' StoreSpecificEffectivePermissionForUser_File reads it below.
-                                InheritedSpecificPermission_File(gSID, Sid, usefilesDict, ugsDict)
+                                MergeGroupPermissionsIntoUser(gSID, Sid, usefilesDict, ugsDict)
                             End If
                         Next
                         For Each gSID As String In groupFolderDict.Keys
@@ -350,11 +350,11 @@ Partial Public Class BuiltinReports
                             If IsGuestAccount(Sid) = False Then
                                 If gSID = "S-1-5-11" Then
                                     usergroups.Add("Authenticated Users")
-                                    InheritedSpecificPermission_File(gSID, Sid, groupFiledict, ugsDict)
+                                    MergeGroupPermissionsIntoUser(gSID, Sid, groupFiledict, ugsDict)
                                 End If
                             End If
                             If gSID = "S-1-1-0" Then
-                                InheritedSpecificPermission_File(gSID, Sid, groupFiledict, ugsDict)
+                                MergeGroupPermissionsIntoUser(gSID, Sid, groupFiledict, ugsDict)
                             End If
                         Next
                     Else
@@ -364,11 +364,11 @@ Partial Public Class BuiltinReports
                             If IsGuestAccount(Sid) = False Then
                                 If gSID = "S-1-5-11" Then
                                     usergroups.Add("Authenticated Users")
-                                    InheritedSpecificPermission_File(gSID, Sid, groupFiledict, ugsDict)
+                                    MergeGroupPermissionsIntoUser(gSID, Sid, groupFiledict, ugsDict)
                                 End If
                             End If
                             If gSID = "S-1-1-0" Then
-                                InheritedSpecificPermission_File(gSID, Sid, groupFiledict, ugsDict)
+                                MergeGroupPermissionsIntoUser(gSID, Sid, groupFiledict, ugsDict)
                             End If
                         Next
                     End If
@@ -392,8 +392,8 @@ Partial Public Class BuiltinReports
             End If
             ' Group rows are stored after the user loop, and also when dict is empty.
             ' User-assigned groups come first, then built-in groups.
-            StoreGroupEffectivePermission_File(usefilesDict, useFolderDict, ReportName, ReportDate, CurrentReportID)
-            StoreGroupEffectivePermission_File(groupFiledict, groupFolderDict, ReportName, ReportDate, CurrentReportID)
+            StoreSpecificEffectivePermission_File(usefilesDict, useFolderDict, ReportName, ReportDate, CurrentReportID)
+            StoreSpecificEffectivePermission_File(groupFiledict, groupFolderDict, ReportName, ReportDate, CurrentReportID)
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetUsersSpecificEffectivePermissionFromDictionary_File")
@@ -433,21 +433,21 @@ Partial Public Class BuiltinReports
             dict.TryGetValue(Sid & DENY, specificpermissionDeny)
             dict.TryGetValue(Sid & "$AllowNI", specificpermissionAllowNI)
             dict.TryGetValue(Sid & "$DenyNI", specificpermissionDenyNI)
-            specificpermissionAllow = CheckPermissionWithSpace(specificpermissionAllow)
-            specificpermissionDeny = CheckPermissionWithSpace(specificpermissionDeny)
-            specificpermissionAllowNI = CheckPermissionWithSpace(specificpermissionAllowNI)
-            specificpermissionDenyNI = CheckPermissionWithSpace(specificpermissionDenyNI)
-            CalculateEffectivePermission(specificpermissionAllow, specificpermissionDeny, permissionForUser)
+            specificpermissionAllow = RemoveRepeatedPermissionsFromString(specificpermissionAllow)
+            specificpermissionDeny = RemoveRepeatedPermissionsFromString(specificpermissionDeny)
+            specificpermissionAllowNI = RemoveRepeatedPermissionsFromString(specificpermissionAllowNI)
+            specificpermissionDenyNI = RemoveRepeatedPermissionsFromString(specificpermissionDenyNI)
+            InterSectGrouprights(specificpermissionAllow, specificpermissionDeny, permissionForUser)
             specificpermissionAllowNI = specificpermissionAllowNI + permissionForUser
-            CalculateEffectivePermission(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
-            allowalldenyNonInerit = CheckPermissionWithSpace(allowalldenyNonInerit)
+            InterSectGrouprights(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
+            allowalldenyNonInerit = RemoveRepeatedPermissionsFromString(allowalldenyNonInerit)
             finalEffectivePermissionsNonInrit = ""
             finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit + allowalldenyNonInerit
-            finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+            finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
             sidobject = New SecurityIdentifier(Sid)
             User = String.Empty
             group = String.Empty
-            GetAccType(sidobject, AssignedServerName, User, group)
+            TranslateAccountSid(sidobject, AssignedServerName, User, group)
             Select Case (group)
                 Case "User"
                     ' Members of Administrators get Read Permissions and Change Permissions added.
@@ -458,16 +458,16 @@ Partial Public Class BuiltinReports
                     End If
             End Select
             specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
-            If IsEmptyPermission(specificpermission) = True Then
-                StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
+            If IsEmptyList(specificpermission) = True Then
+                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
             End If
             ' Full control is stored as a single row instead of one row per permission.
-            If IsFullControlPermission(specificpermission) = True Then
-                StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
+            If IsFullControl(specificpermission) = True Then
+                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
             Else
                 For i As Integer = 0 To specificpermission.Length - 1
                     If specificpermission(i) <> "" Then
-                        StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
+                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
                     End If
                 Next
             End If
@@ -503,35 +503,35 @@ Partial Public Class BuiltinReports
                 dict.TryGetValue(Sid & DENY, specificpermissionDeny)
                 dict.TryGetValue(Sid & "$AllowNI", specificpermissionAllowNI)
                 dict.TryGetValue(Sid & "$DenyNI", specificpermissionDenyNI)
-                specificpermissionAllow = CheckPermissionWithSpace(specificpermissionAllow)
-                specificpermissionDeny = CheckPermissionWithSpace(specificpermissionDeny)
-                specificpermissionAllowNI = CheckPermissionWithSpace(specificpermissionAllowNI)
-                specificpermissionDenyNI = CheckPermissionWithSpace(specificpermissionDenyNI)
-                CalculateEffectivePermission(specificpermissionAllow, specificpermissionDeny, permissionForUser)
+                specificpermissionAllow = RemoveRepeatedPermissionsFromString(specificpermissionAllow)
+                specificpermissionDeny = RemoveRepeatedPermissionsFromString(specificpermissionDeny)
+                specificpermissionAllowNI = RemoveRepeatedPermissionsFromString(specificpermissionAllowNI)
+                specificpermissionDenyNI = RemoveRepeatedPermissionsFromString(specificpermissionDenyNI)
+                InterSectGrouprights(specificpermissionAllow, specificpermissionDeny, permissionForUser)
                 specificpermissionAllowNI = specificpermissionAllowNI + permissionForUser
-                CalculateEffectivePermission(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
-                allowalldenyNonInerit = CheckPermissionWithSpace(allowalldenyNonInerit)
+                InterSectGrouprights(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
+                allowalldenyNonInerit = RemoveRepeatedPermissionsFromString(allowalldenyNonInerit)
                 finalEffectivePermissionsNonInrit = ""
                 finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit + allowalldenyNonInerit
-                finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+                finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
                 ' A malformed SID throws here, and the catch sits outside the loop, so all
                 ' remaining SIDs are skipped.
                 sidobject = New SecurityIdentifier(Sid)
                 User = String.Empty
                 ' Group names are resolved here without an account-type check, so the
                 ' Administrators addition never applies to these rows.
-                GetAccountNameFromSid(sidobject.Value, AssignedServerName, User)
+                TranslateAccountSidwithouttype(sidobject.Value, AssignedServerName, User)
                 specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
                 ' A group with no permissions still gets one row, with blank permission text.
-                If IsEmptyPermission(specificpermission) = True Then
-                    StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
+                If IsEmptyList(specificpermission) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
                 End If
-                If IsFullControlPermission(specificpermission) = True Then
-                    StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
+                If IsFullControl(specificpermission) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
                 Else
                     For i As Integer = 0 To specificpermission.Length - 1
                         If specificpermission(i) <> "" Then
-                            StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
+                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
                         End If
                     Next
                 End If

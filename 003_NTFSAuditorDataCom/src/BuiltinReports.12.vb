@@ -35,14 +35,14 @@ Partial Public Class BuiltinReports
         Dim strFullFolderFileName As String = String.Empty
 
         Try
-            fGetFolderFullPath(Section, strFullFolderFileName)
+            GetSharePathFromUNCPathForStoring(Section, strFullFolderFileName)
 
             strTableQuery = "SELECT * FROM [NTFSSecurityAuditor-" & _
-           gobjDirServices.Computer.Name & "].dbo." & strTableName & " Where 1=2"
+           My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
 
-            If OpenSQLConnection(p_SQLConnection, "NTFSSecurityAuditor-" & gobjDirServices.Computer.Name) = True Then
+            If OpenSQLConnection(p_SQLConnection, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
                 strSqlquery = "Insert into [NTFSSecurityAuditor-" & _
-                gobjDirServices.Computer.Name & "].dbo." & _
+                My.Computer.Name & "].dbo." & _
                 strTableName & _
                 "([Host Name],[SecShareName],[SecFolder/FileName],[SecFolder/FilePath],[User/Group Name],[Effective Permissions] ,[Type (Inherited & Explicit)]) values (" & _
                 Quotes(HostName) & "," & _
@@ -102,13 +102,13 @@ Partial Public Class BuiltinReports
         Dim strFullFolderFileName As String = String.Empty
 
         Try
-            fGetFolderFullPath(Section, strFullFolderFileName)
+            GetSharePathFromUNCPathForStoring(Section, strFullFolderFileName)
 
             strTableQuery = "SELECT * FROM [NTFSSecurityAuditor-" & _
-            gobjDirServices.Computer.Name & "].dbo." & strTableName & " Where 1=2"
+            My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
 
             strSqlquery = "Insert into [NTFSSecurityAuditor-" & _
-            gobjDirServices.Computer.Name & "].dbo." & _
+            My.Computer.Name & "].dbo." & _
             strTableName & _
              "([Host Name],[SecShareName],[SecFolderName],[SecFolderPath],[User/Group Name],[Effective Permissions] ,[Type (Inherited & Explicit)]) values (" & _
              Quotes(HostName) & "," & _
@@ -144,9 +144,9 @@ Partial Public Class BuiltinReports
 
         Try
             strTableQuery = "SELECT * FROM [NTFSSecurityAuditor-" & _
-            gobjDirServices.Computer.Name & "].dbo." & strTableName & " Where 1=2"
+            My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
 
-            If OpenSQLConnection(p_SQLConnection, "NTFSSecurityAuditor-" & gobjDirServices.Computer.Name) = True Then
+            If OpenSQLConnection(p_SQLConnection, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
                 p_SQLInsertCommand = New SqlCommand(strSQL, p_SQLConnection)
 
                 p_SQLInsertCommand.ExecuteNonQuery()
@@ -193,13 +193,13 @@ Partial Public Class BuiltinReports
         Dim strFullFolderFileName As String = String.Empty
 
         Try
-            fGetFolderFullPath(Section, strFullFolderFileName)
+            GetSharePathFromUNCPathForStoring(Section, strFullFolderFileName)
 
             strTableQuery = "SELECT * FROM [NTFSSecurityAuditor-" & _
-           gobjDirServices.Computer.Name & "].dbo." & strTableName & " Where 1=2"
+           My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
 
             strSqlquery = "Insert into [NTFSSecurityAuditor-" & _
-            gobjDirServices.Computer.Name & "].dbo." & strTableName & _
+            My.Computer.Name & "].dbo." & strTableName & _
              "([Host Name],[SecShareName],[SecFolder/FileName],[SecFolder/FilePath],[User/Group Name],[Effective Permissions] ,[Type (Inherited & Explicit)]) values (" & _
              Quotes(HostName) & "," & _
              Quotes(SecShareName) & "," & _
@@ -234,9 +234,9 @@ Partial Public Class BuiltinReports
         Dim strSqlquery As String = String.Empty
         Try
             strTableQuery = "SELECT * FROM [NTFSSecurityAuditor-" & _
-           gobjDirServices.Computer.Name & "].dbo." & strTableName & " Where 1=2"
+           My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
 
-            If OpenSQLConnection(p_SQLConnection, "NTFSSecurityAuditor-" & gobjDirServices.Computer.Name) = True Then
+            If OpenSQLConnection(p_SQLConnection, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
                 p_SQLInsertCommand = New SqlCommand(strSQL, p_SQLConnection)
 
                 p_SQLInsertCommand.ExecuteNonQuery()
@@ -282,7 +282,7 @@ Partial Public Class BuiltinReports
         Try
             strAbsoluteFolderPath = strFolderPath
             'Get Absolute path folder permission on the folder
-            ProcessAbsoluteSymbolicLinkFolder(strAbsoluteFolderPath, strAbsoluteFolderPath, "")
+            SetReportsRichTextInfo(strAbsoluteFolderPath, strAbsoluteFolderPath, "")
 
             'Enum folder level
             ProcessFolderLevelPermissions(strServerName, strAbsoluteFolderPath, bhidesameperm)
@@ -293,10 +293,10 @@ Partial Public Class BuiltinReports
             Else
                 'PROC 2:With Subfolder level specified
 
-                GetEachSubFolderNameWithinSpecifiedLevel(strFolderPath, lSubFolderLevel, SubFolderCol)
+                TraverseSubFolders(strFolderPath, lSubFolderLevel, SubFolderCol)
 
                 For Each strFolder As String In SubFolderCol
-                    ProcessAbsoluteSymbolicLinkFolder(strAbsoluteFolderPath, Path.GetFileName(strFolder), "")
+                    SetReportsRichTextInfo(strAbsoluteFolderPath, Path.GetFileName(strFolder), "")
 
                     If Not String.Equals(strFolder, strAbsoluteFolderPath, StringComparison.InvariantCultureIgnoreCase) = True Then
                         'Enum folder level
@@ -336,14 +336,14 @@ Partial Public Class BuiltinReports
             objredirectorySecurity = System.IO.Directory.GetAccessControl(strFolder)
             folderaccessRules = objredirectorySecurity.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            Call GetFolderPermissionRemarks(objredirectorySecurity, strServerName, strFilePermissionRemarks)
-            strSharename = GetShareFolderNameFromUNCPath(AbsoluteSymbolicFolder)
+            Call GetOwnerName(objredirectorySecurity, strServerName, strFilePermissionRemarks)
+            strSharename = GetShareFolderNameFromUNCPath(strShareFolder)
             strSharename = Path.GetFileName(strSharename)
 
             'Determine whether folder is original folder or symbolic link
-            If (String.Equals(AbsoluteSymbolicFolder, _
+            If (String.Equals(strShareFolder, _
                               strFolder)) Then
-                strHostName = AbsoluteSymbolicFolder
+                strHostName = strShareFolder
 
                 'Get share name from uNC path
                 strAbsoluteFolderName = GetShareFolderNameFromUNCPath(strFolder)
@@ -358,9 +358,9 @@ Partial Public Class BuiltinReports
                 strAbsoluteFolderName = Path.GetFileName(strAbsoluteFolderName)
             End If
 
-            If Not fCheckIfSelDirIsSymLink(strFolder) Then
+            If Not IsEqualACE(strFolder) Then
 
-                If InsertFolderPermissions(MainTable, _
+                If StoreBasicFolderProperties(MainTable, _
                                     strServerName, _
                                     strSharename, _
                                     strAbsoluteFolderName, _
@@ -368,7 +368,7 @@ Partial Public Class BuiltinReports
                                     strFilePermissionRemarks, _
                                     "", "") Then
                     'Get only one SID Propogate to all
-                    ProcessSIDPropogateAllFolderPermissions(strSharename, _
+                    SeperatePrincipalsFromAceListUsingDictionary(strSharename, _
                                             strAbsoluteFolderName, _
                                             strFolder, _
                                             strServerName, _
@@ -381,7 +381,7 @@ Partial Public Class BuiltinReports
                     strADDomain = SAME_AS_PARENT
                     strTypeExplicitInheritedPermission = YES
 
-                    InsertFolderPermissions(MainTable, _
+                    StoreBasicFolderProperties(MainTable, _
                                             strServerName, _
                                             strSharename, _
                                             strAbsoluteFolderName, _
@@ -389,7 +389,7 @@ Partial Public Class BuiltinReports
                                             strFilePermissionRemarks, _
                                             "", strADDomain)
 
-                    storedatadgv(strADDomain, _
+                    StoreFolderSecuritywithDataBase(strADDomain, _
                                     strSharename, _
                                     strAbsoluteFolderName, _
                                     strFolder, _

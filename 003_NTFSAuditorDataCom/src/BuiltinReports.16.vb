@@ -566,7 +566,7 @@ Partial Public Class BuiltinReports
                 End If
                 ''Control with local lists is required as different servers have
                 ''different principals. When server is different from the previous lists need to be built again
-                RequiredLists = CreateRequiredLists(ReportName)
+                RequiredLists = GetAccountsToSearch(ReportName)
                 ' CStr, CBool and CLng throw on entries that cannot convert. Like any other error
                 ' this ends the loop in the Catch, and the remaining shares are skipped.
                 SearchSubFolderPermissions(strCurrentServerName, CStr(varShareFoldersList(intShareLoop)), CBool(varEnumShareFolderslevel(intShareLoop)), CLng(varSubFolderlevelList(intShareLoop)), blnHideIdenticalPermissons, CStr(varShareDomainList(intShareLoop)))
@@ -603,9 +603,9 @@ Partial Public Class BuiltinReports
             ReportCollection = objFS.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
 
-            GetObjectAceSource(objFS, strServerName, strAceSource)
-            GetObjectType(strFileObject, strFileObjectType)
-            strShareFolderName = GetShareFolderNameFromUNCPath(strFolder_Share_Parent)
+            GetFileOwnerName(objFS, strServerName, strAceSource)
+            CheckResourceType(strFileObject, strFileObjectType)
+            strShareFolderName = GetShareFolderNameFromUNCPath(strShareFolder)
             ' Path.GetFileName keeps the last segment, for example "a\b\Docs" gives "Docs".
             strShareFolderName = System.IO.Path.GetFileName(strShareFolderName)
             ' An object type other than File or Folder leaves both names empty, and the row is
@@ -617,9 +617,9 @@ Partial Public Class BuiltinReports
                 ' The match is exact and case-sensitive, so only the share root itself takes this
                 ' branch. A difference in case or a trailing backslash sends it to the subfolder
                 ' branch.
-                If String.Equals(strFolder_Share_Parent, strFileObject) Then
+                If String.Equals(strShareFolder, strFileObject) Then
                     ''''If it is the same then is the top folder of the share.
-                    strShareSubFolderName = strFolder_Share_Parent
+                    strShareSubFolderName = strShareFolder
                     strTempFileName = GetShareFolderNameFromUNCPath(strFileObject)
                     strTempFileName = System.IO.Path.GetFileName(strTempFileName)
                 Else
@@ -634,13 +634,13 @@ Partial Public Class BuiltinReports
                 End If
             End If
             '''''Update report
-            If Not IsInherited(strFileObject) Then
+            If Not IsEqualACE_File(strFileObject) Then
                 ' Basic permission values are added only when the row insert reports success.
-                If InsertBuiltinPermissionsRecord(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObjectType, strFileObject, strAceSource) Then
+                If StoreFileProperties(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObjectType, strFileObject, strAceSource) Then
                     If strFileObjectType = TYPE_FILE Then
-                        BasicPermissionValueFile(strShareFolderName, strTempFileName, strFileObject, strServerName)
+                        SeperateUserAndGroupsFromAceListUsingDictionaryFile(strShareFolderName, strTempFileName, strFileObject, strServerName)
                     Else
-                        BasicPermissionValue(strShareFolderName, strTempFileName, strFileObject, strServerName)
+                        SeperateUserAndGroupsFromAceListUsingDictionary_FolderFile(strShareFolderName, strTempFileName, strFileObject, strServerName)
                     End If
                 End If
             Else
@@ -651,8 +651,8 @@ Partial Public Class BuiltinReports
                     ' The insert result is ignored here, so the lookup update runs even if no row
                     ' was added. strTypeOfEntity is still empty, because nothing in this method
                     ' sets it.
-                    InsertBuiltinPermissionsRecord(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObjectType, strFileObject, strAceSource)
-                    BuiltInReports_UpdatePermission_OnRecord(LookupTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strInheritance, strInheritThisObjectFolderOnly, strFolderSpecificPermissionToReport, strTypeOfEntity, strFileObjectType)
+                    StoreFileProperties(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObjectType, strFileObject, strAceSource)
+                    StoreFolderSecuritywithDataBase(LookupTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strInheritance, strInheritThisObjectFolderOnly, strFolderSpecificPermissionToReport, strTypeOfEntity, strFileObjectType)
                 End If
             End If
 

@@ -431,7 +431,7 @@ Partial Public Class BuiltinReports
                 HoldingPermissions.TryGetValue(strKey, StoredPresentWorkingPermissions)
                 'streams and brings the data to the standard level. This bit of code is the answer to 
                 'crambling in report data.
-                HoldingPermissions.Item(strKey) = CleansedPermissions(StoredPresentWorkingPermissions)
+                HoldingPermissions.Item(strKey) = RemoveRepeatedPermissionsFromString(StoredPresentWorkingPermissions)
 
             Next
         Catch ex As Exception
@@ -523,7 +523,7 @@ Partial Public Class BuiltinReports
 
                 ' The folder path is normalised before storing. Only the Access branch uses
                 ' strFolderPath here, because the SQL branch normalises FolderPath itself.
-                Call PasstoStandardForm(FolderPath, strFolderPath)
+                Call GetSharePathFromUNCPathForStoring(FolderPath, strFolderPath)
 
                 If mGlob.OpenConnection(CNSearchStore, CurrentPath("PowerSearch.dat")) = True Then
 
@@ -601,7 +601,7 @@ Partial Public Class BuiltinReports
 
         Try
 
-            Call PasstoStandardForm(FolderPath, strFolderPath)
+            Call GetSharePathFromUNCPathForStoring(FolderPath, strFolderPath)
 
             ' Each machine has its own database, named "NTFSSecurityAuditor-" plus the computer
             ' name. The name is bracketed because it contains a hyphen.

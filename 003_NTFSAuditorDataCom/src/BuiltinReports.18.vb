@@ -280,7 +280,7 @@ Partial Public Class BuiltinReports
             ' RemoveEmptyEntries drops the blanks from leading, trailing or doubled '#'.
             ' Duplicates are removed in the loop below.
             arrperms = StoredPermissions.Split(separators, StringSplitOptions.RemoveEmptyEntries)
-            If Not isAllPermissionsAreSelected(arrperms) Then
+            If Not IsFullControl(arrperms) Then
                 For Each perm As String In arrperms
                     If Not String.IsNullOrEmpty(perm) Then
                         If Not lstperms.Contains(perm) Then lstperms.Add(perm)
@@ -331,7 +331,7 @@ Partial Public Class BuiltinReports
         Try
 
             arrperms = StoredPermissions.Split(separators, StringSplitOptions.RemoveEmptyEntries)
-            If Not isAllPermissionsAreSelected(arrperms) Then
+            If Not IsFullControl(arrperms) Then
                 For Each perm As String In arrperms
                     If Not String.IsNullOrEmpty(perm) Then
                         If Not lstperms.Contains(perm) Then lstperms.Add(perm)

@@ -277,7 +277,7 @@ Partial Public Class BuiltinReports
         Dim strServerName As String = String.Empty
         Dim intIndex As Integer
         Try
-            YLHfmZ = strTableName1
+            strMainTableName = strTableName1
             MtFKiZ = strTableName2
             ' The same index is read from the level, sub folder level and domain arrays, so they
             ' must be at least as long as the share list.
@@ -341,7 +341,7 @@ Partial Public Class BuiltinReports
             Call GetFileOwnerName(objFileSecurity, strHostName, strAccountName)
             Call CheckResourceType(strFilePath, strObjectType)
             'Get Share Folder Name
-            strShareName = GetShareFolderNameFromUNCPath(hw)
+            strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
             ' Keeps only the last path segment, for example server\Share gives Share.
             strShareName = System.IO.Path.GetFileName(strShareName)
             ' An object type that is neither File nor Folder leaves the qualified path and item
@@ -353,9 +353,9 @@ Partial Public Class BuiltinReports
             ElseIf strObjectType = TYPE_FOLDER Then
                 ' The comparison is ordinal and case-sensitive, so a share root written with
                 ' different case takes the sub folder branch.
-                If String.Equals(hw, strFilePath) = True Then
+                If String.Equals(strShareFolder, strFilePath) = True Then
                     '' share name is the qualified name 
-                    strQualifiedPath = hw
+                    strQualifiedPath = strShareFolder
                     '' foldername is the name from qualified path
                     strFileFolderName = GetShareFolderNameFromUNCPath(strFilePath)
                     strFileFolderName = System.IO.Path.GetFileName(strFileFolderName)
@@ -373,13 +373,13 @@ Partial Public Class BuiltinReports
             End If
             '' ONLY ADD THE CURRENT ACE TO OUR LIST IF THE CURRENT ACE IS DIFFERENT FROM PARENT ACE
             If IsEqualACE_File(strFilePath) = False Then
-                If InsertDataIntoTable1(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
+                If StoreBasicFolderProperties(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
                     '' check whether the current traversed item is a file , if so add it to list of file permissions
                     If strObjectType = TYPE_FILE Then
                         Call dt(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
                     Else
                         '' check whether the current traversed item is a folder , if so add it to list of folder permissions 
-                        Call PdpNJZ(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
+                        Call SeperatePrincipalsFromAceListUsingDictionary_FILE(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
                     End If
                 End If
             Else
@@ -388,8 +388,8 @@ Partial Public Class BuiltinReports
                     strParentPermission = SAME_AS_PARENT
                     strInherited = YES
                     ' The result of ea is not checked here, so dy runs whether or not ea succeeds.
-                    InsertDataIntoTable1(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
-                    dy(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
+                    StoreBasicFolderProperties(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
+                    StoreFolderSecuritywithDataBase(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
                 End If
             End If
         Catch ex As Exception
@@ -424,7 +424,7 @@ Partial Public Class BuiltinReports
         Try
             '' Change the share folder to Global variable
             ax = strShareFolder
-            AddSubPathName(ax, ax, "")
+            SetReportsRichTextInfo(ax, ax, "")
             ' The share root is always processed first, whatever the sub folder level.
             GetFileListedPermission(strHostName, ax, blnHideIdenticalPermissions)
             ' A level of 0 hands the whole tree to ProcessDirectoryWithFile; any other level walks
@@ -435,7 +435,7 @@ Partial Public Class BuiltinReports
                 TraverseSubFolders(strShareFolder, lngSubFolderLevel, lstSubFolders)
                 For Each strSubFolder As String In lstSubFolders
                     ' bx is called for every listed folder, including one equal to the share root.
-                    AddSubPathName(ax, System.IO.Path.GetFileName(strSubFolder), "")
+                    SetReportsRichTextInfo(ax, System.IO.Path.GetFileName(strSubFolder), "")
                     'Call method to get the Permissions for the sub folder
                     If Not String.Equals(ax, strSubFolder) Then
                         GetFileListedPermission(strHostName, strSubFolder, blnHideIdenticalPermissions)

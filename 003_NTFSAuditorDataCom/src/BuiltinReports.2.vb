@@ -232,7 +232,7 @@ ShowError:
             SetReportsRichTextInfo(strPath, strPath)
             ' The root is collected here before the branch. That is why the loop below skips the
             ' entry equal to strPath.
-            CollectSubFiles(domain, strPath, reportKind)
+            GetFileObjectEffectivePermission(domain, strPath, reportKind)
 
 
             ' Depth 0 does not walk; the root alone goes to ProcessDirectoryWithFile.
@@ -246,7 +246,7 @@ ShowError:
                     ' Ordinal, case-sensitive match. The root is the first list entry and the same
                     ' string, so it is skipped.
                     If Not String.Equals(strPath, strFile) Then
-                        CollectSubFiles(domain, strFile, reportKind)
+                        GetFileObjectEffectivePermission(domain, strFile, reportKind)
                     End If
                 Next
             End If
@@ -409,7 +409,7 @@ ShowError:
             End If
             SetReportsRichTextInfo(strPath, strPath)
 
-            CollectSubFolders(domain, strPath, reportKind)
+            GetFolderObjectEffectivePermission(domain, strPath, reportKind)
 
             ' Depth 0 does not walk; the root alone goes to ProcessDirectory.
             If scanDepth = 0 Then
@@ -421,7 +421,7 @@ ShowError:
                     ' Ordinal, case-sensitive match. The root is listed first and was already
                     ' collected above.
                     If Not String.Equals(strFolder, strPath) Then
-                        CollectSubFolders(domain, strFolder, reportKind)
+                        GetFolderObjectEffectivePermission(domain, strFolder, reportKind)
                     End If
                 Next
             End If

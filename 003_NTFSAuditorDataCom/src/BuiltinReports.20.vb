@@ -79,7 +79,7 @@ Partial Public Class BuiltinReports
                     ' strPrincipalSource decides the category. Only "Alias", "Group", "User" and
                     ' "Well Known Sid" are handled. An entry with any other value is left out of
                     ' every dictionary, including the SID lists.
-                    GetTrusteeSource(filePermission.IdentityReference, assignedServer, strDomainFromSID, strPrincipalSource)
+                    TranslateAccountSid(filePermission.IdentityReference, assignedServer, strDomainFromSID, strPrincipalSource)
 
                     ' Declared inside the loop so each entry starts with an empty permNI.
                     Dim permNI As String = String.Empty
@@ -546,13 +546,13 @@ Partial Public Class BuiltinReports
                     ' this method runs. When it holds any entries, DictPostProcessing handles the
                     ' results; otherwise DictPostProcess does. Both receive the same nine
                     ' dictionaries plus TYPE_FILE.
-                    DictPostProcessing(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
+                    SearchForSpecificUsersPermissionFromDictionary(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
                           GroupSIDDictionary, GroupAllowDictionary, GroupAllowDictionaryNI, _
                           WLSSIDDictionary, WLSUserAllowDictionary, WLSUserAllowDictionaryNI, _
                           strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FILE)
                 Else
 
-                    DictPostProcess(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
+                    SearchAllItemsPermissionFromDictionary(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
                           GroupSIDDictionary, GroupAllowDictionary, GroupAllowDictionaryNI, _
                           WLSSIDDictionary, WLSUserAllowDictionary, WLSUserAllowDictionaryNI, _
                           strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FILE)

@@ -71,7 +71,7 @@ Partial Public Class BuiltinReports
                             ' anything. Exit For keeps this list to one row: the first name in
                             ' stored order that CommonPermissions contains is the one reported.
                             If CommonPermissions.Contains(strSinglePermission) = True AndAlso (localInheritedFromParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.ALLOW_ONLY, NTFSAuditorDataCom.BuiltinReports.YES, ObjectType)
                                 Exit For
@@ -93,7 +93,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit1
                             If CommonPermissions.Contains(strSinglePermission) = True AndAlso (localInheritedFromParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.ALLOW_ONLY, NTFSAuditorDataCom.BuiltinReports.YES, ObjectType)
                                 Exit For
@@ -114,7 +114,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit
                             If CommonPermissions.Contains(strSinglePermission) = True AndAlso (localNoParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.ALLOW_ONLY, NTFSAuditorDataCom.BuiltinReports.NO, ObjectType)
                                 Exit For
@@ -133,7 +133,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit1
                             If CommonPermissions.Contains(strSinglePermission) = True AndAlso (localNoParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.ALLOW_ONLY, NTFSAuditorDataCom.BuiltinReports.NO, ObjectType)
                                 Exit For
@@ -154,7 +154,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit
                             If CommonPermissions.Contains(strSinglePermission) = True AndAlso (localInheritedFromParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.DENY_ONLY, NTFSAuditorDataCom.BuiltinReports.YES, ObjectType)
                                 Exit For
@@ -172,7 +172,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit1
                             If CommonPermissions.Contains(strSinglePermission) = True AndAlso (localInheritedFromParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.DENY_ONLY, NTFSAuditorDataCom.BuiltinReports.YES, ObjectType)
                                 Exit For
@@ -193,7 +193,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit
                             If CommonPermissions.Contains(strSinglePermission) = True AndAlso (localNoParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.DENY_ONLY, NTFSAuditorDataCom.BuiltinReports.NO, ObjectType)
                                 Exit For
@@ -211,7 +211,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit1
                             If CommonPermissions.Contains(strSinglePermission) = True AndAlso (localNoParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.DENY_ONLY, NTFSAuditorDataCom.BuiltinReports.NO, ObjectType)
                                 Exit For
@@ -285,7 +285,7 @@ Partial Public Class BuiltinReports
                             ' Whole-string comparison, so a stored name with a space, such as
                             ' "Full Control", or with extra text around it does not match.
                             If strSinglePermission = "FullControl" AndAlso (localInheritedFromParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.ALLOW_ONLY, NTFSAuditorDataCom.BuiltinReports.YES, ObjectType)
                                 Exit For
@@ -304,7 +304,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit1
                             If strSinglePermission = "FullControl" AndAlso (localInheritedFromParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.ALLOW_ONLY, NTFSAuditorDataCom.BuiltinReports.YES, ObjectType)
                                 Exit For
@@ -325,7 +325,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit
                             If strSinglePermission = "FullControl" AndAlso (localNoParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.ALLOW_ONLY, NTFSAuditorDataCom.BuiltinReports.NO, ObjectType)
                                 Exit For
@@ -343,7 +343,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit1
                             If strSinglePermission = "FullControl" AndAlso (localNoParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.ALLOW_ONLY, NTFSAuditorDataCom.BuiltinReports.NO, ObjectType)
                                 Exit For
@@ -363,7 +363,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit
                             If strSinglePermission = "FullControl" AndAlso (localInheritedFromParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.DENY_ONLY, NTFSAuditorDataCom.BuiltinReports.YES, ObjectType)
                                 Exit For
@@ -381,7 +381,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit1
                             If strSinglePermission = "FullControl" AndAlso (localInheritedFromParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.DENY_ONLY, NTFSAuditorDataCom.BuiltinReports.YES, ObjectType)
                                 Exit For
@@ -402,7 +402,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit
                             If strSinglePermission = "FullControl" AndAlso (localNoParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.DENY_ONLY, NTFSAuditorDataCom.BuiltinReports.NO, ObjectType)
                                 Exit For
@@ -420,7 +420,7 @@ Partial Public Class BuiltinReports
 
                         For Each strSinglePermission In PermissionSplit1
                             If strSinglePermission = "FullControl" AndAlso (localNoParent = True Or localBoth = True) Then
-                                Call AddItemToListView( _
+                                Call StoreSearchBasicPermission( _
                                         Username, strShareName, strShareFolderName, strFolderPath, strServerName, strSinglePermission, strCurrentSID, _
                                         NTFSAuditorDataCom.BuiltinReports.DENY_ONLY, NTFSAuditorDataCom.BuiltinReports.NO, ObjectType)
                                 Exit For

@@ -106,7 +106,7 @@ Partial Public Class BuiltinReports
 
 					' The stored path is the converted value in strConnictve, not strFolderPath
 					' itself.
-					ConvertUNCPathToGuid(strFolderPath, strConnictve)
+					GetSharePathFromUNCPathForStoring(strFolderPath, strConnictve)
 
 					If bPRSCreated = True Then
 
@@ -192,14 +192,14 @@ Partial Public Class BuiltinReports
 						strNISPerms = sbNI_AddionalPerms.ToString()
 					End If
 
-					StoreData(strTableName, strServerName, strSharedFolderName, strSharedFileFolderName, strFolderPath, strCurrentUser, sbBase_NI_Perms.ToString(), sbBase_NI_AddionalPerms.ToString(), CurrentSID, AccessControlType, Inherited, InheritanceAppliesTo, lstReports, strNIPerms, InheritanceType, strNISPerms, InheritedOnly)
+					CreateFolderSearchBulkInsertQuery(strTableName, strServerName, strSharedFolderName, strSharedFileFolderName, strFolderPath, strCurrentUser, sbBase_NI_Perms.ToString(), sbBase_NI_AddionalPerms.ToString(), CurrentSID, AccessControlType, Inherited, InheritanceAppliesTo, lstReports, strNIPerms, InheritanceType, strNISPerms, InheritedOnly)
 
 					Dim strReport As String = String.Empty
 					' StoreData fills lstReports; the names are joined with ";", e.g. "A" and "B"
 					' give "A;B", and the registry is updated only when at least one was added.
 					If lstReports.Count > 0 Then
 						strReport = String.Join(";", lstReports.ToArray)
-						UpdateRegReports(strTableName, strReport)
+						InsertSearchBulkFolderSecuritySQL(strTableName, strReport)
 					End If
 
 

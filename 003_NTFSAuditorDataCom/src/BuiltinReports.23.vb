@@ -172,7 +172,7 @@ Partial Public Class BuiltinReports
             Dim intIndex As Integer
             ' MtFKiZ names the table that InsertDataIntoTable2 writes to for every folder of every
             ' share in this run.
-            YLHfmZ = strTableName1
+            strMainTableName = strTableName1
             MtFKiZ = strTableName2
 
 
@@ -335,18 +335,18 @@ DoTraversalWithoutAdditionalInfo:
             End If
             ' The root folder is always written first. The per-level loop below skips it so it is
             ' not written twice.
-            AddSubPathName(ax, ax, "")
+            SetReportsRichTextInfo(ax, ax, "")
             ReadAndWriteSubFolderSecurity(strServerName, ax, lbhidesamperm, StrDomainName)
             ' A level of zero walks the whole tree, or only the first level if blnTraverseTree is
             ' False. Any other level writes only the folders FindSubFolderLevel collects.
             If lngLevel = 0 Then
                 TraverseDirectory(blnTraverseTree, ax, strServerName, lbhidesamperm)
             Else
-                Call FindSubFolderLevel(strRootFolderPath, lngLevel, strSubFolders)
+                Call TraverseSubFolders(strRootFolderPath, lngLevel, strSubFolders)
                 Dim path As String
 
                 For Each path In strSubFolders
-                    AddSubPathName(ax, System.IO.Path.GetFileName(path), "")
+                    SetReportsRichTextInfo(ax, System.IO.Path.GetFileName(path), "")
                     If Not String.Equals(path, ax) Then
                         ReadAndWriteSubFolderSecurity(strServerName, path, lbhidesamperm, StrDomainName)
                     End If
@@ -396,14 +396,14 @@ DoTraversalWithoutAdditionalInfo:
             ' account names.
             dacls = dinfo.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            Call GetOwner(dinfo, StrServerName, myAccount)
-            strShareFolder = GetShareFolderNameFromUNCPath(m_strShareFolderName)
+            Call GetOwnerName(dinfo, StrServerName, myAccount)
+            strShareFolder = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareFolder = System.IO.Path.GetFileName(strShareFolder)
 
             ' The share root takes the full share path as its share name. A subfolder takes the
             ' parent of its share-relative path, prefixed with two backslashes.
-            If String.Equals(m_strShareFolderName, path) Then
-                strShareName = m_strShareFolderName
+            If String.Equals(strShareFolder, path) Then
+                strShareName = strShareFolder
                 strFolderName = GetShareFolderNameFromUNCPath(path)
                 strFolderName = System.IO.Path.GetFileName(strFolderName)
 
@@ -421,9 +421,9 @@ DoTraversalWithoutAdditionalInfo:
 
             ' When shareroot(path) is False, the owner row is written first. The rule rows follow
             ' only if that insert succeeds.
-            If Not shareroot(path) Then
+            If Not IsEqualACE(path) Then
 
-                If InsertDataIntoTable1(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", "") Then
+                If StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", "") Then
                     ProcessUserAndGroupsFromAceList(strShareFolder, strFolderName, path, StrServerName, myAccount)
                 End If
             Else
@@ -433,8 +433,8 @@ DoTraversalWithoutAdditionalInfo:
                     strAppliesTo = SAME_AS_PARENT
                     strPermissionDetails = SAME_AS_PARENT
                     strInheritance = YES
-                    InsertDataIntoTable1(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", strPermissionDetails)
-                    InsertDataIntoTable2(MtFKiZ, StrServerName, strShareFolder, strFolderName, path, _
+                    StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", strPermissionDetails)
+                    StoreBasicFolderSecurity(MtFKiZ, StrServerName, strShareFolder, strFolderName, path, _
                                            strPermissionDetails, strAppliesTo, strInheritance, strAccessMask, strAccntType, "", "", "")
 
                 End If
@@ -486,7 +486,7 @@ DoTraversalWithoutAdditionalInfo:
                     If Not fsTfN Then
                         ' Depth first: each folder is written before its own subfolders are
                         ' visited.
-                        AddSubPathName(ax, Path.GetFileName(fileName), String.Empty)
+                        SetReportsRichTextInfo(ax, Path.GetFileName(fileName), String.Empty)
                         ReadAndWriteSubFolderSecurity(StrServerName, fileName, lbhidesamperm, Me.AssignedDomainName)
                         If blnEnumSubFolder Then
                             ' Recurse into subdirectories of this directory.
@@ -537,14 +537,14 @@ DoTraversalWithoutAdditionalInfo:
             objAcl = Directory.GetAccessControl(path)
             dacls = objAcl.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            strShare = GetShareFolderNameFromUNCPath(m_strShareFolderName)
+            strShare = GetShareFolderNameFromUNCPath(strShareFolder)
             strShare = System.IO.Path.GetFileName(strShare)
             For Each aclToRule In dacls
-                GetAccount(aclToRule.IdentityReference, strServerOnly, strUserOnlyName, strFullName)
+                TranslateAccountSid(aclToRule.IdentityReference, strServerOnly, strUserOnlyName, strFullName)
                 ' Reset before every rule because GetAccessMask sets it by reference. Otherwise a
                 ' rule could inherit the previous rule's advanced flag.
                 blnAdvancePermissions = False
-                strAccssRights = GetAccessMask(aclToRule.FileSystemRights, blnAdvancePermissions, strAdvancedList)
+                strAccssRights = InterpretAccessMaskBasicRights(aclToRule.FileSystemRights, blnAdvancePermissions, strAdvancedList)
 
                 ' With the standard flags (ContainerInherit = 1, ObjectInherit = 2,
                 ' NoPropagateInherit = 1, InheritOnly = 2), the enums are passed as plain numbers.
@@ -591,7 +591,7 @@ DoTraversalWithoutAdditionalInfo:
                 End If
                 If Not blnAdvancePermissions Then
 
-                    InsertDataIntoTable2(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
+                    StoreBasicFolderSecurity(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
                             strAccssRights, strInheritance, strAppliesTo, strCnt, strAllowDeny, aclToRule.IdentityReference.ToString, AceWithMembershipInfo.ToString)
                 Else
                     If blnAdvancePermissions Then
@@ -604,7 +604,7 @@ DoTraversalWithoutAdditionalInfo:
 
                         For Each Item In pArray
                             If Not String.IsNullOrEmpty(Item) Then
-                                InsertDataIntoTable2(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
+                                StoreBasicFolderSecurity(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
                                     Item, strInheritance, strAppliesTo, strCnt, strAllowDeny, aclToRule.IdentityReference.ToString, AceWithMembershipInfo.ToString)
                             End If
                         Next

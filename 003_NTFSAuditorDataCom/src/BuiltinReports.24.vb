@@ -22,7 +22,7 @@ Partial Public Class BuiltinReports
             ' BackEndDatabase 0 writes to the local report file ARKBR.ark through ADO. Any other
             ' value sends the row to SQL Server.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                FormatFolderPath(strFolderPath, strLocalPath)
+                GetSharePathFromUNCPathForStoring(strFolderPath, strLocalPath)
                 If mGlob.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
                     ' The condition 1=2 returns no rows. The recordset is opened only for its
                     ' schema, so that AddNew can append one record.
@@ -75,7 +75,7 @@ Partial Public Class BuiltinReports
         Dim strInsertSQL As String
 
         Try
-            FormatFolderPath(strFolderPath, strLocalPath)
+            GetSharePathFromUNCPathForStoring(strFolderPath, strLocalPath)
             strSQL = "SELECT * FROM [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
             ' This connects to master, but the insert uses the three-part name
             ' [NTFSSecurityAuditor-<computer name>].dbo, so the row still lands in the auditor
@@ -129,7 +129,7 @@ Partial Public Class BuiltinReports
             ' Same back-end switch as StoreBasicFolderProperties: 0 writes to the local report
             ' file, anything else goes to SQL Server.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                FormatFolderPath(strFolderPath, strLocalPath)
+                GetSharePathFromUNCPathForStoring(strFolderPath, strLocalPath)
                 If mGlob.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
                     ' The recordset is opened empty, as in StoreBasicFolderProperties, so AddNew
                     ' appends exactly one permission row per call.
@@ -190,7 +190,7 @@ Partial Public Class BuiltinReports
         strInsertSQL = String.Empty
 
         Try
-            FormatFolderPath(strFolderPath, strLocalPath)
+            GetSharePathFromUNCPathForStoring(strFolderPath, strLocalPath)
             ' The query is built against the same three-part database name that the insert below
             ' uses.
             strSQL = "SELECT * FROM [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo." & strTableName & " Where 1=2"
@@ -247,7 +247,7 @@ Partial Public Class BuiltinReports
 
         Try
             ' Set once before the loop, so every share in this call writes to the same two tables.
-            Me.YLHfmZ = strTableName1
+            Me.strMainTableName = strTableName1
             Me.MtFKiZ = strTableName2
 
             'Perform the code for all the share/disks.
@@ -396,8 +396,8 @@ Partial Public Class BuiltinReports
                 End If
             End If
             'Insert folder name and path for traversing later
-            AddSubPathName(Me.ax, Me.ax, "")
-            StoreFolderPermissions(strServerName, Me.ax, blnHideIdenticalPermissons)
+            SetReportsRichTextInfo(Me.ax, Me.ax, "")
+            GetFileObjectPermission(strServerName, Me.ax, blnHideIdenticalPermissons)
 
             ' Zero means a full traversal of folders and their files. Any other value limits the
             ' walk to the folders LoadFoldersList returns for that depth.
@@ -406,17 +406,17 @@ Partial Public Class BuiltinReports
                 TraverseDirectoryWithFile(Me.ax, strServerName, blnHideIdenticalPermissons)
             Else
                 'Get the list of folders which are at lngSubFolderLevels depth from the top folder.
-                LoadFoldersList(strFolderPath, lngSubFolderLevels, colFolderList)
+                TraverseSubFolders(strFolderPath, lngSubFolderLevels, colFolderList)
                 'Loop through the collection object to get the folder list to be searched.
                 For Each strFolder In colFolderList
                     'Inserts the folders name in SQL table for later traversing
-                    AddSubPathName(Me.ax, Path.GetFileName(strFolder), "")
+                    SetReportsRichTextInfo(Me.ax, Path.GetFileName(strFolder), "")
 
                     ' The top folder was already stored before the branch. String.Equals is
                     ' ordinal and case-sensitive, so a listed path that differs from Me.ax only in
                     ' case is stored a second time.
                     If Not String.Equals(Me.ax, strFolder) Then
-                        StoreFolderPermissions(strServerName, strFolder, blnHideIdenticalPermissons)
+                        GetFileObjectPermission(strServerName, strFolder, blnHideIdenticalPermissons)
                     End If
                 Next
             End If

@@ -126,7 +126,7 @@ Partial Public Class BuiltinReports
             Else
                 ' When blnPermisForDc is True, nothing is queried and the list comes back empty.
                 If blnPermisForDc = False Then
-                    GetUserObjectMapping(userpath, path)
+                    GetUserPathInDomainController(userpath, path)
                     If Not String.IsNullOrEmpty(path) Then
                         GetUserTokenFormPath(path, user_sid)
                         If Not (intTokenType = 2) Then
@@ -219,7 +219,7 @@ Partial Public Class BuiltinReports
                 mGlob.WriteToLog(5, "Unable to access domain controller with current credentials", "Built-in Reports", "GetUsersMemberShipFromDcgroups")
             Else
                 If blnPermisForDc = False Then
-                    GetGroupObjectMapping(strGrouppath, path)
+                    GetGroupPathInDomainController(strGrouppath, path)
                     If Not String.IsNullOrEmpty(path) Then
                         GetGroupTokenFrompath(path, user_sid)
                         If Not (intTokenType = 2) Then
@@ -310,7 +310,7 @@ Partial Public Class BuiltinReports
                     ' Results whose type value is 2 are skipped, the same value the DC lookups
                     ' check against.
                     If Not (user_group_sid = 2) Then
-                        flag = GetGroupToGroupMemberShipFromDCDirectBind(objsearchresult.Path, strGroupName, strMemberOfGroup)
+                        flag = BindToDomainControllerPath(objsearchresult.Path, strGroupName, strMemberOfGroup)
                         ' strGroupMemberOf carries the chain being walked, such as "Admins->Ops".
                         ' Each nested group is appended before the deeper search and cut off again
                         ' if nothing matched, so only the path that reached the target stays when
@@ -325,7 +325,7 @@ Partial Public Class BuiltinReports
                         Else
                             ' No direct match was found, so the search continues into this group's
                             ' own parent groups and shares the same visited list.
-                            flag = GetMemberofGroups(objsearchresult.Path, strGroupName, strGroupMemberOf, lstGroupList)
+                            flag = FilterOnlyGroupsFromGivenGroup(objsearchresult.Path, strGroupName, strGroupMemberOf, lstGroupList)
                             If flag Then
                                 Exit For
                             End If

@@ -335,7 +335,7 @@ Partial Public Class BuiltinReports
 
                     End If
 
-                    Dictionary_user_perm_dicts = GetZeroPermissionSettings(ReportName)
+                    Dictionary_user_perm_dicts = GetAccountsToSearch(ReportName)
                     ' The server name comes from this folder's UNC path, not from
                     ' AssignedServerName.
                     SearchSubFolderAuditPermissions(strCurrentServerName, varShareFoldersList(i), varEnumShareFolderslevel(i), varSubFolderlevelList(i), blnHideIdenticalPermissons, varShareDomainList(i))
@@ -372,7 +372,7 @@ Partial Public Class BuiltinReports
             ' Stored in a field because the helpers called below read the start path from it.
             m_strStartFolderPath = strFolderPath
 
-            SearchUsersPermissionsToDictionary(strFolderPath, m_strStartFolderPath, "")
+            SetReportsRichTextInfo(strFolderPath, m_strStartFolderPath, "")
 
             'the first thing we do is process the file permissions of the folder object 
             'in strItemPath, no matter what its file system object is
@@ -385,12 +385,12 @@ Partial Public Class BuiltinReports
             Else
                 'at this point bEnumSubFolder will be true, so we enumerate all folders recursively from 
                 'strLevelOneFolderPath (the starting folder for this call to ProcessDirectory) to level lSubFolderLevel
-                GetChildFolderFromLevelN(strFolderPath, lSubFolderLevel, retlist)
+                TraverseSubFolders(strFolderPath, lSubFolderLevel, retlist)
                 For Each strCurrentSubFolder In retlist
 
                     ' Each subfolder is loaded into the dictionary by its last path segment,
                     ' relative to the start folder.
-                    SearchUsersPermissionsToDictionary(m_strStartFolderPath, System.IO.Path.GetFileName(strCurrentSubFolder), "")
+                    SetReportsRichTextInfo(m_strStartFolderPath, System.IO.Path.GetFileName(strCurrentSubFolder), "")
 
                     ' The start folder was already audited above, so it is skipped here. The
                     ' compare ignores case so a path returned in different case is still skipped.
@@ -442,14 +442,14 @@ Partial Public Class BuiltinReports
             ' Both explicit and inherited rules are returned, with identities as SIDs rather than
             ' account names.
             AP = objSecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
-            GetdomainNameFromSID(objSecurity, strServerName, ExisitingNTFSServerName)
+            GetOwnerName(objSecurity, strServerName, ExisitingNTFSServerName)
             ' The share name always comes from the root path, not from the folder being checked.
-            strShareName = GetShareFolderNameFromUNCPath(m_strRootFolderPath)
+            strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareName = System.IO.Path.GetFileName(strShareName)
             ' This is an exact, case sensitive compare. The root folder is its own parent, and any
             ' other folder's parent is found from its path.
-            If String.Equals(m_strRootFolderPath, strFolderpath) Then
-                strParentFolderName = m_strRootFolderPath
+            If String.Equals(strShareFolder, strFolderpath) Then
+                strParentFolderName = strShareFolder
                 strShareFolderName = GetShareFolderNameFromUNCPath(strFolderpath)
                 strShareFolderName = System.IO.Path.GetFileName(strShareFolderName)
             Else
@@ -462,9 +462,9 @@ Partial Public Class BuiltinReports
                 strShareFolderName = System.IO.Path.GetFileName(strShareFolderName)
             End If
 
-            If IsFolder(strFolderpath) = False Then
-                If ApplyUserGroupFilter(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", "") = True Then
-                    InsertUserPermissionstoDictionary1(strShareName, strShareFolderName, strFolderpath, strServerName, ExisitingNTFSServerName)
+            If IsEqualACEForAudit(strFolderpath) = False Then
+                If StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", "") = True Then
+                    SeperateBasicandSpecialPermFromAceListForFolder(strShareName, strShareFolderName, strFolderpath, strServerName, ExisitingNTFSServerName)
                 End If
             Else
                 ' When identical permissions are not hidden, the row says "Same as parent" in
@@ -473,8 +473,8 @@ Partial Public Class BuiltinReports
                     ChildFolderObjectType = SAME_AS_PARENT
                     strIdentity = SAME_AS_PARENT
                     strACLFlags = YES
-                    ApplyUserGroupFilter(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", strIdentity)
-                    InsertAuditReportRow(strIdentity, strShareName, strShareFolderName, strFolderpath, strServerName, ChildFolderObjectType, "", "", strACLFlags, TYPE_FOLDER)
+                    StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", strIdentity)
+                    StoreFolderSecuritywithDataBase(strIdentity, strShareName, strShareFolderName, strFolderpath, strServerName, ChildFolderObjectType, "", "", strACLFlags, TYPE_FOLDER)
 
                 End If
 

@@ -100,15 +100,15 @@ Partial Public Class BuiltinReports
             ' name sets.
             For Each objAr As FileSystemAuditRule In objACL
                 'find server name
-                Call FindServerNameOrDomainName(CType(objAr.IdentityReference, SecurityIdentifier), FldrserverName, PrincipleName, DomainName)
+                Call TranslateAccountSid(CType(objAr.IdentityReference, SecurityIdentifier), FldrserverName, PrincipleName, DomainName)
 
                 ' This is declared inside the loop so it starts empty for every rule.
                 Dim FldrPermString As String = String.Empty
 
                 'get permission string for the permission enum mentioned.
-                FldrbasicPermString = GetPermissionTypeString(objAr.FileSystemRights, False, FldrPermString)
+                FldrbasicPermString = InterpretAccessMaskBasicRights(objAr.FileSystemRights, False, FldrPermString)
 
-                TempFldrPermString = ConvertBaseTypePermToString(objAr.FileSystemRights)
+                TempFldrPermString = InterpretAccessMask(objAr.FileSystemRights)
 
                 FldrBasePermTypeString = FldrbasicPermString
                 ' From here FldrPermString holds the ConvertBaseTypePermToString text, which
@@ -745,9 +745,9 @@ Partial Public Class BuiltinReports
             ' fields and TYPE_FOLDER. Swapping any set of three would file its entries under
             ' the wrong account type.
             If _ALLChangeRecord.Count > 0 Then
-                CallUnApplicableAuditRecord(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
+                SearchForSpecificUsersPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
             Else
-                ApplyUnapplicableAuditPermission(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
+                SearchAllItemsPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
             End If
         Catch ex As Exception
             ' Inside a Catch, Err describes the exception that was caught. The failure is

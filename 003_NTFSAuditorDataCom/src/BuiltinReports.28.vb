@@ -96,7 +96,7 @@ Partial Public Class BuiltinReports
                     ' SID. That exception goes to the outer Catch and ends the loop, so the
                     ' remaining accounts in bh are not processed for this folder.
                     ObjectAccountSID = New SecurityIdentifier(strObjectSID)
-                    Call GetNameAndSID(ObjectAccountSID, strServerName, strAccountName, strAccountType)
+                    Call TranslateAccountSid(ObjectAccountSID, strServerName, strAccountName, strAccountType)
                     ' The account resolved to a SID but its name could not be translated. The
                     ' failure is logged, and the name comparison below then decides whether the
                     ' account is still processed.

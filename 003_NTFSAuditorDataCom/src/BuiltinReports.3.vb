@@ -512,11 +512,11 @@ Partial Public Class BuiltinReports
 
                 ' Bug ID : 15590
                 ' To remove the domain/DC name from the path
-                RemoveDomainNameFrompath(Sourcepath, AssignedServerName, SrcName)
+                TranslateAccountSidwithouttype(Sourcepath, AssignedServerName, SrcName)
                 ' The checks below use only the names produced here, while the guest test still
                 ' uses the raw Sourcepath. DestName is appended to the caller's membershipString
                 ' before any check, so the string grows even when the result is False.
-                RemoveDomainNameFrompath(destpath, AssignedServerName, DestName)
+                TranslateAccountSidwithouttype(destpath, AssignedServerName, DestName)
 
                 'Bug ID : 15590
                 ' Intermediary Source Groups begin with ->
@@ -681,12 +681,12 @@ Partial Public Class BuiltinReports
                 ' Runs only when the audited server is the domain controller; on any other server
                 ' the result is False with no lookup. An empty strGrppath or strConstructpath also
                 ' ends with False.
-                GetBuiltinGroups("BUILTIN/ADMINISTRATORS", strGrppath)
+                GetGroupPathInDomainController("BUILTIN/ADMINISTRATORS", strGrppath)
 
                 If Not strGrppath = "" Then
 
                     ' checks if the user is the part of the particular group.
-                    GetUserDisplayFromPath(userpath, strConstructpath)
+                    GetUserPathInDomainController(userpath, strConstructpath)
 
                     If Not strConstructpath = "" Then
                         ' Bug ID : 19086
@@ -862,7 +862,7 @@ Partial Public Class BuiltinReports
                 ' "BUILTIN/Administrators" becomes "Administrators". Replace is case-sensitive, so
                 ' "builtin/" is left as is.
                 GroupPath = GroupPath.Replace("BUILTIN/", "")
-                If Not RemoveDomainNameFromAuditGroup(GroupPath, AssignedServerName) Then
+                If Not IsFormattedPathForDC(GroupPath, AssignedServerName) Then
                     Localgroups = New DirectoryEntry(strGroupPath & AssignedServerName & "/" & GroupPath)
                     strSourcepath = AssignedServerName & "/" & GroupPath
                 Else
@@ -899,7 +899,7 @@ Partial Public Class BuiltinReports
                         ' from the search scope scan and has found a member
                         ' it breaks up the traversal 
                         ' The same fix is applied for Report and trustee analysis
-                        bGetMembershipForLocalGroups = GetMembershipWithNestedMembers(strSourcepath, userpath, strtraversedpath)
+                        bGetMembershipForLocalGroups = GetUserMembershipFromDCgroups(strSourcepath, userpath, strtraversedpath)
                         If bGetMembershipForLocalGroups Then
                             bGetMembershipForLocalGroups = True
                             Exit Try

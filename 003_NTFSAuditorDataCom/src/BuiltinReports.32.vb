@@ -300,7 +300,7 @@ Partial Public Class BuiltinReports
         Dim J As Integer
         Try
 
-            YLHfmZ = strTableName1
+            strMainTableName = strTableName1
             MtFKiZ = strTableName2
             ' The loop stops at GetUpperBound(0) - 1, so the last element of varShareFoldersList
             ' is never processed. The other three arrays need elements up to the same index.
@@ -316,7 +316,7 @@ Partial Public Class BuiltinReports
                     OnDZoZ = String.Empty
                     LfNrPZ = String.Empty
                 End If
-                bh = qiSHm(ReportName) ''Insert table data into disctionary
+                bh = GetAccountsToSearch(ReportName) ''Insert table data into disctionary
 
                 ' CBool and CLng throw on values that cannot convert, and the Try around the loop
                 ' then stops all remaining shares. Errors inside SearchFileAuditPermissions are
@@ -342,7 +342,7 @@ Partial Public Class BuiltinReports
         Dim strDomainName As String = String.Empty
         Try
             ax = strShareFolderPAth
-            AddSubPathName(ax, ax, "")
+            SetReportsRichTextInfo(ax, ax, "")
             GetSharefolderPermissions(strServerName, ax, blnHideIdenticalPermissons)
             ' Only 0 takes this path. Any other value, negative included, collects folders with
             ' kwgAh instead.
@@ -351,7 +351,7 @@ Partial Public Class BuiltinReports
             Else
                 TraverseSubFolders(strShareFolderPAth, varSubFolderlevel, allfolders)
                 For Each folder As String In allfolders
-                    AddSubPathName(ax, IO.Path.GetFileName(folder), "")
+                    SetReportsRichTextInfo(ax, IO.Path.GetFileName(folder), "")
                     ' The root was already reported above, so if kwgAh returned it, it is skipped
                     ' to avoid a duplicate row.
                     If Not String.Equals(ax, folder) Then
@@ -402,7 +402,7 @@ Partial Public Class BuiltinReports
             objFileAccesscontrol = FSsecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
             GetFileOwnerName(FSsecurity, strServerName, strDomainName)
             CheckResourceType(strShareFolderPAth, strFolderType)
-            strShareName = GetShareFolderNameFromUNCPath(hw)
+            strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareName = IO.Path.GetFileName(strShareName)
             ' If cx yields neither type, strShareFolderName stays empty.
             If strFolderType = TYPE_FILE Then
@@ -411,8 +411,8 @@ Partial Public Class BuiltinReports
             ElseIf strFolderType = TYPE_FOLDER Then
                 ' At the share root the current folder is the root itself. Below it, the parent
                 ' directory is used, with a leading "\\" prepended.
-                If String.Equals(hw, strShareFolderPAth) Then
-                    strCurrentFolderName = hw
+                If String.Equals(strShareFolder, strShareFolderPAth) Then
+                    strCurrentFolderName = strShareFolder
                     strShareFolderName = GetShareFolderNameFromUNCPath(strShareFolderPAth)
                     strShareFolderName = IO.Path.GetFileName(strShareFolderName)
                 Else
@@ -424,14 +424,14 @@ Partial Public Class BuiltinReports
                 End If
             End If
 
-            If Not tDySi(strShareFolderPAth) Then
+            If Not IsEqualACEForAudit(strShareFolderPAth) Then
 
-                If InsertDataIntoTable1(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
+                If StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
                     If strFolderType = TYPE_FILE Then
-                        ex(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
+                        SeperateBasicandSpecialPermFromAceFileListForFile(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
                     Else
                         'call this subroutine to get inherited extra permissions of subfolders
-                        es(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
+                        SeperateBasicandSpecialPermFromAceListForFolder(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
                     End If
                 End If
 
@@ -443,8 +443,8 @@ Partial Public Class BuiltinReports
                     strFoldersAllowInheritedAccessRight = SAME_AS_PARENT
                     strFoldersNOTInheritedAccessRight = SAME_AS_PARENT
                     strInheritedFrom = YES
-                    InsertDataIntoTable1(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
-                    dy(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
+                    StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
+                    StoreFolderSecuritywithDataBase(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
                 End If
 
             End If

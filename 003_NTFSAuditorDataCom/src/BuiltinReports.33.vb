@@ -68,12 +68,12 @@ Partial Public Class BuiltinReports
             Auths = fs.GetAuditRules(True, True, GetType(SecurityIdentifier))
             For Each rule In Auths
                 ' Parse the account name to get the domain name & account type
-                GetDomainAndAccountNameFromAccountString(rule.IdentityReference, strServer, strDomain, strAccountNameObj)
+                TranslateAccountSid(rule.IdentityReference, strServer, strDomain, strAccountNameObj)
                 Dim strNTFSPerm As String = String.Empty
                 Dim flag As Boolean = False
 
-                strPermissions = GetPermissionsAsString(rule.FileSystemRights, flag, strNTFSPerm)
-                strNTFSPermissions = GetNTFSPermissionAsString(rule.FileSystemRights)
+                strPermissions = InterpretAccessMaskBasicRights(rule.FileSystemRights, flag, strNTFSPerm)
+                strNTFSPermissions = InterpretAccessMask(rule.FileSystemRights)
                 strDispPerm = strPermissions
                 ' From here on strNTFSPerm holds the GetNTFSPermissionAsString text, and that text
                 ' is what goes into the special dictionaries. strPermissions goes into the basic
@@ -650,9 +650,9 @@ Partial Public Class BuiltinReports
                 ' outputs, path, filters and TYPE_FILE. The argument order must match their
                 ' signatures, because a mismatch among the same-typed dictionaries would still
                 ' compile.
-                SeperateBasicandSpecialPermFromAce2(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
+                SearchForSpecificUsersPermissionFromDictionary(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
             Else
-                SeperateBasicandSpecialPermFromAce(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
+                SearchAllItemsPermissionFromDictionary(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
             End If
 
         Catch ex As Exception

@@ -153,11 +153,11 @@ Partial Public Class BuiltinReports
 
                 If strDname = "" Then
                     strDname = AssignedDomainName
-                    If (URGDomainNamePresentCheck(strAccname, strDname)) Then
+                    If (IsFormattedPath(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
                 Else
-                    If (getNameNDomainName(strAccname, strDname)) Then
+                    If (IsFormattedPath(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
 
@@ -222,7 +222,7 @@ Partial Public Class BuiltinReports
 
                 If strDname = "" Then
                     strDname = AssignedDomainName
-                    If (URGDomainNamePresentCheck(strAccname, strDname)) Then
+                    If (IsFormattedPath(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
                     ' Separators are stripped only in this branch. In the Else branch the name
@@ -231,7 +231,7 @@ Partial Public Class BuiltinReports
                     strAccname = Trim(strAccname.Replace("\", ""))
                     strAccname = Trim(strAccname.Replace("/", ""))
                 Else
-                    If (getNameNDomainName(strAccname, strDname)) Then
+                    If (IsFormattedPath(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
                 End If
@@ -443,14 +443,14 @@ Partial Public Class BuiltinReports
             ' is written for this folder.
             diacl = Directory.GetAccessControl(strPath)
             colRules = diacl.GetAccessRules(True, True, GetType(SecurityIdentifier))
-            AddObjectUsers(diacl, strFolderPath, tDomainName)
-            strShareName = GetShareFolderNameFromUNCPath(MainShareUNCPath)
+            GetOwnerName(diacl, strFolderPath, tDomainName)
+            strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareName = Path.GetFileName(strShareName)
 
             ' The share root is matched by exact string comparison, so a trailing separator or
             ' different casing takes the Else branch.
-            If String.Equals(MainShareUNCPath, strPath) Then
-                strserver1 = MainShareUNCPath
+            If String.Equals(strShareFolder, strPath) Then
+                strserver1 = strShareFolder
                 strFolderName = GetShareFolderNameFromUNCPath(strPath)
                 strFolderName = Path.GetFileName(strFolderName)
             Else
@@ -463,9 +463,9 @@ Partial Public Class BuiltinReports
 
             ' Non-root folders get explicit rows only when CheckSSARIfFolderStatusDataExists
             ' returns True.
-            If (Not CheckifRootPath(strPath)) Then
-                If (CheckSSARIfFolderStatusDataExists(MainTable, strFolderPath, strShareName, strFolderName, strPath, tDomainName, "", "")) Then
-                    CreateForExplicitNoninheritedPermissionF(strShareName, strFolderName, strPath, strFolderPath, tDomainName)
+            If (Not IsEqualACE(strPath)) Then
+                If (StoreBasicFolderProperties(MainTable, strFolderPath, strShareName, strFolderName, strPath, tDomainName, "", "")) Then
+                    SeperateUserAndGroupsFromAceListUsingDictionary(strShareName, strFolderName, strPath, strFolderPath, tDomainName)
                 End If
             Else
                 ' For a root path with ISPIR False, one row is written with "Same as parent" as
@@ -478,9 +478,9 @@ Partial Public Class BuiltinReports
 
                     ' The result is ignored here, and the inherited row below is written either
                     ' way.
-                    CheckSSARIfFolderStatusDataExists(MainTable, strFolderPath, strShareName, strFolderName, strPath, tDomainName, "", strAccess)
+                    StoreBasicFolderProperties(MainTable, strFolderPath, strShareName, strFolderName, strPath, tDomainName, "", strAccess)
 
-                    CreateForExplicitInheritedPermissionF(MtFKiZ, strFolderPath, strShareName, strFolderName, strPath, strAccess, strUsername, temptype, strGroupSID, strCaclErrMessage)
+                    StoreFolderSecuritywithDataBase(MtFKiZ, strFolderPath, strShareName, strFolderName, strPath, strAccess, strUsername, temptype, strGroupSID, strCaclErrMessage)
 
 
                 End If
@@ -535,10 +535,10 @@ Partial Public Class BuiltinReports
             diacl = File.GetAccessControl(strPath)
             colRules = diacl.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            AddFileObjectUsers(diacl, strFilePath, tDomainName)
+            GetFileOwnerName(diacl, strFilePath, tDomainName)
 
-            GetFileType(strPath, tFiletype)
-            tServerNameParentfolder = GetShareFolderNameFromUNCPath(MainShareUNCPath)
+            CheckResourceType(strPath, tFiletype)
+            tServerNameParentfolder = GetShareFolderNameFromUNCPath(strShareFolder)
             tServerNameParentfolder = Path.GetFileName(tServerNameParentfolder)
 
             ' When tFiletype matches neither constant, tPath and tfileName stay empty.
@@ -547,8 +547,8 @@ Partial Public Class BuiltinReports
                 tfileName = Path.GetFileName(tPath)
             ElseIf tFiletype = TYPE_FOLDER Then
                 ' The share root is matched by exact string comparison, as in the folder routine.
-                If String.Equals(MainShareUNCPath, strPath) Then
-                    tPath = MainShareUNCPath
+                If String.Equals(strShareFolder, strPath) Then
+                    tPath = strShareFolder
                     tfileName = GetShareFolderNameFromUNCPath(strPath)
                     tfileName = Path.GetFileName(tfileName)
                 Else
@@ -562,13 +562,13 @@ Partial Public Class BuiltinReports
 
             ' Non-root entries get rows only when CheckSSARIfFileStatusDataExists returns True.
             ' tFiletype then picks the file or folder writer.
-            If Not CheckIfRootFilePath(strPath) Then
+            If Not IsEqualACE_File(strPath) Then
 
-                If (CheckSSARIfFileStatusDataExists(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)) Then
+                If (StoreFileProperties(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)) Then
                     If tFiletype = TYPE_FILE Then
-                        createexplicitinheritedpermissionFiles(tServerNameParentfolder, tfileName, strPath, strFilePath)
+                        SeperateUserAndGroupsFromAceListUsingDictionaryFile(tServerNameParentfolder, tfileName, strPath, strFilePath)
                     Else
-                        CreateExplicitInheritedPermissionFolders(tServerNameParentfolder, tfileName, strPath, strFilePath)
+                        SeperateUserAndGroupsFromAceListUsingDictionary_FolderFile(tServerNameParentfolder, tfileName, strPath, strFilePath)
                     End If
                 End If
             Else
@@ -580,8 +580,8 @@ Partial Public Class BuiltinReports
                     temptype = YES
                     ' The result is ignored here, and the inherited row below is written either
                     ' way.
-                    CheckSSARIfFileStatusDataExists(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)
-                    CreateForExplicitInheritedPermissionFiles(MtFKiZ, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
+                    StoreFileProperties(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)
+                    StoreFolderSecuritywithDataBase(MtFKiZ, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
                 End If
             End If
 

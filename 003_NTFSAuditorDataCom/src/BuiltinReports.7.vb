@@ -54,13 +54,13 @@ Partial Public Class BuiltinReports
             pSourceDictionary.TryGetValue(pUserSid & "$AllowNI", strAllowAccessListNI)
             pSourceDictionary.TryGetValue(pUserSid & "$DenyNI", strDenyAccessListNI)
 
-            strAllowAccessList = GetModifiedList(strAllowAccessList)
-            strDenyAccessList = GetModifiedList(strDenyAccessList)
-            strAllowAccessListNI = GetModifiedList(strAllowAccessListNI)
-            strDenyAccessListNI = GetModifiedList(strDenyAccessListNI)
+            strAllowAccessList = RemoveRepeatedPermissionsFromString(strAllowAccessList)
+            strDenyAccessList = RemoveRepeatedPermissionsFromString(strDenyAccessList)
+            strAllowAccessListNI = RemoveRepeatedPermissionsFromString(strAllowAccessListNI)
+            strDenyAccessListNI = RemoveRepeatedPermissionsFromString(strDenyAccessListNI)
 
             'Generate the effective permission for the account
-            GetEffectiveFolderPermissionPerAccount(strAllowAccessList, strDenyAccessList, strEffectivePermission)
+            InterSectGrouprights(strAllowAccessList, strDenyAccessList, strEffectivePermission)
             ' The result of comparing inherited allows with inherited denies is appended to the
             ' explicit allow list, so the second call weighs it together with the explicit denies.
             ' Inherited denies are never passed alongside explicit allows.
@@ -68,14 +68,14 @@ Partial Public Class BuiltinReports
 
 
             'Now generate the effective permission without considering this/subfolder & files
-            GetEffectiveFolderPermissionPerAccount(strAllowAccessListNI, strDenyAccessListNI, strclassdata)
-            strclassdata = GetModifiedList(strclassdata)
+            InterSectGrouprights(strAllowAccessListNI, strDenyAccessListNI, strclassdata)
+            strclassdata = RemoveRepeatedPermissionsFromString(strclassdata)
 
 
             strEffectivePermission = ""
             strEffectivePermission = strEffectivePermission & strclassdata
             ' remove the multiple occurance of hash
-            strEffectivePermission = GetModifiedList(strEffectivePermission)
+            strEffectivePermission = RemoveRepeatedPermissionsFromString(strEffectivePermission)
 
             ' pUserSid must be a SID in string form. Otherwise the constructor throws, the catch
             ' below logs it, and no record is written for this account.
@@ -83,7 +83,7 @@ Partial Public Class BuiltinReports
             Dim strAccountName As String = String.Empty
             Dim strAccountType As String = String.Empty
             'Members of the administrators group also get "Read Permissions" and "Change Permissions"
-            Call GetTranslatedAccountName(userSID, AssignedServerName, strAccountName, strAccountType)
+            Call TranslateAccountSid(userSID, AssignedServerName, strAccountName, strAccountType)
             ' Only accounts whose type is "User" are checked for membership, so the two extra
             ' rights are never added for groups or well-known SIDs.
             If strAccountType = "User" Then
@@ -104,22 +104,22 @@ Partial Public Class BuiltinReports
             ' nothing.
             If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 'If the effective permission is contains "No Permission" record add it
-                If CheckForNoAccess(arrPermissionSplitVariable) = True Then
+                If IsEmptyList(arrPermissionSplitVariable) = True Then
                     ' A blank permission marks the account as having no access on this item. This
                     ' record is written in addition to any written below.
-                    CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "", "", "", pUserGroupName)
                 End If
 
                 ' When every right is present, one "Full control" record replaces the per-right
                 ' records.
-                If IsAllPermission(arrPermissionSplitVariable) = True Then
-                    CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                If IsFullControl(arrPermissionSplitVariable) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "Full control", "", "", pUserGroupName)
                 Else
                     For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                         If arrPermissionSplitVariable(intCounter) <> "" Then
-                            CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                             strAccountName, arrPermissionSplitVariable(intCounter), "", "", pUserGroupName)
                         End If
                     Next
@@ -127,20 +127,20 @@ Partial Public Class BuiltinReports
                 End If
             ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
 
-                If CheckForNoAccess(arrPermissionSplitVariable) = True Then
+                If IsEmptyList(arrPermissionSplitVariable) = True Then
                     ' Only the SQL Server overload receives listOfDeletedAccount, and the
                     ' deleted-account entry below is built from that list.
-                    CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "", "", "", pUserGroupName, listOfDeletedAccount)
                 End If
 
-                If IsAllPermission(arrPermissionSplitVariable) = True Then
-                    CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                If IsFullControl(arrPermissionSplitVariable) = True Then
+                    CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "Full control", "", "", pUserGroupName, listOfDeletedAccount)
                 Else
                     For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                         If arrPermissionSplitVariable(intCounter) <> "" Then
-                            CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                            CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                             strAccountName, arrPermissionSplitVariable(intCounter), "", "", pUserGroupName, listOfDeletedAccount)
 
                         End If
@@ -158,7 +158,7 @@ Partial Public Class BuiltinReports
                 End If
                 ' This call is made even when the list is empty, and then an empty string is
                 ' passed. The group method below skips the call in that case.
-                CreateEntryForDeletedAccount_F_F(MtFKiZ, strDeletedAccounts)
+                InsertBulkFolderSecuritySQL(MtFKiZ, strDeletedAccounts)
             End If
         Catch ex As Exception
             ' Inside a Catch block, Err is filled from the caught exception, so Err.Number and
@@ -214,44 +214,44 @@ Partial Public Class BuiltinReports
                 pSourceDictionary.TryGetValue(accountSid & "$AllowNI", strAllowAccessListNI)
                 pSourceDictionary.TryGetValue(accountSid & "$DenyNI", strDenyAccessListNI)
 
-                strAllowAccessList = GetModifiedList(strAllowAccessList)
-                strDenyAccessList = GetModifiedList(strDenyAccessList)
-                strAllowAccessListNI = GetModifiedList(strAllowAccessListNI)
-                strDenyAccessListNI = GetModifiedList(strDenyAccessListNI)
+                strAllowAccessList = RemoveRepeatedPermissionsFromString(strAllowAccessList)
+                strDenyAccessList = RemoveRepeatedPermissionsFromString(strDenyAccessList)
+                strAllowAccessListNI = RemoveRepeatedPermissionsFromString(strAllowAccessListNI)
+                strDenyAccessListNI = RemoveRepeatedPermissionsFromString(strDenyAccessListNI)
 
-                GetEffectiveFolderPermissionPerAccount(strAllowAccessList, strDenyAccessList, strEffectivePermission)
+                InterSectGrouprights(strAllowAccessList, strDenyAccessList, strEffectivePermission)
                 strAllowAccessListNI = strAllowAccessListNI & strEffectivePermission
 
-                GetEffectiveFolderPermissionPerAccount(strAllowAccessListNI, strDenyAccessListNI, strclassdata)
-                strclassdata = GetModifiedList(strclassdata)
+                InterSectGrouprights(strAllowAccessListNI, strDenyAccessListNI, strclassdata)
+                strclassdata = RemoveRepeatedPermissionsFromString(strclassdata)
 
                 strEffectivePermission = ""
                 strEffectivePermission = strEffectivePermission & strclassdata
-                strEffectivePermission = GetModifiedList(strEffectivePermission)
+                strEffectivePermission = RemoveRepeatedPermissionsFromString(strEffectivePermission)
 
                 Dim userSID As New SecurityIdentifier(accountSid)
                 strAccountName = String.Empty
 
                 ' This overload takes the SID string and returns no account type.
-                Call GetTranslatedAccountName(userSID.Value, AssignedServerName, strAccountName)
+                Call TranslateAccountSidwithouttype(userSID.Value, AssignedServerName, strAccountName)
 
                 'Split the effective permission now
                 arrPermissionSplitVariable = Split(strEffectivePermission, "#")
                 If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
 
                     'If the effective permission is contains "No Permission" record add it
-                    If CheckForNoAccess(arrPermissionSplitVariable) = True Then
-                        CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    If IsEmptyList(arrPermissionSplitVariable) = True Then
+                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "", "", "", "Explicitly assigned group")
                     End If
 
-                    If IsAllPermission(arrPermissionSplitVariable) = True Then
-                        CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    If IsFullControl(arrPermissionSplitVariable) = True Then
+                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "Full control", "", "", "Explicitly assigned group")
                     Else
                         For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                             If arrPermissionSplitVariable(intCounter) <> "" Then
-                                CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                                 strAccountName, arrPermissionSplitVariable(intCounter), "", "", "Explicitly assigned group")
                             End If
                         Next
@@ -262,18 +262,18 @@ Partial Public Class BuiltinReports
                 ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
 
                     'If the effective permission is contains "No Permission" record add it
-                    If CheckForNoAccess(arrPermissionSplitVariable) = True Then
-                        CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    If IsEmptyList(arrPermissionSplitVariable) = True Then
+                        CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "", "", "", "Explicitly assigned group", listOfDeletedAccount)
                     End If
 
-                    If IsAllPermission(arrPermissionSplitVariable) = True Then
-                        CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    If IsFullControl(arrPermissionSplitVariable) = True Then
+                        CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "Full control", "", "", "Explicitly assigned group", listOfDeletedAccount)
                     Else
                         For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                             If arrPermissionSplitVariable(intCounter) <> "" Then
-                                CreateRecordForStoringEffectiveFolderInDB(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                                CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                                 strAccountName, arrPermissionSplitVariable(intCounter), "", "", "Explicitly assigned group", listOfDeletedAccount)
                             End If
                         Next
@@ -292,7 +292,7 @@ Partial Public Class BuiltinReports
                 If listOfDeletedAccount.Count > 0 Then
 
                     strDeletedAccounts = String.Join(";", listOfDeletedAccount.ToArray)
-                    CreateEntryForDeletedAccount_F_F(MtFKiZ, strDeletedAccounts)
+                    InsertBulkFolderSecuritySQL(MtFKiZ, strDeletedAccounts)
                 End If
 
             End If
@@ -415,11 +415,11 @@ Partial Public Class BuiltinReports
             For Each rule In rules
 
                 'Modified to resolve SID using DLL 
-                GetTranslatedAccountName(rule.IdentityReference, strServerName, strCurrentSid, strCurrentAccountType)
+                TranslateAccountSid(rule.IdentityReference, strServerName, strCurrentSid, strCurrentAccountType)
                 ' All rights of one rule become one permission string. Rules that share a key are
                 ' concatenated, with the current rule's rights placed before those collected
                 ' earlier.
-                strAccessType = ConvertFileSystemRights(rule.FileSystemRights)
+                strAccessType = InterpretAccesMaskEffectiveRights(rule.FileSystemRights)
                 strPermission = strAccessType
 
                 ' Anything other than Allow is handled as Deny below. Inherited rules go under the
@@ -715,7 +715,7 @@ Partial Public Class BuiltinReports
                     If String.IsNullOrEmpty(strAccountSid) = False Then
                         Dim userSID As New SecurityIdentifier(strAccountSid)
 
-                        GetTranslatedAccountName(userSID, pLookupServerName, strTranslatedAccount, strTranslatedType)
+                        TranslateAccountSid(userSID, pLookupServerName, strTranslatedAccount, strTranslatedType)
                         ' A SID that translates to UNKNOWN_ACCOUNT is logged. Unless the requested
                         ' name is itself "Unknown Account", it then fails the name match below and
                         ' is not added.
@@ -765,7 +765,7 @@ Partial Public Class BuiltinReports
 
                 Next
 
-                FILLUP_Custom(dictUserList, dictUserAccessList, dictGroupList, dictGroupAccessList, _
+                FillUserDictionaryAndModifySidDictionary_FOLDERFILE(dictUserList, dictUserAccessList, dictGroupList, dictGroupAccessList, _
                 dictWellKnownSidList, dictWellKnownSidAccessList, pServerName, pResourceType, pFolderPath)
             End If
 

@@ -572,17 +572,17 @@ Partial Public Class BuiltinReports
                 ' When cl is true, a row with an empty right is written first. The rows below may
                 ' still follow it.
                 If IsEmptyList(rightsArray) Then
-                    Call StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText)
+                    Call StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText)
                 End If
                 ' When uqT7lZ is true, a single "Full control" row stands in for all the
                 ' individual rights.
                 If IsFullControl(rightsArray) Then
-                    Call StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText)
+                    Call StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText)
                 Else
                     For accessIndex = 0 To rightsArray.Length - 1
 
                         If Not rightsArray(accessIndex) = "" Then
-                            StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(accessIndex), "", "", sourceText)
+                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(accessIndex), "", "", sourceText)
                         End If
                     Next
                 End If
@@ -591,14 +591,14 @@ Partial Public Class BuiltinReports
                 If IsEmptyList(rightsArray) Then
                     ' dp also receives permissionList, and that list is joined and sent after all
                     ' rows are written.
-                    Call StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText, permissionList)
+                    Call CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText, permissionList)
                 End If
                 If IsFullControl(rightsArray) Then
-                    StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText, permissionList)
+                    CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText, permissionList)
                 Else
                     For sqlIndex = 0 To rightsArray.Length - 1
                         If Not String.IsNullOrEmpty(rightsArray(sqlIndex)) Then
-                            StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(sqlIndex), "", "", sourceText, permissionList)
+                            CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(sqlIndex), "", "", sourceText, permissionList)
                         End If
                     Next
                 End If

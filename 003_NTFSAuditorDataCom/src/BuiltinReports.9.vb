@@ -189,7 +189,7 @@ Partial Public Class BuiltinReports
         ' the function returns blnResult, which stays False unless a match was recorded.
         On Error Resume Next
 
-        If IsFormattedPathForWinNT(strServerName, AssignedServerName) = False Then
+        If IsFormattedPathForLDAP(strServerName, AssignedServerName) = False Then
             directoryEntry = New DirectoryEntry(sPrefix & AssignedServerName & "/" & strServerName)
         Else
             directoryEntry = New DirectoryEntry(sPrefix & strServerName)
@@ -217,7 +217,7 @@ Partial Public Class BuiltinReports
                     ' Local groups are searched through machine groups; others go to the directory
                     ' lookup, which takes backslash names.
                     If (IsLocalGroup(strtrusteegroup)) Then
-                        If (GetTrusteeMembershipFromMachineGroups(strtrusteegroup, StrSamAccount, GroupName)) Then
+                        If (CheckNestedGroupMemberShip(strtrusteegroup, StrSamAccount, GroupName)) Then
                             blnResult = True
                             Exit For
                         End If
@@ -557,7 +557,7 @@ Partial Public Class BuiltinReports
                     If dictusersingroup.Count > 0 Then
                         For Each sTrusteeSid In dictusersingroup.Keys
                             sbasepath = String.Empty
-                            If GetSidInheritPath(sid, sTrusteeSid, sbasepath) = True Then
+                            If CheckNestedGroupMemberShip(sid, sTrusteeSid, sbasepath) = True Then
                                 userpath.Add(sbasepath)
                                 AddPermissionToList(sTrusteeSid, sid, dictinheritacls, dictrustees)
                             End If
@@ -604,7 +604,7 @@ Partial Public Class BuiltinReports
                     ' "Explicitly assigned" always comes last, even with no inherited paths, e.g.
                     ' "Inherited from: Authenticated Users", CR LF, "Explicitly assigned".
                     swrite.Append("Explicitly assigned")
-                    StoreUserEffectivePermission(dictrustees, sid, sgroups, sattrib, strtenantid, swrite.ToString)
+                    StoreEffectivePermissionForUser(dictrustees, sid, sgroups, sattrib, strtenantid, swrite.ToString)
                     ' Reset per user so paths and text do not carry into the next SID.
                     userpath.Clear()
                     swrite.Length = 0
@@ -612,8 +612,8 @@ Partial Public Class BuiltinReports
             End If
             ' Runs even when dicvals is empty, but not if an earlier step threw, since everything
             ' shares one Try.
-            StoreInheritedEffectivePermission(dictinheritacls, dictusersingroup, sgroups, sattrib, strtenantid)
-            StoreInheritedEffectivePermission(dictinheritaclGU, dictgrousersingroup, sgroups, sattrib, strtenantid)
+            StoreGroupEffectivePermissions(dictinheritacls, dictusersingroup, sgroups, sattrib, strtenantid)
+            StoreGroupEffectivePermissions(dictinheritaclGU, dictgrousersingroup, sgroups, sattrib, strtenantid)
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetSpecificUsersEffectivePermissionFromDictionary")
         Finally

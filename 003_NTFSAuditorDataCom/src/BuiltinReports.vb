@@ -803,15 +803,15 @@ PrepareReport_Err:
                     'Stop collecting permissions if report collection is canceled
                     If Not fCancelled Then
                         'Add second level folder name to temporary table
-                        Call AddSubPathName(strShareFolder, System.IO.Path.GetFileName(strSubDir), String.Empty)
+                        Call SetReportsRichTextInfo(strShareFolder, System.IO.Path.GetFileName(strSubDir), String.Empty)
 
                         'Collect permissions
                         If Not IsSearchReport Then
                             'Collect the permissions for the folder object
-                            Call ReportCollectFolderPermission(StrServerName, strSubDir, lbhidesamperm)
+                            Call GetFolderObjectEffectivePermission(StrServerName, strSubDir, lbhidesamperm)
                         Else
                             'Collect the permissions for the folder object
-                            Call ReportCollectFolderACECriterias(StrServerName, strSubDir, lbhidesamperm)
+                            Call ProcessFolderLevelPermissions(StrServerName, strSubDir, lbhidesamperm)
                         End If
 
                         ' The walk is depth first. A subfolder's own entry and permissions are
@@ -856,10 +856,10 @@ PrepareReport_Err:
                     If Not fCancelled Then
 
                         'Add second level folder name to temporary table
-                        Call AddSubPathName(strShareFolder, System.IO.Path.GetFileName(strSubDir), String.Empty)
+                        Call SetReportsRichTextInfo(strShareFolder, System.IO.Path.GetFileName(strSubDir), String.Empty)
 
                         'Collect the permissions for the folder object
-                        Call ReportCollectFoldersAuditPolicy(StrServerName, strSubDir, lbhidesamperm)
+                        Call CheckFolderAuditPermissionsForReport(StrServerName, strSubDir, lbhidesamperm)
 
                         If blnEnumSubFolder Then
                             ProcessDirectoryForAudit(blnEnumSubFolder, strSubDir, StrServerName, lbhidesamperm)
@@ -900,14 +900,14 @@ PrepareReport_Err:
                     If Not fCancelled Then
 
                         'Add the file name to temporary table
-                        Call AddSubPathName(strShareFolder, System.IO.Path.GetFileName(fileName), "")
+                        Call SetReportsRichTextInfo(strShareFolder, System.IO.Path.GetFileName(fileName), "")
 
                         'Collect permissions
                         If Not IsSearchReport Then
                             'Collect the permissions for the file object
-                            Call ReportCollectFilePermission(StrServerName, fileName, lbhidesamperm)
+                            Call GetFileObjectEffectivePermission(StrServerName, fileName, lbhidesamperm)
                         Else
-                            Call ReportCollectFileACECriterias(StrServerName, fileName, lbhidesamperm)
+                            Call SearchFileObjectPermission(StrServerName, fileName, lbhidesamperm)
                         End If
                     End If
                 End If
@@ -931,13 +931,13 @@ PrepareReport_Err:
                 If subdirectoryName <> "" Then
                     If Not fCancelled = True Then
                         'Add the file name to temporary table
-                        Call AddSubPathName(strShareFolder, System.IO.Path.GetFileName(subdirectoryName), "")
+                        Call SetReportsRichTextInfo(strShareFolder, System.IO.Path.GetFileName(subdirectoryName), "")
                         'Collect permissions
                         If Not IsSearchReport Then
                             'Collect the permissions for the file object
-                            Call ReportCollectFilePermission(StrServerName, subdirectoryName, lbhidesamperm)
+                            Call GetFileObjectEffectivePermission(StrServerName, subdirectoryName, lbhidesamperm)
                         Else
-                            Call ReportCollectFileACECriterias(StrServerName, subdirectoryName, lbhidesamperm)
+                            Call SearchFileObjectPermission(StrServerName, subdirectoryName, lbhidesamperm)
                         End If
                         ' When subfolders are not enumerated, one more level is still read. That
                         ' covers the target's files, each direct subfolder, and the files directly
@@ -956,14 +956,14 @@ PrepareReport_Err:
                                         If Not fCancelled Then
 
                                             'Add the file name to temporary table
-                                            Call AddSubPathName(strShareFolder, System.IO.Path.GetFileName(fileName1), "")
+                                            Call SetReportsRichTextInfo(strShareFolder, System.IO.Path.GetFileName(fileName1), "")
 
                                             'Collect permissions
                                             If Not IsSearchReport Then
                                                 'Collect the permissions for the file object
-                                                Call ReportCollectFilePermission(StrServerName, fileName1, lbhidesamperm)
+                                                Call GetFileObjectEffectivePermission(StrServerName, fileName1, lbhidesamperm)
                                             Else
-                                                Call ReportCollectFileACECriterias(StrServerName, fileName1, lbhidesamperm)
+                                                Call SearchFileObjectPermission(StrServerName, fileName1, lbhidesamperm)
                                             End If
                                         End If
                                     End If
@@ -994,10 +994,10 @@ PrepareReport_Err:
                     If Not fCancelled Then
 
                         'Add the file name to temporary table
-                        Call AddSubPathName(strShareFolder, System.IO.Path.GetFileName(fileName), "")
+                        Call SetReportsRichTextInfo(strShareFolder, System.IO.Path.GetFileName(fileName), "")
 
                         'Collect the permissions of files object
-                        Call ReportCollectFilesAuditPolicy(StrServerName, fileName, lbhidesamperm)
+                        Call GetSharefolderPermissions(StrServerName, fileName, lbhidesamperm)
 
                     End If
                 End If
@@ -1020,10 +1020,10 @@ PrepareReport_Err:
                     If Not fCancelled = True Then
 
                         'Add the file name to temporary table
-                        Call AddSubPathName(strShareFolder, System.IO.Path.GetFileName(subdirectoryName), "")
+                        Call SetReportsRichTextInfo(strShareFolder, System.IO.Path.GetFileName(subdirectoryName), "")
 
                         'Collect the permissions of files object
-                        Call ReportCollectFilesAuditPolicy(StrServerName, subdirectoryName, lbhidesamperm)
+                        Call GetSharefolderPermissions(StrServerName, subdirectoryName, lbhidesamperm)
 
                         ' Without enumeration this still covers one level below the target: each
                         ' subfolder and the files directly inside it.
@@ -1044,10 +1044,10 @@ PrepareReport_Err:
                                         If Not fCancelled Then
 
                                             'Add the file name to temporary table
-                                            Call AddSubPathName(strShareFolder, System.IO.Path.GetFileName(fileName1), "")
+                                            Call SetReportsRichTextInfo(strShareFolder, System.IO.Path.GetFileName(fileName1), "")
 
                                             'Collect the permissions of files object
-                                            Call ReportCollectFilesAuditPolicy(StrServerName, fileName1, lbhidesamperm)
+                                            Call GetSharefolderPermissions(StrServerName, fileName1, lbhidesamperm)
 
                                         End If
                                     End If
@@ -1090,7 +1090,7 @@ PrepareReport_Err:
                     ' folders of the same level are still expanded.
                     subCollectFolders(tmpstr, FolderLevel2)
                 Next tmpstr
-                FolderAddToArray(FolderLevel2, BaseLevel)
+                CopyItems(FolderLevel2, BaseLevel)
                 ' The next pass expands only the folders found in this pass, not the whole
                 ' accumulated list, so no folder is visited twice.
                 Folderlevel = FolderLevel2

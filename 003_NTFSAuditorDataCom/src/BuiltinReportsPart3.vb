@@ -239,7 +239,7 @@ Partial Public Class BuiltinReports
             ' The owner is read as a SID and translated through GetNameFromSID, so an owner whose
             ' account no longer resolves still has a SID to work from.
             objSID = objSecurity.GetOwner(GetType(Security.Principal.SecurityIdentifier))
-            GetNameFromSID(objSID, strFPPath, strAccountName, strtempAcctName)
+            TranslateAccountSid(objSID, strFPPath, strAccountName, strtempAcctName)
             ' An empty translation becomes UNKNOWN_ACCOUNT so the report never shows a blank
             ' owner. If an exception occurs first, strAccountName keeps whatever value the caller
             ' passed in.
@@ -266,7 +266,7 @@ Partial Public Class BuiltinReports
         Dim strtempAcctName As String = String.Empty
         Try
             objNTAccnt = objFileSecurity.GetOwner(GetType(Security.Principal.SecurityIdentifier))
-            GetNameFromSID(objNTAccnt, strFPPath, strAccountName, strtempAcctName)
+            TranslateAccountSid(objNTAccnt, strFPPath, strAccountName, strtempAcctName)
             ' Same rule as for folders: an empty translated name becomes UNKNOWN_ACCOUNT. An
             ' exception leaves the caller's value unchanged.
             If String.IsNullOrEmpty(strAccountName) Then
@@ -403,7 +403,7 @@ Partial Public Class BuiltinReports
 
         Try
             If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
-                GetSecFolderName(strSecFolderName, strShareFolderPath)
+                GetSharePathFromUNCPathForStoring(strSecFolderName, strShareFolderPath)
                 If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
                     ' "Where 1=2" matches no rows. It opens an empty recordset that still carries
                     ' the table's columns, so AddNew can build a row without reading existing
@@ -440,7 +440,7 @@ Partial Public Class BuiltinReports
             Else
                 ' Back ends other than Data_Access_Provider take their own storage path, with
                 ' every argument passed through unchanged.
-                StoreFolderSecuritywithDataBase = StoreFolderSecuirty(strTablename, strHostName, strShareName, _
+                StoreFolderSecuritywithDataBase = StoreFolderSecuritySQL(strTablename, strHostName, strShareName, _
                     strsharedFolderName, strSecFolderName, strUsrGrp, strEffPerm, strSecFolderPath, strInheritance, strAdvPerm)
             End If
 
@@ -479,7 +479,7 @@ Partial Public Class BuiltinReports
 
         Try
             If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
-                GetSecFolderName(strSecFolderName, strFldPath)
+                GetSharePathFromUNCPathForStoring(strSecFolderName, strFldPath)
                 If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
                     strSQL = "SELECT * FROM " & strTablename & " Where 1=2"
                     If (mGlob.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
@@ -508,7 +508,7 @@ Partial Public Class BuiltinReports
             Else
                 ' Back ends other than Data_Access_Provider are handled by
                 ' StoreFolderPropertiesInDatabase with the same arguments.
-                StoreFolderProperties = StoreFolderPropertiesInDatabase(strTablename, strHostName, strShareName, _
+                StoreFolderProperties = StoreBasicFolderPropertiesInSQL(strTablename, strHostName, strShareName, _
                     strsharedFolderName, strSecFolderName, strOwner, strSecFolderPath, strInheritance)
             End If
 

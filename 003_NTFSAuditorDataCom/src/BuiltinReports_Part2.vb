@@ -52,7 +52,7 @@ Partial Public Class BuiltinReports
 
             CheckResourceType(strFileObject, sidType)
 
-            shareFolder = GetShareFolderNameFromUNCPath(hw)
+            shareFolder = GetShareFolderNameFromUNCPath(strShareFolder)
             shareFolder = IO.Path.GetFileName(shareFolder)
 
             If sidType = TYPE_FILE Then
@@ -64,8 +64,8 @@ Partial Public Class BuiltinReports
                 isFolderData = True
                 ' The shared root itself is stored with hw as its path; anything below it gets the
                 ' parent directory of the helper's result.
-                If String.Equals(hw, strFileObject) Then
-                    shareFolderPath = hw
+                If String.Equals(strShareFolder, strFileObject) Then
+                    shareFolderPath = strShareFolder
                     shareFolderType = GetShareFolderNameFromUNCPath(strFileObject)
                     shareFolderType = IO.Path.GetFileName(shareFolderType)
                 Else
@@ -156,7 +156,7 @@ Partial Public Class BuiltinReports
                 End If
                 If Not (fileName = System.String.Empty) Then
                     If Not (fsTfN) Then
-                        AddSubPathName(ax, IO.Path.GetFileName(fileName), "")
+                        SetReportsRichTextInfo(ax, IO.Path.GetFileName(fileName), "")
                         GetFileObjectPermission(StrServerName, fileName, lbhidesamperm)
                     End If
                 End If
@@ -177,7 +177,7 @@ Partial Public Class BuiltinReports
                 If Not (subdirectory = System.String.Empty) Then
 
                     If Not (fsTfN) Then
-                        AddSubPathName(ax, IO.Path.GetFileName(subdirectory), "")
+                        SetReportsRichTextInfo(ax, IO.Path.GetFileName(subdirectory), "")
                         GetFileObjectPermission(StrServerName, subdirectory, lbhidesamperm)
                         ' Recursion depth follows folder depth, and each level repeats the stop
                         ' check before doing any work.

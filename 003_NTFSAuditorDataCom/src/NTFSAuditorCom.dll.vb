@@ -39,7 +39,7 @@ Partial Public Class BuiltinReports
 
             ' The item path is worked out before the connection check, so it is computed even when
             ' the connection fails to open.
-            GetItemPath(strFolderPath, strItemPath)
+            GetSharePathFromUNCPathForStoring(strFolderPath, strItemPath)
             If dbConnection = True Then
 
                 Dim strTableName As String
