@@ -262,6 +262,10 @@ Public Module SqlClient
             End Try
         End Function
 
+        ''' <summary>Each statement has finished when its Execute returns: nothing is left to cancel.</summary>
+        Public Sub Cancel()
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
