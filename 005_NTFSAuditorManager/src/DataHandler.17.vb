@@ -1,4 +1,3 @@
-Imports NTFSAuditorCommon.mGlob
 Imports NTFSAuditorCommon
 Imports App.SystemReport.DatabaseHelpers
 Imports System.Runtime.InteropServices
@@ -43,7 +42,7 @@ Partial Public Class DataHandler
 
                         ' The domain list is filled only when at least one All row exists, since
                         ' only that pass reads tblDomains.
-                        If Not HasData("Select * from [" & TablePref & "tblDomains]", IIf(ADConnectionManager.BackEndDatabase = SQLBackEnd.NTFSAuditor, DbName("DomainList"), SingleSQLDbName("DomainList"))) Then Call EnsureDomainList(True)
+                        If Not HasData("Select * from [" & TablePref & "tblDomains]", IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("DomainList"), SingleSQLDbName("DomainList"))) Then Call EnsureDomainList(True)
 
                     End If
 
@@ -119,7 +118,7 @@ Partial Public Class DataHandler
                                          , 128S)
 
                             Else
-                                If Not HasData("Select * from [" & TablePref & "tblServers] where [Domain name]=" & Quotes(rLevel), IIf(ADConnectionManager.BackEndDatabase = SQLBackEnd.NTFSAuditor, DbName("ServerList"), SQLDbName("ServerList"))) Then LoadDomainComputers(rLevel)
+                                If Not HasData("Select * from [" & TablePref & "tblServers] where [Domain name]=" & Quotes(rLevel), IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("ServerList"), SQLDbName("ServerList"))) Then LoadDomainComputers(rLevel)
 
                                 'Save any New Server to tblServer on ServerList.mdb
                                 If Not OpenDBConnectionEx(mDomainsServers, SingleSQLDbName("ServerList")) Then Exit Sub

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports App.SystemReport
+Imports App.SystemReport.DatabaseHelpers
 Imports NTFSAuditorCommon
 
 Partial Public Class DataHandler
@@ -151,16 +151,16 @@ ErrHandler:
 
         ARKinfoLocal = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
         ARKinfoLocal.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-        If ADConnectionManager.BackEndDatabase = BEDatabaseType.Access Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ARKinfoLocal.IsMDB = True
-        ElseIf ADConnectionManager.BackEndDatabase = BEDatabaseType.MSSQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             ARKinfoLocal.IsMDB = False
             ' "1=2" returns no rows, only the table's columns; if that fails, no computers are
             ' loaded.
             If Not GetSQLRecordSet(rsSQLConnct, SQLMDB, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") Then Exit Sub
             ARKinfoLocal.rsSQLConnct = SQLMDB
         End If
-        If ADConnectionManager.BackEndDatabase = BEDatabaseType.MSSQL Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             Call CloseRecordsetEx(SQLMDB)
             Call CloseDBConnectionEx(rsSQLConnct)
         End If

@@ -54,7 +54,7 @@ Partial Public Class DataHandler
     Private Sub EnsureDefaultSettingRows(ByRef oDBConnection As Object, ByVal stResourceName As String)
         Dim oDBCommand As Object = Nothing
         Dim stTableName As String = Replace(stResourceName, "]", "]]")
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.DBBackEndDatabase.SQL Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             oDBCommand = CreateObject("ADODB.Recordset")
             oDBCommand.Open("Select * from [" & stTableName & "tblTipSetting]", oDBConnection, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockOptimistic)
         Else
@@ -69,7 +69,7 @@ Partial Public Class DataHandler
         oDBCommand.Close()
 
 
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.DBBackEndDatabase.SQL Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             ' The same recordset object is reopened after Close, so it must not be set to Nothing
             ' before this point.
             oDBCommand.Open("Select * from [" & stTableName & "tblCustomPropertySettings]", oDBConnection, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockOptimistic)
@@ -98,7 +98,7 @@ Partial Public Class DataHandler
         oDBCommand = Nothing
     End Sub
 
-    Public Function SingleSQLDbName(ByVal AStr_Resource As String) As String
+    Public Function SingleSQLDbName(Optional ByVal AStr_Resource As String = ".") As String
         SingleSQLDbName = String.Empty
         If AStr_Resource = "." Then AStr_Resource = GStr_Resource
         Select Case AStr_Resource

@@ -47,7 +47,7 @@ Partial Public Class DataHandler
         ' Clearing both tables leaves tblDomains empty, so the HasData check below always triggers
         ' a rebuild.
         If ForceReset Then
-            If ADConnectionManager.BackEndDatabase = eDBType.Mdb Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 DatabaseHelpers.Zap("tblDomains", DbName("DomainList"), "")
                 DatabaseHelpers.Zap("tblServers", DbName("DomainList"), "")
             Else
@@ -66,11 +66,11 @@ Partial Public Class DataHandler
         TempStr = "Select * from [" & strServers & "tblDomains]"
         ' The list is built only when tblDomains holds no rows, so an existing list is kept unless
         ' ForceReset cleared it.
-        If Not DatabaseHelpers.HasData(TempStr, CStr(IIf(ADConnectionManager.BackEndDatabase = eDBType.Mdb, DbName("DomainList"), SQLDbName("DomainList")))) Then
+        If Not DatabaseHelpers.HasData(TempStr, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("DomainList"), SQLDbName("DomainList")))) Then
             DomainList = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             '--------------- ARKInfo Constructor -----------------
             DomainList.ErrorLogFileName = mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-            If ADConnectionManager.BackEndDatabase = eDBType.Mdb Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 DomainList.IsMDB = True
             Else
                 DomainList.IsMDB = False
@@ -84,7 +84,7 @@ Partial Public Class DataHandler
             DomainList.GetDomainList(DbName("DomainList"))
             ' The connection and recordset are closed only here because only the SQL branch opened
             ' them.
-            If ADConnectionManager.BackEndDatabase = eDBType.SQL Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 mGlob.CloseRecordsetEx(rsSQLConnct)
                 mGlob.CloseDBConnectionEx(conSQLConnct)
             End If
@@ -99,7 +99,7 @@ DL_Error:
     ''' Maps a resource name to its data file path. "." stands for the current GStr_Resource.
     ''' GStr_Path is joined with no separator added, so it must already end with one.
     ''' </summary>
-    Public Function DbName(ByVal AStr_Resource As String) As String
+    Public Function DbName(Optional ByVal AStr_Resource As String = ".") As String
 
         Dim Asaved As Boolean
         Dim lstart As Boolean

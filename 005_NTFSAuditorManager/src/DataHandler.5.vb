@@ -12,7 +12,7 @@ Partial Public Class DataHandler
     ''' </summary>
     Private Sub SeedDefaultSettings(ByRef DBObject As Object)
         Dim rs As Object = Nothing
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access2003 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             rs = CreateObject("ADODB.Recordset")
             rs.Open("Select * from [tblTipSetting]", DBObject, App.SystemReport.DatabaseHelpers.AdoCursorType.adOpenForwardOnly, App.SystemReport.DatabaseHelpers.AdoLockType.adLockOptimistic)
         Else
@@ -27,7 +27,7 @@ Partial Public Class DataHandler
 
 
         ' On Access, the Recordset object created above is reused for the second query.
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access2003 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             rs.Open("Select * from [tblCustomPropertySettings]", DBObject, App.SystemReport.DatabaseHelpers.AdoCursorType.adOpenForwardOnly, App.SystemReport.DatabaseHelpers.AdoLockType.adLockOptimistic)
         Else
             OpenRecordsetEx(DBObject, rs, "Select * from tblCustomPropertySettings")

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports NTFSAuditorCommon
-Imports App.SystemReport
+Imports App.SystemReport.DatabaseHelpers
 
 <System.Runtime.InteropServices.ProgId("DataHandler_NET.DataHandler")>
 Partial Public Class DataHandler

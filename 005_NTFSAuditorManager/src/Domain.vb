@@ -133,7 +133,7 @@ Public Class Domain
                                "[Domain Name]=" & _
                                DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain)
             ElseIf TabName = "Domains-Shares" Then
-                If BackEndDatabase = DatabaseType.MSAccess Then
+                If BackEndDatabase = DatabaseOption.MDB Then
                     ' Host Name, Server Name, Share Name and SecShareName are unqualified, so each
                     ' must exist in only one of the two joined tables or the query becomes
                     ' ambiguous.
@@ -149,26 +149,26 @@ Public Class Domain
                     ' and the timestamp prefix. For computer PC1 and prefix T1_, tblDisk becomes
                     ' [NTFSSecurityAuditor-PC1].dbo.[T1_tblDisk].
                     DomainClause = " From [NTFSSecurityAuditor-" & _
-                                   AppEnvironment.AppInfo.Computer.Name & _
+                                   My.Computer.Name & _
                                    "].dbo.[" & _
                                    FObj_DataHandler.Gstr_TableTimeStamp & _
                                    "tblDisk],[NTFSSecurityAuditor-" & _
-                                   AppEnvironment.AppInfo.Computer.Name & _
+                                   My.Computer.Name & _
                                    "].dbo.[" & _
                                      FObj_DataHandler.Gstr_TableTimeStamp & _
                                    "tblDiskSecurity] Where [NTFSSecurityAuditor-" & _
-                                     AppEnvironment.AppInfo.Computer.Name & _
+                                     My.Computer.Name & _
                                    "].dbo.[" & _
                                    FObj_DataHandler.Gstr_TableTimeStamp & _
                                    "tblDisk].[Domain Name]=" & _
                                    DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain) & _
                                    " And [NTFSSecurityAuditor-" & _
-                                    AppEnvironment.AppInfo.Computer.Name & _
+                                    My.Computer.Name & _
                                    "].dbo.[" & _
                                     FObj_DataHandler.Gstr_TableTimeStamp & _
                                    "tblDisk].[Domain Name] =" & _
                                    "[NTFSSecurityAuditor-" & _
-                                   AppEnvironment.AppInfo.Computer.Name & _
+                                   My.Computer.Name & _
                                    "].dbo.[" & _
                                    FObj_DataHandler.Gstr_TableTimeStamp & _
                                    "tblDiskSecurity].[Domain Name]" & _
@@ -221,7 +221,7 @@ Public Class Domain
                     ' Shares spans three tables, all cleared per domain by Collect. On SQL Server
                     ' their names carry the timestamp prefix, for example [T1_tblDisk].
                     ReDim strTableList(2)
-                    If BackEndDatabase = DatabaseType.SQLServer Then
+                    If BackEndDatabase = DatabaseOption.SQL Then
                         strTableList(0) = "[" & FObj_DataHandler.Gstr_TableTimeStamp & "tblDisk]"
                         strTableList(1) = "[" & FObj_DataHandler.Gstr_TableTimeStamp & "tblDiskSecurity]"
                         strTableList(2) = "[" & FObj_DataHandler.Gstr_TableTimeStamp & "tblOther]"
@@ -348,13 +348,13 @@ Public Class Domain
         ' errors caught by errhand.
         Collect = True
         If Not ABForced Then
-            If BackEndDatabase = DatabaseType.MSAccess Then
+            If BackEndDatabase = DatabaseOption.MDB Then
                 AStr_Status = DatabaseHelpers.GetReportStatus(FObj_DataHandler.GStr_Domain, FObj_DataHandler.CollectionKey, _
                                                         FObj_DataHandler.DbName("."), FObj_DataHandler.GStr_Interactive = "Y", _
                                                         FObj_DataHandler.GetTableResName("."), GeneratedDate)
-            ElseIf BackEndDatabase = DatabaseType.SQLServer Then
+            ElseIf BackEndDatabase = DatabaseOption.SQL Then
                 AStr_Status = DatabaseHelpers.GetReportStatusWithTableName(FObj_DataHandler.GStr_Domain, _
-                                                        FObj_DataHandler.CollectionKey, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, FObj_DataHandler.GStr_Interactive = "Y", _
+                                                        FObj_DataHandler.CollectionKey, "NTFSSecurityAuditor-" & My.Computer.Name, FObj_DataHandler.GStr_Interactive = "Y", _
                                                         FObj_DataHandler.Gstr_TableTimeStamp & "tblError", _
                                                         FObj_DataHandler.Gstr_TableTimeStamp & "tblStatus", GeneratedDate)
 
@@ -394,20 +394,20 @@ Public Class Domain
         ' keeps the existing rows. Tables stays Nothing for a tab it does not list, so UBound
         ' raises here and control passes to errhand.
         For i = 0 To UBound(Tables)
-            If BackEndDatabase = DatabaseType.MSAccess Then
+            If BackEndDatabase = DatabaseOption.MDB Then
                 DatabaseHelpers.Zap(Tables(i), FObj_DataHandler.DbName("."), "[Domain Name]=" & DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain))
-            ElseIf BackEndDatabase = DatabaseType.SQLServer Then
-                DatabaseHelpers.ZapSQLTable(Tables(i), "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Domain Name]=" & DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain))
+            ElseIf BackEndDatabase = DatabaseOption.SQL Then
+                DatabaseHelpers.ZapSQLTable(Tables(i), "NTFSSecurityAuditor-" & My.Computer.Name, "[Domain Name]=" & DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain))
             End If
         Next
 
-        If BackEndDatabase = DatabaseType.MSAccess Then
+        If BackEndDatabase = DatabaseOption.MDB Then
             ' Only the status row for this domain and this CollectionKey is removed. Status rows
             ' for other reports and domains stay.
             DatabaseHelpers.Zap("tblStatus", FObj_DataHandler.DbName("."), "Src=" & DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain) & _
             " And ReportName=" & DatabaseHelpers.Quotes(FObj_DataHandler.CollectionKey))
-        ElseIf BackEndDatabase = DatabaseType.SQLServer Then
-            DatabaseHelpers.ZapSQLTable("[" & FObj_DataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Src=" & DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain) & _
+        ElseIf BackEndDatabase = DatabaseOption.SQL Then
+            DatabaseHelpers.ZapSQLTable("[" & FObj_DataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "Src=" & DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain) & _
             " And ReportName=" & DatabaseHelpers.Quotes(FObj_DataHandler.CollectionKey))
         End If
 StartCollect:
@@ -415,15 +415,15 @@ StartCollect:
         GobjARK.bstrInteractive = FObj_DataHandler.GStr_Interactive
         GobjARK.ErrorLogFileName = FObj_DataHandler.GStr_Path & "NTFSSecurityAuditorErrorLog.Log"
 
-        If BackEndDatabase = DatabaseType.SQLServer Then
+        If BackEndDatabase = DatabaseOption.SQL Then
             ' The condition 1=2 matches no rows, so each recordset opens empty and carries only
             ' the table's column layout. If any open fails, the function returns with Collect
             ' still True.
-            If Not GetSQLRecordSet(rsNew, rsSQLConnct, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblDisk] where 1=2") Then Exit Function
-            If Not GetSQLRecordSet(rsNew, rsSQLConSec, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblDiskSecurity] where 1=2") Then Exit Function
-            If Not GetSQLRecordSet(rsNew, rsShareOthers, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblOther] where 1=2") Then Exit Function
-            If Not GetSQLRecordSet(rsNew, rsTab1, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblStatus] where 1=2") Then Exit Function
-            If Not GetSQLRecordSet(rsNew, rsErrorInfo, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblError] where 1=2") Then Exit Function
+            If Not GetSQLRecordSet(rsNew, rsSQLConnct, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblDisk] where 1=2") Then Exit Function
+            If Not GetSQLRecordSet(rsNew, rsSQLConSec, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblDiskSecurity] where 1=2") Then Exit Function
+            If Not GetSQLRecordSet(rsNew, rsShareOthers, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblOther] where 1=2") Then Exit Function
+            If Not GetSQLRecordSet(rsNew, rsTab1, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblStatus] where 1=2") Then Exit Function
+            If Not GetSQLRecordSet(rsNew, rsErrorInfo, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblError] where 1=2") Then Exit Function
             ' Option 1 reads the domain's host list and option 2 reads the named profile's
             ' computer list. With option 0, rsEnumeration stays Nothing when it is handed to the
             ' collector.
@@ -433,7 +433,7 @@ StartCollect:
                 ElseIf AScanOption = 2 Then
                     SQLQuery = "Select * from [" & FObj_DataHandler.Gstr_TableTimeStamp & "tblProfileComputerList] where [Domain Name]=" & DatabaseHelpers.Quotes(FObj_DataHandler.GStr_Domain) & " AND [Profile Name]=" & DatabaseHelpers.Quotes(strScanProfileName)
                 End If
-                If Not GetSQLRecordSet(rsNew, rsEnumeration, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, SQLQuery) Then Exit Function
+                If Not GetSQLRecordSet(rsNew, rsEnumeration, "NTFSSecurityAuditor-" & My.Computer.Name, SQLQuery) Then Exit Function
             End If
             GobjARK.IsMDB = False
             GobjARK.rsSQLConnct = rsSQLConnct
@@ -442,7 +442,7 @@ StartCollect:
             GobjARK.rsStatus = rsTab1
             GobjARK.rsErrorInfo = rsErrorInfo
             GobjARK.rsEnumeration = rsEnumeration
-        ElseIf BackEndDatabase = DatabaseType.MSAccess Then
+        ElseIf BackEndDatabase = DatabaseOption.MDB Then
             ' For Access no recordsets are passed. The collector gets only IsMDB and the database
             ' path given in the call below.
             GobjARK.IsMDB = True
@@ -450,7 +450,7 @@ StartCollect:
         ' The collector does the actual gathering. The rest of this function only prepares storage
         ' beforehand and reads the outcome afterwards.
         GobjARK.GetDomainDetails(FObj_DataHandler.GStr_Domain, strUserName, strPassword, FObj_DataHandler.CollectionKey, FObj_DataHandler.DbName("."), AScanOption, strScanProfileName)
-        If BackEndDatabase = DatabaseType.SQLServer Then
+        If BackEndDatabase = DatabaseOption.SQL Then
             CloseRecordsetEx(rsSQLConnct)
             CloseRecordsetEx(rsSQLConSec)
             CloseRecordsetEx(rsShareOthers)
@@ -461,12 +461,12 @@ StartCollect:
         End If
         ' The status is read again after collection, so AStr_Status and GeneratedDate reflect this
         ' run rather than the check made before it.
-        If BackEndDatabase = DatabaseType.MSAccess Then
+        If BackEndDatabase = DatabaseOption.MDB Then
             AStr_Status = DatabaseHelpers.GetReportStatus(FObj_DataHandler.GStr_Domain, FObj_DataHandler.CollectionKey, _
                                                                   FObj_DataHandler.DbName("."), FObj_DataHandler.GStr_Interactive = "Y", FObj_DataHandler.GetTableResName("."), GeneratedDate)
-        ElseIf BackEndDatabase = DatabaseType.SQLServer Then
+        ElseIf BackEndDatabase = DatabaseOption.SQL Then
             AStr_Status = DatabaseHelpers.GetReportStatusWithTableName(FObj_DataHandler.GStr_Domain, _
-                                                        FObj_DataHandler.CollectionKey, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, FObj_DataHandler.GStr_Interactive = "Y", _
+                                                        FObj_DataHandler.CollectionKey, "NTFSSecurityAuditor-" & My.Computer.Name, FObj_DataHandler.GStr_Interactive = "Y", _
                                                         FObj_DataHandler.Gstr_TableTimeStamp & "tblError", _
                                                         FObj_DataHandler.Gstr_TableTimeStamp & "tblStatus", GeneratedDate)
 

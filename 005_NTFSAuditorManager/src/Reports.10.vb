@@ -61,13 +61,13 @@ Partial Public Class Reports
             .WndHandle = WndHandle
             .ErrorLogFileName = _dataHandler.GStr_Path & "NTFSSecurityAuditorErrorLog.Log"
             .DBFileName = objDataHandler.DbName(".")
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.SQLDB Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 .IsMDB = False
 
                 ' Where 1=2 returns no rows, so the recordset holds only the table's columns. If
                 ' it cannot be opened, the whole report is abandoned.
                 If Not mGlob.GetSQLRecordSet(Gconntemp, GrsShareProp, _
-                    "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, _
+                    "NTFSSecurityAuditor-" & My.Computer.Name, _
                     "Select * from [" & _dataHandler.Gstr_TableTimeStamp & "tblShare] Where 1=2") Then Exit Sub
                 .rsShareProp = GrsShareProp
 
@@ -75,12 +75,12 @@ Partial Public Class Reports
                 ' second pass gathers security data.
                 If ToolName = "Report17" Then
                     If Not mGlob.GetSQLRecordSet(Gconntemp, GrsShareSecurity, _
-                        "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, _
+                        "NTFSSecurityAuditor-" & My.Computer.Name, _
                         "Select * from [" & _dataHandler.Gstr_TableTimeStamp & "tblShareSecurity] Where 1=2") Then Exit Sub
 
                     .rsShareSecurity = GrsShareSecurity
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.MDBDB Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 .IsMDB = True
             End If
 
@@ -98,14 +98,14 @@ Partial Public Class Reports
                                 'this will be used for comparing the orignal properites with the current properties in the the Html Reports.
                                 Dim strCriteria As String = String.Empty
                                 Dim strDBName As String = String.Empty
-                                If ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.MDBDB Then
+                                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                     strCriteria = "Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(Param2(II)) & _
                                                     "And ReportName =" & DatabaseHelpers.Quotes(m_ReportsArr(i))
                                     strDBName = objDataHandler.DbName(".")
-                                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.SQLDB Then
+                                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                                     strCriteria = "Select ReportStatus from [" & _dataHandler.Gstr_TableTimeStamp & "tblStatus] Where [Src]=" & DatabaseHelpers.Quotes(Param2(II)) & _
                                         "And [ReportName] =" & DatabaseHelpers.Quotes(m_ReportsArr(i))
-                                    strDBName = "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name
+                                    strDBName = "NTFSSecurityAuditor-" & My.Computer.Name
                                 End If
 
                                 ' A share that already has a status row for this report name is
@@ -143,7 +143,7 @@ Partial Public Class Reports
                                 If Trim(strTmpShareName(k)) <> "" Then
                                     ' The status is written only after gathering, so the next run
                                     ' treats these shares as done.
-                                    WriteReportStatus(strTmpShareName(k), m_ReportsArr(i), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.MDBDB, objDataHandler.DbName("."), objDataHandler.SingleSQLDbName(".")), Nothing, Scope)
+                                    WriteReportStatus(strTmpShareName(k), m_ReportsArr(i), IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, objDataHandler.DbName("."), objDataHandler.SingleSQLDbName(".")), Nothing, Scope)
                                 End If
                             Next
                         End If
@@ -166,14 +166,14 @@ Partial Public Class Reports
                                 'this will be used for comparing the orignal properites with the current properties in the the Html Reports.
                                 Dim strCriteria As String = String.Empty
                                 Dim strDBName As String = String.Empty
-                                If ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.MDBDB Then
+                                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                     strCriteria = "Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(Param1(II)) & _
                                         "And ReportName =" & DatabaseHelpers.Quotes(m_ReportsArr(i))
                                     strDBName = objDataHandler.DbName(".")
-                                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.SQLDB Then
+                                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                                     strCriteria = "Select ReportStatus from [" & _dataHandler.Gstr_TableTimeStamp & "tblStatus] Where Src=" & DatabaseHelpers.Quotes(Param1(II)) & _
                                         "And ReportName =" & DatabaseHelpers.Quotes(m_ReportsArr(i))
-                                    strDBName = "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name
+                                    strDBName = "NTFSSecurityAuditor-" & My.Computer.Name
                                 End If
 
                                 If Not DatabaseHelpers.HasData(strCriteria, strDBName) Then
@@ -196,7 +196,7 @@ Partial Public Class Reports
                             ReportName = m_ReportsArr(i)
                             For k = 0 To UBound(SharesArr)
                                 If Trim(SharesArr(k)) <> "" Then
-                                    WriteReportStatus(SharesArr(k), m_ReportsArr(i), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.MDBDB, objDataHandler.DbName("."), objDataHandler.SingleSQLDbName(".")), Nothing, Scope)
+                                    WriteReportStatus(SharesArr(k), m_ReportsArr(i), IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, objDataHandler.DbName("."), objDataHandler.SingleSQLDbName(".")), Nothing, Scope)
                                 End If
                             Next
                         End If
@@ -214,7 +214,7 @@ Partial Public Class Reports
 
         ' Recordsets and the connection are opened only for SQL Server, so only that back end
         ' closes them.
-        If ADConnectionManager.BackEndDatabase = NTFSAuditorDBLib.enBackEndDatabase.SQLDB Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             mGlob.CloseRecordsetEx(GrsShareProp)
             mGlob.CloseRecordsetEx(GrsShareSecurity)
             mGlob.CloseDBConnectionEx(Gconntemp)

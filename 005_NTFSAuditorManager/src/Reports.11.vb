@@ -10,8 +10,6 @@ Imports App.SystemReport
 
 Partial Public Class Reports
 
-    Private _dataHandler As DataHandler
-
 #Region "Independant Report processing and Daughter functions"
     ''' <summary>
     ''' When NameLess is set, prior results and status rows are first deleted for each nonblank
@@ -128,7 +126,7 @@ Partial Public Class Reports
                                 If Trim(serverMembers(memberIndex)) <> "" Then
                                     ' Jet back ends write status to the report file itself; other
                                     ' back ends use the single SQL database name.
-                                    WriteReportStatus(serverMembers(memberIndex), statusName, IIf(ADConnectionManager.BackEndDatabase = DataHandler.ConnectionMode.Jet, .DbName("."), .SingleSQLDbName(".")), Nothing, Nothing)
+                                    WriteReportStatus(serverMembers(memberIndex), statusName, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName(".")), Nothing, Nothing)
                                 End If
                             Next
                         End If
@@ -164,7 +162,7 @@ Partial Public Class Reports
 
                             For memberIndex = 0 To UBound(accountMembers)
                                 If Trim(accountMembers(memberIndex)) <> "" Then
-                                    WriteReportStatus(accountMembers(memberIndex), statusName, IIf(ADConnectionManager.BackEndDatabase = DataHandler.ConnectionMode.Jet, .DbName("."), .SingleSQLDbName(".")), Nothing, Nothing)
+                                    WriteReportStatus(accountMembers(memberIndex), statusName, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName(".")), Nothing, Nothing)
                                 End If
                             Next
                         End If

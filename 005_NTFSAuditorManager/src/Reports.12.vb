@@ -35,7 +35,7 @@ Partial Public Class Reports
         rpname1 = String.Empty
 
         Try
-            If (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Access) Then
+            If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                 dbCon2 = CreateObject("ADODB.Connection")
                 dbCon2.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBPath)
 
@@ -47,7 +47,7 @@ Partial Public Class Reports
 
                 dbCon2.Close()
                 dbCon2 = Nothing
-            ElseIf (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Sql) Then
+            ElseIf (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 If (mGlob.OpenDBConnectionEx(dbCon2, DBPath) = True) Then
                     tmppath1 = ReportName
 
@@ -64,9 +64,9 @@ Partial Public Class Reports
             Call mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAudtor-Manager-modglob", "SetStatus")
         Finally
 
-            If (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Access) Then
+            If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                 dbCon2 = Nothing
-            ElseIf (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Sql) Then
+            ElseIf (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 ' This closes the SQL connection whether or not the insert succeeded.
                 Call mGlob.CloseDBConnectionEx(dbCon2)
             End If
@@ -312,7 +312,7 @@ Partial Public Class Reports
 
         Try
 
-            If (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Sql) Then
+            If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 If IsNothing(varServers) = False And IsArray(varServers) = True Then
                     For i = 0 To UBound(varServers)
                         If Trim(varServers(i)) <> "" Then
@@ -320,10 +320,10 @@ Partial Public Class Reports
                                 ' DomainName = ' ' selects rows stored with a single-space domain,
                                 ' which keeps rows for the same server collected under a domain.
                                 strCondition = "DomainName = ' ' And ServerName = " & DatabaseHelpers.Quotes(Replace(varServers(i), "\", "")) & BuildReportIdFilter(strReportID)
-                                DatabaseHelpers.ZapSQLTable(Tables(c), "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, strCondition)
+                                DatabaseHelpers.ZapSQLTable(Tables(c), "NTFSSecurityAuditor-" & My.Computer.Name, strCondition)
                                 ' The LIKE is a prefix match, so every status row whose ReportName
                                 ' starts with the report ID is removed.
-                                DatabaseHelpers.ZapSQLTable("tblStatus", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(i)) & " And ReportName Like " & DatabaseHelpers.Quotes(strReportID & "%"))
+                                DatabaseHelpers.ZapSQLTable("tblStatus", "NTFSSecurityAuditor-" & My.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(i)) & " And ReportName Like " & DatabaseHelpers.Quotes(strReportID & "%"))
                             Next c
                         End If
                     Next
@@ -346,14 +346,14 @@ Partial Public Class Reports
         Dim strCondition As String
 
         Try
-            If (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Sql) Then
+            If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 If IsNothing(varServers) = False And IsArray(varServers) = True Then
                     For i = 0 To UBound(varServers)
                         If Trim(varServers(i)) <> "" Then
                             For c = 0 To UBound(Tables)
                                 strCondition = "DomainName = " & DatabaseHelpers.Quotes(Replace(varServers(i), "\", "")) & BuildReportIdFilter(strReportID)
-                                DatabaseHelpers.ZapSQLTable(Tables(c), "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, strCondition)
-                                DatabaseHelpers.ZapSQLTable("[BRtblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(i)) & " And ReportName Like " & DatabaseHelpers.Quotes(strReportID & "%"))
+                                DatabaseHelpers.ZapSQLTable(Tables(c), "NTFSSecurityAuditor-" & My.Computer.Name, strCondition)
+                                DatabaseHelpers.ZapSQLTable("[BRtblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(i)) & " And ReportName Like " & DatabaseHelpers.Quotes(strReportID & "%"))
                             Next c
                         End If
                     Next
@@ -374,14 +374,14 @@ Partial Public Class Reports
         Dim strCondition As String
 
         Try
-            If (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Sql) Then
+            If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 If IsNothing(varServers) = False And IsArray(varServers) = True Then
                     For i = 0 To UBound(varServers)
                         If Trim(varServers(i)) <> "" Then
                             strCondition = "DomainName = ' ' And ServerName = " & DatabaseHelpers.Quotes(Replace(varServers(i), "\", ""))
 
-                            DatabaseHelpers.ZapSQLTable("[" & _dataHandler.Gstr_TableTimeStamp & "tblShare]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, strCondition)
-                            DatabaseHelpers.ZapSQLTable("[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(i)) & " And ReportName Like " & DatabaseHelpers.Quotes("Report16%"))
+                            DatabaseHelpers.ZapSQLTable("[" & _dataHandler.Gstr_TableTimeStamp & "tblShare]", "NTFSSecurityAuditor-" & My.Computer.Name, strCondition)
+                            DatabaseHelpers.ZapSQLTable("[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(i)) & " And ReportName Like " & DatabaseHelpers.Quotes("Report16%"))
                         End If
                     Next
                 End If
@@ -401,14 +401,14 @@ Partial Public Class Reports
         Dim strCondition As String
 
         Try
-            If (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.Sql) Then
+            If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 If IsNothing(varServers) = False And IsArray(varServers) = True Then
                     For i = 0 To UBound(varServers)
                         If Trim(varServers(i)) <> "" Then
                             strCondition = "DomainName = " & DatabaseHelpers.Quotes(Replace(varServers(i), "\", ""))
 
-                            DatabaseHelpers.ZapSQLTable("[" & _dataHandler.Gstr_TableTimeStamp & "tblShare]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, strCondition)
-                            DatabaseHelpers.ZapSQLTable("[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(i)) & " And ReportName Like " & DatabaseHelpers.Quotes("Report16%"))
+                            DatabaseHelpers.ZapSQLTable("[" & _dataHandler.Gstr_TableTimeStamp & "tblShare]", "NTFSSecurityAuditor-" & My.Computer.Name, strCondition)
+                            DatabaseHelpers.ZapSQLTable("[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(i)) & " And ReportName Like " & DatabaseHelpers.Quotes("Report16%"))
                         End If
                     Next
                 End If

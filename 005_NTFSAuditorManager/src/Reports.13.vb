@@ -70,8 +70,8 @@ Partial Public Class Reports
                         For i = 0 To UBound(sharedFolders, 1)
                             If Trim(CStr(sharedFolders(i))) <> "" Then
                                 For tableIndex = 0 To UBound(Tables, 1)
-                                    DatabaseHelpers.ZapSQLTable(Tables(tableIndex), "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "")
-                                    DatabaseHelpers.ZapSQLTable("[PowerSearchtblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "ReportName = " & DatabaseHelpers.Quotes(reportId))
+                                    DatabaseHelpers.ZapSQLTable(Tables(tableIndex), "NTFSSecurityAuditor-" & My.Computer.Name, "")
+                                    DatabaseHelpers.ZapSQLTable("[PowerSearchtblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "ReportName = " & DatabaseHelpers.Quotes(reportId))
                                 Next
                             End If
                         Next
@@ -156,10 +156,10 @@ Partial Public Class Reports
                         ' "Where 1=2" returns no rows, so the engine gets an empty recordset
                         ' carrying the table's columns. If this fails, the sub exits before any
                         ' status is written.
-                        If Not NTFSAuditorCommon.mGlob.GetSQLRecordSet(connection, rsShareProp, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Select * from " & tableNames(0) & " Where 1=2") Then
+                        If Not NTFSAuditorCommon.mGlob.GetSQLRecordSet(connection, rsShareProp, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from " & tableNames(0) & " Where 1=2") Then
                             Exit Sub
                         End If
-                        If Not NTFSAuditorCommon.mGlob.GetSQLRecordSet(connection, rsShareSecurity, "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "Select * from " & tableNames(1) & " Where 1=2") Then
+                        If Not NTFSAuditorCommon.mGlob.GetSQLRecordSet(connection, rsShareSecurity, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from " & tableNames(1) & " Where 1=2") Then
                             Exit Sub
                         End If
                         reportResources.rsShareProp = rsShareProp

@@ -46,7 +46,7 @@ Partial Public Class Reports
             .GGrid.ColumnCount = 0
             enumeratorDbName = .DbName("Enumerator")
             If purgeData Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseEnum.Access Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     If Not IsNothing(AuditReportInfoSelection) AndAlso AuditReportInfoSelection.ShareWrapper.Count > 0 Then
                         For Each oSelectedShare In AuditReportInfoSelection.ShareWrapper
                             If Trim(oSelectedShare.ShareName) <> "" Then
@@ -81,13 +81,13 @@ Partial Public Class Reports
             If Not IsNothing(AuditReportInfoSelection) AndAlso AuditReportInfoSelection.ShareWrapper.Count > 0 Then
                 ' IIf evaluates both branches, so DbName and SingleSQLDbName are both called
                 ' whichever back end is active.
-                LoadFolderPermissionOptions(CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseEnum.Access, _
+                LoadFolderPermissionOptions(CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, _
                         .DbName("."), .SingleSQLDbName("."))), _
                     reportId, optionFlag, secondOptionFlag, False, False)
                 For Each oSharesNotSetDomain In AuditReportInfoSelection.ShareWrapper
                     If Trim(oSharesNotSetDomain.ShareName) <> "" Then
                         GetFolderOptionsForSharedFolder(oSharesNotSetDomain.ShareName, _
-                            CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseEnum.Access, _
+                            CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, _
                                 .DbName("."), .SingleSQLDbName("."))), _
                             reportId, _
                             shareOptionFlag, _
@@ -100,7 +100,7 @@ Partial Public Class Reports
 
                         DatabaseHelpers.GetBuiltinReportStatus(statusKey, _
                             reportId, _
-                            CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseEnum.Access, _
+                            CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, _
                                 .DbName("."), .SingleSQLDbName("."))), _
                             collectionStatus, _
                             .GetTableResName("Power Search"))
@@ -153,7 +153,7 @@ Partial Public Class Reports
                 tableNames = Microsoft.VisualBasic.Compatibility.VB6.Support.CopyArray(Tables)
                 ' Old entries for the queued shares are removed before the new scan writes its
                 ' results.
-                PurgeReportEntries(reportId, shareNames, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseEnum.Access, _
+                PurgeReportEntries(reportId, shareNames, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, _
                         .DbName("."), .SingleSQLDbName("."))))
 
                 ' Statuses below are written even when this condition is false and no scan
@@ -208,13 +208,13 @@ Partial Public Class Reports
                             ' The time is written on a 12-hour clock with an AM/PM marker, in
                             ' the format given here.
                             Dim sh_StartTime = o_startTime.ToString("dd MMM, yyyy hh:mm:ss tt")
-                            SetFolderPermissionReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseEnum.Access, .DbName("."), .SingleSQLDbName("."))), _
+                            SetFolderPermissionReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName("."))), _
                                 _cancelTextBox.Text, CurrentWindowHandle, sh_StartTime)
                             Exit For
                         Else
                             Dim o_startTime = System.DateTime.Now()
                             Dim sh_StartTime = o_startTime.ToString("dd MMM, yyyy hh:mm:ss tt")
-                            SetFolderPermissionReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseEnum.Access, .DbName("."), .SingleSQLDbName("."))), _
+                            SetFolderPermissionReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName("."))), _
                                 "D", CurrentWindowHandle, sh_StartTime)
                         End If
                     End If

@@ -284,7 +284,7 @@ Partial Public Class Reports
 				Case "Report16"
 					' Access takes iif and & concatenation. Every other back end gets the CASE and
 					' + form below.
-					If ADConnectionManager.BackEndDatabase = enumBackend.Msaccess Then
+					If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 						' Combines domain and server into one column. Example: DomainName "CORP"
 						' and ServerName "FS01" give "CORP\FS01". A blank domain gives just
 						' "FS01".
@@ -296,7 +296,7 @@ Partial Public Class Reports
 					End If
 
 				Case "Report17"
-					If ADConnectionManager.BackEndDatabase = enumBackend.Msaccess Then
+					If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 						' DomainName and ServerName are qualified with tblShare so they resolve to
 						' that table even if another table in the query has columns with the same
 						' names.

@@ -3,7 +3,7 @@ Imports System.Runtime.InteropServices.Marshal
 Imports System.Security.Principal
 Imports NTFSSecurityAuditorDataCom.DataManager
 Imports Microsoft.VisualBasic.Compatibility.VB6
-Imports App.SystemReport
+Imports App.SystemReport.DatabaseHelpers
 
 Partial Public Class Reports
 

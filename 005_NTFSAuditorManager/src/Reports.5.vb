@@ -46,7 +46,7 @@ Partial Public Class Reports
                 '0: ADO
                 '1: ADO.net
                 Select Case NTFSAuditorCommon.ADConnectionManager.BackEndDatabase
-                    Case NTFSAuditorCommon.SecurityProviders.ADO
+                    Case NTFSAuditorCommon.mGlob.DatabaseOption.MDB
                         If Not IsNothing(varServers) And IsArray(varServers) Then
                             For ServerIdx = 0 To UBound(varServers)
                                 If Trim(varServers(ServerIdx)) <> "" Then
@@ -71,7 +71,7 @@ Partial Public Class Reports
                             Next
                         End If
 
-                    Case NTFSAuditorCommon.SecurityProviders.ADONET
+                    Case NTFSAuditorCommon.mGlob.DatabaseOption.SQL
                         If Not IsNothing(varServers) And IsArray(varServers) Then
                             For ServerIdx = 0 To UBound(varServers)
                                 If Trim(varServers(ServerIdx)) <> "" Then
@@ -84,8 +84,8 @@ Partial Public Class Reports
                                         Result = "DomainName = ' ' And ServerName = " & DatabaseHelpers.Quotes(Replace(aServerName, "\", "")) & BuildReportIdFilter(strReportID)
                                         ' The database name is built from the local computer name,
                                         ' e.g. "NTFSSecurityAuditor-PC1".
-                                        DatabaseHelpers.ZapSQLTable(Tables(TableIdx), String.Concat("NTFSSecurityAuditor-", AppEnvironment.AppInfo.Computer.Name), Result)
-                                        DatabaseHelpers.ZapSQLTable("[BRtblStatus]", String.Concat("NTFSSecurityAuditor-", AppEnvironment.AppInfo.Computer.Name), "Src=" & DatabaseHelpers.Quotes(varServers(ServerIdx)) & " And ReportName Like " & DatabaseHelpers.Quotes(strReportID & "%"))
+                                        DatabaseHelpers.ZapSQLTable(Tables(TableIdx), String.Concat("NTFSSecurityAuditor-", My.Computer.Name), Result)
+                                        DatabaseHelpers.ZapSQLTable("[BRtblStatus]", String.Concat("NTFSSecurityAuditor-", My.Computer.Name), "Src=" & DatabaseHelpers.Quotes(varServers(ServerIdx)) & " And ReportName Like " & DatabaseHelpers.Quotes(strReportID & "%"))
                                     Next
                                 End If
                             Next

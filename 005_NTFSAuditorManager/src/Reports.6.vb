@@ -102,15 +102,15 @@ Partial Public Class Reports
                                     ' Server-collected rows carry a single-space DomainName, so
                                     ' only rows gathered by server are removed. The name is
                                     ' matched with all backslashes removed.
-                                    StrWhereClause = "DomainName = ' ' And ServerName = " & Database.DatabaseHelpers.Quotes(Replace(NewSrc, "\", "")) & BuildReportIdFilter(strReportID)
+                                    StrWhereClause = "DomainName = ' ' And ServerName = " & DatabaseHelpers.Quotes(Replace(NewSrc, "\", "")) & BuildReportIdFilter(strReportID)
 
                                     'V3.0
-                                    Database.DatabaseHelpers.Zap(Tables(i), DataHandler.DbName, StrWhereClause)
+                                    DatabaseHelpers.Zap(Tables(i), DataHandler.DbName, StrWhereClause)
                                     ' Status rows are matched on the raw varServers value,
                                     ' backslashes included, because that is the form written as
                                     ' Src. Like with a trailing % also matches longer IDs:
                                     ' "Report1%" matches "Report10" to "Report15".
-                                    Database.DatabaseHelpers.Zap("tblStatus", DataHandler.DbName, "Src=" & Database.DatabaseHelpers.Quotes(varServers(VarCtr)) & " And ReportName Like " & Database.DatabaseHelpers.Quotes(strReportID & "%"))
+                                    DatabaseHelpers.Zap("tblStatus", DataHandler.DbName, "Src=" & DatabaseHelpers.Quotes(varServers(VarCtr)) & " And ReportName Like " & DatabaseHelpers.Quotes(strReportID & "%"))
                                 Next i
                             End If
                         Next VarCtr
@@ -128,9 +128,9 @@ Partial Public Class Reports
                                         If tmpServerName.StartsWith("\\") Then
                                             tmpServerName = tmpServerName.Replace("\\", "").Trim()
                                         End If
-                                        StrWhereClause = "DomainName = ' ' And ServerName = " & Database.DatabaseHelpers.Quotes(Replace(tmpServerName, "\", "")) & BuildReportIdFilter(strReportID)
-                                        Database.DatabaseHelpers.ZapSQLTable(Tables(i), "NTFSSecurityAuditor-" & My.Computer.Name, StrWhereClause)
-                                        Database.DatabaseHelpers.ZapSQLTable("[BRtblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "Src=" & Database.DatabaseHelpers.Quotes(varServers(VarCtr)) & " And ReportName Like " & Database.DatabaseHelpers.Quotes(strReportID & "%"))
+                                        StrWhereClause = "DomainName = ' ' And ServerName = " & DatabaseHelpers.Quotes(Replace(tmpServerName, "\", "")) & BuildReportIdFilter(strReportID)
+                                        DatabaseHelpers.ZapSQLTable(Tables(i), "NTFSSecurityAuditor-" & My.Computer.Name, StrWhereClause)
+                                        DatabaseHelpers.ZapSQLTable("[BRtblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "Src=" & DatabaseHelpers.Quotes(varServers(VarCtr)) & " And ReportName Like " & DatabaseHelpers.Quotes(strReportID & "%"))
 
                                     Next i
                                 End If
@@ -171,7 +171,7 @@ Partial Public Class Reports
                 If Trim(varServers(VarCtr)) <> "" Then
                     ' A source with any status row for exactly this report ID is treated as
                     ' already collected and left out.
-                    If Database.DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & Database.DatabaseHelpers.Quotes(varServers(VarCtr)) & "And ReportName=" & Database.DatabaseHelpers.Quotes(strReportID), DataHandler.DbName) = False Then
+                    If DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(varServers(VarCtr)) & "And ReportName=" & DatabaseHelpers.Quotes(strReportID), DataHandler.DbName) = False Then
                         k = k + 1
                         ' ReDim to k gives an upper bound of k, so the array always ends with one
                         ' empty slot. With two pending servers it holds indexes 0 to 2, and index
@@ -203,7 +203,7 @@ Partial Public Class Reports
                         End If
                         ' The skip check uses the "\\SERVER" form, which is the same form written
                         ' as Src at the status step below.
-                        If Database.DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & Database.DatabaseHelpers.Quotes(tmpserver) & "And ReportName=" & Database.DatabaseHelpers.Quotes(strReportID), DataHandler.DbName) = False Then
+                        If DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(tmpserver) & "And ReportName=" & DatabaseHelpers.Quotes(strReportID), DataHandler.DbName) = False Then
                             lCount = lCount + 1
                             ' The two arrays are grown together so that index n of each describes
                             ' the same source.
@@ -222,7 +222,7 @@ Partial Public Class Reports
         If Not IsNothing(varDomains) And IsArray(varDomains) Then
             For VarCtr = 0 To UBound(varDomains)
                 If Trim(varDomains(VarCtr)) <> "" Then
-                    If Database.DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & Database.DatabaseHelpers.Quotes(varDomains(VarCtr)) & "And ReportName=" & Database.DatabaseHelpers.Quotes(strReportID), DataHandler.DbName) = False Then
+                    If DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(varDomains(VarCtr)) & "And ReportName=" & DatabaseHelpers.Quotes(strReportID), DataHandler.DbName) = False Then
 
                         l = l + 1
                         ReDim Preserve VarSrc(l)

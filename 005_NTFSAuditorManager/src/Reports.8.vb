@@ -52,7 +52,7 @@ Partial Public Class Reports
         Try
             ' Only the Access and SQL Server backends are handled; any other setting returns
             ' without deleting anything.
-            If ADConnectionManager.BackEndDatabase = UtilityMain.BackendDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CN_Access = CreateObject("ADODB.Connection")
                 ' The Jet 4.0 OLE DB provider is 32-bit only, so this branch needs the process to
                 ' run as x86.
@@ -134,7 +134,7 @@ Partial Public Class Reports
                         End If
                     Next
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = UtilityMain.BackendDatabase.MsSQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' One connection is opened from DBPath and reused for every delete in the loop,
                 ' then closed after it.
                 bStatus = OpenDBConnectionEx(RS_IOpendatabase, DBPath)
@@ -149,50 +149,50 @@ Partial Public Class Reports
                                 ' brackets are required because the names contain hyphens.
                                 ' _dataHandler must be assigned before this branch runs; otherwise
                                 ' the first access throws and the catch below ends the purge.
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Folders]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FolderSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Folders]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FolderSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf ReportID = "Report211" Then
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups-FolderSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups-FolderSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf ReportID = "Report223" Then
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Files]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder/File Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FileSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolder/FilePath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Files]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder/File Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FileSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolder/FilePath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf ReportID = "Report212" Then
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder/File Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups-FileSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolder/FilePath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder/File Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups-FileSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolder/FilePath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf ReportID = "Report213" Then
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-FolderPermissions]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-FolderPermissionsSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-FolderPermissions]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-FolderPermissionsSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf ReportID = "Report214" Then
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-EffectivePermissions]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-EffectivePermissionsSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-EffectivePermissions]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-EffectivePermissionsSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf ReportID = "Report224" Then
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolderPath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf ReportID = "Report215" Then
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Users-EffectivePermissions]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder/File Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-User-EffectivePermissionsSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolder/FilePath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Users-EffectivePermissions]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder/File Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-User-EffectivePermissionsSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolder/FilePath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf ReportID = "Report225" Then
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder/File Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[SecFolder/FilePath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
-                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder/File Path] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity]", "NTFSSecurityAuditor-" & My.Computer.Name, "[SecFolder/FilePath] like " & DatabaseHelpers.Quotes(SubStringToDelete))
+                                DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                             ElseIf IsSearchReport Then
                                 If Not IsAuditReport Then
-                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-PowerSearch-Property]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[TaskName]=" + DatabaseHelpers.Quotes(ReportName))
-                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-PowerSearch-Security]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[TaskName]=" + DatabaseHelpers.Quotes(ReportName))
-                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-PowerSearch-Property]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" + DatabaseHelpers.Quotes(ReportName))
+                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-PowerSearch-Security]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" + DatabaseHelpers.Quotes(ReportName))
+                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                                 Else
-                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-AuditPowerSearch-Property]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[TaskName]=" + DatabaseHelpers.Quotes(ReportName))
-                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-AuditPowerSearch-Security]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[TaskName]=" + DatabaseHelpers.Quotes(ReportName))
-                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & AppEnvironment.AppInfo.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
+                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-AuditPowerSearch-Property]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" + DatabaseHelpers.Quotes(ReportName))
+                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-AuditPowerSearch-Security]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" + DatabaseHelpers.Quotes(ReportName))
+                                    DatabaseHelpers.ZapSQLTableWithConnection(RS_IOpendatabase, "[" & _dataHandler.Gstr_TableTimeStamp & "tblStatus]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Folder Path] like " & DatabaseHelpers.Quotes(SubStringToDelete) & " And ReportName = " & DatabaseHelpers.Quotes(ReportID))
                                 End If
                             End If
                         End If
@@ -206,14 +206,14 @@ Partial Public Class Reports
             ' No transaction is opened here, so deletes already issued before an error stay done.
             ' The error is neither logged nor rethrown, so the caller cannot tell the purge
             ' stopped partway.
-            If ADConnectionManager.BackEndDatabase = UtilityMain.BackendDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 If Not CN_Access Is Nothing Then
                     If CN_Access.State Then CN_Access.Close()
                 End If
                 ' The Access connection is released only on the error path; the normal path leaves
                 ' it to go out of scope.
                 CN_Access = Nothing
-            ElseIf ADConnectionManager.BackEndDatabase = UtilityMain.BackendDatabase.MsSQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 CloseDBConnectionEx(RS_IOpendatabase)
             End If
         End Try

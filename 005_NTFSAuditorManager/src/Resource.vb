@@ -164,7 +164,7 @@ Imports VB = Microsoft.VisualBasic
         Get
             Select Case Replace(mObjDataHandler.GStr_Tab, "Resources-", "")
                 Case "Shares"
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         ' Host names are stored with a leading "\\", so the host "SRV1" is matched
                         ' as '\\SRV1'. The unqualified [Share Name] and SecShareName pair each
                         ' disk row with its security rows.
@@ -177,7 +177,7 @@ Imports VB = Microsoft.VisualBasic
                         WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblDisk],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblDiskSecurity] Where [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblDisk].[Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host) & " And [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblDisk].[Host Name] =[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblDiskSecurity].[Host Name] And [Share Name]=SecShareName"
                     End If
                 Case "Folders"
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         ' "Contents" lists folder names only, so no security table is joined.
                         If ListOption = "Contents" Then
                             WhereFrom = " From tblFolders Where tblFolders.[Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
@@ -194,7 +194,7 @@ Imports VB = Microsoft.VisualBasic
                         End If
                     End If
                 Case "Files"
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         WhereFrom = " From tblFiles, tblFileSecurity Where tblFiles.[Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host) & " And tblFiles.[Host Name] = tblFileSecurity.[Host Name] And [Folder/File Name]=[SecFolder/FileName] And [Folder/File Path]= [SecFolder/FilePath] And [Share Name]=[SecShareName]"
                     Else
                         WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFiles],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFileSecurity] Where [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFiles].[Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host) & " And [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFiles].[Host Name] =[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFileSecurity].[Host Name] And [Folder/File Name]=[SecFolder/FileName] And [Folder/File Path]= [SecFolder/FilePath] And [Share Name]=[SecShareName]"
@@ -204,13 +204,13 @@ Imports VB = Microsoft.VisualBasic
                     ' unprefixed table name for both back ends.
                     WhereFrom = " From tblDrive Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                 Case "Printers"
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         WhereFrom = " From tblPrinter Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                     Else
                         WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblPrinter] Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                     End If
                 Case "Current Sessions"
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         WhereFrom = " From tblCurrent Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                     Else
                         WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblCurrent] Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
@@ -218,7 +218,7 @@ Imports VB = Microsoft.VisualBasic
                 Case "Replication"
                     WhereFrom = " From tblReplications Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                 Case "Open Files"
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         WhereFrom = " From tblOpenFiles Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                     Else
                         WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblOpenFiles] Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
@@ -228,7 +228,7 @@ Imports VB = Microsoft.VisualBasic
                 Case "Scheduled Tasks"
                     WhereFrom = " From tblScheduledTasks Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                 Case "Others"
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         WhereFrom = " From tblOther Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                     Else
                         WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblOther] Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
@@ -254,7 +254,7 @@ Imports VB = Microsoft.VisualBasic
                 ' these tabs clears the data of all three.
                 Case "Shares", "Disks", "Others"
                     ReDim ArrTable(2)
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         ' The SQL Server names carry the timestamp prefix, matching the names used
                         ' in WhereFrom and in the recordsets opened by Collect.
                         ArrTable(0) = "[" & mObjDataHandler.Gstr_TableTimeStamp & "tblDisk]"
@@ -267,7 +267,7 @@ Imports VB = Microsoft.VisualBasic
                     End If
                 Case "Printers"
                     ReDim ArrTable(0)
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         ArrTable(0) = "[" & mObjDataHandler.Gstr_TableTimeStamp & "tblPrinter]"
                     Else
                         ArrTable(0) = "[tblPrinter]"
@@ -479,16 +479,16 @@ Imports VB = Microsoft.VisualBasic
                 Collect = CollectFiles(AStr_Status, ABForced, ReportGeneratedDate)
             Else
                 Collect = True
-                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     lStr_DBName = .DbName(".")
-                ElseIf ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     lStr_DBName = .SingleSQLDbName(".")
                 End If
 
                 ' Unless ABForced is set, the stored status decides whether collection runs. A
                 ' forced run skips the check and always clears this host's rows first.
                 If Not ABForced Then
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         AStr_Status = DatabaseHelpers.GetReportStatus("\\" & .GStr_Host, .CollectionKey, lStr_DBName, (.GStr_Interactive = "Y"), .GetTableResName("."), ReportGeneratedDate)
                     Else
                         AStr_Status = DatabaseHelpers.GetReportStatusWithTableName("\\" & .GStr_Host, .CollectionKey, lStr_DBName, (.GStr_Interactive = "Y"), .Gstr_TableTimeStamp & "tblError", .Gstr_TableTimeStamp & "tblStatus", ReportGeneratedDate)
@@ -512,13 +512,13 @@ Imports VB = Microsoft.VisualBasic
                                 ' status after, so a later status check cannot report a collection
                                 ' whose rows are gone.
                                 For iCntr = 0 To UBound(Tables)
-                                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                         DatabaseHelpers.Zap(Tables(iCntr), .DbName("."), "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                                     Else
                                         DatabaseHelpers.ZapSQLTable(Tables(iCntr), .SingleSQLDbName("."), "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                                     End If
                                 Next
-                                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                     DatabaseHelpers.Zap("tblStatus", .DbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                                 Else
                                     DatabaseHelpers.ZapSQLTable(.Gstr_TableTimeStamp & "tblStatus", .SingleSQLDbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
@@ -545,13 +545,13 @@ Imports VB = Microsoft.VisualBasic
                         ElseIf ResponseVariable = MsgBoxResult.Yes Then
                             'Delete the Status data for the specified report
                             For iCntr = 0 To UBound(Tables)
-                                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                     DatabaseHelpers.Zap(Tables(iCntr), .DbName("."), "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                                 Else
                                     DatabaseHelpers.ZapSQLTable(Tables(iCntr), .SingleSQLDbName("."), "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                                 End If
                             Next
-                            If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                 DatabaseHelpers.Zap("tblStatus", .DbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                             Else
                                 DatabaseHelpers.ZapSQLTable(.Gstr_TableTimeStamp & "tblStatus", .SingleSQLDbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
@@ -561,13 +561,13 @@ Imports VB = Microsoft.VisualBasic
                 Else
                     'Delete the Status data for the specified report
                     For iCntr = 0 To UBound(Tables)
-                        If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             DatabaseHelpers.Zap(Tables(iCntr), .DbName("."), "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                         Else
                             DatabaseHelpers.ZapSQLTable(Tables(iCntr), .SingleSQLDbName("."), "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                         End If
                     Next
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         DatabaseHelpers.Zap("tblStatus", .DbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                     Else
                         DatabaseHelpers.ZapSQLTable(.Gstr_TableTimeStamp & "tblStatus", .SingleSQLDbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
@@ -584,7 +584,7 @@ Imports VB = Microsoft.VisualBasic
 
                 ' On SQL Server the collector writes through recordsets that this method opens. On
                 ' Access it is only told IsMDB and uses the database name it is given.
-                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     LObj_DataHandler = mObjDataHandler
                     LStr_ReportTableTabName = Replace(LObj_DataHandler.GStr_Tab, "Resources-", "")
                     If LStr_ReportTableTabName = "Shares" OrElse LStr_ReportTableTabName = "Disks" OrElse LStr_ReportTableTabName = "Others" Then
@@ -631,7 +631,7 @@ Imports VB = Microsoft.VisualBasic
                     ARKObj.rsStatus = rsStatus
                     ARKObj.rsErrorInfo = rsErrorInfo
                 Else
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         ARKObj.IsMDB = True
                     End If
                 End If
@@ -646,7 +646,7 @@ Imports VB = Microsoft.VisualBasic
 
 
                 ' The recordsets are closed before the shared connection that they use.
-                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     CloseRecordsetEx(RsLstShr)
                     CloseRecordsetEx(RsShareothers)
                     CloseRecordsetEx(RsOthers)
@@ -658,7 +658,7 @@ Imports VB = Microsoft.VisualBasic
 
                 ' The status is read again after the run so that AStr_Status and
                 ' ReportGeneratedDate describe this collection rather than the one before it.
-                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     AStr_Status = DatabaseHelpers.GetReportStatus("\\" & .GStr_Host, .CollectionKey, lStr_DBName, LStr_Interactive, .GetTableResName("."), ReportGeneratedDate)
                 Else
                     AStr_Status = DatabaseHelpers.GetReportStatusWithTableName("\\" & .GStr_Host, .CollectionKey, lStr_DBName, LStr_Interactive, .Gstr_TableTimeStamp & "tblError", .Gstr_TableTimeStamp & "tblStatus", ReportGeneratedDate)
@@ -702,9 +702,9 @@ Imports VB = Microsoft.VisualBasic
             End If
 
             CollectFolders = True
-            If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 lStr_DBName = .DbName(".")
-            ElseIf ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 lStr_DBName = .SingleSQLDbName(".")
             End If
 
@@ -745,13 +745,13 @@ Imports VB = Microsoft.VisualBasic
                         For iCntr = 0 To UBound(FolderTable)
                             ' Deletes this host's rows from the share, folder and folder-security
                             ' tables named by FolderTable.
-                            If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                 DatabaseHelpers.Zap(FolderTable(iCntr), lStr_DBName, "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                             Else
                                 DatabaseHelpers.ZapSQLTable(FolderTable(iCntr), lStr_DBName, "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                             End If
                         Next
-                        If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             DatabaseHelpers.Zap("tblStatus", .DbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                         Else
                             ' The SQL status table name is bracketed here; Collect passes it
@@ -764,13 +764,13 @@ Imports VB = Microsoft.VisualBasic
                 'Delete the Status data for the specified report
                 For iCntr = 0 To UBound(FolderTable)
                     ' A forced run clears the same tables and status row as the Yes answer above.
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         DatabaseHelpers.Zap(FolderTable(iCntr), lStr_DBName, "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                     Else
                         DatabaseHelpers.ZapSQLTable(FolderTable(iCntr), lStr_DBName, "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                     End If
                 Next
-                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     DatabaseHelpers.Zap("tblStatus", .DbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                 Else
                     DatabaseHelpers.ZapSQLTable("[" & .Gstr_TableTimeStamp & "tblStatus]", lStr_DBName, "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
@@ -781,7 +781,7 @@ Imports VB = Microsoft.VisualBasic
             ARKObj.bstrInteractive = mObjDataHandler.GStr_Interactive
             ARKObj.ErrorLogFileName = mObjDataHandler.GStr_Path & "NTFSSecurityAuditorErrorLog.Log"
 
-            If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' Empty recordsets give the collector the column layout for adding rows, as in
                 ' Collect.
                 If Not (GetSQLRecordSet(RecSetConnect, RsLstShr, ("NTFSSecurityAuditor-" & My.Computer.Name), "Select * from [" & .Gstr_TableTimeStamp + "tblFolders] where 1=2")) Then
@@ -806,7 +806,7 @@ Imports VB = Microsoft.VisualBasic
                 ARKObj.rsStatus = rsStatus
                 ARKObj.rsErrorInfo = rsErrorInfo
             Else
-                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ARKObj.IsMDB = True
                 End If
             End If
@@ -853,9 +853,9 @@ Imports VB = Microsoft.VisualBasic
                 LStr_Interactive = False
             End If
 
-            If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 lStr_DBName = .DbName(".")
-            ElseIf ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 lStr_DBName = .SingleSQLDbName(".")
             End If
 
@@ -888,7 +888,7 @@ Imports VB = Microsoft.VisualBasic
                     ElseIf ResponseVariable = MsgBoxResult.Yes Then
                         'Delete the Status data for the specified report
                         For iCntr = 0 To UBound(FileTable)
-                            If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                 ' Deletes this host's rows from the share, file and file-security
                                 ' tables named by FileTable.
                                 DatabaseHelpers.Zap(FileTable(iCntr), .DbName("."), "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
@@ -896,7 +896,7 @@ Imports VB = Microsoft.VisualBasic
                                 DatabaseHelpers.ZapSQLTable(FileTable(iCntr), lStr_DBName, "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                             End If
                         Next
-                        If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             DatabaseHelpers.Zap("tblStatus", .DbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                         Else
                             DatabaseHelpers.ZapSQLTable("[" & mObjDataHandler.Gstr_TableTimeStamp & "tblStatus]", lStr_DBName, "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
@@ -906,13 +906,13 @@ Imports VB = Microsoft.VisualBasic
             Else
                 'Delete the Status data for the specified report
                 For iCntr = 0 To UBound(FileTable)
-                    If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         DatabaseHelpers.Zap(FileTable(iCntr), .DbName("."), "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                     Else
                         DatabaseHelpers.ZapSQLTable(FileTable(iCntr), lStr_DBName, "[Host Name]=" & DatabaseHelpers.Quotes("\\" & .GStr_Host))
                     End If
                 Next
-                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     DatabaseHelpers.Zap("tblStatus", .DbName("."), "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                 Else
                     DatabaseHelpers.ZapSQLTable("[" & mObjDataHandler.Gstr_TableTimeStamp & "tblStatus]", lStr_DBName, "Src=" & DatabaseHelpers.Quotes("\\" & .GStr_Host) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
@@ -923,7 +923,7 @@ Imports VB = Microsoft.VisualBasic
             ARKObj.bstrInteractive = mObjDataHandler.GStr_Interactive
             ARKObj.ErrorLogFileName = mObjDataHandler.GStr_Path & "NTFSSecurityAuditorErrorLog.Log"
 
-            If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbSQL Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 If Not (GetSQLRecordSet(RecSetConnect, RsLstShr, ("NTFSSecurityAuditor-" & My.Computer.Name), "Select * from  [" & mObjDataHandler.Gstr_TableTimeStamp + "tblFiles] where 1=2")) Then
                     Exit Function
                 End If
@@ -946,7 +946,7 @@ Imports VB = Microsoft.VisualBasic
                 ARKObj.rsStatus = rsStatus
                 ARKObj.rsErrorInfo = rsErrorInfo
             Else
-                If ADConnectionManager.BackEndDatabase = EBackEndDatabase.edbMSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ARKObj.IsMDB = True
                 End If
             End If

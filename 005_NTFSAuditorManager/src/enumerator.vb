@@ -63,7 +63,7 @@ Imports App.SystemReport
                     ReDim mStr_DATABASE_TABLES(0)
                     ' On SQL Server all tables live in one database and carry the "Enumeration"
                     ' prefix; in the Access file they keep their plain names.
-                    If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_SQLSERVER Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         mStr_DATABASE_TABLES(0) = "[EnumerationtblAllAccounts]"
                     Else
                         mStr_DATABASE_TABLES(0) = "[tblAllAccounts]"
@@ -71,7 +71,7 @@ Imports App.SystemReport
 
                 Case MSTR_ENUMERATION_SHARE_KEY
                     ReDim mStr_DATABASE_TABLES(0)
-                    If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_SQLSERVER Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         mStr_DATABASE_TABLES(0) = "[EnumerationtblShares]"
                     Else
                         mStr_DATABASE_TABLES(0) = "[tblShares]"
@@ -125,7 +125,7 @@ Imports App.SystemReport
                 For lintCounter1 = 0 To UBound(varServers)
                     'Zap those servers if they are being collected now.
                     For lintCounter2 = 0 To UBound(Tables)
-                        If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             ' Server names are stored with a leading "\\", so a name is passed
                             ' here without one. For example, "FS01" matches "\\FS01".
                             Call DatabaseHelpers.Zap(Tables(lintCounter2), .DbName(MstrModuleName), "[ServerName]=" & DatabaseHelpers.Quotes("\\" & varServers(lintCounter1)))
@@ -134,7 +134,7 @@ Imports App.SystemReport
                         End If
                     Next
                     'Remove the status record of this server because the collection is forced.
-                    If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         Call DatabaseHelpers.Zap("tblStatus", .DbName(MstrModuleName), "Src=" & DatabaseHelpers.Quotes("\\" & varServers(lintCounter1)) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                     Else
                         Call DatabaseHelpers.ZapSQLTable("[EnumerationtblStatus]", .SingleSQLDbName(MstrModuleName), "Src=" & DatabaseHelpers.Quotes("\\" & varServers(lintCounter1)) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
@@ -145,11 +145,11 @@ Imports App.SystemReport
             ' A server that already has a status record for this collection key counts as done and
             ' is skipped. Its name and credentials stay out of the arrays.
             For lintCounter1 = 0 To UBound(varServers)
-                If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     strSQL = "Select [ReportStatus] from tblstatus where [Src] = " & DatabaseHelpers.Quotes("\\" & varServers(lintCounter1)) & _
                     " And [ReportName] = " & DatabaseHelpers.Quotes(moDataHandler.CollectionKey)
                     strDBConnct = moDataHandler.DbName(MstrModuleName)
-                ElseIf ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_SQLSERVER Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     strSQL = "Select [ReportStatus] from [Enumerationtblstatus] where [Src] = " & DatabaseHelpers.Quotes("\\" & varServers(lintCounter1)) & _
                     " And [ReportName] = " & DatabaseHelpers.Quotes(moDataHandler.CollectionKey)
                     strDBConnct = moDataHandler.SingleSQLDbName(MstrModuleName)
@@ -176,7 +176,7 @@ Imports App.SystemReport
             objARKInfo.bstrInteractive = moDataHandler.GStr_Interactive
             objARKInfo.ErrorLogFileName = moDataHandler.GStr_Path & "NTFSSecurityAuditorErrorLog.Log"
 
-            If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_SQLSERVER Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' "where 1=2" returns no rows, only the column layout. These empty recordsets are
                 ' handed to the collector to write into. rsTemp receives the connection that the
                 ' later calls reuse.
@@ -189,7 +189,7 @@ Imports App.SystemReport
                 objARKInfo.rsSQLConnct = rsADAllAccounts
                 objARKInfo.rsStatus = rsStatus
                 objARKInfo.rsErrorInfo = rsErrorInfo
-            ElseIf ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' In the Access case no recordsets are prepared; the collector gets only the
                 ' database name in each call.
                 objARKInfo.IsMDB = True
@@ -203,7 +203,7 @@ Imports App.SystemReport
             Next
             objARKInfo = Nothing
 
-            If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_SQLSERVER Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 Call mGlob.CloseRecordsetEx(rsADAllAccounts)
                 Call mGlob.CloseRecordsetEx(rsStatus)
                 Call mGlob.CloseRecordsetEx(rsErrorInfo)
@@ -263,14 +263,14 @@ Imports App.SystemReport
                         strServerName = lServer.ServerName
                         'Zap those servers if they are being collected now.
                         For lintCounter1 = 0 To UBound(Tables)
-                            If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+                            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                 Call DatabaseHelpers.Zap(Tables(lintCounter1), .DbName(MstrModuleName), "[ServerName]=" & DatabaseHelpers.Quotes("\\" & strServerName))
                             Else
                                 Call DatabaseHelpers.ZapSQLTable(Tables(lintCounter1), .SingleSQLDbName(MstrModuleName), "[ServerName]=" & DatabaseHelpers.Quotes("\\" & strServerName))
                             End If
                         Next
                         'Remove the status record of this server because the collection is forced.
-                        If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             Call DatabaseHelpers.Zap("tblStatus", .DbName(MstrModuleName), "Src=" & DatabaseHelpers.Quotes("\\" & strServerName) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
                         Else
                             Call DatabaseHelpers.ZapSQLTable("[EnumerationtblStatus]", .SingleSQLDbName(MstrModuleName), "Src=" & DatabaseHelpers.Quotes("\\" & strServerName) & " And ReportName=" & DatabaseHelpers.Quotes(.CollectionKey))
@@ -284,11 +284,11 @@ Imports App.SystemReport
                     strServerName = String.Empty
                     strServerName = lServer.ServerName
 
-                    If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         strSQL = "Select [ReportStatus] from tblstatus where [Src] = " & DatabaseHelpers.Quotes("\\" & strServerName) & _
                         " And [ReportName] = " & DatabaseHelpers.Quotes(moDataHandler.CollectionKey)
                         strDBConnct = moDataHandler.DbName(MstrModuleName)
-                    ElseIf ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_SQLSERVER Then
+                    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         strSQL = "Select [ReportStatus] from [Enumerationtblstatus] where [Src] = " & DatabaseHelpers.Quotes("\\" & strServerName) & _
                         " And [ReportName] = " & DatabaseHelpers.Quotes(moDataHandler.CollectionKey)
                         strDBConnct = moDataHandler.SingleSQLDbName(MstrModuleName)
@@ -309,7 +309,7 @@ Imports App.SystemReport
                 objARKInfo.bstrInteractive = moDataHandler.GStr_Interactive
                 objARKInfo.ErrorLogFileName = moDataHandler.GStr_Path & "NTFSSecurityAuditorErrorLog.Log"
 
-                If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_SQLSERVER Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     ' The share table is used directly, whatever the current tab.
                     If Not mGlob.GetSQLRecordSet(rsTemp, rsADAllAccounts, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [EnumerationtblShares] where 1=2") Then Exit Function
                     If Not mGlob.GetSQLRecordSet(rsTemp, rsStatus, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [EnumerationtblStatus] where 1=2") Then Exit Function
@@ -318,7 +318,7 @@ Imports App.SystemReport
                     objARKInfo.rsSQLConnct = rsADAllAccounts
                     objARKInfo.rsStatus = rsStatus
                     objARKInfo.rsErrorInfo = rsErrorInfo
-                ElseIf ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     objARKInfo.IsMDB = True
                 End If
 
@@ -330,7 +330,7 @@ Imports App.SystemReport
                     objARKInfo.EnumerateObjectsEx(strServerName, moDataHandler.CollectionKey, moDataHandler.DbName(MstrModuleName), lServer.UserName, lServer.Password)
                     ' After each server is enumerated, its shares are tagged with the entry's
                     ' domain, in the database that belongs to the current backend.
-                    DatabaseHelpers.UpdateSharesWithDomainInfo(strServerName, moDataHandler.CollectionKey, IIf(ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB, moDataHandler.DbName(MstrModuleName), moDataHandler.SingleSQLDbName(MstrModuleName)), lServer.DomainName, "Enumeration")
+                    DatabaseHelpers.UpdateSharesWithDomainInfo(strServerName, moDataHandler.CollectionKey, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, moDataHandler.DbName(MstrModuleName), moDataHandler.SingleSQLDbName(MstrModuleName)), lServer.DomainName, "Enumeration")
                 Next
                 objARKInfo = Nothing
 
@@ -367,7 +367,7 @@ Imports App.SystemReport
             If ABForced Then
                 'Forced.
                 'These tables will be zapped for existing servers only in the passed list.
-                If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call DatabaseHelpers.Zap("tblDcAllAccounts", moDataHandler.DbName(MstrModuleName), "[ServerName]=" & DatabaseHelpers.Quotes("\\" & strServerName))
                     Call DatabaseHelpers.Zap("tblStatus", moDataHandler.DbName(MstrModuleName), "Src=" & DatabaseHelpers.Quotes("\\" & strServerName) & " And ReportName=" & DatabaseHelpers.Quotes(MSTR_ENUMERATION_USERGROUPDC_KEY))
                 Else
@@ -376,11 +376,11 @@ Imports App.SystemReport
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_MDB Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 strSQL = "Select [ReportStatus] from tblstatus where [Src] = " & DatabaseHelpers.Quotes("\\" & strServerName) & _
                 " And [ReportName] = " & DatabaseHelpers.Quotes(MSTR_ENUMERATION_USERGROUPDC_KEY)
                 strDBConnct = moDataHandler.DbName(MstrModuleName)
-            ElseIf ADConnectionManager.BackEndDatabase = E_BACKEND_DATABASE.gintBACKEND_SQLSERVER Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strSQL = "Select [ReportStatus] from [Enumerationtblstatus] where [Src] = " & DatabaseHelpers.Quotes("\\" & strServerName) & _
                 " And [ReportName] = " & DatabaseHelpers.Quotes(MSTR_ENUMERATION_USERGROUPDC_KEY)
                 strDBConnct = moDataHandler.SingleSQLDbName(MstrModuleName)

@@ -93,12 +93,12 @@ Module DatabaseHelpers
             ' Access reads ArkInfo.src from GStr_Path, which is joined directly to the file name
             ' and so must end with a separator. SQL Server uses the database named after this
             ' machine.
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Obj_Connection = CreateObject("ADODB.Connection")
                 Obj_RecordSet = CreateObject("ADODB.Recordset")
                 Obj_Connection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & .GStr_Path & "ArkInfo.src")
             Else
-                OpenDBConnectionEx(Obj_Connection, "NTFSSecurityAuditor-" & My.Computer.Name)
+                OpenDBConnectionEx(Obj_Connection, "NTFSSecurityAuditor-" & NTFSAuditorManager.My.Computer.Name)
                 strInfoTempTable = "Info"
             End If
 
@@ -113,7 +113,7 @@ Module DatabaseHelpers
                 StrQuery = StrQuery & IIf(Len(.GStr_Domain) = 0, "", " And [Domain Name]=" & Quotes(.GStr_Domain))
                 StrQuery = StrQuery & IIf(Len(.GStr_Host) = 0, "", " And [Host Name]=" & Quotes(.GStr_Host)) & " Order By Sno"
 
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Obj_RecordSet.Open(StrQuery, Obj_Connection, AdoCursorType.adOpenForwardOnly, AdoLockType.adLockReadOnly)
                 Else
                     OpenRecordsetEx(Obj_Connection, Obj_RecordSet, StrQuery)
@@ -154,7 +154,7 @@ PROC_EXIT:
         GetFilter = AStr_Condition
 
         ' Runs on both the normal and the error path, because PROC_ERR resumes at PROC_EXIT.
-        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Dim result As Boolean = True
             CloseRecordset(Obj_RecordSet, result)
             CloseConnection(Obj_Connection)
@@ -187,12 +187,12 @@ PROC_ERR:
 
             AStr_CustomView = ""   ''Initialisation
 
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Obj_Connection = CreateObject("ADODB.Connection")
                 Obj_RecordSet = CreateObject("ADODB.Recordset")
                 Obj_Connection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & .GStr_Path & "ArkInfo.src")
             Else
-                OpenDBConnectionEx(Obj_Connection, "NTFSSecurityAuditor-" & My.Computer.Name)
+                OpenDBConnectionEx(Obj_Connection, "NTFSSecurityAuditor-" & NTFSAuditorManager.My.Computer.Name)
                 strInfoTempTable = "Info"
             End If
 
@@ -203,7 +203,7 @@ PROC_ERR:
                 StrQuery_CustomView = StrQuery_CustomView & IIf(Len(.GStr_Domain) = 0, "", " And [Domain Name]=" & Quotes(.GStr_Domain))
                 StrQuery_CustomView = StrQuery_CustomView & IIf(Len(.GStr_Host) = 0, "", " And [Host Name]=" & Quotes(.GStr_Host))
 
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Obj_RecordSet.Open(StrQuery_CustomView, Obj_Connection, AdoCursorType.adOpenForwardOnly, AdoLockType.adLockReadOnly)
                 Else
                     OpenRecordsetEx(Obj_Connection, Obj_RecordSet, StrQuery_CustomView)
@@ -227,13 +227,13 @@ PROC_ERR:
 
 PROC_EXIT:
         GetCustom = AStr_CustomView
-        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Dim result As Boolean = True
             CloseRecordset(Obj_RecordSet, result)
         Else
             CloseRecordsetEx(Obj_RecordSet)
         End If
-        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseConnection(Obj_Connection)
         Else
             CloseDBConnectionEx(Obj_Connection)
@@ -257,7 +257,7 @@ PROC_ERR:
         Dim Ofrm_ViewError As ErrorReportForm
 
         'Shows The Error List, If Any
-        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Obj_Connection = CreateObject("ADODB.Connection")
             Obj_RecordSet = CreateObject("ADODB.Recordset")
             ' Astr_DbName is the file path for Access and the database name for SQL Server.
@@ -269,11 +269,11 @@ PROC_ERR:
 
             Dim StrSqlQuery As String
             StrSqlQuery = String.Empty
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' On SQL Server every table name carries the strResName prefix, e.g.
                 ' [<prefix>tblerror].
                 StrSqlQuery = "Select * from [" & strResname & "tblerror] order by src"
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StrSqlQuery = "Select * from tblerror order by src"
             End If
             If HasData(StrSqlQuery, Astr_DbName) Then
@@ -281,12 +281,13 @@ PROC_ERR:
                     Ofrm_ViewError = New ErrorReportForm
                     With Ofrm_ViewError
                         .mstr_DbName = Astr_DbName
+                        .mstr_ErrorTableName = strResname & "tblError"
                         .ShowDialog()
 
                         ' Once the dialog is closed the error rows are deleted, so each logged
                         ' error is shown only once. Without the dialog they are deleted silently
                         ' below.
-                        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             Obj_Connection.Execute("Delete from tblError")
                         Else
                             Call ZapSQLTable("[" & strResname & "tblError]", Astr_DbName)
@@ -297,9 +298,9 @@ PROC_ERR:
                         Loop While (Obj_Connection.State <> 1)
                     End With
                 Else
-                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         Call Zap("tblError", Astr_DbName)
-                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+                    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         Call ZapSQLTable("[" & strResname & "tblError]", Astr_DbName)
                     End If
                 End If
@@ -308,9 +309,9 @@ PROC_ERR:
                 ' the function returns Nothing.
                 GetReportStatus = "Error"
             End If
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Obj_RecordSet.Open("Select ReportStatus,ReportDate from tblStatus Where Src=" & Quotes(AStr_Key) & IIf(StatusOf = "", "", " And ReportName=" & Quotes(StatusOf)), Obj_Connection, AdoCursorType.adOpenForwardOnly, AdoLockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 OpenRecordsetEx(Obj_Connection, Obj_RecordSet, "Select ReportStatus,ReportDate from [" & strResname & "tblStatus] Where Src=" & Quotes(AStr_Key) & IIf(StatusOf = "", "", " And ReportName=" & Quotes(StatusOf)))
             End If
             If Obj_RecordSet.State Then
@@ -387,7 +388,7 @@ PROC_ERR:
         GetReportStatusWithTableName = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Obj_Connection = CreateObject("ADODB.Connection")
                 Obj_RecordSet = CreateObject("ADODB.Recordset")
                 Obj_Connection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Astr_DbName)
@@ -397,9 +398,9 @@ PROC_ERR:
             If Obj_Connection.State Then
                 Dim StrSqlQuery_Error As String
                 StrSqlQuery_Error = String.Empty
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     StrSqlQuery_Error = "Select * from [" & strErrorTableName & "] order by src"
-                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     StrSqlQuery_Error = "Select * from tblerror order by src"
                 End If
                 If HasData(StrSqlQuery_Error, Astr_DbName) Then
@@ -413,7 +414,7 @@ PROC_ERR:
                             .mstr_ErrorTableName = strErrorTableName
                             .ShowDialog()
 
-                            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+                            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                 Obj_Connection.Execute("Delete from tblError")
                             Else
                                 Call ZapSQLTable("[" & strErrorTableName & "]", Astr_DbName)
@@ -422,17 +423,17 @@ PROC_ERR:
                             Loop While (Obj_Connection.State <> 1)
                         End With
                     Else
-                        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             Call Zap("tblError", Astr_DbName)
-                        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+                        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                             Call ZapSQLTable("[" & strErrorTableName & "]", Astr_DbName)
                         End If
                     End If
                     GetReportStatusWithTableName = "Error"
                 End If
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Obj_RecordSet.Open("Select ReportStatus,ReportDate from tblStatus Where Src=" & Quotes(AStr_Key) & IIf(StatusOf = "", "", " And ReportName=" & Quotes(StatusOf)), Obj_Connection, AdoCursorType.adOpenForwardOnly, AdoLockType.adLockReadOnly)
-                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     OpenRecordsetEx(Obj_Connection, Obj_RecordSet, "Select ReportStatus,ReportDate from [" & strStatusTableName & "]" & " Where Src=" & Quotes(AStr_Key) & IIf(StatusOf = "", "", " And ReportName=" & Quotes(StatusOf)))
                 End If
                 If Obj_RecordSet.State Then
@@ -485,7 +486,7 @@ PROC_ERR:
 
         Try
             strStatus = String.Empty
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' On Access the status is matched by report name and folder path. strStatus stays
                 ' empty when no row matches or an error occurs.
                 strQuery = "Select [ReportStatus] from tblStatus where [ReportName]=" & Quotes(strReportID) & " and [Folder Path]=" & Quotes(strFolderPath)
@@ -502,7 +503,7 @@ PROC_ERR:
                     CloseRecordset(objRecordset)
                 End If
                 CloseConnection(objConnection)
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strQuery = "Select [ReportStatus] from [" & TimeStampName & _
                 "tblStatus] where [ReportName]=" & Quotes(strReportID) & _
                 " and [Folder Path]=" & Quotes(strFolderPath)
@@ -521,7 +522,7 @@ PROC_ERR:
             NTFSAuditorCommon.WriteToLog(Err.Number, Err.Description, "modglob", "GetBuiltinReportStatus")
         Finally
 
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 If objRecordset IsNot Nothing Then
                     CloseRecordset(objRecordset)
                 End If
@@ -598,7 +599,7 @@ PROC_ERR:
         Dim BObj_RecordSet As Object = Nothing
 
         Try
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 BObj_Connection = CreateObject("ADODB.Connection")
                 BObj_RecordSet = CreateObject("ADODB.Recordset")
 
@@ -614,7 +615,7 @@ PROC_ERR:
                 Dim isResult As Boolean = True
                 CloseRecordset(BObj_RecordSet, isResult)
                 CloseConnection(BObj_Connection)
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 If OpenDBConnectionEx(BObj_Connection, AStr_DbFullName) Then
                     If OpenRecordsetEx(BObj_Connection, BObj_RecordSet, AStr_Query) Then
                         If BObj_RecordSet.State Then
@@ -631,11 +632,11 @@ PROC_ERR:
         Finally
             ' On the Access path the objects were already closed above, so they are only released
             ' here.
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 BObj_Connection = Nothing
                 BObj_RecordSet = Nothing
             End If
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 CloseRecordsetEx(BObj_RecordSet)
                 CloseDBConnectionEx(BObj_Connection)
             End If
@@ -855,7 +856,7 @@ ErrorTrap:
             objconnection = Nothing
             objRecordset = Nothing
 
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objconnection = CreateObject("ADODB.Connection")
                 objRecordset = CreateObject("ADODB.Recordset")
                 If OpenConnection(objconnection, dbname) Then
@@ -873,7 +874,7 @@ ErrorTrap:
                     CloseRecordset(objRecordset)
                 End If
                 CloseConnection(objconnection)
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 NTFSAuditorCommon.OpenDBConnectionEx(objconnection, dbname)
                 ' On SQL Server the shares table carries the strResName prefix, e.g.
                 ' [<prefix>tblShares].
@@ -907,7 +908,7 @@ ErrorTrap:
         Dim Strlogpath As String = String.Empty
         CheckSQLExistence = False
         Try
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' Queried on Master. Returns False when the backend is not SQL Server, the
                 ' connection fails, or an error occurs.
                 Strquery = "Select count(*) from sys.databases where name= " & Quotes(SQLDBName)
@@ -938,7 +939,7 @@ ErrorTrap:
         Dim Strquery As String
         CreateSQLDatabase = False
         Try
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.MDL_COLLECTIONINFO.DatabaseType.SQLServer Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 If NTFSAuditorCommon.OpenDBConnectionEx(Obj_Connection, "Master") Then
                     ' A closing bracket in the name is doubled so the name stays a single
                     ' bracketed identifier, e.g. a]b becomes [a]]b].
