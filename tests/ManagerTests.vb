@@ -1,0 +1,151 @@
+' Tests of part 005 (NTFSAuditorManager): the local stores that DataHandler.CheckDb creates and
+' upgrades, the report catalogue the main window's Reports tree reads, and the store names.
+Imports Mono.Data.Sqlite
+Imports NTFSAuditorCommon
+Imports NTFSAuditorManager
+
+Public Class ManagerTests
+    Implements IDisposable
+
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "p005tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly handler As New DataHandler()
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        handler.GStr_Path = folder & Path.DirectorySeparatorChar
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(folder, True)
+    End Sub
+
+    Private Shared Function Query(ByVal file As String, ByVal sql As String) As List(Of String)
+        Dim result As New List(Of String)
+        Using cn As New SqliteConnection("Data Source=" & file)
+            cn.Open()
+            Using cmd As New SqliteCommand(sql, cn)
+                Using reader = cmd.ExecuteReader()
+                    While reader.Read()
+                        result.Add(Convert.ToString(reader(0)))
+                    End While
+                End Using
+            End Using
+        End Using
+        Return result
+    End Function
+
+    Private Shared Function Tables(ByVal file As String) As List(Of String)
+        Return Query(file, "SELECT name FROM sqlite_master WHERE type = 'table'")
+    End Function
+
+    <Theory>
+    <InlineData("Filter", "ARKInfo.src", "tblFilter,tblScheduleMain,tblScheduleMast,tblTipSetting,tblCustomPropertySettings,tblPrimaryKeyList,tblArchiveHistory")>
+    <InlineData("DomainList", "ArkMain.lst", "tblDomains,tblServers,tblADDomains,tblADServers")>
+    <InlineData("Domains", "ArkDom.ark", "tblError,tblStatus,tblDomainSummary,tblDisk,tblDiskSecurity,tblOther")>
+    <InlineData("Resources", "ARKResource.ark", "tblError,tblStatus,tblShares,tblFolders,tblFolderSecurity,tblFiles,tblFileSecurity")>
+    <InlineData("Reports", "ARKBR.ark", "tblStatus,tblReportConfig,tblShare,tblShareSecurity,tblFolders-Users-FolderPermissions,tblFiles-User-EffectivePermissionsSecurity")>
+    <InlineData("TempScheduleInfo", "tmpSchduleInfo.ark", "tblScheduledReports,tblSchedules,tblSharedFoldersList,tblReportHostInputSettings")>
+    <InlineData("Enumerator", "Enumeration.ark", "tblAllAccounts,tblDCAllAccounts,tblShares,tblError,tblStatus")>
+    <InlineData("Archive", "Archive.src", "tblArchiveList,tblPrimaryKeyList,tblArchiveHistory")>
+    <InlineData("Power Search", "PowerSearch.dat", "tblSearchReports,tblStatus,tblError,tblFolders-PowerSearch-Security,tblFolders-AuditPowerSearch-Security")>
+    Public Sub CheckDb_CreatesTheStoreWithItsTables_AndASecondRunKeepsItsRows(ByVal resource As String, ByVal fileName As String, ByVal expected As String)
+        Assert.True(handler.CheckDb(resource))
+        Dim file As String = Path.Combine(folder, fileName)
+        Assert.True(System.IO.File.Exists(file))
+        Dim created = Tables(file)
+        For Each table In expected.Split(","c)
+            Assert.Contains(table, created)
+        Next
+        Dim firstTable As String = expected.Split(","c)(0)
+        Query(file, "INSERT INTO [" & firstTable & "] DEFAULT VALUES")
+
+        handler.CheckDb(resource)
+
+        Dim after = Tables(file)
+        For Each table In created
+            Assert.Contains(table, after)
+        Next
+        Assert.Equal({"1"}, Query(file, "SELECT count(*) FROM [" & firstTable & "]"))
+    End Sub
+
+    <Fact>
+    Public Sub CheckDb_SettingsStore_UpgradesOnTheSecondRun_SeedsDefaultsOnce_AndKeepsUserRows()
+        handler.CheckDb("Filter")
+        Dim file As String = Path.Combine(folder, "ARKInfo.src")
+        Assert.DoesNotContain("tblScheduledReports", Tables(file))
+        Using cn As New SqliteConnection("Data Source=" & file)
+            cn.Open()
+            Using cmd As New SqliteCommand("INSERT INTO tblScheduleMain (TaskName, TaskType) VALUES ('nightly', 'Standard')", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+
+        Assert.True(handler.CheckDb("Filter"))
+
+        Assert.Contains("tblScheduledReports", Tables(file))
+        Assert.Equal({"Y"}, Query(file, "SELECT ShowTips FROM tblTipSetting"))
+        Assert.Equal({"ActionPaneAlertMSG", "AutoHideMode", "ShowActionPane", "ShowConfigPane", "Startup"},
+                     Query(file, "SELECT [Property Name] FROM tblCustomPropertySettings ORDER BY [Property Name]"))
+        Assert.Equal({"nightly"}, Query(file, "SELECT TaskName FROM tblScheduleMain"))
+    End Sub
+
+    <Fact>
+    Public Sub CheckDb_InAFolderThatDoesNotExist_ReturnsFalse()
+        handler.GStr_Path = Path.Combine(folder, "missing") & Path.DirectorySeparatorChar
+        Assert.False(handler.CheckDb("Reports"))
+        Assert.False(Directory.Exists(Path.Combine(folder, "missing")))
+    End Sub
+
+    <Theory>
+    <InlineData("Reports", "ARKBR.ark", "NTFSSecurityAuditor", "BR")>
+    <InlineData("Schedule", "ARKInfo.src", "NTFSSecurityAuditor", "Info")>
+    <InlineData("ServerList", "ArkMain.lst", "NTFSSecurityAuditor", "MainDB")>
+    <InlineData("Shares and Resources", "ARKResource.ark", "NTFSSecurityAuditor", "Resource")>
+    <InlineData("TempScheduleInfo", "tmpSchduleInfo.ark", "NTFSSecurityAuditortmpSchduleInfo", "Info")>
+    <InlineData("Power Search", "PowerSearch.dat", "NTFSSecurityAuditor", "PowerSearch")>
+    Public Sub StoreNames_ForBothBackEnds_FollowTheCurrentResource(ByVal resource As String, ByVal fileName As String, ByVal sqlName As String, ByVal tablePrefix As String)
+        handler.GStr_Resource = resource
+        Assert.Equal(folder & Path.DirectorySeparatorChar & fileName, handler.DbName())
+        Assert.Equal(handler.DbName(), handler.DbName(resource))
+        Assert.Equal(sqlName & "-" & Environment.MachineName, handler.SingleSQLDbName())
+        Assert.Equal(tablePrefix, handler.GetTableResName("."))
+    End Sub
+
+    <Fact>
+    Public Sub StoreNames_UnknownResource_AreEmpty()
+        Assert.Equal("", handler.DbName("Unknown"))
+        Assert.Equal("", handler.SingleSQLDbName("Unknown"))
+        Assert.Equal("", handler.GetTableResName("Unknown"))
+    End Sub
+
+    <Fact>
+    Public Sub ReportCatalogue_AsTheReportsTreeReadsIt()
+        Dim catalogue As New Reports()
+        catalogue.GObj_DataHandler = handler
+        Dim categories As String() = catalogue.GetReportCategories
+        Assert.Equal({"Permissions", "Shares and Resources"}, categories)
+        Dim ids As New List(Of String)
+        For Each category In categories
+            handler.GStr_Tab = "Reports-" & category
+            Dim titles As String() = catalogue.GetReportTitles
+            Assert.NotEmpty(titles)
+            For Each entry In titles
+                Dim parts = entry.Split(";"c)
+                Assert.Equal(2, parts.Length)
+                Assert.Equal(parts(0), catalogue.GetReportName(parts(1)))
+                Assert.NotEqual("", catalogue.GetReportDescription(parts(1)))
+                ids.Add(parts(1))
+            Next
+        Next
+        Assert.Equal(11, ids.Count)
+        Assert.Contains("Report16", ids)
+        Assert.Contains("Report222", ids)
+
+        handler.GStr_Tab = "Reports-Report16"
+        Assert.Equal({"Folder Share", "Admin Share"}, catalogue.GetCriteria1)
+        Assert.Equal(vbTab & "Domain/Server" & vbTab & "Share Name" & vbTab & "Path" & vbTab & "Maximum Uses" & vbTab & "Comment", catalogue.GetGridHeader)
+        handler.GStr_Tab = "Reports-Report17"
+        Assert.Equal(vbTab & "Domain/Server" & vbTab & "Share Name" & vbTab & "Path" & vbTab & "User Name" & vbTab & "Security" & vbTab & "Maximum Uses" & vbTab & "Comment", catalogue.GetGridHeader)
+    End Sub
+End Class
