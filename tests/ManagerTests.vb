@@ -97,6 +97,34 @@ Public Class ManagerTests
         Assert.False(Directory.Exists(Path.Combine(folder, "missing")))
     End Sub
 
+    <Fact>
+    Public Sub CheckSQLDBTables_CreatesTheResourceTablesInTheOneDatabase_AndASecondRunKeepsThem()
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        ADConnectionManager.SQLServerName = "."
+        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
+        Try
+            handler.CheckSQLDBTables("Reports")
+            handler.CheckSQLDBTables("Filter")
+            Dim file As String = Path.Combine(folder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db")
+            Dim created = Tables(file)
+            For Each table In {"BRtblStatus", "BRtblShare", "InfotblFilter", "InfotblScheduleMain", "InfotblTipSetting"}
+                Assert.Contains(table, created)
+            Next
+            Query(file, "INSERT INTO [InfotblScheduleMain] (TaskName, TaskType) VALUES ('nightly', 'Standard')")
+
+            Assert.True(handler.CheckSQLDBTables("Filter"))
+            handler.CheckSQLDBTables("Reports")
+
+            Assert.Equal(created.Count, Tables(file).Count)
+            Assert.Equal({"nightly"}, Query(file, "SELECT TaskName FROM [InfotblScheduleMain]"))
+            Assert.Equal({"Y"}, Query(file, "SELECT ShowTips FROM [InfotblTipSetting]"))
+        Finally
+            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+            Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", Nothing)
+        End Try
+    End Sub
+
     <Theory>
     <InlineData("Reports", "ARKBR.ark", "NTFSSecurityAuditor", "BR")>
     <InlineData("Schedule", "ARKInfo.src", "NTFSSecurityAuditor", "Info")>
