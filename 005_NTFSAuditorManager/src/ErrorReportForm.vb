@@ -31,11 +31,12 @@ Public Class ErrorReportForm
             While Not objRecordset.EOF
                 ReDim arrValues(objRecordset.Fields.Count - 1)
                 For intField = 0 To objRecordset.Fields.Count - 1
-                    arrValues(intField) = DatabaseHelpers.Nvl(objRecordset.Fields(intField).Value, "")
+                    arrValues(intField) = Convert.ToString(objRecordset.Fields(intField).Value)
                 Next
                 dgErrors.Rows.Add(arrValues)
                 objRecordset.MoveNext()
             End While
+            dgErrors.AutoResizeColumns()
         Catch ex As Exception
             WriteToLog(Err.Number, ex.Message, "ErrorReportForm", "ErrorReportForm_Load")
         Finally
