@@ -173,7 +173,9 @@ Public Class ManagerTests
         handler.GStr_Tab = "Reports-Report16"
         Assert.Equal({"Folder Share", "Admin Share"}, catalogue.GetCriteria1)
         Assert.Equal(vbTab & "Domain/Server" & vbTab & "Share Name" & vbTab & "Path" & vbTab & "Maximum Uses" & vbTab & "Comment", catalogue.GetGridHeader)
+        Assert.Equal({"[tblShare]"}, catalogue.Tables)
         handler.GStr_Tab = "Reports-Report17"
+        Assert.Equal({"[tblShareSecurity]"}, catalogue.Tables)
         Assert.Equal(vbTab & "Domain/Server" & vbTab & "Share Name" & vbTab & "Path" & vbTab & "User Name" & vbTab & "Security" & vbTab & "Maximum Uses" & vbTab & "Comment", catalogue.GetGridHeader)
     End Sub
 End Class

@@ -94,138 +94,138 @@ Partial Public Class Reports
     ''' </summary>
     Public ReadOnly Property Tables() As String()
         Get
-            Tables = Nothing
+            Dim arrTables() As String = Nothing
             ' The report id comes from the tab name with its "Reports-" prefix removed, so
             ' "Reports-Report16" selects the "Report16" case. Any id not listed here leaves Tables
             ' as Nothing.
             Select Case Replace(_dataHandler.GStr_Tab, "Reports-", "")
                 Case "Report16" 'Share
-                    ReDim Tables(0)
+                    ReDim arrTables(0)
                     ' When BackEndDatabase is 1, each table name is prefixed with
                     ' Gstr_TableTimeStamp inside the brackets. A stamp of "T1" gives
                     ' "[T1tblShare]". For any other value, the plain table name is used.
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblShare]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblShare]"
                     Else
                         ' Brackets let names with hyphens, such as tblUserGroups-Folders, be used
                         ' as single identifiers in the query text.
-                        Tables(0) = "[tblShare]"
+                        arrTables(0) = "[tblShare]"
                     End If
                 Case "Report17" 'Share Security
-                    ReDim Tables(0)
+                    ReDim arrTables(0)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblShareSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblShareSecurity]"
                     Else
-                        Tables(0) = "[tblShareSecurity]"
+                        arrTables(0) = "[tblShareSecurity]"
                     End If
                 Case "Report222" 'Files owned by the user
-                    ' ReDim Tables(1) gives two elements, indexes 0 and 1. Each two-table report
+                    ' ReDim arrTables(1) gives two elements, indexes 0 and 1. Each two-table report
                     ' pairs a data table at index 0 with its matching security table at index 1.
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Folders]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FolderSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Folders]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FolderSecurity]"
                     Else
-                        Tables(0) = "[tblUserGroups-Folders]"
-                        Tables(1) = "[tblUserGroups-FolderSecurity]"
+                        arrTables(0) = "[tblUserGroups-Folders]"
+                        arrTables(1) = "[tblUserGroups-FolderSecurity]"
                     End If
                 Case "Report211" 'Folders in each Folder
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups-FolderSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups-FolderSecurity]"
                     Else
-                        Tables(0) = "[tblFolders-UserGroups]"
-                        Tables(1) = "[tblFolders-UserGroups-FolderSecurity]"
+                        arrTables(0) = "[tblFolders-UserGroups]"
+                        arrTables(1) = "[tblFolders-UserGroups-FolderSecurity]"
                     End If
                 Case "Report223" 'Files User owns
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Files]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FileSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Files]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FileSecurity]"
                     Else
-                        Tables(0) = "[tblUserGroups-Files]"
-                        Tables(1) = "[tblUserGroups-FileSecurity]"
+                        arrTables(0) = "[tblUserGroups-Files]"
+                        arrTables(1) = "[tblUserGroups-FileSecurity]"
                     End If
                 Case "Report212" 'Files in each Folder
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups-FileSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups-FileSecurity]"
                     Else
-                        Tables(0) = "[tblFiles-UserGroups]"
-                        Tables(1) = "[tblFiles-UserGroups-FileSecurity]"
+                        arrTables(0) = "[tblFiles-UserGroups]"
+                        arrTables(1) = "[tblFiles-UserGroups-FileSecurity]"
                     End If
                 Case "Report213" 'Folder - User Direct Permission report
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-FolderPermissions]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-FolderPermissionsSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-FolderPermissions]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-FolderPermissionsSecurity]"
                     Else
-                        Tables(0) = "[tblFolders-Users-FolderPermissions]"
-                        Tables(1) = "[tblFolders-User-FolderPermissionsSecurity]"
+                        arrTables(0) = "[tblFolders-Users-FolderPermissions]"
+                        arrTables(1) = "[tblFolders-User-FolderPermissionsSecurity]"
                     End If
                 Case "Report214" 'Folder - User - Effective Permissions Report on subfolders
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-EffectivePermissions]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-EffectivePermissionsSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-EffectivePermissions]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-EffectivePermissionsSecurity]"
                     Else
-                        Tables(0) = "[tblFolders-Users-EffectivePermissions]"
-                        Tables(1) = "[tblFolders-User-EffectivePermissionsSecurity]"
+                        arrTables(0) = "[tblFolders-Users-EffectivePermissions]"
+                        arrTables(1) = "[tblFolders-User-EffectivePermissionsSecurity]"
                     End If
                 Case "Report224" 'Folder specific permission Report on Parent folder
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity]"
                     Else
-                        Tables(0) = "[tblFolders-Specific-EffectivePermissions]"
-                        Tables(1) = "[tblFolders-Specific-EffectivePermissionsSecurity]"
+                        arrTables(0) = "[tblFolders-Specific-EffectivePermissions]"
+                        arrTables(1) = "[tblFolders-Specific-EffectivePermissionsSecurity]"
                     End If
                 Case "Report215" 'File - User - Effective Permissions Report on files
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Users-EffectivePermissions]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-User-EffectivePermissionsSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Users-EffectivePermissions]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-User-EffectivePermissionsSecurity]"
                     Else
-                        Tables(0) = "[tblFiles-Users-EffectivePermissions]"
-                        Tables(1) = "[tblFiles-User-EffectivePermissionsSecurity]"
+                        arrTables(0) = "[tblFiles-Users-EffectivePermissions]"
+                        arrTables(1) = "[tblFiles-User-EffectivePermissionsSecurity]"
                     End If
                 Case "Report225" 'File specific permissions Report on files
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions]"
-                        Tables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity]"
+                        arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions]"
+                        arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity]"
                     Else
-                        Tables(0) = "[tblFiles-Specific-EffectivePermissions]"
-                        Tables(1) = "[tblFiles-Specific-EffectivePermissionsSecurity]"
+                        arrTables(0) = "[tblFiles-Specific-EffectivePermissions]"
+                        arrTables(1) = "[tblFiles-Specific-EffectivePermissionsSecurity]"
                     End If
                 Case "Report255" 'Simple Search on Folders
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
                         ' The search reports use the fixed "PowerSearch" prefix instead of
                         ' Gstr_TableTimeStamp, so their table names do not change with the stamp.
-                        Tables(0) = "[PowerSearchtblFolders-PowerSearch-Property]"
-                        Tables(1) = "[PowerSearchtblFolders-PowerSearch-Security]"
+                        arrTables(0) = "[PowerSearchtblFolders-PowerSearch-Property]"
+                        arrTables(1) = "[PowerSearchtblFolders-PowerSearch-Security]"
                     Else
-                        Tables(0) = "[tblFolders-PowerSearch-Property]"
-                        Tables(1) = "[tblFolders-PowerSearch-Security]"
+                        arrTables(0) = "[tblFolders-PowerSearch-Property]"
+                        arrTables(1) = "[tblFolders-PowerSearch-Security]"
                     End If
                 Case "Report256" 'Audit Search on Folders
-                    ReDim Tables(1)
+                    ReDim arrTables(1)
                     If ADConnectionManager.BackEndDatabase = 1 Then
-                        Tables(0) = "[PowerSearchtblFolders-AuditPowerSearch-Property]"
-                        Tables(1) = "[PowerSearchtblFolders-AuditPowerSearch-Security]"
+                        arrTables(0) = "[PowerSearchtblFolders-AuditPowerSearch-Property]"
+                        arrTables(1) = "[PowerSearchtblFolders-AuditPowerSearch-Security]"
                     Else
-                        Tables(0) = "[tblFolders-AuditPowerSearch-Property]"
-                        Tables(1) = "[tblFolders-AuditPowerSearch-Security]"
+                        arrTables(0) = "[tblFolders-AuditPowerSearch-Property]"
+                        arrTables(1) = "[tblFolders-AuditPowerSearch-Security]"
                     End If
 
             End Select
             ' Callers receive the result of VB6.CopyArray rather than the array that was just
             ' filled.
-            Tables = CType(VB6.CopyArray(Tables), String())
+            Tables = CType(VB6.CopyArray(arrTables), String())
         End Get
     End Property
 
