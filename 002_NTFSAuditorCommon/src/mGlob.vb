@@ -709,13 +709,13 @@ Public Module mGlob
             'determine whether to copy or move
             Dim newDir As DirectoryInfo = New DirectoryInfo(CommonUserDataPath)
             Dim existingDir As DirectoryInfo = New DirectoryInfo(existingPath)
-            Dim isNewDirSubPathOfExistingDirPath As Boolean = newDir.FullName.StartsWith(existingDir.FullName + "\")
+            Dim isNewDirSubPathOfExistingDirPath As Boolean = newDir.FullName.StartsWith(existingDir.FullName + Path.DirectorySeparatorChar)
 
             ' Settings are moved or copied only when the folders really differ
-            ' (case-insensitive) and the old path ends with "\" plus APPDATA_FOLDER. For any
+            ' (case-insensitive) and the old path ends with a separator plus APPDATA_FOLDER. For any
             ' other folder nothing is copied and only a log line is written.
             If String.Compare(existingDir.FullName, newDir.FullName, StringComparison.InvariantCultureIgnoreCase) <> 0 AndAlso
-                existingPath.EndsWith("\" & APPDATA_FOLDER, StringComparison.InvariantCultureIgnoreCase) Then
+                existingPath.EndsWith(Path.DirectorySeparatorChar & APPDATA_FOLDER, StringComparison.InvariantCultureIgnoreCase) Then
                 'get whether the user wants to move or copy the settings
                 Dim dlgCopierConfirmation As New Dialogs.SettingsCopierConfirmationDialog()
                 Dim dlgDialogResult As New System.Windows.Forms.DialogResult()
