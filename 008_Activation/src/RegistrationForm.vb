@@ -1,3 +1,5 @@
+' Stand-in for the hidden registration dialog b.RegistrationForm (missing from the first commit) that
+' LicenseManager.ShowRegistrationDialog opens; written in 008 because it takes a LicenseManager.
 Namespace b
     ''' <summary>
     ''' Stand-in for the hidden registration (About and licence activation) dialog that
