@@ -57,7 +57,7 @@ Friend Class AuditDataUtility
 
         blnReturn = False
         strCriteria = "[Domain Name]=" & Quotes(strDomainName) & " AND [Host Name]=" & Quotes(strHostName)
-        If BackEndDatabase = E.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             temp = "[tblServers]"
         Else
             temp = "[SCPRCOMPtblServers]"
@@ -92,7 +92,7 @@ ErrorRoutine:
         blnReturn = False
         iCount = 0
 
-        If BackEndDatabase = E.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             blnReturn = OpenConnection(objConnection, strDatabase)
         Else
             blnReturn = OpenDBConnectionEx(objConnection, strDatabase)
@@ -106,14 +106,14 @@ ErrorRoutine:
                     If Not objRecordset.EOF Then
                         iCount = objRecordset("Field1").Value
                     End If
-                    If BackEndDatabase = E.MSAccess Then
+                    If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRecordset)
                     Else
                         CloseRecordsetEx(objRecordset)
                     End If
                 End If
             End If
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConnection)
             Else
                 CloseDBConnectionEx(objConnection)
@@ -122,7 +122,7 @@ ErrorRoutine:
 ExitRoutine:
         GetRecordCount = iCount
         If Not objConnection Is Nothing Then
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(objRecordset)
             Else
                 CloseRecordsetEx(objRecordset)
@@ -130,7 +130,7 @@ ExitRoutine:
         End If
 
         If Not objConnection Is Nothing Then
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConnection)
             Else
                 CloseDBConnectionEx(objConnection)
@@ -282,7 +282,7 @@ ErrorRoutine:
         Dim blnReturn As Boolean
         blnReturn = False
 
-        If BackEndDatabase = E.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If OpenConnection(objConnection, strDatabaseName) Then
                 objConnection.Execute("Delete from " & strTableName & _
                                IIf(Len(strCondition) > 0, " WHERE " & strCondition, ""), , 128S)
@@ -298,7 +298,7 @@ ErrorRoutine:
 
 ExitRoutine:
         If Not objConnection Is Nothing Then
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConnection)
             Else
                 CloseDBConnectionEx(objConnection)
@@ -332,7 +332,7 @@ ErrorRoutine:
         strCriteria = "[Domain Name]=" & Quotes(strDomainName)
         blnReturn = True
 
-        If BackEndDatabase = E.SQL Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             temp = "SCPRCOMP"
         End If
 
@@ -340,7 +340,7 @@ ErrorRoutine:
 
         If iRecCount = 0 Then
 
-            blnReturn = m_objScanProfile.GetComputers(strDomainName, varComputerList, iCompCount, 0)
+            blnReturn = m_objScanProfile.EnumerateDomain(strDomainName, varComputerList, iCompCount, 0)
 
             If blnReturn Then
                 If iCompCount > 0 Then
@@ -389,7 +389,7 @@ ErrorRoutine:
         If Not IsNothing(varComputerList) Then
             Cursor.Current = Cursors.WaitCursor
 
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 blnConnectionOpened = OpenConnection(objConnection, strDatbaseName)
             Else
                 blnConnectionOpened = OpenDBConnectionEx(objConnection, strDatbaseName)
@@ -397,7 +397,7 @@ ErrorRoutine:
 
             If blnConnectionOpened Then
 
-                If BackEndDatabase = E.MSAccess Then
+                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     blnRecordsetOpened = OpenRecordSet(objRecordset, "SELECT * FROM [tblServers] WHERE 1=2", _
                         objConnection, ScanConstants.CursorTypeEnum.adOpenForwardOnly, ScanConstants.LockTypeEnum.adLockOptimistic, ScanConstants.CursorLocationEnum.adUseServer)
                 Else
@@ -426,7 +426,7 @@ ExitRoutine:
         SaveComputerList = blnReturn
 
         If Not objRecordset Is Nothing Then
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(objRecordset)
             Else
                 CloseRecordsetEx(objRecordset)
@@ -434,7 +434,7 @@ ExitRoutine:
         End If
 
         If Not objConnection Is Nothing Then
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConnection)
             Else
                 CloseDBConnectionEx(objConnection)
@@ -469,7 +469,7 @@ ErrorRoutine:
 
         blnReturn = True
 
-        If BackEndDatabase = E.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             temp = "[tblDomains]"
         Else
             temp = "[SCPRCOMPtblDomains]"
@@ -523,7 +523,7 @@ ErrorRoutine:
             Cursor.Current = Cursors.WaitCursor
 
 
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 blnConnectionOpened = OpenConnection(objConnection, strDatbaseName)
             Else
                 blnConnectionOpened = OpenDBConnectionEx(objConnection, strDatbaseName)
@@ -531,7 +531,7 @@ ErrorRoutine:
 
             If blnConnectionOpened Then
 
-                If BackEndDatabase = E.MSAccess Then
+                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     blnRecordsetOpened = OpenRecordSet(objRecordset, "SELECT * FROM [tblDomains] WHERE 1=2", _
                     objConnection, ScanConstants.CursorTypeEnum.adOpenForwardOnly, ScanConstants.LockTypeEnum.adLockOptimistic, ScanConstants.CursorLocationEnum.adUseServer)
                 Else
@@ -564,7 +564,7 @@ ExitRoutine:
         SaveDomainList = blnReturn
 
         If Not objRecordset Is Nothing Then
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(objRecordset)
             Else
                 CloseRecordsetEx(objRecordset)
@@ -572,7 +572,7 @@ ExitRoutine:
         End If
 
         If Not objConnection Is Nothing Then
-            If BackEndDatabase = E.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConnection)
             Else
                 CloseDBConnectionEx(objConnection)
@@ -731,7 +731,7 @@ ErrorRoutine:
         Dim temp As String = String.Empty
 
 
-        If BackEndDatabase = E.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             temp = "[tblServers]"
         Else
             temp = "[SCPRCOMPtblServers]"
@@ -743,7 +743,7 @@ ErrorRoutine:
 
         If iRecCount = 0 Then
 
-            blnReturn = m_objUserProfile.GetComputers(strDomainName, varComputerList, iCompCount, 0)
+            blnReturn = m_objUserProfile.EnumerateDomain(strDomainName, iCompCount, varComputerList, 0)
 
             If blnReturn Then
                 If iCompCount > 0 Then

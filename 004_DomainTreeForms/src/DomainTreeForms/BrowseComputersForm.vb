@@ -153,11 +153,11 @@ Friend Class BrowseComputersForm
                         ' The torch key marks a domain whose computers have not been loaded yet.
                         If lnode.FirstNode.ImageKey = "torch" Then
 
-                            If ADConnectionManager.EnumerationMode = ADConnectionManager.ADEnumerationMode.WindowsNT Then
+                            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                                 ' IIf evaluates both branches, so mGlob.CurrentPath("Hosts.lst",
                                 ' True) is called even when the back end is not Access.
-                                LoadComputersToTree(IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.ADConnectionType.Access, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), lnode, clsADO, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
-                            ElseIf ADConnectionManager.EnumerationMode = ADConnectionManager.ADEnumerationMode.ActiveDirectory Then
+                                LoadComputersToTree(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), lnode, clsADO, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
+                            ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                                 LoadComputersToTreeForAD(lnode, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
                             End If
 
@@ -276,7 +276,7 @@ Friend Class BrowseComputersForm
         If Not mblnFormCreationStatus Then
             mblnFormCreationStatus = True
             'Transfer the Domains of the Scan Profile into The TreeView
-            If ADConnectionManager.EnumerationMode = ADConnectionManager.ADEnumerationMode.ActiveDirectory Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 TransferSelectedServersForAD(tvwEnterprise)
             Else
                 TransferSelectedServers(tvwEnterprise)
@@ -313,7 +313,7 @@ Friend Class BrowseComputersForm
 
         ' cmdNewDirectoryContext_Click only acts in Active Directory mode, so the button is hidden
         ' otherwise.
-        If ADConnectionManager.EnumerationMode = ADConnectionManager.ADEnumerationMode.ActiveDirectory Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             cmdNewDirectoryContext.Visible = True
         Else
             cmdNewDirectoryContext.Visible = False
@@ -324,14 +324,14 @@ Friend Class BrowseComputersForm
         ' Hosts.lst file. Otherwise it uses [SCPRCOMPtblServers] in "NTFSSecurityAuditor-" plus
         ' the machine name, e.g. "NTFSSecurityAuditor-WS01". The same data source is passed to
         ' LoadComputersToTree.
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.ADConnectionType.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             DatabaseName = "[tblServers]"
         Else
             DatabaseName = "[SCPRCOMPtblServers]"
         End If
 
         'Clear All Records in tblServers 
-        Call clsADO.DeleteRecords(DatabaseName, IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.ADConnectionType.Access, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), "")
+        Call clsADO.DeleteRecords(DatabaseName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), "")
 
     End Sub
 
@@ -432,8 +432,8 @@ ErrLine:
                 strKey = ichildNode.Name
                 Call GetTreeNode(strKey, tvwEnterprise, lnode)
                 If Not lnode Is Nothing Then
-                    If ADConnectionManager.EnumerationMode = ADConnectionManager.ADEnumerationMode.WindowsNT Then
-                        LoadComputersToTree(IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.ADConnectionType.Access, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), lnode, clsADO, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
+                    If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
+                        LoadComputersToTree(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), lnode, clsADO, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
                     Else
                         LoadComputersToTreeForAD(lnode, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
                     End If
@@ -671,7 +671,7 @@ ErrLine:
     ''' </summary>
     Private Sub cmdNewDirectoryContext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNewDirectoryContext.Click
         Try
-            If ADConnectionManager.EnumerationMode = ADConnectionManager.ADEnumerationMode.ActiveDirectory Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 ADConnectionManager.GetBindingOptions("", False, Nothing)
                 TransferSelectedServersForAD(tvwEnterprise)
             End If
@@ -700,8 +700,8 @@ ErrLine:
                 System.Windows.Forms.Application.DoEvents()
                 LockWindowUpdate(Me.Handle.ToInt32)
 
-                If ADConnectionManager.EnumerationMode = ADConnectionManager.ADEnumerationMode.WindowsNT Then
-                    LoadComputersToTree(IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.ADConnectionType.Access, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), lnode, clsADO, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
+                If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
+                    LoadComputersToTree(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), lnode, clsADO, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
                 Else
                     LoadComputersToTreeForAD(lnode, tvwEnterprise, mstrErrLogFileName, "SCPRCOMP")
                 End If

@@ -26,7 +26,10 @@ Module DomainScanFunctions
     ''' Passing a window handle suspends drawing for that window, and passing 0 releases the lock.
     ''' Only one window can be locked at a time.
     ''' </summary>
-    Public Declare Function LockWindowUpdate Lib "user32" (ByVal hwndLock As Integer) As Integer
+    Public Function LockWindowUpdate(ByVal hwndLock As Integer) As Integer
+        ' user32 does not load here: stubs/ holds the call.
+        Return User32.LockWindowUpdate(hwndLock)
+    End Function
 
 #Region "Variables Declaration"
     Private mstrErrorLogFileName As String = String.Empty
@@ -62,7 +65,7 @@ Module DomainScanFunctions
             ' Print writes without a line break, and PrintLine ends the record. Each line reads
             ' "MM-DD-YYYY HH:MM:SS", three spaces, then module-function, host, error number and
             ' message separated by tabs.
-            Print(intFileHandle, New Object(0) {Support.Format(Month(Now), "0#") & "-" & Support.Format(Day(Now), "0#") & "-" & Support.Format(Year(Now), "####")})
+            Print(intFileHandle, New Object(0) {Support.Format(Month(Now), "0#") & "-" & Support.Format(DateAndTime.Day(Now), "0#") & "-" & Support.Format(Year(Now), "####")})
             Print(intFileHandle, New Object(0) {" " & Support.Format(Hour(Now), "0#") & ":" & Support.Format(Minute(Now), "0#") & ":" & Support.Format(Second(Now), "0#")})
             PrintLine(intFileHandle, New Object(0) {Space(3) & strModuleName & "-" & strFunctionName & vbTab & strHostName & vbTab & lngErrorNumber & vbTab & strErrorMessage})
         End If
@@ -518,7 +521,7 @@ err_Init:
         Try
             ' This uses the Jet 4.0 provider, which is available only to 32-bit processes. On
             ' failure dbConnection may hold an unopened connection while False is returned.
-            dbConnection = New System.Data.OleDb.OleDbConnection("Provider = Microsoft.jet.oledb.4.0; data source = " & DataSource)
+            dbConnection = New OleDb.OleDbConnection("Provider = Microsoft.jet.oledb.4.0; data source = " & DataSource)
             dbConnection.Open()
             bSuccess = True
         Catch exp As Exception
@@ -1127,11 +1130,11 @@ Err_Init:
     '*********************************************************************
     Public Function CheckSQLExistence(ByVal SQLDBName As String, ByVal ErrorLogFileName As String) As Boolean
         Dim bExistStatus As Boolean = False
-        Dim objConnection As System.Data.SqlClient.SqlConnection
+        Dim objConnection As SqlClient.SqlConnection
         Dim strConnectionString As String = String.Empty
         Dim varDBNameCount As Object = Nothing
         Dim command As SqlClient.SqlCommand
-        objConnection = New System.Data.SqlClient.SqlConnection
+        objConnection = New SqlClient.SqlConnection
         Dim strSqlDBName As String
         strSqlDBName = String.Empty
         Dim varCount As Integer = 0
@@ -1146,7 +1149,7 @@ Err_Init:
                 ' query.
                 strConnectionString = "Select count(*) from sys.databases where name= @DatabaseName"
                 If OpenSQLConnection(objConnection, "Master", ErrorLogFileName) Then
-                    varDBNameCount = New System.Data.SqlClient.SqlCommand(strConnectionString, objConnection)
+                    varDBNameCount = New SqlClient.SqlCommand(strConnectionString, objConnection)
                     varDBNameCount.Parameters.AddWithValue("@DatabaseName", SQLDBName)
                     varCount = varDBNameCount.ExecuteScalar()
                     If varCount > 0 Then
@@ -1168,11 +1171,11 @@ Err_Init:
     '* Creates the sql server database with the given name
     '*********************************************************************
     Public Function CreateSQLDatabase(ByVal SQLDBName As String, ByVal ErrorLogFileName As String) As Boolean
-        Dim objCommand As System.Data.SqlClient.SqlCommand
-        Dim objConnection As System.Data.SqlClient.SqlConnection
+        Dim objCommand As SqlClient.SqlCommand
+        Dim objConnection As SqlClient.SqlConnection
         Dim strConnectionString As String = String.Empty
         Dim varDBNameCount As Object = Nothing
-        objConnection = New System.Data.SqlClient.SqlConnection
+        objConnection = New SqlClient.SqlConnection
         Dim strSqlDatabaseName As String
         Dim strConnectionInfo As String
         Dim bStatus As Boolean
@@ -1186,7 +1189,7 @@ Err_Init:
                     ' The name is bracket-quoted and any ] inside it is doubled, so "a]b" becomes
                     ' [a]]b].
                     strSqlDatabaseName = "Create database [" & Replace(SQLDBName, "]", "]]") & "]"
-                    objCommand = New System.Data.SqlClient.SqlCommand(strSqlDatabaseName, objConnection)
+                    objCommand = New SqlClient.SqlCommand(strSqlDatabaseName, objConnection)
                     Call objCommand.ExecuteNonQuery()
                     ' The function returns True only when the CREATE ran. A non-SQL backend, a
                     ' failed open or an exception all leave the default False.
@@ -1205,7 +1208,7 @@ Err_Init:
     '* Description:
     '* Closes the connection object
     '*********************************************************************
-    Public Function CloseSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False, Optional ByVal ErrorLogFileName As String = Nothing) As Boolean
+    Public Function CloseSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False, Optional ByVal ErrorLogFileName As String = Nothing) As Boolean
         CloseSQLConnection = False
         Try
             If ADConnectionManager.BackEndDatabase = 1 Then
@@ -1236,21 +1239,21 @@ Err_Init:
     '* Input: source name
     '* Returns: boolean - success or failure
     '*********************************************************************
-    Public Function OpenSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master", Optional ByVal ErrorLogFileName As String = Nothing) As Boolean
+    Public Function OpenSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master", Optional ByVal ErrorLogFileName As String = Nothing) As Boolean
         OpenSQLConnection = False
         Dim strConnectionString As String = String.Empty
 
         Try
             ' The auth mode decides between SQL login credentials and integrated Windows security.
             ' Any other mode leaves the string empty, so Open throws and False is returned.
-            If ADConnectionManager.CurrentAuthMode = AuthenticationMode.SQLServer Then
+            If ADConnectionManager.CurrentAuthMode = AuthenticationMode.SQLAuthentication Then
                 strConnectionString = "Data Source=" & ADConnectionManager.SQLServerName & ";Initial Catalog=" & strDatabaseName & ";User ID=" & ADConnectionManager.SQLServerUserName & ";Password=" & ADConnectionManager.SQLServerUserPassword
-            ElseIf ADConnectionManager.CurrentAuthMode = AuthenticationMode.WindowsSecurity Then
+            ElseIf ADConnectionManager.CurrentAuthMode = AuthenticationMode.WindowsAuthentication Then
                 strConnectionString = "Data Source=" & ADConnectionManager.SQLServerName & ";Initial Catalog=" & strDatabaseName & ";Integrated Security=SSPI"
             End If
             ' The caller's reference is replaced by a new connection. Any connection it held
             ' before is not closed here.
-            objConnectionObject = New System.Data.SqlClient.SqlConnection(strConnectionString)
+            objConnectionObject = New SqlClient.SqlConnection(strConnectionString)
             objConnectionObject.Open()
             OpenSQLConnection = True
         Catch exp As Exception
@@ -1294,11 +1297,11 @@ Err_Init:
     '*********************************************************************
     Public Function CheckProfileTableExistence(ByVal SQLDBName As String, ByVal ErrorLogFileName As String, ByVal strResourceToCheck As String) As Boolean
         Dim bExistStatus As Boolean = False
-        Dim objConnection As System.Data.SqlClient.SqlConnection
+        Dim objConnection As SqlClient.SqlConnection
         Dim strConnectionString As String = String.Empty
         Dim varDBNameCount As Object = Nothing
-        Dim command As System.Data.SqlClient.SqlCommand
-        objConnection = New System.Data.SqlClient.SqlConnection
+        Dim command As SqlClient.SqlCommand
+        objConnection = New SqlClient.SqlConnection
         Dim strSqlDBName As String
         strSqlDBName = String.Empty
         Dim varCount As Integer = 0
@@ -1311,7 +1314,7 @@ Err_Init:
             If ADConnectionManager.BackEndDatabase = 1 Then
                 strConnectionString = "Select count(*) from sys.databases where name= @DatabaseName"
                 If OpenSQLConnection(objConnection, "Master", ErrorLogFileName) Then
-                    varDBNameCount = New System.Data.SqlClient.SqlCommand(strConnectionString, objConnection)
+                    varDBNameCount = New SqlClient.SqlCommand(strConnectionString, objConnection)
                     varDBNameCount.Parameters.AddWithValue("@DatabaseName", SQLDBName)
                     varCount = varDBNameCount.ExecuteScalar()
                     If varCount > 0 Then

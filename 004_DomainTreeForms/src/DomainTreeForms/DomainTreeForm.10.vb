@@ -65,7 +65,7 @@ Partial Friend Class DomainTreeForm
 
         ' Access uses the bare table name inside its own database file. Other back ends prefix the
         ' table with its resource name and bracket the whole so it reads as one identifier.
-        If ADConnectionManager.BackEndDatabase = mVariables.BackEndDatabaseEnum.BED_ACCESS Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If blnFromSchedule Then
                 strTemp = "tblDomainScanOption"
                 strDatabaseQyery = _dataHandler.DbName("TempScheduleInfo")
@@ -96,7 +96,7 @@ Partial Friend Class DomainTreeForm
             strSQL = strSQL + " And [TaskName] = " & Quotes(strTaskName)
         End If
 
-        If ADConnectionManager.BackEndDatabase = mVariables.BackEndDatabaseEnum.BED_ACCESS Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             Conn = CreateObject("ADODB.Connection")
             isConnected = OpenConnection(Conn, strDatabaseQyery)
             If isConnected Then
@@ -125,13 +125,13 @@ Partial Friend Class DomainTreeForm
                     Rs("TaskName") = strTaskName
                 End If
                 Rs.Update()
-                If ADConnectionManager.BackEndDatabase = mVariables.BackEndDatabaseEnum.BED_ACCESS Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(Rs, True)
                 Else
                     CloseRecordsetEx(Rs)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = mVariables.BackEndDatabaseEnum.BED_ACCESS Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(Conn)
             Else
                 CloseDBConnectionEx(Conn)
@@ -155,7 +155,7 @@ Err_Handler:
 
         ' Callers get SERVER_PROFILE and False when Initialize fails or an error occurs before the
         ' lookup.
-        ProfileType = mVariables.ScanProfileTypeEnum.SERVER_PROFILE
+        ProfileType = mVariables.ScanProfileTypeEnum.spTypeUnknown
 
         Dim objScanProfile As New NTFSAuditorDomainScanner.ScanProfile()
         If objScanProfile.Initialize(CurrentPath(Nothing, True), _
@@ -196,9 +196,9 @@ ErrHandler1:
 
         ATTreeView.ImageList = img16by16
         ' In any other enumeration mode the tree is not filled.
-        If ADConnectionManager.EnumerationMode = mVariables.EnumerationModeEnum.BASIC Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
             PopulateDomainNodes(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
-        ElseIf ADConnectionManager.EnumerationMode = mVariables.EnumerationModeEnum.ADVANCED Then
+        ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             ADConnectionManager.GetADDomainsEX(ATTreeView, ABOnlyDomains, ABWithRoot, _
                         AStr_SelPict, AB_Forced)
         End If
@@ -224,11 +224,11 @@ ErrHandler1:
         ATTreeView.Refresh()
         LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32())
         Processing = True
-        If ADConnectionManager.EnumerationMode = mVariables.EnumerationModeEnum.BASIC Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
             Call PopulateDomainNodes(ATTreeView, _
                         ANodeDomain, ABWithSelectedPicture, AStr_SelPict, _
                         AStr_DomainName, ABWithRoot)
-        ElseIf ADConnectionManager.EnumerationMode = mVariables.EnumerationModeEnum.ADVANCED Then
+        ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             Dim strDomainName As String
             Dim IsLocalToDomain As Boolean
             Dim ISPasswordExist As Boolean

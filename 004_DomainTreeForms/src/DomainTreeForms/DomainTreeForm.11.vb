@@ -6,7 +6,7 @@ Partial Friend Class DomainTreeForm
     ''' a domain node given) they go under that node in "DC" and "WKC" groups; otherwise the tree is
     ''' cleared first and they go under ANodeDomain if one is given, or at the top level of ATree.
     ''' </summary>
-    Sub AddNodesForShares(ByRef ATree As System.Windows.Forms.TreeView, ByRef ANodeDomain As System.Windows.Forms.TreeNode, _
+    Shared Sub AddNodesForShares(ByRef ATree As System.Windows.Forms.TreeView, ByRef ANodeDomain As System.Windows.Forms.TreeNode, _
 ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional ByRef AStr_DomainName As String = "", Optional ByRef ABWithRoot As Boolean = True)
         Dim lConCat As New Object
         Dim lConn As Object = Nothing

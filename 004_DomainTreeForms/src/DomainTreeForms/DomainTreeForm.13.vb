@@ -106,24 +106,24 @@ Partial Friend Class DomainTreeForm
 
         ' Emptying both tables makes the HasData check below fail, so the list is rebuilt.
         If BReloadDomains Then
-            If ADConnectionManager.BackEndDatabase = eBackEndDBType.xMDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.Zap("tblDomains", mGlob.CurrentPath("ARKMain.lst", True), "")
                 mGlob.Zap("tblServers", mGlob.CurrentPath("ARKMain.lst", True), "")
                 strSQL = "Select * from [tblDomains]"
-            ElseIf ADConnectionManager.BackEndDatabase = eBackEndDBType.xSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 mGlob.ZapSQLTable("[MainDBtblDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 mGlob.ZapSQLTable("[MainDBtblServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 strSQL = "Select * from [MainDBtblDomains]"
             End If
         Else
-            If ADConnectionManager.BackEndDatabase = eBackEndDBType.xMDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 strSQL = "Select * from [tblDomains]"
-            ElseIf ADConnectionManager.BackEndDatabase = eBackEndDBType.xSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 strSQL = "Select * from [MainDBtblDomains]"
             End If
         End If
         ' The SQL back end is addressed by a per-machine name, and MDB by the list file path.
-        If Not mGlob.HasData(strSQL, CStr(IIf(ADConnectionManager.BackEndDatabase = eBackEndDBType.xSQL, "NTFSSecurityAuditor-" & My.Computer.Name, mGlob.CurrentPath("ARKMain.lst", True)))) Then
+        If Not mGlob.HasData(strSQL, CStr(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL, "NTFSSecurityAuditor-" & My.Computer.Name, mGlob.CurrentPath("ARKMain.lst", True)))) Then
 
             If strTagString = "greencomputer" Then
                 ' Only the "greencomputer" tree records the refresh time.
@@ -131,7 +131,7 @@ Partial Friend Class DomainTreeForm
             End If
             LocAdoRecordSet1 = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             LocAdoRecordSet1.ErrorLogFileName = mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-            If ADConnectionManager.BackEndDatabase = eBackEndDBType.xMDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 LocAdoRecordSet1.IsMDB = True
             Else
                 LocAdoRecordSet1.IsMDB = False
@@ -144,7 +144,7 @@ Partial Friend Class DomainTreeForm
                 LocAdoRecordSet1.rsSQLConnct = LocAdoRecordSet
             End If
             LocAdoRecordSet1.GetDomainList(mGlob.CurrentPath("ARKMain.lst", True))
-            If Not ADConnectionManager.BackEndDatabase = eBackEndDBType.xMDB Then
+            If Not ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordsetEx(LocAdoRecordSet)
                 mGlob.CloseDBConnectionEx(LocAdoConnection)
             End If
@@ -156,7 +156,7 @@ Partial Friend Class DomainTreeForm
         RecordSet = CreateObject("ADODB.Connection")
         Connection = CreateObject("ADODB.Recordset")
 
-        If ADConnectionManager.BackEndDatabase = eBackEndDBType.xMDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             RecordSet = CreateObject("ADODB.Connection")
             Connection = CreateObject("ADODB.Recordset")
             blnRes = mGlob.OpenConnection(RecordSet, _dataHandler.DbName("DomainList"))
@@ -164,7 +164,7 @@ Partial Friend Class DomainTreeForm
                 blnReturn = mGlob.OpenRecordSet(Connection, "Select * from [tblDomains]", RecordSet, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             End If
 
-        ElseIf ADConnectionManager.BackEndDatabase = eBackEndDBType.xSQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnRes = mGlob.OpenDBConnectionEx(RecordSet, _dataHandler.SingleSQLDbName("DomainList"))
             If blnRes Then
                 blnReturn = mGlob.OpenRecordsetEx(RecordSet, Connection, "Select * from [MainDBtblDomains]")
@@ -221,7 +221,7 @@ Partial Friend Class DomainTreeForm
 ' Reached both after the normal path and after an error, through Resume LERR_. The close calls
 ' therefore always run.
 LERR_:
-        If ADConnectionManager.BackEndDatabase = eBackEndDBType.xMDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             mGlob.CloseRecordset(Connection, True)
             mGlob.CloseConnection(RecordSet)
         Else
@@ -245,7 +245,7 @@ LERR:
         Dim strDBName As String
         Dim strSQL As String
         Dim strResTable As String = String.Empty
-        If ADConnectionManager.BackEndDatabase = eBackEndDBType.xMDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If blnFromSchedule Then
                 strDBName = _dataHandler.DbName("TempScheduleInfo")
             Else
@@ -276,12 +276,12 @@ LERR:
             ' alone.
             strSQL = strSQL & " AND [TaskName] IS NULL"
         End If
-        If ADConnectionManager.BackEndDatabase = eBackEndDBType.xMDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             Call mGlob.Zap(strTableName, strDBName, strSQL)
         Else
             Call mGlob.ZapSQLTable(strTableName, strDBName, strSQL)
         End If
-        If ReportHostInputOption = mVariables.ReportHostInputOptionEnum.roScanProfile Then
+        If ReportHostInputOption = mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
             Call SetReportHostInputOption(strReportName, strTaskName, blnFromSchedule, ReportHostInputOption, strProfileName, ScanProfileType)
         End If
     End Sub

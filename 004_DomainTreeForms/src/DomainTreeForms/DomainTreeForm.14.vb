@@ -26,7 +26,7 @@ Partial Friend Class DomainTreeForm
         Dim strResTblQry As String
 
         strTableResName = String.Empty
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If blnFromSchedule Then
                 strDBName = _dataHandler.DbName("TempScheduleInfo")
             Else
@@ -52,7 +52,7 @@ Partial Friend Class DomainTreeForm
         If Not DomainScanFunctions.ISEmpty(strTaskName) Then
             strSQL = strSQL & " And " & "[TaskName] = " & DomainScanFunctions.Quotes(strTaskName)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnTemp = CreateObject("ADODB.Connection")
             blnOK = OpenConnection(cnTemp, strDBName)
             If blnOK Then
@@ -89,14 +89,14 @@ Partial Friend Class DomainTreeForm
                 rsData("Profile Type") = ProfileType
 
                 rsData.Update()
-                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rsData)
                 Else
                     CloseRecordsetEx(rsData)
                 End If
             End If
 
-            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(cnTemp)
             Else
                 CloseDBConnectionEx(cnTemp)
@@ -105,12 +105,12 @@ Partial Friend Class DomainTreeForm
 ' Both the normal path and the error path reach this label. The close helpers therefore get
 ' objects that are already closed, or still Nothing if opening failed.
 ErrHandler:
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rsData)
         Else
             CloseRecordsetEx(rsData)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(cnTemp)
         Else
             CloseDBConnectionEx(cnTemp)
@@ -133,7 +133,7 @@ ResumeHandler:
         Dim strDBName As String
         Dim strTableResName As String = String.Empty
 
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not IsSearchReport Then
                 strDBName = _dataHandler.DbName("Reports")
             Else
@@ -160,13 +160,13 @@ ResumeHandler:
         strSql = strSql
         ' Clears the old rows first. Only UserEnteredHosts writes a new row, so any other option
         ' leaves no row for this report.
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             Zap(strTblResName, strDBName, strSql)
         Else
             ZapSQLTable(strTblResName, strDBName, strSql)
         End If
 
-        If ReportHostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.UserEnteredHosts Then
+        If ReportHostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
             SetPermissionReportHostInputOption(strReportName, ReportHostInputOption, strProfileName, ScanProfileType, strSearchReportName)
         End If
 
@@ -189,7 +189,7 @@ ResumeHandler:
         Dim strResTblQry As String
 
         strTableResName = String.Empty
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strDBName = _dataHandler.DbName("Reports")
         Else
             strDBName = _dataHandler.SingleSQLDbName("Reports")
@@ -200,7 +200,7 @@ ResumeHandler:
 
         strSQL = "Delete from " & strResTblQry & " WHERE " & "[Report Name] = " & DomainScanFunctions.Quotes(strReportName)
 
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnTemp = CreateObject("ADODB.Connection")
             blnOK = OpenConnection(cnTemp, strDBName)
         Else
@@ -213,7 +213,7 @@ ResumeHandler:
             ' for this report name.
             cnTemp.Execute(strSQL, , 128S)
 
-            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rsData = CreateObject("ADODB.Recordset")
                 blnOpen = OpenRecordSet(rsData, "SELECT * FROM " & strResTblQry & " WHERE 1=2", cnTemp)
             Else
@@ -229,26 +229,26 @@ ResumeHandler:
                 rsData("Profile Name") = strProfileName
                 rsData("Profile Type") = ProfileType
                 rsData.Update()
-                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rsData)
                 Else
                     CloseRecordsetEx(rsData)
                 End If
             End If
 
-            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(cnTemp)
             Else
                 CloseDBConnectionEx(cnTemp)
             End If
         End If
 ErrHandler:
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rsData)
         Else
             CloseRecordsetEx(rsData)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(cnTemp)
         Else
             CloseDBConnectionEx(cnTemp)
@@ -438,7 +438,7 @@ ErrHandler:
         Dim strResTblQry As String
 
         strTableResName = String.Empty
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If blnFromSchedule Then
                 strDBName = _dataHandler.DbName("TempScheduleInfo")
             Else
@@ -460,12 +460,12 @@ ErrHandler:
         If Not DomainScanFunctions.ISEmpty(strTaskName) Then
             strSQL = strSQL & " And " & "[TaskName] = " & DomainScanFunctions.Quotes(strTaskName)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnTemp = CreateObject("ADODB.Connection")
             blnOK = OpenConnection(cnTemp, strDBName)
             If blnOK Then
                 rsData = CreateObject("ADODB.Recordset")
-                blnOpen = OpenRecordSet(rsData, "SELECT [Host Input Option], [Profile Name], [Profile Type]" & " FROM " & strResTblQry & strSQL, cnTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.DB_READER, NTFSAuditorCommon.mGlob.LockTypeEnum.DB_LOCK_READONLY)
+                blnOpen = OpenRecordSet(rsData, "SELECT [Host Input Option], [Profile Name], [Profile Type]" & " FROM " & strResTblQry & strSQL, cnTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         Else
             blnOK = OpenDBConnectionEx(cnTemp, strDBName)
@@ -485,13 +485,13 @@ ErrHandler:
                     strProfileName = rsData("Profile Name").Value
                     ProfileType = rsData("Profile Type").Value
                 End If
-                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rsData)
                 Else
                     CloseRecordsetEx(rsData)
                 End If
             End If
-            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(cnTemp)
             Else
                 CloseDBConnectionEx(cnTemp)
@@ -501,12 +501,12 @@ ErrHandler:
         ' The return value is set here so the error path also returns whatever was read before the
         ' failure. The result is 0 when no row matches or the connection fails.
         GetReportHostInputOption = shtUserEnteredSharedFolders
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rsData)
         Else
             CloseRecordsetEx(rsData)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(cnTemp)
         Else
             CloseDBConnectionEx(cnTemp)

@@ -23,7 +23,7 @@ Partial Friend Class DomainTreeForm
 		' Reset the ByRef outputs first, so callers get an empty name and sptUserDefined whenever
 		' no row is read.
 		strProfileName = vbNullString
-		ProfileType = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.sptUserDefined
+		ProfileType = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown
 		Dim strResourceName As String = String.Empty
 
 		' BackEndDatabase 0 uses DbName with ADODB objects created here. Any other value uses the

@@ -43,31 +43,31 @@ Partial Friend Class DomainTreeForm
     ' Emptying both tables makes the HasData check below fail, so a fresh domain lookup always
     ' runs.
     If locSkipNullDN = True Then
-      If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtAccess Then
+      If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
         Call Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
         Call Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
         sSQLDomain = "Select * from [tblDomains]"
-      ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtSQLServer Then
+      ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
         Call ZapSQLTable("[MainDBtblDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
         Call ZapSQLTable("[MainDBtblServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
         sSQLDomain = "Select * from [MainDBtblDomains]"
       End If
     Else
-      If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtAccess Then
+      If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
         sSQLDomain = "Select * from [tblDomains]"
-      ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtSQLServer Then
+      ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
         sSQLDomain = "Select * from [MainDBtblDomains]"
       End If
     End If
   
     ' SQL Server is addressed by a name that includes the machine name, and Access by the
     ' ARKMain.lst file.
-    If mGlob.HasData(sSQLDomain, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtSQLServer, "NTFSSecurityAuditor-" & My.Computer.Name, CurrentPath("ARKMain.lst", True))) = False Then
+    If mGlob.HasData(sSQLDomain, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL, "NTFSSecurityAuditor-" & My.Computer.Name, CurrentPath("ARKMain.lst", True))) = False Then
       If StrSeperator = "greencomputer" Then TreeLastRefreshed = VB.Now()
       Dim PreLookup As Object
       PreLookup = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
       PreLookup.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-      If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtAccess Then
+      If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
         PreLookup.IsMDB = True
       Else
         PreLookup.IsMDB = False
@@ -80,7 +80,7 @@ Partial Friend Class DomainTreeForm
         PreLookup.rsSQLConnct = rsSQL
       End If
       PreLookup.GetDomainList(CurrentPath("ARKMain.lst", True))
-      If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase <> DatabaseType.dtAccess Then
+      If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase <> NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
         Call CloseRecordsetEx(rsSQL)
         Call CloseDBConnectionEx(cnSQL)
       End If
@@ -90,7 +90,7 @@ Partial Friend Class DomainTreeForm
     oCN = CreateObject("ADODB.Connection")
     oRST = CreateObject("ADODB.Recordset")
 
-    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtAccess Then
+    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
       oCN = CreateObject("ADODB.Connection")
       oRST = CreateObject("ADODB.Recordset")
       rc = OpenConnection(oCN, _dataHandler.DbName("DomainList"))
@@ -98,7 +98,7 @@ Partial Friend Class DomainTreeForm
         ' Rows are read once in order, so a forward-only, read-only cursor is enough.
         rsOpened = OpenRecordSet(oRST, "Select * from [tblDomains]", oCN, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly, CursorLocationEnum.adUseClient)
       End If
-    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtSQLServer Then
+    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
       rc = OpenDBConnectionEx(oCN, _dataHandler.SingleSQLDbName("DomainList"))
       If rc = True Then
         rsOpened = OpenRecordsetEx(oCN, oRST, "Select * from [MainDBtblDomains]")
@@ -155,7 +155,7 @@ Partial Friend Class DomainTreeForm
     tmpNode.Expand()
 ' Reached from both the normal path and the error handler, so the connection is always closed.
 PopulateDomainTree_Cleanup:
-    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.dtAccess Then
+    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
       CloseRecordset(oRST, True)
       CloseConnection(oCN)
     Else

@@ -66,7 +66,7 @@ Partial Friend Class DomainTreeForm
 					' The profile key passed to the dialog is the item text; ItemData serves only
 					' as the -1 marker.
 					lngScanProfileKeyID = VB6.GetItemString(cboScanProfiles, cboScanProfiles.SelectedIndex)
-					Call InvokeScanProfileDialog(cboScanProfiles, lngScanProfileKeyID, ScanProfile.ScanProfileCreationDispositionEnum.scpEditProfile, strScanProfileName, CurrentPathNew("", True), CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
+					Call InvokeScanProfileDialog(cboScanProfiles, lngScanProfileKeyID, ScanProfile.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strScanProfileName, CurrentPathNew("", True), CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
 				End If
 			End If
 		End If
@@ -92,7 +92,7 @@ Partial Friend Class DomainTreeForm
 		End If
 		
 		' The new-profile dialog opens even with no valid selection, and then the key stays empty.
-		Call InvokeScanProfileDialog(cboScanProfiles, lngScanProfileKeyID, ScanProfile.ScanProfileCreationDispositionEnum.scpNewProfile, strScanProfileName, CurrentPathNew("", True), CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
+		Call InvokeScanProfileDialog(cboScanProfiles, lngScanProfileKeyID, ScanProfile.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strScanProfileName, CurrentPathNew("", True), CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
 		
 	End Sub
 	
@@ -321,7 +321,7 @@ Partial Friend Class DomainTreeForm
 		blnOpenRs = False
 		strDBName = String.Empty
 		
-		If ADConnectionManager.BackEndDatabase = ResultsViewerDatabaseEnum.Access Then
+		If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			
 			cnDomProp = CreateObject("ADODB.Connection")
 			blnOpenSuccess = OpenConnection(cnDomProp, _dataHandler.DbName("TempScheduleInfo"))
@@ -333,7 +333,7 @@ Partial Friend Class DomainTreeForm
 				blnOpenRs = OpenRecordSet(rsDomProp, "Select * from tblDomainSummaryHostsList where 1=2", cnDomProp, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
 			End If
 			
-		ElseIf ADConnectionManager.BackEndDatabase = ResultsViewerDatabaseEnum.SQLServer Then
+		ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 			
 			blnOpenSuccess = OpenDBConnectionEx(cnDomProp, _dataHandler.SingleSQLDbName("TempScheduleInfo"))
 			' On Access this stays empty, so the delete uses the table name without a prefix.
@@ -370,14 +370,14 @@ Partial Friend Class DomainTreeForm
 					colDomainHosts.Remove(1)
 				Loop 
 				
-				If ADConnectionManager.BackEndDatabase = ResultsViewerDatabaseEnum.Access Then
+				If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 					CloseRecordset(rsDomProp, True)
 				Else
 					CloseRecordsetEx(rsDomProp)
 				End If
 			End If
 			
-			If ADConnectionManager.BackEndDatabase = ResultsViewerDatabaseEnum.Access Then
+			If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				CloseConnection(cnDomProp)
 			Else
 				CloseDBConnectionEx(cnDomProp)

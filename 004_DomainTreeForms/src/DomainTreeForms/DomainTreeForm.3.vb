@@ -25,7 +25,7 @@ Partial Friend Class DomainTreeForm
 
         ' With manual selection and nothing checked, the method returns before anything is seeded
         ' or saved.
-        If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.ManualSelection Then
+        If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
 
             'Check for selection
             If (HasCheckedServers() = False) Then
@@ -42,8 +42,8 @@ Partial Friend Class DomainTreeForm
 
         If (NTFSAuditorCommon.mGlob.GB_FullVersion = False) Then
             If ((Not gobjReportInfo.IsPermissionsReport)) Then
-                If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.ManualSelection) Then
-                ElseIf (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.FromScanProfile) Then
+                If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork) Then
+                ElseIf (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile) Then
                     If (cboScanProfiles.Items.Count > 0) Then
                         If (cboScanProfiles.SelectedIndex > -1) Then
                             ' An entry whose item data is -1 is not taken as a profile, so no name
@@ -56,14 +56,14 @@ Partial Friend Class DomainTreeForm
                     End If
                 End If
             Else
-                If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.ManualSelection) Then
+                If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork) Then
                     If (gobjReportInfo.AllowDomainSelection = False) Then
                         If (Not (tvwEnterprise.SelectedNode Is Nothing)) Then
                             'Select Domain, Computer Or Share
                         End If
                     Else
                     End If
-                ElseIf (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.FromScanProfile) Then
+                ElseIf (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile) Then
                     If (cboScanProfiles.Items.Count > 0) Then
                         If (cboScanProfiles.SelectedIndex > -1) Then
                             If (Not (VB6.GetItemData(cboScanProfiles, cboScanProfiles.SelectedIndex) = -1)) Then
@@ -91,7 +91,7 @@ Partial Friend Class DomainTreeForm
             End If
         End If
 
-        If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.ManualSelection) Then
+        If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork) Then
 
             ' CollectSelectedNodes runs only after this check passes, so it never works on an
             ' empty selection.
@@ -112,14 +112,14 @@ Partial Friend Class DomainTreeForm
         'If dealing with domain report types, add the selected domain names to this tree
         If (gobjReportInfo.IsDomainReport) Then
 
-            If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.ManualSelection) Then
+            If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork) Then
                 'Add selected domain to apply to report
                 If (Not Me.ValidateDomainSelection(tvwApplyToReports, gobjReportInfo.IsDomainReport)) Then
                     Exit Sub
                 Else
                     Me.SaveScheduleRecords(tvwApplyToReports, tvwSelected, gobjReportInfo.IsStandardReport, _hostInputOption, "", 0)
                 End If
-            ElseIf (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.FromScanProfile) Then
+            ElseIf (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile) Then
                 'Add selected domain  to apply to report
                 If (Not Me.CanApplyProfileToNodes(tvwApplyToReports, gobjReportInfo.IsDomainReport)) Then
                     Exit Sub
@@ -142,9 +142,9 @@ Partial Friend Class DomainTreeForm
                                 ' The back end picks the Access or SQL Server variant. If neither
                                 ' matches, no profile is applied, but the dialog still closes with
                                 ' OK.
-                                If ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabase.MSAccess)) Then
+                                If ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB)) Then
                                     Call ApplyScanProfileToSelectedReports(tvwApplyToReports, _hostInputOption, lstrScanProfileName, lenmScanProfileType)
-                                ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabase.MSSQLServer)) Then
+                                ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL)) Then
                                     Call ApplyScanProfileToSelectedReportsSQL(tvwApplyToReports, _hostInputOption, lstrScanProfileName, lenmScanProfileType)
                                 End If
                             End If
@@ -155,10 +155,10 @@ Partial Friend Class DomainTreeForm
         Else
             'Add compuers for HF-84
             If (gobjReportInfo.IsPermissionsReport = False) Then
-                If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.ManualSelection) Then
+                If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork) Then
                     Me.SaveScheduleRecordsEx(tvwApplyToReports, tvwSelected, gobjReportInfo.IsStandardReport, _hostInputOption, "", 0)
                 Else
-                    If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.FromScanProfile) Then
+                    If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile) Then
                         If (cboScanProfiles.Items.Count > 0) Then
                             If (cboScanProfiles.SelectedIndex > -1) Then
                                 If (Not (VB6.GetItemData(cboScanProfiles, cboScanProfiles.SelectedIndex) = -1)) Then
@@ -169,9 +169,9 @@ Partial Friend Class DomainTreeForm
                                         Exit Sub
                                     End If
 
-                                    If ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabase.MSAccess)) Then
+                                    If ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB)) Then
                                         Call ApplyScanProfileToSelectedReports(tvwApplyToReports, _hostInputOption, lstrScanProfileName, lenmScanProfileType)
-                                    ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabase.MSSQLServer)) Then
+                                    ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL)) Then
                                         Call ApplyScanProfileToSelectedReportsSQL(tvwApplyToReports, _hostInputOption, lstrScanProfileName, lenmScanProfileType)
                                     End If
                                 End If
@@ -183,7 +183,7 @@ Partial Friend Class DomainTreeForm
                 ' When OperationMode is False, hosts are saved per node of the apply-to tree. When
                 ' it is True, they are saved under a single report name.
                 If (gobjReportInfo.OperationMode = False) Then
-                    If (_hostInputOption <> NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.FromScanProfile) Then
+                    If (_hostInputOption <> NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile) Then
                         Call Me.SaveScheduleHostInputs(tvwApplyToReports, tvwSelected, gobjReportInfo.EnumObjectType)
                     Else
 
@@ -253,7 +253,7 @@ Partial Friend Class DomainTreeForm
                         End If
                     End If
                 Else
-                    If (_hostInputOption <> NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.FromScanProfile) Then
+                    If (_hostInputOption <> NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile) Then
                         If (gobjReportInfo.IsSearchReport) Then
                             ' Search reports store their hosts under TempReportName rather than
                             ' ReportName.

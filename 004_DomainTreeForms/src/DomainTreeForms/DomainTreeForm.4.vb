@@ -32,11 +32,11 @@ Partial Friend Class DomainTreeForm
         'This routine adds all the selected Sources with tblSchedules table
 
 
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.AccessDatabase Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             connection = CreateObject("ADODB.Connection")
             isConnected = mGlob.OpenConnection(connection, _dataHandler.DbName("TempScheduleInfo"))
 
-        ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.SQLDatabase Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             isConnected = mGlob.OpenDBConnectionEx(connection, _dataHandler.SingleSQLDbName("TempScheduleInfo"))
             ' Only the SQL Server tables carry a prefix, so tablePrefix stays empty for Access.
@@ -58,12 +58,12 @@ Partial Friend Class DomainTreeForm
                 End If
                 ' Called for every tab, including a "Domains-Trust" tab whose rows are left alone.
                 SaveReportHostInputOption(tabName, Nothing, True, hostInputOption, profileName, profileType)
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.AccessDatabase Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     recordset = CreateObject("ADODB.Recordset")
                     ' "where 1=2" matches no row, so the recordset opens empty and is used only to
                     ' add rows.
                     isRecordsetOpen = mGlob.OpenRecordSet(recordset, "Select * from tblSchedules where 1=2", connection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
-                ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.SQLDatabase Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" & tablePrefix & "tblSchedules] where 1=2")
                 End If
                 If isRecordsetOpen Then
@@ -105,14 +105,14 @@ Partial Friend Class DomainTreeForm
                     Next sourceIndex
                     ' A recordset is opened for each tab, so it is closed before the next tab
                     ' opens its own.
-                    If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.AccessDatabase Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         mGlob.CloseRecordset(recordset, True)
                     Else
                         mGlob.CloseRecordsetEx(recordset)
                     End If
                 End If
             Next reportIndex
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.AccessDatabase Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 mGlob.CloseConnection(connection)
             Else
@@ -139,10 +139,10 @@ Partial Friend Class DomainTreeForm
         tablePrefix = String.Empty
 
         'This routine adds all the selected Sources with tblSchedules table
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.AccessDatabase Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             connection = CreateObject("ADODB.Connection")
             isConnected = mGlob.OpenConnection(connection, _dataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.SQLDatabase Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             isConnected = mGlob.OpenDBConnectionEx(connection, _dataHandler.SingleSQLDbName("TempScheduleInfo"))
             tablePrefix = _dataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -156,10 +156,10 @@ Partial Friend Class DomainTreeForm
                 & DomainScanFunctions.Quotes(tabName), , 128S)
                 SaveReportHostInputOption(tabName, Nothing, True, hostInputOption, profileName, profileType)
 
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.AccessDatabase Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     recordset = CreateObject("ADODB.Recordset")
                     isRecordsetOpen = mGlob.OpenRecordSet(recordset, "Select * from tblSchedules where 1=2", connection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
-                ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.SQLDatabase Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" & tablePrefix & "tblSchedules] where 1=2")
                 End If
 
@@ -188,7 +188,7 @@ Partial Friend Class DomainTreeForm
                             recordset.Update()
                         End If
                     Next sourceIndex
-                    If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.AccessDatabase Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         mGlob.CloseRecordset(recordset, True)
                     Else
                         mGlob.CloseRecordsetEx(recordset)
@@ -197,7 +197,7 @@ Partial Friend Class DomainTreeForm
             Next reportIndex
 
 
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackEndOption.AccessDatabase Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(connection)
             Else
                 mGlob.CloseDBConnectionEx(connection)

@@ -50,7 +50,7 @@ Partial Friend Class DomainTreeForm
             ' The profile combo is filled before LoadSelectedScanProfile selects an entry from it
             ' below.
             Call DomainScanFunctions.LoadSavedProfiles(cboScanProfiles, mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), mGlob.CurrentPathNew("", True))
-            If _hostInputOption = mVariables.ReportHostInputOptionEnum.Default Then
+            If _hostInputOption = mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
                 If gobjReportInfo.IsDomainReport Then
                     Call PopulateScheduleNodes(tvwEnterprise, strSelectedReportName, gobjReportInfo.IsStandardReport)
 
@@ -58,9 +58,9 @@ Partial Friend Class DomainTreeForm
                     Call RestoreHostCheckStates(tvwEnterprise, gobjReportInfo.TempReportName)
 
                 ElseIf gobjReportInfo.IsPermissionsReport = False Then
-                    Call FillTreeWithDomainEnterpriseServers(tvwEnterprise, strSelectedReportName, gobjReportInfo.IsStandardReport)
+                    Call ToggleScheduleSourceNodes(tvwEnterprise, strSelectedReportName, gobjReportInfo.IsStandardReport)
                 End If
-            ElseIf _hostInputOption = mVariables.ReportHostInputOptionEnum.RSelectedComputer Then
+            ElseIf _hostInputOption = mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
                 LoadSelectedScanProfile(_scanProfileName, cboScanProfiles)
 
             End If
@@ -89,14 +89,14 @@ ErrHandler1:
         Dim strSelectedReportName As String
         ' Computer selection picks a single server, so checkboxes are turned off and icons are
         ' shown instead.
-        If gobjReportInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.DomainSelection Then
+        If gobjReportInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection Then
             lblDescription.Text = "Select one or more domains. Click on the Apply To button in order to apply the same list of domains for all the selected Reports."
             tvwEnterprise.ImageList = Nothing
-        ElseIf gobjReportInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.ComputerSelection Then
+        ElseIf gobjReportInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection Then
             lblDescription.Text = "Select a server to view available users and groups."
             tvwEnterprise.CheckBoxes = False
             tvwEnterprise.ImageList = img16by16
-        ElseIf gobjReportInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.UserComputerSelection Then
+        ElseIf gobjReportInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection Then
             lblDescription.Text = ShareSelectionDescription
             tvwEnterprise.ImageList = Nothing
         End If
@@ -124,7 +124,7 @@ ErrHandler1:
         End If
 
         ' Any saved host input other than the default starts the form on the profile option.
-        If _hostInputOption = mVariables.ReportHostInputOptionEnum.Default Then
+        If _hostInputOption = mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
             optScanOption0.Checked = True
         Else
             optScanOption1.Checked = True
@@ -154,7 +154,7 @@ ErrHandler1:
             cmdNewProfile.Enabled = (Index = 2)
             cmdEditProfile.Enabled = (Index = 2)
             If Index = 2 Then
-                _hostInputOption = mVariables.ReportHostInputOptionEnum.RSelectedComputer
+                _hostInputOption = mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile
             Else
                 ' Any index other than 2 is stored as the host input option value directly.
                 _hostInputOption = Index

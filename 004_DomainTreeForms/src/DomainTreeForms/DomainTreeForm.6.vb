@@ -182,5 +182,22 @@ Partial Friend Class DomainTreeForm
 		
 	End Sub
 
+	''' <summary>
+	''' Marks a saved source's domain node inactive: its check is cleared and run through
+	''' ToggleNodeCheck as if it had been clicked.
+	''' </summary>
+	Private Sub UpdateScheduleStatusInActive(ByVal Server As String)
+		Dim nC As TreeNode
+		nC = tvwEnterprise.Nodes.Item(0)
+		While Not nC Is Nothing
+			If nC.Text = Server Then
+				nC.Checked = False
+				Call ToggleNodeCheck(tvwEnterprise, New TreeNodeMouseClickEventArgs(nC, MouseButtons.None, 0, 0, 0))
+				Exit Sub
+			End If
+			nC = nC.NextNode
+		End While
+	End Sub
+
 End Class
 End Namespace

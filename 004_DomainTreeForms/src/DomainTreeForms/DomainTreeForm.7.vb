@@ -31,13 +31,13 @@ Partial Friend Class DomainTreeForm
 
         ' Only one of these branches sets tablePrefix; under Access it stays empty, so the
         ' bracketed name is just the table name.
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
             connection = CreateObject("ADODB.Connection")
             isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, _dataHandler.DbName("TempScheduleInfo"))
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSSQL Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
 
             isConnected = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, _dataHandler.SingleSQLDbName("TempScheduleInfo"))
@@ -55,7 +55,7 @@ Partial Friend Class DomainTreeForm
                 connection.Execute("Delete from [" & tablePrefix & "tblHostsListForObjectEnum] where [Report Name] = " & _
                             DomainScanFunctions.Quotes((reportName)) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes(enumObjectType), , 128S)
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                     recordset = CreateObject("ADODB.Recordset")
                     ' "where 1=2" matches no rows, giving an empty recordset with the table's
@@ -66,7 +66,7 @@ Partial Friend Class DomainTreeForm
                                                                  NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
 
 
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSSQL Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
 
                     isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(connection, recordset, _
@@ -91,7 +91,7 @@ Partial Friend Class DomainTreeForm
                     Next
                     ' Each recordset is closed with the helper matching the backend that opened
                     ' it.
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                         NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
 
@@ -103,7 +103,7 @@ Partial Friend Class DomainTreeForm
                 End If
             Next
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
 
@@ -115,7 +115,7 @@ Partial Friend Class DomainTreeForm
 
             ' Receives the name of the last report node only, or an empty string when reportTree
             ' has no nodes; skipped entirely when the connection failed.
-            SaveReportHostInputOption(reportName)
+            SaveReportHostInputOption(reportName, Nothing, True, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, String.Empty, NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
         End If
     End Sub
     ''' <summary>
@@ -135,13 +135,13 @@ Partial Friend Class DomainTreeForm
         Dim tablePrefix As String = String.Empty
         Dim shortHostName, host As String
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
             connection = CreateObject("ADODB.Connection")
             isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, _dataHandler.DbName("TempScheduleInfo"))
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSSQL Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
 
             isConnected = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, _dataHandler.SingleSQLDbName("TempScheduleInfo"))
@@ -155,7 +155,7 @@ Partial Friend Class DomainTreeForm
                 connection.Execute("Delete from [" & tablePrefix & "tblHostsListForObjectEnum] where [Report Name] = " & _
                             DomainScanFunctions.Quotes((reportName)) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes((enumObjectType)), , 128S)
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
                     recordset = CreateObject("ADODB.Recordset")
@@ -165,7 +165,7 @@ Partial Friend Class DomainTreeForm
                                                 NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
 
 
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSSQL Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
 
                     isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(connection, recordset, _
@@ -189,7 +189,7 @@ Partial Friend Class DomainTreeForm
                         recordset.Update()
                     Next
 
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
                         NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
@@ -203,7 +203,7 @@ Partial Friend Class DomainTreeForm
                 End If
 
             Next
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
@@ -307,7 +307,7 @@ ErrDesc:
         Dim tablePrefix As String = String.Empty
         Dim shortHostName As String
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
             connection = CreateObject("ADODB.Connection")
@@ -317,7 +317,7 @@ ErrDesc:
                 isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, _dataHandler.DbName("Power Search"))
             End If
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSSQL Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             If gobjReportInfo.IsSearchReport = False Then
                 isConnected = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(connection, _dataHandler.SingleSQLDbName("Reports"))
@@ -341,7 +341,7 @@ ErrDesc:
                 DomainScanFunctions.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes(enumObjectType), , 128S)
             End If
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
                 recordset = CreateObject("ADODB.Recordset")
@@ -353,7 +353,7 @@ ErrDesc:
                                             NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
 
 
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSSQL Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
 
                 isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(connection, recordset, _
@@ -377,7 +377,7 @@ ErrDesc:
                     recordset("Enum Object Type") = enumObjectType
                     recordset.Update()
                 Next
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
                     NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
@@ -389,7 +389,7 @@ ErrDesc:
 
                 End If
             End If
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mVariables.BackEndDatabaseEnum.MSACCESS Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
@@ -403,7 +403,7 @@ ErrDesc:
 
             ' Like the delete, this depends on IsSearchReport and TempReportName, so both must
             ' still hold the values used above.
-            SavePermissionReportHostInputOption(reportName, , , , 0, gobjReportInfo.IsSearchReport, gobjReportInfo.TempReportName)
+            SavePermissionReportHostInputOption(reportName, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, String.Empty, NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown, 0, gobjReportInfo.IsSearchReport, gobjReportInfo.TempReportName)
         End If
     End Sub
 

@@ -16,14 +16,14 @@ Partial Friend Class DomainTreeForm
         Dim RecordSetOpened As Boolean = False
         Dim retVal As Boolean = False
         Dim TempTableName As String = String.Empty
-        If ADConnectionManager.BackEndDatabase = BackEndTypeEnum.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objCN = CreateObject("ADODB.Connection")
             If Not gobjReportInfo.IsSearchReport Then
                 retVal = mGlob.OpenConnection(objCN, _dataHandler.DbName("Reports"))
             Else
                 retVal = mGlob.OpenConnection(objCN, _dataHandler.DbName("Power Search"))
             End If
-        ElseIf (ADConnectionManager.BackEndDatabase = BackEndTypeEnum.SQL) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             If Not gobjReportInfo.IsSearchReport Then
                 retVal = mGlob.OpenDBConnectionEx(objCN, _dataHandler.SingleSQLDbName("Reports"))
                 TempTableName = _dataHandler.GetTableResName("Reports")
@@ -48,7 +48,7 @@ Partial Friend Class DomainTreeForm
                        " and [Enum Object Type] = " & Quotes(hostName), , 128S)
             End If
 
-            If (ADConnectionManager.BackEndDatabase = BackEndTypeEnum.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
 
                 objRS = CreateObject("ADODB.Recordset")
                 ' "where 1=2" returns no rows but gives a recordset with the table's columns for
@@ -56,7 +56,7 @@ Partial Friend Class DomainTreeForm
                 RecordSetOpened = mGlob.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", objCN, _
                             CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
 
-            ElseIf (ADConnectionManager.BackEndDatabase = BackEndTypeEnum.SQL) Then
+            ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
 
                 RecordSetOpened = mGlob.OpenRecordsetEx(objCN, objRS, "Select * from [" & TempTableName & "tblHostsListForObjectEnum] where 1=2")
 
@@ -84,7 +84,7 @@ Partial Friend Class DomainTreeForm
 
                 Next
                 ' The close call must match the backend the recordset was opened with.
-                If ADConnectionManager.BackEndDatabase = BackEndTypeEnum.Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(objRS, True)
                 Else
                     mGlob.CloseRecordsetEx(objRS)
@@ -93,7 +93,7 @@ Partial Friend Class DomainTreeForm
 
             End If
 
-            If ADConnectionManager.BackEndDatabase = BackEndTypeEnum.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(objCN)
             Else
                 mGlob.CloseDBConnectionEx(objCN)
@@ -174,7 +174,7 @@ CleanUp:
         ' Stops the window from redrawing while many nodes change. LockWindowUpdate(0) at the end
         ' releases it, and On Error Resume Next lets execution always reach that line.
         LockWindowUpdate(Me.Handle.ToInt32)
-        If ADConnectionManager.BackEndDatabase = BackEndTypeEnum.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cncm = CreateObject("ADODB.Connection")
             blnAdoConnOpened = mGlob.OpenConnection(cncm, _dataHandler.DbName("Power Search"))
         Else
@@ -186,7 +186,7 @@ CleanUp:
 
             Dim StrSql As String = "Select * from [" & strUseTable & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(strName)
 
-            If ADConnectionManager.BackEndDatabase = BackEndTypeEnum.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rs = CreateObject("ADODB.Recordset")
                 blnrsopened = mGlob.OpenRecordSet(rs, StrSql, cncm, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
             Else
@@ -238,7 +238,7 @@ CleanUp:
                 End If
 
 
-                If ADConnectionManager.BackEndDatabase = BackEndTypeEnum.Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs, True)
                 Else
                     mGlob.CloseRecordsetEx(rs)
@@ -246,7 +246,7 @@ CleanUp:
 
             End If
 
-            If ADConnectionManager.BackEndDatabase = BackEndTypeEnum.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(cncm)
             Else
                 mGlob.CloseDBConnectionEx(cncm)

@@ -68,7 +68,7 @@ Partial Friend Class DomainTreeForm
                 strTempTableName = "Reports-Enumeration-Shares"
                 ' Access uses its own database name; SQL Server uses the single shared database
                 ' name.
-                strTempDBName = IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enumBackEndDatabaseType.NTFSAuditorMSAccessDB, _dataHandler.DbName("Enumerator"), _dataHandler.SingleSQLDbName("Enumerator"))
+                strTempDBName = IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, _dataHandler.DbName("Enumerator"), _dataHandler.SingleSQLDbName("Enumerator"))
                 ' Despite its name, the result is True when at least one server has no status row
                 ' for this report. In that case a scan is started before reading. When every
                 ' server already has a row, the stored results are read as they are.
@@ -81,7 +81,7 @@ Partial Friend Class DomainTreeForm
                 ' A refresh always collects again, whatever status rows exist.
                 CollectSharedFolders(strListOfSharedServers, True)
             End If
-            LoadSharesIntoTree(strListOfSharedServers, ReferenceNode, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enumBackEndDatabaseType.NTFSAuditorMSAccessDB, _dataHandler.DbName("Enumerator"), _dataHandler.SingleSQLDbName("Enumerator")), _dataHandler.GetTableResName("Enumerator"), True, ISProfile)
+            LoadSharesIntoTree(strListOfSharedServers, ReferenceNode, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, _dataHandler.DbName("Enumerator"), _dataHandler.SingleSQLDbName("Enumerator")), _dataHandler.GetTableResName("Enumerator"), True, ISProfile)
             ' OK stays disabled until at least one share is checked.
             cmdOK.Enabled = IsAnySharedFolderSelectedInTreeview(tvwEnterprise)
             Cursor.Current = Cursors.Default
@@ -108,7 +108,7 @@ Partial Friend Class DomainTreeForm
 
         If StrServerbListName.Count > 0 Then
             ' Access tables carry no prefix, so the prefix is cleared before the query is built.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enumBackEndDatabaseType.NTFSAuditorMSAccessDB Then TablePrefix = String.Empty
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then TablePrefix = String.Empty
             strTempServer = StrServerbListName.GetEnumerator
             Do While strTempServer.MoveNext
 
@@ -178,9 +178,9 @@ Partial Friend Class DomainTreeForm
             Next
             ' The tables are checked for the active back end before enumeration starts. Any other
             ' back end value skips the check.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enumBackEndDatabaseType.NTFSAuditorMSAccessDB Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 _dataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enumBackEndDatabaseType.NTFSAuditorSQLServerDB Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 _dataHandler.CheckSQLDBTables("Enumerator")
             End If
             objEnumeration.CollectFolderWithDictionary(lstDomainUserNamePassword, blnIsRefresh)
@@ -295,7 +295,7 @@ Partial Friend Class DomainTreeForm
 
                 ' Access goes through late-bound ADODB objects with a forward-only, read-only,
                 ' client-side recordset. SQL Server prefixes the table name with SourceName.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enumBackEndDatabaseType.NTFSAuditorMSAccessDB Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     adoCon = CreateObject("ADODB.Connection")
                     bOpen = NTFSAuditorCommon.mGlob.OpenConnection(adoCon, DBName)
                     If bOpen = True Then
@@ -313,7 +313,7 @@ Partial Friend Class DomainTreeForm
                         End If
                         Call NTFSAuditorCommon.mGlob.CloseConnection(adoCon)
                     End If
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enumBackEndDatabaseType.NTFSAuditorSQLServerDB Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     bOpen = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(adoCon, DBName)
                     If bOpen = True Then
                         bOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(adoCon, oDTAdo, "Select * from [" & SourceName & "tblShares] where [ServerName] in (" & templist & ")")
@@ -398,10 +398,10 @@ Partial Friend Class DomainTreeForm
         DomainScanFunctions.LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32)
         NTFSAuditorCommon.mGlob.Processing = True
 
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.enumEnumerationModes.ADEnumeration Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             LoadDomainServers(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.enumEnumerationModes.ServerEnumeration Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
             Dim userName As String, l_domain As Boolean, ok As Boolean
             Dim sTempDomain As String
 

@@ -37,6 +37,20 @@ Friend Class ReportHostsForm
     End Sub
 
     ''' <summary>
+    ''' Fills the two-column grid with "domain" & vbTab & "server" entries and shows the profile name.
+    ''' </summary>
+    Public Sub LoadSelectedComputers(ByVal SelectedComputers As List(Of String), ByVal strprofilename As String)
+        CreateFlexColumns(True)
+        flxHosts.RowCount = SelectedComputers.Count
+        txtReporName.Text = strprofilename
+        For intRowNo As Integer = 0 To SelectedComputers.Count - 1
+            Dim astrCells() As String = SelectedComputers(intRowNo).Split(vbTab)
+            flxHosts.Rows(intRowNo).Cells.Item(0).Value = astrCells(0)
+            flxHosts.Rows(intRowNo).Cells.Item(1).Value = astrCells(1)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Each non-empty key fills one row, and only the first account type in its list is shown. A
     ''' null or empty list leaves the type cell blank, and empty keys leave blank rows at the end.
     ''' </summary>

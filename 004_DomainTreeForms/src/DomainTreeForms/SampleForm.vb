@@ -31,10 +31,10 @@ Friend Class SampleForm
         ' a picture shows the label instead.
         If Me.mtypProfileType <> NTFSAuditorDomainScanner.ScanProfile.ScanProfileTypeEnum.spTypeUnknown Then
             Select Case Me.mtypProfileType
-                Case NTFSAuditorDomainScanner.ScanProfile.ScanProfileTypeEnum.spTypeComputerList
+                Case NTFSAuditorDomainScanner.ScanProfile.ScanProfileTypeEnum.spTypeImportedComputerList
                     Me.Text = SAMPLE_COMPUTER_LIST
                     imgComputerList.Visible = True
-                Case NTFSAuditorDomainScanner.ScanProfile.ScanProfileTypeEnum.spTypeIPAddressList
+                Case NTFSAuditorDomainScanner.ScanProfile.ScanProfileTypeEnum.spTypeImportedIPAddressList
                     Me.Text = SAMPLE_IP_ADDRESS_LIST
                     imgIPAddressList.Visible = True
                 Case Else

@@ -65,6 +65,11 @@ Module ScanConstants
     End Enum
     Public Const adExecuteNoRecords As Short = 128
 
+    ' The enumeration object type that the share picker's search info carries.
+    Public Enum GB_ENUM_OBJECT_TYPE
+        Application_NTFSSecurityAuditor = 0
+    End Enum
+
     Public Const ENTERPRISE_PROFILE_DB_NAME As String = "SavedProfiles.dat"
     Public Const ENTERPRISE_PROFILE_HOSTS_DB_NAME As String = "Hosts.lst"
     Public Const REPORT_FIELD_LEN As Short = 90

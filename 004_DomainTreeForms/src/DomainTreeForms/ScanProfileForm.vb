@@ -192,7 +192,7 @@ errhandler:
 
         ' Reads back the entries saved with this profile. The source is the SavedProfiles.dat file
         ' under Jet; for SQL it is the machine-named data source.
-        Return m_ScanProfile.ImportData(profileName, profileType, m_ImportedEntries, CType(0, ScanConstants.ImportDataSourceEnum), IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("SavedProfiles.dat", True), "NTFSSecurityAuditor-" & My.Computer.Name))
+        Return m_ScanProfile.ImportData(profileName, profileType, m_ImportedEntries, CType(0, ScanConstants.ImportDataSourceEnum), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("SavedProfiles.dat", True), "NTFSSecurityAuditor-" & My.Computer.Name))
     End Function
 
     Public Property Flags() As Integer
@@ -480,17 +480,17 @@ errhandler:
 
         lstDomainList.Items.Clear()
 
-        If Me.m_DataUtility.GetDomainList(IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+        If Me.m_DataUtility.GetDomainList(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
-            If ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40 Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 blnSucceeded = Me.m_DataUtility.OpenConnection(dbConn, mGlob.CurrentPath("Hosts.lst", True))
             Else
                 blnSucceeded = mGlob.OpenDBConnectionEx(dbConn, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
 
             If blnSucceeded Then
-                If ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40 Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     blnRecordsetOpened = Me.m_DataUtility.OpenRecordSet(rsDomains, "SELECT [Domain Name] FROM [tblDomains]", dbConn, ScanConstants.CursorTypeEnum.adOpenForwardOnly, ScanConstants.LockTypeEnum.adLockReadOnly, ScanConstants.CursorLocationEnum.adUseServer)
                 Else
                     blnRecordsetOpened = mGlob.OpenRecordsetEx(dbConn, rsDomains, "SELECT [Domain Name] FROM [SCPRCOMPtblDomains]")
@@ -509,7 +509,7 @@ ExitHandler:
         ' This cleanup runs on both the normal and error paths. Each close call matches the
         ' backend that opened the object.
         If rsDomains Is Nothing = False Then
-            If ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40 Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Me.m_DataUtility.CloseRecordset(rsDomains, True)
             Else
                 mGlob.CloseRecordsetEx(rsDomains)
@@ -517,7 +517,7 @@ ExitHandler:
         End If
 
         If dbConn Is Nothing = False Then
-            If ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40 Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Me.m_DataUtility.CloseConnection(dbConn)
             Else
                 mGlob.CloseDBConnectionEx(dbConn)
@@ -715,7 +715,7 @@ errhandler:
         End If
 
 
-        If ADConnectionManager.BackEndDatabase = AccessMDBFiles.MSSQLDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             tablePrefix = "SCPRCOMP"
         End If
 
@@ -723,8 +723,8 @@ errhandler:
         ' The cached server and domain tables are emptied each time the dialog loads. The first
         ' Add per domain and the first switch to the OS filter therefore fetch fresh data instead
         ' of reusing an earlier session's cache.
-        m_DataUtility.DeleteRecords("[" & tablePrefix & "tblServers]", IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), "")
-        m_DataUtility.DeleteRecords("[" & tablePrefix & "tblDomains]", IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), "")
+        m_DataUtility.DeleteRecords("[" & tablePrefix & "tblServers]", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), "")
+        m_DataUtility.DeleteRecords("[" & tablePrefix & "tblDomains]", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), "")
     End Sub
 
     Private Sub Form_Unload_Renamed(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
@@ -792,7 +792,7 @@ errhandler:
                 ' Domains load once, on the first switch to the OS filter. If none are found, the
                 ' list stays empty and the next switch tries again.
                 If lstDomainList.Items.Count = 0 Then
-                    If ADConnectionManager.EnumerationMode = EnumerationModeEnum.EnumDomainsADsOpenDSObject Then
+                    If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                         Call LoadAllDomains()
                     Else
                         Call LoadAllDomainsForAD()
@@ -1166,7 +1166,7 @@ errhandler:
 
             ' The same filter is used for the domain table and the server table.
             domainFilter = "[Domain Name]=" & Quotes(domainName)
-            If ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40 Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 domainTable = "[tbldomains]"
                 serverTable = "[tblServers]"
             Else
@@ -1175,13 +1175,13 @@ errhandler:
             End If
 
             'Check whether the domain list is updated
-            recordCount = m_DataUtility.GetRecordCount(domainTable, IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), "")
+            recordCount = m_DataUtility.GetRecordCount(domainTable, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), "")
             If recordCount = 0 Then
-                isMember = m_DataUtility.GetDomainList(IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
+                isMember = m_DataUtility.GetDomainList(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
             End If
 
             'Check domain exists in the domains list
-            recordCount = m_DataUtility.GetRecordCount(domainTable, IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), domainFilter)
+            recordCount = m_DataUtility.GetRecordCount(domainTable, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), domainFilter)
             If recordCount = 0 Then
                 MsgBox("The domain " & Quotes(domainName) & " was not found.", vbExclamation, "Scan Profile (Computers)")
                 If txtComputer.Enabled Then txtComputer.Focus()
@@ -1190,14 +1190,14 @@ errhandler:
             End If
 
             'Update the computer list for this domain
-            recordCount = m_DataUtility.GetRecordCount(serverTable, IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), domainFilter)
+            recordCount = m_DataUtility.GetRecordCount(serverTable, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), domainFilter)
             ' The server list for a domain is fetched once, on the first Add that names that
             ' domain. Later Adds for the same domain read the cached rows.
             If recordCount = 0 Then
-                isMember = m_DataUtility.GetComputerList(IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), domainName)
+                isMember = m_DataUtility.GetComputerList(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), domainName)
             End If
 
-            isMember = m_DataUtility.IsDomainMember(IIf(ADConnectionManager.BackEndDatabase = AccessMDBFiles.Jet40, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), domainName, hostName)
+            isMember = m_DataUtility.IsDomainMember(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), domainName, hostName)
         Else
             isMember = True
         End If
@@ -1643,7 +1643,7 @@ errhandler:
         'Side effects: None.
         'NOTES: None
         '==========================================================================
-        If ADConnectionManager.EnumerationMode = EnumerationModeEnum.EnumGetAllNetworkResourcesAPI Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
             If ADConnectionManager.EnumerateDomainsInForest() Then
                 LoadAllDomainsForAD()
             End If

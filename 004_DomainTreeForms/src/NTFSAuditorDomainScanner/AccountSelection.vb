@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports NTFSAuditorCommon
-Imports NTFSAuditorDomainScanner.DomainTreeForms
+Imports DomainTreeForms
 Imports Pelvera.Office.Application.UI
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
@@ -201,7 +201,7 @@ Public Class AccountSelection
 
             ' The status table name differs by back end; on SQL Server it carries the Enumeration
             ' prefix.
-            If ADConnectionManager.BackEndDatabase = EnumStorage.SQLServer Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 strEnumTable = "[Enumerationtblstatus]"
             Else
                 strEnumTable = "[tblstatus]"
@@ -215,7 +215,7 @@ Public Class AccountSelection
                 ' "\\"; server FS01 is looked up as "\\FS01". The second argument is the
                 ' Enumeration.ark file in AppPath for Access, and "NTFSSecurityAuditor-" plus this
                 ' machine's name for SQL Server.
-                If HasData("Select [ReportStatus] from " & strEnumTable & " where [Src] = " & Quotes("\\" & strServerName) & " And [ReportName] = " & Quotes("Enumeration-UserGroups"), IIf(ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess, IO.Path.Combine(UserProfInfoObject.AppPath, ENUMERATION), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
+                If HasData("Select [ReportStatus] from " & strEnumTable & " where [Src] = " & DomainScanFunctions.Quotes("\\" & strServerName) & " And [ReportName] = " & DomainScanFunctions.Quotes("Enumeration-UserGroups"), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, IO.Path.Combine(UserProfInfoObject.AppPath, ENUMERATION), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
                     ctr += 1
                     ReDim Preserve strServer(ctr) '= server from which we need to gather the data.
                     ReDim Preserve strComputerUserName(ctr) 'User name of the System
@@ -248,7 +248,7 @@ Public Class AccountSelection
                 .IsMDB = True
             End With
 
-            If ADConnectionManager.BackEndDatabase = EnumStorage.SQLServer Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 ' "where 1=2" matches no row, so each call opens an empty recordset that carries
                 ' the table's columns. The three recordsets are handed to the component as
                 ' rsSQLConnct, rsStatus and rsErrorInfo. The same objOleDbConnect is passed ByRef
@@ -271,7 +271,7 @@ Public Class AccountSelection
                     .rsErrorInfo = objErrorRecordSet
                 End With
             Else
-                If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     'Passing database name
                     objSQLConnect.IsMDB = True
                 End If
@@ -345,7 +345,7 @@ ErrHandler:
 
         Try
 
-            If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 ADOConnection = CreateObject("ADODB.Connection")
                 ADORecordSet = CreateObject("ADODB.Recordset")
@@ -366,7 +366,7 @@ ErrHandler:
                 Call mGlob.CloseRecordset(ADORecordSet, True)
                 Call mGlob.CloseConnection(ADOConnection)
 
-            ElseIf ADConnectionManager.BackEndDatabase = EnumStorage.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                 If mGlob.OpenDBConnectionEx(ADOConnection, AStr_DbFullName) Then
                     If mGlob.OpenRecordsetEx(ADOConnection, ADORecordSet, AStr_Query) Then
@@ -385,11 +385,11 @@ ErrHandler:
         Finally
             ' For SQL Server the close calls run again here, so a connection left open by an
             ' exception is still closed. For Access only the references are dropped.
-            If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ADOConnection = Nothing
                 ADORecordSet = Nothing
             End If
-            If ADConnectionManager.BackEndDatabase = EnumStorage.SQLServer Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 mGlob.CloseRecordsetEx(ADORecordSet)
                 mGlob.CloseDBConnectionEx(ADOConnection)
             End If
@@ -415,17 +415,17 @@ ErrHandler:
         Dim objDataSet As DataSet
         Dim objSQLDataAdapter As SqlDataAdapter
 
-        If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
-            If ISEmpty(strFilter) Then
-                strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName)
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            If DomainScanFunctions.ISEmpty(strFilter) Then
+                strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & DomainScanFunctions.Quotes("\\" & strServerName)
             Else
-                strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
+                strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & DomainScanFunctions.Quotes("\\" & strServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = EnumStorage.SQLServer Then
-            If ISEmpty(strFilter) Then
-                strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[tblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName)
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+            If DomainScanFunctions.ISEmpty(strFilter) Then
+                strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[tblAllAccounts] where [ServerName] = " & DomainScanFunctions.Quotes("\\" & strServerName)
             Else
-                strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[tblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
+                strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[tblAllAccounts] where [ServerName] = " & DomainScanFunctions.Quotes("\\" & strServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         End If
 
@@ -435,23 +435,23 @@ ErrHandler:
         ' Unbinding first keeps a failed load from leaving the previous server's rows on screen.
         objgrdview.DataSource = Nothing
 
-        If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If OpenOLEDBConnection(OleDbConnection1, strDBName) = True Then
-                OleDbDataAdapter1 = New System.Data.OleDb.OleDbDataAdapter(strSQL, OleDbConnection1)
+                OleDbDataAdapter1 = New OleDb.OleDbDataAdapter(strSQL, OleDbConnection1)
                 objDataSet = New DataSet
                 OleDbDataAdapter1.Fill(objDataSet, "ResultTable")
                 objgrdview.DataSource = objDataSet.Tables("ResultTable")
             End If
             CloseOLEDBConnection(OleDbConnection1)
-        ElseIf ADConnectionManager.BackEndDatabase = EnumStorage.SQLServer Then
-            If OpenSQLConnection(SQLConn, String.Empty, UserProfInfoObject.ErrorLogFileName) = True Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+            If DomainScanFunctions.OpenSQLConnection(SQLConn, String.Empty, UserProfInfoObject.ErrorLogFileName) = True Then
                 objSQLDataAdapter = New SqlDataAdapter(strSQL, SQLConn)
                 objDataSet = New DataSet
                 objSQLDataAdapter.Fill(objDataSet, "ResultTable")
                 objgrdview.DataSource = objDataSet.Tables("ResultTable")
                 objSQLDataAdapter = Nothing
             End If
-            CloseSQLConnection(SQLConn, False, Nothing)
+            DomainScanFunctions.CloseSQLConnection(SQLConn, False, Nothing)
         End If
 
     End Sub
@@ -490,7 +490,7 @@ ErrHandler:
         On Error Resume Next
         Dim objlistViewItem As New ListViewItem()
 
-        If Not ISEmpty(strAccountName) Then
+        If Not DomainScanFunctions.ISEmpty(strAccountName) Then
             Err.Clear()
 
             If objListView.Items.ContainsKey(strAccountName) Then
@@ -580,11 +580,11 @@ ErrHandler:
                     lvwSelectedAccounts.Items.Add(LCase(strAccountName), strAccountName, "")
                     txtSpecifyAccountName.Text = String.Empty
                 Else
-                    ShowToolTip(Quotes(strAccountName) & " already exists in the list.", _
+                    ShowToolTip(DomainScanFunctions.Quotes(strAccountName) & " already exists in the list.", _
                                 txtSpecifyAccountName, _
                                 strTitle:="NTFS Security Auditor", _
                                 TipIcon:=ToolTipIcon.Info)
-                    ShowToolTip(Quotes(strAccountName) & " already exists in the list.", _
+                    ShowToolTip(DomainScanFunctions.Quotes(strAccountName) & " already exists in the list.", _
                                 txtSpecifyAccountName, _
                                 strTitle:="NTFS Security Auditor", _
                                 TipIcon:=ToolTipIcon.Info)
@@ -751,7 +751,7 @@ ErrHandler:
         Dim bIsRstOpen As Boolean = False
         Dim nCount As Integer = 0
 
-        If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             bIsConnOpen = mGlob.OpenConnection(cnn, strDatabase)
         Else
             bIsConnOpen = mGlob.OpenDBConnectionEx(cnn, strDatabase)
@@ -765,7 +765,7 @@ ErrHandler:
                         nCount = rst("Field1").Value
                     End If
 
-                    If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         mGlob.CloseRecordset(rst, True)
                     Else
                         mGlob.CloseRecordsetEx(rst)
@@ -773,7 +773,7 @@ ErrHandler:
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(cnn)
             Else
                 mGlob.CloseDBConnectionEx(cnn)
@@ -783,7 +783,7 @@ ErrHandler:
 ErrorHandler:
         GetRecordCount = nCount
         If Not cnn Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(cnn)
             Else
                 mGlob.CloseDBConnectionEx(cnn)
@@ -791,7 +791,7 @@ ErrorHandler:
         End If
 
         If Not rst Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rst, True)
             Else
                 mGlob.CloseRecordsetEx(rst)
@@ -801,7 +801,7 @@ ErrorHandler:
 
 ErrHandler:
         'User defined error handler
-        If Not ISEmpty(UserProfInfoObject.ErrorLogFileName) Then
+        If Not DomainScanFunctions.ISEmpty(UserProfInfoObject.ErrorLogFileName) Then
             WriteToLogFile(UserProfInfoObject.ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetRecordCount", Nothing)
         End If
         nCount = -1
@@ -823,7 +823,7 @@ ErrHandler:
         Dim nCount As Integer = 0
 
         Try
-            If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 bIsConnOpen = mGlob.OpenConnection(cnn, strDatabase)
             Else
                 bIsConnOpen = mGlob.OpenDBConnectionEx(cnn, strDatabase)
@@ -846,13 +846,13 @@ ErrHandler:
             End If
 
         Catch ex As Exception
-            If Not ISEmpty(UserProfInfoObject.ErrorLogFileName) Then
+            If Not DomainScanFunctions.ISEmpty(UserProfInfoObject.ErrorLogFileName) Then
                 WriteToLogFile(UserProfInfoObject.ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetProfileRecordCount", Nothing)
             End If
             nCount = -1
         Finally
             If Not rst Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rst, True)
                 Else
                     mGlob.CloseRecordsetEx(rst)
@@ -860,7 +860,7 @@ ErrHandler:
             End If
             cmd = Nothing
             If Not cnn Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     mGlob.CloseConnection(cnn)
                 Else
                     mGlob.CloseDBConnectionEx(cnn)
@@ -879,7 +879,7 @@ ErrHandler:
         Try
             ' The saved-profile table name differs by back end; on SQL Server it carries the
             ' SCPRUSER prefix.
-            If ADConnectionManager.BackEndDatabase = EnumStorage.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 strTableName = "[tblUserSavedProfiles]"
             Else
                 strTableName = "[SCPRUSERtblUserSavedProfiles]"

@@ -17,7 +17,6 @@ Public Class FindData
     ''' Nonzero when mouse or keyboard input is waiting in the queue, so DoEvents is only paid for
     ''' when there is input to handle, such as a Cancel click.
     ''' </summary>
-    Public Declare Function GetInputState Lib "user32" () As Integer
     Private Const INPUT_WAIT As Integer = 0
 
 #End Region

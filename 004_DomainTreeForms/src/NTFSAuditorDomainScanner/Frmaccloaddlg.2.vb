@@ -24,9 +24,6 @@ Partial Public Class frmAccLoadDlg
 #End Region
 #Region "My Variables"
     'Ability to store the server name and associated tree node, which is required for adding the user list to save time.
-    Public Property ServerName As String
-    Public Property ReferenceTreeNode As TreeNode
-    Public Property ISScanProfile As Boolean
 #End Region
 #Region "Node Click (Store the server name and its treenode)"
 

@@ -650,7 +650,7 @@ CheckExit:
         If mActivated Then
 
 
-            If UserProfInfoObject.OperationMode = UserProfileInfo.OperationType.otNewUserProfile Then
+            If UserProfInfoObject.OperationMode = UserProfileInfo.Modes.Create Then
                 If UserProfInfoObject.ScanProfileMode = UserProfileInfo.ProfileType.ScanProfile Then
                     If optSelectProfile.Checked Then
 
@@ -717,7 +717,7 @@ CheckExit:
         DomainScanFunctions.LoadSavedProfiles(cboScanprofiles, UserProfInfoObject.ErrorLogFileName, UserProfInfoObject.AppPath)
 
 
-        If UserProfInfoObject.OperationMode = UserProfileInfo.OperationType.otNewUserProfile Then
+        If UserProfInfoObject.OperationMode = UserProfileInfo.Modes.Create Then
 
             If UserProfInfoObject.ScanProfileMode = UserProfileInfo.ProfileType.Server Then
                 SelectServers()
@@ -920,7 +920,7 @@ CheckExit:
             End If
 
 
-            If UserProfInfoObject.OperationMode = UserProfileInfo.OperationType.otDefinedUserProfile Then
+            If UserProfInfoObject.OperationMode = UserProfileInfo.Modes.Edit Then
                 Save()
             End If
 
@@ -959,7 +959,7 @@ CheckExit:
             tspAdd.Visible = False
         End If
 
-        If UserProfInfoObject.OperationMode = UserProfileInfo.OperationType.otDefinedUserProfile Then
+        If UserProfInfoObject.OperationMode = UserProfileInfo.Modes.Edit Then
             Save()
         End If
 

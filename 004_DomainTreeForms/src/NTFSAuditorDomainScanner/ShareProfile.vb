@@ -1,5 +1,5 @@
 Imports NTFSAuditorCommon
-Imports NTFSAuditorDomainScanner.DomainTreeForms
+Imports DomainTreeForms
 
 Namespace NTFSAuditorDomainScanner
 ''' <summary>
@@ -49,7 +49,7 @@ Public Class ShareProfile
         End Get
         Set(ByVal Value As String)
             ' Blank or whitespace-only values are ignored, so an earlier path is kept.
-            If Not DatabaseHelper.ISEmpty(Trim(Value)) Then
+            If Not DomainScanFunctions.ISEmpty(Trim(Value)) Then
                 mstrAppPath = Value
             End If
         End Set
@@ -62,7 +62,7 @@ Public Class ShareProfile
         End Get
         Set(ByVal Value As String)
             ' Blank values are ignored; the log file name keeps its previous value.
-            If Not DatabaseHelper.ISEmpty(Trim(Value)) Then
+            If Not DomainScanFunctions.ISEmpty(Trim(Value)) Then
                 mstrErrorLogFileName = Value
             End If
         End Set
@@ -73,7 +73,7 @@ Public Class ShareProfile
             ProductVersion = mstrProductVersion
         End Get
         Set(ByVal Value As String)
-            If Not DatabaseHelper.ISEmpty(Trim(Value)) Then
+            If Not DomainScanFunctions.ISEmpty(Trim(Value)) Then
                 mstrProductVersion = Value
             End If
         End Set
@@ -110,7 +110,7 @@ Public Class ShareProfile
         Catch ex As Exception
             ' Inside a Catch, the Err object is filled from the caught exception, so its number
             ' and description describe that exception.
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileDialog", Nothing)
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileDialog", Nothing)
         End Try
     End Sub
 
@@ -133,7 +133,7 @@ Public Class ShareProfile
             Dim objProfileFrm As New frmShareProfileManager(mobjProfileInfo)
             objProfileFrm.ShowDialog()
         Catch ex As Exception
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileManager", Nothing)
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileManager", Nothing)
         End Try
 
     End Function
@@ -153,7 +153,7 @@ Public Class ShareProfile
                 ' attributes still counts as present; an empty result means no file.
                 bProfileDBExists = Not (Len(Dir(mGlob.CurrentPath(ENTERPRISE_SHARE_PROFILE_DATABASE, True), FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System)) = 0)
             Else
-                bProfileDBExists = DatabaseHelper.CheckProfileTableExistence("NTFSSecurityAuditor-" & My.Computer.Name, mstrErrorLogFileName, "SCPRUSERtblSavedProfiles")
+                bProfileDBExists = DomainScanFunctions.CheckProfileTableExistence("NTFSSecurityAuditor-" & My.Computer.Name, mstrErrorLogFileName, "SCPRUSERtblSavedProfiles")
             End If
 
             If bProfileDBExists = False Then
@@ -161,7 +161,7 @@ Public Class ShareProfile
                 ' the Object it returns is converted to the String parameter.
                 bCreated = CreateSavedShareProfilesDatabase(IIf(ADConnectionManager.BackEndDatabase = DatabaseOption.MDB, mGlob.CurrentPath(ENTERPRISE_SHARE_PROFILE_DATABASE, True), "NTFSSecurityAuditor-" & My.Computer.Name))
                 If Not bCreated Then
-                    Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, MSG_PROFILENAME_EMPTY, MODULE_NAME, InitializeShareProfileDB, "")
+                    Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, MSG_PROFILENAME_EMPTY, MODULE_NAME, InitializeShareProfileDB, "")
                 End If
 
             Else
@@ -173,20 +173,20 @@ Public Class ShareProfile
             Else
                 ' On SQL Server both stores share one database, so table names carry a prefix to
                 ' keep them apart.
-                bEnumerationDBExists = DatabaseHelper.CheckProfileTableExistence("NTFSSecurityAuditor-" & My.Computer.Name, mstrErrorLogFileName, "EnumerationtblShares")
+                bEnumerationDBExists = DomainScanFunctions.CheckProfileTableExistence("NTFSSecurityAuditor-" & My.Computer.Name, mstrErrorLogFileName, "EnumerationtblShares")
             End If
 
             If bEnumerationDBExists = False Then
                 bCreated = CreateEnumerationDatabase(IIf(ADConnectionManager.BackEndDatabase = DatabaseOption.MDB, mGlob.CurrentPath(ENTERPRISE_ENUMERATOR, True), "NTFSSecurityAuditor-" & My.Computer.Name))
                 If Not bCreated Then
-                    Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, MSG_PROFILENAME_EMPTY, MODULE_NAME, InitializeShareProfileDB, "")
+                    Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, MSG_PROFILENAME_EMPTY, MODULE_NAME, InitializeShareProfileDB, "")
                 End If
 
             Else
                 bCreated = True
             End If
         Catch ex As Exception
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, InitializeShareProfileDB, "")
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, InitializeShareProfileDB, "")
         End Try
     End Function
 
@@ -204,7 +204,7 @@ Public Class ShareProfile
                 ' An existing file at this path is taken as the database already being in place:
                 ' no schema is written and True is returned.
                 If Len(Dir(strDBPath, FileAttribute.Hidden Or FileAttribute.ReadOnly)) = 0 Then
-                    If DatabaseHelper.CreateMDB(strDBPath, mstrErrorLogFileName) Then
+                    If DomainScanFunctions.CreateMDB(strDBPath, mstrErrorLogFileName) Then
                         If mGlob.OpenConnection(oConnection, strDBPath) Then
                             oConnection.Execute("Create table [tblShareSavedProfileDetails] ([Profile Name] Text(150), [Share Path] Text(255), [Domain Name] text(255))")
                             CreateSavedShareProfilesDatabase = True
@@ -215,8 +215,8 @@ Public Class ShareProfile
                     CreateSavedShareProfilesDatabase = True
                 End If
             Else
-                If Not DatabaseHelper.CheckSQLExistence(strDBPath, mstrErrorLogFileName) Then
-                    If DatabaseHelper.CreateSQLDatabase(strDBPath, mstrErrorLogFileName) Then
+                If Not DomainScanFunctions.CheckSQLExistence(strDBPath, mstrErrorLogFileName) Then
+                    If DomainScanFunctions.CreateSQLDatabase(strDBPath, mstrErrorLogFileName) Then
                         If mGlob.OpenDBConnectionEx(oConnection, strDBPath) Then
                             oConnection.Execute("Create table [SCPRSHAREtblShareSavedProfileDetails] ([Profile Name] nvarchar(150), [Share Path] nvarchar(255), [Domain Name] nvarchar(255))")
                             CreateSavedShareProfilesDatabase = True
@@ -224,7 +224,7 @@ Public Class ShareProfile
                     End If
                 Else
                     If mGlob.OpenDBConnectionEx(oConnection, strDBPath) Then
-                        If Not DatabaseHelper.ResourceTableExistsSQL(oConnection, "SCPRSHAREtblShareSavedProfileDetails", mstrErrorLogFileName) Then
+                        If Not DomainScanFunctions.ResourceTableExistsSQL(oConnection, "SCPRSHAREtblShareSavedProfileDetails", mstrErrorLogFileName) Then
                             oConnection.Execute("Create table [SCPRSHAREtblShareSavedProfileDetails] ([Profile Name] nvarchar(150), [Share Path] nvarchar(255), [Domain Name] nvarchar(255))")
                             CreateSavedShareProfilesDatabase = True
                         End If
@@ -239,7 +239,7 @@ Public Class ShareProfile
             lngErrorNumber = Err.Number
             Dim strErrorDescription As String
             strErrorDescription = Err.Description
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, lngErrorNumber, strErrorDescription, MODULE_NAME, "CreateSavedShareProfilesDatabase", Nothing)
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, lngErrorNumber, strErrorDescription, MODULE_NAME, "CreateSavedShareProfilesDatabase", Nothing)
         Finally
             ' MDB and SQL connections are opened by different helpers, so the close call must
             ' match the backend that opened the connection.
@@ -264,7 +264,7 @@ Public Class ShareProfile
         Try
             If ADConnectionManager.BackEndDatabase = DatabaseOption.MDB Then
                 If Len(Dir(strDBPath, FileAttribute.Hidden Or FileAttribute.ReadOnly)) = 0 Then
-                    If DatabaseHelper.CreateMDB(strDBPath, mstrErrorLogFileName) Then
+                    If DomainScanFunctions.CreateMDB(strDBPath, mstrErrorLogFileName) Then
                         If mGlob.OpenConnection(oConnection, strDBPath) Then
                             ' 128 is the ADO option for commands that return no records, which
                             ' fits DDL. Column names match the SQL Server branch; only the table
@@ -280,8 +280,8 @@ Public Class ShareProfile
                     End If
                 End If
             Else
-                If Not DatabaseHelper.CheckSQLExistence(strDBPath, mstrErrorLogFileName) Then
-                    If DatabaseHelper.CreateSQLDatabase(strDBPath, mstrErrorLogFileName) Then
+                If Not DomainScanFunctions.CheckSQLExistence(strDBPath, mstrErrorLogFileName) Then
+                    If DomainScanFunctions.CreateSQLDatabase(strDBPath, mstrErrorLogFileName) Then
                         If mGlob.OpenDBConnectionEx(oConnection, strDBPath) Then
                             oConnection.execute(("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))"), , 128S)
                             oConnection.execute(("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))"), , 128S)
@@ -297,7 +297,7 @@ Public Class ShareProfile
                     If mGlob.OpenDBConnectionEx(oConnection, strDBPath) Then
                         ' Only the first table is probed; the five tables are always created
                         ' together, so its presence stands for the whole set.
-                        If Not DatabaseHelper.ResourceTableExistsSQL(oConnection, "EnumerationtblAllAccounts", mstrErrorLogFileName) Then
+                        If Not DomainScanFunctions.ResourceTableExistsSQL(oConnection, "EnumerationtblAllAccounts", mstrErrorLogFileName) Then
                             oConnection.execute(("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))"), , 128S)
                             oConnection.execute(("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))"), , 128S)
                             oConnection.execute(("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))"), , 128S)
@@ -319,7 +319,7 @@ Public Class ShareProfile
             strErrorDescription = Err.Description
             ' Nothing is logged unless a log file name has been set.
             If Not String.IsNullOrEmpty(mstrErrorLogFileName) Then
-                Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, lngErrorNumber, strErrorDescription, MODULE_NAME, "CreateHostListDatabase", Nothing)
+                Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, lngErrorNumber, strErrorDescription, MODULE_NAME, "CreateHostListDatabase", Nothing)
             End If
             CreateEnumerationDatabase = False
         Finally
@@ -346,7 +346,7 @@ Public Class ShareProfile
         ' CreateObject raises and the function returns False.
         objComponent = CreateObject("NTFSSecurityAuditorDomainScannerHelper.ScanProfileHelper")
 
-        If Not DatabaseHelper.ISEmpty(mstrErrorLogFileName) Then
+        If Not DomainScanFunctions.ISEmpty(mstrErrorLogFileName) Then
             objComponent.ErrorLogFileName = mstrErrorLogFileName
         End If
         bReturnValue = objComponent.GetDomainList(varDomains, varEntriesRead)
@@ -356,8 +356,8 @@ Public Class ShareProfile
 
         Exit Function
 ErrHandler:
-        If Not DatabaseHelper.ISEmpty(mstrErrorLogFileName) Then
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetDomains", Nothing)
+        If Not DomainScanFunctions.ISEmpty(mstrErrorLogFileName) Then
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetDomains", Nothing)
         End If
         bReturnValue = False
         ' On any error the result is forced to False and execution resumes at label 60, so the
@@ -382,7 +382,7 @@ ErrHandler:
 
         objComponent = CreateObject("NTFSSecurityAuditorDomainScannerHelper.ScanProfileHelper")
 
-        If Not DatabaseHelper.ISEmpty(mstrErrorLogFileName) Then
+        If Not DomainScanFunctions.ISEmpty(mstrErrorLogFileName) Then
             objComponent.ErrorLogFileName = mstrErrorLogFileName
         End If
         objComponent.GetComputerList(strDomainName, oComputerCollection, lstedComputer, intEnumerationMode)
@@ -394,8 +394,8 @@ ErrHandler:
         EnumerateDomain = bReturnValue
         Exit Function
 ErrHandler:
-        If Not DatabaseHelper.ISEmpty(mstrErrorLogFileName) Then
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "EnumerateDomain", Nothing)
+        If Not DomainScanFunctions.ISEmpty(mstrErrorLogFileName) Then
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "EnumerateDomain", Nothing)
         End If
         bReturnValue = False
         ' Resuming at label 60 skips the True assignment, so an error always yields False while
@@ -423,10 +423,10 @@ ErrHandler:
 
             Dim objProfileFrm As New frmShareProfile(mobjProfileInfo)
             ' The caller's list is filled through the ByRef argument.
-            DatabaseHelper.GetShareSavedProfileListFromDB(mobjProfileInfo.DatabasePath, lstProfileList, mobjProfileInfo.ErrorLogFile)
+            DomainScanFunctions.GetShareSavedProfileListFromDB(mobjProfileInfo.DatabasePath, lstProfileList, mobjProfileInfo.ErrorLogFile)
 
         Catch ex As Exception
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetSavedUserProfile", Nothing)
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetSavedUserProfile", Nothing)
         End Try
     End Sub
 
@@ -452,7 +452,7 @@ ErrHandler:
 
 
         Catch ex As Exception
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "CreateNewAccountProfile", Nothing)
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "CreateNewAccountProfile", Nothing)
         End Try
     End Sub
 
@@ -477,7 +477,7 @@ ErrHandler:
             Dim objProfileFrm As New frmShareProfile(mobjProfileInfo)
 
         Catch ex As Exception
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileDialog", Nothing)
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileDialog", Nothing)
         End Try
         Return bReturnValue
     End Function
@@ -500,13 +500,13 @@ ErrHandler:
 
             ' dctAccount is replaced even when the profile has no shares; only the return value
             ' tells empty from found.
-            dctAccount = DatabaseHelper.GetShareProfileSavedShares(profilename, mobjProfileInfo.DatabasePath)
+            dctAccount = DomainScanFunctions.GetShareProfileSavedShares(profilename, mobjProfileInfo.DatabasePath)
             ' A profile with no saved shares returns False, the same as a failure.
             If (dctAccount.Count > 0) Then
                 GetProfileDetails = True
             End If
         Catch ex As Exception
-            Call DatabaseHelper.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileDialog", Nothing)
+            Call DomainScanFunctions.WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileDialog", Nothing)
         End Try
 
     End Function

@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices.Marshal
 Imports Microsoft.VisualBasic.ControlChars
 Imports System.Runtime.InteropServices
 Imports NTFSAuditorCommon
-Imports NTFSAuditorDomainScanner.DomainTreeForms
+Imports DomainTreeForms
 Imports System.Data.OleDb
 
 Namespace NTFSAuditorDomainScanner
@@ -58,7 +58,7 @@ Public Class UserProfile
         Set(ByVal Value As String)
             ' Values that ISEmpty reports as empty after trimming are ignored, so the previously
             ' set path stays in place.
-            If Not ISEmpty(Trim(Value)) Then strAppPath = Value
+            If Not DomainScanFunctions.ISEmpty(Trim(Value)) Then strAppPath = Value
         End Set
     End Property
 
@@ -67,7 +67,7 @@ Public Class UserProfile
             ErrorLogFileName = strErrorLogPath
         End Get
         Set(ByVal Value As String)
-            If Not ISEmpty(Trim(Value)) Then strErrorLogPath = Value
+            If Not DomainScanFunctions.ISEmpty(Trim(Value)) Then strErrorLogPath = Value
         End Set
     End Property
 
@@ -76,7 +76,7 @@ Public Class UserProfile
             ProductVersion = strProdVer
         End Get
         Set(ByVal Value As String)
-            If Not ISEmpty(Trim(Value)) Then strProdVer = Value
+            If Not DomainScanFunctions.ISEmpty(Trim(Value)) Then strProdVer = Value
         End Set
     End Property
 
@@ -272,7 +272,7 @@ Public Class UserProfile
             Else
 
                 ' In the SQL branch p_strDBPath is a database name, not a file path.
-                If Not CheckSQLExistence(p_strDBPath, ErrorLogFileName) Then
+                If Not DomainScanFunctions.CheckSQLExistence(p_strDBPath, ErrorLogFileName) Then
                     'Then create the database
                     If CreateSQLDatabase(p_strDBPath, ErrorLogFileName) Then
                         'Create a connection
@@ -365,7 +365,7 @@ Public Class UserProfile
                     End If
                 End If
             Else
-                If Not CheckSQLExistence(p_strDBPath, ErrorLogFileName) Then
+                If Not DomainScanFunctions.CheckSQLExistence(p_strDBPath, ErrorLogFileName) Then
                     'Then create the database
                     If CreateSQLDatabase(p_strDBPath, ErrorLogFileName) Then
                         'Create a connection
@@ -454,7 +454,7 @@ Public Class UserProfile
                     End If
                 End If
             Else
-                If Not CheckSQLExistence(p_strDBPath, ErrorLogFileName) Then
+                If Not DomainScanFunctions.CheckSQLExistence(p_strDBPath, ErrorLogFileName) Then
                     'Then create the database
                     If CreateSQLDatabase(p_strDBPath, ErrorLogFileName) Then
                         'Create a connection
@@ -566,7 +566,7 @@ Public Class UserProfile
                     End If
                 End If
             Else
-                If Not CheckSQLExistence(p_strDBPath, ErrorLogFileName) Then
+                If Not DomainScanFunctions.CheckSQLExistence(p_strDBPath, ErrorLogFileName) Then
                     'Then create the database
                     If CreateSQLDatabase(p_strDBPath, ErrorLogFileName) Then
                         'Create a connection
@@ -645,7 +645,7 @@ Public Class UserProfile
         ' creation fails, control goes to ErrHandler and False is returned.
         Dim objNTFS As Object = CreateObject("NTFSSecurityAuditorDomainScannerHelper.ScanProfileHelper")
 
-        If Not ISEmpty(ErrorLogFileName) Then
+        If Not DomainScanFunctions.ISEmpty(ErrorLogFileName) Then
             objNTFS.ErrorLogFileName = ErrorLogFileName
         End If
 
@@ -659,7 +659,7 @@ NormalReturn:
         Exit Function
 
 ErrHandler:
-        If Not ISEmpty(ErrorLogFileName) Then
+        If Not DomainScanFunctions.ISEmpty(ErrorLogFileName) Then
             WriteToLogFile(ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetDomains", Nothing)
         End If
 
@@ -685,7 +685,7 @@ ErrHandler:
 
         Dim objNTFS As Object = CreateObject("NTFSSecurityAuditorDomainScannerHelper.ScanProfileHelper")
 
-        If Not ISEmpty(ErrorLogFileName) Then
+        If Not DomainScanFunctions.ISEmpty(ErrorLogFileName) Then
             objNTFS.ErrorLogFileName = ErrorLogFileName
         End If
         ' p_EntriesRead is passed by value, so the caller's variable is never changed by this
@@ -700,7 +700,7 @@ NormalReturn:
         Exit Function
 
 ErrHandler:
-        If Not ISEmpty(ErrorLogFileName) Then
+        If Not DomainScanFunctions.ISEmpty(ErrorLogFileName) Then
             WriteToLogFile(ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "EnumerateDomain", Nothing)
         End If
         EnumerateDomain = False
@@ -728,7 +728,7 @@ ErrHandler:
                 objAuditSettings.DatabasePath = "NTFSSecurityAuditor-" & My.Computer.Name
             End If
             objUserProfile = New frmUserProfiles(objAuditSettings)
-            DatabaseHelper.GetUserSavedProfileListFromDB(objAuditSettings.DatabasePath, lstProfileList, objAuditSettings.ErrorLogFileName)
+            DomainScanFunctions.GetUserSavedProfileListFromDB(objAuditSettings.DatabasePath, lstProfileList, objAuditSettings.ErrorLogFileName)
         Catch ex As Exception
             WriteToLogFile(ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetSavedUserProfile", Nothing)
         End Try
@@ -830,7 +830,7 @@ ErrHandler:
             Else
                 objAuditSettings.DatabasePath = "NTFSSecurityAuditor-" & My.Computer.Name
             End If
-            flgGetProfileDone = DatabaseHelper.GetUserProfileSavedAccounts(profilename, objAuditSettings.DatabasePath, dctAccount, objAuditSettings.ErrorLogFileName)
+            flgGetProfileDone = DomainScanFunctions.GetUserProfileSavedAccounts(profilename, objAuditSettings.DatabasePath, dctAccount, objAuditSettings.ErrorLogFileName)
             If flgGetProfileDone Then
                 ' Throws if dctAccount is still Nothing after the lookup. The exception is caught
                 ' and logged, and False is returned.

@@ -24,12 +24,12 @@ Partial Public Class frmAccLoadDlg
         Dim objConnectionSysAuth, objRecordSetSysAuth As Object
         objConnectionSysAuth = Nothing
         objRecordSetSysAuth = Nothing
-        If (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.AccessDB) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DomainScanFunctions.Quotes("\\" & strServerName)
-        ElseIf (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.SQLDB) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DomainScanFunctions.Quotes("\\" & strServerName)
         End If
-        If (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.AccessDB) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             objConnectionSysAuth = CreateObject("ADODB.Connection")
             objRecordSetSysAuth = CreateObject("ADODB.Recordset")
             If (OpenConnection(objConnectionSysAuth, strDBName)) Then
@@ -45,7 +45,7 @@ Partial Public Class frmAccLoadDlg
                 End If
             End If
             CloseConnection(objConnectionSysAuth)
-        ElseIf (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.SQLDB) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             If (OpenDBConnectionEx(objConnectionSysAuth, strDBName)) Then
                 If (OpenRecordsetEx(objConnectionSysAuth, objRecordSetSysAuth, strQuery)) Then
                     While Not objRecordSetSysAuth.EOF
@@ -81,12 +81,12 @@ Partial Public Class frmAccLoadDlg
         Dim objConnectionSysAuth, objRecordSetSysAuth As Object
         objConnectionSysAuth = Nothing
         objRecordSetSysAuth = Nothing
-        If (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.AccessDB) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DomainScanFunctions.Quotes("\\" & ServerName)
-        ElseIf (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.SQLDB) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DomainScanFunctions.Quotes("\\" & ServerName)
         End If
-        If (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.AccessDB) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             objConnectionSysAuth = CreateObject("ADODB.Connection")
             objRecordSetSysAuth = CreateObject("ADODB.Recordset")
             If (OpenConnection(objConnectionSysAuth, strDBName)) Then
@@ -102,7 +102,7 @@ Partial Public Class frmAccLoadDlg
                 End If
             End If
             CloseConnection(objConnectionSysAuth)
-        ElseIf (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.SQLDB) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             If (OpenDBConnectionEx(objConnectionSysAuth, strDBName)) Then
                 If (OpenRecordsetEx(objConnectionSysAuth, objRecordSetSysAuth, strQuery)) Then
                     While Not objRecordSetSysAuth.EOF
@@ -123,9 +123,9 @@ Partial Public Class frmAccLoadDlg
         On Error Resume Next
 
         Dim strQuery As String = String.Empty
-        If (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.AccessDB) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             strQuery = "Select [Account Name],[Account Type],[ServerName] as [Server Name] from [tblDCAllAccounts] where [ServerName] in  (" & strServerName & ")"
-        ElseIf (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.SQLDB) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             strQuery = "Select [Account Name],[Account Type],[ServerName] as [Server Name]  from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] in  (" & strServerName & ")"
         End If
         Dim cnOLEDBConnection As OleDbConnection = Nothing
@@ -139,7 +139,7 @@ Partial Public Class frmAccLoadDlg
         Else
             objgrdview.DataSource = Nothing
         End If
-        If (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.AccessDB) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             If (DomainScanFunctions.OpenOLEDBConnection(cnOLEDBConnection, strDBName)) Then
                 cmdOLEDBCommand = New OleDbDataAdapter(strQuery, cnOLEDBConnection)
                 ds = New DataSet
@@ -151,7 +151,7 @@ Partial Public Class frmAccLoadDlg
                 objgrdview.DataSource = ds.Tables("ResultTable")
             End If
             DomainScanFunctions.CloseOLEDBConnection(cnOLEDBConnection)
-        ElseIf (ADConnectionManager.BackEndDatabase = ADConnectionManager.AuditorBackEndDB.SQLDB) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             If (DomainScanFunctions.OpenSQLConnection(cnSQLConnection, "", Nothing)) Then
                 sqlDscmd = New SqlDataAdapter(strQuery, cnSQLConnection)
                 ds = New DataSet

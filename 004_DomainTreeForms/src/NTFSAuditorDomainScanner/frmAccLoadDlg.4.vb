@@ -9,9 +9,6 @@ Namespace NTFSAuditorDomainScanner
 Partial Public Class frmAccLoadDlg
     Inherits System.Windows.Forms.Form
 
-    Public Property ServerName As String
-    Public Property ReferenceTreeNode As System.Windows.Forms.TreeNode
-    Public Property ISScanProfile As Boolean
 
     Public Sub TraverseEachServerNodeAndEnumerateUsers(ByRef RootNode As TreeNode)
 
@@ -46,14 +43,14 @@ Partial Public Class frmAccLoadDlg
                                     ' The data source is the local list file in ARKDB mode,
                                     ' otherwise a SQL source named after this machine. IIf
                                     ' evaluates both operands, so CurrentPath runs in either mode.
-                                    AddDCAllAccountsListToListView(NewDomainNode, NewDomainNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                                    AddDCAllAccountsListToListView(NewDomainNode, NewDomainNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
                                 Else
                                     ServerDomainR = String.Empty
                                     If Not (NewDomainNode.Parent Is Nothing) Then ServerDomainR = NewDomainNode.Parent.Text
                                     Collect(NewDomainNode.Text, ServerDomainR, RetrieveDataFromConfiguration, CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                                     ServerName = NewDomainNode.Text
                                     ReferenceTreeNode = NewDomainNode
-                                    AddAllWksAccountsListToListView(NewDomainNode, NewDomainNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                                    AddAllWksAccountsListToListView(NewDomainNode, NewDomainNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
                                 End If
 
 
@@ -64,7 +61,7 @@ Partial Public Class frmAccLoadDlg
                                 Collect(NewDomainNode.Text, ServerDomainW, RetrieveDataFromConfiguration, CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                                 ServerName = NewDomainNode.Text
                                 ReferenceTreeNode = NewDomainNode
-                                AddAllWksAccountsListToListView(NewDomainNode, NewDomainNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                                AddAllWksAccountsListToListView(NewDomainNode, NewDomainNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
 
                             Else
                                 ServerDomainW = String.Empty
@@ -72,7 +69,7 @@ Partial Public Class frmAccLoadDlg
                                 Collect(NewDomainNode.Text, ServerDomainW, RetrieveDataFromConfiguration, CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                                 ServerName = NewDomainNode.Text
                                 ReferenceTreeNode = NewDomainNode
-                                AddAllWksAccountsListToListView(NewDomainNode, NewDomainNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                                AddAllWksAccountsListToListView(NewDomainNode, NewDomainNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
                             End If
 
                         End If
@@ -115,7 +112,7 @@ Partial Public Class frmAccLoadDlg
                         ServerName = SubNode.Text
                         Collect(SubNode.Text, Domain, RetrieveDataFromConfiguration, CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                         ReferenceTreeNode = SubNode
-                        AddDCAllAccountsListToListView(SubNode, SubNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                        AddDCAllAccountsListToListView(SubNode, SubNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
 
                     Else
                         ServerDomainR = String.Empty
@@ -123,7 +120,7 @@ Partial Public Class frmAccLoadDlg
                         Collect(SubNode.Text, ServerDomainR, RetrieveDataFromConfiguration, CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                         ServerName = SubNode.Text
                         ReferenceTreeNode = SubNode
-                        AddAllWksAccountsListToListView(SubNode, SubNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                        AddAllWksAccountsListToListView(SubNode, SubNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
 
                     End If
 
@@ -134,7 +131,7 @@ Partial Public Class frmAccLoadDlg
                         Collect(SubNode.Text, ServerDomainW, RetrieveDataFromConfiguration, CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                         ServerName = SubNode.Text
                         ReferenceTreeNode = SubNode
-                        AddAllWksAccountsListToListView(SubNode, SubNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                        AddAllWksAccountsListToListView(SubNode, SubNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
 
                     Else
                         ServerDomainW = String.Empty
@@ -142,7 +139,7 @@ Partial Public Class frmAccLoadDlg
                         Collect(SubNode.Text, ServerDomainW, RetrieveDataFromConfiguration, CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                         ServerName = SubNode.Text
                         ReferenceTreeNode = SubNode
-                        AddAllWksAccountsListToListView(SubNode, SubNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                        AddAllWksAccountsListToListView(SubNode, SubNode.Text, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
                     End If
                 End If
             End If
@@ -176,10 +173,10 @@ Partial Public Class frmAccLoadDlg
         End If
 
         ' Any other enumeration mode leaves the tree untouched.
-        If (ADConnectionManager.EnumerationMode = NTFSAuditorCommon.EnumerationMode.EnumerationMode_ARKADAPI) Then
+        If (ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService) Then
             LoadDomainTree(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
 
-        ElseIf (ADConnectionManager.EnumerationMode = NTFSAuditorCommon.EnumerationMode.EnumerationMode_ARKADSI) Then
+        ElseIf (ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory) Then
             ADConnectionManager.GetADDomainsEXWithSeperator(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
 
         End If
@@ -223,13 +220,13 @@ Partial Public Class frmAccLoadDlg
         On Error GoTo Err_Handler
 
         If AB_Forced Then
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
                 Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
 
                 StrSQL = "Select * from [tblDomains]"
 
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.SQLDB Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 ZapSQLTable("[MainDBtblDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 ZapSQLTable("[MainDBtblServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
 
@@ -237,17 +234,17 @@ Partial Public Class frmAccLoadDlg
             End If
 
         Else
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 StrSQL = "Select * from [tblDomains]"
 
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.SQLDB Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StrSQL = "Select * from [MainDBtblDomains]"
             End If
         End If
 
         ' The domain list is regenerated only when the domain table is empty, which is always the
         ' case after a forced load.
-        If Not HasData(StrSQL, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+        If Not HasData(StrSQL, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
             ' The "greencomputer" picture key doubles as the marker that stamps TreeLastRefreshed.
             If AStr_SelPict = "greencomputer" Then TreeLastRefreshed = Now
 
@@ -255,7 +252,7 @@ Partial Public Class frmAccLoadDlg
             With ADInfo
                 .ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
 
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     .IsMDB = True
                 Else
                     .IsMDB = False
@@ -272,7 +269,7 @@ Partial Public Class frmAccLoadDlg
 
                 ' The list file path is passed in SQL mode as well.
                 .GetDomainList(CurrentPath("ARKMain.lst", True))
-                If ADConnectionManager.BackEndDatabase <> NTFSAuditorCommon.BackEndDatabase.ARKDB Then
+                If ADConnectionManager.BackEndDatabase <> NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' Only SQL mode opened a connection above, so only SQL mode closes one here.
                     CloseRecordsetEx(oRecordset)
                     CloseDBConnectionEx(oDBConnection)
@@ -285,7 +282,7 @@ Partial Public Class frmAccLoadDlg
         oCnn = CreateObject("ADODB.Connection")
         oRs = CreateObject("ADODB.Recordset")
 
-        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             oCnn = CreateObject("ADODB.Connection")
             oRs = CreateObject("ADODB.Recordset")
 
@@ -296,7 +293,7 @@ Partial Public Class frmAccLoadDlg
                 lb_OpenRecordsetSucceeds = OpenRecordSet(oRs, "Select * from [tblDomains]", oCnn, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             End If
 
-        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.SQLDB) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             lb_OpenConnectionSucceeds = OpenDBConnectionEx(oCnn, "NTFSSecurityAuditor-" & My.Computer.Name)
 
             If lb_OpenConnectionSucceeds Then
@@ -411,7 +408,7 @@ Err_Handler:
         Resume ExitProc
 ExitProc:
         ' The close routines must match the back end that opened the objects.
-        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.ARKDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(oRs, True)
             CloseConnection(oCnn)
         Else

@@ -1,5 +1,5 @@
 Imports NTFSAuditorCommon
-Imports NTFSAuditorDomainScanner.DomainTreeForms
+Imports DomainTreeForms
 
 Namespace NTFSAuditorDomainScanner
     Partial Public Class frmAccLoadDlg
@@ -26,7 +26,7 @@ Namespace NTFSAuditorDomainScanner
             ATTreeView.Refresh()
             ' This is paired with LockWindowUpdate(0) at the end of the method. Every path must
             ' reach that call, or the window stays locked.
-            DatabaseHelper.LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32())
+            DomainScanFunctions.LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32())
             ' This is reset to False at the end. Both the Processing flag and the lock span the
             ' whole fill.
             mGlob.Processing = True
@@ -50,7 +50,7 @@ Namespace NTFSAuditorDomainScanner
                 End If
             End If
             strT = "NTFSSecurityAuditorErrorLog.Log"
-            If DatabaseHelper.GetSavedProfiles(varProfileList, mGlob.CurrentPath(strT, True), mGlob.RetrieveDataFromConfiguration()) Then
+            If DomainScanFunctions.GetSavedProfiles(varProfileList, mGlob.CurrentPath(strT, True), mGlob.RetrieveDataFromConfiguration()) Then
 
                 If varProfileList Is Nothing Then
                     ' The guard keeps a single "no profile" entry across repeated fills.
@@ -72,11 +72,11 @@ Namespace NTFSAuditorDomainScanner
                     Dim vnDI As Integer = 0
                     Dim vnCI As Integer = 0
                     strT = "NTFSSecurityAuditorErrorLog.Log"
-                    If DatabaseHelper.GetDomainListForScanProfile(strProfile, varDomainList, varDomainListAll, mGlob.RetrieveDataFromConfiguration(), mGlob.CurrentPath(strT, True)) Then
+                    If DomainScanFunctions.GetDomainListForScanProfile(strProfile, varDomainList, varDomainListAll, mGlob.RetrieveDataFromConfiguration(), mGlob.CurrentPath(strT, True)) Then
                         If Not IsNothing(varDomainList) Then
                             For vnDI = 0 To UBound(varDomainList)
                                 Dim strT3 As String = "NTFSSecurityAuditorErrorLog.Log"
-                                If DatabaseHelper.GetComputerListForScanProfile(strProfile, varDomainList(vnDI), varComputerList, varServerList, mGlob.RetrieveDataFromConfiguration(), mGlob.CurrentPath(strT3, True)) Then
+                                If DomainScanFunctions.GetComputerListForScanProfile(strProfile, varDomainList(vnDI), varComputerList, varServerList, mGlob.RetrieveDataFromConfiguration(), mGlob.CurrentPath(strT3, True)) Then
                                     If Not IsNothing(varComputerList) Then
                                         For vnCI = 0 To UBound(varComputerList)
 
@@ -157,7 +157,7 @@ Namespace NTFSAuditorDomainScanner
 
 
             mGlob.Processing = False
-            DatabaseHelper.LockWindowUpdate(0)
+            DomainScanFunctions.LockWindowUpdate(0)
             System.Windows.Forms.Cursor.Current = Cursors.Default
         End Sub
 
@@ -226,14 +226,14 @@ Namespace NTFSAuditorDomainScanner
 
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
             ATTreeView.Refresh()
-            DatabaseHelper.LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32())
+            DomainScanFunctions.LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32())
             mGlob.Processing = True
 
-            If ADConnectionManager.EnumerationMode = ENUMERATION_MODE.LDAP_ENUM Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
                 PopulateDomainComputers(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
 
-            ElseIf ADConnectionManager.EnumerationMode = ENUMERATION_MODE.NET_ENUM Then
+            ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                 'To enumerate with user given credential.
 
                 Dim strDomainName As String = String.Empty
@@ -257,7 +257,7 @@ Namespace NTFSAuditorDomainScanner
                     ADConnectionManager.ServerEnumUserName = String.Empty
                     ADConnectionManager.ServerEnumPassword = String.Empty
 
-                    If ADConnectionManager.GetBindingCredentials(strDomainName, strTempUserName, strTempPassword, bIsLocalBinding) Then
+                    ADConnectionManager.GetBindingCredentials(strDomainName, strTempUserName, strTempPassword, bIsLocalBinding)
 
                         ' These are stored on ADConnectionManager and then passed to
                         ' ShowStatusEnumeration with the same values.
@@ -276,10 +276,7 @@ Namespace NTFSAuditorDomainScanner
                                                                      AStr_DomainName, _
                                                                      ABWithRoot)
 
-                        AddNodesForShares(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
-                    Else
-                        'User press cancel
-                    End If
+                        DomainTreeForm.AddNodesForShares(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
 
                 Else
                     'Binding not found or user level not given for the particular domain!
@@ -287,9 +284,9 @@ Namespace NTFSAuditorDomainScanner
 
                     mGlob.Zap("tblADServers", _
                               mGlob.CurrentPath("ARKMain.lst", True), _
-                              "[Domain Name]=" & DatabaseHelper.Quotes(strDomainName))
+                              "[Domain Name]=" & DomainScanFunctions.Quotes(strDomainName))
 
-                    AddNodesForShares(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
+                    DomainTreeForm.AddNodesForShares(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
 
                     If ANodeDomain.ImageKey = "domainerror" Then
                         ' When the domain node is marked "domainerror", its first child is
@@ -306,7 +303,7 @@ Namespace NTFSAuditorDomainScanner
             Else
 
 
-                AddNodesForShares(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
+                DomainTreeForm.AddNodesForShares(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
 
                 If ANodeDomain.ImageKey = "domainerror" Then
                     ANodeDomain.FirstNode.Text = "No Servers/Workstations found"
@@ -322,7 +319,7 @@ Namespace NTFSAuditorDomainScanner
             mGlob.Processing = False
 
             ' This releases the lock taken at the start of the method.
-            DatabaseHelper.LockWindowUpdate(0)
+            DomainScanFunctions.LockWindowUpdate(0)
             System.Windows.Forms.Cursor.Current = Cursors.Default
         End Sub
 

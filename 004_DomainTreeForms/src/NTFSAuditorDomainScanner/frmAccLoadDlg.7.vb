@@ -25,7 +25,7 @@ Partial Public Class frmAccLoadDlg
         On Error GoTo ErrorHandler
         AddRootTreeNode = False
         RootNodeReference = Nothing
-        If (Not objTreeview Is Nothing) And Not DomainTreeForms.DatabaseHelper.ISEmpty(Trim(strInternalResourceName)) Then
+        If (Not objTreeview Is Nothing) And Not DomainTreeForms.DomainScanFunctions.ISEmpty(Trim(strInternalResourceName)) Then
             ' Names are matched case-insensitively, so "users" and "USERS" both map to the "Users
             ' and Groups" label. Every node is added with an empty key, so these roots cannot be
             ' found later by key.
@@ -86,7 +86,7 @@ ErrorHandler:
             ' highest index shared by the three parallel arrays.
             NumberOfServers = -1
 
-            If ADConnectionManager.BackEndDatabase = BACKEND_DATABASE.SQL_SERVER Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StrStatustable = "[Enumerationtblstatus]"
             Else
                 StrStatustable = "[tblstatus]"
@@ -96,7 +96,7 @@ ErrorHandler:
             ' server is already recorded, so it is skipped. For Access the lookup uses the
             ' Enumeration.ark file path, and for SQL Server it uses the machine-specific database
             ' name.
-            If Not HasData("Select [ReportStatus] from " & StrStatustable & " where [Src] = " & DomainTreeForms.DatabaseHelper.Quotes("\\" & varServers) & " And [ReportName] = " & DomainTreeForms.DatabaseHelper.Quotes("Enumeration-UserGroups"), IIf(ADConnectionManager.BackEndDatabase = BACKEND_DATABASE.MS_ACCESS_2000, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+            If Not HasData("Select [ReportStatus] from " & StrStatustable & " where [Src] = " & DomainTreeForms.DomainScanFunctions.Quotes("\\" & varServers) & " And [ReportName] = " & DomainTreeForms.DomainScanFunctions.Quotes("Enumeration-UserGroups"), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
                 NumberOfServers = NumberOfServers + 1
                 ReDim strServers(NumberOfServers)
                 ReDim arrAccName(NumberOfServers)
@@ -125,7 +125,7 @@ ErrorHandler:
                 .ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
                 .IsMDB = True
 
-                If ADConnectionManager.BackEndDatabase = BACKEND_DATABASE.SQL_SERVER Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                     ' The "where 1=2" filter returns no rows, only the table's column layout. This
                     ' gives the component an empty recordset it can add rows to.
@@ -149,7 +149,7 @@ ErrorHandler:
                     .rsStatus = rsStatus
                     .rsErrorInfo = rsErrorInfo
                 Else
-                    If ADConnectionManager.BackEndDatabase = BACKEND_DATABASE.MS_ACCESS_2000 Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         .IsMDB = True
                     End If
                 End If

@@ -372,7 +372,7 @@ Partial Public Class frmAccLoadDlg
     Private Sub LoadAccountTree(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Try
             ' Adding domains is offered only in SINGLE_DOMAIN mode.
-            If EnumerationMode = enumOperationMode.SINGLE_DOMAIN Then
+            If EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 tsAdd.Visible = True
             Else
                 tsAdd.Visible = False

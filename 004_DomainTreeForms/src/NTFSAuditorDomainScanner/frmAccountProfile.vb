@@ -1,5 +1,5 @@
 #Region " NameSpace Import  "
-Imports NTFSAuditorDomainScanner.DomainTreeForms
+Imports DomainTreeForms
 Imports System.ComponentModel
 Imports Pelvera.Office.Application
 Imports Pelvera.Office.Application.UI
@@ -102,6 +102,8 @@ Public Class frmAccountProfile
         End SyncLock
 
         InitializeComponent()
+        UserProfInfoObject = New UserProfileInfo
+        _navigator = New ExportWizardNavigator(pnlHolder, UserProfInfoObject)
     End Sub
 
     Public Property UserProfInfoObject() As UserProfileInfo
@@ -123,7 +125,7 @@ Public Class frmAccountProfile
         UserProfInfoObject = objUserInfoObject
         InitializeComponent()
         ' Must follow InitializeComponent, because the navigator is handed pnlHolder, which that
-        ' call creates. Only this constructor creates _navigator.
+        ' call creates.
         _navigator = New ExportWizardNavigator(pnlHolder, UserProfInfoObject)
     End Sub
 
@@ -171,7 +173,7 @@ Public Class frmAccountProfile
         Dim bReturn As Boolean
         bReturn = False
         'Database connection...
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             bReturn = OpenConnection(objADOXConnection, sDBPath)
         Else
             bReturn = OpenDBConnectionEx(objADOXConnection, sDBPath)
@@ -180,26 +182,26 @@ Public Class frmAccountProfile
         If bReturn Then
             ' Details are deleted before the parent profile rows. Keep this order if the tables
             ' are related.
-            If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 'Delete profile details table...
                 objADOXConnection.Execute("DELETE FROM [tblUserSavedProfileDetails]" & _
-                            " WHERE [Profile Name] = " & DatabaseHelper.Quotes(sProfileName), , adExecuteNoRecords)
+                            " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(sProfileName), , mGlob.adExecuteNoRecords)
 
                 'Delete profile table...
                 objADOXConnection.execute("DELETE FROM [tblUserSavedProfiles]" & _
-                            " WHERE [Profile Name] = " & DatabaseHelper.Quotes(UserProfInfoObject.ProfileName), , adExecuteNoRecords)
+                            " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(UserProfInfoObject.ProfileName), , mGlob.adExecuteNoRecords)
             Else
                 'Delete profile details table...
                 objADOXConnection.Execute("DELETE FROM [SCPRUSERtblUserSavedProfileDetails]" & _
-                            " WHERE [Profile Name] = " & DatabaseHelper.Quotes(sProfileName), , adExecuteNoRecords)
+                            " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(sProfileName), , mGlob.adExecuteNoRecords)
 
                 'Delete profile table...
                 objADOXConnection.execute("DELETE FROM [SCPRUSERtblUserSavedProfiles]" & _
-                            " WHERE [Profile Name] = " & DatabaseHelper.Quotes(UserProfInfoObject.ProfileName), , adExecuteNoRecords)
+                            " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(UserProfInfoObject.ProfileName), , mGlob.adExecuteNoRecords)
             End If
 
         End If
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(objADOXConnection)
         Else
             CloseDBConnectionEx(objADOXConnection)
@@ -216,17 +218,17 @@ Public Class frmAccountProfile
         bReturn = False
 
         'Database connection...
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             bReturn = OpenConnection(objADOXConnection, sDBPath)
         Else
             bReturn = OpenDBConnectionEx(objADOXConnection, sDBPath)
         End If
 
         If bReturn Then
-            objADOXConnection.Execute(sQuery, , adExecuteNoRecords)
+            objADOXConnection.Execute(sQuery, , mGlob.adExecuteNoRecords)
         End If
 
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(objADOXConnection)
         Else
             CloseDBConnectionEx(objADOXConnection)
@@ -251,7 +253,7 @@ Public Class frmAccountProfile
         Dim bADOXRecordSet As Boolean
         bDBOpen = False
         bADOXRecordSet = False
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             bDBOpen = OpenConnection(objADOXConnection, Me.objUserProfileInfo.DatabasePath)
         Else
             bDBOpen = OpenDBConnectionEx(objADOXConnection, Me.objUserProfileInfo.DatabasePath)
@@ -259,11 +261,11 @@ Public Class frmAccountProfile
 
         If bDBOpen Then
 
-            If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' WHERE 1=2 returns no rows. The recordset only supplies the table's columns for
                 ' AddNew without reading existing data.
                 bADOXRecordSet = OpenRecordSet(objADORecordset, "SELECT * FROM [tblUserSavedProfileDetails]" & _
-                                    " WHERE 1=2", objADOXConnection, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
+                                    " WHERE 1=2", objADOXConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
             Else
                 bADOXRecordSet = OpenRecordsetEx(objADOXConnection, objADORecordset, "SELECT * FROM [SCPRUSERtblUserSavedProfileDetails]" & _
                                     " WHERE 1=2")
@@ -316,7 +318,7 @@ Public Class frmAccountProfile
             End If
         End If
 
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(objADOXConnection)
         Else
             CloseDBConnectionEx(objADOXConnection)
@@ -327,7 +329,7 @@ Public Class frmAccountProfile
 Exit_Function:
         SaveUserProfileDetails = bReturn
         If Not objADORecordset Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(objADORecordset, True)
             Else
                 CloseRecordsetEx(objADORecordset)
@@ -335,7 +337,7 @@ Exit_Function:
         End If
 
         If Not objADOXConnection Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objADOXConnection)
             Else
                 CloseDBConnectionEx(objADOXConnection)
@@ -347,8 +349,8 @@ Exit_Function:
 ErrHandler:
         ' Logging happens only when a log file name is set. Otherwise the error is dropped and
         ' only the False result remains.
-        If Not DatabaseHelper.ISEmpty(Me.objUserProfileInfo.ErrorLogFileName) Then
-            DatabaseHelper.WriteToLogFile(Me.objUserProfileInfo.ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "SaveUserProfileDetails", Nothing)
+        If Not DomainScanFunctions.ISEmpty(Me.objUserProfileInfo.ErrorLogFileName) Then
+            DomainScanFunctions.WriteToLogFile(Me.objUserProfileInfo.ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "SaveUserProfileDetails", Nothing)
         End If
         bReturn = False
 
@@ -371,7 +373,7 @@ ErrHandler:
         bDBOpen = False
 
         'Database connection...
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             bDBOpen = OpenConnection(objADOXConnection, objUserProfileInfo.DatabasePath)
         Else
             bDBOpen = OpenDBConnectionEx(objADOXConnection, objUserProfileInfo.DatabasePath)
@@ -380,10 +382,10 @@ ErrHandler:
         If bDBOpen Then
             Dim bADOXRecordSet As Boolean
             bADOXRecordSet = False
-            If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' The empty result set only provides the column layout for the new row.
                 bADOXRecordSet = OpenRecordSet(objADORecordset, "SELECT * FROM [tblUserSavedProfiles]" & _
-                                    " WHERE 1=2", objADOXConnection, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
+                                    " WHERE 1=2", objADOXConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
             Else
                 bADOXRecordSet = OpenRecordsetEx(objADOXConnection, objADORecordset, "SELECT * FROM [SCPRUSERtblUserSavedProfiles]" & _
                                     " WHERE 1=2")
@@ -414,7 +416,7 @@ ErrHandler:
             End If
         End If
 
-        If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(objADOXConnection)
         Else
             CloseDBConnectionEx(objADOXConnection)
@@ -423,7 +425,7 @@ ErrHandler:
 Exit_Function:
         SaveProfileInDB = bReturn
         If Not objADORecordset Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(objADORecordset, True)
             Else
                 CloseRecordsetEx(objADORecordset)
@@ -431,7 +433,7 @@ Exit_Function:
         End If
 
         If Not objADOXConnection Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = eBackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objADOXConnection)
             Else
                 CloseDBConnectionEx(objADOXConnection)
@@ -441,8 +443,8 @@ Exit_Function:
         Exit Function
 
 ErrHandler:
-        If Not DatabaseHelper.ISEmpty(Me.objUserProfileInfo.ErrorLogFileName) Then
-            DatabaseHelper.WriteToLogFile(Me.objUserProfileInfo.ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "SaveProfileInDB", Nothing)
+        If Not DomainScanFunctions.ISEmpty(Me.objUserProfileInfo.ErrorLogFileName) Then
+            DomainScanFunctions.WriteToLogFile(Me.objUserProfileInfo.ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "SaveProfileInDB", Nothing)
         End If
         bReturn = False
 

@@ -65,7 +65,7 @@ Public Class frmShareProfile
         If Not NTFSAuditorCommon.mGlob.GB_FullVersion Then       'If demo version
             If GetComputerNameFromUncPath(ShareFolderUNCPath, strComputerName) Then
                 If GetComputerDomainName(strComputerName, Nothing, Nothing, True, Me.Handle.ToInt32, strDomainName, strNetbiosComputerName, varErrorInfo) Then
-                    If ISEmpty(strDomainName) Then
+                    If DomainScanFunctions.ISEmpty(strDomainName) Then
                         MsgBox("Unable to determine the domain to which the computer belongs.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                         Exit Sub
                     End If
@@ -89,7 +89,7 @@ Public Class frmShareProfile
         ' The domain is stored only when both the domain and the NetBIOS computer name are
         ' non-empty; otherwise the row gets an empty domain. A failed lookup is not reported on
         ' this path.
-        If Not ISEmpty(strDomainName) And Not ISEmpty(strNetbiosComputerName) Then
+        If Not DomainScanFunctions.ISEmpty(strDomainName) And Not DomainScanFunctions.ISEmpty(strNetbiosComputerName) Then
             strNewShareFolderUNCPath = String.Empty
             strNewShareFolderUNCPath = "D" & strDomainName & "\" & strNetbiosComputerName
             AddFolderToListview(lvwFolders, ShareFolderUNCPath, colSecurityChecks, strDomainName)
@@ -119,7 +119,7 @@ ErrHandler:
     ''' </summary>
     Public Function IsValidUNCPath(ByRef strUncpath As String) As Boolean
         IsValidUNCPath = False
-        If ISEmpty(strUncpath) Then Exit Function
+        If DomainScanFunctions.ISEmpty(strUncpath) Then Exit Function
         If Not Strings.Left(strUncpath, 2) = "\\" Then Exit Function
         If Strings.Right(strUncpath, 1) = "\" Then Exit Function
         If Occurs(strUncpath, "\\") > 1 Then Exit Function
@@ -145,7 +145,7 @@ ErrHandler:
     Public Function ListItemPresent(ByRef objListView As System.Windows.Forms.ListView, ByRef strAccountName As String) As Boolean
         On Error Resume Next
         Dim objListItem As System.Windows.Forms.ListViewItem
-        If Not ISEmpty(strAccountName) Then
+        If Not DomainScanFunctions.ISEmpty(strAccountName) Then
             Err.Clear()
             objListItem = objListView.Items.Item(LCase(strAccountName))
             If Err.Number = 0 And Not objListItem Is Nothing Then
@@ -221,7 +221,7 @@ ErrHandler:
             ReDim varErrorInfo(1)
             varErrorInfo(0) = lngErrorNumber
 
-            If ISEmpty(strErrorDesc) Then
+            If DomainScanFunctions.ISEmpty(strErrorDesc) Then
                 strErrorDesc = "An unknown error occurred."
             End If
 
@@ -341,7 +341,7 @@ ErrHandler:
         objSearchInfo.EnableApplyToOption = False
         objSearchInfo.OperationMode = True
         objSearchInfo.ReportName = "Report277"
-        objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.IncludeOneOrFewHosts
+        objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         objSearchInfo.EnumObjectType = CStr(GB_ENUM_OBJECT_TYPE.Application_NTFSSecurityAuditor)
         frmPowerSearchObj = New DomainTreeForm()
         frmPowerSearchObj.gobjReportInfo = objSearchInfo
@@ -573,7 +573,7 @@ ErrHandler:
     Private Sub frmShareProfile_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Try
             SetListViewColWidth(lvwFolders)
-            If objProfileInfo.OperationMode = ProfileInfo.Mode.EDIT Then
+            If objProfileInfo.OperationMode = ShareProfileInfo.Modes.Edit Then
                 txtProfileName.ReadOnly = True
                 txtProfileName.Text = objProfileInfo.ProfileName
                 LoadExistingShares(objProfileInfo.ShareDomWrapper)
@@ -599,7 +599,7 @@ ErrHandler:
             strImportfileName = dlgOpenFileDialog.FileName
         End If
 
-        If Not ISEmpty(strImportfileName) Then
+        If Not DomainScanFunctions.ISEmpty(strImportfileName) Then
             mobjProcessingDialog = New ProcessingDialog
             mobjProcessingDialog.DialogCaption = "Importing..."
             mobjProcessingDialog.DataCollectorObject = Me
@@ -646,7 +646,7 @@ ErrHandler:
 
         Dim strData As String = ""
 
-        If Not (ISEmpty(strFilePathName)) Then
+        If Not (DomainScanFunctions.ISEmpty(strFilePathName)) Then
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
             lngFileHandle = FreeFile()
             FileOpen(lngFileHandle, strFilePathName, OpenMode.Input)
@@ -669,7 +669,7 @@ ErrHandler:
                                     Nothing, Nothing, True, _
                                     Me.Handle.ToInt32, strDomainName, strNetbiosComputerName, varErrorInfo)
 
-                    If Not ISEmpty(strDomainName) And Not ISEmpty(strNetbiosComputerName) Then
+                    If Not DomainScanFunctions.ISEmpty(strDomainName) And Not DomainScanFunctions.ISEmpty(strNetbiosComputerName) Then
                         Dim strNewShareFolderUNCPath As String = String.Empty
                         strNewShareFolderUNCPath = "D" & strDomainName & "\" & strNetbiosComputerName
                         AddFolderToListview(lvwFolders, strData, colSecurityChecks, strDomainName)
@@ -796,7 +796,7 @@ ErrHandler:
             If Not String.IsNullOrEmpty(profileName) Then
                 If (lvwFolders.Items.Count > 0) Then
                     ValidateInputs = True
-                    If ((ShareInfo.OperationMode = ProfileInfo.Mode.EDIT) Or _
+                    If ((ShareInfo.OperationMode = ShareProfileInfo.Modes.Edit) Or _
                         (Not IsSavedProfileExists(ShareInfo.DatabasePath, profileName))) Then
                         ValidateInputs = True
                     Else
@@ -837,14 +837,14 @@ ErrHandler:
         blnOpenConnection = False
         blnOpenRecordset = False
 
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             blnOpenConnection = OpenConnection(adoCon, objProfile.DatabasePath)        'Open connection to the database
         Else
             blnOpenConnection = OpenDBConnectionEx(adoCon, objProfile.DatabasePath)
         End If
 
         If blnOpenConnection Then
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' WHERE 1=2 matches no rows; the recordset is opened only to append new ones.
                 blnOpenRecordset = OpenRecordSet(adoRs, "SELECT * FROM [tblShareSavedProfileDetails] WHERE 1=2", adoCon, _
                 mGlob.CursorTypeEnum.adOpenForwardOnly, _
@@ -866,7 +866,7 @@ ErrHandler:
 
         End If
 
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(adoCon)
         Else
             CloseDBConnectionEx(adoCon)
@@ -874,14 +874,14 @@ ErrHandler:
 ExitHandler:
 
         If Not (adoRs Is Nothing) Then
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(adoRs, True)
             Else
                 CloseRecordsetEx(adoRs)
             End If
         End If
         If Not (adoCon Is Nothing) Then
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(adoCon)
             Else
                 CloseDBConnectionEx(adoCon)
@@ -890,7 +890,7 @@ ExitHandler:
 
         Exit Function
 ErrHandler:
-        If Not ISEmpty(objProfile.ErrorLogFile) Then
+        If Not DomainScanFunctions.ISEmpty(objProfile.ErrorLogFile) Then
             WriteToLogFile(objProfile.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "SaveProfileInDB", Nothing)
         End If
         SaveProfileInDB = False
@@ -927,20 +927,20 @@ ErrHandler:
     Private Function DeleteProfileDetails(ByVal strProfileName As String, ByVal strPath As String, ByVal ErrorLogFilePath As String) As Boolean
         Dim adoCon As Object = Nothing
         Dim blnOpenConnection As Boolean = False
-        If (ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             blnOpenConnection = OpenConnection(adoCon, strPath)        'Open connection to the database
         Else
             blnOpenConnection = OpenDBConnectionEx(adoCon, strPath)
         End If
 
         If blnOpenConnection Then
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS Then
-                adoCon.Execute("DELETE FROM [tblShareSavedProfileDetails] WHERE [Profile Name] = " & Quotes(strProfileName), , CShort(128))
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                adoCon.Execute("DELETE FROM [tblShareSavedProfileDetails] WHERE [Profile Name] = " & DomainScanFunctions.Quotes(strProfileName), , CShort(128))
             Else
-                adoCon.Execute("DELETE FROM [SCPRSHAREtblShareSavedProfileDetails] WHERE [Profile Name] = " & Quotes(strProfileName), , CShort(128))
+                adoCon.Execute("DELETE FROM [SCPRSHAREtblShareSavedProfileDetails] WHERE [Profile Name] = " & DomainScanFunctions.Quotes(strProfileName), , CShort(128))
             End If
         End If
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(adoCon)
         Else
             CloseDBConnectionEx(adoCon)
@@ -955,8 +955,8 @@ ErrHandler:
         Try
             Dim sqlCriteria As String = String.Empty
             Dim sqlTable As String = String.Empty
-            sqlCriteria = "[Profile Name]=" & Quotes(ProfileName)
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.ACCESS Then
+            sqlCriteria = "[Profile Name]=" & DomainScanFunctions.Quotes(ProfileName)
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 sqlTable = "[tblShareSavedProfileDetails]"
             Else
                 sqlTable = "[SCPRSHAREtblShareSavedProfileDetails]"

@@ -89,7 +89,7 @@ Public Class frmShareProfileManager
             Me.ReLoadProfiles()
 
         Catch ex As Exception
-            Call DomainTreeForms.DatabaseHelper.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "CreateNewAccountProfile", String.Empty)
+            Call DomainTreeForms.DomainScanFunctions.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "CreateNewAccountProfile", String.Empty)
         End Try
     End Sub
 
@@ -106,7 +106,7 @@ Public Class frmShareProfileManager
             If Not String.IsNullOrEmpty(profileName) Then
                 ' Fills ShareProfObject in place from the database, so the form opened next shows
                 ' the stored values.
-                DomainTreeForms.DatabaseHelper.GetSavedShareProfilesDetails(profileName, Me.ShareProfObject.DatabasePath, Me.ShareProfObject, Me.ShareProfObject.ErrorLogFile)
+                DomainTreeForms.DomainScanFunctions.GetSavedShareProfilesDetails(profileName, Me.ShareProfObject.DatabasePath, Me.ShareProfObject, Me.ShareProfObject.ErrorLogFile)
 
                 frmProfile = New frmShareProfile(Me.ShareProfObject)
                 frmProfile.Text = "Scan Profile (Shares)-" & Space(1) & profileName
@@ -117,7 +117,7 @@ Public Class frmShareProfileManager
                 frmProfile = Nothing
             End If
         Catch ex As Exception
-            Call DomainTreeForms.DatabaseHelper.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "EditProfile", String.Empty)
+            Call DomainTreeForms.DomainScanFunctions.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "EditProfile", String.Empty)
         End Try
         Return flag
     End Function
@@ -126,7 +126,7 @@ Public Class frmShareProfileManager
         Try
             ' Clears the EditApplyToDB mode and profile name left by a previous edit. Without
             ' this, New would open carrying the last edited profile.
-            objUserProfileInfoObject.OperationMode = ShareProfileOperation.None
+            objUserProfileInfoObject.OperationMode = ShareProfileInfo.Modes.Create
             objUserProfileInfoObject.ProfileName = String.Empty
         Catch ex As Exception
             Call NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "ResetPreviousItems")
@@ -137,7 +137,7 @@ Public Class frmShareProfileManager
         ' This local list hides the lstProfiles ListBox field inside this method.
         Dim lstProfiles As New List(Of String)
         ' Fills the list passed in with the saved profile names for the current back end.
-        Call DomainTreeForms.DatabaseHelper.GetShareSavedProfileListFromDB(ShareProfObject.DatabasePath, lstProfiles, ShareProfObject.ErrorLogFile)
+        Call DomainTreeForms.DomainScanFunctions.GetShareSavedProfileListFromDB(ShareProfObject.DatabasePath, lstProfiles, ShareProfObject.ErrorLogFile)
         Call Me.LoadExistingProfiles(lstProfiles)
         Call Me.EnableButtons()
     End Sub
@@ -190,7 +190,7 @@ Public Class frmShareProfileManager
             frmCreate = Nothing
 
         Catch ex As Exception
-            Call DomainTreeForms.DatabaseHelper.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "CmdNew_Click", String.Empty)
+            Call DomainTreeForms.DomainScanFunctions.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "CmdNew_Click", String.Empty)
         End Try
     End Sub
 
@@ -215,7 +215,7 @@ Public Class frmShareProfileManager
             Call Me.EnableButtons()
 
         Catch ex As Exception
-            Call DomainTreeForms.DatabaseHelper.WriteToLogFile(ShareProfObject.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "SaveProfileInDB", Nothing)
+            Call DomainTreeForms.DomainScanFunctions.WriteToLogFile(ShareProfObject.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "SaveProfileInDB", Nothing)
         End Try
     End Sub
 
@@ -234,7 +234,7 @@ Public Class frmShareProfileManager
 
         ' Access and SQL Server use different open helpers and different table names for the same
         ' profile details.
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.Microsoft_Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             bConnectionOpen = NTFSAuditorCommon.mGlob.OpenConnection(cnObjADO, strDatabaseName)
             sTableName = "[tblShareSavedProfileDetails]"
         Else
@@ -246,9 +246,9 @@ Public Class frmShareProfileManager
             ' Every row with this profile name is removed. The name goes through Quotes before it
             ' is placed in the SQL text. 128 is ADO's adExecuteNoRecords option, so no recordset
             ' is built.
-            cnObjADO.Execute("DELETE FROM " & sTableName & " WHERE [Profile Name] = " & DomainTreeForms.DatabaseHelper.Quotes(strProfileName), , 128S)
+            cnObjADO.Execute("DELETE FROM " & sTableName & " WHERE [Profile Name] = " & DomainTreeForms.DomainScanFunctions.Quotes(strProfileName), , 128S)
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.Microsoft_Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(cnObjADO)
             Else
                 Call NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnObjADO)
@@ -259,7 +259,7 @@ Exit_Handler:
         DeleteShareProfileInDB = bReturnValue
 
         If Not rsObjADO Is Nothing Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.Microsoft_Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseRecordset(rsObjADO, True)
             Else
                 Call NTFSAuditorCommon.mGlob.CloseRecordsetEx(rsObjADO)
@@ -267,7 +267,7 @@ Exit_Handler:
         End If
 
         If Not cnObjADO Is Nothing Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.Microsoft_Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(cnObjADO)
             Else
                 Call NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnObjADO)
@@ -277,7 +277,7 @@ Exit_Handler:
 
 Err_Handler:
         ' The error is only logged when an error file path was supplied.
-        If Not DomainTreeForms.DatabaseHelper.ISEmpty(strErrorFile) Then Call DomainTreeForms.DatabaseHelper.WriteToLogFile(strErrorFile, Err.Number, Err.Description, MODULE_NAME, "DeleteShareProfileInDB", Nothing)
+        If Not DomainTreeForms.DomainScanFunctions.ISEmpty(strErrorFile) Then Call DomainTreeForms.DomainScanFunctions.WriteToLogFile(strErrorFile, Err.Number, Err.Description, MODULE_NAME, "DeleteShareProfileInDB", Nothing)
         bReturnValue = False
         Resume Exit_Handler
     End Function
@@ -290,7 +290,7 @@ Err_Handler:
                 If Not String.IsNullOrEmpty(Me.lstProfiles.SelectedItem.ToString) Then
                     ' Preview only needs share names as strings; Edit loads full
                     ' ShareDomainWrapper items instead.
-                    lstProfileShares = DomainTreeForms.DatabaseHelper.GetProfileSavedShares(Me.lstProfiles.SelectedItem.ToString, pShareProfileInfo.DatabasePath)
+                    lstProfileShares = DomainTreeForms.DomainScanFunctions.GetProfileSavedShares(Me.lstProfiles.SelectedItem.ToString, pShareProfileInfo.DatabasePath)
                     SharePreview = New DomainTreeForms.ReportHostsForm()
                     SharePreview.Text = "Preview -" & Space(1) & Me.lstProfiles.SelectedItem.ToString
                     Call SharePreview.LoadSelectedShares(lstProfileShares, Me.lstProfiles.SelectedItem.ToString)
@@ -300,7 +300,7 @@ Err_Handler:
             End If
 
         Catch ex As Exception
-            Call DomainTreeForms.DatabaseHelper.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "CmdNew_Click", String.Empty)
+            Call DomainTreeForms.DomainScanFunctions.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "CmdNew_Click", String.Empty)
         Finally
             SharePreview = Nothing
         End Try
@@ -316,13 +316,13 @@ Err_Handler:
                     ' Reset first, then mark the object as EditApplyToDB with this profile's name,
                     ' so the profile form writes changes back to this profile.
                     Call Me.ResetPreviousItems(Me.ShareProfObject)
-                    lstShareResultItems = DomainTreeForms.DatabaseHelper.GetShareProfileSavedShares(Me.lstProfiles.SelectedItem.ToString(), Me.ShareProfObject.DatabasePath)
+                    lstShareResultItems = DomainTreeForms.DomainScanFunctions.GetShareProfileSavedShares(Me.lstProfiles.SelectedItem.ToString(), Me.ShareProfObject.DatabasePath)
                     Me.ShareProfObject.ShareDomWrapper = lstShareResultItems
-                    Me.ShareProfObject.OperationMode = ShareProfileOperation.EditApplyToDB
+                    Me.ShareProfObject.OperationMode = ShareProfileInfo.Modes.Edit
                     Me.ShareProfObject.ProfileName = Me.lstProfiles.SelectedItem.ToString
                     ' Loads the remaining saved settings into the same shared object before the
                     ' form reads it.
-                    DomainTreeForms.DatabaseHelper.GetSavedShareProfilesDetails(lstProfiles.SelectedItem.ToString, Me.ShareProfObject.DatabasePath, Me.ShareProfObject, Me.ShareProfObject.ErrorLogFile)
+                    DomainTreeForms.DomainScanFunctions.GetSavedShareProfilesDetails(lstProfiles.SelectedItem.ToString, Me.ShareProfObject.DatabasePath, Me.ShareProfObject, Me.ShareProfObject.ErrorLogFile)
 
                     frmShareProfile = New frmShareProfile(ShareProfObject)
                     frmShareProfile.Text = "Scan Profile (Shares)-" & Space(1) & Me.lstProfiles.SelectedItem.ToString()
@@ -336,7 +336,7 @@ Err_Handler:
             End If
 
         Catch ex As Exception
-            Call DomainTreeForms.DatabaseHelper.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "CmdNew_Click", String.Empty)
+            Call DomainTreeForms.DomainScanFunctions.WriteToLogFile(pShareProfileInfo.ErrorLogFile, Err.Number, Err.Description, MODULE_NAME, "CmdNew_Click", String.Empty)
         End Try
     End Sub
 

@@ -92,7 +92,7 @@ Public Class frmUserProfileNew
 
         On Error Resume Next
         Dim mListViewItm As New ListViewItem
-        If ISEmpty(strAccountName) Then Exit Function
+        If DomainTreeForms.DomainScanFunctions.ISEmpty(strAccountName) Then Exit Function
         Call Err.Clear()
         ' Items are keyed by the lower-cased name in cmdAddAccount_Click, so this checks keys, not
         ' the displayed text. If the test is skipped, the result stays False.
@@ -134,8 +134,8 @@ Public Class frmUserProfileNew
                     txtSpecifyAccountName.Text = String.Empty
 
                 Else
-                    ShowToolTip(Quotes(strAccntTmp) & " already exists in the list.", txtSpecifyAccountName, "NTFS Security Auditor", ToolTipIcon.Info)
-                    ShowToolTip(Quotes(strAccntTmp) & " already exists in the list.", txtSpecifyAccountName, "NTFS Security Auditor", ToolTipIcon.Info)
+                    ShowToolTip(DomainTreeForms.DomainScanFunctions.Quotes(strAccntTmp) & " already exists in the list.", txtSpecifyAccountName, "NTFS Security Auditor", ToolTipIcon.Info)
+                    ShowToolTip(DomainTreeForms.DomainScanFunctions.Quotes(strAccntTmp) & " already exists in the list.", txtSpecifyAccountName, "NTFS Security Auditor", ToolTipIcon.Info)
                 End If
             Else
                 ShowToolTip("Enter a valid account name in Domain Name\Account Name format.", txtSpecifyAccountName, "NTFS Security Auditor", ToolTipIcon.Info)

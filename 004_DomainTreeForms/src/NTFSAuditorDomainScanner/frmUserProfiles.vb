@@ -1,6 +1,6 @@
 Imports NTFSAuditorCommon
 Imports NTFSSecurityAuditorManager
-Imports NTFSAuditorDomainScanner.DomainTreeForms
+Imports DomainTreeForms
 Imports VB = Microsoft.VisualBasic
 
 Namespace NTFSAuditorDomainScanner
@@ -178,7 +178,7 @@ Public Class frmUserProfiles
                 ' defaults set in ResetPreviousItems.
                 GetUserProfileSavedAccounts(profileName, UserProfileInfoObject.DatabasePath, objAccountNames, UserProfileInfoObject.ErrorLogFileName)
                 UserProfileInfoObject.SelectedUserAccounts = objAccountNames
-                UserProfileInfoObject.OperationMode = OperationType.EditProfile
+                UserProfileInfoObject.OperationMode = UserProfileInfo.Modes.Edit
                 UserProfileInfoObject.ProfileName = profileName
                 GetSavedUserProfilesDetails(profileName, UserProfileInfoObject.DatabasePath, UserProfileInfoObject, UserProfileInfoObject.ErrorLogFileName)
 
@@ -212,9 +212,9 @@ Public Class frmUserProfiles
             objUserProfileInfoObject.IsGlobalGroup = True
             objUserProfileInfoObject.IsLocalGroup = True
             objUserProfileInfoObject.IsUserAccount = True
-            objUserProfileInfoObject.OperationMode = OperationType.None
+            objUserProfileInfoObject.OperationMode = UserProfileInfo.Modes.Create
             objUserProfileInfoObject.ProfileName = String.Empty
-            objUserProfileInfoObject.ScanProfileMode = ScanProfileModeType.None
+            objUserProfileInfoObject.ScanProfileMode = UserProfileInfo.ProfileType.Server
             objUserProfileInfoObject.SelectedScanProfileName = String.Empty
             objUserProfileInfoObject.SelectedServers.Clear()
             objUserProfileInfoObject.SelectedUserAccounts.Clear()
@@ -317,7 +317,7 @@ Public Class frmUserProfiles
 
 
         'Check  connection
-        If ADConnectionManager.BackEndDatabase = Database.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             blnIsOpenConnection = OpenConnection(objDAO, sourcePath)
             strDeleteProfileDetailsQuery = "[tblUserSavedProfileDetails]"
             strDeleteProfilesQuery = "[tblUserSavedProfiles]"
@@ -332,12 +332,12 @@ Public Class frmUserProfiles
 
         If blnIsOpenConnection Then
             'Delete Profile settings from TblUserSavedProfiles
-            objDAO.Execute("DELETE FROM " & strDeleteProfileDetailsQuery & " WHERE [Profile Name] = " & Quotes(profileName), , CShort(128))
+            objDAO.Execute("DELETE FROM " & strDeleteProfileDetailsQuery & " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(profileName), , CShort(128))
 
-            objDAO.Execute("DELETE FROM " & strDeleteProfilesQuery & " WHERE [Profile Name] = " & Quotes(profileName), , CShort(128))
+            objDAO.Execute("DELETE FROM " & strDeleteProfilesQuery & " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(profileName), , CShort(128))
 
             'Close connection
-            If ADConnectionManager.BackEndDatabase = Database.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objDAO)
             Else
                 CloseDBConnectionEx(objDAO)
@@ -351,7 +351,7 @@ PROC_EXIT:
         DeleteProfileFromDB = blnDeleteProfiles
         'Close recordset
         If Not RS Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = Database.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(RS, True)
             Else
                 CloseRecordsetEx(RS)
@@ -360,7 +360,7 @@ PROC_EXIT:
 
         'Close connection
         If Not objDAO Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = Database.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objDAO)
             Else
                 CloseDBConnectionEx(objDAO)
@@ -370,7 +370,7 @@ PROC_EXIT:
 
 PROC_ERR:
         ' Nothing is logged when no log file path is given.
-        If Not ISEmpty(logFilePath) Then
+        If Not DomainScanFunctions.ISEmpty(logFilePath) Then
             WriteToLogFile(logFilePath, Err.Number, Err.Description, MODULE_NAME, "SaveProfileInDB", Nothing)
         End If
 
@@ -433,7 +433,7 @@ PROC_ERR:
 
                         GetUserProfileSavedAccounts(lstProfiles.SelectedItem.ToString, UserProfileInfoObject.DatabasePath, objAccountNames, UserProfileInfoObject.ErrorLogFileName)
                         UserProfileInfoObject.SelectedUserAccounts = objAccountNames
-                        UserProfileInfoObject.OperationMode = OperationType.EditProfile
+                        UserProfileInfoObject.OperationMode = UserProfileInfo.Modes.Edit
                         UserProfileInfoObject.ProfileName = lstProfiles.SelectedItem.ToString
                         GetSavedUserProfilesDetails(lstProfiles.SelectedItem.ToString, UserProfileInfoObject.DatabasePath, UserProfileInfoObject, UserProfileInfoObject.ErrorLogFileName)
 

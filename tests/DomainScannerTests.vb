@@ -1,0 +1,142 @@
+' Tests of part 004 (NTFSAuditorDomainScanner): computer, user and share scan profiles saved in the
+' local stores of the data folder and read back, through the profile forms as the program opens them.
+' The computers come from the network stand-in's sample network (CORP: DC01, FS01).
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports NTFSAuditorCommon
+Imports NTFSAuditorDomainScanner
+
+Public Class DomainScannerTests
+    Implements IDisposable
+
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "p004tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly logFile As String = Path.Combine(folder, "error.log")
+    Private ReadOnly unique As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(folder, True)
+    End Sub
+
+    ' ScanProfileForm's Import then OK: ImportData reads the file into a HostRegistry, CreateProfileByType saves it.
+    Private Function ImportAndSave(ByVal scanner As ScanProfile, ByVal name As String, ByVal ParamArray lines() As String) As Object
+        Dim file As String = Path.Combine(folder, name & ".txt")
+        System.IO.File.WriteAllLines(file, lines)
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim import As MethodInfo = GetType(ScanProfile).GetMethod("ImportData", flags)
+        Dim registry As Object = Activator.CreateInstance(GetType(ScanProfile).Assembly.GetType("DomainTreeForms.HostRegistry"), True)
+        Dim fromTextFile As Object = [Enum].ToObject(import.GetParameters()(3).ParameterType, 1)
+        Assert.True(CBool(import.Invoke(scanner, New Object() {name, ScanProfile.ScanProfileTypeEnum.spTypeImportedComputerList, registry, fromTextFile, file})))
+        Assert.True(CBool(GetType(ScanProfile).GetMethod("CreateProfileByType", flags).Invoke(scanner, New Object() {name, ScanProfile.ScanProfileTypeEnum.spTypeImportedComputerList, ScanProfile.ScanProfileCreationDispositionEnum.spDispositionCreateNew, file, Nothing, registry})))
+        Return registry
+    End Function
+
+    Private Function NewScanner() As ScanProfile
+        Dim scanner As New ScanProfile()
+        Assert.True(scanner.Initialize(mGlob.CurrentPath("", False), logFile))
+        Return scanner
+    End Function
+
+    <Fact>
+    Public Sub ImportedComputerList_IsSaved_Listed_AndReadBack()
+        Dim scanner As ScanProfile = NewScanner()
+        Dim name As String = "Imported " & unique
+        ImportAndSave(scanner, name, "CORP\DC01", "CORP\FS01")
+
+        Dim profiles As Object = Nothing
+        Assert.True(scanner.GetSavedProfiles(profiles))
+        Assert.Contains(name, CType(profiles, Object()).Cast(Of String)())
+        Dim computers As Object = Nothing, count As Object = 0
+        Assert.True(scanner.GetProfileComputerList(name, "CORP", computers, count))
+        Assert.Equal({"DC01", "FS01"}, CType(computers, Object()).Cast(Of String)().OrderBy(Function(c) c).ToArray())
+        Assert.Equal(2, CInt(count))
+    End Sub
+
+    <Fact>
+    Public Sub ImportedComputerList_WithABadLine_KeepsOnlyTheGoodEntries()
+        Dim scanner As ScanProfile = NewScanner()
+        Dim name As String = "Bad line " & unique
+        ' FS01 is in CORP, not LAB; a line without "domain\" is not an entry at all.
+        Dim registry As Object = ImportAndSave(scanner, name, "CORP\DC01", "LAB\FS01", "just-a-name")
+
+        Assert.Equal(2, CInt(registry.TotalItemsCount))
+        Assert.Equal(1, CInt(registry.ErrorItemsCount))
+        Dim computers As Object = Nothing, count As Object = 0
+        Assert.True(scanner.GetProfileComputerList(name, Nothing, computers, count))
+        Assert.Equal({"CORP\DC01"}, CType(computers, Object()).Cast(Of String)().ToArray())
+    End Sub
+    ' Acts on the first shown form that fits, from a timer, while the program's modal dialog waits.
+    Private Shared Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal action As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) o.Visible AndAlso fits(o))
+                                   If f IsNot Nothing Then
+                                       timer.Stop()
+                                       action(f)
+                                   End If
+                               End Sub
+        timer.Start()
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
+        Return CType(owner.Controls.Find(name, True)(0), T)
+    End Function
+
+    Private Shared Sub CloseMessageBox()
+        WhenShown(Function(f) f.GetType().Name = "MessageBoxForm", Sub(f) f.Close())
+    End Sub
+
+    <Fact>
+    Public Sub UserProfile_IsSaved_AndReadBack()
+        Dim profiles As New UserProfile With {.AppPath = mGlob.CurrentPath("", False), .ErrorLogFileName = logFile}
+        Dim name As String = "Users " & unique
+        ' Scan Profiles Manager (Users/Groups) > New: the account profile wizard, name and one account, Finish.
+        WhenShown(Function(f) TypeOf f Is frmUserProfiles,
+                  Sub(manager)
+                      WhenShown(Function(f) TypeOf f Is frmAccountProfile,
+                                Sub(wizard)
+                                    Find(Of TextBox)(wizard, "txtProfileName").Text = name
+                                    Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = "CORP\alice"
+                                    Find(Of Button)(wizard, "cmdAddAccount").PerformClick()
+                                    CloseMessageBox()
+                                    Find(Of Button)(wizard, "cmdFinish").PerformClick()
+                                End Sub)
+                      Find(Of Button)(manager, "CmdNew").PerformClick()
+                      manager.Close()
+                  End Sub)
+        profiles.InvokeUserProfileDialog()
+
+        Dim saved As New List(Of String)
+        profiles.GetSavedUserProfile(saved)
+        Assert.Contains(name, saved)
+        Dim accounts As New Dictionary(Of String, List(Of String))
+        Assert.True(profiles.GetProfileDetails(name, accounts))
+        Assert.Equal({"CORP\alice"}, accounts.Keys.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ShareProfile_IsSaved_AndReadBack()
+        Dim profiles As New ShareProfile With {.AppPath = mGlob.CurrentPath("", False), .ErrorLogFileName = logFile}
+        Dim name As String = "Shares " & unique
+        ' Scan Profiles Manager (Shares) > New: name and a typed share path, Add, OK.
+        WhenShown(Function(f) TypeOf f Is frmShareProfile,
+                  Sub(form)
+                      Find(Of TextBox)(form, "txtProfileName").Text = name
+                      Find(Of TextBox)(form, "txtFolderPath").Text = "\\FS01\Finance"
+                      Find(Of Button)(form, "cmdAddFolder").PerformClick()
+                      Find(Of Button)(form, "cmdOK").PerformClick()
+                  End Sub)
+        profiles.InvokeShareProfileDialog()
+
+        Dim saved As New List(Of String)
+        profiles.GetSavedShareProfile(saved)
+        Assert.Contains(name, saved)
+        Dim shares As New List(Of ShareDomainWrapper)
+        Assert.True(profiles.GetProfileDetails(name, shares))
+        Assert.Single(shares)
+    End Sub
+End Class
