@@ -16,6 +16,8 @@ Public Class DomainScannerTests
     Public Sub New()
         Directory.CreateDirectory(folder)
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        ' The sample network in bin/, also when the runner shadow-copies the assemblies.
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(Path.GetDirectoryName(New Uri(GetType(ScanProfile).Assembly.CodeBase).LocalPath), "Network", "SampleNetwork.xml"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
