@@ -3,7 +3,7 @@ Imports NTFSAuditorCommon
 Imports NTFSAuditorDomainScanner
 
 Namespace DomainTreeForms
-Module DomainScanFunctions
+Public Module DomainScanFunctions
 
 
 #Region "Constants Declaration"
@@ -249,7 +249,7 @@ err_Handler:
     'fetches computers from the ds and populates their infromation
     '*Return Value: None
     '*********************************************************************
-    Sub LoadComputersToTree(ByVal strDatabaseName As String, ByRef domainNode As TreeNode, ByVal mobjUtil As AuditDataUtility, ByVal tvwEnterprise As TreeView, ByVal mstrErrorLogFileName As String, ByVal strResourceName As String)
+    Friend Sub LoadComputersToTree(ByVal strDatabaseName As String, ByRef domainNode As TreeNode, ByVal mobjUtil As AuditDataUtility, ByVal tvwEnterprise As TreeView, ByVal mstrErrorLogFileName As String, ByVal strResourceName As String)
 
         On Error GoTo err_Handler
 

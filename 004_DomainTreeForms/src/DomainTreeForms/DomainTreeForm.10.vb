@@ -2,7 +2,7 @@ Imports VB = Microsoft.VisualBasic
 Imports NTFSAuditorCommon
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
@@ -147,7 +147,7 @@ Err_Handler:
 
     End Sub
 
-    Public Function GetScanProfileType(ByVal strProfileName As String, ByRef ProfileType As mVariables.ScanProfileTypeEnum) As Boolean
+    Public Shared Function GetScanProfileType(ByVal strProfileName As String, ByRef ProfileType As mVariables.ScanProfileTypeEnum) As Boolean
         ' Errors are logged and never reach the caller; the function returns whatever blnSuccess
         ' held at that point.
         On Error GoTo ErrHandler1

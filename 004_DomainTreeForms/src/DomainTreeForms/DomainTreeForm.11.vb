@@ -1,5 +1,5 @@
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
     ''' <summary>
     ''' Fills the tree with the computers recorded for one domain. In root mode (ABWithRoot True and

@@ -1,7 +1,7 @@
 Imports NTFSAuditorCommon
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 #Region "NEW3 Fill Tree with domain list - n* and Fill Compuetar List - n*"
     ''' <summary>
@@ -240,7 +240,7 @@ LERR:
     ''' Replaces the stored host-input setting for a report by deleting matching rows first. A new
     ''' row is written only for roScanProfile, so any other option just clears the setting.
     ''' </summary>
-    Public Sub SaveReportHostInputOption(ByRef strReportName As String, ByRef strTaskName As String, ByRef blnFromSchedule As Boolean, ByRef ReportHostInputOption As mVariables.ReportHostInputOptionEnum, ByRef strProfileName As String, ByRef ScanProfileType As mVariables.ScanProfileTypeEnum)
+    Public Shared Sub SaveReportHostInputOption(ByRef strReportName As String, ByRef strTaskName As String, ByRef blnFromSchedule As Boolean, ByRef ReportHostInputOption As mVariables.ReportHostInputOptionEnum, ByRef strProfileName As String, ByRef ScanProfileType As mVariables.ScanProfileTypeEnum)
         Dim strTableName As String
         Dim strDBName As String
         Dim strSQL As String

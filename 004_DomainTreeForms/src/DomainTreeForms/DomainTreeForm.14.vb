@@ -4,7 +4,7 @@ Imports NTFSAuditorCommon.ADConnectionManager
 
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
 #Region "HostInputOption in Saved Report"
@@ -13,7 +13,7 @@ Partial Friend Class DomainTreeForm
     ''' Replaces the host input settings row for a report, or for a report and task, in the schedule
     ''' store. With blnFromSchedule set, it uses the temporary schedule store instead.
     ''' </summary>
-    Public Sub SetReportHostInputOption(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByVal HostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByVal strProfileName As String, ByVal ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
+    Public Shared Sub SetReportHostInputOption(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByVal HostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByVal strProfileName As String, ByVal ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         On Error GoTo ResumeHandler
         Dim blnOK As Boolean
         Dim cnTemp As Object = Nothing
@@ -377,7 +377,7 @@ ResumeHandler:
     ''' A blank or whitespace-only name leaves the combo box unchanged. A name not in the list only
     ''' shows a message.
     ''' </summary>
-    Public Sub LoadSelectedScanProfile(ByVal strProfileName As String, ByRef ScanProfilesComboBox As System.Windows.Forms.ComboBox)
+    Public Shared Sub LoadSelectedScanProfile(ByVal strProfileName As String, ByRef ScanProfilesComboBox As System.Windows.Forms.ComboBox)
         Dim shtIndex As Short
         On Error GoTo ErrHandler
 
@@ -404,7 +404,7 @@ ErrHandler:
     ''' <summary>
     ''' Looks only at top-level nodes. An empty tree returns False.
     ''' </summary>
-    Public Function IsAnySharedFolderSelectedInTreeview(ByVal objListView As TreeView) As Boolean
+    Public Shared Function IsAnySharedFolderSelectedInTreeview(ByVal objListView As TreeView) As Boolean
         Dim i As Short
         For i = 0 To objListView.Nodes.Count - 1
             If objListView.Nodes.Item(i).Checked Then
@@ -418,7 +418,7 @@ ErrHandler:
     ''' Returns the stored Host Input Option as a Short, and passes the profile name and type back
     ''' through the ByRef arguments.
     ''' </summary>
-    Public Function GetReportHostInputOption(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByRef strProfileName As String, ByRef ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum) As Short
+    Public Shared Function GetReportHostInputOption(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByRef strProfileName As String, ByRef ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum) As Short
         On Error GoTo ResumeHandler
         Dim blnOK As Boolean
         Dim cnTemp As Object = Nothing

@@ -1,5 +1,5 @@
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
 	Inherits Form
 	
 	''' <summary>

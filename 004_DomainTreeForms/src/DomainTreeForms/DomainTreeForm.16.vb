@@ -1,7 +1,7 @@
 Imports NTFSAuditorCommon
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits Form
 
     ''' <summary>
@@ -212,7 +212,7 @@ ErrHandler:
     ''' <summary>
     ''' Fills the credential record for a server from the domain's saved connection.
     ''' </summary>
-    Public Function GetComputerDomainNameUserNamePasswordList(ByVal ServerName As String, ByVal Handle As Integer, ByVal strDomainName As String) As DomainUserNameandPasswordInfo
+    Public Shared Function GetComputerDomainNameUserNamePasswordList(ByVal ServerName As String, ByVal Handle As Integer, ByVal strDomainName As String) As DomainUserNameandPasswordInfo
         Dim strUserName As String = String.Empty
         Dim strPassword As String = String.Empty
         ' The result is created before the Try, so the caller never gets Nothing; after an error

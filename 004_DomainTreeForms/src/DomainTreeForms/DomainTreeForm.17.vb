@@ -9,7 +9,7 @@ Imports NTFSSecurityAuditorCommon.AdsObjectNamespace
 Imports NTFSSecurityAuditorCommon.MSNamespace.NTFSUtility.NTFSPermissionsItemCollection
 Imports NTFSSecurityAuditorCommon.MSNamespace.NTFSSecurityUtilities
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
 	Inherits System.Windows.Forms.Form
 
     ''' <summary>

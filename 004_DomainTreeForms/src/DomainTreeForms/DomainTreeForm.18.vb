@@ -6,7 +6,7 @@ Imports NTFSAuditorCommon
 Imports NTFSAuditorCommon.mGlob
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
   ''' <summary>

@@ -5,7 +5,7 @@ Imports NTFSAuditorDomainScanner
 
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
 	Inherits System.Windows.Forms.Form
 	
 	Private Function CanApplyProfileToNodes(ByRef objNode As Object, ByRef ShowMessage As Boolean) As Boolean

@@ -6,7 +6,7 @@ Imports NTFSAuditorCommon.mVariables
 #End Region
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
 

@@ -1,7 +1,7 @@
 Imports NTFSAuditorManager
 Imports NTFSAuditorCommon
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
 

@@ -2,7 +2,7 @@ Imports NTFSAuditorCommon
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
     Private Sub OnFormActivated(ByVal sender As Object, _

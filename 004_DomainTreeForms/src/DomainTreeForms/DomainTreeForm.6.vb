@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
 	Inherits System.Windows.Forms.Form
 	
 	

@@ -5,7 +5,7 @@ Imports NTFSAuditorManager
 Imports Microsoft.VisualBasic.Compatibility
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
     ''' <summary>

@@ -4,7 +4,7 @@ Imports NTFSAuditorCommon.mVariables
 Imports NTFSAuditorCommon.mGlob
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
     Private Sub SaveObjectEnumHosts(ByRef hostName As String, ByRef HostList As List(Of String), ByVal ReportName As String)

@@ -3,7 +3,7 @@ Option Strict Off
 Option Explicit On
 #End Region 'Options/Imports
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 #Region " Variable Declarations "
 #End Region 'Variable Declaration

@@ -1,6 +1,6 @@
 Namespace DomainTreeForms
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
 	Inherits System.Windows.Forms.Form
 #Region "Windows Form Designer generated code "
 	<System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
@@ -64,6 +64,6 @@ Partial Friend Class DomainTreeForm
 	Private _isFormClosing As Boolean = False
 	Private _currentShareInfo As NTFSAuditorCommon.SharedFolderInfo
 	Private _sharesListView As System.Windows.Forms.ListView
-	Private _dataHandler As New NTFSAuditorManager.DataHandler()
+	Private Shared _dataHandler As New NTFSAuditorManager.DataHandler()
 End Class
 End Namespace
