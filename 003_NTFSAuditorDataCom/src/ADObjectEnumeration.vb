@@ -76,38 +76,6 @@ Public Class ADObjectEnumeration
         SidTypeComputer
     End Enum
 
-    ''' <summary>
-    ''' The ANSI entry point is used. The string buffers are written in place, and the lengths are
-    ''' counts of characters.
-    ''' </summary>
-    Public Declare Function LookupAccountSid Lib "advapi32.dll" Alias "LookupAccountSidA" ( _
-            ByVal systemName As String, _
-            ByVal psid As Byte(), _
-            ByVal accountName As String, _
-            ByRef cbAccount As Integer, _
-            ByVal domainName As String, _
-            ByRef cbDomainName As Integer, _
-            ByRef use As Integer) As Boolean
-
-    Private Declare Auto Function LookupAccountName Lib "advapi32.dll" (ByVal p0 As String, ByVal p1 As String, _
-                                                              ByVal p2 As IntPtr, ByRef p3 As Integer, _
-                                                              ByVal p4 As String, ByRef p5 As Integer, ByRef p6 As Integer) As Boolean
-    Public Declare Auto Function ConvertSidToStringSid Lib "advapi32.dll" ( _
-        ByVal pSID As IntPtr, _
-        ByRef ptrSid As IntPtr) As Boolean
-    Private Declare Auto Function NetGroupGetUsers Lib "Netapi32.dll" (<MarshalAs(UnmanagedType.LPWStr)> ByVal p0 As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal p1 As String, ByVal p2 As Integer, _
-                                                              ByRef p3 As IntPtr, ByVal p4 As Integer, ByRef p5 As Integer, _
-                                                              ByRef p6 As Integer, ByVal p7 As IntPtr) As Integer
-    Private Declare Auto Function DsGetDcName Lib "Netapi32.dll" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, _
-                                                          ByVal p3 As String, ByVal p4 As DS_FLAGS, ByRef p5 As IntPtr) As Integer
-    Private Declare Auto Function NetUserGetLocalGroups Lib "Netapi32.dll" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, _
-                                                      ByVal p3 As Integer, ByRef p4 As IntPtr, ByVal p5 As Integer, ByRef p6 As Integer, _
-                                                      ByRef p7 As Integer) As Integer
-    ''' <summary>
-    ''' Buffers returned by the Net* functions through their ByRef IntPtr must be released with this
-    ''' call.
-    ''' </summary>
-    Private Declare Auto Function NetApiBufferFree Lib "Netapi32.dll" (ByVal p0 As IntPtr) As Integer
 
     ' Specifies the structure that contains information about the donain controller selection
     Private Structure DOMAIN_CONTROLLER_INFO

@@ -40,7 +40,7 @@ Partial Public Class BuiltinReports
             ' Set before the loop so AssignedServerName holds this path's host for the whole scan.
             strForignAccountHostName = GetServerNameFromUNCPath(pstrFolderPath)
             AssignedServerName = strForignAccountHostName
-            acl = File.GetAccessControl(pstrFolderPath)
+            acl = NetworkHost.GetFileSecurity(pstrFolderPath)
             ' Asks for explicit and inherited rules with identities as SecurityIdentifier. The
             ' cast on the next line relies on that; any other type, such as NTAccount, would make
             ' the CType fail.

@@ -188,7 +188,7 @@ Partial Public Class BuiltinReports
         Dim totalitr As Integer
         Dim Isuser As Boolean = False
         Try
-            result = GetNetGroupUsers(ServerName, GroupName, 0, _
+            result = NetGroupGetUsers(ServerName, GroupName, 0, _
             bufptr, -1, entriesread, totalentries, GRBYREF)
             ' Result 5 triggers one retry with the same arguments, but only when both the session
             ' check and the registry access check on the server pass; otherwise the method returns
@@ -197,7 +197,7 @@ Partial Public Class BuiltinReports
                 If CheckSessionStatus(ServerName, Me.IsInteractive) Then
                     If New CredentialManager.CredUI().IsRegistryAccessAllowed(ServerName, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
                         itr = 0
-                        result = GetNetGroupUsers(ServerName, GroupName, 0, _
+                        result = NetGroupGetUsers(ServerName, GroupName, 0, _
                         bufptr, -1, entriesread, totalentries, GRBYREF)
                         If result = 0 Then
                             ' Entries sit back to back in the buffer, so each step advances by the
@@ -223,7 +223,7 @@ Partial Public Class BuiltinReports
             Else
                 ' Any result other than 0 leaves Isuser False.
                 totalitr = 0
-                result = GetNetGroupUsers(ServerName, GroupName, 0, _
+                result = NetGroupGetUsers(ServerName, GroupName, 0, _
                 bufptr, -1, entriesread, totalentries, GRBYREF)
                 If result = 0 Then
                     For i As Integer = 0 To entriesread - 1 Step 1
@@ -260,14 +260,14 @@ Partial Public Class BuiltinReports
         Dim i As Integer = 0
         Dim Isuser As Boolean = False
         Try
-            result = GetNetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
+            result = NetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
             1024, entriesRead, totalEntries)
 
             ' Same retry rule as in CheckLocalCustomGroupMemberhip.
             If result = 5 Then
                 If CheckSessionStatus(Servername, Me.IsInteractive) Then
                     If New CredentialManager.CredUI().IsRegistryAccessAllowed(Servername, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
-                        result = GetNetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
+                        result = NetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
                        1024, entriesRead, totalEntries)
                         If result = 0 Then
                             ' Users returns True before the buffer is walked.
@@ -301,7 +301,7 @@ Partial Public Class BuiltinReports
                     End If
                 End If
             Else
-                result = GetNetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
+                result = NetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
                 1024, entriesRead, totalEntries)
                 If result = 0 Then
                     If tempgroupname = "Users" Then

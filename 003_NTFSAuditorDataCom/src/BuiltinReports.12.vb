@@ -333,7 +333,7 @@ Partial Public Class BuiltinReports
         Dim strFilePermissionRemarks As String = String.Empty
         Dim fileSecurity As FileSecurity = Nothing
         Try
-            objredirectorySecurity = System.IO.Directory.GetAccessControl(strFolder)
+            objredirectorySecurity = NetworkHost.GetDirectorySecurity(strFolder)
             folderaccessRules = objredirectorySecurity.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
             Call GetOwnerName(objredirectorySecurity, strServerName, strFilePermissionRemarks)

@@ -68,7 +68,7 @@ Partial Public Class BuiltinReports
             AssignedServerName = strServerName
 
             ' Retrieve the ACL.
-            acl = Directory.GetAccessControl(FolderPath)
+            acl = NetworkHost.GetDirectorySecurity(FolderPath)
 
             ' Get the ACL as a set of access rules.
             ' List the access rules.

@@ -75,7 +75,7 @@ Partial Public Class BuiltinReports
 
             ' A folder that does not exist or cannot be read raises here, and the exception ends
             ' up in the Catch.
-            DirSecurity = Directory.GetAccessControl(FolderPath)
+            DirSecurity = NetworkHost.GetDirectorySecurity(FolderPath)
             ' Both explicit and inherited rules are read, and identities come back as
             ' SecurityIdentifier. So IdentityReference.Value is SID text in the "S-1-..." form,
             ' never an account name, and every key below starts with it.

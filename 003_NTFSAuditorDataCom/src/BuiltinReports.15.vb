@@ -59,7 +59,7 @@ Partial Public Class BuiltinReports
             ' GetAccessControl then fails.
             serverName = GetServerNameFromUNCPath(filePath)
             Me.AssignedServerName = serverName
-            securitySettings = IO.File.GetAccessControl(filePath)
+            securitySettings = NetworkHost.GetFileSecurity(filePath)
             ' Both explicit and inherited rules are returned, with identities as
             ' SecurityIdentifier. The DirectCast below depends on that type, and every dictionary
             ' key is built from the SID string, not from an account name.

@@ -64,7 +64,7 @@ Partial Public Class BuiltinReports
             AssignedServerName = strComputerName
             ' Any failure while reading the rules lands in the Catch. It is logged and no rows are
             ' written for this folder.
-            objDACL = Directory.GetAccessControl(strDirectoryShareFolder)
+            objDACL = NetworkHost.GetDirectorySecurity(strDirectoryShareFolder)
 
             ' Both explicit and inherited rules come back, with identities as SecurityIdentifier.
             ' So every key below starts with the SID in "S-1-..." form, not an account name.
@@ -599,7 +599,7 @@ Partial Public Class BuiltinReports
         Dim strAceSource As String = String.Empty
 
         Try
-            objFS = File.GetAccessControl(strFileObject)
+            objFS = NetworkHost.GetFileSecurity(strFileObject)
             ReportCollection = objFS.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
 

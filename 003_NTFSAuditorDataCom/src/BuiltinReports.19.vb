@@ -334,7 +334,7 @@ Partial Public Class BuiltinReports
         Dim strParentPermission As String = String.Empty
         Try
             'Get The acl (access control list items as collection of rules)
-            objFileSecurity = File.GetAccessControl(strFilePath)
+            objFileSecurity = NetworkHost.GetFileSecurity(strFilePath)
             '' get the access rules from the method call, we now have all the users access on this given file
             objRules = objFileSecurity.GetAccessRules(True, True, GetType(SecurityIdentifier))
             '' GET THE USER ACCOUNT NAME WHICH IS GROUP OR USER NAME

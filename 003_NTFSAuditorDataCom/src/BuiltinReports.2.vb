@@ -107,7 +107,7 @@ Partial Public Class BuiltinReports
 
         ' An empty path adds nothing.
         If strFolderPath <> "" Then
-            For Each strFolder In Directory.GetDirectories(strFolderPath)
+            For Each strFolder In NetworkHost.GetDirectories(strFolderPath)
                 listFolders.Add(strFolder)
             Next
         End If
@@ -273,10 +273,10 @@ ShowError:
         ' One Try covers both listings. If reading the subfolders fails, the files of that folder
         ' are not listed either.
         Try
-            For Each strFolder In Directory.GetDirectories(strFolderPath)
+            For Each strFolder In NetworkHost.GetDirectories(strFolderPath)
                 listFolders.Add(strFolder)
             Next
-            For Each strFile In Directory.GetFiles(strFolderPath)
+            For Each strFile In NetworkHost.GetFiles(strFolderPath)
                 listFolders.Add(strFile)
             Next
 
@@ -308,7 +308,7 @@ ShowError:
                 For Each strCurrentFolder In workingListFolders
                     ' Files stay in the result but are not expanded, so only folders produce the
                     ' next level.
-                    If Not File.Exists(strCurrentFolder) Then
+                    If Not NetworkHost.FileExists(strCurrentFolder) Then
                         CollectLevelFolderPathwithfile(strCurrentFolder, levellist)
                     End If
                 Next
@@ -498,7 +498,7 @@ ShowError:
         Try
 
             If Not String.Equals(parFolder, subFolder, StringComparison.InvariantCultureIgnoreCase) Then
-                subdirSecurity = Directory.GetAccessControl(subFolder)
+                subdirSecurity = NetworkHost.GetDirectorySecurity(subFolder)
 
                 ' Asks for both explicit and inherited rules, with identities as SIDs. No account
                 ' name lookup is needed.

@@ -62,7 +62,7 @@ Partial Public Class BuiltinReports
                 AssignedServerName = assignedServer
 
                 'Get the Permission and Owner Information on the File
-                fileSecurity = System.IO.File.GetAccessControl(strBaseFolder)
+                fileSecurity = NetworkHost.GetFileSecurity(strBaseFolder)
                 ' With both flags True, explicit and inherited rules come back together. Asking
                 ' for SecurityIdentifier keeps each IdentityReference as a SID string of the form
                 ' "S-1-5-...", so no name lookup happens here. Every key below is therefore a SID

@@ -131,7 +131,7 @@ Partial Public Class BuiltinReports
             ' With no flags, the wording depends on whether the path exists as a directory. A path
             ' that does not exist also counts as a file.
             Case iFlag = 0 And PFlag = 0
-                If Directory.Exists(path) Then
+                If NetworkHost.DirectoryExists(path) Then
                     strApplyTo = "This folder only"
                 Else
                     strApplyTo = "This file only"
@@ -391,7 +391,7 @@ DoTraversalWithoutAdditionalInfo:
 
         Try
 
-            dinfo = Directory.GetAccessControl(path)
+            dinfo = NetworkHost.GetDirectorySecurity(path)
             ' Both explicit and inherited rules are read, with identities as SIDs rather than
             ' account names.
             dacls = dinfo.GetAccessRules(True, True, GetType(SecurityIdentifier))
@@ -470,7 +470,7 @@ DoTraversalWithoutAdditionalInfo:
         Dim fileName As String
 
         ' Only directories are listed, so files are never written by this walk.
-        Dim fileEntries As String() = Directory.GetDirectories(targetDirectory)
+        Dim fileEntries As String() = NetworkHost.GetDirectories(targetDirectory)
         ' Any non-empty text in Tboj4Z sets fsTfN. This ends this walk and the share loop in
         ' GetSharesPermissionsForFolders. It is checked once per directory, before its children.
         If Not Tboj4Z Is Nothing Then
@@ -534,7 +534,7 @@ DoTraversalWithoutAdditionalInfo:
             ' AssignedServerName is set from this path. The membership lookups and every row
             ' written below use it.
             AssignedServerName = strServerOnly
-            objAcl = Directory.GetAccessControl(path)
+            objAcl = NetworkHost.GetDirectorySecurity(path)
             dacls = objAcl.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
             strShare = GetShareFolderNameFromUNCPath(strShareFolder)

@@ -43,7 +43,7 @@ Partial Public Class BuiltinReports
         Try
             ' Flag 1 (LG_INCLUDE_INDIRECT) also returns groups the user belongs to through other
             ' groups. The 1024-byte cap can leave iEntriesRead below iTotalEntries.
-            lRet = GetNetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries)
+            lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries)
             ' 5 is ERROR_ACCESS_DENIED. The call is retried only when the session check and a
             ' remote registry read both succeed. Otherwise the list is returned empty.
             If lRet = 5 Then
@@ -55,7 +55,7 @@ Partial Public Class BuiltinReports
                 If blnIsServiceRunning Then
                     RegAdvapi32_Accessible = New CredentialManager.CredUI().IsRegistryAccessAllowed(strServername, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
                     If RegAdvapi32_Accessible Then
-                        lRet = GetNetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries) 'Second attempt to get group membership.
+                        lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries) 'Second attempt to get group membership.
                         ' Only a return of 0 is read. Any other code leaves the list empty.
                         If lRet = 0 Then
                             intLoopEnder = iEntriesRead - 1
@@ -80,7 +80,7 @@ Partial Public Class BuiltinReports
                     End If
                 End If
             Else
-                lRet = GetNetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries)
+                lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries)
                 If lRet = 0 Then
                     intLoopEnder = iEntriesRead - 1
                     For i = 0 To intLoopEnder
@@ -418,7 +418,7 @@ Partial Public Class BuiltinReports
             End If
             ' -1 (MAX_PREFERRED_LENGTH) lets the API allocate enough for every member in one call,
             ' so ResumeHandle is never passed back.
-            lRet = GetNetGroupUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
+            lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
             If lRet = 5 Then
 
                 Dim blnIsServiceRunning As Boolean
@@ -429,7 +429,7 @@ Partial Public Class BuiltinReports
                     If RegAdvapi32_Accessible Then
                         Dim i As Integer
                         Dim NextStructureOffset As Integer = 0
-                        lRet = GetNetGroupUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
+                        lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
                         If lRet = 0 Then
                             Dim intLoopEnder As Integer = iEntriesRead - 1
                             For i = 0 To intLoopEnder
@@ -449,7 +449,7 @@ Partial Public Class BuiltinReports
             Else
                 Dim i As Integer
                 Dim NextStructureOffset As Integer = 0
-                lRet = GetNetGroupUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
+                lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
                 If lRet = 0 Then
                     Dim intLoopEnder As Integer = iEntriesRead - 1
                     For i = 0 To intLoopEnder

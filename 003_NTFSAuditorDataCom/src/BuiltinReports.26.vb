@@ -438,7 +438,7 @@ Partial Public Class BuiltinReports
             ' Reading the Audit section reads the SACL, which Windows allows only when the caller
             ' holds the security privilege. Without it the call throws, and the error is logged
             ' below.
-            objSecurity = System.IO.Directory.GetAccessControl(strFolderpath, AccessControlSections.Audit Or AccessControlSections.Owner)
+            objSecurity = NetworkHost.GetDirectorySecurity(strFolderpath, AccessControlSections.Audit Or AccessControlSections.Owner)
             ' Both explicit and inherited rules are returned, with identities as SIDs rather than
             ' account names.
             AP = objSecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))

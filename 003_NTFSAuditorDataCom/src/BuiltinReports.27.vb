@@ -89,7 +89,7 @@ Partial Public Class BuiltinReports
             ' Asking only for the Audit section reads the folder's SACL. Windows allows this
             ' only when the process holds the security-log privilege (SeSecurityPrivilege);
             ' otherwise the call throws, and the Catch below handles it.
-            objDirSec = Directory.GetAccessControl(FolderPath, AccessControlSections.Audit)
+            objDirSec = NetworkHost.GetDirectorySecurity(FolderPath, AccessControlSections.Audit)
 
             'Get Folder Audit Rules including Inherited
             objACL = objDirSec.GetAuditRules(True, True, GetType(SecurityIdentifier))

@@ -396,7 +396,7 @@ Partial Public Class BuiltinReports
         Try
             ' Reading the Audit section needs the caller to hold SeSecurityPrivilege. Without it
             ' the call throws and only a log entry is written for this path.
-            FSsecurity = File.GetAccessControl(strShareFolderPAth, AccessControlSections.Audit Or AccessControlSections.Owner)
+            FSsecurity = NetworkHost.GetFileSecurity(strShareFolderPAth, AccessControlSections.Audit Or AccessControlSections.Owner)
             ' True, True returns both explicit and inherited rules, with identities as SIDs rather
             ' than account names.
             objFileAccesscontrol = FSsecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))

@@ -60,7 +60,7 @@ Partial Public Class BuiltinReports
             ' Reading the Audit section needs the security privilege in the calling process.
             ' Without it GetAccessControl throws, and the catch below logs the error instead of
             ' producing a report.
-            fs = System.IO.File.GetAccessControl(strFilePath, AccessControlSections.Audit Or AccessControlSections.Owner)
+            fs = NetworkHost.GetFileSecurity(strFilePath, AccessControlSections.Audit Or AccessControlSections.Owner)
             ' The two True arguments return both explicit and inherited rules. Asking for
             ' SecurityIdentifier returns identities as SID strings such as "S-1-5-32-545", with no
             ' name translation. Every dictionary key is therefore SID based, and SIDs that no

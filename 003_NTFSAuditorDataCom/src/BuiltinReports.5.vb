@@ -441,7 +441,7 @@ Partial Public Class BuiltinReports
         Try
             ' GetAccessControl throws on a denied or missing path. The Catch logs it, and no row
             ' is written for this folder.
-            diacl = Directory.GetAccessControl(strPath)
+            diacl = NetworkHost.GetDirectorySecurity(strPath)
             colRules = diacl.GetAccessRules(True, True, GetType(SecurityIdentifier))
             GetOwnerName(diacl, strFolderPath, tDomainName)
             strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
@@ -532,7 +532,7 @@ Partial Public Class BuiltinReports
         Try
             ' GetAccessControl throws on a denied or missing path. The Catch logs it, and no row
             ' is written for this entry.
-            diacl = File.GetAccessControl(strPath)
+            diacl = NetworkHost.GetFileSecurity(strPath)
             colRules = diacl.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
             GetFileOwnerName(diacl, strFilePath, tDomainName)

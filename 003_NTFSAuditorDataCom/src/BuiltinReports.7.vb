@@ -316,7 +316,7 @@ Partial Public Class BuiltinReports
     Private Sub CheckResourceType(ByVal resrouceName As String, ByRef resourceType As String)
 
         Try
-            If System.IO.File.Exists(resrouceName) Then
+            If NetworkHost.FileExists(resrouceName) Then
                 resourceType = TYPE_FILE
             Else
                 resourceType = TYPE_FOLDER
@@ -406,7 +406,7 @@ Partial Public Class BuiltinReports
             ' This is set before the rules are read, because the Store methods in this class use
             ' AssignedServerName for name lookups and records.
             AssignedServerName = strServerName
-            dirSecurity = System.IO.Directory.GetAccessControl(pFolderPath)
+            dirSecurity = NetworkHost.GetDirectorySecurity(pFolderPath)
 
             ' Both explicit and inherited rules are returned, with identities as
             ' SecurityIdentifier. That makes IdentityReference.Value the SID string used in every

@@ -48,7 +48,7 @@ Partial Public Class BuiltinReports
             serverName = GetServerNameFromUNCPath(folderPath)
             AssignedServerName = serverName
 
-            security = Directory.GetAccessControl(folderPath)
+            security = NetworkHost.GetDirectorySecurity(folderPath)
             ' The rules come back with both explicit and inherited entries, and each identity is a
             ' SecurityIdentifier. IdentityReference.Value is therefore a SID string such as
             ' "S-1-5-11", so every dictionary here is keyed by SID and never by account name.

@@ -50,7 +50,7 @@ Partial Public Class BuiltinReports
                 TraverseSubFolders(strShareFolder, lSubFolderLevel, lstSubFolders)
                 For Each strSubFolder As String In lstSubFolders
                     If fCancelled Then Exit For
-                    For Each strFile As String In Directory.GetFiles(strSubFolder)
+                    For Each strFile As String In NetworkHost.GetFiles(strSubFolder)
                         SetReportsRichTextInfo(strSubFolder, Path.GetFileName(strFile), "")
                         GetFileObjectEffectivePermission(strServerName, strFile, blnHideIdenticalPermissions)
                     Next

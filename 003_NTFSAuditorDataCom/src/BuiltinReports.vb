@@ -389,38 +389,6 @@ Partial Public Class BuiltinReports
 
 #Region "=== BUILT-IN REPORT PRIVATE VARIABLES ==="
 
-    ''' <summary>
-    ''' The ANSI entry point. accountName and domainName must be preallocated buffers whose sizes
-    ''' are passed in cbAccount and cbDomainName. On return, those two values hold the actual
-    ''' lengths.
-    ''' </summary>
-    Public Declare Function LookupAccountSid Lib "advapi32.dll" Alias _
-    "LookupAccountSidA" (ByVal systemName As String, ByVal psid As Byte(), _
-    ByVal accountName As String, ByRef cbAccount As Integer, _
-    ByVal domainName As String, ByRef cbDomainName As Integer, _
-    ByRef use As Integer) As Boolean
-    Private Declare Auto Function LookupAccountName Lib "advapi32.dll" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As System.IntPtr, ByRef p3 As Integer, ByVal p4 As String, ByRef p5 As Integer, ByRef p6 As Integer) As Boolean
-    ''' <summary>
-    ''' The string returned in ptrSid is allocated by the system and must be released with
-    ''' LocalFree.
-    ''' </summary>
-    Public Declare Auto Function ConvertSidToStringSid Lib "advapi32.dll" (ByVal pSID As System.IntPtr, ByRef ptrSid As System.IntPtr) As Boolean
-
-    ''' <summary>
-    ''' The buffer returned in p3 must be released with NetApiBufferFree, even when the call returns
-    ''' fewer entries than it found.
-    ''' </summary>
-    Private Declare Auto Function GetNetGroupUsers Lib "Netapi32.dll" Alias "NetGroupGetUsers" (<MarshalAs(UnmanagedType.LPWStr)> ByVal p0 As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal p1 As String, ByVal p2 As Integer, ByRef p3 As IntPtr, ByVal p4 As Integer, ByRef p5 As Integer, ByRef p6 As Integer, ByVal p7 As IntPtr) As Integer
-
-    ''' <summary>
-    ''' The domain controller information returned in p5 must be released with NetApiBufferFree.
-    ''' </summary>
-    Private Declare Auto Function getDCName Lib "Netapi32.dll" Alias "DsGetDcName" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, ByVal p3 As String, ByVal p4 As DS_FLAGS, ByRef p5 As IntPtr) As Integer
-    ''' <summary>
-    ''' The group list returned in p4 must be released with NetApiBufferFree.
-    ''' </summary>
-    Private Declare Auto Function GetNetUserGetLocalGroups Lib "Netapi32.dll" Alias "NetUserGetLocalGroups" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, ByVal p3 As Integer, ByRef p4 As IntPtr, ByVal p5 As Integer, ByRef p6 As Integer, ByRef p7 As Integer) As Integer
-    Private Declare Auto Function NetApiBufferFree Lib "Netapi32.dll" (ByVal p0 As IntPtr) As Integer
 
 #End Region
 
@@ -763,7 +731,7 @@ PrepareReport_Err:
             Dim Ls_path As String
             ' GetDirectories builds its whole array before the loop starts. If it throws, nothing
             ' from this folder is added. If it succeeds, every entry is added.
-            For Each Ls_path In System.IO.Directory.GetDirectories(strFolderpath)
+            For Each Ls_path In NetworkHost.GetDirectories(strFolderpath)
                 tmpcolln.Add(Ls_path)
             Next Ls_path
         Catch ex As Exception
@@ -788,7 +756,7 @@ PrepareReport_Err:
         ' Under On Error Resume Next, a failing GetDirectories call (for example access denied or
         ' a missing path) leaves subdirectoryEntries as Nothing. The Nothing check below then
         ' skips this folder's children instead of stopping the walk.
-        subdirectoryEntries = Directory.GetDirectories(targetDirectory)
+        subdirectoryEntries = NetworkHost.GetDirectories(targetDirectory)
         If Me.PermissionReportCancel IsNot Nothing Then
             ' Any non-blank text in PermissionReportCancel signals cancellation. It is checked
             ' once per folder, before any child is processed. Setting fCancelled also makes the
@@ -843,7 +811,7 @@ PrepareReport_Err:
         'Process the list of files found in the directory.
         Dim subdirectoryEntries() As String = Nothing
 
-        subdirectoryEntries = Directory.GetDirectories(targetDirectory)
+        subdirectoryEntries = NetworkHost.GetDirectories(targetDirectory)
         If Me.PermissionReportCancel IsNot Nothing Then
             If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
         End If
@@ -885,7 +853,7 @@ PrepareReport_Err:
         On Error Resume Next
         If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
         'Process the list of files found in the directory.
-        Dim fileEntries() As String = Directory.GetFiles(targetDirectory)
+        Dim fileEntries() As String = NetworkHost.GetFiles(targetDirectory)
         Dim fileName As String
         Dim subdirectoryEntries() As String
         Dim subdirectoryName As String
@@ -914,7 +882,7 @@ PrepareReport_Err:
             Next fileName
         End If
         'Here Start again with File Permisions of the Folders
-        subdirectoryEntries = Directory.GetDirectories(targetDirectory)
+        subdirectoryEntries = NetworkHost.GetDirectories(targetDirectory)
         If subdirectoryEntries IsNot Nothing Then
             For Each subdirectoryName In subdirectoryEntries
 
@@ -946,7 +914,7 @@ PrepareReport_Err:
                             ProcessDirectoryWithFile(subdirectoryName, StrServerName, lbhidesamperm, blnEnumSubFolders)
                         Else
                             If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
-                            Dim fileEntries1() As String = Directory.GetFiles(subdirectoryName)
+                            Dim fileEntries1() As String = NetworkHost.GetFiles(subdirectoryName)
                             Dim fileName1 As String
                             If fileEntries1 IsNot Nothing Then
                                 For Each fileName1 In fileEntries1
@@ -982,7 +950,7 @@ PrepareReport_Err:
         On Error Resume Next
         If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
         'Process the list of files found in the directory.
-        Dim fileEntries() As String = Directory.GetFiles(targetDirectory)
+        Dim fileEntries() As String = NetworkHost.GetFiles(targetDirectory)
         Dim fileName As String
         Dim subdirectoryEntries() As String
         Dim subdirectoryName As String
@@ -1004,7 +972,7 @@ PrepareReport_Err:
             Next fileName
         End If
         'Here Start again with File Permisions of the Folders
-        subdirectoryEntries = Directory.GetDirectories(targetDirectory)
+        subdirectoryEntries = NetworkHost.GetDirectories(targetDirectory)
         If subdirectoryEntries IsNot Nothing Then
             For Each subdirectoryName In subdirectoryEntries
 
@@ -1034,7 +1002,7 @@ PrepareReport_Err:
 
                             If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
 
-                            Dim fileEntries1() As String = Directory.GetFiles(subdirectoryName)
+                            Dim fileEntries1() As String = NetworkHost.GetFiles(subdirectoryName)
                             Dim fileName1 As String
                             If fileEntries1 IsNot Nothing Then
                                 For Each fileName1 In fileEntries1

@@ -34,7 +34,7 @@ Partial Public Class BuiltinReports
             ' A name equal to strEveryoneString, compared case-insensitively, is not looked up,
             ' and the function returns False.
             If Not String.Equals(ObjectName, strEveryoneString, StringComparison.InvariantCultureIgnoreCase) Then
-                objSecurity = Directory.GetAccessControl(ObjectName)
+                objSecurity = NetworkHost.GetDirectorySecurity(ObjectName)
                 ' Passing True, False returns only explicit rules. A folder whose every rule is
                 ' inherited from its parent has a count of 0 and is reported as True.
                 objACLCollection = objSecurity.GetAccessRules(True, False, GetType(Security.Principal.SecurityIdentifier))
@@ -75,7 +75,7 @@ Partial Public Class BuiltinReports
             ' A name equal to strEveryoneString, compared case-insensitively, skips the lookup and
             ' gives False.
             If Not String.Equals(FileName, strEveryoneString, StringComparison.InvariantCultureIgnoreCase) Then
-                objSec = File.GetAccessControl(FileName)
+                objSec = NetworkHost.GetFileSecurity(FileName)
                 ' Explicit access rules only. A file with only inherited rules counts as having
                 ' none and gives True.
                 colAccessRules = objSec.GetAccessRules(True, False, GetType(Security.Principal.SecurityIdentifier))
@@ -116,7 +116,7 @@ Partial Public Class BuiltinReports
                 ' Only the Audit and Owner sections are requested. Reading the audit list on
                 ' Windows requires the security privilege, and a failure here is logged and
                 ' returns False.
-                objSec = File.GetAccessControl(FileName, AccessControlSections.Audit Or AccessControlSections.Owner)
+                objSec = NetworkHost.GetFileSecurity(FileName, AccessControlSections.Audit Or AccessControlSections.Owner)
                 ' Counts explicit audit rules only. A file whose audit entries are all inherited
                 ' is reported as True.
                 colAuditRules = objSec.GetAuditRules(True, False, GetType(Security.Principal.SecurityIdentifier))
@@ -154,7 +154,7 @@ Partial Public Class BuiltinReports
             If Not String.Equals(ObjectName, strEveryoneString, StringComparison.InvariantCultureIgnoreCase) Then
                 ' Only the Audit section is requested. Failure to read it, for example without the
                 ' security privilege, is logged and gives False.
-                objSecurity = Directory.GetAccessControl(ObjectName, AccessControlSections.Audit)
+                objSecurity = NetworkHost.GetDirectorySecurity(ObjectName, AccessControlSections.Audit)
                 ' Explicit audit rules only. Inherited audit entries do not count, so an
                 ' all-inherited audit list gives True.
                 objACLCollection = objSecurity.GetAuditRules(True, False, GetType(Security.Principal.SecurityIdentifier))
@@ -199,7 +199,7 @@ Partial Public Class BuiltinReports
                 'If Its a folder then check then if ACE is equal to Everyone
                 bIsEqual = IsEqualACE(strFilePathQueried)
             ElseIf Not String.Equals(ObjectName, strFilePathQueried) Then
-                objSecurity = File.GetAccessControl(strFilePathQueried)
+                objSecurity = NetworkHost.GetFileSecurity(strFilePathQueried)
                 ' Unlike the other checks, this reads both explicit and inherited rules, so that
                 ' an explicit rule shows up among the inherited ones.
                 objACLCollection = objSecurity.GetAccessRules(True, True, GetType(Security.Principal.SecurityIdentifier))

@@ -44,7 +44,7 @@ Partial Public Class BuiltinReports
         isFolderData = False
 
         Try
-            security = IO.File.GetAccessControl(strFileObject)
+            security = NetworkHost.GetFileSecurity(strFileObject)
 
             objTempList = security.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
@@ -145,7 +145,7 @@ Partial Public Class BuiltinReports
         End If
 
         ' gets files in the selected folder
-        filePaths = Directory.GetFiles(targetDirectory)
+        filePaths = NetworkHost.GetFiles(targetDirectory)
         Dim fileName As String = String.Empty
         Dim subdirectory As String
 
@@ -164,7 +164,7 @@ Partial Public Class BuiltinReports
             Next
         End If
 
-        subdirectoryEntries = Directory.GetDirectories(targetDirectory)
+        subdirectoryEntries = NetworkHost.GetDirectories(targetDirectory)
         'recursive call for each directory
         If Not (subdirectoryEntries Is Nothing) Then
 
@@ -507,12 +507,12 @@ Partial Public Class BuiltinReports
             ' Folders are read through DirectorySecurity and files through FileSecurity; the rules
             ' come back as FileSystemAccessRule in both cases.
             If isFolderData Then
-                Dim fSecurity As DirectorySecurity = IO.Directory.GetAccessControl(strFileobject)
+                Dim fSecurity As DirectorySecurity = NetworkHost.GetDirectorySecurity(strFileobject)
                 ' True, True includes explicit and inherited rules, and identities come back as
                 ' SIDs so that accounts which no longer resolve still produce a row.
                 objTempList = fSecurity.GetAccessRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
             Else
-                Dim fSecurity As System.Security.AccessControl.FileSecurity = IO.File.GetAccessControl(strFileobject)
+                Dim fSecurity As System.Security.AccessControl.FileSecurity = NetworkHost.GetFileSecurity(strFileobject)
                 objTempList = fSecurity.GetAccessRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
             End If
 
