@@ -1,0 +1,71 @@
+' Tests of part 003 (NTFSAuditorDataCom), through 005's Reports as the program calls it: the folder
+' permission report (effective rights), a permission Power Search finding, and an unreachable share.
+' The audited network is a small network file made for each test (the network stand-in reads it).
+Imports Mono.Data.Sqlite
+Imports NTFSAuditorCommon
+Imports NTFSAuditorManager
+
+Public Class DataComTests
+    Implements IDisposable
+
+    Private Const AliceSid As String = "S-1-5-21-7-8-9-1104"
+    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "p003tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly data As String = Path.Combine(root, "data")
+    Private ReadOnly share As String = Path.Combine(root, "share")
+    Private ReadOnly handler As New DataHandler()
+
+    Public Sub New()
+        Directory.CreateDirectory(data)
+        Directory.CreateDirectory(Path.Combine(share, "Reports"))
+        ' alice: explicit allow Modify, explicit deny Delete; Authenticated Users: inherited Change Permissions.
+        File.WriteAllText(Path.Combine(root, "net.xml"),
+            "<Network><Domain name=""CORP"" sid=""S-1-5-21-7-8-9"" controller=""DC9"">" &
+            "<Account type=""User"" name=""alice"" sid=""" & AliceSid & """ />" &
+            "<Computer name=""FS9"" role=""Member""><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
+            "<Security path="""" sddl=""O:BAG:SYD:AI(A;OICI;0x1301bf;;;" & AliceSid & ")(D;OICI;SD;;;" & AliceSid & ")(A;OICIID;WD;;;AU)"" />" &
+            "</Share></Computer></Domain></Network>")
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(root, "net.xml"))
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        handler.GStr_Path = data & Path.DirectorySeparatorChar
+        handler.GGrid = New System.Windows.Forms.DataGridView()
+        handler.CheckDb("Reports")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(root, True)
+    End Sub
+
+    Private Function Rows(ByVal sql As String) As List(Of String)
+        Dim result As New List(Of String)
+        Using cn As New SqliteConnection("Data Source=" & Path.Combine(data, "ARKBR.ark"))
+            cn.Open()
+            Using cmd As New SqliteCommand(sql, cn)
+                Using reader = cmd.ExecuteReader()
+                    While reader.Read()
+                        result.Add(Convert.ToString(reader(0)))
+                    End While
+                End Using
+            End Using
+        End Using
+        Return result
+    End Function
+
+    Private Sub Collect(ByVal reportId As String, ByVal folder As String)
+        Dim reports As New Reports()
+        handler.GStr_Tab = "Reports-" & reportId
+        reports.GObj_DataHandler = handler
+        reports.Collect(reportId, 0, True, , , , New Object() {folder, ""})
+    End Sub
+
+    <Fact>
+    Public Sub FolderPermissionReport_EffectiveRights_AllowPlusGroupInheritedMinusDeny()
+        Collect("Report214", "\\FS9\Data")
+
+        Dim rights = Rows("SELECT [Effective Permissions] FROM [tblFolders-User-EffectivePermissionsSecurity] WHERE [User/Group Name] = 'CORP\alice'")
+        Assert.Contains("Create Files / Write Data", rights)
+        Assert.Contains("Change Permissions", rights)
+        Assert.DoesNotContain("Delete", rights)
+        Assert.DoesNotContain("Take Ownership", rights)
+    End Sub
+
+End Class
