@@ -29,15 +29,16 @@ Public Class DataComTests
         handler.GStr_Path = data & Path.DirectorySeparatorChar
         handler.GGrid = New System.Windows.Forms.DataGridView()
         handler.CheckDb("Reports")
+        handler.CheckDb("Power Search")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(root, True)
     End Sub
 
-    Private Function Rows(ByVal sql As String) As List(Of String)
+    Private Function Rows(ByVal store As String, ByVal sql As String) As List(Of String)
         Dim result As New List(Of String)
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(data, "ARKBR.ark"))
+        Using cn As New SqliteConnection("Data Source=" & Path.Combine(data, store))
             cn.Open()
             Using cmd As New SqliteCommand(sql, cn)
                 Using reader = cmd.ExecuteReader()
@@ -50,22 +51,37 @@ Public Class DataComTests
         Return result
     End Function
 
-    Private Sub Collect(ByVal reportId As String, ByVal folder As String)
-        Dim reports As New Reports()
+    Private Sub Collect(ByVal reportId As String, ByVal folder As String, Optional ByVal reports As Reports = Nothing)
+        If reports Is Nothing Then reports = New Reports()
         handler.GStr_Tab = "Reports-" & reportId
         reports.GObj_DataHandler = handler
-        reports.Collect(reportId, 0, True, , , , New Object() {folder, ""})
+        reports.Collect(reportId, 0, True, , , , New Object() {folder, ""}, , , reports.IsSearchReport)
     End Sub
 
     <Fact>
     Public Sub FolderPermissionReport_EffectiveRights_AllowPlusGroupInheritedMinusDeny()
         Collect("Report214", "\\FS9\Data")
 
-        Dim rights = Rows("SELECT [Effective Permissions] FROM [tblFolders-User-EffectivePermissionsSecurity] WHERE [User/Group Name] = 'CORP\alice'")
+        Dim rights = Rows("ARKBR.ark", "SELECT [Effective Permissions] FROM [tblFolders-User-EffectivePermissionsSecurity] WHERE [User/Group Name] = 'CORP\alice'")
         Assert.Contains("Create Files / Write Data", rights)
         Assert.Contains("Change Permissions", rights)
         Assert.DoesNotContain("Delete", rights)
         Assert.DoesNotContain("Take Ownership", rights)
+    End Sub
+
+    <Fact>
+    Public Sub PermissionPowerSearch_FindsTheAccountHoldingTheSearchedRight()
+        Dim search As New Reports()
+        search.IsSearchReport = True
+        search.ReportName = "Who can modify"
+        search.SelectedAceTypes = New List(Of String) From {"Allow"}
+        search.BasicPermissions = New List(Of String) From {"Modify"}
+        search.CommonPermissions = New List(Of String)
+        search.AdvancedPermissions = New List(Of String)
+        Collect("Report255", "\\FS9\Data", search)
+
+        Dim found = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-PowerSearch-Security]")
+        Assert.Contains("CORP\alice", found)
     End Sub
 
 End Class

@@ -281,6 +281,8 @@ Partial Public Class BuiltinReports
         Dim strFolderPermission As String = String.Empty
         Try
             strAbsoluteFolderPath = strFolderPath
+            strShareFolder = strFolderPath
+            ax = strFolderPath
             'Get Absolute path folder permission on the folder
             SetReportsRichTextInfo(strAbsoluteFolderPath, strAbsoluteFolderPath, "")
 
@@ -360,7 +362,7 @@ Partial Public Class BuiltinReports
 
             If Not IsEqualACE(strFolder) Then
 
-                If StoreBasicFolderProperties(MainTable, _
+                If SaveSearchTodb(MainTable, _
                                     strServerName, _
                                     strSharename, _
                                     strAbsoluteFolderName, _
@@ -381,7 +383,7 @@ Partial Public Class BuiltinReports
                     strADDomain = SAME_AS_PARENT
                     strTypeExplicitInheritedPermission = YES
 
-                    StoreBasicFolderProperties(MainTable, _
+                    SaveSearchTodb(MainTable, _
                                             strServerName, _
                                             strSharename, _
                                             strAbsoluteFolderName, _
@@ -389,7 +391,7 @@ Partial Public Class BuiltinReports
                                             strFilePermissionRemarks, _
                                             "", strADDomain)
 
-                    StoreFolderSecuritywithDataBase(strADDomain, _
+                    StoreSearchBasicPermission(strADDomain, _
                                     strSharename, _
                                     strAbsoluteFolderName, _
                                     strFolder, _

@@ -527,11 +527,10 @@ Partial Public Class BuiltinReports
                 End If
             Next rule
 
-            ' dic_IdentitiesWithSameName is a class field that this method never creates, so it
-            ' has to exist before this runs. Otherwise Count throws, and the folder ends in the
-            ' Catch with no report. If it holds any entry, all nine tables go to dz; otherwise
-            ' they go to ec, with the same arguments.
-            If dic_IdentitiesWithSameName.Count > 0 Then
+            ' RequiredLists holds the accounts the search names (SearchSharedFolderPermissions sets
+            ' it). If it holds any entry, all nine tables go to dz; otherwise they go to ec, with
+            ' the same arguments.
+            If RequiredLists.Count > 0 Then
                 SearchForSpecificUsersPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
             Else
                 SearchAllItemsPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)

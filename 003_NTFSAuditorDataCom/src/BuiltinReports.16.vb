@@ -373,7 +373,7 @@ Partial Public Class BuiltinReports
             '''''Interpret the access mask to retrieve the ACE rights
             strBasicAclRightsDecodedAllowed = String.Empty
             If String.IsNullOrEmpty(strBasicAclRightsDecodedAllowed) Then
-                strBasicAclRightsDecodedAllowed = InterpretAccessMask(strAceRigths)
+                strBasicAclRightsDecodedAllowed = InterpretAccesMaskEffectiveRights(strAceRigths)
                 strBasicAclRightsDecodedAllowed = GetBasicCategory(strBasicAclRightsDecodedAllowed, blnIsSpecialAce, strSpecialAceControlString)
             End If
 
@@ -389,7 +389,7 @@ Partial Public Class BuiltinReports
             '''''Interpret the access mask to retrieve the ACE rights
             strBasicAclRightsDecodedAllowed = String.Empty
             If String.IsNullOrEmpty(strBasicAclRightsDecodedAllowed) Then
-                strBasicAclRightsDecodedAllowed = InterpretAccessMask(strAceRigths)
+                strBasicAclRightsDecodedAllowed = InterpretAccesMaskEffectiveRights(strAceRigths)
                 strBasicAclRightsDecodedAllowed = GetBasicCategorySpecial(strBasicAclRightsDecodedAllowed, blnIsSpecialAce, strSpecialAceControlString)
                 ' An empty return here covers both a special rule and a logged failure.
                 If blnIsSpecialAce = True Then strBasicAclRightsDecodedAllowed = String.Empty
@@ -411,7 +411,7 @@ Partial Public Class BuiltinReports
             '''''Interpret the access mask to retrieve the ACE rights
             strBasicAclRightsDecodedAllowed = String.Empty
             If String.IsNullOrEmpty(strBasicAclRightsDecodedAllowed) Then
-                strBasicAclRightsDecodedAllowed = InterpretAccessMask(strAceRigths)
+                strBasicAclRightsDecodedAllowed = InterpretAccesMaskEffectiveRights(strAceRigths)
                 strBasicAclRightsDecodedAllowed = GetBasicCategory(strBasicAclRightsDecodedAllowed, blnIsSpecialAce, strSpecialAceControlString)
                 If blnIsSpecialAce = True Then strBasicAclRightsDecodedAllowed = String.Empty
             End If
@@ -547,8 +547,8 @@ Partial Public Class BuiltinReports
         Dim strCurrentServerName As String = String.Empty
         Try
             Cursor.Current = Cursors.Arrow
-            MainTableName = strTableName1
-            LookupTable = strTableName2
+            strMainTableName = strTableName1
+            MtFKiZ = strTableName2
             For intShareLoop As Integer = 0 To varShareFoldersList.GetUpperBound(0) - 1
                 ' Checked once per share, so an abort takes effect only after the current share's
                 ' walk returns.
@@ -652,7 +652,7 @@ Partial Public Class BuiltinReports
                     ' was added. strTypeOfEntity is still empty, because nothing in this method
                     ' sets it.
                     StoreFileProperties(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObjectType, strFileObject, strAceSource)
-                    StoreFolderSecuritywithDataBase(LookupTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strInheritance, strInheritThisObjectFolderOnly, strFolderSpecificPermissionToReport, strTypeOfEntity, strFileObjectType)
+                    StoreFolderSecuritywithDataBase(MtFKiZ, strServerName, strShareFolderName, strTempFileName, strFileObject, strInheritance, strInheritThisObjectFolderOnly, strFolderSpecificPermissionToReport, strTypeOfEntity, strFileObjectType)
                 End If
             End If
 

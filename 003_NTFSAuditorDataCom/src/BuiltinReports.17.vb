@@ -765,7 +765,7 @@ Partial Public Class BuiltinReports
                 If Not String.IsNullOrEmpty(ItemSID) Then
                     Dim ItemFolderPath As String = String.Empty
                     'OK Let's grab the Private Value of the Folder Path.
-                    Me.GetItemFolderPath(ItemSID, TableName, ItemFolderPath)
+                    Me.TranslateAccountSidwithouttype(ItemSID, TableName, ItemFolderPath)
 
                     ' Items whose folder path cannot be found are skipped without logging.
                     If Not String.IsNullOrEmpty(ItemFolderPath) Then
@@ -808,7 +808,7 @@ Partial Public Class BuiltinReports
 
                 If Not String.IsNullOrEmpty(ItemSID) Then
                     'OK Let's grab the Private Value of the Folder Path.
-                    Me.GetItemFolderPath(ItemSID, TableName, ItemFolderPath)
+                    Me.TranslateAccountSidwithouttype(ItemSID, TableName, ItemFolderPath)
 
                     If Not String.IsNullOrEmpty(ItemFolderPath) Then
                         If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Then
@@ -847,7 +847,7 @@ Partial Public Class BuiltinReports
 
                 If Not String.IsNullOrEmpty(ItemSID) Then
                     'OK Let's grab the Private Value of the Folder Path.
-                    Me.GetItemFolderPath(ItemSID, TableName, ItemFolderPath)
+                    Me.TranslateAccountSidwithouttype(ItemSID, TableName, ItemFolderPath)
 
                     If Not String.IsNullOrEmpty(ItemFolderPath) Then
                         If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Then

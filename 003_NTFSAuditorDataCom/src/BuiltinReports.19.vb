@@ -373,7 +373,7 @@ Partial Public Class BuiltinReports
             End If
             '' ONLY ADD THE CURRENT ACE TO OUR LIST IF THE CURRENT ACE IS DIFFERENT FROM PARENT ACE
             If IsEqualACE_File(strFilePath) = False Then
-                If StoreBasicFolderProperties(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
+                If SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
                     '' check whether the current traversed item is a file , if so add it to list of file permissions
                     If strObjectType = TYPE_FILE Then
                         Call dt(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
@@ -388,8 +388,8 @@ Partial Public Class BuiltinReports
                     strParentPermission = SAME_AS_PARENT
                     strInherited = YES
                     ' The result of ea is not checked here, so dy runs whether or not ea succeeds.
-                    StoreBasicFolderProperties(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
-                    StoreFolderSecuritywithDataBase(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
+                    SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
+                    StoreSearchBasicPermission(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
                 End If
             End If
         Catch ex As Exception

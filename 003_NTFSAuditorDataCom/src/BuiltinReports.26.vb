@@ -463,7 +463,7 @@ Partial Public Class BuiltinReports
             End If
 
             If IsEqualACEForAudit(strFolderpath) = False Then
-                If StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", "") = True Then
+                If SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", "") = True Then
                     SeperateBasicandSpecialPermFromAceListForFolder(strShareName, strShareFolderName, strFolderpath, strServerName, ExisitingNTFSServerName)
                 End If
             Else
@@ -473,8 +473,8 @@ Partial Public Class BuiltinReports
                     ChildFolderObjectType = SAME_AS_PARENT
                     strIdentity = SAME_AS_PARENT
                     strACLFlags = YES
-                    StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", strIdentity)
-                    StoreFolderSecuritywithDataBase(strIdentity, strShareName, strShareFolderName, strFolderpath, strServerName, ChildFolderObjectType, "", "", strACLFlags, TYPE_FOLDER)
+                    SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", strIdentity)
+                    StoreSearchBasicPermission(strIdentity, strShareName, strShareFolderName, strFolderpath, strServerName, ChildFolderObjectType, "", "", strACLFlags, TYPE_FOLDER)
 
                 End If
 

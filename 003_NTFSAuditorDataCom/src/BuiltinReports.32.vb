@@ -444,7 +444,7 @@ Partial Public Class BuiltinReports
                     strFoldersNOTInheritedAccessRight = SAME_AS_PARENT
                     strInheritedFrom = YES
                     StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
-                    StoreFolderSecuritywithDataBase(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
+                    StoreSearchBasicPermission(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
                 End If
 
             End If

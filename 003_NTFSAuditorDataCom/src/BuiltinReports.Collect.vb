@@ -159,9 +159,4 @@ Partial Public Class BuiltinReports
         End Try
     End Sub
 
-    ''' <summary>The folder searched when an account's entries are looked up (the folder now collected).</summary>
-    Private Sub GetItemFolderPath(ByVal strItemSID As String, ByVal strTableName As String, ByRef strItemFolderPath As String)
-        strItemFolderPath = strAbsoluteFolderPath
-    End Sub
-
 End Class

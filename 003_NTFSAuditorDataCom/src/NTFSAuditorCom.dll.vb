@@ -43,7 +43,7 @@ Partial Public Class BuiltinReports
             If dbConnection = True Then
 
                 Dim strTableName As String
-                strTableName = FolderSecurityTable
+                strTableName = MtFKiZ
                 ' Brackets are stripped so the name can be wrapped in exactly one pair below. A
                 ' stored name of "[T]" would otherwise become "[[T]]".
                 strTableName = strTableName.Replace("[", "").Trim
