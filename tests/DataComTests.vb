@@ -51,22 +51,32 @@ Public Class DataComTests
         Return result
     End Function
 
-    Private Sub Collect(ByVal reportId As String, ByVal folder As String, Optional ByVal reports As Reports = Nothing)
+    Private Sub Collect(ByVal reportId As String, ByVal folders As Object(), Optional ByVal reports As Reports = Nothing)
         If reports Is Nothing Then reports = New Reports()
         handler.GStr_Tab = "Reports-" & reportId
         reports.GObj_DataHandler = handler
-        reports.Collect(reportId, 0, True, , , , New Object() {folder, ""}, , , reports.IsSearchReport)
+        reports.Collect(reportId, 0, True, , , , folders, , , reports.IsSearchReport)
     End Sub
 
     <Fact>
     Public Sub FolderPermissionReport_EffectiveRights_AllowPlusGroupInheritedMinusDeny()
-        Collect("Report214", "\\FS9\Data")
+        Collect("Report214", {"\\FS9\Data", ""})
 
         Dim rights = Rows("ARKBR.ark", "SELECT [Effective Permissions] FROM [tblFolders-User-EffectivePermissionsSecurity] WHERE [User/Group Name] = 'CORP\alice'")
         Assert.Contains("Create Files / Write Data", rights)
         Assert.Contains("Change Permissions", rights)
         Assert.DoesNotContain("Delete", rights)
         Assert.DoesNotContain("Take Ownership", rights)
+    End Sub
+
+    <Fact>
+    Public Sub FolderPermissionReport_UnreachableShare_NoRows_AndTheNextShareIsStillCollected()
+        Collect("Report214", {"\\NOHOST\Data", "\\FS9\Data", ""})
+
+        Dim hosts = Rows("ARKBR.ark", "SELECT DISTINCT [Host Name] FROM [tblFolders-User-EffectivePermissionsSecurity]")
+        Assert.DoesNotContain("NOHOST", hosts)
+        Assert.Contains("FS9", hosts)
+        Assert.Empty(Rows("ARKBR.ark", "SELECT [Host Name] FROM [tblFolders-Users-EffectivePermissions] WHERE [Host Name] = 'NOHOST'"))
     End Sub
 
     <Fact>
@@ -78,7 +88,7 @@ Public Class DataComTests
         search.BasicPermissions = New List(Of String) From {"Modify"}
         search.CommonPermissions = New List(Of String)
         search.AdvancedPermissions = New List(Of String)
-        Collect("Report255", "\\FS9\Data", search)
+        Collect("Report255", {"\\FS9\Data", ""}, search)
 
         Dim found = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-PowerSearch-Security]")
         Assert.Contains("CORP\alice", found)
