@@ -133,10 +133,10 @@ Namespace Global.NTFSAuditorDomainScanner
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents cmdCancel As System.Windows.Forms.Button
+    Public WithEvents cmdCancel As System.Windows.Forms.Button
     Friend WithEvents lblCurrentProcessDescription As System.Windows.Forms.Label
     Friend WithEvents lblOverallProcessDescription As System.Windows.Forms.Label
-    Friend WithEvents pbrProgress As System.Windows.Forms.ProgressBar
+    Public WithEvents pbrProgress As System.Windows.Forms.ProgressBar
     Friend WithEvents txtHidden As System.Windows.Forms.TextBox
     Friend WithEvents txtOverallProcessDescription As System.Windows.Forms.RichTextBox
     Public WithEvents txtCurrentProcessDescription As System.Windows.Forms.RichTextBox
