@@ -496,7 +496,7 @@ Partial Public Class BuiltinReports
                 ' Runs whether or not the connection opened.
                 Call CloseConnection(cn)
             Else
-                rc = StoreFolderSecuritySQL(pstrTableName, pstrHostName, pstrShareName, _
+                rc = StoreFileSecuritySQl(pstrTableName, pstrHostName, pstrShareName, _
                                                                    pstrFolderFileName, pstrFolderFilePath, pstrAccountName, _
                                                                    pstrFileSystemRights, pstrAccountType, pstrDomainName, pstrInheritanceAndExplicitAssignment)
             End If

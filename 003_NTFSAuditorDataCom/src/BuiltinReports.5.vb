@@ -581,7 +581,7 @@ Partial Public Class BuiltinReports
                     ' The result is ignored here, and the inherited row below is written either
                     ' way.
                     StoreFileProperties(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)
-                    StoreFolderSecuritywithDataBase(MtFKiZ, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
+                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
                 End If
             End If
 

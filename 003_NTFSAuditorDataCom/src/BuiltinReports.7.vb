@@ -107,19 +107,19 @@ Partial Public Class BuiltinReports
                 If IsEmptyList(arrPermissionSplitVariable) = True Then
                     ' A blank permission marks the account as having no access on this item. This
                     ' record is written in addition to any written below.
-                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "", "", "", pUserGroupName)
                 End If
 
                 ' When every right is present, one "Full control" record replaces the per-right
                 ' records.
                 If IsFullControl(arrPermissionSplitVariable) = True Then
-                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "Full control", "", "", pUserGroupName)
                 Else
                     For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                         If arrPermissionSplitVariable(intCounter) <> "" Then
-                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                            StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                             strAccountName, arrPermissionSplitVariable(intCounter), "", "", pUserGroupName)
                         End If
                     Next
@@ -130,17 +130,17 @@ Partial Public Class BuiltinReports
                 If IsEmptyList(arrPermissionSplitVariable) = True Then
                     ' Only the SQL Server overload receives listOfDeletedAccount, and the
                     ' deleted-account entry below is built from that list.
-                    CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "", "", "", pUserGroupName, listOfDeletedAccount)
                 End If
 
                 If IsFullControl(arrPermissionSplitVariable) = True Then
-                    CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "Full control", "", "", pUserGroupName, listOfDeletedAccount)
                 Else
                     For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                         If arrPermissionSplitVariable(intCounter) <> "" Then
-                            CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                            CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                             strAccountName, arrPermissionSplitVariable(intCounter), "", "", pUserGroupName, listOfDeletedAccount)
 
                         End If
@@ -158,7 +158,7 @@ Partial Public Class BuiltinReports
                 End If
                 ' This call is made even when the list is empty, and then an empty string is
                 ' passed. The group method below skips the call in that case.
-                InsertBulkFolderSecuritySQL(MtFKiZ, strDeletedAccounts)
+                InsertBulkFileSecurity(MtFKiZ, strDeletedAccounts)
             End If
         Catch ex As Exception
             ' Inside a Catch block, Err is filled from the caught exception, so Err.Number and
@@ -241,17 +241,17 @@ Partial Public Class BuiltinReports
 
                     'If the effective permission is contains "No Permission" record add it
                     If IsEmptyList(arrPermissionSplitVariable) = True Then
-                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                        StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "", "", "", "Explicitly assigned group")
                     End If
 
                     If IsFullControl(arrPermissionSplitVariable) = True Then
-                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                        StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "Full control", "", "", "Explicitly assigned group")
                     Else
                         For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                             If arrPermissionSplitVariable(intCounter) <> "" Then
-                                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                                StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                                 strAccountName, arrPermissionSplitVariable(intCounter), "", "", "Explicitly assigned group")
                             End If
                         Next
@@ -263,17 +263,17 @@ Partial Public Class BuiltinReports
 
                     'If the effective permission is contains "No Permission" record add it
                     If IsEmptyList(arrPermissionSplitVariable) = True Then
-                        CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                        CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "", "", "", "Explicitly assigned group", listOfDeletedAccount)
                     End If
 
                     If IsFullControl(arrPermissionSplitVariable) = True Then
-                        CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                        CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "Full control", "", "", "Explicitly assigned group", listOfDeletedAccount)
                     Else
                         For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                             If arrPermissionSplitVariable(intCounter) <> "" Then
-                                CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                                CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
                                 strAccountName, arrPermissionSplitVariable(intCounter), "", "", "Explicitly assigned group", listOfDeletedAccount)
                             End If
                         Next
@@ -292,7 +292,7 @@ Partial Public Class BuiltinReports
                 If listOfDeletedAccount.Count > 0 Then
 
                     strDeletedAccounts = String.Join(";", listOfDeletedAccount.ToArray)
-                    InsertBulkFolderSecuritySQL(MtFKiZ, strDeletedAccounts)
+                    InsertBulkFileSecurity(MtFKiZ, strDeletedAccounts)
                 End If
 
             End If
