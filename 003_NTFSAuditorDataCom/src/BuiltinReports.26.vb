@@ -307,8 +307,8 @@ Partial Public Class BuiltinReports
             Cursor.Current = Cursors.Arrow
 
             ' The table names are kept in fields for the helpers that build report rows.
-            m_strShareName = strTableName1
-            m_strParentFolderPath = strTableName2
+            strMainTableName = strTableName1
+            MtFKiZ = strTableName2
             Dim i As Integer = 0
             ' The index runs from 0 to GetUpperBound(0) - 1. For an array with upper bound 3,
             ' indexes 0, 1 and 2 are visited.
