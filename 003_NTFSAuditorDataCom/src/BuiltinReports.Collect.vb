@@ -63,7 +63,7 @@ Partial Public Class BuiltinReports
 
     ''' <summary>
     ''' The share now collected, under the names the collecting halves read it by (share root, security
-    ''' table, progress boxes, connection manager, accounts of a specific-accounts report).
+    ''' table, progress boxes, accounts of a specific-accounts report).
     ''' </summary>
     Private Sub BeginShare(ByVal strSharePath As String, ByVal strDomainName As String)
         strShareFolder = strSharePath
@@ -76,7 +76,6 @@ Partial Public Class BuiltinReports
         rtReportSubFolderName = PermissionReportFolderProcessingTexboxORG
         tbReportCurrentFolderName = PermissionReportFolderTexboxORG_PowerExport
         tbReportSubFolderName = PermissionReportFolderProcessingTexboxORG_PowerExport
-        ConManager = objConnectionManager
         strReportDate = Now.ToString("dd MMM, yyyy hh:mm:ss tt")
         bh = GetAccountsToSearch(ReportName)
     End Sub

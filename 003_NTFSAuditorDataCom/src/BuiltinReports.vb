@@ -268,6 +268,10 @@ Partial Public Class BuiltinReports
     Public WriteOnly Property ConnectionMGRObject() As Object
         Set(ByVal value As Object)
             objConnectionManager = value
+            ' the halves read the connection manager under these names
+            xW9ZbZ = value
+            ConManager = value
+            DCConnectionManager = value
         End Set
     End Property
 
