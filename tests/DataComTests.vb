@@ -13,6 +13,7 @@ Public Class DataComTests
     Private ReadOnly data As String = Path.Combine(root, "data")
     Private ReadOnly share As String = Path.Combine(root, "share")
     Private ReadOnly handler As New DataHandler()
+    Private ReadOnly previousNetworkFile As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
 
     Public Sub New()
         Directory.CreateDirectory(data)
@@ -33,6 +34,7 @@ Public Class DataComTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", previousNetworkFile)
         Directory.Delete(root, True)
     End Sub
 
