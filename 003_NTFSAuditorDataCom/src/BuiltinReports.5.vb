@@ -441,7 +441,7 @@ Partial Public Class BuiltinReports
         Try
             ' GetAccessControl throws on a denied or missing path. The Catch logs it, and no row
             ' is written for this folder.
-            diacl = Directory.GetAccessControl(strPath)
+            diacl = NetworkHost.GetDirectorySecurity(strPath)
             colRules = diacl.GetAccessRules(True, True, GetType(SecurityIdentifier))
             GetOwnerName(diacl, strFolderPath, tDomainName)
             strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
@@ -532,7 +532,7 @@ Partial Public Class BuiltinReports
         Try
             ' GetAccessControl throws on a denied or missing path. The Catch logs it, and no row
             ' is written for this entry.
-            diacl = File.GetAccessControl(strPath)
+            diacl = NetworkHost.GetFileSecurity(strPath)
             colRules = diacl.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
             GetFileOwnerName(diacl, strFilePath, tDomainName)
@@ -581,7 +581,7 @@ Partial Public Class BuiltinReports
                     ' The result is ignored here, and the inherited row below is written either
                     ' way.
                     StoreFileProperties(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)
-                    StoreFolderSecuritywithDataBase(MtFKiZ, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
+                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
                 End If
             End If
 
