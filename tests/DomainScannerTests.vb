@@ -12,6 +12,7 @@ Public Class DomainScannerTests
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "p004tests-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly logFile As String = Path.Combine(folder, "error.log")
     Private ReadOnly unique As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+    Private ReadOnly networkFile As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
 
     Public Sub New()
         Directory.CreateDirectory(folder)
@@ -22,6 +23,7 @@ Public Class DomainScannerTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(folder, True)
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", networkFile)
     End Sub
 
     ' ScanProfileForm's Import then OK: ImportData reads the file into a HostRegistry, CreateProfileByType saves it.
