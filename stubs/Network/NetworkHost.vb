@@ -15,6 +15,7 @@ Public Module NetworkHost
 
     Private _doc As XDocument
     Private _docPath As String
+    Private _docTime As Date
 
     ''' <summary>The XML file in use: the environment variable, else SampleNetwork.xml beside Stubs.dll.</summary>
     Public ReadOnly Property NetworkFile() As String
@@ -28,9 +29,10 @@ Public Module NetworkHost
     Private ReadOnly Property Doc() As XDocument
         Get
             Dim p As String = NetworkFile
-            If _doc Is Nothing OrElse _docPath <> p Then
+            If _doc Is Nothing OrElse _docPath <> p OrElse _docTime <> File.GetLastWriteTimeUtc(p) Then
                 _doc = XDocument.Load(p)
                 _docPath = p
+                _docTime = File.GetLastWriteTimeUtc(p)
             End If
             Return _doc
         End Get
