@@ -29,9 +29,9 @@ Partial Public Class BuiltinReports
                 Else
                     dbPath = CurrentPath("ARKBR.ark")
                 End If
-                If mFunctions.OpenConnection(conn, dbPath) = True Then
-                    strSQL = "SELECT * FROM  [tblAccountsList] Where [ReportID]=" & mFunctions.Quotes(ReportId)
-                    If mFunctions.OpenRecordSet(rs, strSQL, conn, ADOConstants.CursorTypeEnum.adOpenForwardOnly, ADOConstants.LockTypeEnum.adLockReadOnly, ADOConstants.CursorLocationEnum.adUseServer) = True Then
+                If mGlob.OpenConnection(conn, dbPath) = True Then
+                    strSQL = "SELECT * FROM  [tblAccountsList] Where [ReportID]=" & mGlob.Quotes(ReportId)
+                    If mGlob.OpenRecordSet(rs, strSQL, conn, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockReadOnly, modGlobal.CursorLocationEnum.adUseServer) = True Then
                         Do While Not rs.Eof
                             ' A repeated account name keeps only the server from its first row;
                             ' later rows for that name are skipped.
@@ -44,19 +44,19 @@ Partial Public Class BuiltinReports
                             rs.movenext()
                         Loop
                     End If
-                    mFunctions.CloseRecordset(rs, True)
+                    mGlob.CloseRecordset(rs, True)
                 End If
-                mFunctions.CloseConnection(conn)
+                mGlob.CloseConnection(conn)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 If ReportId = "Report255" Then
                     dbPath = "NTFSSecurityAuditor-" & My.Computer.Name
                 Else
                     dbPath = "NTFSSecurityAuditor-" & My.Computer.Name
                 End If
-                If mFunctions.OpenDBConnectionEx(conn, dbPath) = True Then
+                If mGlob.OpenDBConnectionEx(conn, dbPath) = True Then
                     ' Only this back end adds the TimeStampName prefix to the table name.
-                    strSQL = "SELECT * FROM  [" & TimeStampName & "tblAccountsList] Where [ReportID]=" & mFunctions.Quotes(ReportId)
-                    If mFunctions.OpenRecordsetEx(conn, rs, strSQL) = True Then
+                    strSQL = "SELECT * FROM  [" & TimeStampName & "tblAccountsList] Where [ReportID]=" & mGlob.Quotes(ReportId)
+                    If mGlob.OpenRecordsetEx(conn, rs, strSQL) = True Then
                         Do While Not rs.Eof
                             If Not accounts.ContainsKey(CStr(rs("Account Name").value)) Then
                                 serverListEx = New List(Of String)
@@ -67,9 +67,9 @@ Partial Public Class BuiltinReports
                             rs.movenext()
                         Loop
                     End If
-                    mFunctions.CloseRecordsetEx(rs)
+                    mGlob.CloseRecordsetEx(rs)
                 End If
-                mFunctions.CloseDBConnectionEx(conn)
+                mGlob.CloseDBConnectionEx(conn)
             End If
         Catch ex As Exception
             ' On error, the accounts read so far are still returned.
@@ -100,13 +100,13 @@ Partial Public Class BuiltinReports
             ' The first call runs with a zero pointer and zero sizes. The allocation and the
             ' second call use whatever sizes it leaves in cbSid and cchDomainName, so these steps
             ' must stay in this order.
-            status = y2Dzu(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
+            status = LookupAccountName(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
             szDomainName = Marshal.AllocHGlobal(cbSid)
             sBulid.EnsureCapacity(cchDomainName)
             ' szDomainName is the buffer this call fills and ConvertSidToStringSid then reads as a
             ' SID. Only a True status leads to the string conversion; otherwise strSid stays
             ' empty.
-            status = y2Dzu(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
+            status = LookupAccountName(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
             If status = True Then
                 status = ConvertSidToStringSid(szDomainName, pSID)
                 If status Then
@@ -126,14 +126,14 @@ Partial Public Class BuiltinReports
             ' repeated. An empty string is returned when every attempt fails or an exception is
             ' logged.
             If strSid = "" Then
-                status = mFunctions.CheckSessionStatus(systemname, IsInteractive)
+                status = CheckSessionStatus(systemname, IsInteractive)
                 If status = True Then
-                    status = mFunctions.IsRegistryAccessAllowed(systemname, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
+                    status = New CredentialManager.CredUI().IsRegistryAccessAllowed(systemname, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
                     If status = True Then
-                        status = y2Dzu(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
+                        status = LookupAccountName(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
                         szDomainName = Marshal.AllocHGlobal(cbSid)
                         sBulid.EnsureCapacity(cchDomainName)
-                        status = y2Dzu(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
+                        status = LookupAccountName(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
                         If status = True Then
                             status = ConvertSidToStringSid(szDomainName, pSID)
                             If status Then
@@ -183,26 +183,26 @@ Partial Public Class BuiltinReports
             dict.TryGetValue(Sid & DENY, specificpermissionDeny)
             dict.TryGetValue(Sid & "$AllowNI", specificpermissionAllowNI)
             dict.TryGetValue(Sid & "$DenyNI", specificpermissionDenyNI)
-            specificpermissionAllow = CheckPermissionWithSpace(specificpermissionAllow)
-            specificpermissionDeny = CheckPermissionWithSpace(specificpermissionDeny)
-            specificpermissionAllowNI = CheckPermissionWithSpace(specificpermissionAllowNI)
-            specificpermissionDenyNI = CheckPermissionWithSpace(specificpermissionDenyNI)
+            specificpermissionAllow = RemoveRepeatedPermissionsFromString(specificpermissionAllow)
+            specificpermissionDeny = RemoveRepeatedPermissionsFromString(specificpermissionDeny)
+            specificpermissionAllowNI = RemoveRepeatedPermissionsFromString(specificpermissionAllowNI)
+            specificpermissionDenyNI = RemoveRepeatedPermissionsFromString(specificpermissionDenyNI)
             ' The combined result of the $Allow/$Deny pair is appended to the $AllowNI list before
             ' the second call. The $DenyNI list is therefore the deny input for both sets, while
             ' $Deny is only ever paired with $Allow.
-            CalculateEffectivePermission(specificpermissionAllow, specificpermissionDeny, permissionForUser)
+            InterSectGrouprights(specificpermissionAllow, specificpermissionDeny, permissionForUser)
             specificpermissionAllowNI = specificpermissionAllowNI + permissionForUser
-            CalculateEffectivePermission(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
-            allowalldenyNonInerit = CheckPermissionWithSpace(allowalldenyNonInerit)
+            InterSectGrouprights(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
+            allowalldenyNonInerit = RemoveRepeatedPermissionsFromString(allowalldenyNonInerit)
             finalEffectivePermissionsNonInrit = ""
             finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit + allowalldenyNonInerit
-            finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+            finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
             ' SecurityIdentifier throws on a malformed SID string. The catch below logs it and no
             ' row is stored for this account.
             sidobject = New SecurityIdentifier(Sid)
             User = String.Empty
             group = String.Empty
-            GetAccType(sidobject, AssignedServerName, User, group)
+            TranslateAccountSid(sidobject, AssignedServerName, User, group)
             ' Only accounts reported as "User" get the extra entries; groups and other account
             ' types keep the computed list as it is.
             Select Case (group)
@@ -214,20 +214,20 @@ Partial Public Class BuiltinReports
                         finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit & "Read Permissions#Change Permissions#"
                     End If
             End Select
-            finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+            finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
             ' For example, Split("Read#Write#", "#") gives {"Read", "Write", ""}.
             specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
             ' An account with no permissions still gets one row, with blank permission text.
-            If IsEmptyPermission(specificpermission) = True Then
-                EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
+            If IsEmptyList(specificpermission) = True Then
+                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
             End If
             ' Full control is stored as a single row instead of one row per permission.
-            If IsFullControlPermission(specificpermission) = True Then
-                EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
+            If IsFullControl(specificpermission) = True Then
+                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
             Else
                 For i As Integer = 0 To specificpermission.Length - 1
                     If specificpermission(i) <> "" Then
-                        EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
+                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
                     End If
                 Next
             End If
@@ -266,42 +266,42 @@ Partial Public Class BuiltinReports
                 dict.TryGetValue(Sid & DENY, specificpermissionDeny)
                 dict.TryGetValue(Sid & "$AllowNI", specificpermissionAllowNI)
                 dict.TryGetValue(Sid & "$DenyNI", specificpermissionDenyNI)
-                specificpermissionAllow = CheckPermissionWithSpace(specificpermissionAllow)
-                specificpermissionDeny = CheckPermissionWithSpace(specificpermissionDeny)
-                specificpermissionAllowNI = CheckPermissionWithSpace(specificpermissionAllowNI)
-                specificpermissionDenyNI = CheckPermissionWithSpace(specificpermissionDenyNI)
+                specificpermissionAllow = RemoveRepeatedPermissionsFromString(specificpermissionAllow)
+                specificpermissionDeny = RemoveRepeatedPermissionsFromString(specificpermissionDeny)
+                specificpermissionAllowNI = RemoveRepeatedPermissionsFromString(specificpermissionAllowNI)
+                specificpermissionDenyNI = RemoveRepeatedPermissionsFromString(specificpermissionDenyNI)
                 ' The combined result of the $Allow/$Deny pair joins the $AllowNI list, so $DenyNI
                 ' is the deny input for both sets.
-                CalculateEffectivePermission(specificpermissionAllow, specificpermissionDeny, permissionForUser)
+                InterSectGrouprights(specificpermissionAllow, specificpermissionDeny, permissionForUser)
                 specificpermissionAllowNI = specificpermissionAllowNI + permissionForUser
-                CalculateEffectivePermission(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
-                allowalldenyNonInerit = CheckPermissionWithSpace(allowalldenyNonInerit)
+                InterSectGrouprights(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
+                allowalldenyNonInerit = RemoveRepeatedPermissionsFromString(allowalldenyNonInerit)
                 finalEffectivePermissionsNonInrit = ""
                 finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit + allowalldenyNonInerit
-                finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+                finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
                 ' A malformed SID throws here, and the catch sits outside the loop, so all
                 ' remaining SIDs are skipped.
                 sidobject = New SecurityIdentifier(Sid)
                 User = String.Empty
                 group = String.Empty
-                GetAccType(sidobject, AssignedServerName, User, group)
+                TranslateAccountSid(sidobject, AssignedServerName, User, group)
                 Select Case (group)
                     Case "User"
                         If IsMemberOfAdminstrator(User) = True Then
                             finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit & "Read Permissions#Change Permissions#"
                         End If
                 End Select
-                finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+                finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
                 specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
-                If IsEmptyPermission(specificpermission) = True Then
-                    EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
+                If IsEmptyList(specificpermission) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
                 End If
-                If IsFullControlPermission(specificpermission) = True Then
-                    EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
+                If IsFullControl(specificpermission) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
                 Else
                     For i As Integer = 0 To specificpermission.Length - 1
                         If specificpermission(i) <> "" Then
-                            EffectiveAccountSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
+                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
                         End If
                     Next
                 End If
@@ -334,11 +334,11 @@ Partial Public Class BuiltinReports
                             groupsid = String.Empty
                             ' A True result from CreateGroupSid makes gSID count as one of Sid's
                             ' groups, and groupsid is the name added to the source text.
-                            If CreateGroupSid(Sid, gSID, groupsid) = True Then
+                            If CheckNestedGroupMemberShip(Sid, gSID, groupsid) = True Then
                                 usergroups.Add(groupsid)
                                 ' Group permissions must be merged into ugsDict before
                                 ' StoreSpecificEffectivePermissionForUser_File reads it below.
-                                InheritedSpecificPermission_File(gSID, Sid, usefilesDict, ugsDict)
+                                MergeGroupPermissionsIntoUser(gSID, Sid, usefilesDict, ugsDict)
                             End If
                         Next
                         For Each gSID As String In groupFolderDict.Keys
@@ -350,11 +350,11 @@ Partial Public Class BuiltinReports
                             If IsGuestAccount(Sid) = False Then
                                 If gSID = "S-1-5-11" Then
                                     usergroups.Add("Authenticated Users")
-                                    InheritedSpecificPermission_File(gSID, Sid, groupFiledict, ugsDict)
+                                    MergeGroupPermissionsIntoUser(gSID, Sid, groupFiledict, ugsDict)
                                 End If
                             End If
                             If gSID = "S-1-1-0" Then
-                                InheritedSpecificPermission_File(gSID, Sid, groupFiledict, ugsDict)
+                                MergeGroupPermissionsIntoUser(gSID, Sid, groupFiledict, ugsDict)
                             End If
                         Next
                     Else
@@ -364,11 +364,11 @@ Partial Public Class BuiltinReports
                             If IsGuestAccount(Sid) = False Then
                                 If gSID = "S-1-5-11" Then
                                     usergroups.Add("Authenticated Users")
-                                    InheritedSpecificPermission_File(gSID, Sid, groupFiledict, ugsDict)
+                                    MergeGroupPermissionsIntoUser(gSID, Sid, groupFiledict, ugsDict)
                                 End If
                             End If
                             If gSID = "S-1-1-0" Then
-                                InheritedSpecificPermission_File(gSID, Sid, groupFiledict, ugsDict)
+                                MergeGroupPermissionsIntoUser(gSID, Sid, groupFiledict, ugsDict)
                             End If
                         Next
                     End If
@@ -392,8 +392,8 @@ Partial Public Class BuiltinReports
             End If
             ' Group rows are stored after the user loop, and also when dict is empty.
             ' User-assigned groups come first, then built-in groups.
-            StoreGroupEffectivePermission_File(usefilesDict, useFolderDict, ReportName, ReportDate, CurrentReportID)
-            StoreGroupEffectivePermission_File(groupFiledict, groupFolderDict, ReportName, ReportDate, CurrentReportID)
+            StoreSpecificEffectivePermission_File(usefilesDict, useFolderDict, ReportName, ReportDate, CurrentReportID)
+            StoreSpecificEffectivePermission_File(groupFiledict, groupFolderDict, ReportName, ReportDate, CurrentReportID)
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetUsersSpecificEffectivePermissionFromDictionary_File")
@@ -433,21 +433,21 @@ Partial Public Class BuiltinReports
             dict.TryGetValue(Sid & DENY, specificpermissionDeny)
             dict.TryGetValue(Sid & "$AllowNI", specificpermissionAllowNI)
             dict.TryGetValue(Sid & "$DenyNI", specificpermissionDenyNI)
-            specificpermissionAllow = CheckPermissionWithSpace(specificpermissionAllow)
-            specificpermissionDeny = CheckPermissionWithSpace(specificpermissionDeny)
-            specificpermissionAllowNI = CheckPermissionWithSpace(specificpermissionAllowNI)
-            specificpermissionDenyNI = CheckPermissionWithSpace(specificpermissionDenyNI)
-            CalculateEffectivePermission(specificpermissionAllow, specificpermissionDeny, permissionForUser)
+            specificpermissionAllow = RemoveRepeatedPermissionsFromString(specificpermissionAllow)
+            specificpermissionDeny = RemoveRepeatedPermissionsFromString(specificpermissionDeny)
+            specificpermissionAllowNI = RemoveRepeatedPermissionsFromString(specificpermissionAllowNI)
+            specificpermissionDenyNI = RemoveRepeatedPermissionsFromString(specificpermissionDenyNI)
+            InterSectGrouprights(specificpermissionAllow, specificpermissionDeny, permissionForUser)
             specificpermissionAllowNI = specificpermissionAllowNI + permissionForUser
-            CalculateEffectivePermission(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
-            allowalldenyNonInerit = CheckPermissionWithSpace(allowalldenyNonInerit)
+            InterSectGrouprights(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
+            allowalldenyNonInerit = RemoveRepeatedPermissionsFromString(allowalldenyNonInerit)
             finalEffectivePermissionsNonInrit = ""
             finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit + allowalldenyNonInerit
-            finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+            finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
             sidobject = New SecurityIdentifier(Sid)
             User = String.Empty
             group = String.Empty
-            GetAccType(sidobject, AssignedServerName, User, group)
+            TranslateAccountSid(sidobject, AssignedServerName, User, group)
             Select Case (group)
                 Case "User"
                     ' Members of Administrators get Read Permissions and Change Permissions added.
@@ -458,16 +458,16 @@ Partial Public Class BuiltinReports
                     End If
             End Select
             specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
-            If IsEmptyPermission(specificpermission) = True Then
-                StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
+            If IsEmptyList(specificpermission) = True Then
+                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
             End If
             ' Full control is stored as a single row instead of one row per permission.
-            If IsFullControlPermission(specificpermission) = True Then
-                StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
+            If IsFullControl(specificpermission) = True Then
+                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
             Else
                 For i As Integer = 0 To specificpermission.Length - 1
                     If specificpermission(i) <> "" Then
-                        StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
+                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
                     End If
                 Next
             End If
@@ -503,35 +503,35 @@ Partial Public Class BuiltinReports
                 dict.TryGetValue(Sid & DENY, specificpermissionDeny)
                 dict.TryGetValue(Sid & "$AllowNI", specificpermissionAllowNI)
                 dict.TryGetValue(Sid & "$DenyNI", specificpermissionDenyNI)
-                specificpermissionAllow = CheckPermissionWithSpace(specificpermissionAllow)
-                specificpermissionDeny = CheckPermissionWithSpace(specificpermissionDeny)
-                specificpermissionAllowNI = CheckPermissionWithSpace(specificpermissionAllowNI)
-                specificpermissionDenyNI = CheckPermissionWithSpace(specificpermissionDenyNI)
-                CalculateEffectivePermission(specificpermissionAllow, specificpermissionDeny, permissionForUser)
+                specificpermissionAllow = RemoveRepeatedPermissionsFromString(specificpermissionAllow)
+                specificpermissionDeny = RemoveRepeatedPermissionsFromString(specificpermissionDeny)
+                specificpermissionAllowNI = RemoveRepeatedPermissionsFromString(specificpermissionAllowNI)
+                specificpermissionDenyNI = RemoveRepeatedPermissionsFromString(specificpermissionDenyNI)
+                InterSectGrouprights(specificpermissionAllow, specificpermissionDeny, permissionForUser)
                 specificpermissionAllowNI = specificpermissionAllowNI + permissionForUser
-                CalculateEffectivePermission(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
-                allowalldenyNonInerit = CheckPermissionWithSpace(allowalldenyNonInerit)
+                InterSectGrouprights(specificpermissionAllowNI, specificpermissionDenyNI, allowalldenyNonInerit)
+                allowalldenyNonInerit = RemoveRepeatedPermissionsFromString(allowalldenyNonInerit)
                 finalEffectivePermissionsNonInrit = ""
                 finalEffectivePermissionsNonInrit = finalEffectivePermissionsNonInrit + allowalldenyNonInerit
-                finalEffectivePermissionsNonInrit = CheckPermissionWithSpace(finalEffectivePermissionsNonInrit)
+                finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
                 ' A malformed SID throws here, and the catch sits outside the loop, so all
                 ' remaining SIDs are skipped.
                 sidobject = New SecurityIdentifier(Sid)
                 User = String.Empty
                 ' Group names are resolved here without an account-type check, so the
                 ' Administrators addition never applies to these rows.
-                GetAccountNameFromSid(sidobject.Value, AssignedServerName, User)
+                TranslateAccountSidwithouttype(sidobject.Value, AssignedServerName, User)
                 specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
                 ' A group with no permissions still gets one row, with blank permission text.
-                If IsEmptyPermission(specificpermission) = True Then
-                    StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
+                If IsEmptyList(specificpermission) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
                 End If
-                If IsFullControlPermission(specificpermission) = True Then
-                    StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
+                If IsFullControl(specificpermission) = True Then
+                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
                 Else
                     For i As Integer = 0 To specificpermission.Length - 1
                         If specificpermission(i) <> "" Then
-                            StoreSpecificPermission(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
+                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
                         End If
                     Next
                 End If

@@ -12,6 +12,7 @@ Partial Public Class BuiltinReports
     ''' string comes back empty, are skipped. All three loops share one Try, so an exception
     ''' escaping a search call ends the walk and any remaining groups or users are not searched.
     ''' </summary>
+#If False Then ' repeat: fuller SearchAllItemsPermissionFromDictionary in BuiltinReports.17.vb
     Private Sub SearchAllItemsPermissionFromDictionary(ByRef OwnerSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef OwnerDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef OwnerDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef UserSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef UserDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef UserDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef strShareName As String, ByRef strShareFolderName As String, ByVal strFolderPath As String, ByVal strServerName As String, ByVal strUserName As String, ByVal objectType As String)
 
         Dim strInheritedBasicpermissions As String = String.Empty
@@ -126,6 +127,7 @@ Partial Public Class BuiltinReports
         End Try
 
     End Sub
+#End If
 
     ''' <summary>
     ''' For one SID, this reads the stored basic permission strings under the SID plus SUCCESS,
@@ -535,7 +537,7 @@ Partial Public Class BuiltinReports
 
                                     ' The last argument is True on every call in this method. "I"
                                     ' and YES mark the row as inherited.
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY,
                                         YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -558,7 +560,7 @@ Partial Public Class BuiltinReports
 
                         If Not IsBaseFound Then
 
-                            DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                            StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                 strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                 PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY,
                                 YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -592,7 +594,7 @@ Partial Public Class BuiltinReports
                                 ' the fallback below.
                                 If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY,
                                         NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -614,7 +616,7 @@ Partial Public Class BuiltinReports
                     ' one row.
                     If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not IsNIBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, SUCCESS_ONLY,
                             NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -637,7 +639,7 @@ Partial Public Class BuiltinReports
                                 ' FAILURE_ONLY.
                                 If (IsSearchBoth Or IsSearchInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY,
                                         YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -656,7 +658,7 @@ Partial Public Class BuiltinReports
 
                     If (IsSearchBoth Or IsSearchInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 AndAlso Not IsBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY,
                             YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -687,7 +689,7 @@ Partial Public Class BuiltinReports
                                 ' This mirrors the Success case for the not-inherited failure row.
                                 If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY,
                                         NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -708,7 +710,7 @@ Partial Public Class BuiltinReports
                     ' row.
                     If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not IsNIBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY,
                             NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -735,7 +737,7 @@ Partial Public Class BuiltinReports
                                 ' ALL_ONLY.
                                 If (IsSearchBoth Or IsSearchInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY,
                                         YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -756,7 +758,7 @@ Partial Public Class BuiltinReports
                     ' written above.
                     If (IsSearchBoth Or IsSearchInherited) AndAlso (PresentBaseInheritedPermissions.Count > 0 AndAlso Not IsBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY,
                             YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
@@ -786,7 +788,7 @@ Partial Public Class BuiltinReports
                                 ' This mirrors the Success case for the not-inherited ALL row.
                                 If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 OrElse currentUserCurrentSidInheritedAdvancedPermissions.Count > 0) Then
 
-                                    DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                                    StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                                         strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                                         PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY,
                                         NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,
@@ -807,7 +809,7 @@ Partial Public Class BuiltinReports
                     ' row was written above.
                     If (IsSearchBoth Or IsSearchNotInherited) AndAlso (PresentBaseNotInheritedPermissions.Count > 0 AndAlso Not IsNIBaseFound) Then
 
-                        DisplayAdvAuditReinitialiseVariable(Username, strShareName, strShareFolderName, strFolderPath,
+                        StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
                             PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALL_ONLY,
                             NO, ObjectType, NOTINHERITED, PresentBaseInheritedExtraPermisions,

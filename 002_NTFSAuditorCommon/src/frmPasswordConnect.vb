@@ -68,8 +68,8 @@ Public Class frmPasswordConnect
 				Me.DialogResult = System.Windows.Forms.DialogResult.OK
 				Me.Close()
 			Else
-				ReportScheduling.DatabaseHelper.ShowTip(PasswordTip, "Password cannot be empty.", txtPassword, "Set Password", ToolTipIcon.Info)
-				ReportScheduling.DatabaseHelper.ShowTip(PasswordTip, "Password cannot be empty.", txtPassword, "Set Password", ToolTipIcon.Info)
+				mGlob.ShowTip(PasswordTip, "Password cannot be empty.", txtPassword, "Set Password", ToolTipIcon.Info)
+				mGlob.ShowTip(PasswordTip, "Password cannot be empty.", txtPassword, "Set Password", ToolTipIcon.Info)
 			End If
 		Catch ex As Exception
 			' Errors are logged, not rethrown, so the dialog stays open.
