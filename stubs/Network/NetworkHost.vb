@@ -17,11 +17,11 @@ Public Module NetworkHost
     Private _docPath As String
     Private _docTime As Date
 
-    ''' <summary>The XML file in use: the environment variable, else SampleNetwork.xml beside Stubs.dll.</summary>
+    ''' <summary>The XML file in use: the environment variable, else Network/SampleNetwork.xml beside Stubs.dll (its CodeBase: test runners shadow-copy).</summary>
     Public ReadOnly Property NetworkFile() As String
         Get
             Dim p As String = Environment.GetEnvironmentVariable(NetworkFileVariable)
-            If String.IsNullOrEmpty(p) Then p = Path.Combine(Path.GetDirectoryName(GetType(NetworkHost).Assembly.Location), "Network", "SampleNetwork.xml")
+            If String.IsNullOrEmpty(p) Then p = Path.Combine(Path.GetDirectoryName(New Uri(GetType(NetworkHost).Assembly.CodeBase).LocalPath), "Network", "SampleNetwork.xml")
             Return Path.GetFullPath(p)
         End Get
     End Property
