@@ -455,7 +455,7 @@ Partial Public Class BuiltinReports
             ' bh sends the results to dz, otherwise they go to ec. Both receive the same nine
             ' dictionaries, the ByRef report strings and TYPE_FILE.
             If bh.Count > 0 Then
-                SearchForSpecificUsersPermissionFromDictionary(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
+                DictPostProcessing(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
             Else
                 SearchAllItemsPermissionFromDictionary(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
             End If

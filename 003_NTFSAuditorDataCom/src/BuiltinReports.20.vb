@@ -546,7 +546,7 @@ Partial Public Class BuiltinReports
                     ' this method runs. When it holds any entries, DictPostProcessing handles the
                     ' results; otherwise DictPostProcess does. Both receive the same nine
                     ' dictionaries plus TYPE_FILE.
-                    SearchForSpecificUsersPermissionFromDictionary(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
+                    DictPostProcessing(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
                           GroupSIDDictionary, GroupAllowDictionary, GroupAllowDictionaryNI, _
                           WLSSIDDictionary, WLSUserAllowDictionary, WLSUserAllowDictionaryNI, _
                           strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FILE)

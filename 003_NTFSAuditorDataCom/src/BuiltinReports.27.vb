@@ -747,7 +747,7 @@ Partial Public Class BuiltinReports
             If _ALLChangeRecord.Count > 0 Then
                 SearchForSpecificUsersPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
             Else
-                SearchAllItemsPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
+                ApplyUnapplicableAuditPermission(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
             End If
         Catch ex As Exception
             ' Inside a Catch, Err describes the exception that was caught. The failure is

@@ -12,8 +12,7 @@ Partial Public Class BuiltinReports
     ''' string comes back empty, are skipped. All three loops share one Try, so an exception
     ''' escaping a search call ends the walk and any remaining groups or users are not searched.
     ''' </summary>
-#If False Then ' repeat: fuller SearchAllItemsPermissionFromDictionary in BuiltinReports.17.vb
-    Private Sub SearchAllItemsPermissionFromDictionary(ByRef OwnerSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef OwnerDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef OwnerDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef UserSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef UserDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef UserDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef strShareName As String, ByRef strShareFolderName As String, ByVal strFolderPath As String, ByVal strServerName As String, ByVal strUserName As String, ByVal objectType As String)
+    Private Sub ApplyUnapplicableAuditPermission(ByRef OwnerSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef OwnerDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef OwnerDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef GroupDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef UserSIDDict As System.Collections.Generic.Dictionary(Of String, String), ByRef UserDictBasicPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef UserDictAdvancedPerms As System.Collections.Generic.Dictionary(Of String, String), ByRef strShareName As String, ByRef strShareFolderName As String, ByVal strFolderPath As String, ByVal strServerName As String, ByVal strUserName As String, ByVal objectType As String)
 
         Dim strInheritedBasicpermissions As String = String.Empty
         Dim strAdvancedPermissionLocal As String = String.Empty
@@ -40,7 +39,7 @@ Partial Public Class BuiltinReports
 
                     Dim strcurrbasicperms As String = String.Empty
 
-                    Call ReturnStoredBasicPermsFromDictionary(objsid, strServerName, strcurrbasicperms)
+                    Call TranslateAccountSidwithouttype(objsid, strServerName, strcurrbasicperms)
 
                     If Not String.IsNullOrEmpty(strcurrbasicperms) Then
 
@@ -69,7 +68,7 @@ Partial Public Class BuiltinReports
 
                 If Not String.IsNullOrEmpty(grpsid) Then
 
-                    Call ReturnStoredBasicPermsFromDictionary(grpsid, strServerName, strcurrbasicperms)
+                    Call TranslateAccountSidwithouttype(grpsid, strServerName, strcurrbasicperms)
 
                     If Not String.IsNullOrEmpty(strcurrbasicperms) Then
 
@@ -93,7 +92,7 @@ Partial Public Class BuiltinReports
 
                 If Not String.IsNullOrEmpty(usrsid) Then
 
-                    Call ReturnStoredBasicPermsFromDictionary(usrsid, strServerName, strcurrbasicperms)
+                    Call TranslateAccountSidwithouttype(usrsid, strServerName, strcurrbasicperms)
 
                     If Not String.IsNullOrEmpty(strcurrbasicperms) Then
 
@@ -127,7 +126,6 @@ Partial Public Class BuiltinReports
         End Try
 
     End Sub
-#End If
 
     ''' <summary>
     ''' For one SID, this reads the stored basic permission strings under the SID plus SUCCESS,

@@ -652,7 +652,7 @@ Partial Public Class BuiltinReports
                 ' compile.
                 SearchForSpecificUsersPermissionFromDictionary(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
             Else
-                SearchAllItemsPermissionFromDictionary(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
+                ApplyUnapplicableAuditPermission(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
             End If
 
         Catch ex As Exception

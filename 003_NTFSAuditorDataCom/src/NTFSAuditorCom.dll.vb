@@ -119,8 +119,7 @@ Partial Public Class BuiltinReports
     ''' Resolves each account of the account dictionary to its SID and searches the permission entries
     ''' of the matching user, group or well known SID in the existing dictionaries
     ''' </summary>
-#If False Then ' repeat: fuller SearchForSpecificUsersPermissionFromDictionary in BuiltinReports.28.vb
-    Private Sub SearchForSpecificUsersPermissionFromDictionary(ByRef UsersDictionary As Dictionary(Of String, String), ByRef UserBasicPermDictionary As Dictionary(Of String, String), ByRef UserAdvancedPermDictionary As Dictionary(Of String, String), ByRef GroupsDictionary As Dictionary(Of String, String), ByRef GroupBasicPermDictionary As Dictionary(Of String, String), ByRef GroupAdvancedPermDictionary As Dictionary(Of String, String), ByRef WellknownDictionary As Dictionary(Of String, String), ByRef wellknownPermDictionary As Dictionary(Of String, String), ByRef WellknownAdvPermDictionary As Dictionary(Of String, String), ByRef SearchFoldername As String, ByRef strShareName As String, ByVal SearchFolderpath As String, ByVal strServerName As String, ByVal DomainName As String, ByVal ItemObjectType As String)
+    Private Sub DictPostProcessing(ByRef UsersDictionary As Dictionary(Of String, String), ByRef UserBasicPermDictionary As Dictionary(Of String, String), ByRef UserAdvancedPermDictionary As Dictionary(Of String, String), ByRef GroupsDictionary As Dictionary(Of String, String), ByRef GroupBasicPermDictionary As Dictionary(Of String, String), ByRef GroupAdvancedPermDictionary As Dictionary(Of String, String), ByRef WellknownDictionary As Dictionary(Of String, String), ByRef wellknownPermDictionary As Dictionary(Of String, String), ByRef WellknownAdvPermDictionary As Dictionary(Of String, String), ByRef SearchFoldername As String, ByRef strShareName As String, ByVal SearchFolderpath As String, ByVal strServerName As String, ByVal DomainName As String, ByVal ItemObjectType As String)
         Dim groupBasicPerm As String = String.Empty
         Dim strGroupName As String = String.Empty
         Dim strDomain As String = String.Empty
@@ -158,7 +157,7 @@ Partial Public Class BuiltinReports
                     ' SecurityIdentifier throws on a malformed SID string. The catch below then
                     ' ends the loop, so the remaining accounts are not searched.
                     Dim objSid As New SecurityIdentifier(strSid)
-                    TranslateSidToAccount(objSid, strServerName, strAccountName, strAccountType)
+                    TranslateAccountSid(objSid, strServerName, strAccountName, strAccountType)
                     If String.Equals(strAccountName, UNKNOWN_ACCOUNT, StringComparison.InvariantCultureIgnoreCase) Then
                         WriteToLog(Err.Number, "Unable to translate the account" & Space(1) & strAccountKey & Space(1) & "on" & Space(1) & strServerName, "Built-in Reports", "SearchForSpecificUsersPermissionFromDictionary")
                     End If
@@ -218,7 +217,6 @@ Partial Public Class BuiltinReports
         End Try
 
     End Sub
-#End If
 
     ''' <summary>
     ''' Searches the allow and deny entries of the given SID in the existing basic permission dictionary
