@@ -1,5 +1,6 @@
 ' Tests of part 003 (NTFSAuditorDataCom), through 005's Reports as the program calls it: the folder
-' permission report (effective rights), a permission Power Search finding, and an unreachable share.
+' permission report (effective rights), a permission and an audit (SACL) Power Search finding, and an
+' unreachable share.
 ' The audited network is a small network file made for each test (the network stand-in reads it).
 Imports Mono.Data.Sqlite
 Imports NTFSAuditorCommon
@@ -18,12 +19,13 @@ Public Class DataComTests
     Public Sub New()
         Directory.CreateDirectory(data)
         Directory.CreateDirectory(Path.Combine(share, "Reports"))
-        ' alice: explicit allow Modify, explicit deny Delete; Authenticated Users: inherited Change Permissions.
+        ' alice: explicit allow Modify, explicit deny Delete, audited (success and failure, Full Control);
+        ' Authenticated Users: inherited Change Permissions.
         File.WriteAllText(Path.Combine(root, "net.xml"),
             "<Network><Domain name=""CORP"" sid=""S-1-5-21-7-8-9"" controller=""DC9"">" &
             "<Account type=""User"" name=""alice"" sid=""" & AliceSid & """ />" &
             "<Computer name=""FS9"" role=""Member""><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
-            "<Security path="""" sddl=""O:BAG:SYD:AI(A;OICI;0x1301bf;;;" & AliceSid & ")(D;OICI;SD;;;" & AliceSid & ")(A;OICIID;WD;;;AU)"" />" &
+            "<Security path="""" sddl=""O:BAG:SYD:AI(A;OICI;0x1301bf;;;" & AliceSid & ")(D;OICI;SD;;;" & AliceSid & ")(A;OICIID;WD;;;AU)S:(AU;OICISAFA;FA;;;" & AliceSid & ")"" />" &
             "</Share></Computer></Domain></Network>")
         Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(root, "net.xml"))
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
@@ -94,6 +96,21 @@ Public Class DataComTests
 
         Dim found = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-PowerSearch-Security]")
         Assert.Contains("CORP\alice", found)
+    End Sub
+
+    <Fact>
+    Public Sub AuditPowerSearch_OverAllAccounts_FindsTheAuditedAccount()
+        Dim search As New Reports()
+        search.IsSearchReport = True
+        search.IsAuditReport = True
+        search.ReportName = "Audited access"
+        search.AuditReportInfoSelection = New AuditInfoSelection() With {.IsAll = True, .IsSuccess = True, .IsFailure = True,
+            .Permissions = New List(Of String) From {"Full Control"},
+            .ShareWrapper = New List(Of ShareFolderWrapper) From {New ShareFolderWrapper() With {.ShareName = "\\FS9\Data", .DomainName = "CORP"}}}
+        Collect("Report256", {"\\FS9\Data", ""}, search)
+
+        Dim audited = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-AuditPowerSearch-Security]")
+        Assert.Contains("CORP\alice", audited)
     End Sub
 
 End Class

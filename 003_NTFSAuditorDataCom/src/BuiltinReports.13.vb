@@ -527,10 +527,10 @@ Partial Public Class BuiltinReports
                 End If
             Next rule
 
-            ' RequiredLists holds the accounts the search names (SearchSharedFolderPermissions sets
+            ' bh holds the accounts the search names (SearchSharedFolderPermissions sets
             ' it). If it holds any entry, all nine tables go to dz; otherwise they go to ec, with
             ' the same arguments.
-            If RequiredLists.Count > 0 Then
+            If bh.Count > 0 Then
                 DictPostProcessing(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
             Else
                 SearchAllItemsPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)

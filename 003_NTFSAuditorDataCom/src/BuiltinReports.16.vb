@@ -19,10 +19,6 @@ Partial Public Class BuiltinReports
     Private MainTableName As String
     Private LookupTable As String
 
-    ''' <summary>
-    ''' Set per share in SearchSharedFolderPermissions. Its count picks the full or low-footprint
-    ''' writer.
-    ''' </summary>
     Private RequiredLists As Dictionary(Of String, List(Of String))
 
     ''' <summary>
@@ -566,7 +562,7 @@ Partial Public Class BuiltinReports
                 End If
                 ''Control with local lists is required as different servers have
                 ''different principals. When server is different from the previous lists need to be built again
-                RequiredLists = GetAccountsToSearch(ReportName)
+                bh = GetAccountsToSearch(ReportName)
                 ' CStr, CBool and CLng throw on entries that cannot convert. Like any other error
                 ' this ends the loop in the Catch, and the remaining shares are skipped.
                 SearchSubFolderPermissions(strCurrentServerName, CStr(varShareFoldersList(intShareLoop)), CBool(varEnumShareFolderslevel(intShareLoop)), CLng(varSubFolderlevelList(intShareLoop)), blnHideIdenticalPermissons, CStr(varShareDomainList(intShareLoop)))

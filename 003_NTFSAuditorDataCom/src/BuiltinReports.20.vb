@@ -5,9 +5,6 @@ Imports System.Security.AccessControl
 Imports System.Security.Principal
 Partial Public Class BuiltinReports
 
-    ''' <summary>
-    ''' Only its Count is read in this method; it decides which post-processing routine runs.
-    ''' </summary>
     Dim UserDictionary As Dictionary(Of String, List(Of String))
 
 #Region "Separating the list of users and groups File"
@@ -541,9 +538,9 @@ Partial Public Class BuiltinReports
                 Next
 
                 'Process the Dictionaries
-                If UserDictionary.Count > 0 Then
-                    ' UserDictionary is a class field read here, so it must be assigned before
-                    ' this method runs. When it holds any entries, DictPostProcessing handles the
+                If bh.Count > 0 Then
+                    ' bh holds the accounts the search names (SearchShareFilePermissions sets it).
+                    ' When it holds any entries, DictPostProcessing handles the
                     ' results; otherwise DictPostProcess does. Both receive the same nine
                     ' dictionaries plus TYPE_FILE.
                     DictPostProcessing(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _

@@ -12,9 +12,6 @@ Partial Public Class BuiltinReports
     Private m_strStartFolderPath As String
     Private m_strShareName As String
     Private m_strParentFolderPath As String
-    ''' <summary>
-    ''' Reloaded for every share folder before it is searched.
-    ''' </summary>
     Private Dictionary_user_perm_dicts As Dictionary(Of String, List(Of String))
 #End Region
     ''With permisions seleted search for matching permissions of these users and their corresponding groups
@@ -335,7 +332,7 @@ Partial Public Class BuiltinReports
 
                     End If
 
-                    Dictionary_user_perm_dicts = GetAccountsToSearch(ReportName)
+                    bh = GetAccountsToSearch(ReportName)
                     ' The server name comes from this folder's UNC path, not from
                     ' AssignedServerName.
                     SearchSubFolderAuditPermissions(strCurrentServerName, varShareFoldersList(i), varEnumShareFolderslevel(i), varSubFolderlevelList(i), blnHideIdenticalPermissons, varShareDomainList(i))

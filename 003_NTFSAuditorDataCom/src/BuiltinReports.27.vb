@@ -11,11 +11,6 @@ Partial Public Class BuiltinReports
 
 #Region "Declarations"
 
-    ''' <summary>
-    ''' This is read at the end of the folder method and never assigned there, so it must exist
-    ''' before that method runs. If it is Nothing, the Count check throws, the Catch only logs
-    ''' it, and neither report routine is called.
-    ''' </summary>
     Private _ALLChangeRecord As Dictionary(Of String, List(Of String))
 #End Region
 
@@ -737,14 +732,14 @@ Partial Public Class BuiltinReports
                 End If
             Next
 
-            ' Any entry in _ALLChangeRecord sends the collected data to
+            ' Any entry in bh (the accounts the search names) sends the collected data to
             ' CallUnApplicableAuditRecord. An empty record applies it through
             ' ApplyUnapplicableAuditPermission instead. Both routines take the same fifteen
             ' arguments in the same order: the user name, base and permission dictionaries,
             ' then the group set of three, then the well-known set of three, then the report
             ' fields and TYPE_FOLDER. Swapping any set of three would file its entries under
             ' the wrong account type.
-            If _ALLChangeRecord.Count > 0 Then
+            If bh.Count > 0 Then
                 SearchForSpecificUsersPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
             Else
                 ApplyUnapplicableAuditPermission(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)

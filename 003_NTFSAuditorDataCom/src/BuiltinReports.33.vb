@@ -7,12 +7,6 @@ Partial Public Class BuiltinReports
 
 #End Region
 #Region "Class Variables"
-    ''' <summary>
-    ''' Only its Count is read in this file, to choose which report routine gets the sorted entries.
-    ''' It must be assigned before the method runs. If it is Nothing, the Count check throws only
-    ''' after every rule has been sorted. The catch then logs the error and no report routine is
-    ''' called.
-    ''' </summary>
     Private htWellknownAllUsers As Dictionary(Of String, List(Of String))
 #End Region
 #Region "File code"
@@ -642,10 +636,10 @@ Partial Public Class BuiltinReports
                 End If
             Next
 
-            ' A non-empty htWellknownAllUsers selects SeperateBasicandSpecialPermFromAce2;
+            ' A non-empty bh (the accounts the search names) selects SeperateBasicandSpecialPermFromAce2;
             ' otherwise SeperateBasicandSpecialPermFromAce is used. This check runs only after all
             ' rules are sorted.
-            If htWellknownAllUsers.Count > 0 Then
+            If bh.Count > 0 Then
                 ' Both routines get the same nine dictionaries in the same order, followed by the
                 ' outputs, path, filters and TYPE_FILE. The argument order must match their
                 ' signatures, because a mismatch among the same-typed dictionaries would still
