@@ -98,18 +98,20 @@ Public Class DataComTests
         Assert.Contains("CORP\alice", found)
     End Sub
 
-    <Fact>
-    Public Sub AuditPowerSearch_OverAllAccounts_FindsTheAuditedAccount()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub AuditPowerSearch_OverAllAccounts_FindsTheAuditedAccountOnTheShare(ByVal includeFiles As Boolean)
         Dim search As New Reports()
         search.IsSearchReport = True
         search.IsAuditReport = True
         search.ReportName = "Audited access"
-        search.AuditReportInfoSelection = New AuditInfoSelection() With {.IsAll = True, .IsSuccess = True, .IsFailure = True,
+        search.AuditReportInfoSelection = New AuditInfoSelection() With {.IsAll = True, .IsSuccess = True, .IsFailure = True, .IncludeFiles = includeFiles,
             .Permissions = New List(Of String) From {"Full Control"},
             .ShareWrapper = New List(Of ShareFolderWrapper) From {New ShareFolderWrapper() With {.ShareName = "\\FS9\Data", .DomainName = "CORP"}}}
         Collect("Report256", {"\\FS9\Data", ""}, search)
 
-        Dim audited = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-AuditPowerSearch-Security]")
+        Dim audited = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-AuditPowerSearch-Security] WHERE [SecShareName] = 'Data'")
         Assert.Contains("CORP\alice", audited)
     End Sub
 

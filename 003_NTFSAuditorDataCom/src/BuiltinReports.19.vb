@@ -424,6 +424,7 @@ Partial Public Class BuiltinReports
         Try
             '' Change the share folder to Global variable
             ax = strShareFolder
+            Me.strShareFolder = strShareFolder
             SetReportsRichTextInfo(ax, ax, "")
             ' The share root is always processed first, whatever the sub folder level.
             GetFileListedPermission(strHostName, ax, blnHideIdenticalPermissions)

@@ -216,6 +216,7 @@ Partial Public Class BuiltinReports
             ' ax keeps the current share's root path. TraverseDirectory passes it to
             ' StructureForFolderPermissions for every subfolder.
             ax = strRootFolderPath
+            strShareFolder = strRootFolderPath
 
             ' The match is tested before AssignedDomainName is overwritten. When this share is in
             ' the same domain as the previous call, the domain controller lookup is skipped and
@@ -397,7 +398,7 @@ DoTraversalWithoutAdditionalInfo:
             dacls = dinfo.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
             Call GetOwnerName(dinfo, StrServerName, myAccount)
-            strShareFolder = GetShareFolderNameFromUNCPath(strShareFolder)
+            strShareFolder = GetShareFolderNameFromUNCPath(Me.strShareFolder)
             strShareFolder = System.IO.Path.GetFileName(strShareFolder)
 
             ' The share root takes the full share path as its share name. A subfolder takes the
@@ -537,7 +538,7 @@ DoTraversalWithoutAdditionalInfo:
             objAcl = NetworkHost.GetDirectorySecurity(path)
             dacls = objAcl.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            strShare = GetShareFolderNameFromUNCPath(strShareFolder)
+            strShare = GetShareFolderNameFromUNCPath(Me.strShareFolder)
             strShare = System.IO.Path.GetFileName(strShare)
             For Each aclToRule In dacls
                 TranslateAccountSid(aclToRule.IdentityReference, strServerOnly, strUserOnlyName, strFullName)

@@ -299,6 +299,7 @@ Partial Public Class BuiltinReports
             ' The top folder of the current share is the root passed to InsertFileFinder and
             ' StoreFolderPermissions below.
             Me.ax = strFolderPath
+            Me.strShareFolder = strFolderPath
 
             ' A share on the same domain as the previous share (compared without regard to case)
             ' skips the domain controller lookup below. It then reuses the controller found

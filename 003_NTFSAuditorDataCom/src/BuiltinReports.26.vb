@@ -368,6 +368,7 @@ Partial Public Class BuiltinReports
 
             ' Stored in a field because the helpers called below read the start path from it.
             m_strStartFolderPath = strFolderPath
+            strShareFolder = strFolderPath
 
             SetReportsRichTextInfo(strFolderPath, m_strStartFolderPath, "")
 

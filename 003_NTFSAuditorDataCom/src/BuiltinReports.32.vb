@@ -342,6 +342,7 @@ Partial Public Class BuiltinReports
         Dim strDomainName As String = String.Empty
         Try
             ax = strShareFolderPAth
+            strShareFolder = strShareFolderPAth
             SetReportsRichTextInfo(ax, ax, "")
             GetSharefolderPermissions(strServerName, ax, blnHideIdenticalPermissons)
             ' Only 0 takes this path. Any other value, negative included, collects folders with
@@ -426,7 +427,7 @@ Partial Public Class BuiltinReports
 
             If Not IsEqualACEForAudit(strShareFolderPAth) Then
 
-                If StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
+                If SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
                     If strFolderType = TYPE_FILE Then
                         SeperateBasicandSpecialPermFromAceFileListForFile(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
                     Else
@@ -443,7 +444,7 @@ Partial Public Class BuiltinReports
                     strFoldersAllowInheritedAccessRight = SAME_AS_PARENT
                     strFoldersNOTInheritedAccessRight = SAME_AS_PARENT
                     strInheritedFrom = YES
-                    StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
+                    SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
                     StoreSearchBasicPermission(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
                 End If
 
