@@ -178,4 +178,52 @@ Public Class ManagerTests
         Assert.Equal({"[tblShareSecurity]"}, catalogue.Tables)
         Assert.Equal(vbTab & "Domain/Server" & vbTab & "Share Name" & vbTab & "Path" & vbTab & "User Name" & vbTab & "Security" & vbTab & "Maximum Uses" & vbTab & "Comment", catalogue.GetGridHeader)
     End Sub
+
+    ' The collectors below read the sample network of the network stand-in (stubs/Network).
+
+    <Fact>
+    Public Sub ReportsCollect_Shares_ReachesTheSharesCollector()
+        handler.CheckDb("Reports")
+        handler.GStr_Resource = "Reports"
+        handler.GGrid = New System.Windows.Forms.DataGridView()
+        Dim reports As New Reports()
+        reports.GObj_DataHandler = handler
+        handler.GStr_Tab = "Reports-Report16"
+        reports.Collect("Report16", 0, True, Nothing, New Object() {"\\FS01"})
+        Dim file As String = Path.Combine(folder, "ARKBR.ark")
+        Assert.Equal({"Finance", "Home$", "IPC$", "LJ4250", "Public"}, Query(file, "SELECT ShareName FROM tblShare ORDER BY ShareName"))
+        Assert.Equal({"D"}, Query(file, "SELECT ReportStatus FROM tblStatus WHERE Src = '\\FS01' AND ReportName = 'Report16'"))
+    End Sub
+
+    <Fact>
+    Public Sub ResourceCollect_Shares_StoresTheHostsSharesAndIsDone()
+        handler.GStr_Resource = "Resources"
+        handler.CheckDb("Resources")
+        handler.GStr_Tab = "Resources-Shares"
+        handler.GStr_Host = "FS01"
+        handler.GStr_Interactive = "N"
+        handler.GGrid = New System.Windows.Forms.DataGridView()
+        Dim resource As New Resource()
+        resource.GObj_DataHandler = handler
+        Dim status As String = "", generated As String = ""
+        Assert.True(resource.Collect(status, True, generated))
+        Assert.Equal("Done", status)
+        Assert.Equal({"Finance", "Home$", "Public"}, Query(Path.Combine(folder, "ARKResource.ark"), "SELECT [Share Name] FROM tblDisk ORDER BY [Share Name]"))
+    End Sub
+
+    <Fact>
+    Public Sub DomainCollect_Summary_StoresTheDomainsHostsAndIsDone()
+        handler.GStr_Resource = "Domains"
+        handler.CheckDb("Domains")
+        handler.GStr_Tab = "Domains-Summary"
+        handler.GStr_Domain = "CORP"
+        handler.GStr_Interactive = "N"
+        handler.GGrid = New System.Windows.Forms.DataGridView()
+        Dim domain As New Domain()
+        domain.GObj_DataHandler = handler
+        Dim status As String = "", generated As String = ""
+        Assert.True(domain.Collect("", "", status, True, 0, "", generated))
+        Assert.Equal("Done", status)
+        Assert.Equal({"DC01", "FS01", "WS01"}, Query(Path.Combine(folder, "ArkDom.ark"), "SELECT [Host Name] FROM tblDomainSummary ORDER BY [Host Name]"))
+    End Sub
 End Class
