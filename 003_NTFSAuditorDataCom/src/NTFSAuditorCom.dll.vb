@@ -31,7 +31,7 @@ Partial Public Class BuiltinReports
             ' The backend decides both how the connection is opened here and which close helpers
             ' run below. BackEndDatabase is read again at each step, so it must not change while
             ' this call runs.
-            If ADConnectionManager.BackEndDatabase = DBType.ACCESS_DATABASE Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 dbConnection = OpenConnection(cnReportData, CurrentPath("PowerSearch.dat"))
             Else
                 dbConnection = OpenDBConnectionEx(cnReportData, "NTFSSecurityAuditor-" + My.Computer.Name)
@@ -39,7 +39,7 @@ Partial Public Class BuiltinReports
 
             ' The item path is worked out before the connection check, so it is computed even when
             ' the connection fails to open.
-            GetItemPath(strFolderPath, strItemPath)
+            GetSharePathFromUNCPathForStoring(strFolderPath, strItemPath)
             If dbConnection = True Then
 
                 Dim strTableName As String
@@ -48,7 +48,7 @@ Partial Public Class BuiltinReports
                 ' stored name of "[T]" would otherwise become "[[T]]".
                 strTableName = strTableName.Replace("[", "").Trim
                 strTableName = strTableName.Replace("]", "").Trim
-                If ADConnectionManager.BackEndDatabase = DBType.ACCESS_DATABASE Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     ' The "1=2" filter returns no rows. The recordset is opened only to get the
                     ' table's columns, so AddNew can append one row without reading existing data.
                     strSqlValue = "SELECT * FROM  [" & strTableName & "] Where 1=2"
@@ -93,7 +93,7 @@ Partial Public Class BuiltinReports
                 End If
                 ' The recordset is closed whenever the connection opened, whether or not the
                 ' recordset itself opened.
-                If ADConnectionManager.BackEndDatabase = DBType.ACCESS_DATABASE Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     CloseRecordset(rsReportData, True)
                 Else
 
@@ -102,7 +102,7 @@ Partial Public Class BuiltinReports
             End If
 
 
-            If ADConnectionManager.BackEndDatabase = DBType.ACCESS_DATABASE Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 CloseConnection(cnReportData)
             Else
                 CloseDBConnectionEx(cnReportData)
@@ -119,6 +119,7 @@ Partial Public Class BuiltinReports
     ''' Resolves each account of the account dictionary to its SID and searches the permission entries
     ''' of the matching user, group or well known SID in the existing dictionaries
     ''' </summary>
+#If False Then ' repeat: fuller SearchForSpecificUsersPermissionFromDictionary in BuiltinReports.28.vb
     Private Sub SearchForSpecificUsersPermissionFromDictionary(ByRef UsersDictionary As Dictionary(Of String, String), ByRef UserBasicPermDictionary As Dictionary(Of String, String), ByRef UserAdvancedPermDictionary As Dictionary(Of String, String), ByRef GroupsDictionary As Dictionary(Of String, String), ByRef GroupBasicPermDictionary As Dictionary(Of String, String), ByRef GroupAdvancedPermDictionary As Dictionary(Of String, String), ByRef WellknownDictionary As Dictionary(Of String, String), ByRef wellknownPermDictionary As Dictionary(Of String, String), ByRef WellknownAdvPermDictionary As Dictionary(Of String, String), ByRef SearchFoldername As String, ByRef strShareName As String, ByVal SearchFolderpath As String, ByVal strServerName As String, ByVal DomainName As String, ByVal ItemObjectType As String)
         Dim groupBasicPerm As String = String.Empty
         Dim strGroupName As String = String.Empty
@@ -217,6 +218,7 @@ Partial Public Class BuiltinReports
         End Try
 
     End Sub
+#End If
 
     ''' <summary>
     ''' Searches the allow and deny entries of the given SID in the existing basic permission dictionary
