@@ -6,7 +6,7 @@ Imports NTFSAuditorCommon
 #End Region 'Imports
 
 Namespace Global.App.SystemReport
-Module DatabaseHelpers
+Public Module DatabaseHelpers
 
 
 #Region "Declarations"
