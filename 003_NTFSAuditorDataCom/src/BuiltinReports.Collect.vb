@@ -50,7 +50,7 @@ Partial Public Class BuiltinReports
                 TraverseSubFolders(strShareFolder, lSubFolderLevel, lstSubFolders)
                 For Each strSubFolder As String In lstSubFolders
                     If fCancelled Then Exit For
-                    For Each strFile As String In Directory.GetFiles(strSubFolder)
+                    For Each strFile As String In NetworkHost.GetFiles(strSubFolder)
                         SetReportsRichTextInfo(strSubFolder, Path.GetFileName(strFile), "")
                         GetFileObjectEffectivePermission(strServerName, strFile, blnHideIdenticalPermissions)
                     Next
@@ -63,7 +63,7 @@ Partial Public Class BuiltinReports
 
     ''' <summary>
     ''' The share now collected, under the names the collecting halves read it by (share root, security
-    ''' table, progress boxes, connection manager, accounts of a specific-accounts report).
+    ''' table, progress boxes, accounts of a specific-accounts report).
     ''' </summary>
     Private Sub BeginShare(ByVal strSharePath As String, ByVal strDomainName As String)
         strShareFolder = strSharePath
@@ -76,7 +76,6 @@ Partial Public Class BuiltinReports
         rtReportSubFolderName = PermissionReportFolderProcessingTexboxORG
         tbReportCurrentFolderName = PermissionReportFolderTexboxORG_PowerExport
         tbReportSubFolderName = PermissionReportFolderProcessingTexboxORG_PowerExport
-        ConManager = objConnectionManager
         strReportDate = Now.ToString("dd MMM, yyyy hh:mm:ss tt")
         bh = GetAccountsToSearch(ReportName)
     End Sub
@@ -157,11 +156,6 @@ Partial Public Class BuiltinReports
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, BUILTIN_REPORTS, "FillUserDictionaryAndModifySidDictionary_FOLDERFILE")
         End Try
-    End Sub
-
-    ''' <summary>The folder searched when an account's entries are looked up (the folder now collected).</summary>
-    Private Sub GetItemFolderPath(ByVal strItemSID As String, ByVal strTableName As String, ByRef strItemFolderPath As String)
-        strItemFolderPath = strAbsoluteFolderPath
     End Sub
 
 End Class

@@ -15,12 +15,13 @@ Public Module NetworkHost
 
     Private _doc As XDocument
     Private _docPath As String
+    Private _docTime As Date
 
-    ''' <summary>The XML file in use: the environment variable, else SampleNetwork.xml beside Stubs.dll.</summary>
+    ''' <summary>The XML file in use: the environment variable, else Network/SampleNetwork.xml beside Stubs.dll (its CodeBase: test runners shadow-copy).</summary>
     Public ReadOnly Property NetworkFile() As String
         Get
             Dim p As String = Environment.GetEnvironmentVariable(NetworkFileVariable)
-            If String.IsNullOrEmpty(p) Then p = Path.Combine(Path.GetDirectoryName(GetType(NetworkHost).Assembly.Location), "Network", "SampleNetwork.xml")
+            If String.IsNullOrEmpty(p) Then p = Path.Combine(Path.GetDirectoryName(New Uri(GetType(NetworkHost).Assembly.CodeBase).LocalPath), "Network", "SampleNetwork.xml")
             Return Path.GetFullPath(p)
         End Get
     End Property
@@ -28,9 +29,10 @@ Public Module NetworkHost
     Private ReadOnly Property Doc() As XDocument
         Get
             Dim p As String = NetworkFile
-            If _doc Is Nothing OrElse _docPath <> p Then
+            If _doc Is Nothing OrElse _docPath <> p OrElse _docTime <> File.GetLastWriteTimeUtc(p) Then
                 _doc = XDocument.Load(p)
                 _docPath = p
+                _docTime = File.GetLastWriteTimeUtc(p)
             End If
             Return _doc
         End Get

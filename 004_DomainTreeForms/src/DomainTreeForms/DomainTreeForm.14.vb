@@ -4,7 +4,7 @@ Imports NTFSAuditorCommon.ADConnectionManager
 
 
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
     Inherits System.Windows.Forms.Form
 
 #Region "HostInputOption in Saved Report"
@@ -13,7 +13,7 @@ Partial Friend Class DomainTreeForm
     ''' Replaces the host input settings row for a report, or for a report and task, in the schedule
     ''' store. With blnFromSchedule set, it uses the temporary schedule store instead.
     ''' </summary>
-    Public Sub SetReportHostInputOption(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByVal HostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByVal strProfileName As String, ByVal ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
+    Public Shared Sub SetReportHostInputOption(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByVal HostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByVal strProfileName As String, ByVal ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         On Error GoTo ResumeHandler
         Dim blnOK As Boolean
         Dim cnTemp As Object = Nothing
@@ -26,7 +26,7 @@ Partial Friend Class DomainTreeForm
         Dim strResTblQry As String
 
         strTableResName = String.Empty
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If blnFromSchedule Then
                 strDBName = _dataHandler.DbName("TempScheduleInfo")
             Else
@@ -52,7 +52,7 @@ Partial Friend Class DomainTreeForm
         If Not DomainScanFunctions.ISEmpty(strTaskName) Then
             strSQL = strSQL & " And " & "[TaskName] = " & DomainScanFunctions.Quotes(strTaskName)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnTemp = CreateObject("ADODB.Connection")
             blnOK = OpenConnection(cnTemp, strDBName)
             If blnOK Then
@@ -89,14 +89,14 @@ Partial Friend Class DomainTreeForm
                 rsData("Profile Type") = ProfileType
 
                 rsData.Update()
-                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rsData)
                 Else
                     CloseRecordsetEx(rsData)
                 End If
             End If
 
-            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(cnTemp)
             Else
                 CloseDBConnectionEx(cnTemp)
@@ -105,12 +105,12 @@ Partial Friend Class DomainTreeForm
 ' Both the normal path and the error path reach this label. The close helpers therefore get
 ' objects that are already closed, or still Nothing if opening failed.
 ErrHandler:
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rsData)
         Else
             CloseRecordsetEx(rsData)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(cnTemp)
         Else
             CloseDBConnectionEx(cnTemp)
@@ -133,7 +133,7 @@ ResumeHandler:
         Dim strDBName As String
         Dim strTableResName As String = String.Empty
 
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not IsSearchReport Then
                 strDBName = _dataHandler.DbName("Reports")
             Else
@@ -160,13 +160,13 @@ ResumeHandler:
         strSql = strSql
         ' Clears the old rows first. Only UserEnteredHosts writes a new row, so any other option
         ' leaves no row for this report.
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             Zap(strTblResName, strDBName, strSql)
         Else
             ZapSQLTable(strTblResName, strDBName, strSql)
         End If
 
-        If ReportHostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.UserEnteredHosts Then
+        If ReportHostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
             SetPermissionReportHostInputOption(strReportName, ReportHostInputOption, strProfileName, ScanProfileType, strSearchReportName)
         End If
 
@@ -189,7 +189,7 @@ ResumeHandler:
         Dim strResTblQry As String
 
         strTableResName = String.Empty
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strDBName = _dataHandler.DbName("Reports")
         Else
             strDBName = _dataHandler.SingleSQLDbName("Reports")
@@ -200,7 +200,7 @@ ResumeHandler:
 
         strSQL = "Delete from " & strResTblQry & " WHERE " & "[Report Name] = " & DomainScanFunctions.Quotes(strReportName)
 
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnTemp = CreateObject("ADODB.Connection")
             blnOK = OpenConnection(cnTemp, strDBName)
         Else
@@ -213,7 +213,7 @@ ResumeHandler:
             ' for this report name.
             cnTemp.Execute(strSQL, , 128S)
 
-            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rsData = CreateObject("ADODB.Recordset")
                 blnOpen = OpenRecordSet(rsData, "SELECT * FROM " & strResTblQry & " WHERE 1=2", cnTemp)
             Else
@@ -229,26 +229,26 @@ ResumeHandler:
                 rsData("Profile Name") = strProfileName
                 rsData("Profile Type") = ProfileType
                 rsData.Update()
-                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rsData)
                 Else
                     CloseRecordsetEx(rsData)
                 End If
             End If
 
-            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(cnTemp)
             Else
                 CloseDBConnectionEx(cnTemp)
             End If
         End If
 ErrHandler:
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rsData)
         Else
             CloseRecordsetEx(rsData)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(cnTemp)
         Else
             CloseDBConnectionEx(cnTemp)
@@ -377,7 +377,7 @@ ResumeHandler:
     ''' A blank or whitespace-only name leaves the combo box unchanged. A name not in the list only
     ''' shows a message.
     ''' </summary>
-    Public Sub LoadSelectedScanProfile(ByVal strProfileName As String, ByRef ScanProfilesComboBox As System.Windows.Forms.ComboBox)
+    Public Shared Sub LoadSelectedScanProfile(ByVal strProfileName As String, ByRef ScanProfilesComboBox As System.Windows.Forms.ComboBox)
         Dim shtIndex As Short
         On Error GoTo ErrHandler
 
@@ -404,7 +404,7 @@ ErrHandler:
     ''' <summary>
     ''' Looks only at top-level nodes. An empty tree returns False.
     ''' </summary>
-    Public Function IsAnySharedFolderSelectedInTreeview(ByVal objListView As TreeView) As Boolean
+    Public Shared Function IsAnySharedFolderSelectedInTreeview(ByVal objListView As TreeView) As Boolean
         Dim i As Short
         For i = 0 To objListView.Nodes.Count - 1
             If objListView.Nodes.Item(i).Checked Then
@@ -418,7 +418,7 @@ ErrHandler:
     ''' Returns the stored Host Input Option as a Short, and passes the profile name and type back
     ''' through the ByRef arguments.
     ''' </summary>
-    Public Function GetReportHostInputOption(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByRef strProfileName As String, ByRef ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum) As Short
+    Public Shared Function GetReportHostInputOption(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByRef strProfileName As String, ByRef ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum) As Short
         On Error GoTo ResumeHandler
         Dim blnOK As Boolean
         Dim cnTemp As Object = Nothing
@@ -438,7 +438,7 @@ ErrHandler:
         Dim strResTblQry As String
 
         strTableResName = String.Empty
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If blnFromSchedule Then
                 strDBName = _dataHandler.DbName("TempScheduleInfo")
             Else
@@ -460,12 +460,12 @@ ErrHandler:
         If Not DomainScanFunctions.ISEmpty(strTaskName) Then
             strSQL = strSQL & " And " & "[TaskName] = " & DomainScanFunctions.Quotes(strTaskName)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnTemp = CreateObject("ADODB.Connection")
             blnOK = OpenConnection(cnTemp, strDBName)
             If blnOK Then
                 rsData = CreateObject("ADODB.Recordset")
-                blnOpen = OpenRecordSet(rsData, "SELECT [Host Input Option], [Profile Name], [Profile Type]" & " FROM " & strResTblQry & strSQL, cnTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.DB_READER, NTFSAuditorCommon.mGlob.LockTypeEnum.DB_LOCK_READONLY)
+                blnOpen = OpenRecordSet(rsData, "SELECT [Host Input Option], [Profile Name], [Profile Type]" & " FROM " & strResTblQry & strSQL, cnTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         Else
             blnOK = OpenDBConnectionEx(cnTemp, strDBName)
@@ -485,13 +485,13 @@ ErrHandler:
                     strProfileName = rsData("Profile Name").Value
                     ProfileType = rsData("Profile Type").Value
                 End If
-                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+                If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rsData)
                 Else
                     CloseRecordsetEx(rsData)
                 End If
             End If
-            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+            If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(cnTemp)
             Else
                 CloseDBConnectionEx(cnTemp)
@@ -501,12 +501,12 @@ ErrHandler:
         ' The return value is set here so the error path also returns whatever was read before the
         ' failure. The result is 0 when no row matches or the connection fails.
         GetReportHostInputOption = shtUserEnteredSharedFolders
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rsData)
         Else
             CloseRecordsetEx(rsData)
         End If
-        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseType.MSAccess Then
+        If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(cnTemp)
         Else
             CloseDBConnectionEx(cnTemp)

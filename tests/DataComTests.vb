@@ -1,0 +1,99 @@
+' Tests of part 003 (NTFSAuditorDataCom), through 005's Reports as the program calls it: the folder
+' permission report (effective rights), a permission Power Search finding, and an unreachable share.
+' The audited network is a small network file made for each test (the network stand-in reads it).
+Imports Mono.Data.Sqlite
+Imports NTFSAuditorCommon
+Imports NTFSAuditorManager
+
+Public Class DataComTests
+    Implements IDisposable
+
+    Private Const AliceSid As String = "S-1-5-21-7-8-9-1104"
+    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "p003tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly data As String = Path.Combine(root, "data")
+    Private ReadOnly share As String = Path.Combine(root, "share")
+    Private ReadOnly handler As New DataHandler()
+    Private ReadOnly previousNetworkFile As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
+
+    Public Sub New()
+        Directory.CreateDirectory(data)
+        Directory.CreateDirectory(Path.Combine(share, "Reports"))
+        ' alice: explicit allow Modify, explicit deny Delete; Authenticated Users: inherited Change Permissions.
+        File.WriteAllText(Path.Combine(root, "net.xml"),
+            "<Network><Domain name=""CORP"" sid=""S-1-5-21-7-8-9"" controller=""DC9"">" &
+            "<Account type=""User"" name=""alice"" sid=""" & AliceSid & """ />" &
+            "<Computer name=""FS9"" role=""Member""><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
+            "<Security path="""" sddl=""O:BAG:SYD:AI(A;OICI;0x1301bf;;;" & AliceSid & ")(D;OICI;SD;;;" & AliceSid & ")(A;OICIID;WD;;;AU)"" />" &
+            "</Share></Computer></Domain></Network>")
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(root, "net.xml"))
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        handler.GStr_Path = data & Path.DirectorySeparatorChar
+        handler.GGrid = New System.Windows.Forms.DataGridView()
+        handler.CheckDb("Reports")
+        handler.CheckDb("Power Search")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", previousNetworkFile)
+        Directory.Delete(root, True)
+    End Sub
+
+    Private Function Rows(ByVal store As String, ByVal sql As String) As List(Of String)
+        Dim result As New List(Of String)
+        Using cn As New SqliteConnection("Data Source=" & Path.Combine(data, store))
+            cn.Open()
+            Using cmd As New SqliteCommand(sql, cn)
+                Using reader = cmd.ExecuteReader()
+                    While reader.Read()
+                        result.Add(Convert.ToString(reader(0)))
+                    End While
+                End Using
+            End Using
+        End Using
+        Return result
+    End Function
+
+    Private Sub Collect(ByVal reportId As String, ByVal folders As Object(), Optional ByVal reports As Reports = Nothing)
+        If reports Is Nothing Then reports = New Reports()
+        handler.GStr_Tab = "Reports-" & reportId
+        reports.GObj_DataHandler = handler
+        reports.Collect(reportId, 0, True, , , , folders, , , reports.IsSearchReport)
+    End Sub
+
+    <Fact>
+    Public Sub FolderPermissionReport_EffectiveRights_AllowPlusGroupInheritedMinusDeny()
+        Collect("Report214", {"\\FS9\Data", ""})
+
+        Dim rights = Rows("ARKBR.ark", "SELECT [Effective Permissions] FROM [tblFolders-User-EffectivePermissionsSecurity] WHERE [User/Group Name] = 'CORP\alice'")
+        Assert.Contains("Create Files / Write Data", rights)
+        Assert.Contains("Change Permissions", rights)
+        Assert.DoesNotContain("Delete", rights)
+        Assert.DoesNotContain("Take Ownership", rights)
+    End Sub
+
+    <Fact>
+    Public Sub FolderPermissionReport_UnreachableShare_NoRows_AndTheNextShareIsStillCollected()
+        Collect("Report214", {"\\NOHOST\Data", "\\FS9\Data", ""})
+
+        Dim hosts = Rows("ARKBR.ark", "SELECT DISTINCT [Host Name] FROM [tblFolders-User-EffectivePermissionsSecurity]")
+        Assert.DoesNotContain("NOHOST", hosts)
+        Assert.Contains("FS9", hosts)
+        Assert.Empty(Rows("ARKBR.ark", "SELECT [Host Name] FROM [tblFolders-Users-EffectivePermissions] WHERE [Host Name] = 'NOHOST'"))
+    End Sub
+
+    <Fact>
+    Public Sub PermissionPowerSearch_FindsTheAccountHoldingTheSearchedRight()
+        Dim search As New Reports()
+        search.IsSearchReport = True
+        search.ReportName = "Who can modify"
+        search.SelectedAceTypes = New List(Of String) From {"Allow"}
+        search.BasicPermissions = New List(Of String) From {"Modify"}
+        search.CommonPermissions = New List(Of String)
+        search.AdvancedPermissions = New List(Of String)
+        Collect("Report255", {"\\FS9\Data", ""}, search)
+
+        Dim found = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-PowerSearch-Security]")
+        Assert.Contains("CORP\alice", found)
+    End Sub
+
+End Class
