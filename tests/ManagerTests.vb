@@ -226,4 +226,22 @@ Public Class ManagerTests
         Assert.Equal("Done", status)
         Assert.Equal({"DC01", "FS01", "WS01"}, Query(Path.Combine(folder, "ArkDom.ark"), "SELECT [Host Name] FROM tblDomainSummary ORDER BY [Host Name]"))
     End Sub
+
+    <Theory>
+    <InlineData("Report211", "tblFolders-UserGroups-FolderSecurity")>
+    <InlineData("Report213", "tblFolders-User-FolderPermissionsSecurity")>
+    Public Sub ReportsCollect_FolderPermissions_ReachesThePermissionEngines(ByVal reportId As String, ByVal securityTable As String)
+        handler.CheckDb("Reports")
+        handler.GStr_Resource = "Reports"
+        handler.GGrid = New System.Windows.Forms.DataGridView()
+        Dim file As String = Path.Combine(folder, "ARKBR.ark")
+        Query(file, "INSERT INTO tblSharedFoldersList ([Folder Path], [Folder Level], [Include subFolders], ReportID) VALUES ('\\FS01\Finance', 0, 1, '" & reportId & "')")
+        Query(file, "INSERT INTO tblFolderPermReportLevelOptions (ReportID, [Hide Identical Permissions], [Include Membership], [Include SID]) VALUES ('" & reportId & "', 'No', 'No', 'No')")
+        Dim reports As New Reports()
+        reports.GObj_DataHandler = handler
+        handler.GStr_Tab = "Reports-" & reportId
+        reports.Collect(reportId, 0, True, Nothing, Nothing, Nothing, New Object() {"\\FS01\Finance"})
+        Assert.Contains("CORP\Finance", Query(file, "SELECT [User Name] FROM [" & securityTable & "]"))
+        Assert.Equal({"D"}, Query(file, "SELECT ReportStatus FROM tblStatus WHERE ReportName = '" & reportId & "'"))
+    End Sub
 End Class
