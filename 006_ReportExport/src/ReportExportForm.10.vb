@@ -5,8 +5,6 @@ Imports NTFSAuditorManager
 Partial Class ReportExportForm
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents vssProgBar As System.Windows.Forms.DataGridView
-
     Private Sub OnFormLoad2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         _activated = False
         _allowClose = True
@@ -94,13 +92,13 @@ Partial Class ReportExportForm
                             CloseDatabaseResources(Me, New System.Windows.Forms.FormClosedEventArgs(System.Windows.Forms.CloseReason.UserClosing))
                             End
                         End If
-                        _progressControl = New NTFSAuditorSchedule.VssProgressControl()
+                        _progressControl = New NTFSAuditorCommon.NTFSAUDITOR.FennodexProgressControl(fennodexProgBar)
                         _progressControl.Initialize()
                         _progressControl.Maximum = _dbRecordset.recordcount * 2
                         _dbRecordset.Close()
                         txtStatus.Visible = False
                         txtFolderName.Visible = False
-                        vssProgBar.Visible = True
+                        fennodexProgBar.Visible = True
                         LblStatus.Visible = True
                     ElseIf _scheduleMode = 2 Then
                         txtStatus.Text = ""
@@ -108,7 +106,7 @@ Partial Class ReportExportForm
                         txtStatus.Visible = True
                         txtFolderName.Visible = True
                         LblStatus.Visible = False
-                        _progressControl = New NTFSAuditorSchedule.VssProgressControl()
+                        _progressControl = New NTFSAuditorCommon.NTFSAUDITOR.FennodexProgressControl(fennodexProgBar)
                         _progressControl.Initialize()
                         _progressControl.Maximum = 6
                     End If

@@ -17,7 +17,7 @@ Partial Friend Class ReportExportForm
     Private _taskName As String
     Private _scheduleName As String
     Private _exportPath As String
-    Private _progressControl As NTFSAuditorSchedule.FennodexProgressControl
+    Private _progressControl As NTFSAuditorCommon.NTFSAUDITOR.FennodexProgressControl
     Private _isRunning As Boolean
     Private _scheduleMode As Short
     Private _isEmailed As Boolean

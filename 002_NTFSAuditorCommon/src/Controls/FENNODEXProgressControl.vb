@@ -5,8 +5,11 @@ Namespace NTFSAUDITOR
 ''' </summary>
 Public Class FennodexProgressControl
   Private _Maximum As Integer
+  Private ReadOnly fennodexProgBar As DataGridView
 
-  Public Sub New()
+  ' The grid it draws on: the calling program's form's fennodexProgBar.
+  Public Sub New(ByVal progressBar As DataGridView)
+    fennodexProgBar = progressBar
   End Sub
 
   Public Property Maximum() As Integer
@@ -20,16 +23,16 @@ Public Class FennodexProgressControl
   End Property
 
   Public Sub Initialize()
-    MainForm.fennodexProgBar.ColumnCount = 0
-    MainForm.fennodexProgBar.RowCount = 1
-    MainForm.fennodexProgBar.ColumnCount = 25
-    MainForm.fennodexProgBar.Rows(0).Height = MainForm.fennodexProgBar.Height
-    MainForm.fennodexProgBar.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
-    MainForm.fennodexProgBar.DefaultCellStyle.BackColor = MainForm.fennodexProgBar.BackgroundColor
-    MainForm.fennodexProgBar.AllowUserToResizeColumns = False
-    MainForm.fennodexProgBar.AllowUserToResizeRows = False
-    MainForm.fennodexProgBar.CellBorderStyle = DataGridViewCellBorderStyle.None
-    MainForm.fennodexProgBar.Columns(12).Width = 30
+    fennodexProgBar.ColumnCount = 0
+    fennodexProgBar.RowCount = 1
+    fennodexProgBar.ColumnCount = 25
+    fennodexProgBar.Rows(0).Height = fennodexProgBar.Height
+    fennodexProgBar.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
+    fennodexProgBar.DefaultCellStyle.BackColor = fennodexProgBar.BackgroundColor
+    fennodexProgBar.AllowUserToResizeColumns = False
+    fennodexProgBar.AllowUserToResizeRows = False
+    fennodexProgBar.CellBorderStyle = DataGridViewCellBorderStyle.None
+    fennodexProgBar.Columns(12).Width = 30
 
   End Sub
   Dim iLvl1 As Integer
@@ -49,26 +52,26 @@ Public Class FennodexProgressControl
     iPerct = (iLvl1 / _Maximum) * 100 / 4
     If iPerct > 0 Then
       For i As Integer = 0 To iPerct - 1
-        MainForm.fennodexProgBar.Rows(0).Cells(i).Style.BackColor = Drawing.Color.DarkBlue
+        fennodexProgBar.Rows(0).Cells(i).Style.BackColor = Drawing.Color.DarkBlue
       Next
 
-      MainForm.fennodexProgBar.Rows(0).Cells(12).Value = CStr(iPerct * 4)
+      fennodexProgBar.Rows(0).Cells(12).Value = CStr(iPerct * 4)
 
       ' Repaint only when the shown percentage changes.
       If Not (samevalueUpdate = iPerct * 4) Then
         samevalueUpdate = iPerct * 4
-        MainForm.fennodexProgBar.Refresh()
+        fennodexProgBar.Refresh()
       End If
 
       If iPerct >= 11 Then
-        MainForm.fennodexProgBar.Rows(0).Cells(12).Style.ForeColor = Drawing.Color.White
+        fennodexProgBar.Rows(0).Cells(12).Style.ForeColor = Drawing.Color.White
       Else
-        MainForm.fennodexProgBar.Rows(0).Cells(12).Style.ForeColor = Drawing.SystemColors.WindowText
+        fennodexProgBar.Rows(0).Cells(12).Style.ForeColor = Drawing.SystemColors.WindowText
       End If
 
       ' At 96% the text is cleared, and reaching 100% writes it again.
       If iPerct = 24 Then
-        MainForm.fennodexProgBar.Rows(0).Cells(12).Value = String.Empty
+        fennodexProgBar.Rows(0).Cells(12).Value = String.Empty
       End If
     End If
   End Sub
