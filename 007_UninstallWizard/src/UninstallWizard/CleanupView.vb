@@ -66,7 +66,7 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
     ''' foreground thread, so the process stays alive until DoCleanup ends. This Catch only covers
     ''' starting the thread, not the cleanup itself.
     ''' </summary>
-    Public Sub Start() Implements Pelvera.Office.Application.UI.IWizardViewTransition.Start
+    Public Sub Start()
         Try
             CleanupProgress.Visible = True
             _supportsCancel = False
@@ -134,8 +134,8 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
         Dim dtbResultTable As DataTable = Nothing
         Dim objDataRow As DataRow = Nothing
         Dim strJobName As String = String.Empty
-        Dim objSQLC As System.Data.SqlClient.SqlConnection = Nothing
-        Dim daChildTable As System.Data.SqlClient.SqlDataAdapter = Nothing
+        Dim objSQLC As SqlClient.SqlConnection = Nothing
+        Dim daChildTable As SqlClient.SqlDataAdapter = Nothing
         Dim dsChildSet As DataSet = Nothing
         Dim strTaskDB As String
         strTaskDB = "NTFSSecurityAuditor" & "-" & My.Computer.Name
@@ -145,7 +145,7 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
             If (OpenSQLConnection(objSQLC, strTaskDB)) Then
                 If _mWizardManager.CleanupScheduleTasks Or _mWizardManager.CleanupWorkerFiles Then
                     OnProcessStatusUpdate("Cleaning up scheduled tasks...")
-                    daChildTable = New System.Data.SqlClient.SqlDataAdapter("Select * From [InfotblScheduleMain]", objSQLC)
+                    daChildTable = New SqlClient.SqlDataAdapter("Select * From [InfotblScheduleMain]", objSQLC)
                     dsChildSet = New DataSet
                     daChildTable.Fill(dsChildSet, "ResultTable")
                     If dsChildSet.Tables("ResultTable").Rows.Count > 0 Then

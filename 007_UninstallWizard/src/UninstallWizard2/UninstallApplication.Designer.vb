@@ -2,9 +2,9 @@ Option Strict On
 Option Explicit On
 
 
-Namespace UninstallWizard2
+Namespace My
 
-    Partial Friend Class UninstallApplication
+    Partial Friend Class MyApplication
         Inherits Global.Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>  _

@@ -8,9 +8,9 @@ Imports Microsoft.VisualBasic.ApplicationServices
 
 Imports DatabaseAccess
 
-Namespace UninstallWizard2
+Namespace My
 
-Partial Friend Class UninstallApplication
+Partial Friend Class MyApplication
 
     Private _errorLogWriter As IErrorLogWriter
 
@@ -21,7 +21,7 @@ Partial Friend Class UninstallApplication
             Try
                 ' Shutdown runs after the main form closes; Process.Start does not wait, so the
                 ' removal with reduced UI (/qr) runs on after this wizard exits.
-                System.Diagnostics.Process.Start("MsiExec.exe", "/uninstall {50281CAF-FEED-4A15-AB00-DBDDD850CB9B} /qr")
+                WindowsInstaller.Start("MsiExec.exe", "/uninstall {50281CAF-FEED-4A15-AB00-DBDDD850CB9B} /qr")
 
                 If System.IO.File.Exists(NTFSAuditorCommon.mGlob.RetrieveDataFromConfiguration & "\NTFSSecurityAuditorErrorLog.txt") = True Then
                     ' Close the writer before the file it writes to is deleted.
@@ -40,7 +40,7 @@ Partial Friend Class UninstallApplication
 
                 Try
                     ' This is the last resort, so a failure here is ignored.
-                    System.Diagnostics.Process.Start("control.exe", "appwiz.cpl")
+                    WindowsInstaller.Start("control.exe", "appwiz.cpl")
                 Catch
                 End Try
             End Try
@@ -52,13 +52,13 @@ Partial Friend Class UninstallApplication
         System.Environment.CurrentDirectory = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Desktop)
 
         'Register for unhandled exceptions
-        AddHandler Application.ThreadException, AddressOf OnThreadException
+        AddHandler System.Windows.Forms.Application.ThreadException, AddressOf OnThreadException
 
         'Disable the cross-thread call checks
         Control.CheckForIllegalCrossThreadCalls = False
 
         'Enable the window themes 
-        Application.EnableVisualStyles()
+        System.Windows.Forms.Application.EnableVisualStyles()
 
         'Get the application version
         GetApplicationVersion()
