@@ -35,20 +35,20 @@ Partial Class ReportExportForm
                     _allowClose = False
                 Else
                     Dim isWindowsAuth As Boolean = False
-                    If backEndType = "MDB" Then BackEndDatabase = ACCESS_BACKEND Else BackEndDatabase = SQLSERVER_BACKEND
+                    If backEndType = "MDB" Then BackEndDatabase = DatabaseKind.MDB Else BackEndDatabase = DatabaseKind.SQL
                     Dim databaseName As String
-                    If BackEndDatabase = SQLSERVER_BACKEND Then
+                    If BackEndDatabase = DatabaseKind.SQL Then
                         databaseName = FindDatabase(IO.Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml"), isWindowsAuth, SQLServerName, SQLServerUserName)
                         If isWindowsAuth Then
-                            CurrentAuthMode = SpecialFunc.enumDBAuthenticationMode.WindowsAuthentication
+                            CurrentAuthMode = AuthenticationMode.WindowsAuthentication
                         Else
-                            CurrentAuthMode = SpecialFunc.enumDBAuthenticationMode.SQLAuthentication
-                            SQLServerUserPassword = ProfileStore.GetPasswordForProfile(SQLServerUserName)
+                            CurrentAuthMode = AuthenticationMode.SQLAuthentication
+                            SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(SQLServerUserName)
                         End If
                     End If
 
                     'Check info database
-                    If BackEndDatabase = ACCESS_BACKEND Then
+                    If BackEndDatabase = DatabaseKind.MDB Then
                         If Len(Dir(mGlob.CurrentPath("ARKInfo.src", True))) = 0 Then
                             WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 0, "Could not find the Schedule information database.", "Schedule", "form_load", Nothing)
                             _allowClose = False
@@ -59,13 +59,13 @@ Partial Class ReportExportForm
                     LblStatus.Text = "Initializing..."
                     txtStatus.Text = "Initializing..."
 
-                    If BackEndDatabase = ACCESS_BACKEND Then
+                    If BackEndDatabase = DatabaseKind.MDB Then
                         If Not RecordExists("Select * from tblScheduleMain where lcase(TaskName) = " & Quotes(LCase(_taskName)), mGlob.CurrentPath("ARKInfo.src", True)) Then End
                     Else
                         If Not RecordExists("Select * from [InfotblScheduleMain] where LOWER(TaskName) = " & Quotes(LCase(_taskName)), "NTFSSecurityAuditor-" & My.Computer.Name) Then End
                     End If
 
-                    If BackEndDatabase = ACCESS_BACKEND Then
+                    If BackEndDatabase = DatabaseKind.MDB Then
                         _connection = CreateObject("ADODB.Connection")
                         _dbRecordset = CreateObject("ADODB.Recordset")
                         _connection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & mGlob.CurrentPath("ARKInfo.src", True))
@@ -83,7 +83,7 @@ Partial Class ReportExportForm
                     End If
 
                     If _scheduleMode = 0 Or _scheduleMode = 1 Then
-                        If BackEndDatabase = ACCESS_BACKEND Then
+                        If BackEndDatabase = DatabaseKind.MDB Then
                             _dbRecordset.Open("Select * From tblSchedules Where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, 2, 3)
                         Else
                             OpenRecordsetEx_WithLocation(_connection, _dbRecordset, "Select * From [InfotblSchedules] Where LOWER(TaskName) = " & Quotes(LCase(_taskName)), CursorLocation.adUseClient)
@@ -115,6 +115,34 @@ Partial Class ReportExportForm
         End If
     End Sub
 
+    ''' <summary>
+    ''' The task may run when the task scheduler holds a task of this name and no other copy of
+    ''' this program is running it already (its window has the title set just before the call).
+    ''' </summary>
+    Private Function CanRunTask() As Boolean
+        Dim scheduler As Object
+        CanRunTask = False
+        Try
+            scheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
+            scheduler.ScheduleHandle = "NTFSSecAudScheduleMgrLIB_1286"
+            If Len(Trim(_taskName)) = 0 OrElse Not scheduler.TaskExists(_taskName) Then
+                WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 0, "Could not find the scheduled task - " & _taskName, "Schedule", "CanRunTask", Nothing)
+                Exit Function
+            End If
+            Dim current As Process = Process.GetCurrentProcess()
+            For Each other As Process In Process.GetProcessesByName(current.ProcessName)
+                If other.Id <> current.Id AndAlso other.MainWindowTitle = Me.Text Then _isRunning = True
+            Next
+            If _isRunning Then
+                WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 0, "The scheduled task is already running - " & _taskName, "Schedule", "CanRunTask", Nothing)
+                Exit Function
+            End If
+            CanRunTask = True
+        Catch ex As Exception
+            WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), Err.Number, Err.Description, "Schedule", "CanRunTask", Nothing)
+        End Try
+    End Function
+
     Function ProgramFilePath(ByRef AStr_FileName As String, Optional ByVal IncludeBackSlash As Boolean = True) As String
         If IncludeBackSlash = True Then
             ProgramFilePath = Application.StartupPath & vb.IIf(vb.Right(Application.StartupPath, 1) = "\", "", "\") & AStr_FileName
@@ -134,7 +162,7 @@ Partial Class ReportExportForm
         Dim conn As Object 'adodb.connection
         Dim rs As Object 'adodb.recordset
         Dim headerParts As String()
-        If BackEndDatabase = ACCESS_BACKEND Then
+        If BackEndDatabase = DatabaseKind.MDB Then
             conn = CreateObject("ADODB.Connection")
             rs = CreateObject("ADODB.Recordset")
             Grd.Parent.Refresh()
@@ -202,7 +230,7 @@ Err_Handler:
         Dim reportConn As Object ''adodb.connection
         Dim rs As Object ''adodb.recordset
         conn = Nothing
-        If BackEndDatabase = ACCESS_BACKEND Then
+        If BackEndDatabase = DatabaseKind.MDB Then
             conn = CreateObject("ADODB.Connection")
             reportConn = CreateObject("ADODB.Connection")
             rs = CreateObject("ADODB.Recordset")
@@ -214,7 +242,7 @@ Err_Handler:
         End If
 
         If conn.State Then
-            If BackEndDatabase = ACCESS_BACKEND Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 rs.Open("Select * from tblCriteria1 where TaskName = " & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), conn, 0, 1)
             Else
                 OpenRecordsetEx(conn, rs, "Select * from [InfotblCriteria1] where TaskName = " & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value))

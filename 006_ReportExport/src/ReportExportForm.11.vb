@@ -6,14 +6,14 @@ Partial Friend Class ReportExportForm
 		Dim Tcd As Object = Nothing
 		Dim Tcd2 As Object = Nothing
 		Dim temp As String = String.Empty
-		If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+		If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 			db = CreateObject("ADODB.Connection")
 			Tcd = CreateObject("ADODB.Connection")
 			Tcd2 = CreateObject("ADODB.Recordset")
 			db.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True))
 			Tcd.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
 		Else
-			If ScheduleHelpers.OpenDBConnectionEx(db, "NTFSSecurityAuditor-" & AppHost.Computer.Name) = True Then
+			If ScheduleHelpers.OpenDBConnectionEx(db, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
 				ScheduleHelpers.OpenDBConnectionEx(Tcd, _dataHandler.SingleSQLDbName("Reports"))
 			End If
 		End If
@@ -21,7 +21,7 @@ Partial Friend Class ReportExportForm
 			' The name must be "Report" followed by a number, which becomes the type code. For
 			' example, "Report150" gives 150.
 			Str = Replace(_dbRecordset("Report Name").value, "Report", "")
-			If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+			If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 				Tcd2.Open("Select * from tblCriteria2 where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), db, 0, 1)
 			Else
 				ScheduleHelpers.OpenRecordsetEx(db, Tcd2, "Select * from [InfotblCriteria2] where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value))
@@ -118,7 +118,7 @@ Partial Friend Class ReportExportForm
 		End If
 		' The domain list is fetched only when tblDomains is empty, so resetCache forces a refetch
 		' by clearing it.
-		If Me.RecordExists("Select * from tblDomains", CStr(IIf(ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess, _dataHandler.DbName("Reports"), _dataHandler.SingleSQLDbName("Reports")))) = False Then
+		If Me.RecordExists("Select * from tblDomains", CStr(IIf(ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB, _dataHandler.DbName("Reports"), _dataHandler.SingleSQLDbName("Reports")))) = False Then
 			arkInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
 			arkInfo.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
 			arkInfo.GetDomainList(_dataHandler.DbName("Reports"))
@@ -140,7 +140,7 @@ L0:
 		Dim conn As Object = Nothing
 		Dim rs As Object = Nothing
 		RecordExists = False
-		If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+		If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 			conn = CreateObject("ADODB.Connection")
 			rs = CreateObject("ADODB.Recordset")
 			conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & dbPath)
@@ -153,12 +153,12 @@ L0:
 		RecordExists = Not rs.EOF
 ' Success also falls through here, so the recordset and connection are closed either way.
 L0:
-		If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+		If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 			ScheduleHelpers.CloseRecordset(rs)
 		Else
 			ScheduleHelpers.CloseRecordsetEx(rs)
 		End If
-		If ScheduleHelpers.BackEndDatabase = DatabaseBackEnd.msAccess Then
+		If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 			ScheduleHelpers.CloseConnection(conn)
 		Else
 			ScheduleHelpers.CloseDBConnectionEx(conn)

@@ -38,7 +38,7 @@ Partial Friend Class ReportExportForm
 		Else
             ' The other back end reads from the Info-prefixed table and writes to a table whose
             ' name starts with Gstr_TableTimeStamp.
-            blnADOConnect = OpenDBConnectionEx(ADOConnect, "NTFSSecurityAuditor-" & AppHost.Computer.Name)
+            blnADOConnect = OpenDBConnectionEx(ADOConnect, "NTFSSecurityAuditor-" & My.Computer.Name)
             blnADOConnectReports = OpenDBConnectionEx(ADOConnectReports, _dataHandler.SingleSQLDbName("Reports"))
             blnReportsource = OpenRecordsetEx(ADOConnect, rs, "SELECT * FROM [InfotblSharedFoldersList] WHERE TaskName = " & Quotes(_taskName) & " AND ReportID = " & Quotes(_dbRecordset("Report Name").value))
             blnReportDest = OpenRecordsetEx(ADOConnectReports, rsReports, "SELECT * FROM [" & _dataHandler.Gstr_TableTimeStamp & "tblSharedFoldersList] WHERE 1=2")
@@ -160,7 +160,7 @@ Partial Friend Class ReportExportForm
             blnReportsource = OpenRecordSet(rs, "SELECT * FROM [tblFolderPermReportLevelOptions] WHERE TaskName = " & Quotes(_taskName) & " AND ReportID = " & Quotes(_dbRecordset("Report Name").value), ADOConnect, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient)
             blnReportDest = OpenRecordSet(rsReports, "SELECT * FROM [tblFolderPermReportLevelOptions] WHERE 1=2", ADOConnectReports, CursorType.adOpenForwardOnly, LockType.adLockOptimistic, CursorLocation.adUseServer)
         Else
-            blnADOConnect = OpenDBConnectionEx(ADOConnect, "NTFSSecurityAuditor-" & AppHost.Computer.Name)
+            blnADOConnect = OpenDBConnectionEx(ADOConnect, "NTFSSecurityAuditor-" & My.Computer.Name)
             blnADOConnectReports = OpenDBConnectionEx(ADOConnectReports, _dataHandler.SingleSQLDbName("Reports"))
             blnReportsource = OpenRecordsetEx(ADOConnect, rs, "SELECT * FROM [InfotblFolderPermReportLevelOptions] WHERE TaskName = " & Quotes(_taskName) & " AND ReportID = " & Quotes(_dbRecordset("Report Name").value))
             ' WHERE 1=2 opens an empty, updatable recordset that serves only as the target for

@@ -125,8 +125,8 @@ ErrHandler:
     End Sub
 
     Public Function ShowReportViewerEX(ByVal strReportTitle As String, ByVal StrQuery As String, ByVal strDBFullPath As String, ByVal strTimeStampFolderPath As String, ByVal strExportFormat As String, ByVal strDomainORServerName As String, ByVal strPrintOption As String, ByVal strPrinterName As String, Optional ByVal strFieldDisplayNames As String = "", Optional ByVal reportname As String = "") As Boolean
-        Dim OLEDBDbConn As System.Data.OleDb.OleDbConnection = Nothing
-        Dim DataAdapter_1 As System.Data.OleDb.OleDbDataAdapter = Nothing
+        Dim OLEDBDbConn As OleDb.OleDbConnection = Nothing
+        Dim DataAdapter_1 As OleDb.OleDbDataAdapter = Nothing
         Dim DataSet_1 As System.Data.DataSet = Nothing
         Dim gobj_MainObjcManager As Pelvera.ReportViewer.Manager.Main = Nothing
         Dim gobj_SQLDataAdapter As SqlDataAdapter = Nothing
@@ -159,7 +159,7 @@ ErrHandler:
 
             If boolIsConnected Then
                 If BackEndDatabase = 0 Then
-                    DataAdapter_1 = New System.Data.OleDb.OleDbDataAdapter(StrQuery, OLEDBDbConn)
+                    DataAdapter_1 = New OleDb.OleDbDataAdapter(StrQuery, OLEDBDbConn)
                     DataSet_1 = New System.Data.DataSet
                     DataAdapter_1.Fill(DataSet_1, "ResultTable") ' Execute the given Query
                 Else
@@ -250,7 +250,7 @@ exit_Renamed:
     ''' block disposes a connection that exists but was never opened. A Nothing argument raises
     ''' on State and the empty Catch swallows it.
     ''' </summary>
-    Public Sub CloseOLEDBConnection(ByRef dbConnection As System.Data.OleDb.OleDbConnection)
+    Public Sub CloseOLEDBConnection(ByRef dbConnection As OleDb.OleDbConnection)
         Try
             If dbConnection.State = System.Data.ConnectionState.Open Then
                 dbConnection.Close()
@@ -270,12 +270,12 @@ exit_Renamed:
     ''' Opens a Jet 4.0 connection to an Access file. On failure it returns False, and
     ''' dbConnection may still refer to an unopened connection.
     ''' </summary>
-    Public Function OpenOLEDBConnection(ByRef dbConnection As System.Data.OleDb.OleDbConnection, ByVal DataSource As String) As Boolean
+    Public Function OpenOLEDBConnection(ByRef dbConnection As OleDb.OleDbConnection, ByVal DataSource As String) As Boolean
         Dim boolIsSuccess As Boolean
         'In this function a connection is opened
         boolIsSuccess = False
         Try
-            dbConnection = New System.Data.OleDb.OleDbConnection("Provider = Microsoft.jet.oledb.4.0; data source = " & DataSource)
+            dbConnection = New OleDb.OleDbConnection("Provider = Microsoft.jet.oledb.4.0; data source = " & DataSource)
             dbConnection.Open()
             boolIsSuccess = True
         Catch Ex As Exception

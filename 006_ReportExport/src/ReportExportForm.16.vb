@@ -87,10 +87,10 @@ ErrFailed:
             End If
         End If
 ErrOut:
-        If ADConnectionManager.BackEndDatabase = DatabaseType.Access Then
+        If ADConnectionManager.BackEndDatabase = DatabaseKind.MDB Then
             CloseRecordset(Rst, True)
         End If
-        If ADConnectionManager.BackEndDatabase = DatabaseType.Access Then
+        If ADConnectionManager.BackEndDatabase = DatabaseKind.MDB Then
             CloseConnection(ScanConnection)
         End If
         GetAppEvalComputerListCount = bRetVal
@@ -136,10 +136,10 @@ ErrFailed:
             End If
         End If
 ErrOut:
-        If ADConnectionManager.BackEndDatabase = DatabaseType.Access Then
+        If ADConnectionManager.BackEndDatabase = DatabaseKind.MDB Then
             CloseRecordset(Rst, True)
         End If
-        If ADConnectionManager.BackEndDatabase = DatabaseType.Access Then
+        If ADConnectionManager.BackEndDatabase = DatabaseKind.MDB Then
             CloseConnection(ScanConnection)
         End If
         GetAppEvalComputerList = bRetVal
@@ -284,8 +284,8 @@ ErrFailed:
         Dim Ret As Boolean = False
         Dim ReportFlag As Boolean = False
         Dim report As Pelvera.ReportViewer.Manager.Main = Nothing
-        Dim adapter1 As System.Data.SqlClient.SqlDataAdapter = Nothing
-        Dim ConnSQL As System.Data.SqlClient.SqlConnection = Nothing
+        Dim adapter1 As SqlClient.SqlDataAdapter = Nothing
+        Dim ConnSQL As SqlClient.SqlConnection = Nothing
         Dim l_ConnOLE As OleDb.OleDbConnection = Nothing
         Dim ConOpened As Boolean = False
         Dim OleConnected As Boolean = False
@@ -304,13 +304,13 @@ ErrFailed:
                 ReportFlag = True
             End If
             If _scheduleMode = 2 Then
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     OleConnected = OpenOLEDBConnection(oConnection, strDBName)
                 Else
                     SqlConnected = OpenSQLConnection(ConnSQL, strDBName)
                 End If
             Else
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     OleConnected = OpenOLEDBConnection(oConnection, strDBName)
                 Else
                     SqlConnected = OpenSQLConnection(ConnSQL, strDBName)
@@ -319,12 +319,12 @@ ErrFailed:
             Err.Clear()
             If _scheduleMode = 2 Then
 
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     oAdapter = New OleDb.OleDbDataAdapter(strQuery, oConnection)
                     adoDs = New DataSet
                     oAdapter.Fill(adoDs, "ResultTable")
                 Else
-                    adapter1 = New System.Data.SqlClient.SqlDataAdapter(strQuery, ConnSQL)
+                    adapter1 = New SqlClient.SqlDataAdapter(strQuery, ConnSQL)
                     adoDs = New DataSet
                     ' The SQL Server connection is closed as soon as the data set is filled, since
                     ' the report is built from the data set alone.
@@ -333,12 +333,12 @@ ErrFailed:
                     CloseSQLConnection(ConnSQL, True)
                 End If
             Else
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     oAdapter = New OleDb.OleDbDataAdapter(strQuery, oConnection)
                     adoDs = New DataSet
                     oAdapter.Fill(adoDs, "ResultTable")
                 Else
-                    adapter1 = New System.Data.SqlClient.SqlDataAdapter(strQuery, ConnSQL)
+                    adapter1 = New SqlClient.SqlDataAdapter(strQuery, ConnSQL)
                     adoDs = New DataSet
                     adapter1.Fill(adoDs, "ResultTable")
                     adapter1 = Nothing
@@ -369,7 +369,7 @@ ErrFailed:
                 End If
             End If
 
-            If BackEndDatabase = DatabaseType.Access Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseOLEDBConnection(oConnection)
             Else
                 CloseSQLConnection(ConnSQL, False)
@@ -387,7 +387,7 @@ ErrFailed:
 
             report = Nothing
             If oConnection IsNot Nothing Then
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     CloseOLEDBConnection(oConnection)
                 Else
                     CloseSQLConnection(ConnSQL, False)
@@ -425,13 +425,13 @@ Ex_Proc:
                 ReportFlag = True
             End If
             If _scheduleMode = 2 Then
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     bOpened1 = OpenConnection(oConnection, strDBName)
                 Else
                     bOpened1 = OpenDBConnectionEx(oConnection, strDBName)
                 End If
             Else
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     bOpened1 = OpenConnection(oConnection, strDBName)
                 Else
                     bOpened1 = OpenDBConnectionEx(oConnection, strDBName)
@@ -442,7 +442,7 @@ Ex_Proc:
 
                 Err.Clear()
                 If _scheduleMode = 2 Then
-                    If BackEndDatabase = DatabaseType.Access Then
+                    If BackEndDatabase = DatabaseKind.MDB Then
                         ' A client-side cursor is requested for both back ends before the
                         ' recordset is handed to the report viewer.
                         bOpened = OpenRecordSet(PreviousRecordsetEx_ADODB, strQuery, oConnection, _
@@ -455,7 +455,7 @@ Ex_Proc:
                     End If
 
                 Else
-                    If BackEndDatabase = DatabaseType.Access Then
+                    If BackEndDatabase = DatabaseKind.MDB Then
                         bOpened = OpenRecordSet(PreviousRecordsetEx_ADODB, strQuery, oConnection, _
                            CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient)
                     Else
@@ -512,14 +512,14 @@ Ex_Proc:
 
                 ' The recordset is closed with the routine that matches the back end it was opened
                 ' with.
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     CloseRecordset(PreviousRecordsetEx_ADODB, True)
                 Else
                     CloseRecordsetEx(PreviousRecordsetEx_ADODB)
                 End If
             End If
 
-            If BackEndDatabase = DatabaseType.Access Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseConnection(oConnection)
             Else
                 CloseDBConnectionEx(oConnection)
@@ -536,7 +536,7 @@ Ex_Proc:
             ' The Finally block closes the recordset and connection again when they are still set,
             ' covering exits caused by an exception.
             If Not PreviousRecordsetEx_ADODB = Nothing Then
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
 
                     CloseRecordset(PreviousRecordsetEx_ADODB, True)
                 Else
@@ -544,7 +544,7 @@ Ex_Proc:
                 End If
             End If
             If oConnection IsNot Nothing Then
-                If BackEndDatabase = DatabaseType.Access Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     CloseConnection(oConnection)
                 Else
                     CloseDBConnectionEx(oConnection)

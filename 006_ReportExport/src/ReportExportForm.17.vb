@@ -255,7 +255,7 @@ Partial Friend Class ReportExportForm
     '* Purpose			:	This procedure will be used to open the connection of the SQL database
     '* Inputs			:	ByRef objConnectionObject
     '************************************************************************
-    Public Function OpenSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
+    Public Function OpenSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
         Dim sqlconStringbuilder As System.Data.SqlClient.SqlConnectionStringBuilder = New System.Data.SqlClient.SqlConnectionStringBuilder
         Dim strConnectionString As String = String.Empty
 
@@ -273,7 +273,7 @@ Partial Friend Class ReportExportForm
 
             ' The ByRef parameter is replaced before Open, so on a False return the caller
             ' holds a connection that never opened.
-            objConnectionObject = New System.Data.SqlClient.SqlConnection(strConnectionString)
+            objConnectionObject = New SqlClient.SqlConnection(strConnectionString)
 
             objConnectionObject.Open()
             OpenSQLConnection = True
@@ -293,7 +293,7 @@ Partial Friend Class ReportExportForm
     '* Purpose			:	This procedure will be used to close the connection of the SQL database
     '* Inputs			:	ByRef objConnectionObject
     '************************************************************************
-    Public Function CloseSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False) As Boolean
+    Public Function CloseSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False) As Boolean
         ' The result is True only when an open connection was closed. Nothing or an already
         ' closed connection gives False without an error. With SetNothing, the caller's
         ' reference is cleared even when Close fails.

@@ -48,7 +48,7 @@ Partial Friend Class ReportExportForm
             ' Clears the grid columns once, before the first source, so FillDGrid can rebuild
             ' them.
             .GFrm.ReportGrid.ColumnCount = 0
-            If ScheduleHelpers.BackEndDatabase = enumBackEnd.MSAccess Then
+            If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
                 recordset = CreateObject("ADODB.RecordSet")
                 ' 3 is adUseClient. The Open call uses 0 (forward-only) and 1 (read-only).
                 recordset.CursorLocation = 3
@@ -81,7 +81,7 @@ Partial Friend Class ReportExportForm
                         .GStr_Domain = ""
                     End If
                 End If
-                If ScheduleHelpers.BackEndDatabase = enumBackEnd.MSAccess Then
+                If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
                     .CheckDb(".")
                 Else
                     .CheckScheduleSQLDB(".", .Gstr_TableTimeStamp)
@@ -110,7 +110,7 @@ Partial Friend Class ReportExportForm
                     ' Next.
                     domainOption = 0
                     domainOption = GetScanOption(.GStr_Domain, .GStr_Tab, _taskName)
-                    If ScheduleHelpers.BackEndDatabase = enumBackEnd.MSAccess Then
+                    If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
                         ' Option 1 deletes this domain's saved host list and saves it again before
                         ' collecting.
                         If domainOption = 1 Then
@@ -252,7 +252,7 @@ ErrPrint:
         WriteToLogFile(NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 0, "Schedule Start - " & _taskName, "Schedule", "Activate", Nothing)
 		Call HideCaret(txtStatus.Handle.ToInt32)
 		Call HideCaret(txtFolderName.Handle.ToInt32)
-		If ScheduleHelpers.BackEndDatabase = enumBackEnd.MSAccess Then
+		If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 			_dbRecordset.Open("Select * From tblScheduledReports Where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, 0, 1)
 		Else
 			_dbRecordset.Open("Select * From [InfotblScheduledReports] Where LOWER(TaskName) = " & Quotes(LCase(_taskName)), _connection, 0, 1)
@@ -274,14 +274,14 @@ ErrPrint:
         If _archiveFolder = "Standard" Then
             ExportReports()
         ElseIf _scheduleMode = 1 Then
-            If ScheduleHelpers.BackEndDatabase = enumBackEnd.SQLServer Then
+            If ScheduleHelpers.BackEndDatabase = DatabaseKind.SQL Then
                 ' The timestamp is 14 characters: date as yyyymmdd, then time as hhmmss. It is set
                 ' only for SQL Server, where it prefixes table names.
                 _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim & Format$(TimeOfDay, "hhmmss")
             End If
             ExportReports2()
         ElseIf _scheduleMode = 2 Then
-            If ScheduleHelpers.BackEndDatabase = enumBackEnd.SQLServer Then
+            If ScheduleHelpers.BackEndDatabase = DatabaseKind.SQL Then
                 _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim & Format$(TimeOfDay, "hhmmss")
             End If
             RunReportExport()

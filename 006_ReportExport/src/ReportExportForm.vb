@@ -239,7 +239,7 @@ Partial Friend Class ReportExportForm
             ScheduleHelpers.ReportExportPath = .Gstr_ExportPath
             ' The work tables are checked once, before the loop, in the store that matches the
             ' back end.
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorManager.DBType.Access Then
+            If ADConnectionManager.BackEndDatabase = DatabaseKind.MDB Then
                 .CheckDb("Reports")
             Else
                 .CheckScheduleSQLDB("Reports", _dataHandler.Gstr_TableTimeStamp)
@@ -266,7 +266,7 @@ Partial Friend Class ReportExportForm
                 End If
                 ' Only 0 and 1 start an export; any other value skips this record, but its
                 ' .ark files are still deleted.
-                iReportOpt = ScheduleHelpers.GetReportHostInputOption(IIf(ScheduleHelpers.BackEndDatabase = NTFSAuditorManager.DBType.Access, mGlob.CurrentPath("ARKInfo.src", True), String.Concat("NTFSSecurityAuditor-", My.Computer.Name)), _dbRecordset("Report Name").value, _taskName, strFromAddr, objNetCredential)
+                iReportOpt = ScheduleHelpers.GetReportHostInputOption(IIf(ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB, mGlob.CurrentPath("ARKInfo.src", True), String.Concat("NTFSSecurityAuditor-", My.Computer.Name)), _dbRecordset("Report Name").value, _taskName, strFromAddr, objNetCredential)
                 If iReportOpt = 0 Then
                     Me.RunReportExport(_dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
                 ElseIf iReportOpt = 1 Then  ''Host with input options

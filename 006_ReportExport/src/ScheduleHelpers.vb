@@ -1357,7 +1357,7 @@ Error_Resume:
                 ConnStatus = OpenOLEDBConnection(Strconn, strDBFullPath)
             Else
                 'SQL Server
-                ConnStatus = frmExporter.OpenSQLConnection(sqlConnection, strDBFullPath)
+                ConnStatus = ReportExportForm.OpenSQLConnection(sqlConnection, strDBFullPath)
             End If
 
             If (ConnStatus) Then
@@ -1390,7 +1390,7 @@ Error_Resume:
                     CloseOLEDBConnection(Strconn)
                 Else
                     'SQL Server
-                    frmExporter.CloseSQLConnection(sqlConnection, False)
+                    ReportExportForm.CloseSQLConnection(sqlConnection, False)
                 End If
 
             End If
@@ -1778,7 +1778,7 @@ Error_Resume:
                 ConnStatus = OpenOLEDBConnection(Strconn, strDBFullPath)
             Else
                 'SQL Server
-                ConnStatus = frmExporter.OpenSQLConnection(sqlConnection, strDBFullPath)
+                ConnStatus = ReportExportForm.OpenSQLConnection(sqlConnection, strDBFullPath)
             End If
 
 
@@ -1831,7 +1831,7 @@ Error_Resume:
                 CloseOLEDBConnection(Strconn)
             Else
                 'SQL Server
-                frmExporter.CloseSQLConnection(sqlConnection, False)
+                ReportExportForm.CloseSQLConnection(sqlConnection, False)
             End If
 
         Catch ex As Exception
