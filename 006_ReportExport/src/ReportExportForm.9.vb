@@ -238,7 +238,8 @@ ErrPrint:
         WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Schedule", "PrintReport", Nothing)
         Resume ExitHere
     End Sub
-	Private Sub HandleActivated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
+	' Shown as well: without a window manager (Xvfb) a form is never activated; _activated keeps it to one run.
+	Private Sub HandleActivated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
         ' A failing report step is skipped, so the end log line and Close still run.
         On Error Resume Next
 		' Unless closing is allowed, the process ends at once without running the job.
