@@ -98,8 +98,8 @@ Partial Friend Class ReportExportForm
     End Function
 
     ''' <summary>
-    ''' This appends one row to tblArchiveHistory in the database at
-    ''' ApplicationPath("Archive.src"). Any failure is logged and the row is skipped.
+    ''' This appends one row to tblArchiveHistory in the data folder's Archive.src, where the
+    ''' Archive Manager reads it. Any failure is logged and the row is skipped.
     ''' </summary>
     Private Sub SaveArchiveHistory(ByVal strReportName As String, ByVal strFolderPath As String, ByVal strDomainName As String, ByVal strReportType As String, ByVal strExportedDate As String, ByVal strSourceName As String)
         Dim objAppConnection As Object = Nothing
@@ -113,7 +113,7 @@ Partial Friend Class ReportExportForm
             GetRootCategory_For_StandardReports(strReportName.ToString, strInternalReportName)
             GetCategoryForReports(strInternalReportName.ToString, strReportCategory)
             Dim s As String = "Archive.src"
-            If OpenConnection(objAppConnection, ApplicationPath(s)) Then
+            If OpenConnection(objAppConnection, mGlob.CurrentPath(s, True)) Then
                 strQuery = "Select * from [tblArchiveHistory]"
                 ' An optimistic lock is needed so AddNew and Update can write, because a
                 ' read-only recordset rejects AddNew.
