@@ -33,7 +33,7 @@ Public Class ADObjectEnumeration
 
     ' specifies if report collection is complete
     Private mblnReportCollectionComplete As Boolean
-    Private WithEvents objProcessingDlg As NTFSAuditorAD.frmProgressDialog
+    Private WithEvents objProcessingDlg As ProcessingDialog
 
     'specifies the collection method for active directory
     Private mstrCollectionMethod As String = String.Empty
@@ -76,38 +76,6 @@ Public Class ADObjectEnumeration
         SidTypeComputer
     End Enum
 
-    ''' <summary>
-    ''' The ANSI entry point is used. The string buffers are written in place, and the lengths are
-    ''' counts of characters.
-    ''' </summary>
-    Public Declare Function LookupAccountSid Lib "advapi32.dll" Alias "LookupAccountSidA" ( _
-            ByVal systemName As String, _
-            ByVal psid As Byte(), _
-            ByVal accountName As String, _
-            ByRef cbAccount As Integer, _
-            ByVal domainName As String, _
-            ByRef cbDomainName As Integer, _
-            ByRef use As Integer) As Boolean
-
-    Private Declare Auto Function LookupAccountName Lib "advapi32.dll" (ByVal p0 As String, ByVal p1 As String, _
-                                                              ByVal p2 As IntPtr, ByRef p3 As Integer, _
-                                                              ByVal p4 As String, ByRef p5 As Integer, ByRef p6 As Integer) As Boolean
-    Public Declare Auto Function ConvertSidToStringSid Lib "advapi32.dll" ( _
-        ByVal pSID As IntPtr, _
-        ByRef ptrSid As IntPtr) As Boolean
-    Private Declare Auto Function NetGroupGetUsers Lib "Netapi32.dll" (<MarshalAs(UnmanagedType.LPWStr)> ByVal p0 As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal p1 As String, ByVal p2 As Integer, _
-                                                              ByRef p3 As IntPtr, ByVal p4 As Integer, ByRef p5 As Integer, _
-                                                              ByRef p6 As Integer, ByVal p7 As IntPtr) As Integer
-    Private Declare Auto Function DsGetDcName Lib "Netapi32.dll" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, _
-                                                          ByVal p3 As String, ByVal p4 As DS_FLAGS, ByRef p5 As IntPtr) As Integer
-    Private Declare Auto Function NetUserGetLocalGroups Lib "Netapi32.dll" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, _
-                                                      ByVal p3 As Integer, ByRef p4 As IntPtr, ByVal p5 As Integer, ByRef p6 As Integer, _
-                                                      ByRef p7 As Integer) As Integer
-    ''' <summary>
-    ''' Buffers returned by the Net* functions through their ByRef IntPtr must be released with this
-    ''' call.
-    ''' </summary>
-    Private Declare Auto Function NetApiBufferFree Lib "Netapi32.dll" (ByVal p0 As IntPtr) As Integer
 
     ' Specifies the structure that contains information about the donain controller selection
     Private Structure DOMAIN_CONTROLLER_INFO
@@ -199,10 +167,10 @@ Public Class ADObjectEnumeration
             Return mstrAppPath
         End Get
         Set(ByVal Value As String)
-            ' Classes that read ADGlobals.gstrAppPath see the same path.
+            ' Classes that read modGlobal.gstrAppPath see the same path.
             mstrAppPath = Value
             ' store the same in the global settings
-            ADGlobals.gstrAppPath = Value
+            modGlobal.gstrAppPath = Value
         End Set
     End Property
 
@@ -271,8 +239,8 @@ Public Class ADObjectEnumeration
 
         ' PrepareReport reads this method and the server, domain and credentials stored above.
         mstrCollectionMethod = "DCGROUPS"
-        objProcessingDlg = New NTFSAuditorAD.frmProgressDialog
-        Dim frmNew As New NTFSAuditorAD.frmID
+        objProcessingDlg = New ProcessingDialog
+        Dim frmNew As New frmProgressDialog
         frmNew.Text = "Working"
         objProcessingDlg.ProgressDialog = frmNew
         objProcessingDlg.ShowProgressBar(False)
@@ -318,7 +286,7 @@ ErrHandler:
         ' Access, or a database named after this computer for SQL Server.
         SetReportStatusForEnumeration("\\" & mstrSearchServerName, _
                     "", "Enumeration-UserGroupsDC", _
-                    IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), _
+                    IIf(ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), _
                     strStatusCode)
 EndSub:
         Cursor.Current = Cursors.WaitCursor
@@ -396,8 +364,8 @@ ErrHandler:
             ' Groups are enumerated before users, and both write to the same table. The database
             ' name must match the one PrepareReport stamps with the status. If Cancel is pressed
             ' during groups, the user loop exits on its first result.
-            Me.EnumerateGroups(strServerName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), strDomainName)
-            Me.EnumerateUsers(strServerName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), strDomainName)
+            Me.EnumerateGroups(strServerName, IIf(ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), strDomainName)
+            Me.EnumerateUsers(strServerName, IIf(ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB, NTFSAuditorCommon.CurrentPath("Enumeration.ark", True), "NTFSSecurityAuditor-" & My.Computer.Name), strDomainName)
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, cstrModuleName, "EnumerateObjects")
@@ -462,7 +430,7 @@ ErrHandler:
             End If
             ' A database connection is opened and closed for every search result, so each account
             ' costs one connect and disconnect.
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 blnResult = OpenConnection(objCOMdbConnection, strDataBaseName)
             Else
                 blnResult = OpenDBConnectionEx(objCOMdbConnection, strDataBaseName)
@@ -471,13 +439,13 @@ ErrHandler:
             If blnResult Then
                 ' open the adodb recordset
 
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     ' WHERE 1=2 matches no rows. It opens an empty updatable recordset whose only
                     ' use is AddNew. Access and SQL Server use different table names for the same
                     ' columns.
                     strSQL = "SELECT * FROM [tblDCAllAccounts] WHERE 1=2"
-                    blnIsRecordsetOpen = OpenRecordSet(objCOMUserPath, strSQL, objCOMdbConnection, ADGlobals.AdoOpenConst.adOpenForwardOnly, _
-                                                  ADGlobals.AdoLockConst.adLockOptimistic, ADGlobals.AdoCommandConst.adUseServer)
+                    blnIsRecordsetOpen = OpenRecordSet(objCOMUserPath, strSQL, objCOMdbConnection, modGlobal.CursorTypeEnum.adOpenForwardOnly, _
+                                                  modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer)
                 Else
                     strSQL = "SELECT * FROM [EnumerationtblDCAllAccounts] WHERE 1=2"
                     blnIsRecordsetOpen = OpenRecordsetEx(objCOMdbConnection, objCOMUserPath, strSQL)
@@ -600,7 +568,7 @@ ErrHandler:
             If mblnCancelEnumeration = True Then
                 Exit For
             End If
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 blnResult = OpenConnection(objCOMdbConnection, strDataBaseName)
             Else
                 blnResult = OpenDBConnectionEx(objCOMdbConnection, strDataBaseName)
@@ -609,10 +577,10 @@ ErrHandler:
             If blnResult Then
                 ' open the adodb recordset
 
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.CDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     strSQL = "SELECT * FROM [tblDCAllAccounts] WHERE 1=2"
-                    blnIsRecordsetOpen = OpenRecordSet(objCOMUserPath, strSQL, objCOMdbConnection, ADGlobals.AdoOpenConst.adOpenForwardOnly, _
-                                                  ADGlobals.AdoLockConst.adLockOptimistic, ADGlobals.AdoCommandConst.adUseServer)
+                    blnIsRecordsetOpen = OpenRecordSet(objCOMUserPath, strSQL, objCOMdbConnection, modGlobal.CursorTypeEnum.adOpenForwardOnly, _
+                                                  modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer)
                 Else
                     strSQL = "SELECT * FROM [EnumerationtblDCAllAccounts] WHERE 1=2"
                     blnIsRecordsetOpen = OpenRecordsetEx(objCOMdbConnection, objCOMUserPath, strSQL)

@@ -68,7 +68,7 @@ Partial Public Class BuiltinReports
             AssignedServerName = strServerName
 
             ' Retrieve the ACL.
-            acl = Directory.GetAccessControl(FolderPath)
+            acl = NetworkHost.GetDirectorySecurity(FolderPath)
 
             ' Get the ACL as a set of access rules.
             ' List the access rules.
@@ -88,7 +88,7 @@ Partial Public Class BuiltinReports
 
                 ' ----------------------------------------------------------------------------------
 
-                ch(rule.IdentityReference, strServerName, strLogonName, strIdentityType)
+                TranslateAccountSid(rule.IdentityReference, strServerName, strLogonName, strIdentityType)
 
                 ' Reset for each rule, like the flag below, so text from the previous rule cannot
                 ' carry over.
@@ -97,7 +97,7 @@ Partial Public Class BuiltinReports
                 ' local declared in a loop without one keeps its value from the previous pass,
                 ' which would let one rule's combined flag carry into the next.
                 Dim bln_IsCumulativePermission As Boolean = False
-                strAccessType = UPSUV(rule.FileSystemRights, bln_IsCumulativePermission, strRetvalFromParseFileSystemRights)
+                strAccessType = InterpretAccessMaskBasicRights(rule.FileSystemRights, bln_IsCumulativePermission, strRetvalFromParseFileSystemRights)
 
                 strItemType = strAccessType
 
@@ -527,14 +527,13 @@ Partial Public Class BuiltinReports
                 End If
             Next rule
 
-            ' dic_IdentitiesWithSameName is a class field that this method never creates, so it
-            ' has to exist before this runs. Otherwise Count throws, and the folder ends in the
-            ' Catch with no report. If it holds any entry, all nine tables go to dz; otherwise
-            ' they go to ec, with the same arguments.
-            If dic_IdentitiesWithSameName.Count > 0 Then
-                dz(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
+            ' bh holds the accounts the search names (SearchSharedFolderPermissions sets
+            ' it). If it holds any entry, all nine tables go to dz; otherwise they go to ec, with
+            ' the same arguments.
+            If bh.Count > 0 Then
+                DictPostProcessing(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
             Else
-                ec(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
+                SearchAllItemsPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
             End If
 
 

@@ -46,7 +46,7 @@ Partial Public Class BuiltinReports
             For i As Integer = 0 To scanDepth - 1
                 workingListFolders = New List(Of String)
                 For Each strCurrentFolder As String In lastListFolders
-                    CollectFolders(strCurrentFolder, workingListFolders)
+                    subCollectFolders(strCurrentFolder, workingListFolders)
                 Next
 
                 ' This append must stay after the For Each ends. On the first pass lastListFolders
@@ -107,7 +107,7 @@ Partial Public Class BuiltinReports
 
         ' An empty path adds nothing.
         If strFolderPath <> "" Then
-            For Each strFolder In Directory.GetDirectories(strFolderPath)
+            For Each strFolder In NetworkHost.GetDirectories(strFolderPath)
                 listFolders.Add(strFolder)
             Next
         End If
@@ -207,7 +207,7 @@ ShowError:
                         conObject = Nothing
                     End If
                     If Not loginStatus = ConMGRProperty.ConMGRPropertyLoginCanceled Then
-                        Me.bConnected = ConnectionHelper.ConnectToComputer(Me.ConManager, Me.AssignedDomainName, Me.AssignedDomainController, _
+                        Me.bConnected = ConnectToComputer(Me.ConManager, Me.AssignedDomainName, Me.AssignedDomainController, _
                                                           "root\cimv2", _
                                                           Me.username, Me.password, wmiObject, bfoundDC, _
                                                           Me.MainWindowHandle, conStatus, bSucceeded, objError)
@@ -232,7 +232,7 @@ ShowError:
             SetReportsRichTextInfo(strPath, strPath)
             ' The root is collected here before the branch. That is why the loop below skips the
             ' entry equal to strPath.
-            CollectSubFiles(domain, strPath, reportKind)
+            GetFileObjectEffectivePermission(domain, strPath, reportKind)
 
 
             ' Depth 0 does not walk; the root alone goes to ProcessDirectoryWithFile.
@@ -246,7 +246,7 @@ ShowError:
                     ' Ordinal, case-sensitive match. The root is the first list entry and the same
                     ' string, so it is skipped.
                     If Not String.Equals(strPath, strFile) Then
-                        CollectSubFiles(domain, strFile, reportKind)
+                        GetFileObjectEffectivePermission(domain, strFile, reportKind)
                     End If
                 Next
             End If
@@ -273,10 +273,10 @@ ShowError:
         ' One Try covers both listings. If reading the subfolders fails, the files of that folder
         ' are not listed either.
         Try
-            For Each strFolder In Directory.GetDirectories(strFolderPath)
+            For Each strFolder In NetworkHost.GetDirectories(strFolderPath)
                 listFolders.Add(strFolder)
             Next
-            For Each strFile In Directory.GetFiles(strFolderPath)
+            For Each strFile In NetworkHost.GetFiles(strFolderPath)
                 listFolders.Add(strFile)
             Next
 
@@ -308,7 +308,7 @@ ShowError:
                 For Each strCurrentFolder In workingListFolders
                     ' Files stay in the result but are not expanded, so only folders produce the
                     ' next level.
-                    If Not File.Exists(strCurrentFolder) Then
+                    If Not NetworkHost.FileExists(strCurrentFolder) Then
                         CollectLevelFolderPathwithfile(strCurrentFolder, levellist)
                     End If
                 Next
@@ -391,7 +391,7 @@ ShowError:
                         conObject = Nothing
                     End If
                     If Not loginStatus = ConMGRProperty.ConMGRPropertyLoginCanceled Then
-                        Me.bConnected = ConnectionHelper.ConnectToComputer(Me.ConManager, Me.AssignedDomainName, Me.AssignedDomainController, "root\cimv2", Me.username, Me.password, wmiObject, bfoundDC, Me.MainWindowHandle, conStatus, bSucceeded, objError)
+                        Me.bConnected = ConnectToComputer(Me.ConManager, Me.AssignedDomainName, Me.AssignedDomainController, "root\cimv2", Me.username, Me.password, wmiObject, bfoundDC, Me.MainWindowHandle, conStatus, bSucceeded, objError)
 
                         If bSucceeded Then
                             If ConManager.GetConnectionObject(AssignedDomainName, conInfoObject) = True Then
@@ -409,7 +409,7 @@ ShowError:
             End If
             SetReportsRichTextInfo(strPath, strPath)
 
-            CollectSubFolders(domain, strPath, reportKind)
+            GetFolderObjectEffectivePermission(domain, strPath, reportKind)
 
             ' Depth 0 does not walk; the root alone goes to ProcessDirectory.
             If scanDepth = 0 Then
@@ -421,7 +421,7 @@ ShowError:
                     ' Ordinal, case-sensitive match. The root is listed first and was already
                     ' collected above.
                     If Not String.Equals(strFolder, strPath) Then
-                        CollectSubFolders(domain, strFolder, reportKind)
+                        GetFolderObjectEffectivePermission(domain, strFolder, reportKind)
                     End If
                 Next
             End If
@@ -498,7 +498,7 @@ ShowError:
         Try
 
             If Not String.Equals(parFolder, subFolder, StringComparison.InvariantCultureIgnoreCase) Then
-                subdirSecurity = Directory.GetAccessControl(subFolder)
+                subdirSecurity = NetworkHost.GetDirectorySecurity(subFolder)
 
                 ' Asks for both explicit and inherited rules, with identities as SIDs. No account
                 ' name lookup is needed.

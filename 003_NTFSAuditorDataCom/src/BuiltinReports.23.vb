@@ -17,6 +17,7 @@ Partial Public Class BuiltinReports
     ''' Permission strings are keyed by SID plus a suffix: "$Allow", "$AllowNI", "$Deny" or
     ''' "$DenyNI". An InheritanceType other than ALLOW_ONLY or DENY_ONLY matches nothing.
     ''' </summary>
+#If False Then ' repeat (_BACK copy of SearchAllItemsForAdvancedPermissions)
     Public Function SearchAllItemsForAdvancedPermissions_BACK(ByRef HoldingAdvancePerms As Generic.Dictionary(Of String, String), _
                                                         ByVal Username As String, _
                                                         ByVal strFolderPath As String, _
@@ -82,6 +83,7 @@ Partial Public Class BuiltinReports
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "SearchAlItemsForAdvancedPermissions")
         End Try
     End Function
+#End If
 
 #Region "Methods to Identify Basic Pemissions not Used by Advanced Permissions"
 
@@ -129,7 +131,7 @@ Partial Public Class BuiltinReports
             ' With no flags, the wording depends on whether the path exists as a directory. A path
             ' that does not exist also counts as a file.
             Case iFlag = 0 And PFlag = 0
-                If Directory.Exists(path) Then
+                If NetworkHost.DirectoryExists(path) Then
                     strApplyTo = "This folder only"
                 Else
                     strApplyTo = "This file only"
@@ -170,7 +172,7 @@ Partial Public Class BuiltinReports
             Dim intIndex As Integer
             ' MtFKiZ names the table that InsertDataIntoTable2 writes to for every folder of every
             ' share in this run.
-            YLHfmZ = strTableName1
+            strMainTableName = strTableName1
             MtFKiZ = strTableName2
 
 
@@ -205,7 +207,7 @@ Partial Public Class BuiltinReports
         Dim objcmobj As Object
         Dim lngErr As Boolean
         Dim strReturnStatus As Object
-        Dim Objected As ConnectionConstants.ConnectionStatus
+        Dim Objected As ConMGRConnectionStatus
         Dim objConnect As Object = Nothing
         Dim objConnect2 As Object = Nothing
         Dim objConnectInfo As Object = Nothing
@@ -263,7 +265,7 @@ Partial Public Class BuiltinReports
 DoTraversalWithoutAdditionalInfo:
 
             If IncludeMembership Then
-                Objected = ConnectionConstants.ConnectionStatus.ConMGRConnectionStatusNotConnected
+                Objected = ConMGRConnectionStatus.ConMGRConnectionStatusNotConnected
 
                 blnUsingStoredCredentials = True
                 If IsInteractive = "Y" Then
@@ -285,18 +287,18 @@ DoTraversalWithoutAdditionalInfo:
 
                         If xW9ZbZ.GetConnectionObject(AssignedDomainName, objcmobj) = True Then
 
-                            Me.OnDZoZ = objcmobj.GetInfo(ConnectionConstants.ConnectionProperty.ConMGRPropertyUserName)
-                            Me.LfNrPZ = objcmobj.GetInfo(ConnectionConstants.ConnectionProperty.ConMGRPropertyPassword)
+                            Me.OnDZoZ = objcmobj.GetInfo(ConMGRProperty.ConMGRPropertyUserName)
+                            Me.LfNrPZ = objcmobj.GetInfo(ConMGRProperty.ConMGRPropertyPassword)
 
                             objcmobj = Nothing
                         End If
 
                         ' No connection is attempted if the login was cancelled. OnDZoZ and LfNrPZ
                         ' then keep whatever GetConnectionObject gave them.
-                        If Not strReturnStatus = ConnectionConstants.ConnectionProperty.ConMGRPropertyLoginCanceled Then
+                        If Not strReturnStatus = ConMGRProperty.ConMGRPropertyLoginCanceled Then
 
 
-                            bStHM = ConnectionHelper.ConnectToComputer(xW9ZbZ, AssignedDomainName, AssignedDomainController, "root\cimv2", OnDZoZ, LfNrPZ, objConnect2, blnUsingStoredCredentials, MainWindowHandle, Objected, lngErr, objConnectInfo)
+                            bStHM = ConnectToComputer(xW9ZbZ, AssignedDomainName, AssignedDomainController, "root\cimv2", OnDZoZ, LfNrPZ, objConnect2, blnUsingStoredCredentials, MainWindowHandle, Objected, lngErr, objConnectInfo)
 
                             ' When ConnectToComputer sets lngErr, OnDZoZ and LfNrPZ are read again
                             ' from the connection object held for the domain.
@@ -304,8 +306,8 @@ DoTraversalWithoutAdditionalInfo:
 
                                 If xW9ZbZ.GetConnectionObject(AssignedDomainName, objConnect) Then
 
-                                    Me.OnDZoZ = objConnect.GetInfo(ConnectionConstants.ConnectionProperty.ConMGRPropertyUserName)
-                                    Me.LfNrPZ = objConnect.GetInfo(ConnectionConstants.ConnectionProperty.ConMGRPropertyPassword)
+                                    Me.OnDZoZ = objConnect.GetInfo(ConMGRProperty.ConMGRPropertyUserName)
+                                    Me.LfNrPZ = objConnect.GetInfo(ConMGRProperty.ConMGRPropertyPassword)
 
                                     objConnect = Nothing
                                 End If
@@ -333,18 +335,18 @@ DoTraversalWithoutAdditionalInfo:
             End If
             ' The root folder is always written first. The per-level loop below skips it so it is
             ' not written twice.
-            StructureForFolderPermissions(ax, ax, "")
+            SetReportsRichTextInfo(ax, ax, "")
             ReadAndWriteSubFolderSecurity(strServerName, ax, lbhidesamperm, StrDomainName)
             ' A level of zero walks the whole tree, or only the first level if blnTraverseTree is
             ' False. Any other level writes only the folders FindSubFolderLevel collects.
             If lngLevel = 0 Then
                 TraverseDirectory(blnTraverseTree, ax, strServerName, lbhidesamperm)
             Else
-                Call FindSubFolderLevel(strRootFolderPath, lngLevel, strSubFolders)
+                Call TraverseSubFolders(strRootFolderPath, lngLevel, strSubFolders)
                 Dim path As String
 
                 For Each path In strSubFolders
-                    StructureForFolderPermissions(ax, System.IO.Path.GetFileName(path), "")
+                    SetReportsRichTextInfo(ax, System.IO.Path.GetFileName(path), "")
                     If Not String.Equals(path, ax) Then
                         ReadAndWriteSubFolderSecurity(strServerName, path, lbhidesamperm, StrDomainName)
                     End If
@@ -389,19 +391,19 @@ DoTraversalWithoutAdditionalInfo:
 
         Try
 
-            dinfo = Directory.GetAccessControl(path)
+            dinfo = NetworkHost.GetDirectorySecurity(path)
             ' Both explicit and inherited rules are read, with identities as SIDs rather than
             ' account names.
             dacls = dinfo.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            Call GetOwner(dinfo, StrServerName, myAccount)
-            strShareFolder = GetShareFolderNameFromUNCPath(m_strShareFolderName)
+            Call GetOwnerName(dinfo, StrServerName, myAccount)
+            strShareFolder = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareFolder = System.IO.Path.GetFileName(strShareFolder)
 
             ' The share root takes the full share path as its share name. A subfolder takes the
             ' parent of its share-relative path, prefixed with two backslashes.
-            If String.Equals(m_strShareFolderName, path) Then
-                strShareName = m_strShareFolderName
+            If String.Equals(strShareFolder, path) Then
+                strShareName = strShareFolder
                 strFolderName = GetShareFolderNameFromUNCPath(path)
                 strFolderName = System.IO.Path.GetFileName(strFolderName)
 
@@ -419,9 +421,9 @@ DoTraversalWithoutAdditionalInfo:
 
             ' When shareroot(path) is False, the owner row is written first. The rule rows follow
             ' only if that insert succeeds.
-            If Not shareroot(path) Then
+            If Not IsEqualACE(path) Then
 
-                If InsertDataIntoTable1(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", "") Then
+                If StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", "") Then
                     ProcessUserAndGroupsFromAceList(strShareFolder, strFolderName, path, StrServerName, myAccount)
                 End If
             Else
@@ -431,8 +433,8 @@ DoTraversalWithoutAdditionalInfo:
                     strAppliesTo = SAME_AS_PARENT
                     strPermissionDetails = SAME_AS_PARENT
                     strInheritance = YES
-                    InsertDataIntoTable1(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", strPermissionDetails)
-                    InsertDataIntoTable2(MtFKiZ, StrServerName, strShareFolder, strFolderName, path, _
+                    StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", strPermissionDetails)
+                    StoreBasicFolderSecurity(MtFKiZ, StrServerName, strShareFolder, strFolderName, path, _
                                            strPermissionDetails, strAppliesTo, strInheritance, strAccessMask, strAccntType, "", "", "")
 
                 End If
@@ -468,7 +470,7 @@ DoTraversalWithoutAdditionalInfo:
         Dim fileName As String
 
         ' Only directories are listed, so files are never written by this walk.
-        Dim fileEntries As String() = Directory.GetDirectories(targetDirectory)
+        Dim fileEntries As String() = NetworkHost.GetDirectories(targetDirectory)
         ' Any non-empty text in Tboj4Z sets fsTfN. This ends this walk and the share loop in
         ' GetSharesPermissionsForFolders. It is checked once per directory, before its children.
         If Not Tboj4Z Is Nothing Then
@@ -484,7 +486,7 @@ DoTraversalWithoutAdditionalInfo:
                     If Not fsTfN Then
                         ' Depth first: each folder is written before its own subfolders are
                         ' visited.
-                        StructureForFolderPermissions(ax, Path.GetFileName(fileName), String.Empty)
+                        SetReportsRichTextInfo(ax, Path.GetFileName(fileName), String.Empty)
                         ReadAndWriteSubFolderSecurity(StrServerName, fileName, lbhidesamperm, Me.AssignedDomainName)
                         If blnEnumSubFolder Then
                             ' Recurse into subdirectories of this directory.
@@ -532,17 +534,17 @@ DoTraversalWithoutAdditionalInfo:
             ' AssignedServerName is set from this path. The membership lookups and every row
             ' written below use it.
             AssignedServerName = strServerOnly
-            objAcl = Directory.GetAccessControl(path)
+            objAcl = NetworkHost.GetDirectorySecurity(path)
             dacls = objAcl.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            strShare = GetShareFolderNameFromUNCPath(m_strShareFolderName)
+            strShare = GetShareFolderNameFromUNCPath(strShareFolder)
             strShare = System.IO.Path.GetFileName(strShare)
             For Each aclToRule In dacls
-                GetAccount(aclToRule.IdentityReference, strServerOnly, strUserOnlyName, strFullName)
+                TranslateAccountSid(aclToRule.IdentityReference, strServerOnly, strUserOnlyName, strFullName)
                 ' Reset before every rule because GetAccessMask sets it by reference. Otherwise a
                 ' rule could inherit the previous rule's advanced flag.
                 blnAdvancePermissions = False
-                strAccssRights = GetAccessMask(aclToRule.FileSystemRights, blnAdvancePermissions, strAdvancedList)
+                strAccssRights = InterpretAccessMaskBasicRights(aclToRule.FileSystemRights, blnAdvancePermissions, strAdvancedList)
 
                 ' With the standard flags (ContainerInherit = 1, ObjectInherit = 2,
                 ' NoPropagateInherit = 1, InheritOnly = 2), the enums are passed as plain numbers.
@@ -589,7 +591,7 @@ DoTraversalWithoutAdditionalInfo:
                 End If
                 If Not blnAdvancePermissions Then
 
-                    InsertDataIntoTable2(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
+                    StoreBasicFolderSecurity(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
                             strAccssRights, strInheritance, strAppliesTo, strCnt, strAllowDeny, aclToRule.IdentityReference.ToString, AceWithMembershipInfo.ToString)
                 Else
                     If blnAdvancePermissions Then
@@ -602,7 +604,7 @@ DoTraversalWithoutAdditionalInfo:
 
                         For Each Item In pArray
                             If Not String.IsNullOrEmpty(Item) Then
-                                InsertDataIntoTable2(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
+                                StoreBasicFolderSecurity(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
                                     Item, strInheritance, strAppliesTo, strCnt, strAllowDeny, aclToRule.IdentityReference.ToString, AceWithMembershipInfo.ToString)
                             End If
                         Next

@@ -11,11 +11,6 @@ Partial Public Class BuiltinReports
 
 #Region "Declarations"
 
-    ''' <summary>
-    ''' This is read at the end of the folder method and never assigned there, so it must exist
-    ''' before that method runs. If it is Nothing, the Count check throws, the Catch only logs
-    ''' it, and neither report routine is called.
-    ''' </summary>
     Private _ALLChangeRecord As Dictionary(Of String, List(Of String))
 #End Region
 
@@ -89,7 +84,7 @@ Partial Public Class BuiltinReports
             ' Asking only for the Audit section reads the folder's SACL. Windows allows this
             ' only when the process holds the security-log privilege (SeSecurityPrivilege);
             ' otherwise the call throws, and the Catch below handles it.
-            objDirSec = Directory.GetAccessControl(FolderPath, AccessControlSections.Audit)
+            objDirSec = NetworkHost.GetDirectorySecurity(FolderPath, AccessControlSections.Audit)
 
             'Get Folder Audit Rules including Inherited
             objACL = objDirSec.GetAuditRules(True, True, GetType(SecurityIdentifier))
@@ -100,15 +95,15 @@ Partial Public Class BuiltinReports
             ' name sets.
             For Each objAr As FileSystemAuditRule In objACL
                 'find server name
-                Call FindServerNameOrDomainName(CType(objAr.IdentityReference, SecurityIdentifier), FldrserverName, PrincipleName, DomainName)
+                Call TranslateAccountSid(CType(objAr.IdentityReference, SecurityIdentifier), FldrserverName, PrincipleName, DomainName)
 
                 ' This is declared inside the loop so it starts empty for every rule.
                 Dim FldrPermString As String = String.Empty
 
                 'get permission string for the permission enum mentioned.
-                FldrbasicPermString = GetPermissionTypeString(objAr.FileSystemRights, False, FldrPermString)
+                FldrbasicPermString = InterpretAccessMaskBasicRights(objAr.FileSystemRights, False, FldrPermString)
 
-                TempFldrPermString = ConvertBaseTypePermToString(objAr.FileSystemRights)
+                TempFldrPermString = InterpretAccessMask(objAr.FileSystemRights)
 
                 FldrBasePermTypeString = FldrbasicPermString
                 ' From here FldrPermString holds the ConvertBaseTypePermToString text, which
@@ -737,15 +732,15 @@ Partial Public Class BuiltinReports
                 End If
             Next
 
-            ' Any entry in _ALLChangeRecord sends the collected data to
+            ' Any entry in bh (the accounts the search names) sends the collected data to
             ' CallUnApplicableAuditRecord. An empty record applies it through
             ' ApplyUnapplicableAuditPermission instead. Both routines take the same fifteen
             ' arguments in the same order: the user name, base and permission dictionaries,
             ' then the group set of three, then the well-known set of three, then the report
             ' fields and TYPE_FOLDER. Swapping any set of three would file its entries under
             ' the wrong account type.
-            If _ALLChangeRecord.Count > 0 Then
-                CallUnApplicableAuditRecord(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
+            If bh.Count > 0 Then
+                SearchForSpecificUsersPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
             Else
                 ApplyUnapplicableAuditPermission(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
             End If

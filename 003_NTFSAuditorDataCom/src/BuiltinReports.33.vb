@@ -7,12 +7,6 @@ Partial Public Class BuiltinReports
 
 #End Region
 #Region "Class Variables"
-    ''' <summary>
-    ''' Only its Count is read in this file, to choose which report routine gets the sorted entries.
-    ''' It must be assigned before the method runs. If it is Nothing, the Count check throws only
-    ''' after every rule has been sorted. The catch then logs the error and no report routine is
-    ''' called.
-    ''' </summary>
     Private htWellknownAllUsers As Dictionary(Of String, List(Of String))
 #End Region
 #Region "File code"
@@ -60,7 +54,7 @@ Partial Public Class BuiltinReports
             ' Reading the Audit section needs the security privilege in the calling process.
             ' Without it GetAccessControl throws, and the catch below logs the error instead of
             ' producing a report.
-            fs = System.IO.File.GetAccessControl(strFilePath, AccessControlSections.Audit Or AccessControlSections.Owner)
+            fs = NetworkHost.GetFileSecurity(strFilePath, AccessControlSections.Audit Or AccessControlSections.Owner)
             ' The two True arguments return both explicit and inherited rules. Asking for
             ' SecurityIdentifier returns identities as SID strings such as "S-1-5-32-545", with no
             ' name translation. Every dictionary key is therefore SID based, and SIDs that no
@@ -68,12 +62,12 @@ Partial Public Class BuiltinReports
             Auths = fs.GetAuditRules(True, True, GetType(SecurityIdentifier))
             For Each rule In Auths
                 ' Parse the account name to get the domain name & account type
-                GetDomainAndAccountNameFromAccountString(rule.IdentityReference, strServer, strDomain, strAccountNameObj)
+                TranslateAccountSid(rule.IdentityReference, strServer, strDomain, strAccountNameObj)
                 Dim strNTFSPerm As String = String.Empty
                 Dim flag As Boolean = False
 
-                strPermissions = GetPermissionsAsString(rule.FileSystemRights, flag, strNTFSPerm)
-                strNTFSPermissions = GetNTFSPermissionAsString(rule.FileSystemRights)
+                strPermissions = InterpretAccessMaskBasicRights(rule.FileSystemRights, flag, strNTFSPerm)
+                strNTFSPermissions = InterpretAccessMask(rule.FileSystemRights)
                 strDispPerm = strPermissions
                 ' From here on strNTFSPerm holds the GetNTFSPermissionAsString text, and that text
                 ' is what goes into the special dictionaries. strPermissions goes into the basic
@@ -642,17 +636,17 @@ Partial Public Class BuiltinReports
                 End If
             Next
 
-            ' A non-empty htWellknownAllUsers selects SeperateBasicandSpecialPermFromAce2;
+            ' A non-empty bh (the accounts the search names) selects SeperateBasicandSpecialPermFromAce2;
             ' otherwise SeperateBasicandSpecialPermFromAce is used. This check runs only after all
             ' rules are sorted.
-            If htWellknownAllUsers.Count > 0 Then
+            If bh.Count > 0 Then
                 ' Both routines get the same nine dictionaries in the same order, followed by the
                 ' outputs, path, filters and TYPE_FILE. The argument order must match their
                 ' signatures, because a mismatch among the same-typed dictionaries would still
                 ' compile.
-                SeperateBasicandSpecialPermFromAce2(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
+                SearchForSpecificUsersPermissionFromDictionary(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
             Else
-                SeperateBasicandSpecialPermFromAce(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
+                ApplyUnapplicableAuditPermission(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
             End If
 
         Catch ex As Exception

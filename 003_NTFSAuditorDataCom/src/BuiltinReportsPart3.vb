@@ -12,9 +12,9 @@ Imports System.Security.Policy
 Imports System.Security.Permissions
 Imports NTFSAuditorCommon
 Imports NTFSAuditorCommon.mGlob
-Imports NTFSSecurityAuditorSupport.ADOConstants.CursorTypeEnum
-Imports NTFSSecurityAuditorSupport.ADOConstants.LockTypeEnum
-Imports NTFSSecurityAuditorSupport.ADOConstants.CursorLocationEnum
+Imports modGlobal.CursorTypeEnum
+Imports modGlobal.LockTypeEnum
+Imports modGlobal.CursorLocationEnum
 
 Partial Public Class BuiltinReports
 
@@ -34,7 +34,7 @@ Partial Public Class BuiltinReports
             ' A name equal to strEveryoneString, compared case-insensitively, is not looked up,
             ' and the function returns False.
             If Not String.Equals(ObjectName, strEveryoneString, StringComparison.InvariantCultureIgnoreCase) Then
-                objSecurity = Directory.GetAccessControl(ObjectName)
+                objSecurity = NetworkHost.GetDirectorySecurity(ObjectName)
                 ' Passing True, False returns only explicit rules. A folder whose every rule is
                 ' inherited from its parent has a count of 0 and is reported as True.
                 objACLCollection = objSecurity.GetAccessRules(True, False, GetType(Security.Principal.SecurityIdentifier))
@@ -75,7 +75,7 @@ Partial Public Class BuiltinReports
             ' A name equal to strEveryoneString, compared case-insensitively, skips the lookup and
             ' gives False.
             If Not String.Equals(FileName, strEveryoneString, StringComparison.InvariantCultureIgnoreCase) Then
-                objSec = File.GetAccessControl(FileName)
+                objSec = NetworkHost.GetFileSecurity(FileName)
                 ' Explicit access rules only. A file with only inherited rules counts as having
                 ' none and gives True.
                 colAccessRules = objSec.GetAccessRules(True, False, GetType(Security.Principal.SecurityIdentifier))
@@ -116,7 +116,7 @@ Partial Public Class BuiltinReports
                 ' Only the Audit and Owner sections are requested. Reading the audit list on
                 ' Windows requires the security privilege, and a failure here is logged and
                 ' returns False.
-                objSec = File.GetAccessControl(FileName, AccessControlSections.Audit Or AccessControlSections.Owner)
+                objSec = NetworkHost.GetFileSecurity(FileName, AccessControlSections.Audit Or AccessControlSections.Owner)
                 ' Counts explicit audit rules only. A file whose audit entries are all inherited
                 ' is reported as True.
                 colAuditRules = objSec.GetAuditRules(True, False, GetType(Security.Principal.SecurityIdentifier))
@@ -154,7 +154,7 @@ Partial Public Class BuiltinReports
             If Not String.Equals(ObjectName, strEveryoneString, StringComparison.InvariantCultureIgnoreCase) Then
                 ' Only the Audit section is requested. Failure to read it, for example without the
                 ' security privilege, is logged and gives False.
-                objSecurity = Directory.GetAccessControl(ObjectName, AccessControlSections.Audit)
+                objSecurity = NetworkHost.GetDirectorySecurity(ObjectName, AccessControlSections.Audit)
                 ' Explicit audit rules only. Inherited audit entries do not count, so an
                 ' all-inherited audit list gives True.
                 objACLCollection = objSecurity.GetAuditRules(True, False, GetType(Security.Principal.SecurityIdentifier))
@@ -199,7 +199,7 @@ Partial Public Class BuiltinReports
                 'If Its a folder then check then if ACE is equal to Everyone
                 bIsEqual = IsEqualACE(strFilePathQueried)
             ElseIf Not String.Equals(ObjectName, strFilePathQueried) Then
-                objSecurity = File.GetAccessControl(strFilePathQueried)
+                objSecurity = NetworkHost.GetFileSecurity(strFilePathQueried)
                 ' Unlike the other checks, this reads both explicit and inherited rules, so that
                 ' an explicit rule shows up among the inherited ones.
                 objACLCollection = objSecurity.GetAccessRules(True, True, GetType(Security.Principal.SecurityIdentifier))
@@ -239,7 +239,7 @@ Partial Public Class BuiltinReports
             ' The owner is read as a SID and translated through GetNameFromSID, so an owner whose
             ' account no longer resolves still has a SID to work from.
             objSID = objSecurity.GetOwner(GetType(Security.Principal.SecurityIdentifier))
-            GetNameFromSID(objSID, strFPPath, strAccountName, strtempAcctName)
+            TranslateAccountSid(objSID, strFPPath, strAccountName, strtempAcctName)
             ' An empty translation becomes UNKNOWN_ACCOUNT so the report never shows a blank
             ' owner. If an exception occurs first, strAccountName keeps whatever value the caller
             ' passed in.
@@ -266,7 +266,7 @@ Partial Public Class BuiltinReports
         Dim strtempAcctName As String = String.Empty
         Try
             objNTAccnt = objFileSecurity.GetOwner(GetType(Security.Principal.SecurityIdentifier))
-            GetNameFromSID(objNTAccnt, strFPPath, strAccountName, strtempAcctName)
+            TranslateAccountSid(objNTAccnt, strFPPath, strAccountName, strtempAcctName)
             ' Same rule as for folders: an empty translated name becomes UNKNOWN_ACCOUNT. An
             ' exception leaves the caller's value unchanged.
             If String.IsNullOrEmpty(strAccountName) Then
@@ -292,7 +292,7 @@ Partial Public Class BuiltinReports
 
         'Check for Data in ARKBR.ark
         'Server Type = DC indicates that the server is a DC
-        If NTFSSecurityAuditorSupport.ARKInfo.HasData("Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", CurrentPath("ARKBR.ark")) = False Then
+        If mGlob.HasData("Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", CurrentPath("ARKBR.ark")) = False Then
             Dim objImportARk
             objImportARk = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             objImportARk.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log")
@@ -303,9 +303,9 @@ Partial Public Class BuiltinReports
         adoconn = CreateObject("ADODB.Connection")
         adorecset = CreateObject("ADODB.Recordset")
 
-        If NTFSSecurityAuditorSupport.ARKInfo.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
+        If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
             adorecset.CursorLocation = 3 '3 is adUseclient const
-            If NTFSSecurityAuditorSupport.ARKInfo.OpenRecordSet(adorecset, "Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "' and [Server Type] = 'DC'", adoconn, adOpenDynamic, adLockPessimistic, adUseServer) = True Then
+            If mGlob.OpenRecordSet(adorecset, "Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "' and [Server Type] = 'DC'", adoconn, adOpenDynamic, adLockPessimistic, adUseServer) = True Then
                 ' With no DC row, the function logs the domain and returns an empty string.
                 If Not adorecset.EOF Then
                     ' Only the first DC row is used when the domain has several.
@@ -315,10 +315,10 @@ Partial Public Class BuiltinReports
                     'This happens sometimes when ADSI fails
                     WriteToLog(995, strDomainName & " : Could not find domain controller for this domain.", "frmARKBuiltinReport", "GetDCName")
                 End If
-                NTFSSecurityAuditorSupport.ARKInfo.CloseRecordset(adorecset)
+                mGlob.CloseRecordset(adorecset)
             End If
 
-            NTFSSecurityAuditorSupport.ARKInfo.CloseConnection(adoconn)
+            mGlob.CloseConnection(adoconn)
         End If
 
         adorecset = Nothing
@@ -351,19 +351,19 @@ Partial Public Class BuiltinReports
         Dim adorecset As Object = Nothing
 
         Try
-            If (NTFSSecurityAuditorSupport.ARKInfo.OpenConnection(adoconn, CurrentPath("ARKBR.ark"))) Then
+            If (mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark"))) Then
                 ' The host name is upper-cased before quoting, so matching relies on names being
                 ' stored in upper case.
-                If (NTFSSecurityAuditorSupport.ARKInfo.OpenRecordSet(adorecset, "Select [Domain Name] from [tblservers1] where [Host Name]=" & NTFSSecurityAuditorSupport.ARKInfo.Quotes(strServerName.ToUpper), adoconn, adOpenForwardOnly, adLockReadOnly, adUseServer)) Then
+                If (mGlob.OpenRecordSet(adorecset, "Select [Domain Name] from [tblservers1] where [Host Name]=" & mGlob.Quotes(strServerName.ToUpper), adoconn, adOpenForwardOnly, adLockReadOnly, adUseServer)) Then
                     If Not adorecset.Eof Then
                         ' strDomainName is left unchanged by the caller when no row matches or the
                         ' database cannot be opened.
                         strDomainName = adorecset("Domain Name").value
                     End If
                 End If
-                NTFSSecurityAuditorSupport.ARKInfo.CloseRecordset(adorecset)
+                mGlob.CloseRecordset(adorecset)
             End If
-            NTFSSecurityAuditorSupport.ARKInfo.CloseConnection(adoconn)
+            mGlob.CloseConnection(adoconn)
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetDomainNameFromServerName")
@@ -402,14 +402,14 @@ Partial Public Class BuiltinReports
         Dim strShareFolderPath As String = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.Data_Access_Provider Then
-                GetSecFolderName(strSecFolderName, strShareFolderPath)
-                If NTFSSecurityAuditorSupport.ARKInfo.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
+                GetSharePathFromUNCPathForStoring(strSecFolderName, strShareFolderPath)
+                If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
                     ' "Where 1=2" matches no rows. It opens an empty recordset that still carries
                     ' the table's columns, so AddNew can build a row without reading existing
                     ' data.
                     strSQL = "SELECT * FROM " & strTablename & " Where 1=2"
-                    If (NTFSSecurityAuditorSupport.ARKInfo.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
+                    If (mGlob.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
                         adorecset.AddNew()
                         adorecset("Host Name") = strHostName
                         adorecset("SecShareName") = strShareName
@@ -433,14 +433,14 @@ Partial Public Class BuiltinReports
                         ' failure or an exception leaves the default False.
                         StoreFolderSecuritywithDataBase = True
                     End If
-                    NTFSSecurityAuditorSupport.ARKInfo.CloseRecordset(adorecset)
+                    mGlob.CloseRecordset(adorecset)
                 End If
 
-                NTFSSecurityAuditorSupport.ARKInfo.CloseConnection(adoconn)
+                mGlob.CloseConnection(adoconn)
             Else
                 ' Back ends other than Data_Access_Provider take their own storage path, with
                 ' every argument passed through unchanged.
-                StoreFolderSecuritywithDataBase = StoreFolderSecuirty(strTablename, strHostName, strShareName, _
+                StoreFolderSecuritywithDataBase = StoreFolderSecuritySQL(strTablename, strHostName, strShareName, _
                     strsharedFolderName, strSecFolderName, strUsrGrp, strEffPerm, strSecFolderPath, strInheritance, strAdvPerm)
             End If
 
@@ -478,11 +478,11 @@ Partial Public Class BuiltinReports
         Dim strFldPath As String = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.Data_Access_Provider Then
-                GetSecFolderName(strSecFolderName, strFldPath)
-                If NTFSSecurityAuditorSupport.ARKInfo.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
+                GetSharePathFromUNCPathForStoring(strSecFolderName, strFldPath)
+                If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
                     strSQL = "SELECT * FROM " & strTablename & " Where 1=2"
-                    If (NTFSSecurityAuditorSupport.ARKInfo.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
+                    If (mGlob.OpenRecordSet(adorecset, strSQL, adoconn, adOpenForwardOnly, adLockOptimistic, adUseServer)) = True Then
                         adorecset.AddNew()
                         adorecset("Host Name") = strHostName
                         adorecset("Share Name") = strShareName
@@ -501,14 +501,14 @@ Partial Public Class BuiltinReports
                         adorecset.Update()
                         StoreFolderProperties = True
                     End If
-                    NTFSSecurityAuditorSupport.ARKInfo.CloseRecordset(adorecset)
+                    mGlob.CloseRecordset(adorecset)
                 End If
 
-                NTFSSecurityAuditorSupport.ARKInfo.CloseConnection(adoconn)
+                mGlob.CloseConnection(adoconn)
             Else
                 ' Back ends other than Data_Access_Provider are handled by
                 ' StoreFolderPropertiesInDatabase with the same arguments.
-                StoreFolderProperties = StoreFolderPropertiesInDatabase(strTablename, strHostName, strShareName, _
+                StoreFolderProperties = StoreBasicFolderPropertiesInSQL(strTablename, strHostName, strShareName, _
                     strsharedFolderName, strSecFolderName, strOwner, strSecFolderPath, strInheritance)
             End If
 

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 Namespace DomainTreeForms
-Partial Friend Class DomainTreeForm
+Partial Public Class DomainTreeForm
 	Inherits System.Windows.Forms.Form
 	
 	
@@ -180,6 +180,23 @@ Partial Friend Class DomainTreeForm
         LockWindowUpdate(0)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 		
+	End Sub
+
+	''' <summary>
+	''' Marks a saved source's domain node inactive: its check is cleared and run through
+	''' ToggleNodeCheck as if it had been clicked.
+	''' </summary>
+	Private Sub UpdateScheduleStatusInActive(ByVal Server As String)
+		Dim nC As TreeNode
+		nC = tvwEnterprise.Nodes.Item(0)
+		While Not nC Is Nothing
+			If nC.Text = Server Then
+				nC.Checked = False
+				Call ToggleNodeCheck(tvwEnterprise, New TreeNodeMouseClickEventArgs(nC, MouseButtons.None, 0, 0, 0))
+				Exit Sub
+			End If
+			nC = nC.NextNode
+		End While
 	End Sub
 
 End Class
