@@ -98,8 +98,8 @@ Partial Friend Class ReportExportForm
     End Function
 
     ''' <summary>
-    ''' This appends one row to tblArchiveHistory in the database at
-    ''' ApplicationPath("Archive.src"). Any failure is logged and the row is skipped.
+    ''' This appends one row to tblArchiveHistory in the data folder's Archive.src, where the
+    ''' Archive Manager reads it. Any failure is logged and the row is skipped.
     ''' </summary>
     Private Sub SaveArchiveHistory(ByVal strReportName As String, ByVal strFolderPath As String, ByVal strDomainName As String, ByVal strReportType As String, ByVal strExportedDate As String, ByVal strSourceName As String)
         Dim objAppConnection As Object = Nothing
@@ -113,7 +113,7 @@ Partial Friend Class ReportExportForm
             GetRootCategory_For_StandardReports(strReportName.ToString, strInternalReportName)
             GetCategoryForReports(strInternalReportName.ToString, strReportCategory)
             Dim s As String = "Archive.src"
-            If OpenConnection(objAppConnection, ApplicationPath(s)) Then
+            If OpenConnection(objAppConnection, mGlob.CurrentPath(s, True)) Then
                 strQuery = "Select * from [tblArchiveHistory]"
                 ' An optimistic lock is needed so AddNew and Update can write, because a
                 ' read-only recordset rejects AddNew.
@@ -255,7 +255,7 @@ Partial Friend Class ReportExportForm
     '* Purpose			:	This procedure will be used to open the connection of the SQL database
     '* Inputs			:	ByRef objConnectionObject
     '************************************************************************
-    Public Function OpenSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
+    Public Function OpenSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
         Dim sqlconStringbuilder As System.Data.SqlClient.SqlConnectionStringBuilder = New System.Data.SqlClient.SqlConnectionStringBuilder
         Dim strConnectionString As String = String.Empty
 
@@ -273,7 +273,7 @@ Partial Friend Class ReportExportForm
 
             ' The ByRef parameter is replaced before Open, so on a False return the caller
             ' holds a connection that never opened.
-            objConnectionObject = New System.Data.SqlClient.SqlConnection(strConnectionString)
+            objConnectionObject = New SqlClient.SqlConnection(strConnectionString)
 
             objConnectionObject.Open()
             OpenSQLConnection = True
@@ -293,7 +293,7 @@ Partial Friend Class ReportExportForm
     '* Purpose			:	This procedure will be used to close the connection of the SQL database
     '* Inputs			:	ByRef objConnectionObject
     '************************************************************************
-    Public Function CloseSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False) As Boolean
+    Public Function CloseSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False) As Boolean
         ' The result is True only when an open connection was closed. Nothing or an already
         ' closed connection gives False without an error. With SetNothing, the caller's
         ' reference is cleared even when Close fails.
