@@ -115,10 +115,10 @@ Public Class frmAccLoadDlg
         Else
             'if the node is wks root then the first child of the wksroot will be a place holder node
             If Node.FirstNode.ImageKey = "torch" Then
-                MainForm.msg.Text = "Searching servers in '" & Node.Text & "' domain..."
+                MainForm.MessageLabel.Text = "Searching servers in '" & Node.Text & "' domain..."
                 DatabaseHelper.FillTreeWithComputersEXForShares(tvwUserListServers, Node, False, "unchecked", "", True)
                 Application.DoEvents()
-                MainForm.msg.Text = ""
+                MainForm.MessageLabel.Text = ""
 
                 If Node.Checked = True AndAlso (Node.Checked = True Or Node.Checked = False) Then
                     blnSkipExpand = False
@@ -135,7 +135,7 @@ Public Class frmAccLoadDlg
                 End If
                 'if the node is a server or a workstation
                 'call the collect function
-                MainForm.msg.Text = "Searching shares inServers/Workstations '" & Node.Text & "' ..."
+                MainForm.MessageLabel.Text = "Searching shares inServers/Workstations '" & Node.Text & "' ..."
                 If Node.Tag = "server" Then
 
                     Dim strServerToSend As String
@@ -180,7 +180,7 @@ Public Class frmAccLoadDlg
 
                 End If
                 System.Windows.Forms.Application.DoEvents()
-                MainForm.msg.Text = ""
+                MainForm.MessageLabel.Text = ""
             End If
 
             If Node.Tag = "scanserver" Then
@@ -189,7 +189,7 @@ Public Class frmAccLoadDlg
                 End If
                 'if the node is a server or a workstation
                 'call the collect function
-                MainForm.msg.Text = "Searching shares inServers/Workstations '" & Node.Text & "' ..."
+                MainForm.MessageLabel.Text = "Searching shares inServers/Workstations '" & Node.Text & "' ..."
                 If Node.Tag = "scanserver" Then
                     Dim strServerToSend As String
                     Dim strDCToSend As String
@@ -244,7 +244,7 @@ Public Class frmAccLoadDlg
                     TraverseEachServerNodeAndEnumerateUsers(Node)
                 End If
                 System.Windows.Forms.Application.DoEvents()
-                MainForm.msg.Text = ""
+                MainForm.MessageLabel.Text = ""
             End If
         End If
 

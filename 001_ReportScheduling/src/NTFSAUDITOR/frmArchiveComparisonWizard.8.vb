@@ -133,7 +133,7 @@ Partial Public Class frmArchiveComparisonwizard
     ''' Remove also drops every child of the selected node, so removing a server drops its chosen
     ''' time periods.
     ''' </summary>
-    Private Sub OnRemoveRefServerTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdRemoveRefServerTimeByreports.Click
+    Private Sub OnRemoveRefServerTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ExportButton.Click
         Try
             Me.LeftTreeView.SelectedNode.Remove()
         Catch ex As Exception

@@ -26,11 +26,11 @@ Partial Public Class frmArchiveComparisonwizard
         Return bRV
     End Function
 
-    Private Sub OnCategorySelectionLoad(ByVal sender As Object, ByVal e As EventArgs) Handles drv.Click
+    Private Sub OnCategorySelectionLoad(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click
         TogglePanelForSteps(DatabaseHelper.SelectedCategory)
     End Sub
 
-    Private Sub OnCategorySelectionReports(ByVal sender As Object, ByVal e As EventArgs) Handles drw.Click
+    Private Sub OnCategorySelectionReports(ByVal sender As Object, ByVal e As EventArgs) Handles FinishButton.Click
         TogglePanelForStepsBackWard(DatabaseHelper.SelectedCategory)
     End Sub
 
@@ -42,7 +42,7 @@ Partial Public Class frmArchiveComparisonwizard
         LoadItemWithProgress("Start")
     End Sub
 
-    Private Sub OnCloseRequested(ByVal sender As Object, ByVal e As EventArgs) Handles drt.Click
+    Private Sub OnCloseRequested(ByVal sender As Object, ByVal e As EventArgs) Handles BackButton.Click
         GetCloseConfirmation()
     End Sub
 
@@ -231,7 +231,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub OnArchiveNodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles drz.NodeMouseClick
+    Private Sub OnArchiveNodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles SourceTreeView.NodeMouseClick
         Try
             ' Only archive name nodes load dates. A click on the root does nothing.
             If e.Node.Name <> "ArchiveNamesRootNode" Then

@@ -124,7 +124,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub OnBrowseExportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BrowseButton.Click
+    Private Sub OnBrowseExportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CompareButton.Click
         ' FilterTextBox holds the export folder that RunComparison passes as Exportpath.
         BrowseFolderToTextBox(FilterTextBox)
     End Sub

@@ -271,7 +271,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Function
 #End Region
 
-    Private Sub CollapseRightPanel(sender As Object, e As EventArgs) Handles Panel146.Click
+    Private Sub CollapseRightPanel(sender As Object, e As EventArgs) Handles RefreshToolStripButton.Click
         ArchiveSplitContainer.Panel2Collapsed = True
     End Sub
     Public Sub LoadSelectedreportsinTreeview(ByVal trvReference As TreeView, ByRef selectedreports As List(Of String))

@@ -113,7 +113,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub CollapseComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton4.Click
+    Private Sub CollapseComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveToolStripButton.Click
         Try
             ' The status strip takes the place of the collapsed comparison panel.
             ' ShowComparisonPanel reverses both steps.
@@ -125,7 +125,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
 
-    Private Sub ShowComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolstripShowReports.Click
+    Private Sub ShowComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenToolStripButton.Click
         Try
             RightSplitContainer.Panel2Collapsed = False
             StatusToolStrip.Visible = False
@@ -134,7 +134,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub ShowCompReportsStrip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonClose.Click
+    Private Sub ShowCompReportsStrip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripButton.Click
         Try
             ' Collapsing the report panel shows this strip so the panel can be opened again from
             ' it. HideCompReportsStrip reverses both steps.
@@ -145,7 +145,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub HideCompReportsStrip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonShowReportWizard.Click
+    Private Sub HideCompReportsStrip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StepButton.Click
         Try
             OuterSplitContainer.Panel2Collapsed = False
             ToolStripShowCompReports.Visible = False

@@ -158,11 +158,11 @@ Partial Public Class frmBRWizard
         ' expansions exit here.
         If tvnExpanded.FirstNode.ImageKey <> "torch" Then Exit Sub
 
-        MainForm.msg.Text = "Searching servers in '" & tvnExpanded.Text & "' domain..."
+        MainForm.MessageLabel.Text = "Searching servers in '" & tvnExpanded.Text & "' domain..."
         FillTreeWithComputersEX(tvwDomServers, tvnExpanded, False, "unchecked", "", True)
         ' Lets pending messages run before the status text is cleared.
         System.Windows.Forms.Application.DoEvents()
-        MainForm.msg.Text = ""
+        MainForm.MessageLabel.Text = ""
     End Sub
 
     Private Sub OnDomServersKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwDomServers.KeyDown

@@ -42,7 +42,7 @@ Partial Class frmBRWizardForPermission
     Public WithEvents lblInfo As System.Windows.Forms.Label
     Public WithEvents fraReportSelection As System.Windows.Forms.Panel
     Public WithEvents tvwBuiltinReport As System.Windows.Forms.TreeView
-    Friend WithEvents AddServerButton As System.Windows.Forms.Button
+    Friend WithEvents AddServer As System.Windows.Forms.Button
     Public WithEvents lvwAccountsList As System.Windows.Forms.ListView
     Friend WithEvents AllUsersRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents LocalRadioButton As System.Windows.Forms.RadioButton

@@ -21,10 +21,10 @@ Partial Public Class frmBRWizardForPermission
     Private Sub BrowseImportFile(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdImportFolderUNCPathFromFile.Click
         On Error GoTo ErrHandler
         ' Clearing the file name keeps the dialog from offering the previous pick.
-        My.Forms.MainForm.dlgOpenFile.FileName = ""
-        My.Forms.MainForm.dlgOpenFile.Filter = "Text Documents (*.txt)|*.txt"
-        If My.Forms.MainForm.dlgOpenFile.ShowDialog() = DialogResult.OK Then
-            _importFilePath = My.Forms.MainForm.dlgOpenFile.FileName
+        My.Forms.MainForm.OpenFileDialog1.FileName = ""
+        My.Forms.MainForm.OpenFileDialog1.Filter = "Text Documents (*.txt)|*.txt"
+        If My.Forms.MainForm.OpenFileDialog1.ShowDialog() = DialogResult.OK Then
+            _importFilePath = My.Forms.MainForm.OpenFileDialog1.FileName
         End If
 
         If Not ISEmpty(_importFilePath) Then
@@ -341,7 +341,7 @@ ErrHandler0:
         End If
     End Sub
 
-    Private Sub ShowEnterpriseSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSelectFromEnterprise.Click
+    Private Sub ShowEnterpriseSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddServer.Click
         On Error Resume Next
         IsInputAlreadyGiven = True
         _searchCriteria.IsPermissionsReport = True

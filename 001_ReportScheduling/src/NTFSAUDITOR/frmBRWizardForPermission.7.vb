@@ -366,7 +366,7 @@ Partial Public Class frmBRWizardForPermission
         cmdCancel.Enabled = If(lvwSelectedAccounts.Items.Count > 0, True, False)
     End Sub
 
-    Private Sub ShowAccountTooltip(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblAddAccount.Click
+    Private Sub ShowAccountTooltip(ByVal sender As Object, ByVal e As System.EventArgs) Handles ClearSelectionButton.Click
         ShowTooltip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", SearchTextBox, "Specify User/Group Accounts", System.Windows.Forms.ToolTipIcon.Info)
         ShowTooltip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", SearchTextBox, "Specify User/Group Accounts", System.Windows.Forms.ToolTipIcon.Info)
     End Sub
@@ -556,7 +556,7 @@ Partial Public Class frmBRWizardForPermission
     Private Sub OnPlaceholderPaint(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.PaintEventArgs) Handles frUserListServerSelection.Paint
 
     End Sub
-    Private Sub AddDomainsFromForestClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdAddDomain.Click
+    Private Sub AddDomainsFromForestClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BrowseButton2.Click
         Try
             If (ADConnectionManager.EnumerateDomainsInForest()) Then
                 DatabaseHelper.FillTreeWithDomains(tvwUserListServers, False, False, "computers", False)

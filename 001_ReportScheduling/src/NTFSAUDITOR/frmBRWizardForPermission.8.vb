@@ -191,7 +191,7 @@ ErrHandler:
         Loop
     End Sub
 
-    Private Sub OnLoadDomainAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dvb.Click
+    Private Sub OnLoadDomainAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportButton.Click
         Dim frmUserDomainLoad As New frmAccLoadDlg
 
         Dim result As DialogResult

@@ -44,9 +44,6 @@ Partial Public Class frmBRWizardForPermission
     Friend WithEvents _userCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents _localGroupCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents _globalGroupCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents _label9 As System.Windows.Forms.Label
-    Friend WithEvents _label3 As System.Windows.Forms.Label
-    Friend WithEvents _label6 As System.Windows.Forms.Label
     Friend WithEvents _foldersPanel As System.Windows.Forms.Panel
     Friend WithEvents _importFolderPathButton As System.Windows.Forms.Button
     Friend WithEvents _hideIdenticalCheckBox As System.Windows.Forms.CheckBox
@@ -55,12 +52,10 @@ Partial Public Class frmBRWizardForPermission
     Friend WithEvents _folderPathTextBox As System.Windows.Forms.TextBox
     Friend WithEvents _addFolderButton As System.Windows.Forms.Button
     Friend WithEvents _foldersListView As System.Windows.Forms.ListView
-    Friend WithEvents _label1 As System.Windows.Forms.Label
     Friend WithEvents _bannerLabel As System.Windows.Forms.Label
     Friend WithEvents _infoLabel As System.Windows.Forms.Label
     Friend WithEvents _reportSelectionPanel As System.Windows.Forms.Panel
     Friend WithEvents _builtinReportTree As System.Windows.Forms.TreeView
-    Friend WithEvents _addServerButton As System.Windows.Forms.Button
     Friend WithEvents _profileComputerRadio As System.Windows.Forms.RadioButton
     Friend WithEvents _selectServerRadio As System.Windows.Forms.RadioButton
     Friend WithEvents _editProfileButton As System.Windows.Forms.Button
@@ -83,21 +78,17 @@ Partial Public Class frmBRWizardForPermission
     Friend WithEvents _addDomainToolButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents _includeSidCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents _includeMembershipCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents _browseButton As System.Windows.Forms.Button
     Friend WithEvents _imageList16 As System.Windows.Forms.ImageList
     Friend WithEvents _label5 As System.Windows.Forms.Label
     Friend WithEvents _comboBox1 As System.Windows.Forms.ComboBox
     Friend WithEvents _descriptionGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents _descriptionTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _removeButton As System.Windows.Forms.Button
     Friend WithEvents _label7 As System.Windows.Forms.Label
     Friend WithEvents _savedUserProfilesCombo As System.Windows.Forms.ComboBox
     Friend WithEvents _label8 As System.Windows.Forms.Label
-    Friend WithEvents _resetButton As System.Windows.Forms.Button
     Friend WithEvents _button1 As System.Windows.Forms.Button
     Friend WithEvents _infoToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents _savedShareProfilesCombo As System.Windows.Forms.ComboBox
-    Friend WithEvents _label10 As System.Windows.Forms.Label
     Friend WithEvents _shareProfileInfoButton As System.Windows.Forms.Button
     Friend WithEvents _label2 As System.Windows.Forms.Label
     Private Const _formIdentifier As String = "NTFSAUDITOR-Main-frmBRWizardForPermission"

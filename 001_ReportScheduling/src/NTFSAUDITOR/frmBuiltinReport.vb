@@ -158,7 +158,7 @@ Public Class frmBuiltinReport
             ' Requires Parent to be set before Load. Example: a parent width of 1200 gives 1200 -
             ' 200 = 1000. When the action pane timer is running, the width gains the pane width,
             ' loses the splitter width and loses 3 more pixels.
-            Me.Width = CInt(Me.Parent.DisplayRectangle.Width - (Me.Parent.DisplayRectangle.Width / 6) + (MainForm.fraActionPane.Width) - (MainForm.picSplitter.Width) - 3)
+            Me.Width = CInt(Me.Parent.DisplayRectangle.Width - (Me.Parent.DisplayRectangle.Width / 6) + (MainForm.fraActionPane.Width) - (MainForm.Splitter1.Width) - 3)
         Else
             Me.Width = CInt(Me.Parent.DisplayRectangle.Width - (Me.Parent.DisplayRectangle.Width / 6))
         End If
@@ -663,7 +663,7 @@ L2:
             ' Prepares the shared main-form context menu for the grid before it is shown.
             DatabaseHelper.SetMenuFor("Grid", 0, 0)
 
-            Grd1.ContextMenuStrip = MainForm.gridContextMenu
+            Grd1.ContextMenuStrip = MainForm.mnuContextMenu
             Grd1.ContextMenuStrip.Show(Grd1, New System.Drawing.Point(e.X, e.Y))
             Grd1.ContextMenuStrip.Close()
 

@@ -87,7 +87,7 @@ Public Class frmPowerSearchReports
             ' The form is sized from its parent, so Me.Parent must be set when Load runs. A
             ' 1200-pixel-wide parent gives 1200 - 200 = 1000. With the action pane timer on, a
             ' 250-pixel pane and a 4-pixel splitter, it gives 1000 + 250 - 4 - 3 = 1243.
-            Me.Width = Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6 + MainForm.fraActionPane.Width - MainForm.frmSplitter.Width - 3
+            Me.Width = Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6 + MainForm.fraActionPane.Width - MainForm.Splitter1.Width - 3
 
         Else
             Me.Width = Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6
@@ -600,7 +600,7 @@ L2:
         If e.Button = Windows.Forms.MouseButtons.Right Then
             Grd1.Focus()
             SetMenuFor("Grid", 0, 0)
-            Grd1.ContextMenuStrip = MainForm.mnu
+            Grd1.ContextMenuStrip = MainForm.mnuContextMenu
             Grd1.ContextMenuStrip.Show(Grd1, New Point(e.X, e.Y))
             Grd1.ContextMenuStrip.Close()
         End If

@@ -46,7 +46,7 @@ Partial Public Class frmPowerSearchWizard
         End Try
     End Sub
 
-    Private Sub LoadLocalAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles edp.Click
+    Private Sub LoadLocalAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MoveUpButton.Click
         Try
 
         Catch ex As Exception
@@ -57,12 +57,6 @@ Partial Public Class frmPowerSearchWizard
 #End Region
 
 #Region " Methods "
-    ''' <summary>
-    ''' Both dictionaries must be set before "AddAllDCAccounts" starts. If either is Nothing,
-    ''' reading Keys throws, and the handler only logs it.
-    ''' </summary>
-    Public Property SelectedDC As Dictionary(Of String, String)
-    Public Property SelectedWk As Dictionary(Of String, String)
 
     Public Sub AddAllItems()
         Try

@@ -10,7 +10,7 @@ Partial Public Class frmPowerSearchWizard
     ''' Removes every selected account and then reselects the last remaining one. This way the next
     ''' click on Remove has a target without the user picking again.
     ''' </summary>
-    Private Sub RemoveSelectedAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RemoveAccountsButton.Click
+    Private Sub RemoveSelectedAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MoveDownButton.Click
         Try
             Dim objListItem As ListViewItem
             If lvwSelectedAccounts.Items.Count > 0 Then
@@ -31,7 +31,7 @@ Partial Public Class frmPowerSearchWizard
     ''' Adds the trimmed account name when it passes validation and is not already listed. It
     ''' reports an empty, invalid or repeated name in a message box.
     ''' </summary>
-    Private Sub AddAccount(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddAccountButton.Click
+    Private Sub AddAccount(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ClearAccountsButton.Click
         Dim blnUserNameOk As Boolean
         Dim strGroupName As String
         Dim strMessage As String = String.Empty
@@ -83,7 +83,7 @@ Partial Public Class frmPowerSearchWizard
         End Try
     End Sub
 
-    Private Sub ShowAccountHelp(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AccountHelpButton.Click
+    Private Sub ShowAccountHelp(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddAccountButton.Click
         ' Lines are split with vbCrLf so the tip shows the three account formats on separate lines
         ' under the text box.
         ShowToolTip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", AccountNameTextBox, "Specify User/Group Accounts", ToolTipIcon.Info)
@@ -94,7 +94,7 @@ Partial Public Class frmPowerSearchWizard
     ''' Opens the account picker modally. Accounts are collected from its server tree only when the
     ''' dialog returns OK.
     ''' </summary>
-    Private Sub BrowseAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BrowseAccountsButton.Click
+    Private Sub BrowseAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SearchButton.Click
         Dim frmAccount As New frmAccLoadDlg()
 
         Dim ret As DialogResult

@@ -5,7 +5,6 @@ Namespace NTFSAUDITOR
 Partial Public Class frmPowerSearchWizard
     Inherits System.Windows.Forms.Form
 
-    Public Overloads Property ACEOption() As String
 
     ''' <summary>
     ''' "DACL" shows ContentPanel and selects Report255, "SACL" shows FooterPanel and selects
@@ -183,7 +182,7 @@ Partial Public Class frmPowerSearchWizard
     ''' <summary>
     ''' Clears only the collected accounts; lvwFolders and _sharedFolders are left as they are.
     ''' </summary>
-    Private Sub HandleResetClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdReset.Click
+    Private Sub HandleResetClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ExportButton.Click
         Try
             If lvwSelectedAccounts.Items.Count > 0 Then
                 lvwSelectedAccounts.Items.Clear()
@@ -198,13 +197,13 @@ Partial Public Class frmPowerSearchWizard
     End Sub
 
 
-    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles btnHelpProfile.Click
+    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ImportButton.Click
         DatabaseHelper.ShowTipForUserProfile(HintToolTip, AccountComboBox, AccountComboBox)
     End Sub
     ''' <summary>
     ''' Differs from ShowProfileTip only in the third argument.
     ''' </summary>
-    Private Sub ShowTargetProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles btnHelpSelectedProf.Click
+    Private Sub ShowTargetProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ResetButton.Click
         DatabaseHelper.ShowTipForUserProfile(HintToolTip, AccountComboBox, SortComboBox)
     End Sub
     ''' <summary>

@@ -176,12 +176,12 @@ Partial Public Class frmPowerSearchWizard
         ' servers have not been loaded.
         If objTreeNode.FirstNode.ImageKey = "torch" Then
 
-            MainForm.msg.Text = "Searching servers in '" & objTreeNode.Text & "' domain..."
+            MainForm.MessageLabel.Text = "Searching servers in '" & objTreeNode.Text & "' domain..."
 
             ' DoEvents lets the status text paint before it is cleared.
             System.Windows.Forms.Application.DoEvents()
 
-            MainForm.msg.Text = ""
+            MainForm.MessageLabel.Text = ""
 
         End If
     End Sub
@@ -244,11 +244,11 @@ Partial Public Class frmPowerSearchWizard
 
         If objTreeNode.FirstNode.ImageKey = "torch" Then
 
-            MainForm.msg.Text = "Searching servers in '" & objTreeNode.Text & "' domain..."
+            MainForm.MessageLabel.Text = "Searching servers in '" & objTreeNode.Text & "' domain..."
 
             System.Windows.Forms.Application.DoEvents()
 
-            MainForm.msg.Text = ""
+            MainForm.MessageLabel.Text = ""
 
         End If
 
@@ -491,12 +491,12 @@ Partial Public Class frmPowerSearchWizard
     Private Sub ImportFolderPathsFromFile(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdImportFolderUNCPathFromFile.Click
         On Error GoTo CmdImportFolderUNCPathFromFileError
 
-        MainForm.dlgCommonDialog.FileName = ""
-        MainForm.dlgCommonDialog.Filter = "Text Documents (*.txt)|*.txt"
-        If MainForm.dlgCommonDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then     'Checking whether the user cancelled the operation
+        MainForm.OpenFileDialog1.FileName = ""
+        MainForm.OpenFileDialog1.Filter = "Text Documents (*.txt)|*.txt"
+        If MainForm.OpenFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then     'Checking whether the user cancelled the operation
             ' _currentDomain holds the import file path. On cancel it keeps any earlier value, and
             ' Prepare reads it.
-            _currentDomain = MainForm.dlgCommonDialog.FileName 'Copy file name if not cancel
+            _currentDomain = MainForm.OpenFileDialog1.FileName 'Copy file name if not cancel
         End If
 
         If Not DatabaseHelper.ISEmpty(_currentDomain) Then

@@ -173,7 +173,7 @@ Partial Public Class frmPowerSearchWizard
         If lvwFolders.Items.Count > 0 Then lvwFolders.Items(0).Selected = True
     End Sub
 
-    Private Sub OnEnterpriseSharesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles IvleU.Click
+    Private Sub OnEnterpriseSharesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddServer.Click
         On Error Resume Next
         DatabaseHelper.IsInputAlreadyGiven = True
         _searchInfo.IsPermissionsReport = True

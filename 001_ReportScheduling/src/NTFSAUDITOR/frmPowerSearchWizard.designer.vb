@@ -108,7 +108,6 @@ Partial Class frmPowerSearchWizard
     Private _isExportRequested As Boolean
     Private _reportSelection As BuiltinReportSelectionInfo
     Private _isSearchEnabled As Boolean
-    Private Const FolderEntryHint As String = "Enter the full path of a Share or Shared Folder. Click Add From to load the list of shares, Import to import a list of UNC folder paths from a text file. Select a folder in the list below and Click Edit Folder Options to modify the default properties for scanning each folder."
     Private _aceOptionValue As String
 End Class
 End Namespace

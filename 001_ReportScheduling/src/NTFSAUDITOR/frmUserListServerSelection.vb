@@ -207,10 +207,10 @@ Public Class frmUserListServerSelection
         ' A first child with the "torch" image marks a domain whose computers are not loaded yet;
         ' only then is the directory queried.
         If expandedNode.FirstNode.ImageKey = "torch" Then
-            MainForm.msg.Text = "Searching servers in '" & expandedNode.Text & "' domain..."
+            MainForm.MessageLabel.Text = "Searching servers in '" & expandedNode.Text & "' domain..."
             Call DatabaseHelper.FillTreeWithComputers_OnlyWORKSTATIONS(tvwUserListServers, expandedNode, False, "greencomputer", "", True)
             Application.DoEvents()
-            MainForm.msg.Text = ""
+            MainForm.MessageLabel.Text = ""
         End If
     End Sub
 

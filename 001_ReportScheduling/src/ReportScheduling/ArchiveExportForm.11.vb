@@ -4,7 +4,6 @@ Namespace ReportScheduling
 Partial Friend Class ArchiveExportForm
 	Inherits System.Windows.Forms.Form
 
-    Const EditRestrictionMessage As String = "You cannot change the scheduled report for 'Permissions Reports' category during edit operation." & vbCrLf & "Click Next to proceed."
 
     Private Sub LoadSharedFolders(ByRef iObjListView As ListView, ByRef sTaskId As String, ByRef sCollection As Collection)
         ' Every error is skipped, so LockWindowUpdate(0) and the cursor reset at the end are

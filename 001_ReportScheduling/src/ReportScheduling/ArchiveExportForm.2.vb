@@ -87,7 +87,7 @@ Partial Friend Class ArchiveExportForm
     Private Sub OnRefreshTriggered(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboday.SelectedIndexChanged
         UpdateScheduleSummary()
     End Sub
-    Private Sub OnRefreshHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboWeek.SelectedIndexChanged
+    Private Sub OnRefreshHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WeekComboBox.SelectedIndexChanged
         UpdateScheduleSummary()
     End Sub
     Private Sub OnReportCategoryChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboReportCategory.SelectedIndexChanged

@@ -201,7 +201,7 @@ Partial Friend Class ArchiveExportForm
             AddReportNodes(TNode)
         Next TNode
     End Sub
-    Private Sub OnSelectReportClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdDomainList3.Click, cmdDomainList0.Click, cmdDomainList1.Click, dts.Click
+    Private Sub OnSelectReportClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdDomainList3.Click, cmdDomainList0.Click, cmdDomainList1.Click, ButtonThree.Click
         Dim objSearchInfo As NTFSAuditorCommon.SearchInfo
         Dim strReportName As String = ""
         Dim ReportId As String = ""

@@ -154,7 +154,7 @@ Partial Friend Class ArchiveExportForm
 		' called only after the saved settings are loaded and ComboBoxSecond has an index, so the
 		' handler sees those values.
 		NextButton_Click(cmdNext, New System.EventArgs())
-		My.Forms.MainForm.msg.Text = ""
+		My.Forms.MainForm.MessageLabel.Text = ""
 	End Sub
 
 	'Description:

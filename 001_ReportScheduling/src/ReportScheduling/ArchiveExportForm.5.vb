@@ -8,7 +8,7 @@ Namespace ReportScheduling
     Partial Friend Class ArchiveExportForm
         Inherits System.Windows.Forms.Form
 
-        Private Sub HandleNextClick()
+        Private Sub HandleNextClick() Handles cmdNext.Click
 
             Dim lStandardTask As Boolean
 
@@ -64,7 +64,7 @@ Namespace ReportScheduling
                 gTaskSettings.HasCustomData = CBool(_currentStepIndex >= 0)
                 _scheduleInfo.m_strTaskParameters = Trim(Me.TxtTaskName.Text)
 
-                My.Forms.MainForm.msg.Text = "Saving task details..."
+                My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
 
                 Dim lSaved As Boolean
                 ' The save result is kept so TaskError is its inverse and the success message
@@ -114,7 +114,7 @@ Namespace ReportScheduling
                 ' the task data.
                 DatabaseHelper.MoveDataForTaskEx("Source", gTaskSettings)
 
-                My.Forms.MainForm.msg.Text = ""
+                My.Forms.MainForm.MessageLabel.Text = ""
 
                 If lSaved = True Then
 

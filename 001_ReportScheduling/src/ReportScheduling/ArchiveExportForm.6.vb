@@ -41,7 +41,7 @@ Namespace ReportScheduling
                 _scheduleInfo.m_strTaskName = Trim(TxtTaskName.Text)
                 gTaskSettings.TaskType = IIf(_isStandardReport, DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin)
                 _scheduleInfo.m_strTaskParameters = Trim(TxtTaskName.Text)
-                My.Forms.MainForm.msg.Text = "Saving task details..."
+                My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
                 ' The save result is kept in TaskError. The success messages below appear only
                 ' when SaveSchedule returned True.
                 blnSaved = SaveSchedule(gTaskSettings.Mode)
@@ -66,7 +66,7 @@ Namespace ReportScheduling
                 gTaskSettings.HasReportRequiringSharesListSelection = False
                 gTaskSettings.HasReportRequiringUsersListSelection = False
                 DatabaseHelper.MoveDataForTaskEx("Source", gTaskSettings)
-                My.Forms.MainForm.msg.Text = ""
+                My.Forms.MainForm.MessageLabel.Text = ""
                 If blnSaved Then
                     If gTaskSettings.Mode = "Create" Then
                         MsgBox("Task created successfully.", MsgBoxStyle.Information, "NTFS Security Auditor")

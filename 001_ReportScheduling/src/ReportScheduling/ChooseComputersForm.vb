@@ -109,7 +109,7 @@ Friend Class ChooseComputersForm
             ' A first child with the "torch" image marks a domain whose servers have not been
             ' loaded yet. Marking runs only once that placeholder is gone after filling.
             If .FirstNode.ImageKey = "torch" Then
-                MainForm.msg.Text = "Searching servers in '" & .Text & "' domain..."
+                MainForm.MessageLabel.Text = "Searching servers in '" & .Text & "' domain..."
 
                 Select Case GStr_SrcFrmName
                     Case "frmComparison1"
@@ -127,7 +127,7 @@ Friend Class ChooseComputersForm
 
                 System.Windows.Forms.Application.DoEvents()
 
-                MainForm.msg.Text = ""
+                MainForm.MessageLabel.Text = ""
             End If
         End With
     End Sub

@@ -182,7 +182,7 @@ Namespace ReportScheduling
                 End If
             ElseIf ocn.GStr_Resource = "EnvironmentInfos" And ShowDialog = True Then
             End If
-            MainForm.msg.Text = "Collecting data for '" & MainForm.ActiveMdiChild.tvwEnterprise.SelectedNode.Text & "'" & IIf(MainForm.ActiveMdiChild.tvwEnterprise.SelectedNode.ImageKey = "greencomputer", " Server", " Domain") & "...     "
+            MainForm.MessageLabel.Text = "Collecting data for '" & MainForm.ActiveMdiChild.tvwEnterprise.SelectedNode.Text & "'" & IIf(MainForm.ActiveMdiChild.tvwEnterprise.SelectedNode.ImageKey = "greencomputer", " Server", " Domain") & "...     "
             LockWindowUpdate(ocn.GFrm.Handle.ToInt32)
             Cursor.Current = Cursors.WaitCursor
             lngHwnd = False

@@ -201,7 +201,7 @@ Friend Class DomainsForm
         If InStr(Tag, "T") = 0 Then Tag = Tag & "T"
 
         ' Set the images in the Tab
-        Call SetImages(Me, MainForm.iml16by16BMP)
+        Call SetImages(Me, MainForm.BitmapImageList16x16)
 
         ' ** Add Toolbar icons
         Call SetToolBarButtonsImage(tbrTools, MainForm.img16by16)
@@ -232,7 +232,7 @@ Friend Class DomainsForm
             ' The width is five sixths of the MDI area, plus the action pane width less the eko
             ' width and 3 when tmrAction runs. For example, with an area of 1200 and panes of 200
             ' and 20, it is 1000 + 200 - 20 - 3 = 1177.
-            Me.Width = (Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6) + MainForm.fraActionPane.Width - MainForm.eko.Width - 3
+            Me.Width = (Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6) + MainForm.fraActionPane.Width - MainForm.Splitter1.Width - 3
         Else
             Me.Width = (Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6)
         End If

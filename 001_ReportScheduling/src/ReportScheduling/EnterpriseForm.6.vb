@@ -224,7 +224,7 @@ Error_Handler:
 		End If
 	End Sub
 	
-	Private Sub OnLoadDomainsClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles eaq.Click
+	Private Sub OnLoadDomainsClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddDomainsButtonControl.Click
 		Dim strloadddomainname As String = ""
 		Dim blnOFDomainOnly As Boolean = False
 		

@@ -65,7 +65,7 @@ Partial Friend Class EnterpriseForm
         End Try
     End Sub
 
-    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles quQLp.Click
+    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles InfoButtonControl.Click
         Call DatabaseHelper.ShowTipForComputerProfile(InfoToolTip, cboScanProfiles, cboScanProfiles)
     End Sub
 

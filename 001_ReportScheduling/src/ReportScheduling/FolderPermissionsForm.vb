@@ -212,13 +212,13 @@ Friend Class FolderPermissionsForm
             Me.Text = TAG_FOLDERS
             lblHideIdenticalPerm.Text = "&Do not display files that have the same permissions as the parent folder"
 
-            oIcon = CType(My.Forms.MainForm.iml16by16BMP.Images.Item("files"), System.Drawing.Bitmap)
+            oIcon = CType(My.Forms.MainForm.BitmapImageList16x16.Images.Item("files"), System.Drawing.Bitmap)
             Me.Icon = System.Drawing.Icon.FromHandle(oIcon.GetHicon)
         ElseIf objectType = ReportConstants.ObjectType.ObjectTypeFolders Then
             Me.Text = TAG_FILES
             lblHideIdenticalPerm.Text = "&Do not display folders that have the same permissions as the parent folder"
 
-            oIcon = CType(My.Forms.MainForm.iml16by16BMP.Images.Item("folders"), System.Drawing.Bitmap)
+            oIcon = CType(My.Forms.MainForm.BitmapImageList16x16.Images.Item("folders"), System.Drawing.Bitmap)
             Me.Icon = System.Drawing.Icon.FromHandle(oIcon.GetHicon)
         End If
         chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked

@@ -133,7 +133,7 @@ Partial Friend Class MainForm
         MnuViewCopyright.Visible = False
 
         'Added to set Help file name in the help provider namespace property.
-        HlpProvider.HelpNamespace = mGlob.CurrentPath("NTFS Security Auditor.chm", True)
+        HelpProvider1.HelpNamespace = mGlob.CurrentPath("NTFS Security Auditor.chm", True)
 
         Me.Text = "NTFS Security Auditor v2.0"
 
@@ -150,13 +150,13 @@ Partial Friend Class MainForm
 
         ' Makes the progress bar a child of the status bar, so HandleResize places it relative to
         ' the status bar.
-        Call DatabaseHelper.SetParent(fennodexProgBar.Handle.ToInt32, SbrMain.Handle.ToInt32)
+        Call DatabaseHelper.SetParent(vssProgBar.Handle.ToInt32, SbrMain.Handle.ToInt32)
 
         Call HidePbar()
         Call LoadReportTree()
 
-        ToolTip1.SetToolTip(Me.LbCloseAction, "Close")
-        ToolTip1.SetToolTip(Me.lbl_AutoHideAction, "Auto Hide")
+        ToolTip1.SetToolTip(Me.pbClose, "Close")
+        ToolTip1.SetToolTip(Me.pbAutoHide, "Auto Hide")
 
         Me.mnuActionPane.Checked = False
         MnuViewTree.Enabled = False
@@ -185,7 +185,7 @@ Partial Friend Class MainForm
             If Me.mnuActionPane.Checked Then
 
                 If IIf(strAutoHide = "Y", True, False) Then
-                    Call lbl_AutoHideAction_Click(Me.lbl_AutoHideAction, New System.EventArgs)
+                    Call lbl_AutoHideAction_Click(Me.pbAutoHide, New System.EventArgs)
                     Me.fraParent.Visible = True
                 Else
                     Me.fraParent.Visible = False

@@ -152,7 +152,7 @@ Partial Friend Class MainForm
     ''' One handler serves many items. The action is picked by each item's Tag, not by the sender,
     ''' and a Tag not listed does nothing.
     ''' </summary>
-    Private Sub OnToolStripMenuItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles builtinreports.Click, standardreports.Click, scheduledtasks.Click, customize.Click, filter.Click, preview.Click, export.Click, exportplus.Click, printplus.Click, schedule.Click, compare.Click, customreport.Click, favorites.Click, print.Click, ToolStripButton77.Click
+    Private Sub OnToolStripMenuItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles builtinreports.Click, standardreports.Click, scheduledtasks.Click, customize.Click, filter.Click, preview.Click, export.Click, exportplus.Click, printplus.Click, schedule.Click, compare.Click, customreport.Click, favorites.Click, print.Click, RefreshMenuItem.Click
         Dim oButton As ToolStripItem
         oButton = CType(sender, ToolStripItem)
         Select Case oButton.Tag
@@ -322,7 +322,7 @@ Partial Friend Class MainForm
     ''' The print button is also wired to the other toolbar handler. That handler has no "print"
     ''' case, so only this one acts on it.
     ''' </summary>
-    Private Sub OnToolStripItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles powerexport.Click, tools.Click, print.Click, HelpButton.Click
+    Private Sub OnToolStripItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles powerexport.Click, tools.Click, print.Click, HelpButton.Click, domains.Click, resourcesEx.Click, builtin.Click
         Dim oButton As ToolStripItem
         oButton = CType(sender, ToolStripItem)
         Select Case oButton.Tag

@@ -13,7 +13,7 @@ Partial Friend Class MainForm
 #Region "Action Pane"
 
 
-    Private Sub OnActionNodeSelected(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnActionNodeSelected(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TvwActionStandard.AfterSelect
         If TvwActionStandard.SelectedNode Is Nothing Then Exit Sub
         ' The name is cleared on every selection so a report picked earlier is not carried into
         ' the next handler call.
@@ -133,12 +133,12 @@ Partial Friend Class MainForm
             If (ActiveMdiChild.Name = "frmDomains") Then Exit Sub
             If (ActiveMdiChild.Name = "frmResources") Then Exit Sub
             SetMenuFor("Main")
-            Me.ContextMenuStrip = ctxMenuStrip
+            Me.ContextMenuStrip = mnuContextMenu
             Me.ContextMenuStrip.Show(Me, New Point(e.X, e.Y))
         End If
     End Sub
 
-    Private Sub OnActionNodeClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs)
+    Private Sub OnActionNodeClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles TvwActionStandard.NodeMouseClick
         ' The clicked node is selected first. The colour reset then clears any search
         ' highlighting.
         TvwActionStandard.SelectedNode = e.Node
@@ -200,31 +200,31 @@ Partial Friend Class MainForm
         arrReportCategories = Nothing
 
     End Sub
-    Private Sub OnActionNodeActivated(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnActionNodeActivated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOpen.Click, cmnuActionOpen.Click
         If TvwActionStandard.SelectedNode IsNot Nothing Then
             ' mSNewSearch is passed as the sender, not the tree.
-            OnActionNodeSelected(mSNewSearch, New EventArgs)
+            OnActionNodeSelected(cmdOpen, New EventArgs)
         End If
     End Sub
 
     Private Sub RunActionShortcut(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        MnuSearchReports_Click(MnuSearchReports, New EventArgs)
+        OnSearchDialogClick(SortMenuItem, New EventArgs)
     End Sub
 
     Private Sub RunStandardAction(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        MnuSearchUser_Click(MnuSearchUser, New EventArgs)
+        OnNewSearchClick(SearchMenuItem, New EventArgs)
     End Sub
 
-    Private Sub SyncMenuChecked(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub SyncMenuChecked(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CMenuForActionPane.Opening
         ' The menu check mirrors _isUpdating each time the menu opens.
         If _isUpdating Then
-            ShowActionPaneMenuItem.Checked = True
+            cmnuActionAutoHide.Checked = True
         Else
-            ShowActionPaneMenuItem.Checked = False
+            cmnuActionAutoHide.Checked = False
         End If
     End Sub
 
-    Private Sub ShowBuiltinReportDialog(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowBuiltinReportDialog(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tblBuiltinPermission.Click, tblBuiltinResource.Click
 
         Dim MObjReportInfo As BuiltinReportSelectionInfo
         Dim frmwizard As Object = Nothing
@@ -289,11 +289,11 @@ Partial Friend Class MainForm
 
     End Sub
 
-    Private Sub OnBuiltinReportMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnBuiltinReportMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBuiltinPermission.Click, mnuBuiltinResource.Click
         ShowBuiltinReportDialog(sender, e)
     End Sub
 
-    Private Sub ShowPowerExportDialog(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowPowerExportDialog(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BuiltinPermissionReports.Click, BuiltinResourceReports.Click, BuiltinUserReports.Click, BuiltinDomainReports.Click
         Refresh()
         Dim GobjTaskProfile As New ScheduledTask
         GobjTaskProfile.Mode = "Create"
@@ -329,7 +329,7 @@ Partial Friend Class MainForm
     ''' <summary>
     ''' This passes the same arguments as ShowScanProfileManagerFromMenu. Keep the two in step.
     ''' </summary>
-    Private Sub ShowScanProfileManager(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowScanProfileManager(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ScanProfileManager111.Click
 
 
         Dim blnret As Boolean
@@ -343,12 +343,12 @@ Partial Friend Class MainForm
         blnret = InvokeScanProfileMgr(intNodeType, tob, objDomainNode, strIsDCMissing, strToolbarSignature)
 
     End Sub
-    Private Sub FindNextInActionTree(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FindNextInActionTree(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFind.Click
 
 
         ' The selection is cleared first so the match is shown only by the colours set below.
         TvwActionStandard.SelectedNode = Nothing
-        If ISEmpty(txtFindinTreeview.Text) Then Exit Sub
+        If ISEmpty(txtFind.Text) Then Exit Sub
         ' cmdFind.Tag is a two-state mode. "Find" rebuilds the match list, and "Find Next" steps
         ' through the existing list. Only ResetFindState puts it back to "Find".
         If cmdFind.Tag = "Find" Then
@@ -362,7 +362,7 @@ Partial Friend Class MainForm
             ' When nothing matches, the list stays Nothing and the mode stays "Find", so the next
             ' press searches again.
             If (_searchMatches Is Nothing) Then
-                MessageBox.Show("The following specified text was not found" & vbCrLf & txtFindinTreeview.Text, "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show("The following specified text was not found" & vbCrLf & txtFind.Text, "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
 
                 If CInt(_searchMatches.Length) > 0 Then
@@ -461,7 +461,7 @@ Partial Friend Class MainForm
 
         ' Matching is a case-insensitive substring test. Nodes are appended parent first, then
         ' children in order, so Find Next walks the tree top to bottom.
-        If node.Text.ToLower.Contains(txtFindinTreeview.Text.ToLower) Then
+        If node.Text.ToLower.Contains(txtFind.Text.ToLower) Then
             If _searchMatches Is Nothing Then
                 ReDim _searchMatches(0)
             Else
@@ -496,7 +496,7 @@ Partial Friend Class MainForm
         Next
     End Sub
 
-    Private Sub OnFindKeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub OnFindKeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtFind.KeyPress
         ' Enter (character 13) runs the same step as the Find button.
         If e.KeyChar = Chr(13) Then
             FindNextInActionTree(Me, New System.EventArgs)
@@ -506,12 +506,12 @@ Partial Friend Class MainForm
     ''' This returns to "Find" mode and clears highlights, so the next press searches the current
     ''' text from scratch.
     ''' </summary>
-    Private Sub ResetFindState(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ResetFindState(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFind.TextChanged
         cmdFind.Tag = "Find"
         ApplyTreeAction(TvwActionStandard, "Color")
     End Sub
 
-    Private Sub ShowArchiveExportDialog(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ArkhivePermissionReportsMenuItem.Click, ArkhiveResourceReportsMenuItem.Click, ArkhiveUserReportsMenuItem.Click
+    Private Sub ShowArchiveExportDialog(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ArchivePermissionsMenuItem.Click, ReportsMenuItem.Click, ArchiveUserGroupsMenuItem.Click, PreviewMenuItem.Click
         Refresh()
         Dim GobjTaskProfile As New ScheduledTask
         GobjTaskProfile.Mode = "Create"
@@ -547,7 +547,7 @@ Partial Friend Class MainForm
     ''' <summary>
     ''' Standard tasks set no report category. Any exception is logged, not shown to the user.
     ''' </summary>
-    Private Sub ShowStandardArchiveReport(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowStandardArchiveReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ArchiveStandardReportsMenuItem.Click
         Try
             Dim GobjTaskProfile As New ScheduledTask
 
@@ -566,7 +566,7 @@ Partial Friend Class MainForm
             mGlob.WriteToLog(Err.Number, Err.Description, "ARKHiveStandardReportsMenuItem1", "ARKHiveStandardReportsMenuItem1_Click")
         End Try
     End Sub
-    Private Sub ShowArchiveComparisonWizard(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ArkhiveComparisonMenuItem.Click
+    Private Sub ShowArchiveComparisonWizard(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FilterMenuItem.Click
         Dim frmArkhiveComparisionwizard As frmArchiveComparisonwizard = Nothing
         frmArkhiveComparisionwizard = New frmArchiveComparisonwizard
 
@@ -577,7 +577,7 @@ Partial Friend Class MainForm
 
     End Sub
 
-    Private Sub ShowHistoryWindow(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HistoryWindowMenuItem.Click
+    Private Sub ShowHistoryWindow(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CustomizeMenuItem.Click
 
         ' A new window is created on each click, so several history windows can be open at once.
         Dim frmbackante As New frmHistoryWindow
@@ -589,11 +589,11 @@ Partial Friend Class MainForm
 
     End Sub
 
-    Private Sub OnPlaceholderMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MnuHelp.Click
+    Private Sub OnPlaceholderMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpMenuItem.Click
 
     End Sub
 
-    Private Sub ShowConfigurationSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConfigurationSettingsMenuItem.Click
+    Private Sub ShowConfigurationSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitMenuItem.Click
         frmConfigurationSettings.ShowDialog()
         frmConfigurationSettings = Nothing
     End Sub

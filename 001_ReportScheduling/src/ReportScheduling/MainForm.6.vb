@@ -10,7 +10,7 @@ Namespace ReportScheduling
 Partial Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub OnScanProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles T2T4r.Click
+    Private Sub OnScanProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SaveMenuItem.Click
         ' Exit Sub below keeps the normal path from falling into the error handler.
         On Error GoTo L0
         DatabaseHelper.InvokeScanProfileMgr(ReportConstants.DialogStyle.ScanProfile)
@@ -19,7 +19,7 @@ L0:
         mGlob.WriteToLog(Err.Number, Err.Description, "mdiARK", "MnuToolScanProfiles_Click")
     End Sub
 
-    Private Sub OnUserProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles T2czp.Click
+    Private Sub OnUserProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles OpenMenuItem.Click
         Try
 
             Dim mObjprofile As New NTFSAuditorDomainScanner.UserProfile
@@ -50,7 +50,7 @@ L0:
     Private Sub OnFirstPlaceholderClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles scheduledtasks.Click
     End Sub
 
-    Private Sub OnNewSearchClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles elg.Click
+    Private Sub OnNewSearchClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SearchMenuItem.Click
         Dim objPowerSearchWizard As NTFSAUDITOR.frmPowerSearchWizard = Nothing
         Dim objPowerSearchReports As NTFSAUDITOR.frmPowerSearchReports = Nothing
         Dim bRSelectionInfo As NTFSAUDITOR.BuiltinReportSelectionInfo = Nothing
@@ -108,7 +108,7 @@ L0:
         End Try
     End Sub
 
-    Private Sub OnSearchDialogClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles elh.Click
+    Private Sub OnSearchDialogClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SortMenuItem.Click
         Dim result As DialogResult = Nothing
         Dim bRSelectionInfo As New NTFSAUDITOR.BuiltinReportSelectionInfo
         Dim AuditInfoSelection As New AuditInfoSelection
@@ -145,7 +145,7 @@ L0:
         End Try
     End Sub
 
-    Private Sub OnShareProfileClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rVpzTZ.Click
+    Private Sub OnShareProfileClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim objSearchInfo As New NTFSAuditorCommon.SearchInfo
         Dim mObjFrmShareProfile As New NTFSAuditorDomainScanner.frmShareProfile
         mObjFrmShareProfile.ShowDialog()
@@ -188,14 +188,14 @@ L0:
 
     Private Sub OnSecondPlaceholderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
     End Sub
-    Private Sub OnThirdPlaceholderClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles u9lpD.Click
+    Private Sub OnThirdPlaceholderClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
     End Sub
 
     Private Sub OnFourthPlaceholderClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EmailToolStripMenuItem.Click
 
     End Sub
 
-    Private Sub OnConfigurationWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles eli.Click
+    Private Sub OnConfigurationWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ColumnsMenuItem.Click
         Try
             Dim objClsconfig As New NTFSAUDITOR.frmStartupWizard(True)
             objClsconfig.ShowDialog()
@@ -213,7 +213,7 @@ L0:
     ''' <summary>
     ''' One handler serves both menu items, so they always open the same manager.
     ''' </summary>
-    Private Sub OnShareProfileManagerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nrkRU.Click, elk.Click
+    Private Sub OnShareProfileManagerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CloseAllMenuItem.Click, CloseMenuItem.Click
         Try
 
             Dim mObjShareProfile As New NTFSAuditorDomainScanner.ShareProfile
@@ -225,7 +225,7 @@ L0:
         End Try
     End Sub
 
-    Private Sub OnAuditingSaclClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles elj.Click
+    Private Sub OnAuditingSaclClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewMenuItem.Click
         Dim objPowerSearchWizard As NTFSAUDITOR.frmPowerSearchWizard = Nothing
         Dim objPowerSearchReports As NTFSAUDITOR.frmPowerSearchReports = Nothing
         Dim bRSelectionInfo As NTFSAUDITOR.BuiltinReportSelectionInfo = Nothing

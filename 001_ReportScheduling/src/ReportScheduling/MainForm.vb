@@ -63,8 +63,8 @@ Partial Friend Class MainForm
     ''' AddHandler.
     ''' </summary>
     Public CdlgPrint As System.Windows.Forms.PrintDialog
-    Friend WithEvents hlpHelpProvider As System.Windows.Forms.HelpProvider
-    Friend WithEvents dlgOpenFileDialog As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents HelpProvider1 As System.Windows.Forms.HelpProvider
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
     Friend WithEvents mnuContextMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents MnuPopupRefresh As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MnuPopupSep1 As System.Windows.Forms.ToolStripSeparator
@@ -81,7 +81,7 @@ Partial Friend Class MainForm
     Friend WithEvents MnuPopupFav As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MnuPopupSep2 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents MnuPopupExport As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents img As System.Windows.Forms.ImageList
+    Friend WithEvents imgPrint As System.Windows.Forms.ImageList
     Friend WithEvents resourcesEx As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents newreports As System.Windows.Forms.ToolStripDropDownButton
     Friend WithEvents sbrPanel As System.Windows.Forms.Panel
@@ -110,7 +110,7 @@ Partial Friend Class MainForm
     Friend WithEvents ImgListTvw As System.Windows.Forms.ImageList
     Friend WithEvents cmdOpen As System.Windows.Forms.Button
     Friend WithEvents fraActionOpenButton As System.Windows.Forms.Panel
-    Friend WithEvents CMenuForActonPane As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents CMenuForActionPane As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents cmnuActionOpen As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents cmnuActionAutoHide As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents cmnuActionClose As System.Windows.Forms.ToolStripMenuItem
@@ -135,11 +135,11 @@ Partial Friend Class MainForm
     Friend WithEvents Splitter1 As System.Windows.Forms.Splitter
     Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ARKHIVE As System.Windows.Forms.ToolStripDropDownButton
-    Friend WithEvents ARKHiveBuiltinreportsMenuItem1 As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ARKHiveStandardReportsMenuItem1 As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ARKHIVEPermissionMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ArchiveBuiltinReportsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ArchiveStandardReportsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ArchivePermissionsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ARKHIVEResourcesMenuItem2 As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ARKHIVEUsergroupsMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ArchiveUserGroupsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ARKHIVEDomainsMenuItem4 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator

@@ -10,8 +10,6 @@ Partial Friend Class PowerExportForm
     "from a text file. Select a folder in the list below and Click Edit Folder Options to modify the default properties for scanning each folder."
 
 
-    Const PermissionsEditWarning As String = "You cannot change the scheduled report for 'Permissions Reports' category during edit operation." & vbNewLine & _
-        "Click Next to proceed."
 
     Private Sub LoadSharedFolders(ByRef objListView As System.Windows.Forms.ListView, ByRef strREportID As String, ByRef colSharedFoldersList As Collection)
 

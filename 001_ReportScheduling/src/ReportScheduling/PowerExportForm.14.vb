@@ -372,10 +372,10 @@ Partial Friend Class PowerExportForm
     Private Sub ImportFolderListFromFile(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdImportFolderUNCPathFromFile.Click
         On Error GoTo errHandler
 
-        MainForm.mFileDialog.FileName = ""
-        MainForm.mFileDialog.Filter = "Text Documents (*.txt)|*.txt"
-        If MainForm.mFileDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            _criteriaText = MainForm.mFileDialog.FileName
+        MainForm.OpenFileDialog1.FileName = ""
+        MainForm.OpenFileDialog1.Filter = "Text Documents (*.txt)|*.txt"
+        If MainForm.OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            _criteriaText = MainForm.OpenFileDialog1.FileName
         End If
         If Not IsNothing(_criteriaText) Then
             mobjProcessingDialog = New ProgressReporter()

@@ -85,7 +85,7 @@ Partial Friend Class PowerExportForm
 	Private Sub HandleReportsRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles dtpStartTime.ValueChanged
 		UpdateScheduleSummary()
 	End Sub
-	Private Sub HandleSettingsRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDWeek.ValueChanged
+	Private Sub HandleSettingsRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles WeekSelector.ValueChanged
 		UpdateScheduleSummary()
 	End Sub
 	Private Sub HandleServerRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDMonthDay.ValueChanged

@@ -8,7 +8,7 @@ Namespace ReportScheduling
     Partial Friend Class PowerExportForm
         Inherits System.Windows.Forms.Form
 
-        Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNewProfile.Click
+        Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles DeleteButton.Click
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
@@ -28,7 +28,7 @@ Namespace ReportScheduling
             End Try
 
         End Sub
-        Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdEditProfile.Click
+        Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BrowseButton.Click
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
@@ -461,7 +461,7 @@ Namespace ReportScheduling
             ' Set last, so Next is enabled exactly when at least one account is in the list.
             cmdNext.Enabled = lvwSelectedAccounts.Items.Count > 0
         End Sub
-        Private Sub ShowAccountTooltip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles picAccountHelp.Click
+        Private Sub ShowAccountTooltip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MoveDownButton.Click
             Dim ToolString As String
             ToolString = "Enter user or group account names for which you" & vbCrLf & _
                          "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & _
@@ -512,7 +512,7 @@ Namespace ReportScheduling
             My.Settings.ReuseEnumeration = Me.EnabledCheckBox.Checked
             My.Settings.Save()
         End Sub
-        Private Sub EditAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdEditAccountProf.Click
+        Private Sub EditAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles TestButton.Click
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
@@ -535,7 +535,7 @@ Namespace ReportScheduling
             End Try
         End Sub
 
-        Private Sub CreateAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCreateAccntProf.Click
+        Private Sub CreateAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles HelpButton.Click
             CreateAccountProfile(DayComboBox)
         End Sub
 

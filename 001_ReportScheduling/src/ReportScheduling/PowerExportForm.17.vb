@@ -14,8 +14,6 @@ Partial Friend Class PowerExportForm
     Inherits Form
 
 #Region " "
-    Public Property SelectedDC As Dictionary(Of String, String)
-    Public Property SelectedWk As Dictionary(Of String, String)
 
     ''' <summary>
     ''' Adds one row per key of dctUserAccounts whose name is not already in objListView. The first
@@ -244,7 +242,7 @@ Partial Friend Class PowerExportForm
         Return bIsValidRunAsName
     End Function
 
-    Private Sub cmdBrowse_Click_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdBrowse.Click
+    Private Sub cmdBrowse_Click_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
         Dim objAccLoadDlg As New frmAccLoadDlg
         Dim frmAccLoadDlg_DialogResult As DialogResult = New DialogResult
         Try

@@ -59,7 +59,7 @@ Partial Friend Class PowerExportForm
         End If
     End Sub
 
-    Private Sub LoadDomainsIntoTree(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAddDomain.Click
+    Private Sub LoadDomainsIntoTree(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddDomainButton.Click
         ' Only the Computer enumeration mode fills the tree. In other modes the button does
         ' nothing.
         If ADConnectionManager.EnumerationMode = 1 Then 'Computer

@@ -110,7 +110,7 @@ Partial Friend Class PowerExportForm
     ''' Runs when the week selection changes. It matches the day handler so the summary stays
     ''' current whichever of the two changes.
     ''' </summary>
-    Private Sub OnRefreshRequested(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboWeek.SelectedIndexChanged
+    Private Sub OnRefreshRequested(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WeekComboBox.SelectedIndexChanged
         UpdateScheduleSummary()
     End Sub
 

@@ -39,7 +39,7 @@ Partial Friend Class PowerExportForm
         End Try
     End Sub
 
-    Private Sub ResetForm(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdReset.Click
+    Private Sub ResetForm(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MoveUpButton.Click
         Try
 
 
@@ -65,11 +65,11 @@ Partial Friend Class PowerExportForm
         End Try
     End Sub
 
-    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInfoEditProfile.Click
+    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SaveButton.Click
         DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, ReportTypeComboBox)
     End Sub
 
-    Private Sub ShowSavedProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInfoUserProf.Click
+    Private Sub ShowSavedProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ClearButton.Click
         DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, TimeZoneComboBox)
     End Sub
 

@@ -373,7 +373,7 @@ Namespace ReportScheduling
 			' The wizard is moved onto its first real step by calling the Next handler directly
 			' once everything above is loaded.
 			Call GoToNextStep(Me.cmdNext, New System.EventArgs())
-			My.Forms.MainForm.msg.Text = ""
+			My.Forms.MainForm.MessageLabel.Text = ""
 		End Sub
 	End Class
 End Namespace

@@ -8,8 +8,6 @@ Partial Friend Class PowerExportForm
 
 #End Region
 
-    Private Const DomainPrompt As String = "For each of the following reports, select the list of domains for which you would like to generate the report. Double-click on a report or click Add Domains. The report for each of the selected domains will be exported as a separate file."
-    Private Const ServerPrompt As String = "For each of the following reports, select the list of servers for which you would like to generate the report. Double-click on a report or click Add Servers. The report for each of the selected servers will be exported as a separate file."
 
     'Variables used to store the current Page Index
 

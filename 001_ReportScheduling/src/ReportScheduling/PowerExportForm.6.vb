@@ -247,7 +247,7 @@ Partial Friend Class PowerExportForm
             gTaskSettings.HasCustomData = _currentStep >= 0
             _advancedTaskInfo.m_strTaskParameters = Trim(TxtTaskName.Text)
 
-            My.Forms.MainForm.msg.Text = "Saving task details..."
+            My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
 
             blnSuccess = CreateScheduledTask(gTaskSettings.Mode)
 
@@ -275,7 +275,7 @@ Partial Friend Class PowerExportForm
 
             DatabaseHelper.MoveDataForTaskEx("Source", gTaskSettings)
 
-            My.Forms.MainForm.msg.Text = ""
+            My.Forms.MainForm.MessageLabel.Text = ""
 
             If blnSuccess = True Then
                 'Check for recorded(existing data). Do it for both create and overwrite.

@@ -133,7 +133,6 @@ Partial Friend Class PowerExportForm
     Private Const ServerAccountPrompt As String = "Select a server to view available users and groups. Click Select Server."
     Private Const AccountListPrompt As String = "Select the list of users and groups for which you would like to generate the permissions report. To view only a desired set of accounts, select the account type using the checkboxes given below and then click Refresh Accounts."
 
-    Private Const FolderPrompt As String = "Enter the full path of a Share or Shared Folder. Click Add From to load the list of shares, Import to import a list of UNC folder paths from a text file. Select a folder in the list below and Click Edit Folder Options to modify the default properties for scanning each folder."
 
     ''' <summary>
     ''' vbCrLf splits the warning onto two lines when shown.

@@ -124,7 +124,7 @@ Partial Friend Class ResourcesForm
             Me.Tag = Me.Tag & "T"   'This is to stop the treeview from expanding more than once
         End If
 
-        SetImages(Me, MainForm.iml16by16BMP)
+        SetImages(Me, MainForm.BitmapImageList16x16)
         SetToolBarButtonsImage(tbrTools, MainForm.img16by16)
 
         ResultsGrid.ColumnCount = 0
@@ -144,7 +144,7 @@ Partial Friend Class ResourcesForm
             ' The form starts at five sixths of the MDI client width. When the action timer runs,
             ' the action pane width is added and the eko width and 3 pixels are taken off. For
             ' example, a 1200-pixel client gives 1200 - 200 = 1000 before that adjustment.
-            Me.Width = Me.Parent.DisplayRectangle.Width() - Me.Parent.DisplayRectangle.Width() / 6 + MainForm.fraActionPane.Width - MainForm.eko.Width - 3
+            Me.Width = Me.Parent.DisplayRectangle.Width() - Me.Parent.DisplayRectangle.Width() / 6 + MainForm.fraActionPane.Width - MainForm.Splitter1.Width - 3
         Else
             Me.Width = Me.Parent.DisplayRectangle.Width() - Me.Parent.DisplayRectangle.Width() / 6
         End If
@@ -221,7 +221,7 @@ Partial Friend Class ResourcesForm
         ' Computers are loaded only when the first child carries the "torch" image key. Nodes with
         ' the "net" key have already exited above.
         If ptrNode.FirstNode.ImageKey = "torch" Then
-            MainForm.msg.Text = "Searching servers in '" & ptrNode.Text & "' domain..."
+            MainForm.MessageLabel.Text = "Searching servers in '" & ptrNode.Text & "' domain..."
             ' With no scan profile the whole domain is enumerated. With a profile, only that
             ' profile's computers are loaded.
             If IsNothing(ScanProfileName) Then
@@ -232,7 +232,7 @@ Partial Friend Class ResourcesForm
             ' Pending messages are processed so the tree repaints before the status text is
             ' cleared.
             DoEvents()
-            MainForm.msg.Text = ""
+            MainForm.MessageLabel.Text = ""
         End If
     End Sub
     Private Sub tvwEnterprise_AfterCollapse(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles tvwEnterprise.AfterCollapse

@@ -133,7 +133,7 @@ Friend Class ScheduleForm
       strTaskname = CStr(flxSchDetails.SelectedRows(0).Cells(0).Value)
     End If
 
-    My.Forms.MainForm.msg.Text = "Loading details of " & DatabaseHelper.Quotes(strTaskname) & "..."
+    My.Forms.MainForm.MessageLabel.Text = "Loading details of " & DatabaseHelper.Quotes(strTaskname) & "..."
 
     ' Nodes.Find matches the node key, which is the trimmed task name. A name without a node makes
     ' the (0) index fail and jumps to ErrHandler. Built-in tasks read their report category first,
@@ -207,7 +207,7 @@ Friend Class ScheduleForm
 		Exit Sub
 ErrHandler:
     ' Clears the loading message set above, which would otherwise stay on the main form.
-    My.Forms.MainForm.msg.Text = vbNullString
+    My.Forms.MainForm.MessageLabel.Text = vbNullString
     Call mGlob.WriteToLog(Err.Number, Err.Description, "frmSchedule", "cmdEditServ_Click")
 	End Sub
 
@@ -545,7 +545,7 @@ LoadErr:
       End If
     End If
 
-    My.Forms.MainForm.msg.Text = "Searcing for scheduled Jobs..."
+    My.Forms.MainForm.MessageLabel.Text = "Searcing for scheduled Jobs..."
 
     Do While Not rsTemp.EOF
       ' Cleared for each row so a failure from an earlier job is not taken for this one.
@@ -599,7 +599,7 @@ LoadErr:
       Call rsTemp.MoveNext()
     Loop
 
-    My.Forms.MainForm.msg.Text = ""
+    My.Forms.MainForm.MessageLabel.Text = ""
 
     ' Selecting the first row gives the Edit and Delete buttons a row to act on while the root is
     ' selected.
@@ -668,7 +668,7 @@ LoadErr:
 			End If
 		End If
 
-		My.Forms.MainForm.msg.Text = "Searcing for scheduled Jobs..."
+		My.Forms.MainForm.MessageLabel.Text = "Searcing for scheduled Jobs..."
 		While Not dtrJobs.EOF
 			Err.Clear()
 			'------------------------------------------------------------------
@@ -721,7 +721,7 @@ LoadErr:
 		varSchedules = Nothing
 		m_oSchedule = Nothing
 		DatabaseHelper.LockWindowUpdate(0)
-		My.Forms.MainForm.msg.Text = ""
+		My.Forms.MainForm.MessageLabel.Text = ""
 
 	End Function
 
