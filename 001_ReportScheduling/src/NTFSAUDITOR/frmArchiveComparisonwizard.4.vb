@@ -769,11 +769,11 @@ Partial Public Class frmArchiveComparisonwizard
         ' data collector. The marquee style is used because no progress amount is reported.
         ' ShowDialog blocks until loading ends.
         ItemToLoad = patha
-        Dim pno As New ProgressDialog
+        Dim pno As New NTFSAuditorDomainScanner.frmProgressDialog
         pno.ProgressIndicator.Style = ProgressBarStyle.Marquee
         pno.CancelButton.Visible = False
 
-        _progressDialog = New ProgressReporter
+        _progressDialog = New NTFSAuditorDomainScanner.ProcessingDialog
         _progressDialog.ProgressDialog = pno
         _progressDialog.DataCollectorObject = Me
         _progressDialog.ShowCancelButton(False)

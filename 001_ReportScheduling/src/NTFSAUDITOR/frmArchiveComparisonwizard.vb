@@ -130,7 +130,7 @@ Partial Public Class frmArchiveComparisonwizard
     ''' The progress reporter is created with the form. Code that uses it can rely on it being
     ''' non-Nothing unless it is reassigned.
     ''' </summary>
-    Private _progressDialog As New ReportScheduling.ProgressReporter()
+    Private _progressDialog As New NTFSAuditorDomainScanner.ProcessingDialog()
     Private _itemToLoadValue As String = String.Empty
     Private ReportNames As New List(Of String)()
     ''' <summary>

@@ -65,7 +65,7 @@ Partial Public Class frmBRWizard
     Friend WithEvents StatusToolTip As System.Windows.Forms.ToolTip
 #End Region
 
-    Private WithEvents mobjProcessingDialog As ReportScheduling.ProgressReporter
+    Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
     ''' <summary>
     ''' Must be set before the form loads, because OnFormLoad reads ReportKey, ReportName and
     ''' ReportCategory from this object.

@@ -25,7 +25,7 @@ Partial Public Class frmBRWizardForPermission
     Public WithEvents Label10 As System.Windows.Forms.Label
     Friend WithEvents BrowseButton As System.Windows.Forms.Button
     Friend WithEvents ServerLabel As System.Windows.Forms.Label
-    Private WithEvents mobjProcessingDialog As ReportScheduling.ProgressReporter
+    Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
 
 #Region "Properties"
     Public Property DCOption() As Integer
@@ -124,7 +124,7 @@ Partial Public Class frmBRWizardForPermission
         Dim int_ReportNumber As Integer
         Cursor.Current = Cursors.WaitCursor
 
-        Me.tvwBuiltinReport.ImageList = AppHost.AppContext.Forms.MainForm.ImgListTvw
+        Me.tvwBuiltinReport.ImageList = My.Forms.MainForm.ImgListTvw
 
         If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MDB Then
             If ADConnectionManager.EnumerationMode = EnumerationType.Domain Then

@@ -135,18 +135,18 @@ ErrorHandler:
                         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                             DatabaseHelper.SaveAccountsListForScanProfile(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
-                            DatabaseHelper.SaveAccountsListForScanProfileSQL(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, "NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name)
+                            DatabaseHelper.SaveAccountsListForScanProfileSQL(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, "NTFSSecurityAuditor-" & My.Computer.Name)
                         End If
                     End If
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                         SaveSharedFolderList(lvwFolders, _selectedReport.ReportKey, _selectedItems, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                     ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
-                        SaveSharedFolders(lvwFolders, _selectedReport.ReportKey, _selectedItems, "NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name)
+                        SaveSharedFolders(lvwFolders, _selectedReport.ReportKey, _selectedItems, "NTFSSecurityAuditor-" & My.Computer.Name)
                     End If
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                         DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(StartupHelpers.GObj_DataHandler.DbName("Reports"), _selectedReport.ReportKey, chkHideIdenticalPermissions.CheckState = CheckState.Checked, StartupHelpers.GObj_DataHandler.GetTableResName("Reports"), chkIncludeMembership.CheckState = CheckState.Checked, chkIncludeSID.CheckState = CheckState.Checked)
                     ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
-                        DatabaseHelper.SaveFolderPermBuiltinReportLevelOptionsSQL("NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name, _selectedReport.ReportKey, chkHideIdenticalPermissions.CheckState = CheckState.Checked, StartupHelpers.GObj_DataHandler.GetTableResName("Reports"), chkIncludeMembership.CheckState = CheckState.Checked, chkIncludeSID.CheckState = CheckState.Checked)
+                        DatabaseHelper.SaveFolderPermBuiltinReportLevelOptionsSQL("NTFSSecurityAuditor-" & My.Computer.Name, _selectedReport.ReportKey, chkHideIdenticalPermissions.CheckState = CheckState.Checked, StartupHelpers.GObj_DataHandler.GetTableResName("Reports"), chkIncludeMembership.CheckState = CheckState.Checked, chkIncludeSID.CheckState = CheckState.Checked)
                     End If
                     ' Folder selection is accepted only after the folders and options have been
                     ' saved.

@@ -206,12 +206,12 @@ Partial Public Class frmBRWizardForPermission
             ' A "torch" first child marks a domain node that has not been filled yet, so servers
             ' are loaded only on its first expansion.
             If .FirstNode.ImageKey = "torch" Then 'if neccessary deal with the dummy node
-                AppHost.AppContext.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & .Text & "' domain..."
+                My.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & .Text & "' domain..."
                 DatabaseHelper.FillTreeWithComputers(tvwSharedFolderListServers, nodX, False, "unchecked", "", True)
                 ' Pending messages are processed so the filled tree repaints before the status
                 ' text is cleared.
                 System.Windows.Forms.Application.DoEvents()
-                AppHost.AppContext.Forms.MainForm.MessageLabel.Text = ""
+                My.Forms.MainForm.MessageLabel.Text = ""
             End If
         End With
     End Sub
@@ -279,10 +279,10 @@ Partial Public Class frmBRWizardForPermission
         Dim nodX As System.Windows.Forms.TreeNode = e.Node
         With nodX
             If .FirstNode.ImageKey = "torch" Then 'if neccessary deal with the dummy node
-                AppHost.AppContext.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & .Text & "' domain..."
+                My.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & .Text & "' domain..."
                 DatabaseHelper.FillTreeWithComputers(tvwUserListServers, nodX, False, "greencomputer", "", True)
                 System.Windows.Forms.Application.DoEvents()
-                AppHost.AppContext.Forms.MainForm.MessageLabel.Text = ""
+                My.Forms.MainForm.MessageLabel.Text = ""
             End If
         End With
     End Sub
@@ -409,9 +409,9 @@ Partial Public Class frmBRWizardForPermission
             ' the entries this form keeps.
             oSharedFolderInfo.SharedFoldersListCollection = _selectedItems
             oSharedFolderInfo.SourceSharedFoldersListview = lvwFolders
-            AppHost.AppContext.Forms.frmFolderOptions.gSharedFolderInfo = oSharedFolderInfo
-            AppHost.AppContext.Forms.frmFolderOptions.ShowDialog()
-            AppHost.AppContext.Forms.frmFolderOptions = Nothing
+            My.Forms.FolderOptionsForm.gSharedFolderInfo = oSharedFolderInfo
+            My.Forms.FolderOptionsForm.ShowDialog()
+            My.Forms.FolderOptionsForm = Nothing
             oSharedFolderInfo = Nothing
         Else
             MessageBox.Show("Select a folder in the list", "NTFS Security Auditor", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information)

@@ -28,10 +28,10 @@ Partial Public Class frmBRWizardForPermission
         End If
 
         If Not ISEmpty(_importFilePath) Then
-            mobjProcessingDialog = New ProgressReporter
+            mobjProcessingDialog = New NTFSAuditorDomainScanner.ProcessingDialog
             mobjProcessingDialog.DialogCaption = "Importing..."
             mobjProcessingDialog.DataCollectorObject = Me
-            mobjProcessingDialog.ProgressDialog = My.Forms.frmProgressDialog
+            mobjProcessingDialog.ProgressDialog = New NTFSAuditorDomainScanner.frmProgressDialog
             mobjProcessingDialog.ShowDialog()
         End If
         Exit Sub
@@ -355,17 +355,18 @@ ErrHandler0:
         Else
             _searchCriteria.EnumObjectType = 2
         End If
-        My.Forms.frmEnterpriseWithShares.gobjReportInfo = _searchCriteria
+        Dim frmEnterpriseWithShares As New DomainTreeForms.DomainTreeForm
+        frmEnterpriseWithShares.gobjReportInfo = _searchCriteria
         Dim dlgRetValue As New DialogResult
 
-        dlgRetValue = My.Forms.frmEnterpriseWithShares.ShowDialog()
+        dlgRetValue = frmEnterpriseWithShares.ShowDialog()
         If dlgRetValue = DialogResult.OK Then
             ' Shares are collected only on OK; a cancelled dialog leaves the list as it was.
-            CollectSelectedShares(My.Forms.frmEnterpriseWithShares.tvwEnterprise, False, True)
+            CollectSelectedShares(frmEnterpriseWithShares.tvwEnterprise, False, True)
         End If
         ' Clearing the default instance makes the next access create a fresh form, so no selection
         ' carries over.
-        My.Forms.frmEnterpriseWithShares = Nothing
+        frmEnterpriseWithShares = Nothing
 
         If Not IsInputFromProgram Then
             ' Keys 222 to 225 go to the user-share path, which acts only above 220; every other

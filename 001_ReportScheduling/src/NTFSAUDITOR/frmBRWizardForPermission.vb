@@ -135,7 +135,7 @@ Partial Public Class frmBRWizardForPermission
     ''' Being WithEvents, the progress dialog's event handlers are attached when it is assigned to
     ''' this field and dropped when the field is set to Nothing or replaced.
     ''' </summary>
-    Friend WithEvents _processingDialog As ProgressReporter
+    Friend WithEvents _processingDialog As NTFSAuditorDomainScanner.ProcessingDialog
     Private _selectedServer As String
     Private _selectedShare As String
     Private _selectedUserGroup As String

@@ -11,7 +11,7 @@ Public Class frmBuiltinReport
     Private mstrReportDBName As String
     Private mstrFieldDisplayName As String
     Private mBuiltinReportselectionInfo As BuiltinReportSelectionInfo
-    Private WithEvents objProcessingDlg As ProgressReporter
+    Private WithEvents objProcessingDlg As NTFSAuditorDomainScanner.ProcessingDialog
     Private mblnIsRefresh As Boolean = False
     Private mstrReportDate As String = String.Empty
 
@@ -238,8 +238,8 @@ Public Class frmBuiltinReport
         ' Stored here so Prepare, run while the modal progress dialog is shown, can pass it on.
         isReferesh = blnRefresh
         Dim objDataCollector As Object
-        objDataCollector = New ProgressDialog
-        objProcessingDlg = New ProgressReporter
+        objDataCollector = New NTFSAuditorDomainScanner.frmProgressDialog
+        objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog
         objProcessingDlg.ProgressDialog = objDataCollector
         objProcessingDlg.DataCollectorObject = Me
         ' Modal; returns only after the dialog closes. A new dialog is created on every

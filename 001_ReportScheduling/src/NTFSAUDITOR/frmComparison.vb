@@ -15,8 +15,8 @@ Public Class frmComparison
     Private compareAllResults As New DataSet
     Private compareInputs As New ComparisonInputs
     Private compareParameterList As New List(Of ComparisonInputs)
-    Private WithEvents objProcessingDlg As New ProgressReporter
-    Private progressForm As New ProgressDialog()
+    Private WithEvents objProcessingDlg As New NTFSAuditorDomainScanner.ProcessingDialog
+    Private progressForm As New NTFSAuditorDomainScanner.frmProgressDialog()
     Private exportFolderPath As String = String.Empty
     Private eventIdentifier As String = String.Empty
     Private cancelledFlag As Boolean = False
@@ -95,9 +95,9 @@ Public Class frmComparison
     ''' </summary>
     Private Sub CreateProcessingDialog(ByVal EventIdentifier As String, Optional ByVal visible As Boolean = False)
         EventId = EventIdentifier
-        Dim objForm As New ProgressDialog()
+        Dim objForm As New NTFSAuditorDomainScanner.frmProgressDialog()
         objForm.CancelButton.Visible = visible
-        objProcessingDlg = New ProgressReporter()
+        objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog()
         objProcessingDlg.ProgressDialog = objForm
         objProcessingDlg.DataCollectorObject = Me
         objProcessingDlg.ShowCancelButton(False)
@@ -157,7 +157,7 @@ Public Class frmComparison
     ''' </summary>
     Public Sub PrcStart(ByVal objInputs As ComparisonInputs)
         Dim objfrmnew As New frmComparison
-        objfrmnew.MdiParent = AppHost.AppContext.Forms.MainForm
+        objfrmnew.MdiParent = My.Forms.MainForm
         objfrmnew.CompareParmater = objInputs
         objfrmnew.Show()
     End Sub

@@ -6,7 +6,7 @@ Public Class frmHistoryWindow
     'To track the module
     Public Const MODULE_NAME As String = "frmHistoryWindow"
     'User define
-    Private WithEvents objProcessingDlg As New ProgressReporter
+    Private WithEvents objProcessingDlg As New NTFSAuditorDomainScanner.ProcessingDialog
 
     Private mstrEventId As String = String.Empty
     Public Property EventId() As String
@@ -24,10 +24,10 @@ Public Class frmHistoryWindow
     ''' </summary>
     Private Sub ShowProcessingDialog(ByVal EvId As String)
         EventId = EvId
-        Dim frmProgress As New ProgressDialog
+        Dim frmProgress As New NTFSAuditorDomainScanner.frmProgressDialog
         frmProgress.ProgressIndicator.Style = ProgressBarStyle.Marquee
         frmProgress.CancelButton.Visible = False
-        objProcessingDlg = New ProgressReporter
+        objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog
         objProcessingDlg.ProgressDialog = frmProgress
         objProcessingDlg.DataCollectorObject = Me
         objProcessingDlg.ShowCancelButton(False)

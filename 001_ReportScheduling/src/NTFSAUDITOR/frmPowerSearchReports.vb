@@ -19,7 +19,7 @@ Public Class frmPowerSearchReports
     Private mstrFieldDisplayName As String
     Private m_objBRSelectionInfo As BuiltinReportSelectionInfo
 
-    Private WithEvents objProcessingDlg As ProgressReporter
+    Private WithEvents objProcessingDlg As NTFSAuditorDomainScanner.ProcessingDialog
     ''' <summary>
     ''' Carries the refresh flag from Collect to Prepare, which passes it to CollectReport.
     ''' </summary>
@@ -171,8 +171,8 @@ Public Class frmPowerSearchReports
         Dim obj As Object
 
         isReferesh = blnRefresh
-        obj = New ProgressDialog
-        objProcessingDlg = New ProgressReporter
+        obj = New NTFSAuditorDomainScanner.frmProgressDialog
+        objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog
         objProcessingDlg.ProgressDialog = obj
         objProcessingDlg.DataCollectorObject = Me
         objProcessingDlg.ShowDialog()

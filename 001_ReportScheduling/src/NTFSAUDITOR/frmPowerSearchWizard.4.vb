@@ -358,12 +358,12 @@ Partial Public Class frmPowerSearchWizard
             objSelectedFolderInfo.SharedFoldersListCollection = _sharedFolders
             objSelectedFolderInfo.SourceSharedFoldersListview = lvwFolders
 
-            frmFolderOptions.gSharedFolderInfo = objSelectedFolderInfo
-            frmFolderOptions.ShowDialog()
+            FolderOptionsForm.gSharedFolderInfo = objSelectedFolderInfo
+            FolderOptionsForm.ShowDialog()
 
             ' Clearing the default instance makes the next edit open a new dialog, not the one
             ' already used.
-            frmFolderOptions = Nothing
+            FolderOptionsForm = Nothing
             objSelectedFolderInfo = Nothing
 
         Else
@@ -500,10 +500,10 @@ Partial Public Class frmPowerSearchWizard
         End If
 
         If Not DatabaseHelper.ISEmpty(_currentDomain) Then
-            mobjProcessingDialog = New ProgressReporter
+            mobjProcessingDialog = New NTFSAuditorDomainScanner.ProcessingDialog
             mobjProcessingDialog.DialogCaption = "Importing..."
             mobjProcessingDialog.DataCollectorObject = Me
-            mobjProcessingDialog.ProgressDialog = frmProgressDialog
+            mobjProcessingDialog.ProgressDialog = New NTFSAuditorDomainScanner.frmProgressDialog
             mobjProcessingDialog.ShowDialog()
 
         End If

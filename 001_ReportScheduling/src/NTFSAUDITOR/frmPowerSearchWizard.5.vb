@@ -189,8 +189,9 @@ Partial Public Class frmPowerSearchWizard
         Else
             _searchInfo.EnumObjectType = CStr(2)
         End If
-        AppHost.AppContext.Forms.frmEnterpriseWithShares.gobjReportInfo = _searchInfo
-        AppHost.AppContext.Forms.frmEnterpriseWithShares.ShowDialog()
+        Dim frmEnterpriseWithShares As New DomainTreeForms.DomainTreeForm
+        frmEnterpriseWithShares.gobjReportInfo = _searchInfo
+        frmEnterpriseWithShares.ShowDialog()
         Dim bIsDomainNotSelected As Boolean = False
 
 
@@ -201,8 +202,8 @@ Partial Public Class frmPowerSearchWizard
             bIsDomainNotSelected = False
         End If
         ' The dialog's tree must be read before the form reference is dropped on the next line.
-        CollectSelectedShares(AppHost.AppContext.Forms.frmEnterpriseWithShares.tvwEnterprise, False, bIsDomainNotSelected)
-        AppHost.AppContext.Forms.frmEnterpriseWithShares = Nothing
+        CollectSelectedShares(frmEnterpriseWithShares.tvwEnterprise, False, bIsDomainNotSelected)
+        frmEnterpriseWithShares = Nothing
         If Not IsInputFromProgram Then
             ' Keys 222–225 go to the user share path and the rest to the server path. Each of
             ' those methods filters the key range again.

@@ -93,6 +93,6 @@ Partial Public Class frmPowerSearchWizard
     ''' reporter to this field moves those handlers to the new instance. Setting it to Nothing
     ''' detaches them, so a discarded reporter no longer reaches this form through those clauses.
     ''' </summary>
-    Private WithEvents mobjProcessingDialog As ReportScheduling.ProgressReporter
+    Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
 End Class
 End Namespace

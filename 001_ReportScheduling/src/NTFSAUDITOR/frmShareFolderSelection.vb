@@ -327,9 +327,9 @@ Public Class frmShareFolderSelection
         mobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShowExceptionAlone
         mobjReportInfo.EnumObjectType = "Reports-Enumeration-Shares"
 
-        frmEnterprise.gobjReportInfo = OBJReportInfo
-        frmEnterprise.ShowDialog()
-        frmEnterprise = Nothing
+        EnterpriseForm.gobjReportInfo = OBJReportInfo
+        EnterpriseForm.ShowDialog()
+        EnterpriseForm = Nothing
 
         If Not blnIsSharedModuleLoaded Then
             ' Search reports reload through the user-share path, others through the server path;

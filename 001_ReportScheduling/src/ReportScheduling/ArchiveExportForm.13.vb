@@ -22,11 +22,11 @@ Partial Friend Class ArchiveExportForm
             End If
             objSharedFolderInfo.SharedFoldersListCollection = _folderCache
             objSharedFolderInfo.SourceSharedFoldersListview = lvwFolders
-            My.Forms.frmFolderOptions.gSharedFolderInfo = objSharedFolderInfo
-            My.Forms.frmFolderOptions.ShowDialog()
+            My.Forms.FolderOptionsForm.gSharedFolderInfo = objSharedFolderInfo
+            My.Forms.FolderOptionsForm.ShowDialog()
             ' Dropping the default instance makes the next access create a fresh form, so no state
             ' from this edit carries over.
-            My.Forms.frmFolderOptions = Nothing
+            My.Forms.FolderOptionsForm = Nothing
             objSharedFolderInfo = Nothing
         End If
 
@@ -473,7 +473,7 @@ Partial Friend Class ArchiveExportForm
             ' Prepare runs the import only when mobjProcessingDialog is set, so the dialog is
             ' assigned before it opens.
             mobjProcessingDialog.DataCollectorObject = Me
-            mobjProcessingDialog.ProgressDialog = My.Forms.frmProgressDialog
+            mobjProcessingDialog.ProgressDialog = New NTFSAuditorDomainScanner.frmProgressDialog
             mobjProcessingDialog.ShowDialog()
         End If
         Exit Sub

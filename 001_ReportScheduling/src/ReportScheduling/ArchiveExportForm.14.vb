@@ -115,30 +115,30 @@ Err_Handler:
                 strInternalTabName = grdSummary.CurrentRow.Cells(0).Value
                 strInternalTabName = GetInternalTabNameFromDisplayTabName(strInternalTabName)
             End If
-            frmReportHosts.gstrReportID = strInternalTabName
-            frmReportHosts.gblnIsForSchdule = True
-            frmReportHosts.gTaskType = IIf(_isStandardReport, TaskType.TaskTypeStandard, TaskType.TaskTypeBuiltin)
-            frmReportHosts.gstrReportTitle = grdSummary.CurrentRow.Cells(0).Value
-            frmReportHosts.gstrTaskName = Trim(TxtTaskName.Text)
+            ReportHostsForm.gstrReportID = strInternalTabName
+            ReportHostsForm.gblnIsForSchdule = True
+            ReportHostsForm.gTaskType = IIf(_isStandardReport, TaskType.TaskTypeStandard, TaskType.TaskTypeBuiltin)
+            ReportHostsForm.gstrReportTitle = grdSummary.CurrentRow.Cells(0).Value
+            ReportHostsForm.gstrTaskName = Trim(TxtTaskName.Text)
 
 
             ' With actions on but neither cell actions nor compact mode set, or with cell actions
             ' on and a click outside columns 1 and 2, gCurrentAction keeps whatever value it
             ' already had.
             If _actionsEnabled = False Then
-                frmReportHosts.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaNone
+                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaNone
             ElseIf _cellActionsEnabled = True Then
                 If e.ColumnIndex = 1 Then
-                    frmReportHosts.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaExportAll
+                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaExportAll
                 ElseIf e.ColumnIndex = 2 Then
-                    frmReportHosts.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaMailAll
+                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaMailAll
                 End If
             ElseIf _compactReportMode = True Then
-                frmReportHosts.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaMailAll
+                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaMailAll
             End If
 
-            frmReportHosts.ShowDialog()
-            frmReportHosts = Nothing
+            ReportHostsForm.ShowDialog()
+            ReportHostsForm = Nothing
 
         End If
     End Sub

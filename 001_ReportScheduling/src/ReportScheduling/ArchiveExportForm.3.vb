@@ -128,9 +128,9 @@ Partial Friend Class ArchiveExportForm
             MsgBox("Criteria settings do not apply to this report", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
             Exit Sub
         End If
-        frmCriteria.gReportSettings = _currentReport
-        frmCriteria.ShowDialog()
-        frmCriteria = Nothing
+        CriteriaSettingsForm.gReportSettings = _currentReport
+        CriteriaSettingsForm.ShowDialog()
+        CriteriaSettingsForm = Nothing
         ' Criteria are saved only if the criteria dialog marked the report dirty.
         If _currentReport.IsDirty Then
             objRpts = CreateObject("ADODB.Connection")
@@ -269,9 +269,9 @@ Partial Friend Class ArchiveExportForm
                 objSearchInfo.MaximumServerSelection = CShort(-1)
             End If
         End If
-        frmEnterprise.gobjReportInfo = objSearchInfo
-        frmEnterprise.ShowDialog()
-        frmEnterprise = Nothing
+        EnterpriseForm.gobjReportInfo = objSearchInfo
+        EnterpriseForm.ShowDialog()
+        EnterpriseForm = Nothing
         objSearchInfo = Nothing
         ' After the dialog closes, the node click handler is raised again so the panes reflect the
         ' new selection.

@@ -122,11 +122,11 @@ FillOnly:
         ' The main window is refreshed after closing so that the active child redraws with the new
         ' column set.
         Close()
-        If Not AppHost.AppContext.Forms.MainForm.ActiveMdiChild Is Nothing Then
-            DatabaseHelper.SetDomain_Host((AppHost.AppContext.Forms.MainForm.ActiveMdiChild).tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource)
+        If Not My.Forms.MainForm.ActiveMdiChild Is Nothing Then
+            DatabaseHelper.SetDomain_Host((My.Forms.MainForm.ActiveMdiChild).tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource)
         End If
-        AppHost.AppContext.Forms.MainForm.ActiveMdiChild.Refresh()
-        DatabaseHelper.NodeClicked(AppHost.AppContext.Forms.MainForm.ActiveMdiChild, False, "", "", False)
+        My.Forms.MainForm.ActiveMdiChild.Refresh()
+        DatabaseHelper.NodeClicked(My.Forms.MainForm.ActiveMdiChild, False, "", "", False)
 ' This is shared cleanup for the normal path and for errors resumed from ErrHand. It releases any
 ' recordset or connection still referenced.
 Leave:
@@ -174,8 +174,8 @@ ErrHand:
             ' The manager name is the resource without its last character, e.g. "Registrys"
             ' becomes "Registry". GStr_Resource must not be empty.
             oManager = DatabaseHelper.CreateObjectForARKManager(.GStr_Resource.Substring(0, Len(.GStr_Resource) - 1))
-            If Not AppHost.AppContext.Forms.MainForm.ActiveMdiChild Is Nothing Then
-                DatabaseHelper.SetDomain_Host(AppHost.AppContext.Forms.MainForm.ActiveMdiChild.tvwEnterprise, .GStr_Resource)
+            If Not My.Forms.MainForm.ActiveMdiChild Is Nothing Then
+                DatabaseHelper.SetDomain_Host(My.Forms.MainForm.ActiveMdiChild.tvwEnterprise, .GStr_Resource)
             End If
             oManager.GObj_DataHandler = StartupHelpers.GObj_DataHandler
             strViewRtype = .GStr_Resource

@@ -211,7 +211,7 @@ L0:
             ATTreeView.Nodes.Clear()
         End If
 
-        ATTreeView.ImageList = AppHost.AppContext.Forms.MainForm.img16by16
+        ATTreeView.ImageList = My.Forms.MainForm.img16by16
 
         If ABWithRoot Then
             If AddRootTreeNode(ATTreeView, GObj_DataHandler.GStr_Resource, ANodeRoot, "net") Then

@@ -50,7 +50,7 @@ Partial Module DatabaseHelper
         ' below has rows to read. Single quotes are doubled so a domain name can sit inside the
         ' SQL literal. The second argument is the list file for Access and the connection name for
         ' SQL Server.
-        If Not HasData(SQL & " where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'", IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.Access, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name)) Then
+        If Not HasData(SQL & " where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'", IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.Access, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
             ARKInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             ARKInfo.ErrorLogFileName = mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
 
@@ -61,7 +61,7 @@ Partial Module DatabaseHelper
                 ' The condition 1=2 is never true, so this opens the servers table with its
                 ' columns but no rows. That recordset is handed to ARKInfo as its SQL Server
                 ' target in place of the list file.
-                If GetSQLRecordSet(lcon, lrec, "NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name, "Select * from [MainDBtblServers] where 1=2") = False Then Exit Function
+                If GetSQLRecordSet(lcon, lrec, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") = False Then Exit Function
                 ARKInfo.rsSQLConnct = lrec
             End If
 
@@ -82,7 +82,7 @@ Partial Module DatabaseHelper
             OpenConnection(CN, mGlob.CurrentPath("ARKMain.lst", True))
             OpenRecordSet(rs, "Select * from tblServers where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'", CN, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
         ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.SQL_SERVER Then
-            If OpenDBConnectionEx(CN, "NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name) Then
+            If OpenDBConnectionEx(CN, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 mGlob.OpenRecordsetEx(CN, rs, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'")
             End If
         End If

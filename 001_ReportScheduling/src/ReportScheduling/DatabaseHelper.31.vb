@@ -31,7 +31,7 @@ Partial Module DatabaseHelper
         If AB_Forced Then
             ATTreeView.Nodes.Clear()
         End If
-        ATTreeView.ImageList = AppHost.AppContext.Forms.MainForm.img16by16
+        ATTreeView.ImageList = My.Forms.MainForm.img16by16
         Dim profileName As String
         Dim computerInfo, computers, domains, domainInfo As Object
         Dim iDomain, iComputer As Integer

@@ -427,8 +427,8 @@ Friend Class DomainsForm
                 objfrmStandardFilter = Nothing
 
             Case customize.Name, MnuPopupCustomize.Name
-                Call frmCustomView.ShowDialog()
-                frmCustomView = Nothing
+                Call CustomViewForm.ShowDialog()
+                CustomViewForm = Nothing
 
             Case email.Name
                 Call GetDomainHost(tvwEnterprise, GObj_DataHandler.GStr_Resource, strHostname, strDomainname)
@@ -568,7 +568,7 @@ ErrHand:
     End Sub
 
     Private Sub MnuPopupPowerExport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MnuPopupPowerExport.Click
-        Call frmSchedule.ShowDialog()
+        Call ScheduleForm.ShowDialog()
     End Sub
 
     Private Sub tsbDomains_Click(ByVal sender As Object, ByVal e As EventArgs)

@@ -213,12 +213,12 @@ ErrHandler:
     ''' </summary>
     Private Sub ShowApplyToDialog(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdApplyTo.Click
         'Apply scan profile to the selected domains
-        My.Forms.frmApplyTo.gApplyToReportsTree = tvwApplyToReports
+        My.Forms.ApplyToReportsForm.gApplyToReportsTree = tvwApplyToReports
 
         'Send the Reports Treeview from Main Screen
-        My.Forms.frmApplyTo.gSourceTree = gobjReportInfo.ReportsTreeview
+        My.Forms.ApplyToReportsForm.gSourceTree = gobjReportInfo.ReportsTreeview
 
-        My.Forms.frmApplyTo.ShowDialog()
+        My.Forms.ApplyToReportsForm.ShowDialog()
     End Sub
 
     Private Sub CloseForm(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdCancel.Click

@@ -232,7 +232,7 @@ Partial Friend Class EnterpriseForm
         If Not _isLoaded Then
             _isLoaded = True
             Me.Refresh()
-            AppHost.AppContext.Forms.MainForm.MessageLabel.Text = "Loading available domains..."
+            My.Forms.MainForm.MessageLabel.Text = "Loading available domains..."
             _allowDomainSelection = gobjReportInfo.AllowDomainSelection
             ' This is a comparison, not an assignment: _isClosing is True only when
             ' MaximumServerSelection is -1.
@@ -249,7 +249,7 @@ Partial Friend Class EnterpriseForm
             Else
                 tvwEnterprise.HideSelection = False
             End If
-            AppHost.AppContext.Forms.MainForm.MessageLabel.Text = ""
+            My.Forms.MainForm.MessageLabel.Text = ""
             Dim strReportName As String
             If gobjReportInfo.IsSearchReport = False Then
                 ' The report name is the part after the first "|". With no "|", InStr returns 0
@@ -263,15 +263,15 @@ Partial Friend Class EnterpriseForm
             DatabaseHelper.LoadSavedProfiles(cboScanProfiles)
             If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
                 If gobjReportInfo.IsDomainReport Then
-                    AppHost.AppContext.Forms.MainForm.MessageLabel.Text = "Loading selected domains..."
+                    My.Forms.MainForm.MessageLabel.Text = "Loading selected domains..."
                     gblnCancelUnload = True
                     LoadSelectedDomainServerDescription(tvwEnterprise, strReportName, gobjReportInfo.IsStandardReport)
                 ElseIf gobjReportInfo.IsSearchReport Then
-                    AppHost.AppContext.Forms.MainForm.MessageLabel.Text = "Loading selected servers..."
+                    My.Forms.MainForm.MessageLabel.Text = "Loading selected servers..."
                     gblnCancelUnload = True
                     LoadTaskHostsIntoTree(tvwEnterprise, gobjReportInfo.TempReportName)
                 Else
-                    AppHost.AppContext.Forms.MainForm.MessageLabel.Text = "Loading selected servers..."
+                    My.Forms.MainForm.MessageLabel.Text = "Loading selected servers..."
                     ' Permissions reports load no saved servers here, so the tree keeps only what
                     ' the fill above produced.
                     If gobjReportInfo.IsPermissionsReport = False Then
@@ -283,7 +283,7 @@ Partial Friend Class EnterpriseForm
                 strProfile = _profileName
                 DatabaseHelper.LoadSelectedScanProfile(strProfile, cboScanProfiles)
             End If
-            AppHost.AppContext.Forms.MainForm.MessageLabel.Text = ""
+            My.Forms.MainForm.MessageLabel.Text = ""
             If tvwEnterprise.Nodes.Count > 1 Then
                 tvwEnterprise.Nodes(0).EnsureVisible()
             End If
@@ -312,7 +312,7 @@ ErrHandler:
         ElseIf gobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaExportServers Then
             lblDescription.Text = "Select a server to view available users and groups."
             tvwEnterprise.CheckBoxes = False
-            tvwEnterprise.ImageList = AppHost.AppContext.Forms.MainForm.img16by16
+            tvwEnterprise.ImageList = My.Forms.MainForm.img16by16
         ElseIf gobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaExportShare Then
             lblDescription.Text = ServerHelpText
             tvwEnterprise.CheckBoxes = True

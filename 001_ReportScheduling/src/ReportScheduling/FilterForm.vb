@@ -108,7 +108,7 @@ Friend Class FilterForm
             ' refreshed so it picks up the saved filter.
             System.Windows.Forms.Application.DoEvents()
             Me.Close()
-            Call DatabaseHelper.NodeClicked(AppHost.AppContext.Forms.MainForm.ActiveMdiChild, False, "", "", False)
+            Call DatabaseHelper.NodeClicked(My.Forms.MainForm.ActiveMdiChild, False, "", "", False)
         End If
     End Sub
 
@@ -208,7 +208,7 @@ Friend Class FilterForm
             ' The last character of GStr_Resource is dropped for the object name, e.g. "Registrys"
             ' becomes "Registry".
             oDomainResObject = DatabaseHelper.CreateObjectForARKManager(.GStr_Resource.Substring(0, Len(.GStr_Resource) - 1))
-            Call DatabaseHelper.SetDomain_Host(CObj(AppHost.AppContext.Forms.MainForm.ActiveMdiChild).tvwEnterprise, .GStr_Resource)
+            Call DatabaseHelper.SetDomain_Host(CObj(My.Forms.MainForm.ActiveMdiChild).tvwEnterprise, .GStr_Resource)
             oDomainResObject.GObj_DataHandler = StartupHelpers.GObj_DataHandler
             If .GStr_Resource = "Registrys" Or .GStr_Tab = "Resources-Folders" Or .GStr_Tab = "Resources-Files" Then
                 Call DatabaseHelper.SetResourceProperties(oDomainResObject, .GStr_Resource)

@@ -201,9 +201,9 @@ Friend Class FolderOptionsForm
             ' The hidden list collects the folders chosen in the apply dialog. Unchecking the box
             ' does not clear it.
             gSharedFolderInfo.ApplyToSharedFoldersListview = lvwApplyToFolders
-            frmApplyFolderOptions.gSharedFolderInfo = gSharedFolderInfo
-            frmApplyFolderOptions.ShowDialog()
-            frmApplyFolderOptions = Nothing
+            ApplyFolderOptionsForm.gSharedFolderInfo = gSharedFolderInfo
+            ApplyFolderOptionsForm.ShowDialog()
+            ApplyFolderOptionsForm = Nothing
         End If
     End Sub
 End Class

@@ -141,7 +141,7 @@ Partial Friend Class MainForm
         Call RefreshData(Keys.F5, ReportConstants.SourceControl2.SourceControlNothing)
     End Sub
     Private Sub ShowPowerExportDialog()
-        frmPowerExport.ShowDialog()
+        PowerExportForm.ShowDialog()
     End Sub
 
 
@@ -175,30 +175,30 @@ Partial Friend Class MainForm
                 ' The new task is filled before the export dialog reads gTaskSettings.
                 MoveDataForTaskEx("Temp", objTask)
                 Dim frmStdExport As New PowerExportForm
-                frmPowerExport.gTaskSettings = objTask
-                frmPowerExport.ShowDialog()
+                PowerExportForm.gTaskSettings = objTask
+                PowerExportForm.ShowDialog()
                 objTask = Nothing
                 ' Clearing the default instance gives the next export a new form that carries no
                 ' earlier task settings.
-                frmPowerExport = Nothing
+                PowerExportForm = Nothing
             Case "scheduledtasks"
-                frmSchedule.ShowDialog()
+                ScheduleForm.ShowDialog()
             Case "arkhivestandardreports"
                 Dim objTask As New ScheduledTask()
                 objTask.Mode = "Create"
                 objTask.TaskType = DatabaseHelper.TaskType.TaskTypeStandard
                 MoveDataForTaskEx("Temp", objTask)
-                frmArchiveExport.gTaskSettings = objTask
-                frmArchiveExport.ShowDialog()
+                ArchiveExportForm.gTaskSettings = objTask
+                ArchiveExportForm.ShowDialog()
                 objTask = Nothing
-                frmArchiveExport = Nothing
+                ArchiveExportForm = Nothing
         End Select
     End Sub
     Public Sub MnuToolCustomize_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolCustomize.Click
         If Not ActiveMdiChild Is Nothing Then
             ' Customize is not offered for the AD reports window.
             If ActiveMdiChild.Name <> "frmADReports" Then
-                frmCustomView.ShowDialog()
+                CustomViewForm.ShowDialog()
             End If
 
         End If
@@ -258,8 +258,8 @@ Partial Friend Class MainForm
 	Private Sub CopyDataHandler()
 		Dim oOldDM As Object = New DataHandler()
 		oOldDM.Copy(GObj_DataHandler)
-		frmSchedule.ShowDialog()
-		frmSchedule = Nothing
+		ScheduleForm.ShowDialog()
+		ScheduleForm = Nothing
 		GObj_DataHandler.Copy(oOldDM)
 		oOldDM = Nothing
 	End Sub

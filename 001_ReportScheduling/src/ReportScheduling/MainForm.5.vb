@@ -307,21 +307,21 @@ Partial Friend Class MainForm
         Else
             GobjTaskProfile.ScheduledReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS
             If sender.Tag = "builtinresourcereports" Then
-                frmPowerExport.SelectedBuiltinReportName = "Shares and Resources"
+                PowerExportForm.SelectedBuiltinReportName = "Shares and Resources"
             ElseIf sender.Tag = "builtinuserreports" Then
-                frmPowerExport.SelectedBuiltinReportName = "Users and Groups"
+                PowerExportForm.SelectedBuiltinReportName = "Users and Groups"
             ElseIf sender.Tag = "builtindomainreports" Then
-                frmPowerExport.SelectedBuiltinReportName = "Domains"
+                PowerExportForm.SelectedBuiltinReportName = "Domains"
             End If
         End If
         ' The task profile goes through MoveDataForTaskEx before the form receives it, so the
         ' dialog sees the prepared settings.
         MoveDataForTaskEx("Temp", GobjTaskProfile)
-        frmPowerExport.gTaskSettings = GobjTaskProfile
-        frmPowerExport.ShowDialog()
+        PowerExportForm.gTaskSettings = GobjTaskProfile
+        PowerExportForm.ShowDialog()
         GobjTaskProfile = Nothing
 
-        frmPowerExport = Nothing
+        PowerExportForm = Nothing
 
 
     End Sub
@@ -526,21 +526,21 @@ Partial Friend Class MainForm
             GobjTaskProfile.ScheduledReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS
 
             If sender.Tag = "arkhivebuiltinresourcereports" Then
-                frmArchiveExport.SelectedBuiltinReportName = "Shares and Resources"
+                ArchiveExportForm.SelectedBuiltinReportName = "Shares and Resources"
             ElseIf sender.Tag = "arkhivebuiltinusergroupreports" Then
-                frmArchiveExport.SelectedBuiltinReportName = "Users and Groups"
+                ArchiveExportForm.SelectedBuiltinReportName = "Users and Groups"
             ElseIf sender.Tag = "arkhivebuiltindomainreports" Then
-                frmArchiveExport.SelectedBuiltinReportName = "Domains"
+                ArchiveExportForm.SelectedBuiltinReportName = "Domains"
             End If
 
         End If
 
         MoveDataForTaskEx("Temp", GobjTaskProfile)
-        frmArchiveExport.gTaskSettings = GobjTaskProfile
-        frmArchiveExport.ShowDialog()
+        ArchiveExportForm.gTaskSettings = GobjTaskProfile
+        ArchiveExportForm.ShowDialog()
         GobjTaskProfile = Nothing
 
-        frmArchiveExport = Nothing
+        ArchiveExportForm = Nothing
 
 
     End Sub
@@ -557,11 +557,11 @@ Partial Friend Class MainForm
             MoveDataForTaskEx("Temp", GobjTaskProfile)
             Dim frmwizard As New ArchiveExportForm
 
-            frmArchiveExport.gTaskSettings = GobjTaskProfile
-            frmArchiveExport.ShowDialog()
+            ArchiveExportForm.gTaskSettings = GobjTaskProfile
+            ArchiveExportForm.ShowDialog()
             GobjTaskProfile = Nothing
 
-            frmArchiveExport = Nothing
+            ArchiveExportForm = Nothing
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "ARKHiveStandardReportsMenuItem1", "ARKHiveStandardReportsMenuItem1_Click")
         End Try

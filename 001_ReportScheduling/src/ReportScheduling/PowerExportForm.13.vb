@@ -321,9 +321,9 @@ errHandler:
             iSharedFolderInfo.SourceSharedFoldersListview = lvwFolders
 
 
-            frmFolderOptions.gSharedFolderInfo = iSharedFolderInfo
-            frmFolderOptions.ShowDialog()
-            frmFolderOptions = Nothing
+            FolderOptionsForm.gSharedFolderInfo = iSharedFolderInfo
+            FolderOptionsForm.ShowDialog()
+            FolderOptionsForm = Nothing
             iSharedFolderInfo = Nothing
             Exit Sub
         End If

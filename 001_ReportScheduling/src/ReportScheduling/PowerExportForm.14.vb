@@ -378,10 +378,10 @@ Partial Friend Class PowerExportForm
             _criteriaText = MainForm.OpenFileDialog1.FileName
         End If
         If Not IsNothing(_criteriaText) Then
-            mobjProcessingDialog = New ProgressReporter()
+            mobjProcessingDialog = New NTFSAuditorDomainScanner.ProcessingDialog()
             mobjProcessingDialog.DialogCaption = "Importing..."
             mobjProcessingDialog.DataCollectorObject = Me
-            mobjProcessingDialog.ProgressDialog = frmProgressDialog
+            mobjProcessingDialog.ProgressDialog = New NTFSAuditorDomainScanner.frmProgressDialog
             mobjProcessingDialog.ShowDialog()
 
         End If
@@ -517,30 +517,30 @@ errHandler:
                 'code done to modify the report id
                 mReportID = DatabaseHelper.GetInternalTabNameFromDisplayTabName(mReportID)
             End If
-            frmReportHosts.gstrReportID = mReportID
-            frmReportHosts.gblnIsForSchdule = True
-            frmReportHosts.gTaskType = IIf(_isStandardReport, DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin)
-            frmReportHosts.gstrReportTitle = grdSummary.CurrentRow.Cells(0).Value
-            frmReportHosts.gstrTaskName = Trim(Me.TxtTaskName.Text)
+            ReportHostsForm.gstrReportID = mReportID
+            ReportHostsForm.gblnIsForSchdule = True
+            ReportHostsForm.gTaskType = IIf(_isStandardReport, DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin)
+            ReportHostsForm.gstrReportTitle = grdSummary.CurrentRow.Cells(0).Value
+            ReportHostsForm.gstrTaskName = Trim(Me.TxtTaskName.Text)
             'code done to tell the controller the action taken from the GUI
             If _clickActionsEnabled = False Then
-                frmReportHosts.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.NoAction
+                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.NoAction
             Else
                 If IsUserGroupMode Then
                     'code done if its a network type of report
                     If eventArgs.ColumnIndex = 1 Then
-                        frmReportHosts.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.UserGroupAction
+                        ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.UserGroupAction
                     ElseIf eventArgs.ColumnIndex = 2 Then
-                        frmReportHosts.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShareQueryAction
+                        ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShareQueryAction
                     End If
                 ElseIf IsSharedFolderMode Then
                     'code done if its any other network report
-                    frmReportHosts.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShareQueryAction
+                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShareQueryAction
 
                 End If
             End If
-            frmReportHosts.ShowDialog()
-            frmReportHosts = Nothing
+            ReportHostsForm.ShowDialog()
+            ReportHostsForm = Nothing
         End If
     End Sub
 

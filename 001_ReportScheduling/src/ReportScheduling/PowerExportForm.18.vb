@@ -10,12 +10,12 @@ Partial Friend Class PowerExportForm
         Dim CurrentNode As System.Windows.Forms.TreeNode
         CurrentNode = eventArgs.Node
         If CurrentNode.FirstNode.ImageKey = "torch" Then
-            AppHost.AppContext.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & CurrentNode.Text & "' domain..."
+            My.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & CurrentNode.Text & "' domain..."
             DatabaseHelper.FillTreeWithComputers(DomainsTree, CurrentNode, False, "greencomputer", "", True)
             ' Pumps pending messages before the status text is cleared, which also lets other UI
             ' events run at this point.
             System.Windows.Forms.Application.DoEvents()
-            AppHost.AppContext.Forms.MainForm.MessageLabel.Text = ""
+            My.Forms.MainForm.MessageLabel.Text = ""
         End If
         Call SelectExistingInputs()
         ' The Next button is enabled or disabled here only for the weekly option, and only when

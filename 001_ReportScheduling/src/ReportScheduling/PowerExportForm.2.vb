@@ -67,7 +67,7 @@ Partial Friend Class PowerExportForm
     Public Property DCOption() As Integer
     Public Property SelectedDC() As Dictionary(Of String, String)
     Public Property SelectedWk() As Dictionary(Of String, String)
-    Private WithEvents mobjProcessingDialog As ProgressReporter
+    Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
     Public Property SelectedBuiltinReportName() As String
 
     ''' <summary>

@@ -464,9 +464,9 @@ Partial Friend Class PowerExportForm
             Exit Sub
         End If
 
-        My.Forms.frmCriteria.gReportSettings = _accountCache
-        My.Forms.frmCriteria.ShowDialog()
-        My.Forms.frmCriteria = Nothing
+        My.Forms.CriteriaSettingsForm.gReportSettings = _accountCache
+        My.Forms.CriteriaSettingsForm.ShowDialog()
+        My.Forms.CriteriaSettingsForm = Nothing
 
         ' Nothing is written unless the criteria dialog marked the cached settings as changed.
         If _accountCache.IsDirty = True Then

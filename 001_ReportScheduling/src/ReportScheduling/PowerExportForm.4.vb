@@ -85,20 +85,21 @@ Namespace ReportScheduling
 			' selection is collected only when the user presses OK. Every other task uses
 			' frmEnterprise and ignores how it was closed.
 			If Me.gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin And Me.gTaskSettings.ScheduledReportCategory = ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
-				My.Forms.frmEnterpriseWithShares.gobjReportInfo = obj_CriteriaData
+				Dim frmEnterpriseWithShares As New DomainTreeForms.DomainTreeForm
+				frmEnterpriseWithShares.gobjReportInfo = obj_CriteriaData
 				Dim i_DialogResult As System.Windows.Forms.DialogResult
-				i_DialogResult = My.Forms.frmEnterpriseWithShares.ShowDialog()
+				i_DialogResult = frmEnterpriseWithShares.ShowDialog()
 				If i_DialogResult = System.Windows.Forms.DialogResult.OK = True Then
-					Call CollectSelectedShares(My.Forms.frmEnterpriseWithShares.tvwEnterprise, False, True)
+					Call CollectSelectedShares(frmEnterpriseWithShares.tvwEnterprise, False, True)
 				End If
 				' Setting a My.Forms instance to Nothing disposes it, so the next ShowDialog gets
 				' a new form with no earlier state. gobjReportInfo must therefore be assigned
 				' again before every call.
-				My.Forms.frmEnterpriseWithShares = Nothing
+				frmEnterpriseWithShares = Nothing
 			Else
-				My.Forms.frmEnterprise.gobjReportInfo = obj_CriteriaData
-				My.Forms.frmEnterprise.ShowDialog()
-				My.Forms.frmEnterprise = Nothing
+				My.Forms.EnterpriseForm.gobjReportInfo = obj_CriteriaData
+				My.Forms.EnterpriseForm.ShowDialog()
+				My.Forms.EnterpriseForm = Nothing
 			End If
 
 			obj_CriteriaData = Nothing

@@ -51,7 +51,7 @@ Namespace ReportScheduling
                 gTaskSettings.TaskType = IIf(_isStandardReport, TaskType.TaskTypeStandard, TaskType.TaskTypeBuiltin)
                 _advancedTaskInfo.m_strTaskParameters = Trim(TxtTaskName.Text)
 
-                AppHost.AppContext.Forms.MainForm.MessageLabel.Text = "Saving task details..."
+                My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
                 ' SaveTask's result only drives TaskError, the message and the XML update. The
                 ' database writes below run whether or not it succeeded.
                 bnlsuccess = SaveTask(gTaskSettings.Mode)
@@ -93,7 +93,7 @@ Namespace ReportScheduling
                 gTaskSettings.HasReportRequiringUsersListSelection = False
                 MoveDataForTaskEx("Source", gTaskSettings)
 
-                AppHost.AppContext.Forms.MainForm.MessageLabel.Text = ""
+                My.Forms.MainForm.MessageLabel.Text = ""
                 If bnlsuccess = True Then
 
                     strBackEndDatabase = String.Empty

@@ -434,7 +434,7 @@ ErrHandler:
         chkHideIdenticalPermissions.Enabled = False
 
         ' Needs the main form and its img16by16 list to be loaded.
-        chkHideIdenticalPermissions.Image = AppHost.AppContext.Forms.MainForm.img16by16.Images("checked")
+        chkHideIdenticalPermissions.Image = My.Forms.MainForm.img16by16.Images("checked")
 
         If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.NTFSAuditor Then
             Me.Text = "Selected Servers/Domains"

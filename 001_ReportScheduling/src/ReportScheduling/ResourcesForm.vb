@@ -326,11 +326,11 @@ Partial Friend Class ResourcesForm
                 ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, , strServer, strDomain, , mstrReportDate)
             Case "print"
             Case "filter", "MnuPopupFilter"
-                frmFilter.ShowDialog(Me)
-                frmFilter = Nothing
+                FilterForm.ShowDialog(Me)
+                FilterForm = Nothing
             Case "customize", "MnuPopupCustomize"
-                frmCustomView.ShowDialog()
-                frmFilter = Nothing
+                CustomViewForm.ShowDialog()
+                FilterForm = Nothing
             Case "email"
                 GetDomainHost(tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource, strServer, strDomain)
                 EmailReportViewerDataEX(Me, ReportViewerSQLQuery, ReportDBName, , strServer, strDomain, , , mstrReportDate)
@@ -430,7 +430,7 @@ Err_tbrTools_ButtonClick:
 
     End Sub
     Private Sub MnuPopupPowerExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuPopupPowerExport.Click
-        frmSchedule.ShowDialog()
+        ScheduleForm.ShowDialog()
     End Sub
     Private Sub tsbmnuAddForest_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
         Try

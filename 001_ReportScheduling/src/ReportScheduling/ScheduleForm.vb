@@ -173,22 +173,22 @@ Friend Class ScheduleForm
 		Call DatabaseHelper.MoveDataForTaskEx("Temp", mCurrTaskSettings)
 
     If mCurrTaskSettings.TaskExportFormat = "Archive" Then
-      With My.Forms.frmArchiveExport
+      With My.Forms.ArchiveExportForm
         .gTaskSettings = mCurrTaskSettings
         .ShowDialog()
       End With
       ' Setting the My.Forms instance to Nothing disposes it, so the next edit gets a fresh dialog
       ' with no state left from this one.
-      My.Forms.frmArchiveExport = Nothing
+      My.Forms.ArchiveExportForm = Nothing
       Me.Refresh()
     Else
-      With My.Forms.frmPowerExport
+      With My.Forms.PowerExportForm
         .gTaskSettings = mCurrTaskSettings
         .ShowDialog()
 
       End With
 
-      My.Forms.frmPowerExport = Nothing
+      My.Forms.PowerExportForm = Nothing
       Me.Refresh()
 
     End If
@@ -1080,29 +1080,29 @@ EndGetParentNode:
             ' shared folders. With hosts only, the link opens the host list.
             If m_bHasReportWhichRequiresUsersSelection Then
               If eventArgs.ColumnIndex = 1 Then
-                My.Forms.frmReportHosts.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowUsers
+                My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowUsers
               ElseIf eventArgs.ColumnIndex = 2 Then
-                My.Forms.frmReportHosts.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowHosts
+                My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowHosts
               End If
             ElseIf m_bHasReportWhichRequiresHostSelection Then
-              My.Forms.frmReportHosts.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowHosts
+              My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowHosts
             End If
           Else
             strInternalRptName = CStr(flxSchDetails.CurrentRow.Cells(0).Value)
             strInternalRptName = DatabaseHelper.GetInternalTabNameFromDisplayTabName(strInternalRptName)
-            My.Forms.frmReportHosts.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_Report
+            My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_Report
 
           End If
 
-          My.Forms.frmReportHosts.gstrReportID = strInternalRptName
+          My.Forms.ReportHostsForm.gstrReportID = strInternalRptName
 
-          My.Forms.frmReportHosts.gblnIsForSchdule = False
-          My.Forms.frmReportHosts.gTaskType = CType(IIf(tvwEnterprise.SelectedNode.Tag = "S", DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin), DatabaseHelper.TaskType)
-          My.Forms.frmReportHosts.gstrReportTitle = CStr(flxSchDetails.CurrentRow.Cells(0).Value)
-          My.Forms.frmReportHosts.gstrTaskName = tvwEnterprise.SelectedNode.Text
-          Call My.Forms.frmReportHosts.ShowDialog(Me)
+          My.Forms.ReportHostsForm.gblnIsForSchdule = False
+          My.Forms.ReportHostsForm.gTaskType = CType(IIf(tvwEnterprise.SelectedNode.Tag = "S", DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin), DatabaseHelper.TaskType)
+          My.Forms.ReportHostsForm.gstrReportTitle = CStr(flxSchDetails.CurrentRow.Cells(0).Value)
+          My.Forms.ReportHostsForm.gstrTaskName = tvwEnterprise.SelectedNode.Text
+          Call My.Forms.ReportHostsForm.ShowDialog(Me)
           ' Disposes the dialog so its public fields start empty the next time it opens.
-          My.Forms.frmReportHosts = Nothing
+          My.Forms.ReportHostsForm = Nothing
         End If
       End If
     End If

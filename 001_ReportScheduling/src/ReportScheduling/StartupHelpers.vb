@@ -40,9 +40,9 @@ Public Const GB_EnableCompareTool As Boolean = False
 
 
     Public Function AskForRegister() As Boolean
-        frmAbout.ShowDialog()
+        AboutForm.ShowDialog()
         ' Clearing the default instance makes the next use of frmAbout build a new form.
-        frmAbout = Nothing
+        AboutForm = Nothing
         ' True when the dialog left any evaluation type other than IsNone.
         AskForRegister = Not (gVssEvalType = VSSEvalType.IsNone)
     End Function
