@@ -1,5 +1,5 @@
 Imports Pelvera.Office.Application.UI
-Imports NTFSSecurityAuditorDomainScanner
+Imports NTFSAuditorDomainScanner
 Imports Pelvera.Office.Application
 Namespace NTFSAUDITOR
 Partial Public Class ArchiveReferenceSelect

@@ -85,7 +85,7 @@ Public Class frmAccLoadDlg
     Private Sub frmAccLoadDlg_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) _
                 Handles MyBase.Load
         Try
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = CommonComponents.EnumerationModes.ePowerEnumerator Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 AddDomainsButton.Visible = True
             Else
                 AddDomainsButton.Visible = False
@@ -152,7 +152,7 @@ Public Class frmAccLoadDlg
                                 Me.ReferenceTreeNode = Node
                                 Me.ISScanProfile = False
 
-                                Me.AddDCAllAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
+                                Me.AddDCAllAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
                             Else
                                 Dim wksDC As String = String.Empty
                                 If Not Node.Parent.Parent Is Nothing Then wksDC = Node.Parent.Parent.Text
@@ -161,7 +161,7 @@ Public Class frmAccLoadDlg
                                 Me.ReferenceTreeNode = Node
                                 Me.ISScanProfile = False
 
-                                Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
+                                Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
                             End If
                         ElseIf Node.Parent.Tag = "WKC" Then
                             Dim strWKC As String = String.Empty
@@ -173,7 +173,7 @@ Public Class frmAccLoadDlg
                             Me.ReferenceTreeNode = Node
                             Me.ISScanProfile = False
 
-                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
+                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
                         End If
 
                     End If
@@ -205,7 +205,7 @@ Public Class frmAccLoadDlg
                                 Me.ReferenceTreeNode = Node
                                 Me.ISScanProfile = True
 
-                                Me.AddDCAllAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                Me.AddDCAllAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                             Else
                                 Dim wksDC As String = String.Empty
                                 If Not Node.Parent Is Nothing Then wksDC = Node.Parent.Text
@@ -214,7 +214,7 @@ Public Class frmAccLoadDlg
                                 Me.ReferenceTreeNode = Node
                                 Me.ISScanProfile = True
 
-                                Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                             End If
                         ElseIf Node.Parent.Tag = "WKC" Then
                             strWKC = String.Empty
@@ -225,7 +225,7 @@ Public Class frmAccLoadDlg
                             Me.ServerName = strServerToSend
                             Me.ReferenceTreeNode = Node
                             Me.ISScanProfile = True
-                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                         Else
                             strWKC = String.Empty
                             If Not Node.Parent Is Nothing Then
@@ -235,7 +235,7 @@ Public Class frmAccLoadDlg
                             Me.ServerName = strServerToSend
                             Me.ReferenceTreeNode = Node
                             Me.ISScanProfile = True
-                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                         End If
                     End If
                 End If
@@ -399,9 +399,9 @@ Public Class frmAccLoadDlg
 
             oEnumerator.ConnectionMGRObject = ReportConstants.gobjConnectionMGR
             oEnumerator.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32()
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
             Dim strUserName As String = String.Empty
@@ -436,9 +436,9 @@ Public Class frmAccLoadDlg
                 Case "AddItems"
                     AddAllItems()
                 Case "AddAllDCAccounts"
-                    Me.AddDCAllAccountsListToListView(Me.ReferenceTreeNode, Me.ServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), Me.ISScanProfile)
+                    Me.AddDCAllAccountsListToListView(Me.ReferenceTreeNode, Me.ServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), Me.ISScanProfile)
                 Case "AddAllWKAccounts"
-                    Me.AddAllWksAccountsListToListView(Me.ReferenceTreeNode, Me.ServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), Me.ISScanProfile)
+                    Me.AddAllWksAccountsListToListView(Me.ReferenceTreeNode, Me.ServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), Me.ISScanProfile)
 
 
             End Select
@@ -487,12 +487,12 @@ Public Class frmAccLoadDlg
         Dim objADORecObject As Object
         objADOConObject = Nothing
         objADORecObject = Nothing
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objADOConObject = CreateObject("ADODB.Connection")
             objADORecObject = CreateObject("ADODB.Recordset")
 
@@ -511,7 +511,7 @@ Public Class frmAccLoadDlg
             End If
 
             CloseConnection(objADOConObject)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             If OpenDBConnectionEx(objADOConObject, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConObject, objADORecObject, strSelectQuery) Then
@@ -556,12 +556,12 @@ Public Class frmAccLoadDlg
         objADOConObject = Nothing
         objADORecObject = Nothing
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objADOConObject = CreateObject("ADODB.Connection")
             objADORecObject = CreateObject("ADODB.Recordset")
 
@@ -580,7 +580,7 @@ Public Class frmAccLoadDlg
             End If
 
             CloseConnection(objADOConObject)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             If OpenDBConnectionEx(objADOConObject, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConObject, objADORecObject, strSelectQuery) Then
@@ -633,9 +633,9 @@ Public Class frmAccLoadDlg
             strUserNames(iIndex) = strUserName
             strPasswords(iIndex) = strPassword
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
             oEnumerator.Collect(strDomainNames, strUserNames, strPasswords, blnIsProfile)
@@ -659,9 +659,9 @@ Public Class frmAccLoadDlg
         Dim objSQLDataAdapter As SqlDataAdapter
         Dim strSelectQuery As String = String.Empty
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strSelectQuery = "Select [Account Name],[Account Type],[ServerName] as [Server Name] from [tblDCAllAccounts] where [ServerName] in  (" + strServerName + ")"
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             strSelectQuery = "Select [Account Name],[Account Type],[ServerName] as [Server Name]  from [" + strDBName + "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] in  (" + strServerName + ")"
         End If
 
@@ -674,7 +674,7 @@ Public Class frmAccLoadDlg
         Else
             objgrdview.DataSource = Nothing
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
             If DatabaseHelper.OpenOLEDBConnection(objOLEConnection, strDBName) Then
                 objOleDBDataAdapter = New OleDb.OleDbDataAdapter(strSelectQuery, objOLEConnection)
@@ -688,7 +688,7 @@ Public Class frmAccLoadDlg
             End If
             DatabaseHelper.CloseOLEDBConnection(objOLEConnection)
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
 
             If DatabaseHelper.OpenSQLConnection(objSQLConnection, "") Then
@@ -716,7 +716,7 @@ Public Class frmAccLoadDlg
 
 
     Private Sub optMode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = CommonComponents.EnumerationModes.ePowerEnumerator Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             Dim strDomainNames As String = ""
             Dim realcall As Boolean = False
             NTFSAuditorCommon.ADConnectionManager.GetBindingOptions(strDomainNames, realcall, Nothing)
@@ -805,7 +805,7 @@ Public Class frmAccLoadDlg
     Private Sub cboHostOption_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Try
             tvwUserListServers.Nodes.Clear()
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = CommonComponents.EnumerationModes.ePowerEnumerator Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 AddDomainsButton.Visible = True
             Else
                 AddDomainsButton.Visible = False
@@ -816,7 +816,7 @@ Public Class frmAccLoadDlg
     End Sub
 
     Private Sub cmdAddRoot_Click(sender As Object, e As EventArgs) Handles AddDomainsButton.Click
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = CommonComponents.EnumerationModes.ePowerEnumerator Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             Dim strDomainNames As String = ""
             Dim realcall As Boolean = False
             NTFSAuditorCommon.ADConnectionManager.GetBindingOptions(strDomainNames, realcall, Nothing)
@@ -842,7 +842,7 @@ Public Class frmAccLoadDlg
                                     CollectAllUserAndGroupAccounts(Me.strServerName, strDC, False)
                                     Me.ReferenceTreeNode = ChildTN
                                     Me.ISScanProfile = True
-                                    Me.AddDCAllAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                    Me.AddDCAllAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                                 Else
                                     strWKC = String.Empty
                                     If Not ChildTN.Parent Is Nothing Then
@@ -852,7 +852,7 @@ Public Class frmAccLoadDlg
                                     Me.ServerName = Me.strServerName
                                     Me.ReferenceTreeNode = ChildTN
 
-                                    Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                    Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                                 End If
 
                             ElseIf ChildTN.Parent.Tag = "WKC" Then
@@ -864,7 +864,7 @@ Public Class frmAccLoadDlg
                                 CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                                 Me.ServerName = Me.strServerName
                                 Me.ReferenceTreeNode = ChildTN
-                                Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                             Else
                                 strWKC = String.Empty
                                 If Not ChildTN.Parent Is Nothing Then
@@ -873,7 +873,7 @@ Public Class frmAccLoadDlg
                                 CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                                 Me.ServerName = Me.strServerName
                                 Me.ReferenceTreeNode = ChildTN
-                                Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
 
                             End If
                         End If
@@ -898,7 +898,7 @@ Public Class frmAccLoadDlg
                         Me.ServerName = Me.strServerName
                         CollectAllUserAndGroupAccounts(Me.strServerName, strDC, False)
                         Me.ReferenceTreeNode = SubNode
-                        Me.AddDCAllAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                        Me.AddDCAllAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                     Else
                         strWKC = String.Empty
                         If Not SubNode.Parent Is Nothing Then
@@ -907,7 +907,7 @@ Public Class frmAccLoadDlg
                         CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                         Me.ServerName = Me.strServerName
                         Me.ReferenceTreeNode = SubNode
-                        Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                        Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                     End If
                 ElseIf SubNode.Parent.Tag = "WKC" Then
                     strWKC = String.Empty
@@ -917,7 +917,7 @@ Public Class frmAccLoadDlg
                     CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                     Me.ServerName = Me.strServerName
                     Me.ReferenceTreeNode = SubNode
-                    Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                    Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                 Else
                     strWKC = String.Empty
                     If Not SubNode.Parent Is Nothing Then
@@ -926,7 +926,7 @@ Public Class frmAccLoadDlg
                     CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                     Me.ServerName = Me.strServerName
                     Me.ReferenceTreeNode = SubNode
-                    Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                    Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                 End If
             End If
         End If

@@ -1,6 +1,6 @@
 Imports Pelvera.Reports
 Imports System.Data.OleDb
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 Imports NTFSAuditorCommon
 Imports Pelvera.UI.ReportViewer
 Imports WS = Pelvera.Office.Application.Word

@@ -3,8 +3,8 @@ Imports System.Windows.Forms
 Imports System.Security.Permissions
 Imports System.ComponentModel
 Imports Microsoft.Win32
-Imports NTFSSecurityAuditorManager
-Imports NTFSSecurityAuditorCommon
+Imports NTFSAuditorManager
+Imports NTFSAuditorCommon
 Imports System.Diagnostics
 
 Namespace NTFSAUDITOR

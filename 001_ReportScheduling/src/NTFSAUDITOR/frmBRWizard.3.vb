@@ -351,12 +351,12 @@ vbHandler:
                     ' Rows with a null TaskName are deleted first, so this save replaces the
                     ' previous configuration that has no task instead of adding to it. Only the
                     ' Access and SQL Server back ends are handled.
-                    If ADConnectionManager.BackEndDatabase = clsDataHandler.DBType.AccessEdition Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         Call DatabaseHelper.Zap("tblReportConfig", StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
-                    ElseIf ADConnectionManager.BackEndDatabase = clsDataHandler.DBType.SQLServer Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         Call DatabaseHelper.ZapSQLTable("[BRtblReportConfig]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName] is null")
                     End If
-                    If ADConnectionManager.EnumerationMode = clsADConnectionManager.AutoEnumerationMode.ActiveDirectory Then
+                    If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
                         ' The second argument is True for reports numbered below 300, which makes
                         ' the checked criteria and accounts be saved along with the scope.
@@ -554,21 +554,21 @@ vbHandler:
         objConn = Nothing
         objRS = Nothing
         bIsConnected = False
-        If ADConnectionManager.BackEndDatabase = clsDataHandler.DBType.AccessEdition Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objConn = CreateObject("ADODB.Connection")
             bIsConnected = DatabaseHelper.OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("Reports"))
-        ElseIf ADConnectionManager.BackEndDatabase = clsDataHandler.DBType.SQLServer Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenDBConnectionEx(objConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 bIsConnected = True
             End If
         End If
 
         If bIsConnected = True Then
-            If ADConnectionManager.BackEndDatabase = clsDataHandler.DBType.AccessEdition Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objRS = CreateObject("ADODB.Recordset")
                 Call DatabaseHelper.OpenRecordSet(objRS, "select * from tblReportConfig", objConn, _
                                         DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
-            ElseIf ADConnectionManager.BackEndDatabase = clsDataHandler.DBType.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 Call mGlob.OpenRecordsetEx(objConn, objRS, "select * from [BRtblReportConfig]")
             End If
 
@@ -672,10 +672,10 @@ vbHandler:
             End If
 
             ' Each back end is closed with its own helper, matching the one used to open it.
-            If ADConnectionManager.BackEndDatabase = clsDataHandler.DBType.AccessEdition Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call DatabaseHelper.CloseRecordset(objRS, True)
                 Call DatabaseHelper.CloseConnection(objConn)
-            ElseIf ADConnectionManager.BackEndDatabase = clsDataHandler.DBType.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                 Call DatabaseHelper.CloseRecordsetEx(objRS)
                 Call DatabaseHelper.CloseDBConnectionEx(objConn)

@@ -4,8 +4,8 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.Win32
 Imports Pelvera.Office.Application
-Imports NTFSSecurityAuditorCommon
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorCommon
+Imports NTFSAuditorManager
 Imports Microsoft.VisualBasic.Compatibility
 Namespace NTFSAUDITOR
 Partial Public Class frmBRWizard

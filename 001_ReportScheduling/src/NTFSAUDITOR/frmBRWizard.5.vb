@@ -307,7 +307,7 @@ Partial Public Class frmBRWizard
             UpdateRemoveEnabled(tvwAccounts, New System.Windows.Forms.TreeNodeMouseClickEventArgs(NewNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
 
             System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
-            If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccessDatabase Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ConnectionObject = CreateObject("ADODB.Connection")
                 If OpenConnection(ConnectionObject, GObj_DataHandler.DbName("Schedule")) Then
                     ' 128 is ADO's adExecuteNoRecords, so no recordset is returned. The node is

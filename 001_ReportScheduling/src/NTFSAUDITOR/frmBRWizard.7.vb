@@ -67,12 +67,12 @@ Partial Public Class frmBRWizard
     Public Sub ADTableZap(ByRef varContentHolder As Object)
 
         Try
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enuDB.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' Only rows with a null TaskName are deleted, which leaves rows tied to scheduled
                 ' tasks in place. If the backend is neither Access nor SQL Server, nothing is
                 ' deleted, but the save below still runs.
                 ReportScheduling.DatabaseHelper.Zap("tblReportConfig", ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enuDB.SQLServer Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 ReportScheduling.DatabaseHelper.ZapSQLTable("[" & ReportScheduling.StartupHelpers.GObj_DataHandler.GetTableResName("Reports") & "tblReportConfig]", ReportScheduling.StartupHelpers.GObj_DataHandler.SingleSQLDbName("Reports"), "[TaskName] is null")
             End If
             ' "Report12" becomes 12, and anything under 300 passes True. A key that does not parse
@@ -91,7 +91,7 @@ Partial Public Class frmBRWizard
 
             '19 May 2008
             'If the enumeration level is at the domain level then fill the domain resources into the database
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.ENUMERATION_MODE.DomainsOnly Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
                 Dim varDomainNames As New Object()
                 Dim varObjDomain As New Object()
@@ -129,7 +129,7 @@ Partial Public Class frmBRWizard
 
             '16 May 2008
             'If the EnumerationMode is Host only then fill the host list in the database table
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = ENUMERATION_MODE.HostOnly Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
 
                 'Add the domain list varible to the database just to keep up the database consistency
                 If _reportSelection.ReportKey = "Report1" Or _reportSelection.ReportKey = "Report4" Then

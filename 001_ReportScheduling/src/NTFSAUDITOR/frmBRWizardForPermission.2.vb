@@ -126,8 +126,8 @@ Partial Public Class frmBRWizardForPermission
 
         Me.tvwBuiltinReport.ImageList = My.Forms.MainForm.ImgListTvw
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MDB Then
-            If ADConnectionManager.EnumerationMode = EnumerationType.Domain Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                 ' This clearing runs only for an MDB back end in domain enumeration mode.
                 DatabaseHelper.Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
                 DatabaseHelper.Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
@@ -150,9 +150,9 @@ Partial Public Class frmBRWizardForPermission
 
         _finishPending = False
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb("Reports")
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.SQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Reports")
         End If
 
@@ -194,9 +194,9 @@ Partial Public Class frmBRWizardForPermission
         Me.cmdOK.Enabled = False
         Me.cmdCancel.Enabled = False
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.SQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
         End If
         tvwUserListServers.HideSelection = False
@@ -258,7 +258,7 @@ Partial Public Class frmBRWizardForPermission
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
         End If
 
-        If ADConnectionManager.EnumerationMode = EnumerationType.Local Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
             If (LocalRadioButton.Checked = True) Then
                 RefreshToolStripButton.Visible = True

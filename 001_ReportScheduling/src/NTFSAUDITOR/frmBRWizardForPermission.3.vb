@@ -3,9 +3,9 @@ Option Explicit On
 Imports Microsoft.VisualBasic.Compatibility
 
 Imports System.IO
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 Imports System.Linq
-Imports NTFSSecurityAuditorCommon
+Imports NTFSAuditorCommon
 Imports vbAccelerator.Components.Shell
 Imports System.Windows.Forms.TreeNode
 Imports ReportScheduling

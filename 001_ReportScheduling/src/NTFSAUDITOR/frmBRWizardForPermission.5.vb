@@ -57,9 +57,9 @@ Partial Public Class frmBRWizardForPermission
 
             ' The table check depends on the backend. With any other backend value, enumeration
             ' runs without a check.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator") 'Server Reports
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.SQLSERVER Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator") 'Server Reports
             End If
             GObj_ListerManager.CollectFolderWithDictionary(lstDomainAndUsernamePassword, False)
@@ -506,7 +506,7 @@ Partial Public Class frmBRWizardForPermission
                 PrepareUserGroupEnumeration()
                 ' IIf evaluates both arguments, so both DbName and SingleSQLDbName are called
                 ' whatever the backend is.
-                Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
+                Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
             End If
         ElseIf AllUsersRadioButton.Checked Then
 
@@ -514,7 +514,7 @@ Partial Public Class frmBRWizardForPermission
                 ''''fill the list''''
                 DatabaseHelper.GetComputerListView(ServerComboBox.SelectedItem.ToString(), arrList)
                 Dim arrViewedServers As List(Of String) = New List(Of String)
-                FindHostsWithoutStatus(arrList, "Reports-Enumeration-UserGroups", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), arrViewedServers)
+                FindHostsWithoutStatus(arrList, "Reports-Enumeration-UserGroups", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), arrViewedServers)
                 ' The enumeration report is started only when the host check returned at least one
                 ' server.
                 If arrViewedServers.Count > 0 Then
@@ -527,9 +527,9 @@ Partial Public Class frmBRWizardForPermission
         ' In Local mode with no server picked, sCopiedCollection is still empty when the filter is
         ' built here.
         If LocalRadioButton.Checked Then
-            Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
+            Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
         Else
-            Call BuildAccountTypeFilter(lvwAccountsList, arrList, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
+            Call BuildAccountTypeFilter(lvwAccountsList, arrList, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
         End If
 
     End Sub

@@ -210,20 +210,20 @@ ErrHandler0:
         Dim bDoesTableExist As Boolean = False
         Dim strFromTable As String = String.Empty
         ' For any other backend type bReturn stays False and the list is left unchanged.
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             conBE = CreateObject("ADODB.Connection")
             bReturn = OpenConnection(conBE, GObj_DataHandler.DbName("Reports"))
-        ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MSSql Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             bReturn = OpenDBConnectionEx(conBE, GObj_DataHandler.SingleSQLDbName("Reports"))
             ' On SQL Server the table name carries this prefix, so the query below builds the
             ' prefixed name.
             strFromTable = GObj_DataHandler.GetTableResName("Reports")
         End If
         If bReturn Then
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rsBE = CreateObject("ADODB.Recordset")
                 bDoesTableExist = OpenRecordSet(rsBE, "Select * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(strReportKey), conBE, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MSSql Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bDoesTableExist = mGlob.OpenRecordsetEx(conBE, rsBE, "Select * from [" & strFromTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportKey))
             End If
             If bDoesTableExist Then
@@ -236,13 +236,13 @@ ErrHandler0:
                     End If
                     rsBE.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rsBE, True)
                 Else
                     CloseRecordsetEx(rsBE)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(conBE)
             Else
                 CloseDBConnectionEx(conBE)
@@ -268,7 +268,7 @@ ErrHandler0:
                     strHostName = Mid(strHostInfo, 2)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     strStatusQuery = "Select * from [tblStatus] where [Src] = " & Quotes("\\" & strHostName) & "  And [ReportName] = " & Quotes(strReportName)
                 Else
                     strStatusQuery = "Select * from [BRtblStatus] where [Src] = " & Quotes("\\" & strHostName) & "  And [ReportName] = " & Quotes(strReportName)
@@ -309,7 +309,7 @@ ErrHandler0:
         ' item is still selected.
         If Len(strFilterCondition) Then
             strFilterCondition = "(" & Strings.Left(strFilterCondition, Len(strFilterCondition) - 1) & ")"
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 conAccount = CreateObject("ADODB.Connection")
                 If OpenConnection(conAccount, strEnumerationDbNameIN) Then
                     rsMachineAccounts = CreateObject("ADODB.Recordset")
@@ -323,7 +323,7 @@ ErrHandler0:
                     CloseConnection(conAccount)
                 End If
 
-            ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MSSql Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If OpenDBConnectionEx(conAccount, strEnumerationDbNameIN) Then
                     If mGlob.OpenRecordsetEx(conAccount, rsMachineAccounts, "Select * from [EnumerationtblShares] where [ServerName] in " & strFilterCondition) Then
                         Do While Not rsMachineAccounts.EOF
@@ -392,12 +392,12 @@ ErrHandler0:
             Cursor.Current = Cursors.WaitCursor
             ' Credentials are collected only when at least one host has no status row, and before
             ' the shares are read.
-            If HasUnenumeratedHosts(strhostNamesFromTable, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
+            If HasUnenumeratedHosts(strhostNamesFromTable, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
                 CollectDomainCredentials(strhostNamesFromTable)
             End If
             ' The Access backend takes the database file name and SQL Server the single database
             ' name for the same "Enumerator" store.
-            AddSharesForServers(lvwFolders, IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _selectedItems, strhostNamesFromTable)
+            AddSharesForServers(lvwFolders, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _selectedItems, strhostNamesFromTable)
             UpdateControlStates()
             cmdCancel.Enabled = IsAnySharedFolderSelectedInListview(lvwFolders)
             Cursor.Current = Cursors.Default
@@ -410,10 +410,10 @@ ErrHandler0:
             Dim strhostNamesFromTable As New List(Of String)
             LoadReportHosts(_selectedReport.ReportKey, strhostNamesFromTable)
             Cursor.Current = Cursors.WaitCursor
-            If HasUnenumeratedHosts(strhostNamesFromTable, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
+            If HasUnenumeratedHosts(strhostNamesFromTable, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
                 CollectDomainCredentials(strhostNamesFromTable)
             End If
-            AddSharesForServers(lvwFolders, IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _selectedItems, strhostNamesFromTable)
+            AddSharesForServers(lvwFolders, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _selectedItems, strhostNamesFromTable)
             UpdateControlStates()
             cmdCancel.Enabled = IsAnySharedFolderSelectedInListview(lvwFolders)
             Cursor.Current = Cursors.Default

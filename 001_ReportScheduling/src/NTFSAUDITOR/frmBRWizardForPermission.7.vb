@@ -94,7 +94,7 @@ Partial Public Class frmBRWizardForPermission
         UpdateProfileButtonState(eventSender, eventArgs)
         UpdateAccountProfileButtonState(eventSender, eventArgs)
         ' The refresh button is enabled only in cluster mode with Local checked.
-        If ADConnectionManager.EnumerationMode = EnumerationModeEnum.ClusterMode And LocalRadioButton.Checked = True Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory And LocalRadioButton.Checked = True Then
             RefreshToolStripButton.Enabled = True
         Else
             RefreshToolStripButton.Enabled = False

@@ -125,12 +125,12 @@ Partial Public Class frmConfigurationSettings
                     End If
 
                     If MdbRadio.Checked Then
-                        ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_MDB
+                        ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB
                     Else
                         If SqlRadio.Checked Then
-                            ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_SQL
+                            ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL
 
-                            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_SQL Then
+                            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 ' Any mode other than NTFSSQLSERVER_NT is shown as SQL Server
                                 ' authentication with the stored user name.
                                 If ADConnectionManager.CurrentAuthMode <> ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT Then
@@ -292,9 +292,9 @@ Partial Public Class frmConfigurationSettings
                 ' Setting a radio raises AdRadio_CheckedChanged when its state changes, and that
                 ' handler stores the mode again. If the stored mode is neither value, both radios
                 ' keep their state.
-                If ADConnectionManager.EnumerationMode = ADConnectionManager.ComputerEnumerationMode.COMPUTER_BROWSER Then
+                If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     NetBrowserRadio.Checked = True
-                ElseIf ADConnectionManager.EnumerationMode = ADConnectionManager.ComputerEnumerationMode.ACTIVE_DIRECTORY Then
+                ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                     AdRadio.Checked = True
                 End If
                 MakeButtonChanges(False)
@@ -312,7 +312,7 @@ Partial Public Class frmConfigurationSettings
                 HeaderDescriptionLabel.Text = "Select an option for storing the application data either in MS Access or SQL server. If you choose SQL server, enter a SQL server running SQL Server 2005 / 2008 (Enterprise / Standard / Express) edition and the user credential having sufficient privileges to connect, create and delete database in the specified SQL server."
                 ' Setting these radios can raise MdbRadio_CheckedChanged and
                 ' SqlAuthRadio_CheckedChanged, which enable or disable the SQL fields.
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_SQL Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     SqlRadio.Checked = True
                     If ADConnectionManager.CurrentAuthMode = ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT Then
                         WindowsAuthRadio.Checked = True
@@ -329,7 +329,7 @@ Partial Public Class frmConfigurationSettings
                 ForestPanel.BringToFront()
                 ' Forest settings apply only to Active Directory enumeration. In Browser mode the
                 ' empty panel with its note is put in front instead.
-                If ADConnectionManager.EnumerationMode = ADConnectionManager.ComputerEnumerationMode.ACTIVE_DIRECTORY Then
+                If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                     ForestPanel.BringToFront()
                 Else
                     EmptyPanel.BringToFront()
@@ -549,7 +549,7 @@ Partial Public Class frmConfigurationSettings
         statusupdater.OnProcessStatusUpdate("Creating databases.....")
 
         Dim objDBInitializer As New DataHandler()
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_SQL Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             objDBInitializer.CheckSQLDBTables("DomainList")
             objDBInitializer.CheckSQLDBTables("DomainList")
             objDBInitializer.CheckSQLDBTables("Filter")
@@ -557,7 +557,7 @@ Partial Public Class frmConfigurationSettings
             objDBInitializer.CheckSQLDBTables("EvalSettings")
             statusupdater.OnProcessStatusUpdate("Finishing database creation.....")
 
-        ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_MDB Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objDBInitializer.GStr_Path = mGlob.CurrentPath("", True)
             objDBInitializer.CheckDb("DomainList")
             objDBInitializer.CheckDb("Filter")
@@ -719,11 +719,11 @@ Partial Public Class frmConfigurationSettings
         Try
             'Option boxes to either enumerate from browser or from AD
             If NetBrowserRadio.Checked = True Then
-                ADConnectionManager.EnumerationMode = ADConnectionManager.ComputerEnumerationMode.COMPUTER_BROWSER
+                ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService
                 strEnumerationMode = "Browser Service"
                 ConnectionsPanel.Enabled = True
             ElseIf AdRadio.Checked = True Then
-                ADConnectionManager.EnumerationMode = ADConnectionManager.ComputerEnumerationMode.ACTIVE_DIRECTORY
+                ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory
                 strEnumerationMode = "Active Directory"
                 ConnectionsPanel.Enabled = True
             End If
@@ -933,7 +933,7 @@ Partial Public Class frmConfigurationSettings
                                         ADConnectionManager.SQLServerUserName = strUserName
                                         ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                                         ADConnectionManager.CurrentAuthMode = ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_SERVER
-                                        ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_SQL
+                                        ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL
                                         ValidateSQLSettings = True
                                         Me.DialogResult = Windows.Forms.DialogResult.OK
                                         Me.Close()
@@ -959,7 +959,7 @@ Partial Public Class frmConfigurationSettings
                                 DatabaseHelper.CheckandCreateDatabaseSettings(strFileName, "SQL", blnIsWindows, strServerName, strUserName, ADConnectionManager.EnumerationMode)
                                 ADConnectionManager.SQLServerName = strServerName
                                 ADConnectionManager.CurrentAuthMode = ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT
-                                ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_SQL
+                                ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL
                                 ValidateSQLSettings = True
                                 Me.DialogResult = Windows.Forms.DialogResult.OK
                                 Me.Close()
@@ -981,7 +981,7 @@ Partial Public Class frmConfigurationSettings
                         blnIsWindows = False
                     End If
                     DatabaseHelper.CheckandCreateDatabaseSettings(strFileName, "MDB", blnIsWindows, strServerName, strUserName, ADConnectionManager.EnumerationMode)
-                    ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_MDB
+                    ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB
                     Me.DialogResult = Windows.Forms.DialogResult.OK
                     ValidateSQLSettings = True
                     Me.Close()
@@ -1066,7 +1066,7 @@ Partial Public Class frmConfigurationSettings
                             ' The auth radios are restored from the stored mode only when SQL
                             ' Server is already the stored backend. Otherwise the current choice
                             ' is kept.
-                            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DatabaseType.NTFSDBTYPE_SQL Then
+                            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 If ADConnectionManager.CurrentAuthMode <> ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT Then
                                     SqlAuthRadio.Checked = True
                                     SqlUserComboBox.Text = ADConnectionManager.SQLServerUserName

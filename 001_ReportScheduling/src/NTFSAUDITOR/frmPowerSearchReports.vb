@@ -196,7 +196,7 @@ Public Class frmPowerSearchReports
         clnCollect = New Reports
         Try
             ' The table timestamp is only set for the SQL Server back end.
-            If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.Gstr_TableTimeStamp = "PowerSearch"
             End If
             clnCollect.GObj_DataHandler = GObj_DataHandler
@@ -269,9 +269,9 @@ Public Class frmPowerSearchReports
                 ' This database name must match the one read by
                 ' GetPowerSearchDataCollectionStatus. For Access that is PowerSearch.dat in the
                 ' current path; for SQL Server it is a database named after this machine.
-                If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     strPermDBName = CurrentPath("PowerSearch.dat", True)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     strPermDBName = "NTFSSecurityAuditor-" & My.Computer.Name
                 End If
 
@@ -290,9 +290,9 @@ Public Class frmPowerSearchReports
                             clnCollect.PutUNCFolderPathName(m_objBRSelectionInfo.SharedFolderList(i))
                             strPermSQLQuery = clnCollect.Query
 
-                            If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+                            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                 FillDGrid(Grd1, strPermSQLQuery, strPermDBName, clnCollect.GetGridHeader, False, blnAccessmask)
-                            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+                            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 FillDGridSQL(Grd1, strPermSQLQuery, strPermDBName, clnCollect.GetGridHeader, False, blnAccessmask)
                             End If
                             Me.ReportViewerSQLQuery = strPermSQLQuery
@@ -313,9 +313,9 @@ Public Class frmPowerSearchReports
 
                             clnCollect.PutUNCFolderPathName(objwrapper.ShareName)
                             strPermSQLQuery = clnCollect.Query
-                            If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+                            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                 FillDGrid(Grd1, strPermSQLQuery, strPermDBName, clnCollect.GetGridHeader, False, blnAccessmask)
-                            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+                            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 FillDGridSQL(Grd1, strPermSQLQuery, strPermDBName, clnCollect.GetGridHeader, False, blnAccessmask)
                             End If
                             Me.ReportViewerSQLQuery = strPermSQLQuery
@@ -357,11 +357,11 @@ Public Class frmPowerSearchReports
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                     FillDGrid(Grd1, clnCollect.Query, GObj_DataHandler.DbName("Reports"), clnCollect.GetGridHeader, gblnSortColumn2, True)
 
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     FillDGridSQL(Grd1, clnCollect.Query, GObj_DataHandler.SingleSQLDbName("Reports"), clnCollect.GetGridHeader, gblnSortColumn2, True)
 
                 End If
@@ -403,13 +403,13 @@ Public Class frmPowerSearchReports
                         strSharedFolderOptions = String.Empty
                         ' IIf evaluates both of its branches, so DbName and SingleSQLDbName are
                         ' both called whichever back end is active.
-                        GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
-                        GetFolderOptionsForSharedFolder(m_objBRSelectionInfo.SharedFolderList(0), IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
+                        GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
+                        GetFolderOptionsForSharedFolder(m_objBRSelectionInfo.SharedFolderList(0), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
                         ' The option string is joined with pipes, and Booleans are written as
                         ' "True" or "False". A folder F with the values left at their defaults
                         ' gives "F|False|0|False".
                         strSharedFolderOptions = m_objBRSelectionInfo.SharedFolderList(0) & "|" & blnIsDomainLevel & "|" & shWhereCondition & "|" & blnAccessmask
-                        GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
+                        GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
 
                     End If
                 End If
@@ -422,10 +422,10 @@ Public Class frmPowerSearchReports
                     blnAccessmask = False
                     strReportStatus = ""
                     strSharedFolderOptions = String.Empty
-                    GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
-                    GetFolderOptionsForSharedFolder(ASACLInfo.ShareWrapper(0).ShareName, IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
+                    GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
+                    GetFolderOptionsForSharedFolder(ASACLInfo.ShareWrapper(0).ShareName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
                     strSharedFolderOptions = ASACLInfo.ShareWrapper(0).ShareName & "|" & blnIsDomainLevel & "|" & shWhereCondition & "|" & blnAccessmask
-                    GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
+                    GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
 
                 End If
             End If
@@ -804,7 +804,7 @@ L0:
         Dim oRs As Object = Nothing
         Dim strPermDBName As String
         On Error GoTo L1
-        If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strStatus = ""
             ' Chr(91) and Chr(93) are the square brackets that quote the column name. The Access
             ' status table is tblStatus in PowerSearch.dat.
@@ -822,7 +822,7 @@ L0:
                 CloseRecordset(oRs, True)
             End If
             CloseConnection(oConn)
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If OpenDBConnectionEx(oConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 strStatus = String.Empty
                 ' The SQL Server table is PowerSearchtblStatus, in the database named after this
@@ -840,7 +840,7 @@ L0:
         End If
 ' The cleanup here applies to Access only, because the SQL branch closes its own objects above.
 L0:
-        If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not oConn Is Nothing Then
                 CloseConnection(oConn)
             End If

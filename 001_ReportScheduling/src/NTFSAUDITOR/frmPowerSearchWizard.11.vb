@@ -38,10 +38,10 @@ Partial Public Class frmPowerSearchWizard
         ' Stops the list view from redrawing while rows are added. It is released by
         ' LockWindowUpdate(0) at the end of this method.
         DatabaseHelper.LockWindowUpdate(l_hwnd.ToInt32)
-        If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             lobjcon = CreateObject("ADODB.Connection")
             bret = DatabaseHelper.OpenConnection(lobjcon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             bret = DatabaseHelper.OpenDBConnectionEx(lobjcon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             ' Only SQL Server tables carry this prefix. For Jet it stays empty, so the query below
             ' names the table as is.
@@ -51,10 +51,10 @@ Partial Public Class frmPowerSearchWizard
         ' If the connection did not open, nothing is loaded and the list and collection are left
         ' as they were.
         If bret = True Then
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lobjdhrs = CreateObject("ADODB.Recordset")
                 retAllFoldersList = DatabaseHelper.OpenRecordSet(lobjdhrs, selQuery, lobjcon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 retAllFoldersList = OpenRecordsetEx(lobjcon, lobjdhrs, selQuery)
             End If
             If retAllFoldersList = True Then
@@ -124,14 +124,14 @@ Partial Public Class frmPowerSearchWizard
                     a_objlstvwreport.Items(LCase(mypath)).Checked = True
                     lobjdhrs.MoveNext()
                 End While
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call DatabaseHelper.CloseRecordset(lobjdhrs, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(lobjdhrs)
                 End If
 
             End If
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call DatabaseHelper.CloseConnection(lobjcon)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(lobjcon)
@@ -162,19 +162,19 @@ Partial Public Class frmPowerSearchWizard
         Dim retHostsListEnum As Boolean = False
         Try
             System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lobjdhconn = CreateObject("ADODB.Connection")
                 bret = DatabaseHelper.OpenConnection(lobjdhconn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bret = DatabaseHelper.OpenDBConnectionEx(lobjdhconn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
                 lstrTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
             End If
             selQuery = "Select distinct * from [" & lstrTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(a_taskname) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(enumobjtype)
             If bret = True Then
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     lobjdhrs = CreateObject("ADODB.Recordset")
                     retHostsListEnum = DatabaseHelper.OpenRecordSet(lobjdhrs, selQuery, lobjdhconn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     retHostsListEnum = mGlob.OpenRecordsetEx(lobjdhconn, lobjdhrs, selQuery)
                 End If
                 If retHostsListEnum = True Then
@@ -204,14 +204,14 @@ Partial Public Class frmPowerSearchWizard
                         End If
                         lobjdhrs.MoveNext()
                     End While
-                    If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         Call DatabaseHelper.CloseRecordset(lobjdhrs, True)
                     Else
                         Call DatabaseHelper.CloseRecordsetEx(lobjdhrs)
                     End If
 
                 End If
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call DatabaseHelper.CloseConnection(lobjdhconn)
                 Else
                     Call DatabaseHelper.CloseDBConnectionEx(lobjdhconn)
@@ -313,7 +313,7 @@ Partial Public Class frmPowerSearchWizard
         Dim lstrTableResName As String = String.Empty
         Try
             'Set dummy connection
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 robjCon = CreateObject("ADODB.Connection")
                 dummyCon = DatabaseHelper.OpenConnection(robjCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             Else
@@ -336,13 +336,13 @@ Partial Public Class frmPowerSearchWizard
                         retValue = False
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call DatabaseHelper.CloseRecordset(robjrs, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(robjrs)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call DatabaseHelper.CloseConnection(robjCon)
                 Else
                     Call DatabaseHelper.CloseDBConnectionEx(robjCon)
@@ -375,11 +375,11 @@ Partial Public Class frmPowerSearchWizard
             ' The enumerator receives this form's window handle as an integer.
             objEnumerator.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32()
 
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' The enumerator's database or tables are checked before collection starts, for
                 ' whichever backend is active.
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
@@ -415,11 +415,11 @@ Partial Public Class frmPowerSearchWizard
         Dim DstData As DataSet
 
         Dim lstrSelQuery As String = String.Empty
-        If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' Server names are stored with a leading "\\", so a bare name is expected here. For
             ' example, "DC01" matches rows stored as "\\DC01".
             lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' For SQL Server, strDBName qualifies the table in the query and the connection is
             ' opened without a database name. For Jet it is the database opened below.
             lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
@@ -433,7 +433,7 @@ Partial Public Class frmPowerSearchWizard
         ' earlier server.
         objgrdview.DataSource = Nothing
 
-        If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If DatabaseHelper.OpenOLEDBConnection(oConnection, strDBName) = True Then
                 DbDataAdap = New OleDb.OleDbDataAdapter(lstrSelQuery, oConnection)
                 DstData = New DataSet
@@ -442,7 +442,7 @@ Partial Public Class frmPowerSearchWizard
             End If
             Call DatabaseHelper.CloseOLEDBConnection(oConnection)
 
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenSQLConnection(objSQLConnection, "") = True Then
                 SQLDBDataAdap = New SqlClient.SqlDataAdapter(lstrSelQuery, objSQLConnection)
                 DstData = New DataSet

@@ -25,10 +25,10 @@ Partial Public Class frmPowerSearchWizard
                     ' the single SQL database name, which is then put into the query as
                     ' [name].dbo.
                     For Each DCName As String In SelectedDC.Keys
-                        AddDCAllAccountsListToListView(DCName, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                        AddDCAllAccountsListToListView(DCName, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                     Next
                     For Each WksName As String In SelectedWk.Keys
-                        AddAllWksAccountsListToListView(WksName, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                        AddAllWksAccountsListToListView(WksName, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                     Next
             End Select
         Catch ex As Exception
@@ -271,15 +271,15 @@ Partial Public Class frmPowerSearchWizard
         obj_Connection = Nothing
         obj_RecordSet = Nothing
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' Server names are stored with a leading "\\", so "FS01" is matched as "\\FS01". In
             ' Access the table is in the opened file. In SQL Server the same data sits in
             ' EnumerationtblAllAccounts of strDBName.
             strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.SQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             obj_Connection = CreateObject("ADODB.Connection")
             obj_RecordSet = CreateObject("ADODB.Recordset")
 
@@ -306,7 +306,7 @@ Partial Public Class frmPowerSearchWizard
                 obj_RecordSet.MoveNext()
             End While
             DatabaseHelper.CloseConnection(obj_Connection)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.SQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' SQL Server uses its own open and close helpers; they are not interchangeable with
             ' the Access pair above.
             If Not DatabaseHelper.OpenDBConnectionEx(obj_Connection, strDBName) Then Exit Sub
@@ -343,14 +343,14 @@ Partial Public Class frmPowerSearchWizard
         obj_Connection = Nothing
         obj_RecordSet = Nothing
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' The "\\" prefix matches how the scan stored the server name; for example, "DC1" is
             ' matched as "\\DC1".
             strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.SQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             obj_Connection = CreateObject("ADODB.Connection")
             obj_RecordSet = CreateObject("ADODB.Recordset")
 
@@ -376,7 +376,7 @@ Partial Public Class frmPowerSearchWizard
                 obj_RecordSet.MoveNext()
             End While
             DatabaseHelper.CloseConnection(obj_Connection)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.SQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If Not DatabaseHelper.OpenDBConnectionEx(obj_Connection, strDBName) Then Exit Sub
             If Not NTFSAuditorCommon.mGlob.OpenRecordsetEx(obj_Connection, obj_RecordSet, strSQL) Then
                 DatabaseHelper.CloseDBConnectionEx(obj_Connection)

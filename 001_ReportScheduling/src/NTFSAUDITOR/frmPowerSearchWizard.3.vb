@@ -265,20 +265,20 @@ Herr:
         ' The report name is everything after the first "-", so "Reports-Enumeration-Shares" gives
         ' "Enumeration-Shares". Without a "-", InStr returns 0 and the whole name is used.
         strReportName = Mid(EnumTBLName, InStr(EnumTBLName, "-") + 1)
-        If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strCn = CreateObject("ADODB.Connection")
             blnIsOpen = DatabaseHelper.OpenConnection(strCn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnIsOpen = DatabaseHelper.OpenDBConnectionEx(strCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             ' strResName is set only for SQL Server. On Access it stays empty, so the table names
             ' built below carry no prefix.
             strResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
         If blnIsOpen Then
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rst = CreateObject("ADODB.Recordset")
                 blnIsRsOpen = DatabaseHelper.OpenRecordSet(rst, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(TaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(EnumTBLName), strCn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnIsRsOpen = mGlob.OpenRecordsetEx(strCn, rst, "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(TaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(EnumTBLName))
             End If
             If blnIsRsOpen = True Then
@@ -299,13 +299,13 @@ Herr:
                     End If
                     rst.MoveNext()
                 End While
-                If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call DatabaseHelper.CloseRecordset(rst, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(rst)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call DatabaseHelper.CloseConnection(strCn)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(strCn)
@@ -399,9 +399,9 @@ Herr:
             Next
             ' The enumerator tables are checked for the active backend before collection starts.
             ' Any other backend skips the check.
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
@@ -443,23 +443,23 @@ Herr:
         blnIsRsOpen = False
         strResName = String.Empty
 
-        If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objConnection = CreateObject("ADODB.Connection")
             blnIsOpen = DatabaseHelper.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnIsOpen = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
         objEnumeratorObject = New NTFSAuditorManager.Enumerator
         If blnIsOpen Then
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objRecordset = CreateObject("ADODB.Recordset")
                 ' 3 is the ADO adUseClient value. A client cursor makes RecordCount return the
                 ' real row count, which sizes strComputerList below; a forward-only server cursor
                 ' would report -1.
                 objRecordset.CursorLocation = 3
                 blnIsRsOpen = DatabaseHelper.OpenRecordSet(objRecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes("Reports-Enumeration-Shares"), objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 strSql = "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes("Reports-Enumeration-Shares")
                 ' The SQL Server path also asks for a client cursor, so RecordCount can size the
                 ' array in the same way.
@@ -475,9 +475,9 @@ Herr:
                     StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-Shares"
 
                     objEnumeratorObject.GObj_DataHandler = StartupHelpers.GObj_DataHandler
-                    If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-                    ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
                     End If
                     ' Sized from RecordCount, so 4 host rows give indices 0 to 3.
@@ -508,13 +508,13 @@ Herr:
 
                     objRecordset.MoveNext()
                 End While
-                If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call DatabaseHelper.CloseRecordset(objRecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objRecordset)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call DatabaseHelper.CloseConnection(objConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objConnection)

@@ -27,18 +27,18 @@ Partial Public Class frmPowerSearchWizard
         IsSuccess = False
         IsExist = False
         strtableName = String.Empty
-        If ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             i = CreateObject("ADODB.Connection")
             IsSuccess = DatabaseHelper.OpenConnection(i, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             IsSuccess = DatabaseHelper.OpenDBConnectionEx(i, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strtableName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
         If (IsSuccess) Then
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 rs = CreateObject("ADODB.Recordset")
                 IsExist = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where [TaskName] = " & DatabaseHelper.Quotes(strTaskName), i, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL) Then
+            ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                 IsExist = mGlob.OpenRecordsetEx(i, rs, "Select * from [" & strtableName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName))
             End If
 
@@ -56,13 +56,13 @@ Partial Public Class frmPowerSearchWizard
                     rs.MoveNext()
                 Loop
                 ' Each back end's close routine must match the one that opened the recordset.
-                If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+                If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     DatabaseHelper.CloseRecordset(rs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rs)
                 End If
             End If
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 DatabaseHelper.CloseConnection(i)
             Else
                 DatabaseHelper.CloseDBConnectionEx(i)
@@ -84,7 +84,7 @@ Partial Public Class frmPowerSearchWizard
         ' "Enumeration-Shares". With no "-", InStr returns 0 and Mid(…, 1) keeps the whole string.
         Dim strReportNameS As String = Mid(strtask, InStr(strtask, "-") + 1)
         If (arrData.Count > 0) Then
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 ' Access tables have no prefix, so the SQL table prefix is dropped.
                 strtableName = String.Empty
             End If
@@ -141,7 +141,7 @@ Partial Public Class frmPowerSearchWizard
         ' SQL.
         If Len(strServerNames) Then
             strServerNames = "(" & Strings.Left(strServerNames, Len(strServerNames) - 1) & ")"
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 tmpConnection = CreateObject("ADODB.Connection")
 
                 If DatabaseHelper.OpenConnection(tmpConnection, prmConnection) Then
@@ -155,7 +155,7 @@ Partial Public Class frmPowerSearchWizard
                     End If
                     DatabaseHelper.CloseConnection(tmpConnection)
                 End If
-            ElseIf (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL) Then
+            ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                 If (DatabaseHelper.OpenDBConnectionEx(tmpConnection, prmConnection)) Then
                     If (mGlob.OpenRecordsetEx(tmpConnection, rs, "Select * from [" & strtableName & "tblShares] where [ServerName] in " & strServerNames)) Then
                         Do While Not rs.EOF
@@ -285,7 +285,7 @@ Partial Public Class frmPowerSearchWizard
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         ' Share enumeration runs only when some host has no status row. Access passes the
         ' Enumerator file name and SQL passes the single database name plus the table prefix.
-        If NeedsEnumeration(arrServer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator")) Then
+        If NeedsEnumeration(arrServer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator")) Then
             EnumerateShareFolders(arrServer)
 
         End If
@@ -317,7 +317,7 @@ Partial Public Class frmPowerSearchWizard
             LoadHostNames(SearchReportName, arrServer)
         End If
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-        If NeedsEnumeration(arrServer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator")) Then
+        If NeedsEnumeration(arrServer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator")) Then
             EnumerateShareFolders(arrServer)
         End If
 
@@ -336,13 +336,13 @@ Partial Public Class frmPowerSearchWizard
     Public Sub LoadAllAccountsListToListView(ByVal dcQuery As String, ByRef objgrdview As DataGridView, ByRef ServerName As String, ByRef strFilter As String, ByRef strDBName As String)
         On Error Resume Next
         Dim strQuery As String = String.Empty
-        If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             If DatabaseHelper.ISEmpty(strFilter) Then
                 strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & DatabaseHelper.Quotes("\\" & ServerName)
             Else
                 strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & DatabaseHelper.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
-        ElseIf (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             If DatabaseHelper.ISEmpty(strFilter) Then
                 strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & ServerName)
             Else
@@ -356,7 +356,7 @@ Partial Public Class frmPowerSearchWizard
         ' The grid is cleared first, so if the connection or a Fill fails it shows nothing rather
         ' than the previous server's rows.
         objgrdview.DataSource = Nothing
-        If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             If DatabaseHelper.OpenOLEDBConnection(dbcon, strDBName) = True Then
                 dadp = New OleDbDataAdapter(strQuery, dbcon)
                 dAdminadp = New OleDbDataAdapter(dcQuery, dbcon)
@@ -369,7 +369,7 @@ Partial Public Class frmPowerSearchWizard
                 objgrdview.DataSource = daTempDS.Tables("ResultTable")
             End If
             DatabaseHelper.CloseOLEDBConnection(dbcon)
-        ElseIf ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If (DatabaseHelper.OpenSQLConnection(oSqlDbCon, "")) Then
                 Dim sqladp As SqlDataAdapter
                 Dim sqlAdminAdp As SqlDataAdapter
@@ -400,7 +400,7 @@ Partial Public Class frmPowerSearchWizard
         Dim strQuery As String = String.Empty
         Try
             IsChecked = False
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 strtableName = String.Empty
             End If
             Dim strReportNameS As String = Mid(strtask, InStr(strtask, "-") + 1)
@@ -464,9 +464,9 @@ Partial Public Class frmPowerSearchWizard
 
 
             ' The Enumerator database or tables are checked only when at least one name was given.
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL) Then
+            ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports NTFSAUDITOR.NTFSAuditorCommon
+Imports NTFSAuditorCommon
 Imports ReportScheduling
 
 Namespace NTFSAUDITOR

@@ -34,16 +34,16 @@ Partial Public Class frmPowerSearchWizard
         Try
             ' If neither backend matches, the open status stays False and nothing is deleted or
             ' written.
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
                 blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             End If
 
             If blnFileOpenStatus = True Then
                 strReportName = strReportID
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' 128 is ADO's adExecuteNoRecords, so the delete returns no recordset.
                     ' Deleting first makes a re-save replace this task's rows for the category
                     ' instead of duplicating them. It also removes rows written by the other
@@ -53,7 +53,7 @@ Partial Public Class frmPowerSearchWizard
                     ' The 1=2 filter matches no rows. The recordset only supplies the table's
                     ' columns for AddNew.
                     boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportID) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
@@ -78,14 +78,14 @@ Partial Public Class frmPowerSearchWizard
 
                     ' The recordset and connection must be closed with the helper that matches the
                     ' backend they were opened with.
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
@@ -116,7 +116,7 @@ Partial Public Class frmPowerSearchWizard
         boolRecordsetStatus = False
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
                 blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             Else
@@ -125,7 +125,7 @@ Partial Public Class frmPowerSearchWizard
 
             If blnFileOpenStatus = True Then
                 strTaskName1 = strTaskName
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' Host rows already stored for this task and category are removed, so this one
                     ' row replaces them.
                     cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName1) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
@@ -144,14 +144,14 @@ Partial Public Class frmPowerSearchWizard
                     rs("HostOption") = 2
                     rs("ProfileName") = strAccountProfileName
                     rs.Update()
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
@@ -181,20 +181,20 @@ Partial Public Class frmPowerSearchWizard
         boolRecordsetStatus = False
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
                 blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             End If
 
             If blnFileOpenStatus = True Then
                 strReportName = strTaskName
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
                     rs = CreateObject("ADODB.Recordset")
                     boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
@@ -209,14 +209,14 @@ Partial Public Class frmPowerSearchWizard
                     rs("HostOption") = inti
                     rs("ProfileName") = strProfileName
                     rs.Update()
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
@@ -336,10 +336,10 @@ Partial Public Class frmPowerSearchWizard
         blnFileOpenStatus = False
         Dim boolRecordsetStatus As Boolean = False
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cn = CreateObject("ADODB.Connection")
             blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
         End If
 
@@ -349,11 +349,11 @@ Partial Public Class frmPowerSearchWizard
 
         If blnFileOpenStatus = True Then
             strReportName = strReportID
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
                 rs = CreateObject("ADODB.Recordset")
                 boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
                 boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
             End If
@@ -376,14 +376,14 @@ Partial Public Class frmPowerSearchWizard
                     rs.Update()
                 Next
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseRecordset(rs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 DatabaseHelper.CloseConnection(cn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(cn)

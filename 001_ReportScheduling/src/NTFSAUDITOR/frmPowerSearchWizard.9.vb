@@ -113,7 +113,7 @@ Partial Public Class frmPowerSearchWizard
                         ' IIf is a function, so both DbName and SingleSQLDbName are evaluated
                         ' whatever the backend. Only the result for the active backend is passed
                         ' on.
-                        Call BuildAccountTypeFilter(strDCQuery, lvwSelectedAccounts, mComputerName, IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), IsUser, IsLocalGroup, isGlobalGroup)
+                        Call BuildAccountTypeFilter(strDCQuery, lvwSelectedAccounts, mComputerName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), IsUser, IsLocalGroup, isGlobalGroup)
 
                     End If
                 ElseIf intOpt = 1 Then
@@ -123,7 +123,7 @@ Partial Public Class frmPowerSearchWizard
                     If D2 <> "--Select a Profile--" Then
                         DatabaseHelper.GetComputerListView(D2, ComputerListView)
                         Dim QueryResult As New List(Of String)
-                        Call CollectUnprocessedHosts(ComputerListView, "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), QueryResult, GObj_DataHandler.GetTableResName("Enumerator"))
+                        Call CollectUnprocessedHosts(ComputerListView, "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), QueryResult, GObj_DataHandler.GetTableResName("Enumerator"))
                         ' An empty host list skips database preparation.
                         If QueryResult.Count > 0 Then PrepareEnumerationDb(QueryResult)
                     End If
@@ -131,10 +131,10 @@ Partial Public Class frmPowerSearchWizard
 
                 If intOpt = 0 Then
                     'Adding Individual servers or Domains from scan options 
-                    BuildAccountTypeFilter(strDCQuery, lvwSelectedAccounts, mComputerName, IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), IsUser, IsLocalGroup, isGlobalGroup)
+                    BuildAccountTypeFilter(strDCQuery, lvwSelectedAccounts, mComputerName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), IsUser, IsLocalGroup, isGlobalGroup)
                 ElseIf intOpt = 1 Then
                     'Adding Profiles 
-                    BuildGroupTypeFilter(lvwSelectedAccounts, ComputerListView, IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), IsUser, IsLocalGroup, isGlobalGroup)
+                    BuildGroupTypeFilter(lvwSelectedAccounts, ComputerListView, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), IsUser, IsLocalGroup, isGlobalGroup)
                 End If
             Next
         Catch ex As Exception
@@ -162,9 +162,9 @@ Partial Public Class frmPowerSearchWizard
             resourceString = mComputerName
             If InStr(resourceString, "\") <> 0 Then resourceString = Mid(resourceString, InStr(resourceString, "\") + 1)
             aryControlArray51(intIndex) = resourceString
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.MSSQLDB Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
         Catch ex As Exception
@@ -414,18 +414,18 @@ Partial Public Class frmPowerSearchWizard
         Dim RetVal As Boolean = False
         listwnd.Items.Clear()
 
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adoRs = CreateObject("ADODB.Connection")
             blnReadRegistry = DatabaseHelper.OpenConnection(adoRs, strConnectionString)
-        ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.MSSQLDB Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnReadRegistry = DatabaseHelper.OpenDBConnectionEx(adoRs, strConnectionString)
         End If
 
         If blnReadRegistry = True Then
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 BlnResult = CreateObject("ADODB.Recordset")
                 RetVal = DatabaseHelper.OpenRecordSet(BlnResult, "Select * from [tblAccountsList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskname), adoRs, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.MSSQLDB Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 RetVal = mGlob.OpenRecordsetEx(adoRs, BlnResult, "Select * from [PowerSearchtblAccountsList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskname))
             End If
 
@@ -439,14 +439,14 @@ Partial Public Class frmPowerSearchWizard
                     listwnd.Items.Add(LCase(BlnResult("Account Name").Value), BlnResult("Account Name").Value, "").Tag = BlnResult("ServerName").Value
                     BlnResult.MoveNext()
                 End While
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseRecordset(BlnResult, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(BlnResult)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.DBTypes.AccessDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 DatabaseHelper.CloseConnection(adoRs)
             Else
                 DatabaseHelper.CloseDBConnectionEx(adoRs)

@@ -11,9 +11,9 @@ Imports System.IO
 Imports System.Xml
 Imports System.Security.Cryptography
 
-Imports NTFSAUDITOR.NTFSAuditorCommon
+Imports NTFSAuditorCommon
 Imports System.ComponentModel
-Imports NTFSAUDITOR.NTFSAuditorManager
+Imports NTFSAuditorManager
 Imports System.Reflection
 Imports ReportScheduling
 

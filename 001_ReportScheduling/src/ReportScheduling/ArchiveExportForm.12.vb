@@ -56,11 +56,11 @@ Partial Friend Class ArchiveExportForm
 
                     'Check for database type..
                     'MDB file
-                    If (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.eMDBFile) Then
+                    If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                         'Check for the database and tables and if all the tables are
                         'not present create it..
                         AppGlobals.GObj_DataHandler.CheckDb("Enumerator")
-                    ElseIf (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.eSQLServer) Then
+                    ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                         ' The SQL Server branch only checks tables. The MDB branch can also create
                         ' the database. Any other back end does neither.
                         AppGlobals.GObj_DataHandler.CheckSQLDBTables("Enumerator")

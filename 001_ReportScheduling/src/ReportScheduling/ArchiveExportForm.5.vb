@@ -302,7 +302,7 @@ Namespace ReportScheduling
                                     ' IIf evaluates both arguments, so DbName and SingleSQLDbName
                                     ' are both called whatever the back end is. Only the matching
                                     ' name is passed on.
-                                    Call Me.FilterNewHosts(lMachineList, "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = ConnectionType.DataTableConnection, AppGlobals.GObj_DataHandler.DbName("Enumerator"), AppGlobals.GObj_DataHandler.SingleSQLDbName("Enumerator")), lListCollection)
+                                    Call Me.FilterNewHosts(lMachineList, "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, AppGlobals.GObj_DataHandler.DbName("Enumerator"), AppGlobals.GObj_DataHandler.SingleSQLDbName("Enumerator")), lListCollection)
                                     ' The selected accounts are cleared only when the profile
                                     ' brings hosts that were not enumerated before.
                                     If lListCollection.Count > 0 Then
@@ -417,7 +417,7 @@ Namespace ReportScheduling
                             ' schedule store before the summary is shown.
                             SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))
 
-                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = ConnectionType.DataTableConnection, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), AppGlobals.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
+                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), AppGlobals.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
                             Call CollectReportSelections()
 
                             fraSummary.Visible = True
@@ -460,7 +460,7 @@ Namespace ReportScheduling
 
                             SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))
 
-                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = ConnectionType.DataTableConnection, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), AppGlobals.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
+                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), AppGlobals.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
                             ' In the 7-step layout, selected accounts are saved too, keyed by task
                             ' name and report.
                             Call SaveSelectedAccounts(Trim(Me.TxtTaskName.Text), tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))

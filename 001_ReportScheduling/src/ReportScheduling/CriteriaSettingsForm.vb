@@ -93,7 +93,7 @@ Partial Friend Class CriteriaSettingsForm
         ' Only the 101 to 299 range loads saved custom groups. Each node's Tag holds its NodeTag,
         ' which marks it as removable and prefixes its value on save.
         If IsCriteria2Treeview Then
-            If ADConnectionManager.BackEndDatabase = srtDataBaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 XCon = CreateObject("ADODB.Connection")
                 XRS = CreateObject("ADODB.Recordset")
@@ -102,7 +102,7 @@ Partial Friend Class CriteriaSettingsForm
                 If Result Then
                     Res = DatabaseHelper.OpenRecordSet(XRS, "Select * from tbltCustomList where ReportID = " & DatabaseHelper.Quotes(nReportName), XCon, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = srtDataBaseType.SQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 Result = DatabaseHelper.OpenDBConnectionEx(XCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 Dim TableResName As String = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
                 ' On SQL Server the table name is prefixed with the resolved table name for
@@ -124,18 +124,18 @@ Partial Friend Class CriteriaSettingsForm
                         End If
                         XRS.MoveNext()
                     Loop
-                    If ADConnectionManager.BackEndDatabase = srtDataBaseType.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(XRS)
-                    ElseIf ADConnectionManager.BackEndDatabase = srtDataBaseType.SQLServer Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         DatabaseHelper.CloseRecordsetEx(XRS)
                     End If
                 End If
 
                 ' The connection is closed only when it opened, using the close helper for the
                 ' active backend.
-                If ADConnectionManager.BackEndDatabase = srtDataBaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(XCon)
-                ElseIf ADConnectionManager.BackEndDatabase = srtDataBaseType.SQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     DatabaseHelper.CloseDBConnectionEx(XCon)
                 End If
             End If

@@ -56,13 +56,13 @@ Partial Module DatabaseHelper
 		On Error Resume Next
 
 		Dim sSQL As String = String.Empty
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			If ISEmpty(strFilter) Then
 				sSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName)
 			Else
 				sSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
 			End If
-		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_SQL Then
+		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 			If ISEmpty(strFilter) Then
 				sSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName)
 			Else
@@ -79,7 +79,7 @@ Partial Module DatabaseHelper
 		Dim sourceTable As DataSet
 		objgrdview.DataSource = Nothing
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			If OpenOLEDBConnection(cnn, strDBName) Then
 				dataAdap = New OleDbDataAdapter(sSQL, cnn)
 				sourceTable = New DataSet
@@ -89,7 +89,7 @@ Partial Module DatabaseHelper
 			End If
 
 			CloseOLEDBConnection(cnn)
-		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_SQL Then
+		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 			If OpenSQLConnection(cSQLcnn, "") Then
 				sqlDataAdap = New SqlClient.SqlDataAdapter(sSQL, cSQLcnn)
 				sourceTable = New DataSet
@@ -145,7 +145,7 @@ Partial Module DatabaseHelper
 		Dim I As Short
 		Dim flgTransactionOK As Boolean = False
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			Zap("tblAccountsList", strDBName, "[ReportID] = " & Quotes(strReportID))
 
 			cnn = CreateObject("ADODB.Connection")
@@ -157,7 +157,7 @@ Partial Module DatabaseHelper
 
 		If boolConnectionEstablished = True Then
 
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				rs = CreateObject("ADODB.Recordset")
 				flgTransactionOK = OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cnn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
 			Else
@@ -174,14 +174,14 @@ Partial Module DatabaseHelper
 					rs.Update()
 				Next
 
-				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 					CloseRecordset(rs, True)
 				Else
 					CloseRecordsetEx(rs)
 				End If
 			End If
 
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				CloseConnection(cnn)
 			Else
 				CloseDBConnectionEx(cnn)
@@ -189,14 +189,14 @@ Partial Module DatabaseHelper
 
 		End If
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			CloseRecordset(rs, True)
 		Else
 			CloseRecordsetEx(rs)
 		End If
 
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			CloseConnection(cnn)
 		Else
 			CloseDBConnectionEx(cnn)
@@ -275,7 +275,7 @@ Partial Module DatabaseHelper
 		Dim rptMgr As Object
 		Dim lRptCategory As PowerExportForm.ReportCategory
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			cnn = CreateObject("ADODB.Connection")
 			boolConnectionEstablished = OpenConnection(cnn, strDBName)
 		Else
@@ -283,7 +283,7 @@ Partial Module DatabaseHelper
 		End If
 
 		If boolConnectionEstablished = True Then
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				rs = CreateObject("ADODB.Recordset")
 				flgTransactionOK = OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports] where taskname=" & Quotes(strTaskName) & " order by [Report Name]", cnn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
 			Else
@@ -318,14 +318,14 @@ Partial Module DatabaseHelper
 
 				End If
 
-				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 					CloseRecordset(rs, True)
 				Else
 					CloseRecordsetEx(rs)
 				End If
 			End If
 
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				CloseConnection(cnn)
 			Else
 				CloseDBConnectionEx(cnn)
@@ -335,14 +335,14 @@ Partial Module DatabaseHelper
 
 		rptMgr = Nothing
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			CloseRecordset(rs, True)
 		Else
 			CloseRecordsetEx(rs)
 		End If
 
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			CloseConnection(cnn)
 		Else
 			CloseDBConnectionEx(cnn)

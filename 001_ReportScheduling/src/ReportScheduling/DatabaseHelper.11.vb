@@ -21,8 +21,8 @@ Public Const RES_DB As String = "Resource"
             ' enumeration mode. With them empty, the HasData check below starts a new enumeration.
             If blnRefreshList Then
                 'Modified Domain Name enumeration based on enumeration mode
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         Zap("tblDomains", strDatabasePathName, "")
                         Zap("tblServers", strDatabasePathName, "")
                     Else
@@ -30,7 +30,7 @@ Public Const RES_DB As String = "Resource"
                         Zap("tblADServers", strDatabasePathName, "")
                     End If
                 Else
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         ZapSQLTable("[MainDBtblDomains]", strDatabasePathName, "")
                         ZapSQLTable("[MainDBtblServers]", strDatabasePathName, "")
                     Else
@@ -40,14 +40,14 @@ Public Const RES_DB As String = "Resource"
                 End If
             End If
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     strQuery = NTFS_MDB_DOMAIN_QUERY
                 Else
                     strQuery = "Select * from [tblADDomains]"
                 End If
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     strQuery = "Select * from [MainDBtblDomains]"
                 Else
                     strQuery = "Select * from [MainDBtblADDomains]"
@@ -59,11 +59,11 @@ Public Const RES_DB As String = "Resource"
             If Not HasData(strQuery, strDatabasePathName) Then
                 isDomainListRefreshForSql = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
                 isDomainListRefreshForSql.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     isDomainListRefreshForSql.IsMDB = True
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isDomainListRefreshForSql.IsMDB = False
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         ' "where 1=2" matches no row, so the recordset carries only the table's
                         ' columns for the support object. If it cannot be opened the function
                         ' returns False.
@@ -75,15 +75,15 @@ Public Const RES_DB As String = "Resource"
                 End If
                 ' Outside AllDomains mode nothing is fetched here; only the enumeration status is
                 ' shown, and True is still returned.
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     isDomainListRefreshForSql.GetDomainList(strDatabasePathName)
                 Else
                     NTFSAuditorCommon.ADConnectionManager.ShowStatusForDomainEnumeration()
                 End If
                 ' The recordset and connection are opened only for SQL Server in AllDomains mode,
                 ' so only that case closes them.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         CloseRecordsetEx(rsSQLConnct)
                         CloseDBConnectionEx(objSQLConn)
                     End If
@@ -341,9 +341,9 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
             LockWindowUpdate(ObjFrm.Handle.ToInt32)
 
             If Not IsPermissionReport Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ConnSuccess = OpenOLEDBConnection(objCon, strDBFullPath)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     ConnSuccess = OpenSQLConnection(objConSql, "")
                 End If
             Else
@@ -355,13 +355,13 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
             If ConnSuccess Then
                 If Not IsPermissionReport Then
 
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         objData = New OleDb.OleDbDataAdapter(strQuery, objCon)
                         objRecord = New DataSet
                         ' The table name "ResultTable" must match the lookups used for renaming
                         ' and for building the report.
                         objData.Fill(objRecord, "ResultTable")
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         objDataSql = New SqlClient.SqlDataAdapter(strQuery, objConSql)
                         objRecord = New DataSet
                         objDataSql.Fill(objRecord, "ResultTable")
@@ -373,7 +373,7 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                 End If
 
                 If Not (IsPermissionReport) Then
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         objDataSql = Nothing
                         ' The DataSet holds the rows after Fill, so the SQL Server connection can
                         ' close here. The OLE DB connection closes only at the end.

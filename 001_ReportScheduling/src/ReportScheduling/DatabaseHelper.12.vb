@@ -268,7 +268,7 @@ Partial Friend Module DatabaseHelper
         Try
             ' Access opens late-bound ADODB objects and reads tblCustomPropertySettings. SQL
             ' Server goes through the Ex helpers and reads InfotblCustomPropertySettings.
-            If ADConnectionManager.BackEndDatabase = EM.BackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cnn = CreateObject("ADODB.Connection")
                 rs = CreateObject("ADODB.Recordset")
                 boolServer = OpenConnection(cnn, StartupHelpers.GObj_DataHandler.DbName("Filter"))
@@ -277,7 +277,7 @@ Partial Friend Module DatabaseHelper
             End If
 
             If boolServer Then
-                If ADConnectionManager.BackEndDatabase = EM.BackEndDatabase.Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     BoolReadReord = OpenRecordSet(rs, "Select * from tblCustomPropertySettings", cnn, CursorType.adOpenDynamic, LockType.adLockPessimistic)
                 Else
                     BoolReadReord = mGlob.OpenRecordsetEx(cnn, rs, "Select * from [InfotblCustomPropertySettings]")
@@ -304,14 +304,14 @@ Partial Friend Module DatabaseHelper
                         GetActionPaneSetting = True
                     End While
 
-                    If ADConnectionManager.BackEndDatabase = EM.BackEndDatabase.Access Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(rs, True)
                     Else
                         CloseRecordsetEx(rs)
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = EM.BackEndDatabase.Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(cnn)
                 Else
                     CloseDBConnectionEx(cnn)
@@ -325,13 +325,13 @@ Partial Friend Module DatabaseHelper
             ' Finally runs after the closes above as well, so on success the recordset and
             ' connection are closed a second time. When they were never opened, the close helpers
             ' receive Nothing or an unopened object.
-            If ADConnectionManager.BackEndDatabase = EM.BackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(rs, True)
             Else
                 CloseRecordsetEx(rs)
             End If
 
-            If ADConnectionManager.BackEndDatabase = EM.BackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(cnn)
             Else
                 CloseDBConnectionEx(cnn)

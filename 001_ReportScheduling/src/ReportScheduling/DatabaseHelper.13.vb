@@ -19,7 +19,7 @@ Partial Module DatabaseHelper
     Public Sub SetActionPaneAlertSetting(ByRef blnActionPaneAlertSetting As Boolean)
         Dim ConnectionObj As Object = Nothing
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.Access_AND_XP Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ConnectionObj = CreateObject("ADODB.Connection")
                 If OpenConnection(ConnectionObj, GObj_DataHandler.DbName("Filter")) = False Then
                     Exit Sub
@@ -52,7 +52,7 @@ Partial Module DatabaseHelper
             ' connection, after an early Exit Sub when opening failed, and after an error. The
             ' close helpers must therefore accept a connection that is open, closed or never
             ' opened.
-            If ADConnectionManager.BackEndDatabase = BackEnd.Access_AND_XP Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(ConnectionObj)
             Else
                 Call CloseDBConnectionEx(ConnectionObj)
@@ -64,7 +64,7 @@ Partial Module DatabaseHelper
         Dim ConnectionObj As Object = Nothing
         Try
 
-            If ADConnectionManager.BackEndDatabase = BackEnd.Access_AND_XP Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ConnectionObj = CreateObject("ADODB.Connection")
                 If OpenConnection(ConnectionObj, GObj_DataHandler.DbName("Filter")) = False Then Exit Sub
 
@@ -83,7 +83,7 @@ Partial Module DatabaseHelper
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "mGlob", "SetShowActionPaneSetting")
         Finally
-            If ADConnectionManager.BackEndDatabase = BackEnd.Access_AND_XP Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(ConnectionObj)
             Else
                 Call CloseDBConnectionEx(ConnectionObj)
@@ -95,7 +95,7 @@ Partial Module DatabaseHelper
         Dim ConnectionObj As Object = Nothing
         Dim strResourceName As String
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.Access_AND_XP Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ConnectionObj = CreateObject("ADODB.Connection")
                 If OpenConnection(ConnectionObj, GObj_DataHandler.DbName("Filter")) = False Then Exit Sub
 
@@ -117,7 +117,7 @@ Partial Module DatabaseHelper
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "mGlob", "SetAutoHideModeSetting")
         Finally
-            If ADConnectionManager.BackEndDatabase = BackEnd.Access_AND_XP Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(ConnectionObj)
             Else
                 Call CloseDBConnectionEx(ConnectionObj)
@@ -231,10 +231,10 @@ L0:
         ' Domains load only when no domain profile is set. An enumeration mode other than System
         ' or EnumerationEx loads nothing.
         If String.IsNullOrEmpty(DomainProfileName) Then
-            If ADConnectionManager.EnumerationMode = EnumerationType.System Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                 LoadDomainTree(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
             Else
-                If ADConnectionManager.EnumerationMode = EnumerationType.EnumerationEx Then
+                If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                     ADConnectionManager.GetADDomainsEX(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
                 End If
             End If
@@ -257,10 +257,10 @@ L0:
         LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32())
         Processing = True
 
-        If ADConnectionManager.EnumerationMode = EnumerationType.System Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
             Call FillTreeWithComputers(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
         Else
-            If ADConnectionManager.EnumerationMode = EnumerationType.EnumerationEx Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 Dim strDomainName As String = String.Empty
                 ' The node text is used only when a root exists and a domain node was passed.
                 ' Otherwise the caller's AStr_DomainName is used.

@@ -1,5 +1,5 @@
 Imports NTFSAuditorCommon
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 
 Namespace ReportScheduling
 Partial Module DatabaseHelper
@@ -33,24 +33,24 @@ Partial Module DatabaseHelper
         ' Emptying the domain and server tables makes the HasData check below fail, which forces a
         ' fresh scan.
         If ReloadDomainsFromForest = True Then
-            If ADConnectionManager.BackEndDatabase = BackEndType.MDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
                 Call Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
                 RecSql = NTFS_MDB_DOMAIN_QUERY
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndType.SQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 Call ZapSQLTable("[MainDBtblDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 Call ZapSQLTable("[MainDBtblServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 RecSql = "Select * from [MainDBtblDomains]"
             End If
         Else
-            If ADConnectionManager.BackEndDatabase = BackEndType.MDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 RecSql = NTFS_MDB_DOMAIN_QUERY
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndType.SQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 RecSql = "Select * from [MainDBtblDomains]"
             End If
         End If
         ' HasData takes the SQL database name for SQL, or the local list file path for MDB.
-        strConn = CStr(IIf(ADConnectionManager.BackEndDatabase = BackEndType.SQL, "NTFSSecurityAuditor-" & My.Computer.Name, CurrentPath("ARKMain.lst", True)))
+        strConn = CStr(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL, "NTFSSecurityAuditor-" & My.Computer.Name, CurrentPath("ARKMain.lst", True)))
 
         ' The scan runs only when the domain table has no rows, so an existing list is reused as
         ' stored.
@@ -60,7 +60,7 @@ Partial Module DatabaseHelper
 
             DomainObject = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             DomainObject.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-            If ADConnectionManager.BackEndDatabase = BackEndType.MDB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 DomainObject.IsMDB = True
             Else
                 DomainObject.IsMDB = False
@@ -75,7 +75,7 @@ Partial Module DatabaseHelper
 
             DomainObject.GetDomainList(CurrentPath("ARKMain.lst", True))
             ' Only the SQL branch opened these objects, so only it closes them.
-            If ADConnectionManager.BackEndDatabase <> BackEndType.MDB Then
+            If ADConnectionManager.BackEndDatabase <> NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordsetEx(rsSQL)
                 CloseDBConnectionEx(cnSQL)
             End If
@@ -84,14 +84,14 @@ Partial Module DatabaseHelper
 
         cnDomains = CreateObject("ADODB.Connection")
         rsDomains = CreateObject("ADODB.Recordset")
-        If ADConnectionManager.BackEndDatabase = BackEndType.MDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnDomains = CreateObject("ADODB.Connection")
             rsDomains = CreateObject("ADODB.Recordset")
             OpenedConnection = OpenConnection(cnDomains, StartupHelpers.GObj_DataHandler.DbName("DomainList"))
             If OpenedConnection = True Then
                 OpenedRecordset = OpenRecordSet(rsDomains, NTFS_MDB_DOMAIN_QUERY, cnDomains, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndType.SQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             OpenedConnection = OpenDBConnectionEx(cnDomains, StartupHelpers.GObj_DataHandler.SingleSQLDbName("DomainList"))
             If OpenedConnection = True Then
                 OpenedRecordset = mGlob.OpenRecordsetEx(cnDomains, rsDomains, "Select * from [MainDBtblDomains]")
@@ -130,7 +130,7 @@ Partial Module DatabaseHelper
 
 CleanUp:
         ' Each backend closes its objects with the helpers that match how they were opened.
-        If ADConnectionManager.BackEndDatabase = BackEndType.MDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rsDomains, True)
             CloseConnection(cnDomains)
         Else

@@ -103,7 +103,7 @@ PROC_ERR:
         strVerNo = String.Empty
         ' On Access the table prefix stays empty, giving [tblReportHostInputSettings]. On SQL
         ' Server GetTableResName supplies the prefix.
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not IsSearchReport Then
                 strMSAccessDBFullPath = StartupHelpers.GObj_DataHandler.DbName("Reports")
             Else
@@ -126,7 +126,7 @@ PROC_ERR:
             strCon = "[" & strVerNo & "tblReportHostInputSettings" & "]"
             strWhere = " WHERE [TaskName] = " & Quotes(strReportName)
         End If
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adoCon = CreateObject("ADODB.Connection")
             blnConOpen = OpenConnection(adoCon, strMSAccessDBFullPath)
         Else
@@ -136,7 +136,7 @@ PROC_ERR:
 
         If blnConOpen Then
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 adoRec = CreateObject("ADODB.Recordset")
                 blnRecOpen = OpenRecordSet(adoRec, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strCon & strWhere, adoCon, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
             Else
@@ -149,14 +149,14 @@ PROC_ERR:
                     strProfileName = adoRec("Profile Name").Value
                     ProfileType = adoRec("Profile Type").Value
                 End If
-                If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(adoRec, True)
                 Else
                     CloseRecordsetEx(adoRec)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(adoCon)
             Else
                 CloseDBConnectionEx(adoCon)
@@ -166,12 +166,12 @@ PROC_ERR:
         ' The result is assigned here because this label is reached both normally and through
         ' Resume after an error. It stays 0 unless the row was read first.
         GetPermissionReportHostInputOption = HostInputOption
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(adoRec, True)
         Else
             CloseRecordsetEx(adoRec)
         End If
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(adoCon)
         Else
             CloseDBConnectionEx(adoCon)
@@ -206,7 +206,7 @@ PROC_ERR1:
         blnRecOpen = False
         Dim strVerNo As String
         strVerNo = String.Empty
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not IsSearchReport Then
                 strMSAccessDBFullPath = StartupHelpers.GObj_DataHandler.DbName("Reports")
             Else
@@ -230,7 +230,7 @@ PROC_ERR1:
             strWhere = " WHERE [TaskName] = " & Quotes(strSearchReportName)
             strSQL = "Delete from " & strCon & strWhere
         End If
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adoCon = CreateObject("ADODB.Connection")
             blnConOpen = OpenConnection(adoCon, strMSAccessDBFullPath)
         Else
@@ -241,7 +241,7 @@ PROC_ERR1:
             ' before the insert so each key is left with a single row.
             adoCon.Execute(strSQL, , CShort(128))
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 adoRec = CreateObject("ADODB.Recordset")
                 ' WHERE 1=2 returns no rows but exposes the table's columns, giving an empty
                 ' updatable recordset for AddNew.
@@ -261,26 +261,26 @@ PROC_ERR1:
                 adoRec("Profile Name") = strProfileName
                 adoRec("Profile Type") = ProfileType
                 adoRec.Update()
-                If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(adoRec, True)
                 Else
                     CloseRecordsetEx(adoRec)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(adoCon)
             Else
                 CloseDBConnectionEx(adoCon)
             End If
         End If
 PROC_ERR:
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(adoRec, True)
         Else
             CloseRecordsetEx(adoRec)
         End If
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(adoCon)
         Else
             CloseDBConnectionEx(adoCon)
@@ -303,7 +303,7 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
         Dim strTableWhere As String
         Dim VerNo As String
         VerNo = String.Empty
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not IsSearchReport Then
                 strDBFullPath = StartupHelpers.GObj_DataHandler.DbName("Reports")
             Else
@@ -325,7 +325,7 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
             strTableWhere = "[TaskName] = " & Quotes(strSearchReportName)
         End If
         strTableWhere = strTableWhere
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' Zap and ZapSQLTable take the condition without the WHERE keyword, unlike strWhere in
             ' the Get and Set methods.
             Zap(strTableCon, strDBFullPath, strTableWhere)
@@ -356,7 +356,7 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
         strName = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 If strReportName = REPORT_ID Then
                     strDBFullPath = StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH)
                 Else
@@ -377,10 +377,10 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
             ' store.
             strWhere = "[Report Name] = " & Quotes(strReportName)
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Zap(strCon, strDBFullPath, strWhere)
             Else
-                If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuSQLServer Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     If strReportName = REPORT_ID Then
                         ' On SQL Server the database passed is built from the machine name, for
                         ' example "NTFSSecurityAuditor-PC01" on a computer named PC01. REPORT_ID
@@ -414,7 +414,7 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
         strName = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 If strreportname = REPORT_ID Then
                     strDBFullPath = StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH)
                 Else
@@ -433,10 +433,10 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
             strCon = "[" & strName & "tblHostsListForObjectEnum]"
             strWhere = "[Report Name] = " & Quotes(strreportname)
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Zap(strCon, strDBFullPath, strWhere)
             Else
-                If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuSQLServer Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     If strreportname = REPORT_ID Then
                         ZapSQLTable(strCon, "NTFSSecurityAuditor-" & My.Computer.Name, strWhere)
                     Else

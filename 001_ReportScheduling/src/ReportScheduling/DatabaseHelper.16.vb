@@ -1,12 +1,12 @@
 Option Strict Off
 Option Explicit On
 Imports NTFSAuditorManager.cGlobClass
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 Imports NTFSAuditorCommon.mGlob
-Imports NTFSSecurityAuditorCommon
+Imports NTFSAuditorCommon
 Imports Pelvera.DirectoryServices
 Imports Microsoft.Win32
-Imports NTFSSecurityAuditorDomainScanner
+Imports NTFSAuditorDomainScanner
 Namespace ReportScheduling
 Partial Module DatabaseHelper
     ''' <summary>

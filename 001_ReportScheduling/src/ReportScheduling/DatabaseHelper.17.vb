@@ -1,6 +1,6 @@
 #Region " Imports "
 Imports NTFSAuditorCommon
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 Imports Pelvera.Office.Application.WindowsManagement
 #End Region
 

@@ -60,7 +60,7 @@ Partial Module DatabaseHelper
         Dim strSQL As String = String.Empty
         Try
 
-            If ADConnectionManager.BackEndDatabase = DatabaseType.MicrosoftAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 ocon = CreateObject("ADODB.Connection")
                 rstObj = CreateObject("ADODB.Recordset")
@@ -113,7 +113,7 @@ Partial Module DatabaseHelper
         Dim strSQL1 As String = String.Empty
         Dim Causer As String = String.Empty
         Try
-            If ADConnectionManager.BackEndDatabase = DatabaseType.MicrosoftAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ocon = CreateObject("ADODB.Connection")
                 rstObj = CreateObject("ADODB.Recordset")
 

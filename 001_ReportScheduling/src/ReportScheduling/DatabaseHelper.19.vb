@@ -86,9 +86,9 @@ Partial Module DatabaseHelper
             ' Permission reports always read the OLE DB database file at strDBFullPath, whatever
             ' the configured backend.
             If Not IsPermissionReport Then
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.MDB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     blnResult = OpenOLEDBConnection(objADOConnection, strDBFullPath)
-                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.SQLSERVER Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     blnResult = OpenSQLConnection(SqlCon, "")
                 End If
             Else
@@ -97,11 +97,11 @@ Partial Module DatabaseHelper
 
             If blnResult Then
                 If Not IsPermissionReport Then
-                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.MDB Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         objADODataAdapter = New OleDb.OleDbDataAdapter(strQuery, objADOConnection)
                         Ds1 = New DataSet 'create dataset
                         objADODataAdapter.Fill(Ds1, "ResultTable")
-                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.SQLSERVER Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         SqlDa = New SqlClient.SqlDataAdapter(strQuery, SqlCon)
                         Ds1 = New DataSet 'create dataset
                         SqlDa.Fill(Ds1, "ResultTable")
@@ -115,7 +115,7 @@ Partial Module DatabaseHelper
                 ' The SQL connection can close right after Fill because the DataSet keeps the
                 ' rows. The OLE DB connection is closed further down.
                 If Not IsPermissionReport Then
-                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.SQLSERVER Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         SqlDa = Nothing
                         CloseSQLConnection(SqlCon, True)
                     End If
@@ -150,7 +150,7 @@ Partial Module DatabaseHelper
                     End If
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.MDB Or IsPermissionReport Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Or IsPermissionReport Then
                 CloseOLEDBConnection(objADOConnection)
             End If
             LockWindowUpdate(0)

@@ -54,9 +54,9 @@ Partial Module DatabaseHelper
         ' This value is returned on every path that reaches LeaveHere, including after an error,
         ' so errors do not turn the result into False.
         lBlnParameterCheck = True 'return value in case of input error
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             lQueryStr = NTFS_MDB_COMPUTER_QUERY
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSSQL Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             lQueryStr = "Select * from [MainDBtblServers]"
         End If
 
@@ -65,15 +65,15 @@ Partial Module DatabaseHelper
         Dim lQuerystring As String = lQueryStr & " where [Domain Name]='" & Replace(lStr_DomainName, "'", "''") & "'"
         ' Access reads a list file next to the program, while SQL Server uses a database named
         ' after this machine.
-        Dim lDBName As String = IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSAccess, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"), "NTFSSecurityAuditor-" & My.Computer.Name)
+        Dim lDBName As String = IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"), "NTFSSecurityAuditor-" & My.Computer.Name)
         ' If the list holds no rows for this domain, it is refreshed from the domain before being
         ' read, so the tree is only empty when the refresh also found nothing.
         If HasData(lQuerystring, lDBName) = False Then
             lObjArkInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             lObjArkInfo.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log")
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lObjArkInfo.IsMDB = True
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSSQL Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 lObjArkInfo.IsMDB = False
                 ' The condition 1=2 returns no rows, so this opens the server table only for its
                 ' column layout, which is handed to ARKInfo as rsSQLConnct. If it cannot be
@@ -91,7 +91,7 @@ Partial Module DatabaseHelper
 
             ' The SQL connection used for the refresh is closed here. The Access refresh opened
             ' none.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSSQL Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 NTFSAuditorCommon.mGlob.CloseRecordsetEx(lObjRecSet)
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(lObjConnect)
             End If
@@ -99,14 +99,14 @@ Partial Module DatabaseHelper
             lObjArkInfo = Nothing
         End If
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             lObjConnection = CreateObject("ADODB.Connection")
             lObjRecordSet = CreateObject("ADODB.Recordset")
 
             OpenConnection(lObjConnection, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst"))
             OpenRecordSet(lObjRecordSet, "Select * from tblServers where [Domain Name]='" & Replace(lStr_DomainName, "'", "''") & "'", _
                             lObjConnection, 0, 1)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSSQL Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If OpenDBConnectionEx(lObjConnection, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
                 NTFSAuditorCommon.mGlob.OpenRecordsetEx(lObjConnection, lObjRecordSet, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(lStr_DomainName, "'", "''") & "'")
             End If
@@ -232,7 +232,7 @@ Partial Module DatabaseHelper
         End If
 ' Cleanup runs both after normal completion and after an error, through Resume LeaveHere.
 LeaveHere:
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSSecurityAuditorCommon.PublicConstants.enmBackEndDatabase.MSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(lObjRecordSet, True)
             CloseConnection(lObjConnection)
         Else

@@ -18,9 +18,9 @@ Partial Module DatabaseHelper
         Dim strDatabase As String = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 strDatabase = CurrentPath(ENTERPRISE_USER_PROFILE_DATABASE, True)
-            ElseIf ADConnectionManager.BackEndDatabase = BackEnd.BackEndSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 ' On SQL Server the database name comes from the machine name. For a computer
                 ' named PC1 it is "NTFSSecurityAuditor-PC1". With any other back end, strDatabase
                 ' stays empty.
@@ -52,11 +52,11 @@ Partial Module DatabaseHelper
         blnError = False
         blnOpen = False
         i = 0
-        If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnDB = CreateObject("ADODB.Connection")
             rsTemp = CreateObject("ADODB.RecordSet")
             blnError = OpenConnection(cnDB, strDatabase)
-        ElseIf ADConnectionManager.BackEndDatabase = BackEnd.BackEndSQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnError = OpenDBConnectionEx(cnDB, strDatabase)
         End If
         ' blnError holds the result of opening the connection. True means it opened and the count
@@ -71,14 +71,14 @@ Partial Module DatabaseHelper
                     If Not rsTemp.EOF Then
                         i = rsTemp("Field1").Value
                     End If
-                    If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         Call CloseRecordset(rsTemp, True)
                     Else
                         Call CloseRecordsetEx(rsTemp)
                     End If
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(cnDB)
             Else
                 CloseDBConnectionEx(cnDB)
@@ -89,14 +89,14 @@ Partial Module DatabaseHelper
 Ender:
         GetRecordCount = i
         If Not cnDB Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(cnDB)
             Else
                 Call CloseDBConnectionEx(cnDB)
             End If
         End If
         If Not cnDB Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call CloseRecordset(rsTemp, True)
             Else
                 Call CloseRecordsetEx(rsTemp)
@@ -186,7 +186,7 @@ ErrHandler:
 
         Try
 
-            If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call Zap("tblAccountsList", strDBName, "[ReportID] = " & Quotes(strReportID))
                 cnDB = CreateObject("ADODB.Connection")
                 blnError = OpenConnection(cnDB, strDBName)
@@ -200,7 +200,7 @@ ErrHandler:
             End If
 
             If blnError Then
-                If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     rsTemp = CreateObject("ADODB.Recordset")
                     blnOpen = OpenRecordSet(rsTemp, "Select * from [tblAccountsList] where 1=2", cnDB, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
                 Else
@@ -234,7 +234,7 @@ ErrHandler:
                         rsTemp.Update()
                     Next
 
-                    If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         Call CloseRecordset(rsTemp, True)
                     Else
 
@@ -244,7 +244,7 @@ ErrHandler:
 
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call CloseConnection(cnDB)
                 Else
 
@@ -400,7 +400,7 @@ ErrHandler:
         rsTemp = Nothing
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cnDB = CreateObject("ADODB.Connection")
                 rsTemp = CreateObject("ADODB.Recordset")
 
@@ -441,20 +441,20 @@ ErrHandler:
 
             ' The back end is written as MDB_DATABASE or SQL_DATABASE, together with a flag for
             ' Windows authentication, into SQLServerDetails.xml under the Settings folder.
-            CheckandCreateDatabaseSettings(System.IO.Path.Combine(CurrentPath("Settings", True), SQL_SERVER_SETTINGS), IIf(ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess, MDB_DATABASE, SQL_DATABASE), IIf(ADConnectionManager.CurrentAuthMode = AdAuthMode.WindowsAuth, True, False), ADConnectionManager.SQLServerName, _
+            CheckandCreateDatabaseSettings(System.IO.Path.Combine(CurrentPath("Settings", True), SQL_SERVER_SETTINGS), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, MDB_DATABASE, SQL_DATABASE), IIf(ADConnectionManager.CurrentAuthMode = AdAuthMode.WindowsAuth, True, False), ADConnectionManager.SQLServerName, _
                                 ADConnectionManager.SQLServerUserName, ADConnectionManager.EnumerationMode)
 
             Exit Try
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "mGlob", "SetEnumerationSetting")
         Finally
-            If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call CloseRecordset(rsTemp, True)
             Else
                 Call CloseRecordsetEx(rsTemp)
             End If
 
-            If ADConnectionManager.BackEndDatabase = BackEnd.BackEndAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(cnDB)
             Else
                 Call CloseDBConnectionEx(cnDB)

@@ -20,7 +20,7 @@ Partial Module DatabaseHelper
         Dim blnGridRowAdded As Boolean = False
         Dim blnAdded As Boolean = False
         Try
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objConnection = CreateObject("ADODB.Connection")
                 objRecordSet = CreateObject("ADODB.Recordset")
 
@@ -32,7 +32,7 @@ Partial Module DatabaseHelper
 
             If blnAdded Then
 
-                If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     'Open reccordset
                     blnGridRowAdded = OpenRecordSet(objRecordSet, "Select * from tblCustomPropertySettings", objConnection, CursorType.adOpenDynamic, LockType.adLockPessimistic)
                 Else
@@ -54,14 +54,14 @@ Partial Module DatabaseHelper
                         objRecordSet.MoveNext()
                         GetConfigPaneSetting = True
                     End While
-                    If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRecordSet, True)
                     Else
                         CloseRecordsetEx(objRecordSet)
                     End If
 
                 End If
-                If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objConnection)
                 Else
                     CloseDBConnectionEx(objConnection)
@@ -73,12 +73,12 @@ Partial Module DatabaseHelper
         Finally
             ' This block runs on every path, so the recordset and connection are also closed when
             ' an exception leaves them open.
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(objRecordSet, True)
             Else
                 CloseRecordsetEx(objRecordSet)
             End If
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConnection)
             Else
                 CloseDBConnectionEx(objConnection)
@@ -159,7 +159,7 @@ Partial Module DatabaseHelper
             Dim TabArray() As String
             Dim strDBSectionName As Object = String.Empty
 
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Sql_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 strDBSectionName = DOM_DB
             End If
             Select Case tabname
@@ -214,7 +214,7 @@ Partial Module DatabaseHelper
 
         Try
 
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Sql_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If ADConnectionManager.CurrentAuthMode = 1 Then
                     strConnString = "Data Source=" & ADConnectionManager.SQLServerName & ";Initial Catalog=" & strDatabaseName & ";User ID=" & ADConnectionManager.SQLServerUserName & ";Password=" & ADConnectionManager.SQLServerUserPassword
                 ElseIf ADConnectionManager.CurrentAuthMode = 0 Then

@@ -379,7 +379,7 @@ ErrHandler:
             ' The Access back end uses its own database file and a table name without a prefix.
             ' Other back ends use the single SQL database, and the table name is prefixed with
             ' GetTableResName.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objConnection = CreateObject("ADODB.Connection")
                 IsConnectionOpen = OpenConnection(objConnection, GObj_DataHandler.DbName(POWER_SEARCH))
             Else
@@ -387,7 +387,7 @@ ErrHandler:
             End If
 
             If IsConnectionOpen Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRecordset = CreateObject("ADODB.Recordset")
                     IsRecordSet = OpenRecordSet(objRecordset, "Select * from [tblSearchReports]", objConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
                 Else
@@ -412,13 +412,13 @@ ErrHandler:
                         End If
                         objRecordset.MoveNext()
                     Loop
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRecordset, True)
                     Else
                         CloseRecordsetEx(objRecordset)
                     End If
                 End If
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objConnection)
                 Else
                     CloseDBConnectionEx(objConnection)
@@ -441,7 +441,7 @@ ErrHandler:
         Dim IsRecordSet As Boolean = False
         Dim ACEItem As String
         Try
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objConnection = CreateObject("ADODB.Connection")
                 IsConnectionOpen = OpenConnection(objConnection, GObj_DataHandler.DbName(POWER_SEARCH))
             Else
@@ -449,7 +449,7 @@ ErrHandler:
             End If
 
             If IsConnectionOpen Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRecordset = CreateObject("ADODB.Recordset")
                     IsRecordSet = OpenRecordSet(objRecordset, "Select * from [" & strTableName & "] where [TaskName]=" & Quotes(strTaskName), objConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
                 Else
@@ -471,13 +471,13 @@ ErrHandler:
                             objRecordset.Movenext()
                         Loop
                     End If
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRecordset, True)
                     Else
                         CloseRecordsetEx(objRecordset)
                     End If
                 End If
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objConnection)
                 Else
                     CloseDBConnectionEx(objConnection)

@@ -10,7 +10,7 @@ Imports NTFSSecurityAuditorManager.ErrLogger
 Imports NTFSAuditorCommon.Collection
 Imports NTFSSecurityAuditor.GroupSummaryReportDetailswrapper
 
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 Imports System.Management
 Imports NTFSSecurityAuditor.DirViewStruct
 Imports VSSComponent
@@ -40,14 +40,14 @@ Partial Module DatabaseHelper
             ' With no back-end database, the ADO connection is created here and table names are
             ' used bare. Otherwise the shared SQL store is opened, and table names get the prefix
             ' from GetTableResName.
-            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 oConnection = CreateObject("ADODB.Connection")
                 blnOpencon = OpenConnection(oConnection, StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH))
             Else
                 blnOpencon = OpenDBConnectionEx(oConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName(POWER_SEARCH))
             End If
             If blnOpencon Then
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     Orecordset = CreateObject("ADODB.Recordset")
                     Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedCommonPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
                 Else
@@ -67,14 +67,14 @@ Partial Module DatabaseHelper
                         Orecordset.Movenext()
                     End While
                     ' The recordset must be closed by the same back-end branch that opened it.
-                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                         CloseRecordset(Orecordset, True)
                     Else
                         CloseRecordsetEx(Orecordset)
                     End If
                 End If
                 ' The connection close likewise follows the branch that opened it.
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     CloseConnection(oConnection)
                 Else
                     CloseDBConnectionEx(oConnection)
@@ -93,14 +93,14 @@ Partial Module DatabaseHelper
         Dim Orecordset As Object = Nothing
         Dim blnOpencon As Boolean = False, Rst As Boolean = False, strPermissionType As String
         Try
-            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 oConnection = CreateObject("ADODB.Connection")
                 blnOpencon = OpenConnection(oConnection, StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH))
             Else
                 blnOpencon = OpenDBConnectionEx(oConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName(POWER_SEARCH))
             End If
             If blnOpencon Then
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     Orecordset = CreateObject("ADODB.Recordset")
                     Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedBasicPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
                 Else
@@ -117,13 +117,13 @@ Partial Module DatabaseHelper
                         End If
                         Orecordset.Movenext()
                     End While
-                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                         CloseRecordset(Orecordset, True)
                     Else
                         CloseRecordsetEx(Orecordset)
                     End If
                 End If
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     CloseConnection(oConnection)
                 Else
                     CloseDBConnectionEx(oConnection)
@@ -144,14 +144,14 @@ Partial Module DatabaseHelper
         Dim Orecordset As Object = Nothing
         Dim blnOpencon As Boolean = False, Rst As Boolean = False, strPermissionType As String
         Try
-            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 oConnection = CreateObject("ADODB.Connection")
                 blnOpencon = OpenConnection(oConnection, StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH))
             Else
                 blnOpencon = OpenDBConnectionEx(oConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName(POWER_SEARCH))
             End If
             If blnOpencon Then
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     Orecordset = CreateObject("ADODB.Recordset")
                     Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedAdvancedPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
                 Else
@@ -168,13 +168,13 @@ Partial Module DatabaseHelper
                         End If
                         Orecordset.Movenext()
                     End While
-                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                         CloseRecordset(Orecordset, True)
                     Else
                         CloseRecordsetEx(Orecordset)
                     End If
                 End If
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     CloseConnection(oConnection)
                 Else
                     CloseDBConnectionEx(oConnection)
@@ -196,14 +196,14 @@ Partial Module DatabaseHelper
         Dim strLocalGroup As String = String.Empty
         Dim strGlobalGroup As String = String.Empty
         Try
-            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 oConnection = CreateObject("ADODB.Connection")
                 blnOpencon = OpenConnection(oConnection, StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH))
             Else
                 blnOpencon = OpenDBConnectionEx(oConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName(POWER_SEARCH))
             End If
             If blnOpencon Then
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     oRecordset = CreateObject("ADODB.Recordset")
                     Rst = OpenRecordSet(oRecordset, "Select * from [tblSearchReports] where [TaskName]=" & Quotes(ReportName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
                 Else
@@ -231,13 +231,13 @@ Partial Module DatabaseHelper
                         ReportType = oRecordset("ReportType").value.ToString
                         IsBasic = oRecordset("IsBasic").value.ToString
                     End If
-                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                         CloseRecordset(oRecordset, True)
                     Else
                         CloseRecordsetEx(oRecordset)
                     End If
                 End If
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     CloseConnection(oConnection)
                 Else
                     CloseDBConnectionEx(oConnection)
@@ -258,14 +258,14 @@ Partial Module DatabaseHelper
         Dim lngRowCount As Object
         Dim objShareFolderWrapper As NTFSAuditorCommon.ShareFolderWrapper
         Try
-            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 oConnection = CreateObject("ADODB.Connection")
                 blnOpencon = OpenConnection(oConnection, StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH))
             Else
                 blnOpencon = OpenDBConnectionEx(oConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName(POWER_SEARCH))
             End If
             If blnOpencon Then
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     oRecordset = CreateObject("ADODB.Recordset")
                     Rst = OpenRecordSet(oRecordset, "Select * from [tblSharedFoldersList] where [TaskName]=" & Quotes(strTaskName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
                 Else
@@ -304,13 +304,13 @@ Partial Module DatabaseHelper
                         End While
                     End If
                     ' The recordset must be closed by the same back-end branch that opened it.
-                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                    If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                         CloseRecordset(oRecordset, True)
                     Else
                         CloseRecordsetEx(oRecordset)
                     End If
                 End If
-                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DatabaseType.NONE) Then
+                If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     CloseConnection(oConnection)
                 Else
                     CloseDBConnectionEx(oConnection)

@@ -40,9 +40,9 @@ Partial Module DatabaseHelper
         lrec = Nothing
         bRet = False
         bTempConnectionOpened = False
-        If ADConnectionManager.BackEndDatabase = BackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             SQL = NTFS_MDB_COMPUTER_QUERY
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.SQL_SERVER Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             SQL = "Select * from [MainDBtblServers]"
         End If
         PopulateServerNodes = True
@@ -50,13 +50,13 @@ Partial Module DatabaseHelper
         ' below has rows to read. Single quotes are doubled so a domain name can sit inside the
         ' SQL literal. The second argument is the list file for Access and the connection name for
         ' SQL Server.
-        If Not HasData(SQL & " where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'", IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.Access, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+        If Not HasData(SQL & " where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
             ARKInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             ARKInfo.ErrorLogFileName = mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
 
-            If ADConnectionManager.BackEndDatabase = BackEndDatabase.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ARKInfo.IsMDB = True
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.SQL_SERVER Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 ARKInfo.IsMDB = False
                 ' The condition 1=2 is never true, so this opens the servers table with its
                 ' columns but no rows. That recordset is handed to ARKInfo as its SQL Server
@@ -67,7 +67,7 @@ Partial Module DatabaseHelper
 
             ARKInfo.GetComputersInDomain(sLocalDomainName, mGlob.CurrentPath("ARKMain.lst", True), 0)
 
-            If ADConnectionManager.BackEndDatabase = BackEndDatabase.SQL_SERVER Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 ' The scan's recordset and connection are closed here because reading uses a
                 ' separate connection, CN.
                 CloseRecordsetEx(lrec)
@@ -76,12 +76,12 @@ Partial Module DatabaseHelper
             ARKInfo = Nothing
         End If
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CN = CreateObject("ADODB.Connection")
             rs = CreateObject("ADODB.Recordset")
             OpenConnection(CN, mGlob.CurrentPath("ARKMain.lst", True))
             OpenRecordSet(rs, "Select * from tblServers where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'", CN, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.SQL_SERVER Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If OpenDBConnectionEx(CN, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 mGlob.OpenRecordsetEx(CN, rs, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'")
             End If
@@ -220,7 +220,7 @@ Partial Module DatabaseHelper
 ' Reached both after success and from the error handler, so the recordset and connection are
 ' closed on either path. The close helpers must match the backend that opened them.
 Cleanup:
-        If ADConnectionManager.BackEndDatabase = BackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rs, True)
             CloseConnection(CN)
         Else

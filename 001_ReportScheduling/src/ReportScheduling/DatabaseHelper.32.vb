@@ -41,7 +41,7 @@ Partial Module DatabaseHelper
 
             ' The backend choice here decides which pair of functions is used to open and close,
             ' and the close calls below must use the same pair.
-            If ADConnectionManager.BackEndDatabase = MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 oCn = CreateObject("ADODB.Connection")
                 oRs = CreateObject("ADODB.Recordset")
                 bResult = OpenConnection(oCn, mGlob.CurrentPath("ARKMain.lst", True))
@@ -54,7 +54,7 @@ Partial Module DatabaseHelper
             ' The recordset is closed only when the connection opened, but the connection close
             ' below runs in both cases.
             If bResult Then
-                If ADConnectionManager.BackEndDatabase = MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' Single quotes are doubled so that a domain name containing an apostrophe
                     ' stays inside the SQL string literal.
                     bRes = OpenRecordSet(oRs, "Select distinct " & _
@@ -208,14 +208,14 @@ Partial Module DatabaseHelper
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(oRs)
                 Else
                     CloseRecordsetEx(oRs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(oCn)
             Else
                 CloseDBConnectionEx(oCn)

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 Imports NTFSSecurityAuditorCommon
 Imports NTFSAuditorCommon
 

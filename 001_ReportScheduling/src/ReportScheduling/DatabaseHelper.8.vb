@@ -1,4 +1,4 @@
-Imports NTFSSecurityAuditorCommon
+Imports NTFSAuditorCommon
 
 Namespace ReportScheduling
 Partial Module DatabaseHelper
@@ -23,7 +23,7 @@ Partial Module DatabaseHelper
 
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DataBaseEngine.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If strMoveDataTo = "Temp" Then
                 DBSource = StartupHelpers.GObj_DataHandler.DbName("Schedule")
                 DbDestination = StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")
@@ -68,13 +68,13 @@ Partial Module DatabaseHelper
             End If
         End With
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DataBaseEngine.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             MoveExportInfoOfReportsForTaskMdb(strMoveDataTo, DBSource, DbDestination, IsStandardType, TaskName)
         Else
             MoveExportInfoOfReportsForTaskSql(strMoveDataTo, DBSource, DbDestination, IsStandardType, ResourceNameSource, ResourceNameDestination, TaskName)
         End If
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DataBaseEngine.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             SaveTaskSettingsMdb(strMoveDataTo, DBSource, DbDestination, IsStandardType, TaskName, IsScheduledTaskInfo, IsReportWithUser)
         Else
             SaveTaskSettings(strMoveDataTo, DBSource, DbDestination, IsStandardType, ResourceNameSource, ResourceNameDestination, TaskName, IsScheduledTaskInfo, IsReportWithUser)
@@ -83,7 +83,7 @@ Partial Module DatabaseHelper
         ' Criteria, custom data and report settings are copied only for non-standard tasks.
         ' Standard tasks get just export info and task settings.
         If Not IsStandardType Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DataBaseEngine.Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 MoveCriteriaInfoOfReportsForTaskMDB(strMoveDataTo, DBSource, DbDestination, TaskName)
             Else
                 MoveCriteriaInfoOfReportsForTaskSQL(strMoveDataTo, DBSource, DbDestination, TaskName)
@@ -91,14 +91,14 @@ Partial Module DatabaseHelper
 
             ' These helpers take no task name, so the copy is not limited to this task by name.
             If HasCustomData Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DataBaseEngine.Access Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     MoveCustomDataForTaskMDB(strMoveDataTo, DBSource, DbDestination)
                 Else
                     MoveCustomDataForTaskSQL(strMoveDataTo, DBSource, DbDestination)
                 End If
             End If
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = DataBaseEngine.Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 MoveReportSettingsForTask(strMoveDataTo, DBSource, DbDestination, TaskName, ScheduledTaskInfo.HasReportRequiringUsersListSelection, ScheduledTaskInfo.HasReportRequiringSharesListSelection)
             Else
                 MoveSettingsInfoOfPermissionsReportForTaskSql(strMoveDataTo, DBSource, DbDestination, TaskName, ScheduledTaskInfo.HasReportRequiringUsersListSelection, ScheduledTaskInfo.HasReportRequiringSharesListSelection)

@@ -33,25 +33,25 @@ Namespace ReportScheduling
             If ABForced Then
                 ' A forced refresh empties both the domain and server tables, so the HasData check
                 ' below finds nothing and the cache is rebuilt.
-                If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
                     Call Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
                     StrCriteria = NTFS_MDB_DOMAIN_QUERY
-                ElseIf ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     ZapSQLTable("[MainDBtblDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                     ZapSQLTable("[MainDBtblServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                     StrCriteria = "Select * from [MainDBtblDomains]"
                 End If
             Else
-                If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     StrCriteria = NTFS_MDB_DOMAIN_QUERY
-                ElseIf ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     StrCriteria = "Select * from [MainDBtblDomains]"
                 End If
             End If
 
             'Check if the file is already populated or not
-            If Not HasData(StrCriteria, IIf(ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server, "NTFSSecurityAuditor-" & My.Computer.Name, CurrentPath("ARKMain.lst", True))) Then
+            If Not HasData(StrCriteria, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL, "NTFSSecurityAuditor-" & My.Computer.Name, CurrentPath("ARKMain.lst", True))) Then
                 ' TreeLastRefreshed is stamped only when the cache is rebuilt and the caller
                 ' passes the "greencomputer" picture.
                 If AStr_SelPict = "greencomputer" Then TreeLastRefreshed = Now
@@ -59,7 +59,7 @@ Namespace ReportScheduling
                 arkInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
                 arkInfo.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
 
-                If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     arkInfo.IsMDB = True
                 Else
                     arkInfo.IsMDB = False
@@ -72,7 +72,7 @@ Namespace ReportScheduling
 
                 arkInfo.GetDomainList(CurrentPath("ARKMain.lst", True))
 
-                If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     Call CloseRecordsetEx(tempRecordset)
                     Call CloseDBConnectionEx(TempConnection)
                 End If
@@ -81,7 +81,7 @@ Namespace ReportScheduling
 
             'Open the db now. Use the same database to  populate the tree as well
             'as used for other stuff
-            If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' From here on, localFindRecordSet holds the connection and localOpenConnection
                 ' holds the recordset, and they are passed that way to every call below.
                 localFindRecordSet = CreateObject("ADODB.Connection")
@@ -94,7 +94,7 @@ Namespace ReportScheduling
                     rsExist = OpenRecordSet(localOpenConnection, NTFS_MDB_DOMAIN_QUERY, localFindRecordSet, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
                 End If
 
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 dbStarted = OpenDBConnectionEx(localFindRecordSet, GObj_DataHandler.SingleSQLDbName("DomainList"))
                 If dbStarted Then rsExist = OpenRecordsetEx(localFindRecordSet, localOpenConnection, "Select * from [MainDBtblDomains]")
             End If
@@ -130,10 +130,10 @@ Namespace ReportScheduling
             End If
 
 L0:
-            If ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_Access_Mdb Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call CloseRecordset(localOpenConnection, True)
                 Call CloseConnection(localFindRecordSet)
-            ElseIf ADConnectionManager.BackEndDatabase = NTFSADAuditorBackendDatabase.Microsoft_SQL_Server Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 'Close RecordSet
                 Call CloseRecordsetEx(localOpenConnection)
 

@@ -101,14 +101,14 @@ Friend Class DomainSelectionForm
 
         Dim bBackEndMdb As Boolean
 
-        bBackEndMdb = (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.Access)
+        bBackEndMdb = (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB)
 
         ' The first call rebuilds the stored domain list, and the second reloads the combo from
         ' it. The source is the local list file for Access, or the named server connection
         ' otherwise.
         DatabaseHelper.GetDomainList(IIf(bBackEndMdb, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
 
-        LoadAllDomains(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.Access, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
+        LoadAllDomains(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
 
         DatabaseHelper.LockWindowUpdate(0)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
@@ -132,7 +132,7 @@ Friend Class DomainSelectionForm
 
             DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
 
-            LoadAllDomains(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.Access, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
+            LoadAllDomains(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
 
         End If
 
@@ -182,11 +182,11 @@ ErrorHandler:
         sDatabase = String.Empty
 
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.SqlServer Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             sDatabase = "MainDB"
         End If
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
             oConnection = CreateObject("ADODB.Connection")
             oRecordSet = CreateObject("ADODB.Recordset")
@@ -195,7 +195,7 @@ ErrorHandler:
 
             If bConnOpen = True Then
                 ' Normal enumeration reads tblDomains; any other mode reads tblADDomains.
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = Enumeration.Normal Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
 
                     bRSOpen = DatabaseHelper.OpenRecordSet(oRecordSet, "Select * from [" & "tblDomains" & "]", oConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
                 Else
@@ -205,13 +205,13 @@ ErrorHandler:
 
             End If
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.SqlServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             bConnOpen = DatabaseHelper.OpenDBConnectionEx(oConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
 
             If bConnOpen = True Then
 
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = Enumeration.Normal Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     bRSOpen = mGlob.OpenRecordsetEx(oConnection, oRecordSet, "Select * from " & "[" & sDatabase & "tblDomains" & "]")
                 Else
 

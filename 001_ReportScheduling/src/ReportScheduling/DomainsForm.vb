@@ -182,9 +182,9 @@ Friend Class DomainsForm
 
         Call SetDataHandler(Me, mstrResourceCategoryName)
 
-        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             Call GObj_DataHandler.CheckDb(".")
-        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.SQLServer Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             Call GObj_DataHandler.CheckSQLDBTables(".")
             Call GObj_DataHandler.CheckSQLDBTables(".")
         End If

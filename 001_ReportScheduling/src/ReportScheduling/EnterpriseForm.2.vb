@@ -369,14 +369,14 @@ ErrHandler:
 
         lblnBackendConnection = False
         lblnOpenRecordSet = False
-        If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adocn = CreateObject("ADODB.Connection")
             lblnBackendConnection = OpenConnection(adocn, GObj_DataHandler.DbName("TempScheduleInfo"))
             If lblnBackendConnection = True Then
                 adors = CreateObject("ADODB.Recordset")
                 lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = DBType.Ms_Sql Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             lblnBackendConnection = OpenDBConnectionEx(adocn, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             lstrTableName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
             If lblnBackendConnection = True Then
@@ -400,14 +400,14 @@ ErrHandler:
                     colHostList.Remove(1)
                 End While
                 'Close the recordset 
-                If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(adors, True)
                 Else
                     CloseRecordsetEx(adors)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 'close the database connection
                 Call CloseConnection(adocn)
             Else
@@ -433,14 +433,14 @@ ErrHandler:
 
         lblnBackendConnection = False
         lblnOpenRecordSet = False
-        If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adocn = CreateObject("ADODB.Connection")
             lblnBackendConnection = OpenConnection(adocn, GObj_DataHandler.DbName("TempScheduleInfo"))
             If lblnBackendConnection = True Then
                 adors = CreateObject("ADODB.Recordset")
                 lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = DBType.Ms_Sql Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             lblnBackendConnection = OpenDBConnectionEx(adocn, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             lstrTableName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
             If lblnBackendConnection = True Then
@@ -462,14 +462,14 @@ ErrHandler:
                     ArrListRemoveDomain.RemoveAt(0)
                 End While
                 'Close the recordset 
-                If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(adors, True)
                 Else
                     CloseRecordsetEx(adors)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 'close the database connection
                 Call CloseConnection(adocn)
             Else

@@ -219,12 +219,12 @@ Partial Friend Class EnterpriseForm
 
                         ' Only the two listed back ends are handled. With any other value, no
                         ' profile is applied and the form still closes.
-                        If ADConnectionManager.BackEndDatabase = ADDatabaseType.MSAccess2007Format Then
+                        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                             Call Me.ApplyScanProfileToSelectedReports(tvwApplyToReports, _
                                             _hostInputOption, strTemp, lenumProfileType)
 
-                        ElseIf ADConnectionManager.BackEndDatabase = ADDatabaseType.MSSQLServer Then
+                        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                             Call Me.ApplyScanProfileToSelectedReports2(tvwApplyToReports, _
                                                         _hostInputOption, strTemp, lenumProfileType)
@@ -263,12 +263,12 @@ Partial Friend Class EnterpriseForm
 
                             End If
 
-                            If ADConnectionManager.BackEndDatabase = ADDatabaseType.MSAccess2007Format Then
+                            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                                 Call Me.ApplyScanProfileToSelectedReports(tvwApplyToReports, _
                                             _hostInputOption, strTemp, lenumProfileType)
 
-                            ElseIf ADConnectionManager.BackEndDatabase = ADDatabaseType.MSSQLServer Then
+                            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                                 Call Me.ApplyScanProfileToSelectedReports2(tvwApplyToReports, _
                                                                _hostInputOption, strTemp, lenumProfileType)

@@ -20,10 +20,10 @@ Namespace ReportScheduling
 
             ' If the back end is neither mode, isConnected stays False and the method writes
             ' nothing and saves no input option.
-            If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
                 isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-            ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             End If
@@ -40,13 +40,13 @@ Namespace ReportScheduling
                     ' already run if the recordset then fails to open, which leaves this report
                     ' with no hosts for this object type.
                     connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
-                    If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         recordset = CreateObject("ADODB.Recordset")
                         ' The 1=2 filter matches no rows, so this opens an empty recordset that
                         ' only carries the table's columns for AddNew. In ADO mode tablePrefix is
                         ' always empty, so the unprefixed table name refers to the same table.
                         isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                    ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                     End If
                     If isRecordsetOpen = True Then
@@ -65,14 +65,14 @@ Namespace ReportScheduling
                         Next
                         ' The recordset is closed for each report, and a new one is opened for the
                         ' next report.
-                        If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                             DatabaseHelper.CloseRecordset(recordset, True)
                         Else
                             DatabaseHelper.CloseRecordsetEx(recordset)
                         End If
                     End If
                 Next
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
@@ -101,10 +101,10 @@ Namespace ReportScheduling
             Dim tablePrefix As String = String.Empty
             Dim shortHostName As String, listItem As String
 
-            If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
                 isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-            ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             End If
@@ -115,12 +115,12 @@ Namespace ReportScheduling
                     ' Deleting first keeps each report's rows equal to the current list, so a
                     ' repeat save adds no duplicates.
                     connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
-                    If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         recordset = CreateObject("ADODB.Recordset")
                         ' The 1=2 filter opens an empty recordset used only for AddNew.
                         ' tablePrefix is empty in ADO mode, so this is the same table.
                         isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                    ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                     End If
                     If isRecordsetOpen = True Then
@@ -134,14 +134,14 @@ Namespace ReportScheduling
                             recordset("Enum Object Type") = enumObjectType
                             recordset.Update()
                         Next
-                        If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                             DatabaseHelper.CloseRecordset(recordset, True)
                         Else
                             DatabaseHelper.CloseRecordsetEx(recordset)
                         End If
                     End If
                 Next
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
@@ -218,7 +218,7 @@ ErrHandler:
             isConnected = False : isRecordsetOpen = False
             Dim tablePrefix As String = String.Empty
 
-            If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
                 ' gobjReportInfo must be set before this runs, because reading IsSearchReport on
                 ' Nothing throws. Search reports use the Power Search database and all other
@@ -228,7 +228,7 @@ ErrHandler:
                 Else
                     isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If gobjReportInfo.IsSearchReport = False Then
                     isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Reports"))
                     tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("Reports")
@@ -250,12 +250,12 @@ ErrHandler:
                     connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     recordset = CreateObject("ADODB.Recordset")
                     ' The 1=2 filter matches no rows, so the recordset only supplies the table's
                     ' columns for AddNew.
                     isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -275,13 +275,13 @@ ErrHandler:
                         recordset("Enum Object Type") = enumObjectType
                         recordset.Update()
                     Next
-                    If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(recordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(recordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
@@ -307,14 +307,14 @@ ErrHandler:
             Dim hostName As String, reportName As String, tablePrefix As String = String.Empty, listItem As String
             Dim shortHostName As String
 
-            If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
                 If gobjReportInfo.IsSearchReport = False Then
                     isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                 Else
                     isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If gobjReportInfo.IsSearchReport = False Then
                     isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Reports"))
                     tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("Reports")
@@ -333,12 +333,12 @@ ErrHandler:
                     connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     recordset = CreateObject("ADODB.Recordset")
                     ' tablePrefix is always empty in ADO mode, so the unprefixed name is the same
                     ' table.
                     isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -356,13 +356,13 @@ ErrHandler:
                         recordset("Enum Object Type") = enumObjectType
                         recordset.Update()
                     Next
-                    If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(recordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(recordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)

@@ -102,7 +102,7 @@ Error_Handler:
 		
 		' With Access, the table prefix stays empty and a plain connection is used; other back
 		' ends prefix the table names with GetTableResName.
-		If ADConnectionManager.BackEndDatabase = enmDataBaseTypes.MicrosoftAccess Then
+		If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			objAdoCon = CreateObject("ADODB.Connection")
 			blnOpenConnection = DatabaseHelper.OpenConnection(objAdoCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 		Else
@@ -113,7 +113,7 @@ Error_Handler:
 		If blnOpenConnection Then
 			strSqlCmd = "Select * from [" & strReportName & "tblHostsListForObjectEnum] " & "where [TaskName] = " & (DatabaseHelper.Quotes(strReportType))
 			
-			If ADConnectionManager.BackEndDatabase = enmDataBaseTypes.MicrosoftAccess Then
+			If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				objAdoRS = CreateObject("ADODB.Recordset")
 				blnEndOfRecordse = DatabaseHelper.OpenRecordSet(objAdoRS, strSqlCmd, objAdoCon, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
 			Else
@@ -156,13 +156,13 @@ Error_Handler:
 						objAdoRS.MoveNext()
 					Loop
 				End If
-				If ADConnectionManager.BackEndDatabase = enmDataBaseTypes.MicrosoftAccess Then
+				If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 					DatabaseHelper.CloseRecordset(objAdoRS, True)
 				Else
 					DatabaseHelper.CloseRecordsetEx(objAdoRS)
 				End If
 			End If
-			If ADConnectionManager.BackEndDatabase = enmDataBaseTypes.MicrosoftAccess Then
+			If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				DatabaseHelper.CloseConnection(objAdoCon)
 			Else
 				DatabaseHelper.CloseDBConnectionEx(objAdoCon)

@@ -220,7 +220,7 @@ Partial Friend Class MainForm
 
         ' An Access back end has its database checked. Any other back end has its SQL tables
         ' checked for the report data.
-        If ADConnectionManager.BackEndDatabase = Databases.asAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb("Reports")
         Else
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Reports")

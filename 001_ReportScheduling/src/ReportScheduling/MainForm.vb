@@ -13,13 +13,13 @@ Imports Pelvera.Common
 Imports Pelvera.Common.Utility
 Imports NTFSSecurityAuditorCommon.LogManagement
 Imports NTFSSecurityAuditorCommon.Utilities
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 Imports Pelvera.Office.Application.Outlook
 Imports Pelvera.Office.Application
 Imports Pelvera.Office.Application.WindowsManagement
 Imports NTFSSecurityAuditorManager.Utilities
 Imports NTFSSecurityAuditorManager.UI.Wizards
-Imports NTFSSecurityAuditorCommon
+Imports NTFSAuditorCommon
 Imports NTFSSecurityAuditorCommon.Domain
 Imports System.Threading.Thread
 Imports Microsoft.Win32

@@ -103,10 +103,10 @@ Namespace ReportScheduling
             ' strDBName stays empty for Access, so the table name has no prefix. For SQL Server it
             ' becomes the prefix returned by GetTableResName. If the backend is neither type,
             ' nothing is opened and nothing is written.
-            If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cnnHosts = CreateObject("ADODB.Connection")
                 blnSuccess = OpenConnection(cnnHosts, GObj_DataHandler.DbName("TempScheduleInfo"))
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSSQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnSuccess = OpenDBConnectionEx(cnnHosts, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 strDBName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
             End If
@@ -118,12 +118,12 @@ Namespace ReportScheduling
                 ' rows. If this call throws, the exception reaches the caller, which logs it and
                 ' returns False.
                 cnnHosts.Execute("Delete from [" & strDBName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strHostName) & " and [Enum Object Type] = " & Quotes(u_HostOption), , CShort(128))
-                If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     rsHosts = CreateObject("ADODB.Recordset")
                     ' The "where 1=2" filter returns no rows. It only opens an updatable recordset
                     ' with the table's columns so AddNew can be used.
                     blnRec = OpenRecordSet(rsHosts, "Select * from tblHostsListForObjectEnum where 1=2", cnnHosts, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSSQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     blnRec = mGlob.OpenRecordsetEx(cnnHosts, rsHosts, "Select * from [" & strDBName & "tblHostsListForObjectEnum] where 1=2")
                 End If
                 If blnRec Then
@@ -146,13 +146,13 @@ Namespace ReportScheduling
                         rsHosts("ProfileName") = strProfileName
                         rsHosts.Update()
                     Next
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(rsHosts, True)
                     Else
                         CloseRecordsetEx(rsHosts)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(cnnHosts)
                 Else
                     CloseDBConnectionEx(cnnHosts)
@@ -164,7 +164,7 @@ Namespace ReportScheduling
             Dim l_strReportName As String
             Try
                 ' Access tables take no prefix, so any prefix passed in is ignored for Access.
-                If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     strDBName = String.Empty
                 End If
                 blnSuccess = False
@@ -242,9 +242,9 @@ Namespace ReportScheduling
                 Next
 
                 ' The enumerator tables are only checked when at least one server was passed.
-                If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     GObj_DataHandler.CheckDb("Enumerator")
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSSQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     GObj_DataHandler.CheckSQLDBTables("Enumerator")
                 End If
             End If
@@ -298,7 +298,7 @@ Namespace ReportScheduling
                 strTempSrvNames = Strings.Left(strTempSrvNames, Len(strTempSrvNames) - 1)
             End If
 
-            If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 If ISEmpty(strFilter) Then
                     strSQL = "Select distinct [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] in ( " & strTempSrvNames & ")"
                 Else
@@ -315,7 +315,7 @@ Namespace ReportScheduling
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objConnection = Nothing
                 objDataAdapter = Nothing
                 objgrdview.DataSource = Nothing
@@ -328,7 +328,7 @@ Namespace ReportScheduling
                 End If
                 ' Close is called whether or not the open succeeded.
                 CloseOLEDBConnection(objConnection)
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSSQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 objConnectionSQLServer = New SqlConnection
                 objDataAdapterSQLServer = Nothing
                 objgrdview.DataSource = Nothing
@@ -359,10 +359,10 @@ Namespace ReportScheduling
             Try
                 Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     cTempConfig = CreateObject("ADODB.Connection")
                     blnSuccess = OpenConnection(cTempConfig, GObj_DataHandler.DbName("TempScheduleInfo"))
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSSQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     blnSuccess = OpenDBConnectionEx(cTempConfig, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                     strDBName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
                 End If
@@ -372,10 +372,10 @@ Namespace ReportScheduling
 
                 If blnSuccess = True Then
 
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         rTempConfig = CreateObject("ADODB.Recordset")
                         blnRec = OpenRecordSet(rTempConfig, strSQL, cTempConfig, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-                    ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSSQLServer Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         blnRec = mGlob.OpenRecordsetEx(cTempConfig, rTempConfig, strSQL)
                     End If
 
@@ -395,14 +395,14 @@ Namespace ReportScheduling
                             rTempConfig.MoveNext()
                         Loop
 
-                        If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                             CloseRecordset(rTempConfig, True)
                         Else
                             CloseRecordsetEx(rTempConfig)
                         End If
                     End If
 
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseConnection(cTempConfig)
                     Else
                         CloseDBConnectionEx(cTempConfig)

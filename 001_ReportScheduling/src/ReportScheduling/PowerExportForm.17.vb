@@ -79,7 +79,7 @@ Partial Friend Class PowerExportForm
         blnRecExist = False
         strHstTbl = String.Empty
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objTempConnection = CreateObject("ADODB.Connection")
                 blnConnected = OpenConnection(objTempConnection, GObj_DataHandler.DbName("TempScheduleInfo"))
             Else
@@ -95,7 +95,7 @@ Partial Friend Class PowerExportForm
                 ' returned.
                 objTempConnection.Execute("Delete from [" & strHstTbl & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & " and [Enum Object Type] = " & Quotes(strEnumObject), , 128S)
 
-                If ADConnectionManager.BackEndDatabase = BackEnd.Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objTempRecordset = CreateObject("ADODB.Recordset")
                     ' "where 1=2" opens an empty recordset only to get the table's columns for
                     ' AddNew.
@@ -114,7 +114,7 @@ Partial Friend Class PowerExportForm
                     objTempRecordset("ProfileName") = strProfileName
                     objTempRecordset.Update()
 
-                    If ADConnectionManager.BackEndDatabase = BackEnd.Access Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objTempRecordset)
                     Else
                         CloseRecordsetEx(objTempRecordset)
@@ -122,7 +122,7 @@ Partial Friend Class PowerExportForm
 
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEnd.Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objTempConnection)
                 Else
                     CloseDBConnectionEx(objTempConnection)
@@ -371,10 +371,10 @@ Partial Friend Class PowerExportForm
                     For Each strDC In SelectedDC.Keys
                         ' IIf evaluates both name lookups on every pass and passes on only the one
                         ' that matches the backend.
-                        AddDCAllAccountsListToListView(strDC, CStr(IIf(ADConnectionManager.BackEndDatabase = BackEnd.Access, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                        AddDCAllAccountsListToListView(strDC, CStr(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                     Next
                     For Each strwk In SelectedWk.Keys
-                        AddAllWksAccountsListToListView(strwk, CStr(IIf(ADConnectionManager.BackEndDatabase = BackEnd.Access, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                        AddAllWksAccountsListToListView(strwk, CStr(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                     Next
             End Select
         Catch ex As Exception

@@ -41,7 +41,7 @@ Partial Friend Class PowerExportForm
         Dim strSQL As String = String.Empty
         Dim objConn As Object = Nothing
         Dim objRS As Object = Nothing
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
             objConn = CreateObject("ADODB.Connection")
             objRS = CreateObject("ADODB.Recordset")
@@ -60,7 +60,7 @@ Partial Friend Class PowerExportForm
                 End If
             End If
             DatabaseHelper.CloseConnection(objConn)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' For SQL Server, strDBName is used as the database part of a three-part table name,
             ' not as a file.
             strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
@@ -107,7 +107,7 @@ Partial Friend Class PowerExportForm
         Dim strSQL As String = String.Empty
         Dim objConn As Object = Nothing
         Dim objRS As Object = Nothing
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
             objConn = CreateObject("ADODB.Connection")
             objRS = CreateObject("ADODB.Recordset")
@@ -124,7 +124,7 @@ Partial Friend Class PowerExportForm
                 End If
             End If
             DatabaseHelper.CloseConnection(objConn)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
             If DatabaseHelper.OpenDBConnectionEx(objConn, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConn, objRS, strSQL) Then
@@ -190,10 +190,10 @@ Partial Friend Class PowerExportForm
         OpenTag = False
         Dim strSQL As String
         Dim strTableResName As String = String.Empty
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             loConn = CreateObject("ADODB.Connection")
             CheckedTag = DatabaseHelper.OpenConnection(loConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             CheckedTag = DatabaseHelper.OpenDBConnectionEx(loConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -212,12 +212,12 @@ Partial Friend Class PowerExportForm
                 strReportName = strSetValueDCInfo
                 Dim lProfileName As String = String.Empty
                 SelectedDC.TryGetValue(key, lProfileName)
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRS = CreateObject("ADODB.Recordset")
                     ' The "1=2" filter returns no rows and only supplies the table's columns, so
                     ' AddNew can append one record without fetching existing data.
                     OpenTag = DatabaseHelper.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loConn, objRS, "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where 1=2")
                 End If
                 If OpenTag Then
@@ -232,7 +232,7 @@ Partial Friend Class PowerExportForm
                     objRS("HostOption") = 0
                     objRS("ProfileName") = "DC"
                     objRS.Update()
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(objRS, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRS)
@@ -244,10 +244,10 @@ Partial Friend Class PowerExportForm
             For Each key In SelectedWk.Keys
                 SWk = ""
                 SelectedWk.TryGetValue(key, SWk)
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRS = CreateObject("ADODB.Recordset")
                     OpenTag = DatabaseHelper.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loConn, objRS, "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where 1=2")
                 End If
                 If OpenTag Then
@@ -259,14 +259,14 @@ Partial Friend Class PowerExportForm
                     objRS("HostOption") = 0
                     objRS("ProfileName") = "WKC"
                     objRS.Update()
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(objRS, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRS)
                     End If
                 End If
             Next
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 DatabaseHelper.CloseConnection(loConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(loConn)
@@ -296,19 +296,19 @@ Partial Friend Class PowerExportForm
         ' The wait cursor is restored at the end. Under On Error Resume Next, an error inside does
         ' not skip that restore.
         System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             loAppConn = CreateObject("ADODB.Connection")
             CheckedTag = DatabaseHelper.OpenConnection(loAppConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             CheckedTag = DatabaseHelper.OpenDBConnectionEx(loAppConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
         strSQL = "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(strReportName)
         If CheckedTag Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 loRs = CreateObject("ADODB.Recordset")
                 OpenTag = DatabaseHelper.OpenRecordSet(loRs, strSQL, loAppConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loAppConn, loRs, strSQL)
             End If
             If OpenTag Then
@@ -331,13 +331,13 @@ Partial Friend Class PowerExportForm
                     End If
                     loRs.MoveNext()
                 Loop
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseRecordset(loRs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(loRs)
                 End If
             End If
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 DatabaseHelper.CloseConnection(loAppConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(loAppConn)

@@ -55,7 +55,7 @@ Partial Friend Class PowerExportForm
 
                     ' The database name depends on the back end: an Access store uses DbName,
                     ' anything else uses SingleSQLDbName, both for the TempScheduleInfo table.
-                    DatabaseHelper.LoadAccountsListForScanProfilePowerExport(lvwSelectedAccounts, Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, IIf(ADConnectionManager.BackEndDatabase = DatabaseMode.AccessBase, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
+                    DatabaseHelper.LoadAccountsListForScanProfilePowerExport(lvwSelectedAccounts, Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
                 End If
             End If
 

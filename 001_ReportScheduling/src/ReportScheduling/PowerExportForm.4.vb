@@ -116,10 +116,10 @@ Namespace ReportScheduling
 				' With the Access back end the Enumerator database is addressed by DbName, with
 				' any other back end by SingleSQLDbName. Accounts are reloaded only when some host
 				' has no status for the report.
-				If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.NTFSAuditorBackEndDatabase.NTFSAuditorBackendDatabase_MicrosoftAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator")) = True Then
+				If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator")) = True Then
 					Call LoadAccountsForReport(tvwReports.SelectedNode.Name)
 				End If
-				Call LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.NTFSAuditorBackEndDatabase.NTFSAuditorBackendDatabase_MicrosoftAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _sharedFolders, GObj_DataHandler.GetTableResName("Enumerator"))
+				Call LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _sharedFolders, GObj_DataHandler.GetTableResName("Enumerator"))
 				Call UpdateFolderControlsEnabled()
 				' Remove and Next stay enabled only while at least one shared folder is listed.
 				RemoveDomainButton.Enabled = lvwFolders.Items.Count > 0
@@ -213,10 +213,10 @@ Namespace ReportScheduling
 
 			' Only the Access and SQL Server back ends get their TempScheduleInfo and Enumerator
 			' storage checked. Any other back end skips this step.
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.NTFSAuditorBackEndDatabase.NTFSAuditorBackendDatabase_MicrosoftAccess Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				Call GObj_DataHandler.CheckDb("TempScheduleInfo")
 				Call GObj_DataHandler.CheckDb("Enumerator")
-			ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.NTFSAuditorBackEndDatabase.NTFSAuditorBackendDatabase_MicrosoftSQLServer Then
+			ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 				Call GObj_DataHandler.CheckSQLDBTables("TempScheduleInfo")
 				Call GObj_DataHandler.CheckSQLDBTables("Enumerator")
 			End If

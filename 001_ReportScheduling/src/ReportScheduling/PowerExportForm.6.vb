@@ -283,9 +283,9 @@ Partial Friend Class PowerExportForm
                 Dim dbType As String
                 dbType = String.Empty
                 ' dbType stays empty when the back end is neither MDB nor SQL.
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.DB_TYPE.ADConnectionManager_BackEndDatabase_MDB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     dbType = "MDB"
-                ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.DB_TYPE.ADConnectionManager_BackEndDatabase_SQL Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     dbType = "SQL"
                 End If
                 If gTaskSettings.Mode = "Create" Then

@@ -5,8 +5,8 @@ Imports Pelvera.Office.Application.WindowsManagement
 Imports Pelvera.Office.Application
 Imports System.IO
 Imports System.Security.Cryptography
-Imports NTFSSecurityAuditorManager
-Imports NTFSSecurityAuditorCommon
+Imports NTFSAuditorManager
+Imports NTFSAuditorCommon
 Imports Pelvera.ReportViewer.Manager
 
 Namespace ReportScheduling

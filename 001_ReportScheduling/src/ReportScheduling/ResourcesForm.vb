@@ -152,7 +152,7 @@ Partial Friend Class ResourcesForm
         ' The height is two thirds of the MDI client. For example, 900 - 300 = 600.
         Me.Height = Me.Parent.DisplayRectangle.Height() - Me.Parent.DisplayRectangle.Height() / 3
         ' The Add Domains strip is shown only in Active Directory enumeration mode.
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = DirectoryService.EnumerationMode.ActiveDirectoryService Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             AddDomainButton.Visible = True
             TreeBottomPanel.Visible = True
         Else
@@ -485,7 +485,7 @@ Err_tbrTools_ButtonClick:
         Try
 
             ' Outside Active Directory enumeration, the button shows an information message only.
-            If ADConnectionManager.EnumerationMode = EnumerationMode.ActiveDirectoryService Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 Dim strCurUsr As String = ""
                 Dim blnCancelled As Boolean = False
 
