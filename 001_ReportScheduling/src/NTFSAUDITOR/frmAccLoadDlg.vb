@@ -397,7 +397,7 @@ Public Class frmAccLoadDlg
             oEnumerator = New Enumerator
             oEnumerator.GObj_DataHandler = GObj_DataHandler
 
-            oEnumerator.ConnectionMGRObject = ReportConstants.gobjConnectionMGR
+            oEnumerator.ConnectionMGRObject = NTFSAuditorCommon.mVariables.gobjConnectionMGR
             oEnumerator.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32()
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")

@@ -77,7 +77,7 @@ Public Class frmAccountFilter
             StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
             ObjEnum = New NTFSAuditorManager.Enumerator
             ObjEnum.GObj_DataHandler = StartupHelpers.GObj_DataHandler
-            ObjEnum.ConnectionMGRObject = ReportConstants.gobjConnectionMGR
+            ObjEnum.ConnectionMGRObject = NTFSAuditorCommon.mVariables.gobjConnectionMGR
             ObjEnum.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32
             ' BackEndDatabase 0 is the OLE DB store and 1 is SQL Server, as the adapters below
             ' show. Any other value skips the table check.

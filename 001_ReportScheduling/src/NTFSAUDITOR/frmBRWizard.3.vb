@@ -243,7 +243,7 @@ vbHandler:
             If Not GB_FullVersion Then
                 If Not DatabaseHelper.ISEmpty(SIDAcct) Then
                     If Not DatabaseHelper.LookupEvaluationDomainList(SIDAcct, _
-                        ReportConstants.gvarAppEvaluationDomainList) Then
+                        NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList) Then
 
                         ' The cursor is reset before every early exit so the wait cursor does not
                         ' stay on screen.

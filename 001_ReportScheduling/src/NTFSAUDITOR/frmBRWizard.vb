@@ -66,7 +66,7 @@ Partial Public Class frmBRWizard
     ''' </summary>
     Private _items As Collection
     Private _previousReportKey As String
-    Private _reportOptions As ReportScheduling.ReportConstants.ObjectType
+    Private _reportOptions As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     Private _isReportReady As Boolean
     Private _reportName As String
     Private _inputText As String

@@ -103,7 +103,7 @@ ErrorHandler:
             ' The memory warning is shown only on the finish pass, for file reports, when the user
             ' has unchecked the hide option. Answering No returns without saving. Answering Yes
             ' clears the flag so the question is not asked again.
-            If reportNumber > 200 And reportNumber < 300 AndAlso cmdCancel.Text = "&Finish" AndAlso _currentObjectType = ReportConstants.ObjectType.ObjectTypeFiles AndAlso _hideIdenticalEnabled AndAlso chkHideIdenticalPermissions.CheckState = CheckState.Unchecked Then
+            If reportNumber > 200 And reportNumber < 300 AndAlso cmdCancel.Text = "&Finish" AndAlso _currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles AndAlso _hideIdenticalEnabled AndAlso chkHideIdenticalPermissions.CheckState = CheckState.Unchecked Then
                 answer = CShort(MsgBox("You have chosen to include files that have the same permissions as that of the parent folder for viewing. This may consume significantly high memory resources depending on the number of files processed." & vbCrLf & vbCrLf & "Do you wish to proceed?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "NTFS Security Auditor"))
                 If answer = vbNo Then
                     Exit Sub
@@ -186,9 +186,9 @@ ErrorHandler:
                             ' finish prompt therefore appears only if the user unchecks it.
                             chkHideIdenticalPermissions.CheckState = CheckState.Checked
                             _hideIdenticalEnabled = True
-                            If _currentObjectType = ReportConstants.ObjectType.ObjectTypeFolders Then
+                            If _currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders Then
                                 chkHideIdenticalPermissions.Text = "&Do not display folders that have the same permissions as the parent folder"
-                            ElseIf _currentObjectType = ReportConstants.ObjectType.ObjectTypeFiles Then
+                            ElseIf _currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles Then
                                 chkHideIdenticalPermissions.Text = "&Do not display files that have the same permissions as the parent folder"
                             End If
                             If _selectedItems Is Nothing Then

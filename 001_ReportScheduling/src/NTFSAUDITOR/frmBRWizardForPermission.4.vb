@@ -47,7 +47,7 @@ Partial Public Class frmBRWizardForPermission
             If intAccessRightOption > 200 And intAccessRightOption < 300 Then
                 ' Issue 189
 
-                If Me.cmdCancel.Text = "&Finish" AndAlso Me._currentObjectType = ReportConstants.ObjectType.ObjectTypeFiles AndAlso _hideIdenticalEnabled AndAlso Me.chkHideIdenticalPermissions.CheckState = CheckState.Unchecked Then
+                If Me.cmdCancel.Text = "&Finish" AndAlso Me._currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles AndAlso _hideIdenticalEnabled AndAlso Me.chkHideIdenticalPermissions.CheckState = CheckState.Unchecked Then
                     ' DefaultButton2 makes No the default, so pressing Enter cancels the finish.
                     intDialogResult = CShort(MsgBox("You have chosen to include files that have the same permissions as that of the parent folder for viewing. This may consume significantly high memory resources depending on the number of files processed." & vbNewLine & vbNewLine & "Do you wish to proceed?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "NTFS Security Auditor"))
 
@@ -147,9 +147,9 @@ Partial Public Class frmBRWizardForPermission
                         Me._hideIdenticalEnabled = True
 
 
-                        If Me._currentObjectType = ReportConstants.ObjectType.ObjectTypeFolders Then
+                        If Me._currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders Then
                             Me.chkHideIdenticalPermissions.Text = "&Do not display folders that have the same permissions as the parent folder"
-                        ElseIf Me._currentObjectType = ReportConstants.ObjectType.ObjectTypeFiles Then
+                        ElseIf Me._currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles Then
                             Me.chkHideIdenticalPermissions.Text = "&Do not display files that have the same permissions as the parent folder"
                         End If
 

@@ -128,7 +128,7 @@ Partial Public Class frmBRWizardForPermission
     Private _selectedItems As Microsoft.VisualBasic.Collection
 
     Private _currentProfileName As String
-    Private _currentObjectType As ReportConstants.ObjectType
+    Private _currentObjectType As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     Private _hideIdenticalEnabled As Boolean
     Private _importFilePath As String
     ''' <summary>

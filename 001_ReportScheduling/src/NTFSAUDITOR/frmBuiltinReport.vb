@@ -516,9 +516,9 @@ Public Class frmBuiltinReport
                 If BRSelectionInfoObject.IspermissionReport = True Then
                     Dim tblPermForPrint As New DataTable
                     DatabaseHelper.SavePermissionDataInTableForReportViwer(Grd1, tblPermForPrint)
-                    DatabaseHelper.ShowReportViewerForPermissionReports(Me, tblPermForPrint, ReportConstants.ExportDialogAction.ShowExportDialog, mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
+                    DatabaseHelper.ShowReportViewerForPermissionReports(Me, tblPermForPrint, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
                 Else
-                    DatabaseHelper.ShowReportViewerEX(Me, mstrReportViewerSQLQuery, mstrReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, mstrFieldDisplayName, "Nothing", "Nothing", False, Nothing)
+                    DatabaseHelper.ShowReportViewerEX(Me, mstrReportViewerSQLQuery, mstrReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, mstrFieldDisplayName, "Nothing", "Nothing", False, Nothing)
                 End If
 
             Case "preview"
@@ -530,10 +530,10 @@ Public Class frmBuiltinReport
                 If BRSelectionInfoObject.IspermissionReport = True Then
                     Dim tblPermForPrint As New DataTable
                     DatabaseHelper.SavePermissionDataInTableForReportViwer(Grd1, tblPermForPrint)
-                    DatabaseHelper.ShowReportViewerForPermissionReports(Me, tblPermForPrint, ReportConstants.ExportDialogAction.ShowReportViewWindow, mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
+                    DatabaseHelper.ShowReportViewerForPermissionReports(Me, tblPermForPrint, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
 
                 Else
-                    DatabaseHelper.ShowReportViewerEX(Me, mstrReportViewerSQLQuery, mstrReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, mstrFieldDisplayName, "Nothing", "Nothing", False, Nothing)
+                    DatabaseHelper.ShowReportViewerEX(Me, mstrReportViewerSQLQuery, mstrReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, mstrFieldDisplayName, "Nothing", "Nothing", False, Nothing)
                 End If
 
             Case "print", "filter", "customize"

@@ -91,11 +91,11 @@ Partial Public Class frmConfigurationSettings
                 ' radios and the saved view name reflect the choice just stored.
                 SetDataBaseOptions()
                 StartupHelpers.CheckEval(False)
-                If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalApp Then
+                If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
                     DatabaseHelper.GetAppEvalComputerListCount(ReportConstants.giAppEvaluationComputerCount)
                 End If
 
-                If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalApp Then
+                If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
                     blnStart = True
                     If Not blnStart Then
                         My.Forms.MainForm.Close()

@@ -499,9 +499,9 @@ Public Class frmPowerSearchReports
                     objPermTable = New System.Data.DataTable
                     SavePermissionDataInTableForReportViwer(Me.Grd1, objPermTable)
 
-                    ShowReportViewerForPermissionReports(Me, objPermTable, ReportConstants.ExportDialogAction.ShowExportDialog, Me.mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
+                    ShowReportViewerForPermissionReports(Me, objPermTable, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, Me.mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
                 Else
-                    ShowReportViewerEX(Me, Me.mstrReportViewerSQLQuery, Me.mstrReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, Me.mstrFieldDisplayName, "Nothing", "Nothing", False, ReportDate)
+                    ShowReportViewerEX(Me, Me.mstrReportViewerSQLQuery, Me.mstrReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, Me.mstrFieldDisplayName, "Nothing", "Nothing", False, ReportDate)
                 End If
             Case "preview"
                 ShowEvalMessageForPrint()
@@ -515,9 +515,9 @@ Public Class frmPowerSearchReports
                     objPermTable = New System.Data.DataTable
                     SavePermissionDataInTableForReportViwer(Me.Grd1, objPermTable)
 
-                    ShowReportViewerForPermissionReports(Me, objPermTable, ReportConstants.ExportDialogAction.ShowReportViewWindow, Me.mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
+                    ShowReportViewerForPermissionReports(Me, objPermTable, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, Me.mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
                 Else
-                    ShowReportViewerEX(Me, Me.mstrReportViewerSQLQuery, Me.mstrReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, Me.mstrFieldDisplayName, "Nothing", "Nothing", False, ReportDate)
+                    ShowReportViewerEX(Me, Me.mstrReportViewerSQLQuery, Me.mstrReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, Me.mstrFieldDisplayName, "Nothing", "Nothing", False, ReportDate)
                 End If
             ' Print, filter and customize do nothing here, and their buttons are hidden in the
             ' designer.

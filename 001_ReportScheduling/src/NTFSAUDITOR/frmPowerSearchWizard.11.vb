@@ -371,7 +371,7 @@ Partial Public Class frmPowerSearchWizard
 
             objEnumerator = New NTFSAuditorManager.Enumerator
             objEnumerator.GObj_DataHandler = StartupHelpers.GObj_DataHandler
-            objEnumerator.ConnectionMGRObject = ReportConstants.gobjConnectionMGR
+            objEnumerator.ConnectionMGRObject = NTFSAuditorCommon.mVariables.gobjConnectionMGR
             ' The enumerator receives this form's window handle as an integer.
             objEnumerator.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32()
 

@@ -225,7 +225,7 @@ Partial Public Class frmPowerSearchWizard
 
                 ' Runs only when the connection opened, even if the recordset did not, and after
                 ' the connection is closed. strReportName equals strTaskName at this point.
-                DatabaseHelper.SavePermissionReportHostInputOption(strReportName, ReportConstants.HostInputOption2.HostInputOptionFromNetwork, Nothing, vbNullString, 0, True, strTaskName)
+                DatabaseHelper.SavePermissionReportHostInputOption(strReportName, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, Nothing, vbNullString, 0, True, strTaskName)
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "AddServersForPermissionsReportsInDBInteractive")

@@ -98,7 +98,7 @@ Partial Class frmPowerSearchWizard
     Private Const ServerSelectionHint As String = "Select one or more server(s) to enumerate the shared folders and a server to view all the user/group accounts available."
     Private _sharedFolders As Collection
     Private _currentServer As String
-    Private _reportState As ReportScheduling.ReportConstants.ObjectType
+    Private _reportState As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     Private _isDialogVisible As Boolean
     Private _currentDomain As String
     Private _reportFolderPath As String

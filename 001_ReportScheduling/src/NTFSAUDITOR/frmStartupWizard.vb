@@ -1206,12 +1206,12 @@ Public Class frmStartupWizard
             DatabaseHelper.SetEnumerationSetting()
             'CHECK AND UPDATE EVAL DETAILS
             StartupHelpers.CheckEval(False)
-            If mGlob.gFennodexEvalType = mGlob.FENNODEXEvalType.vEvalApp Then
+            If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
                 DatabaseHelper.GetAppEvalComputerListCount(ReportConstants.giAppEvaluationComputerCount)
             End If
 
             bCheckValidation = True ' -- ALLOW SETTTINGS TO BE SAVED THEN ONLY APP WILL OPEN
-            If mGlob.gFennodexEvalType = mGlob.FENNODEXEvalType.vEvalApp Then
+            If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
                 bCheckValidation = True
             End If
         Catch ex As Exception

@@ -15,14 +15,14 @@ Friend Class AboutForm
 	Const CloseCaption As String = "&Close"
 	Const StartCaption As String = "&Start"
 	
-	Dim mButtonStyle As ReportConstants.DialogButton
+	Dim mButtonStyle As NTFSAuditorCommon.mVariables.DialogButtonStyleEnum
 	
 	''' <summary>
 	''' Read only in Load, so it must be set before the form is shown. Any style other than Close or
 	''' Start keeps the designer caption "Close".
 	''' </summary>
-	Public WriteOnly Property DialogButtonStyle() As ReportConstants.DialogButton
-		Set(ByVal value As ReportConstants.DialogButton)
+	Public WriteOnly Property DialogButtonStyle() As NTFSAuditorCommon.mVariables.DialogButtonStyleEnum
+		Set(ByVal value As NTFSAuditorCommon.mVariables.DialogButtonStyleEnum)
 			mButtonStyle = value
 		End Set
 	End Property
@@ -72,10 +72,10 @@ Friend Class AboutForm
 		txtApplicationFolder.Text = RetrieveDataFromInstallState("ProgramData")
 
 		' according to the style, set the diplay of the button
-		If mButtonStyle = ReportConstants.DialogButton.DialogButtonClose Then
+		If mButtonStyle = NTFSAuditorCommon.mVariables.DialogButtonStyleEnum.DialogButtonClose Then
 			cmdClose.Text = CloseCaption
 			cmdClose.Font = New System.Drawing.Font(System.Windows.Forms.Control.DefaultFont, System.Drawing.FontStyle.Regular)
-		ElseIf mButtonStyle = ReportConstants.DialogButton.DialogButtonStart Then 
+		ElseIf mButtonStyle = NTFSAuditorCommon.mVariables.DialogButtonStyleEnum.DialogButtonStart Then 
 			cmdClose.Text = StartCaption
 			cmdClose.Font = New System.Drawing.Font(System.Windows.Forms.Control.DefaultFont, System.Drawing.FontStyle.Bold)
 		End If
@@ -97,17 +97,17 @@ Friend Class AboutForm
 			AppendPlainText(txtLicenseInfo, "Unable to retrieve license information from the license files." & vbCrLf & vbCrLf & _
 				  "Please uninstall and reinstall the application or contact technical support at support@northwind.example with the product name and version for more information.")
 			' The license data is invalid,
-		ElseIf gVssEvalType = VSSEvalType.VSSeval_Expired Or gblnEvalExpired Then 
+		ElseIf gVssEvalType = VSSEvalType.VSSEvalTypeExpired Or gblnEvalExpired Then 
 			' Either the evaluation type or the expired flag alone is enough to reach this branch.
 			AppendColoredText(txtLicenseInfo, "Your " & gstrLicenseDisplayName & " has expired." & vbCrLf & vbCrLf, Color.Red)
 			AppendPlainText(txtLicenseInfo, "Please purchase the product to continue using the software by clicking the 'Purchase' button. " & vbCrLf & vbCrLf & "Click 'Activate' button to activate the product if you have the valid license.")
 			cmdPurchase.Text = "&Purchase..."
-		ElseIf gVssEvalType = VSSEvalType.VSSeval_Commercial Or gVssEvalType = VSSEvalType.VSSeval_NFR Then 
+		ElseIf gVssEvalType = VSSEvalType.VssEvalTypeFull Or gVssEvalType = VSSEvalType.VssEvalTypeFullFeature Then 
 			' The license data is valid, show information
 			AppendPlainText(txtLicenseInfo, "License Type: " & gstrLicenseDisplayName & vbCrLf & vbCrLf & "This product is licensed to: " & gstrCustomerName & vbCrLf & vbCrLf & gstrLicenseDescription)
 			cmdPurchase.Text = "&Upgrade..."
 			cmdPurchase.Tag = "http://www.northwind.example"
-		ElseIf gVssEvalType = VSSEvalType.VSSeval_EvalNaggingDay Then 
+		ElseIf gVssEvalType = VSSEvalType.VssEvalTypeFullFeature Then 
 			AppendColoredText(txtLicenseInfo, "You are on day" & Space(1), Color.Black)
 			' Evaluating version, with naging
 			AppendColoredText(txtLicenseInfo, VB6.Format(giNthEvalDay, "###"), Color.Red)
@@ -117,7 +117,7 @@ Friend Class AboutForm
 			AppendPlainText(txtLicenseInfo, vbCrLf & vbCrLf & "License Type: " & gstrLicenseDisplayName & vbCrLf & vbCrLf & "This NFR version is licensed to: " & gstrCustomerName & vbCrLf & vbCrLf & gstrLicenseDescription)
 			cmdPurchase.Text = "&Purchase..."
 			cmdPurchase.Tag = "http://www.northwind.example"
-		ElseIf gVssEvalType = VSSEvalType.VSSeval_EvalNoNagging Then 
+		ElseIf gVssEvalType = VSSEvalType.VssEvalTypeEval Then 
 			AppendColoredText(txtLicenseInfo, "You are on day" & Space(1), Color.Black)
 			AppendColoredText(txtLicenseInfo, VB6.Format(giNthEvalDay, "###"), Color.Red)
 			AppendColoredText(txtLicenseInfo, Space(1) & "of your" & Space(1), Color.Black)

@@ -505,7 +505,7 @@ Partial Friend Class ArchiveExportForm
                     'If the searched domain is not in the evaluation domain list, then SHOW error message. Quit the evaluation
                     If (ISEmpty(DomPlusCompName) = False) Then
                         ' A domain outside the evaluation list stops the add.
-                        If LookupEvaluationDomainList(DomPlusCompName, ReportConstants.gvarAppEvaluationDomainList) = False Then
+                        If LookupEvaluationDomainList(DomPlusCompName, NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList) = False Then
                             'Show the evaluation restriction message
                             ShowAppEvalDomainRestrictionMessage()
                             Exit Sub

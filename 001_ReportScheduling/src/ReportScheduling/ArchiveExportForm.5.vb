@@ -179,9 +179,9 @@ Namespace ReportScheduling
                             ' option talks about folders or files.
                             Me._mailOptions = DatabaseHelper.GetPermReportObjectTypeForID(Me.tvwReports.SelectedNode.Name)
 
-                            If Me._mailOptions = ReportConstants.ObjectType.ObjectTypeFolders Then
+                            If Me._mailOptions = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders Then
                                 Me.lblHideIdenticalPerm.Text = "&Do not display folders that have the same permissions as the parent folder"
-                            ElseIf Me._mailOptions = ReportConstants.ObjectType.ObjectTypeFiles Then
+                            ElseIf Me._mailOptions = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles Then
                                 Me.lblHideIdenticalPerm.Text = "&Do not display files that have the same permissions as the parent folder"
                             End If
 

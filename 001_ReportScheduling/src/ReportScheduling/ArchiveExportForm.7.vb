@@ -257,11 +257,11 @@ Partial Friend Class ArchiveExportForm
     ''' all-trusted-hosts, and a single profile row is shown for an applied scan profile. Any other
     ''' option leaves the grid as it is.
     ''' </summary>
-    Private Sub LoadSelectedHosts(ByRef objDataGrid As Object, ByRef strTabCaption As String, ByRef bAllHosts As Boolean, ByRef ReportHostType As ReportConstants.ReportHostType)
+    Private Sub LoadSelectedHosts(ByRef objDataGrid As Object, ByRef strTabCaption As String, ByRef bAllHosts As Boolean, ByRef ReportHostType As NTFSAuditorCommon.mVariables.ReportHostTypeEnum)
         On Error GoTo e_Err
         Dim DomainScanOption As Short
         Dim nATHOption As String = ""
-        Dim htOptionOut As ReportConstants.HostListType
+        Dim htOptionOut As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
         LockWindowUpdate((objDataGrid.Handle.ToInt32))
@@ -270,13 +270,13 @@ Partial Friend Class ArchiveExportForm
 
         DomainScanOption = GetReportHostInputOption(strSTab, "", True, nATHOption, htOptionOut)
 
-        If DomainScanOption = ReportConstants.HostListType.ReportHostInputOption_AllTrustedHosts Then
-            If ReportHostType = ReportConstants.ReportHostType.ReportHostTypeDomain Then
+        If DomainScanOption = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.ReportHostInputOption_AllTrustedHosts Then
+            If ReportHostType = NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeDomain Then
                 LoadDomainGrid(objDataGrid, strSTab, bAllHosts)
-            ElseIf ReportHostType = ReportConstants.ReportHostType.ReportHostTypeComputer Then
+            ElseIf ReportHostType = NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeComputer Then
                 LoadServerRows(objDataGrid, strSTab, bAllHosts)
             End If
-        ElseIf DomainScanOption = ReportConstants.HostListType.ReportHostInputOption_AppliedScannedHost Then
+        ElseIf DomainScanOption = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.ReportHostInputOption_AppliedScannedHost Then
             LoadAppliedScanProfile(objDataGrid, strSTab, bAllHosts, nATHOption, htOptionOut)
         End If
 ' The error path resumes here too, so the default cursor and normal repainting come back even
@@ -296,7 +296,7 @@ e_Err:
     ''' Shows one row holding the profile text passed in as HostInput, under the header "Applied
     ''' Scan Profile".
     ''' </summary>
-    Private Sub LoadAppliedScanProfile(ByRef objDataGrid As Object, ByRef strTabCaption As String, ByRef bAllDomains As Boolean, ByRef HostInput As String, ByRef htOptionOut As ReportConstants.HostListType)
+    Private Sub LoadAppliedScanProfile(ByRef objDataGrid As Object, ByRef strTabCaption As String, ByRef bAllDomains As Boolean, ByRef HostInput As String, ByRef htOptionOut As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         Dim objConn As Object
         Dim objRS As Object
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
@@ -449,9 +449,9 @@ e_Err:
         ' Standard reports are looked up by the node's Text and other reports by its Name. The
         ' server tree below uses Name in both cases.
         If _isStandardReport Then
-            LoadSelectedHosts(grdDomains, nodx.Text, _isStandardReport, ReportConstants.ReportHostType.ReportHostTypeDomain)
+            LoadSelectedHosts(grdDomains, nodx.Text, _isStandardReport, NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeDomain)
         Else
-            LoadSelectedHosts(grdDomains, nodx.Name, _isStandardReport, ReportConstants.ReportHostType.ReportHostTypeDomain)
+            LoadSelectedHosts(grdDomains, nodx.Name, _isStandardReport, NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeDomain)
         End If
     End Sub
 
@@ -472,9 +472,9 @@ e_Err:
         Dim nodx As TreeNode = eventArgs.Node
         If _isLoading Then Exit Sub
         If _isStandardReport Then
-            LoadSelectedHosts(grdServers, nodx.Name, _isStandardReport, ReportConstants.ReportHostType.ReportHostTypeComputer)
+            LoadSelectedHosts(grdServers, nodx.Name, _isStandardReport, NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeComputer)
         Else
-            LoadSelectedHosts(grdServers, nodx.Name, _isStandardReport, ReportConstants.ReportHostType.ReportHostTypeComputer)
+            LoadSelectedHosts(grdServers, nodx.Name, _isStandardReport, NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeComputer)
         End If
     End Sub
 

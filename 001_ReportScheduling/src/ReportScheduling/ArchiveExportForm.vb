@@ -189,7 +189,7 @@ Partial Friend Class ArchiveExportForm
     ''' exists before InitializeComponent, and a new one is made for every instance of this form.
     ''' </summary>
     Private _mailSettingsForm As New NTFSAUDITOR.frmAdditionalMailSettings()
-    Private _mailOptions As ReportConstants.ObjectType
+    Private _mailOptions As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     Private _importFilePath As String
     Private _finishPending As Boolean
     Private _isClosing As Boolean

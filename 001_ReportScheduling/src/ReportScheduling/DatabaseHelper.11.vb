@@ -146,12 +146,12 @@ ErrHandler:
     ''' Any conversion type not handled below returns Nothing. ToLower and ToUpper use the current
     ''' culture.
     ''' </summary>
-    Private Function ConvertText(ByVal strSource As String, ByVal enumType As ReportConstants.CaseConversion) As String
-        If enumType = ReportConstants.CaseConversion.TOLowerCase Then
+    Private Function ConvertText(ByVal strSource As String, ByVal enumType As NTFSAuditorCommon.mVariables.ConversionEnum) As String
+        If enumType = NTFSAuditorCommon.mVariables.ConversionEnum.TOLowerCase Then
             ConvertText = strSource.ToLower
-        ElseIf enumType = ReportConstants.CaseConversion.ToUpperCase Then
+        ElseIf enumType = NTFSAuditorCommon.mVariables.ConversionEnum.ToUpperCase Then
             ConvertText = strSource.ToUpper
-        ElseIf enumType = ReportConstants.CaseConversion.ToUnicode Then
+        ElseIf enumType = NTFSAuditorCommon.mVariables.ConversionEnum.ToUnicode Then
             Dim objBytes() As Byte
             Dim strBytes() As Byte
 
@@ -161,7 +161,7 @@ ErrHandler:
             objBytes = System.Text.Encoding.Unicode.GetBytes(strSource)
             strBytes = System.Text.Encoding.Convert(System.Text.Encoding.Default, System.Text.Encoding.Unicode, objBytes)
             ConvertText = System.Text.Encoding.Unicode.GetString(strBytes)
-        ElseIf enumType = ReportConstants.CaseConversion.FromUniCode Then
+        ElseIf enumType = NTFSAuditorCommon.mVariables.ConversionEnum.FromUniCode Then
             Dim strBytes() As Byte
             ' Reverses the ToUnicode case: each pair of code page 1252 bytes becomes one UTF-16
             ' character, so "A", NUL, "B", NUL gives back "AB". Characters outside code page 1252
@@ -204,7 +204,7 @@ ErrHandler:
     ''' loads it and opens the export dialog. FieldDisplayName defaults to the literal "Nothing",
     ''' which keeps the field names.
     ''' </summary>
-    Public Function ShowReportViewer(ByVal ObjFrm As Object, ByVal strQuery As String, ByVal strDBFullPath As String, ByVal iReportViewerShowType As ReportConstants.ExportDialogAction, Optional ByVal FieldDisplayName As String = "Nothing", Optional ByVal ReportGeneratedDate As String = Nothing) As Boolean
+    Public Function ShowReportViewer(ByVal ObjFrm As Object, ByVal strQuery As String, ByVal strDBFullPath As String, ByVal iReportViewerShowType As NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum, Optional ByVal FieldDisplayName As String = "Nothing", Optional ByVal ReportGeneratedDate As String = Nothing) As Boolean
         Const ProcName As String = "ShowReportViewer"
 
         Dim objCon As Object = True
@@ -249,7 +249,7 @@ ErrHandler:
                             CallByName(objRec.Fields(lngstrRow - 1), "Name", CallType.Let, strCaptions(lngstrRow))
                         Next
                     End If
-                    If (iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow) Then
+                    If (iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow) Then
                         ' The view and export constructors differ only in the ninth and tenth
                         ' arguments, which are swapped.
                         objCommDatazedSQL = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", NTFS_AUDITOR, NTFSAuditorCommon.mGlob.CurrentPath("", False), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), IsEval, NTFSAuditorCommon.mGlob.gstrLicenseDisplayName, 10, True, False, True, False)
@@ -268,7 +268,7 @@ ErrHandler:
                     End If
 
                     If objCommDatazedSQL.CreateReportUsingRecordSet(objRec) Then
-                        If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                        If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                             If objCommDatazedSQL.LoadReportViewer Then
                                 intReportShowed = True
                             End If
@@ -306,7 +306,7 @@ ErrHandler:
 ''' Reads through OLE DB or SqlClient into a DataSet according to the back end, and can add a Domain
 ''' or Server header. Here an empty FieldDisplayName, not "Nothing", keeps the column names.
 ''' </summary>
-Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As String, ByVal strDBFullPath As String, ByVal iReportViewerShowType As ReportConstants.ExportDialogAction, Optional ByVal FieldDisplayName As String = "", Optional ByVal strDomainName As String = "Nothing", Optional ByVal strHostName As String = "Nothing", Optional ByVal IsPermissionReport As Boolean = False, Optional ByVal ReportGeneratedDate As String = Nothing) As Boolean
+Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As String, ByVal strDBFullPath As String, ByVal iReportViewerShowType As NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum, Optional ByVal FieldDisplayName As String = "", Optional ByVal strDomainName As String = "Nothing", Optional ByVal strHostName As String = "Nothing", Optional ByVal IsPermissionReport As Boolean = False, Optional ByVal ReportGeneratedDate As String = Nothing) As Boolean
         Const ProcName As String = "ShowReportViewerEx"
 
         Dim IsEval As Boolean
@@ -400,7 +400,7 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                     IsEval = True
                 End If
 
-                If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                     objCommDatazedSQL = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", NTFS_AUDITOR, NTFSAuditorCommon.mGlob.CurrentPath("", False), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), IsEval, NTFSAuditorCommon.mGlob.gstrLicenseDisplayName, 10, True, False, True, False)
                 Else
                     objCommDatazedSQL = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", NTFS_AUDITOR, NTFSAuditorCommon.mGlob.CurrentPath("", False), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), IsEval, NTFSAuditorCommon.mGlob.gstrLicenseDisplayName, 10, False, True, True, False)
@@ -427,7 +427,7 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                 End If
 
                 If objCommDatazedSQL.CreateReportUsingDataTable(objRecord.Tables("ResultTable")) Then
-                    If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                    If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                         If objCommDatazedSQL.LoadReportViewer Then
                             intReportShowed = True
                         End If

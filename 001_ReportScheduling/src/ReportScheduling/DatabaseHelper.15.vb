@@ -79,7 +79,7 @@ PROC_ERR:
     ''' case strProfileName stays Nothing and ProfileType stays spTypeUnknown.
     ''' </summary>
     Public Function GetPermissionReportHostInputOption(ByVal strReportName As String, ByRef strProfileName As String, ByRef ProfileType As _
-        ReportConstants.HostListType) As Short
+        NTFSAuditorCommon.mVariables.ScanProfileTypeEnum) As Short
         On Error GoTo PROC_ERR1
 
         Dim adoCon As Object
@@ -96,7 +96,7 @@ PROC_ERR:
         blnConOpen = False
         blnRecOpen = False
         strProfileName = Nothing
-        ProfileType = ReportConstants.HostListType.spTypeUnknown
+        ProfileType = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown
 
         Dim strVerNo As String
 
@@ -188,8 +188,8 @@ PROC_ERR1:
     ''' Replaces the settings row for a report or search task by deleting and then inserting. Search
     ''' tasks are matched on strSearchReportName, not strReportName.
     ''' </summary>
-    Public Sub SetPermissionReportHostInputOption(ByVal strReportName As String, ByVal HostInputOption As ReportConstants.HostInputOption2, ByVal strProfileName As String, ByVal ProfileType As _
-                   ReportConstants.HostListType, ByVal strSearchReportName As String)
+    Public Sub SetPermissionReportHostInputOption(ByVal strReportName As String, ByVal HostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByVal strProfileName As String, ByVal ProfileType As _
+                   NTFSAuditorCommon.mVariables.ScanProfileTypeEnum, ByVal strSearchReportName As String)
         On Error GoTo PROC_ERR1
 
         Dim adoCon As Object
@@ -295,8 +295,8 @@ PROC_ERR1:
     ''' HostInputOptionFromScanProfile. Any other option leaves no row, so
     ''' GetPermissionReportHostInputOption then returns 0 with no profile.
     ''' </summary>
-    Public Sub SavePermissionReportHostInputOption(ByRef strReportName As String, ByRef ReportHostInputOption As ReportConstants.HostInputOption2, _
-ByRef strProfileName As String, ByRef ScanProfileType As ReportConstants.HostListType, _
+    Public Sub SavePermissionReportHostInputOption(ByRef strReportName As String, ByRef ReportHostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, _
+ByRef strProfileName As String, ByRef ScanProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum, _
 ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optional ByVal strSearchReportName As String = Nothing)
         Dim strDBFullPath As String
         Dim strTableCon As String
@@ -332,7 +332,7 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
         Else
             ZapSQLTable(strTableCon, strDBFullPath, strTableWhere)
         End If
-        If ReportHostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile Then
+        If ReportHostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
             ' The IsSearchReport read inside SetPermissionReportHostInputOption is not this
             ' method's optional parameter, which is visible only here.
             SetPermissionReportHostInputOption(strReportName, ReportHostInputOption, strProfileName, ScanProfileType, strSearchReportName)

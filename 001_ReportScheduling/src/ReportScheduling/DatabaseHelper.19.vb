@@ -41,7 +41,7 @@ Partial Module DatabaseHelper
         Dim isEnterpriseEdition As Boolean = False
 
         Try
-            If gVssEvalType = mGlob.VSSEvalType.EnterpriseEdition Then
+            If gVssEvalType = mGlob.VSSEvalType.VssEvalTypeCorporate Then
                 isEnterpriseEdition = True
             Else
                 isEnterpriseEdition = False
@@ -191,7 +191,7 @@ Partial Module DatabaseHelper
         Dim isEnterpriseEdition As Boolean = False
 
         Try
-            If gVssEvalType = mGlob.VSSEvalType.EnterpriseEdition Then
+            If gVssEvalType = mGlob.VSSEvalType.VssEvalTypeCorporate Then
                 isEnterpriseEdition = True
             Else
                 isEnterpriseEdition = False
@@ -314,7 +314,7 @@ Partial Module DatabaseHelper
     ''' when no row matches or on error. strProfileName and ProfileType are reset first, so callers
     ''' get Nothing in those cases.
     ''' </summary>
-    Function GetReportHostInputOption_UserScanProfile(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByRef strProfileName As String, ByRef ProfileType As ReportConstants.HostListType) As Short
+    Function GetReportHostInputOption_UserScanProfile(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByRef strProfileName As String, ByRef ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum) As Short
         On Error GoTo ErrorHandler
         Dim objConnection As Object 'connection object
         Dim rsReportSettings As Object 'recordset object

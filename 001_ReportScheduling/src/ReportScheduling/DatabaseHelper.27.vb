@@ -38,7 +38,7 @@ Partial Module DatabaseHelper
         Dim objDBConn, objComputerListRecordset As Object
         Dim arrComputerList As Object = Nothing
         Dim arrComputerNameOnly As Object = Nothing
-        Dim PropType As ReportConstants.HostListType
+        Dim PropType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
         objDBConn = Nothing
         objComputerListRecordset = Nothing
 
@@ -258,7 +258,7 @@ ErrHandler:
     End Sub
 
     Public Function ShowReportViewerForPermissionReports(ByVal ObjFrm As Object, ByVal ResultTable As DataTable, _
-                                                         ByVal iReportViewerShowType As ReportConstants.ExportDialogAction, _
+                                                         ByVal iReportViewerShowType As NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum, _
                                                          Optional ByVal FieldDisplayName As String = "", _
                                                          Optional ByVal strDomainName As String = "Nothing", _
                                                          Optional ByVal strHostName As String = "Nothing", _
@@ -286,7 +286,7 @@ ErrHandler:
 
             If blnHasRows = True Then
                 Err.Clear()
-                If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                     ' The two constructor calls differ only in the two flags that follow the 10,
                     ' chosen by the dialog action.
                     rv = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", NTFS_AUDITOR, NTFSAuditorCommon.mGlob.CurrentPath("", False), _
@@ -315,7 +315,7 @@ ErrHandler:
                     End If
                 End If
                 If (rv.CreateReportUsingDataTable(ResultTable)) Then
-                    If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                    If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                         If rv.LoadReportViewer = True Then
                             ' -1 converts to True through CBool, and 0 converts to False.
                             Error_Renamed = -1

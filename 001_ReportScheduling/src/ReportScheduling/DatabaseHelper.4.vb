@@ -145,9 +145,9 @@ Namespace ReportScheduling
                 If ocn.GStr_Tab = "Resources-Folders" Or ocn.GStr_Tab = "Resources-Files" Then
                     With New FolderPermissionsForm
                         If ocn.GStr_Tab = "Resources-Folders" Then
-                            .objectType = ReportConstants.ObjectType.ObjectTypeFolders
+                            .objectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders
                         ElseIf ocn.GStr_Tab = "Resources-Files" Then
-                            .objectType = ReportConstants.ObjectType.ObjectTypeFiles
+                            .objectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles
                         End If
                         .DomainName = ocn.GstrCustomDomainName
                         ' Redraw of the report form is frozen while the modal dialog is up. The
@@ -233,15 +233,15 @@ Namespace ReportScheduling
                     Call GetReportCollectionDate(ocn.GStr_Tab, ReportGenerated, ReportStatus)
                 End If
             ElseIf ocn.GStr_Resource = "Domains" And (ocn.GStr_Tab = "Domains-Summary" Or ocn.GStr_Tab = "Domains-Shares" Or ocn.GStr_Tab = "Domains-Applications") Then
-                objMCO.ConnectionMGRObject = ReportConstants.gobjConnectionMGR
+                objMCO.ConnectionMGRObject = NTFSAuditorCommon.mVariables.gobjConnectionMGR
 
                 strDomainName = CStr(StartupHelpers.GObj_DataHandler.GStr_Domain)
 
                 ' Stored connection credentials for the domain are passed on when they exist.
                 ' Otherwise both values are set to Nothing.
-                If ReportConstants.gobjConnectionMGR.GetConnectionObject(strDomainName, objConnectionPWD) Then
-                    objMCO.ConnectAsUserName = objConnectionPWD.GetInfo(ReportConstants.ConnectionProperty.ConMGRPropertyUserName)
-                    objMCO.ConnectAsUserPassword = objConnectionPWD.GetInfo(ReportConstants.ConnectionProperty.ConMGRPropertyPassword)
+                If NTFSAuditorCommon.mVariables.gobjConnectionMGR.GetConnectionObject(strDomainName, objConnectionPWD) Then
+                    objMCO.ConnectAsUserName = objConnectionPWD.GetInfo(NTFSAuditorCommon.mVariables.ConMGRPropertyEnum.ConMGRPropertyUserName)
+                    objMCO.ConnectAsUserPassword = objConnectionPWD.GetInfo(NTFSAuditorCommon.mVariables.ConMGRPropertyEnum.ConMGRPropertyPassword)
                     objConnectionPWD = Nothing
                 Else
                     objMCO.ConnectAsUserName = Nothing

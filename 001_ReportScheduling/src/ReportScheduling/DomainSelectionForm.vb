@@ -57,7 +57,7 @@ Friend Class DomainSelectionForm
 
         ' Once an evaluation domain count of one or more exists, OK does nothing and the dialog
         ' stays open.
-        If ReportConstants.giAppEvaluationDomainCount >= 1 Then
+        If NTFSAuditorCommon.mVariables.giAppEvaluationDomainCount >= 1 Then
             Exit Sub
         End If
 
@@ -68,7 +68,7 @@ Friend Class DomainSelectionForm
         If DatabaseHelper.ISEmpty(sDomainName) Then Exit Sub
 
         ' A name already in the evaluation list ends here with no prompt and no save.
-        If DatabaseHelper.LookupEvaluationDomainList(sDomainName, ReportConstants.gvarAppEvaluationDomainList) Then Exit Sub
+        If DatabaseHelper.LookupEvaluationDomainList(sDomainName, NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList) Then Exit Sub
 
         ' DefaultButton2 makes No the default, so pressing Enter does not commit the single trial
         ' domain.
@@ -82,7 +82,7 @@ Friend Class DomainSelectionForm
                     MsgBox("An error occurred saving your settings.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "NTFS Security Auditor")
                 Else
 
-                    DatabaseHelper.UpdateAppEvalDomainList(ReportConstants.gvarAppEvaluationDomainList, sDomainName)
+                    DatabaseHelper.UpdateAppEvalDomainList(NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList, sDomainName)
                     m_oDomainSelectionObject.DomainName = sDomainName
                     m_oDomainSelectionObject.IsDialogCanceled = False
                     Me.Close()

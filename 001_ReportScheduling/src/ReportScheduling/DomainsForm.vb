@@ -156,7 +156,7 @@ Friend Class DomainsForm
         Dim Shift As Short = eventArgs.KeyData \ &H10000
 
         If KeyCode = System.Windows.Forms.Keys.F5 Then
-            Call RefreshData(KeyCode, ReportConstants.SourceControl2.SourceControlNothing)
+            Call RefreshData(KeyCode, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
         End If
 
         If KeyCode = System.Windows.Forms.Keys.Enter And txtFind.Focused = True Then
@@ -392,7 +392,7 @@ Friend Class DomainsForm
                     If blnBrowse = True Then
                         ' 116 is the value of Keys.F5, so this refresh behaves like pressing F5 in
                         ' KeyDown.
-                        Call RefreshData(116, ReportConstants.SourceControl2.SourceControlNothing)
+                        Call RefreshData(116, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
                     End If
                 Else
                     If tvwEnterprise.Visible = True And tvwEnterprise.Enabled = True Then
@@ -401,7 +401,7 @@ Friend Class DomainsForm
                     End If
 
                     If blnBrowse = True Then
-                        Call RefreshData(116, ReportConstants.SourceControl2.SourceControlTreeView)
+                        Call RefreshData(116, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
                     End If
                 End If
 
@@ -409,14 +409,14 @@ Friend Class DomainsForm
             Case export.Name, MnuPopupExport.Name
 
                 Call GetDomainHost(tvwEnterprise, GObj_DataHandler.GStr_Resource, strHostname, strDomainname)
-                Call ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, "", strHostname, strDomainname, False, ReportDate)
+                Call ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, "", strHostname, strDomainname, False, ReportDate)
 
 
             Case preview.Name, MnuPopupPreview.Name
 
                 Call ShowEvalMessageForPrint()
                 Call GetDomainHost(tvwEnterprise, GObj_DataHandler.GStr_Resource, strHostname, strDomainname)
-                Call ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, "", strHostname, strDomainname, False, ReportDate)
+                Call ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, "", strHostname, strDomainname, False, ReportDate)
 
             Case print.Name
 
@@ -615,7 +615,7 @@ ErrHand:
 
         Call ADConnectionManager.GetBindingOptions(strComputerName, blnWithCancelOption, Nothing)
 
-        Call RefreshData(116, ReportConstants.SourceControl2.SourceControlTreeView)
+        Call RefreshData(116, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
 
 
     End Sub
@@ -629,7 +629,7 @@ ErrHand:
                 Dim blnWithCancelOption As Boolean = False
                 Call ADConnectionManager.GetBindingOptions(strComputerName, blnWithCancelOption, Nothing)
 
-                Call RefreshData(116, ReportConstants.SourceControl2.SourceControlTreeView)
+                Call RefreshData(116, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
             Else
                 MessageBox.Show("This option is applicable for enumerating computers in a domain using Active Directory Services.", PRODUCT_NAME, MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If

@@ -14,7 +14,7 @@ Partial Friend Class EnterpriseForm
     ''' runs before the insert, so applying again replaces the row rather than duplicating it. Any
     ''' error is logged and ends the loop, and later nodes are left unchanged.
     ''' </summary>
-    Private Sub ApplyScanProfileToSelectedReports(ByRef tvw As Object, ByRef enmHostInputOption As ReportConstants.HostInputOption2, ByRef strScheduleName As String, ByRef enmDatabaseBackend As ReportConstants.HostListType)
+    Private Sub ApplyScanProfileToSelectedReports(ByRef tvw As Object, ByRef enmHostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByRef strScheduleName As String, ByRef enmDatabaseBackend As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         'This function store domain name 
         'and current run Ho input option (All Host / Hosts Exists In Domains)in schedule database.
 
@@ -125,7 +125,7 @@ ErrHandler:
             If cboScanProfiles.SelectedIndex >= 0 Then
                 If VB6.GetItemData(cboScanProfiles, cboScanProfiles.SelectedIndex) <> -1 Then
                     strScanProfile = VB6.GetItemString(cboScanProfiles, cboScanProfiles.SelectedIndex)
-                    InvokeScanProfileDialog(cboScanProfiles, strScanProfile, ReportConstants.DispositionType.spDispositionEditExisting, strDefaultProfile, 1)
+                    InvokeScanProfileDialog(cboScanProfiles, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strDefaultProfile, 1)
                 End If
             End If
         End If
@@ -150,7 +150,7 @@ ErrHandler:
                 End If
             End If
         End If
-        InvokeScanProfileDialog(cboScanProfiles, strScanProfile, ReportConstants.DispositionType.spDispositionCreateNew, strDefaultProfile, 1)
+        InvokeScanProfileDialog(cboScanProfiles, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strDefaultProfile, 1)
     End Sub
 
     ''' <summary>

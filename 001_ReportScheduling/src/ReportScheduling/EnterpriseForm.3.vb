@@ -20,14 +20,14 @@ Partial Friend Class EnterpriseForm
         Dim strActualReportName As String
         Dim strFriendlyReportName As String
 
-        Dim lenumProfileType As ReportConstants.HostListType
+        Dim lenumProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
 
         Dim lstrDomainList As String
 
 
         ' With network input, at least one checked server or domain is required before the edition
         ' limits are checked. The same check runs again after the apply-to tree is filled.
-        If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+        If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
 
             If Me.HasAnyCheckedServer() = False Then
                 If gobjReportInfo.AllowDomainSelection = True Then
@@ -47,7 +47,7 @@ Partial Friend Class EnterpriseForm
 
             If gobjReportInfo.IsPermissionsReport = False Then
 
-                If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+                If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
 
                     If Me.EnumerateAndValidateHostSelection(tvwEnterprise, False) = False Then
 
@@ -56,7 +56,7 @@ Partial Friend Class EnterpriseForm
 
                     End If
 
-                ElseIf _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile Then
+                ElseIf _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
 
                     ' A profile is only validated when one is selected and its item data is not
                     ' -1. Otherwise this step passes without a message.
@@ -83,7 +83,7 @@ Partial Friend Class EnterpriseForm
 
             Else
 
-                If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+                If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
 
                     If gobjReportInfo.AllowDomainSelection = False Then
 
@@ -110,7 +110,7 @@ Partial Friend Class EnterpriseForm
 
                     End If
 
-                ElseIf _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile Then
+                ElseIf _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
 
                     If (cboScanProfiles.Items.Count > 0 AndAlso cboScanProfiles.SelectedIndex > -1) Then
 
@@ -161,7 +161,7 @@ Partial Friend Class EnterpriseForm
 
         End If
 
-        If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+        If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
 
             If Me.HasAnyCheckedServer() = False Then
 
@@ -181,7 +181,7 @@ Partial Friend Class EnterpriseForm
         ''Ufff finally saving the reports
         If gobjReportInfo.IsDomainReport = True Then
 
-            If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+            If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
 
                 ' A False result here stops the save and keeps the form open so the selection can
                 ' be changed.
@@ -192,9 +192,9 @@ Partial Friend Class EnterpriseForm
 
                 End If
                 Call Me.SaveHostSchedules(tvwApplyToReports, tvwSelected, _
-                        gobjReportInfo.IsStandardReport, _hostInputOption, "", ReportConstants.HostListType.spTypeUnknown)
+                        gobjReportInfo.IsStandardReport, _hostInputOption, "", NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
 
-            ElseIf _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile Then
+            ElseIf _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
 
                 ' The profile is not applied unless CanApplyScanProfile allows it for every target
                 ' report.
@@ -243,12 +243,12 @@ Partial Friend Class EnterpriseForm
             ' for network input.
             If gobjReportInfo.IsPermissionsReport = False Then
 
-                If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+                If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
 
                     Call Me.SaveHostSchedulesLegacy(tvwApplyToReports, tvwSelected, _
-                        gobjReportInfo.IsStandardReport, _hostInputOption, "", ReportConstants.HostListType.spTypeUnknown)
+                        gobjReportInfo.IsStandardReport, _hostInputOption, "", NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
 
-                ElseIf _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile Then
+                ElseIf _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
 
                     If (cboScanProfiles.Items.Count > 0 AndAlso cboScanProfiles.SelectedIndex > -1) Then
 
@@ -288,7 +288,7 @@ Partial Friend Class EnterpriseForm
                 ' is True, they are saved against the report itself.
                 If gobjReportInfo.OperationMode = False Then
 
-                    If (_hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile) = False Then
+                    If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile) = False Then
 
                         Call Me.SaveNodeHostsToTempTable(tvwApplyToReports, _
                                                          tvwSelected, _
@@ -383,7 +383,7 @@ Partial Friend Class EnterpriseForm
 
                 Else
 
-                    If (_hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile) = False Then
+                    If (_hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile) = False Then
 
                         ' Search reports save under TempReportName, and all others save under
                         ' ReportName. The same split is used for profile host lists below.

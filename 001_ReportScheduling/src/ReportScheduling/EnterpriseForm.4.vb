@@ -13,7 +13,7 @@ Partial Friend Class EnterpriseForm
 #Region "Controls"
 #End Region
 #Region "Save Schedules"
-    Private Sub SaveHostSchedules(ByRef reportsTree As Object, ByRef hostsTree As Object, ByRef saveReportLevel As Boolean, ByRef hostInputOption As ReportConstants.HostInputOption2, Optional ByVal profileName As String = "", Optional ByVal hostListType As ReportConstants.HostListType = ReportConstants.HostListType.spTypeUnknown)
+    Private Sub SaveHostSchedules(ByRef reportsTree As Object, ByRef hostsTree As Object, ByRef saveReportLevel As Boolean, ByRef hostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, Optional ByVal profileName As String = "", Optional ByVal hostListType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
         Dim blnIncludeTrusts, blnSaveTab, blnConnected As Boolean
         Dim intReport, intHost As Short
         Dim objConnection As Object = Nothing
@@ -118,7 +118,7 @@ Partial Friend Class EnterpriseForm
     ''' Unlike SaveHostSchedules, this always deletes and rewrites every tab, including the trust
     ''' tab. It also stores the full node Name as the source name instead of only the host part.
     ''' </summary>
-    Private Sub SaveHostSchedulesLegacy(ByRef reportsTree As Object, ByRef hostsTree As Object, ByRef saveReportLevel As Boolean, ByRef hostInputOption As ReportConstants.HostInputOption2, Optional ByVal profileName As String = "", Optional ByVal hostListType As ReportConstants.HostListType = ReportConstants.HostListType.spTypeUnknown)
+    Private Sub SaveHostSchedulesLegacy(ByRef reportsTree As Object, ByRef hostsTree As Object, ByRef saveReportLevel As Boolean, ByRef hostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, Optional ByVal profileName As String = "", Optional ByVal hostListType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
         Dim blnConnected As Boolean
         Dim intReport, intHost As Short
         Dim objConnection As Object = Nothing
@@ -261,7 +261,7 @@ Partial Friend Class EnterpriseForm
             Dim strProfile As String
             gblnCancelUnload = True
             DatabaseHelper.LoadSavedProfiles(cboScanProfiles)
-            If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+            If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
                 If gobjReportInfo.IsDomainReport Then
                     My.Forms.MainForm.MessageLabel.Text = "Loading selected domains..."
                     gblnCancelUnload = True
@@ -279,7 +279,7 @@ Partial Friend Class EnterpriseForm
                         LoadSelectedServers(tvwEnterprise, strReportName, gobjReportInfo.IsStandardReport)
                     End If
                 End If
-            ElseIf _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile Then
+            ElseIf _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
                 strProfile = _profileName
                 DatabaseHelper.LoadSelectedScanProfile(strProfile, cboScanProfiles)
             End If
@@ -349,7 +349,7 @@ ErrHandler:
 
 
         ' Any option other than from-network selects the scan-profile option.
-        If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+        If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
             optScanOption0.Checked = True
         Else
             optScanOption1.Checked = True

@@ -80,7 +80,7 @@ Namespace ReportScheduling
 
                 ' This runs once after the loop, so reportName holds the name of the last report
                 ' node. With no report nodes it is still String.Empty.
-                DatabaseHelper.SaveReportHostInputOption(reportName, Nothing, True, ReportConstants.HostInputOption2.HostInputOptionFromNetwork, Nothing, 0)
+                DatabaseHelper.SaveReportHostInputOption(reportName, Nothing, True, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, Nothing, 0)
 
             End If
         End Sub
@@ -289,7 +289,7 @@ ErrHandler:
 
                 ' This runs only when the connection opened, and only after the connection is
                 ' closed. reportName here is reportNameValue.
-                DatabaseHelper.SavePermissionReportHostInputOption(reportName, ReportConstants.HostInputOption2.HostInputOptionFromNetwork, Nothing, 0, 0, gobjReportInfo.IsSearchReport, gobjReportInfo.TempReportName)
+                DatabaseHelper.SavePermissionReportHostInputOption(reportName, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, Nothing, 0, 0, gobjReportInfo.IsSearchReport, gobjReportInfo.TempReportName)
 
             End If
         End Sub

@@ -11,8 +11,8 @@ Partial Friend Class EnterpriseForm
 	''' with the same STab is deleted before the new one is added, so one row per report remains.
 	''' Execute option 128 is ADO adExecuteNoRecords.
 	''' </summary>
-	Private Sub ApplyScanProfileToSelectedReports2(ByRef tvwReports As Object, ByRef htype As ReportConstants.HostInputOption2, ByRef Hstring As String, _
-							ByRef stringHostOption As ReportConstants.HostListType)
+	Private Sub ApplyScanProfileToSelectedReports2(ByRef tvwReports As Object, ByRef htype As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByRef Hstring As String, _
+							ByRef stringHostOption As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
 		On Error GoTo Error_Handler
 		' Purpose   : This function copies selected scan profile to search reports   '
 		

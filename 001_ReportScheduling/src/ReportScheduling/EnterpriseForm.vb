@@ -367,8 +367,8 @@ Partial Friend Class EnterpriseForm
     Public gobjReportInfo As SearchInfo
     Private _allowDomainSelection As Boolean
     Private _isClosing As Boolean
-    Private _hostInputOption As ReportConstants.HostInputOption2
+    Private _hostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum
     Private _profileName As String
-    Private _enterpriseModel As ReportConstants.HostListType
+    Private _enterpriseModel As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
 End Class
 End Namespace

@@ -10,7 +10,7 @@ Friend Class FolderPermissionsForm
     Dim bIsNavigationKey As Boolean
     Dim bCancel As Boolean
 
-    Private m_objectType As ReportConstants.ObjectType
+    Private m_objectType As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     Private m_sDomainName As String = String.Empty
     Private OpValue As String = String.Empty
     Public Property DomainName() As String
@@ -26,11 +26,11 @@ Friend Class FolderPermissionsForm
         End Set
 
     End Property
-    Public Property objectType() As ReportConstants.ObjectType
+    Public Property objectType() As NTFSAuditorCommon.mVariables.ObjectTypeEnum
         Get
             Return m_objectType
         End Get
-        Set(ByVal Value As ReportConstants.ObjectType)
+        Set(ByVal Value As NTFSAuditorCommon.mVariables.ObjectTypeEnum)
             m_objectType = Value
         End Set
     End Property
@@ -118,7 +118,7 @@ Friend Class FolderPermissionsForm
         ' their parent. Answering No leaves the dialog open.
         If chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Unchecked Then
 
-            If m_objectType = ReportConstants.ObjectType.ObjectTypeFiles Then
+            If m_objectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles Then
 
                 ans = MsgBox("You have chosen to include files that have the same permissions as that of the parent folder for viewing. This may consume significantly high memory resources depending on the number of files processed." + vbNewLine + vbNewLine + "Do you wish to proceed?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "NTFS Security Auditor")
 
@@ -208,13 +208,13 @@ Friend Class FolderPermissionsForm
         ' If anything between here and the reset at the end of Load throws, the report window
         ' stays marked as cancelled.
         CObj(My.Forms.MainForm.ActiveMdiChild).IsCancelled = True
-        If objectType = ReportConstants.ObjectType.ObjectTypeFiles Then
+        If objectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles Then
             Me.Text = TAG_FOLDERS
             lblHideIdenticalPerm.Text = "&Do not display files that have the same permissions as the parent folder"
 
             oIcon = CType(My.Forms.MainForm.BitmapImageList16x16.Images.Item("files"), System.Drawing.Bitmap)
             Me.Icon = System.Drawing.Icon.FromHandle(oIcon.GetHicon)
-        ElseIf objectType = ReportConstants.ObjectType.ObjectTypeFolders Then
+        ElseIf objectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders Then
             Me.Text = TAG_FILES
             lblHideIdenticalPerm.Text = "&Do not display folders that have the same permissions as the parent folder"
 

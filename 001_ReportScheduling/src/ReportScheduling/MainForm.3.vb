@@ -137,7 +137,7 @@ Partial Friend Class MainForm
 
         Me.Text = "NTFS Security Auditor v2.0"
 
-        If mGlob.gFennodexEvalType = mGlob.FENNODEXEvalType.Evaluation Or mGlob.gFennodexEvalType = mGlob.FENNODEXEvalType.ExpiredEvaluation Then
+        If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Or mGlob.gVssEvalType = mGlob.VSSEvalType.VSSEvalTypeExpired Then
             Me.Text = Me.Text & " (Evaluation Version)"
         End If
 
@@ -348,7 +348,7 @@ ErrHandler:
         ' Deletes every .ark file in the application folder.
         Kill(mGlob.CurrentPath("", False) & "\*.ark")
 
-        ReportConstants.gobjConnectionMGR = Nothing
+        NTFSAuditorCommon.mVariables.gobjConnectionMGR = Nothing
 
         My.Forms.frmSplash.Close()
 

@@ -20,14 +20,14 @@ Partial Friend Class MainForm
             InitializeForAppChanges()
             blnIsPathChanged = False
         End If
-        If gVssEvalType = VSSEvalType.EvalTypeEvaluation Or gVssEvalType = VSSEvalType.EvalTypeFull Then
+        If gVssEvalType = VSSEvalType.VssEvalTypeEval Or gVssEvalType = VSSEvalType.VssEvalTypeFull Then
             Me.Text = "NTFS Security Auditor v2.0 (Evaluation Version)"
         Else
             Me.Text = "NTFS Security Auditor v2.0"
         End If
         ' After the about dialog, the main window closes when there is no evaluation type, the
         ' evaluation has expired or no license type is set.
-        If gVssEvalType = VSSEvalType.EvalTypeNothing Or gblnEvalExpired Or IsNothing(gstrLicenseType) Then Me.Close()
+        If gVssEvalType = VSSEvalType.VSSEvalTypeExpired Or gblnEvalExpired Or IsNothing(gstrLicenseType) Then Me.Close()
 
 
     End Sub
@@ -110,7 +110,7 @@ Partial Friend Class MainForm
             If ActiveMdiChild.BRSelectionInfoObject.IspermissionReport And Not ActiveMdiChild.BRSelectionInfoObject.IsSearchReport Then
                 Dim dt_PermissionData As New Data.DataTable
                 SavePermissionDataInTableForReportViwer(ActiveMdiChild.Grd1, dt_PermissionData)
-                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, ReportConstants.ExportDialogAction.ShowReportViewWindow, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
+                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
 
             Else
                 If ActiveMdiChild.BRSelectionInfoObject.IsSearchReport Then
@@ -125,20 +125,20 @@ Partial Friend Class MainForm
                 End If
                 Dim dt_PermissionData As New Data.DataTable
                 SavePermissionDataInTableForReportViwer(ActiveMdiChild.Grd1, dt_PermissionData)
-                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, ReportConstants.ExportDialogAction.ShowReportViewWindow, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
+                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
             End If
         Else
             ' Any other child prints from its SQL query. Server and domain are filled ByRef from
             ' the child's tree and the current resource.
             Call GetDomainHost(ActiveMdiChild.tvwEnterprise, GObj_DataHandler.GStr_Resource, strServerName, strDomainName)
-            ShowReportViewerEX(ActiveMdiChild, ActiveMdiChild.ReportViewerSQLQuery, ActiveMdiChild.ReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, "", strServerName, strDomainName, False, Nothing)
+            ShowReportViewerEX(ActiveMdiChild, ActiveMdiChild.ReportViewerSQLQuery, ActiveMdiChild.ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, "", strServerName, strDomainName, False, Nothing)
         End If
 
         LockWindowUpdate(0)
     End Sub
 	
     Public Sub MnuReportRefresh_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportRefresh.Click
-        Call RefreshData(Keys.F5, ReportConstants.SourceControl2.SourceControlNothing)
+        Call RefreshData(Keys.F5, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
     End Sub
     Private Sub ShowPowerExportDialog()
         PowerExportForm.ShowDialog()
@@ -216,7 +216,7 @@ Partial Friend Class MainForm
             If ActiveMdiChild.BRSelectionInfoObject.IspermissionReport And Not ActiveMdiChild.BRSelectionInfoObject.IsSearchReport Then
                 Dim dt_PermissionData As New Data.DataTable
                 SavePermissionDataInTableForReportViwer(ActiveMdiChild.Grd1, dt_PermissionData)
-                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, ReportConstants.ExportDialogAction.ShowExportDialog, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
+                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
 
             Else
                 If ActiveMdiChild.BRSelectionInfoObject.IsSearchReport Then
@@ -229,12 +229,12 @@ Partial Friend Class MainForm
                 End If
                 Dim dt_PermissionData As New Data.DataTable
                 SavePermissionDataInTableForReportViwer(ActiveMdiChild.Grd1, dt_PermissionData)
-                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, ReportConstants.ExportDialogAction.ShowExportDialog, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
+                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
             End If
 
         Else
             Call GetDomainHost(ActiveMdiChild.tvwEnterprise, GObj_DataHandler.GStr_Resource, strServerName, strDomainName)
-            ShowReportViewerEX(ActiveMdiChild, ActiveMdiChild.ReportViewerSQLQuery, ActiveMdiChild.ReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, "", strServerName, strDomainName, False, Nothing)
+            ShowReportViewerEX(ActiveMdiChild, ActiveMdiChild.ReportViewerSQLQuery, ActiveMdiChild.ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, "", strServerName, strDomainName, False, Nothing)
         End If
 
 

@@ -333,7 +333,7 @@ Partial Friend Class MainForm
 
 
         Dim blnret As Boolean
-        Dim tob As ReportConstants.DialogResult2
+        Dim tob As NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum
         Dim strCDName As String = ""
         Dim strDomainName As String = ""
         Dim intNodeType As Int32 = 2
@@ -652,7 +652,7 @@ Partial Friend Class MainForm
 
         Dim blnret As Boolean
 
-        Dim tob As ReportConstants.DialogResult2
+        Dim tob As NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum
         Dim strCDName As String = ""
         Dim strDomainName As String = ""
         Dim intNodeType As Int32 = 2

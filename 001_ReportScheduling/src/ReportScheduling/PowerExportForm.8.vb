@@ -324,8 +324,8 @@ Partial Friend Class PowerExportForm
         Cursor.Current = Cursors.Default
     End Sub
 
-    Private Sub LoadReportHostRows(ByRef grdHosts As Object, ByRef TabName As String, ByRef ShowScanOption As Boolean, ByRef HostType As ReportConstants.ReportHostType)
-        Dim ListType As ReportConstants.HostListType
+    Private Sub LoadReportHostRows(ByRef grdHosts As Object, ByRef TabName As String, ByRef ShowScanOption As Boolean, ByRef HostType As NTFSAuditorCommon.mVariables.ReportHostTypeEnum)
+        Dim ListType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
         On Error GoTo ErrorHandler
         Dim InputOption As Short
         Dim ProfileName As String
@@ -339,9 +339,9 @@ Partial Friend Class PowerExportForm
         ' scan profile filled in by GetReportHostInputOption. Any other value leaves the grid as
         ' it is.
         If InputOption = 0 Then
-            If HostType = ReportConstants.ReportHostType.ReportHostTypeDomain Then
+            If HostType = NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeDomain Then
                 LoadDomainsIntoGrid(grdHosts, InternalTabName, ShowScanOption)
-            ElseIf HostType = ReportConstants.ReportHostType.ReportHostTypeComputer Then
+            ElseIf HostType = NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeComputer Then
                 LoadComputerRows(grdHosts, InternalTabName, ShowScanOption)
             End If
         ElseIf InputOption = 1 Then
@@ -358,7 +358,7 @@ ErrorHandler:
         Resume ExitHandler
     End Sub
 
-    Private Sub AddAppliedScanProfileRow(ByRef grdHosts As Object, ByRef TabName As String, ByRef ShowScanOption As Boolean, ByRef ProfileName As String, ByRef ListType As ReportConstants.HostListType)
+    Private Sub AddAppliedScanProfileRow(ByRef grdHosts As Object, ByRef TabName As String, ByRef ShowScanOption As Boolean, ByRef ProfileName As String, ByRef ListType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         Cursor.Current = Cursors.WaitCursor
         DatabaseHelper.LockWindowUpdate(grdHosts.Handle.ToInt32())
         ' This always shows exactly one row, the profile name, under its own header.

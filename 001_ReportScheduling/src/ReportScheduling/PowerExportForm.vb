@@ -280,7 +280,7 @@ Partial Friend Class PowerExportForm
     Private WithEvents objStatusUpdater As New Pelvera.Office.Application.UI.ProcessStatusUpdater(True)
     Private _selectedCount As Integer = 0
     Private _cancelRequested As Boolean = False
-    Private _reportCriteria As ReportConstants.ObjectType
+    Private _reportCriteria As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     Private _criteriaText As String
     Private _closeConfirmed As Boolean
     Private _isSaving As Boolean

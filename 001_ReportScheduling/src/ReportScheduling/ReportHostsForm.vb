@@ -41,7 +41,7 @@ Friend Class ReportHostsForm
     ''' </summary>
     Private mblnIsOnlyDomainReport As Boolean
     Private mblnIsActivated As Boolean
-    Private mObjectType As ReportConstants.ObjectType
+    Private mObjectType As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     ''' <summary>
     ''' Title bar and border height in twips, measured in Load.
     ''' </summary>
@@ -80,7 +80,7 @@ Friend Class ReportHostsForm
         'Purpose: Loads group applied to report
 
         Dim nResult As Short
-        Dim objAppliedScanProfile As ReportConstants.HostListType
+        Dim objAppliedScanProfile As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
 
         Dim strFormula As String = String.Empty
 
@@ -100,7 +100,7 @@ Friend Class ReportHostsForm
         End If
     End Sub
 
-    Private Sub LoadAppliedScanProfileForReport(ByRef strReportID As String, ByRef strFormula As String, ByRef objAppliedScanProfile As ReportConstants.HostListType)
+    Private Sub LoadAppliedScanProfileForReport(ByRef strReportID As String, ByRef strFormula As String, ByRef objAppliedScanProfile As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
 
         'Purpose: Shows the scan profile applied to report
 
@@ -446,9 +446,9 @@ ErrHandler:
             ' text.
             mObjectType = DatabaseHelper.GetPermReportObjectTypeForID(gstrReportID)
 
-            If mObjectType = ReportConstants.ObjectType.ObjectTypeFolders Then
+            If mObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders Then
                 lblHideIdenticalPerm.Text = "&Do not display folders that have the same permissions as the parent folder"
-            ElseIf mObjectType = ReportConstants.ObjectType.ObjectTypeFiles Then
+            ElseIf mObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles Then
                 lblHideIdenticalPerm.Text = "&Do not display files that have the same permissions as the parent folder"
             End If
 

@@ -44,7 +44,7 @@ Partial Friend Class ResourcesForm
         oToolItem = sender
         menu = oToolItem
         Dim blnStatus As Boolean
-        Dim enumProfileAction As ReportConstants.DialogResult2
+        Dim enumProfileAction As NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum
         Dim strReportName As String = ""
         Dim strProfileName As String = ""
 
@@ -54,7 +54,7 @@ Partial Friend Class ResourcesForm
 
                 ' Either an Apply result or a True status is enough to rebuild the tree. The form
                 ' is repainted first so the closed dialog disappears before the tree is rebuilt.
-                If enumProfileAction = ReportConstants.DialogResult2.spDialogResultApply Or blnStatus = True Then
+                If enumProfileAction = NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum.spDialogResultApply Or blnStatus = True Then
                     Me.Refresh()
                     ApplyScanProfileToTree(Me, tvwEnterprise, ScanProfileName, strReportName, blnStatus, strProfileName)
                 End If
@@ -78,7 +78,7 @@ Partial Friend Class ResourcesForm
 
         ' Every key is passed to RefreshData first. KeyPreview is set in the designer, so the form
         ' sees keys before its child controls.
-        RefreshData(KeyCode, ReportConstants.SourceControl2.SourceControlNothing)
+        RefreshData(KeyCode, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
         Select Case KeyCode
             Case Keys.Enter
                 ' Enter searches only when the find box has focus, and the text is trimmed first.
@@ -309,7 +309,7 @@ Partial Friend Class ResourcesForm
                         End If
                         If blnBool Then
                             intTemp = Keys.F5
-                            RefreshData(intTemp, ReportConstants.SourceControl2.SourceControlTreeView)
+                            RefreshData(intTemp, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
                         End If
                 End Select
                 DisableToolBarIcons(StartupHelpers.GObj_DataHandler.GStr_Resource,
@@ -317,13 +317,13 @@ Partial Friend Class ResourcesForm
 
             Case "export", "MnuPopupExport"
                 GetDomainHost(tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource, strServer, strDomain)
-                ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, , strServer, strDomain, , mstrReportDate)
+                ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, , strServer, strDomain, , mstrReportDate)
             Case "preview", "MnuPopupPreview"
                 ' The evaluation message is shown only on the preview path, not on export or
                 ' e-mail.
                 ShowEvalMessageForPrint()
                 GetDomainHost(tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource, strServer, strDomain)
-                ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, , strServer, strDomain, , mstrReportDate)
+                ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, , strServer, strDomain, , mstrReportDate)
             Case "print"
             Case "filter", "MnuPopupFilter"
                 FilterForm.ShowDialog(Me)
@@ -478,7 +478,7 @@ Err_tbrTools_ButtonClick:
         Dim blnCancelled As Boolean = False
 
         ADConnectionManager.GetBindingOptions(strCurUsr, blnCancelled, Nothing)
-        RefreshData(Keys.F5, ReportConstants.SourceControl2.SourceControlTreeView)
+        RefreshData(Keys.F5, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
 
     End Sub
     Private Sub AddDomainButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddDomainButton.Click
@@ -491,7 +491,7 @@ Err_tbrTools_ButtonClick:
 
                 ' The tree is refreshed after the binding dialog whether or not it was cancelled.
                 ADConnectionManager.GetBindingOptions(strCurUsr, blnCancelled, Nothing)
-                RefreshData(Keys.F5, ReportConstants.SourceControl2.SourceControlTreeView)
+                RefreshData(Keys.F5, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
             Else
                 MessageBox.Show("This option is applicable for enumerating computers in a domain using Active Directory Services.", mGlob.PRODUCT_NAME, MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If

@@ -31,7 +31,7 @@ Partial Friend Class SearchSettingsForm
     Dim mblnOpenFlag1 As Boolean
     Dim mblnOpenFlag2 As Boolean
 
-    Dim m_ObjectType As ReportConstants.ObjectType
+    Dim m_ObjectType As NTFSAuditorCommon.mVariables.ObjectTypeEnum
 
     Dim mintTotalPages As Integer 'Mantain the no.of pages to fit in to the report viewer buttons.which enables/Disables
 
@@ -50,7 +50,7 @@ Partial Friend Class SearchSettingsForm
 
     Private Sub LoadReportHostInputOption(ByRef Name As String, ByRef ReportID As String, ByRef bIsCommon As Boolean, ByRef strTaskName As String, ByRef blnIsForSchdule As Boolean)
         Dim nRowCount As Short
-        Dim vProfileDetail As ReportConstants.HostListType
+        Dim vProfileDetail As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
         Dim strDisplay As String = ""
 
         ' A common report is looked up by task name alone, with no report ID.
@@ -72,7 +72,7 @@ Partial Friend Class SearchSettingsForm
         End If
     End Sub
 
-    Private Sub LoadAppliedScanProfileForReport(ByRef strTaskName As String, ByRef strDisplay As String, ByRef vScanProfile As ReportConstants.HostListType)
+    Private Sub LoadAppliedScanProfileForReport(ByRef strTaskName As String, ByRef strDisplay As String, ByRef vScanProfile As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         ' Any error is logged and the sub returns, leaving the grid as far as it got.
         On Error GoTo ErrHandle
 

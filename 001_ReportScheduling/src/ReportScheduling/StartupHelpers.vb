@@ -44,7 +44,7 @@ Public Const GB_EnableCompareTool As Boolean = False
         ' Clearing the default instance makes the next use of frmAbout build a new form.
         AboutForm = Nothing
         ' True when the dialog left any evaluation type other than IsNone.
-        AskForRegister = Not (gVssEvalType = VSSEvalType.IsNone)
+        AskForRegister = Not (gVssEvalType = VSSEvalType.VSSEvalTypeExpired)
     End Function
 
 	Public Function CheckRequiredDlls_tmp() As Boolean
@@ -439,7 +439,7 @@ PROC_ERR:
 		
 		objJob = Nothing
 		
-		If gVssEvalType = VSSEvalType.IsEvaluation Then
+		If gVssEvalType = VSSEvalType.VssEvalTypeEval Then
 			Call GetAppEvalComputerListCount(giAppEvaluationComputerCount)
 		End If
 		
@@ -867,7 +867,7 @@ PROC_ERR:
 
         objJob = Nothing
 
-        If gVssEvalType = VSSEvalType.IsEvaluation Then
+        If gVssEvalType = VSSEvalType.VssEvalTypeEval Then
             Call GetAppEvalComputerListCount(giAppEvaluationComputerCount)
         End If
 

@@ -11,18 +11,18 @@ Friend Class frmSplash
         lblProductName.Text = "NTFS Security Auditor"
         lblProductName.Text = "NTFS Security Auditor" + vbCrLf + "Version: 2.0"
         lblCopyright.Text = "Copyright © 2011 Pelvera Software Systems Private Limited. All Rights Reserved." + vbCrLf + "Email: support@pelvera.example   Web: www.pelvera.example"
-        If gVssEvalType = VSSEvalType.IS_VALID_VERSION Then
+        If gVssEvalType = VSSEvalType.VssEvalTypeFull Then
             ' A valid license shows text only when a display name is set; otherwise the label
             ' stays blank.
             If Not DatabaseHelper.ISEmpty(gstrLicenseDisplayName) Then
                 sLicense = gstrLicenseDescription + vbCrLf + "(" + gstrLicenseDisplayName + ")"
             End If
-        ElseIf gVssEvalType = VSSEvalType.IS_BETA_VERSION Or gVssEvalType = VSSEvalType.IS_GOLD_RELEASE Then
+        ElseIf gVssEvalType = VSSEvalType.VssEvalTypeCorporate Or gVssEvalType = VSSEvalType.VssEvalTypeCorporate Then
             ' Beta and gold releases share this layout, customer name first.
             sLicense = "This product is licensed to: " + vbCrLf + gstrCustomerName + vbCrLf + "(" + gstrLicenseDisplayName + ")" + vbCrLf + gstrLicenseDescription
-        ElseIf gVssEvalType = VSSEvalType.IS_NFR_VERSION Then
+        ElseIf gVssEvalType = VSSEvalType.VssEvalTypeFullFeature Then
             sLicense = gstrLicenseDescription + vbCrLf + "This NFR version is licensed to: " + vbCrLf + gstrCustomerName + vbCrLf + "(" + gstrLicenseDisplayName + ")"
-        ElseIf gVssEvalType = VSSEvalType.IS_DEMO_VERSION Then
+        ElseIf gVssEvalType = VSSEvalType.VssEvalTypeEval Then
             sLicense = gstrLicenseDescription + vbCrLf + "(" + gstrLicenseDisplayName + ")"
         End If
         ' Always replaces the designer placeholder text, even with an empty string.
