@@ -343,7 +343,7 @@ Partial Friend Class ArchiveExportForm
     'Create Object of database connection
     objDBConnection = CreateObject("ADODB.Connection")
     'Open database connection to delete the unchecked report information
-    If DatabaseHelper.OpenConnection(objDBConnection, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+    If DatabaseHelper.OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
       ' With a task name, deletes are limited to that task. Without one, rows for all tasks that
       ' are not in the list are deleted. The 128 option is ADO's adExecuteNoRecords, so no
       ' recordset is returned.

@@ -31,7 +31,7 @@ Partial Friend Class ArchiveExportForm
 
         sQuery = "Select * from [tblSharedFoldersList] where [ReportID] = " & DatabaseHelper.Quotes(sTaskId)
 
-        If DatabaseHelper.OpenConnection(Connection, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If DatabaseHelper.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             Recordset = CreateObject("ADODB.Recordset")
 
             If DatabaseHelper.OpenRecordSet(Recordset, _
@@ -144,7 +144,7 @@ Partial Friend Class ArchiveExportForm
         Dim sCategoryName As String
         Dim vCategories() As String
 
-        objReports.GObj_DataHandler = AppGlobals.GObj_DataHandler
+        objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
         cboReportCategory.Items.Clear()
         ' The placeholder takes index 0 with item data 0, so real categories start at index 1.
@@ -195,7 +195,7 @@ Partial Friend Class ArchiveExportForm
         End If
 
         objReports = New NTFSAuditorManager.Reports
-        objReports.GObj_DataHandler = AppGlobals.GObj_DataHandler
+        objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
         ' Category 2 puts every name returned for it at the root. Any other category shows one
         ' root, taken from _currentReportCategory when set, or else from GetReportCategory.
@@ -216,7 +216,7 @@ Partial Friend Class ArchiveExportForm
 
             ' Set for each root just before GetReportTitles, which takes no arguments. Keep this
             ' order.
-            AppGlobals.GObj_DataHandler.GStr_Tab = "Reports-" & vNames(nIndex1)
+            StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-" & vNames(nIndex1)
 
             ' Always the first name, even when several roots are loaded.
             SelectedBuiltinReportName = vNames(0)
@@ -409,7 +409,7 @@ Partial Friend Class ArchiveExportForm
 
         objListView.Text = ""
 
-        If DatabaseHelper.OpenConnection(objCon, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If DatabaseHelper.OpenConnection(objCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRs = CreateObject("ADODB.Recordset")
 
             If DatabaseHelper.OpenRecordSet(objRs, sQuery, objCon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
@@ -459,7 +459,7 @@ Partial Friend Class ArchiveExportForm
 
         Connection = CreateObject("ADODB.Connection")
 
-        If DatabaseHelper.OpenConnection(Connection, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If DatabaseHelper.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             Recordset = CreateObject("ADODB.Recordset")
             Recordset = Connection.Execute("Select count(*) as FldCount from tblHostsListForObjectEnum where [Report Name] = " & DatabaseHelper.Quotes(sTaskId) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(sEnumType))
 
@@ -503,7 +503,7 @@ Partial Friend Class ArchiveExportForm
 
         Connection = CreateObject("ADODB.Connection")
 
-        If DatabaseHelper.OpenConnection(Connection, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If DatabaseHelper.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             Recordset = CreateObject("ADODB.Recordset")
 
             If DatabaseHelper.OpenRecordSet(Recordset, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(sTaskId) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(sEnumType), Connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then

@@ -30,7 +30,7 @@ Partial Friend Class ArchiveExportForm
         ObjDBConn = CreateObject("ADODB.Connection")
 
         'Open the database connection
-        If (OpenConnection(ObjDBConn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
+        If (OpenConnection(ObjDBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
             '*******Open a recordset for temp report host names
             'Create the object for resultset
             objRS1 = CreateObject("ADODB.Recordset")
@@ -49,21 +49,21 @@ Partial Friend Class ArchiveExportForm
                 If (IsEmptyRecordSet = False) Then
                     ' These are shared settings on the global data handler. They stay set for
                     ' every later user of it after this method returns.
-                    AppGlobals.GObj_DataHandler.GStr_Resource = "Reports"
-                    AppGlobals.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
+                    StartupHelpers.GObj_DataHandler.GStr_Resource = "Reports"
+                    StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
                     objAccountsPickerTemp = New NTFSAuditorManager.Enumerator()
-                    objAccountsPickerTemp.GObj_DataHandler = AppGlobals.GObj_DataHandler
+                    objAccountsPickerTemp.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
                     'Check for database type..
                     'MDB file
                     If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                         'Check for the database and tables and if all the tables are
                         'not present create it..
-                        AppGlobals.GObj_DataHandler.CheckDb("Enumerator")
+                        StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
                     ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                         ' The SQL Server branch only checks tables. The MDB branch can also create
                         ' the database. Any other back end does neither.
-                        AppGlobals.GObj_DataHandler.CheckSQLDBTables("Enumerator")
+                        StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
                     End If
 
                     'Copy the host names list values to the array..
@@ -139,7 +139,7 @@ Partial Friend Class ArchiveExportForm
         'Create the object for connection
         objDBConn = CreateObject("ADODB.Connection")
         'Open the database connection
-        If (OpenConnection(objDBConn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
+        If (OpenConnection(objDBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
             'Create the object for resultset
             objRSHostList = CreateObject("ADODB.Recordset")
 
@@ -373,7 +373,7 @@ Partial Friend Class ArchiveExportForm
                         ' selected report node name as the report type, and the temp schedule
                         ' database name as the task name. tvwReports must have a selected node
                         ' here.
-                        SaveSelectedAccounts(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))
+                        SaveSelectedAccounts(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
                     End If
                 Next
             End If
@@ -391,7 +391,7 @@ Partial Friend Class ArchiveExportForm
             ' before the list item, while SelectedItems(0) still refers to that account.
             If (lvwSelectedAccounts.SelectedItems.Count > 0) Then
                 'Remove the account from Tbl_AccountsList table
-                Zap("tblAccountsList", AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & _
+                Zap("tblAccountsList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & _
                     " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems.Item(0).Text))
 
                 'Remove the listview value

@@ -101,7 +101,7 @@ Partial Friend Class ArchiveExportForm
         htHostsList = New System.Collections.Generic.Dictionary(Of String, String)
 
         objADOConnection1 = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(objADOConnection1, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If DatabaseHelper.OpenConnection(objADOConnection1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             objADORecordSet1 = CreateObject("ADODB.Recordset")
             ' Client-side cursor (adUseClient), so RecordCount is known before the loop. A
             ' forward-only server cursor reports -1 and could not size hostsArray.
@@ -112,19 +112,19 @@ Partial Friend Class ArchiveExportForm
                 RSfoundERROR = objADORecordSet1.EOF
 
                 If RSfoundERROR = False Then
-                    AppGlobals.GObj_DataHandler.GStr_Resource = "Reports"
-                    AppGlobals.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-Shares"
+                    StartupHelpers.GObj_DataHandler.GStr_Resource = "Reports"
+                    StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-Shares"
 
                     objFolderPaths = New NTFSAuditorManager.Enumerator
 
-                    objFolderPaths.GObj_DataHandler = AppGlobals.GObj_DataHandler
+                    objFolderPaths.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
                     ' The table check depends on the back-end value: 0 and 1 each run their own
                     ' check, and any other value runs neither.
                     If ADConnectionManager.BackEndDatabase = 0 Then
-                        AppGlobals.GObj_DataHandler.CheckDb("Enumerator")
+                        StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
                     ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-                        AppGlobals.GObj_DataHandler.CheckSQLDBTables("Enumerator")
+                        StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
                     End If
 
                     ' The array is sized from RecordCount, so the loop below must add exactly one
@@ -211,7 +211,7 @@ Partial Friend Class ArchiveExportForm
         ObjADORs1 = Nothing
 
         objADOCon1 = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(objADOCon1, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If DatabaseHelper.OpenConnection(objADOCon1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             ObjADORs1 = CreateObject("ADODB.Recordset")
             ' Unlike LoadHostsForReport, this query does not filter on [Enum Object Type].
             If DatabaseHelper.OpenRecordSet(ObjADORs1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(ReportName), objADOCon1, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then

@@ -117,7 +117,7 @@ Err_Handler:
             End If
             ReportHostsForm.gstrReportID = strInternalTabName
             ReportHostsForm.gblnIsForSchdule = True
-            ReportHostsForm.gTaskType = IIf(_isStandardReport, TaskType.TaskTypeStandard, TaskType.TaskTypeBuiltin)
+            ReportHostsForm.gTaskType = IIf(_isStandardReport, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin)
             ReportHostsForm.gstrReportTitle = grdSummary.CurrentRow.Cells(0).Value
             ReportHostsForm.gstrTaskName = Trim(TxtTaskName.Text)
 
@@ -182,7 +182,7 @@ Err_Handler:
 
         objDBConnection = CreateObject("ADODB.Connection")
 
-        If OpenConnection(objDBConnection, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRecordSet = CreateObject("ADODB.Recordset")
             If OpenRecordSet(objRecordSet, "Select * from tblScheduledReports", objDBConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) = True Then
                 ' Every Case ends with Exit Do, so the category comes from the first row only and

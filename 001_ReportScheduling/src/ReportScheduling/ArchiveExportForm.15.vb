@@ -149,7 +149,7 @@ Partial Class ArchiveExportForm
         Dim strServerName As String
 
         objDB = CreateObject("ADODB.Connection")
-        If OpenConnection(objDB, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             ' Earlier rows for this report and tab are deleted first, so saving again replaces the
             ' host list instead of adding duplicates. 128 is the ADO option for a command that
             ' returns no records.
@@ -224,12 +224,12 @@ Partial Class ArchiveExportForm
         Dim arr3() As String = Nothing
 
         ' These are set on the shared data handler, which is handed to the enumerator below.
-        AppGlobals.GObj_DataHandler.GStr_Resource = "Reports"
-        AppGlobals.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
+        StartupHelpers.GObj_DataHandler.GStr_Resource = "Reports"
+        StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
 
 
         Enum1 = New Enumerator
-        Enum1.GObj_DataHandler = AppGlobals.GObj_DataHandler
+        Enum1.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
         lCount = 0
         If ServerList.Count > 0 Then ReDim arr3(ServerList.Count - 1)
@@ -246,7 +246,7 @@ Partial Class ArchiveExportForm
                 lCount = lCount + 1
             Next
             ' This runs before Collect and only when there is at least one server.
-            Call AppGlobals.GObj_DataHandler.CheckDb("Enumerator")
+            Call StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
             Enum1.Collect(arr3, False)
         End If
         Enum1 = Nothing
@@ -328,7 +328,7 @@ Partial Class ArchiveExportForm
         Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         objDB = CreateObject("ADODB.Connection")
         Dim Sql As String = "Select distinct * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(reportname) & " And [Enum Object Type] = " & Quotes(strTabName)
-        If OpenConnection(objDB, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRS = CreateObject("ADODB.Recordset")
             If OpenRecordSet(objRS, Sql, objDB, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
                 blnIsEOF = objRS.EOF

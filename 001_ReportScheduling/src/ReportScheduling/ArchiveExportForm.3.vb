@@ -134,11 +134,11 @@ Partial Friend Class ArchiveExportForm
         ' Criteria are saved only if the criteria dialog marked the report dirty.
         If _currentReport.IsDirty Then
             objRpts = CreateObject("ADODB.Connection")
-            If DatabaseHelper.OpenConnection(objRpts, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Exit Sub
+            If DatabaseHelper.OpenConnection(objRpts, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Exit Sub
             Dim strReportname As String = _currentReport.ReportName
             Dim objReports As Object = New NTFSAuditorManager.Reports
-            objReports.GObj_DataHandler = AppGlobals.GObj_DataHandler
-            AppGlobals.GObj_DataHandler.GStr_Tab = "Reports-" & strReportname
+            objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
+            StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-" & strReportname
             IsCriteria2 = objReports.IsCriteria2Required(strReportname)
 
             Dim stringValue As String()
@@ -289,10 +289,10 @@ Partial Friend Class ArchiveExportForm
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
                 ' The database name depends on the back end: the Access file name or the single
                 ' SQL database name. Hosts are reloaded only when some host has no status.
-                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, AppGlobals.GObj_DataHandler.DbName("Enumerator"), AppGlobals.GObj_DataHandler.SingleSQLDbName("Enumerator")))) Then
+                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))) Then
                     LoadHostsForReport(tvwReports.SelectedNode.Name)
                 End If
-                LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("Enumerator"), _folderCache)
+                LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), _folderCache)
                 ' Button states depend on the folder list that was just loaded, so this must
                 ' follow LoadSharedFolders.
                 UpdateFolderButtonStates()

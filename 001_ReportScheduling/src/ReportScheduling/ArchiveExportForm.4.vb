@@ -21,11 +21,11 @@ Partial Friend Class ArchiveExportForm
 		' 0 checks the schedule tables in the local database and 1 checks them in SQL Server; any
 		' other value checks nothing.
 		If ADConnectionManager.BackEndDatabase = 0 Then
-			AppGlobals.GObj_DataHandler.CheckDb("TempScheduleInfo")
-			AppGlobals.GObj_DataHandler.CheckDb("Enumerator")
+			StartupHelpers.GObj_DataHandler.CheckDb("TempScheduleInfo")
+			StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
 		ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-			AppGlobals.GObj_DataHandler.CheckSQLDBTables("TempScheduleInfo")
-			AppGlobals.GObj_DataHandler.CheckSQLDBTables("Enumerator")
+			StartupHelpers.GObj_DataHandler.CheckSQLDBTables("TempScheduleInfo")
+			StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
 		End If
 
 		fraReports.Visible = True
@@ -93,7 +93,7 @@ Partial Friend Class ArchiveExportForm
 			cboReportCategory.BackColor = System.Drawing.SystemColors.Control
 		End If
 
-		If gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard Then
+		If gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
 			optReportType0.Checked = True
 		Else
 			optReportType1.Checked = True
@@ -101,7 +101,7 @@ Partial Friend Class ArchiveExportForm
 
 		_isTaskNameValid = False
 
-		If gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin Then
+		If gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin Then
 			tvwReports.HideSelection = True
 			cboReportCategory.Visible = False
 			tvwReports.Top = cboReportCategory.Top
@@ -119,7 +119,7 @@ Partial Friend Class ArchiveExportForm
 					cboReportCategory.Enabled = False
 					cboReportCategory.BackColor = System.Drawing.SystemColors.Control
 					tvwReports.Enabled = False
-					DatabaseHelper.GetFolderPermBuiltinReportLevelOptions(AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), Nothing, blnIdenticalCheck, "", False, False, gTaskSettings.TaskName)
+					DatabaseHelper.GetFolderPermBuiltinReportLevelOptions(StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), Nothing, blnIdenticalCheck, "", False, False, gTaskSettings.TaskName)
 					chkHideIdenticalPermissions.CheckState = CInt(IIf(blnIdenticalCheck, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked))
 				End If
 			End If
@@ -140,7 +140,7 @@ Partial Friend Class ArchiveExportForm
 		End If
 
 		' The title is rebuilt here, replacing "Power Export" set earlier.
-		Text = "Archive Export - " & IIf(gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard, "Standard Reports", "Built-in Reports")
+		Text = "Archive Export - " & IIf(gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, "Standard Reports", "Built-in Reports")
 
 		If Not gTaskSettings.Mode = "Create" Then
 			Text = Text & " (" & gTaskSettings.TaskName & ")"
@@ -174,7 +174,7 @@ Partial Friend Class ArchiveExportForm
 		End If
 
 		db_cn = CreateObject("ADODB.Connection")
-		If DatabaseHelper.OpenConnection(db_cn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Return
+		If DatabaseHelper.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Return
 
 		rsSchedule = CreateObject("ADODB.Recordset")
 		If DatabaseHelper.OpenRecordSet(rsSchedule, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body]," & " [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports" & " Where [TaskName] =  " & DatabaseHelper.Quotes(strTaskName), db_cn, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic) = False Then
@@ -228,7 +228,7 @@ Partial Friend Class ArchiveExportForm
 
 		db_cn = CreateObject("ADODB.Connection")
 
-		If DatabaseHelper.OpenConnection(db_cn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+		If DatabaseHelper.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
 
 			rstemp = CreateObject("ADODB.Recordset")
 

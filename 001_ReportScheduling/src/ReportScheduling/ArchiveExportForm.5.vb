@@ -93,7 +93,7 @@ Namespace ReportScheduling
                     SaveScheduledReport(tvwReports.SelectedNode.Name, _isStandardReport, False, tvwReports.SelectedNode.Text, tvwReports.SelectedNode.Text)
                 End If
 
-                lStandardTask = CBool(IIf(gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard, True, False))
+                lStandardTask = CBool(IIf(gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, True, False))
 
                 If tvwReports.SelectedNode IsNot Nothing Then
                     ' The report id comes from the node name with "Report" removed. For example,
@@ -247,11 +247,11 @@ Namespace ReportScheduling
 
                             ' Hosts are enumerated again only when at least one has no recorded
                             ' status.
-                            If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", AppGlobals.GObj_DataHandler.DbName("Enumerator")) Then
+                            If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", StartupHelpers.GObj_DataHandler.DbName("Enumerator")) Then
                                 Call LoadHostsForReport(tvwReports.SelectedNode.Name)
                             End If
 
-                            Call Me.LoadSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("Enumerator"), _folderCache)
+                            Call Me.LoadSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), _folderCache)
 
                             ' The cache-based load runs only once per wizard session. The database
                             ' load above runs on every visit.
@@ -286,10 +286,10 @@ Namespace ReportScheduling
                             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
                             If OptionSecondary.Checked Then
-                                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups", AppGlobals.GObj_DataHandler.DbName("Enumerator")) Then
+                                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups", StartupHelpers.GObj_DataHandler.DbName("Enumerator")) Then
                                     Call EnumerateReportHosts(tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
                                 End If
-                                Call LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("Enumerator"))
+                                Call LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"))
 
                             ElseIf Me.OptionPrimary.Checked Then
 
@@ -302,7 +302,7 @@ Namespace ReportScheduling
                                     ' IIf evaluates both arguments, so DbName and SingleSQLDbName
                                     ' are both called whatever the back end is. Only the matching
                                     ' name is passed on.
-                                    Call Me.FilterNewHosts(lMachineList, "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, AppGlobals.GObj_DataHandler.DbName("Enumerator"), AppGlobals.GObj_DataHandler.SingleSQLDbName("Enumerator")), lListCollection)
+                                    Call Me.FilterNewHosts(lMachineList, "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), lListCollection)
                                     ' The selected accounts are cleared only when the profile
                                     ' brings hosts that were not enumerated before.
                                     If lListCollection.Count > 0 Then
@@ -312,7 +312,7 @@ Namespace ReportScheduling
 
                                 End If
 
-                                Call RefreshAccountList(lvwAccountsList, lMachineList, AppGlobals.GObj_DataHandler.DbName("Enumerator"))
+                                Call RefreshAccountList(lvwAccountsList, lMachineList, StartupHelpers.GObj_DataHandler.DbName("Enumerator"))
 
                             End If
 
@@ -322,7 +322,7 @@ Namespace ReportScheduling
 
                             End If
 
-                            Call LoadAccountsList(lvwSelectedAccounts, tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))
+                            Call LoadAccountsList(lvwSelectedAccounts, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
 
                             If lvwAccountsList.Items.Count > 0 Then
                                 lvwAccountsList.Items(0).Selected = True
@@ -349,11 +349,11 @@ Namespace ReportScheduling
 
                             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
-                            If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", AppGlobals.GObj_DataHandler.DbName("Enumerator")) Then
+                            If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", StartupHelpers.GObj_DataHandler.DbName("Enumerator")) Then
                                 Call LoadHostsForReport(tvwReports.SelectedNode.Name)
                             End If
 
-                            Call Me.LoadSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("Enumerator"), _folderCache)
+                            Call Me.LoadSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), _folderCache)
 
 
                             If _folderListInitialized = False Then
@@ -415,9 +415,9 @@ Namespace ReportScheduling
 
                             ' Shares and the hide-identical option are written to the temporary
                             ' schedule store before the summary is shown.
-                            SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))
+                            SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
 
-                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), AppGlobals.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
+                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
                             Call CollectReportSelections()
 
                             fraSummary.Visible = True
@@ -458,12 +458,12 @@ Namespace ReportScheduling
 
                         If _cellActionsEnabled Then
 
-                            SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))
+                            SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
 
-                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), AppGlobals.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
+                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
                             ' In the 7-step layout, selected accounts are saved too, keyed by task
                             ' name and report.
-                            Call SaveSelectedAccounts(Trim(Me.TxtTaskName.Text), tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))
+                            Call SaveSelectedAccounts(Trim(Me.TxtTaskName.Text), tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
 
                             Call CollectReportSelections()
 

@@ -39,7 +39,7 @@ Namespace ReportScheduling
                 gTaskSettings.IsDirty = True
                 gTaskSettings.TaskName = Trim(TxtTaskName.Text)
                 _scheduleInfo.m_strTaskName = Trim(TxtTaskName.Text)
-                gTaskSettings.TaskType = IIf(_isStandardReport, DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin)
+                gTaskSettings.TaskType = IIf(_isStandardReport, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin)
                 _scheduleInfo.m_strTaskParameters = Trim(TxtTaskName.Text)
                 My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
                 ' The save result is kept in TaskError. The success messages below appear only
@@ -62,7 +62,7 @@ Namespace ReportScheduling
                 If _exportServerReports Then
                     ProcessChildNodes(tvwServerReports, _isStandardReport, False)
                 End If
-                blnIsStandard = CBool(IIf(gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard, True, False))
+                blnIsStandard = CBool(IIf(gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, True, False))
                 gTaskSettings.HasReportRequiringSharesListSelection = False
                 gTaskSettings.HasReportRequiringUsersListSelection = False
                 DatabaseHelper.MoveDataForTaskEx("Source", gTaskSettings)
@@ -226,7 +226,7 @@ Namespace ReportScheduling
             Dim objCmd As Object
             objConn = CreateObject("ADODB.Connection")
             Dim strTaskType As String = CStr(IIf(blnIsStandard, "Standard", "Built-in"))
-            If DatabaseHelper.OpenConnection(objConn, AppGlobals.GObj_DataHandler.DbName("Schedule")) Then
+            If DatabaseHelper.OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("Schedule")) Then
                 objCmd = CreateObject("ADODB.Command")
                 objCmd.ActiveConnection = objConn
                 ' This is a positional insert, so tblScheduleMain must have exactly these two

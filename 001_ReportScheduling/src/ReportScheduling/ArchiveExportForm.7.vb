@@ -22,7 +22,7 @@ Partial Friend Class ArchiveExportForm
         Dim varConn As Object
         Dim varRS As Object
         varConn = CreateObject("ADODB.Connection")
-        If OpenConnection(varConn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenConnection(varConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             varRS = CreateObject("ADODB.Recordset")
             If OpenRecordSet(varRS, "Select * from tblScheduledReports", varConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
                 With varRS
@@ -205,7 +205,7 @@ Partial Friend Class ArchiveExportForm
         objConn = CreateObject("ADODB.Connection")
         strSTab = GetInternalTabNameFromDisplayTabName(strTabCaption)
         strQry = "Select * from tblSchedules where [STab] = " & Quotes(strSTab)
-        If OpenConnection(objConn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRS = CreateObject("ADODB.Recordset")
             If OpenRecordSet(objRS, strQry, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
                 With objRS
@@ -327,7 +327,7 @@ e_Err:
         PrepareGridColumns(objDataGrid, False)
         objConn = CreateObject("ADODB.Connection")
         strQry = "Select * from tblSchedules where [STab] = " & Quotes((strTabCaption))
-        If OpenConnection(objConn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRS = CreateObject("ADODB.Recordset")
             If OpenRecordSet(objRS, strQry, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
                 With objRS

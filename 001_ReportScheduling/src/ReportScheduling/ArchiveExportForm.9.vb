@@ -12,7 +12,7 @@ Partial Friend Class ArchiveExportForm
         Dim adoCon As Object = Nothing
         Dim adoRs As Object = Nothing
         adoCon = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(adoCon, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If DatabaseHelper.OpenConnection(adoCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             adoRs = CreateObject("ADODB.Recordset")
             ' The 1=2 filter returns no rows. The recordset is opened only so that AddNew has the
             ' table's columns.
@@ -22,7 +22,7 @@ Partial Friend Class ArchiveExportForm
                     strsql = "Select [Report Name] from tblScheduledReports where [Report Name] = " & DatabaseHelper.Quotes(mszHandMString)
                     ' The shared-report row is inserted only when none exists by that name, so
                     ' existing settings for it are left untouched.
-                    If Not DatabaseHelper.HasData(strsql, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+                    If Not DatabaseHelper.HasData(strsql, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
                         adoRs.AddNew()
                         adoRs("Report Name") = mszHandMString
                         adoRs("Export") = "Y"

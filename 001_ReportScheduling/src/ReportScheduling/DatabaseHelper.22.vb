@@ -172,7 +172,7 @@ ErrorHandler:
     ''' An existing recordset is reused, and Location is applied only when the recordset is created
     ''' here, so a passed-in one keeps its own cursor location.
     ''' </summary>
-    Public Function OpenRecordsetEx_WithLocation(ByRef objCnSrc As Object, ByRef objRsSrc As Object, ByVal strQuery As String, ByVal Location As CursorLocation) As Boolean
+    Public Function OpenRecordsetEx_WithLocation(ByRef objCnSrc As Object, ByRef objRsSrc As Object, ByVal strQuery As String, ByVal Location As NTFSAuditorCommon.mGlob.CursorLocationEnum) As Boolean
 
         Dim blnSuccess As Boolean = False
 

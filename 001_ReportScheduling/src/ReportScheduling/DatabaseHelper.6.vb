@@ -471,7 +471,7 @@ ErrHnd:
             .m_blnEndDate = False
             .m_blnRepeat = False
             .m_varMonthsSel = ""
-            .m_lScheduleType = gEnm_ScheduleType.SCH_ONETIMEONLY
+            .m_lScheduleType = SCHEDULE_TYPE.ONCE
 
             'get the month names
             aMonthNames = GetMonthNames()

@@ -52,7 +52,7 @@ Partial Module DatabaseHelper
 
             ' All three flags start False, and each check only overrides earlier ones. A standard
             ' task in the permissions category therefore ends with IsScheduledTaskInfo True.
-            If .TaskType = TaskType.TaskTypeStandard Then
+            If .TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
                 IsStandardType = True
                 IsScheduledTaskInfo = False
                 IsReportWithUser = False

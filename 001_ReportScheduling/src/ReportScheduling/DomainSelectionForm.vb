@@ -6,7 +6,7 @@ Imports NTFSAuditorCommon
 Namespace ReportScheduling
 Friend Class DomainSelectionForm
 
-	Private m_oDomainSelectionObject As DomainSelection
+	Private m_oDomainSelectionObject As DomainDialogInfo
 
 	Const THIS_FILE_NAME As String = "NTFSAUDITOR-Main-frmAppEvalDomainSelection"
 
@@ -22,7 +22,7 @@ Friend Class DomainSelectionForm
     Public WriteOnly Property DomainSelectionObject() As Object
         Set(ByVal Value As Object)
             ' Any value that is not a DomainSelection makes this cast throw.
-            m_oDomainSelectionObject = CType(Value, DomainSelection)
+            m_oDomainSelectionObject = CType(Value, DomainDialogInfo)
         End Set
     End Property
 

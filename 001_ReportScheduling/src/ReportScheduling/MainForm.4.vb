@@ -171,7 +171,7 @@ Partial Friend Class MainForm
             Case "standardreports"
                 Dim objTask As New ScheduledTask()
                 objTask.Mode = "Create"
-                objTask.TaskType = DatabaseHelper.TaskType.TaskTypeStandard
+                objTask.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard
                 ' The new task is filled before the export dialog reads gTaskSettings.
                 MoveDataForTaskEx("Temp", objTask)
                 Dim frmStdExport As New PowerExportForm
@@ -186,7 +186,7 @@ Partial Friend Class MainForm
             Case "arkhivestandardreports"
                 Dim objTask As New ScheduledTask()
                 objTask.Mode = "Create"
-                objTask.TaskType = DatabaseHelper.TaskType.TaskTypeStandard
+                objTask.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard
                 MoveDataForTaskEx("Temp", objTask)
                 ArchiveExportForm.gTaskSettings = objTask
                 ArchiveExportForm.ShowDialog()

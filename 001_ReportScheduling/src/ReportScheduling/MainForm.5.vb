@@ -297,7 +297,7 @@ Partial Friend Class MainForm
         Refresh()
         Dim GobjTaskProfile As New ScheduledTask
         GobjTaskProfile.Mode = "Create"
-        GobjTaskProfile.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin
+        GobjTaskProfile.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin
 
         ' Permission reports have their own category. Resource, user and domain reports share one
         ' category and are told apart by SelectedBuiltinReportName.
@@ -515,7 +515,7 @@ Partial Friend Class MainForm
         Refresh()
         Dim GobjTaskProfile As New ScheduledTask
         GobjTaskProfile.Mode = "Create"
-        GobjTaskProfile.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin
+        GobjTaskProfile.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin
         ' These tags differ from the power-export ones ("arkhive" prefix, "usergroup"), and each
         ' must match its menu item's Tag exactly. An unmatched tag leaves
         ' SelectedBuiltinReportName as it was.
@@ -552,7 +552,7 @@ Partial Friend Class MainForm
             Dim GobjTaskProfile As New ScheduledTask
 
             GobjTaskProfile.Mode = "Create"
-            GobjTaskProfile.TaskType = DatabaseHelper.TaskType.TaskTypeStandard
+            GobjTaskProfile.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard
 
             MoveDataForTaskEx("Temp", GobjTaskProfile)
             Dim frmwizard As New ArchiveExportForm

@@ -7,7 +7,7 @@ Namespace ReportScheduling
 Partial Friend Class PowerExportForm
 	Inherits System.Windows.Forms.Form
 
-	Private Function LoadTaskIntoForm(ByRef taskName As String, ByRef taskInfo As AdvancedTaskInfo) As Boolean
+	Private Function LoadTaskIntoForm(ByRef taskName As String, ByRef taskInfo As ScheduledTaskSettings) As Boolean
 		
 		' Under Resume Next, a failing assignment is skipped and loading goes on, so the result
 		' can still be True with some controls unfilled.
@@ -92,7 +92,7 @@ Partial Friend Class PowerExportForm
 		
 	End Function
 	
-	Private Function ReadTaskDetails(ByRef taskName As String, ByRef taskInfo As AdvancedTaskInfo) As Boolean
+	Private Function ReadTaskDetails(ByRef taskName As String, ByRef taskInfo As ScheduledTaskSettings) As Boolean
 		
 		Dim oTask As Object
 		Dim oExec As Object

@@ -519,7 +519,7 @@ errHandler:
             End If
             ReportHostsForm.gstrReportID = mReportID
             ReportHostsForm.gblnIsForSchdule = True
-            ReportHostsForm.gTaskType = IIf(_isStandardReport, DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin)
+            ReportHostsForm.gTaskType = IIf(_isStandardReport, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin)
             ReportHostsForm.gstrReportTitle = grdSummary.CurrentRow.Cells(0).Value
             ReportHostsForm.gstrTaskName = Trim(Me.TxtTaskName.Text)
             'code done to tell the controller the action taken from the GUI

@@ -84,7 +84,7 @@ Namespace ReportScheduling
 			' Only built-in permissions tasks use the dialog that also lists shares, and its
 			' selection is collected only when the user presses OK. Every other task uses
 			' frmEnterprise and ignores how it was closed.
-			If Me.gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin And Me.gTaskSettings.ScheduledReportCategory = ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
+			If Me.gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin And Me.gTaskSettings.ScheduledReportCategory = ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
 				Dim frmEnterpriseWithShares As New DomainTreeForms.DomainTreeForm
 				frmEnterpriseWithShares.gobjReportInfo = obj_CriteriaData
 				Dim i_DialogResult As System.Windows.Forms.DialogResult
@@ -304,14 +304,14 @@ Namespace ReportScheduling
 				cboReportCategory.BackColor = System.Drawing.SystemColors.Control
 			End If
 
-			If gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard Then
+			If gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
 				Me.optReportType0.Checked = True
 			Else
 				Me.optReportType1.Checked = True
 			End If
 
 			_folderValidationRequired = False
-			If gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin Then
+			If gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin Then
 				tvwReports.HideSelection = True
 				cboReportCategory.Visible = False
 				tvwReports.Top = cboReportCategory.Top
@@ -359,7 +359,7 @@ Namespace ReportScheduling
 				tvwReports.Height = VB6.TwipsToPixelsY(VB6.PixelsToTwipsY(Me.FraBottomsep.Top) - VB6.PixelsToTwipsY(tvwReports.Top) - 1350)
 			End If
 
-			Me.Text = "Power Export - " & IIf(gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard, "Standard Reports", "Built-in Reports")
+			Me.Text = "Power Export - " & IIf(gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, "Standard Reports", "Built-in Reports")
 			If gTaskSettings.Mode <> "Create" Then
 				Me.Text = Me.Text & " (" & gTaskSettings.TaskName & ")"
 			End If

@@ -48,7 +48,7 @@ Namespace ReportScheduling
 
                 gTaskSettings.TaskName = Trim(TxtTaskName.Text)
                 _advancedTaskInfo.m_strTaskName = Trim(TxtTaskName.Text)
-                gTaskSettings.TaskType = IIf(_isStandardReport, TaskType.TaskTypeStandard, TaskType.TaskTypeBuiltin)
+                gTaskSettings.TaskType = IIf(_isStandardReport, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin)
                 _advancedTaskInfo.m_strTaskParameters = Trim(TxtTaskName.Text)
 
                 My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
@@ -87,7 +87,7 @@ Namespace ReportScheduling
                 ''************ Both manual and scheduled creations have to follow the same path *****
                 Dim blnHasServerAccess As Boolean
 
-                blnHasServerAccess = IIf(gTaskSettings.TaskType = TaskType.TaskTypeStandard, True, False)
+                blnHasServerAccess = IIf(gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, True, False)
                 ' Both flags are reset before MoveDataForTaskEx reads gTaskSettings.
                 gTaskSettings.HasReportRequiringSharesListSelection = False
                 gTaskSettings.HasReportRequiringUsersListSelection = False
@@ -237,7 +237,7 @@ Namespace ReportScheduling
                             ' chosen in cboScheduleTask. Create mode gets defaults; otherwise
                             ' settings are read by the trimmed task name.
                             If cboScheduleTask.SelectedIndex = -1 Then
-                                _advancedTaskInfo = New AdvancedTaskInfo
+                                _advancedTaskInfo = New ScheduledTaskSettings
                                 If gTaskSettings.Mode = "Create" Then
                                     InitializeTaskInfo(_advancedTaskInfo)
                                 Else
@@ -259,7 +259,7 @@ Namespace ReportScheduling
                         If _domainReportsSelected And Me._hasCriteriaStep Then
                             ' Unlike the 5-step path, a new AdvancedTaskInfo is created here
                             ' before the SelectedIndex check.
-                            _advancedTaskInfo = New AdvancedTaskInfo
+                            _advancedTaskInfo = New ScheduledTaskSettings
                             If cboScheduleTask.SelectedIndex = -1 Then
                                 If gTaskSettings.Mode = "Create" Then
                                     InitializeTaskInfo(_advancedTaskInfo)

@@ -15,7 +15,7 @@ Partial Friend Class PowerExportForm
         Dim i As Short
         Dim strTemp() As String
         Dim strTemp1 As String
-        Dim objSchedule As AdvancedTaskInfo
+        Dim objSchedule As ScheduledTaskSettings
 
         objSchedule = _advancedTaskInfo
 

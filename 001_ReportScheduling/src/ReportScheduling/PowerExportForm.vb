@@ -146,8 +146,8 @@ Partial Friend Class PowerExportForm
     ''' <summary>
     ''' Public and starts as Nothing; nothing in this declaration creates it.
     ''' </summary>
-    Public gTaskSettings As TaskSettingsModel
-    Private _advancedTaskInfo As AdvancedTaskInfo
+    Public gTaskSettings As ScheduledTask
+    Private _advancedTaskInfo As ScheduledTaskSettings
 
     Private _isInitialized As Boolean
 
@@ -182,8 +182,8 @@ Partial Friend Class PowerExportForm
     ''' Both are created together with the form, so unlike the Collection fields they are never
     ''' Nothing at first use.
     ''' </summary>
-    Private _accountCache As New ReportSettings()
-    Private _deliveryOptions As New ReportSettings()
+    Private _accountCache As New ReportExportSettings()
+    Private _deliveryOptions As New ReportExportSettings()
 
     ''' <summary>
     ''' The step and last-index fields are Short, so they hold -32768 to 32767 and start at 0 until

@@ -33,7 +33,7 @@ Friend Class ReportHostsForm
 	Public gstrReportTitle As String
 	Public gstrReportID As String
     Public gstrTaskName As String
-    Public gTaskType As DatabaseHelper.TaskType
+    Public gTaskType As NTFSAuditorCommon.mGlob.TaskTypeEnum
     Public gblnIsForSchdule As Boolean
     Public gCurrentAction As NTFSAuditorCommon.SearchInfo.PowerExportActionEnum
     ''' <summary>
@@ -203,7 +203,7 @@ ErrHandler:
                     Else
                         strDomainName = rsFillGroupDetail("Src Name").value
 
-                        If gTaskType = DatabaseHelper.TaskType.TaskTypeStandard Then
+                        If gTaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
 
                             strFolderDetailTableName = Mid(strReportID, 1, InStr(strReportID, "-") - 1)
                             strSearchFolderDetailTableName = Mid(strReportID, InStr(strReportID, "-") + 1)
@@ -311,11 +311,11 @@ ErrHandler:
         ' (flg still False), which hides the second column.
         intCount = 2
 
-        If gTaskType = DatabaseHelper.TaskType.TaskTypeBuiltin Then
+        If gTaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin Then
             If mblnIsOnlyDomainReport Then
                 intCount = 1
             End If
-        ElseIf gTaskType = DatabaseHelper.TaskType.TaskTypeStandard Then
+        ElseIf gTaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
             If flg = False Then
                 intCount = 1
             End If
@@ -361,7 +361,7 @@ ErrHandler:
         ' For built-in tasks the shared data handler's GStr_Tab is set to this report ID, and this
         ' dialog does not restore it. mblnIsOnlyDomainReport must be known before
         ' FillGroupDetailGrid picks the column count.
-        If gTaskType = DatabaseHelper.TaskType.TaskTypeBuiltin Then
+        If gTaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin Then
 
             oDocRpt = New NTFSAuditorManager.Reports
 

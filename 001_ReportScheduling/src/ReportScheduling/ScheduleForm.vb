@@ -160,7 +160,7 @@ Friend Class ScheduleForm
 			.TaskName = strTaskname
 
 
-      .TaskType = CType(IIf(tvwEnterprise.Nodes.Find(strTaskname, True)(0).Tag = "S", DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin), DatabaseHelper.TaskType)
+      .TaskType = CType(IIf(tvwEnterprise.Nodes.Find(strTaskname, True)(0).Tag = "S", NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin), NTFSAuditorCommon.mGlob.TaskTypeEnum)
 
 
       .HasCustomData = mhasCustomData
@@ -1097,7 +1097,7 @@ EndGetParentNode:
           My.Forms.ReportHostsForm.gstrReportID = strInternalRptName
 
           My.Forms.ReportHostsForm.gblnIsForSchdule = False
-          My.Forms.ReportHostsForm.gTaskType = CType(IIf(tvwEnterprise.SelectedNode.Tag = "S", DatabaseHelper.TaskType.TaskTypeStandard, DatabaseHelper.TaskType.TaskTypeBuiltin), DatabaseHelper.TaskType)
+          My.Forms.ReportHostsForm.gTaskType = CType(IIf(tvwEnterprise.SelectedNode.Tag = "S", NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin), NTFSAuditorCommon.mGlob.TaskTypeEnum)
           My.Forms.ReportHostsForm.gstrReportTitle = CStr(flxSchDetails.CurrentRow.Cells(0).Value)
           My.Forms.ReportHostsForm.gstrTaskName = tvwEnterprise.SelectedNode.Text
           Call My.Forms.ReportHostsForm.ShowDialog(Me)

@@ -23,7 +23,7 @@ Partial Friend Class SearchSettingsForm
     Public gstrReportID As String 'Search Name ID
     Public gstrTaskName As String
 
-    Public gTaskType As DatabaseHelper.TaskType
+    Public gTaskType As NTFSAuditorCommon.mGlob.TaskTypeEnum
     Public gblnIsForSchdule As Boolean
     Public gCurrentAction As NTFSAuditorCommon.SearchInfo.PowerExportActionEnum
 
