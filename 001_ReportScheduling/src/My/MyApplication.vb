@@ -62,7 +62,7 @@ Partial Friend Class MyApplication
                 DatabaseHelper.IsFirstTimeLoad = True
             End If
             StartupHelpers.FindEnumMode(Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml"), ADConnectionManager.EnumerationMode)
-            StartupHelpers.CheckEval(False)
+            NTFSAuditorCommon.mGlob.CheckEval(False)
             My.Forms.frmSplash.Close()
             My.Forms.frmSplash.Show()
             StartupHelpers.CheckMDAC()

@@ -90,7 +90,7 @@ Partial Public Class frmConfigurationSettings
                 ' This runs after ValidateSQLSettings has updated ADConnectionManager, so the
                 ' radios and the saved view name reflect the choice just stored.
                 SetDataBaseOptions()
-                StartupHelpers.CheckEval(False)
+                NTFSAuditorCommon.mGlob.CheckEval(False)
                 If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
                     DatabaseHelper.GetAppEvalComputerListCount(ReportConstants.giAppEvaluationComputerCount)
                 End If

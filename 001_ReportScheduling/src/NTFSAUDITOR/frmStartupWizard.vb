@@ -1205,7 +1205,7 @@ Public Class frmStartupWizard
             End If
             DatabaseHelper.SetEnumerationSetting()
             'CHECK AND UPDATE EVAL DETAILS
-            StartupHelpers.CheckEval(False)
+            NTFSAuditorCommon.mGlob.CheckEval(False)
             If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
                 DatabaseHelper.GetAppEvalComputerListCount(ReportConstants.giAppEvaluationComputerCount)
             End If

@@ -40,7 +40,7 @@ Friend Class AboutForm
 	Private Sub cmdActivate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdActivate.Click
 		' ShowLicenseInfo rereads the globals afterwards, so the text reflects whatever state
 		' CheckEval leaves behind.
-		StartupHelpers.CheckEval(True)
+		NTFSAuditorCommon.mGlob.CheckEval(True)
 		ShowLicenseInfo()
 	End Sub
 	

@@ -555,7 +555,7 @@ Module ComparisonEngine
     ''' </summary>
     Private Function DoSubstitution(ByVal strColumn As String) As Boolean
         Dim objDataTable As DataTable = Nothing
-        Dim objAdp As System.Data.OleDb.OleDbDataAdapter = Nothing
+        Dim objAdp As OleDb.OleDbDataAdapter = Nothing
         Dim bReturnValue As Boolean = False
         Dim strDirectoryName As String
         Dim strTempHeaderName As String
@@ -682,7 +682,7 @@ Module ComparisonEngine
     ''' </summary>
     Public Function HasCompareData(ByVal strFilePath As String) As Boolean
 
-        Dim objAdp As System.Data.OleDb.OleDbDataAdapter = Nothing
+        Dim objAdp As OleDb.OleDbDataAdapter = Nothing
         Dim objDs As System.Data.DataSet = Nothing
         Dim objCommand As OleDb.OleDbCommand = Nothing
         Dim strConnectionString As String

@@ -207,7 +207,7 @@ Partial Module DatabaseHelper
     ''' Opens a connection only when the back end is SQL Server. Otherwise it returns False and
     ''' leaves the caller's object unchanged.
     ''' </summary>
-    Public Function OpenSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
+    Public Function OpenSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
 
         Dim bRetValue As Boolean = False
         Dim strConnString As String = String.Empty
@@ -240,7 +240,7 @@ Partial Module DatabaseHelper
     ''' Returns True only if an open connection was actually closed. A Nothing or already closed
     ''' connection gives False.
     ''' </summary>
-    Public Function CloseSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False) As Boolean
+    Public Function CloseSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False) As Boolean
 
         Dim bRetValue As Boolean = False
 

@@ -146,9 +146,10 @@ L0:
     End Sub
 
     Private Sub OnShareProfileClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim objSearchInfo As New NTFSAuditorCommon.SearchInfo
-        Dim mObjFrmShareProfile As New NTFSAuditorDomainScanner.frmShareProfile
-        mObjFrmShareProfile.ShowDialog()
+        Dim mObjShareProfile As New NTFSAuditorDomainScanner.ShareProfile
+        mObjShareProfile.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
+        mObjShareProfile.AppPath = NTFSAuditorCommon.mGlob.CurrentPath("", False)
+        mObjShareProfile.InvokeShareProfileDialog()
     End Sub
     ''' <summary>
     ''' Gathers every user and group account of one domain into the configured back end. Failures

@@ -819,7 +819,7 @@ PROC_ERR:
             End If
         End If
 
-        CheckEval(False)
+        NTFSAuditorCommon.mGlob.CheckEval(False)
         CreateScanProfileFromFavorites()
 
         GObj_DataHandler = New NTFSAuditorManager.DataHandler
