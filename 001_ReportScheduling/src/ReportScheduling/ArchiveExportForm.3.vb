@@ -63,13 +63,13 @@ Partial Friend Class ArchiveExportForm
             RichTextContent.Text = settings.DisplayName
             ComboBoxSecond.SelectedItem = settings.EmailFormat
             CheckBoxFirst.CheckState = IIf(settings.IsZip, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
-            _mailSettingsForm.ypum.Text = settings.SMTPServer
-            _mailSettingsForm.drn.Text = settings.FromAddress
-            _mailSettingsForm.yhFAV.Text = settings.MailSubject
+            _mailSettingsForm.txtMailServer.Text = settings.SMTPServer
+            _mailSettingsForm.txtFromAddress.Text = settings.FromAddress
+            _mailSettingsForm.txtSubject.Text = settings.MailSubject
             ' This reads RichTextContent, which was just set from DisplayName above, so it must
             ' stay after that assignment.
-            _mailSettingsForm.cIHt2.Text = RichTextContent.Text.Trim
-            _mailSettingsForm.drm.Text = settings.MailBody
+            _mailSettingsForm.txtToAddress.Text = RichTextContent.Text.Trim
+            _mailSettingsForm.txtMailBody.Text = settings.MailBody
 
         End If
         txtExportPath.Text = settings.ExportPath

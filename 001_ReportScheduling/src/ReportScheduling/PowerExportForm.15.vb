@@ -154,46 +154,46 @@ Partial Friend Class PowerExportForm
             Dim ret As System.Windows.Forms.DialogResult = Nothing
             ' In any mode except "Create", the dialog is loaded from this form's stored fields.
             If gTaskSettings.Mode <> "Create" Then
-                _additionalMailSettings.MailServerTextBox.Text = strmailserver
-                _additionalMailSettings.FromAddressTextBox.Text = strfromaddress
-                _additionalMailSettings.SubjectTextBox.Text = strmailsubject
-                _additionalMailSettings.BodyTextBox.Text = strmailbody
-                _additionalMailSettings.RecipientsTextBox.Text = NotesTextBox.Text.Trim
+                _additionalMailSettings.txtMailServer.Text = strmailserver
+                _additionalMailSettings.txtFromAddress.Text = strfromaddress
+                _additionalMailSettings.txtSubject.Text = strmailsubject
+                _additionalMailSettings.txtMailBody.Text = strmailbody
+                _additionalMailSettings.txtToAddress.Text = NotesTextBox.Text.Trim
 
                 ret = _additionalMailSettings.ShowDialog()
                 ' The same dialog instance is shown again on every click. Cancel leaves the stored
                 ' fields and recipients untouched.
                 If (ret = Windows.Forms.DialogResult.OK) Then
-                    strmailbody = _additionalMailSettings.BodyTextBox.Text
-                    strmailsubject = _additionalMailSettings.SubjectTextBox.Text
-                    strfromaddress = _additionalMailSettings.FromAddressTextBox.Text
-                    strmailserver = _additionalMailSettings.MailServerTextBox.Text
-                    NotesTextBox.Text = _additionalMailSettings.RecipientsTextBox.Text.Trim
+                    strmailbody = _additionalMailSettings.txtMailBody.Text
+                    strmailsubject = _additionalMailSettings.txtSubject.Text
+                    strfromaddress = _additionalMailSettings.txtFromAddress.Text
+                    strmailserver = _additionalMailSettings.txtMailServer.Text
+                    NotesTextBox.Text = _additionalMailSettings.txtToAddress.Text.Trim
                 End If
             Else
                 '::Loading THE FROM ADDRESS ON MODE CREATE
-                If _additionalMailSettings.MailServerTextBox.Text = "" Or _additionalMailSettings.FromAddressTextBox.Text = "" Then
+                If _additionalMailSettings.txtMailServer.Text = "" Or _additionalMailSettings.txtFromAddress.Text = "" Then
                     ' In "Create" mode, saved settings are fetched only when the server or From
                     ' address is blank.
-                    GetPreviousSettings(_additionalMailSettings.MailServerTextBox.Text, _additionalMailSettings.FromAddressTextBox.Text)
+                    GetPreviousSettings(_additionalMailSettings.txtMailServer.Text, _additionalMailSettings.txtFromAddress.Text)
                 End If
                 ' If either value is still blank, all four fields fall back to this form's stored
                 ' values. When GetPreviousSettings fills both, the subject and body shown are
                 ' whatever the dialog last held.
-                If _additionalMailSettings.MailServerTextBox.Text = "" Or _additionalMailSettings.FromAddressTextBox.Text = "" Then
-                    _additionalMailSettings.BodyTextBox.Text = strmailbody
-                    _additionalMailSettings.SubjectTextBox.Text = strmailsubject
-                    _additionalMailSettings.FromAddressTextBox.Text = strfromaddress
-                    _additionalMailSettings.MailServerTextBox.Text = strmailserver
+                If _additionalMailSettings.txtMailServer.Text = "" Or _additionalMailSettings.txtFromAddress.Text = "" Then
+                    _additionalMailSettings.txtMailBody.Text = strmailbody
+                    _additionalMailSettings.txtSubject.Text = strmailsubject
+                    _additionalMailSettings.txtFromAddress.Text = strfromaddress
+                    _additionalMailSettings.txtMailServer.Text = strmailserver
                 End If
-                _additionalMailSettings.RecipientsTextBox.Text = NotesTextBox.Text.Trim
+                _additionalMailSettings.txtToAddress.Text = NotesTextBox.Text.Trim
                 ret = _additionalMailSettings.ShowDialog()
                 If (ret = Windows.Forms.DialogResult.OK) Then
-                    strmailbody = _additionalMailSettings.BodyTextBox.Text
-                    strmailsubject = _additionalMailSettings.SubjectTextBox.Text
-                    strfromaddress = _additionalMailSettings.FromAddressTextBox.Text
-                    strmailserver = _additionalMailSettings.MailServerTextBox.Text
-                    NotesTextBox.Text = _additionalMailSettings.RecipientsTextBox.Text.Trim
+                    strmailbody = _additionalMailSettings.txtMailBody.Text
+                    strmailsubject = _additionalMailSettings.txtSubject.Text
+                    strfromaddress = _additionalMailSettings.txtFromAddress.Text
+                    strmailserver = _additionalMailSettings.txtMailServer.Text
+                    NotesTextBox.Text = _additionalMailSettings.txtToAddress.Text.Trim
                 End If
             End If
         Catch ex As Exception

@@ -355,11 +355,11 @@ Partial Friend Class PowerExportForm
             ReportComboBox.SelectedItem = SCInfo.EmailFormat
             IncludeEmailCheckBox.CheckState = IIf(SCInfo.IsZip = True, CheckState.Checked, CheckState.Unchecked)
 
-            _additionalMailSettings.txtSMTPServer.Text = SCInfo.SMTPServer
+            _additionalMailSettings.txtMailServer.Text = SCInfo.SMTPServer
             _additionalMailSettings.txtFromAddress.Text = SCInfo.FromAddress
             _additionalMailSettings.txtSubject.Text = SCInfo.MailSubject
-            _additionalMailSettings.txtToaddress.Text = NotesTextBox.Text.Trim
-            _additionalMailSettings.txtBody.Text = SCInfo.MailBody
+            _additionalMailSettings.txtToAddress.Text = NotesTextBox.Text.Trim
+            _additionalMailSettings.txtMailBody.Text = SCInfo.MailBody
         End If
         txtExportPath.Text = SCInfo.ExportPath
 
