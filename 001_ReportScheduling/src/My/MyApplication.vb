@@ -37,7 +37,7 @@ Partial Friend Class MyApplication
             ' is treated as a first-time load.
             If Not File.Exists(Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")) Then
                 DatabaseHelper.CheckandCreateDatabaseSettings(Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml"), "MDB", False, "", "", ADConnectionManager.EnumerationMode)
-                DatabaseHelper.IsFirstTimeLoad = True
+                NTFSAuditorCommon.mGlob.IsFirstTimeLoad = True
             End If
             Dim useWindowsAuth As Boolean = False
             ' Only the "MDB" result selects the local database (0); any other value selects SQL
@@ -59,7 +59,7 @@ Partial Friend Class MyApplication
             ' With SQL Server authentication, an empty server name, user name or password sends
             ' the user back through first-time setup.
             If ADConnectionManager.BackEndDatabase = 1 AndAlso Not useWindowsAuth AndAlso (String.IsNullOrEmpty(ADConnectionManager.SQLServerName) Or String.IsNullOrEmpty(ADConnectionManager.SQLServerUserName) Or String.IsNullOrEmpty(ADConnectionManager.SQLServerUserPassword)) Then
-                DatabaseHelper.IsFirstTimeLoad = True
+                NTFSAuditorCommon.mGlob.IsFirstTimeLoad = True
             End If
             StartupHelpers.FindEnumMode(Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml"), ADConnectionManager.EnumerationMode)
             NTFSAuditorCommon.mGlob.CheckEval(False)

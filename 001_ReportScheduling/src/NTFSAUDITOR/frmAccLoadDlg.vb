@@ -488,16 +488,16 @@ Public Class frmAccLoadDlg
         objADOConObject = Nothing
         objADORecObject = Nothing
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         End If
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objADOConObject = CreateObject("ADODB.Connection")
             objADORecObject = CreateObject("ADODB.Recordset")
 
             If OpenConnection(objADOConObject, strDBName) Then
-                If OpenRecordSet(objADORecObject, strSelectQuery, objADOConObject, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
+                If OpenRecordSet(objADORecObject, strSelectQuery, objADOConObject, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     Do While objADORecObject.EOF = False
                         If IsCancel Then Exit Do
                         Me.objStatusUpdater.OnProcessStatusUpdate("Loading account: " & objADORecObject("Account Name").value.ToString)
@@ -557,16 +557,16 @@ Public Class frmAccLoadDlg
         objADORecObject = Nothing
 
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
         End If
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objADOConObject = CreateObject("ADODB.Connection")
             objADORecObject = CreateObject("ADODB.Recordset")
 
             If OpenConnection(objADOConObject, strDBName) Then
-                If OpenRecordSet(objADORecObject, strSelectQuery, objADOConObject, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
+                If OpenRecordSet(objADORecObject, strSelectQuery, objADOConObject, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     Do While objADORecObject.EOF = False
                         If IsCancel Then Exit Do
                         Me.objStatusUpdater.OnProcessStatusUpdate("Loading account: " & objADORecObject("Account Name").value.ToString)

@@ -127,7 +127,7 @@ Public Class frmAccountFilter
             ' Builds the IN list text. For example, keys A and B give Quotes("\\A") & "," &
             ' Quotes("\\B") once the trailing comma is removed.
             For Each Key As String In SelectedDC.Keys
-                strSrvNames &= DatabaseHelper.Quotes("\\" & Key) & ","
+                strSrvNames &= NTFSAuditorCommon.mGlob.Quotes("\\" & Key) & ","
             Next
             If strSrvNames.EndsWith(",") Then
                 strSrvNames = strSrvNames.Remove(strSrvNames.Length - 1, 1)
@@ -146,7 +146,7 @@ Public Class frmAccountFilter
             Next
 
             For Each srvName As String In SelServerNames.Keys
-                strSrvFolders &= DatabaseHelper.Quotes("\\" & srvName) & ","
+                strSrvFolders &= NTFSAuditorCommon.mGlob.Quotes("\\" & srvName) & ","
             Next
 
             If strSrvFolders.EndsWith(",") Then
@@ -247,11 +247,11 @@ Public Class frmAccountFilter
             strFindText = SearchKeyTextBox.Text.Trim()
             If Not String.IsNullOrEmpty(strFindText) Then
                 For Each strKey In SelectedDC.Keys
-                    strSrvNames &= DatabaseHelper.Quotes("\\" & strKey) & ","
+                    strSrvNames &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
                 Next
 
                 For Each strKey In SelServerNames.Keys
-                    strSrvFolders &= DatabaseHelper.Quotes("\\" & strKey) & ","
+                    strSrvFolders &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
                 Next
 
                 If strSrvNames.EndsWith(",") Then
@@ -267,7 +267,7 @@ Public Class frmAccountFilter
             Else
 
                 For Each strKey In SelectedDC.Keys
-                    strSrvNames &= DatabaseHelper.Quotes("\\" & strKey) & ","
+                    strSrvNames &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
                 Next
 
                 If strSrvNames.EndsWith(",") Then
@@ -276,7 +276,7 @@ Public Class frmAccountFilter
                 LoadDCAllAccountsListToListView(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
                 For Each strKey In SelServerNames.Keys
-                    strSrvFolders &= DatabaseHelper.Quotes("\\" & strKey) & ","
+                    strSrvFolders &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
                 Next
                 If strSrvFolders.EndsWith(",") Then
                     strSrvFolders = strSrvFolders.Remove(strSrvFolders.Length - 1, 1)

@@ -28,11 +28,11 @@ Partial Public Class frmArchiveComparisonwizard
             adoconn = CreateObject("ADODB.Connection")
             adorecset = CreateObject("ADODB.RecordSet")
 
-            If DatabaseHelper.OpenConnection(adoconn, CurrentPath("Archive.src", True)) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(adoconn, CurrentPath("Archive.src", True)) Then
                 ' The report name goes through DatabaseHelper.Quotes before it is joined into the
                 ' SQL text.
-                sqlarchstring = "Select distinct [Exported Date] from [tblArchiveHistory] where [ServerReportName]=" & DatabaseHelper.Quotes(reportname)
-                If DatabaseHelper.OpenRecordSet(adorecset, sqlarchstring, adoconn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+                sqlarchstring = "Select distinct [Exported Date] from [tblArchiveHistory] where [ServerReportName]=" & NTFSAuditorCommon.mGlob.Quotes(reportname)
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(adorecset, sqlarchstring, adoconn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not adorecset.eof
                         ' Recordset values are Object; with Option Strict Off they are converted
                         ' to String for Contains and Add.
@@ -42,10 +42,10 @@ Partial Public Class frmArchiveComparisonwizard
                         adorecset.MoveNext()
                     Loop
                 End If
-                DatabaseHelper.CloseRecordset(adorecset, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(adorecset, True)
             End If
 
-            DatabaseHelper.CloseConnection(adoconn)
+            NTFSAuditorCommon.mGlob.CloseConnection(adoconn)
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetExportedTimeperiods")
 
@@ -75,11 +75,11 @@ Partial Public Class frmArchiveComparisonwizard
             adoconn = CreateObject("ADODB.Connection")
             adorecset = CreateObject("ADODB.RecordSet")
 
-            If DatabaseHelper.OpenConnection(adoconn, CurrentPath("Archive.src", True)) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(adoconn, CurrentPath("Archive.src", True)) Then
                 ' Distinct applies to the path and date pair, so one date can come back with
                 ' several paths. Only the first path read for a date is kept.
-                sqlarchstring = "Select distinct [ExportPath], [Exported Date] from [tblArchiveHistory] where [ServerReportName]=" & DatabaseHelper.Quotes(reportname)
-                If DatabaseHelper.OpenRecordSet(adorecset, sqlarchstring, adoconn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+                sqlarchstring = "Select distinct [ExportPath], [Exported Date] from [tblArchiveHistory] where [ServerReportName]=" & NTFSAuditorCommon.mGlob.Quotes(reportname)
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(adorecset, sqlarchstring, adoconn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not adorecset.eof
                         If Not timeperiodDict.ContainsKey(adorecset("Exported Date").Value) Then
                             timeperiodDict.Add(adorecset("Exported Date").Value, adorecset("ExportPath").Value)
@@ -90,10 +90,10 @@ Partial Public Class frmArchiveComparisonwizard
                         adorecset.MoveNext()
                     Loop
                 End If
-                DatabaseHelper.CloseRecordset(adorecset, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(adorecset, True)
             End If
 
-            DatabaseHelper.CloseConnection(adoconn)
+            NTFSAuditorCommon.mGlob.CloseConnection(adoconn)
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetExportedTimeperiodsUsingDictionary")
 

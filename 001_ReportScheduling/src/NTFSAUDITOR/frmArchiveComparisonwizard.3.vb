@@ -208,9 +208,9 @@ Partial Public Class frmArchiveComparisonwizard
             ' The caller's list is emptied first, so it stays empty if the connection fails.
             grp.Clear()
             'Open Connection
-            If DatabaseHelper.OpenConnection(objConnection, mGlob.CurrentPath("Archive.src", True)) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objConnection, mGlob.CurrentPath("Archive.src", True)) Then
                 sSQlstring = "Select distinct [Archive Name] from [tblArchiveHistory]"
-                If DatabaseHelper.OpenRecordSet(objRs, sSQlstring, objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objRs, sSQlstring, objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not objRs.eof
                         ' The list must hold unique names because the tree keys are built from
                         ' them.
@@ -220,9 +220,9 @@ Partial Public Class frmArchiveComparisonwizard
                         objRs.MoveNext()
                     Loop
                 End If
-                Call DatabaseHelper.CloseRecordset(objRs, True)
+                Call NTFSAuditorCommon.mGlob.CloseRecordset(objRs, True)
             End If
-            Call DatabaseHelper.CloseConnection(objConnection)
+            Call NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetUniqueArchiveNames")
         Finally
@@ -271,9 +271,9 @@ Partial Public Class frmArchiveComparisonwizard
                 objConnection = CreateObject("ADODB.Connection")
                 objRs = CreateObject("ADODB.RecordSet")
                 'get dates for which archives are available
-                sSQLString = "Select Distinct [Exported Date],[ExportPath] from [tblArchiveHistory] where [Archive Name]=" + DatabaseHelper.Quotes(KeyName)
-                If DatabaseHelper.OpenConnection(objConnection, mGlob.CurrentPath("Archive.src", True)) Then
-                    If DatabaseHelper.OpenRecordSet(objRs, sSQLString, objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+                sSQLString = "Select Distinct [Exported Date],[ExportPath] from [tblArchiveHistory] where [Archive Name]=" + NTFSAuditorCommon.mGlob.Quotes(KeyName)
+                If NTFSAuditorCommon.mGlob.OpenConnection(objConnection, mGlob.CurrentPath("Archive.src", True)) Then
+                    If NTFSAuditorCommon.mGlob.OpenRecordSet(objRs, sSQLString, objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                         Do While Not objRs.Eof
                             If Not DisplayArea.Items.ContainsKey(objRs("Exported Date").Value) Then
                                 ' Key and image key are both the export path and the text is the
@@ -284,9 +284,9 @@ Partial Public Class frmArchiveComparisonwizard
                             objRs.Movenext()
                         Loop
                     End If
-                    Call DatabaseHelper.CloseRecordset(objRs, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objRs, True)
                 End If
-                Call DatabaseHelper.CloseConnection(objConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             End If
             ' The prompt is added even when KeyName is empty or the database could not be opened.
             HistoryTreeView.Nodes.Add("Please select an item for viewing the list of reports")

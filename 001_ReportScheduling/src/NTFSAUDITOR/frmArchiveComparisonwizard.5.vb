@@ -71,9 +71,9 @@ Partial Public Class frmArchiveComparisonwizard
             ReportRootItems.Clear()
             DBConn = VB.CreateObject("ADODB.Connection")
             RecordSet = VB.CreateObject("ADODB.RecordSet")
-            If ReportScheduling.DatabaseHelper.OpenConnection(DBConn, mGlob.CurrentPath("Archive.src", True)) Then
-                sSQL = "Select distinct  [ReportName] from [tblArchiveHistory] where [ReportCategory]=" & ReportScheduling.DatabaseHelper.Quotes(Me.ArchiveComboBox.SelectedItem.ToString)
-                If ReportScheduling.DatabaseHelper.OpenRecordSet(RecordSet, sSQL, DBConn, ReportScheduling.DatabaseHelper.CursorType.adOpenForwardOnly, ReportScheduling.DatabaseHelper.LockType.adLockReadOnly) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(DBConn, mGlob.CurrentPath("Archive.src", True)) Then
+                sSQL = "Select distinct  [ReportName] from [tblArchiveHistory] where [ReportCategory]=" & NTFSAuditorCommon.mGlob.Quotes(Me.ArchiveComboBox.SelectedItem.ToString)
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(RecordSet, sSQL, DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not RecordSet.eof
                         ' ReportRootItems collects the full report names and ReportNames their
                         ' root categories. Only ReportRootItems is cleared, so ReportNames keeps
@@ -91,9 +91,9 @@ Partial Public Class frmArchiveComparisonwizard
                 End If
                 ' The recordset is closed only when the connection opened, but closing the
                 ' connection is attempted either way.
-                ReportScheduling.DatabaseHelper.CloseRecordset(RecordSet, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(RecordSet, True)
             End If
-            ReportScheduling.DatabaseHelper.CloseConnection(DBConn)
+            NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetArchiveReports")
         Finally

@@ -255,12 +255,12 @@ Partial Public Class frmArchiveComparisonwizard
             ApplicableDomainList.Clear()
             Objconnection = CreateObject("ADODB.Connection")
             ObjRecordset = CreateObject("ADODB.RecordSet")
-            If DatabaseHelper.OpenConnection(Objconnection, NTFSAuditorCommon.mGlob.CurrentPath("Archive.src", True)) = True Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(Objconnection, NTFSAuditorCommon.mGlob.CurrentPath("Archive.src", True)) = True Then
 
                 ' The distinct source names in the archive history for this report are the domains
                 ' it can compare.
-                strquery = "Select distinct [Source Name] from [tblArchiveHistory] where [ReportName]=" & DatabaseHelper.Quotes(reportname)
-                If DatabaseHelper.OpenRecordSet(ObjRecordset, strquery, Objconnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+                strquery = "Select distinct [Source Name] from [tblArchiveHistory] where [ReportName]=" & NTFSAuditorCommon.mGlob.Quotes(reportname)
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(ObjRecordset, strquery, Objconnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                     While Not ObjRecordset.eof
                         If ApplicableDomainList.Contains(ObjRecordset("Source Name").Value) = False Then
                             ApplicableDomainList.Add(ObjRecordset("Source Name").Value)
@@ -270,9 +270,9 @@ Partial Public Class frmArchiveComparisonwizard
                 End If
                 ' The recordset is closed only when the connection opened; the connection close
                 ' runs either way.
-                Call DatabaseHelper.CloseRecordset(ObjRecordset, True)
+                Call NTFSAuditorCommon.mGlob.CloseRecordset(ObjRecordset, True)
             End If
-            Call DatabaseHelper.CloseConnection(Objconnection)
+            Call NTFSAuditorCommon.mGlob.CloseConnection(Objconnection)
 
         Catch ex As Exception
             ' Failures are logged, not shown.

@@ -98,8 +98,8 @@ Partial Public Class frmBRWizard
         tvwDomServers.ImageList = Nothing
 
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-        Call DatabaseHelper.Zap("tblDomains", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
-        Call DatabaseHelper.Zap("tblServers", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
+        Call NTFSAuditorCommon.mGlob.Zap("tblDomains", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
+        Call NTFSAuditorCommon.mGlob.Zap("tblServers", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
         _isDomainSelected = False
 
         HasPrinter()

@@ -242,7 +242,7 @@ vbHandler:
 
             If Not GB_FullVersion Then
                 If Not DatabaseHelper.ISEmpty(SIDAcct) Then
-                    If Not DatabaseHelper.LookupEvaluationDomainList(SIDAcct, _
+                    If Not NTFSAuditorCommon.mGlob.LookupEvaluationDomainList(SIDAcct, _
                         NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList) Then
 
                         ' The cursor is reset before every early exit so the wait cursor does not
@@ -352,7 +352,7 @@ vbHandler:
                     ' previous configuration that has no task instead of adding to it. Only the
                     ' Access and SQL Server back ends are handled.
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        Call DatabaseHelper.Zap("tblReportConfig", StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
+                        Call NTFSAuditorCommon.mGlob.Zap("tblReportConfig", StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
                     ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         Call DatabaseHelper.ZapSQLTable("[BRtblReportConfig]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName] is null")
                     End If
@@ -556,7 +556,7 @@ vbHandler:
         bIsConnected = False
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objConn = CreateObject("ADODB.Connection")
-            bIsConnected = DatabaseHelper.OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("Reports"))
+            bIsConnected = NTFSAuditorCommon.mGlob.OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("Reports"))
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenDBConnectionEx(objConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 bIsConnected = True
@@ -566,8 +566,8 @@ vbHandler:
         If bIsConnected = True Then
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objRS = CreateObject("ADODB.Recordset")
-                Call DatabaseHelper.OpenRecordSet(objRS, "select * from tblReportConfig", objConn, _
-                                        DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                Call NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, "select * from tblReportConfig", objConn, _
+                                        NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 Call mGlob.OpenRecordsetEx(objConn, objRS, "select * from [BRtblReportConfig]")
             End If
@@ -673,8 +673,8 @@ vbHandler:
 
             ' Each back end is closed with its own helper, matching the one used to open it.
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                Call DatabaseHelper.CloseRecordset(objRS, True)
-                Call DatabaseHelper.CloseConnection(objConn)
+                Call NTFSAuditorCommon.mGlob.CloseRecordset(objRS, True)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objConn)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                 Call DatabaseHelper.CloseRecordsetEx(objRS)

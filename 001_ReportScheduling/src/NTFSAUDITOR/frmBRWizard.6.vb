@@ -33,21 +33,21 @@ Partial Public Class frmBRWizard
         strHeaders = Nothing
         oConn = CreateObject("ADODB.Connection")
         oRecordset = CreateObject("ADODB.Recordset")
-        ReportScheduling.DatabaseHelper.OpenConnection(oConn, ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Schedule"))
+        NTFSAuditorCommon.mGlob.OpenConnection(oConn, ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Schedule"))
         ' 3 is the ADO value for adUseClient, a client-side cursor.
         oRecordset.CursorLocation = 3
 
         ' Only custom entries whose TaskName is null are loaded, which leaves out entries tied to
         ' a task.
-        ReportScheduling.DatabaseHelper.OpenRecordSet(oRecordset, "Select * from tbltCustomList where [ReportID] = " & ReportScheduling.DatabaseHelper.Quotes(_reportSelection.ReportKey) & " and  [TaskName] is null", oConn, ReportScheduling.DatabaseHelper.CursorType.adOpenDynamic, ReportScheduling.DatabaseHelper.LockType.adLockPessimistic)
+        NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordset, "Select * from tbltCustomList where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(_reportSelection.ReportKey) & " and  [TaskName] is null", oConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
         Do While Not oRecordset.EOF
             node = tvwAccounts.Nodes.Add(VB.LCase(oRecordset("NodeText").value), oRecordset("NodeText").Value)
             node.Tag = oRecordset("NodeTag").Value
             oRecordset.MoveNext()
         Loop
 
-        ReportScheduling.DatabaseHelper.CloseRecordset(oRecordset, True)
-        ReportScheduling.DatabaseHelper.CloseConnection(oConn)
+        NTFSAuditorCommon.mGlob.CloseRecordset(oRecordset, True)
+        NTFSAuditorCommon.mGlob.CloseConnection(oConn)
         ' This assumes at least one node exists. Index 0 is the first criteria header, and it is
         ' checked by default.
         tvwAccounts.Nodes.Item(0).Checked = True

@@ -71,7 +71,7 @@ Partial Public Class frmBRWizard
                 ' Only rows with a null TaskName are deleted, which leaves rows tied to scheduled
                 ' tasks in place. If the backend is neither Access nor SQL Server, nothing is
                 ' deleted, but the save below still runs.
-                ReportScheduling.DatabaseHelper.Zap("tblReportConfig", ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
+                NTFSAuditorCommon.mGlob.Zap("tblReportConfig", ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 ReportScheduling.DatabaseHelper.ZapSQLTable("[" & ReportScheduling.StartupHelpers.GObj_DataHandler.GetTableResName("Reports") & "tblReportConfig]", ReportScheduling.StartupHelpers.GObj_DataHandler.SingleSQLDbName("Reports"), "[TaskName] is null")
             End If

@@ -87,7 +87,7 @@ Partial Public Class frmBRWizardForPermission
         If Not ((_selectedReport.ReportKey = "Report222") Or (_selectedReport.ReportKey = "Report223") Or (_selectedReport.ReportKey = "Report224") Or (_selectedReport.ReportKey = "Report225")) Then
             ' The flag is set at most once per opening and cleared again in OnFormClosed, so later
             ' activations skip this check.
-            If Not DatabaseHelper.IsInputAlreadyGiven Then
+            If Not NTFSAuditorCommon.mGlob.IsInputAlreadyGiven Then
                 If IsInputFromActionPane Then
                     If Me.Visible = True Then
                         ' From here, errors in the rest of this handler are ignored instead of
@@ -98,7 +98,7 @@ Partial Public Class frmBRWizardForPermission
                             Dim objTmp As Object = New Object()
                             ' An empty folder list at step 2 is what marks the input as given.
                             If lvwFolders.Items.Count = 0 Then
-                                DatabaseHelper.IsInputAlreadyGiven = True
+                                NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True
                             End If
 
                         End If
@@ -112,7 +112,7 @@ Partial Public Class frmBRWizardForPermission
     'Resets the input flag when the form is closed
     Private Sub OnFormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Clears the flag so that the next opening of the wizard runs the activation check again.
-        DatabaseHelper.IsInputAlreadyGiven = False
+        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = False
 
     End Sub
 
@@ -129,8 +129,8 @@ Partial Public Class frmBRWizardForPermission
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                 ' This clearing runs only for an MDB back end in domain enumeration mode.
-                DatabaseHelper.Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
-                DatabaseHelper.Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
+                NTFSAuditorCommon.mGlob.Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
+                NTFSAuditorCommon.mGlob.Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
             End If
         End If
 

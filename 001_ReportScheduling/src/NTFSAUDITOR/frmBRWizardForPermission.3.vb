@@ -44,7 +44,7 @@ Partial Public Class frmBRWizardForPermission
         ' Only in the non-full edition must the computer's domain be found before the folder is
         ' accepted. A failed lookup or an empty domain name rejects the path.
         If Not NTFSAuditorCommon.mGlob.GB_FullVersion AndAlso DatabaseHelper.GetComputerNameFromUncPath(folderPath, computerName) Then
-            If DatabaseHelper.GetComputerDomainName(computerName, Nothing, Nothing, True, Me.Handle.ToInt32(), domainName, domainFullName, errorInfo) Then
+            If NTFSAuditorCommon.mGlob.GetComputerDomainName(computerName, Nothing, Nothing, True, Me.Handle.ToInt32(), domainName, domainFullName, errorInfo) Then
                 If DatabaseHelper.ISEmpty(domainName) Then
                     MsgBox("Unable to determine the domain to which the computer belongs.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                     Exit Sub
@@ -64,7 +64,7 @@ Partial Public Class frmBRWizardForPermission
         ' These calls run in every edition, and their results are not checked. The folder is still
         ' added, tagged with a domain only when both the short and full names came back.
         DatabaseHelper.GetComputerNameFromUncPath(folderPath, computerName)
-        DatabaseHelper.GetComputerDomainName(computerName, Nothing, Nothing, True, Me.Handle.ToInt32(), domainName, domainFullName, errorInfo)
+        NTFSAuditorCommon.mGlob.GetComputerDomainName(computerName, Nothing, Nothing, True, Me.Handle.ToInt32(), domainName, domainFullName, errorInfo)
         If Not DatabaseHelper.ISEmpty(domainName) And Not DatabaseHelper.ISEmpty(domainFullName) Then
             AddFolderToListView(lvwFolders, folderPath, _selectedItems, domainName)
         Else

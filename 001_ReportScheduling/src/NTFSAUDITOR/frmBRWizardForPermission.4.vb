@@ -345,13 +345,13 @@ Partial Public Class frmBRWizardForPermission
         Dim m_conn As Object = Nothing
         Dim objSharedFolderInfo As SharedFolderInfo
         Dim strServerName As String
-        DatabaseHelper.Zap("tblSharedFoldersList", DataBase, "[ReportID] = " & DatabaseHelper.Quotes(ReportId))
+        NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", DataBase, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(ReportId))
         m_conn = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(m_conn, DataBase) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(m_conn, DataBase) Then
             m_rs = CreateObject("ADODB.Recordset")
             ' The "1=2" filter opens an empty recordset that is used only to add new rows.
-            If DatabaseHelper.OpenRecordSet(m_rs, "Select * from [tblSharedFoldersList] where 1=2", m_conn, _
-                             DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(m_rs, "Select * from [tblSharedFoldersList] where 1=2", m_conn, _
+                             NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                 Dim lngValues As Integer
 
                 lngValues = 0
@@ -381,9 +381,9 @@ Partial Public Class frmBRWizardForPermission
                         m_rs.Update()
                     End If
                 Next
-                DatabaseHelper.CloseRecordset(m_rs, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(m_rs, True)
             End If
-            DatabaseHelper.CloseConnection(m_conn)
+            NTFSAuditorCommon.mGlob.CloseConnection(m_conn)
         End If
     End Sub
 
@@ -459,9 +459,9 @@ ErrGoToHandler:
                 ' leaves the query empty.
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     ' Src is stored with a leading "\\", e.g. "\\SRV1".
-                    m_strsql = "Select * from tblStatus where [Src] = " & DatabaseHelper.Quotes("\\" & strSelectedNode) & "  And [ReportName] = " & DatabaseHelper.Quotes(strShareFolder)
+                    m_strsql = "Select * from tblStatus where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strSelectedNode) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strShareFolder)
                 ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-                    m_strsql = "Select * from [BRtblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strSelectedNode) & "  And [ReportName] = " & DatabaseHelper.Quotes(strShareFolder)
+                    m_strsql = "Select * from [BRtblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strSelectedNode) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strShareFolder)
                 End If
 
                 If Not DatabaseHelper.HasData(m_strsql, dbName) Then

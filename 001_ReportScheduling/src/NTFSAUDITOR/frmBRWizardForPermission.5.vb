@@ -92,7 +92,7 @@ Partial Public Class frmBRWizardForPermission
                     ' This builds a list of the form `"\\FS01","\\FS02",` with one quoted value
                     ' and comma per selected server. The next step drops the final comma and wraps
                     ' the list in parentheses for the IN clause.
-                    TempValue = TempValue & DatabaseHelper.Quotes("\\" & SharedFolder) & ","
+                    TempValue = TempValue & NTFSAuditorCommon.mGlob.Quotes("\\" & SharedFolder) & ","
                     ChildNode = ChildNode.NextNode
 
                 Loop
@@ -105,16 +105,16 @@ Partial Public Class frmBRWizardForPermission
         If Len(TempValue) Then
             TempValue = "(" & Microsoft.VisualBasic.Left(TempValue, Len(TempValue) - 1) & ")"
             objConnection = CreateObject("ADODB.Connection")
-            If DatabaseHelper.OpenConnection(objConnection, as_Caption) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objConnection, as_Caption) Then
                 objRecordSet = CreateObject("ADODB.Recordset")
-                If DatabaseHelper.OpenRecordSet(objRecordSet, "Select * from [tblShares]" & " where [ServerName] in " & TempValue, objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordSet, "Select * from [tblShares]" & " where [ServerName] in " & TempValue, objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not objRecordSet.EOF
                         AddFolderToListView(lvwFolders, objRecordSet("Share Path").Value, _selectedItems, objRecordSet("DomainName").Value)
                         objRecordSet.MoveNext()
                     Loop
-                    Call DatabaseHelper.CloseRecordset(objRecordSet, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objRecordSet, True)
                 End If
-                Call DatabaseHelper.CloseConnection(objConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             End If
         End If
         ' The first folder is selected so that editing folder settings has a target right away.

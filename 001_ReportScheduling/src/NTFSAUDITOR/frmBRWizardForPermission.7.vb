@@ -17,18 +17,18 @@ Partial Public Class frmBRWizardForPermission
             If (DatabaseHelper.ISEmpty(strFilter)) Then
                 ' Server names are stored with a leading "\\", so "SRV01" is matched as '\\SRV01'.
                 ' Only the filtered queries are ordered by account name.
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             Else
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
             If (DatabaseHelper.ISEmpty(strFilter)) Then
                 ' In SQL Server the table is qualified with strDBName and the connection below is
                 ' opened with an empty database argument. In Access, strDBName is passed to the
                 ' connection instead.
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             Else
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         End If
 
@@ -177,7 +177,7 @@ Partial Public Class frmBRWizardForPermission
                         Else
                             strTblAll = "BR"
                         End If
-                        bReportExist = DatabaseHelper.HasData("Select * from [" & strTblAll & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & ServerName) & "  And [ReportName] = " & DatabaseHelper.Quotes(ReportID), ConnectionStr)
+                        bReportExist = DatabaseHelper.HasData("Select * from [" & strTblAll & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(ReportID), ConnectionStr)
                         If bReportExist = False Then
                             FindHostsWithoutStatus = True
                             If Not String.IsNullOrEmpty(ServerName) AndAlso SrcServerNotfound.Contains(ServerName) = False Then
@@ -342,7 +342,7 @@ Partial Public Class frmBRWizardForPermission
                 lvwSelectedAccounts.Items.Add(Microsoft.VisualBasic.LCase(sAddAccount), sAddAccount, "")
                 SearchTextBox.Text = String.Empty
             Else
-                System.Windows.Forms.MessageBox.Show(DatabaseHelper.Quotes(sAddAccount) & " already exists in the list.", "NTFS Security Auditor", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
+                System.Windows.Forms.MessageBox.Show(NTFSAuditorCommon.mGlob.Quotes(sAddAccount) & " already exists in the list.", "NTFS Security Auditor", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
             End If
         Else
             System.Windows.Forms.MessageBox.Show("Enter a valid account name in Domain Name\Account Name format.", "NTFS Security Auditor", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
@@ -504,7 +504,7 @@ Partial Public Class frmBRWizardForPermission
         Dim strSrc As String = String.Empty
         Dim strDomainName As String = String.Empty
 
-        DatabaseHelper.ZapSQLTable("[BRtblSharedFoldersList]", strDBName, "[ReportID] = " & DatabaseHelper.Quotes(sReportID))
+        DatabaseHelper.ZapSQLTable("[BRtblSharedFoldersList]", strDBName, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(sReportID))
 
         ' do this for exceptionhandling -This should be the ideal procedure in all the module.so please don't forget this from now onwards.
         If DatabaseHelper.OpenDBConnectionEx(rcServers, strDBName) = False Then Exit Sub

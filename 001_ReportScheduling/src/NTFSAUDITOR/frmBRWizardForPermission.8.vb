@@ -319,18 +319,18 @@ ErrHandler:
 
             Case 0
                 strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] " & _
-                            "where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+                            "where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             Case 1
                 strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo." & _
-                            "[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+                            "[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
 
         End Select
         If ADConnectionManager.BackEndDatabase = 0 Then
             FD = CreateObject("ADODB.Connection")
             RS = CreateObject("ADODB.Recordset")
-            If DatabaseHelper.OpenConnection(FD, strDBName) = True Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(FD, strDBName) = True Then
                 ' The forward-only cursor reads the rows once, in order.
-                If DatabaseHelper.OpenRecordSet(RS, strSQL, FD, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) = True Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(RS, strSQL, FD, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) = True Then
                     While Not RS.EOF
                         ' The flag is checked before each record, so a cancel stops the load
                         ' between rows; rows already added stay in the list.
@@ -355,7 +355,7 @@ ErrHandler:
                 End If
             End If
             ' This runs whether or not the connection or recordset opened.
-            DatabaseHelper.CloseConnection(FD)
+            NTFSAuditorCommon.mGlob.CloseConnection(FD)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenDBConnectionEx(FD, strDBName) = True Then
                 If mGlob.OpenRecordsetEx(FD, RS, strSQL) = True Then
@@ -414,18 +414,18 @@ ErrHandler:
 
             Case 0
                 strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] " & _
-                         "where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+                         "where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             Case 1
                 strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo." & _
-                          "[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+                          "[EnumerationtblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
         End Select
 
         If ADConnectionManager.BackEndDatabase = 0 Then
 
             FD = CreateObject("ADODB.Connection")
             RS = CreateObject("ADODB.Recordset")
-            If DatabaseHelper.OpenConnection(FD, strDBName) = True Then
-                If DatabaseHelper.OpenRecordSet(RS, strSQL, FD, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) = True Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(FD, strDBName) = True Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(RS, strSQL, FD, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) = True Then
                     While Not RS.EOF
                         If _cancelRequested = True Then
                             Exit While
@@ -439,7 +439,7 @@ ErrHandler:
                     End While
                 End If
             End If
-            DatabaseHelper.CloseConnection(FD)
+            NTFSAuditorCommon.mGlob.CloseConnection(FD)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenDBConnectionEx(FD, strDBName) = True Then
                 If mGlob.OpenRecordsetEx(FD, RS, strSQL) = True Then

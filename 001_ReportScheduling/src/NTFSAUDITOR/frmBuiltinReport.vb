@@ -108,7 +108,7 @@ Public Class frmBuiltinReport
 
         DatabaseHelper.FormUnLoad()
         'Resetting the StopMerging variable to False value to avoid leaking of this variable value to other controls.
-        DatabaseHelper.StopMerge = False
+        NTFSAuditorCommon.mGlob.StopMerge = False
 
     End Sub
 
@@ -151,7 +151,7 @@ Public Class frmBuiltinReport
         ' Removes the designer's placeholder Column1 and Column2 until data is loaded.
         Grd1.ColumnCount = 0
 
-        DatabaseHelper.GI_ActiveWindows = CShort(DatabaseHelper.GI_ActiveWindows + 1)
+        NTFSAuditorCommon.mGlob.GI_ActiveWindows = CShort(NTFSAuditorCommon.mGlob.GI_ActiveWindows + 1)
 
         FrmReport_Resize(Me, New System.EventArgs())
         If MainForm.tmrAction.Enabled Then
@@ -736,14 +736,14 @@ L2:
                 objSource = CreateObject("ADODB.Connection")
                 objTarget = CreateObject("ADODB.RecordSet")
 
-                If DatabaseHelper.OpenConnection(objSource, strDBName) Then
+                If NTFSAuditorCommon.mGlob.OpenConnection(objSource, strDBName) Then
 
                     ' 128 is adExecuteNoRecords, so the CREATE TABLE returns no recordset.
                     objSource.execute(SQL, , 128S)
 
                     ' WHERE 1=2 opens an empty recordset that carries the table's schema, so
                     ' AddNew can add rows without reading any.
-                    If DatabaseHelper.OpenRecordSet(objTarget, "SELECT * FROM [tblPermissions] WHERE 1=2", objSource, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) Then
+                    If NTFSAuditorCommon.mGlob.OpenRecordSet(objTarget, "SELECT * FROM [tblPermissions] WHERE 1=2", objSource, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
 
 
                         For i = 0 To objGrid.RowCount - 1
@@ -784,8 +784,8 @@ L2:
         Finally
             ' Both objects are closed, and the return value is set, on every path, including after
             ' an exception.
-            DatabaseHelper.CloseConnection(objSource)
-            DatabaseHelper.CloseRecordset(objTarget, True)
+            NTFSAuditorCommon.mGlob.CloseConnection(objSource)
+            NTFSAuditorCommon.mGlob.CloseRecordset(objTarget, True)
             SavePermissionDataInMDBForReportViwer = blnRetValue
 
         End Try

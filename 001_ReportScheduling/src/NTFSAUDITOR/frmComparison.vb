@@ -627,10 +627,10 @@ Public Class frmComparison
             oCon = CreateObject("ADODB.Connection")
             oRs = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenConnection(oCon, CurrentPath("Archive.src", True)) Then
-                strSql = "Select * from [tblPrimaryKeyList] where [Report Name]=" & DatabaseHelper.Quotes(strReportname)
+            If NTFSAuditorCommon.mGlob.OpenConnection(oCon, CurrentPath("Archive.src", True)) Then
+                strSql = "Select * from [tblPrimaryKeyList] where [Report Name]=" & NTFSAuditorCommon.mGlob.Quotes(strReportname)
 
-                If DatabaseHelper.OpenRecordSet(oRs, strSql, oCon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(oRs, strSql, oCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     If Not oRs.Eof Then
                         For i As Integer = 1 To 7
                             If oRs("Key" & i).value <> "" Then

@@ -660,7 +660,7 @@ Partial Public Class frmConfigurationSettings
             If File.Exists(FilePath) Then
                 dsAllProfiles.ReadXml(FilePath)
                 If dsAllProfiles.Tables.Count > 0 Then
-                    SelProfileDetailsRows = dsAllProfiles.Tables("Profile Details").Select("[Profile Name]=" & DatabaseHelper.Quotes(ProfileName))
+                    SelProfileDetailsRows = dsAllProfiles.Tables("Profile Details").Select("[Profile Name]=" & NTFSAuditorCommon.mGlob.Quotes(ProfileName))
 
                     For Each ProfileDetailsRow In SelProfileDetailsRows
                         FindDescription = ProfileDetailsRow("Description").ToString
@@ -690,7 +690,7 @@ Partial Public Class frmConfigurationSettings
             If File.Exists(FilePath) Then
                 dsAllProfiles.ReadXml(FilePath)
                 If dsAllProfiles.Tables.Count > 0 Then
-                    SelProfileDetailsRows = dsAllProfiles.Tables("Profile Details").Select("[Profile Name]=" & DatabaseHelper.Quotes(ProfileName))
+                    SelProfileDetailsRows = dsAllProfiles.Tables("Profile Details").Select("[Profile Name]=" & NTFSAuditorCommon.mGlob.Quotes(ProfileName))
 
                     For Each ProfileDetailsRow In SelProfileDetailsRows
 

@@ -183,7 +183,7 @@ Public Class frmHistoryWindow
                     End If
                     ' Every history record with this ExportPath goes, so entries sharing one
                     ' export folder are removed together.
-                    DatabaseHelper.Zap("tblArchiveHistory", mGlob.CurrentPath("Archive.src", True), "ExportPath =" & DatabaseHelper.Quotes(fparent))
+                    NTFSAuditorCommon.mGlob.Zap("tblArchiveHistory", mGlob.CurrentPath("Archive.src", True), "ExportPath =" & NTFSAuditorCommon.mGlob.Quotes(fparent))
                 End If
             End If
         Catch ex As Exception
@@ -299,7 +299,7 @@ Public Class frmHistoryWindow
 
     Public Sub ClearArchiveHistory()
         Try
-            DatabaseHelper.Zap("tblArchiveHistory", mGlob.CurrentPath("Archive.src", True), "")
+            NTFSAuditorCommon.mGlob.Zap("tblArchiveHistory", mGlob.CurrentPath("Archive.src", True), "")
         Catch ex As Exception
             'Write the error to log file
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadArchiveHistory")

@@ -234,8 +234,8 @@ Namespace NTFSAUDITOR
             If ADConnectionManager.BackEndDatabase = 0 Then
                 vAdoCn = CreateObject("ADODB.Connection")
                 vAdoRs = CreateObject("ADODB.Recordset")
-                If DatabaseHelper.OpenConnection(vAdoCn, strDBFullPath) Then
-                    If DatabaseHelper.OpenRecordSet(vAdoRs, "SELECT * FROM [tblFolderPermReportLevelOptions] WHERE [TaskName] = " & DatabaseHelper.Quotes(strReportID), vAdoCn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+                If NTFSAuditorCommon.mGlob.OpenConnection(vAdoCn, strDBFullPath) Then
+                    If NTFSAuditorCommon.mGlob.OpenRecordSet(vAdoRs, "SELECT * FROM [tblFolderPermReportLevelOptions] WHERE [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID), vAdoCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                         If vAdoRs.EOF = False Then
                             ' ''##5.3.17.1
                             blnHideIdenticalPermissions = IIf(vAdoRs("Hide Identical Permissions").Value = "Y", True, False)
@@ -243,15 +243,15 @@ Namespace NTFSAUDITOR
                             ' #5.4.3. Search fails to display the results for the report created based on 5.3.X search
                             blnExactpermissions = IIf(vAdoRs("Show Exact Permissions").Value = "Y", True, False)
                         End If
-                        DatabaseHelper.CloseRecordset(vAdoRs, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(vAdoRs, True)
                     End If
-                    DatabaseHelper.CloseConnection(vAdoCn)
+                    NTFSAuditorCommon.mGlob.CloseConnection(vAdoCn)
                 End If
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 If DatabaseHelper.OpenDBConnectionEx(vAdoCn, strDBFullPath) Then
                     ' Backend 1 reads a table name with the PowerSearch prefix; the columns read
                     ' are the same.
-                    If mGlob.OpenRecordsetEx(vAdoCn, vAdoRs, "SELECT * FROM [PowerSearchtblFolderPermReportLevelOptions] WHERE [TaskName] = " & DatabaseHelper.Quotes(strReportID)) Then
+                    If mGlob.OpenRecordsetEx(vAdoCn, vAdoRs, "SELECT * FROM [PowerSearchtblFolderPermReportLevelOptions] WHERE [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)) Then
                         If vAdoRs.EOF = False Then
                             ' ''##5.3.17.1
                             blnHideIdenticalPermissions = IIf(vAdoRs("Hide Identical Permissions").Value = "Y", True, False)

@@ -40,20 +40,20 @@ Partial Public Class frmPowerSearchWizard
         DatabaseHelper.LockWindowUpdate(l_hwnd.ToInt32)
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             lobjcon = CreateObject("ADODB.Connection")
-            bret = DatabaseHelper.OpenConnection(lobjcon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            bret = NTFSAuditorCommon.mGlob.OpenConnection(lobjcon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             bret = DatabaseHelper.OpenDBConnectionEx(lobjcon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             ' Only SQL Server tables carry this prefix. For Jet it stays empty, so the query below
             ' names the table as is.
             lstrTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
-        selQuery = "Select * from [" & lstrTableResName & "tblSharedFoldersList] where [TaskName] = " & DatabaseHelper.Quotes(a_taskname)
+        selQuery = "Select * from [" & lstrTableResName & "tblSharedFoldersList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(a_taskname)
         ' If the connection did not open, nothing is loaded and the list and collection are left
         ' as they were.
         If bret = True Then
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lobjdhrs = CreateObject("ADODB.Recordset")
-                retAllFoldersList = DatabaseHelper.OpenRecordSet(lobjdhrs, selQuery, lobjcon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                retAllFoldersList = NTFSAuditorCommon.mGlob.OpenRecordSet(lobjdhrs, selQuery, lobjcon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 retAllFoldersList = OpenRecordsetEx(lobjcon, lobjdhrs, selQuery)
             End If
@@ -125,14 +125,14 @@ Partial Public Class frmPowerSearchWizard
                     lobjdhrs.MoveNext()
                 End While
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    Call DatabaseHelper.CloseRecordset(lobjdhrs, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(lobjdhrs, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(lobjdhrs)
                 End If
 
             End If
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                Call DatabaseHelper.CloseConnection(lobjcon)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(lobjcon)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(lobjcon)
             End If
@@ -164,16 +164,16 @@ Partial Public Class frmPowerSearchWizard
             System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lobjdhconn = CreateObject("ADODB.Connection")
-                bret = DatabaseHelper.OpenConnection(lobjdhconn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                bret = NTFSAuditorCommon.mGlob.OpenConnection(lobjdhconn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bret = DatabaseHelper.OpenDBConnectionEx(lobjdhconn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
                 lstrTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
             End If
-            selQuery = "Select distinct * from [" & lstrTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(a_taskname) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(enumobjtype)
+            selQuery = "Select distinct * from [" & lstrTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(a_taskname) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumobjtype)
             If bret = True Then
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     lobjdhrs = CreateObject("ADODB.Recordset")
-                    retHostsListEnum = DatabaseHelper.OpenRecordSet(lobjdhrs, selQuery, lobjdhconn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    retHostsListEnum = NTFSAuditorCommon.mGlob.OpenRecordSet(lobjdhrs, selQuery, lobjdhconn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     retHostsListEnum = mGlob.OpenRecordsetEx(lobjdhconn, lobjdhrs, selQuery)
                 End If
@@ -205,14 +205,14 @@ Partial Public Class frmPowerSearchWizard
                         lobjdhrs.MoveNext()
                     End While
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        Call DatabaseHelper.CloseRecordset(lobjdhrs, True)
+                        Call NTFSAuditorCommon.mGlob.CloseRecordset(lobjdhrs, True)
                     Else
                         Call DatabaseHelper.CloseRecordsetEx(lobjdhrs)
                     End If
 
                 End If
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    Call DatabaseHelper.CloseConnection(lobjdhconn)
+                    Call NTFSAuditorCommon.mGlob.CloseConnection(lobjdhconn)
                 Else
                     Call DatabaseHelper.CloseDBConnectionEx(lobjdhconn)
                 End If
@@ -315,7 +315,7 @@ Partial Public Class frmPowerSearchWizard
             'Set dummy connection
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 robjCon = CreateObject("ADODB.Connection")
-                dummyCon = DatabaseHelper.OpenConnection(robjCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                dummyCon = NTFSAuditorCommon.mGlob.OpenConnection(robjCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             Else
                 dummyCon = DatabaseHelper.OpenDBConnectionEx(robjCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
                 lstrTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
@@ -325,7 +325,7 @@ Partial Public Class frmPowerSearchWizard
                 robjrs = CreateObject("ADODB.Recordset")
                 ' Report names are matched against the [TaskName] column. The result replaces the
                 ' recordset created on the line above.
-                robjrs = robjCon.Execute("Select count(*) as FldCount from [" & lstrTableResName & "tblSearchReports] where [TaskName]=" & DatabaseHelper.Quotes(SearchRepName))
+                robjrs = robjCon.Execute("Select count(*) as FldCount from [" & lstrTableResName & "tblSearchReports] where [TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(SearchRepName))
                 ' State is nonzero only when Execute returned an open recordset.
                 If robjrs.state Then
                     ' True only when no report of that name exists. For example, a count of 1
@@ -337,13 +337,13 @@ Partial Public Class frmPowerSearchWizard
                     End If
                 End If
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    Call DatabaseHelper.CloseRecordset(robjrs, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(robjrs, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(robjrs)
                 End If
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    Call DatabaseHelper.CloseConnection(robjCon)
+                    Call NTFSAuditorCommon.mGlob.CloseConnection(robjCon)
                 Else
                     Call DatabaseHelper.CloseDBConnectionEx(robjCon)
                 End If
@@ -418,11 +418,11 @@ Partial Public Class frmPowerSearchWizard
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' Server names are stored with a leading "\\", so a bare name is expected here. For
             ' example, "DC01" matches rows stored as "\\DC01".
-            lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' For SQL Server, strDBName qualifies the table in the query and the connection is
             ' opened without a database name. For Jet it is the database opened below.
-            lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         End If
 
         oConnection = Nothing

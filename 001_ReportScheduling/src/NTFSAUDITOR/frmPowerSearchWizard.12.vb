@@ -275,9 +275,9 @@ Partial Public Class frmPowerSearchWizard
             ' Server names are stored with a leading "\\", so "FS01" is matched as "\\FS01". In
             ' Access the table is in the opened file. In SQL Server the same data sits in
             ' EnumerationtblAllAccounts of strDBName.
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
         End If
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             obj_Connection = CreateObject("ADODB.Connection")
@@ -285,9 +285,9 @@ Partial Public Class frmPowerSearchWizard
 
             ' On either open failure nothing is added. When only the recordset fails, the
             ' connection is closed before leaving.
-            If Not DatabaseHelper.OpenConnection(obj_Connection, strDBName) Then Exit Sub
-            If Not DatabaseHelper.OpenRecordSet(obj_RecordSet, strSQL, obj_Connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
-                DatabaseHelper.CloseConnection(obj_Connection)
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(obj_Connection, strDBName) Then Exit Sub
+            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(obj_RecordSet, strSQL, obj_Connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
+                NTFSAuditorCommon.mGlob.CloseConnection(obj_Connection)
                 Exit Sub
             End If
             While Not obj_RecordSet.EOF
@@ -305,7 +305,7 @@ Partial Public Class frmPowerSearchWizard
                 End If
                 obj_RecordSet.MoveNext()
             End While
-            DatabaseHelper.CloseConnection(obj_Connection)
+            NTFSAuditorCommon.mGlob.CloseConnection(obj_Connection)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' SQL Server uses its own open and close helpers; they are not interchangeable with
             ' the Access pair above.
@@ -346,17 +346,17 @@ Partial Public Class frmPowerSearchWizard
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' The "\\" prefix matches how the scan stored the server name; for example, "DC1" is
             ' matched as "\\DC1".
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         End If
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             obj_Connection = CreateObject("ADODB.Connection")
             obj_RecordSet = CreateObject("ADODB.Recordset")
 
-            If Not DatabaseHelper.OpenConnection(obj_Connection, strDBName) Then Exit Sub
-            If Not DatabaseHelper.OpenRecordSet(obj_RecordSet, strSQL, obj_Connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
-                DatabaseHelper.CloseConnection(obj_Connection)
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(obj_Connection, strDBName) Then Exit Sub
+            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(obj_RecordSet, strSQL, obj_Connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
+                NTFSAuditorCommon.mGlob.CloseConnection(obj_Connection)
                 Exit Sub
             End If
 
@@ -375,7 +375,7 @@ Partial Public Class frmPowerSearchWizard
                 End If
                 obj_RecordSet.MoveNext()
             End While
-            DatabaseHelper.CloseConnection(obj_Connection)
+            NTFSAuditorCommon.mGlob.CloseConnection(obj_Connection)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If Not DatabaseHelper.OpenDBConnectionEx(obj_Connection, strDBName) Then Exit Sub
             If Not NTFSAuditorCommon.mGlob.OpenRecordsetEx(obj_Connection, obj_RecordSet, strSQL) Then

@@ -51,7 +51,7 @@ Partial Public Class frmPowerSearchWizard
                 ' place to be corrected.
                 AccountNameTextBox.Text = String.Empty
             Else
-                MessageBox.Show(DatabaseHelper.Quotes(strGroupName) & " already exists in the list.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show(NTFSAuditorCommon.mGlob.Quotes(strGroupName) & " already exists in the list.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         Else
             MessageBox.Show("Enter a valid account name in Domain Name\Account Name format.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

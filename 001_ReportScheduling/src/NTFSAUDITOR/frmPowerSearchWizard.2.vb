@@ -205,13 +205,13 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
     Private Sub OnFormLoad(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Dim objFormObject As System.Object
         If _reportSelection.ReportKey = "Report255" And Not IsSearchLoaded Then
-            If DatabaseHelper.IsInputAlreadyGiven = False Then
+            If NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = False Then
                 If Visible = True Then
                     On Error Resume Next
                     If _currentPage = 1 Then
                         objFormObject = New Object
                         If lvwFolders.Items.Count = 0 Then
-                            DatabaseHelper.IsInputAlreadyGiven = True
+                            NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True
                         End If
                     End If
                 End If
@@ -224,7 +224,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
     ''' so the next wizard instance starts over.
     ''' </summary>
     Private Sub OnFormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        DatabaseHelper.IsInputAlreadyGiven = False
+        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = False
     End Sub
 
     ''' <summary>
@@ -789,7 +789,7 @@ cmdCancel_Click_Error:
         If DatabaseHelper.GetComputerNameFromUncPath(strTextBoxFolderPath, strServerName) = True Then
 
 
-            If DatabaseHelper.GetComputerDomainName(strServerName, Nothing, Nothing, True, Me.Handle.ToInt32(), strDomainName, strNetBIOSName, objError) = True Then
+            If NTFSAuditorCommon.mGlob.GetComputerDomainName(strServerName, Nothing, Nothing, True, Me.Handle.ToInt32(), strDomainName, strNetBIOSName, objError) = True Then
 
                 If DatabaseHelper.ISEmpty(strDomainName) = False Then
                 Else
@@ -816,7 +816,7 @@ cmdCancel_Click_Error:
         DatabaseHelper.GetComputerNameFromUncPath(strTextBoxFolderPath, strServerName)
 
         'now get the domain name
-        DatabaseHelper.GetComputerDomainName(strServerName, Nothing, Nothing, True, Me.Handle.ToInt32(), strDomainName, strNetBIOSName, objError)
+        NTFSAuditorCommon.mGlob.GetComputerDomainName(strServerName, Nothing, Nothing, True, Me.Handle.ToInt32(), strDomainName, strNetBIOSName, objError)
 
 
         'Add Folder to the list of folders to be scaned

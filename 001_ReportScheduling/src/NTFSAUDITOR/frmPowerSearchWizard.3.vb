@@ -44,15 +44,15 @@ Partial Public Class frmPowerSearchWizard
         Dim objAllFoldersRS As Object = Nothing
 
         ''Delete Previous records for the reportid if any
-        Call DatabaseHelper.Zap("tblSharedFoldersList", strTaskName, "[ReportID] = " & DatabaseHelper.Quotes(strReportID))
+        Call NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", strTaskName, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID))
         ' Rows for this ReportID were deleted just above, so the table ends up holding only the
         ' folders checked now.
         objAllFoldersCN = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(objAllFoldersCN, strTaskName) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(objAllFoldersCN, strTaskName) Then
             objAllFoldersRS = CreateObject("ADODB.Recordset")
             ' The condition 1=2 returns no rows. The recordset is opened only to get the table's
             ' columns for AddNew.
-            If DatabaseHelper.OpenRecordSet(objAllFoldersRS, "Select * from [tblSharedFoldersList] where 1=2", objAllFoldersCN, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(objAllFoldersRS, "Select * from [tblSharedFoldersList] where 1=2", objAllFoldersCN, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                 For lngIndex = 0 To ThisListView.Items.Count - 1
                     Err.Clear()
                     If ThisListView.Items(lngIndex).Checked = True Then
@@ -79,9 +79,9 @@ Partial Public Class frmPowerSearchWizard
                         End If
                     End If
                 Next
-                Call DatabaseHelper.CloseRecordset(objAllFoldersRS, True)
+                Call NTFSAuditorCommon.mGlob.CloseRecordset(objAllFoldersRS, True)
             End If
-            Call DatabaseHelper.CloseConnection(objAllFoldersCN)
+            Call NTFSAuditorCommon.mGlob.CloseConnection(objAllFoldersCN)
         End If
     End Sub
 
@@ -267,7 +267,7 @@ Herr:
         strReportName = Mid(EnumTBLName, InStr(EnumTBLName, "-") + 1)
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strCn = CreateObject("ADODB.Connection")
-            blnIsOpen = DatabaseHelper.OpenConnection(strCn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            blnIsOpen = NTFSAuditorCommon.mGlob.OpenConnection(strCn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnIsOpen = DatabaseHelper.OpenDBConnectionEx(strCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             ' strResName is set only for SQL Server. On Access it stays empty, so the table names
@@ -277,9 +277,9 @@ Herr:
         If blnIsOpen Then
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rst = CreateObject("ADODB.Recordset")
-                blnIsRsOpen = DatabaseHelper.OpenRecordSet(rst, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(TaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(EnumTBLName), strCn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnIsRsOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(rst, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(TaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(EnumTBLName), strCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                blnIsRsOpen = mGlob.OpenRecordsetEx(strCn, rst, "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(TaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(EnumTBLName))
+                blnIsRsOpen = mGlob.OpenRecordsetEx(strCn, rst, "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(TaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(EnumTBLName))
             End If
             If blnIsRsOpen = True Then
                 While Not rst.EOF
@@ -289,8 +289,8 @@ Herr:
                     If InStr(strHostName, "\") <> 0 Then
                         strHostName = Mid(strHostName, InStr(strHostName, "\") + 1)
                     End If
-                    strSQL = "Select * from [" & strResName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strHostName) & _
-                       "  And [ReportName] = " & DatabaseHelper.Quotes(strReportName)
+                    strSQL = "Select * from [" & strResName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strHostName) & _
+                       "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName)
                     If DatabaseHelper.HasData(strSQL, ReportID) = False Then
                         RetVal = True
                         ' Stops at the first host without a status. The recordset and the
@@ -300,13 +300,13 @@ Herr:
                     rst.MoveNext()
                 End While
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    Call DatabaseHelper.CloseRecordset(rst, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(rst, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(rst)
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                Call DatabaseHelper.CloseConnection(strCn)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(strCn)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(strCn)
             End If
@@ -445,7 +445,7 @@ Herr:
 
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objConnection = CreateObject("ADODB.Connection")
-            blnIsOpen = DatabaseHelper.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            blnIsOpen = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnIsOpen = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
@@ -458,12 +458,12 @@ Herr:
                 ' real row count, which sizes strComputerList below; a forward-only server cursor
                 ' would report -1.
                 objRecordset.CursorLocation = 3
-                blnIsRsOpen = DatabaseHelper.OpenRecordSet(objRecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes("Reports-Enumeration-Shares"), objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnIsRsOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares"), objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                strSql = "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes("Reports-Enumeration-Shares")
+                strSql = "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares")
                 ' The SQL Server path also asks for a client cursor, so RecordCount can size the
                 ' array in the same way.
-                blnIsRsOpen = DatabaseHelper.OpenRecordsetEx_WithLocation(objConnection, objRecordset, strSql, DatabaseHelper.CursorLocation.adUseClient)
+                blnIsRsOpen = DatabaseHelper.OpenRecordsetEx_WithLocation(objConnection, objRecordset, strSql, NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
             End If
             If blnIsRsOpen = True Then
                 blnIsEOF = objRecordset.EOF()
@@ -509,13 +509,13 @@ Herr:
                     objRecordset.MoveNext()
                 End While
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    Call DatabaseHelper.CloseRecordset(objRecordset, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objRecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objRecordset)
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                Call DatabaseHelper.CloseConnection(objConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objConnection)
             End If

@@ -49,7 +49,7 @@ Partial Public Class frmPowerSearchWizard
             ' prefixes the table name with strDBName. Any other value opens nothing.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                 objConn = CreateObject("ADODB.Connection")
-                blnOpen = DatabaseHelper.OpenConnection(objConn, strComputer)
+                blnOpen = NTFSAuditorCommon.mGlob.OpenConnection(objConn, strComputer)
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                 blnOpen = DatabaseHelper.OpenDBConnectionEx(objConn, strComputer)
             End If
@@ -58,7 +58,7 @@ Partial Public Class frmPowerSearchWizard
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     objRst = CreateObject("ADODB.Recordset")
-                    blnState = DatabaseHelper.OpenRecordSet(objRst, "Select * from [tblShares] where [ServerName] in " & strServerNameEx, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    blnState = NTFSAuditorCommon.mGlob.OpenRecordSet(objRst, "Select * from [tblShares] where [ServerName] in " & strServerNameEx, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                     blnState = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConn, objRst, "Select * from [" & strDBName & "tblShares] where [ServerName] in " & strServerNameEx)
                 End If
@@ -72,14 +72,14 @@ Partial Public Class frmPowerSearchWizard
                         objRst.MoveNext()
                     Loop
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                        DatabaseHelper.CloseRecordset(objRst, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRst, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRst)
                     End If
                 End If
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseConnection(objConn)
+                    NTFSAuditorCommon.mGlob.CloseConnection(objConn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(objConn)
                 End If
@@ -603,7 +603,7 @@ CmdImportFolderUNCPathFromFileError:
 
                     'Get Computer Domain Name from UNC Path
                     Call DatabaseHelper.GetComputerNameFromUncPath(strReadFromFile, strServerName)
-                    Call DatabaseHelper.GetComputerDomainName(strServerName, Nothing, Nothing, True, Me.Handle.ToInt32(), strDomainName, strComputerDomai, objGroup)
+                    Call NTFSAuditorCommon.mGlob.GetComputerDomainName(strServerName, Nothing, Nothing, True, Me.Handle.ToInt32(), strDomainName, strComputerDomai, objGroup)
 
                     ' The domain becomes the image key only when both names resolve. Otherwise the
                     ' item gets no image key.

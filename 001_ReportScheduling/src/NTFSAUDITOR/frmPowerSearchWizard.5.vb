@@ -29,7 +29,7 @@ Partial Public Class frmPowerSearchWizard
         strtableName = String.Empty
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             i = CreateObject("ADODB.Connection")
-            IsSuccess = DatabaseHelper.OpenConnection(i, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            IsSuccess = NTFSAuditorCommon.mGlob.OpenConnection(i, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             IsSuccess = DatabaseHelper.OpenDBConnectionEx(i, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strtableName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
@@ -37,9 +37,9 @@ Partial Public Class frmPowerSearchWizard
         If (IsSuccess) Then
             If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 rs = CreateObject("ADODB.Recordset")
-                IsExist = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where [TaskName] = " & DatabaseHelper.Quotes(strTaskName), i, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                IsExist = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), i, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
-                IsExist = mGlob.OpenRecordsetEx(i, rs, "Select * from [" & strtableName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName))
+                IsExist = mGlob.OpenRecordsetEx(i, rs, "Select * from [" & strtableName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
             End If
 
             If (IsExist) Then
@@ -57,13 +57,13 @@ Partial Public Class frmPowerSearchWizard
                 Loop
                 ' Each back end's close routine must match the one that opened the recordset.
                 If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
-                    DatabaseHelper.CloseRecordset(rs, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rs)
                 End If
             End If
             If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
-                DatabaseHelper.CloseConnection(i)
+                NTFSAuditorCommon.mGlob.CloseConnection(i)
             Else
                 DatabaseHelper.CloseDBConnectionEx(i)
             End If
@@ -95,7 +95,7 @@ Partial Public Class frmPowerSearchWizard
                 Else
                     Port = Mid(strHostName, 2)
                 End If
-                strQuery = "Select * from [" & strtableName & "tblStatus]where [Src] = " & DatabaseHelper.Quotes("\\" & Port) & "  And [ReportName] = " & DatabaseHelper.Quotes(strReportNameS)
+                strQuery = "Select * from [" & strtableName & "tblStatus]where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & Port) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportNameS)
                 IsExist = DatabaseHelper.HasData(strQuery, strConnection)
                 If IsExist = False Then
                     IsChecked = True
@@ -133,7 +133,7 @@ Partial Public Class frmPowerSearchWizard
                     End If
                     ' ["DOM\SRV1", "SRV2"] builds Quotes("\\SRV1"),Quotes("\\SRV2"), and the
                     ' trailing comma is cut below.
-                    strServerNames = strServerNames & DatabaseHelper.Quotes("\\" & strName) & ","
+                    strServerNames = strServerNames & NTFSAuditorCommon.mGlob.Quotes("\\" & strName) & ","
                 Next
             End If
         End If
@@ -144,16 +144,16 @@ Partial Public Class frmPowerSearchWizard
             If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 tmpConnection = CreateObject("ADODB.Connection")
 
-                If DatabaseHelper.OpenConnection(tmpConnection, prmConnection) Then
+                If NTFSAuditorCommon.mGlob.OpenConnection(tmpConnection, prmConnection) Then
                     rs = CreateObject("ADODB.Recordset")
-                    If DatabaseHelper.OpenRecordSet(rs, "Select * from [tblShares] where [ServerName] in " & strServerNames, tmpConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+                    If NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from [tblShares] where [ServerName] in " & strServerNames, tmpConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                         Do While Not rs.EOF
                             AddFolderItem(lvwFolders, rs("Share Path").Value, _sharedFolders, rs("DomainName").value)
                             rs.MoveNext()
                         Loop
-                        DatabaseHelper.CloseRecordset(rs, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     End If
-                    DatabaseHelper.CloseConnection(tmpConnection)
+                    NTFSAuditorCommon.mGlob.CloseConnection(tmpConnection)
                 End If
             ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                 If (DatabaseHelper.OpenDBConnectionEx(tmpConnection, prmConnection)) Then
@@ -175,7 +175,7 @@ Partial Public Class frmPowerSearchWizard
 
     Private Sub OnEnterpriseSharesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddServer.Click
         On Error Resume Next
-        DatabaseHelper.IsInputAlreadyGiven = True
+        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True
         _searchInfo.IsPermissionsReport = True
         _searchInfo.ReportID = _reportSelection.ReportKey
         _searchInfo.EnableApplyToOption = False
@@ -338,15 +338,15 @@ Partial Public Class frmPowerSearchWizard
         Dim strQuery As String = String.Empty
         If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             If DatabaseHelper.ISEmpty(strFilter) Then
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & DatabaseHelper.Quotes("\\" & ServerName)
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             Else
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & DatabaseHelper.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             If DatabaseHelper.ISEmpty(strFilter) Then
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & ServerName)
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             Else
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         End If
         Dim dbcon As OleDbConnection = Nothing
@@ -408,7 +408,7 @@ Partial Public Class frmPowerSearchWizard
             If (arrData.Count > 0) Then
                 For Each strHostName In arrData
                     If Not String.IsNullOrEmpty(strHostName) Then
-                        strQuery = "Select * from [" & strtableName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strHostName) & "  And [ReportName] = " & DatabaseHelper.Quotes(strReportNameS)
+                        strQuery = "Select * from [" & strtableName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strHostName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportNameS)
                         IsExist = DatabaseHelper.HasData(strQuery, strConnection)
 
                         If IsExist = False Then

@@ -372,14 +372,14 @@ Partial Public Class frmPowerSearchWizard
                         blnHideIdenticalPermissions = IIf(rs("Hide Identical Permissions").Value = "Y", True, False)
                     End If
                     If ADConnectionManager.BackEndDatabase = 0 Then 'MDB
-                        DatabaseHelper.CloseRecordset(rs, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     Else 'SQL
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
                 If ADConnectionManager.BackEndDatabase = 0 Then 'MDB
-                    DatabaseHelper.CloseConnection(cn)
+                    NTFSAuditorCommon.mGlob.CloseConnection(cn)
                 Else 'SQL
                     DatabaseHelper.CloseDBConnectionEx(cn)
                 End If
@@ -391,7 +391,7 @@ Partial Public Class frmPowerSearchWizard
 Exit_Sub:
         If IsNothing(rs) = False Then
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseRecordset(rs, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
             Else
                 DatabaseHelper.CloseRecordsetEx(rs)
             End If
@@ -399,7 +399,7 @@ Exit_Sub:
 
         If IsNothing(cn) = False Then
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(cn)
+                NTFSAuditorCommon.mGlob.CloseConnection(cn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(cn)
             End If

@@ -36,7 +36,7 @@ Partial Public Class frmPowerSearchWizard
             ' written.
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
-                blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                blnFileOpenStatus = NTFSAuditorCommon.mGlob.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             End If
@@ -48,13 +48,13 @@ Partial Public Class frmPowerSearchWizard
                     ' Deleting first makes a re-save replace this task's rows for the category
                     ' instead of duplicating them. It also removes rows written by the other
                     ' methods here under the same task and category.
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportID) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     rs = CreateObject("ADODB.Recordset")
                     ' The 1=2 filter matches no rows. The recordset only supplies the table's
                     ' columns for AddNew.
-                    boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportID) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -79,14 +79,14 @@ Partial Public Class frmPowerSearchWizard
                     ' The recordset and connection must be closed with the helper that matches the
                     ' backend they were opened with.
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        DatabaseHelper.CloseRecordset(rs, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseConnection(cn)
+                    NTFSAuditorCommon.mGlob.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
                 End If
@@ -118,7 +118,7 @@ Partial Public Class frmPowerSearchWizard
         Try
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
-                blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                blnFileOpenStatus = NTFSAuditorCommon.mGlob.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             Else
                 blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             End If
@@ -128,11 +128,11 @@ Partial Public Class frmPowerSearchWizard
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' Host rows already stored for this task and category are removed, so this one
                     ' row replaces them.
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName1) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName1) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     rs = CreateObject("ADODB.Recordset")
-                    boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName1) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName1) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -145,14 +145,14 @@ Partial Public Class frmPowerSearchWizard
                     rs("ProfileName") = strAccountProfileName
                     rs.Update()
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        DatabaseHelper.CloseRecordset(rs, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseConnection(cn)
+                    NTFSAuditorCommon.mGlob.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
                 End If
@@ -183,7 +183,7 @@ Partial Public Class frmPowerSearchWizard
         Try
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
-                blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                blnFileOpenStatus = NTFSAuditorCommon.mGlob.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             End If
@@ -191,11 +191,11 @@ Partial Public Class frmPowerSearchWizard
             If blnFileOpenStatus = True Then
                 strReportName = strTaskName
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     rs = CreateObject("ADODB.Recordset")
-                    boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -210,14 +210,14 @@ Partial Public Class frmPowerSearchWizard
                     rs("ProfileName") = strProfileName
                     rs.Update()
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        DatabaseHelper.CloseRecordset(rs, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseConnection(cn)
+                    NTFSAuditorCommon.mGlob.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
                 End If
@@ -288,12 +288,12 @@ Partial Public Class frmPowerSearchWizard
         Dim cn As Object = Nothing
         Dim rs As Object = Nothing
         'Delete the records if already exist.
-        DatabaseHelper.Zap("tblAccountsList", strDBName, "[TaskName] = " & DatabaseHelper.Quotes(strTaskName))
+        NTFSAuditorCommon.mGlob.Zap("tblAccountsList", strDBName, "[TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
 
         cn = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(cn, strDBName) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(cn, strDBName) Then
             rs = CreateObject("ADODB.Recordset")
-            If DatabaseHelper.OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                 ' The Short counter limits this loop to 32,767 items.
                 For i = 0 To objListView.Items.Count - 1
                     rs.AddNew()
@@ -317,9 +317,9 @@ Partial Public Class frmPowerSearchWizard
                     rs("ReportID").Value = strReportID
                     rs.Update()
                 Next
-                DatabaseHelper.CloseRecordset(rs, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
             End If
-            DatabaseHelper.CloseConnection(cn)
+            NTFSAuditorCommon.mGlob.CloseConnection(cn)
         End If
     End Sub
 
@@ -338,7 +338,7 @@ Partial Public Class frmPowerSearchWizard
 
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cn = CreateObject("ADODB.Connection")
-            blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            blnFileOpenStatus = NTFSAuditorCommon.mGlob.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
         End If
@@ -350,11 +350,11 @@ Partial Public Class frmPowerSearchWizard
         If blnFileOpenStatus = True Then
             strReportName = strReportID
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                 rs = CreateObject("ADODB.Recordset")
-                boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                 boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
             End If
 
@@ -377,14 +377,14 @@ Partial Public Class frmPowerSearchWizard
                 Next
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseRecordset(rs, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rs)
                 End If
             End If
 
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                DatabaseHelper.CloseConnection(cn)
+                NTFSAuditorCommon.mGlob.CloseConnection(cn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(cn)
             End If

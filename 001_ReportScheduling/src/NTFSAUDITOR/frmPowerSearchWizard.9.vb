@@ -218,7 +218,7 @@ Partial Public Class frmPowerSearchWizard
                 lvwSelectedAccounts.Items.Add(LCase(strInput), strInput, "")
                 AccountNameTextBox.Text = String.Empty
             Else
-                MessageBox.Show(DatabaseHelper.Quotes(strInput) & " " & "already exists in the list.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show(NTFSAuditorCommon.mGlob.Quotes(strInput) & " " & "already exists in the list.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         Else
             MessageBox.Show("Enter a valid account name in Domain Name\Account Name format.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -416,7 +416,7 @@ Partial Public Class frmPowerSearchWizard
 
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adoRs = CreateObject("ADODB.Connection")
-            blnReadRegistry = DatabaseHelper.OpenConnection(adoRs, strConnectionString)
+            blnReadRegistry = NTFSAuditorCommon.mGlob.OpenConnection(adoRs, strConnectionString)
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnReadRegistry = DatabaseHelper.OpenDBConnectionEx(adoRs, strConnectionString)
         End If
@@ -424,9 +424,9 @@ Partial Public Class frmPowerSearchWizard
         If blnReadRegistry = True Then
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 BlnResult = CreateObject("ADODB.Recordset")
-                RetVal = DatabaseHelper.OpenRecordSet(BlnResult, "Select * from [tblAccountsList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskname), adoRs, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                RetVal = NTFSAuditorCommon.mGlob.OpenRecordSet(BlnResult, "Select * from [tblAccountsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskname), adoRs, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                RetVal = mGlob.OpenRecordsetEx(adoRs, BlnResult, "Select * from [PowerSearchtblAccountsList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskname))
+                RetVal = mGlob.OpenRecordsetEx(adoRs, BlnResult, "Select * from [PowerSearchtblAccountsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskname))
             End If
 
             ' The recordset is closed only if it opened, while the connection is closed whenever
@@ -440,14 +440,14 @@ Partial Public Class frmPowerSearchWizard
                     BlnResult.MoveNext()
                 End While
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseRecordset(BlnResult, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(BlnResult, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(BlnResult)
                 End If
             End If
 
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                DatabaseHelper.CloseConnection(adoRs)
+                NTFSAuditorCommon.mGlob.CloseConnection(adoRs)
             Else
                 DatabaseHelper.CloseDBConnectionEx(adoRs)
             End If

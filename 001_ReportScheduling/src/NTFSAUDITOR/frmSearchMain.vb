@@ -323,21 +323,21 @@ L1:
             objADODBConnection = CreateObject("ADODB.Connection")
             objrecordset = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenConnection(objADODBConnection, strDBFullPath) Then
-                If DatabaseHelper.OpenRecordSet(objrecordset, "SELECT * FROM [tblFolderPermReportLevelOptions] WHERE [TaskName] = " & DatabaseHelper.Quotes(strReportID), objADODBConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objADODBConnection, strDBFullPath) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objrecordset, "SELECT * FROM [tblFolderPermReportLevelOptions] WHERE [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID), objADODBConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     If Not objrecordset.EOF Then
                         blnHideIdenticalPermissions = IIf(objrecordset.Fields("Hide Identical Permissions").Value = "Y", True, False)
                         blnIncludeFiles = IIf(objrecordset.Fields("Include Files").Value = "Y", True, False)
                         blnExactpermissions = IIf(objrecordset.Fields("Show Exact Permissions").Value = "Y", True, False)
                     End If
-                    DatabaseHelper.CloseRecordset(objrecordset, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(objrecordset, True)
                 End If
-                DatabaseHelper.CloseConnection(objADODBConnection)
+                NTFSAuditorCommon.mGlob.CloseConnection(objADODBConnection)
             End If
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenDBConnectionEx(objADODBConnection, strDBFullPath) Then
                 ' SQL tables carry a "PowerSearch" prefix on the local table name.
-                If OpenRecordsetEx(objADODBConnection, objrecordset, "SELECT * FROM [PowerSearchtblFolderPermReportLevelOptions] WHERE [TaskName] = " & DatabaseHelper.Quotes(strReportID)) Then
+                If OpenRecordsetEx(objADODBConnection, objrecordset, "SELECT * FROM [PowerSearchtblFolderPermReportLevelOptions] WHERE [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)) Then
                     If Not objrecordset.EOF Then
                         blnHideIdenticalPermissions = IIf(objrecordset.Fields("Hide Identical Permissions").Value = "Y", True, False)
                         blnIncludeFiles = IIf(objrecordset.Fields("Include Files").Value = "Y", True, False)
@@ -376,7 +376,7 @@ L0:
             End If
             strSearchName = Me.lstSavedReports.SelectedItems(0).Text
             ' Delete always asks for confirmation, while Run and Edit don't.
-            objDialogResult = MessageBox.Show("Do you want to delete " & DatabaseHelper.Quotes(strSearchName) & "?", "NTFS Security Auditor", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            objDialogResult = MessageBox.Show("Do you want to delete " & NTFSAuditorCommon.mGlob.Quotes(strSearchName) & "?", "NTFS Security Auditor", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If objDialogResult = DialogResult.Yes Then
                 RemoveSearch(strSearchName)
             End If
@@ -409,11 +409,11 @@ L0:
                 ' uses this form. The local file uses the plain name.
                 strtable = "[" & "PowerSearch" & tablename & "]"
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.Zap(tablename, CurrentPath("PowerSearch.dat", True), "[TaskName]=" & DatabaseHelper.Quotes(SearchName))
+                    NTFSAuditorCommon.mGlob.Zap(tablename, CurrentPath("PowerSearch.dat", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(SearchName))
                 Else
                     ' The SQL database is named per machine, for example "NTFSSecurityAuditor-"
                     ' followed by the computer name.
-                    DatabaseHelper.ZapSQLTable(strtable, "NTFSSecurityAuditor-" & CStr(My.Computer.Name), "[TaskName]=" & DatabaseHelper.Quotes(SearchName))
+                    DatabaseHelper.ZapSQLTable(strtable, "NTFSSecurityAuditor-" & CStr(My.Computer.Name), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(SearchName))
                 End If
             Next
 

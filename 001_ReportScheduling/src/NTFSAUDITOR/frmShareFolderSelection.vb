@@ -160,7 +160,7 @@ Public Class frmShareFolderSelection
     Private Sub frmShareFolderSelection_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
 
         If mobjReportInfo.ReportName = "Report255" And mobjReportInfo.IsSearchLoaded = False Then
-            If DatabaseHelper.IsInputAlreadyGiven = False Then
+            If NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = False Then
 
                 If Me.Visible Then
 
@@ -168,7 +168,7 @@ Public Class frmShareFolderSelection
                     Dim objEvent As New Object
 
                     If ShareTree.Nodes.Count = 0 Then
-                        DatabaseHelper.IsInputAlreadyGiven = True
+                        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True
                         Exit Sub
                     End If
 
@@ -321,7 +321,7 @@ Public Class frmShareFolderSelection
         ' Every step below runs even if an earlier one fails.
         On Error Resume Next
 
-        DatabaseHelper.IsInputAlreadyGiven = True ' flag for dont display AD server display in frmEnterprize
+        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True ' flag for dont display AD server display in frmEnterprize
 
         ' To load server enumeration report
         mobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShowExceptionAlone
@@ -383,7 +383,7 @@ Public Class frmShareFolderSelection
                     If InStr(strServerNames, "\", CompareMethod.Binary) Then
                         strServerNames = Mid(strServerNames, InStr(strServerNames, "\", CompareMethod.Binary) + 1)
                     End If
-                    strQuotedServerNames += DatabaseHelper.Quotes("\\" & strServerNames) & ","
+                    strQuotedServerNames += NTFSAuditorCommon.mGlob.Quotes("\\" & strServerNames) & ","
                 Next
 
             End If
@@ -402,7 +402,7 @@ Public Class frmShareFolderSelection
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
 
                     objADOConnection = CreateObject("ADODB.Connection")
-                    blnIsDBconnectionOK = DatabaseHelper.OpenConnection(objADOConnection, strDbName)
+                    blnIsDBconnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, strDbName)
 
                     If blnIsDBconnectionOK Then
 
@@ -410,7 +410,7 @@ Public Class frmShareFolderSelection
                         objADORecordset = CreateObject("ADODB.Recordset")
                         ' Access tables have no name prefix. The SQL Server query below puts
                         ' strBackendResName in front of tblShares.
-                        blnIsDBconnectionOK = DatabaseHelper.OpenRecordSet(objADORecordset, "Select * from [tblShares] where [ServerName] in (" & strQuotedServerNames & ")", objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                        blnIsDBconnectionOK = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, "Select * from [tblShares] where [ServerName] in (" & strQuotedServerNames & ")", objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
                         If blnIsDBconnectionOK Then
                             With objADORecordset
@@ -427,12 +427,12 @@ Public Class frmShareFolderSelection
                             End With
 
                             ' Close resources
-                            Call DatabaseHelper.CloseRecordset(objADORecordset, True)
+                            Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
 
                         End If
 
                         ' Close connection
-                        Call DatabaseHelper.CloseConnection(objADOConnection)
+                        Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
 
                     End If
 
@@ -498,7 +498,7 @@ Public Class frmShareFolderSelection
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
 
             objADOConnection = CreateObject("ADODB.Connection")
-            blnIsConnectionOK = DatabaseHelper.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
 
@@ -512,11 +512,11 @@ Public Class frmShareFolderSelection
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
-                blnIsScanned = DatabaseHelper.OpenRecordSet(objADORecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(strSelectedNodeType), objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnIsScanned = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeType), objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
 
-                strQuery = "Select * from [" & strBackendTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(strSelectedNodeType)
+                strQuery = "Select * from [" & strBackendTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeType)
                 blnIsScanned = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, strQuery)
 
             End If
@@ -535,7 +535,7 @@ Public Class frmShareFolderSelection
 
                         ' With Access, strBackendTableResName stays empty, so the unprefixed
                         ' tblStatus is queried.
-                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strDomainScanned) & "  And [ReportName] = " & DatabaseHelper.Quotes(strScannedObjectPath)
+                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strDomainScanned) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strScannedObjectPath)
 
                         If Not DatabaseHelper.HasData(strQuery, strDbName) Then
                             blnFoundScannedNode = True
@@ -550,7 +550,7 @@ Public Class frmShareFolderSelection
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
                         ' Also reached after Exit Do, so the recordset is closed on an early exit
                         ' too.
-                        Call DatabaseHelper.CloseRecordset(objADORecordset, True)
+                        Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
                     Else
                         Call DatabaseHelper.CloseRecordsetEx(objADORecordset)
                     End If
@@ -561,7 +561,7 @@ Public Class frmShareFolderSelection
 
             ' close Connection
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                Call DatabaseHelper.CloseConnection(objADOConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
             End If
@@ -603,7 +603,7 @@ Public Class frmShareFolderSelection
 
                     If Not String.IsNullOrEmpty(strComputerName) Then
 
-                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strComputerName) & "  And [ReportName] = " & DatabaseHelper.Quotes(strScannedObjectPath)
+                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strComputerName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strScannedObjectPath)
 
                         If Not DatabaseHelper.HasData(strQuery, strDbName) Then
                             blnHostsSelChanged = True
@@ -726,7 +726,7 @@ Public Class frmShareFolderSelection
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
 
             objADOConnection = CreateObject("ADODB.Connection")
-            blnIsConnectionOK = DatabaseHelper.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
 
@@ -740,11 +740,11 @@ Public Class frmShareFolderSelection
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
-                blnIsRecordsetOK = DatabaseHelper.OpenRecordSet(objADORecordset, "Select * from tblHostsListForObjectEnum where [TaskName] = " & DatabaseHelper.Quotes(strTaskName), objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, "Select * from tblHostsListForObjectEnum where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
 
-                blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, "Select * from [" & strBackendTableresName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName))
+                blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, "Select * from [" & strBackendTableresName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
 
             End If
 
@@ -766,7 +766,7 @@ Public Class frmShareFolderSelection
 
                 ' close recordset
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                    Call DatabaseHelper.CloseRecordset(objADORecordset, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objADORecordset)
                 End If
@@ -775,7 +775,7 @@ Public Class frmShareFolderSelection
 
             ' close Connection
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                Call DatabaseHelper.CloseConnection(objADOConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
             End If
@@ -816,7 +816,7 @@ Public Class frmShareFolderSelection
                     strServerName = Mid(strHostName, 2)
                 End If
 
-                strQuery = "Select * from [" & strBackendTableResName & "tblStatus]where [Src] = " & DatabaseHelper.Quotes("\\" & strServerName) & "  And [ReportName] = " & DatabaseHelper.Quotes(strScannedObjectPath)
+                strQuery = "Select * from [" & strBackendTableResName & "tblStatus]where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strScannedObjectPath)
 
                 If Not DatabaseHelper.HasData(strQuery, strDbName) Then
                     blnScanRequired = True
@@ -856,7 +856,7 @@ Public Class frmShareFolderSelection
                 For Each strComputerName In lstSelectedHosts
                     If Not String.IsNullOrEmpty(strComputerName) Then
 
-                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strComputerName) & "  And [ReportName] = " & DatabaseHelper.Quotes(strScannedObjectPath)
+                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strComputerName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strScannedObjectPath)
 
                         If Not DatabaseHelper.HasData(strQuery, strDbName) Then
                             Return True
@@ -1088,20 +1088,20 @@ Public Class frmShareFolderSelection
 
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
             objADOConnection = CreateObject("ADODB.Connection")
-            blnIsConnectionOK = DatabaseHelper.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
             blnIsConnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strBackendTableresName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
 
-        strTaskName = "Select * from [" & strBackendTableresName & "tblSharedFoldersList] where [TaskName] = " & DatabaseHelper.Quotes(strNodeName)
+        strTaskName = "Select * from [" & strBackendTableresName & "tblSharedFoldersList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strNodeName)
 
         If blnIsConnectionOK Then
 
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
-                blnIsRecordsetOK = DatabaseHelper.OpenRecordSet(objADORecordset, strTaskName, objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, strTaskName, objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
                 blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, strTaskName)
@@ -1129,7 +1129,7 @@ Public Class frmShareFolderSelection
 
                 ' close recordset
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                    Call DatabaseHelper.CloseRecordset(objADORecordset, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objADORecordset)
                 End If
@@ -1138,7 +1138,7 @@ Public Class frmShareFolderSelection
 
             ' close Connection
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                Call DatabaseHelper.CloseConnection(objADOConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
             End If

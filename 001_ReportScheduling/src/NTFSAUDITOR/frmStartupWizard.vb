@@ -539,7 +539,7 @@ Public Class frmStartupWizard
                     ' The profile name goes through DatabaseHelper.Quotes before it is placed in
                     ' the Select filter. A file without a "Profile Details" table throws here, the
                     ' error is logged, and an empty string is returned.
-                    Dim drProfile() As DataRow = dsProfile.Tables("Profile Details").Select("[Profile Name]=" & DatabaseHelper.Quotes(ProfileName))
+                    Dim drProfile() As DataRow = dsProfile.Tables("Profile Details").Select("[Profile Name]=" & NTFSAuditorCommon.mGlob.Quotes(ProfileName))
                     ' Only the first match is used. A missing file, no tables or no match all
                     ' return an empty string.
                     For Each dr As DataRow In drProfile
@@ -564,7 +564,7 @@ Public Class frmStartupWizard
             If File.Exists(FilePath) Then
                 dsProfile.ReadXml(FilePath)
                 If dsProfile.Tables.Count > 0 Then
-                    Dim drProfile() As DataRow = dsProfile.Tables("Profile Details").Select("[Profile Name]=" & DatabaseHelper.Quotes(ProfileName))
+                    Dim drProfile() As DataRow = dsProfile.Tables("Profile Details").Select("[Profile Name]=" & NTFSAuditorCommon.mGlob.Quotes(ProfileName))
                     ' Every row with the name is removed, and the file is rewritten even when
                     ' nothing matched. The return value is always an empty string.
                     For Each dr As DataRow In drProfile

@@ -304,7 +304,7 @@ Public Class frmUserListServerSelection
 
                 If SelectServerRadio.Checked Then
                     If tvwUserListServers.SelectedNode IsNot Nothing Then
-                        If DatabaseHelper.IsValidHostSelection(tvwUserListServers.SelectedNode) = False Then
+                        If NTFSAuditorCommon.mGlob.IsValidHostSelection(tvwUserListServers.SelectedNode) = False Then
                             Call DatabaseHelper.ShowAppEvalDomainRestrictionMessage()
                             Exit Function
                         Else

@@ -336,22 +336,22 @@ Partial Friend Class ArchiveExportForm
     'Check item count for Listbox/ combo box
     If e.Items.Count = 0 Then Exit Sub
     For I = 0 To e.Items.Count - 1
-      strTabIds = strTabIds & DatabaseHelper.Quotes(e.Items(I)) & ","
+      strTabIds = strTabIds & NTFSAuditorCommon.mGlob.Quotes(e.Items(I)) & ","
     Next
     ' Removes the trailing comma from the quoted, comma-separated list.
     strTabIds = VB.Left(strTabIds, Len(strTabIds) - 1)
     'Create Object of database connection
     objDBConnection = CreateObject("ADODB.Connection")
     'Open database connection to delete the unchecked report information
-    If DatabaseHelper.OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+    If NTFSAuditorCommon.mGlob.OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
       ' With a task name, deletes are limited to that task. Without one, rows for all tasks that
       ' are not in the list are deleted. The 128 option is ADO's adExecuteNoRecords, so no
       ' recordset is returned.
       If DatabaseHelper.ISEmpty(strTaskName) = False Then
         ' Delete unchecked reports in report info table
-        objDBConnection.Execute("Delete from tblScheduledReports where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and  [Report Name] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from tblScheduledReports where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & strTabIds & ")", , CShort(128))
 
-        objDBConnection.Execute("Delete from tblSchedules where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [STab] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from tblSchedules where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & strTabIds & ")", , CShort(128))
 
       Else
         ' Delete unchecked reports in report info table
@@ -363,8 +363,8 @@ Partial Friend Class ArchiveExportForm
       If p_blnStdReport Then
         'Domain scan built-in reports delete queries
         If DatabaseHelper.ISEmpty(strTaskName) = False Then
-          objDBConnection.Execute("Delete from tblDomainScanOption where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from tblDomainSummaryHostsList where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from tblDomainScanOption where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from tblDomainSummaryHostsList where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
         Else
           objDBConnection.Execute("Delete from tblDomainScanOption where [Report Name] not in (" & strTabIds & ")", , CShort(128))
           objDBConnection.Execute("Delete from tblDomainSummaryHostsList where [Report Name] not in (" & strTabIds & ")", , CShort(128))
@@ -373,15 +373,15 @@ Partial Friend Class ArchiveExportForm
 
         'Delete scan options for unchecked report
         If DatabaseHelper.ISEmpty(strTaskName) = False Then
-          objDBConnection.Execute("Delete from tblCriteria1 where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from tblCriteria2 where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from tblCriteria1 where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from tblCriteria2 where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
         Else
           objDBConnection.Execute("Delete from tblCriteria1 where [ReportID] not in (" & strTabIds & ")", , CShort(128))
           objDBConnection.Execute("Delete from tblCriteria2 where [ReportID] not in (" & strTabIds & ")", , CShort(128))
         End If
       End If
       'Close open database connection
-      DatabaseHelper.CloseConnection(objDBConnection)
+      NTFSAuditorCommon.mGlob.CloseConnection(objDBConnection)
     End If
     'Set database connection nothing
     objDBConnection = Nothing

@@ -29,16 +29,16 @@ Partial Friend Class ArchiveExportForm
 
         Connection = CreateObject("ADODB.Connection")
 
-        sQuery = "Select * from [tblSharedFoldersList] where [ReportID] = " & DatabaseHelper.Quotes(sTaskId)
+        sQuery = "Select * from [tblSharedFoldersList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId)
 
-        If DatabaseHelper.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             Recordset = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenRecordSet(Recordset, _
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(Recordset, _
                             sQuery, _
                             Connection, _
-                            DatabaseHelper.CursorType.adOpenForwardOnly, _
-                            DatabaseHelper.LockType.adLockReadOnly) = True Then
+                            NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, _
+                            NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
 
                 bNoRecords = CBool(Recordset.EOF())
 
@@ -124,11 +124,11 @@ Partial Friend Class ArchiveExportForm
                     Recordset.MoveNext()
                 End While
 
-                DatabaseHelper.CloseRecordset(Recordset, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
 
             End If
 
-            DatabaseHelper.CloseConnection(Connection)
+            NTFSAuditorCommon.mGlob.CloseConnection(Connection)
         End If
 
         DatabaseHelper.LockWindowUpdate(0)
@@ -405,14 +405,14 @@ Partial Friend Class ArchiveExportForm
 
         objCon = CreateObject("ADODB.Connection")
 
-        sQuery = "Select * from tblHostsListForObjectEnum where [Report Name] = " & DatabaseHelper.Quotes(sTaskId) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(sEnumType)
+        sQuery = "Select * from tblHostsListForObjectEnum where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType)
 
         objListView.Text = ""
 
-        If DatabaseHelper.OpenConnection(objCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(objCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRs = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenRecordSet(objRs, sQuery, objCon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(objRs, sQuery, objCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 blnAddItem = objRs.EOF()
 
                 While objRs.EOF() = False
@@ -431,10 +431,10 @@ Partial Friend Class ArchiveExportForm
                     objRs.MoveNext()
                 End While
 
-                DatabaseHelper.CloseRecordset(objRs, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(objRs, True)
             End If
 
-            DatabaseHelper.CloseConnection(objCon)
+            NTFSAuditorCommon.mGlob.CloseConnection(objCon)
         End If
 
         DatabaseHelper.LockWindowUpdate(0)
@@ -459,9 +459,9 @@ Partial Friend Class ArchiveExportForm
 
         Connection = CreateObject("ADODB.Connection")
 
-        If DatabaseHelper.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             Recordset = CreateObject("ADODB.Recordset")
-            Recordset = Connection.Execute("Select count(*) as FldCount from tblHostsListForObjectEnum where [Report Name] = " & DatabaseHelper.Quotes(sTaskId) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(sEnumType))
+            Recordset = Connection.Execute("Select count(*) as FldCount from tblHostsListForObjectEnum where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType))
 
             ' A nonzero State means the Execute result is open. A closed result leaves the True
             ' default in place.
@@ -471,7 +471,7 @@ Partial Friend Class ArchiveExportForm
                 End If
             End If
 
-            DatabaseHelper.CloseConnection(Connection)
+            NTFSAuditorCommon.mGlob.CloseConnection(Connection)
         End If
 
         bReturn = bGoodConnection
@@ -503,10 +503,10 @@ Partial Friend Class ArchiveExportForm
 
         Connection = CreateObject("ADODB.Connection")
 
-        If DatabaseHelper.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             Recordset = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenRecordSet(Recordset, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(sTaskId) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(sEnumType), Connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(Recordset, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType), Connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 While Not Recordset.EOF()
                     sItemName = Recordset("Host Name").Value
 
@@ -516,7 +516,7 @@ Partial Friend Class ArchiveExportForm
 
                     ' The stripped host name is given a "\\" prefix, so "X\HOST1" is matched as
                     ' Src "\\HOST1".
-                    If Not DatabaseHelper.HasData("Select * from tblStatus where [Src] = " & DatabaseHelper.Quotes("\\" & sItemName) & "  And [ReportName] = " & DatabaseHelper.Quotes(sSelectReportName), sTaskType) Then
+                    If Not DatabaseHelper.HasData("Select * from tblStatus where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & sItemName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(sSelectReportName), sTaskType) Then
                         bReturn = True
                         Exit While
                     End If
@@ -524,10 +524,10 @@ Partial Friend Class ArchiveExportForm
                     Recordset.MoveNext()
                 End While
 
-                DatabaseHelper.CloseRecordset(Recordset, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
             End If
 
-            DatabaseHelper.CloseConnection(Connection)
+            NTFSAuditorCommon.mGlob.CloseConnection(Connection)
         End If
 
         Return bReturn

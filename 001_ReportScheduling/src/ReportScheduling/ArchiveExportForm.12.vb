@@ -40,7 +40,7 @@ Partial Friend Class ArchiveExportForm
             objRS1.CursorLocation = 3
             'open a recordset of temp table to get the hostnames..
             If (OpenRecordSet(objRS1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(ReportName) & _
-                " And [Enum Object Type] = " & Quotes(EnumObjType), ObjDBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+                " And [Enum Object Type] = " & Quotes(EnumObjType), ObjDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
 
                 'Check for the Eof. If EOF, then there are no host names
                 IsEmptyRecordSet = objRS1.EOF
@@ -145,7 +145,7 @@ Partial Friend Class ArchiveExportForm
 
             'open a recordset of the host list to get the hosts for the report..
             If (OpenRecordSet(objRSHostList, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & _
-                " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"), objDBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+                " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSHostList.EOF)
 
                     ' Same domain-prefix stripping as in EnumerateReportHosts, for example
@@ -186,7 +186,7 @@ Partial Friend Class ArchiveExportForm
             objRSTemp = CreateObject("ADODB.Recordset")
             'open a recordset of tblAccountsList to get the AccountsListed for the Reportid..
             If (OpenRecordSet(objRSTemp, "Select * from [tblAccountsList] where " & _
-                "[ReportID] = " & Quotes(strTempReportName), objDBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+                "[ReportID] = " & Quotes(strTempReportName), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSTemp.EOF)
                     ' The key is the lower-cased account name, and the displayed text keeps its
                     ' original case.
@@ -223,7 +223,7 @@ Partial Friend Class ArchiveExportForm
             objRSTemp = CreateObject("ADODB.Recordset")
 
             'open a recordset of the host list to get the records..
-            If (OpenRecordSet(objRSTemp, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportType), objDBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+            If (OpenRecordSet(objRSTemp, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportType), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSTemp.EOF)
                     strComputerName = objRSTemp("Host Name").Value
 

@@ -101,12 +101,12 @@ Partial Friend Class ArchiveExportForm
         htHostsList = New System.Collections.Generic.Dictionary(Of String, String)
 
         objADOConnection1 = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(objADOConnection1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             objADORecordSet1 = CreateObject("ADODB.Recordset")
             ' Client-side cursor (adUseClient), so RecordCount is known before the loop. A
             ' forward-only server cursor reports -1 and could not size hostsArray.
             objADORecordSet1.CursorLocation = 3
-            If DatabaseHelper.OpenRecordSet(objADORecordSet1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(ReportName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes("Reports-Enumeration-Shares"), objADOConnection1, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordSet1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(ReportName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares"), objADOConnection1, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 ' EOF right after opening means the report has no share hosts, and the folder
                 ' collection further down is then skipped.
                 RSfoundERROR = objADORecordSet1.EOF
@@ -151,10 +151,10 @@ Partial Friend Class ArchiveExportForm
                     htHostsList.Add(strHostName, strFolder)
                     objADORecordSet1.MoveNext()
                 Loop
-                DatabaseHelper.CloseRecordset(objADORecordSet1, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordSet1, True)
             End If
 
-            DatabaseHelper.CloseConnection(objADOConnection1)
+            NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection1)
         End If
 
         If Not RSfoundERROR Then
@@ -178,19 +178,19 @@ Partial Friend Class ArchiveExportForm
         SelectedserversList = BuildHostList(strReportName)
         If Not DatabaseHelper.ISEmpty(SelectedserversList) Then
             objADOCon = CreateObject("ADODB.Connection")
-            If DatabaseHelper.OpenConnection(objADOCon, strConnStr) = True Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objADOCon, strConnStr) = True Then
                 objADORs = CreateObject("ADODB.Recordset")
-                If DatabaseHelper.OpenRecordSet(objADORs, "Select * from [tblShares] where [ServerName] in " & SelectedserversList, objADOCon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objADORs, "Select * from [tblShares] where [ServerName] in " & SelectedserversList, objADOCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                     Do While Not objADORs.EOF
                         ' Paths are lower-cased here so they match the collection keys used when a
                         ' folder is edited or saved.
                         AddFolderItem(lvwFolders, LCase(objADORs("Share Path").Value), SharedFolderColl, objADORs("DomainName").Value)
                         objADORs.MoveNext()
                     Loop
-                    DatabaseHelper.CloseRecordset(objADORs, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(objADORs, True)
                 End If
 
-                DatabaseHelper.CloseConnection(objADOCon)
+                NTFSAuditorCommon.mGlob.CloseConnection(objADOCon)
             End If
         End If
 
@@ -211,10 +211,10 @@ Partial Friend Class ArchiveExportForm
         ObjADORs1 = Nothing
 
         objADOCon1 = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(objADOCon1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(objADOCon1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
             ObjADORs1 = CreateObject("ADODB.Recordset")
             ' Unlike LoadHostsForReport, this query does not filter on [Enum Object Type].
-            If DatabaseHelper.OpenRecordSet(ObjADORs1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(ReportName), objADOCon1, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(ObjADORs1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(ReportName), objADOCon1, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 Do While Not ObjADORs1.EOF
 
                     strHostname = ObjADORs1("Host Name").Value
@@ -225,12 +225,12 @@ Partial Friend Class ArchiveExportForm
 
                     ' The "\\" prefix makes each entry match the ServerName form used in
                     ' tblShares.
-                    BuildHostList = BuildHostList & DatabaseHelper.Quotes("\\" & strHostname) & ","
+                    BuildHostList = BuildHostList & NTFSAuditorCommon.mGlob.Quotes("\\" & strHostname) & ","
                     ObjADORs1.MoveNext()
                 Loop
-                DatabaseHelper.CloseRecordset(ObjADORs1, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(ObjADORs1, True)
             End If
-            DatabaseHelper.CloseConnection(objADOCon1)
+            NTFSAuditorCommon.mGlob.CloseConnection(objADOCon1)
         End If
 
         ' Drops the trailing comma and wraps the list for an SQL IN clause. For example, hosts
@@ -373,13 +373,13 @@ Partial Friend Class ArchiveExportForm
 
         ' Every stored row for this report is deleted first, so afterwards the table holds only
         ' the items checked now.
-        DatabaseHelper.Zap("tblSharedFoldersList", ConnStr, "[ReportID] = " & DatabaseHelper.Quotes(strReportName))
+        NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", ConnStr, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName))
 
-        If DatabaseHelper.OpenConnection(ObjADOCon, ConnStr) = True Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(ObjADOCon, ConnStr) = True Then
             ObjADORs = CreateObject("ADODB.Recordset")
             ' The 1=2 filter opens an empty, updatable recordset used only to append rows through
             ' AddNew.
-            If DatabaseHelper.OpenRecordSet(ObjADORs, "Select * from [tblSharedFoldersList] where 1=2", ObjADOCon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(ObjADORs, "Select * from [tblSharedFoldersList] where 1=2", ObjADOCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                 For i = 0 To lvwSharedFolders.Items.Count - 1
                     If lvwSharedFolders.Items.Item(i).Checked = True Then
                         strFolder = lvwSharedFolders.Items(i).Text
@@ -406,9 +406,9 @@ Partial Friend Class ArchiveExportForm
                     End If
                 Next
 
-                DatabaseHelper.CloseRecordset(ObjADORs, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(ObjADORs, True)
             End If
-            DatabaseHelper.CloseConnection(ObjADOCon)
+            NTFSAuditorCommon.mGlob.CloseConnection(ObjADOCon)
         End If
     End Sub
 

@@ -157,7 +157,7 @@ Partial Class ArchiveExportForm
             objRS = CreateObject("ADODB.Recordset")
             ' The 1=2 condition matches no rows. The recordset is opened only to get an updatable,
             ' empty set for AddNew.
-            If OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", objDB, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) = True Then
+            If OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", objDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                 For Each strServer As String In arrSelectedServers
                     strServerName = Nothing
                     strServerName = Mid(strServer, InStr(strServer, "\") + 1)
@@ -330,7 +330,7 @@ Partial Class ArchiveExportForm
         Dim Sql As String = "Select distinct * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(reportname) & " And [Enum Object Type] = " & Quotes(strTabName)
         If OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRS = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(objRS, Sql, objDB, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+            If OpenRecordSet(objRS, Sql, objDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 blnIsEOF = objRS.EOF
                 ' Every matching row overwrites the outputs, so the last row wins. With no rows,
                 ' the ByRef arguments keep the values they came in with.

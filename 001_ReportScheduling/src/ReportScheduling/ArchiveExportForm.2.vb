@@ -201,7 +201,7 @@ Partial Friend Class ArchiveExportForm
         ' leaves the current path unchanged.
         On Error Resume Next
         Dim strPath As String
-        strPath = CStr(DatabaseHelper.ActivateDlg(Me.Handle.ToInt32))
+        strPath = CStr(NTFSAuditorCommon.mGlob.ActivateDlg(Me.Handle.ToInt32))
         If strPath <> "" Then
             txtExportPath.Text = strPath
         Else

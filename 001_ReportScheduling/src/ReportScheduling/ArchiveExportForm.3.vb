@@ -45,8 +45,8 @@ Partial Friend Class ArchiveExportForm
         ' Nothing and ToString throws.
         settings.EmailFormat = ComboBoxSecond.SelectedItem.ToString
         DatabaseHelper.GetPreviousSettings(settings.SMTPServer, settings.FromAddress)
-        settings.MailBody = DatabaseHelper.strmailbody
-        settings.MailSubject = DatabaseHelper.strmailsubject
+        settings.MailBody = NTFSAuditorCommon.mGlob.strmailbody
+        settings.MailSubject = NTFSAuditorCommon.mGlob.strmailsubject
         If CheckBoxFirst.Checked Then
             settings.IsZip = True
         Else
@@ -134,7 +134,7 @@ Partial Friend Class ArchiveExportForm
         ' Criteria are saved only if the criteria dialog marked the report dirty.
         If _currentReport.IsDirty Then
             objRpts = CreateObject("ADODB.Connection")
-            If DatabaseHelper.OpenConnection(objRpts, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Exit Sub
+            If NTFSAuditorCommon.mGlob.OpenConnection(objRpts, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Exit Sub
             Dim strReportname As String = _currentReport.ReportName
             Dim objReports As Object = New NTFSAuditorManager.Reports
             objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
@@ -166,7 +166,7 @@ Partial Friend Class ArchiveExportForm
             stringValue = Nothing
             stringValue1 = Nothing
             Value = Nothing
-            DatabaseHelper.CloseConnection(objRpts)
+            NTFSAuditorCommon.mGlob.CloseConnection(objRpts)
             objReports = Nothing
             ' The node click is raised again so the criteria view shows the newly saved values.
             OnCriteriaNodeClick(tvwCriteriaSettings, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwCriteriaSettings.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))

@@ -174,10 +174,10 @@ Partial Friend Class ArchiveExportForm
 		End If
 
 		db_cn = CreateObject("ADODB.Connection")
-		If DatabaseHelper.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Return
+		If NTFSAuditorCommon.mGlob.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Return
 
 		rsSchedule = CreateObject("ADODB.Recordset")
-		If DatabaseHelper.OpenRecordSet(rsSchedule, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body]," & " [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports" & " Where [TaskName] =  " & DatabaseHelper.Quotes(strTaskName), db_cn, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic) = False Then
+		If NTFSAuditorCommon.mGlob.OpenRecordSet(rsSchedule, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body]," & " [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports" & " Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), db_cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = False Then
 			Return
 		End If
 
@@ -202,13 +202,13 @@ Partial Friend Class ArchiveExportForm
 			_exportOptions.DisplayName = rsSchedule("Display Name").value
 			' Also copies the mail settings into shared DatabaseHelper fields, so code reading
 			' them afterwards sees this task's values.
-			DatabaseHelper.strfromaddress = rsSchedule("From Address").value
-			DatabaseHelper.strmailsubject = rsSchedule("Mail Subject").value
-			DatabaseHelper.strmailbody = rsSchedule("Mail Body").value
-			DatabaseHelper.strmailserver = rsSchedule("SMTP Server").value
+			NTFSAuditorCommon.mGlob.strfromaddress = rsSchedule("From Address").value
+			NTFSAuditorCommon.mGlob.strmailsubject = rsSchedule("Mail Subject").value
+			NTFSAuditorCommon.mGlob.strmailbody = rsSchedule("Mail Body").value
+			NTFSAuditorCommon.mGlob.strmailserver = rsSchedule("SMTP Server").value
 		End If
 
-		DatabaseHelper.CloseRecordset(rsSchedule, True)
+		NTFSAuditorCommon.mGlob.CloseRecordset(rsSchedule, True)
 	End Sub
 
 	''' <summary>
@@ -228,13 +228,13 @@ Partial Friend Class ArchiveExportForm
 
 		db_cn = CreateObject("ADODB.Connection")
 
-		If DatabaseHelper.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+		If NTFSAuditorCommon.mGlob.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
 
 			rstemp = CreateObject("ADODB.Recordset")
 
 			For indx = 0 To CShort(objFolderTree.Nodes.Count - 1)
 
-				rstemp = db_cn.Execute("Select count(*) as FldCount from tblSchedules where " & FieldName & " = " & DatabaseHelper.Quotes(objFolderTree.Nodes(indx).Name))
+				rstemp = db_cn.Execute("Select count(*) as FldCount from tblSchedules where " & FieldName & " = " & NTFSAuditorCommon.mGlob.Quotes(objFolderTree.Nodes(indx).Name))
 				' The count is read only when the returned recordset is open (nonzero State);
 				' otherwise that node counts as valid.
 				If rstemp.state Then
@@ -245,7 +245,7 @@ Partial Friend Class ArchiveExportForm
 					End If
 				End If
 			Next indx
-			DatabaseHelper.CloseConnection(db_cn)
+			NTFSAuditorCommon.mGlob.CloseConnection(db_cn)
 		End If
 		System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 	End Function

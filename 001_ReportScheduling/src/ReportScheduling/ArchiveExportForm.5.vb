@@ -124,7 +124,7 @@ Namespace ReportScheduling
 
                     Else
 
-                        MsgBox(DatabaseHelper.Quotes(Trim(Me.TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "NTFS Security Auditor")
+                        MsgBox(NTFSAuditorCommon.mGlob.Quotes(Trim(Me.TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "NTFS Security Auditor")
 
                     End If
 

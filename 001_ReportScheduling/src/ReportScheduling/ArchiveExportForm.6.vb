@@ -71,7 +71,7 @@ Namespace ReportScheduling
                     If gTaskSettings.Mode = "Create" Then
                         MsgBox("Task created successfully.", MsgBoxStyle.Information, "NTFS Security Auditor")
                     Else
-                        MsgBox(DatabaseHelper.Quotes(Trim(TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information, "NTFS Security Auditor")
+                        MsgBox(NTFSAuditorCommon.mGlob.Quotes(Trim(TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information, "NTFS Security Auditor")
                     End If
                 End If
                 DatabaseHelper.LockWindowUpdate(0)
@@ -226,7 +226,7 @@ Namespace ReportScheduling
             Dim objCmd As Object
             objConn = CreateObject("ADODB.Connection")
             Dim strTaskType As String = CStr(IIf(blnIsStandard, "Standard", "Built-in"))
-            If DatabaseHelper.OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("Schedule")) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("Schedule")) Then
                 objCmd = CreateObject("ADODB.Command")
                 objCmd.ActiveConnection = objConn
                 ' This is a positional insert, so tblScheduleMain must have exactly these two
@@ -239,11 +239,11 @@ Namespace ReportScheduling
                 ' 128 is adExecuteNoRecords, since the insert returns no rows.
                 objCmd.Execute(, , 128)
                 objCmd = Nothing
-                DatabaseHelper.CloseConnection(objConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(objConn)
             End If
 ' Reached on both the success path and the error path, so the connection is closed either way.
 ExitHandler:
-            DatabaseHelper.CloseConnection(objConn)
+            NTFSAuditorCommon.mGlob.CloseConnection(objConn)
             Exit Sub
 ErrorHandler:
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "frmArchiveExport", "SaveTaskInDB")
@@ -418,10 +418,10 @@ ErrorHandler:
             _currentReport = Nothing
             _exportOptions = Nothing
             _mailSettingsForm = Nothing
-            DatabaseHelper.strfromaddress = String.Empty
-            DatabaseHelper.strmailbody = String.Empty
-            DatabaseHelper.strmailserver = String.Empty
-            DatabaseHelper.strmailsubject = String.Empty
+            NTFSAuditorCommon.mGlob.strfromaddress = String.Empty
+            NTFSAuditorCommon.mGlob.strmailbody = String.Empty
+            NTFSAuditorCommon.mGlob.strmailserver = String.Empty
+            NTFSAuditorCommon.mGlob.strmailsubject = String.Empty
             Call ClearCollection(_folderCache)
             Call ClearCollection(_criteriaCache)
 

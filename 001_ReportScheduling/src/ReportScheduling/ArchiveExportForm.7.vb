@@ -24,7 +24,7 @@ Partial Friend Class ArchiveExportForm
         varConn = CreateObject("ADODB.Connection")
         If OpenConnection(varConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             varRS = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(varRS, "Select * from tblScheduledReports", varConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+            If OpenRecordSet(varRS, "Select * from tblScheduledReports", varConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                 With varRS
                     Do While Not .EOF
                         ' Find matches on the node's Name (its key), not its Text, and with True
@@ -207,7 +207,7 @@ Partial Friend Class ArchiveExportForm
         strQry = "Select * from tblSchedules where [STab] = " & Quotes(strSTab)
         If OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRS = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(objRS, strQry, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+            If OpenRecordSet(objRS, strQry, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                 With objRS
                     ' Read before the loop, so the placeholder row is added only when the query
                     ' opened and returned no rows. If the connection or recordset fails to open,
@@ -329,7 +329,7 @@ e_Err:
         strQry = "Select * from tblSchedules where [STab] = " & Quotes((strTabCaption))
         If OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRS = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(objRS, strQry, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+            If OpenRecordSet(objRS, strQry, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                 With objRS
                     bEmptyResultSet = .EOF
                     Do While Not .EOF

@@ -12,14 +12,14 @@ Partial Friend Class ArchiveExportForm
         Dim adoCon As Object = Nothing
         Dim adoRs As Object = Nothing
         adoCon = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(adoCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(adoCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             adoRs = CreateObject("ADODB.Recordset")
             ' The 1=2 filter returns no rows. The recordset is opened only so that AddNew has the
             ' table's columns.
-            If DatabaseHelper.OpenRecordSet(adoRs, "Select * from tblScheduledReports where 1=2", adoCon, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(adoRs, "Select * from tblScheduledReports where 1=2", adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                 If blnisBothReports Then
                     Dim strsql As String
-                    strsql = "Select [Report Name] from tblScheduledReports where [Report Name] = " & DatabaseHelper.Quotes(mszHandMString)
+                    strsql = "Select [Report Name] from tblScheduledReports where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszHandMString)
                     ' The shared-report row is inserted only when none exists by that name, so
                     ' existing settings for it are left untouched.
                     If Not DatabaseHelper.HasData(strsql, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
@@ -49,7 +49,7 @@ Partial Friend Class ArchiveExportForm
                     ArryAddresses = GetEmailAddress(_exportOptions.SentAddress)
                     ' Delete-then-insert keeps exactly one row per report name with the current
                     ' export options.
-                    adoCon.Execute("Delete from tblScheduledReports where [Report Name] = " & DatabaseHelper.Quotes(mszHandMString))
+                    adoCon.Execute("Delete from tblScheduledReports where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszHandMString))
                     adoRs.AddNew()
                     adoRs("Report Name") = mszHandMString
                     adoRs("Export") = IIf(_exportOptions.ExportReport = True, "Y", "N")
@@ -77,10 +77,10 @@ Partial Friend Class ArchiveExportForm
                         strSendIDs = _exportOptions.SentAddress
                     End If
                     adoRs("To Address") = strSendIDs
-                    adoRs("From Address") = DatabaseHelper.strfromaddress
-                    adoRs("Mail Subject") = DatabaseHelper.strmailsubject
-                    adoRs("Mail Body") = DatabaseHelper.strmailbody
-                    adoRs("SMTP Server") = DatabaseHelper.strmailserver
+                    adoRs("From Address") = NTFSAuditorCommon.mGlob.strfromaddress
+                    adoRs("Mail Subject") = NTFSAuditorCommon.mGlob.strmailsubject
+                    adoRs("Mail Body") = NTFSAuditorCommon.mGlob.strmailbody
+                    adoRs("SMTP Server") = NTFSAuditorCommon.mGlob.strmailserver
                     If _exportOptions.IsZip Then
                         adoRs("Is Zip") = "Y"
                     Else
@@ -94,9 +94,9 @@ Partial Friend Class ArchiveExportForm
                     ' Cleared only on this replace path, after the row is written.
                     _exportOptions.IsDirty = False
                 End If
-                DatabaseHelper.CloseRecordset(adoRs, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(adoRs, True)
             End If
-            DatabaseHelper.CloseConnection(adoCon)
+            NTFSAuditorCommon.mGlob.CloseConnection(adoCon)
         End If
     End Sub
     Private Function LoadDefaultSchedule(ByRef o As ScheduledTaskSettings) As Boolean

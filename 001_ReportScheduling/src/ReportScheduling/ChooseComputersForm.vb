@@ -60,7 +60,7 @@ Friend Class ChooseComputersForm
 
             Case "frmSchedule"
                 DatabaseHelper.FillTreeWithDomains(tvwEnterprise, False, True, "unchecked", False)
-                Me.Text = "Select Domains/Servers for " & DatabaseHelper.Quotes(gstrTaskName)
+                Me.Text = "Select Domains/Servers for " & NTFSAuditorCommon.mGlob.Quotes(gstrTaskName)
 
                 If GStr_DomLst <> "" Then
                     ' Entries containing a backslash are only recorded in tvSel. Entries without
@@ -82,7 +82,7 @@ Friend Class ChooseComputersForm
                 tvwEnterprise.ShowLines = True
                 tvwEnterprise.ShowPlusMinus = True
                 DatabaseHelper.FillTreeWithComputers(tvwEnterprise, Nothing, False, "uncheckednew", GStrDomainName, False)
-                Me.Text = "Select Servers for " & DatabaseHelper.Quotes(GStrDomainName)
+                Me.Text = "Select Servers for " & NTFSAuditorCommon.mGlob.Quotes(GStrDomainName)
 
                 If GStr_SrcFrmName = "frmSelectHosts" Then
                     objLst = frmSelectHosts.lstFavourites

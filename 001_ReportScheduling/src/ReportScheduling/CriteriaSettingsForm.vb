@@ -98,16 +98,16 @@ Partial Friend Class CriteriaSettingsForm
                 XCon = CreateObject("ADODB.Connection")
                 XRS = CreateObject("ADODB.Recordset")
 
-                Result = DatabaseHelper.OpenConnection(XCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                Result = NTFSAuditorCommon.mGlob.OpenConnection(XCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
                 If Result Then
-                    Res = DatabaseHelper.OpenRecordSet(XRS, "Select * from tbltCustomList where ReportID = " & DatabaseHelper.Quotes(nReportName), XCon, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                    Res = NTFSAuditorCommon.mGlob.OpenRecordSet(XRS, "Select * from tbltCustomList where ReportID = " & NTFSAuditorCommon.mGlob.Quotes(nReportName), XCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
                 End If
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 Result = DatabaseHelper.OpenDBConnectionEx(XCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 Dim TableResName As String = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
                 ' On SQL Server the table name is prefixed with the resolved table name for
                 ' TempScheduleInfo.
-                If Result Then Res = mGlob.OpenRecordsetEx(XCon, XRS, ("Select * from [" & TableResName & "tbltCustomList") & "] where ReportID = " & DatabaseHelper.Quotes(nReportName))
+                If Result Then Res = mGlob.OpenRecordsetEx(XCon, XRS, ("Select * from [" & TableResName & "tbltCustomList") & "] where ReportID = " & NTFSAuditorCommon.mGlob.Quotes(nReportName))
             End If
 
             If Result Then
@@ -125,7 +125,7 @@ Partial Friend Class CriteriaSettingsForm
                         XRS.MoveNext()
                     Loop
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        DatabaseHelper.CloseRecordset(XRS)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(XRS)
                     ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         DatabaseHelper.CloseRecordsetEx(XRS)
                     End If
@@ -134,7 +134,7 @@ Partial Friend Class CriteriaSettingsForm
                 ' The connection is closed only when it opened, using the close helper for the
                 ' active backend.
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseConnection(XCon)
+                    NTFSAuditorCommon.mGlob.CloseConnection(XCon)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     DatabaseHelper.CloseDBConnectionEx(XCon)
                 End If
@@ -318,8 +318,8 @@ Partial Friend Class CriteriaSettingsForm
         Dim RptName As String = gReportSettings.ReportName
         ' Node names are the lowercased text, so the delete compares against lcase of the stored
         ' columns. The group is also removed from the saved Criteria2 selections.
-        DatabaseHelper.Zap("tbltCustomList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "ReportID = " & DatabaseHelper.Quotes(RptName) & " and lcase(NodeText) = " & DatabaseHelper.Quotes(CurKey))
-        DatabaseHelper.Zap("tblCriteria2", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "ReportID = " & DatabaseHelper.Quotes(RptName) & " and lcase(Criteria2) = " & DatabaseHelper.Quotes(CurKey))
+        NTFSAuditorCommon.mGlob.Zap("tbltCustomList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "ReportID = " & NTFSAuditorCommon.mGlob.Quotes(RptName) & " and lcase(NodeText) = " & NTFSAuditorCommon.mGlob.Quotes(CurKey))
+        NTFSAuditorCommon.mGlob.Zap("tblCriteria2", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "ReportID = " & NTFSAuditorCommon.mGlob.Quotes(RptName) & " and lcase(Criteria2) = " & NTFSAuditorCommon.mGlob.Quotes(CurKey))
 
         tvwAccounts.SelectedNode = tvwAccounts.Nodes(NextNodeKey)
 

@@ -61,19 +61,19 @@ FillOnly:
         ' Only backend 0 (local) or 1 (SQL Server) opens a connection. For any other value nothing
         ' is saved and the form just closes.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-            bConnStat = DatabaseHelper.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("CustomView"))
+            bConnStat = NTFSAuditorCommon.mGlob.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("CustomView"))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             bConnStat = DatabaseHelper.OpenDBConnectionEx(pConnectionD, StartupHelpers.GObj_DataHandler.SingleSQLDbName("CustomView"))
             strPrefix = StartupHelpers.GObj_DataHandler.GetTableResName("CustomView")
         End If
         If bConnStat Then
-            sSql = "Select * from [" & strPrefix & "tblCustomView] Where RLevel=" & DatabaseHelper.Quotes(strViewRtype) & " And STab=" & DatabaseHelper.Quotes(strViewTab)
+            sSql = "Select * from [" & strPrefix & "tblCustomView] Where RLevel=" & NTFSAuditorCommon.mGlob.Quotes(strViewRtype) & " And STab=" & NTFSAuditorCommon.mGlob.Quotes(strViewTab)
             ' An empty domain or host adds no filter, so the lookup then keys only on level, tab
             ' and the other name. This must match the query in FillCustomFields.
-            sSql = sSql & IIf(Len(strViewDomain) = 0, "", " And [Domain Name]=" & DatabaseHelper.Quotes(strViewDomain))
-            sSql = sSql & IIf(Len(strViewHost) = 0, "", " And [Host Name]=" & DatabaseHelper.Quotes(strViewHost))
+            sSql = sSql & IIf(Len(strViewDomain) = 0, "", " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(strViewDomain))
+            sSql = sSql & IIf(Len(strViewHost) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(strViewHost))
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                bRecordSetStatus = DatabaseHelper.OpenRecordSet(pRecordSet, sSql, pConnectionD, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockPessimistic)
+                bRecordSetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(pRecordSet, sSql, pConnectionD, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             Else
                 bRecordSetStatus = NTFSAuditorCommon.mGlob.OpenRecordsetEx(pConnectionD, pRecordSet, sSql)
             End If
@@ -107,14 +107,14 @@ FillOnly:
                     End If
                 End If
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(pRecordSet, False)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(pRecordSet, False)
                 Else
                     DatabaseHelper.CloseRecordsetEx(pRecordSet)
                 End If
             End If
 
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(pConnectionD)
+                NTFSAuditorCommon.mGlob.CloseConnection(pConnectionD)
             Else
                 DatabaseHelper.CloseDBConnectionEx(pConnectionD)
             End If
@@ -132,7 +132,7 @@ FillOnly:
 Leave:
         If Not pRecordSet Is Nothing Then
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseRecordset(pRecordSet, False)
+                NTFSAuditorCommon.mGlob.CloseRecordset(pRecordSet, False)
             Else
                 DatabaseHelper.CloseRecordsetEx(pRecordSet)
             End If
@@ -140,7 +140,7 @@ Leave:
         End If
         If Not pConnectionD Is Nothing Then
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(pConnectionD)
+                NTFSAuditorCommon.mGlob.CloseConnection(pConnectionD)
             Else
                 DatabaseHelper.CloseDBConnectionEx(pConnectionD)
             End If
@@ -207,8 +207,8 @@ ErrHand:
 	
     Private Sub FillRecordset()
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-            DatabaseHelper.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("."))
-            DatabaseHelper.OpenRecordSet(pRecordSet, StrFind, pConnectionD, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+            NTFSAuditorCommon.mGlob.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("."))
+            NTFSAuditorCommon.mGlob.OpenRecordSet(pRecordSet, StrFind, pConnectionD, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenDBConnectionEx(pConnectionD, StartupHelpers.GObj_DataHandler.SingleSQLDbName(".")) Then
                 NTFSAuditorCommon.mGlob.OpenRecordsetEx(pConnectionD, pRecordSet, StrFind)
@@ -228,7 +228,7 @@ ErrHand:
             lCount = lCount + 1
         End While
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-            DatabaseHelper.CloseRecordset(pRecordSet, False)
+            NTFSAuditorCommon.mGlob.CloseRecordset(pRecordSet, False)
         Else
             DatabaseHelper.CloseRecordsetEx(pRecordSet)
         End If
@@ -245,12 +245,12 @@ ErrHand:
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             strPrefix = StartupHelpers.GObj_DataHandler.GetTableResName("CustomView")
         End If
-        sSql = "Select SFields from [" & strPrefix & "tblCustomView] Where RLevel=" & DatabaseHelper.Quotes(strViewRtype) & " And STab=" & DatabaseHelper.Quotes(strViewTab)
-        sSql = sSql & IIf(Len(strViewDomain) = 0, "", " And [Domain Name]=" & DatabaseHelper.Quotes(strViewDomain))
-        sSql = sSql & IIf(Len(strViewHost) = 0, "", " And [Host Name]=" & DatabaseHelper.Quotes(strViewHost))
+        sSql = "Select SFields from [" & strPrefix & "tblCustomView] Where RLevel=" & NTFSAuditorCommon.mGlob.Quotes(strViewRtype) & " And STab=" & NTFSAuditorCommon.mGlob.Quotes(strViewTab)
+        sSql = sSql & IIf(Len(strViewDomain) = 0, "", " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(strViewDomain))
+        sSql = sSql & IIf(Len(strViewHost) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(strViewHost))
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-            DatabaseHelper.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("CustomView"))
-            DatabaseHelper.OpenRecordSet(pRecordSet, sSql, pConnectionD, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+            NTFSAuditorCommon.mGlob.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("CustomView"))
+            NTFSAuditorCommon.mGlob.OpenRecordSet(pRecordSet, sSql, pConnectionD, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenDBConnectionEx(pConnectionD, StartupHelpers.GObj_DataHandler.SingleSQLDbName("CustomView")) Then
                 NTFSAuditorCommon.mGlob.OpenRecordsetEx(pConnectionD, pRecordSet, sSql)
@@ -269,7 +269,7 @@ ErrHand:
             pRecordSet.MoveNext()
         End While
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-            DatabaseHelper.CloseRecordset(pRecordSet, False)
+            NTFSAuditorCommon.mGlob.CloseRecordset(pRecordSet, False)
         Else
             DatabaseHelper.CloseRecordsetEx(pRecordSet)
         End If

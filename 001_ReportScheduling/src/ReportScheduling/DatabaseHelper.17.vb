@@ -170,7 +170,7 @@ Partial Module DatabaseHelper
             Dim pdbNAme As String = "ARKInfo.src"
             If OpenConnection(psconn, NTFSAuditorCommon.mGlob.CurrentPath(pdbNAme, True)) Then
                 sqlstring = "Select * from [tblPrimaryKeyList] where [Report Name]=" & Quotes(ReportName)
-                If (OpenRecordSet(psrs, sqlstring, psconn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+                If (OpenRecordSet(psrs, sqlstring, psconn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                     ' Only the first matching row is read. More rows for the same report are
                     ' ignored.
                     If Not (psrs.Eof) Then

@@ -68,21 +68,21 @@ Friend Class DomainSelectionForm
         If DatabaseHelper.ISEmpty(sDomainName) Then Exit Sub
 
         ' A name already in the evaluation list ends here with no prompt and no save.
-        If DatabaseHelper.LookupEvaluationDomainList(sDomainName, NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList) Then Exit Sub
+        If NTFSAuditorCommon.mGlob.LookupEvaluationDomainList(sDomainName, NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList) Then Exit Sub
 
         ' DefaultButton2 makes No the default, so pressing Enter does not commit the single trial
         ' domain.
-        If MsgBox("This evaluation version of NTFS Security Auditor generates reports for a single domain only. The domain you select now will be the only domain used by this application for evaluation purposes." & vbCrLf & vbCrLf & "Do you wish to select " & DatabaseHelper.Quotes(sDomainName) & " domain for evaluating NTFS Security Auditor?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "NTFS Security Auditor") = MsgBoxResult.Yes Then
+        If MsgBox("This evaluation version of NTFS Security Auditor generates reports for a single domain only. The domain you select now will be the only domain used by this application for evaluation purposes." & vbCrLf & vbCrLf & "Do you wish to select " & NTFSAuditorCommon.mGlob.Quotes(sDomainName) & " domain for evaluating NTFS Security Auditor?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "NTFS Security Auditor") = MsgBoxResult.Yes Then
 
             If Not m_oDomainSelectionObject Is Nothing Then
 
                 ' The in-memory list and the selection object change only after the save succeeds;
                 ' on failure the dialog stays open for another try.
-                If Not DatabaseHelper.SaveEvaluationDomainName(sDomainName) Then
+                If Not NTFSAuditorCommon.mGlob.SaveEvaluationDomainName(sDomainName) Then
                     MsgBox("An error occurred saving your settings.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "NTFS Security Auditor")
                 Else
 
-                    DatabaseHelper.UpdateAppEvalDomainList(NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList, sDomainName)
+                    NTFSAuditorCommon.mGlob.UpdateAppEvalDomainList(NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList, sDomainName)
                     m_oDomainSelectionObject.DomainName = sDomainName
                     m_oDomainSelectionObject.IsDialogCanceled = False
                     Me.Close()
@@ -191,16 +191,16 @@ ErrorHandler:
             oConnection = CreateObject("ADODB.Connection")
             oRecordSet = CreateObject("ADODB.Recordset")
 
-            bConnOpen = DatabaseHelper.OpenConnection(oConnection, mGlob.CurrentPath("ARKMain.lst", True))
+            bConnOpen = NTFSAuditorCommon.mGlob.OpenConnection(oConnection, mGlob.CurrentPath("ARKMain.lst", True))
 
             If bConnOpen = True Then
                 ' Normal enumeration reads tblDomains; any other mode reads tblADDomains.
                 If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
 
-                    bRSOpen = DatabaseHelper.OpenRecordSet(oRecordSet, "Select * from [" & "tblDomains" & "]", oConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    bRSOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordSet, "Select * from [" & "tblDomains" & "]", oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 Else
 
-                    bRSOpen = DatabaseHelper.OpenRecordSet(oRecordSet, "Select * from [" & "tblADDomains" & "]", oConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    bRSOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordSet, "Select * from [" & "tblADDomains" & "]", oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 End If
 
             End If
@@ -258,8 +258,8 @@ CleanUp:
         ' re-evaluated through SelectedIndexChanged.
         If cboDomain.Items.Count Then cboDomain.SelectedIndex = 0
 
-        DatabaseHelper.CloseRecordset(oRecordSet, True)
-        DatabaseHelper.CloseConnection(oConnection)
+        NTFSAuditorCommon.mGlob.CloseRecordset(oRecordSet, True)
+        NTFSAuditorCommon.mGlob.CloseConnection(oConnection)
 
         Exit Sub
 

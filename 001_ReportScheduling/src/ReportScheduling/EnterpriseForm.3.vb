@@ -90,7 +90,7 @@ Partial Friend Class EnterpriseForm
                         ''Allow single selection
                         If Not (tvwEnterprise.SelectedNode Is Nothing) Then
 
-                            If (DatabaseHelper.IsValidHostSelection(tvwEnterprise.SelectedNode)) = False Then
+                            If (NTFSAuditorCommon.mGlob.IsValidHostSelection(tvwEnterprise.SelectedNode)) = False Then
 
                                 DatabaseHelper.ShowAppEvalDomainRestrictionMessage()
                                 Exit Sub
@@ -212,7 +212,7 @@ Partial Friend Class EnterpriseForm
                         ' apply, so no step below receives an unset type.
                         If DatabaseHelper.GetScanProfileType(strTemp, lenumProfileType) = False Then
 
-                            VB.MsgBox("Unable to retrive profile type for " & DatabaseHelper.Quotes(strTemp) & ". The profile cannot be applied.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+                            VB.MsgBox("Unable to retrive profile type for " & NTFSAuditorCommon.mGlob.Quotes(strTemp) & ". The profile cannot be applied.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                             Exit Sub
 
                         End If
@@ -258,7 +258,7 @@ Partial Friend Class EnterpriseForm
 
                             If DatabaseHelper.GetScanProfileType(strTemp, lenumProfileType) = False Then
 
-                                VB.MsgBox("Unable to retrive profile type for " & DatabaseHelper.Quotes(strTemp) & ". The profile cannot be applied.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+                                VB.MsgBox("Unable to retrive profile type for " & NTFSAuditorCommon.mGlob.Quotes(strTemp) & ". The profile cannot be applied.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                                 Exit Sub
 
                             End If
@@ -304,7 +304,7 @@ Partial Friend Class EnterpriseForm
 
                                 If DatabaseHelper.GetScanProfileType(strTemp, lenumProfileType) = False Then
 
-                                    VB.MsgBox("Unable to retrive profile type for " & DatabaseHelper.Quotes(strTemp) & ". The profile cannot be applied.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+                                    VB.MsgBox("Unable to retrive profile type for " & NTFSAuditorCommon.mGlob.Quotes(strTemp) & ". The profile cannot be applied.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                                     Exit Sub
 
                                 End If
@@ -408,7 +408,7 @@ Partial Friend Class EnterpriseForm
 
                                 If DatabaseHelper.GetScanProfileType(strTemp, lenumProfileType) = False Then
 
-                                    VB.MsgBox("Unable to retrive profile type for " & DatabaseHelper.Quotes(strTemp) & ". The profile cannot be applied.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+                                    VB.MsgBox("Unable to retrive profile type for " & NTFSAuditorCommon.mGlob.Quotes(strTemp) & ". The profile cannot be applied.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                                     Exit Sub
 
                                 End If

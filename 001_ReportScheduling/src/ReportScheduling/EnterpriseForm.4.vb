@@ -29,7 +29,7 @@ Partial Friend Class EnterpriseForm
         ' nothing is saved.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
             objConnection = CreateObject("ADODB.Connection")
-            blnConnected = DatabaseHelper.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            blnConnected = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             blnConnected = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -47,7 +47,7 @@ Partial Friend Class EnterpriseForm
                     ' Existing rows for the tab are removed first so the save replaces the host
                     ' list rather than appending to it. The value 128 is ADO's adExecuteNoRecords,
                     ' since the delete returns no rows.
-                    objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(strTab), , CShort(128))
+                    objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , CShort(128))
                 End If
                 ' This runs for every tab, including a trust tab skipped above, so that tab's host
                 ' input option is still updated.
@@ -57,7 +57,7 @@ Partial Friend Class EnterpriseForm
                     ' The 1=2 filter opens an empty recordset that only supplies the table schema
                     ' for AddNew. The table is named without the prefix here because the prefix is
                     ' set only for the SQL back end.
-                    blnRecordsetOpen = DatabaseHelper.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                     blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConnection, objRecordset, "Select * from [" & strTablePrefix & "tblSchedules] where 1=2")
                 End If
@@ -100,14 +100,14 @@ Partial Friend Class EnterpriseForm
                     ' A new recordset is created and closed for each report, using the close call
                     ' that matches the back end that opened it.
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                        DatabaseHelper.CloseRecordset(objRecordset, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRecordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRecordset)
                     End If
                 End If
             Next intReport
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(objConnection)
+                NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             Else
                 DatabaseHelper.CloseDBConnectionEx(objConnection)
             End If
@@ -129,7 +129,7 @@ Partial Friend Class EnterpriseForm
         Dim strTablePrefix As String = String.Empty
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
             objConnection = CreateObject("ADODB.Connection")
-            blnConnected = DatabaseHelper.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            blnConnected = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             blnConnected = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -137,11 +137,11 @@ Partial Friend Class EnterpriseForm
         If blnConnected Then
             For intReport = 0 To reportsTree.Nodes.Count - 1
                 strTab = reportsTree.Nodes(intReport).Name
-                objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(strTab), , CShort(128))
+                objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , CShort(128))
                 DatabaseHelper.SaveReportHostInputOption(strTab, Nothing, True, hostInputOption, profileName, hostListType)
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     objRecordset = CreateObject("ADODB.Recordset")
-                    blnRecordsetOpen = DatabaseHelper.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                     blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConnection, objRecordset, "Select * from [" & strTablePrefix & "tblSchedules] where 1=2")
                 End If
@@ -167,14 +167,14 @@ Partial Friend Class EnterpriseForm
                         End If
                     Next intHost
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                        DatabaseHelper.CloseRecordset(objRecordset, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRecordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRecordset)
                     End If
                 End If
             Next intReport
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(objConnection)
+                NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             Else
                 DatabaseHelper.CloseDBConnectionEx(objConnection)
             End If

@@ -22,7 +22,7 @@ Namespace ReportScheduling
             ' nothing and saves no input option.
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
-                isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -39,13 +39,13 @@ Namespace ReportScheduling
                     ' adExecuteNoRecords option, since the delete returns no rows. The delete has
                     ' already run if the recordset then fails to open, which leaves this report
                     ' with no hosts for this object type.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         recordset = CreateObject("ADODB.Recordset")
                         ' The 1=2 filter matches no rows, so this opens an empty recordset that
                         ' only carries the table's columns for AddNew. In ADO mode tablePrefix is
                         ' always empty, so the unprefixed table name refers to the same table.
-                        isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                        isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                     ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                     End If
@@ -66,14 +66,14 @@ Namespace ReportScheduling
                         ' The recordset is closed for each report, and a new one is opened for the
                         ' next report.
                         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                            DatabaseHelper.CloseRecordset(recordset, True)
+                            NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
                         Else
                             DatabaseHelper.CloseRecordsetEx(recordset)
                         End If
                     End If
                 Next
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseConnection(connection)
+                    NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If
@@ -103,7 +103,7 @@ Namespace ReportScheduling
 
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
-                isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -114,12 +114,12 @@ Namespace ReportScheduling
                     reportName = reportTree.Nodes(reportIndex).name
                     ' Deleting first keeps each report's rows equal to the current list, so a
                     ' repeat save adds no duplicates.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         recordset = CreateObject("ADODB.Recordset")
                         ' The 1=2 filter opens an empty recordset used only for AddNew.
                         ' tablePrefix is empty in ADO mode, so this is the same table.
-                        isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                        isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                     ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                     End If
@@ -135,14 +135,14 @@ Namespace ReportScheduling
                             recordset.Update()
                         Next
                         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                            DatabaseHelper.CloseRecordset(recordset, True)
+                            NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
                         Else
                             DatabaseHelper.CloseRecordsetEx(recordset)
                         End If
                     End If
                 Next
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseConnection(connection)
+                    NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If
@@ -224,9 +224,9 @@ ErrHandler:
                 ' Nothing throws. Search reports use the Power Search database and all other
                 ' reports use Reports.
                 If gobjReportInfo.IsSearchReport = False Then
-                    isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
+                    isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                 Else
-                    isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                    isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
                 End If
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If gobjReportInfo.IsSearchReport = False Then
@@ -242,19 +242,19 @@ ErrHandler:
                 reportName = reportNameValue
 
                 If gobjReportInfo.IsSearchReport = False Then
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                 Else
                     ' Search reports are matched by TaskName, not by report name. Every row
                     ' inserted below gets TaskName from TempReportName, so this delete finds the
                     ' rows from the previous save.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                 End If
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     recordset = CreateObject("ADODB.Recordset")
                     ' The 1=2 filter matches no rows, so the recordset only supplies the table's
                     ' columns for AddNew.
-                    isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                 End If
@@ -276,13 +276,13 @@ ErrHandler:
                         recordset.Update()
                     Next
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        DatabaseHelper.CloseRecordset(recordset, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(recordset)
                     End If
                 End If
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseConnection(connection)
+                    NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If
@@ -310,9 +310,9 @@ ErrHandler:
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
                 If gobjReportInfo.IsSearchReport = False Then
-                    isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
+                    isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                 Else
-                    isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                    isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
                 End If
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If gobjReportInfo.IsSearchReport = False Then
@@ -328,16 +328,16 @@ ErrHandler:
                 reportName = reportNameValue
 
                 If gobjReportInfo.IsSearchReport = False Then
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                 Else
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                 End If
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     recordset = CreateObject("ADODB.Recordset")
                     ' tablePrefix is always empty in ADO mode, so the unprefixed name is the same
                     ' table.
-                    isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                 End If
@@ -357,13 +357,13 @@ ErrHandler:
                         recordset.Update()
                     Next
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        DatabaseHelper.CloseRecordset(recordset, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(recordset)
                     End If
                 End If
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseConnection(connection)
+                    NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If

@@ -33,7 +33,7 @@ Partial Friend Class EnterpriseForm
 				strFrom = tvwReports.Nodes(intLoop).Name
 				' Deletion runs before SetReportHostInputOption and the insert; if it came after,
 				' the freshly added row would be removed.
-				objAdoCon.Execute("Delete from [" & strReportName & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(strFrom), , 128S)
+				objAdoCon.Execute("Delete from [" & strReportName & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strFrom), , 128S)
 				
 				DatabaseHelper.SetReportHostInputOption(strFrom, Nothing, True, htype, Hstring, stringHostOption)
 				' WHERE 1=2 returns no rows, only the table's columns, so AddNew has an empty
@@ -104,18 +104,18 @@ Error_Handler:
 		' ends prefix the table names with GetTableResName.
 		If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			objAdoCon = CreateObject("ADODB.Connection")
-			blnOpenConnection = DatabaseHelper.OpenConnection(objAdoCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+			blnOpenConnection = NTFSAuditorCommon.mGlob.OpenConnection(objAdoCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 		Else
 			blnOpenConnection = DatabaseHelper.OpenDBConnectionEx(objAdoCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
 			strReportName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
 		End If
 		
 		If blnOpenConnection Then
-			strSqlCmd = "Select * from [" & strReportName & "tblHostsListForObjectEnum] " & "where [TaskName] = " & (DatabaseHelper.Quotes(strReportType))
+			strSqlCmd = "Select * from [" & strReportName & "tblHostsListForObjectEnum] " & "where [TaskName] = " & (NTFSAuditorCommon.mGlob.Quotes(strReportType))
 			
 			If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				objAdoRS = CreateObject("ADODB.Recordset")
-				blnEndOfRecordse = DatabaseHelper.OpenRecordSet(objAdoRS, strSqlCmd, objAdoCon, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+				blnEndOfRecordse = NTFSAuditorCommon.mGlob.OpenRecordSet(objAdoRS, strSqlCmd, objAdoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
 			Else
 				blnEndOfRecordse = mGlob.OpenRecordsetEx(objAdoCon, objAdoRS, strSqlCmd)
 			End If
@@ -157,13 +157,13 @@ Error_Handler:
 					Loop
 				End If
 				If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-					DatabaseHelper.CloseRecordset(objAdoRS, True)
+					NTFSAuditorCommon.mGlob.CloseRecordset(objAdoRS, True)
 				Else
 					DatabaseHelper.CloseRecordsetEx(objAdoRS)
 				End If
 			End If
 			If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-				DatabaseHelper.CloseConnection(objAdoCon)
+				NTFSAuditorCommon.mGlob.CloseConnection(objAdoCon)
 			Else
 				DatabaseHelper.CloseDBConnectionEx(objAdoCon)
 			End If

@@ -72,7 +72,7 @@ Friend Class FilterForm
                 ' raw.
                 lItemData = VB6.GetItemData(cbField, cbField.SelectedIndex)
                 If lItemData = 202 Then
-                    myStr = myStr & DatabaseHelper.Quotes(Me.cbValues.Text)
+                    myStr = myStr & NTFSAuditorCommon.mGlob.Quotes(Me.cbValues.Text)
                 ElseIf lItemData = 7 Then
                     myStr = myStr & "#" & cbValues.Text & "#"
                 Else
@@ -82,13 +82,13 @@ Friend Class FilterForm
                 lItemData = VB6.GetItemData(cbField, cbField.SelectedIndex)
                 ' For SQL Server, every type other than adDate is quoted, including numbers.
                 If lItemData = 200 Then
-                    myStr = myStr & DatabaseHelper.Quotes(cbValues.Text)
+                    myStr = myStr & NTFSAuditorCommon.mGlob.Quotes(cbValues.Text)
 
                 ElseIf lItemData = 7 Then
                     myStr = myStr & "#" & cbValues.Text & "#"
 
                 Else
-                    myStr = myStr & DatabaseHelper.Quotes(cbValues.Text)
+                    myStr = myStr & NTFSAuditorCommon.mGlob.Quotes(cbValues.Text)
                 End If
             End If
 
@@ -253,7 +253,7 @@ Friend Class FilterForm
         Dim SQ_STR As String
         Try
             If ADConnectionManager.BackEndDatabase = 0 Then
-                Call DatabaseHelper.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("."))
+                Call NTFSAuditorCommon.mGlob.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("."))
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 Call DatabaseHelper.OpenDBConnectionEx(mCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("."))
             End If
@@ -288,7 +288,7 @@ Friend Class FilterForm
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                Call DatabaseHelper.OpenRecordSet(mRs, SQ_STR, mCn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                Call NTFSAuditorCommon.mGlob.OpenRecordSet(mRs, SQ_STR, mCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 Call mGlob.OpenRecordsetEx(mCn, mRs, SQ_STR)
             End If
@@ -305,7 +305,7 @@ Friend Class FilterForm
                 mRs.MoveNext()
             End While
             If ADConnectionManager.BackEndDatabase = 0 Then
-                Call DatabaseHelper.CloseRecordset(mRs, False)
+                Call NTFSAuditorCommon.mGlob.CloseRecordset(mRs, False)
             Else
                 Call DatabaseHelper.CloseRecordsetEx(mRs)
             End If
@@ -433,7 +433,7 @@ subexit:
             If ADConnectionManager.BackEndDatabase = 0 Then
                 oConnTemp = CreateObject("ADODB.Connection")
                 oRsTemp = CreateObject("ADODB.RecordSet")
-                nStatus = DatabaseHelper.OpenConnection(oConnTemp, StartupHelpers.GObj_DataHandler.DbName("Filter"))
+                nStatus = NTFSAuditorCommon.mGlob.OpenConnection(oConnTemp, StartupHelpers.GObj_DataHandler.DbName("Filter"))
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 strPath = StartupHelpers.GObj_DataHandler.GetTableResName("Filter")
                 nStatus = DatabaseHelper.OpenDBConnectionEx(oConnTemp, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Filter"))
@@ -442,12 +442,12 @@ subexit:
             If nStatus Then
                 ' Saved filters are keyed by resource and tab, plus domain and host only when
                 ' those are non-empty. Sno restores the list order.
-                strFilterQuery = "Select * from [" & strPath & "tblFilter] Where RLevel=" & DatabaseHelper.Quotes(mStr_Resource) & " And STab=" & DatabaseHelper.Quotes(mStr_Tab)
-                strFilterQuery = strFilterQuery & IIf(Len(m_strDomain) = 0, "", " And [Domain Name]=" & DatabaseHelper.Quotes(m_strDomain))
-                strFilterQuery = strFilterQuery & IIf(Len(mStr_Host) = 0, "", " And [Host Name]=" & DatabaseHelper.Quotes(mStr_Host)) & " Order By Sno"
+                strFilterQuery = "Select * from [" & strPath & "tblFilter] Where RLevel=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Resource) & " And STab=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Tab)
+                strFilterQuery = strFilterQuery & IIf(Len(m_strDomain) = 0, "", " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(m_strDomain))
+                strFilterQuery = strFilterQuery & IIf(Len(mStr_Host) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Host)) & " Order By Sno"
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    nOPened = DatabaseHelper.OpenRecordSet(oRsTemp, strFilterQuery, oConnTemp, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    nOPened = NTFSAuditorCommon.mGlob.OpenRecordSet(oRsTemp, strFilterQuery, oConnTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                     nOPened = mGlob.OpenRecordsetEx(oConnTemp, oRsTemp, strFilterQuery)
                 End If
@@ -463,13 +463,13 @@ subexit:
                 End If
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    Call DatabaseHelper.CloseRecordset(oRsTemp, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(oRsTemp, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(oRsTemp)
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = 0 Then
-                Call DatabaseHelper.CloseConnection(oConnTemp)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(oConnTemp)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(oConnTemp)
             End If
@@ -496,7 +496,7 @@ subexit:
             If ADConnectionManager.BackEndDatabase = 0 Then
                 oConnTemp = CreateObject("ADODB.Connection")
                 oRsTemp = CreateObject("ADODB.RecordSet")
-                nStatus = DatabaseHelper.OpenConnection(oConnTemp, StartupHelpers.GObj_DataHandler.DbName("."))
+                nStatus = NTFSAuditorCommon.mGlob.OpenConnection(oConnTemp, StartupHelpers.GObj_DataHandler.DbName("."))
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 nStatus = DatabaseHelper.OpenDBConnectionEx(oConnTemp, StartupHelpers.GObj_DataHandler.SingleSQLDbName("."))
             End If
@@ -504,7 +504,7 @@ subexit:
             If nStatus = True Then
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    nOPened = DatabaseHelper.OpenRecordSet(oRsTemp, mDefaultQuery, oConnTemp, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    nOPened = NTFSAuditorCommon.mGlob.OpenRecordSet(oRsTemp, mDefaultQuery, oConnTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                     nOPened = mGlob.OpenRecordsetEx(oConnTemp, oRsTemp, mDefaultQuery)
                 End If
@@ -530,13 +530,13 @@ subexit:
                 End If
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    Call DatabaseHelper.CloseRecordset(oRsTemp, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(oRsTemp, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(oRsTemp)
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = 0 Then
-                Call DatabaseHelper.CloseConnection(oConnTemp)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(oConnTemp)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(oConnTemp)
             End If
@@ -577,14 +577,14 @@ subexit:
     Private Sub SaveSettings()
         Dim strPath As String = String.Empty
         If ADConnectionManager.BackEndDatabase = 0 Then
-            Call DatabaseHelper.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("Filter"))
-            Call DatabaseHelper.OpenRecordSet(mRs, "Select * from tblFilter Where RLevel=" & DatabaseHelper.Quotes(mStr_Resource) & " And STab=" & DatabaseHelper.Quotes(mStr_Tab) & " And [Domain Name]=" & DatabaseHelper.Quotes(m_strDomain) & _
-                 IIf(Len(mStr_Host) = 0, "", " And [Host Name]=" & DatabaseHelper.Quotes(mStr_Host)) & " Order By Sno", mCn, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+            Call NTFSAuditorCommon.mGlob.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("Filter"))
+            Call NTFSAuditorCommon.mGlob.OpenRecordSet(mRs, "Select * from tblFilter Where RLevel=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Resource) & " And STab=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Tab) & " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(m_strDomain) & _
+                 IIf(Len(mStr_Host) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Host)) & " Order By Sno", mCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenDBConnectionEx(mCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Filter")) Then
                 strPath = StartupHelpers.GObj_DataHandler.GetTableResName("Filter")
-                Call mGlob.OpenRecordsetEx(mCn, mRs, "Select * from [" & strPath & "tblFilter] Where RLevel=" & DatabaseHelper.Quotes(mStr_Resource) & " And STab=" & DatabaseHelper.Quotes(mStr_Tab) & " And [Domain Name]=" & DatabaseHelper.Quotes(m_strDomain) & _
-                           IIf(Len(mStr_Host) = 0, "", " And [Host Name]=" & DatabaseHelper.Quotes(mStr_Host)) & " Order By Sno")
+                Call mGlob.OpenRecordsetEx(mCn, mRs, "Select * from [" & strPath & "tblFilter] Where RLevel=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Resource) & " And STab=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Tab) & " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(m_strDomain) & _
+                           IIf(Len(mStr_Host) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Host)) & " Order By Sno")
             End If
         End If
 
@@ -608,7 +608,7 @@ subexit:
             mRs.Update()
         Next
         If ADConnectionManager.BackEndDatabase = 0 Then
-            Call DatabaseHelper.CloseRecordset(mRs, False)
+            Call NTFSAuditorCommon.mGlob.CloseRecordset(mRs, False)
         Else
             Call DatabaseHelper.CloseRecordsetEx(mRs)
         End If

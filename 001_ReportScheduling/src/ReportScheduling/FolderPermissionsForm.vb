@@ -393,7 +393,7 @@ Friend Class FolderPermissionsForm
                 Con = CreateObject("ADODB.Connection")
                 rs = CreateObject("ADODB.Recordset")
                 OpenConnection(Con, GObj_DataHandler.DbName("Resources"))
-                OpenRecordSet(rs, "Select * from tblShares where [Host Name] = " & Quotes("\\" & sParent) & " order by [Shares Name]", Con, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                OpenRecordSet(rs, "Select * from tblShares where [Host Name] = " & Quotes("\\" & sParent) & " order by [Shares Name]", Con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                 If OpenDBConnectionEx(Con, GObj_DataHandler.SingleSQLDbName("Resources")) Then
                     NTFSAuditorCommon.mGlob.OpenRecordsetEx(Con, rs, "Select * from [" & GObj_DataHandler.GetTableResName("Resources") & "tblShares] where [Host Name] = " & Quotes("\\" & sParent) & " order by [Shares Name]")

@@ -150,7 +150,7 @@ Partial Friend Class MainForm
 
         ' Makes the progress bar a child of the status bar, so HandleResize places it relative to
         ' the status bar.
-        Call DatabaseHelper.SetParent(vssProgBar.Handle.ToInt32, SbrMain.Handle.ToInt32)
+        Call NTFSAuditorCommon.mGlob.SetParent(vssProgBar.Handle.ToInt32, SbrMain.Handle.ToInt32)
 
         Call HidePbar()
         Call LoadReportTree()
@@ -197,7 +197,7 @@ Partial Friend Class MainForm
 
         ' On a first-time load the wizard is always shown. After that it is shown only when the
         ' saved setting is "Y".
-        If DatabaseHelper.IsFirstTimeLoad = False Then
+        If NTFSAuditorCommon.mGlob.IsFirstTimeLoad = False Then
             If DatabaseHelper.GetStartupWizardSetting(strStartupWiz, "") = True Then
                 If VB.IIf(strStartupWiz = "Y", True, False) Then
                     Me.StartupWizardMenuItem.Checked = True
@@ -290,7 +290,7 @@ show_err:
 
         ' With no report window open, all output actions are disabled. Otherwise refresh needs at
         ' least one column, and print, preview, export and email need at least one row.
-        If DatabaseHelper.GI_ActiveWindows = 0 Then
+        If NTFSAuditorCommon.mGlob.GI_ActiveWindows = 0 Then
             MnuReportRefresh.Enabled = False
             print.Enabled = False
             MnuReportPrint.Enabled = False

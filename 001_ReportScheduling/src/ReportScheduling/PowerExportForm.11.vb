@@ -41,17 +41,17 @@ Partial Friend Class PowerExportForm
         ' connection opens and nothing is loaded.
         If ADConnectionManager.BackEndDatabase = 0 Then
             objTempConnection = CreateObject("ADODB.Connection")
-            blnTempConnectionOpen = DatabaseHelper.OpenConnection(objTempConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            blnTempConnectionOpen = NTFSAuditorCommon.mGlob.OpenConnection(objTempConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             blnTempConnectionOpen = DatabaseHelper.OpenDBConnectionEx(objTempConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strDBPath = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
 
-        strsql = "Select * from [" & strDBPath & "tblSharedFoldersList] where " & "[ReportID] = " & DatabaseHelper.Quotes(strREportID)
+        strsql = "Select * from [" & strDBPath & "tblSharedFoldersList] where " & "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strREportID)
         If blnTempConnectionOpen Then
             If ADConnectionManager.BackEndDatabase = 0 Then
                 objTempRecordSet = CreateObject("ADODB.Recordset")
-                blnTempRecordSetOpen = DatabaseHelper.OpenRecordSet(objTempRecordSet, strsql, objTempConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnTempRecordSetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objTempRecordSet, strsql, objTempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnTempRecordSetOpen = mGlob.OpenRecordsetEx(objTempConnection, objTempRecordSet, strsql)
             End If
@@ -141,7 +141,7 @@ Partial Friend Class PowerExportForm
                 ' Each recordset and connection is closed with the helper that matches the backend
                 ' that opened it.
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    Call DatabaseHelper.CloseRecordset(objTempRecordSet, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objTempRecordSet, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objTempRecordSet)
                 End If
@@ -149,7 +149,7 @@ Partial Friend Class PowerExportForm
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                Call DatabaseHelper.CloseConnection(objTempConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objTempConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objTempConnection)
             End If
@@ -459,18 +459,18 @@ Partial Friend Class PowerExportForm
 
         If ADConnectionManager.BackEndDatabase = 0 Then
             objTempConnection = CreateObject("ADODB.Connection")
-            blnTempConnectionOpen = DatabaseHelper.OpenConnection(objTempConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            blnTempConnectionOpen = NTFSAuditorCommon.mGlob.OpenConnection(objTempConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             blnTempConnectionOpen = DatabaseHelper.OpenDBConnectionEx(objTempConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strDBPath = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
 
-        strsql = "Select * from [" & strDBPath & "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(strReportID) & _
-        " And [Enum Object Type] = " & DatabaseHelper.Quotes(strObjectType)
+        strsql = "Select * from [" & strDBPath & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & _
+        " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strObjectType)
         If blnTempConnectionOpen Then
             If ADConnectionManager.BackEndDatabase = 0 Then
                 objTempRecordSet = CreateObject("ADODB.Recordset")
-                blnTempRecordSetOpen = DatabaseHelper.OpenRecordSet(objTempRecordSet, strsql, objTempConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnTempRecordSetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objTempRecordSet, strsql, objTempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnTempRecordSetOpen = mGlob.OpenRecordsetEx(objTempConnection, objTempRecordSet, strsql)
             End If
@@ -494,7 +494,7 @@ Partial Friend Class PowerExportForm
                 Loop
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    Call DatabaseHelper.CloseRecordset(objTempRecordSet, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objTempRecordSet, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objTempRecordSet)
                 End If
@@ -502,7 +502,7 @@ Partial Friend Class PowerExportForm
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                Call DatabaseHelper.CloseConnection(objTempConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objTempConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objTempConnection)
             End If

@@ -66,7 +66,7 @@ Partial Friend Class PowerExportForm
         If blnOpenObj Then
             If ADConnectionManager.BackEndDatabase = 0 Then
                 RsReportsSRs = CreateObject("ADODB.Recordset")
-                blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), ConnTempScheduleInfo, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ' On Access the status table is read unprefixed. The caller's strDatabase prefix
                 ' applies only on SQL Server.
                 strDatabase = String.Empty
@@ -131,9 +131,9 @@ Partial Friend Class PowerExportForm
                 ' count, which the array size below depends on. A forward-only server cursor can
                 ' report -1 instead.
                 RsReportsSRs.CursorLocation = 3
-                blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), ConnTempScheduleInfo, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-                blnTableFound = OpenRecordsetEx_WithLocation(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), DatabaseHelper.CursorLocation.adUseClient)
+                blnTableFound = OpenRecordsetEx_WithLocation(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
             End If
             If blnTableFound Then
                 Lastrecord = RsReportsSRs.EOF
@@ -218,7 +218,7 @@ Partial Friend Class PowerExportForm
                 RsReportsSRs = CreateObject("ADODB.Recordset")
                 ' The object type is fixed here. Only host rows queued for user and group
                 ' enumeration are read.
-                blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"), ConnTempScheduleInfo, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnTableFound = mGlob.OpenRecordsetEx(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"))
             End If
@@ -265,7 +265,7 @@ Partial Friend Class PowerExportForm
             If blnOpenObj Then
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     RsReportsSRs = CreateObject("ADODB.Recordset")
-                    blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblAccountsList] where [ReportID] = " & Quotes(strReportID), ConnTempScheduleInfo, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblAccountsList] where [ReportID] = " & Quotes(strReportID), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                     blnTableFound = mGlob.OpenRecordsetEx(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblAccountsList] where [ReportID] = " & Quotes(strReportID))
                 End If
@@ -325,7 +325,7 @@ Partial Friend Class PowerExportForm
                 RsReportsSRs = CreateObject("ADODB.Recordset")
                 ' No object-type filter is applied here. Every host row for the report gets the
                 ' selected accounts, and a host queued under two types is passed twice.
-                blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID), ConnTempScheduleInfo, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnTableFound = mGlob.OpenRecordsetEx(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID))
             End If

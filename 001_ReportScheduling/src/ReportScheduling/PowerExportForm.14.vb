@@ -57,7 +57,7 @@ Partial Friend Class PowerExportForm
         ' nothing and yields an empty string.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
             mCn = CreateObject("ADODB.Connection")
-            mblnCNOpened = (DatabaseHelper.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")))
+            mblnCNOpened = (NTFSAuditorCommon.mGlob.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             'Since a function is already available for sql, we can take advantage of that and avoid redundant code.
             mblnCNOpened = DatabaseHelper.OpenDBConnectionEx(mCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
@@ -70,9 +70,9 @@ Partial Friend Class PowerExportForm
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                 mRs = CreateObject("ADODB.Recordset")
                 'code done to get hosts queried for that report
-                mblnRSOpened = DatabaseHelper.OpenRecordSet(mRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(strReportName), mCn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(mRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName), mCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
-                mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(mCn, mRs, "Select * from [" & strQuery & "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(strReportName))
+                mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(mCn, mRs, "Select * from [" & strQuery & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName))
 
             End If
             If mblnRSOpened Then
@@ -83,11 +83,11 @@ Partial Friend Class PowerExportForm
                     If InStr(mstrUNCPath, "\") Then
                         mstrUNCPath = Mid(mstrUNCPath, InStr(mstrUNCPath, "\") + 1)
                     End If
-                    mstrQueryOutput = mstrQueryOutput & DatabaseHelper.Quotes("\\" & mstrUNCPath) & ","
+                    mstrQueryOutput = mstrQueryOutput & NTFSAuditorCommon.mGlob.Quotes("\\" & mstrUNCPath) & ","
                     mRs.MoveNext()
                 Loop
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(mRs, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(mRs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(mRs)
 
@@ -96,7 +96,7 @@ Partial Friend Class PowerExportForm
             End If
 
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(mCn)
+                NTFSAuditorCommon.mGlob.CloseConnection(mCn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(mCn)
             End If
@@ -257,11 +257,11 @@ Partial Friend Class PowerExportForm
 
             mCn = CreateObject("ADODB.Connection")
             'code done to delete required entries from the table
-            DatabaseHelper.Zap("tblSharedFoldersList", mDbPathName, "[ReportID] = " & DatabaseHelper.Quotes(mstrReportID))
-            mblnCNOpened = DatabaseHelper.OpenConnection(mCn, mDbPathName)
+            NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", mDbPathName, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(mstrReportID))
+            mblnCNOpened = NTFSAuditorCommon.mGlob.OpenConnection(mCn, mDbPathName)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
 
-            DatabaseHelper.ZapSQLTable("[" & strSearchTableResName & "tblSharedFoldersList]", mDbPathName, "[ReportID] = " & DatabaseHelper.Quotes(mstrReportID))
+            DatabaseHelper.ZapSQLTable("[" & strSearchTableResName & "tblSharedFoldersList]", mDbPathName, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(mstrReportID))
             mblnCNOpened = DatabaseHelper.OpenDBConnectionEx(mCn, mDbPathName)
 
         End If
@@ -271,7 +271,7 @@ Partial Friend Class PowerExportForm
                 mRs = CreateObject("ADODB.Recordset")
                 ' The 1=2 filter opens an empty recordset that only carries the table's columns
                 ' for AddNew.
-                mblnRSOpened = DatabaseHelper.OpenRecordSet(mRs, "Select * from [tblSharedFoldersList] where 1=2", mCn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(mRs, "Select * from [tblSharedFoldersList] where 1=2", mCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                 mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(mCn, mRs, "Select * from [" & strSearchTableResName & "tblSharedFoldersList] where 1=2")
 
@@ -299,7 +299,7 @@ Partial Friend Class PowerExportForm
                     mRs.Update()
                 Next
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(mRs, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(mRs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(mRs)
 
@@ -307,7 +307,7 @@ Partial Friend Class PowerExportForm
 
             End If
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(mCn)
+                NTFSAuditorCommon.mGlob.CloseConnection(mCn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(mCn)
             End If
@@ -452,7 +452,7 @@ errHandler:
 
                 Dim mstrComputerName As String = strComputerName
 
-                DatabaseHelper.GetComputerDomainName(mstrComputerName, Nothing, Nothing, True, Me.Handle.ToInt32, mstrDomainName, strNetBIOSName, objDomainObject)
+                NTFSAuditorCommon.mGlob.GetComputerDomainName(mstrComputerName, Nothing, Nothing, True, Me.Handle.ToInt32, mstrDomainName, strNetBIOSName, objDomainObject)
                 ' The domain is recorded only when both the domain and the NetBIOS name were
                 ' resolved. Otherwise the item gets an empty domain.
                 If Not (DatabaseHelper.ISEmpty(mstrDomainName)) And Not (DatabaseHelper.ISEmpty(strNetBIOSName)) Then

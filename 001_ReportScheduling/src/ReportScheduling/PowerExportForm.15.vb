@@ -23,7 +23,7 @@ Partial Friend Class PowerExportForm
 		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
 			'Access
 			connection = CreateObject("ADODB.Connection")
-			connectionOpened = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+			connectionOpened = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
 		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
 			'sql server
 			connectionOpened = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
@@ -36,7 +36,7 @@ Partial Friend Class PowerExportForm
 			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
 				'Access
 				recordset = CreateObject("ADODB.Recordset")
-				recordsetOpened = DatabaseHelper.OpenRecordSet(recordset, "Select * from [tblScheduledReports]", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+				recordsetOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from [tblScheduledReports]", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 			ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
 				'sqlserver
 				recordsetOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" & tableresname & "tblScheduledReports]")
@@ -65,7 +65,7 @@ Partial Friend Class PowerExportForm
 				' opened. Each is closed with the call that matches the backend that opened it.
 				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
 					'Access
-					DatabaseHelper.CloseRecordset(recordset, True)
+					NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
 				Else
 					'sqlserver
 					DatabaseHelper.CloseRecordsetEx(recordset)
@@ -73,7 +73,7 @@ Partial Friend Class PowerExportForm
 			End If
 			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
 				'Access
-				DatabaseHelper.CloseConnection(connection)
+				NTFSAuditorCommon.mGlob.CloseConnection(connection)
 			Else
 				'sqlserver
 				DatabaseHelper.CloseDBConnectionEx(connection)

@@ -122,7 +122,7 @@ Namespace ReportScheduling
                     rsHosts = CreateObject("ADODB.Recordset")
                     ' The "where 1=2" filter returns no rows. It only opens an updatable recordset
                     ' with the table's columns so AddNew can be used.
-                    blnRec = OpenRecordSet(rsHosts, "Select * from tblHostsListForObjectEnum where 1=2", cnnHosts, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    blnRec = OpenRecordSet(rsHosts, "Select * from tblHostsListForObjectEnum where 1=2", cnnHosts, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     blnRec = mGlob.OpenRecordsetEx(cnnHosts, rsHosts, "Select * from [" & strDBName & "tblHostsListForObjectEnum] where 1=2")
                 End If
@@ -374,7 +374,7 @@ Namespace ReportScheduling
 
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         rTempConfig = CreateObject("ADODB.Recordset")
-                        blnRec = OpenRecordSet(rTempConfig, strSQL, cTempConfig, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                        blnRec = OpenRecordSet(rTempConfig, strSQL, cTempConfig, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                     ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         blnRec = mGlob.OpenRecordsetEx(cTempConfig, rTempConfig, strSQL)
                     End If

@@ -42,11 +42,11 @@ Partial Friend Class PowerExportForm
         Dim objConn As Object = Nothing
         Dim objRS As Object = Nothing
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             objConn = CreateObject("ADODB.Connection")
             objRS = CreateObject("ADODB.Recordset")
-            If DatabaseHelper.OpenConnection(objConn, strDBName) Then
-                If DatabaseHelper.OpenRecordSet(objRS, strSQL, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objConn, strDBName) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, strSQL, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     Do While objRS.EOF = False
                         If _cancelRequested Then Exit Do
                         ' Accounts are de-duplicated by name across all servers added so far. The
@@ -59,11 +59,11 @@ Partial Friend Class PowerExportForm
                     Loop
                 End If
             End If
-            DatabaseHelper.CloseConnection(objConn)
+            NTFSAuditorCommon.mGlob.CloseConnection(objConn)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' For SQL Server, strDBName is used as the database part of a three-part table name,
             ' not as a file.
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             If DatabaseHelper.OpenDBConnectionEx(objConn, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConn, objRS, strSQL) Then
                     Do While objRS.EOF = False
@@ -108,11 +108,11 @@ Partial Friend Class PowerExportForm
         Dim objConn As Object = Nothing
         Dim objRS As Object = Nothing
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             objConn = CreateObject("ADODB.Connection")
             objRS = CreateObject("ADODB.Recordset")
-            If DatabaseHelper.OpenConnection(objConn, strDBName) Then
-                If DatabaseHelper.OpenRecordSet(objRS, strSQL, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objConn, strDBName) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, strSQL, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     Do While objRS.EOF = False
                         If _cancelRequested Then Exit Do
                         If DatabaseHelper.ListItemPresent(lvwSelectedAccounts, objRS("Account Name").value.ToString) = False Then
@@ -123,9 +123,9 @@ Partial Friend Class PowerExportForm
                     Loop
                 End If
             End If
-            DatabaseHelper.CloseConnection(objConn)
+            NTFSAuditorCommon.mGlob.CloseConnection(objConn)
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             If DatabaseHelper.OpenDBConnectionEx(objConn, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConn, objRS, strSQL) Then
                     Do While objRS.EOF = False
@@ -192,7 +192,7 @@ Partial Friend Class PowerExportForm
         Dim strTableResName As String = String.Empty
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             loConn = CreateObject("ADODB.Connection")
-            CheckedTag = DatabaseHelper.OpenConnection(loConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            CheckedTag = NTFSAuditorCommon.mGlob.OpenConnection(loConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             CheckedTag = DatabaseHelper.OpenDBConnectionEx(loConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -207,7 +207,7 @@ Partial Friend Class PowerExportForm
             ' Rows are written below with the fixed type "Reports-Enumeration-UserGroups", so this
             ' delete clears the report's earlier rows only when sStyle holds that same value.
             ' Option 128 is adExecuteNoRecords, so no recordset is built for the delete.
-            loConn.Execute("Delete from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(strReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(sStyle), , 128S)
+            loConn.Execute("Delete from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sStyle), , 128S)
             For Each key In SelectedDC.Keys
                 strReportName = strSetValueDCInfo
                 Dim lProfileName As String = String.Empty
@@ -216,7 +216,7 @@ Partial Friend Class PowerExportForm
                     objRS = CreateObject("ADODB.Recordset")
                     ' The "1=2" filter returns no rows and only supplies the table's columns, so
                     ' AddNew can append one record without fetching existing data.
-                    OpenTag = DatabaseHelper.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    OpenTag = NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loConn, objRS, "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where 1=2")
                 End If
@@ -233,7 +233,7 @@ Partial Friend Class PowerExportForm
                     objRS("ProfileName") = "DC"
                     objRS.Update()
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        DatabaseHelper.CloseRecordset(objRS, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRS, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRS)
                     End If
@@ -246,7 +246,7 @@ Partial Friend Class PowerExportForm
                 SelectedWk.TryGetValue(key, SWk)
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRS = CreateObject("ADODB.Recordset")
-                    OpenTag = DatabaseHelper.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    OpenTag = NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loConn, objRS, "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where 1=2")
                 End If
@@ -260,14 +260,14 @@ Partial Friend Class PowerExportForm
                     objRS("ProfileName") = "WKC"
                     objRS.Update()
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        DatabaseHelper.CloseRecordset(objRS, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRS, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRS)
                     End If
                 End If
             Next
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                DatabaseHelper.CloseConnection(loConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(loConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(loConn)
             End If
@@ -298,16 +298,16 @@ Partial Friend Class PowerExportForm
         System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             loAppConn = CreateObject("ADODB.Connection")
-            CheckedTag = DatabaseHelper.OpenConnection(loAppConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            CheckedTag = NTFSAuditorCommon.mGlob.OpenConnection(loAppConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             CheckedTag = DatabaseHelper.OpenDBConnectionEx(loAppConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
-        strSQL = "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(strReportName)
+        strSQL = "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName)
         If CheckedTag Then
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 loRs = CreateObject("ADODB.Recordset")
-                OpenTag = DatabaseHelper.OpenRecordSet(loRs, strSQL, loAppConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                OpenTag = NTFSAuditorCommon.mGlob.OpenRecordSet(loRs, strSQL, loAppConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loAppConn, loRs, strSQL)
             End If
@@ -332,13 +332,13 @@ Partial Friend Class PowerExportForm
                     loRs.MoveNext()
                 Loop
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    DatabaseHelper.CloseRecordset(loRs, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(loRs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(loRs)
                 End If
             End If
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                DatabaseHelper.CloseConnection(loAppConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(loAppConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(loAppConn)
             End If

@@ -118,7 +118,7 @@ Partial Friend Class PowerExportForm
         On Error Resume Next
 
         Dim fp As String
-        fp = DatabaseHelper.ActivateDlg(Me.Handle.ToInt32)
+        fp = NTFSAuditorCommon.mGlob.ActivateDlg(Me.Handle.ToInt32)
         If fp <> "" Then
             txtExportPath.Text = fp
         End If
@@ -329,8 +329,8 @@ Partial Friend Class PowerExportForm
         ' The SMTP server and sender address are filled from the previously stored mail settings,
         ' not from the controls on this form.
         DatabaseHelper.GetPreviousSettings(SCInfo.SMTPServer, SCInfo.FromAddress)
-        SCInfo.MailBody = DatabaseHelper.strmailbody
-        SCInfo.MailSubject = DatabaseHelper.strmailsubject
+        SCInfo.MailBody = NTFSAuditorCommon.mGlob.strmailbody
+        SCInfo.MailSubject = NTFSAuditorCommon.mGlob.strmailsubject
         If Me.IncludeEmailCheckBox.Checked = True Then
             SCInfo.IsZip = True
         Else
@@ -476,7 +476,7 @@ Partial Friend Class PowerExportForm
             ' DBOpen False.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                 Dbs = CreateObject("ADODB.Connection")
-                DBOpen = DatabaseHelper.OpenConnection(Dbs, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                DBOpen = NTFSAuditorCommon.mGlob.OpenConnection(Dbs, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
 
 
@@ -535,7 +535,7 @@ Partial Friend Class PowerExportForm
             CustomGroups = Nothing
             ' The close call must match the kind of connection opened above for the same backend.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(Dbs)
+                NTFSAuditorCommon.mGlob.CloseConnection(Dbs)
             Else
                 DatabaseHelper.CloseDBConnectionEx(Dbs)
             End If

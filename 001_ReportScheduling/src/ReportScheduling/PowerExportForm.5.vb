@@ -34,7 +34,7 @@ Partial Friend Class PowerExportForm
 
             pObjConn = CreateObject("ADODB.Connection")
             'Open Database connection 
-            statwatus = DatabaseHelper.OpenConnection(pObjConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            statwatus = NTFSAuditorCommon.mGlob.OpenConnection(pObjConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
 
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             statwatus = DatabaseHelper.OpenDBConnectionEx(pObjConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
@@ -48,9 +48,9 @@ Partial Friend Class PowerExportForm
             If ADConnectionManager.BackEndDatabase = 0 Then
                 pObjRS = CreateObject("ADODB.Recordset")
                 'Open the recordset containing the values
-                bStat = DatabaseHelper.OpenRecordSet(pObjRS, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body], [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports Where [TaskName] =  " & DatabaseHelper.Quotes(strTaskName), CObj(pObjConn), DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                bStat = NTFSAuditorCommon.mGlob.OpenRecordSet(pObjRS, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body], [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), CObj(pObjConn), NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-                bStat = mGlob.OpenRecordsetEx(pObjConn, pObjRS, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body], [SMTP Server], [Is Zip], [Display Name] from [" & strTable & "tblscheduledreports] Where [TaskName] =  " & DatabaseHelper.Quotes(strTaskName))
+                bStat = mGlob.OpenRecordsetEx(pObjConn, pObjRS, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body], [SMTP Server], [Is Zip], [Display Name] from [" & strTable & "tblscheduledreports] Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
             End If
 
             If bStat = True Then
@@ -78,16 +78,16 @@ Partial Friend Class PowerExportForm
                     ' The mail settings are also written to shared DatabaseHelper fields. These
                     ' are overwritten only when a row is found; otherwise they keep their previous
                     ' values.
-                    DatabaseHelper.strfromaddress = pObjRS("From Address").value
-                    DatabaseHelper.strmailsubject = pObjRS("Mail Subject").value
-                    DatabaseHelper.strmailbody = pObjRS("Mail Body").value
-                    DatabaseHelper.strmailserver = pObjRS("SMTP Server").value
+                    NTFSAuditorCommon.mGlob.strfromaddress = pObjRS("From Address").value
+                    NTFSAuditorCommon.mGlob.strmailsubject = pObjRS("Mail Subject").value
+                    NTFSAuditorCommon.mGlob.strmailbody = pObjRS("Mail Body").value
+                    NTFSAuditorCommon.mGlob.strmailserver = pObjRS("SMTP Server").value
 
                 End If
                 ' The recordset is closed only when it opened, but the connection below is closed
                 ' on every path past the empty-name check.
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    Call DatabaseHelper.CloseRecordset(pObjRS, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(pObjRS, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(pObjRS)
                 End If
@@ -95,7 +95,7 @@ Partial Friend Class PowerExportForm
 
         End If
         If ADConnectionManager.BackEndDatabase = 0 Then
-            Call DatabaseHelper.CloseConnection(pObjConn)
+            Call NTFSAuditorCommon.mGlob.CloseConnection(pObjConn)
         Else
             Call DatabaseHelper.CloseDBConnectionEx(pObjConn)
         End If
@@ -130,7 +130,7 @@ Partial Friend Class PowerExportForm
 
             pObjConn = CreateObject("ADODB.Connection")
             'Open Database connection 
-            bStat = DatabaseHelper.OpenConnection(pObjConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            bStat = NTFSAuditorCommon.mGlob.OpenConnection(pObjConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             ' For backend 0 this object is replaced by the result of Execute inside the loop.
             pObjRS = CreateObject("ADODB.Recordset")
 
@@ -144,7 +144,7 @@ Partial Friend Class PowerExportForm
             ' With no nodes the loop runs from 0 to -1 and never runs. CShort limits this to 32768
             ' nodes before the bound overflows.
             For ind = 0 To CShort(FilterTreeView.Nodes.Count - 1)
-                pObjRS = pObjConn.Execute("Select count(*) as FldCount from [" & strTable & "tblSchedules] where " & strfield & " = " & DatabaseHelper.Quotes(FilterTreeView.Nodes(ind).Name))
+                pObjRS = pObjConn.Execute("Select count(*) as FldCount from [" & strTable & "tblSchedules] where " & strfield & " = " & NTFSAuditorCommon.mGlob.Quotes(FilterTreeView.Nodes(ind).Name))
                 ' A recordset that is not open is treated like a scheduled node, so that node is
                 ' skipped.
                 If pObjRS.state Then
@@ -156,7 +156,7 @@ Partial Friend Class PowerExportForm
                 End If
             Next ind
             If ADConnectionManager.BackEndDatabase = 0 Then
-                Call DatabaseHelper.CloseConnection(pObjConn)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(pObjConn)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(pObjConn)
             End If

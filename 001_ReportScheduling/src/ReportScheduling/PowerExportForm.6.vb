@@ -110,13 +110,13 @@ Partial Friend Class PowerExportForm
                     ' blank field replaces both fields with the cached values, even one the user
                     ' filled.
                     If gTaskSettings.Mode = "Create" Then
-                        If _additionalMailSettings.txtMailServer.Text = "" And _additionalMailSettings.txtFromAddress.Text = "" And DatabaseHelper.strmailserver = "" And DatabaseHelper.strfromaddress = "" Then
+                        If _additionalMailSettings.txtMailServer.Text = "" And _additionalMailSettings.txtFromAddress.Text = "" And NTFSAuditorCommon.mGlob.strmailserver = "" And NTFSAuditorCommon.mGlob.strfromaddress = "" Then
                             DatabaseHelper.GetPreviousSettings(_additionalMailSettings.txtMailServer.Text, _
                                     _additionalMailSettings.txtFromAddress.Text)
                         Else
                             If _additionalMailSettings.txtMailServer.Text = "" Or _additionalMailSettings.txtFromAddress.Text = "" Then
-                                _additionalMailSettings.txtMailServer.Text = DatabaseHelper.strmailserver
-                                _additionalMailSettings.txtFromAddress.Text = DatabaseHelper.strfromaddress
+                                _additionalMailSettings.txtMailServer.Text = NTFSAuditorCommon.mGlob.strmailserver
+                                _additionalMailSettings.txtFromAddress.Text = NTFSAuditorCommon.mGlob.strfromaddress
                             End If
                         End If
                     End If
@@ -129,10 +129,10 @@ Partial Friend Class PowerExportForm
                         dlgResult = System.Windows.Forms.DialogResult.None
                         dlgResult = _additionalMailSettings.ShowDialog
                         If dlgResult = Windows.Forms.DialogResult.OK Then
-                            DatabaseHelper.strmailbody = _additionalMailSettings.txtMailBody.Text
-                            DatabaseHelper.strmailsubject = _additionalMailSettings.txtSubject.Text
-                            DatabaseHelper.strfromaddress = _additionalMailSettings.txtFromAddress.Text
-                            DatabaseHelper.strmailserver = _additionalMailSettings.txtMailServer.Text
+                            NTFSAuditorCommon.mGlob.strmailbody = _additionalMailSettings.txtMailBody.Text
+                            NTFSAuditorCommon.mGlob.strmailsubject = _additionalMailSettings.txtSubject.Text
+                            NTFSAuditorCommon.mGlob.strfromaddress = _additionalMailSettings.txtFromAddress.Text
+                            NTFSAuditorCommon.mGlob.strmailserver = _additionalMailSettings.txtMailServer.Text
                         ElseIf dlgResult = Windows.Forms.DialogResult.Cancel Then
                             _currentStep2 = _currentStep2 - 1
                         End If
@@ -293,7 +293,7 @@ Partial Friend Class PowerExportForm
                     MsgBox("Task created successfully.", MsgBoxStyle.Information, "NTFS Security Auditor")
                 Else
                     DatabaseHelper.CheckandCreateTaskSettings(mGlob.CurrentPath("Schedules.XML", True), Trim(TxtTaskName.Text), dbType)
-                    MsgBox(DatabaseHelper.Quotes(Trim(TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information, "NTFS Security Auditor")
+                    MsgBox(NTFSAuditorCommon.mGlob.Quotes(Trim(TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information, "NTFS Security Auditor")
                 End If
             End If
 

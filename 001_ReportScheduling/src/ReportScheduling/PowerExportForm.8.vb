@@ -23,7 +23,7 @@ Partial Friend Class PowerExportForm
         RowsInserted = False
         If ADConnectionManager.BackEndDatabase = 0 Then
             DBConn = CreateObject("ADODB.Connection")
-            IsConnected = DatabaseHelper.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            IsConnected = NTFSAuditorCommon.mGlob.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             TablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -35,7 +35,7 @@ Partial Friend Class PowerExportForm
         If IsConnected Then
             If ADConnectionManager.BackEndDatabase = 0 Then
                 RS = CreateObject("ADODB.Recordset")
-                RowsInserted = DatabaseHelper.OpenRecordSet(RS, "Select * from tblScheduledReports", DBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                RowsInserted = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, "Select * from tblScheduledReports", DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 RowsInserted = mGlob.OpenRecordsetEx(DBConn, RS, "Select * from [" & TablePrefix & "tblScheduledReports]")
             End If
@@ -54,14 +54,14 @@ Partial Friend Class PowerExportForm
                     RS.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(RS, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(DBConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)
             End If
@@ -265,17 +265,17 @@ Partial Friend Class PowerExportForm
         InternalTabName = DatabaseHelper.GetInternalTabNameFromDisplayTabName(TabName)
         If ADConnectionManager.BackEndDatabase = 0 Then
             DBConn = CreateObject("ADODB.Connection")
-            SQLQuery = "Select * from tblSchedules where [STab] = " & DatabaseHelper.Quotes(InternalTabName)
-            IsConnected = DatabaseHelper.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            SQLQuery = "Select * from tblSchedules where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(InternalTabName)
+            IsConnected = NTFSAuditorCommon.mGlob.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             If IsConnected Then
                 RS = CreateObject("ADODB.Recordset")
-                IsOpened = DatabaseHelper.OpenRecordSet(RS, SQLQuery, DBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                IsOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, SQLQuery, DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             TablePrefix = String.Empty
             TablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
-            SQLQuery = "Select * from [" & TablePrefix & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(InternalTabName)
+            SQLQuery = "Select * from [" & TablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(InternalTabName)
             If IsConnected Then
                 IsOpened = mGlob.OpenRecordsetEx(DBConn, RS, SQLQuery)
             End If
@@ -304,13 +304,13 @@ Partial Friend Class PowerExportForm
                     RS.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(RS, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(DBConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)
             End If
@@ -383,15 +383,15 @@ ErrorHandler:
         If ADConnectionManager.BackEndDatabase = 0 Then
             DBConn = CreateObject("ADODB.Connection")
             ' TabName is used as given here, with no display-to-internal conversion.
-            SQLQuery = "Select * from tblSchedules where [STab] = " & DatabaseHelper.Quotes(TabName)
-            IsConnected = DatabaseHelper.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            SQLQuery = "Select * from tblSchedules where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(TabName)
+            IsConnected = NTFSAuditorCommon.mGlob.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             If IsConnected Then
                 RS = CreateObject("ADODB.Recordset")
-                IsOpened = DatabaseHelper.OpenRecordSet(RS, SQLQuery, DBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                IsOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, SQLQuery, DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
-            SQLQuery = "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo") & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(TabName)
+            SQLQuery = "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo") & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(TabName)
             If IsConnected Then
                 IsOpened = mGlob.OpenRecordsetEx(DBConn, RS, SQLQuery)
             End If
@@ -410,13 +410,13 @@ ErrorHandler:
                     RS.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(RS, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(DBConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)
             End If

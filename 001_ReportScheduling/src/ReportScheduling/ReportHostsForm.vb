@@ -154,15 +154,15 @@ ErrHandler:
         Call DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
 
         If gblnIsForSchdule Then
-            strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
-            strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where TaskName=" & DatabaseHelper.Quotes(strTaskName) & " and [STab] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where TaskName=" & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
 
             To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = DatabaseHelper.OpenConnection(To2, strDBPath)
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
 
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
 
@@ -174,7 +174,7 @@ ErrHandler:
 
             If ADConnectionManager.BackEndDatabase = 0 Then
                 rsFillGroupDetail = CreateObject("ADODB.Recordset")
-                blnOpenRecordSet = DatabaseHelper.OpenRecordSet(rsFillGroupDetail, strSQLStatement, To2, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                blnOpenRecordSet = NTFSAuditorCommon.mGlob.OpenRecordSet(rsFillGroupDetail, strSQLStatement, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnOpenRecordSet = mGlob.OpenRecordsetEx(To2, rsFillGroupDetail, strSQLStatement)
             End If
@@ -235,16 +235,16 @@ ErrHandler:
                                     flg = True
 
                                     If gblnIsForSchdule Then
-                                        strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & DatabaseHelper.Quotes(strDomainName)
+                                        strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & NTFSAuditorCommon.mGlob.Quotes(strDomainName)
                                     Else
-                                        strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & DatabaseHelper.Quotes(strDomainName) & " and [TaskName]=" & DatabaseHelper.Quotes(strTaskName)
+                                        strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & NTFSAuditorCommon.mGlob.Quotes(strDomainName) & " and [TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(strTaskName)
                                     End If
 
                                     If ADConnectionManager.BackEndDatabase = 0 Then
                                         Rst = CreateObject("ADODB.Recordset")
                                         ' Host rows are read once front to back, so a forward-only
                                         ' read-only cursor is enough.
-                                        blnOpenRecordSetDomain = DatabaseHelper.OpenRecordSet(Rst, strSQLDomains, To2, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                                        blnOpenRecordSetDomain = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLDomains, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                                     Else
                                         blnOpenRecordSetDomain = mGlob.OpenRecordsetEx(To2, Rst, strSQLDomains)
                                     End If
@@ -264,7 +264,7 @@ ErrHandler:
                                         Loop
 
                                         If ADConnectionManager.BackEndDatabase = 0 Then
-                                            DatabaseHelper.CloseRecordset(Rst, True)
+                                            NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                                         Else
                                             DatabaseHelper.CloseRecordsetEx(Rst)
                                         End If
@@ -290,7 +290,7 @@ ErrHandler:
                 Loop
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(rsFillGroupDetail, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(rsFillGroupDetail, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rsFillGroupDetail)
                 End If
@@ -299,7 +299,7 @@ ErrHandler:
 
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
             End If
@@ -527,15 +527,15 @@ ErrHandler:
 
         ' A Nothing or blank task name filters on report ID alone.
         If Len(Trim(strTaskName)) <> 0 Then
-            strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
 
-            strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
             To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = DatabaseHelper.OpenConnection(To2, strDBPath)
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
 
             CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
@@ -545,7 +545,7 @@ ErrHandler:
 
             If ADConnectionManager.BackEndDatabase = 0 Then
                 Rst = CreateObject("ADODB.Recordset")
-                blnOpenRecordSetAccount = DatabaseHelper.OpenRecordSet(Rst, strSQLAccount, To2, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLAccount, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(To2, Rst, strSQLAccount)
             End If
@@ -559,14 +559,14 @@ ErrHandler:
                     Rst.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(Rst, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(Rst)
                 End If
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
             End If
@@ -592,16 +592,16 @@ ErrHandler:
         Call DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
 
         If Len(Trim(strTaskName)) <> 0 Then
-            strSQLFolders = "Select [Folder Path],[Folder Level], [Include subFolders] from [" & strTableName & "tblSharedFoldersList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLFolders = "Select [Folder Path],[Folder Level], [Include subFolders] from [" & strTableName & "tblSharedFoldersList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
 
-            strSQLFolders = "Select [Folder Path],[Folder Level], [Include subFolders] from [" & strTableName & "tblSharedFoldersList] where [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLFolders = "Select [Folder Path],[Folder Level], [Include subFolders] from [" & strTableName & "tblSharedFoldersList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
 
         If ADConnectionManager.BackEndDatabase = 0 Then
             To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = DatabaseHelper.OpenConnection(To2, strDBPath)
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
 
             CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
@@ -610,7 +610,7 @@ ErrHandler:
         If CntConnectionID Then
             If ADConnectionManager.BackEndDatabase = 0 Then
                 Rst = CreateObject("ADODB.Recordset")
-                blnOpenRecordSetAccount = DatabaseHelper.OpenRecordSet(Rst, strSQLFolders, To2, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLFolders, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(To2, Rst, strSQLFolders)
             End If
@@ -645,14 +645,14 @@ ErrHandler:
                     Rst.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(Rst, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(Rst)
                 End If
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
             End If

@@ -48,7 +48,7 @@ Friend Class ScheduleForm
     ' prefixes each table with GetTableResName("Schedule").
     If ADConnectionManager.BackEndDatabase = 0 Then
       con = CreateObject("ADODB.Connection")
-      bResult = DatabaseHelper.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
+      bResult = NTFSAuditorCommon.mGlob.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
     ElseIf ADConnectionManager.BackEndDatabase = 1 Then
       bResult = DatabaseHelper.OpenDBConnectionEx(con, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule"))
       strTabName = StartupHelpers.GObj_DataHandler.GetTableResName("Schedule")
@@ -57,9 +57,9 @@ Friend Class ScheduleForm
     If bResult Then
       If ADConnectionManager.BackEndDatabase = 0 Then
         rs = CreateObject("ADODB.Recordset")
-        bResult2 = DatabaseHelper.OpenRecordSet(rs, "Select distinct [Export Path] from tblScheduledReports Where TaskName = " & DatabaseHelper.Quotes(p_strTaskName), con, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+        bResult2 = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select distinct [Export Path] from tblScheduledReports Where TaskName = " & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName), con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
       ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-        bResult2 = mGlob.OpenRecordsetEx(con, rs, "Select distinct [Export Path] from [" & strTabName & "tblScheduledReports] Where TaskName = " & DatabaseHelper.Quotes(p_strTaskName))
+        bResult2 = mGlob.OpenRecordsetEx(con, rs, "Select distinct [Export Path] from [" & strTabName & "tblScheduledReports] Where TaskName = " & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
       End If
 
       If bResult2 Then
@@ -69,14 +69,14 @@ Friend Class ScheduleForm
           strExportPath = CStr(rs("Export Path").value)
         End If
         If ADConnectionManager.BackEndDatabase = 0 Then
-          Call DatabaseHelper.CloseRecordset(rs, True)
+          Call NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
         Else
           Call DatabaseHelper.CloseRecordsetEx(rs)
         End If
       End If
 
       If ADConnectionManager.BackEndDatabase = 0 Then
-        Call DatabaseHelper.CloseConnection(con)
+        Call NTFSAuditorCommon.mGlob.CloseConnection(con)
       Else
         Call DatabaseHelper.CloseDBConnectionEx(con)
       End If
@@ -133,7 +133,7 @@ Friend Class ScheduleForm
       strTaskname = CStr(flxSchDetails.SelectedRows(0).Cells(0).Value)
     End If
 
-    My.Forms.MainForm.MessageLabel.Text = "Loading details of " & DatabaseHelper.Quotes(strTaskname) & "..."
+    My.Forms.MainForm.MessageLabel.Text = "Loading details of " & NTFSAuditorCommon.mGlob.Quotes(strTaskname) & "..."
 
     ' Nodes.Find matches the node key, which is the trimmed task name. A name without a node makes
     ' the (0) index fail and jumps to ErrHandler. Built-in tasks read their report category first,
@@ -385,12 +385,12 @@ LoadErr:
     If ADConnectionManager.BackEndDatabase = 0 Then
       con = CreateObject("ADODB.Connection")
       rs = CreateObject("ADODB.Recordset")
-      Call DatabaseHelper.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
-      Call DatabaseHelper.OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer],[Email],[To Address] from [tblScheduledReports] where taskname=" & DatabaseHelper.Quotes(tvwEnterprise.SelectedNode.Text) & " order by [Report Name]", con, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+      Call NTFSAuditorCommon.mGlob.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
+      Call NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer],[Email],[To Address] from [tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(tvwEnterprise.SelectedNode.Text) & " order by [Report Name]", con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
     ElseIf ADConnectionManager.BackEndDatabase = 1 Then
       If DatabaseHelper.OpenDBConnectionEx(con, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")) = True Then
         strTabName = StartupHelpers.GObj_DataHandler.GetTableResName("Schedule")
-        Call mGlob.OpenRecordsetEx(con, rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer],[Email],[To Address] from [" & strTabName & "tblScheduledReports] where taskname=" & DatabaseHelper.Quotes(tvwEnterprise.SelectedNode.Text) & " order by [Report Name]")
+        Call mGlob.OpenRecordsetEx(con, rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer],[Email],[To Address] from [" & strTabName & "tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(tvwEnterprise.SelectedNode.Text) & " order by [Report Name]")
       End If
     End If
 
@@ -478,8 +478,8 @@ LoadErr:
     oReport = Nothing
 
     If ADConnectionManager.BackEndDatabase = 0 Then
-      Call DatabaseHelper.CloseRecordset(rs, True)
-      Call DatabaseHelper.CloseConnection(con)
+      Call NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
+      Call NTFSAuditorCommon.mGlob.CloseConnection(con)
     ElseIf ADConnectionManager.BackEndDatabase = 1 Then
       Call DatabaseHelper.CloseRecordsetEx(rs)
       Call DatabaseHelper.CloseDBConnectionEx(con)
@@ -536,8 +536,8 @@ LoadErr:
     If ADConnectionManager.BackEndDatabase = 0 Then
       conTemp = CreateObject("ADODB.Connection")
       rsTemp = CreateObject("ADODB.Recordset")
-      Call DatabaseHelper.OpenConnection(conTemp, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
-      Call DatabaseHelper.OpenRecordSet(rsTemp, "Select * From tblScheduleMain", conTemp, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+      Call NTFSAuditorCommon.mGlob.OpenConnection(conTemp, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
+      Call NTFSAuditorCommon.mGlob.OpenRecordSet(rsTemp, "Select * From tblScheduleMain", conTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
     ElseIf ADConnectionManager.BackEndDatabase = 1 Then
       If DatabaseHelper.OpenDBConnectionEx(conTemp, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")) = True Then
         strTabName = StartupHelpers.GObj_DataHandler.GetTableResName("Schedule")
@@ -615,8 +615,8 @@ LoadErr:
     m_oSchedule = Nothing
     SchDT = Nothing
     If ADConnectionManager.BackEndDatabase = 0 Then
-      Call DatabaseHelper.CloseRecordset(rsTemp, True)
-      Call DatabaseHelper.CloseConnection(conTemp)
+      Call NTFSAuditorCommon.mGlob.CloseRecordset(rsTemp, True)
+      Call NTFSAuditorCommon.mGlob.CloseConnection(conTemp)
     ElseIf ADConnectionManager.BackEndDatabase = 1 Then
       Call DatabaseHelper.CloseRecordsetEx(rsTemp)
       Call DatabaseHelper.CloseDBConnectionEx(conTemp)
@@ -657,8 +657,8 @@ LoadErr:
 		If ADConnectionManager.BackEndDatabase = 0 Then
 			con = CreateObject("ADODB.Connection")
 			dtrJobs = CreateObject("ADODB.Recordset")
-			Call DatabaseHelper.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
-			Call DatabaseHelper.OpenRecordSet(dtrJobs, "Select * From tblScheduleMain", con, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+			Call NTFSAuditorCommon.mGlob.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
+			Call NTFSAuditorCommon.mGlob.OpenRecordSet(dtrJobs, "Select * From tblScheduleMain", con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
 		ElseIf ADConnectionManager.BackEndDatabase = 1 Then
 
 			If DatabaseHelper.OpenDBConnectionEx(con, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")) = True Then
@@ -681,16 +681,16 @@ LoadErr:
 			' jobs removed outside the tool, without asking.
 			If Err.Number <> 0 Then 'means job is missing from 'Scheduled Tasks' Folder
 				If ADConnectionManager.BackEndDatabase = 0 Then
-					Call DatabaseHelper.Zap("tblScheduleMain", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(dtrJobs("TaskName")))
+					Call NTFSAuditorCommon.mGlob.Zap("tblScheduleMain", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName")))
 
-					Call DatabaseHelper.Zap("tblScheduleReports", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(dtrJobs("TaskName")))
+					Call NTFSAuditorCommon.mGlob.Zap("tblScheduleReports", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName")))
 
-					Call DatabaseHelper.Zap("tblSchedules", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(dtrJobs("TaskName").Value))
+					Call NTFSAuditorCommon.mGlob.Zap("tblSchedules", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName").Value))
 
 				ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-					Call DatabaseHelper.ZapSQLTable("[InfotblScheduleMain]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(dtrJobs("TaskName")))
-					Call DatabaseHelper.ZapSQLTable("[InfotblScheduleReports]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(dtrJobs("TaskName")))
-					Call DatabaseHelper.ZapSQLTable("[InfotblSchedules]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(dtrJobs("TaskName").Value))
+					Call DatabaseHelper.ZapSQLTable("[InfotblScheduleMain]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName")))
+					Call DatabaseHelper.ZapSQLTable("[InfotblScheduleReports]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName")))
+					Call DatabaseHelper.ZapSQLTable("[InfotblSchedules]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName").Value))
 
 				End If
 			Else
@@ -743,44 +743,44 @@ LoadErr:
 
       clsSch = Nothing
       If ADConnectionManager.BackEndDatabase = 0 Then
-        Call DatabaseHelper.Zap("tblScheduleMain", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblScheduleMain", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.Zap("tblSchedules", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblSchedules", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.Zap("tblScheduledReports", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName] = " & DatabaseHelper.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblScheduledReports", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.Zap("tblCriteria1", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.Zap("tblCriteria2", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblCriteria1", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblCriteria2", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.Zap("tblDomScanOption", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.Zap("tblDomSummaryHostsList", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblDomScanOption", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblDomSummaryHostsList", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.Zap("tblHostsListForObjectEnum", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.Zap("tblSharedFoldersList", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.Zap("tblAccountsList", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblHostsListForObjectEnum", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblAccountsList", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.Zap("tblDomainScanOption", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.Zap("tblDomainSummaryHostsList", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.Zap("tblFolderPermReportLevelOptions", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblDomainScanOption", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblDomainSummaryHostsList", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call NTFSAuditorCommon.mGlob.Zap("tblFolderPermReportLevelOptions", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
       Else
-        Call DatabaseHelper.ZapSQLTable("[InfotblScheduleMain]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblScheduleMain]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.ZapSQLTable("[InfotblSchedules]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.ZapSQLTable("[InfotblScheduledReports]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName] = " & DatabaseHelper.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblSchedules]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblScheduledReports]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.ZapSQLTable("[InfotblCriteria1]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.ZapSQLTable("[InfotblCriteria2]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblCriteria1]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblCriteria2]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.ZapSQLTable("[InfotblDomScanOption]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.ZapSQLTable("[InfotblDomSummaryHostsList]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblDomScanOption]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblDomSummaryHostsList]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.ZapSQLTable("[InfotblHostsListForObjectEnum]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.ZapSQLTable("[InfotblSharedFoldersList]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.ZapSQLTable("[InfotblAccountsList]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblHostsListForObjectEnum]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblSharedFoldersList]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblAccountsList]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
-        Call DatabaseHelper.ZapSQLTable("[InfotblDomainScanOption]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
-        Call DatabaseHelper.ZapSQLTable("[InfotblDomainSummaryHostsList]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & DatabaseHelper.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblDomainScanOption]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
+        Call DatabaseHelper.ZapSQLTable("[InfotblDomainSummaryHostsList]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
       End If
 
@@ -843,7 +843,7 @@ EndGetParentNode:
 
     Call mGlob.WriteToLog(nErrNumber, strErrDesc, "frmSchedule", "OpenExportFolder")
 
-    MsgBox("The export folder " & DatabaseHelper.Quotes(p_strExportFolder) & " refers to a location that is unavailable.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+    MsgBox("The export folder " & NTFSAuditorCommon.mGlob.Quotes(p_strExportFolder) & " refers to a location that is unavailable.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
   End Sub
 
   Private Sub tvwEnterprise_NodeMouseClick(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwEnterprise.NodeMouseClick
@@ -935,7 +935,7 @@ EndGetParentNode:
 
     If ADConnectionManager.BackEndDatabase = 0 Then
       con = CreateObject("ADODB.Connection")
-      bResult = DatabaseHelper.OpenConnection(con, p_strADOConnectionString)
+      bResult = NTFSAuditorCommon.mGlob.OpenConnection(con, p_strADOConnectionString)
     Else
       bResult = DatabaseHelper.OpenDBConnectionEx(con, p_strADOConnectionString)
 
@@ -945,10 +945,10 @@ EndGetParentNode:
 
       If ADConnectionManager.BackEndDatabase = 0 Then
         rs = CreateObject("ADODB.Recordset")
-        bResult2 = DatabaseHelper.OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports] where taskname=" & DatabaseHelper.Quotes(p_strTaskName) & " order by [Report Name]", con, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+        bResult2 = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName) & " order by [Report Name]", con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
       Else
-        bResult2 = mGlob.OpenRecordsetEx(con, rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [" & p_strResBasedTableName & "tblScheduledReports] where taskname=" & DatabaseHelper.Quotes(p_strTaskName) & " order by [Report Name]")
+        bResult2 = mGlob.OpenRecordsetEx(con, rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [" & p_strResBasedTableName & "tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName) & " order by [Report Name]")
 
       End If
 
@@ -967,7 +967,7 @@ EndGetParentNode:
         Loop
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-          Call DatabaseHelper.CloseRecordset(rs, True)
+          Call NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
         Else
           Call DatabaseHelper.CloseRecordsetEx(rs)
 
@@ -976,7 +976,7 @@ EndGetParentNode:
       End If
 
       If ADConnectionManager.BackEndDatabase = 0 Then
-        Call DatabaseHelper.CloseConnection(con)
+        Call NTFSAuditorCommon.mGlob.CloseConnection(con)
       Else
         Call DatabaseHelper.CloseDBConnectionEx(con)
       End If
@@ -996,7 +996,7 @@ EndGetParentNode:
 
     If ADConnectionManager.BackEndDatabase = 0 Then
       con = CreateObject("ADODB.Connection")
-      bResult = DatabaseHelper.OpenConnection(con, p_strADOConnectionString)
+      bResult = NTFSAuditorCommon.mGlob.OpenConnection(con, p_strADOConnectionString)
     Else
       bResult = DatabaseHelper.OpenDBConnectionEx(con, p_strADOConnectionString)
 
@@ -1009,10 +1009,10 @@ EndGetParentNode:
       If ADConnectionManager.BackEndDatabase = 0 Then
         rs = CreateObject("ADODB.Recordset")
 
-        bResult2 = DatabaseHelper.OpenRecordSet(rs, "Select [Export Format] from [tblScheduledReports] where taskname=" & DatabaseHelper.Quotes(p_strTaskName), con, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+        bResult2 = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select [Export Format] from [tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName), con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
       Else
-        bResult2 = mGlob.OpenRecordsetEx(con, rs, "Select [Export Format] from [" & p_strResBasedTableName & "tblScheduledReports] where taskname=" & DatabaseHelper.Quotes(p_strTaskName))
+        bResult2 = mGlob.OpenRecordsetEx(con, rs, "Select [Export Format] from [" & p_strResBasedTableName & "tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
       End If
       If bResult2 = True Then
@@ -1022,7 +1022,7 @@ EndGetParentNode:
         p_strExportTaskFormat = CStr(rs("Export Format").value)
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-          Call DatabaseHelper.CloseRecordset(rs, True)
+          Call NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
 
         Else
           Call DatabaseHelper.CloseRecordsetEx(rs)
@@ -1032,7 +1032,7 @@ EndGetParentNode:
       End If
 
       If ADConnectionManager.BackEndDatabase = 0 Then
-        Call DatabaseHelper.CloseConnection(con)
+        Call NTFSAuditorCommon.mGlob.CloseConnection(con)
       Else
         Call DatabaseHelper.CloseDBConnectionEx(con)
       End If

@@ -144,19 +144,19 @@ ErrHandle:
         ' out of this sub must reach that call. When a task name is given, rows are filtered by
         ' both task and report ID; a blank name filters by report ID alone.
         If Len(Trim(strSearchPath)) <> 0 Then
-            strSQLQuery = "Select [Account Name] from [tblAccountsList] where [TaskName] = " & DatabaseHelper.Quotes(strSearchPath) & " And [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLQuery = "Select [Account Name] from [tblAccountsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSearchPath) & " And [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
-            strSQLQuery = "Select [Account Name] from [tblAccountsList] where [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLQuery = "Select [Account Name] from [tblAccountsList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
 
         oConnection = CreateObject("ADODB.Connection")
 
-        If DatabaseHelper.OpenConnection(oConnection, strDBName) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(oConnection, strDBName) Then
             'Open the accounts in Recordset Object
             oRecordSet = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenRecordSet(oRecordSet, strSQLQuery, oConnection, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordSet, strSQLQuery, oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                 Do While Not oRecordSet.EOF
 
                     With flxHosts
@@ -169,10 +169,10 @@ ErrHandle:
                     oRecordSet.MoveNext()
                 Loop
 
-                DatabaseHelper.CloseRecordset(oRecordSet, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(oRecordSet, True)
             End If
 
-            DatabaseHelper.CloseConnection(oConnection)
+            NTFSAuditorCommon.mGlob.CloseConnection(oConnection)
 
         End If
 
@@ -194,18 +194,18 @@ ErrHandle:
         ' Every path out of this sub must reach LockWindowUpdate(0) below, which releases the
         ' redraw lock. A blank search name filters by report ID alone.
         If Len(Trim(strSearchName)) <> 0 Then
-            strSQLQuery = "Select [Folder Path],[Folder Level], [Include subFolders] from [tblSharedFoldersList] where [TaskName] = " & DatabaseHelper.Quotes(strSearchName) & " And [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLQuery = "Select [Folder Path],[Folder Level], [Include subFolders] from [tblSharedFoldersList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSearchName) & " And [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
-            strSQLQuery = "Select [Folder Path],[Folder Level], [Include subFolders] from [tblSharedFoldersList] where [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLQuery = "Select [Folder Path],[Folder Level], [Include subFolders] from [tblSharedFoldersList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
         oConnection = CreateObject("ADODB.Connection")
 
-        If DatabaseHelper.OpenConnection(oConnection, DBName) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(oConnection, DBName) Then
             'Open the folders in Recordset Object
             oRecordSet = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenRecordSet(oRecordSet, strSQLQuery, oConnection, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordSet, strSQLQuery, oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                 Do While Not oRecordSet.EOF
 
                     With flxHosts
@@ -229,10 +229,10 @@ ErrHandle:
                     oRecordSet.MoveNext()
                 Loop
 
-                DatabaseHelper.CloseRecordset(oRecordSet, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(oRecordSet, True)
             End If
 
-            DatabaseHelper.CloseConnection(oConnection)
+            NTFSAuditorCommon.mGlob.CloseConnection(oConnection)
 
         End If
 
