@@ -13,7 +13,7 @@ Partial Class MainForm
     Private Sub OnScanProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SaveMenuItem.Click
         ' Exit Sub below keeps the normal path from falling into the error handler.
         On Error GoTo L0
-        DatabaseHelper.InvokeScanProfileMgr(ReportConstants.DialogStyle.ScanProfile)
+        DatabaseHelper.InvokeScanProfileMgr(DatabaseHelper.DialogStyle.ScanProfile)
         Exit Sub
 L0:
         mGlob.WriteToLog(Err.Number, Err.Description, "mdiARK", "MnuToolScanProfiles_Click")

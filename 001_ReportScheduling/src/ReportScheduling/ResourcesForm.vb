@@ -50,7 +50,7 @@ Partial Friend Class ResourcesForm
 
         Select Case menu.Name
             Case "applyprofile"
-                blnStatus = InvokeScanProfileMgr(ReportConstants.DialogStyle.Rsrce, enumProfileAction, cboScanProfiles, ScanProfileName, strReportName)
+                blnStatus = InvokeScanProfileMgr(DatabaseHelper.DialogStyle.Rsrce, enumProfileAction, cboScanProfiles, ScanProfileName, strReportName)
 
                 ' Either an Apply result or a True status is enough to rebuild the tree. The form
                 ' is repainted first so the closed dialog disappears before the tree is rebuilt.
