@@ -102,5 +102,131 @@ Partial Module DatabaseHelper
             End If
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The evaluation copy reports on one domain only: shown when an evaluation copy asks for all
+    ''' domains or for a second domain.
+    ''' </summary>
+    Public Sub ShowAppEvalDomainRestrictionMessage()
+        MessageBox.Show("This evaluation version of NTFS Security Auditor generates reports for a single domain only.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+
+    ''' <summary>
+    ''' Before print or preview: an evaluation copy says that it is one; a licensed copy shows
+    ''' nothing.
+    ''' </summary>
+    Public Sub ShowEvalMessageForPrint()
+        If NTFSAuditorCommon.mGlob.gVssEvalType = NTFSAuditorCommon.mGlob.VSSEvalType.VssEvalTypeEval Then
+            MessageBox.Show("This report is printed from the evaluation version of NTFS Security Auditor.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Tip of the saved-profile info buttons: shown at ctlTarget; tells how to make a profile when
+    ''' cboProfiles holds none (only the "--Select a Profile--" entry).
+    ''' </summary>
+    Public Sub ShowTipForUserProfile(ByVal infotip As ToolTip, ByVal cboProfiles As ComboBox, ByVal ctlTarget As IWin32Window)
+        If cboProfiles.Items.Count <= 1 Then
+            NTFSAuditorCommon.mGlob.ShowTip(infotip, "No Profiles found. Click Scan Profile Manager in the toolbar to create new profile", ctlTarget, "NTFS Security Auditor", ToolTipIcon.Info)
+        Else
+            NTFSAuditorCommon.mGlob.ShowTip(infotip, "Select a saved profile from the list.", ctlTarget, "NTFS Security Auditor", ToolTipIcon.Info)
+        End If
+    End Sub
+
+    Public Sub ShowTipForComputerProfile(ByVal infotip As ToolTip, ByVal cboProfiles As ComboBox, ByVal ctlTarget As IWin32Window)
+        ShowTipForUserProfile(infotip, cboProfiles, ctlTarget)
+    End Sub
+
+    ''' <summary>
+    ''' Report trees show each node's ToolTipText (the report description).
+    ''' </summary>
+    Public Sub EnableTreeviewTooltips(ByVal tvw As TreeView)
+        tvw.ShowNodeToolTips = True
+    End Sub
+
+    ''' <summary>
+    ''' The inverse of GetDisplayTabNameFromInternalTabName: "System Info-X" = "SystemInfos-X",
+    ''' "Registry-X" = "Registrys-X"; other names are the same inside and on screen.
+    ''' </summary>
+    Public Function GetInternalTabNameFromDisplayTabName(ByVal strTabName As String) As String
+        Dim pos As Integer = InStr(strTabName & "", "-")
+        If pos = 0 Then Return strTabName
+        Select Case Mid(strTabName, 1, pos - 1)
+            Case "System Info"
+                Return "SystemInfos" & Mid(strTabName, pos)
+            Case "Registry"
+                Return "Registrys" & Mid(strTabName, pos)
+        End Select
+        Return strTabName
+    End Function
+
+    ''' <summary>
+    ''' Reads the start-up settings of tblCustomPropertySettings (Filter store): 'Startup' (Y = show
+    ''' the Startup Wizard) and 'ShowConfigPane'. True when the table was read.
+    ''' </summary>
+    Public Function GetStartupWizardSetting(Optional ByRef strStartup As String = "", Optional ByRef strShowConfigPane As String = "") As Boolean
+        Dim rs As Object = Nothing
+        Dim cnn As Object = Nothing
+        Try
+            If Not OpenCustomPropertySettings(cnn, rs) Then Return False
+            While Not rs.EOF
+                Select Case rs("Property Name").Value
+                    Case "Startup"
+                        strStartup = rs("Property Value").Value
+                    Case "ShowConfigPane"
+                        strShowConfigPane = rs("Property Value").Value
+                End Select
+                GetStartupWizardSetting = True
+                rs.MoveNext()
+            End While
+        Catch ex As Exception
+            GetStartupWizardSetting = False
+        Finally
+            CloseCustomPropertySettings(cnn, rs)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Stores the Startup Wizard's "show at startup" box as 'Startup' = Y or N.
+    ''' </summary>
+    Public Sub SetStartupWizardVisibleSetting(ByVal blnShow As Boolean)
+        Dim rs As Object = Nothing
+        Dim cnn As Object = Nothing
+        Try
+            If Not OpenCustomPropertySettings(cnn, rs) Then Exit Sub
+            While Not rs.EOF
+                If rs("Property Name").Value = "Startup" Then
+                    rs("Property Value").Value = IIf(blnShow, "Y", "N")
+                    rs.Update()
+                End If
+                rs.MoveNext()
+            End While
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "SetStartupWizardVisibleSetting")
+        Finally
+            CloseCustomPropertySettings(cnn, rs)
+        End Try
+    End Sub
+
+    Private Function OpenCustomPropertySettings(ByRef cnn As Object, ByRef rs As Object) As Boolean
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            cnn = CreateObject("ADODB.Connection")
+            rs = CreateObject("ADODB.Recordset")
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(cnn, StartupHelpers.GObj_DataHandler.DbName("Filter")) Then Return False
+            Return NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblCustomPropertySettings", cnn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
+        End If
+        If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cnn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Filter")) Then Return False
+        Return NTFSAuditorCommon.mGlob.OpenRecordsetEx(cnn, rs, "Select * from [InfotblCustomPropertySettings]")
+    End Function
+
+    Private Sub CloseCustomPropertySettings(ByRef cnn As Object, ByRef rs As Object)
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            If rs IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
+            If cnn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseConnection(cnn)
+        Else
+            If rs IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseRecordsetEx(rs)
+            If cnn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnn)
+        End If
+    End Sub
 End Module
 End Namespace
