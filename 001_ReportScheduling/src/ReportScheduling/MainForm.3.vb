@@ -327,7 +327,7 @@ ErrHandler:
 
         If _isFiltered Then
 
-            With fennodexProgBar
+            With vssProgBar
                 ' Places the bar 214 pixels from the status bar's right edge. For example, an
                 ' 800-pixel status bar gives Left = 586.
                 .Left = SbrMain.Width - 214
