@@ -468,7 +468,7 @@ Partial Friend Class ArchiveExportForm
         End If
 
         If Not IsNothing(_importFilePath) Then
-            mobjProcessingDialog = New ProcessingDialog
+            mobjProcessingDialog = New NTFSAuditorDomainScanner.ProcessingDialog
             mobjProcessingDialog.DialogCaption = "Importing..."
             ' Prepare runs the import only when mobjProcessingDialog is set, so the dialog is
             ' assigned before it opens.

@@ -49,7 +49,7 @@ Partial Friend Class ArchiveExportForm
     Public WithEvents cboPrinters As System.Windows.Forms.ComboBox
     Public WithEvents lblPrinter As System.Windows.Forms.Label
 
-	Private WithEvents mobjProcessingDialog As ProcessingDialog
+	Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
 	
 	Public Property SelectedBuiltinReportName() As String
     '-----------------------------------------------------------
