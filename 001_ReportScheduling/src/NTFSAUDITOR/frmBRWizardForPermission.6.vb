@@ -222,7 +222,7 @@ ErrHandler0:
         If bReturn Then
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rsBE = CreateObject("ADODB.Recordset")
-                bDoesTableExist = OpenRecordSet(rsBE, "Select * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(strReportKey), conBE, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                bDoesTableExist = OpenRecordSet(rsBE, "Select * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(strReportKey), conBE, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bDoesTableExist = mGlob.OpenRecordsetEx(conBE, rsBE, "Select * from [" & strFromTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportKey))
             End If
@@ -313,7 +313,7 @@ ErrHandler0:
                 conAccount = CreateObject("ADODB.Connection")
                 If OpenConnection(conAccount, strEnumerationDbNameIN) Then
                     rsMachineAccounts = CreateObject("ADODB.Recordset")
-                    If OpenRecordSet(rsMachineAccounts, "Select * from [tblShares] where [ServerName] in " & strFilterCondition, conAccount, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) Then
+                    If OpenRecordSet(rsMachineAccounts, "Select * from [tblShares] where [ServerName] in " & strFilterCondition, conAccount, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                         Do While Not rsMachineAccounts.EOF
                             Call AddFolderToListView(lvwFolders, rsMachineAccounts("Share Path").Value, _selectedItems, rsMachineAccounts("DomainName").value)
                             rsMachineAccounts.MoveNext()

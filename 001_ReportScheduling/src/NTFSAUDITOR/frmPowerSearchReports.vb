@@ -673,7 +673,7 @@ L2:
                     ' recordset.
                     cnInsight.execute(strsql, , 128S)
                     ' The false condition "1=2" opens an empty recordset used only to append rows.
-                    If OpenRecordSet(rsInsight, "SELECT * FROM [tblPermissions] WHERE 1=2", cnInsight, CursorType.adOpenForwardOnly, LockType.adLockOptimistic) Then
+                    If OpenRecordSet(rsInsight, "SELECT * FROM [tblPermissions] WHERE 1=2", cnInsight, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                         For intRecordNo = 0 To (objGrid.RowCount - 1) Step 1
                             Err.Clear()
                             rsInsight.AddNew()
@@ -814,7 +814,7 @@ L0:
             strPermDBName = "PowerSearch.dat"
 
             If OpenConnection(oConn, CurrentPath(strPermDBName, True)) Then
-                If OpenRecordSet(oRs, strSql, oConn, CursorType.adOpenForwardOnly, LockType.adLockBatchOptimistic) Then
+                If OpenRecordSet(oRs, strSql, oConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     If Not oRs.Eof Then
                         strStatus = oRs("ReportStatus").value
                     End If

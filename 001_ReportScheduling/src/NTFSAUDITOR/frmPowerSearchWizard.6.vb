@@ -265,7 +265,7 @@ Partial Public Class frmPowerSearchWizard
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     objRs = CreateObject("ADODB.Recordset")
 
-                    bRecordsetOpen = OpenRecordSet(objRs, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & Quotes(strTaskName), cn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                    bRecordsetOpen = OpenRecordSet(objRs, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & Quotes(strTaskName), cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
                 ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                     bRecordsetOpen = mGlob.OpenRecordsetEx(cn, objRs, "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(strTaskName))
@@ -360,7 +360,7 @@ Partial Public Class frmPowerSearchWizard
 
                 If ADConnectionManager.BackEndDatabase = 0 Then 'MDB
                     rs = CreateObject("ADODB.Recordset")
-                    bRS_IsOpen = OpenRecordSet(rs, strSql, cn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                    bRS_IsOpen = OpenRecordSet(rs, strSql, cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 Else 'SQL
                     bRS_IsOpen = mGlob.OpenRecordsetEx(cn, rs, strSql)
                 End If

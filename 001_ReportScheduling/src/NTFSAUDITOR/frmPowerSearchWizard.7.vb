@@ -49,7 +49,7 @@ Partial Public Class frmPowerSearchWizard
                     objRecordSet = CreateObject("ADODB.Recordset")
                     ' The "where 1=2" filter returns no rows. It opens an empty recordset with the
                     ' table's columns, used only to add a new row.
-                    blnRecordSetOpen = OpenRecordSet(objRecordSet, "Select * from [tblSearchReports] where 1=2", objConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    blnRecordSetOpen = OpenRecordSet(objRecordSet, "Select * from [tblSearchReports] where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     blnRecordSetOpen = mGlob.OpenRecordsetEx(objConnection, objRecordSet, "Select * from [PowerSearchtblSearchReports] where 1=2")
                 End If
@@ -268,7 +268,7 @@ L1:
         If blnDBOpen = True Then
             If BackEndDatabase = 0 Then
                 objRecordSet = CreateObject("ADODB.Recordset")
-                blnRecordSetOpen = OpenRecordSet(objRecordSet, "Select * from [tblAccountsList] where 1=2", objConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                blnRecordSetOpen = OpenRecordSet(objRecordSet, "Select * from [tblAccountsList] where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             Else
                 blnRecordSetOpen = mGlob.OpenRecordsetEx(objConnection, objRecordSet, "Select * from [PowerSearchtblAccountsList] where 1=2")
             End If

@@ -184,7 +184,7 @@ Err_Handler:
 
         If OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRecordSet = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(objRecordSet, "Select * from tblScheduledReports", objDBConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) = True Then
+            If OpenRecordSet(objRecordSet, "Select * from tblScheduledReports", objDBConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 ' Every Case ends with Exit Do, so the category comes from the first row only and
                 ' MoveNext is never reached.
                 Do While objRecordSet.EOF = False

@@ -28,7 +28,7 @@ Partial Module DatabaseHelper
 
 		If OpenConnection(cnn, strDBName) = True Then
 			rs = CreateObject("ADODB.Recordset")
-			If OpenRecordSet(rs, sSQL, cnn, CursorType.adOpenForwardOnly, LockType.adLockPessimistic) = True Then
+			If OpenRecordSet(rs, sSQL, cnn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = True Then
 				Do While Not rs.EOF
 					itmX = objListView.Items.Add(LCase(rs("Account Name").Value), rs("Account Name").Value, "")
 					If itmX.SubItems.Count > 1 Then
@@ -159,7 +159,7 @@ Partial Module DatabaseHelper
 
 			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				rs = CreateObject("ADODB.Recordset")
-				flgTransactionOK = OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cnn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+				flgTransactionOK = OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cnn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
 			Else
 				flgTransactionOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(cnn, rs, "Select * from [" & strResName & "tblAccountsList] where 1=2")
 			End If
@@ -285,7 +285,7 @@ Partial Module DatabaseHelper
 		If boolConnectionEstablished = True Then
 			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				rs = CreateObject("ADODB.Recordset")
-				flgTransactionOK = OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports] where taskname=" & Quotes(strTaskName) & " order by [Report Name]", cnn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+				flgTransactionOK = OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports] where taskname=" & Quotes(strTaskName) & " order by [Report Name]", cnn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 			Else
 				flgTransactionOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(cnn, rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [" & strResName & "tblScheduledReports] where taskname=" & Quotes(strTaskName) & " order by [Report Name]")
 			End If

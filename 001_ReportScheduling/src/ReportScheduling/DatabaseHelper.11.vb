@@ -239,7 +239,7 @@ ErrHandler:
 
             If OpenConnection(objCon, strDBFullPath) Then
                 Err.Clear()
-                If OpenRecordSet(objRec, strQuery, objCon, CursorType.adOpenForwardOnly, LockType.adLockPessimistic) Then
+                If OpenRecordSet(objRec, strQuery, objCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                     If FieldDisplayName <> "Nothing" Then
                         strCaptions = FieldDisplayName.Split(Chr(9))
                         ' Element 0 of the tab-separated list is skipped and element i renames

@@ -278,7 +278,7 @@ Partial Friend Module DatabaseHelper
 
             If boolServer Then
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    BoolReadReord = OpenRecordSet(rs, "Select * from tblCustomPropertySettings", cnn, CursorType.adOpenDynamic, LockType.adLockPessimistic)
+                    BoolReadReord = OpenRecordSet(rs, "Select * from tblCustomPropertySettings", cnn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
                 Else
                     BoolReadReord = mGlob.OpenRecordsetEx(cnn, rs, "Select * from [InfotblCustomPropertySettings]")
                 End If

@@ -89,7 +89,7 @@ Partial Module DatabaseHelper
             rsDomains = CreateObject("ADODB.Recordset")
             OpenedConnection = OpenConnection(cnDomains, StartupHelpers.GObj_DataHandler.DbName("DomainList"))
             If OpenedConnection = True Then
-                OpenedRecordset = OpenRecordSet(rsDomains, NTFS_MDB_DOMAIN_QUERY, cnDomains, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                OpenedRecordset = OpenRecordSet(rsDomains, NTFS_MDB_DOMAIN_QUERY, cnDomains, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             OpenedConnection = OpenDBConnectionEx(cnDomains, StartupHelpers.GObj_DataHandler.SingleSQLDbName("DomainList"))

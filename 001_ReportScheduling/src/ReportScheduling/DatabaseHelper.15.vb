@@ -46,7 +46,7 @@ Partial Module DatabaseHelper
             adoRec = CreateObject("ADODB.Recordset")
             strSQL = "SELECT * FROM " & "[tblSharedFoldersList]" & " WHERE [Folder Path] = " & Quotes(varSharedFolder) & " AND [ReportID] = " & Quotes(strReportID)
 
-            adoRec.Open(strSQL, adoCon, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+            adoRec.Open(strSQL, adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
             If adoRec.State Then
                 If Not adoRec.EOF Then
@@ -138,7 +138,7 @@ PROC_ERR:
 
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 adoRec = CreateObject("ADODB.Recordset")
-                blnRecOpen = OpenRecordSet(adoRec, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strCon & strWhere, adoCon, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                blnRecOpen = OpenRecordSet(adoRec, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strCon & strWhere, adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             Else
                 blnRecOpen = mGlob.OpenRecordsetEx(adoCon, adoRec, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strCon & strWhere)
             End If
@@ -245,7 +245,7 @@ PROC_ERR1:
                 adoRec = CreateObject("ADODB.Recordset")
                 ' WHERE 1=2 returns no rows but exposes the table's columns, giving an empty
                 ' updatable recordset for AddNew.
-                blnRecOpen = OpenRecordSet(adoRec, "SELECT * FROM " & strCon & " WHERE 1=2", adoCon, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                blnRecOpen = OpenRecordSet(adoRec, "SELECT * FROM " & strCon & " WHERE 1=2", adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             Else
                 blnRecOpen = mGlob.OpenRecordsetEx(adoCon, adoRec, "SELECT * FROM " & strCon & " WHERE 1=2")
             End If

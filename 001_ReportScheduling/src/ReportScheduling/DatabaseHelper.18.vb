@@ -69,7 +69,7 @@ Partial Module DatabaseHelper
                     strSQL = "Select * from [tblConfigSettings]"
                     ' Only the first row is read. StoreConfigSettings keeps the table to a single
                     ' row.
-                    If OpenRecordSet(rstObj, strSQL, ocon, CursorType.adOpenForwardOnly, LockType.adLockOptimistic) = True Then
+                    If OpenRecordSet(rstObj, strSQL, ocon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                         If Not rstObj.Eof Then
                             SmtpServerName = rstObj("Server Name").value
                             emailaddress = rstObj("Email Address").value
@@ -125,7 +125,7 @@ Partial Module DatabaseHelper
                     ' The condition is always false. It opens an empty recordset that carries the
                     ' table schema, so AddNew works without fetching existing rows.
                     ssql = "select * from [tblConfigSettings] where 1=2"
-                    If OpenRecordSet(rstObj, ssql, ocon, CursorType.adOpenForwardOnly, LockType.adLockOptimistic) = True Then
+                    If OpenRecordSet(rstObj, ssql, ocon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                         rstObj.AddNew()
                         ' Nothing or an empty server name is stored as an empty string.
                         If String.IsNullOrEmpty(SmtpServerName) Then

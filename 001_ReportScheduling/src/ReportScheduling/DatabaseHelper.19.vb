@@ -347,7 +347,7 @@ Partial Module DatabaseHelper
         GetReportHostInputOption_UserScanProfile = 0
         If OpenConnection(objConnection, strConnectionString) = True Then
             rsReportSettings = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(rsReportSettings, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strTable & strCriteria, objConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) = True Then
+            If OpenRecordSet(rsReportSettings, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strTable & strCriteria, objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 If rsReportSettings.EOF = False Then
                     GetReportHostInputOption_UserScanProfile = CShort(rsReportSettings("Host Input Option").Value)
                     strProfileName = rsReportSettings("Profile Name").Value

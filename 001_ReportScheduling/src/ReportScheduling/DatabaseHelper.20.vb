@@ -144,7 +144,7 @@ ErrHandler:
             rsTemp = CreateObject("ADODB.Recordset")
             ' "where 1=2" matches no rows. It opens an empty recordset that carries the table's
             ' columns, ready for AddNew.
-            If OpenRecordSet(rsTemp, "Select * from [tblAccountsList] where 1=2", cnDB, CursorType.adOpenForwardOnly, LockType.adLockOptimistic) Then
+            If OpenRecordSet(rsTemp, "Select * from [tblAccountsList] where 1=2", cnDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                 ' x is a Short, so a list with more than 32767 items overflows the counter.
                 For x = 0 To objListView.Items.Count - 1
                     rsTemp.AddNew()
@@ -202,7 +202,7 @@ ErrHandler:
             If blnError Then
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     rsTemp = CreateObject("ADODB.Recordset")
-                    blnOpen = OpenRecordSet(rsTemp, "Select * from [tblAccountsList] where 1=2", cnDB, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    blnOpen = OpenRecordSet(rsTemp, "Select * from [tblAccountsList] where 1=2", cnDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
 
                     blnOpen = mGlob.OpenRecordsetEx(cnDB, rsTemp, "Select * from [" & strResName & "tblAccountsList] where 1=2")

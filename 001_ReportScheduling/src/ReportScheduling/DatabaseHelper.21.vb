@@ -34,7 +34,7 @@ Partial Module DatabaseHelper
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     'Open reccordset
-                    blnGridRowAdded = OpenRecordSet(objRecordSet, "Select * from tblCustomPropertySettings", objConnection, CursorType.adOpenDynamic, LockType.adLockPessimistic)
+                    blnGridRowAdded = OpenRecordSet(objRecordSet, "Select * from tblCustomPropertySettings", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
                 Else
                     ' The prefix from GetTableResName("Filter") is joined directly before
                     ' tblCustomPropertySettings inside one pair of brackets.

@@ -192,7 +192,7 @@ ErrorHandler:
                 Err.Clear()
 
                 ' A keyset cursor with optimistic locking lets callers add and update rows.
-                objRsSrc.open(strQuery, objCnSrc, CursorType.adOpenKeyset, LockType.adLockOptimistic)
+                objRsSrc.open(strQuery, objCnSrc, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenKeyset, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
 
                 blnSuccess = True
             End If

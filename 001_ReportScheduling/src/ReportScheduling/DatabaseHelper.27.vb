@@ -389,7 +389,7 @@ ErrHandler:
             If IsConnectionOpen Then
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRecordset = CreateObject("ADODB.Recordset")
-                    IsRecordSet = OpenRecordSet(objRecordset, "Select * from [tblSearchReports]", objConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    IsRecordSet = OpenRecordSet(objRecordset, "Select * from [tblSearchReports]", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     ' The resource prefix goes before tblSearchReports inside the brackets.
                     IsRecordSet = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConnection, objRecordset, "Select * from [" & GObj_DataHandler.GetTableResName(POWER_SEARCH) & "tblSearchReports]")
@@ -451,7 +451,7 @@ ErrHandler:
             If IsConnectionOpen Then
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRecordset = CreateObject("ADODB.Recordset")
-                    IsRecordSet = OpenRecordSet(objRecordset, "Select * from [" & strTableName & "] where [TaskName]=" & Quotes(strTaskName), objConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    IsRecordSet = OpenRecordSet(objRecordset, "Select * from [" & strTableName & "] where [TaskName]=" & Quotes(strTaskName), objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     ' On non-Access back ends the resource prefix is put before the caller's table
                     ' name.

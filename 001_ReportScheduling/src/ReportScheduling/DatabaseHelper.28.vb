@@ -49,7 +49,7 @@ Partial Module DatabaseHelper
             If blnOpencon Then
                 If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     Orecordset = CreateObject("ADODB.Recordset")
-                    Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedCommonPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedCommonPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     Rst = NTFSAuditorCommon.mGlob.OpenRecordsetEx(oConnection, Orecordset, "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName(POWER_SEARCH) & "tblSelectedCommonPermissions] where  [TaskName]=" & Quotes(strTaskName))
                 End If
@@ -102,7 +102,7 @@ Partial Module DatabaseHelper
             If blnOpencon Then
                 If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     Orecordset = CreateObject("ADODB.Recordset")
-                    Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedBasicPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedBasicPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     Rst = NTFSAuditorCommon.mGlob.OpenRecordsetEx(oConnection, Orecordset, "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName(POWER_SEARCH) & "tblSelectedBasicPermissions] where  [TaskName]=" & Quotes(strTaskName))
                 End If
@@ -153,7 +153,7 @@ Partial Module DatabaseHelper
             If blnOpencon Then
                 If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     Orecordset = CreateObject("ADODB.Recordset")
-                    Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedAdvancedPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    Rst = OpenRecordSet(Orecordset, "Select * from [tblSelectedAdvancedPermissions] where [TaskName]=" & Quotes(strTaskName), oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     Rst = NTFSAuditorCommon.mGlob.OpenRecordsetEx(oConnection, Orecordset, "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName(POWER_SEARCH) & "tblSelectedAdvancedPermissions] where  [TaskName]=" & Quotes(strTaskName))
                 End If
@@ -205,7 +205,7 @@ Partial Module DatabaseHelper
             If blnOpencon Then
                 If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     oRecordset = CreateObject("ADODB.Recordset")
-                    Rst = OpenRecordSet(oRecordset, "Select * from [tblSearchReports] where [TaskName]=" & Quotes(ReportName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    Rst = OpenRecordSet(oRecordset, "Select * from [tblSearchReports] where [TaskName]=" & Quotes(ReportName), oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     Rst = NTFSAuditorCommon.mGlob.OpenRecordsetEx(oConnection, oRecordset, "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName(POWER_SEARCH) & "tblSearchReports] where [TaskName]=" & Quotes(ReportName))
                 End If
@@ -267,7 +267,7 @@ Partial Module DatabaseHelper
             If blnOpencon Then
                 If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                     oRecordset = CreateObject("ADODB.Recordset")
-                    Rst = OpenRecordSet(oRecordset, "Select * from [tblSharedFoldersList] where [TaskName]=" & Quotes(strTaskName), oConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    Rst = OpenRecordSet(oRecordset, "Select * from [tblSharedFoldersList] where [TaskName]=" & Quotes(strTaskName), oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     Rst = NTFSAuditorCommon.mGlob.OpenRecordsetEx(oConnection, oRecordset, "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName(POWER_SEARCH) & "tblSharedFoldersList] where [TaskName]=" & Quotes(strTaskName))
                 End If

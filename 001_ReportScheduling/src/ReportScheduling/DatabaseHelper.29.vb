@@ -80,7 +80,7 @@ Partial Module DatabaseHelper
             CN = CreateObject("ADODB.Connection")
             rs = CreateObject("ADODB.Recordset")
             OpenConnection(CN, mGlob.CurrentPath("ARKMain.lst", True))
-            OpenRecordSet(rs, "Select * from tblServers where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'", CN, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+            OpenRecordSet(rs, "Select * from tblServers where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'", CN, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If OpenDBConnectionEx(CN, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 mGlob.OpenRecordsetEx(CN, rs, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'")

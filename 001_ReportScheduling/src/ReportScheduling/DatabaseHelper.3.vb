@@ -24,7 +24,7 @@ Partial Module DatabaseHelper
             'Attempt to open the connection and if it works, continue.
             If OpenConnection(lObj_Connection, AStr_DbFullName) = True Then
                 'Attempt to open the recordset and if it works, continue.
-                If OpenRecordSet(lObj_RecordSet, AStr_Query, lObj_Connection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) = True Then
+                If OpenRecordSet(lObj_RecordSet, AStr_Query, lObj_Connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                     ' On a forward-only, read-only cursor, EOF straight after opening means the
                     ' query returned no rows.
                     HasData = Not (lObj_RecordSet.EOF)

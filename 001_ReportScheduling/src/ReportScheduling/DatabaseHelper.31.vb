@@ -143,7 +143,7 @@ Partial Module DatabaseHelper
             If bConnected Then
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     rs = CreateObject("ADODB.Recordset")
-                    bOpened = OpenRecordSet(rs, "Select * from [tblAccountsList] where [TaskName]=" & Quotes(strTaskName) & " and [Reportid]= " & Quotes(strReportID), conn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    bOpened = OpenRecordSet(rs, "Select * from [tblAccountsList] where [TaskName]=" & Quotes(strTaskName) & " and [Reportid]= " & Quotes(strReportID), conn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     bOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(conn, rs, "Select * from [" & strResName & "tblAccountsList] where [TaskName]=" & Quotes(strTaskName) & " and [Reportid]= " & Quotes(strReportID))
                 End If

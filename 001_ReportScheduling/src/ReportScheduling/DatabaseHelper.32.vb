@@ -61,8 +61,8 @@ Partial Module DatabaseHelper
                                          "* " & _
                                          "from tblADServers where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", _
                                          oCn, _
-                                         CursorType.adOpenForwardOnly, _
-                                         LockType.adLockReadOnly)
+                                         NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, _
+                                         NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 Else
                     bRes = mGlob.OpenRecordsetEx(oCn, oRs, "Select distinct " & _
                                          "* " & _

@@ -85,7 +85,7 @@ ErrExit:
             objConn = CreateObject("ADODB.Connection")
             objRs = CreateObject("ADODB.Recordset")
             If OpenConnection(objConn, GObj_DataHandler.DbName("Filter")) Then
-                If OpenRecordSet(objRs, "Select * from [tblTipSetting]", objConn, CursorType.adOpenDynamic, LockType.adLockPessimistic) = True Then
+                If OpenRecordSet(objRs, "Select * from [tblTipSetting]", objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = True Then
                     GetTipSetting = IIf(objRs("ShowTips").Value = "Y", True, False)
                     CloseRecordset(objRs, True)
                 End If
@@ -216,7 +216,7 @@ ErrHandler:
                 objRs = CreateObject("ADODB.Recordset")
                 ' The condition 1=2 matches no rows, so this opens an empty recordset with the
                 ' table's columns, used only for AddNew.
-                blnIsRecordOpen = OpenRecordSet(objRs, "Select * from " & strTableName & " where 1=2", objConn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                blnIsRecordOpen = OpenRecordSet(objRs, "Select * from " & strTableName & " where 1=2", objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             End If
         Else
             blnIsConnected = OpenDBConnectionEx(objConn, strDBName)
@@ -328,7 +328,7 @@ ErrHandler:
             blnIsConnected = OpenConnection(objConn, strDBName)
             If blnIsConnected Then
                 objRs = CreateObject("ADODB.Recordset")
-                blnIsRecordOpen = OpenRecordSet(objRs, "Select * from " & strTableName & strClause, objConn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                blnIsRecordOpen = OpenRecordSet(objRs, "Select * from " & strTableName & strClause, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         Else
             blnIsConnected = OpenDBConnectionEx(objConn, strDBName)

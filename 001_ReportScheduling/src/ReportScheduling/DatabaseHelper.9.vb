@@ -67,7 +67,7 @@ Partial Module DatabaseHelper
 
 
                 End If
-                If OpenRecordSet(OldRs, strInsertIntoReportParamsTable, OldConn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) Then
+                If OpenRecordSet(OldRs, strInsertIntoReportParamsTable, OldConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not OldRs.EOF
                         ' With an empty task name the TaskName column is left out of the insert
                         ' and takes its column default. The same rule holds for every table copied
@@ -85,7 +85,7 @@ Partial Module DatabaseHelper
                 If blnFromConsole = True Then
                     ' OldRs is reused for each source query. Each block closes it before the next
                     ' block reopens it.
-                    If OpenRecordSet(OldRs, strSelectFromAccountsTable, OldConn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) Then
+                    If OpenRecordSet(OldRs, strSelectFromAccountsTable, OldConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                         Do While Not OldRs.EOF
                             Dim strServerName As String = String.Empty
                             ' A null ServerName is turned into Nothing before it reaches Quotes.
@@ -110,10 +110,10 @@ Partial Module DatabaseHelper
                 If blnIsSharePermReport = True Then
                     NewRs = CreateObject("ADODB.Recordset")
 
-                    If OpenRecordSet(OldRs, strSelectFromSharedFoldersTable, OldConn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) Then
+                    If OpenRecordSet(OldRs, strSelectFromSharedFoldersTable, OldConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                         ' The condition 1=2 matches no row, so the recordset opens empty with the
                         ' table's columns and serves only as a target for AddNew.
-                        If OpenRecordSet(NewRs, "SELECT * FROM " & Const_SharedFoldersList & " WHERE 1=2", NewConn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic) Then
+                        If OpenRecordSet(NewRs, "SELECT * FROM " & Const_SharedFoldersList & " WHERE 1=2", NewConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                             Do While Not OldRs.EOF
                                 ' Field values are assigned straight from the source recordset, so
                                 ' nulls in ServerName, DomainName and the other columns carry
@@ -146,7 +146,7 @@ Partial Module DatabaseHelper
                     End If
                 End If
 
-                If OpenRecordSet(OldRs, strSelectFromEnumObjectsTypeTable, OldConn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) Then
+                If OpenRecordSet(OldRs, strSelectFromEnumObjectsTypeTable, OldConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not OldRs.EOF
                         If (Not ISEmpty(strTaskName)) Then
                             ' A row without ProfileName is copied with only its three basic

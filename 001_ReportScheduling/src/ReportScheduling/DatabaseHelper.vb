@@ -91,7 +91,7 @@ Namespace ReportScheduling
                 dbStarted = OpenConnection(localFindRecordSet, GObj_DataHandler.DbName("DomainList"))
 
                 If dbStarted Then
-                    rsExist = OpenRecordSet(localOpenConnection, NTFS_MDB_DOMAIN_QUERY, localFindRecordSet, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                    rsExist = OpenRecordSet(localOpenConnection, NTFS_MDB_DOMAIN_QUERY, localFindRecordSet, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 End If
 
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then

@@ -40,7 +40,7 @@ Partial Friend Class EnterpriseForm
 
                 ' The 1=2 filter opens an empty recordset only for AddNew. It is closed at the end
                 ' of each pass so it can be reopened for the next node.
-                If OpenRecordSet(adors, "SELECT * FROM tblSchedules WHERE 1=2", adocn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic) = True Then
+                If OpenRecordSet(adors, "SELECT * FROM tblSchedules WHERE 1=2", adocn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                     'Store Domain names and reportID
                     adors.AddNew()
                     adors("Src Name") = strScheduleName
@@ -374,7 +374,7 @@ ErrHandler:
             lblnBackendConnection = OpenConnection(adocn, GObj_DataHandler.DbName("TempScheduleInfo"))
             If lblnBackendConnection = True Then
                 adors = CreateObject("ADODB.Recordset")
-                lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             End If
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             lblnBackendConnection = OpenDBConnectionEx(adocn, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
@@ -438,7 +438,7 @@ ErrHandler:
             lblnBackendConnection = OpenConnection(adocn, GObj_DataHandler.DbName("TempScheduleInfo"))
             If lblnBackendConnection = True Then
                 adors = CreateObject("ADODB.Recordset")
-                lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             End If
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             lblnBackendConnection = OpenDBConnectionEx(adocn, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))

@@ -51,6 +51,16 @@ Partial Friend Class MainForm
 #End Region
 
     ''' <summary>
+    ''' The active report window, late bound: callers read its own members (tvwEnterprise, Grd1,
+    ''' BRSelectionInfoObject, ReportDate ...), which the Form type does not have.
+    ''' </summary>
+    Public Shadows ReadOnly Property ActiveMdiChild() As Object
+        Get
+            Return MyBase.ActiveMdiChild
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Reads and writes the report-loaded flag.
     ''' </summary>
     Public Property ISPrinterAvailable() As Boolean

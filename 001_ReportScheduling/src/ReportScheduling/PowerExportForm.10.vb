@@ -24,7 +24,7 @@ Partial Friend Class PowerExportForm
 		Err.Clear()
 		' Existence is checked before the read. When the task is missing, only the name and run-as
 		' fields are filled, and the task is marked for re-creation.
-		Dim isExists As Boolean = AuditHelpers.IsTaskExists(taskName)
+		Dim isExists As Boolean = DatabaseHelper.IsTaskExists(taskName)
 		LoadTaskIntoForm = ReadTaskDetails(taskName, taskInfo)
 		If LoadTaskIntoForm = False Then
 			System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default

@@ -415,9 +415,9 @@ errHandler:
                 ' CursorLocation 3 is ADO's adUseClient; a client cursor gives a real RecordCount,
                 ' which sizes tempArray below. A server-side forward-only cursor can report -1.
                 vtempRecordset.CursorLocation = 3
-                iRecordsetLoaded = OpenRecordSet(vtempRecordset, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), vtempConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                iRecordsetLoaded = OpenRecordSet(vtempRecordset, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), vtempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf BackEndDatabase = 1 Then
-                iRecordsetLoaded = OpenRecordsetEx_WithLocation(vtempConnection, vtempRecordset, "Select * from [" & sTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), CursorLocation.adUseClient)
+                iRecordsetLoaded = OpenRecordsetEx_WithLocation(vtempConnection, vtempRecordset, "Select * from [" & sTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
             End If
             If iRecordsetLoaded Then
                 iNodeRecordset = vtempRecordset.EOF
@@ -521,7 +521,7 @@ errHandler:
                     iRecordset = CreateObject("ADODB.Recordset")
                     ' sFolderNames is placed after IN as it is, so it must already be a complete
                     ' parenthesized list.
-                    bRecordsetLoaded = OpenRecordSet(iRecordset, "Select * from [tblShares] where [ServerName] in " & sFolderNames, iConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                    bRecordsetLoaded = OpenRecordSet(iRecordset, "Select * from [tblShares] where [ServerName] in " & sFolderNames, iConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ElseIf BackEndDatabase = 1 Then
                     bRecordsetLoaded = OpenRecordsetEx(iConnection, iRecordset, "Select * from [" & tablePrefix & "tblShares] where [ServerName] in " & sFolderNames)
                 End If

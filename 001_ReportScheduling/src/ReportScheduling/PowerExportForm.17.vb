@@ -99,7 +99,7 @@ Partial Friend Class PowerExportForm
                     objTempRecordset = CreateObject("ADODB.Recordset")
                     ' "where 1=2" opens an empty recordset only to get the table's columns for
                     ' AddNew.
-                    blnRecExist = OpenRecordSet(objTempRecordset, "Select * from tblHostsListForObjectEnum where 1=2", objTempConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    blnRecExist = OpenRecordSet(objTempRecordset, "Select * from tblHostsListForObjectEnum where 1=2", objTempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     blnRecExist = OpenRecordsetEx(objTempConnection, objTempRecordset, "Select * from [" & strHstTbl & "tblHostsListForObjectEnum] where 1=2")
                 End If

@@ -66,7 +66,7 @@ Partial Friend Class PowerExportForm
             Dim strDomainPath As String = ""
             Dim blnIsFQDN As Boolean = False
             ADConnectionManager.GetBindingOptions(strDomainPath, blnIsFQDN, Nothing)
-            AuditHelpers.FillTreeWithDomains(DomainsTree, False, False, "computers", True)
+            DatabaseHelper.FillTreeWithDomains(DomainsTree, False, False, "computers", True)
         End If
     End Sub
 #End Region

@@ -407,7 +407,7 @@ Partial Friend Class PowerExportForm
     Private Sub AddCollectedUserToListView(ByRef lvwListView As ListView, ByRef strFolder As String, ByRef strshare As String, ByVal strDomain As String)
         Try
 
-            If Not AuditHelpers.ListItemPresent(lvwSelectedAccounts, strFolder) Then
+            If Not DatabaseHelper.ListItemPresent(lvwSelectedAccounts, strFolder) Then
                 AddAccountItem(lvwSelectedAccounts, strFolder, strshare, strDomain)
 
                 ' Selects the last row of the accounts list after the add.
@@ -498,7 +498,7 @@ Partial Friend Class PowerExportForm
             If Me.ReportTypeComboBox.Items.Count > 0 AndAlso (Me.ReportTypeComboBox.Text.ToString <> "--Select a Profile--" And Me.ReportTypeComboBox.Text.ToString <> "") Then
                 ' Fills dctUserAccounts with the accounts saved under the chosen profile name.
                 ' AddAccountsFromProfile then puts them in the accounts list.
-                AuditHelpers.GetSavedUserAccounts(Me.ReportTypeComboBox.Text, dctUserAccounts)
+                DatabaseHelper.GetSavedUserAccounts(Me.ReportTypeComboBox.Text, dctUserAccounts)
                 AddAccountsFromProfile(lvwSelectedAccounts, dctUserAccounts)
             End If
             ' Runs even when nothing was loaded, so the Remove button always reflects the current
@@ -510,7 +510,7 @@ Partial Friend Class PowerExportForm
     End Sub
 
     Private Sub OnCreateProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs)
-        AuditHelpers.CreateAccountProfile(ReportTypeComboBox)
+        DatabaseHelper.CreateAccountProfile(ReportTypeComboBox)
     End Sub
 
 

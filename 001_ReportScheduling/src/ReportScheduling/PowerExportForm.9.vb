@@ -120,7 +120,7 @@ Partial Friend Class PowerExportForm
         End If
 
         If objSchedule.m_blnEndDate = True Then
-            If Not (AuditHelpers.ISEmpty(objSchedule.m_strEndDate)) Then
+            If Not (DatabaseHelper.ISEmpty(objSchedule.m_strEndDate)) Then
                 lblSelected.Text = lblSelected.Text & " and ending " & FormatDateTime(CDate(objSchedule.m_strEndDate), DateFormat.GeneralDate)
             End If
         End If
@@ -216,7 +216,7 @@ Partial Friend Class PowerExportForm
             lblCaption.Text = pTreeview.Nodes(NodCount).Text
 
             StrNodeText = pTreeview.Nodes(NodCount).Text
-            StrNodeText = AuditHelpers.GetDisplayTabNameFromInternalTabName(StrNodeText)
+            StrNodeText = DatabaseHelper.GetDisplayTabNameFromInternalTabName(StrNodeText)
 
             grdSummary.Rows(grdSummary.RowCount - 1).Cells(0).Value = (StrNodeText)
             grdSummary.Rows(grdSummary.RowCount - 1).Cells(1).Value = ("Click here to view")
@@ -305,7 +305,7 @@ Partial Friend Class PowerExportForm
         ' Builds a quoted, comma-separated list for NOT IN. For example, items A and B give
         ' Quotes(A),Quotes(B) once the last comma is trimmed.
         For NodCount = 0 To cboReportSelected.Items.Count - 1
-            StrReportID = StrReportID & AuditHelpers.Quotes((cboReportSelected.Items(NodCount))) & ","
+            StrReportID = StrReportID & DatabaseHelper.Quotes((cboReportSelected.Items(NodCount))) & ","
         Next
 
         StrReportID = VB.Left(StrReportID, Len(StrReportID) - 1)
@@ -316,9 +316,9 @@ Partial Friend Class PowerExportForm
         If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0) Then
             objDbCommand = CreateObject("ADODB.Connection")
 
-            IsInsertIntoTable = AuditHelpers.OpenConnection(objDbCommand, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            IsInsertIntoTable = DatabaseHelper.OpenConnection(objDbCommand, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1)) Then
-            IsInsertIntoTable = AuditHelpers.OpenDBConnectionEx(objDbCommand, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
+            IsInsertIntoTable = DatabaseHelper.OpenDBConnectionEx(objDbCommand, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableRes = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
 
@@ -326,10 +326,10 @@ Partial Friend Class PowerExportForm
         If IsInsertIntoTable = True Then
             ' With no task name these deletes are not limited to one task, so selected-report
             ' filtering applies across every task in the table.
-            If Not AuditHelpers.ISEmpty(strTaskName) Then
+            If Not DatabaseHelper.ISEmpty(strTaskName) Then
                 ' 128 is the ADO adExecuteNoRecords option, since these deletes return no rows.
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & AuditHelpers.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , 128S)
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & AuditHelpers.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , 128S)
+                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , 128S)
+                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , 128S)
             Else
                 objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [Report Name] not in (" & StrReportID & ")", , 128S)
                 objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [STab] not in (" & StrReportID & ")", , 128S)
@@ -340,17 +340,17 @@ Partial Friend Class PowerExportForm
             ' criteria tables by [ReportID], using the same list of selected items.
             If isStandardReport = True Then
 
-                If Not AuditHelpers.ISEmpty(strTaskName) Then
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [TaskName] = " & AuditHelpers.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [TaskName] = " & AuditHelpers.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
+                If Not DatabaseHelper.ISEmpty(strTaskName) Then
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
                 Else
                     objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [Report Name] not in (" & StrReportID & ")", , 128S)
                     objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [Report Name] not in (" & StrReportID & ")", , 128S)
                 End If
             Else
-                If Not AuditHelpers.ISEmpty(strTaskName) Then
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [TaskName] = " & AuditHelpers.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [TaskName] = " & AuditHelpers.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
+                If Not DatabaseHelper.ISEmpty(strTaskName) Then
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
                 Else
                     objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [ReportID] not in (" & StrReportID & ")", , 128S)
                     objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [ReportID] not in (" & StrReportID & ")", , 128S)
@@ -360,9 +360,9 @@ Partial Friend Class PowerExportForm
 
             ' The connection is closed with the helper that matches how it was opened.
             If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0) Then
-                AuditHelpers.CloseConnection(objDbCommand)
+                DatabaseHelper.CloseConnection(objDbCommand)
             Else
-                AuditHelpers.CloseDBConnectionEx(objDbCommand)
+                DatabaseHelper.CloseDBConnectionEx(objDbCommand)
             End If
         End If
         objDbCommand = Nothing
