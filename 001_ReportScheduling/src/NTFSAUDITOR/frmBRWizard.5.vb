@@ -320,13 +320,13 @@ Partial Public Class frmBRWizard
                     CloseConnection(ConnectionObject)
                 End If
             Else
-                If OpenDBConnectionEx(ConnectionObject, GObj_DataHandler.SingleSQLDbName("Schedule")) Then
+                If NTFSAuditorCommon.mGlob.OpenDBConnectionEx(ConnectionObject, GObj_DataHandler.SingleSQLDbName("Schedule")) Then
                     ' On the SQL back end the table name gets the prefix from GetTableResName.
                     ConnectionObject.Execute("insert into [" & GObj_DataHandler.GetTableResName("Schedule") & "tbltCustomList] (ReportID,NodeText,NodeTag) values (" & _
                     "" & Quotes(_reportSelection.ReportKey) & "," & _
                     "" & Quotes(nodekey) & "," & _
                     "" & Quotes(nodetag) & ")", , CShort(128))
-                    CloseDBConnectionEx(ConnectionObject)
+                    NTFSAuditorCommon.mGlob.CloseDBConnectionEx(ConnectionObject)
                 End If
             End If
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default

@@ -133,7 +133,7 @@ Partial Public Class frmConfigurationSettings
                             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 ' Any mode other than NTFSSQLSERVER_NT is shown as SQL Server
                                 ' authentication with the stored user name.
-                                If ADConnectionManager.CurrentAuthMode <> ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT Then
+                                If ADConnectionManager.CurrentAuthMode <> NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                                     SqlAuthRadio.Checked = True
                                     SqlUserComboBox.Text = ADConnectionManager.SQLServerUserName
                                 Else
@@ -225,7 +225,7 @@ Partial Public Class frmConfigurationSettings
             ' and selects it.
             LoadUserCreatedProfiles(SqlUserComboBox, ADConnectionManager.SQLServerUserName)
             SqlServerNameTextBox.Text = ADConnectionManager.SQLServerName
-            If ADConnectionManager.CurrentAuthMode <> ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT Then
+            If ADConnectionManager.CurrentAuthMode <> NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                 SqlAuthRadio.Checked = True
                 SqlUserComboBox.Text = ADConnectionManager.SQLServerUserName
             Else
@@ -314,9 +314,9 @@ Partial Public Class frmConfigurationSettings
                 ' SqlAuthRadio_CheckedChanged, which enable or disable the SQL fields.
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     SqlRadio.Checked = True
-                    If ADConnectionManager.CurrentAuthMode = ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT Then
+                    If ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                         WindowsAuthRadio.Checked = True
-                    ElseIf ADConnectionManager.CurrentAuthMode = ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_SERVER Then
+                    ElseIf ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication Then
                         SqlAuthRadio.Checked = True
                         LoadUserCreatedProfiles(SqlUserComboBox, ADConnectionManager.SQLServerUserName)
                     End If
@@ -932,7 +932,7 @@ Partial Public Class frmConfigurationSettings
                                         ADConnectionManager.SQLServerName = strServerName
                                         ADConnectionManager.SQLServerUserName = strUserName
                                         ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strUserName)
-                                        ADConnectionManager.CurrentAuthMode = ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_SERVER
+                                        ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication
                                         ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL
                                         ValidateSQLSettings = True
                                         Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -958,7 +958,7 @@ Partial Public Class frmConfigurationSettings
                             If DatabaseHelper.CheckSQLExistence(strServerName, "NTFSSecurityAuditor-" & My.Computer.Name, 0, strUserName, strPassword) Then
                                 DatabaseHelper.CheckandCreateDatabaseSettings(strFileName, "SQL", blnIsWindows, strServerName, strUserName, ADConnectionManager.EnumerationMode)
                                 ADConnectionManager.SQLServerName = strServerName
-                                ADConnectionManager.CurrentAuthMode = ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT
+                                ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication
                                 ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL
                                 ValidateSQLSettings = True
                                 Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -1067,7 +1067,7 @@ Partial Public Class frmConfigurationSettings
                             ' Server is already the stored backend. Otherwise the current choice
                             ' is kept.
                             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                                If ADConnectionManager.CurrentAuthMode <> ADConnectionManager.SQLServerAuthenticationMode.NTFSSQLSERVER_NT Then
+                                If ADConnectionManager.CurrentAuthMode <> NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                                     SqlAuthRadio.Checked = True
                                     SqlUserComboBox.Text = ADConnectionManager.SQLServerUserName
                                 Else

@@ -265,7 +265,7 @@ Public Class frmPowerSearchReports
                 txtCurrentlyProcessedFolderName.Visible = False
                 txtStatus.Text = "Loading data..."
 
-                LockWindowUpdate(Me.Handle.ToInt32)
+                NTFSAuditorCommon.mGlob.LockWindowUpdate(Me.Handle.ToInt32)
                 ' This database name must match the one read by
                 ' GetPowerSearchDataCollectionStatus. For Access that is PowerSearch.dat in the
                 ' current path; for SQL Server it is a database named after this machine.
@@ -286,7 +286,7 @@ Public Class frmPowerSearchReports
                         ' False, so the first fill is treated differently from the ones that add
                         ' to it.
                         blnAccessmask = i = 0
-                        If Not ISEmpty(Trim(m_objBRSelectionInfo.SharedFolderList(i))) Then
+                        If Not NTFSAuditorCommon.mGlob.ISEmpty(Trim(m_objBRSelectionInfo.SharedFolderList(i))) Then
                             clnCollect.PutUNCFolderPathName(m_objBRSelectionInfo.SharedFolderList(i))
                             strPermSQLQuery = clnCollect.Query
 
@@ -309,7 +309,7 @@ Public Class frmPowerSearchReports
                         i = 1
 
 
-                        If Not ISEmpty(Trim(objwrapper.ShareName)) Then
+                        If Not NTFSAuditorCommon.mGlob.ISEmpty(Trim(objwrapper.ShareName)) Then
 
                             clnCollect.PutUNCFolderPathName(objwrapper.ShareName)
                             strPermSQLQuery = clnCollect.Query
@@ -331,7 +331,7 @@ Public Class frmPowerSearchReports
                 txtCurrentlyProcessedFolderName.Visible = False
 
             Else
-                LockWindowUpdate(Me.Handle.ToInt32)
+                NTFSAuditorCommon.mGlob.LockWindowUpdate(Me.Handle.ToInt32)
                 clnCollect.EnumMode = ADConnectionManager.EnumerationMode
                 ' The counters decide which lists reach Collect: both domains and servers, domains
                 ' only, or servers only. GroupsRequired adds the group list. When both counters
@@ -395,7 +395,7 @@ Public Class frmPowerSearchReports
                 If Not m_objBRSelectionInfo Is Nothing Then
                     ' The status and date come only from the first shared folder, even when
                     ' several were searched.
-                    If Not ISEmpty(Trim(m_objBRSelectionInfo.SharedFolderList(0))) Then
+                    If Not NTFSAuditorCommon.mGlob.ISEmpty(Trim(m_objBRSelectionInfo.SharedFolderList(0))) Then
                         blnIsDomainLevel = False
                         shWhereCondition = 0
                         blnAccessmask = False
@@ -416,7 +416,7 @@ Public Class frmPowerSearchReports
             ElseIf m_objBRSelectionInfo.IsSearchReport AndAlso m_objBRSelectionInfo.IsAuditReport Then
                 ' The Count check comes first under AndAlso, so an empty share list never indexes
                 ' element 0.
-                If ASACLInfo.ShareWrapper.Count > 0 AndAlso Not ISEmpty(Trim(ASACLInfo.ShareWrapper(0).ShareName)) Then
+                If ASACLInfo.ShareWrapper.Count > 0 AndAlso Not NTFSAuditorCommon.mGlob.ISEmpty(Trim(ASACLInfo.ShareWrapper(0).ShareName)) Then
                     blnIsDomainLevel = False
                     shWhereCondition = 0
                     blnAccessmask = False
@@ -442,7 +442,7 @@ Public Class frmPowerSearchReports
             ' ReportDate keeps whatever value the status lookup left. If neither lookup branch
             ' ran, it keeps its earlier value, which starts as the empty string.
             lblGenerated.Text = "Generated on: " & ReportDate
-            LockWindowUpdate(0)
+            NTFSAuditorCommon.mGlob.LockWindowUpdate(0)
 
             clnCollect = Nothing
             ' Scan profile and server settings are reset only for permission reports that are not
@@ -823,7 +823,7 @@ L0:
             End If
             CloseConnection(oConn)
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-            If OpenDBConnectionEx(oConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+            If NTFSAuditorCommon.mGlob.OpenDBConnectionEx(oConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 strStatus = String.Empty
                 ' The SQL Server table is PowerSearchtblStatus, in the database named after this
                 ' machine.
@@ -834,9 +834,9 @@ L0:
                         strStatus = oRs("ReportStatus").value
                     End If
                 End If
-                CloseRecordsetEx(oRs)
+                NTFSAuditorCommon.mGlob.CloseRecordsetEx(oRs)
             End If
-            CloseDBConnectionEx(oConn)
+            NTFSAuditorCommon.mGlob.CloseDBConnectionEx(oConn)
         End If
 ' The cleanup here applies to Access only, because the SQL branch closes its own objects above.
 L0:

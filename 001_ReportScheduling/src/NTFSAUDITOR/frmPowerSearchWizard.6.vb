@@ -33,13 +33,13 @@ Partial Public Class frmPowerSearchWizard
         Next
         ' Strip the trailing comma only when something was added; Left with Len - 1 on an empty
         ' string would pass a length of -1 and throw.
-        If ISEmpty(ServersList) = False Then
+        If NTFSAuditorCommon.mGlob.ISEmpty(ServersList) = False Then
             ServersList = Strings.Left(ServersList, Len(ServersList) - 1)
         End If
         ' BackEndDatabase 0 reads tblAllAccounts through OLE DB, 1 reads EnumerationtblAllAccounts
         ' on SQL Server; any other value leaves strSQL empty and no query runs.
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If ISEmpty(strFilter) = True Then
+            If NTFSAuditorCommon.mGlob.ISEmpty(strFilter) = True Then
                 strSQL = "Select distinct [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] in ( " & ServersList & ")"
             Else
                 ' strFilter goes into the IN list unchanged, so the caller must pass an already
@@ -47,7 +47,7 @@ Partial Public Class frmPowerSearchWizard
                 strSQL = "Select distinct [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] in (" & ServersList & ")  And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-            If ISEmpty(strFilter) = True Then
+            If NTFSAuditorCommon.mGlob.ISEmpty(strFilter) = True Then
 
                 ' The database name is bracketed with "]" doubled, so a]b becomes [a]]b].
                 strSQL = "Select distinct [Account Name],[Account Type],[ServerName] from [" & Replace(strDBName, "]", "]]") & "].dbo.[EnumerationtblAllAccounts] where [ServerName] in ( " & ServersList & ")"
@@ -72,14 +72,14 @@ Partial Public Class frmPowerSearchWizard
             CloseOLEDBConnection(cnObjcommon)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             ' No database is named here because the query qualifies the table as [db].dbo.[table].
-            If OpenSQLConnection(sqlcnObjcommon, "") = True Then
+            If NTFSAuditorCommon.mGlob.OpenSQLConnection(sqlcnObjcommon, "") = True Then
                 sadp_rs = New SqlClient.SqlDataAdapter(strSQL, sqlcnObjcommon)
                 ds = New DataSet()
                 sadp_rs.Fill(ds, "ResultTable")
                 objgrdview.DataSource = ds.Tables("ResultTable")
                 sadp_rs = Nothing
             End If
-            CloseSQLConnection(sqlcnObjcommon, False)
+            NTFSAuditorCommon.mGlob.CloseSQLConnection(sqlcnObjcommon, False)
         End If
     End Sub
 #End Region
@@ -95,7 +95,7 @@ Partial Public Class frmPowerSearchWizard
         Dim strMessage As String = String.Empty
         strAccountName = Trim(AccountNameTextBox.Text)
         If Not String.IsNullOrEmpty(strAccountName) Then
-            bValidAccount = IsValidAccountName(strAccountName)
+            bValidAccount = NTFSAuditorCommon.mGlob.IsValidAccountName(strAccountName)
         End If
         If bValidAccount = True Then
             If ListItemPresent(Me.lvwSelectedAccounts, strAccountName) = False Then
@@ -257,7 +257,7 @@ Partial Public Class frmPowerSearchWizard
                 cn = CreateObject("ADODB.Connection")
                 bConnOpen = OpenConnection(cn, GObj_DataHandler.DbName("Power Search"))
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-                bConnOpen = OpenDBConnectionEx(cn, GObj_DataHandler.SingleSQLDbName("Power Search"))
+                bConnOpen = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, GObj_DataHandler.SingleSQLDbName("Power Search"))
                 ' On SQL Server the table names carry this resource prefix.
                 strResName = GObj_DataHandler.GetTableResName("Power Search")
             End If
@@ -286,13 +286,13 @@ Partial Public Class frmPowerSearchWizard
                     If ADConnectionManager.BackEndDatabase = 0 Then
                         CloseRecordset(objRs, True)
                     Else
-                        CloseRecordsetEx(objRs)
+                        NTFSAuditorCommon.mGlob.CloseRecordsetEx(objRs)
                     End If
                 End If
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     CloseConnection(cn)
                 Else
-                    CloseDBConnectionEx(cn)
+                    NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
                 End If
             End If
 
@@ -330,14 +330,14 @@ Partial Public Class frmPowerSearchWizard
 
 
         blnHideIdenticalPermissions = False
-        If ISEmpty(strReportID) = False Or ISEmpty(strTaskName) = False Then
+        If NTFSAuditorCommon.mGlob.ISEmpty(strReportID) = False Or NTFSAuditorCommon.mGlob.ISEmpty(strTaskName) = False Then
             If ADConnectionManager.BackEndDatabase = 0 Then 'MDB
                 cn = CreateObject("ADODB.Connection")
                 bCN_IsOpen = OpenConnection(cn, strDBFullPath)
                 ' The MDB tables have no resource prefix.
                 strResName = ""
             Else 'Using SQL 
-                bCN_IsOpen = OpenDBConnectionEx(cn, strDBFullPath)
+                bCN_IsOpen = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, strDBFullPath)
             End If
 
             If bCN_IsOpen = True Then
@@ -345,11 +345,11 @@ Partial Public Class frmPowerSearchWizard
                 ' The trailing space keeps the ReportID criterion, which has no leading space,
                 ' apart from the table name.
                 strSql = "SELECT * FROM [" & strResName & "tblFolderPermReportLevelOptions] "
-                If ISEmpty(strReportID) = False Then
+                If NTFSAuditorCommon.mGlob.ISEmpty(strReportID) = False Then
                     strcriteria = "WHERE [ReportID] = " & Quotes(strReportID)
                 End If
-                If ISEmpty(strTaskName) = False Then
-                    If ISEmpty(strcriteria) = False Then
+                If NTFSAuditorCommon.mGlob.ISEmpty(strTaskName) = False Then
+                    If NTFSAuditorCommon.mGlob.ISEmpty(strcriteria) = False Then
                         strcriteria = strcriteria & " AND [TaskName] = " & Quotes(strTaskName)
                     Else
                         strcriteria = " WHERE [TaskName] = " & Quotes(strTaskName)

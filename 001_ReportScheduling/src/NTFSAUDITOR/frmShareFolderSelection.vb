@@ -399,7 +399,7 @@ Public Class frmShareFolderSelection
                 colSharedFoldersInfo = New Collection
 
                 ' BackEnd MS Access
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                     objADOConnection = CreateObject("ADODB.Connection")
                     blnIsDBconnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, strDbName)
@@ -436,7 +436,7 @@ Public Class frmShareFolderSelection
 
                     End If
 
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                     blnIsDBconnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, strDbName)
 
@@ -495,12 +495,12 @@ Public Class frmShareFolderSelection
         ' Without a hyphen InStr is 0 and the whole text is kept.
         strScannedObjectPath = Mid(strSelectedNodeType, InStr(strSelectedNodeType, "-") + 1)
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
             objADOConnection = CreateObject("ADODB.Connection")
             blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             blnIsConnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strBackendTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
@@ -509,12 +509,12 @@ Public Class frmShareFolderSelection
 
         If blnIsConnectionOK Then
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
                 blnIsScanned = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeType), objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                 strQuery = "Select * from [" & strBackendTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeType)
                 blnIsScanned = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, strQuery)
@@ -547,7 +547,7 @@ Public Class frmShareFolderSelection
                     Loop
 
                     ' close recordset
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         ' Also reached after Exit Do, so the recordset is closed on an early exit
                         ' too.
                         Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
@@ -560,7 +560,7 @@ Public Class frmShareFolderSelection
             End If
 
             ' close Connection
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
@@ -591,7 +591,7 @@ Public Class frmShareFolderSelection
 
             ' strBackendTableResName is passed ByVal, so clearing it for Access does not affect
             ' the caller.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 strBackendTableResName = String.Empty
             End If
 
@@ -643,7 +643,7 @@ Public Class frmShareFolderSelection
         If Not blnIsRefresh Then
             ' Without refresh, enumeration runs only when a host lacks a tblStatus row; a refresh
             ' always re-enumerates. The tree is then reloaded from tblShares either way.
-            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
+            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
                 ProcessShareModule(lstHosts, False)
             End If
         Else
@@ -652,7 +652,7 @@ Public Class frmShareFolderSelection
 
         ' Nodes are added without clearing the tree, so a refresh here keeps existing nodes and
         ' their check marks. AddSharestoRespectiveDomain skips keys already present.
-        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
+        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
 
         OkButton.Enabled = DatabaseHelper.IsAnySharedFolderSelectedInTreeview(ShareTree)
         Cursor.Current = Cursors.Default
@@ -687,7 +687,7 @@ Public Class frmShareFolderSelection
 
         ' Scan this server list.
         If Not blnIsRefresh Then
-            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
+            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
                 ProcessShareModule(lstHosts, False)
             End If
         Else
@@ -700,7 +700,7 @@ Public Class frmShareFolderSelection
             ShareTree.Nodes.Clear()
         End If
 
-        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
+        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
 
         OkButton.Enabled = DatabaseHelper.IsAnySharedFolderSelectedInTreeview(ShareTree)
         Cursor.Current = Cursors.Default
@@ -723,12 +723,12 @@ Public Class frmShareFolderSelection
         Dim strHostName As String
         Dim strBackendTableresName As String = String.Empty
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
             objADOConnection = CreateObject("ADODB.Connection")
             blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             blnIsConnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strBackendTableresName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
@@ -737,12 +737,12 @@ Public Class frmShareFolderSelection
 
         If blnIsConnectionOK Then ' Open a Task "Reports-Enumeration-Share"
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
                 blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, "Select * from tblHostsListForObjectEnum where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                 blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, "Select * from [" & strBackendTableresName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
 
@@ -765,7 +765,7 @@ Public Class frmShareFolderSelection
                 Loop
 
                 ' close recordset
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objADORecordset)
@@ -774,7 +774,7 @@ Public Class frmShareFolderSelection
             End If
 
             ' close Connection
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
@@ -802,7 +802,7 @@ Public Class frmShareFolderSelection
 
         If lstHosts.Count > 0 Then
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 strBackendTableResName = String.Empty
             End If
 
@@ -849,7 +849,7 @@ Public Class frmShareFolderSelection
 
             IsNewNodeSelected = False
 
-            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb) Then strDbName = strDbName
+            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then strDbName = strDbName
 
             If lstSelectedHosts.Count > 0 Then
 
@@ -931,9 +931,9 @@ Public Class frmShareFolderSelection
             Next
 
             ' The Enumerator store or tables are checked before collecting.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
@@ -1086,10 +1086,10 @@ Public Class frmShareFolderSelection
 
         Cursor.Current = Cursors.WaitCursor
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objADOConnection = CreateObject("ADODB.Connection")
             blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnIsConnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strBackendTableresName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
@@ -1098,12 +1098,12 @@ Public Class frmShareFolderSelection
 
         If blnIsConnectionOK Then
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
                 blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, strTaskName, objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, strTaskName)
             End If
 
@@ -1128,7 +1128,7 @@ Public Class frmShareFolderSelection
                 Loop
 
                 ' close recordset
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objADORecordset)
@@ -1137,7 +1137,7 @@ Public Class frmShareFolderSelection
             End If
 
             ' close Connection
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
@@ -1297,14 +1297,14 @@ Public Class frmShareFolderSelection
 
         ' Scan this server list.
         If Not blnIsRefresh Then
-            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
+            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
                 ProcessShareModule(lstHosts, False)
             End If
         Else
             ProcessShareModule(lstHosts, True)
         End If
 
-        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
+        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
 
         OkButton.Enabled = DatabaseHelper.IsAnySharedFolderSelectedInTreeview(ShareTree)
         Cursor.Current = Cursors.Default

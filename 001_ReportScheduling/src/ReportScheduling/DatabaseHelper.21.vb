@@ -115,12 +115,12 @@ Partial Module DatabaseHelper
                 '---start: set Flag values [bug id 1377]
                 If ADConnectionManager.EnumerationMode = 0 Then
                     ' The form may not exist yet, and the buttons are only synced when it does.
-                    If frmConfigurationSettings IsNot Nothing Then
-                        frmConfigurationSettings.optRaw.Checked = True
+                    If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
+                        NTFSAUDITOR.frmConfigurationSettings.optRaw.Checked = True
                     End If
                 ElseIf ADConnectionManager.EnumerationMode = 1 Then
-                    If frmConfigurationSettings IsNot Nothing Then
-                        frmConfigurationSettings.optADExt.Checked = True
+                    If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
+                        NTFSAUDITOR.frmConfigurationSettings.optADExt.Checked = True
                     End If
                 End If
                 '----end
@@ -133,12 +133,12 @@ Partial Module DatabaseHelper
                 End If
                 '---start: set Flag values [bug id 1377]
                 If ADConnectionManager.EnumerationMode = 0 Then
-                    If frmConfigurationSettings IsNot Nothing Then
-                        frmConfigurationSettings.optRaw.Checked = True
+                    If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
+                        NTFSAUDITOR.frmConfigurationSettings.optRaw.Checked = True
                     End If
                 ElseIf ADConnectionManager.EnumerationMode = 1 Then
-                    If frmConfigurationSettings IsNot Nothing Then
-                        frmConfigurationSettings.optADExt.Checked = True
+                    If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
+                        NTFSAUDITOR.frmConfigurationSettings.optADExt.Checked = True
                     End If
                 End If
                 '----end

@@ -594,8 +594,8 @@ Partial Friend Class MainForm
     End Sub
 
     Private Sub ShowConfigurationSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitMenuItem.Click
-        frmConfigurationSettings.ShowDialog()
-        frmConfigurationSettings = Nothing
+        NTFSAUDITOR.frmConfigurationSettings.ShowDialog()
+        NTFSAUDITOR.frmConfigurationSettings = Nothing
     End Sub
     Private Sub OnEmptyMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
