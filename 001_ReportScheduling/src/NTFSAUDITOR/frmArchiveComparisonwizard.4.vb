@@ -770,8 +770,8 @@ Partial Public Class frmArchiveComparisonwizard
         ' ShowDialog blocks until loading ends.
         ItemToLoad = patha
         Dim pno As New NTFSAuditorDomainScanner.frmProgressDialog
-        pno.ProgressIndicator.Style = ProgressBarStyle.Marquee
-        pno.CancelButton.Visible = False
+        pno.pbrProgress.Style = ProgressBarStyle.Marquee
+        pno.cmdCancel.Visible = False
 
         _progressDialog = New NTFSAuditorDomainScanner.ProcessingDialog
         _progressDialog.ProgressDialog = pno

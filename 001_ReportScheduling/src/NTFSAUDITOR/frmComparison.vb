@@ -96,7 +96,7 @@ Public Class frmComparison
     Private Sub CreateProcessingDialog(ByVal EventIdentifier As String, Optional ByVal visible As Boolean = False)
         EventId = EventIdentifier
         Dim objForm As New NTFSAuditorDomainScanner.frmProgressDialog()
-        objForm.CancelButton.Visible = visible
+        objForm.cmdCancel.Visible = visible
         objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog()
         objProcessingDlg.ProgressDialog = objForm
         objProcessingDlg.DataCollectorObject = Me

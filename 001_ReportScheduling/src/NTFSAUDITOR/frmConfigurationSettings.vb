@@ -92,7 +92,7 @@ Partial Public Class frmConfigurationSettings
                 SetDataBaseOptions()
                 NTFSAuditorCommon.mGlob.CheckEval(False)
                 If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
-                    DatabaseHelper.GetAppEvalComputerListCount(ReportConstants.giAppEvaluationComputerCount)
+                    DatabaseHelper.GetAppEvalComputerListCount(DatabaseHelper.giAppEvaluationComputerCount)
                 End If
 
                 If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then

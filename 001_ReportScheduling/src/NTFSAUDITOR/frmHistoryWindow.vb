@@ -25,8 +25,8 @@ Public Class frmHistoryWindow
     Private Sub ShowProcessingDialog(ByVal EvId As String)
         EventId = EvId
         Dim frmProgress As New NTFSAuditorDomainScanner.frmProgressDialog
-        frmProgress.ProgressIndicator.Style = ProgressBarStyle.Marquee
-        frmProgress.CancelButton.Visible = False
+        frmProgress.pbrProgress.Style = ProgressBarStyle.Marquee
+        frmProgress.cmdCancel.Visible = False
         objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog
         objProcessingDlg.ProgressDialog = frmProgress
         objProcessingDlg.DataCollectorObject = Me

@@ -1207,7 +1207,7 @@ Public Class frmStartupWizard
             'CHECK AND UPDATE EVAL DETAILS
             NTFSAuditorCommon.mGlob.CheckEval(False)
             If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
-                DatabaseHelper.GetAppEvalComputerListCount(ReportConstants.giAppEvaluationComputerCount)
+                DatabaseHelper.GetAppEvalComputerListCount(DatabaseHelper.giAppEvaluationComputerCount)
             End If
 
             bCheckValidation = True ' -- ALLOW SETTTINGS TO BE SAVED THEN ONLY APP WILL OPEN

@@ -1,5 +1,16 @@
 Namespace ReportScheduling
 Partial Module DatabaseHelper
+
+    ''' <summary>
+    ''' Set when the report window shows a Power Search result (MainForm's search handlers);
+    ''' the grid and export code read it.
+    ''' </summary>
+    Public IsSearchReport As Boolean
+    ''' <summary>
+    ''' Number of computers an evaluation copy has reported on (read at startup for an evaluation
+    ''' copy, shown by the configuration windows).
+    ''' </summary>
+    Public giAppEvaluationComputerCount As Short
     ''' <summary>
     ''' Month names in calendar order, as the schedule stores them (upper-cased and joined with
     ''' " | " by its callers).
