@@ -349,7 +349,7 @@ ErrHandler0:
         _searchCriteria.EnableApplyToOption = False
         _searchCriteria.OperationMode = True
         _searchCriteria.ReportName = _selectedReport.ReportKey
-        _searchCriteria.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.BuiltinReport
+        _searchCriteria.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         If _selectedReport.ReportKey = "Report213" Or _selectedReport.ReportKey = "Report222" Or _selectedReport.ReportKey = "Report211" Or _selectedReport.ReportKey = "Report213" Or _selectedReport.ReportKey = "Report214" Then
             _searchCriteria.EnumObjectType = 1
         Else

@@ -182,7 +182,7 @@ Partial Public Class frmPowerSearchWizard
         _searchInfo.OperationMode = True
         _searchInfo.ReportName = _reportSelection.ReportKey
         _searchInfo.IsSearchReport = True
-        _searchInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.RefineObjects
+        _searchInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         ' These keys use object type "1", and all others use "2".
         If ((_reportSelection.ReportKey = "Report213") Or (_reportSelection.ReportKey = "Report222") Or (_reportSelection.ReportKey = "Report211") Or (_reportSelection.ReportKey = "Report213") Or (_reportSelection.ReportKey = "Report214")) Then
             _searchInfo.EnumObjectType = CStr(1)
@@ -238,7 +238,7 @@ Partial Public Class frmPowerSearchWizard
             _searchInfo.TempReportName = TempReportName
         End If
         _searchInfo.EnumObjectType = "Reports-Enumeration-Shares"
-        _searchInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.RefineObjects
+        _searchInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         With New frmShareFolderSelection
             .OBJReportInfo = _searchInfo
             ExistingShareSelectionResult = .ShowDialog()

@@ -324,7 +324,7 @@ Public Class frmShareFolderSelection
         NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True ' flag for dont display AD server display in frmEnterprize
 
         ' To load server enumeration report
-        mobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShowExceptionAlone
+        mobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         mobjReportInfo.EnumObjectType = "Reports-Enumeration-Shares"
 
         EnterpriseForm.gobjReportInfo = OBJReportInfo

@@ -126,15 +126,15 @@ Err_Handler:
             ' on and a click outside columns 1 and 2, gCurrentAction keeps whatever value it
             ' already had.
             If _actionsEnabled = False Then
-                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaNone
+                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection
             ElseIf _cellActionsEnabled = True Then
                 If e.ColumnIndex = 1 Then
-                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaExportAll
+                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection
                 ElseIf e.ColumnIndex = 2 Then
-                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaMailAll
+                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
                 End If
             ElseIf _compactReportMode = True Then
-                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaMailAll
+                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
             End If
 
             ReportHostsForm.ShowDialog()

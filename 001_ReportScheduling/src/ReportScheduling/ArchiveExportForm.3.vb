@@ -255,13 +255,13 @@ Partial Friend Class ArchiveExportForm
                 objSearchInfo.EnumObjectType = "Reports-Enumeration-UserGroups"
                 objSearchInfo.IsPermissionsReport = True
                 objSearchInfo.CurrentStep = _currentStep
-                objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.User
+                objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection
                 objSearchInfo.ReportsTreeview = ctlTree
             ElseIf IsEnumShares Then
                 objSearchInfo.EnumObjectType = "Reports-Enumeration-Shares"
                 objSearchInfo.EnableApplyToOption = False
                 objSearchInfo.IsPermissionsReport = True
-                objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.Share
+                objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
                 objSearchInfo.ReportsTreeview = ctlTree
             Else
                 objSearchInfo.ReportsTreeview = tvwServerReports

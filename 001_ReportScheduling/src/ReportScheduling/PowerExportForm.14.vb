@@ -524,18 +524,18 @@ errHandler:
             ReportHostsForm.gstrTaskName = Trim(Me.TxtTaskName.Text)
             'code done to tell the controller the action taken from the GUI
             If _clickActionsEnabled = False Then
-                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.NoAction
+                ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection
             Else
                 If IsUserGroupMode Then
                     'code done if its a network type of report
                     If eventArgs.ColumnIndex = 1 Then
-                        ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.UserGroupAction
+                        ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection
                     ElseIf eventArgs.ColumnIndex = 2 Then
-                        ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShareQueryAction
+                        ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
                     End If
                 ElseIf IsSharedFolderMode Then
                     'code done if its any other network report
-                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShareQueryAction
+                    ReportHostsForm.gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
 
                 End If
             End If

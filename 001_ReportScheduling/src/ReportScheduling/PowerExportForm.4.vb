@@ -67,13 +67,13 @@ Namespace ReportScheduling
 					obj_CriteriaData.EnumObjectType = "Reports-Enumeration-UserGroups"
 					obj_CriteriaData.IsPermissionsReport = True
 					obj_CriteriaData.Currentstep = _currentStep2
-					obj_CriteriaData.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peAssignToServer
+					obj_CriteriaData.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection
 					obj_CriteriaData.ReportsTreeview = obj_Option
 				ElseIf bl_FolderPermissionsBuiltInReport Then
 					obj_CriteriaData.EnumObjectType = "Reports-Enumeration-Shares"
 					obj_CriteriaData.EnableApplyToOption = False
 					obj_CriteriaData.IsPermissionsReport = True
-					obj_CriteriaData.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peAssignActualServerName
+					obj_CriteriaData.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
 					obj_CriteriaData.ReportsTreeview = obj_Option
 				Else
 					obj_CriteriaData.ReportsTreeview = Me.tvwServerReports

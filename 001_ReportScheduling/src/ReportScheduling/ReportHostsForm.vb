@@ -394,9 +394,9 @@ ErrHandler:
             End If
         End If
 
-        If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.NTFSAuditor Then
+        If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection Then
             LoadAppliedScanProfileForReport(dbPath, gstrTaskName, gblnIsForSchdule, gstrReportID, mblnIsOnlyDomainReport, strTableName)
-        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.FoldersAndFiles Then
+        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection Then
             GetFolderDetailsForReport(dbPath, gstrTaskName, gstrReportID, strTableName)
 
             ' The three flags map to the checkboxes below by position. blnShowOnlyLocalGroup sets
@@ -408,7 +408,7 @@ ErrHandler:
             chkHideIdenticalPermissions.CheckState = IIf(blnShowOnlyLocalGroup = True, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
             chkIncludeMembership.CheckState = IIf(blnIsTrusteesIncluded = True, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
             chkIncludeSid.CheckState = IIf(blnIsShowOnlyNetshareEnabled = True, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
-        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.UsersGroups Then
+        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection Then
             Call LoadAccountsForReport(dbPath, gstrTaskName, gstrReportID, strTableName)
         End If
 
@@ -436,9 +436,9 @@ ErrHandler:
         ' Needs the main form and its img16by16 list to be loaded.
         chkHideIdenticalPermissions.Image = My.Forms.MainForm.img16by16.Images("checked")
 
-        If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.NTFSAuditor Then
+        If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection Then
             Me.Text = "Selected Servers/Domains"
-        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.FoldersAndFiles Then
+        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection Then
             Me.Text = "Selected shared folders"
 
 
@@ -461,7 +461,7 @@ ErrHandler:
             Me.Height = VB6.TwipsToPixelsY(VB6.PixelsToTwipsY(cmdClose.Top) + VB6.PixelsToTwipsY(cmdClose.Height) + mintExtraHeight + 60)
 
 
-        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.UsersGroups Then
+        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection Then
             Me.Text = "Selected user/group accounts"
         End If
 

@@ -1080,17 +1080,17 @@ EndGetParentNode:
             ' shared folders. With hosts only, the link opens the host list.
             If m_bHasReportWhichRequiresUsersSelection Then
               If eventArgs.ColumnIndex = 1 Then
-                My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowUsers
+                My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection
               ElseIf eventArgs.ColumnIndex = 2 Then
-                My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowHosts
+                My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
               End If
             ElseIf m_bHasReportWhichRequiresHostSelection Then
-              My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_ShowHosts
+              My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
             End If
           Else
             strInternalRptName = CStr(flxSchDetails.CurrentRow.Cells(0).Value)
             strInternalRptName = DatabaseHelper.GetInternalTabNameFromDisplayTabName(strInternalRptName)
-            My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.powerExportAction_Report
+            My.Forms.ReportHostsForm.gCurrentAction = SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection
 
           End If
 
