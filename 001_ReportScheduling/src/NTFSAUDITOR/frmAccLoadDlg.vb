@@ -676,7 +676,7 @@ Public Class frmAccLoadDlg
         End If
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
-            If DatabaseHelper.OpenOLEDBConnection(objOLEConnection, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objOLEConnection, strDBName) Then
                 objOleDBDataAdapter = New OleDb.OleDbDataAdapter(strSelectQuery, objOLEConnection)
                 objDataSet = New DataSet()
                 objOleDBDataAdapter.Fill(objDataSet, "ResultTable")
@@ -686,7 +686,7 @@ Public Class frmAccLoadDlg
                 End If
                 objgrdview.DataSource = objDataSet.Tables("ResultTable")
             End If
-            DatabaseHelper.CloseOLEDBConnection(objOLEConnection)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objOLEConnection)
 
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 

@@ -199,7 +199,7 @@ Public Class frmAccountFilter
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If DatabaseHelper.OpenOLEDBConnection(myConn, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
                 dset = New Data.DataSet
@@ -214,7 +214,7 @@ Public Class frmAccountFilter
                 objgrdview.DataSource = dset.Tables("ResultTable")
 
             End If
-            DatabaseHelper.CloseOLEDBConnection(myConn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             ' The query names its table with a three-part [db].dbo name, so the connection needs
             ' no database name.
@@ -329,7 +329,7 @@ Public Class frmAccountFilter
         objgrdview.DataSource = Nothing
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If DatabaseHelper.OpenOLEDBConnection(myConn, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
                 ' OLE DB binds ? markers by position, so the parameter name is ignored and only
@@ -343,7 +343,7 @@ Public Class frmAccountFilter
                 objgrdview.DataSource = dset.Tables("ResultTable")
 
             End If
-            DatabaseHelper.CloseOLEDBConnection(myConn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)
@@ -441,7 +441,7 @@ Public Class frmAccountFilter
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If DatabaseHelper.OpenOLEDBConnection(myConn, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
                 dset = New Data.DataSet
@@ -452,7 +452,7 @@ Public Class frmAccountFilter
                 objgrdview.DataSource = dset.Tables("ResultTable")
 
             End If
-            DatabaseHelper.CloseOLEDBConnection(myConn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)
@@ -506,7 +506,7 @@ Public Class frmAccountFilter
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If DatabaseHelper.OpenOLEDBConnection(myConn, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
                 adptr.SelectCommand.Parameters.AddWithValue("@AccountName", strDCUserName)
@@ -518,7 +518,7 @@ Public Class frmAccountFilter
                 objgrdview.DataSource = dset.Tables("ResultTable")
 
             End If
-            DatabaseHelper.CloseOLEDBConnection(myConn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)

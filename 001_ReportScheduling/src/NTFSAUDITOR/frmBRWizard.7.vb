@@ -29,13 +29,13 @@ Partial Public Class frmBRWizard
             objDoms = New Object()
             ' ProfileCombo must have a selected item; otherwise the exception is caught and
             ' logged, and nothing is saved.
-            If ReportScheduling.DatabaseHelper.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varComps, objDoms) Then
+            If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varComps, objDoms) Then
                 If Not varComps Is Nothing Then
                     Dim i As Object
                     For Each i In varComps
                         j = New Object()
                         objcomps = New Object()
-                        ReportScheduling.DatabaseHelper.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, i, j, objcomps)
+                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, i, j, objcomps)
 
                         For Each objServers In j
                             iServerCounter = iServerCounter + 1
@@ -96,7 +96,7 @@ Partial Public Class frmBRWizard
                 Dim varDomainNames As New Object()
                 Dim varObjDomain As New Object()
 
-                ReportScheduling.DatabaseHelper.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain)
+                DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain)
 
                 ' varObjDomain comes back holding the domain count, and the late-bound arithmetic
                 ' relies on that.
@@ -136,7 +136,7 @@ Partial Public Class frmBRWizard
                     Dim varDomainNames As New Object()
                     Dim varObjDomain As New Object()
 
-                    ReportScheduling.DatabaseHelper.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain)
+                    DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain)
 
                     For domainIndex As Integer = 0 To varObjDomain - 1
                         iDomainCounter = iDomainCounter + 1
@@ -175,12 +175,12 @@ Partial Public Class frmBRWizard
 
                 Dim varNames As New Object()
                 Dim varNamesCount As New Object()
-                ReportScheduling.DatabaseHelper.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames, varNamesCount)
+                DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames, varNamesCount)
                 For domainIndex As Integer = 0 To varNamesCount - 1
                     Dim varDomObj As New Object()
                     Dim varCompList As New Object()
 
-                    ReportScheduling.DatabaseHelper.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames(domainIndex), varDomObj, varCompList)
+                    DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames(domainIndex), varDomObj, varCompList)
                     For compIndex As Integer = 0 To varDomObj - 1
 
                         iServerCounter = iServerCounter + 1

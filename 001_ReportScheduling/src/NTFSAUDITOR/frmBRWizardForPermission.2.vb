@@ -230,7 +230,7 @@ Partial Public Class frmBRWizardForPermission
             End If
 
             Me.Text = "Built-in Report Wizard (" & _selectedReport.ReportName & ")"
-            DatabaseHelper.LoadSavedProfiles(ServerComboBox)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox)
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
 
             ' Report selection is skipped by advancing straight to step 2. Any error raised by
@@ -253,7 +253,7 @@ Partial Public Class frmBRWizardForPermission
             Me.tvwBuiltinReport.SelectedNode = tvwBuiltinReport.Nodes.Item(0)
             UpdateStepBanner()
 
-            DatabaseHelper.LoadSavedProfiles(ServerComboBox)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox)
             DatabaseHelper.LoadSavedAccountProfiles(ReportComboBox)
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
         End If

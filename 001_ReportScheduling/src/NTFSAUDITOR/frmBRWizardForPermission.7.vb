@@ -45,7 +45,7 @@ Partial Public Class frmBRWizardForPermission
         'that all database records will be shown ot the user.
 
         If (ADConnectionManager.BackEndDatabase = 0) Then
-            If (DatabaseHelper.OpenOLEDBConnection(cnAccess, strDBName)) Then
+            If (DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnAccess, strDBName)) Then
                 moDataDap = New OleDb.OleDbDataAdapter(strQuery, cnAccess)
                 'Instantiate the Dataset object 
                 moDataSet = New DataSet()
@@ -53,7 +53,7 @@ Partial Public Class frmBRWizardForPermission
                 objgrdview.DataSource = moDataSet.Tables.Item("ResultTable")
             End If
             ' Called whether or not the open succeeded.
-            DatabaseHelper.CloseOLEDBConnection(cnAccess)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnAccess)
         ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
             If DatabaseHelper.OpenSQLConnection(cnSQL, "") Then
                 mosqlDataDap = New SqlClient.SqlDataAdapter(strQuery, cnSQL)
@@ -110,7 +110,7 @@ Partial Public Class frmBRWizardForPermission
             If (ServerComboBox.Items.Count > 0) Then
                 If (ServerComboBox.SelectedIndex >= 0) Then
                     szProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ServerComboBox, ServerComboBox.SelectedIndex)
-                    DatabaseHelper.InvokeScanProfileDialog(ServerComboBox, szProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, xProfileType, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, szProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, xProfileType, 1)
                 End If
             End If
 
@@ -129,7 +129,7 @@ Partial Public Class frmBRWizardForPermission
                     ' profile has no such check.
                     If Microsoft.VisualBasic.Compatibility.VB6.GetItemData(ServerComboBox, ServerComboBox.SelectedIndex) <> -1 Then
                         sProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ServerComboBox, ServerComboBox.SelectedIndex)
-                        DatabaseHelper.InvokeScanProfileDialog(ServerComboBox, sProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, xProfileType, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, sProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, xProfileType, 1)
                     End If
                 End If
             End If
@@ -295,14 +295,14 @@ Partial Public Class frmBRWizardForPermission
 
         If (ADConnectionManager.BackEndDatabase = 0) Then
 
-            If (DatabaseHelper.OpenOLEDBConnection(cnAccess, strDBName)) Then
+            If (DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnAccess, strDBName)) Then
                 moDataDap = New OleDb.OleDbDataAdapter(strQuery, cnAccess)
                 'Instantiate the Dataset object 
                 moDataSet = New DataSet()
                 moDataDap.Fill(moDataSet, "ResultTable")
                 objgrdview.DataSource = moDataSet.Tables.Item("ResultTable")
             End If
-            DatabaseHelper.CloseOLEDBConnection(cnAccess)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnAccess)
 
         ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
 

@@ -271,7 +271,7 @@ Public Class frmHistoryWindow
         Dim ds As New DataSet
         Dim strSql As String = String.Empty
         Try
-            If DatabaseHelper.OpenOLEDBConnection(cn, mGlob.CurrentPath("Archive.src", True)) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cn, mGlob.CurrentPath("Archive.src", True)) Then
                 ' Distinct works over all three columns, and rows without an archive name are
                 ' never listed.
                 strSql = "Select Distinct [Archive Name],[Exported Date],[ExportPath] from [tblArchiveHistory] where [Archive Name] Is Not Null"
@@ -286,7 +286,7 @@ Public Class frmHistoryWindow
                 AddLinkColumn()
             End If
             ' Called whether or not the connection opened.
-            DatabaseHelper.CloseOLEDBConnection(cn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cn)
             ' Column 2 is ExportPath, third in the SELECT list. It stays hidden but is still read
             ' by cell clicks and DoCleanUp. This runs even when the connection did not open, and
             ' then throws into the log.

@@ -434,13 +434,13 @@ Partial Public Class frmPowerSearchWizard
         objgrdview.DataSource = Nothing
 
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-            If DatabaseHelper.OpenOLEDBConnection(oConnection, strDBName) = True Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(oConnection, strDBName) = True Then
                 DbDataAdap = New OleDb.OleDbDataAdapter(lstrSelQuery, oConnection)
                 DstData = New DataSet
                 DbDataAdap.Fill(DstData, "ResultTable")
                 objgrdview.DataSource = DstData.Tables("ResultTable")
             End If
-            Call DatabaseHelper.CloseOLEDBConnection(oConnection)
+            Call DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(oConnection)
 
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenSQLConnection(objSQLConnection, "") = True Then

@@ -357,7 +357,7 @@ Partial Public Class frmPowerSearchWizard
         ' than the previous server's rows.
         objgrdview.DataSource = Nothing
         If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
-            If DatabaseHelper.OpenOLEDBConnection(dbcon, strDBName) = True Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(dbcon, strDBName) = True Then
                 dadp = New OleDbDataAdapter(strQuery, dbcon)
                 dAdminadp = New OleDbDataAdapter(dcQuery, dbcon)
                 Dim daTempDS As New DataSet
@@ -368,7 +368,7 @@ Partial Public Class frmPowerSearchWizard
                 dAdminadp.Fill(daTempDS, "ResultTable")
                 objgrdview.DataSource = daTempDS.Tables("ResultTable")
             End If
-            DatabaseHelper.CloseOLEDBConnection(dbcon)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(dbcon)
         ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If (DatabaseHelper.OpenSQLConnection(oSqlDbCon, "")) Then
                 Dim sqladp As SqlDataAdapter

@@ -63,13 +63,13 @@ Partial Public Class frmPowerSearchWizard
         objgrdview.DataSource = Nothing
         If ADConnectionManager.BackEndDatabase = 0 Then
             'get the list of accounts from the table tblAllAccounts
-            If OpenOLEDBConnection(cnObjcommon, strDBName) = True Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnObjcommon, strDBName) = True Then
                 adp_rs = New OleDb.OleDbDataAdapter(strSQL, cnObjcommon)
                 ds = New DataSet()
                 adp_rs.Fill(ds, "ResultTable")
                 objgrdview.DataSource = ds.Tables("ResultTable")
             End If
-            CloseOLEDBConnection(cnObjcommon)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnObjcommon)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             ' No database is named here because the query qualifies the table as [db].dbo.[table].
             If NTFSAuditorCommon.mGlob.OpenSQLConnection(sqlcnObjcommon, "") = True Then

@@ -73,7 +73,7 @@ Partial Class ArchiveExportForm
             If ComboSelector.Items.Count > 0 Then
                 If ComboSelector.SelectedIndex >= 0 Then
                     ProfileName = Compatibility.VB6.Support.GetItemString(ComboSelector, ComboSelector.SelectedIndex)
-                    InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, OutputProfileName, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, OutputProfileName, 1)
                 End If
             End If
 
@@ -91,7 +91,7 @@ Partial Class ArchiveExportForm
                     ' Entries whose item data is -1 cannot be edited.
                     If Compatibility.VB6.Support.GetItemData(ComboSelector, ComboSelector.SelectedIndex) <> -1 Then
                         ProfileName = Compatibility.VB6.Support.GetItemString(ComboSelector, ComboSelector.SelectedIndex)
-                        InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, OutputProfileName, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, OutputProfileName, 1)
                     End If
                 End If
             End If
@@ -309,7 +309,7 @@ Partial Class ArchiveExportForm
         ' The grid is unbound first, so if the connection fails it shows nothing rather than the
         ' previous results.
         objgrdview.DataSource = Nothing
-        If OpenOLEDBConnection(objConn, strDBName) Then
+        If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objConn, strDBName) Then
             da = New OleDbDataAdapter(SqlStmnt, objConn)
             For Each serverParam As String In serverParams
                 da.SelectCommand.Parameters.AddWithValue("?", serverParam)
@@ -318,7 +318,7 @@ Partial Class ArchiveExportForm
             da.Fill(ds2, "ResultTable")
             objgrdview.DataSource = ds2.Tables("ResultTable")
         End If
-        CloseOLEDBConnection(objConn)
+        DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objConn)
     End Sub
     Private Sub LoadProfileSettings(ByRef HostOptionctr As Integer, ByVal reportname As String, ByVal strTabName As String, ByRef strProfileName As String)
         Dim blnIsEOF As Boolean

@@ -52,7 +52,7 @@ Partial Friend Class ArchiveExportForm
 
 		EmailControls(CheckBoxSecond.CheckState = System.Windows.Forms.CheckState.Checked)
 		SetInitialEmailSettings()
-		DatabaseHelper.LoadSavedProfiles(ComboSelector)
+		DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ComboSelector)
 
 		_currentStepIndex = -1
 		Text = "Power Export"

@@ -80,7 +80,7 @@ Partial Module DatabaseHelper
 		objgrdview.DataSource = Nothing
 
 		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-			If OpenOLEDBConnection(cnn, strDBName) Then
+			If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnn, strDBName) Then
 				dataAdap = New OleDbDataAdapter(sSQL, cnn)
 				sourceTable = New DataSet
 
@@ -88,7 +88,7 @@ Partial Module DatabaseHelper
 				objgrdview.DataSource = sourceTable.Tables("ResultTable")
 			End If
 
-			CloseOLEDBConnection(cnn)
+			DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnn)
 		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 			If OpenSQLConnection(cSQLcnn, "") Then
 				sqlDataAdap = New SqlClient.SqlDataAdapter(sSQL, cSQLcnn)
@@ -122,7 +122,7 @@ Partial Module DatabaseHelper
 		objgrdview.DataSource = Nothing
 
 
-		If OpenOLEDBConnection(cnn, strDBName) Then
+		If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnn, strDBName) Then
 			dataAdap = New OleDbDataAdapter(sSQL, cnn)
 			sourceTable = New DataSet
 
@@ -132,7 +132,7 @@ Partial Module DatabaseHelper
 
 		End If
 
-		CloseOLEDBConnection(cnn)
+		DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnn)
 
 
 	End Sub

@@ -342,14 +342,14 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
 
             If Not IsPermissionReport Then
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    ConnSuccess = OpenOLEDBConnection(objCon, strDBFullPath)
+                    ConnSuccess = DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objCon, strDBFullPath)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     ConnSuccess = OpenSQLConnection(objConSql, "")
                 End If
             Else
                 ' Permission reports are always read through OLE DB from strDBFullPath, whatever
                 ' the back end.
-                ConnSuccess = OpenOLEDBConnection(objCon, strDBFullPath)
+                ConnSuccess = DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objCon, strDBFullPath)
             End If
 
             If ConnSuccess Then
@@ -441,7 +441,7 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                 End If
             End If
 
-            CloseOLEDBConnection(objCon)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objCon)
             LockWindowUpdate(0)
 
         Catch ex As Exception

@@ -87,12 +87,12 @@ Partial Module DatabaseHelper
             ' the configured backend.
             If Not IsPermissionReport Then
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    blnResult = OpenOLEDBConnection(objADOConnection, strDBFullPath)
+                    blnResult = DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objADOConnection, strDBFullPath)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     blnResult = OpenSQLConnection(SqlCon, "")
                 End If
             Else
-                blnResult = OpenOLEDBConnection(objADOConnection, strDBFullPath)
+                blnResult = DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objADOConnection, strDBFullPath)
             End If
 
             If blnResult Then
@@ -151,7 +151,7 @@ Partial Module DatabaseHelper
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Or IsPermissionReport Then
-                CloseOLEDBConnection(objADOConnection)
+                DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objADOConnection)
             End If
             LockWindowUpdate(0)
             intDialogResult = ObjMailer.ShowEmailDialog(Ds1.Tables("ResultTable"))
@@ -283,12 +283,12 @@ Partial Module DatabaseHelper
             ' Cleared first so the list holds only this profile's hosts, even when the domain
             ' lookup fails.
             computerlist.Clear()
-            If (GetDomainListForScanProfile(profilename, strDomain, hostsettings) = True) Then
+            If (DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profilename, strDomain, hostsettings) = True) Then
                 If Not strDomain Is Nothing Then
                     For Each domaininput As Object In strDomain
                         Dim locHostList As New Object
                         Dim locShowComp As New Object
-                        GetComputerListForScanProfile(profilename, domaininput, locHostList, locShowComp)
+                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profilename, domaininput, locHostList, locShowComp)
                         For Each hostname As String In locHostList
                             ' A host listed under several domains is kept once, at its first
                             ' position. Contains is case-sensitive, so "HOST1" and "host1" are

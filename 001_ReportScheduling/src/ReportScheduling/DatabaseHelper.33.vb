@@ -53,7 +53,7 @@ Partial Module DatabaseHelper
             If enumResult = NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum.spDialogResultApply AndAlso varProfileInfo IsNot Nothing Then
                 strProfileName = varProfileInfo.ProfileName
                 If cboProfiles IsNot Nothing Then
-                    LoadSavedProfiles(cboProfiles)
+                    DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboProfiles)
                     cboProfiles.SelectedItem = strProfileName
                 End If
                 Return True

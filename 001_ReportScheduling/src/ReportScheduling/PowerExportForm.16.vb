@@ -18,7 +18,7 @@ Namespace ReportScheduling
                         ' Unlike the edit path, this does not check the item data. Any selected
                         ' entry, including one whose item data is -1, can be the starting point
                         ' for a new profile.
-                        InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strReportName, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strReportName, 1)
                     End If
                 End If
             Catch excp As Exception
@@ -38,7 +38,7 @@ Namespace ReportScheduling
                         ' Entries whose item data is -1 cannot be edited.
                         If GetItemData(HourComboBox, HourComboBox.SelectedIndex) <> -1 Then
                             strProfileName = GetItemString(HourComboBox, HourComboBox.SelectedIndex)
-                            InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strReportName, 1)
+                            DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strReportName, 1)
                         End If
                     End If
                 End If
@@ -320,14 +320,14 @@ Namespace ReportScheduling
                 objDataAdapter = Nothing
                 objgrdview.DataSource = Nothing
 
-                If OpenOLEDBConnection(objConnection, strDBName) Then
+                If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objConnection, strDBName) Then
                     objDataAdapter = New OleDbDataAdapter(strSQL, objConnection)
                     objDataSet = New DataSet
                     objDataAdapter.Fill(objDataSet, "ResultTable")
                     objgrdview.DataSource = objDataSet.Tables("ResultTable")
                 End If
                 ' Close is called whether or not the open succeeded.
-                CloseOLEDBConnection(objConnection)
+                DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objConnection)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 objConnectionSQLServer = New SqlConnection
                 objDataAdapterSQLServer = Nothing

@@ -250,7 +250,7 @@ Namespace ReportScheduling
 			Call EmailControls(SelectAllCheckBox.CheckState = System.Windows.Forms.CheckState.Checked)
 			Call SetInitialEmailSettings()
 
-			Call LoadSavedProfiles(HourComboBox)
+			Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(HourComboBox)
 			Call LoadSavedAccountProfiles(DayComboBox)
 			Call LoadSavedAccountProfiles(ReportTypeComboBox)
 			Call LoadSavedShareProfiles(TimeZoneComboBox)

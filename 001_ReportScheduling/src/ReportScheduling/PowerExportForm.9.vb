@@ -305,7 +305,7 @@ Partial Friend Class PowerExportForm
         ' Builds a quoted, comma-separated list for NOT IN. For example, items A and B give
         ' Quotes(A),Quotes(B) once the last comma is trimmed.
         For NodCount = 0 To cboReportSelected.Items.Count - 1
-            StrReportID = StrReportID & DatabaseHelper.Quotes((cboReportSelected.Items(NodCount))) & ","
+            StrReportID = StrReportID & NTFSAuditorCommon.mGlob.Quotes((cboReportSelected.Items(NodCount))) & ","
         Next
 
         StrReportID = VB.Left(StrReportID, Len(StrReportID) - 1)
@@ -316,7 +316,7 @@ Partial Friend Class PowerExportForm
         If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0) Then
             objDbCommand = CreateObject("ADODB.Connection")
 
-            IsInsertIntoTable = DatabaseHelper.OpenConnection(objDbCommand, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            IsInsertIntoTable = NTFSAuditorCommon.mGlob.OpenConnection(objDbCommand, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1)) Then
             IsInsertIntoTable = DatabaseHelper.OpenDBConnectionEx(objDbCommand, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableRes = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -328,8 +328,8 @@ Partial Friend Class PowerExportForm
             ' filtering applies across every task in the table.
             If Not DatabaseHelper.ISEmpty(strTaskName) Then
                 ' 128 is the ADO adExecuteNoRecords option, since these deletes return no rows.
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , 128S)
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , 128S)
+                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , 128S)
+                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , 128S)
             Else
                 objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [Report Name] not in (" & StrReportID & ")", , 128S)
                 objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [STab] not in (" & StrReportID & ")", , 128S)
@@ -341,16 +341,16 @@ Partial Friend Class PowerExportForm
             If isStandardReport = True Then
 
                 If Not DatabaseHelper.ISEmpty(strTaskName) Then
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
                 Else
                     objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [Report Name] not in (" & StrReportID & ")", , 128S)
                     objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [Report Name] not in (" & StrReportID & ")", , 128S)
                 End If
             Else
                 If Not DatabaseHelper.ISEmpty(strTaskName) Then
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
                 Else
                     objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [ReportID] not in (" & StrReportID & ")", , 128S)
                     objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [ReportID] not in (" & StrReportID & ")", , 128S)
@@ -360,7 +360,7 @@ Partial Friend Class PowerExportForm
 
             ' The connection is closed with the helper that matches how it was opened.
             If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0) Then
-                DatabaseHelper.CloseConnection(objDbCommand)
+                NTFSAuditorCommon.mGlob.CloseConnection(objDbCommand)
             Else
                 DatabaseHelper.CloseDBConnectionEx(objDbCommand)
             End If
