@@ -16,7 +16,7 @@ Partial Friend Class MyApplication
     ''' opens.
     ''' </summary>
     Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
-        Dim evalComponent As New Evaluation.EvaluationComponent()
+        Dim evalComponent As New Activation.LicenseManager()
         Try
             If Not StartupHelpers.CheckRequiredDlls() Then
                 End

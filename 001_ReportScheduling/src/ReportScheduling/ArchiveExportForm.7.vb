@@ -270,13 +270,13 @@ Partial Friend Class ArchiveExportForm
 
         DomainScanOption = GetReportHostInputOption(strSTab, "", True, nATHOption, htOptionOut)
 
-        If DomainScanOption = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.ReportHostInputOption_AllTrustedHosts Then
+        If DomainScanOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
             If ReportHostType = NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeDomain Then
                 LoadDomainGrid(objDataGrid, strSTab, bAllHosts)
             ElseIf ReportHostType = NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeComputer Then
                 LoadServerRows(objDataGrid, strSTab, bAllHosts)
             End If
-        ElseIf DomainScanOption = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.ReportHostInputOption_AppliedScannedHost Then
+        ElseIf DomainScanOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
             LoadAppliedScanProfile(objDataGrid, strSTab, bAllHosts, nATHOption, htOptionOut)
         End If
 ' The error path resumes here too, so the default cursor and normal repainting come back even

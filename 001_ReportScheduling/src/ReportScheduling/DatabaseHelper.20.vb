@@ -277,7 +277,7 @@ ErrHandler:
 
     Public Sub SearchData(ByVal SearchKey As String, ByVal dgGrid As DataGridView)
         Try
-            Dim SearchResult As New NTFSAUDITOR.FindData
+            Dim SearchResult As New NTFSAuditorDomainScanner.FindData
             ' An empty key does nothing, and highlights from the previous search stay on the grid.
             If Not String.IsNullOrEmpty(SearchKey) Then
                 ClearGridBackColor(dgGrid)

@@ -116,11 +116,11 @@ Partial Module DatabaseHelper
                 If ADConnectionManager.EnumerationMode = 0 Then
                     ' The form may not exist yet, and the buttons are only synced when it does.
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
-                        NTFSAUDITOR.frmConfigurationSettings.optRaw.Checked = True
+                        NTFSAUDITOR.frmConfigurationSettings.NetBrowserRadio.Checked = True
                     End If
                 ElseIf ADConnectionManager.EnumerationMode = 1 Then
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
-                        NTFSAUDITOR.frmConfigurationSettings.optADExt.Checked = True
+                        NTFSAUDITOR.frmConfigurationSettings.AdRadio.Checked = True
                     End If
                 End If
                 '----end
@@ -134,11 +134,11 @@ Partial Module DatabaseHelper
                 '---start: set Flag values [bug id 1377]
                 If ADConnectionManager.EnumerationMode = 0 Then
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
-                        NTFSAUDITOR.frmConfigurationSettings.optRaw.Checked = True
+                        NTFSAUDITOR.frmConfigurationSettings.NetBrowserRadio.Checked = True
                     End If
                 ElseIf ADConnectionManager.EnumerationMode = 1 Then
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
-                        NTFSAUDITOR.frmConfigurationSettings.optADExt.Checked = True
+                        NTFSAUDITOR.frmConfigurationSettings.AdRadio.Checked = True
                     End If
                 End If
                 '----end

@@ -22,7 +22,7 @@ Partial Module DatabaseHelper
     ''' The data handler's tab is "Resource-Tab" from the window's selected tab caption, e.g. the
     ''' " Folders" tab of Resources gives "Resources-Folders".
     ''' </summary>
-    Public Sub SetTabSel(ByVal frm As Object, ByVal strResource As String, ByVal blnKeepTab As Boolean)
+    Public Sub SetTabSel(ByVal frm As Object, ByVal strResource As String, Optional ByVal blnKeepTab As Boolean = False)
         If frm.tabMode.SelectedTab IsNot Nothing Then
             StartupHelpers.GObj_DataHandler.GStr_Tab = strResource & "-" & Trim(frm.tabMode.SelectedTab.Text)
         End If
@@ -41,7 +41,7 @@ Partial Module DatabaseHelper
     ''' Shows the report of the window's selected node and current tab (ShowReport collects it when
     ''' no stored result exists, or when ABForced); the report's date and status come back.
     ''' </summary>
-    Public Sub NodeClicked(ByVal frm As Object, ByVal ABForced As Boolean, ByRef ReportDate As String, ByRef ReportStatus As String, ByVal ShowDialog As Boolean)
+    Public Sub NodeClicked(ByVal frm As Object, Optional ByVal ABForced As Boolean = False, Optional ByRef ReportDate As String = "", Optional ByRef ReportStatus As String = "", Optional ByVal ShowDialog As Boolean = False)
         If frm Is Nothing OrElse frm.tvwEnterprise.SelectedNode Is Nothing Then Exit Sub
         SetDataHandler(frm, frm.ResourceCategoryName)
         SetDomain_Host(frm.tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource)
