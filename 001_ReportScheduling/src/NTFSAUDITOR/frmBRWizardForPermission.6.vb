@@ -171,7 +171,7 @@ ErrHandler:
                         strKey = "D" & strDomainName & "\" & strMachineName
                         AddFolderToListView(lvwFolders, strUNCPath, _selectedItems, strDomainName)
                     Else
-                        AddFolderToListView(lvwFolders, strUNCPath, _selectedItems)
+                        AddFolderToListView(lvwFolders, strUNCPath, _selectedItems, "")
                     End If
                     ' The item is looked up by its trimmed, lowercased path. If no item has that
                     ' key the lookup gives Nothing, the error handler logs it and the import

@@ -196,9 +196,9 @@ Partial Friend Class MainForm
 
                 If IIf(strAutoHide = "Y", True, False) Then
                     Call lbl_AutoHideAction_Click(Me.pbAutoHide, New System.EventArgs)
-                    Me.fraParent.Visible = True
+                    Me.tbAction.Visible = True
                 Else
-                    Me.fraParent.Visible = False
+                    Me.tbAction.Visible = False
                 End If
             Else
                 Me.fraActionPane.Visible = False
