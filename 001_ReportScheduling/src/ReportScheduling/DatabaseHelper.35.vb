@@ -1,0 +1,192 @@
+Namespace ReportScheduling
+''' <summary>
+''' More of the standard report windows' plumbing, written from their callers: activation, closing,
+''' F5 refresh, tab and toolbar images, the enterprise root node and the stored report status.
+''' </summary>
+Partial Module DatabaseHelper
+    ''' <summary>
+    ''' The scan profile whose domains a domain tree shows; empty for all domains.
+    ''' </summary>
+    Public DomainProfileName As String = String.Empty
+
+    ''' <summary>
+    ''' A report window became active: the data handler and the status bar follow it.
+    ''' </summary>
+    Public Sub FormActivate(ByVal frm As Object, ByVal strResource As String)
+        If frm Is Nothing Then Exit Sub
+        SetDataHandler(frm, strResource)
+        SetStatus()
+    End Sub
+
+    ''' <summary>
+    ''' A report window closed (each Load counted it in GI_ActiveWindows); with none left the
+    ''' status bar is cleared and the report actions disabled.
+    ''' </summary>
+    Public Sub FormUnLoad()
+        If NTFSAuditorCommon.mGlob.GI_ActiveWindows > 0 Then NTFSAuditorCommon.mGlob.GI_ActiveWindows -= 1
+        If NTFSAuditorCommon.mGlob.GI_ActiveWindows = 0 Then
+            StartupHelpers.GObj_DataHandler.GFrm = Nothing
+            MainForm.SetCancelled(False)
+            MainForm.SetFiltered(False)
+            MainForm.SetCustomized(False)
+            MainForm.SetDataAvailable(False)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' F5 in the current report window: from the tree, the tree is filled again from the network
+    ''' (TreeLastRefreshed moves on) and the selected node's report collected again; otherwise the
+    ''' report of the selected node is collected again. Other keys do nothing.
+    ''' </summary>
+    Public Sub RefreshData(ByVal KeyCode As Integer, Optional ByVal SourceControl As NTFSAuditorCommon.mVariables.SourceControlEnum = NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
+        If KeyCode <> Keys.F5 Then Exit Sub
+        Dim frm As Object = MainForm.ActiveMdiChild
+        If frm Is Nothing Then Exit Sub
+        Dim strDate As String = String.Empty
+        Dim strStatus As String = String.Empty
+        If SourceControl = NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView Then
+            TreeLastRefreshed = Now
+            FillTreeWithDomains(frm.tvwEnterprise, True, True, "computers", True)
+        End If
+        If frm.tvwEnterprise.SelectedNode IsNot Nothing Then
+            NodeClicked(frm, True, strDate, strStatus, True)
+            frm.ReportDate = strDate
+            frm.ReportStatus = strStatus
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Tab images of a report window: each tab shows the image of the list whose key is its Tag
+    ''' ("folders", "files", "diskshare").
+    ''' </summary>
+    Public Sub SetImages(ByVal frm As Object, ByVal objImages As ImageList)
+        frm.tabMode.ImageList = objImages
+        For Each objPage As TabPage In frm.tabMode.TabPages
+            If CStr(objPage.Tag & "") <> "" Then objPage.ImageKey = CStr(objPage.Tag)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Toolbar images of a report window by each button's Tag, as MainForm does for its own toolbar.
+    ''' </summary>
+    Public Sub SetToolBarButtonsImage(ByVal objToolbar As ToolStrip, ByVal objImages As ImageList)
+        objToolbar.ImageList = objImages
+        For Each objItem As ToolStripItem In objToolbar.Items
+            If CStr(objItem.Tag & "") <> "" Then objItem.ImageKey = CStr(objItem.Tag)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The report actions of a window's toolbar (all but refresh) are usable only when its grid
+    ''' holds a report.
+    ''' </summary>
+    Public Sub DisableToolBarIcons(ByVal strResource As String, ByVal objToolbar As ToolStrip, ByVal blnEnable As Boolean)
+        For Each objItem As ToolStripItem In objToolbar.Items
+            If TypeOf objItem Is ToolStripSeparator Then Continue For
+            If CStr(objItem.Tag & "") = "refresh" Then Continue For
+            objItem.Enabled = blnEnable
+        Next
+        SetStatus()
+    End Sub
+
+    ''' <summary>
+    ''' The top node of a host tree, "Enterprise - " and the resource shown; True when added.
+    ''' </summary>
+    Public Function AddRootTreeNode(ByRef objTreeview As TreeView, ByVal strInternalResourceName As String, ByRef RootNodeReference As TreeNode, Optional ByVal strNodeImage As String = "net") As Boolean
+        RootNodeReference = Nothing
+        If objTreeview Is Nothing OrElse Trim(strInternalResourceName & "") = "" Then Return False
+        Dim strCaption As String = UCase(strInternalResourceName)
+        Select Case UCase(strInternalResourceName)
+            Case "SYSTEMINFOS" : strCaption = "SYSTEMINFO"
+            Case "REGISTRYS" : strCaption = "REGISTRY"
+            Case "USERS" : strCaption = "USERS AND GROUPS"
+            Case "RESOURCES" : strCaption = "SHARES AND RESOURCES"
+        End Select
+        RootNodeReference = objTreeview.Nodes.Add("", "Enterprise - " & strCaption, strNodeImage, strNodeImage)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Reads ReportStatus and ReportDate of the first row strSQL returns from the store strDBName
+    ''' (a file for the local back end, a database name for SQL Server).
+    ''' </summary>
+    Public Sub GetReportStatusWithTableName(ByVal strSQL As String, ByVal strDBName As String, ByRef ReportGenerated As String, ByRef ReportStatus As String)
+        Dim cn As Object = Nothing
+        Dim rs As Object = Nothing
+        Dim blnOpen As Boolean
+        Try
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                cn = CreateObject("ADODB.Connection")
+                rs = CreateObject("ADODB.Recordset")
+                If NTFSAuditorCommon.mGlob.OpenConnection(cn, strDBName) Then blnOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, strSQL, cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+            ElseIf NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, strDBName) Then
+                blnOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(cn, rs, strSQL)
+            End If
+            If blnOpen AndAlso Not rs.EOF Then
+                ReportStatus = CStr(rs("ReportStatus").Value & "")
+                ReportGenerated = CStr(rs("ReportDate").Value & "")
+            End If
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "GetReportStatusWithTableName")
+        Finally
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                If rs IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
+                If cn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseConnection(cn)
+            Else
+                If rs IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseRecordsetEx(rs)
+                If cn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
+            End If
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A status row without a collection date means nothing was collected yet: the scan dialog is
+    ''' shown and the report collected.
+    ''' </summary>
+    Public Sub MakeForcedRefresh(ByRef ReportGenerated As String, ByRef ShowDialog As Boolean, ByRef ABForced As Boolean)
+        If Trim(ReportGenerated & "") = "" Then
+            ShowDialog = True
+            ABForced = True
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Date and status of the stored report of the current tab ("Resource-Report") for the current
+    ''' domain (Domains) or host (other resources), from the resource's tblStatus.
+    ''' </summary>
+    Public Sub GetReportCollectionDate(ByVal strTab As String, ByRef ReportGenerated As String, ByRef ReportStatus As String)
+        Dim cn As Object = Nothing
+        Dim rs As Object = Nothing
+        Dim ocn As NTFSAuditorManager.DataHandler = StartupHelpers.GObj_DataHandler
+        Dim strSrc As String = IIf(ocn.GStr_Resource = "Domains", ocn.GStr_Domain, "\\" & ocn.GStr_Host)
+        Try
+            Dim strTable As String = "tblStatus"
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                cn = CreateObject("ADODB.Connection")
+                If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, ocn.DbName(".")) Then Exit Sub
+            Else
+                If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, ocn.SingleSQLDbName(".")) Then Exit Sub
+                strTable = "[" & ocn.GetTableResName(".") & "tblStatus]"
+            End If
+            Dim cmd As Object = CreateObject("ADODB.Command")
+            cmd.ActiveConnection = cn
+            cmd.CommandText = "Select ReportStatus, ReportDate from " & strTable & " Where Src=? And ReportName=?"
+            cmd.Parameters.Append(cmd.CreateParameter("Src", 200, 1, 255, strSrc))
+            cmd.Parameters.Append(cmd.CreateParameter("ReportName", 200, 1, 255, Mid(strTab, InStr(strTab, "-") + 1)))
+            rs = cmd.Execute()
+            If rs IsNot Nothing AndAlso Not rs.EOF Then
+                ReportStatus = CStr(rs("ReportStatus").Value & "")
+                ReportGenerated = CStr(rs("ReportDate").Value & "")
+            End If
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "GetReportCollectionDate")
+        Finally
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                If cn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseConnection(cn)
+            ElseIf cn IsNot Nothing Then
+                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
+            End If
+        End Try
+    End Sub
+End Module
+End Namespace
