@@ -111,6 +111,7 @@ Partial Public Class frmBRWizardForPermission
     Private _sortColumn As Short
     Private _sortOrder As Short
     Private _isScanning As Boolean
+    Private _printerInstalled As Boolean
     Private _isBusy As Boolean
     Private _finishPending As Boolean
 

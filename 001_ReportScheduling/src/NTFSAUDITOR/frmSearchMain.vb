@@ -186,7 +186,7 @@ Public Class frmSearchMain
 
         ' Repaints the list before the database reads block the UI thread.
         Me.Refresh()
-        DoEvents()
+        Application.DoEvents()
 
         Cursor.Current = Cursors.WaitCursor
         Call openactivitywindow(MODULE_NAME, "Generating " & Strtaskname & "...")

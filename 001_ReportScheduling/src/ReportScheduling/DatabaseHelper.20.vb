@@ -441,7 +441,7 @@ ErrHandler:
 
             ' The back end is written as MDB_DATABASE or SQL_DATABASE, together with a flag for
             ' Windows authentication, into SQLServerDetails.xml under the Settings folder.
-            CheckandCreateDatabaseSettings(System.IO.Path.Combine(CurrentPath("Settings", True), SQL_SERVER_SETTINGS), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, MDB_DATABASE, SQL_DATABASE), IIf(ADConnectionManager.CurrentAuthMode = AdAuthMode.WindowsAuth, True, False), ADConnectionManager.SQLServerName, _
+            CheckandCreateDatabaseSettings(System.IO.Path.Combine(CurrentPath("Settings", True), SQL_SERVER_SETTINGS), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, MDB_DATABASE, SQL_DATABASE), IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerName, _
                                 ADConnectionManager.SQLServerUserName, ADConnectionManager.EnumerationMode)
 
             Exit Try

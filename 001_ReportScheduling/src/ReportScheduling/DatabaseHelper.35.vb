@@ -188,5 +188,13 @@ Partial Module DatabaseHelper
             End If
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The SQL Server table prefix of a resource's tables, which the report collectors take as their
+    ''' Gstr_TableTimeStamp.
+    ''' </summary>
+    Public Function SetTimeStamp(ByVal strResource As String) As String
+        Return StartupHelpers.GObj_DataHandler.GetTableResName(strResource)
+    End Function
 End Module
 End Namespace

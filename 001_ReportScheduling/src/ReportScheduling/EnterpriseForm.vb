@@ -360,6 +360,7 @@ Partial Friend Class EnterpriseForm
     Private Const DomainHelpText As String = "Select a server to view available users and groups."
     Private Const ServerHelpText As String = "Select one or more servers to view available shared folders."
     Private _isLoaded As Boolean
+    Private gblnCancelUnload As Boolean
     Private _isSyncing As Boolean
     Private _selectedProfileIndex As Short
     Private _canApply As Boolean

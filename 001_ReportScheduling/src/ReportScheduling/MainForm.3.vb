@@ -140,7 +140,6 @@ Partial Friend Class MainForm
         _isFiltered = True
         _isBusy = False
 
-        MnuViewCopyright.Visible = False
 
         'Added to set Help file name in the help provider namespace property.
         HelpProvider1.HelpNamespace = mGlob.CurrentPath("NTFS Security Auditor.chm", True)

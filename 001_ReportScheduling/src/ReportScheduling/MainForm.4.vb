@@ -71,9 +71,9 @@ Partial Friend Class MainForm
 	
 	Public Sub MnuNewReports_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
 		' The built-in reports window opens as a child inside this window.
-		frmViewBuiltinReports.MdiParent = Me
+		NTFSAUDITOR.frmViewBuiltinReports.MdiParent = Me
 		Me.Refresh()
-		frmViewBuiltinReports.Show()
+		NTFSAUDITOR.frmViewBuiltinReports.Show()
 	End Sub
 	Public Sub MnuNewResources_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuNewResources.Click
 		Dim newResources As New ResourcesForm
