@@ -196,5 +196,82 @@ Partial Module DatabaseHelper
     Public Function SetTimeStamp(ByVal strResource As String) As String
         Return StartupHelpers.GObj_DataHandler.GetTableResName(strResource)
     End Function
+
+    ''' <summary>
+    ''' The main window's context menu for the place it opens on, as the report windows do with
+    ''' their own menus: "Grid" shows the report actions (enabled when the active window's grid holds
+    ''' columns or rows), "Main" only the others.
+    ''' </summary>
+    Public Sub SetMenuFor(ByVal AStr_Type As String, Optional ByVal x As Single = 0, Optional ByVal Y As Single = 0)
+        On Error Resume Next
+        Dim blnHasRows As Boolean = False
+        Dim blnHasColumns As Boolean = False
+        If MainForm.ActiveMdiChild IsNot Nothing Then
+            blnHasRows = MainForm.ActiveMdiChild.Grd1.RowCount >= 1
+            blnHasColumns = MainForm.ActiveMdiChild.Grd1.ColumnCount > 0
+        End If
+        With MainForm
+            .MnuPopupRefresh.Visible = Not (AStr_Type = "Main")
+            .MnuPopupRefresh.Enabled = blnHasColumns
+            .MnuPopupSep1.Visible = Not (AStr_Type = "Main")
+            .MnuPopupPreview.Visible = (AStr_Type = "Grid")
+            .MnuPopupPreview.Enabled = blnHasRows
+            .MnuPopupSep2.Visible = (AStr_Type = "Grid")
+            .MnuPopupCustomize.Visible = (AStr_Type = "Grid")
+            .MnuPopupCustomize.Enabled = blnHasColumns
+            .MnuPopupFilter.Visible = (AStr_Type = "Grid")
+            .MnuPopupFilter.Enabled = blnHasColumns
+            .MnuPopupSep3.Visible = (AStr_Type = "Grid")
+            .MnuPopupExport.Visible = (AStr_Type = "Grid")
+            .MnuPopupExport.Enabled = blnHasRows
+            .MnuPopupSep4.Visible = (AStr_Type = "Grid")
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' View > Show Tree: shows or hides the tree side of a report window.
+    ''' </summary>
+    Public Sub SetTreeVisible(ByVal frm As Object, ByVal blnVisible As Boolean)
+        On Error Resume Next
+        frm.MainSplitter.Panel1Collapsed = Not blnVisible
+    End Sub
+
+    Private _activityWindow As Form
+
+    ''' <summary>
+    ''' A small window that says what is being done while a long step runs (a saved search being
+    ''' generated); closeactivitywindow closes it.
+    ''' </summary>
+    Public Sub openactivitywindow(ByVal strCaller As String, ByVal strMessage As String)
+        closeactivitywindow()
+        _activityWindow = New Form With {.FormBorderStyle = FormBorderStyle.FixedToolWindow, .ControlBox = False, .ShowInTaskbar = False, .StartPosition = FormStartPosition.CenterScreen, .Size = New Size(320, 80), .Text = "NTFS Security Auditor", .TopMost = True}
+        _activityWindow.Controls.Add(New Label With {.Text = strMessage, .Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter})
+        _activityWindow.Show()
+        _activityWindow.Refresh()
+    End Sub
+
+    Public Sub closeactivitywindow()
+        If _activityWindow IsNot Nothing Then
+            _activityWindow.Close()
+            _activityWindow.Dispose()
+            _activityWindow = Nothing
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Tab name for display: "SystemInfos-X" = "System Info-X", "Registrys-X" = "Registry-X"
+    ''' (the inverse of GetInternalTabNameFromDisplayTabName).
+    ''' </summary>
+    Public Function GetDisplayTabNameFromInternalTabName(ByVal strTabName As String) As String
+        Dim pos As Integer = InStr(strTabName & "", "-")
+        If pos = 0 Then Return strTabName
+        Select Case Mid(strTabName, 1, pos - 1)
+            Case "SystemInfos"
+                Return "System Info" & Mid(strTabName, pos)
+            Case "Registrys"
+                Return "Registry" & Mid(strTabName, pos)
+        End Select
+        Return strTabName
+    End Function
 End Module
 End Namespace

@@ -89,7 +89,7 @@ Partial Friend Class MainForm
 		Me.Close()
 	End Sub
 	
-    Public Sub mnuReportPreview_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click
+    Public Sub mnuReportPreview_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click, MnuPopupPreview.Click
 
     End Sub
     Public Sub mnuReportPrint_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click
@@ -137,7 +137,7 @@ Partial Friend Class MainForm
         LockWindowUpdate(0)
     End Sub
 	
-    Public Sub MnuReportRefresh_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportRefresh.Click
+    Public Sub MnuReportRefresh_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportRefresh.Click, MnuPopupRefresh.Click
         Call RefreshData(Keys.F5, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
     End Sub
     Private Sub ShowPowerExportDialog()
@@ -194,7 +194,7 @@ Partial Friend Class MainForm
                 ArchiveExportForm = Nothing
         End Select
     End Sub
-    Public Sub MnuToolCustomize_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolCustomize.Click
+    Public Sub MnuToolCustomize_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolCustomize.Click, MnuPopupCustomize.Click
         If Not ActiveMdiChild Is Nothing Then
             ' Customize is not offered for the AD reports window.
             If ActiveMdiChild.Name <> "frmADReports" Then
@@ -205,7 +205,7 @@ Partial Friend Class MainForm
     End Sub
 
     
-    Public Sub MnuToolExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolExport.Click
+    Public Sub MnuToolExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolExport.Click, MnuPopupExport.Click
 
         Dim strServerName As String = String.Empty
         Dim strDomainName As String = String.Empty
@@ -241,7 +241,7 @@ Partial Friend Class MainForm
         LockWindowUpdate(0)
     End Sub
 	
-	Public Sub MnuToolFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolFilter.Click
+	Public Sub MnuToolFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolFilter.Click, MnuPopupFilter.Click
         Dim dlgFilter As New FilterForm
         dlgFilter.ShowDialog(Me)
         dlgFilter = Nothing
