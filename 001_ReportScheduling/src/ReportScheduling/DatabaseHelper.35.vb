@@ -273,5 +273,75 @@ Partial Module DatabaseHelper
         End Select
         Return strTabName
     End Function
+
+    ''' <summary>
+    ''' Fills a report grid with the rows strQuery returns from the local store strDbFullPath. The
+    ''' header is a tab-led list ("\tName\tType") of captions, one column per tab; without tabs
+    ''' (empty, or "DataSource") the columns and captions are the query's fields. blnMergeCol2 moves
+    ''' the captions one column left; blnClearGrid False appends to the rows already shown.
+    ''' </summary>
+    Public Sub FillDGrid(ByRef Grd As DataGridView, ByVal strQuery As String, ByRef strDbFullPath As String, Optional ByRef strGrdHeader As String = "", Optional ByRef blnMergeCol2 As Boolean = False, Optional ByRef blnClearGrid As Boolean = True)
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        Try
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, strDbFullPath) Then Exit Sub
+            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(rs, strQuery, cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then Exit Sub
+            FillGridFromRecordset(Grd, rs, strGrdHeader, blnMergeCol2, blnClearGrid)
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "FillDGrid")
+        Finally
+            NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
+            NTFSAuditorCommon.mGlob.CloseConnection(cn)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' FillDGrid for the SQL Server back end: strDbName is the database.
+    ''' </summary>
+    Public Sub FillDGridSQL(ByRef Grd As DataGridView, ByVal strQuery As String, ByRef strDbName As String, Optional ByRef strGrdHeader As String = "", Optional ByRef blnMergeCol2 As Boolean = False, Optional ByRef blnClearGrid As Boolean = True)
+        Dim cn As Object = Nothing
+        Dim rs As Object = Nothing
+        Try
+            If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, strDbName) Then Exit Sub
+            If Not NTFSAuditorCommon.mGlob.OpenRecordsetEx(cn, rs, strQuery) Then Exit Sub
+            FillGridFromRecordset(Grd, rs, strGrdHeader, blnMergeCol2, blnClearGrid)
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "FillDGridSQL")
+        Finally
+            If rs IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseRecordsetEx(rs)
+            If cn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
+        End Try
+    End Sub
+
+    Private Sub FillGridFromRecordset(ByVal Grd As DataGridView, ByVal rs As Object, ByVal strGrdHeader As String, ByVal blnMergeCol2 As Boolean, ByVal blnClearGrid As Boolean)
+        Dim colIndex As Integer
+        With Grd
+            If blnClearGrid Then
+                .Rows.Clear()
+                .ColumnCount = 0
+                If InStr(strGrdHeader & "", vbTab) = 0 Then
+                    .ColumnCount = rs.Fields.Count
+                    For colIndex = 0 To .ColumnCount - 1
+                        .Columns(colIndex).HeaderText = rs.Fields(colIndex).Name
+                    Next
+                Else
+                    Dim headerParts() As String = strGrdHeader.Split(Chr(9))
+                    .ColumnCount = headerParts.Length - 1
+                    For colIndex = 1 To headerParts.Length - 1
+                        If colIndex - IIf(blnMergeCol2, 1, 0) < .ColumnCount Then .Columns(colIndex - IIf(blnMergeCol2, 1, 0)).HeaderText = headerParts(colIndex)
+                    Next
+                End If
+            End If
+            If .ColumnCount = 0 Then Exit Sub
+            Do While Not rs.EOF
+                Dim values(.ColumnCount - 1) As Object
+                For colIndex = 0 To Math.Min(.ColumnCount, rs.Fields.Count) - 1
+                    values(colIndex) = NTFSAuditorCommon.mGlob.Nvl(rs(colIndex).Value, "")
+                Next
+                .Rows.Add(values)
+                rs.MoveNext()
+            Loop
+        End With
+    End Sub
 End Module
 End Namespace
