@@ -343,5 +343,30 @@ Partial Module DatabaseHelper
             Loop
         End With
     End Sub
+
+    ''' <summary>
+    ''' Copies a permission report's grid into ResultTable for the report viewer: one column per
+    ''' grid column, named by its caption, and every row. False when the grid has no columns or a row
+    ''' fails.
+    ''' </summary>
+    Public Function SavePermissionDataInTableForReportViwer(ByVal objGrid As DataGridView, ByRef ResultTable As DataTable) As Boolean
+        Try
+            If objGrid.ColumnCount = 0 Then Return False
+            For Each objColumn As DataGridViewColumn In objGrid.Columns
+                ResultTable.Columns.Add(objColumn.HeaderText)
+            Next
+            For intRow As Integer = 0 To objGrid.RowCount - 1
+                Dim objRow As DataRow = ResultTable.NewRow()
+                For intColumn As Integer = 0 To objGrid.ColumnCount - 1
+                    objRow(intColumn) = objGrid.Rows(intRow).Cells(intColumn).Value
+                Next
+                ResultTable.Rows.Add(objRow)
+            Next
+            Return True
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "SavePermissionDataInTableForReportViwer")
+            Return False
+        End Try
+    End Function
 End Module
 End Namespace
