@@ -377,7 +377,7 @@ Partial Public Class frmPowerSearchWizard
         cmdCancel.Enabled = (lvwFolders.Items.Count > 0) Or DatabaseHelper.IsAnySharedFolderSelectedInListview(lvwFolders)
     End Sub
 
-    Private Sub SortSelectedAccountsColumn(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.ColumnClickEventArgs)
+    Private Sub SortSelectedAccountsColumn(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.ColumnClickEventArgs) Handles lvwSelectedAccounts.ColumnClick
         Dim objListView As ColumnHeader
 
         objListView = lvwSelectedAccounts.Columns(eventArgs.Column)
