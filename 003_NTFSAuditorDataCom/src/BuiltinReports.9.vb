@@ -6,14 +6,17 @@ Imports System.Runtime.InteropServices
 Imports System.Collections.Generic
 Imports System.Text
 Partial Public Class BuiltinReports
+#If False Then ' repeats: field-backed AssignedServerName/AssignedDomainName in BuiltinReports.vb
     Public Property AssignedServerName As String
     Public Property AssignedDomainName As String
+#End If
 
     ''' <summary>
     ''' Stores the effective permission for NTFS object in access control lists(ACL)
     ''' </summary>
     ''' <param name="dicvals">Dictionary for NTFS ACL</param>
     ''' <param name="dictrustees">Dictionary containing the all trustee for SID</param>
+#If False Then ' repeat (bkp copy of the effective ACL store)
     Private Sub StoreEffectiveACLbkp(ByVal dicvals As Dictionary(Of String, String), ByRef dictrustees As Dictionary(Of String, String), ByRef strtenantid As String, ByRef strauditid As String, ByRef straducode As String)
         Dim mygroups As New List(Of String)
         Dim strsummaaryarray() As String
@@ -69,7 +72,7 @@ Partial Public Class BuiltinReports
                 ' "Read Permissions#Change Permissions#" gives three elements, the last empty,
                 ' which the loops below skip.
                 strsummaaryarray = Split(strSummaryAllowedPermission, "#")
-                If ADConnectionManager.BackEndDatabase = DataStoreType.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                     ' This check is independent of IsFullControl below, so a trustee can get both
                     ' a row with an empty permission and a "Full control" row.
                     If IsFullControlForLocalGroupOrUser(strsummaaryarray) = True Then
@@ -86,7 +89,7 @@ Partial Public Class BuiltinReports
                             End If
                         Next
                     End If
-                ElseIf ADConnectionManager.BackEndDatabase = DataStoreType.SQLServer Then
+                ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                     If IsFullControlForLocalGroupOrUser(strsummaaryarray) = True Then
                         StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "", "", "", "Explicitly assigned group", mygroups)
                     End If
@@ -103,7 +106,7 @@ Partial Public Class BuiltinReports
             Next
             ' Groups are written once, after all trustees, joined with ";" (e.g. "A;B"), and only
             ' when the list is non-empty.
-            If (ADConnectionManager.BackEndDatabase = DataStoreType.SQLServer) Then
+            If (ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL) Then
                 Dim strgroups As String = String.Empty
                 If (mygroups.Count > 0) Then
                     strgroups = String.Join(";", mygroups.ToArray)
@@ -115,6 +118,7 @@ Partial Public Class BuiltinReports
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreEffectivePermission")
         End Try
     End Sub
+#End If
 
     ''' <summary>
     ''' For each of the four suffixes, the GroupName entry in dictInheritACE becomes the
@@ -185,7 +189,7 @@ Partial Public Class BuiltinReports
         ' the function returns blnResult, which stays False unless a match was recorded.
         On Error Resume Next
 
-        If IsFormattedPathForWinNT(strServerName, AssignedServerName) = False Then
+        If IsFormattedPathForLDAP(strServerName, AssignedServerName) = False Then
             directoryEntry = New DirectoryEntry(sPrefix & AssignedServerName & "/" & strServerName)
         Else
             directoryEntry = New DirectoryEntry(sPrefix & strServerName)
@@ -213,7 +217,7 @@ Partial Public Class BuiltinReports
                     ' Local groups are searched through machine groups; others go to the directory
                     ' lookup, which takes backslash names.
                     If (IsLocalGroup(strtrusteegroup)) Then
-                        If (GetTrusteeMembershipFromMachineGroups(strtrusteegroup, StrSamAccount, GroupName)) Then
+                        If (CheckNestedGroupMemberShip(strtrusteegroup, StrSamAccount, GroupName)) Then
                             blnResult = True
                             Exit For
                         End If
@@ -307,6 +311,7 @@ Partial Public Class BuiltinReports
     ''' Case-insensitive containment test; a Nothing argument is logged by the Catch and yields
     ''' False.
     ''' </summary>
+#If False Then ' repeat: fuller IsFormattedPath in BuiltInReports.4.vb
     Private Function IsFormattedPath(ByRef strName As String, ByRef strtrusteeName As String) As Boolean
         Dim blnResult As Boolean = False
         Dim strUpperName As String = String.Empty
@@ -327,6 +332,7 @@ Partial Public Class BuiltinReports
         End Try
         Return blnResult
     End Function
+#End If
 
     ''' <summary>
     ''' The domain test comes first, so any name containing the assigned domain name is not local
@@ -457,6 +463,7 @@ Partial Public Class BuiltinReports
     ''' returns True at the first match, with groupnames holding the "-&gt;" chain down to it. Local
     ''' groups are skipped.
     ''' </summary>
+#If False Then ' repeat: fuller FilterOnlyGroupsFromGivenGroup in BuiltinReports.25.vb
     Private Function FilterOnlyGroupsFromGivenGroup(ByVal strPath As String, ByVal StrSamAccount As String, ByRef groupnames As String, ByRef arrgroups As List(Of String)) As Boolean
         Dim intGroupType As Integer
         Dim blnResult As Boolean = False
@@ -523,6 +530,7 @@ Partial Public Class BuiltinReports
         End Try
         Return blnResult
     End Function
+#End If
 
     ''' <summary>
     ''' For every SID in dicvals, merges into dictrustees the entries of each trustee it inherits
@@ -549,7 +557,7 @@ Partial Public Class BuiltinReports
                     If dictusersingroup.Count > 0 Then
                         For Each sTrusteeSid In dictusersingroup.Keys
                             sbasepath = String.Empty
-                            If GetSidInheritPath(sid, sTrusteeSid, sbasepath) = True Then
+                            If CheckNestedGroupMemberShip(sid, sTrusteeSid, sbasepath) = True Then
                                 userpath.Add(sbasepath)
                                 AddPermissionToList(sTrusteeSid, sid, dictinheritacls, dictrustees)
                             End If
@@ -596,7 +604,7 @@ Partial Public Class BuiltinReports
                     ' "Explicitly assigned" always comes last, even with no inherited paths, e.g.
                     ' "Inherited from: Authenticated Users", CR LF, "Explicitly assigned".
                     swrite.Append("Explicitly assigned")
-                    StoreUserEffectivePermission(dictrustees, sid, sgroups, sattrib, strtenantid, swrite.ToString)
+                    StoreEffectivePermissionForUser(dictrustees, sid, sgroups, sattrib, strtenantid, swrite.ToString)
                     ' Reset per user so paths and text do not carry into the next SID.
                     userpath.Clear()
                     swrite.Length = 0
@@ -604,8 +612,8 @@ Partial Public Class BuiltinReports
             End If
             ' Runs even when dicvals is empty, but not if an earlier step threw, since everything
             ' shares one Try.
-            StoreInheritedEffectivePermission(dictinheritacls, dictusersingroup, sgroups, sattrib, strtenantid)
-            StoreInheritedEffectivePermission(dictinheritaclGU, dictgrousersingroup, sgroups, sattrib, strtenantid)
+            StoreGroupEffectivePermissions(dictinheritacls, dictusersingroup, sgroups, sattrib, strtenantid)
+            StoreGroupEffectivePermissions(dictinheritaclGU, dictgrousersingroup, sgroups, sattrib, strtenantid)
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetSpecificUsersEffectivePermissionFromDictionary")
         Finally
