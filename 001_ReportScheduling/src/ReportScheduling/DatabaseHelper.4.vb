@@ -224,7 +224,7 @@ Namespace ReportScheduling
                 objMCO.Enumerate = ocn.GFrm.Enumerate
                 objMCO.SubFolderLevel = ocn.GFrm.SubFolderLevel
                 objMCO.HideIdenticalPermissions = ocn.GFrm.HideIdenticalPermissions
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then objMCO.Gstr_TableTimeStamp = RES_DB
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then StartupHelpers.GObj_DataHandler.Gstr_TableTimeStamp = RES_DB
 
                 isWanted = True
                 If bWanted Then
@@ -250,8 +250,7 @@ Namespace ReportScheduling
 
                 isWanted = True
 
-                objMCO.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabase
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then objMCO.Gstr_TableTimeStamp = DOM_DB
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then StartupHelpers.GObj_DataHandler.Gstr_TableTimeStamp = DOM_DB
                 ' In enumeration mode 1, a first-time whole-domain scan (ScanConfiguration 0)
                 ' saves the domain's computer list before collecting. It then passes
                 ' ScanConfiguration 1 to Collect. This only happens after a confirmed dialog.
