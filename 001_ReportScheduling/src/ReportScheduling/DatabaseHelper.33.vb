@@ -239,5 +239,41 @@ Partial Module DatabaseHelper
             If cnn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnn)
         End If
     End Sub
+
+    ''' <summary>
+    ''' SQL Server settings are usable when a server is named and, without Windows authentication,
+    ''' a user and a password are given (as 005's and 006's own checks, which 001 cannot reach).
+    ''' </summary>
+    Public Function IsValidDBInputs(ByVal Servername As String, ByVal IsWindows As Boolean, ByVal Username As String, ByVal password As String) As Boolean
+        If String.IsNullOrEmpty(Servername) Then Return False
+        If Not IsWindows AndAlso (String.IsNullOrEmpty(Username) OrElse String.IsNullOrEmpty(password)) Then Return False
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Number of computers an evaluation copy has reported on (rows of tblEvalComputerInfo in
+    ''' ARKevn.dat, counted up to 3). False, and the count unchanged, when the store cannot be read.
+    ''' </summary>
+    Public Function GetAppEvalComputerListCount(ByRef giAppEvaluationcount As Short) As Boolean
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        Try
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, NTFSAuditorCommon.mGlob.CurrentPath("ARKevn.dat", True)) Then Return False
+            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "SELECT * FROM [tblEvalComputerInfo]", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then Return False
+            Dim ctr As Short = 0
+            While Not rs.EOF And ctr < 3
+                ctr += 1S
+                rs.MoveNext()
+            End While
+            giAppEvaluationcount = ctr
+            Return True
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "GetAppEvalComputerListCount")
+            Return False
+        Finally
+            NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
+            NTFSAuditorCommon.mGlob.CloseConnection(cn)
+        End Try
+    End Function
 End Module
 End Namespace

@@ -353,7 +353,7 @@ PROC_ERR:
 		' it.
 		If ADConnectionManager.BackEndDatabase = 1 Then
 			' IIf passes True for Windows authentication and False for SQL Server authentication.
-			If App.SystemReport.DatabaseHelpers.IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
+			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				dataHandle.CheckSQLDBTables("DomainList")
 				dataHandle.CheckSQLDBTables("Filter")
 				dataHandle.CheckSQLDBTables("TempScheduleInfo")
@@ -395,7 +395,7 @@ PROC_ERR:
 		Zap("tblADServers", CurrentPath("ARKMain.lst", True), "")
 		
 		If ADConnectionManager.BackEndDatabase = 1 Then
-			If App.SystemReport.DatabaseHelpers.IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
+			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				
 				frmSplash.Lbldbcheck.Text = "Creating SQL databases..."
 				frmSplash.Refresh()
@@ -417,7 +417,7 @@ PROC_ERR:
 			objJob.IsMDB = True
 			objJob.GetDomainList(CurrentPath("ARKMain.lst", True))
 		ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-			If App.SystemReport.DatabaseHelpers.IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
+			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				objJob.IsMDB = False
                 GObj_DataHandler.CheckSQLDBTables("DomainList")
                 ' The condition 1=2 matches no rows, so this only opens an empty recordset on
@@ -461,7 +461,7 @@ PROC_ERR:
 		GObj_DataHandler.CheckDb("Enumerator") ' Create Enumerator DB
 		GObj_DataHandler.CheckDb("Power Search") ' Create Query DB
 		If ADConnectionManager.BackEndDatabase = 1 Then
-			If App.SystemReport.DatabaseHelpers.IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
+			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				' Each SQL table name is bracketed, since the names are passed as text into the
 				' statement.
 				Call ZapSQLTable("[" & "MainDBtblDomains" & "]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
@@ -831,7 +831,7 @@ PROC_ERR:
 
 
         If ADConnectionManager.BackEndDatabase = 1 Then
-            If App.SystemReport.DatabaseHelpers.IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
+            If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
                 GObj_DataHandler.CheckSQLDBTables("DomainList") ' Create DomainList DB
                 GObj_DataHandler.CheckSQLDBTables("Filter") ' Create Filter DB
                 GObj_DataHandler.CheckSQLDBTables("TempScheduleInfo") ' Create Schedule DB
@@ -848,7 +848,7 @@ PROC_ERR:
             objJob.IsMDB = True
             objJob.GetDomainList(CurrentPath("ARKMain.lst", True))
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-            If App.SystemReport.DatabaseHelpers.IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
+            If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
                 objJob.IsMDB = False
                 GObj_DataHandler.CheckSQLDBTables("DomainList")
                 If GetSQLRecordSet(mstSQLCN, mstSQLRS, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & "MainDBtblDomains" & "] where 1=2") = False Then
@@ -886,7 +886,7 @@ PROC_ERR:
 
 
         If ADConnectionManager.BackEndDatabase = 1 Then
-            If App.SystemReport.DatabaseHelpers.IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
+            If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
                 Call ZapSQLTable("[" & "MainDBtblDomains" & "]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 Call ZapSQLTable("[" & "MainDBtblServers" & "]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 Call ZapSQLTable("[" & "MainDBtblADDomains" & "]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
