@@ -176,7 +176,7 @@ Partial Public Class frmBRWizard
             fraReportSelection.Visible = False
             Me.Text = "Built-in report Wizard (" & _reportSelection.ReportName & ")"
 
-            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ProfileCombo)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ProfileCombo, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             ' Stays active for the rest of OnFormLoad, so errors from the simulated Next click and
             ' from the lines after it are ignored.
             On Error Resume Next
@@ -187,7 +187,7 @@ Partial Public Class frmBRWizard
             fraGroupsList.Visible = False
             fraCriteria.Visible = False
             fraReportSelection.Visible = True
-            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ProfileCombo)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ProfileCombo, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             AddReportCategory(_reportSelection.ReportCategory)
             tvwBuiltinReports.ExpandAll()
             tvwBuiltinReports.SelectedNode = tvwBuiltinReports.Nodes(0)

@@ -182,7 +182,7 @@ Partial Public Class frmBRWizard
                     If VB6.GetItemData(ProfileCombo, ProfileCombo.SelectedIndex) <> -1 Then
                         strScanProfile = VB6.GetItemString(ProfileCombo, ProfileCombo.SelectedIndex)
                         'only existing profile can be edited
-                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ProfileCombo, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strNewScanProfile, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ProfileCombo, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strNewScanProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If
@@ -204,7 +204,7 @@ Partial Public Class frmBRWizard
                     ' A new profile needs some selected entry, which is passed as the starting
                     ' name. Unlike editing, no ItemData check is made here.
                     strScanProfile = VB6.GetItemString(ProfileCombo, ProfileCombo.SelectedIndex)
-                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ProfileCombo, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strNewScanProfile, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ProfileCombo, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strNewScanProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
 

@@ -29,13 +29,13 @@ Partial Public Class frmBRWizard
             objDoms = New Object()
             ' ProfileCombo must have a selected item; otherwise the exception is caught and
             ' logged, and nothing is saved.
-            If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varComps, objDoms) Then
+            If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varComps, objDoms, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) Then
                 If Not varComps Is Nothing Then
                     Dim i As Object
                     For Each i In varComps
                         j = New Object()
                         objcomps = New Object()
-                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, i, j, objcomps)
+                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, i, j, objcomps, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
 
                         For Each objServers In j
                             iServerCounter = iServerCounter + 1
@@ -96,7 +96,7 @@ Partial Public Class frmBRWizard
                 Dim varDomainNames As New Object()
                 Dim varObjDomain As New Object()
 
-                DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain)
+                DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
 
                 ' varObjDomain comes back holding the domain count, and the late-bound arithmetic
                 ' relies on that.
@@ -136,7 +136,7 @@ Partial Public Class frmBRWizard
                     Dim varDomainNames As New Object()
                     Dim varObjDomain As New Object()
 
-                    DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain)
+                    DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
 
                     For domainIndex As Integer = 0 To varObjDomain - 1
                         iDomainCounter = iDomainCounter + 1
@@ -175,12 +175,12 @@ Partial Public Class frmBRWizard
 
                 Dim varNames As New Object()
                 Dim varNamesCount As New Object()
-                DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames, varNamesCount)
+                DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames, varNamesCount, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                 For domainIndex As Integer = 0 To varNamesCount - 1
                     Dim varDomObj As New Object()
                     Dim varCompList As New Object()
 
-                    DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames(domainIndex), varDomObj, varCompList)
+                    DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames(domainIndex), varDomObj, varCompList, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                     For compIndex As Integer = 0 To varDomObj - 1
 
                         iServerCounter = iServerCounter + 1

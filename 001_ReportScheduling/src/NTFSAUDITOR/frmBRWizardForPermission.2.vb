@@ -230,7 +230,7 @@ Partial Public Class frmBRWizardForPermission
             End If
 
             Me.Text = "Built-in Report Wizard (" & _selectedReport.ReportName & ")"
-            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
 
             ' Report selection is skipped by advancing straight to step 2. Any error raised by
@@ -253,7 +253,7 @@ Partial Public Class frmBRWizardForPermission
             Me.tvwBuiltinReport.SelectedNode = tvwBuiltinReport.Nodes.Item(0)
             UpdateStepBanner()
 
-            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             DatabaseHelper.LoadSavedAccountProfiles(ReportComboBox)
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
         End If

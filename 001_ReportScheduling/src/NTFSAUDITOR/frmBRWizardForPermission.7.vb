@@ -110,7 +110,7 @@ Partial Public Class frmBRWizardForPermission
             If (ServerComboBox.Items.Count > 0) Then
                 If (ServerComboBox.SelectedIndex >= 0) Then
                     szProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ServerComboBox, ServerComboBox.SelectedIndex)
-                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, szProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, xProfileType, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, szProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, xProfileType, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
 
@@ -129,7 +129,7 @@ Partial Public Class frmBRWizardForPermission
                     ' profile has no such check.
                     If Microsoft.VisualBasic.Compatibility.VB6.GetItemData(ServerComboBox, ServerComboBox.SelectedIndex) <> -1 Then
                         sProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ServerComboBox, ServerComboBox.SelectedIndex)
-                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, sProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, xProfileType, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, sProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, xProfileType, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If

@@ -85,7 +85,7 @@ Public Class frmUserListServerSelection
             chkGlobalGroup.CheckState = CheckState.Checked
 
             Call InitHiddenHostTreeview(tvwSelected)
-            Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(SavedProfilesCombo)
+            Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(SavedProfilesCombo, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
 
             If (tvwUserListServers.Nodes.Count = 0) Or (tvwUserListServers.Nodes.Count <> 0) Then
                 Call DatabaseHelper.FillTreeWithDomains(tvwUserListServers, False, False, "computers", False)
@@ -153,7 +153,7 @@ Public Class frmUserListServerSelection
             If SavedProfilesCombo.Items.Count > 0 Then
                 If SavedProfilesCombo.SelectedIndex >= 0 Then
                     selectedItem = Compatibility.VB6.GetItemString(SavedProfilesCombo, SavedProfilesCombo.SelectedIndex)
-                    Call DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(SavedProfilesCombo, selectedItem, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, NewlySavedProfile, 1)
+                    Call DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(SavedProfilesCombo, selectedItem, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, NewlySavedProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
         Catch ex As Exception
@@ -171,7 +171,7 @@ Public Class frmUserListServerSelection
                     ' Entries whose ItemData is -1 cannot be opened for editing.
                     If Compatibility.VB6.GetItemData(SavedProfilesCombo, SavedProfilesCombo.SelectedIndex) <> -1 Then
                         selectedItem = Compatibility.VB6.GetItemString(SavedProfilesCombo, SavedProfilesCombo.SelectedIndex)
-                        Call DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(SavedProfilesCombo, selectedItem, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, NewlySavedProfile, 1)
+                        Call DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(SavedProfilesCombo, selectedItem, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, NewlySavedProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If

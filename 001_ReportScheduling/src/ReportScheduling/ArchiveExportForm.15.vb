@@ -73,7 +73,7 @@ Partial Class ArchiveExportForm
             If ComboSelector.Items.Count > 0 Then
                 If ComboSelector.SelectedIndex >= 0 Then
                     ProfileName = Compatibility.VB6.Support.GetItemString(ComboSelector, ComboSelector.SelectedIndex)
-                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, OutputProfileName, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, OutputProfileName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
 
@@ -91,7 +91,7 @@ Partial Class ArchiveExportForm
                     ' Entries whose item data is -1 cannot be edited.
                     If Compatibility.VB6.Support.GetItemData(ComboSelector, ComboSelector.SelectedIndex) <> -1 Then
                         ProfileName = Compatibility.VB6.Support.GetItemString(ComboSelector, ComboSelector.SelectedIndex)
-                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, OutputProfileName, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, OutputProfileName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If

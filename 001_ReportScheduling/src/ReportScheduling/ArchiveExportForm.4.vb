@@ -52,7 +52,7 @@ Partial Friend Class ArchiveExportForm
 
 		EmailControls(CheckBoxSecond.CheckState = System.Windows.Forms.CheckState.Checked)
 		SetInitialEmailSettings()
-		DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ComboSelector)
+		DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ComboSelector, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
 
 		_currentStepIndex = -1
 		Text = "Power Export"

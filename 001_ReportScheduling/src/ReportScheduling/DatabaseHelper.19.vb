@@ -283,12 +283,12 @@ Partial Module DatabaseHelper
             ' Cleared first so the list holds only this profile's hosts, even when the domain
             ' lookup fails.
             computerlist.Clear()
-            If (DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profilename, strDomain, hostsettings) = True) Then
+            If (DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profilename, strDomain, hostsettings, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) = True) Then
                 If Not strDomain Is Nothing Then
                     For Each domaininput As Object In strDomain
                         Dim locHostList As New Object
                         Dim locShowComp As New Object
-                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profilename, domaininput, locHostList, locShowComp)
+                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profilename, domaininput, locHostList, locShowComp, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                         For Each hostname As String In locHostList
                             ' A host listed under several domains is kept once, at its first
                             ' position. Contains is case-sensitive, so "HOST1" and "host1" are

@@ -370,12 +370,12 @@ ErrHandler:
         Try
             ' The list is cleared first, so it holds only the computers of this profile.
             computerlist.Clear()
-            If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profilename, DomainList, computerlstview) Then
+            If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profilename, DomainList, computerlstview, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) Then
                 If DomainList IsNot Nothing Then
                     For Each objDomain As Object In DomainList
                         Dim comlist As New Object
                         Dim comOU As New Object
-                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profilename, CType(objDomain, String), comlist, comOU)
+                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profilename, CType(objDomain, String), comlist, comOU, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
 
                         For Each cmlist As String In comlist
                             ' Entries have the form "DOMAIN\COMPUTER". Duplicates are skipped

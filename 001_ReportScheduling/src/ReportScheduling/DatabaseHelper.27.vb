@@ -53,7 +53,7 @@ Partial Module DatabaseHelper
         ' lookup or the connection fails, the function returns False and the profile is left with
         ' no computers.
         If GetScanProfileType(strProfileName, PropType) Then
-            If DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(strProfileName, strDomainName, arrComputerList, arrComputerNameOnly) Then
+            If DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(strProfileName, strDomainName, arrComputerList, arrComputerNameOnly, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) Then
                 If Not IsNothing(arrComputerList) Then
                     If OpenDBConnectionEx(objDBConn, strDatabaseName) Then
                         ' WHERE 1=2 matches no rows. It opens an empty recordset that still

@@ -54,7 +54,7 @@ Partial Module DatabaseHelper
         DomainProfileName = String.Empty
 
 
-        If DomainTreeForms.DomainScanFunctions.GetSavedProfiles(lArr_Domains) = True Then
+        If DomainTreeForms.DomainScanFunctions.GetSavedProfiles(lArr_Domains, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True)) = True Then
 
             Dim l_strDomainProfileName As String = String.Empty
 
@@ -71,12 +71,12 @@ Partial Module DatabaseHelper
 
 
                 ' A profile with no subdomain list is skipped.
-                If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(l_strDomainProfileName, lArr_SubDomains, lArr_Shares) = True AndAlso Not IsNothing(lArr_SubDomains) Then
+                If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(l_strDomainProfileName, lArr_SubDomains, lArr_Shares, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) = True AndAlso Not IsNothing(lArr_SubDomains) Then
 
                     Dim intJ As Int32
                     For intJ = 0 To UBound(lArr_SubDomains)
 
-                        If DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(l_strDomainProfileName, CStr(lArr_SubDomains(intJ)), lArr_Computers, lBoo_Shares) = True AndAlso Not IsNothing(lArr_Computers) Then
+                        If DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(l_strDomainProfileName, CStr(lArr_SubDomains(intJ)), lArr_Computers, lBoo_Shares, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) = True AndAlso Not IsNothing(lArr_Computers) Then
                             Dim intIndex As Int32
 
                             For intIndex = 0 To UBound(lArr_Computers)

@@ -57,7 +57,7 @@ Partial Module DatabaseHelper
             ATTreeView.Nodes("SCANROOTSlash").NodeFont = New Font("Tahoma", 8.0F, FontStyle.Bold)
             ATTreeView.Nodes("SCANROOTSlash").Text &= String.Empty
         End If
-        If DomainTreeForms.DomainScanFunctions.GetSavedProfiles(profiles) Then
+        If DomainTreeForms.DomainScanFunctions.GetSavedProfiles(profiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True)) Then
             If profiles Is Nothing AndAlso Not ATTreeView.Nodes("SCANROOTSlash").Nodes.ContainsKey("SCANROOTempty") Then
                 ATTreeView.Nodes("SCANROOTSlash").Nodes.Add("SCANROOTempty", "<No Profile found. Configure using Scan Profiles Manager.>")
                 ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").ImageKey = "dots"
@@ -72,9 +72,9 @@ Partial Module DatabaseHelper
                 computerInfo = Nothing
                 profileName = String.Empty
                 profileName = profiles(iProfile)
-                If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profileName, domains, domainInfo) AndAlso Not IsNothing(domains) Then
+                If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profileName, domains, domainInfo, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) AndAlso Not IsNothing(domains) Then
                     For iDomain = 0 To UBound(domains, 1)
-                        If DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profileName, domains(iDomain), computers, computerInfo) AndAlso Not IsNothing(computers) Then
+                        If DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profileName, domains(iDomain), computers, computerInfo, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) AndAlso Not IsNothing(computers) Then
                             For iComputer = 0 To UBound(computers, 1)
                                 If Not ABWithRoot Then
                                     ' Nodes are keyed by the profile, domain and computer names,

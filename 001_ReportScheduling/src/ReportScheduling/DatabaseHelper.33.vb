@@ -53,7 +53,7 @@ Partial Module DatabaseHelper
             If enumResult = NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum.spDialogResultApply AndAlso varProfileInfo IsNot Nothing Then
                 strProfileName = varProfileInfo.ProfileName
                 If cboProfiles IsNot Nothing Then
-                    DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboProfiles)
+                    DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboProfiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
                     cboProfiles.SelectedItem = strProfileName
                 End If
                 Return True

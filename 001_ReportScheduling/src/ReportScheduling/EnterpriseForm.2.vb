@@ -125,7 +125,7 @@ ErrHandler:
             If cboScanProfiles.SelectedIndex >= 0 Then
                 If VB6.GetItemData(cboScanProfiles, cboScanProfiles.SelectedIndex) <> -1 Then
                     strScanProfile = VB6.GetItemString(cboScanProfiles, cboScanProfiles.SelectedIndex)
-                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboScanProfiles, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strDefaultProfile, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboScanProfiles, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strDefaultProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
         End If
@@ -150,7 +150,7 @@ ErrHandler:
                 End If
             End If
         End If
-        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboScanProfiles, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strDefaultProfile, 1)
+        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboScanProfiles, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strDefaultProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
     End Sub
 
     ''' <summary>

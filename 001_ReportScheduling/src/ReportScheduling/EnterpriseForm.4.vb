@@ -260,7 +260,7 @@ Partial Friend Class EnterpriseForm
             End If
             Dim strProfile As String
             gblnCancelUnload = True
-            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboScanProfiles)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboScanProfiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
                 If gobjReportInfo.IsDomainReport Then
                     My.Forms.MainForm.MessageLabel.Text = "Loading selected domains..."

@@ -18,7 +18,7 @@ Namespace ReportScheduling
                         ' Unlike the edit path, this does not check the item data. Any selected
                         ' entry, including one whose item data is -1, can be the starting point
                         ' for a new profile.
-                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strReportName, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strReportName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             Catch excp As Exception
@@ -38,7 +38,7 @@ Namespace ReportScheduling
                         ' Entries whose item data is -1 cannot be edited.
                         If GetItemData(HourComboBox, HourComboBox.SelectedIndex) <> -1 Then
                             strProfileName = GetItemString(HourComboBox, HourComboBox.SelectedIndex)
-                            DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strReportName, 1)
+                            DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strReportName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                         End If
                     End If
                 End If

@@ -250,7 +250,7 @@ Namespace ReportScheduling
 			Call EmailControls(SelectAllCheckBox.CheckState = System.Windows.Forms.CheckState.Checked)
 			Call SetInitialEmailSettings()
 
-			Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(HourComboBox)
+			Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(HourComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
 			Call LoadSavedAccountProfiles(DayComboBox)
 			Call LoadSavedAccountProfiles(ReportTypeComboBox)
 			Call LoadSavedShareProfiles(TimeZoneComboBox)

@@ -38,7 +38,7 @@ Friend Class frmSelectHosts
 
     Private Sub frmSelectHosts_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Me.Text = "Select Servers for " & NTFSAuditorCommon.mGlob.Quotes(StartupHelpers.GObj_DataHandler.GStr_Domain)
-        DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboProfiles)
+        DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboProfiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
         UpdateControls()
     End Sub
 
