@@ -59,6 +59,9 @@ Partial Module DatabaseHelper
     ''' Returns True and sets TaskBarHeight only when the call succeeds. On failure or error it
     ''' returns False and leaves TaskBarHeight unchanged.
     ''' </summary>
+    ''' <summary>shell32's SHAppBarMessage (as 002's mGlob declares it for its own use).</summary>
+    Private Declare Function SHAppBarMessage Lib "shell32.dll" (ByVal dwMessage As Integer, ByRef pData As NTFSAuditorCommon.mGlob.APPBARDATA) As Integer
+
     Public Function GetTaskBarHeight(ByRef TaskBarHeight As Integer) As Boolean
         On Error GoTo ErrExit
         Dim typ As AppBarData
