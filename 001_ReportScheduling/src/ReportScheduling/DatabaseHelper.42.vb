@@ -1,0 +1,128 @@
+Namespace ReportScheduling
+''' <summary>
+''' Configuration dialog helpers (stored back-end options, enumeration panel), saved report
+''' criteria, and the report-category trees of the export wizards.
+''' </summary>
+Partial Module DatabaseHelper
+    ''' <summary>
+    ''' Reads the stored SQL Server options (Settings\SQLServerDetails.xml: server, user, Windows
+    ''' or SQL authentication) into ADConnectionManager, where the configuration dialog reads
+    ''' them. The back-end choice itself is left as it is. Nothing changes when no file is saved.
+    ''' </summary>
+    Public Sub GetConfigOptions()
+        Try
+            Dim blnIsWindows As Boolean = True
+            Dim strServer As String = String.Empty
+            Dim strUser As String = String.Empty
+            Dim strDb As String = StartupHelpers.FindDatabase(System.IO.Path.Combine(NTFSAuditorCommon.mGlob.CurrentPath("Settings", True), SQL_SERVER_SETTINGS), blnIsWindows, strServer, strUser)
+            If String.IsNullOrEmpty(strDb) Then Exit Sub
+            If Not String.IsNullOrEmpty(strServer) Then ADConnectionManager.SQLServerName = strServer
+            If Not String.IsNullOrEmpty(strUser) Then ADConnectionManager.SQLServerUserName = strUser
+            ADConnectionManager.CurrentAuthMode = If(blnIsWindows, NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication)
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "GetConfigOptions")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the storage chosen in the configuration dialog ("MDB" = Access, "SQL" = SQL Server)
+    ''' as the active back end (ADConnectionManager.BackEndDatabase).
+    ''' </summary>
+    Public Sub SetConfigOptions(ByVal strViewName As String)
+        If String.Equals(strViewName, MDB_DATABASE, StringComparison.OrdinalIgnoreCase) Then
+            ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB
+        ElseIf String.Equals(strViewName, SQL_DATABASE, StringComparison.OrdinalIgnoreCase) Then
+            ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Brings the configuration dialog's panel for a settings node (e.g. "enumeration") to the
+    ''' front with its header, when the dialog is open.
+    ''' </summary>
+    Public Sub ShowEnumerationSettings(ByVal strNodeTag As String)
+        Try
+            For Each f As Form In Application.OpenForms
+                If TypeOf f Is NTFSAUDITOR.frmConfigurationSettings Then
+                    CType(f, NTFSAUDITOR.frmConfigurationSettings).SetPanelDescription(strNodeTag)
+                End If
+            Next
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "ShowEnumerationSettings")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The saved criteria of a report in the schedule being edited (tblCriteria1 / tblCriteria2
+    ''' of TempScheduleInfo, by ReportID), as arrays of strings. strWhich "" reads both, "2" only
+    ''' Criteria1, "1" only Criteria2. An argument stays as it was when its table has no rows.
+    ''' </summary>
+    Public Sub GetCriteriaSettings(ByVal strReportID As String, ByRef Criteria1 As Object, ByRef Criteria2 As Object, ByVal strWhich As String)
+        Dim strDb As String = GObj_DataHandler.DbName("TempScheduleInfo")
+        If strWhich <> "1" Then
+            Dim lst As List(Of String) = ReadCriteriaColumn(strDb, "tblCriteria1", "Criteria1", strReportID)
+            If lst.Count > 0 Then Criteria1 = lst.ToArray()
+        End If
+        If strWhich <> "2" Then
+            Dim lst As List(Of String) = ReadCriteriaColumn(strDb, "tblCriteria2", "Criteria2", strReportID)
+            If lst.Count > 0 Then Criteria2 = lst.ToArray()
+        End If
+    End Sub
+
+    Private Function ReadCriteriaColumn(ByVal strDb As String, ByVal strTable As String, ByVal strField As String, ByVal strReportID As String) As List(Of String)
+        Dim result As New List(Of String)
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        Try
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, strDb) Then Return result
+            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select [" & strField & "] from [" & strTable & "] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID), cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then Return result
+            While Not rs.EOF
+                result.Add(CStr(rs(strField).Value & ""))
+                rs.MoveNext()
+            End While
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "GetCriteriaSettings")
+        Finally
+            NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
+            NTFSAuditorCommon.mGlob.CloseConnection(cn)
+        End Try
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Adds the report categories under a node of an export wizard's report tree, each with its
+    ''' reports (node key = report ID, e.g. "Report211"; text = title; image "unchecked"). Domain
+    ''' reports are the categories "Domains" and "Users and Groups", server reports "Shares and
+    ''' Resources" and "Permissions" (005's Reports lists the titles of each).
+    ''' </summary>
+    Public Sub LoadCategoriesEx(ByVal objTree As TreeView, ByVal objParent As TreeNode, ByVal blnDomainReports As Boolean)
+        Try
+            Dim objReports As New NTFSAuditorManager.Reports
+            objReports.GObj_DataHandler = GObj_DataHandler
+            ' Tab names as 005's GetReportTitles knows them: the two domain categories carry a "1".
+            Dim categories() As String
+            Dim tabs() As String
+            If blnDomainReports Then
+                categories = New String() {"Domains", "Users and Groups"}
+                tabs = New String() {"Domains1", "Users and Groups1"}
+            Else
+                categories = New String() {"Shares and Resources", "Permissions"}
+                tabs = New String() {"Shares and Resources", "Permissions"}
+            End If
+            For i As Integer = 0 To categories.Length - 1
+                GObj_DataHandler.GStr_Tab = "Reports-" & tabs(i)
+                Dim titles() As String = objReports.GetReportTitles
+                If titles Is Nothing Then Continue For
+                Dim catNode As TreeNode = objParent.Nodes.Add(categories(i), categories(i), "unchecked", "unchecked")
+                For Each strTitle As String In titles
+                    Dim k As Integer = InStr(strTitle, ";")
+                    If k = 0 Then Continue For
+                    catNode.Nodes.Add(Mid(strTitle, k + 1), Mid(strTitle, 1, k - 1), "unchecked", "unchecked")
+                Next
+            Next
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "LoadCategoriesEx")
+        End Try
+    End Sub
+End Module
+End Namespace
