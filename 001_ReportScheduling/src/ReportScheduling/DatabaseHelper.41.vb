@@ -5,7 +5,7 @@ Namespace ReportScheduling
 ''' </summary>
 Partial Module DatabaseHelper
     ''' <summary>One column of every row a query returns from a Power Search / report database.</summary>
-    Private Function ReadReportColumn(ByVal strDB As String, ByVal strSQL As String, ByVal strField As String, ByVal ParamArray values() As String) As List(Of String)
+    Friend Function ReadReportColumn(ByVal strDB As String, ByVal strSQL As String, ByVal strField As String, ByVal ParamArray values() As String) As List(Of String)
         Dim result As New List(Of String)
         Dim cn As Object = Nothing
         Dim rs As Object = Nothing
