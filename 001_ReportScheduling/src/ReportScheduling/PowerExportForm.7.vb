@@ -585,7 +585,7 @@ ErrorHandler:
 
             If tvwTarget.Nodes.Count > 0 Then
                 tvwTarget.SelectedNode = tvwTarget.Nodes(0)
-                OnServerReportNodeClick(tvwServerReports, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwServerReports.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))
+                tvwServerReports_NodeMouseClick(tvwServerReports, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwServerReports.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))
             End If
 
         End Sub

@@ -50,7 +50,7 @@ Partial Friend Class PowerExportForm
                     TANode7.Checked = True
                     ' Passes a click with no button at 0,0 so each restored report runs through
                     ' the same path as a user click.
-                    Aysxh(tvwReports, New TreeNodeMouseClickEventArgs(TANode7, MouseButtons.None, 0, 0, 0))
+                    tvwReports_NodeMouseClick(tvwReports, New TreeNodeMouseClickEventArgs(TANode7, MouseButtons.None, 0, 0, 0))
                     RS.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
