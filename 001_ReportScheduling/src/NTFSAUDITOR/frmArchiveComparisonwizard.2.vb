@@ -769,10 +769,10 @@ Partial Public Class frmArchiveComparisonwizard
                     SetStepDetails(_currentStep, False)
 
 
-                    ' Leaving the later steps sends ReportVersionPanel behind, so it cannot cover
+                    ' Leaving the later steps sends the summary page (SummaryPanel) behind, so it cannot cover
                     ' the panel being shown.
                     Me.ToolbarPanel.BringToFront()
-                    ReportVersionPanel.SendToBack()
+                    SummaryPanel.SendToBack()
                     FinishButton.Enabled = True
                     Me.CancelButton.Enabled = True
                     NextButton.Enabled = False
@@ -786,7 +786,7 @@ Partial Public Class frmArchiveComparisonwizard
 
 
                     SourceTreePanel.BringToFront()
-                    ReportVersionPanel.SendToBack()
+                    SummaryPanel.SendToBack()
                     FinishButton.Enabled = True
                     Me.CancelButton.Enabled = True
                     NextButton.Enabled = False
