@@ -124,7 +124,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub OnBrowseExportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BrowseButton.Click
+    Private Sub OnBrowseExportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CompareButton.Click
         ' FilterTextBox holds the export folder that RunComparison passes as Exportpath.
         BrowseFolderToTextBox(FilterTextBox)
     End Sub
@@ -769,11 +769,11 @@ Partial Public Class frmArchiveComparisonwizard
         ' data collector. The marquee style is used because no progress amount is reported.
         ' ShowDialog blocks until loading ends.
         ItemToLoad = patha
-        Dim pno As New ProgressDialog
-        pno.ProgressIndicator.Style = ProgressBarStyle.Marquee
-        pno.CancelButton.Visible = False
+        Dim pno As New NTFSAuditorDomainScanner.frmProgressDialog
+        pno.pbrProgress.Style = ProgressBarStyle.Marquee
+        pno.cmdCancel.Visible = False
 
-        _progressDialog = New ProgressReporter
+        _progressDialog = New NTFSAuditorDomainScanner.ProcessingDialog
         _progressDialog.ProgressDialog = pno
         _progressDialog.DataCollectorObject = Me
         _progressDialog.ShowCancelButton(False)

@@ -158,11 +158,11 @@ Partial Public Class frmBRWizard
         ' expansions exit here.
         If tvnExpanded.FirstNode.ImageKey <> "torch" Then Exit Sub
 
-        MainForm.msg.Text = "Searching servers in '" & tvnExpanded.Text & "' domain..."
+        MainForm.MessageLabel.Text = "Searching servers in '" & tvnExpanded.Text & "' domain..."
         FillTreeWithComputersEX(tvwDomServers, tvnExpanded, False, "unchecked", "", True)
         ' Lets pending messages run before the status text is cleared.
         System.Windows.Forms.Application.DoEvents()
-        MainForm.msg.Text = ""
+        MainForm.MessageLabel.Text = ""
     End Sub
 
     Private Sub OnDomServersKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwDomServers.KeyDown
@@ -307,7 +307,7 @@ Partial Public Class frmBRWizard
             UpdateRemoveEnabled(tvwAccounts, New System.Windows.Forms.TreeNodeMouseClickEventArgs(NewNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
 
             System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
-            If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MSAccessDatabase Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ConnectionObject = CreateObject("ADODB.Connection")
                 If OpenConnection(ConnectionObject, GObj_DataHandler.DbName("Schedule")) Then
                     ' 128 is ADO's adExecuteNoRecords, so no recordset is returned. The node is
@@ -320,13 +320,13 @@ Partial Public Class frmBRWizard
                     CloseConnection(ConnectionObject)
                 End If
             Else
-                If OpenDBConnectionEx(ConnectionObject, GObj_DataHandler.SingleSQLDbName("Schedule")) Then
+                If NTFSAuditorCommon.mGlob.OpenDBConnectionEx(ConnectionObject, GObj_DataHandler.SingleSQLDbName("Schedule")) Then
                     ' On the SQL back end the table name gets the prefix from GetTableResName.
                     ConnectionObject.Execute("insert into [" & GObj_DataHandler.GetTableResName("Schedule") & "tbltCustomList] (ReportID,NodeText,NodeTag) values (" & _
                     "" & Quotes(_reportSelection.ReportKey) & "," & _
                     "" & Quotes(nodekey) & "," & _
                     "" & Quotes(nodetag) & ")", , CShort(128))
-                    CloseDBConnectionEx(ConnectionObject)
+                    NTFSAuditorCommon.mGlob.CloseDBConnectionEx(ConnectionObject)
                 End If
             End If
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default

@@ -29,13 +29,13 @@ Partial Public Class frmBRWizard
             objDoms = New Object()
             ' ProfileCombo must have a selected item; otherwise the exception is caught and
             ' logged, and nothing is saved.
-            If ReportScheduling.DatabaseHelper.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varComps, objDoms) Then
+            If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varComps, objDoms, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) Then
                 If Not varComps Is Nothing Then
                     Dim i As Object
                     For Each i In varComps
                         j = New Object()
                         objcomps = New Object()
-                        ReportScheduling.DatabaseHelper.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, i, j, objcomps)
+                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, i, j, objcomps, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
 
                         For Each objServers In j
                             iServerCounter = iServerCounter + 1
@@ -67,12 +67,12 @@ Partial Public Class frmBRWizard
     Public Sub ADTableZap(ByRef varContentHolder As Object)
 
         Try
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enuDB.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' Only rows with a null TaskName are deleted, which leaves rows tied to scheduled
                 ' tasks in place. If the backend is neither Access nor SQL Server, nothing is
                 ' deleted, but the save below still runs.
-                ReportScheduling.DatabaseHelper.Zap("tblReportConfig", ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.enuDB.SQLServer Then
+                NTFSAuditorCommon.mGlob.Zap("tblReportConfig", ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 ReportScheduling.DatabaseHelper.ZapSQLTable("[" & ReportScheduling.StartupHelpers.GObj_DataHandler.GetTableResName("Reports") & "tblReportConfig]", ReportScheduling.StartupHelpers.GObj_DataHandler.SingleSQLDbName("Reports"), "[TaskName] is null")
             End If
             ' "Report12" becomes 12, and anything under 300 passes True. A key that does not parse
@@ -91,12 +91,12 @@ Partial Public Class frmBRWizard
 
             '19 May 2008
             'If the enumeration level is at the domain level then fill the domain resources into the database
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.ENUMERATION_MODE.DomainsOnly Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
                 Dim varDomainNames As New Object()
                 Dim varObjDomain As New Object()
 
-                ReportScheduling.DatabaseHelper.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain)
+                DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
 
                 ' varObjDomain comes back holding the domain count, and the late-bound arithmetic
                 ' relies on that.
@@ -129,14 +129,14 @@ Partial Public Class frmBRWizard
 
             '16 May 2008
             'If the EnumerationMode is Host only then fill the host list in the database table
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = ENUMERATION_MODE.HostOnly Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
 
                 'Add the domain list varible to the database just to keep up the database consistency
                 If _reportSelection.ReportKey = "Report1" Or _reportSelection.ReportKey = "Report4" Then
                     Dim varDomainNames As New Object()
                     Dim varObjDomain As New Object()
 
-                    ReportScheduling.DatabaseHelper.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain)
+                    DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varDomainNames, varObjDomain, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
 
                     For domainIndex As Integer = 0 To varObjDomain - 1
                         iDomainCounter = iDomainCounter + 1
@@ -175,12 +175,12 @@ Partial Public Class frmBRWizard
 
                 Dim varNames As New Object()
                 Dim varNamesCount As New Object()
-                ReportScheduling.DatabaseHelper.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames, varNamesCount)
+                DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames, varNamesCount, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                 For domainIndex As Integer = 0 To varNamesCount - 1
                     Dim varDomObj As New Object()
                     Dim varCompList As New Object()
 
-                    ReportScheduling.DatabaseHelper.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames(domainIndex), varDomObj, varCompList)
+                    DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames(domainIndex), varDomObj, varCompList, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                     For compIndex As Integer = 0 To varDomObj - 1
 
                         iServerCounter = iServerCounter + 1
@@ -300,7 +300,7 @@ Partial Public Class frmBRWizard
     Private Sub OnUnusedClick(ByVal e As Object, ByVal o As System.EventArgs)
 
     End Sub
-    Private Sub AddDomainClick(ByVal e As Object, ByVal o As System.EventArgs) Handles dui.Click
+    Private Sub AddDomainClick(ByVal e As Object, ByVal o As System.EventArgs) Handles EnumerationButton.Click
         Try
             NTFSAuditorCommon.ADConnectionManager.GetBindingOptions("", False, Nothing)
             Call ReportScheduling.DatabaseHelper.FillTreeWithDomainsEX(tvwDomServers, False, False, "unchecked", False)

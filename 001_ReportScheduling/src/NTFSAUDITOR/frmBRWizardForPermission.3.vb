@@ -3,9 +3,9 @@ Option Explicit On
 Imports Microsoft.VisualBasic.Compatibility
 
 Imports System.IO
-Imports NTFSSecurityAuditorManager
+Imports NTFSAuditorManager
 Imports System.Linq
-Imports NTFSSecurityAuditorCommon
+Imports NTFSAuditorCommon
 Imports vbAccelerator.Components.Shell
 Imports System.Windows.Forms.TreeNode
 Imports ReportScheduling
@@ -44,7 +44,7 @@ Partial Public Class frmBRWizardForPermission
         ' Only in the non-full edition must the computer's domain be found before the folder is
         ' accepted. A failed lookup or an empty domain name rejects the path.
         If Not NTFSAuditorCommon.mGlob.GB_FullVersion AndAlso DatabaseHelper.GetComputerNameFromUncPath(folderPath, computerName) Then
-            If DatabaseHelper.GetComputerDomainName(computerName, Nothing, Nothing, True, Me.Handle.ToInt32(), domainName, domainFullName, errorInfo) Then
+            If NTFSAuditorCommon.mGlob.GetComputerDomainName(computerName, Nothing, Nothing, True, Me.Handle.ToInt32(), domainName, domainFullName, errorInfo) Then
                 If DatabaseHelper.ISEmpty(domainName) Then
                     MsgBox("Unable to determine the domain to which the computer belongs.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                     Exit Sub
@@ -64,7 +64,7 @@ Partial Public Class frmBRWizardForPermission
         ' These calls run in every edition, and their results are not checked. The folder is still
         ' added, tagged with a domain only when both the short and full names came back.
         DatabaseHelper.GetComputerNameFromUncPath(folderPath, computerName)
-        DatabaseHelper.GetComputerDomainName(computerName, Nothing, Nothing, True, Me.Handle.ToInt32(), domainName, domainFullName, errorInfo)
+        NTFSAuditorCommon.mGlob.GetComputerDomainName(computerName, Nothing, Nothing, True, Me.Handle.ToInt32(), domainName, domainFullName, errorInfo)
         If Not DatabaseHelper.ISEmpty(domainName) And Not DatabaseHelper.ISEmpty(domainFullName) Then
             AddFolderToListView(lvwFolders, folderPath, _selectedItems, domainName)
         Else
@@ -103,7 +103,7 @@ ErrorHandler:
             ' The memory warning is shown only on the finish pass, for file reports, when the user
             ' has unchecked the hide option. Answering No returns without saving. Answering Yes
             ' clears the flag so the question is not asked again.
-            If reportNumber > 200 And reportNumber < 300 AndAlso cmdCancel.Text = "&Finish" AndAlso _currentObjectType = ReportConstants.ObjectType.ObjectTypeFiles AndAlso _hideIdenticalEnabled AndAlso chkHideIdenticalPermissions.CheckState = CheckState.Unchecked Then
+            If reportNumber > 200 And reportNumber < 300 AndAlso cmdCancel.Text = "&Finish" AndAlso _currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles AndAlso _hideIdenticalEnabled AndAlso chkHideIdenticalPermissions.CheckState = CheckState.Unchecked Then
                 answer = CShort(MsgBox("You have chosen to include files that have the same permissions as that of the parent folder for viewing. This may consume significantly high memory resources depending on the number of files processed." & vbCrLf & vbCrLf & "Do you wish to proceed?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "NTFS Security Auditor"))
                 If answer = vbNo Then
                     Exit Sub
@@ -135,18 +135,18 @@ ErrorHandler:
                         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                             DatabaseHelper.SaveAccountsListForScanProfile(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
-                            DatabaseHelper.SaveAccountsListForScanProfileSQL(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, "NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name)
+                            DatabaseHelper.SaveAccountsListForScanProfileSQL(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, "NTFSSecurityAuditor-" & My.Computer.Name)
                         End If
                     End If
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                         SaveSharedFolderList(lvwFolders, _selectedReport.ReportKey, _selectedItems, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                     ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
-                        SaveSharedFolders(lvwFolders, _selectedReport.ReportKey, _selectedItems, "NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name)
+                        SaveSharedFolders(lvwFolders, _selectedReport.ReportKey, _selectedItems, "NTFSSecurityAuditor-" & My.Computer.Name)
                     End If
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                         DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(StartupHelpers.GObj_DataHandler.DbName("Reports"), _selectedReport.ReportKey, chkHideIdenticalPermissions.CheckState = CheckState.Checked, StartupHelpers.GObj_DataHandler.GetTableResName("Reports"), chkIncludeMembership.CheckState = CheckState.Checked, chkIncludeSID.CheckState = CheckState.Checked)
                     ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
-                        DatabaseHelper.SaveFolderPermBuiltinReportLevelOptionsSQL("NTFSSecurityAuditor-" & AppHost.AppContext.Computer.Name, _selectedReport.ReportKey, chkHideIdenticalPermissions.CheckState = CheckState.Checked, StartupHelpers.GObj_DataHandler.GetTableResName("Reports"), chkIncludeMembership.CheckState = CheckState.Checked, chkIncludeSID.CheckState = CheckState.Checked)
+                        DatabaseHelper.SaveFolderPermBuiltinReportLevelOptionsSQL("NTFSSecurityAuditor-" & My.Computer.Name, _selectedReport.ReportKey, chkHideIdenticalPermissions.CheckState = CheckState.Checked, StartupHelpers.GObj_DataHandler.GetTableResName("Reports"), chkIncludeMembership.CheckState = CheckState.Checked, chkIncludeSID.CheckState = CheckState.Checked)
                     End If
                     ' Folder selection is accepted only after the folders and options have been
                     ' saved.
@@ -186,9 +186,9 @@ ErrorHandler:
                             ' finish prompt therefore appears only if the user unchecks it.
                             chkHideIdenticalPermissions.CheckState = CheckState.Checked
                             _hideIdenticalEnabled = True
-                            If _currentObjectType = ReportConstants.ObjectType.ObjectTypeFolders Then
+                            If _currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders Then
                                 chkHideIdenticalPermissions.Text = "&Do not display folders that have the same permissions as the parent folder"
-                            ElseIf _currentObjectType = ReportConstants.ObjectType.ObjectTypeFiles Then
+                            ElseIf _currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles Then
                                 chkHideIdenticalPermissions.Text = "&Do not display files that have the same permissions as the parent folder"
                             End If
                             If _selectedItems Is Nothing Then

@@ -49,7 +49,7 @@ Partial Public Class frmPowerSearchWizard
             ' prefixes the table name with strDBName. Any other value opens nothing.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                 objConn = CreateObject("ADODB.Connection")
-                blnOpen = DatabaseHelper.OpenConnection(objConn, strComputer)
+                blnOpen = NTFSAuditorCommon.mGlob.OpenConnection(objConn, strComputer)
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                 blnOpen = DatabaseHelper.OpenDBConnectionEx(objConn, strComputer)
             End If
@@ -58,7 +58,7 @@ Partial Public Class frmPowerSearchWizard
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     objRst = CreateObject("ADODB.Recordset")
-                    blnState = DatabaseHelper.OpenRecordSet(objRst, "Select * from [tblShares] where [ServerName] in " & strServerNameEx, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    blnState = NTFSAuditorCommon.mGlob.OpenRecordSet(objRst, "Select * from [tblShares] where [ServerName] in " & strServerNameEx, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                     blnState = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConn, objRst, "Select * from [" & strDBName & "tblShares] where [ServerName] in " & strServerNameEx)
                 End If
@@ -72,14 +72,14 @@ Partial Public Class frmPowerSearchWizard
                         objRst.MoveNext()
                     Loop
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                        DatabaseHelper.CloseRecordset(objRst, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRst, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRst)
                     End If
                 End If
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseConnection(objConn)
+                    NTFSAuditorCommon.mGlob.CloseConnection(objConn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(objConn)
                 End If
@@ -176,12 +176,12 @@ Partial Public Class frmPowerSearchWizard
         ' servers have not been loaded.
         If objTreeNode.FirstNode.ImageKey = "torch" Then
 
-            MainForm.msg.Text = "Searching servers in '" & objTreeNode.Text & "' domain..."
+            MainForm.MessageLabel.Text = "Searching servers in '" & objTreeNode.Text & "' domain..."
 
             ' DoEvents lets the status text paint before it is cleared.
             System.Windows.Forms.Application.DoEvents()
 
-            MainForm.msg.Text = ""
+            MainForm.MessageLabel.Text = ""
 
         End If
     End Sub
@@ -244,11 +244,11 @@ Partial Public Class frmPowerSearchWizard
 
         If objTreeNode.FirstNode.ImageKey = "torch" Then
 
-            MainForm.msg.Text = "Searching servers in '" & objTreeNode.Text & "' domain..."
+            MainForm.MessageLabel.Text = "Searching servers in '" & objTreeNode.Text & "' domain..."
 
             System.Windows.Forms.Application.DoEvents()
 
-            MainForm.msg.Text = ""
+            MainForm.MessageLabel.Text = ""
 
         End If
 
@@ -358,12 +358,12 @@ Partial Public Class frmPowerSearchWizard
             objSelectedFolderInfo.SharedFoldersListCollection = _sharedFolders
             objSelectedFolderInfo.SourceSharedFoldersListview = lvwFolders
 
-            frmFolderOptions.gSharedFolderInfo = objSelectedFolderInfo
-            frmFolderOptions.ShowDialog()
+            FolderOptionsForm.gSharedFolderInfo = objSelectedFolderInfo
+            FolderOptionsForm.ShowDialog()
 
             ' Clearing the default instance makes the next edit open a new dialog, not the one
             ' already used.
-            frmFolderOptions = Nothing
+            FolderOptionsForm = Nothing
             objSelectedFolderInfo = Nothing
 
         Else
@@ -377,7 +377,7 @@ Partial Public Class frmPowerSearchWizard
         cmdCancel.Enabled = (lvwFolders.Items.Count > 0) Or DatabaseHelper.IsAnySharedFolderSelectedInListview(lvwFolders)
     End Sub
 
-    Private Sub SortSelectedAccountsColumn(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.ColumnClickEventArgs)
+    Private Sub SortSelectedAccountsColumn(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.ColumnClickEventArgs) Handles lvwSelectedAccounts.ColumnClick
         Dim objListView As ColumnHeader
 
         objListView = lvwSelectedAccounts.Columns(eventArgs.Column)
@@ -491,19 +491,19 @@ Partial Public Class frmPowerSearchWizard
     Private Sub ImportFolderPathsFromFile(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdImportFolderUNCPathFromFile.Click
         On Error GoTo CmdImportFolderUNCPathFromFileError
 
-        MainForm.dlgCommonDialog.FileName = ""
-        MainForm.dlgCommonDialog.Filter = "Text Documents (*.txt)|*.txt"
-        If MainForm.dlgCommonDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then     'Checking whether the user cancelled the operation
+        MainForm.OpenFileDialog1.FileName = ""
+        MainForm.OpenFileDialog1.Filter = "Text Documents (*.txt)|*.txt"
+        If MainForm.OpenFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then     'Checking whether the user cancelled the operation
             ' _currentDomain holds the import file path. On cancel it keeps any earlier value, and
             ' Prepare reads it.
-            _currentDomain = MainForm.dlgCommonDialog.FileName 'Copy file name if not cancel
+            _currentDomain = MainForm.OpenFileDialog1.FileName 'Copy file name if not cancel
         End If
 
         If Not DatabaseHelper.ISEmpty(_currentDomain) Then
-            mobjProcessingDialog = New ProgressReporter
+            mobjProcessingDialog = New NTFSAuditorDomainScanner.ProcessingDialog
             mobjProcessingDialog.DialogCaption = "Importing..."
             mobjProcessingDialog.DataCollectorObject = Me
-            mobjProcessingDialog.ProgressDialog = frmProgressDialog
+            mobjProcessingDialog.ProgressDialog = New NTFSAuditorDomainScanner.frmProgressDialog
             mobjProcessingDialog.ShowDialog()
 
         End If
@@ -603,7 +603,7 @@ CmdImportFolderUNCPathFromFileError:
 
                     'Get Computer Domain Name from UNC Path
                     Call DatabaseHelper.GetComputerNameFromUncPath(strReadFromFile, strServerName)
-                    Call DatabaseHelper.GetComputerDomainName(strServerName, Nothing, Nothing, True, Me.Handle.ToInt32(), strDomainName, strComputerDomai, objGroup)
+                    Call NTFSAuditorCommon.mGlob.GetComputerDomainName(strServerName, Nothing, Nothing, True, Me.Handle.ToInt32(), strDomainName, strComputerDomai, objGroup)
 
                     ' The domain becomes the image key only when both names resolve. Otherwise the
                     ' item gets no image key.

@@ -34,27 +34,27 @@ Partial Public Class frmPowerSearchWizard
         Try
             ' If neither backend matches, the open status stays False and nothing is deleted or
             ' written.
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
-                blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+                blnFileOpenStatus = NTFSAuditorCommon.mGlob.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             End If
 
             If blnFileOpenStatus = True Then
                 strReportName = strReportID
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' 128 is ADO's adExecuteNoRecords, so the delete returns no recordset.
                     ' Deleting first makes a re-save replace this task's rows for the category
                     ' instead of duplicating them. It also removes rows written by the other
                     ' methods here under the same task and category.
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportID) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     rs = CreateObject("ADODB.Recordset")
                     ' The 1=2 filter matches no rows. The recordset only supplies the table's
                     ' columns for AddNew.
-                    boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportID) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -78,15 +78,15 @@ Partial Public Class frmPowerSearchWizard
 
                     ' The recordset and connection must be closed with the helper that matches the
                     ' backend they were opened with.
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                        DatabaseHelper.CloseRecordset(rs, True)
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                    DatabaseHelper.CloseConnection(cn)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
                 End If
@@ -116,23 +116,23 @@ Partial Public Class frmPowerSearchWizard
         boolRecordsetStatus = False
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
-                blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                blnFileOpenStatus = NTFSAuditorCommon.mGlob.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             Else
                 blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             End If
 
             If blnFileOpenStatus = True Then
                 strTaskName1 = strTaskName
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' Host rows already stored for this task and category are removed, so this one
                     ' row replaces them.
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName1) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName1) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     rs = CreateObject("ADODB.Recordset")
-                    boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName1) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName1) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -144,15 +144,15 @@ Partial Public Class frmPowerSearchWizard
                     rs("HostOption") = 2
                     rs("ProfileName") = strAccountProfileName
                     rs.Update()
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                        DatabaseHelper.CloseRecordset(rs, True)
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                    DatabaseHelper.CloseConnection(cn)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
                 End If
@@ -181,21 +181,21 @@ Partial Public Class frmPowerSearchWizard
         boolRecordsetStatus = False
 
         Try
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
-                blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+                blnFileOpenStatus = NTFSAuditorCommon.mGlob.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             End If
 
             If blnFileOpenStatus = True Then
                 strReportName = strTaskName
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     rs = CreateObject("ADODB.Recordset")
-                    boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                    boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -209,15 +209,15 @@ Partial Public Class frmPowerSearchWizard
                     rs("HostOption") = inti
                     rs("ProfileName") = strProfileName
                     rs.Update()
-                    If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                        DatabaseHelper.CloseRecordset(rs, True)
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                    DatabaseHelper.CloseConnection(cn)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
                 End If
@@ -225,7 +225,7 @@ Partial Public Class frmPowerSearchWizard
 
                 ' Runs only when the connection opened, even if the recordset did not, and after
                 ' the connection is closed. strReportName equals strTaskName at this point.
-                DatabaseHelper.SavePermissionReportHostInputOption(strReportName, ReportConstants.HostInputOption2.HostInputOptionFromNetwork, Nothing, vbNullString, 0, True, strTaskName)
+                DatabaseHelper.SavePermissionReportHostInputOption(strReportName, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, Nothing, vbNullString, 0, True, strTaskName)
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "AddServersForPermissionsReportsInDBInteractive")
@@ -288,12 +288,12 @@ Partial Public Class frmPowerSearchWizard
         Dim cn As Object = Nothing
         Dim rs As Object = Nothing
         'Delete the records if already exist.
-        DatabaseHelper.Zap("tblAccountsList", strDBName, "[TaskName] = " & DatabaseHelper.Quotes(strTaskName))
+        NTFSAuditorCommon.mGlob.Zap("tblAccountsList", strDBName, "[TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
 
         cn = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(cn, strDBName) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(cn, strDBName) Then
             rs = CreateObject("ADODB.Recordset")
-            If DatabaseHelper.OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                 ' The Short counter limits this loop to 32,767 items.
                 For i = 0 To objListView.Items.Count - 1
                     rs.AddNew()
@@ -317,9 +317,9 @@ Partial Public Class frmPowerSearchWizard
                     rs("ReportID").Value = strReportID
                     rs.Update()
                 Next
-                DatabaseHelper.CloseRecordset(rs, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
             End If
-            DatabaseHelper.CloseConnection(cn)
+            NTFSAuditorCommon.mGlob.CloseConnection(cn)
         End If
     End Sub
 
@@ -336,10 +336,10 @@ Partial Public Class frmPowerSearchWizard
         blnFileOpenStatus = False
         Dim boolRecordsetStatus As Boolean = False
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cn = CreateObject("ADODB.Connection")
-            blnFileOpenStatus = DatabaseHelper.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
+            blnFileOpenStatus = NTFSAuditorCommon.mGlob.OpenConnection(cn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnFileOpenStatus = DatabaseHelper.OpenDBConnectionEx(cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
         End If
 
@@ -349,12 +349,12 @@ Partial Public Class frmPowerSearchWizard
 
         If blnFileOpenStatus = True Then
             strReportName = strReportID
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                 rs = CreateObject("ADODB.Recordset")
-                boolRecordsetStatus = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabases.SQLServer Then
-                cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(strReportCategory), , 128S)
+                boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
                 boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
             End If
 
@@ -376,15 +376,15 @@ Partial Public Class frmPowerSearchWizard
                     rs.Update()
                 Next
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                    DatabaseHelper.CloseRecordset(rs, True)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = BackEndDatabases.MSAccess Then
-                DatabaseHelper.CloseConnection(cn)
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                NTFSAuditorCommon.mGlob.CloseConnection(cn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(cn)
             End If

@@ -49,7 +49,7 @@ Partial Friend Class ArchiveExportForm
     Public WithEvents cboPrinters As System.Windows.Forms.ComboBox
     Public WithEvents lblPrinter As System.Windows.Forms.Label
 
-	Private WithEvents mobjProcessingDialog As ProcessingDialog
+	Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
 	
 	Public Property SelectedBuiltinReportName() As String
     '-----------------------------------------------------------
@@ -87,7 +87,7 @@ Partial Friend Class ArchiveExportForm
     Private Sub OnRefreshTriggered(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboday.SelectedIndexChanged
         UpdateScheduleSummary()
     End Sub
-    Private Sub OnRefreshHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboWeek.SelectedIndexChanged
+    Private Sub OnRefreshHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WeekComboBox.SelectedIndexChanged
         UpdateScheduleSummary()
     End Sub
     Private Sub OnReportCategoryChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboReportCategory.SelectedIndexChanged
@@ -201,7 +201,7 @@ Partial Friend Class ArchiveExportForm
         ' leaves the current path unchanged.
         On Error Resume Next
         Dim strPath As String
-        strPath = CStr(DatabaseHelper.ActivateDlg(Me.Handle.ToInt32))
+        strPath = CStr(NTFSAuditorCommon.mGlob.ActivateDlg(Me.Handle.ToInt32))
         If strPath <> "" Then
             txtExportPath.Text = strPath
         Else
@@ -221,7 +221,7 @@ Partial Friend Class ArchiveExportForm
             Exit Sub
         Else
             ' A report node must be selected in the tree, because its Name is passed as the key.
-            Me.LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("Enumerator"))
+            Me.LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"))
         End If
 
         ' The first account is preselected, so an add right after loading has an item to act on.

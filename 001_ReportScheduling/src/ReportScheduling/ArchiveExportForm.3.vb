@@ -45,8 +45,8 @@ Partial Friend Class ArchiveExportForm
         ' Nothing and ToString throws.
         settings.EmailFormat = ComboBoxSecond.SelectedItem.ToString
         DatabaseHelper.GetPreviousSettings(settings.SMTPServer, settings.FromAddress)
-        settings.MailBody = DatabaseHelper.strmailbody
-        settings.MailSubject = DatabaseHelper.strmailsubject
+        settings.MailBody = NTFSAuditorCommon.mGlob.strmailbody
+        settings.MailSubject = NTFSAuditorCommon.mGlob.strmailsubject
         If CheckBoxFirst.Checked Then
             settings.IsZip = True
         Else
@@ -63,13 +63,13 @@ Partial Friend Class ArchiveExportForm
             RichTextContent.Text = settings.DisplayName
             ComboBoxSecond.SelectedItem = settings.EmailFormat
             CheckBoxFirst.CheckState = IIf(settings.IsZip, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
-            _mailSettingsForm.ypum.Text = settings.SMTPServer
-            _mailSettingsForm.drn.Text = settings.FromAddress
-            _mailSettingsForm.yhFAV.Text = settings.MailSubject
+            _mailSettingsForm.txtMailServer.Text = settings.SMTPServer
+            _mailSettingsForm.txtFromAddress.Text = settings.FromAddress
+            _mailSettingsForm.txtSubject.Text = settings.MailSubject
             ' This reads RichTextContent, which was just set from DisplayName above, so it must
             ' stay after that assignment.
-            _mailSettingsForm.cIHt2.Text = RichTextContent.Text.Trim
-            _mailSettingsForm.drm.Text = settings.MailBody
+            _mailSettingsForm.txtToAddress.Text = RichTextContent.Text.Trim
+            _mailSettingsForm.txtMailBody.Text = settings.MailBody
 
         End If
         txtExportPath.Text = settings.ExportPath
@@ -128,17 +128,17 @@ Partial Friend Class ArchiveExportForm
             MsgBox("Criteria settings do not apply to this report", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
             Exit Sub
         End If
-        frmCriteria.gReportSettings = _currentReport
-        frmCriteria.ShowDialog()
-        frmCriteria = Nothing
+        CriteriaSettingsForm.gReportSettings = _currentReport
+        CriteriaSettingsForm.ShowDialog()
+        CriteriaSettingsForm = Nothing
         ' Criteria are saved only if the criteria dialog marked the report dirty.
         If _currentReport.IsDirty Then
             objRpts = CreateObject("ADODB.Connection")
-            If DatabaseHelper.OpenConnection(objRpts, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Exit Sub
+            If NTFSAuditorCommon.mGlob.OpenConnection(objRpts, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Exit Sub
             Dim strReportname As String = _currentReport.ReportName
             Dim objReports As Object = New NTFSAuditorManager.Reports
-            objReports.GObj_DataHandler = AppGlobals.GObj_DataHandler
-            AppGlobals.GObj_DataHandler.GStr_Tab = "Reports-" & strReportname
+            objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
+            StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-" & strReportname
             IsCriteria2 = objReports.IsCriteria2Required(strReportname)
 
             Dim stringValue As String()
@@ -166,7 +166,7 @@ Partial Friend Class ArchiveExportForm
             stringValue = Nothing
             stringValue1 = Nothing
             Value = Nothing
-            DatabaseHelper.CloseConnection(objRpts)
+            NTFSAuditorCommon.mGlob.CloseConnection(objRpts)
             objReports = Nothing
             ' The node click is raised again so the criteria view shows the newly saved values.
             OnCriteriaNodeClick(tvwCriteriaSettings, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwCriteriaSettings.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))
@@ -201,7 +201,7 @@ Partial Friend Class ArchiveExportForm
             AddReportNodes(TNode)
         Next TNode
     End Sub
-    Private Sub OnSelectReportClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdDomainList3.Click, cmdDomainList0.Click, cmdDomainList1.Click, dts.Click
+    Private Sub OnSelectReportClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdDomainList3.Click, cmdDomainList0.Click, cmdDomainList1.Click, ButtonThree.Click
         Dim objSearchInfo As NTFSAuditorCommon.SearchInfo
         Dim strReportName As String = ""
         Dim ReportId As String = ""
@@ -255,13 +255,13 @@ Partial Friend Class ArchiveExportForm
                 objSearchInfo.EnumObjectType = "Reports-Enumeration-UserGroups"
                 objSearchInfo.IsPermissionsReport = True
                 objSearchInfo.CurrentStep = _currentStep
-                objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.User
+                objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection
                 objSearchInfo.ReportsTreeview = ctlTree
             ElseIf IsEnumShares Then
                 objSearchInfo.EnumObjectType = "Reports-Enumeration-Shares"
                 objSearchInfo.EnableApplyToOption = False
                 objSearchInfo.IsPermissionsReport = True
-                objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.Share
+                objSearchInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
                 objSearchInfo.ReportsTreeview = ctlTree
             Else
                 objSearchInfo.ReportsTreeview = tvwServerReports
@@ -269,9 +269,9 @@ Partial Friend Class ArchiveExportForm
                 objSearchInfo.MaximumServerSelection = CShort(-1)
             End If
         End If
-        frmEnterprise.gobjReportInfo = objSearchInfo
-        frmEnterprise.ShowDialog()
-        frmEnterprise = Nothing
+        EnterpriseForm.gobjReportInfo = objSearchInfo
+        EnterpriseForm.ShowDialog()
+        EnterpriseForm = Nothing
         objSearchInfo = Nothing
         ' After the dialog closes, the node click handler is raised again so the panes reflect the
         ' new selection.
@@ -289,10 +289,10 @@ Partial Friend Class ArchiveExportForm
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
                 ' The database name depends on the back end: the Access file name or the single
                 ' SQL database name. Hosts are reloaded only when some host has no status.
-                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.eInstallationScenarios.MSAccess, AppGlobals.GObj_DataHandler.DbName("Enumerator"), AppGlobals.GObj_DataHandler.SingleSQLDbName("Enumerator")))) Then
+                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))) Then
                     LoadHostsForReport(tvwReports.SelectedNode.Name)
                 End If
-                LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("Enumerator"), _folderCache)
+                LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), _folderCache)
                 ' Button states depend on the folder list that was just loaded, so this must
                 ' follow LoadSharedFolders.
                 UpdateFolderButtonStates()

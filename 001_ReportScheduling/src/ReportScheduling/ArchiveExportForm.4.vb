@@ -21,11 +21,11 @@ Partial Friend Class ArchiveExportForm
 		' 0 checks the schedule tables in the local database and 1 checks them in SQL Server; any
 		' other value checks nothing.
 		If ADConnectionManager.BackEndDatabase = 0 Then
-			AppGlobals.GObj_DataHandler.CheckDb("TempScheduleInfo")
-			AppGlobals.GObj_DataHandler.CheckDb("Enumerator")
+			StartupHelpers.GObj_DataHandler.CheckDb("TempScheduleInfo")
+			StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
 		ElseIf ADConnectionManager.BackEndDatabase = 1 Then
-			AppGlobals.GObj_DataHandler.CheckSQLDBTables("TempScheduleInfo")
-			AppGlobals.GObj_DataHandler.CheckSQLDBTables("Enumerator")
+			StartupHelpers.GObj_DataHandler.CheckSQLDBTables("TempScheduleInfo")
+			StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
 		End If
 
 		fraReports.Visible = True
@@ -52,7 +52,7 @@ Partial Friend Class ArchiveExportForm
 
 		EmailControls(CheckBoxSecond.CheckState = System.Windows.Forms.CheckState.Checked)
 		SetInitialEmailSettings()
-		DatabaseHelper.LoadSavedProfiles(ComboSelector)
+		DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ComboSelector, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
 
 		_currentStepIndex = -1
 		Text = "Power Export"
@@ -93,7 +93,7 @@ Partial Friend Class ArchiveExportForm
 			cboReportCategory.BackColor = System.Drawing.SystemColors.Control
 		End If
 
-		If gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard Then
+		If gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
 			optReportType0.Checked = True
 		Else
 			optReportType1.Checked = True
@@ -101,7 +101,7 @@ Partial Friend Class ArchiveExportForm
 
 		_isTaskNameValid = False
 
-		If gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin Then
+		If gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin Then
 			tvwReports.HideSelection = True
 			cboReportCategory.Visible = False
 			tvwReports.Top = cboReportCategory.Top
@@ -119,7 +119,7 @@ Partial Friend Class ArchiveExportForm
 					cboReportCategory.Enabled = False
 					cboReportCategory.BackColor = System.Drawing.SystemColors.Control
 					tvwReports.Enabled = False
-					DatabaseHelper.GetFolderPermBuiltinReportLevelOptions(AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), Nothing, blnIdenticalCheck, "", False, False, gTaskSettings.TaskName)
+					DatabaseHelper.GetFolderPermBuiltinReportLevelOptions(StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), Nothing, blnIdenticalCheck, "", False, False, gTaskSettings.TaskName)
 					chkHideIdenticalPermissions.CheckState = CInt(IIf(blnIdenticalCheck, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked))
 				End If
 			End If
@@ -140,7 +140,7 @@ Partial Friend Class ArchiveExportForm
 		End If
 
 		' The title is rebuilt here, replacing "Power Export" set earlier.
-		Text = "Archive Export - " & IIf(gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard, "Standard Reports", "Built-in Reports")
+		Text = "Archive Export - " & IIf(gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, "Standard Reports", "Built-in Reports")
 
 		If Not gTaskSettings.Mode = "Create" Then
 			Text = Text & " (" & gTaskSettings.TaskName & ")"
@@ -153,8 +153,8 @@ Partial Friend Class ArchiveExportForm
 		' Runs the Next handler once at load so the wizard moves off step 0 by itself. It is
 		' called only after the saved settings are loaded and ComboBoxSecond has an index, so the
 		' handler sees those values.
-		NextButton_Click(cmdNext, New System.EventArgs())
-		My.Forms.MainForm.msg.Text = ""
+		HandleNextClick()
+		My.Forms.MainForm.MessageLabel.Text = ""
 	End Sub
 
 	'Description:
@@ -174,10 +174,10 @@ Partial Friend Class ArchiveExportForm
 		End If
 
 		db_cn = CreateObject("ADODB.Connection")
-		If DatabaseHelper.OpenConnection(db_cn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Return
+		If NTFSAuditorCommon.mGlob.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Return
 
 		rsSchedule = CreateObject("ADODB.Recordset")
-		If DatabaseHelper.OpenRecordSet(rsSchedule, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body]," & " [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports" & " Where [TaskName] =  " & DatabaseHelper.Quotes(strTaskName), db_cn, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic) = False Then
+		If NTFSAuditorCommon.mGlob.OpenRecordSet(rsSchedule, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body]," & " [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports" & " Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), db_cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = False Then
 			Return
 		End If
 
@@ -202,13 +202,13 @@ Partial Friend Class ArchiveExportForm
 			_exportOptions.DisplayName = rsSchedule("Display Name").value
 			' Also copies the mail settings into shared DatabaseHelper fields, so code reading
 			' them afterwards sees this task's values.
-			DatabaseHelper.strfromaddress = rsSchedule("From Address").value
-			DatabaseHelper.strmailsubject = rsSchedule("Mail Subject").value
-			DatabaseHelper.strmailbody = rsSchedule("Mail Body").value
-			DatabaseHelper.strmailserver = rsSchedule("SMTP Server").value
+			NTFSAuditorCommon.mGlob.strfromaddress = rsSchedule("From Address").value
+			NTFSAuditorCommon.mGlob.strmailsubject = rsSchedule("Mail Subject").value
+			NTFSAuditorCommon.mGlob.strmailbody = rsSchedule("Mail Body").value
+			NTFSAuditorCommon.mGlob.strmailserver = rsSchedule("SMTP Server").value
 		End If
 
-		DatabaseHelper.CloseRecordset(rsSchedule, True)
+		NTFSAuditorCommon.mGlob.CloseRecordset(rsSchedule, True)
 	End Sub
 
 	''' <summary>
@@ -228,13 +228,13 @@ Partial Friend Class ArchiveExportForm
 
 		db_cn = CreateObject("ADODB.Connection")
 
-		If DatabaseHelper.OpenConnection(db_cn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+		If NTFSAuditorCommon.mGlob.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
 
 			rstemp = CreateObject("ADODB.Recordset")
 
 			For indx = 0 To CShort(objFolderTree.Nodes.Count - 1)
 
-				rstemp = db_cn.Execute("Select count(*) as FldCount from tblSchedules where " & FieldName & " = " & DatabaseHelper.Quotes(objFolderTree.Nodes(indx).Name))
+				rstemp = db_cn.Execute("Select count(*) as FldCount from tblSchedules where " & FieldName & " = " & NTFSAuditorCommon.mGlob.Quotes(objFolderTree.Nodes(indx).Name))
 				' The count is read only when the returned recordset is open (nonzero State);
 				' otherwise that node counts as valid.
 				If rstemp.state Then
@@ -245,7 +245,7 @@ Partial Friend Class ArchiveExportForm
 					End If
 				End If
 			Next indx
-			DatabaseHelper.CloseConnection(db_cn)
+			NTFSAuditorCommon.mGlob.CloseConnection(db_cn)
 		End If
 		System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 	End Function

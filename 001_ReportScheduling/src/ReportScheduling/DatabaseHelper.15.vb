@@ -46,7 +46,7 @@ Partial Module DatabaseHelper
             adoRec = CreateObject("ADODB.Recordset")
             strSQL = "SELECT * FROM " & "[tblSharedFoldersList]" & " WHERE [Folder Path] = " & Quotes(varSharedFolder) & " AND [ReportID] = " & Quotes(strReportID)
 
-            adoRec.Open(strSQL, adoCon, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+            adoRec.Open(strSQL, adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
             If adoRec.State Then
                 If Not adoRec.EOF Then
@@ -79,7 +79,7 @@ PROC_ERR:
     ''' case strProfileName stays Nothing and ProfileType stays spTypeUnknown.
     ''' </summary>
     Public Function GetPermissionReportHostInputOption(ByVal strReportName As String, ByRef strProfileName As String, ByRef ProfileType As _
-        ReportConstants.HostListType) As Short
+        NTFSAuditorCommon.mVariables.ScanProfileTypeEnum) As Short
         On Error GoTo PROC_ERR1
 
         Dim adoCon As Object
@@ -96,14 +96,14 @@ PROC_ERR:
         blnConOpen = False
         blnRecOpen = False
         strProfileName = Nothing
-        ProfileType = ReportConstants.HostListType.spTypeUnknown
+        ProfileType = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown
 
         Dim strVerNo As String
 
         strVerNo = String.Empty
         ' On Access the table prefix stays empty, giving [tblReportHostInputSettings]. On SQL
         ' Server GetTableResName supplies the prefix.
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not IsSearchReport Then
                 strMSAccessDBFullPath = StartupHelpers.GObj_DataHandler.DbName("Reports")
             Else
@@ -126,7 +126,7 @@ PROC_ERR:
             strCon = "[" & strVerNo & "tblReportHostInputSettings" & "]"
             strWhere = " WHERE [TaskName] = " & Quotes(strReportName)
         End If
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adoCon = CreateObject("ADODB.Connection")
             blnConOpen = OpenConnection(adoCon, strMSAccessDBFullPath)
         Else
@@ -136,9 +136,9 @@ PROC_ERR:
 
         If blnConOpen Then
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 adoRec = CreateObject("ADODB.Recordset")
-                blnRecOpen = OpenRecordSet(adoRec, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strCon & strWhere, adoCon, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                blnRecOpen = OpenRecordSet(adoRec, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strCon & strWhere, adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             Else
                 blnRecOpen = mGlob.OpenRecordsetEx(adoCon, adoRec, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strCon & strWhere)
             End If
@@ -149,14 +149,14 @@ PROC_ERR:
                     strProfileName = adoRec("Profile Name").Value
                     ProfileType = adoRec("Profile Type").Value
                 End If
-                If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(adoRec, True)
                 Else
                     CloseRecordsetEx(adoRec)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(adoCon)
             Else
                 CloseDBConnectionEx(adoCon)
@@ -166,12 +166,12 @@ PROC_ERR:
         ' The result is assigned here because this label is reached both normally and through
         ' Resume after an error. It stays 0 unless the row was read first.
         GetPermissionReportHostInputOption = HostInputOption
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(adoRec, True)
         Else
             CloseRecordsetEx(adoRec)
         End If
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(adoCon)
         Else
             CloseDBConnectionEx(adoCon)
@@ -188,8 +188,8 @@ PROC_ERR1:
     ''' Replaces the settings row for a report or search task by deleting and then inserting. Search
     ''' tasks are matched on strSearchReportName, not strReportName.
     ''' </summary>
-    Public Sub SetPermissionReportHostInputOption(ByVal strReportName As String, ByVal HostInputOption As ReportConstants.HostInputOption2, ByVal strProfileName As String, ByVal ProfileType As _
-                   ReportConstants.HostListType, ByVal strSearchReportName As String)
+    Public Sub SetPermissionReportHostInputOption(ByVal strReportName As String, ByVal HostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByVal strProfileName As String, ByVal ProfileType As _
+                   NTFSAuditorCommon.mVariables.ScanProfileTypeEnum, ByVal strSearchReportName As String)
         On Error GoTo PROC_ERR1
 
         Dim adoCon As Object
@@ -206,7 +206,7 @@ PROC_ERR1:
         blnRecOpen = False
         Dim strVerNo As String
         strVerNo = String.Empty
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not IsSearchReport Then
                 strMSAccessDBFullPath = StartupHelpers.GObj_DataHandler.DbName("Reports")
             Else
@@ -230,7 +230,7 @@ PROC_ERR1:
             strWhere = " WHERE [TaskName] = " & Quotes(strSearchReportName)
             strSQL = "Delete from " & strCon & strWhere
         End If
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adoCon = CreateObject("ADODB.Connection")
             blnConOpen = OpenConnection(adoCon, strMSAccessDBFullPath)
         Else
@@ -241,11 +241,11 @@ PROC_ERR1:
             ' before the insert so each key is left with a single row.
             adoCon.Execute(strSQL, , CShort(128))
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 adoRec = CreateObject("ADODB.Recordset")
                 ' WHERE 1=2 returns no rows but exposes the table's columns, giving an empty
                 ' updatable recordset for AddNew.
-                blnRecOpen = OpenRecordSet(adoRec, "SELECT * FROM " & strCon & " WHERE 1=2", adoCon, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                blnRecOpen = OpenRecordSet(adoRec, "SELECT * FROM " & strCon & " WHERE 1=2", adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             Else
                 blnRecOpen = mGlob.OpenRecordsetEx(adoCon, adoRec, "SELECT * FROM " & strCon & " WHERE 1=2")
             End If
@@ -261,26 +261,26 @@ PROC_ERR1:
                 adoRec("Profile Name") = strProfileName
                 adoRec("Profile Type") = ProfileType
                 adoRec.Update()
-                If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(adoRec, True)
                 Else
                     CloseRecordsetEx(adoRec)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(adoCon)
             Else
                 CloseDBConnectionEx(adoCon)
             End If
         End If
 PROC_ERR:
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(adoRec, True)
         Else
             CloseRecordsetEx(adoRec)
         End If
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseConnection(adoCon)
         Else
             CloseDBConnectionEx(adoCon)
@@ -295,15 +295,15 @@ PROC_ERR1:
     ''' HostInputOptionFromScanProfile. Any other option leaves no row, so
     ''' GetPermissionReportHostInputOption then returns 0 with no profile.
     ''' </summary>
-    Public Sub SavePermissionReportHostInputOption(ByRef strReportName As String, ByRef ReportHostInputOption As ReportConstants.HostInputOption2, _
-ByRef strProfileName As String, ByRef ScanProfileType As ReportConstants.HostListType, _
+    Public Sub SavePermissionReportHostInputOption(ByRef strReportName As String, ByRef ReportHostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, _
+ByRef strProfileName As String, ByRef ScanProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum, _
 ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optional ByVal strSearchReportName As String = Nothing)
         Dim strDBFullPath As String
         Dim strTableCon As String
         Dim strTableWhere As String
         Dim VerNo As String
         VerNo = String.Empty
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not IsSearchReport Then
                 strDBFullPath = StartupHelpers.GObj_DataHandler.DbName("Reports")
             Else
@@ -325,14 +325,14 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
             strTableWhere = "[TaskName] = " & Quotes(strSearchReportName)
         End If
         strTableWhere = strTableWhere
-        If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' Zap and ZapSQLTable take the condition without the WHERE keyword, unlike strWhere in
             ' the Get and Set methods.
             Zap(strTableCon, strDBFullPath, strTableWhere)
         Else
             ZapSQLTable(strTableCon, strDBFullPath, strTableWhere)
         End If
-        If ReportHostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile Then
+        If ReportHostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
             ' The IsSearchReport read inside SetPermissionReportHostInputOption is not this
             ' method's optional parameter, which is visible only here.
             SetPermissionReportHostInputOption(strReportName, ReportHostInputOption, strProfileName, ScanProfileType, strSearchReportName)
@@ -356,7 +356,7 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
         strName = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 If strReportName = REPORT_ID Then
                     strDBFullPath = StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH)
                 Else
@@ -377,10 +377,10 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
             ' store.
             strWhere = "[Report Name] = " & Quotes(strReportName)
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Zap(strCon, strDBFullPath, strWhere)
             Else
-                If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuSQLServer Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     If strReportName = REPORT_ID Then
                         ' On SQL Server the database passed is built from the machine name, for
                         ' example "NTFSSecurityAuditor-PC01" on a computer named PC01. REPORT_ID
@@ -414,7 +414,7 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
         strName = String.Empty
 
         Try
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 If strreportname = REPORT_ID Then
                     strDBFullPath = StartupHelpers.GObj_DataHandler.DbName(POWER_SEARCH)
                 Else
@@ -433,10 +433,10 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
             strCon = "[" & strName & "tblHostsListForObjectEnum]"
             strWhere = "[Report Name] = " & Quotes(strreportname)
 
-            If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuMSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Zap(strCon, strDBFullPath, strWhere)
             Else
-                If ADConnectionManager.BackEndDatabase = enuBackEndDatabase.enuSQLServer Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     If strreportname = REPORT_ID Then
                         ZapSQLTable(strCon, "NTFSSecurityAuditor-" & My.Computer.Name, strWhere)
                     Else

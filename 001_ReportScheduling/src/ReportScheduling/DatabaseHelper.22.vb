@@ -172,7 +172,7 @@ ErrorHandler:
     ''' An existing recordset is reused, and Location is applied only when the recordset is created
     ''' here, so a passed-in one keeps its own cursor location.
     ''' </summary>
-    Public Function OpenRecordsetEx_WithLocation(ByRef objCnSrc As Object, ByRef objRsSrc As Object, ByVal strQuery As String, ByVal Location As CursorLocation) As Boolean
+    Public Function OpenRecordsetEx_WithLocation(ByRef objCnSrc As Object, ByRef objRsSrc As Object, ByVal strQuery As String, ByVal Location As NTFSAuditorCommon.mGlob.CursorLocationEnum) As Boolean
 
         Dim blnSuccess As Boolean = False
 
@@ -192,7 +192,7 @@ ErrorHandler:
                 Err.Clear()
 
                 ' A keyset cursor with optimistic locking lets callers add and update rows.
-                objRsSrc.open(strQuery, objCnSrc, CursorType.adOpenKeyset, LockType.adLockOptimistic)
+                objRsSrc.open(strQuery, objCnSrc, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenKeyset, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
 
                 blnSuccess = True
             End If

@@ -38,7 +38,7 @@ Partial Module DatabaseHelper
         Dim objDBConn, objComputerListRecordset As Object
         Dim arrComputerList As Object = Nothing
         Dim arrComputerNameOnly As Object = Nothing
-        Dim PropType As ReportConstants.HostListType
+        Dim PropType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
         objDBConn = Nothing
         objComputerListRecordset = Nothing
 
@@ -53,7 +53,7 @@ Partial Module DatabaseHelper
         ' lookup or the connection fails, the function returns False and the profile is left with
         ' no computers.
         If GetScanProfileType(strProfileName, PropType) Then
-            If GetComputerListForScanProfile(strProfileName, strDomainName, arrComputerList, arrComputerNameOnly) Then
+            If DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(strProfileName, strDomainName, arrComputerList, arrComputerNameOnly, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) Then
                 If Not IsNothing(arrComputerList) Then
                     If OpenDBConnectionEx(objDBConn, strDatabaseName) Then
                         ' WHERE 1=2 matches no rows. It opens an empty recordset that still
@@ -258,7 +258,7 @@ ErrHandler:
     End Sub
 
     Public Function ShowReportViewerForPermissionReports(ByVal ObjFrm As Object, ByVal ResultTable As DataTable, _
-                                                         ByVal iReportViewerShowType As ReportConstants.ExportDialogAction, _
+                                                         ByVal iReportViewerShowType As NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum, _
                                                          Optional ByVal FieldDisplayName As String = "", _
                                                          Optional ByVal strDomainName As String = "Nothing", _
                                                          Optional ByVal strHostName As String = "Nothing", _
@@ -286,7 +286,7 @@ ErrHandler:
 
             If blnHasRows = True Then
                 Err.Clear()
-                If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                     ' The two constructor calls differ only in the two flags that follow the 10,
                     ' chosen by the dialog action.
                     rv = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", NTFS_AUDITOR, NTFSAuditorCommon.mGlob.CurrentPath("", False), _
@@ -315,7 +315,7 @@ ErrHandler:
                     End If
                 End If
                 If (rv.CreateReportUsingDataTable(ResultTable)) Then
-                    If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                    If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                         If rv.LoadReportViewer = True Then
                             ' -1 converts to True through CBool, and 0 converts to False.
                             Error_Renamed = -1
@@ -379,7 +379,7 @@ ErrHandler:
             ' The Access back end uses its own database file and a table name without a prefix.
             ' Other back ends use the single SQL database, and the table name is prefixed with
             ' GetTableResName.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objConnection = CreateObject("ADODB.Connection")
                 IsConnectionOpen = OpenConnection(objConnection, GObj_DataHandler.DbName(POWER_SEARCH))
             Else
@@ -387,9 +387,9 @@ ErrHandler:
             End If
 
             If IsConnectionOpen Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRecordset = CreateObject("ADODB.Recordset")
-                    IsRecordSet = OpenRecordSet(objRecordset, "Select * from [tblSearchReports]", objConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    IsRecordSet = OpenRecordSet(objRecordset, "Select * from [tblSearchReports]", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     ' The resource prefix goes before tblSearchReports inside the brackets.
                     IsRecordSet = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConnection, objRecordset, "Select * from [" & GObj_DataHandler.GetTableResName(POWER_SEARCH) & "tblSearchReports]")
@@ -412,13 +412,13 @@ ErrHandler:
                         End If
                         objRecordset.MoveNext()
                     Loop
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRecordset, True)
                     Else
                         CloseRecordsetEx(objRecordset)
                     End If
                 End If
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objConnection)
                 Else
                     CloseDBConnectionEx(objConnection)
@@ -441,7 +441,7 @@ ErrHandler:
         Dim IsRecordSet As Boolean = False
         Dim ACEItem As String
         Try
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objConnection = CreateObject("ADODB.Connection")
                 IsConnectionOpen = OpenConnection(objConnection, GObj_DataHandler.DbName(POWER_SEARCH))
             Else
@@ -449,9 +449,9 @@ ErrHandler:
             End If
 
             If IsConnectionOpen Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRecordset = CreateObject("ADODB.Recordset")
-                    IsRecordSet = OpenRecordSet(objRecordset, "Select * from [" & strTableName & "] where [TaskName]=" & Quotes(strTaskName), objConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    IsRecordSet = OpenRecordSet(objRecordset, "Select * from [" & strTableName & "] where [TaskName]=" & Quotes(strTaskName), objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     ' On non-Access back ends the resource prefix is put before the caller's table
                     ' name.
@@ -471,13 +471,13 @@ ErrHandler:
                             objRecordset.Movenext()
                         Loop
                     End If
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRecordset, True)
                     Else
                         CloseRecordsetEx(objRecordset)
                     End If
                 End If
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEnd.MSAccess Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objConnection)
                 Else
                     CloseDBConnectionEx(objConnection)

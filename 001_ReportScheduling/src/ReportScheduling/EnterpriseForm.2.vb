@@ -14,7 +14,7 @@ Partial Friend Class EnterpriseForm
     ''' runs before the insert, so applying again replaces the row rather than duplicating it. Any
     ''' error is logged and ends the loop, and later nodes are left unchanged.
     ''' </summary>
-    Private Sub ApplyScanProfileToSelectedReports(ByRef tvw As Object, ByRef enmHostInputOption As ReportConstants.HostInputOption2, ByRef strScheduleName As String, ByRef enmDatabaseBackend As ReportConstants.HostListType)
+    Private Sub ApplyScanProfileToSelectedReports(ByRef tvw As Object, ByRef enmHostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByRef strScheduleName As String, ByRef enmDatabaseBackend As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         'This function store domain name 
         'and current run Ho input option (All Host / Hosts Exists In Domains)in schedule database.
 
@@ -40,7 +40,7 @@ Partial Friend Class EnterpriseForm
 
                 ' The 1=2 filter opens an empty recordset only for AddNew. It is closed at the end
                 ' of each pass so it can be reopened for the next node.
-                If OpenRecordSet(adors, "SELECT * FROM tblSchedules WHERE 1=2", adocn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic) = True Then
+                If OpenRecordSet(adors, "SELECT * FROM tblSchedules WHERE 1=2", adocn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                     'Store Domain names and reportID
                     adors.AddNew()
                     adors("Src Name") = strScheduleName
@@ -125,7 +125,7 @@ ErrHandler:
             If cboScanProfiles.SelectedIndex >= 0 Then
                 If VB6.GetItemData(cboScanProfiles, cboScanProfiles.SelectedIndex) <> -1 Then
                     strScanProfile = VB6.GetItemString(cboScanProfiles, cboScanProfiles.SelectedIndex)
-                    InvokeScanProfileDialog(cboScanProfiles, strScanProfile, ReportConstants.DispositionType.spDispositionEditExisting, strDefaultProfile, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboScanProfiles, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strDefaultProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
         End If
@@ -150,7 +150,7 @@ ErrHandler:
                 End If
             End If
         End If
-        InvokeScanProfileDialog(cboScanProfiles, strScanProfile, ReportConstants.DispositionType.spDispositionCreateNew, strDefaultProfile, 1)
+        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboScanProfiles, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strDefaultProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
     End Sub
 
     ''' <summary>
@@ -213,12 +213,12 @@ ErrHandler:
     ''' </summary>
     Private Sub ShowApplyToDialog(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdApplyTo.Click
         'Apply scan profile to the selected domains
-        My.Forms.frmApplyTo.gApplyToReportsTree = tvwApplyToReports
+        My.Forms.ApplyToReportsForm.gApplyToReportsTree = tvwApplyToReports
 
         'Send the Reports Treeview from Main Screen
-        My.Forms.frmApplyTo.gSourceTree = gobjReportInfo.ReportsTreeview
+        My.Forms.ApplyToReportsForm.gSourceTree = gobjReportInfo.ReportsTreeview
 
-        My.Forms.frmApplyTo.ShowDialog()
+        My.Forms.ApplyToReportsForm.ShowDialog()
     End Sub
 
     Private Sub CloseForm(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdCancel.Click
@@ -369,14 +369,14 @@ ErrHandler:
 
         lblnBackendConnection = False
         lblnOpenRecordSet = False
-        If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adocn = CreateObject("ADODB.Connection")
             lblnBackendConnection = OpenConnection(adocn, GObj_DataHandler.DbName("TempScheduleInfo"))
             If lblnBackendConnection = True Then
                 adors = CreateObject("ADODB.Recordset")
-                lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = DBType.Ms_Sql Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             lblnBackendConnection = OpenDBConnectionEx(adocn, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             lstrTableName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
             If lblnBackendConnection = True Then
@@ -400,14 +400,14 @@ ErrHandler:
                     colHostList.Remove(1)
                 End While
                 'Close the recordset 
-                If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(adors, True)
                 Else
                     CloseRecordsetEx(adors)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 'close the database connection
                 Call CloseConnection(adocn)
             Else
@@ -433,14 +433,14 @@ ErrHandler:
 
         lblnBackendConnection = False
         lblnOpenRecordSet = False
-        If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             adocn = CreateObject("ADODB.Connection")
             lblnBackendConnection = OpenConnection(adocn, GObj_DataHandler.DbName("TempScheduleInfo"))
             If lblnBackendConnection = True Then
                 adors = CreateObject("ADODB.Recordset")
-                lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                lblnOpenRecordSet = OpenRecordSet(adors, "Select * from tblDomainSummaryHostsList where 1=2", adocn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = DBType.Ms_Sql Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             lblnBackendConnection = OpenDBConnectionEx(adocn, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             lstrTableName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
             If lblnBackendConnection = True Then
@@ -462,14 +462,14 @@ ErrHandler:
                     ArrListRemoveDomain.RemoveAt(0)
                 End While
                 'Close the recordset 
-                If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(adors, True)
                 Else
                     CloseRecordsetEx(adors)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = DBType.Ms_Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 'close the database connection
                 Call CloseConnection(adocn)
             Else

@@ -13,7 +13,7 @@ Partial Friend Class EnterpriseForm
 #Region "Controls"
 #End Region
 #Region "Save Schedules"
-    Private Sub SaveHostSchedules(ByRef reportsTree As Object, ByRef hostsTree As Object, ByRef saveReportLevel As Boolean, ByRef hostInputOption As ReportConstants.HostInputOption2, Optional ByVal profileName As String = "", Optional ByVal hostListType As ReportConstants.HostListType = ReportConstants.HostListType.spTypeUnknown)
+    Private Sub SaveHostSchedules(ByRef reportsTree As Object, ByRef hostsTree As Object, ByRef saveReportLevel As Boolean, ByRef hostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, Optional ByVal profileName As String = "", Optional ByVal hostListType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
         Dim blnIncludeTrusts, blnSaveTab, blnConnected As Boolean
         Dim intReport, intHost As Short
         Dim objConnection As Object = Nothing
@@ -29,7 +29,7 @@ Partial Friend Class EnterpriseForm
         ' nothing is saved.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
             objConnection = CreateObject("ADODB.Connection")
-            blnConnected = DatabaseHelper.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            blnConnected = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             blnConnected = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -47,7 +47,7 @@ Partial Friend Class EnterpriseForm
                     ' Existing rows for the tab are removed first so the save replaces the host
                     ' list rather than appending to it. The value 128 is ADO's adExecuteNoRecords,
                     ' since the delete returns no rows.
-                    objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(strTab), , CShort(128))
+                    objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , CShort(128))
                 End If
                 ' This runs for every tab, including a trust tab skipped above, so that tab's host
                 ' input option is still updated.
@@ -57,7 +57,7 @@ Partial Friend Class EnterpriseForm
                     ' The 1=2 filter opens an empty recordset that only supplies the table schema
                     ' for AddNew. The table is named without the prefix here because the prefix is
                     ' set only for the SQL back end.
-                    blnRecordsetOpen = DatabaseHelper.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                     blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConnection, objRecordset, "Select * from [" & strTablePrefix & "tblSchedules] where 1=2")
                 End If
@@ -100,14 +100,14 @@ Partial Friend Class EnterpriseForm
                     ' A new recordset is created and closed for each report, using the close call
                     ' that matches the back end that opened it.
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                        DatabaseHelper.CloseRecordset(objRecordset, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRecordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRecordset)
                     End If
                 End If
             Next intReport
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(objConnection)
+                NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             Else
                 DatabaseHelper.CloseDBConnectionEx(objConnection)
             End If
@@ -118,7 +118,7 @@ Partial Friend Class EnterpriseForm
     ''' Unlike SaveHostSchedules, this always deletes and rewrites every tab, including the trust
     ''' tab. It also stores the full node Name as the source name instead of only the host part.
     ''' </summary>
-    Private Sub SaveHostSchedulesLegacy(ByRef reportsTree As Object, ByRef hostsTree As Object, ByRef saveReportLevel As Boolean, ByRef hostInputOption As ReportConstants.HostInputOption2, Optional ByVal profileName As String = "", Optional ByVal hostListType As ReportConstants.HostListType = ReportConstants.HostListType.spTypeUnknown)
+    Private Sub SaveHostSchedulesLegacy(ByRef reportsTree As Object, ByRef hostsTree As Object, ByRef saveReportLevel As Boolean, ByRef hostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, Optional ByVal profileName As String = "", Optional ByVal hostListType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
         Dim blnConnected As Boolean
         Dim intReport, intHost As Short
         Dim objConnection As Object = Nothing
@@ -129,7 +129,7 @@ Partial Friend Class EnterpriseForm
         Dim strTablePrefix As String = String.Empty
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
             objConnection = CreateObject("ADODB.Connection")
-            blnConnected = DatabaseHelper.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            blnConnected = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
             blnConnected = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -137,11 +137,11 @@ Partial Friend Class EnterpriseForm
         If blnConnected Then
             For intReport = 0 To reportsTree.Nodes.Count - 1
                 strTab = reportsTree.Nodes(intReport).Name
-                objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(strTab), , CShort(128))
+                objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , CShort(128))
                 DatabaseHelper.SaveReportHostInputOption(strTab, Nothing, True, hostInputOption, profileName, hostListType)
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     objRecordset = CreateObject("ADODB.Recordset")
-                    blnRecordsetOpen = DatabaseHelper.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
+                    blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                     blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConnection, objRecordset, "Select * from [" & strTablePrefix & "tblSchedules] where 1=2")
                 End If
@@ -167,14 +167,14 @@ Partial Friend Class EnterpriseForm
                         End If
                     Next intHost
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                        DatabaseHelper.CloseRecordset(objRecordset, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRecordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRecordset)
                     End If
                 End If
             Next intReport
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(objConnection)
+                NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             Else
                 DatabaseHelper.CloseDBConnectionEx(objConnection)
             End If
@@ -232,7 +232,7 @@ Partial Friend Class EnterpriseForm
         If Not _isLoaded Then
             _isLoaded = True
             Me.Refresh()
-            AppHost.AppContext.Forms.MainForm.msg.Text = "Loading available domains..."
+            My.Forms.MainForm.MessageLabel.Text = "Loading available domains..."
             _allowDomainSelection = gobjReportInfo.AllowDomainSelection
             ' This is a comparison, not an assignment: _isClosing is True only when
             ' MaximumServerSelection is -1.
@@ -249,7 +249,7 @@ Partial Friend Class EnterpriseForm
             Else
                 tvwEnterprise.HideSelection = False
             End If
-            AppHost.AppContext.Forms.MainForm.msg.Text = ""
+            My.Forms.MainForm.MessageLabel.Text = ""
             Dim strReportName As String
             If gobjReportInfo.IsSearchReport = False Then
                 ' The report name is the part after the first "|". With no "|", InStr returns 0
@@ -260,18 +260,18 @@ Partial Friend Class EnterpriseForm
             End If
             Dim strProfile As String
             gblnCancelUnload = True
-            DatabaseHelper.LoadSavedProfiles(cboScanProfiles)
-            If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboScanProfiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
+            If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
                 If gobjReportInfo.IsDomainReport Then
-                    AppHost.AppContext.Forms.MainForm.msg.Text = "Loading selected domains..."
+                    My.Forms.MainForm.MessageLabel.Text = "Loading selected domains..."
                     gblnCancelUnload = True
                     LoadSelectedDomainServerDescription(tvwEnterprise, strReportName, gobjReportInfo.IsStandardReport)
                 ElseIf gobjReportInfo.IsSearchReport Then
-                    AppHost.AppContext.Forms.MainForm.msg.Text = "Loading selected servers..."
+                    My.Forms.MainForm.MessageLabel.Text = "Loading selected servers..."
                     gblnCancelUnload = True
                     LoadTaskHostsIntoTree(tvwEnterprise, gobjReportInfo.TempReportName)
                 Else
-                    AppHost.AppContext.Forms.MainForm.msg.Text = "Loading selected servers..."
+                    My.Forms.MainForm.MessageLabel.Text = "Loading selected servers..."
                     ' Permissions reports load no saved servers here, so the tree keeps only what
                     ' the fill above produced.
                     If gobjReportInfo.IsPermissionsReport = False Then
@@ -279,11 +279,11 @@ Partial Friend Class EnterpriseForm
                         LoadSelectedServers(tvwEnterprise, strReportName, gobjReportInfo.IsStandardReport)
                     End If
                 End If
-            ElseIf _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromScanProfile Then
+            ElseIf _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
                 strProfile = _profileName
                 DatabaseHelper.LoadSelectedScanProfile(strProfile, cboScanProfiles)
             End If
-            AppHost.AppContext.Forms.MainForm.msg.Text = ""
+            My.Forms.MainForm.MessageLabel.Text = ""
             If tvwEnterprise.Nodes.Count > 1 Then
                 tvwEnterprise.Nodes(0).EnsureVisible()
             End If
@@ -305,15 +305,15 @@ ErrHandler:
         _isLoaded = False
         _canApply = False
         _anyNodeChecked = False
-        If gobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaExportDomains Then
+        If gobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection Then
             lblDescription.Text = "Select one or more domains. Click on the Apply To button in order to apply the same list of domains for all the selected Reports."
             tvwEnterprise.CheckBoxes = True
             tvwEnterprise.ImageList = Nothing
-        ElseIf gobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaExportServers Then
+        ElseIf gobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection Then
             lblDescription.Text = "Select a server to view available users and groups."
             tvwEnterprise.CheckBoxes = False
-            tvwEnterprise.ImageList = AppHost.AppContext.Forms.MainForm.img16by16
-        ElseIf gobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peaExportShare Then
+            tvwEnterprise.ImageList = My.Forms.MainForm.img16by16
+        ElseIf gobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection Then
             lblDescription.Text = ServerHelpText
             tvwEnterprise.CheckBoxes = True
             tvwEnterprise.ImageList = Nothing
@@ -349,7 +349,7 @@ ErrHandler:
 
 
         ' Any option other than from-network selects the scan-profile option.
-        If _hostInputOption = ReportConstants.HostInputOption2.HostInputOptionFromNetwork Then
+        If _hostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork Then
             optScanOption0.Checked = True
         Else
             optScanOption1.Checked = True

@@ -20,10 +20,10 @@ Namespace ReportScheduling
 
             ' If the back end is neither mode, isConnected stays False and the method writes
             ' nothing and saves no input option.
-            If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
-                isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-            ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             End If
@@ -39,14 +39,14 @@ Namespace ReportScheduling
                     ' adExecuteNoRecords option, since the delete returns no rows. The delete has
                     ' already run if the recordset then fails to open, which leaves this report
                     ' with no hosts for this object type.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
-                    If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         recordset = CreateObject("ADODB.Recordset")
                         ' The 1=2 filter matches no rows, so this opens an empty recordset that
                         ' only carries the table's columns for AddNew. In ADO mode tablePrefix is
                         ' always empty, so the unprefixed table name refers to the same table.
-                        isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                    ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                        isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                     End If
                     If isRecordsetOpen = True Then
@@ -65,22 +65,22 @@ Namespace ReportScheduling
                         Next
                         ' The recordset is closed for each report, and a new one is opened for the
                         ' next report.
-                        If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
-                            DatabaseHelper.CloseRecordset(recordset, True)
+                        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                            NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
                         Else
                             DatabaseHelper.CloseRecordsetEx(recordset)
                         End If
                     End If
                 Next
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
-                    DatabaseHelper.CloseConnection(connection)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If
 
                 ' This runs once after the loop, so reportName holds the name of the last report
                 ' node. With no report nodes it is still String.Empty.
-                DatabaseHelper.SaveReportHostInputOption(reportName, Nothing, True, ReportConstants.HostInputOption2.HostInputOptionFromNetwork, Nothing, 0)
+                DatabaseHelper.SaveReportHostInputOption(reportName, Nothing, True, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, Nothing, 0)
 
             End If
         End Sub
@@ -101,10 +101,10 @@ Namespace ReportScheduling
             Dim tablePrefix As String = String.Empty
             Dim shortHostName As String, listItem As String
 
-            If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
-                isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-            ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             End If
@@ -114,13 +114,13 @@ Namespace ReportScheduling
                     reportName = reportTree.Nodes(reportIndex).name
                     ' Deleting first keeps each report's rows equal to the current list, so a
                     ' repeat save adds no duplicates.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
-                    If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         recordset = CreateObject("ADODB.Recordset")
                         ' The 1=2 filter opens an empty recordset used only for AddNew.
                         ' tablePrefix is empty in ADO mode, so this is the same table.
-                        isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                    ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                        isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                     End If
                     If isRecordsetOpen = True Then
@@ -134,15 +134,15 @@ Namespace ReportScheduling
                             recordset("Enum Object Type") = enumObjectType
                             recordset.Update()
                         Next
-                        If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
-                            DatabaseHelper.CloseRecordset(recordset, True)
+                        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                            NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
                         Else
                             DatabaseHelper.CloseRecordsetEx(recordset)
                         End If
                     End If
                 Next
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
-                    DatabaseHelper.CloseConnection(connection)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If
@@ -218,17 +218,17 @@ ErrHandler:
             isConnected = False : isRecordsetOpen = False
             Dim tablePrefix As String = String.Empty
 
-            If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
                 ' gobjReportInfo must be set before this runs, because reading IsSearchReport on
                 ' Nothing throws. Search reports use the Power Search database and all other
                 ' reports use Reports.
                 If gobjReportInfo.IsSearchReport = False Then
-                    isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
+                    isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                 Else
-                    isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                    isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If gobjReportInfo.IsSearchReport = False Then
                     isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Reports"))
                     tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("Reports")
@@ -242,20 +242,20 @@ ErrHandler:
                 reportName = reportNameValue
 
                 If gobjReportInfo.IsSearchReport = False Then
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                 Else
                     ' Search reports are matched by TaskName, not by report name. Every row
                     ' inserted below gets TaskName from TempReportName, so this delete finds the
                     ' rows from the previous save.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     recordset = CreateObject("ADODB.Recordset")
                     ' The 1=2 filter matches no rows, so the recordset only supplies the table's
                     ' columns for AddNew.
-                    isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                    isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -275,21 +275,21 @@ ErrHandler:
                         recordset("Enum Object Type") = enumObjectType
                         recordset.Update()
                     Next
-                    If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
-                        DatabaseHelper.CloseRecordset(recordset, True)
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                        NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(recordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
-                    DatabaseHelper.CloseConnection(connection)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If
 
                 ' This runs only when the connection opened, and only after the connection is
                 ' closed. reportName here is reportNameValue.
-                DatabaseHelper.SavePermissionReportHostInputOption(reportName, ReportConstants.HostInputOption2.HostInputOptionFromNetwork, Nothing, 0, 0, gobjReportInfo.IsSearchReport, gobjReportInfo.TempReportName)
+                DatabaseHelper.SavePermissionReportHostInputOption(reportName, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, Nothing, 0, 0, gobjReportInfo.IsSearchReport, gobjReportInfo.TempReportName)
 
             End If
         End Sub
@@ -307,14 +307,14 @@ ErrHandler:
             Dim hostName As String, reportName As String, tablePrefix As String = String.Empty, listItem As String
             Dim shortHostName As String
 
-            If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 connection = CreateObject("ADODB.Connection")
                 If gobjReportInfo.IsSearchReport = False Then
-                    isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
+                    isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                 Else
-                    isConnected = DatabaseHelper.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                    isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If gobjReportInfo.IsSearchReport = False Then
                     isConnected = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Reports"))
                     tablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("Reports")
@@ -328,17 +328,17 @@ ErrHandler:
                 reportName = reportNameValue
 
                 If gobjReportInfo.IsSearchReport = False Then
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(reportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                 Else
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     recordset = CreateObject("ADODB.Recordset")
                     ' tablePrefix is always empty in ADO mode, so the unprefixed name is the same
                     ' table.
-                    isRecordsetOpen = DatabaseHelper.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = ConnectoinMode.SQLMode Then
+                    isRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from tblHostsListForObjectEnum where 1=2", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isRecordsetOpen = mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" + tablePrefix + "tblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -356,14 +356,14 @@ ErrHandler:
                         recordset("Enum Object Type") = enumObjectType
                         recordset.Update()
                     Next
-                    If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
-                        DatabaseHelper.CloseRecordset(recordset, True)
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                        NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(recordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = ConnectoinMode.ADOMode Then
-                    DatabaseHelper.CloseConnection(connection)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If

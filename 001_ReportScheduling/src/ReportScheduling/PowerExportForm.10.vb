@@ -7,7 +7,7 @@ Namespace ReportScheduling
 Partial Friend Class PowerExportForm
 	Inherits System.Windows.Forms.Form
 
-	Private Function LoadTaskIntoForm(ByRef taskName As String, ByRef taskInfo As AdvancedTaskInfo) As Boolean
+	Private Function LoadTaskIntoForm(ByRef taskName As String, ByRef taskInfo As ScheduledTaskSettings) As Boolean
 		
 		' Under Resume Next, a failing assignment is skipped and loading goes on, so the result
 		' can still be True with some controls unfilled.
@@ -24,7 +24,7 @@ Partial Friend Class PowerExportForm
 		Err.Clear()
 		' Existence is checked before the read. When the task is missing, only the name and run-as
 		' fields are filled, and the task is marked for re-creation.
-		Dim isExists As Boolean = AuditHelpers.IsTaskExists(taskName)
+		Dim isExists As Boolean = DatabaseHelper.IsTaskExists(taskName)
 		LoadTaskIntoForm = ReadTaskDetails(taskName, taskInfo)
 		If LoadTaskIntoForm = False Then
 			System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
@@ -92,7 +92,7 @@ Partial Friend Class PowerExportForm
 		
 	End Function
 	
-	Private Function ReadTaskDetails(ByRef taskName As String, ByRef taskInfo As AdvancedTaskInfo) As Boolean
+	Private Function ReadTaskDetails(ByRef taskName As String, ByRef taskInfo As ScheduledTaskSettings) As Boolean
 		
 		Dim oTask As Object
 		Dim oExec As Object

@@ -14,8 +14,6 @@ Partial Friend Class PowerExportForm
     Inherits Form
 
 #Region " "
-    Public Property SelectedDC As Dictionary(Of String, String)
-    Public Property SelectedWk As Dictionary(Of String, String)
 
     ''' <summary>
     ''' Adds one row per key of dctUserAccounts whose name is not already in objListView. The first
@@ -81,7 +79,7 @@ Partial Friend Class PowerExportForm
         blnRecExist = False
         strHstTbl = String.Empty
         Try
-            If ADConnectionManager.BackEndDatabase = BackEnd.Access Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objTempConnection = CreateObject("ADODB.Connection")
                 blnConnected = OpenConnection(objTempConnection, GObj_DataHandler.DbName("TempScheduleInfo"))
             Else
@@ -97,11 +95,11 @@ Partial Friend Class PowerExportForm
                 ' returned.
                 objTempConnection.Execute("Delete from [" & strHstTbl & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & " and [Enum Object Type] = " & Quotes(strEnumObject), , 128S)
 
-                If ADConnectionManager.BackEndDatabase = BackEnd.Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objTempRecordset = CreateObject("ADODB.Recordset")
                     ' "where 1=2" opens an empty recordset only to get the table's columns for
                     ' AddNew.
-                    blnRecExist = OpenRecordSet(objTempRecordset, "Select * from tblHostsListForObjectEnum where 1=2", objTempConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    blnRecExist = OpenRecordSet(objTempRecordset, "Select * from tblHostsListForObjectEnum where 1=2", objTempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     blnRecExist = OpenRecordsetEx(objTempConnection, objTempRecordset, "Select * from [" & strHstTbl & "tblHostsListForObjectEnum] where 1=2")
                 End If
@@ -116,7 +114,7 @@ Partial Friend Class PowerExportForm
                     objTempRecordset("ProfileName") = strProfileName
                     objTempRecordset.Update()
 
-                    If ADConnectionManager.BackEndDatabase = BackEnd.Access Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objTempRecordset)
                     Else
                         CloseRecordsetEx(objTempRecordset)
@@ -124,7 +122,7 @@ Partial Friend Class PowerExportForm
 
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEnd.Access Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objTempConnection)
                 Else
                     CloseDBConnectionEx(objTempConnection)
@@ -244,7 +242,7 @@ Partial Friend Class PowerExportForm
         Return bIsValidRunAsName
     End Function
 
-    Private Sub cmdBrowse_Click_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdBrowse.Click
+    Private Sub cmdBrowse_Click_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
         Dim objAccLoadDlg As New frmAccLoadDlg
         Dim frmAccLoadDlg_DialogResult As DialogResult = New DialogResult
         Try
@@ -373,10 +371,10 @@ Partial Friend Class PowerExportForm
                     For Each strDC In SelectedDC.Keys
                         ' IIf evaluates both name lookups on every pass and passes on only the one
                         ' that matches the backend.
-                        AddDCAllAccountsListToListView(strDC, CStr(IIf(ADConnectionManager.BackEndDatabase = BackEnd.Access, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                        AddDCAllAccountsListToListView(strDC, CStr(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                     Next
                     For Each strwk In SelectedWk.Keys
-                        AddAllWksAccountsListToListView(strwk, CStr(IIf(ADConnectionManager.BackEndDatabase = BackEnd.Access, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                        AddAllWksAccountsListToListView(strwk, CStr(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                     Next
             End Select
         Catch ex As Exception

@@ -59,14 +59,14 @@ Partial Friend Class PowerExportForm
         End If
     End Sub
 
-    Private Sub LoadDomainsIntoTree(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAddDomain.Click
+    Private Sub LoadDomainsIntoTree(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddDomainButton.Click
         ' Only the Computer enumeration mode fills the tree. In other modes the button does
         ' nothing.
         If ADConnectionManager.EnumerationMode = 1 Then 'Computer
             Dim strDomainPath As String = ""
             Dim blnIsFQDN As Boolean = False
             ADConnectionManager.GetBindingOptions(strDomainPath, blnIsFQDN, Nothing)
-            AuditHelpers.FillTreeWithDomains(DomainsTree, False, False, "computers", True)
+            DatabaseHelper.FillTreeWithDomains(DomainsTree, False, False, "computers", True)
         End If
     End Sub
 #End Region

@@ -39,7 +39,7 @@ Partial Friend Class PowerExportForm
         End Try
     End Sub
 
-    Private Sub ResetForm(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdReset.Click
+    Private Sub ResetForm(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MoveUpButton.Click
         Try
 
 
@@ -55,7 +55,7 @@ Partial Friend Class PowerExportForm
 
                     ' The database name depends on the back end: an Access store uses DbName,
                     ' anything else uses SingleSQLDbName, both for the TempScheduleInfo table.
-                    DatabaseHelper.LoadAccountsListForScanProfilePowerExport(lvwSelectedAccounts, Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, IIf(ADConnectionManager.BackEndDatabase = DatabaseMode.AccessBase, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
+                    DatabaseHelper.LoadAccountsListForScanProfilePowerExport(lvwSelectedAccounts, Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
                 End If
             End If
 
@@ -65,11 +65,11 @@ Partial Friend Class PowerExportForm
         End Try
     End Sub
 
-    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInfoEditProfile.Click
+    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SaveButton.Click
         DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, ReportTypeComboBox)
     End Sub
 
-    Private Sub ShowSavedProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInfoUserProf.Click
+    Private Sub ShowSavedProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ClearButton.Click
         DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, TimeZoneComboBox)
     End Sub
 

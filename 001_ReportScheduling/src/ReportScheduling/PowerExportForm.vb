@@ -5,8 +5,8 @@ Imports Pelvera.Office.Application.WindowsManagement
 Imports Pelvera.Office.Application
 Imports System.IO
 Imports System.Security.Cryptography
-Imports NTFSSecurityAuditorManager
-Imports NTFSSecurityAuditorCommon
+Imports NTFSAuditorManager
+Imports NTFSAuditorCommon
 Imports Pelvera.ReportViewer.Manager
 
 Namespace ReportScheduling
@@ -133,7 +133,6 @@ Partial Friend Class PowerExportForm
     Private Const ServerAccountPrompt As String = "Select a server to view available users and groups. Click Select Server."
     Private Const AccountListPrompt As String = "Select the list of users and groups for which you would like to generate the permissions report. To view only a desired set of accounts, select the account type using the checkboxes given below and then click Refresh Accounts."
 
-    Private Const FolderPrompt As String = "Enter the full path of a Share or Shared Folder. Click Add From to load the list of shares, Import to import a list of UNC folder paths from a text file. Select a folder in the list below and Click Edit Folder Options to modify the default properties for scanning each folder."
 
     ''' <summary>
     ''' vbCrLf splits the warning onto two lines when shown.
@@ -147,8 +146,8 @@ Partial Friend Class PowerExportForm
     ''' <summary>
     ''' Public and starts as Nothing; nothing in this declaration creates it.
     ''' </summary>
-    Public gTaskSettings As TaskSettingsModel
-    Private _advancedTaskInfo As AdvancedTaskInfo
+    Public gTaskSettings As ScheduledTask
+    Private _advancedTaskInfo As ScheduledTaskSettings
 
     Private _isInitialized As Boolean
 
@@ -183,8 +182,8 @@ Partial Friend Class PowerExportForm
     ''' Both are created together with the form, so unlike the Collection fields they are never
     ''' Nothing at first use.
     ''' </summary>
-    Private _accountCache As New ReportSettings()
-    Private _deliveryOptions As New ReportSettings()
+    Private _accountCache As New ReportExportSettings()
+    Private _deliveryOptions As New ReportExportSettings()
 
     ''' <summary>
     ''' The step and last-index fields are Short, so they hold -32768 to 32767 and start at 0 until
@@ -281,7 +280,7 @@ Partial Friend Class PowerExportForm
     Private WithEvents objStatusUpdater As New Pelvera.Office.Application.UI.ProcessStatusUpdater(True)
     Private _selectedCount As Integer = 0
     Private _cancelRequested As Boolean = False
-    Private _reportCriteria As ReportConstants.ObjectType
+    Private _reportCriteria As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     Private _criteriaText As String
     Private _closeConfirmed As Boolean
     Private _isSaving As Boolean

@@ -44,17 +44,17 @@ Partial Friend Class ResourcesForm
         oToolItem = sender
         menu = oToolItem
         Dim blnStatus As Boolean
-        Dim enumProfileAction As ReportConstants.DialogResult2
+        Dim enumProfileAction As NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum
         Dim strReportName As String = ""
         Dim strProfileName As String = ""
 
         Select Case menu.Name
             Case "applyprofile"
-                blnStatus = InvokeScanProfileMgr(ReportConstants.DialogStyle.Rsrce, enumProfileAction, cboScanProfiles, ScanProfileName, strReportName)
+                blnStatus = InvokeScanProfileMgr(DatabaseHelper.DialogStyle.Rsrce, enumProfileAction, cboScanProfiles, ScanProfileName, strReportName)
 
                 ' Either an Apply result or a True status is enough to rebuild the tree. The form
                 ' is repainted first so the closed dialog disappears before the tree is rebuilt.
-                If enumProfileAction = ReportConstants.DialogResult2.spDialogResultApply Or blnStatus = True Then
+                If enumProfileAction = NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum.spDialogResultApply Or blnStatus = True Then
                     Me.Refresh()
                     ApplyScanProfileToTree(Me, tvwEnterprise, ScanProfileName, strReportName, blnStatus, strProfileName)
                 End If
@@ -78,7 +78,7 @@ Partial Friend Class ResourcesForm
 
         ' Every key is passed to RefreshData first. KeyPreview is set in the designer, so the form
         ' sees keys before its child controls.
-        RefreshData(KeyCode, ReportConstants.SourceControl2.SourceControlNothing)
+        RefreshData(KeyCode, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
         Select Case KeyCode
             Case Keys.Enter
                 ' Enter searches only when the find box has focus, and the text is trimmed first.
@@ -124,7 +124,7 @@ Partial Friend Class ResourcesForm
             Me.Tag = Me.Tag & "T"   'This is to stop the treeview from expanding more than once
         End If
 
-        SetImages(Me, MainForm.iml16by16BMP)
+        SetImages(Me, MainForm.BitmapImageList16x16)
         SetToolBarButtonsImage(tbrTools, MainForm.img16by16)
 
         ResultsGrid.ColumnCount = 0
@@ -144,7 +144,7 @@ Partial Friend Class ResourcesForm
             ' The form starts at five sixths of the MDI client width. When the action timer runs,
             ' the action pane width is added and the eko width and 3 pixels are taken off. For
             ' example, a 1200-pixel client gives 1200 - 200 = 1000 before that adjustment.
-            Me.Width = Me.Parent.DisplayRectangle.Width() - Me.Parent.DisplayRectangle.Width() / 6 + MainForm.fraActionPane.Width - MainForm.eko.Width - 3
+            Me.Width = Me.Parent.DisplayRectangle.Width() - Me.Parent.DisplayRectangle.Width() / 6 + MainForm.fraActionPane.Width - MainForm.Splitter1.Width - 3
         Else
             Me.Width = Me.Parent.DisplayRectangle.Width() - Me.Parent.DisplayRectangle.Width() / 6
         End If
@@ -152,7 +152,7 @@ Partial Friend Class ResourcesForm
         ' The height is two thirds of the MDI client. For example, 900 - 300 = 600.
         Me.Height = Me.Parent.DisplayRectangle.Height() - Me.Parent.DisplayRectangle.Height() / 3
         ' The Add Domains strip is shown only in Active Directory enumeration mode.
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = DirectoryService.EnumerationMode.ActiveDirectoryService Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             AddDomainButton.Visible = True
             TreeBottomPanel.Visible = True
         Else
@@ -221,7 +221,7 @@ Partial Friend Class ResourcesForm
         ' Computers are loaded only when the first child carries the "torch" image key. Nodes with
         ' the "net" key have already exited above.
         If ptrNode.FirstNode.ImageKey = "torch" Then
-            MainForm.msg.Text = "Searching servers in '" & ptrNode.Text & "' domain..."
+            MainForm.MessageLabel.Text = "Searching servers in '" & ptrNode.Text & "' domain..."
             ' With no scan profile the whole domain is enumerated. With a profile, only that
             ' profile's computers are loaded.
             If IsNothing(ScanProfileName) Then
@@ -232,7 +232,7 @@ Partial Friend Class ResourcesForm
             ' Pending messages are processed so the tree repaints before the status text is
             ' cleared.
             DoEvents()
-            MainForm.msg.Text = ""
+            MainForm.MessageLabel.Text = ""
         End If
     End Sub
     Private Sub tvwEnterprise_AfterCollapse(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles tvwEnterprise.AfterCollapse
@@ -309,7 +309,7 @@ Partial Friend Class ResourcesForm
                         End If
                         If blnBool Then
                             intTemp = Keys.F5
-                            RefreshData(intTemp, ReportConstants.SourceControl2.SourceControlTreeView)
+                            RefreshData(intTemp, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
                         End If
                 End Select
                 DisableToolBarIcons(StartupHelpers.GObj_DataHandler.GStr_Resource,
@@ -317,20 +317,20 @@ Partial Friend Class ResourcesForm
 
             Case "export", "MnuPopupExport"
                 GetDomainHost(tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource, strServer, strDomain)
-                ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, , strServer, strDomain, , mstrReportDate)
+                ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, , strServer, strDomain, , mstrReportDate)
             Case "preview", "MnuPopupPreview"
                 ' The evaluation message is shown only on the preview path, not on export or
                 ' e-mail.
                 ShowEvalMessageForPrint()
                 GetDomainHost(tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource, strServer, strDomain)
-                ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, , strServer, strDomain, , mstrReportDate)
+                ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, , strServer, strDomain, , mstrReportDate)
             Case "print"
             Case "filter", "MnuPopupFilter"
-                frmFilter.ShowDialog(Me)
-                frmFilter = Nothing
+                FilterForm.ShowDialog(Me)
+                FilterForm = Nothing
             Case "customize", "MnuPopupCustomize"
-                frmCustomView.ShowDialog()
-                frmFilter = Nothing
+                CustomViewForm.ShowDialog()
+                FilterForm = Nothing
             Case "email"
                 GetDomainHost(tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource, strServer, strDomain)
                 EmailReportViewerDataEX(Me, ReportViewerSQLQuery, ReportDBName, , strServer, strDomain, , , mstrReportDate)
@@ -430,7 +430,7 @@ Err_tbrTools_ButtonClick:
 
     End Sub
     Private Sub MnuPopupPowerExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuPopupPowerExport.Click
-        frmSchedule.ShowDialog()
+        ScheduleForm.ShowDialog()
     End Sub
     Private Sub tsbmnuAddForest_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
         Try
@@ -478,20 +478,20 @@ Err_tbrTools_ButtonClick:
         Dim blnCancelled As Boolean = False
 
         ADConnectionManager.GetBindingOptions(strCurUsr, blnCancelled, Nothing)
-        RefreshData(Keys.F5, ReportConstants.SourceControl2.SourceControlTreeView)
+        RefreshData(Keys.F5, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
 
     End Sub
     Private Sub AddDomainButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddDomainButton.Click
         Try
 
             ' Outside Active Directory enumeration, the button shows an information message only.
-            If ADConnectionManager.EnumerationMode = EnumerationMode.ActiveDirectoryService Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 Dim strCurUsr As String = ""
                 Dim blnCancelled As Boolean = False
 
                 ' The tree is refreshed after the binding dialog whether or not it was cancelled.
                 ADConnectionManager.GetBindingOptions(strCurUsr, blnCancelled, Nothing)
-                RefreshData(Keys.F5, ReportConstants.SourceControl2.SourceControlTreeView)
+                RefreshData(Keys.F5, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
             Else
                 MessageBox.Show("This option is applicable for enumerating computers in a domain using Active Directory Services.", mGlob.PRODUCT_NAME, MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If

@@ -23,7 +23,7 @@ Partial Friend Class SearchSettingsForm
     Public gstrReportID As String 'Search Name ID
     Public gstrTaskName As String
 
-    Public gTaskType As DatabaseHelper.TaskType
+    Public gTaskType As NTFSAuditorCommon.mGlob.TaskTypeEnum
     Public gblnIsForSchdule As Boolean
     Public gCurrentAction As NTFSAuditorCommon.SearchInfo.PowerExportActionEnum
 
@@ -31,7 +31,7 @@ Partial Friend Class SearchSettingsForm
     Dim mblnOpenFlag1 As Boolean
     Dim mblnOpenFlag2 As Boolean
 
-    Dim m_ObjectType As ReportConstants.ObjectType
+    Dim m_ObjectType As NTFSAuditorCommon.mVariables.ObjectTypeEnum
 
     Dim mintTotalPages As Integer 'Mantain the no.of pages to fit in to the report viewer buttons.which enables/Disables
 
@@ -50,7 +50,7 @@ Partial Friend Class SearchSettingsForm
 
     Private Sub LoadReportHostInputOption(ByRef Name As String, ByRef ReportID As String, ByRef bIsCommon As Boolean, ByRef strTaskName As String, ByRef blnIsForSchdule As Boolean)
         Dim nRowCount As Short
-        Dim vProfileDetail As ReportConstants.HostListType
+        Dim vProfileDetail As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
         Dim strDisplay As String = ""
 
         ' A common report is looked up by task name alone, with no report ID.
@@ -72,7 +72,7 @@ Partial Friend Class SearchSettingsForm
         End If
     End Sub
 
-    Private Sub LoadAppliedScanProfileForReport(ByRef strTaskName As String, ByRef strDisplay As String, ByRef vScanProfile As ReportConstants.HostListType)
+    Private Sub LoadAppliedScanProfileForReport(ByRef strTaskName As String, ByRef strDisplay As String, ByRef vScanProfile As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         ' Any error is logged and the sub returns, leaving the grid as far as it got.
         On Error GoTo ErrHandle
 
@@ -144,19 +144,19 @@ ErrHandle:
         ' out of this sub must reach that call. When a task name is given, rows are filtered by
         ' both task and report ID; a blank name filters by report ID alone.
         If Len(Trim(strSearchPath)) <> 0 Then
-            strSQLQuery = "Select [Account Name] from [tblAccountsList] where [TaskName] = " & DatabaseHelper.Quotes(strSearchPath) & " And [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLQuery = "Select [Account Name] from [tblAccountsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSearchPath) & " And [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
-            strSQLQuery = "Select [Account Name] from [tblAccountsList] where [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLQuery = "Select [Account Name] from [tblAccountsList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
 
         oConnection = CreateObject("ADODB.Connection")
 
-        If DatabaseHelper.OpenConnection(oConnection, strDBName) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(oConnection, strDBName) Then
             'Open the accounts in Recordset Object
             oRecordSet = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenRecordSet(oRecordSet, strSQLQuery, oConnection, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordSet, strSQLQuery, oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                 Do While Not oRecordSet.EOF
 
                     With flxHosts
@@ -169,10 +169,10 @@ ErrHandle:
                     oRecordSet.MoveNext()
                 Loop
 
-                DatabaseHelper.CloseRecordset(oRecordSet, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(oRecordSet, True)
             End If
 
-            DatabaseHelper.CloseConnection(oConnection)
+            NTFSAuditorCommon.mGlob.CloseConnection(oConnection)
 
         End If
 
@@ -194,18 +194,18 @@ ErrHandle:
         ' Every path out of this sub must reach LockWindowUpdate(0) below, which releases the
         ' redraw lock. A blank search name filters by report ID alone.
         If Len(Trim(strSearchName)) <> 0 Then
-            strSQLQuery = "Select [Folder Path],[Folder Level], [Include subFolders] from [tblSharedFoldersList] where [TaskName] = " & DatabaseHelper.Quotes(strSearchName) & " And [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLQuery = "Select [Folder Path],[Folder Level], [Include subFolders] from [tblSharedFoldersList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSearchName) & " And [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
-            strSQLQuery = "Select [Folder Path],[Folder Level], [Include subFolders] from [tblSharedFoldersList] where [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLQuery = "Select [Folder Path],[Folder Level], [Include subFolders] from [tblSharedFoldersList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
         oConnection = CreateObject("ADODB.Connection")
 
-        If DatabaseHelper.OpenConnection(oConnection, DBName) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(oConnection, DBName) Then
             'Open the folders in Recordset Object
             oRecordSet = CreateObject("ADODB.Recordset")
 
-            If DatabaseHelper.OpenRecordSet(oRecordSet, strSQLQuery, oConnection, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordSet, strSQLQuery, oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                 Do While Not oRecordSet.EOF
 
                     With flxHosts
@@ -229,10 +229,10 @@ ErrHandle:
                     oRecordSet.MoveNext()
                 Loop
 
-                DatabaseHelper.CloseRecordset(oRecordSet, True)
+                NTFSAuditorCommon.mGlob.CloseRecordset(oRecordSet, True)
             End If
 
-            DatabaseHelper.CloseConnection(oConnection)
+            NTFSAuditorCommon.mGlob.CloseConnection(oConnection)
 
         End If
 
