@@ -119,6 +119,9 @@ Public Module OleDb
             Me.New(selectCommandText, New OleDbConnection(selectConnectionString))
         End Sub
 
+        ''' <summary>The select statement's parameters, bound to its ? markers by position.</summary>
+        Public ReadOnly Property SelectCommand As New OleDbCommand()
+
         Public Function Fill(ByVal dataSet As DataSet) As Integer
             Return Fill(dataSet, "Table")
         End Function
@@ -137,8 +140,13 @@ Public Module OleDb
             Dim opened As Boolean = _cn.State = ConnectionState.Closed
             If opened Then _cn.Open()
             Try
-                Using a As New SqliteDataAdapter(_cn.Prepare(_sql), _cn.Db)
-                    Return fill(a)
+                Using cmd As New SqliteCommand(_cn.Prepare(_sql), _cn.Db)
+                    For Each value As Object In SelectCommand.Parameters.Values
+                        cmd.Parameters.Add(New SqliteParameter() With {.Value = If(value, DBNull.Value)})
+                    Next
+                    Using a As New SqliteDataAdapter(cmd)
+                        Return fill(a)
+                    End Using
                 End Using
             Catch ex As SqliteException
                 Throw New InvalidOperationException(JetSql.JetError(ex).Message, ex)
@@ -151,8 +159,23 @@ Public Module OleDb
         End Sub
     End Class
 
-    ' Declared (not used) by 001's ComparisonEngine.
+    ''' <summary>A data adapter's select command: only its parameters are used.</summary>
     Public Class OleDbCommand
+        Implements IDisposable
+        Public ReadOnly Property Parameters As New OleDbParameterCollection()
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+    Public Class OleDbParameterCollection
+        Friend ReadOnly Values As New List(Of Object)
+
+        ''' <summary>Jet binds by position: the name is not used.</summary>
+        Public Function AddWithValue(ByVal parameterName As String, ByVal value As Object) As Object
+            Values.Add(value)
+            Return value
+        End Function
     End Class
 
 End Module
