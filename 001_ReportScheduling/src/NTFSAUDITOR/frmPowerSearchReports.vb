@@ -265,7 +265,7 @@ Public Class frmPowerSearchReports
                 txtCurrentlyProcessedFolderName.Visible = False
                 txtStatus.Text = "Loading data..."
 
-                NTFSAuditorCommon.mGlob.LockWindowUpdate(Me.Handle.ToInt32)
+                WindowsNetwork.User32.LockWindowUpdate(Me.Handle.ToInt32)
                 ' This database name must match the one read by
                 ' GetPowerSearchDataCollectionStatus. For Access that is PowerSearch.dat in the
                 ' current path; for SQL Server it is a database named after this machine.
@@ -331,7 +331,7 @@ Public Class frmPowerSearchReports
                 txtCurrentlyProcessedFolderName.Visible = False
 
             Else
-                NTFSAuditorCommon.mGlob.LockWindowUpdate(Me.Handle.ToInt32)
+                WindowsNetwork.User32.LockWindowUpdate(Me.Handle.ToInt32)
                 clnCollect.EnumMode = ADConnectionManager.EnumerationMode
                 ' The counters decide which lists reach Collect: both domains and servers, domains
                 ' only, or servers only. GroupsRequired adds the group list. When both counters
@@ -442,7 +442,7 @@ Public Class frmPowerSearchReports
             ' ReportDate keeps whatever value the status lookup left. If neither lookup branch
             ' ran, it keeps its earlier value, which starts as the empty string.
             lblGenerated.Text = "Generated on: " & ReportDate
-            NTFSAuditorCommon.mGlob.LockWindowUpdate(0)
+            WindowsNetwork.User32.LockWindowUpdate(0)
 
             clnCollect = Nothing
             ' Scan profile and server settings are reset only for permission reports that are not

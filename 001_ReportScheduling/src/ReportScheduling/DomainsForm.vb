@@ -301,7 +301,7 @@ Friend Class DomainsForm
     End Sub
 
     Private Sub tabMode_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tabMode.SelectedIndexChanged
-        ReleaseCapture()
+        WindowsNetwork.User32.ReleaseCapture()
 
         Call SetTabSel(Me, mstrResourceCategoryName, False)
 

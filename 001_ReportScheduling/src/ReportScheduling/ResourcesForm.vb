@@ -187,7 +187,7 @@ Partial Friend Class ResourcesForm
     End Sub
     Private Sub tabMode_SelectedIndexChanged(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles tabMode.SelectedIndexChanged
         On Error Resume Next
-        ReleaseCapture()
+        WindowsNetwork.User32.ReleaseCapture()
         SetTabSel(Me, ComponentName)
         If Not tvwEnterprise.SelectedNode Is Nothing Then
             NodeClicked(Me, , mstrReportDate, mstrReportStatus)

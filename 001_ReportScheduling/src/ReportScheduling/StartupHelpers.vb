@@ -281,7 +281,7 @@ PROC_ERR:
 		GRS_Catalog.Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source =" & CurrentPath("Test.mdb", True))
 		If Err.Number <> 0 Then
 			MsgBox("Unable to create test database." & vbCrLf & vbCrLf & Err.Description, MsgBoxStyle.Critical)
-			Kill(CurrentPath("test.mdb", True))
+			Kill(CurrentPath("Test.mdb", True))
 			GRS_Catalog = Nothing
 			End
 		End If
@@ -298,7 +298,7 @@ PROC_ERR:
         If OpenConnection(GRS_Connection, CurrentPath("Test.mdb", True)) = False Then
             MsgBox("Unable to open the test database." & vbCrLf & vbCrLf & Err.Description, MsgBoxStyle.Critical)
             CloseConnection(GRS_Connection)
-            Kill(CurrentPath("test.mdb", True))
+            Kill(CurrentPath("Test.mdb", True))
             End
         End If
 		System.Windows.Forms.Application.DoEvents()
@@ -309,7 +309,7 @@ PROC_ERR:
         If Err.Number <> 0 Then
             MsgBox("Unable to create table." & vbCrLf & vbCrLf & Err.Description, MsgBoxStyle.Critical)
             CloseConnection(GRS_Connection)
-            Kill(CurrentPath("test.mdb", True))
+            Kill(CurrentPath("Test.mdb", True))
             End
         End If
 		System.Windows.Forms.Application.DoEvents()
@@ -318,12 +318,12 @@ PROC_ERR:
 		If Err.Number <> 0 Then
 			MsgBox("Unable to insert data.", MsgBoxStyle.Critical)
             CloseConnection(GRS_Connection)
-            Kill(CurrentPath("test.mdb", True))
+            Kill(CurrentPath("Test.mdb", True))
             End
 		End If
         CloseConnection(GRS_Connection)
         ' The test database is removed here on success and on each failure path above.
-        Kill(CurrentPath("test.mdb", True))
+        Kill(CurrentPath("Test.mdb", True))
 		
 		Err.Clear()
 		
