@@ -88,11 +88,15 @@ Partial Friend Class MainForm
 	Public Sub MnuReportExit_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportExit.Click
 		Me.Close()
 	End Sub
+
+    Private Sub MnuPopupPowerExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuPopupPowerExport.Click
+        ScheduleForm.ShowDialog()
+    End Sub
 	
-    Public Sub mnuReportPreview_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click, MnuPopupPreview.Click
+    Public Sub mnuReportPreview_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click
 
     End Sub
-    Public Sub mnuReportPrint_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click
+    Public Sub mnuReportPrint_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click, MnuPopupPreview.Click
         Dim strServerName As String = String.Empty
         Dim strDomainName As String = String.Empty
        
