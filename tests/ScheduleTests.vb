@@ -98,7 +98,10 @@ Public Class ScheduleTests
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("SECURITY_TASKS_FILE") = tasksFile
         Using p As Process = Process.Start(info)
-            Assert.True(p.WaitForExit(180000), "the scheduled task did not end")
+            If Not p.WaitForExit(180000) Then
+                p.Kill()
+                Assert.True(False, "the scheduled task did not end")
+            End If
             Return p.ExitCode
         End Using
     End Function
