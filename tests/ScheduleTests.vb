@@ -33,6 +33,9 @@ Public Class ScheduleTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(exportFolder, True)
+        If System.IO.File.Exists(tasksFile) Then System.IO.File.Delete(tasksFile)
+        Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", previousTasksFile)
         For Each table In New String() {"tblScheduleMain", "tblSchedules", "tblScheduledReports"}
             Execute("ARKInfo.src", "DELETE FROM [" & table & "] WHERE TaskName = @p", taskName)
         Next
@@ -43,9 +46,6 @@ Public Class ScheduleTests
             row.Delete()
         Next
         schedules.WriteXml(Path.Combine(dataFolder, "Schedules.XML"))
-        Directory.Delete(exportFolder, True)
-        If System.IO.File.Exists(tasksFile) Then System.IO.File.Delete(tasksFile)
-        Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", previousTasksFile)
     End Sub
 
     ''' <summary>Adds one row to a DataSet XML file ("Database Details"), keeping the rows already there.</summary>
