@@ -128,7 +128,7 @@ Partial Friend Class MyApplication
 
         Dim aProcess() As System.Diagnostics.Process = Nothing
         Try
-            aProcess = System.Diagnostics.Process.GetProcessesByName("NTFSSecurityAuditor")
+            aProcess = RunningPrograms.GetProcessesByName("NTFSSecurityAuditor")
             If aProcess IsNot Nothing AndAlso aProcess.Length > 0 Then
                 bFallBack = True
                 ' Once the main product is found, the scheduler check is skipped.
@@ -136,7 +136,7 @@ Partial Friend Class MyApplication
             End If
 
             aProcess = Nothing
-            aProcess = System.Diagnostics.Process.GetProcessesByName("NTFSSecurityAuditor" & "Schedule")
+            aProcess = RunningPrograms.GetProcessesByName("NTFSSecurityAuditor" & "Schedule")
             If aProcess IsNot Nothing AndAlso aProcess.Length > 0 Then
                 bFallBack = True
             End If
