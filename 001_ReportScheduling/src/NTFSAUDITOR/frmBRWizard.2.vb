@@ -65,7 +65,7 @@ Partial Public Class frmBRWizard
     Friend WithEvents StatusToolTip As System.Windows.Forms.ToolTip
 #End Region
 
-    Private WithEvents mobjProcessingDialog As ReportScheduling.ProgressReporter
+    Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
     ''' <summary>
     ''' Must be set before the form loads, because OnFormLoad reads ReportKey, ReportName and
     ''' ReportCategory from this object.
@@ -98,8 +98,8 @@ Partial Public Class frmBRWizard
         tvwDomServers.ImageList = Nothing
 
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-        Call DatabaseHelper.Zap("tblDomains", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
-        Call DatabaseHelper.Zap("tblServers", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
+        Call NTFSAuditorCommon.mGlob.Zap("tblDomains", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
+        Call NTFSAuditorCommon.mGlob.Zap("tblServers", NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "")
         _isDomainSelected = False
 
         HasPrinter()
@@ -176,7 +176,7 @@ Partial Public Class frmBRWizard
             fraReportSelection.Visible = False
             Me.Text = "Built-in report Wizard (" & _reportSelection.ReportName & ")"
 
-            DatabaseHelper.LoadSavedProfiles(ProfileCombo)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ProfileCombo, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             ' Stays active for the rest of OnFormLoad, so errors from the simulated Next click and
             ' from the lines after it are ignored.
             On Error Resume Next
@@ -187,7 +187,7 @@ Partial Public Class frmBRWizard
             fraGroupsList.Visible = False
             fraCriteria.Visible = False
             fraReportSelection.Visible = True
-            DatabaseHelper.LoadSavedProfiles(ProfileCombo)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ProfileCombo, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             AddReportCategory(_reportSelection.ReportCategory)
             tvwBuiltinReports.ExpandAll()
             tvwBuiltinReports.SelectedNode = tvwBuiltinReports.Nodes(0)

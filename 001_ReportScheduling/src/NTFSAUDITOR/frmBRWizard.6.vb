@@ -33,21 +33,21 @@ Partial Public Class frmBRWizard
         strHeaders = Nothing
         oConn = CreateObject("ADODB.Connection")
         oRecordset = CreateObject("ADODB.Recordset")
-        ReportScheduling.DatabaseHelper.OpenConnection(oConn, ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Schedule"))
+        NTFSAuditorCommon.mGlob.OpenConnection(oConn, ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Schedule"))
         ' 3 is the ADO value for adUseClient, a client-side cursor.
         oRecordset.CursorLocation = 3
 
         ' Only custom entries whose TaskName is null are loaded, which leaves out entries tied to
         ' a task.
-        ReportScheduling.DatabaseHelper.OpenRecordSet(oRecordset, "Select * from tbltCustomList where [ReportID] = " & ReportScheduling.DatabaseHelper.Quotes(_reportSelection.ReportKey) & " and  [TaskName] is null", oConn, ReportScheduling.DatabaseHelper.CursorType.adOpenDynamic, ReportScheduling.DatabaseHelper.LockType.adLockPessimistic)
+        NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordset, "Select * from tbltCustomList where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(_reportSelection.ReportKey) & " and  [TaskName] is null", oConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
         Do While Not oRecordset.EOF
             node = tvwAccounts.Nodes.Add(VB.LCase(oRecordset("NodeText").value), oRecordset("NodeText").Value)
             node.Tag = oRecordset("NodeTag").Value
             oRecordset.MoveNext()
         Loop
 
-        ReportScheduling.DatabaseHelper.CloseRecordset(oRecordset, True)
-        ReportScheduling.DatabaseHelper.CloseConnection(oConn)
+        NTFSAuditorCommon.mGlob.CloseRecordset(oRecordset, True)
+        NTFSAuditorCommon.mGlob.CloseConnection(oConn)
         ' This assumes at least one node exists. Index 0 is the first criteria header, and it is
         ' checked by default.
         tvwAccounts.Nodes.Item(0).Checked = True
@@ -169,7 +169,7 @@ Partial Public Class frmBRWizard
         End If
 
     End Sub
-    Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Editprofile.Click
+    Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SecondaryButton.Click
         Dim strScanProfile As String = String.Empty
         Dim strNewScanProfile As String = String.Empty
 
@@ -182,7 +182,7 @@ Partial Public Class frmBRWizard
                     If VB6.GetItemData(ProfileCombo, ProfileCombo.SelectedIndex) <> -1 Then
                         strScanProfile = VB6.GetItemString(ProfileCombo, ProfileCombo.SelectedIndex)
                         'only existing profile can be edited
-                        ReportScheduling.DatabaseHelper.InvokeScanProfileDialog(ProfileCombo, strScanProfile, ReportScheduling.ReportConstants.DispositionType.spDispositionEditExisting, strNewScanProfile, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ProfileCombo, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strNewScanProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If
@@ -192,7 +192,7 @@ Partial Public Class frmBRWizard
             Call NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizard", "Editprofile_Click")
         End Try
     End Sub
-    Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Newprofile.Click
+    Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AuxButton.Click
         Dim strScanProfile As String
         Dim strNewScanProfile As String
         strScanProfile = String.Empty
@@ -204,7 +204,7 @@ Partial Public Class frmBRWizard
                     ' A new profile needs some selected entry, which is passed as the starting
                     ' name. Unlike editing, no ItemData check is made here.
                     strScanProfile = VB6.GetItemString(ProfileCombo, ProfileCombo.SelectedIndex)
-                    ReportScheduling.DatabaseHelper.InvokeScanProfileDialog(ProfileCombo, strScanProfile, ReportScheduling.ReportConstants.DispositionType.spDispositionCreateNew, strNewScanProfile, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ProfileCombo, strScanProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strNewScanProfile, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
 

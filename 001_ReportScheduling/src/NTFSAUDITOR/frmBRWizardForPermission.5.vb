@@ -57,9 +57,9 @@ Partial Public Class frmBRWizardForPermission
 
             ' The table check depends on the backend. With any other backend value, enumeration
             ' runs without a check.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator") 'Server Reports
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.SQLSERVER Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator") 'Server Reports
             End If
             GObj_ListerManager.CollectFolderWithDictionary(lstDomainAndUsernamePassword, False)
@@ -92,7 +92,7 @@ Partial Public Class frmBRWizardForPermission
                     ' This builds a list of the form `"\\FS01","\\FS02",` with one quoted value
                     ' and comma per selected server. The next step drops the final comma and wraps
                     ' the list in parentheses for the IN clause.
-                    TempValue = TempValue & DatabaseHelper.Quotes("\\" & SharedFolder) & ","
+                    TempValue = TempValue & NTFSAuditorCommon.mGlob.Quotes("\\" & SharedFolder) & ","
                     ChildNode = ChildNode.NextNode
 
                 Loop
@@ -105,16 +105,16 @@ Partial Public Class frmBRWizardForPermission
         If Len(TempValue) Then
             TempValue = "(" & Microsoft.VisualBasic.Left(TempValue, Len(TempValue) - 1) & ")"
             objConnection = CreateObject("ADODB.Connection")
-            If DatabaseHelper.OpenConnection(objConnection, as_Caption) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objConnection, as_Caption) Then
                 objRecordSet = CreateObject("ADODB.Recordset")
-                If DatabaseHelper.OpenRecordSet(objRecordSet, "Select * from [tblShares]" & " where [ServerName] in " & TempValue, objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordSet, "Select * from [tblShares]" & " where [ServerName] in " & TempValue, objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not objRecordSet.EOF
                         AddFolderToListView(lvwFolders, objRecordSet("Share Path").Value, _selectedItems, objRecordSet("DomainName").Value)
                         objRecordSet.MoveNext()
                     Loop
-                    Call DatabaseHelper.CloseRecordset(objRecordSet, True)
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objRecordSet, True)
                 End If
-                Call DatabaseHelper.CloseConnection(objConnection)
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             End If
         End If
         ' The first folder is selected so that editing folder settings has a target right away.
@@ -206,12 +206,12 @@ Partial Public Class frmBRWizardForPermission
             ' A "torch" first child marks a domain node that has not been filled yet, so servers
             ' are loaded only on its first expansion.
             If .FirstNode.ImageKey = "torch" Then 'if neccessary deal with the dummy node
-                AppHost.AppContext.Forms.MainForm.msg.Text = "Searching servers in '" & .Text & "' domain..."
+                My.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & .Text & "' domain..."
                 DatabaseHelper.FillTreeWithComputers(tvwSharedFolderListServers, nodX, False, "unchecked", "", True)
                 ' Pending messages are processed so the filled tree repaints before the status
                 ' text is cleared.
                 System.Windows.Forms.Application.DoEvents()
-                AppHost.AppContext.Forms.MainForm.msg.Text = ""
+                My.Forms.MainForm.MessageLabel.Text = ""
             End If
         End With
     End Sub
@@ -279,10 +279,10 @@ Partial Public Class frmBRWizardForPermission
         Dim nodX As System.Windows.Forms.TreeNode = e.Node
         With nodX
             If .FirstNode.ImageKey = "torch" Then 'if neccessary deal with the dummy node
-                AppHost.AppContext.Forms.MainForm.msg.Text = "Searching servers in '" & .Text & "' domain..."
+                My.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & .Text & "' domain..."
                 DatabaseHelper.FillTreeWithComputers(tvwUserListServers, nodX, False, "greencomputer", "", True)
                 System.Windows.Forms.Application.DoEvents()
-                AppHost.AppContext.Forms.MainForm.msg.Text = ""
+                My.Forms.MainForm.MessageLabel.Text = ""
             End If
         End With
     End Sub
@@ -409,9 +409,9 @@ Partial Public Class frmBRWizardForPermission
             ' the entries this form keeps.
             oSharedFolderInfo.SharedFoldersListCollection = _selectedItems
             oSharedFolderInfo.SourceSharedFoldersListview = lvwFolders
-            AppHost.AppContext.Forms.frmFolderOptions.gSharedFolderInfo = oSharedFolderInfo
-            AppHost.AppContext.Forms.frmFolderOptions.ShowDialog()
-            AppHost.AppContext.Forms.frmFolderOptions = Nothing
+            My.Forms.FolderOptionsForm.gSharedFolderInfo = oSharedFolderInfo
+            My.Forms.FolderOptionsForm.ShowDialog()
+            My.Forms.FolderOptionsForm = Nothing
             oSharedFolderInfo = Nothing
         Else
             MessageBox.Show("Select a folder in the list", "NTFS Security Auditor", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information)
@@ -506,7 +506,7 @@ Partial Public Class frmBRWizardForPermission
                 PrepareUserGroupEnumeration()
                 ' IIf evaluates both arguments, so both DbName and SingleSQLDbName are called
                 ' whatever the backend is.
-                Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
+                Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
             End If
         ElseIf AllUsersRadioButton.Checked Then
 
@@ -514,7 +514,7 @@ Partial Public Class frmBRWizardForPermission
                 ''''fill the list''''
                 DatabaseHelper.GetComputerListView(ServerComboBox.SelectedItem.ToString(), arrList)
                 Dim arrViewedServers As List(Of String) = New List(Of String)
-                FindHostsWithoutStatus(arrList, "Reports-Enumeration-UserGroups", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), arrViewedServers)
+                FindHostsWithoutStatus(arrList, "Reports-Enumeration-UserGroups", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), arrViewedServers)
                 ' The enumeration report is started only when the host check returned at least one
                 ' server.
                 If arrViewedServers.Count > 0 Then
@@ -527,9 +527,9 @@ Partial Public Class frmBRWizardForPermission
         ' In Local mode with no server picked, sCopiedCollection is still empty when the filter is
         ' built here.
         If LocalRadioButton.Checked Then
-            Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
+            Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
         Else
-            Call BuildAccountTypeFilter(lvwAccountsList, arrList, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEnd.MSAccess, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
+            Call BuildAccountTypeFilter(lvwAccountsList, arrList, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
         End If
 
     End Sub

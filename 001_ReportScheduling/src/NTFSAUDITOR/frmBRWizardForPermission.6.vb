@@ -21,17 +21,17 @@ Partial Public Class frmBRWizardForPermission
     Private Sub BrowseImportFile(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdImportFolderUNCPathFromFile.Click
         On Error GoTo ErrHandler
         ' Clearing the file name keeps the dialog from offering the previous pick.
-        My.Forms.MainForm.dlgOpenFile.FileName = ""
-        My.Forms.MainForm.dlgOpenFile.Filter = "Text Documents (*.txt)|*.txt"
-        If My.Forms.MainForm.dlgOpenFile.ShowDialog() = DialogResult.OK Then
-            _importFilePath = My.Forms.MainForm.dlgOpenFile.FileName
+        My.Forms.MainForm.OpenFileDialog1.FileName = ""
+        My.Forms.MainForm.OpenFileDialog1.Filter = "Text Documents (*.txt)|*.txt"
+        If My.Forms.MainForm.OpenFileDialog1.ShowDialog() = DialogResult.OK Then
+            _importFilePath = My.Forms.MainForm.OpenFileDialog1.FileName
         End If
 
         If Not ISEmpty(_importFilePath) Then
-            mobjProcessingDialog = New ProgressReporter
+            mobjProcessingDialog = New NTFSAuditorDomainScanner.ProcessingDialog
             mobjProcessingDialog.DialogCaption = "Importing..."
             mobjProcessingDialog.DataCollectorObject = Me
-            mobjProcessingDialog.ProgressDialog = My.Forms.frmProgressDialog
+            mobjProcessingDialog.ProgressDialog = New NTFSAuditorDomainScanner.frmProgressDialog
             mobjProcessingDialog.ShowDialog()
         End If
         Exit Sub
@@ -171,7 +171,7 @@ ErrHandler:
                         strKey = "D" & strDomainName & "\" & strMachineName
                         AddFolderToListView(lvwFolders, strUNCPath, _selectedItems, strDomainName)
                     Else
-                        AddFolderToListView(lvwFolders, strUNCPath, _selectedItems)
+                        AddFolderToListView(lvwFolders, strUNCPath, _selectedItems, "")
                     End If
                     ' The item is looked up by its trimmed, lowercased path. If no item has that
                     ' key the lookup gives Nothing, the error handler logs it and the import
@@ -210,20 +210,20 @@ ErrHandler0:
         Dim bDoesTableExist As Boolean = False
         Dim strFromTable As String = String.Empty
         ' For any other backend type bReturn stays False and the list is left unchanged.
-        If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             conBE = CreateObject("ADODB.Connection")
             bReturn = OpenConnection(conBE, GObj_DataHandler.DbName("Reports"))
-        ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MSSql Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             bReturn = OpenDBConnectionEx(conBE, GObj_DataHandler.SingleSQLDbName("Reports"))
             ' On SQL Server the table name carries this prefix, so the query below builds the
             ' prefixed name.
             strFromTable = GObj_DataHandler.GetTableResName("Reports")
         End If
         If bReturn Then
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rsBE = CreateObject("ADODB.Recordset")
-                bDoesTableExist = OpenRecordSet(rsBE, "Select * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(strReportKey), conBE, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MSSql Then
+                bDoesTableExist = OpenRecordSet(rsBE, "Select * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(strReportKey), conBE, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bDoesTableExist = mGlob.OpenRecordsetEx(conBE, rsBE, "Select * from [" & strFromTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportKey))
             End If
             If bDoesTableExist Then
@@ -236,13 +236,13 @@ ErrHandler0:
                     End If
                     rsBE.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rsBE, True)
                 Else
                     CloseRecordsetEx(rsBE)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(conBE)
             Else
                 CloseDBConnectionEx(conBE)
@@ -268,7 +268,7 @@ ErrHandler0:
                     strHostName = Mid(strHostInfo, 2)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     strStatusQuery = "Select * from [tblStatus] where [Src] = " & Quotes("\\" & strHostName) & "  And [ReportName] = " & Quotes(strReportName)
                 Else
                     strStatusQuery = "Select * from [BRtblStatus] where [Src] = " & Quotes("\\" & strHostName) & "  And [ReportName] = " & Quotes(strReportName)
@@ -309,11 +309,11 @@ ErrHandler0:
         ' item is still selected.
         If Len(strFilterCondition) Then
             strFilterCondition = "(" & Strings.Left(strFilterCondition, Len(strFilterCondition) - 1) & ")"
-            If ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 conAccount = CreateObject("ADODB.Connection")
                 If OpenConnection(conAccount, strEnumerationDbNameIN) Then
                     rsMachineAccounts = CreateObject("ADODB.Recordset")
-                    If OpenRecordSet(rsMachineAccounts, "Select * from [tblShares] where [ServerName] in " & strFilterCondition, conAccount, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) Then
+                    If OpenRecordSet(rsMachineAccounts, "Select * from [tblShares] where [ServerName] in " & strFilterCondition, conAccount, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                         Do While Not rsMachineAccounts.EOF
                             Call AddFolderToListView(lvwFolders, rsMachineAccounts("Share Path").Value, _selectedItems, rsMachineAccounts("DomainName").value)
                             rsMachineAccounts.MoveNext()
@@ -323,7 +323,7 @@ ErrHandler0:
                     CloseConnection(conAccount)
                 End If
 
-            ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MSSql Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If OpenDBConnectionEx(conAccount, strEnumerationDbNameIN) Then
                     If mGlob.OpenRecordsetEx(conAccount, rsMachineAccounts, "Select * from [EnumerationtblShares] where [ServerName] in " & strFilterCondition) Then
                         Do While Not rsMachineAccounts.EOF
@@ -341,7 +341,7 @@ ErrHandler0:
         End If
     End Sub
 
-    Private Sub ShowEnterpriseSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSelectFromEnterprise.Click
+    Private Sub ShowEnterpriseSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddServer.Click
         On Error Resume Next
         IsInputAlreadyGiven = True
         _searchCriteria.IsPermissionsReport = True
@@ -349,23 +349,24 @@ ErrHandler0:
         _searchCriteria.EnableApplyToOption = False
         _searchCriteria.OperationMode = True
         _searchCriteria.ReportName = _selectedReport.ReportKey
-        _searchCriteria.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.BuiltinReport
+        _searchCriteria.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         If _selectedReport.ReportKey = "Report213" Or _selectedReport.ReportKey = "Report222" Or _selectedReport.ReportKey = "Report211" Or _selectedReport.ReportKey = "Report213" Or _selectedReport.ReportKey = "Report214" Then
             _searchCriteria.EnumObjectType = 1
         Else
             _searchCriteria.EnumObjectType = 2
         End If
-        My.Forms.frmEnterpriseWithShares.gobjReportInfo = _searchCriteria
+        Dim frmEnterpriseWithShares As New DomainTreeForms.DomainTreeForm
+        frmEnterpriseWithShares.gobjReportInfo = _searchCriteria
         Dim dlgRetValue As New DialogResult
 
-        dlgRetValue = My.Forms.frmEnterpriseWithShares.ShowDialog()
+        dlgRetValue = frmEnterpriseWithShares.ShowDialog()
         If dlgRetValue = DialogResult.OK Then
             ' Shares are collected only on OK; a cancelled dialog leaves the list as it was.
-            CollectSelectedShares(My.Forms.frmEnterpriseWithShares.tvwEnterprise, False, True)
+            CollectSelectedShares(frmEnterpriseWithShares.tvwEnterprise, False, True)
         End If
         ' Clearing the default instance makes the next access create a fresh form, so no selection
         ' carries over.
-        My.Forms.frmEnterpriseWithShares = Nothing
+        frmEnterpriseWithShares = Nothing
 
         If Not IsInputFromProgram Then
             ' Keys 222 to 225 go to the user-share path, which acts only above 220; every other
@@ -391,12 +392,12 @@ ErrHandler0:
             Cursor.Current = Cursors.WaitCursor
             ' Credentials are collected only when at least one host has no status row, and before
             ' the shares are read.
-            If HasUnenumeratedHosts(strhostNamesFromTable, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
+            If HasUnenumeratedHosts(strhostNamesFromTable, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
                 CollectDomainCredentials(strhostNamesFromTable)
             End If
             ' The Access backend takes the database file name and SQL Server the single database
             ' name for the same "Enumerator" store.
-            AddSharesForServers(lvwFolders, IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _selectedItems, strhostNamesFromTable)
+            AddSharesForServers(lvwFolders, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _selectedItems, strhostNamesFromTable)
             UpdateControlStates()
             cmdCancel.Enabled = IsAnySharedFolderSelectedInListview(lvwFolders)
             Cursor.Current = Cursors.Default
@@ -409,10 +410,10 @@ ErrHandler0:
             Dim strhostNamesFromTable As New List(Of String)
             LoadReportHosts(_selectedReport.ReportKey, strhostNamesFromTable)
             Cursor.Current = Cursors.WaitCursor
-            If HasUnenumeratedHosts(strhostNamesFromTable, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
+            If HasUnenumeratedHosts(strhostNamesFromTable, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
                 CollectDomainCredentials(strhostNamesFromTable)
             End If
-            AddSharesForServers(lvwFolders, IIf(ADConnectionManager.BackEndDatabase = ADConnectionManager.BackendDatabaseType.MsAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _selectedItems, strhostNamesFromTable)
+            AddSharesForServers(lvwFolders, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _selectedItems, strhostNamesFromTable)
             UpdateControlStates()
             cmdCancel.Enabled = IsAnySharedFolderSelectedInListview(lvwFolders)
             Cursor.Current = Cursors.Default

@@ -11,7 +11,7 @@ Public Class frmBuiltinReport
     Private mstrReportDBName As String
     Private mstrFieldDisplayName As String
     Private mBuiltinReportselectionInfo As BuiltinReportSelectionInfo
-    Private WithEvents objProcessingDlg As ProgressReporter
+    Private WithEvents objProcessingDlg As NTFSAuditorDomainScanner.ProcessingDialog
     Private mblnIsRefresh As Boolean = False
     Private mstrReportDate As String = String.Empty
 
@@ -108,7 +108,7 @@ Public Class frmBuiltinReport
 
         DatabaseHelper.FormUnLoad()
         'Resetting the StopMerging variable to False value to avoid leaking of this variable value to other controls.
-        DatabaseHelper.StopMerge = False
+        NTFSAuditorCommon.mGlob.StopMerge = False
 
     End Sub
 
@@ -151,14 +151,14 @@ Public Class frmBuiltinReport
         ' Removes the designer's placeholder Column1 and Column2 until data is loaded.
         Grd1.ColumnCount = 0
 
-        DatabaseHelper.GI_ActiveWindows = CShort(DatabaseHelper.GI_ActiveWindows + 1)
+        NTFSAuditorCommon.mGlob.GI_ActiveWindows = CShort(NTFSAuditorCommon.mGlob.GI_ActiveWindows + 1)
 
         FrmReport_Resize(Me, New System.EventArgs())
         If MainForm.tmrAction.Enabled Then
             ' Requires Parent to be set before Load. Example: a parent width of 1200 gives 1200 -
             ' 200 = 1000. When the action pane timer is running, the width gains the pane width,
             ' loses the splitter width and loses 3 more pixels.
-            Me.Width = CInt(Me.Parent.DisplayRectangle.Width - (Me.Parent.DisplayRectangle.Width / 6) + (MainForm.fraActionPane.Width) - (MainForm.picSplitter.Width) - 3)
+            Me.Width = CInt(Me.Parent.DisplayRectangle.Width - (Me.Parent.DisplayRectangle.Width / 6) + (MainForm.fraActionPane.Width) - (MainForm.Splitter1.Width) - 3)
         Else
             Me.Width = CInt(Me.Parent.DisplayRectangle.Width - (Me.Parent.DisplayRectangle.Width / 6))
         End If
@@ -238,8 +238,8 @@ Public Class frmBuiltinReport
         ' Stored here so Prepare, run while the modal progress dialog is shown, can pass it on.
         isReferesh = blnRefresh
         Dim objDataCollector As Object
-        objDataCollector = New ProgressDialog
-        objProcessingDlg = New ProgressReporter
+        objDataCollector = New NTFSAuditorDomainScanner.frmProgressDialog
+        objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog
         objProcessingDlg.ProgressDialog = objDataCollector
         objProcessingDlg.DataCollectorObject = Me
         ' Modal; returns only after the dialog closes. A new dialog is created on every
@@ -516,9 +516,9 @@ Public Class frmBuiltinReport
                 If BRSelectionInfoObject.IspermissionReport = True Then
                     Dim tblPermForPrint As New DataTable
                     DatabaseHelper.SavePermissionDataInTableForReportViwer(Grd1, tblPermForPrint)
-                    DatabaseHelper.ShowReportViewerForPermissionReports(Me, tblPermForPrint, ReportConstants.ExportDialogAction.ShowExportDialog, mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
+                    DatabaseHelper.ShowReportViewerForPermissionReports(Me, tblPermForPrint, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
                 Else
-                    DatabaseHelper.ShowReportViewerEX(Me, mstrReportViewerSQLQuery, mstrReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, mstrFieldDisplayName, "Nothing", "Nothing", False, Nothing)
+                    DatabaseHelper.ShowReportViewerEX(Me, mstrReportViewerSQLQuery, mstrReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, mstrFieldDisplayName, "Nothing", "Nothing", False, Nothing)
                 End If
 
             Case "preview"
@@ -530,10 +530,10 @@ Public Class frmBuiltinReport
                 If BRSelectionInfoObject.IspermissionReport = True Then
                     Dim tblPermForPrint As New DataTable
                     DatabaseHelper.SavePermissionDataInTableForReportViwer(Grd1, tblPermForPrint)
-                    DatabaseHelper.ShowReportViewerForPermissionReports(Me, tblPermForPrint, ReportConstants.ExportDialogAction.ShowReportViewWindow, mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
+                    DatabaseHelper.ShowReportViewerForPermissionReports(Me, tblPermForPrint, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
 
                 Else
-                    DatabaseHelper.ShowReportViewerEX(Me, mstrReportViewerSQLQuery, mstrReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, mstrFieldDisplayName, "Nothing", "Nothing", False, Nothing)
+                    DatabaseHelper.ShowReportViewerEX(Me, mstrReportViewerSQLQuery, mstrReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, mstrFieldDisplayName, "Nothing", "Nothing", False, Nothing)
                 End If
 
             Case "print", "filter", "customize"
@@ -663,7 +663,7 @@ L2:
             ' Prepares the shared main-form context menu for the grid before it is shown.
             DatabaseHelper.SetMenuFor("Grid", 0, 0)
 
-            Grd1.ContextMenuStrip = MainForm.gridContextMenu
+            Grd1.ContextMenuStrip = MainForm.mnuContextMenu
             Grd1.ContextMenuStrip.Show(Grd1, New System.Drawing.Point(e.X, e.Y))
             Grd1.ContextMenuStrip.Close()
 
@@ -736,14 +736,14 @@ L2:
                 objSource = CreateObject("ADODB.Connection")
                 objTarget = CreateObject("ADODB.RecordSet")
 
-                If DatabaseHelper.OpenConnection(objSource, strDBName) Then
+                If NTFSAuditorCommon.mGlob.OpenConnection(objSource, strDBName) Then
 
                     ' 128 is adExecuteNoRecords, so the CREATE TABLE returns no recordset.
                     objSource.execute(SQL, , 128S)
 
                     ' WHERE 1=2 opens an empty recordset that carries the table's schema, so
                     ' AddNew can add rows without reading any.
-                    If DatabaseHelper.OpenRecordSet(objTarget, "SELECT * FROM [tblPermissions] WHERE 1=2", objSource, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) Then
+                    If NTFSAuditorCommon.mGlob.OpenRecordSet(objTarget, "SELECT * FROM [tblPermissions] WHERE 1=2", objSource, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
 
 
                         For i = 0 To objGrid.RowCount - 1
@@ -784,8 +784,8 @@ L2:
         Finally
             ' Both objects are closed, and the return value is set, on every path, including after
             ' an exception.
-            DatabaseHelper.CloseConnection(objSource)
-            DatabaseHelper.CloseRecordset(objTarget, True)
+            NTFSAuditorCommon.mGlob.CloseConnection(objSource)
+            NTFSAuditorCommon.mGlob.CloseRecordset(objTarget, True)
             SavePermissionDataInMDBForReportViwer = blnRetValue
 
         End Try

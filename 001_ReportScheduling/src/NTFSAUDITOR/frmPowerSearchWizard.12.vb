@@ -25,10 +25,10 @@ Partial Public Class frmPowerSearchWizard
                     ' the single SQL database name, which is then put into the query as
                     ' [name].dbo.
                     For Each DCName As String In SelectedDC.Keys
-                        AddDCAllAccountsListToListView(DCName, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                        AddDCAllAccountsListToListView(DCName, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                     Next
                     For Each WksName As String In SelectedWk.Keys
-                        AddAllWksAccountsListToListView(WksName, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                        AddAllWksAccountsListToListView(WksName, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                     Next
             End Select
         Catch ex As Exception
@@ -46,7 +46,7 @@ Partial Public Class frmPowerSearchWizard
         End Try
     End Sub
 
-    Private Sub LoadLocalAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles edp.Click
+    Private Sub LoadLocalAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MoveUpButton.Click
         Try
 
         Catch ex As Exception
@@ -57,12 +57,6 @@ Partial Public Class frmPowerSearchWizard
 #End Region
 
 #Region " Methods "
-    ''' <summary>
-    ''' Both dictionaries must be set before "AddAllDCAccounts" starts. If either is Nothing,
-    ''' reading Keys throws, and the handler only logs it.
-    ''' </summary>
-    Public Property SelectedDC As Dictionary(Of String, String)
-    Public Property SelectedWk As Dictionary(Of String, String)
 
     Public Sub AddAllItems()
         Try
@@ -277,23 +271,23 @@ Partial Public Class frmPowerSearchWizard
         obj_Connection = Nothing
         obj_RecordSet = Nothing
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' Server names are stored with a leading "\\", so "FS01" is matched as "\\FS01". In
             ' Access the table is in the opened file. In SQL Server the same data sits in
             ' EnumerationtblAllAccounts of strDBName.
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.SQLServer Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             obj_Connection = CreateObject("ADODB.Connection")
             obj_RecordSet = CreateObject("ADODB.Recordset")
 
             ' On either open failure nothing is added. When only the recordset fails, the
             ' connection is closed before leaving.
-            If Not DatabaseHelper.OpenConnection(obj_Connection, strDBName) Then Exit Sub
-            If Not DatabaseHelper.OpenRecordSet(obj_RecordSet, strSQL, obj_Connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
-                DatabaseHelper.CloseConnection(obj_Connection)
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(obj_Connection, strDBName) Then Exit Sub
+            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(obj_RecordSet, strSQL, obj_Connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
+                NTFSAuditorCommon.mGlob.CloseConnection(obj_Connection)
                 Exit Sub
             End If
             While Not obj_RecordSet.EOF
@@ -311,8 +305,8 @@ Partial Public Class frmPowerSearchWizard
                 End If
                 obj_RecordSet.MoveNext()
             End While
-            DatabaseHelper.CloseConnection(obj_Connection)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.SQLServer Then
+            NTFSAuditorCommon.mGlob.CloseConnection(obj_Connection)
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' SQL Server uses its own open and close helpers; they are not interchangeable with
             ' the Access pair above.
             If Not DatabaseHelper.OpenDBConnectionEx(obj_Connection, strDBName) Then Exit Sub
@@ -349,20 +343,20 @@ Partial Public Class frmPowerSearchWizard
         obj_Connection = Nothing
         obj_RecordSet = Nothing
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' The "\\" prefix matches how the scan stored the server name; for example, "DC1" is
             ' matched as "\\DC1".
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.SQLServer Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             obj_Connection = CreateObject("ADODB.Connection")
             obj_RecordSet = CreateObject("ADODB.Recordset")
 
-            If Not DatabaseHelper.OpenConnection(obj_Connection, strDBName) Then Exit Sub
-            If Not DatabaseHelper.OpenRecordSet(obj_RecordSet, strSQL, obj_Connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
-                DatabaseHelper.CloseConnection(obj_Connection)
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(obj_Connection, strDBName) Then Exit Sub
+            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(obj_RecordSet, strSQL, obj_Connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
+                NTFSAuditorCommon.mGlob.CloseConnection(obj_Connection)
                 Exit Sub
             End If
 
@@ -381,8 +375,8 @@ Partial Public Class frmPowerSearchWizard
                 End If
                 obj_RecordSet.MoveNext()
             End While
-            DatabaseHelper.CloseConnection(obj_Connection)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BACKENDDB.SQLServer Then
+            NTFSAuditorCommon.mGlob.CloseConnection(obj_Connection)
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If Not DatabaseHelper.OpenDBConnectionEx(obj_Connection, strDBName) Then Exit Sub
             If Not NTFSAuditorCommon.mGlob.OpenRecordsetEx(obj_Connection, obj_RecordSet, strSQL) Then
                 DatabaseHelper.CloseDBConnectionEx(obj_Connection)

@@ -44,15 +44,15 @@ Partial Public Class frmPowerSearchWizard
         Dim objAllFoldersRS As Object = Nothing
 
         ''Delete Previous records for the reportid if any
-        Call DatabaseHelper.Zap("tblSharedFoldersList", strTaskName, "[ReportID] = " & DatabaseHelper.Quotes(strReportID))
+        Call NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", strTaskName, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID))
         ' Rows for this ReportID were deleted just above, so the table ends up holding only the
         ' folders checked now.
         objAllFoldersCN = CreateObject("ADODB.Connection")
-        If DatabaseHelper.OpenConnection(objAllFoldersCN, strTaskName) Then
+        If NTFSAuditorCommon.mGlob.OpenConnection(objAllFoldersCN, strTaskName) Then
             objAllFoldersRS = CreateObject("ADODB.Recordset")
             ' The condition 1=2 returns no rows. The recordset is opened only to get the table's
             ' columns for AddNew.
-            If DatabaseHelper.OpenRecordSet(objAllFoldersRS, "Select * from [tblSharedFoldersList] where 1=2", objAllFoldersCN, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(objAllFoldersRS, "Select * from [tblSharedFoldersList] where 1=2", objAllFoldersCN, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                 For lngIndex = 0 To ThisListView.Items.Count - 1
                     Err.Clear()
                     If ThisListView.Items(lngIndex).Checked = True Then
@@ -79,9 +79,9 @@ Partial Public Class frmPowerSearchWizard
                         End If
                     End If
                 Next
-                Call DatabaseHelper.CloseRecordset(objAllFoldersRS, True)
+                Call NTFSAuditorCommon.mGlob.CloseRecordset(objAllFoldersRS, True)
             End If
-            Call DatabaseHelper.CloseConnection(objAllFoldersCN)
+            Call NTFSAuditorCommon.mGlob.CloseConnection(objAllFoldersCN)
         End If
     End Sub
 
@@ -265,21 +265,21 @@ Herr:
         ' The report name is everything after the first "-", so "Reports-Enumeration-Shares" gives
         ' "Enumeration-Shares". Without a "-", InStr returns 0 and the whole name is used.
         strReportName = Mid(EnumTBLName, InStr(EnumTBLName, "-") + 1)
-        If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strCn = CreateObject("ADODB.Connection")
-            blnIsOpen = DatabaseHelper.OpenConnection(strCn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+            blnIsOpen = NTFSAuditorCommon.mGlob.OpenConnection(strCn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnIsOpen = DatabaseHelper.OpenDBConnectionEx(strCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             ' strResName is set only for SQL Server. On Access it stays empty, so the table names
             ' built below carry no prefix.
             strResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
         If blnIsOpen Then
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rst = CreateObject("ADODB.Recordset")
-                blnIsRsOpen = DatabaseHelper.OpenRecordSet(rst, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(TaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(EnumTBLName), strCn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
-                blnIsRsOpen = mGlob.OpenRecordsetEx(strCn, rst, "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(TaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(EnumTBLName))
+                blnIsRsOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(rst, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(TaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(EnumTBLName), strCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                blnIsRsOpen = mGlob.OpenRecordsetEx(strCn, rst, "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(TaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(EnumTBLName))
             End If
             If blnIsRsOpen = True Then
                 While Not rst.EOF
@@ -289,8 +289,8 @@ Herr:
                     If InStr(strHostName, "\") <> 0 Then
                         strHostName = Mid(strHostName, InStr(strHostName, "\") + 1)
                     End If
-                    strSQL = "Select * from [" & strResName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strHostName) & _
-                       "  And [ReportName] = " & DatabaseHelper.Quotes(strReportName)
+                    strSQL = "Select * from [" & strResName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strHostName) & _
+                       "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName)
                     If DatabaseHelper.HasData(strSQL, ReportID) = False Then
                         RetVal = True
                         ' Stops at the first host without a status. The recordset and the
@@ -299,14 +299,14 @@ Herr:
                     End If
                     rst.MoveNext()
                 End While
-                If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
-                    Call DatabaseHelper.CloseRecordset(rst, True)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(rst, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(rst)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
-                Call DatabaseHelper.CloseConnection(strCn)
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                Call NTFSAuditorCommon.mGlob.CloseConnection(strCn)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(strCn)
             End If
@@ -399,9 +399,9 @@ Herr:
             Next
             ' The enumerator tables are checked for the active backend before collection starts.
             ' Any other backend skips the check.
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
@@ -443,27 +443,27 @@ Herr:
         blnIsRsOpen = False
         strResName = String.Empty
 
-        If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objConnection = CreateObject("ADODB.Connection")
-            blnIsOpen = DatabaseHelper.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+            blnIsOpen = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnIsOpen = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
         objEnumeratorObject = New NTFSAuditorManager.Enumerator
         If blnIsOpen Then
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objRecordset = CreateObject("ADODB.Recordset")
                 ' 3 is the ADO adUseClient value. A client cursor makes RecordCount return the
                 ' real row count, which sizes strComputerList below; a forward-only server cursor
                 ' would report -1.
                 objRecordset.CursorLocation = 3
-                blnIsRsOpen = DatabaseHelper.OpenRecordSet(objRecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes("Reports-Enumeration-Shares"), objConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
-                strSql = "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes("Reports-Enumeration-Shares")
+                blnIsRsOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares"), objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                strSql = "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares")
                 ' The SQL Server path also asks for a client cursor, so RecordCount can size the
                 ' array in the same way.
-                blnIsRsOpen = DatabaseHelper.OpenRecordsetEx_WithLocation(objConnection, objRecordset, strSql, DatabaseHelper.CursorLocation.adUseClient)
+                blnIsRsOpen = DatabaseHelper.OpenRecordsetEx_WithLocation(objConnection, objRecordset, strSql, NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
             End If
             If blnIsRsOpen = True Then
                 blnIsEOF = objRecordset.EOF()
@@ -475,9 +475,9 @@ Herr:
                     StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-Shares"
 
                     objEnumeratorObject.GObj_DataHandler = StartupHelpers.GObj_DataHandler
-                    If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-                    ElseIf ADConnectionManager.BackEndDatabase = DBEnum.MSSQLServer Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
                     End If
                     ' Sized from RecordCount, so 4 host rows give indices 0 to 3.
@@ -508,14 +508,14 @@ Herr:
 
                     objRecordset.MoveNext()
                 End While
-                If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
-                    Call DatabaseHelper.CloseRecordset(objRecordset, True)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objRecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objRecordset)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = DBEnum.MSAccess Then
-                Call DatabaseHelper.CloseConnection(objConnection)
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objConnection)
             End If

@@ -27,19 +27,19 @@ Partial Public Class frmPowerSearchWizard
         IsSuccess = False
         IsExist = False
         strtableName = String.Empty
-        If ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             i = CreateObject("ADODB.Connection")
-            IsSuccess = DatabaseHelper.OpenConnection(i, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL Then
+            IsSuccess = NTFSAuditorCommon.mGlob.OpenConnection(i, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             IsSuccess = DatabaseHelper.OpenDBConnectionEx(i, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strtableName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
         If (IsSuccess) Then
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 rs = CreateObject("ADODB.Recordset")
-                IsExist = DatabaseHelper.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where [TaskName] = " & DatabaseHelper.Quotes(strTaskName), i, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL) Then
-                IsExist = mGlob.OpenRecordsetEx(i, rs, "Select * from [" & strtableName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName))
+                IsExist = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), i, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+            ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
+                IsExist = mGlob.OpenRecordsetEx(i, rs, "Select * from [" & strtableName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
             End If
 
             If (IsExist) Then
@@ -56,14 +56,14 @@ Partial Public Class frmPowerSearchWizard
                     rs.MoveNext()
                 Loop
                 ' Each back end's close routine must match the one that opened the recordset.
-                If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
-                    DatabaseHelper.CloseRecordset(rs, True)
+                If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
+                    NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rs)
                 End If
             End If
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
-                DatabaseHelper.CloseConnection(i)
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
+                NTFSAuditorCommon.mGlob.CloseConnection(i)
             Else
                 DatabaseHelper.CloseDBConnectionEx(i)
             End If
@@ -84,7 +84,7 @@ Partial Public Class frmPowerSearchWizard
         ' "Enumeration-Shares". With no "-", InStr returns 0 and Mid(…, 1) keeps the whole string.
         Dim strReportNameS As String = Mid(strtask, InStr(strtask, "-") + 1)
         If (arrData.Count > 0) Then
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 ' Access tables have no prefix, so the SQL table prefix is dropped.
                 strtableName = String.Empty
             End If
@@ -95,7 +95,7 @@ Partial Public Class frmPowerSearchWizard
                 Else
                     Port = Mid(strHostName, 2)
                 End If
-                strQuery = "Select * from [" & strtableName & "tblStatus]where [Src] = " & DatabaseHelper.Quotes("\\" & Port) & "  And [ReportName] = " & DatabaseHelper.Quotes(strReportNameS)
+                strQuery = "Select * from [" & strtableName & "tblStatus]where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & Port) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportNameS)
                 IsExist = DatabaseHelper.HasData(strQuery, strConnection)
                 If IsExist = False Then
                     IsChecked = True
@@ -133,7 +133,7 @@ Partial Public Class frmPowerSearchWizard
                     End If
                     ' ["DOM\SRV1", "SRV2"] builds Quotes("\\SRV1"),Quotes("\\SRV2"), and the
                     ' trailing comma is cut below.
-                    strServerNames = strServerNames & DatabaseHelper.Quotes("\\" & strName) & ","
+                    strServerNames = strServerNames & NTFSAuditorCommon.mGlob.Quotes("\\" & strName) & ","
                 Next
             End If
         End If
@@ -141,21 +141,21 @@ Partial Public Class frmPowerSearchWizard
         ' SQL.
         If Len(strServerNames) Then
             strServerNames = "(" & Strings.Left(strServerNames, Len(strServerNames) - 1) & ")"
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 tmpConnection = CreateObject("ADODB.Connection")
 
-                If DatabaseHelper.OpenConnection(tmpConnection, prmConnection) Then
+                If NTFSAuditorCommon.mGlob.OpenConnection(tmpConnection, prmConnection) Then
                     rs = CreateObject("ADODB.Recordset")
-                    If DatabaseHelper.OpenRecordSet(rs, "Select * from [tblShares] where [ServerName] in " & strServerNames, tmpConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+                    If NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from [tblShares] where [ServerName] in " & strServerNames, tmpConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                         Do While Not rs.EOF
                             AddFolderItem(lvwFolders, rs("Share Path").Value, _sharedFolders, rs("DomainName").value)
                             rs.MoveNext()
                         Loop
-                        DatabaseHelper.CloseRecordset(rs, True)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     End If
-                    DatabaseHelper.CloseConnection(tmpConnection)
+                    NTFSAuditorCommon.mGlob.CloseConnection(tmpConnection)
                 End If
-            ElseIf (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL) Then
+            ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                 If (DatabaseHelper.OpenDBConnectionEx(tmpConnection, prmConnection)) Then
                     If (mGlob.OpenRecordsetEx(tmpConnection, rs, "Select * from [" & strtableName & "tblShares] where [ServerName] in " & strServerNames)) Then
                         Do While Not rs.EOF
@@ -173,24 +173,25 @@ Partial Public Class frmPowerSearchWizard
         If lvwFolders.Items.Count > 0 Then lvwFolders.Items(0).Selected = True
     End Sub
 
-    Private Sub OnEnterpriseSharesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles IvleU.Click
+    Private Sub OnEnterpriseSharesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddServer.Click
         On Error Resume Next
-        DatabaseHelper.IsInputAlreadyGiven = True
+        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True
         _searchInfo.IsPermissionsReport = True
         _searchInfo.ReportID = _reportSelection.ReportKey
         _searchInfo.EnableApplyToOption = False
         _searchInfo.OperationMode = True
         _searchInfo.ReportName = _reportSelection.ReportKey
         _searchInfo.IsSearchReport = True
-        _searchInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.RefineObjects
+        _searchInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         ' These keys use object type "1", and all others use "2".
         If ((_reportSelection.ReportKey = "Report213") Or (_reportSelection.ReportKey = "Report222") Or (_reportSelection.ReportKey = "Report211") Or (_reportSelection.ReportKey = "Report213") Or (_reportSelection.ReportKey = "Report214")) Then
             _searchInfo.EnumObjectType = CStr(1)
         Else
             _searchInfo.EnumObjectType = CStr(2)
         End If
-        AppHost.AppContext.Forms.frmEnterpriseWithShares.gobjReportInfo = _searchInfo
-        AppHost.AppContext.Forms.frmEnterpriseWithShares.ShowDialog()
+        Dim frmEnterpriseWithShares As New DomainTreeForms.DomainTreeForm
+        frmEnterpriseWithShares.gobjReportInfo = _searchInfo
+        frmEnterpriseWithShares.ShowDialog()
         Dim bIsDomainNotSelected As Boolean = False
 
 
@@ -201,8 +202,8 @@ Partial Public Class frmPowerSearchWizard
             bIsDomainNotSelected = False
         End If
         ' The dialog's tree must be read before the form reference is dropped on the next line.
-        CollectSelectedShares(AppHost.AppContext.Forms.frmEnterpriseWithShares.tvwEnterprise, False, bIsDomainNotSelected)
-        AppHost.AppContext.Forms.frmEnterpriseWithShares = Nothing
+        CollectSelectedShares(frmEnterpriseWithShares.tvwEnterprise, False, bIsDomainNotSelected)
+        frmEnterpriseWithShares = Nothing
         If Not IsInputFromProgram Then
             ' Keys 222–225 go to the user share path and the rest to the server path. Each of
             ' those methods filters the key range again.
@@ -237,7 +238,7 @@ Partial Public Class frmPowerSearchWizard
             _searchInfo.TempReportName = TempReportName
         End If
         _searchInfo.EnumObjectType = "Reports-Enumeration-Shares"
-        _searchInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.RefineObjects
+        _searchInfo.HostSelectionDescriptionType = SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         With New frmShareFolderSelection
             .OBJReportInfo = _searchInfo
             ExistingShareSelectionResult = .ShowDialog()
@@ -284,7 +285,7 @@ Partial Public Class frmPowerSearchWizard
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         ' Share enumeration runs only when some host has no status row. Access passes the
         ' Enumerator file name and SQL passes the single database name plus the table prefix.
-        If NeedsEnumeration(arrServer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator")) Then
+        If NeedsEnumeration(arrServer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator")) Then
             EnumerateShareFolders(arrServer)
 
         End If
@@ -316,7 +317,7 @@ Partial Public Class frmPowerSearchWizard
             LoadHostNames(SearchReportName, arrServer)
         End If
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-        If NeedsEnumeration(arrServer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator")) Then
+        If NeedsEnumeration(arrServer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator")) Then
             EnumerateShareFolders(arrServer)
         End If
 
@@ -335,17 +336,17 @@ Partial Public Class frmPowerSearchWizard
     Public Sub LoadAllAccountsListToListView(ByVal dcQuery As String, ByRef objgrdview As DataGridView, ByRef ServerName As String, ByRef strFilter As String, ByRef strDBName As String)
         On Error Resume Next
         Dim strQuery As String = String.Empty
-        If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
             If DatabaseHelper.ISEmpty(strFilter) Then
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & DatabaseHelper.Quotes("\\" & ServerName)
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             Else
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & DatabaseHelper.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]  = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
-        ElseIf (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
             If DatabaseHelper.ISEmpty(strFilter) Then
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & ServerName)
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             Else
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         End If
         Dim dbcon As OleDbConnection = Nothing
@@ -355,8 +356,8 @@ Partial Public Class frmPowerSearchWizard
         ' The grid is cleared first, so if the connection or a Fill fails it shows nothing rather
         ' than the previous server's rows.
         objgrdview.DataSource = Nothing
-        If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
-            If DatabaseHelper.OpenOLEDBConnection(dbcon, strDBName) = True Then
+        If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(dbcon, strDBName) = True Then
                 dadp = New OleDbDataAdapter(strQuery, dbcon)
                 dAdminadp = New OleDbDataAdapter(dcQuery, dbcon)
                 Dim daTempDS As New DataSet
@@ -367,8 +368,8 @@ Partial Public Class frmPowerSearchWizard
                 dAdminadp.Fill(daTempDS, "ResultTable")
                 objgrdview.DataSource = daTempDS.Tables("ResultTable")
             End If
-            DatabaseHelper.CloseOLEDBConnection(dbcon)
-        ElseIf ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL Then
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(dbcon)
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If (DatabaseHelper.OpenSQLConnection(oSqlDbCon, "")) Then
                 Dim sqladp As SqlDataAdapter
                 Dim sqlAdminAdp As SqlDataAdapter
@@ -399,7 +400,7 @@ Partial Public Class frmPowerSearchWizard
         Dim strQuery As String = String.Empty
         Try
             IsChecked = False
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 strtableName = String.Empty
             End If
             Dim strReportNameS As String = Mid(strtask, InStr(strtask, "-") + 1)
@@ -407,7 +408,7 @@ Partial Public Class frmPowerSearchWizard
             If (arrData.Count > 0) Then
                 For Each strHostName In arrData
                     If Not String.IsNullOrEmpty(strHostName) Then
-                        strQuery = "Select * from [" & strtableName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strHostName) & "  And [ReportName] = " & DatabaseHelper.Quotes(strReportNameS)
+                        strQuery = "Select * from [" & strtableName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strHostName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportNameS)
                         IsExist = DatabaseHelper.HasData(strQuery, strConnection)
 
                         If IsExist = False Then
@@ -463,9 +464,9 @@ Partial Public Class frmPowerSearchWizard
 
 
             ' The Enumerator database or tables are checked only when at least one name was given.
-            If (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.Access) Then
+            If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf (ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQL) Then
+            ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 

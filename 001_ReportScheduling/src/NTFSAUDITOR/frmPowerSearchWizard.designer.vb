@@ -98,7 +98,7 @@ Partial Class frmPowerSearchWizard
     Private Const ServerSelectionHint As String = "Select one or more server(s) to enumerate the shared folders and a server to view all the user/group accounts available."
     Private _sharedFolders As Collection
     Private _currentServer As String
-    Private _reportState As ReportScheduling.ReportConstants.ObjectType
+    Private _reportState As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     Private _isDialogVisible As Boolean
     Private _currentDomain As String
     Private _reportFolderPath As String
@@ -108,7 +108,6 @@ Partial Class frmPowerSearchWizard
     Private _isExportRequested As Boolean
     Private _reportSelection As BuiltinReportSelectionInfo
     Private _isSearchEnabled As Boolean
-    Private Const FolderEntryHint As String = "Enter the full path of a Share or Shared Folder. Click Add From to load the list of shares, Import to import a list of UNC folder paths from a text file. Select a folder in the list below and Click Edit Folder Options to modify the default properties for scanning each folder."
     Private _aceOptionValue As String
 End Class
 End Namespace

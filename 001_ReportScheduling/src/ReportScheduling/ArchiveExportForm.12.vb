@@ -30,7 +30,7 @@ Partial Friend Class ArchiveExportForm
         ObjDBConn = CreateObject("ADODB.Connection")
 
         'Open the database connection
-        If (OpenConnection(ObjDBConn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
+        If (OpenConnection(ObjDBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
             '*******Open a recordset for temp report host names
             'Create the object for resultset
             objRS1 = CreateObject("ADODB.Recordset")
@@ -40,7 +40,7 @@ Partial Friend Class ArchiveExportForm
             objRS1.CursorLocation = 3
             'open a recordset of temp table to get the hostnames..
             If (OpenRecordSet(objRS1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(ReportName) & _
-                " And [Enum Object Type] = " & Quotes(EnumObjType), ObjDBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+                " And [Enum Object Type] = " & Quotes(EnumObjType), ObjDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
 
                 'Check for the Eof. If EOF, then there are no host names
                 IsEmptyRecordSet = objRS1.EOF
@@ -49,21 +49,21 @@ Partial Friend Class ArchiveExportForm
                 If (IsEmptyRecordSet = False) Then
                     ' These are shared settings on the global data handler. They stay set for
                     ' every later user of it after this method returns.
-                    AppGlobals.GObj_DataHandler.GStr_Resource = "Reports"
-                    AppGlobals.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
+                    StartupHelpers.GObj_DataHandler.GStr_Resource = "Reports"
+                    StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
                     objAccountsPickerTemp = New NTFSAuditorManager.Enumerator()
-                    objAccountsPickerTemp.GObj_DataHandler = AppGlobals.GObj_DataHandler
+                    objAccountsPickerTemp.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
                     'Check for database type..
                     'MDB file
-                    If (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.eMDBFile) Then
+                    If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then
                         'Check for the database and tables and if all the tables are
                         'not present create it..
-                        AppGlobals.GObj_DataHandler.CheckDb("Enumerator")
-                    ElseIf (ADConnectionManager.BackEndDatabase = BackEndDatabaseType.eSQLServer) Then
+                        StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
+                    ElseIf (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL) Then
                         ' The SQL Server branch only checks tables. The MDB branch can also create
                         ' the database. Any other back end does neither.
-                        AppGlobals.GObj_DataHandler.CheckSQLDBTables("Enumerator")
+                        StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
                     End If
 
                     'Copy the host names list values to the array..
@@ -139,13 +139,13 @@ Partial Friend Class ArchiveExportForm
         'Create the object for connection
         objDBConn = CreateObject("ADODB.Connection")
         'Open the database connection
-        If (OpenConnection(objDBConn, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
+        If (OpenConnection(objDBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
             'Create the object for resultset
             objRSHostList = CreateObject("ADODB.Recordset")
 
             'open a recordset of the host list to get the hosts for the report..
             If (OpenRecordSet(objRSHostList, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & _
-                " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"), objDBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+                " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSHostList.EOF)
 
                     ' Same domain-prefix stripping as in EnumerateReportHosts, for example
@@ -186,7 +186,7 @@ Partial Friend Class ArchiveExportForm
             objRSTemp = CreateObject("ADODB.Recordset")
             'open a recordset of tblAccountsList to get the AccountsListed for the Reportid..
             If (OpenRecordSet(objRSTemp, "Select * from [tblAccountsList] where " & _
-                "[ReportID] = " & Quotes(strTempReportName), objDBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+                "[ReportID] = " & Quotes(strTempReportName), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSTemp.EOF)
                     ' The key is the lower-cased account name, and the displayed text keeps its
                     ' original case.
@@ -223,7 +223,7 @@ Partial Friend Class ArchiveExportForm
             objRSTemp = CreateObject("ADODB.Recordset")
 
             'open a recordset of the host list to get the records..
-            If (OpenRecordSet(objRSTemp, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportType), objDBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)) Then
+            If (OpenRecordSet(objRSTemp, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportType), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSTemp.EOF)
                     strComputerName = objRSTemp("Host Name").Value
 
@@ -373,7 +373,7 @@ Partial Friend Class ArchiveExportForm
                         ' selected report node name as the report type, and the temp schedule
                         ' database name as the task name. tvwReports must have a selected node
                         ' here.
-                        SaveSelectedAccounts(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"))
+                        SaveSelectedAccounts(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
                     End If
                 Next
             End If
@@ -391,7 +391,7 @@ Partial Friend Class ArchiveExportForm
             ' before the list item, while SelectedItems(0) still refers to that account.
             If (lvwSelectedAccounts.SelectedItems.Count > 0) Then
                 'Remove the account from Tbl_AccountsList table
-                Zap("tblAccountsList", AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & _
+                Zap("tblAccountsList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & _
                     " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems.Item(0).Text))
 
                 'Remove the listview value
@@ -505,7 +505,7 @@ Partial Friend Class ArchiveExportForm
                     'If the searched domain is not in the evaluation domain list, then SHOW error message. Quit the evaluation
                     If (ISEmpty(DomPlusCompName) = False) Then
                         ' A domain outside the evaluation list stops the add.
-                        If LookupEvaluationDomainList(DomPlusCompName, ReportConstants.gvarAppEvaluationDomainList) = False Then
+                        If LookupEvaluationDomainList(DomPlusCompName, NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList) = False Then
                             'Show the evaluation restriction message
                             ShowAppEvalDomainRestrictionMessage()
                             Exit Sub

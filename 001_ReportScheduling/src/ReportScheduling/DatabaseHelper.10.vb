@@ -28,7 +28,7 @@ Partial Module DatabaseHelper
 
 		If OpenConnection(cnn, strDBName) = True Then
 			rs = CreateObject("ADODB.Recordset")
-			If OpenRecordSet(rs, sSQL, cnn, CursorType.adOpenForwardOnly, LockType.adLockPessimistic) = True Then
+			If OpenRecordSet(rs, sSQL, cnn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = True Then
 				Do While Not rs.EOF
 					itmX = objListView.Items.Add(LCase(rs("Account Name").Value), rs("Account Name").Value, "")
 					If itmX.SubItems.Count > 1 Then
@@ -56,13 +56,13 @@ Partial Module DatabaseHelper
 		On Error Resume Next
 
 		Dim sSQL As String = String.Empty
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			If ISEmpty(strFilter) Then
 				sSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName)
 			Else
 				sSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName) & " And [Account Type] in (" & strFilter & ") order by [Account Name]"
 			End If
-		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_SQL Then
+		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 			If ISEmpty(strFilter) Then
 				sSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & Quotes("\\" & strServerName)
 			Else
@@ -79,8 +79,8 @@ Partial Module DatabaseHelper
 		Dim sourceTable As DataSet
 		objgrdview.DataSource = Nothing
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
-			If OpenOLEDBConnection(cnn, strDBName) Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+			If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnn, strDBName) Then
 				dataAdap = New OleDbDataAdapter(sSQL, cnn)
 				sourceTable = New DataSet
 
@@ -88,8 +88,8 @@ Partial Module DatabaseHelper
 				objgrdview.DataSource = sourceTable.Tables("ResultTable")
 			End If
 
-			CloseOLEDBConnection(cnn)
-		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_SQL Then
+			DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnn)
+		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 			If OpenSQLConnection(cSQLcnn, "") Then
 				sqlDataAdap = New SqlClient.SqlDataAdapter(sSQL, cSQLcnn)
 				sourceTable = New DataSet
@@ -122,7 +122,7 @@ Partial Module DatabaseHelper
 		objgrdview.DataSource = Nothing
 
 
-		If OpenOLEDBConnection(cnn, strDBName) Then
+		If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnn, strDBName) Then
 			dataAdap = New OleDbDataAdapter(sSQL, cnn)
 			sourceTable = New DataSet
 
@@ -132,7 +132,7 @@ Partial Module DatabaseHelper
 
 		End If
 
-		CloseOLEDBConnection(cnn)
+		DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnn)
 
 
 	End Sub
@@ -145,7 +145,7 @@ Partial Module DatabaseHelper
 		Dim I As Short
 		Dim flgTransactionOK As Boolean = False
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			Zap("tblAccountsList", strDBName, "[ReportID] = " & Quotes(strReportID))
 
 			cnn = CreateObject("ADODB.Connection")
@@ -157,9 +157,9 @@ Partial Module DatabaseHelper
 
 		If boolConnectionEstablished = True Then
 
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				rs = CreateObject("ADODB.Recordset")
-				flgTransactionOK = OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cnn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+				flgTransactionOK = OpenRecordSet(rs, "Select * from [tblAccountsList] where 1=2", cnn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
 			Else
 				flgTransactionOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(cnn, rs, "Select * from [" & strResName & "tblAccountsList] where 1=2")
 			End If
@@ -174,14 +174,14 @@ Partial Module DatabaseHelper
 					rs.Update()
 				Next
 
-				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 					CloseRecordset(rs, True)
 				Else
 					CloseRecordsetEx(rs)
 				End If
 			End If
 
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				CloseConnection(cnn)
 			Else
 				CloseDBConnectionEx(cnn)
@@ -189,14 +189,14 @@ Partial Module DatabaseHelper
 
 		End If
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			CloseRecordset(rs, True)
 		Else
 			CloseRecordsetEx(rs)
 		End If
 
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			CloseConnection(cnn)
 		Else
 			CloseDBConnectionEx(cnn)
@@ -275,7 +275,7 @@ Partial Module DatabaseHelper
 		Dim rptMgr As Object
 		Dim lRptCategory As PowerExportForm.ReportCategory
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			cnn = CreateObject("ADODB.Connection")
 			boolConnectionEstablished = OpenConnection(cnn, strDBName)
 		Else
@@ -283,9 +283,9 @@ Partial Module DatabaseHelper
 		End If
 
 		If boolConnectionEstablished = True Then
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				rs = CreateObject("ADODB.Recordset")
-				flgTransactionOK = OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports] where taskname=" & Quotes(strTaskName) & " order by [Report Name]", cnn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+				flgTransactionOK = OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports] where taskname=" & Quotes(strTaskName) & " order by [Report Name]", cnn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 			Else
 				flgTransactionOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(cnn, rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [" & strResName & "tblScheduledReports] where taskname=" & Quotes(strTaskName) & " order by [Report Name]")
 			End If
@@ -318,14 +318,14 @@ Partial Module DatabaseHelper
 
 				End If
 
-				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 					CloseRecordset(rs, True)
 				Else
 					CloseRecordsetEx(rs)
 				End If
 			End If
 
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				CloseConnection(cnn)
 			Else
 				CloseDBConnectionEx(cnn)
@@ -335,14 +335,14 @@ Partial Module DatabaseHelper
 
 		rptMgr = Nothing
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			CloseRecordset(rs, True)
 		Else
 			CloseRecordsetEx(rs)
 		End If
 
 
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackendStorage.MS_Access Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			CloseConnection(cnn)
 		Else
 			CloseDBConnectionEx(cnn)

@@ -20,7 +20,7 @@ Partial Module DatabaseHelper
         Dim blnGridRowAdded As Boolean = False
         Dim blnAdded As Boolean = False
         Try
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objConnection = CreateObject("ADODB.Connection")
                 objRecordSet = CreateObject("ADODB.Recordset")
 
@@ -32,9 +32,9 @@ Partial Module DatabaseHelper
 
             If blnAdded Then
 
-                If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     'Open reccordset
-                    blnGridRowAdded = OpenRecordSet(objRecordSet, "Select * from tblCustomPropertySettings", objConnection, CursorType.adOpenDynamic, LockType.adLockPessimistic)
+                    blnGridRowAdded = OpenRecordSet(objRecordSet, "Select * from tblCustomPropertySettings", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
                 Else
                     ' The prefix from GetTableResName("Filter") is joined directly before
                     ' tblCustomPropertySettings inside one pair of brackets.
@@ -54,14 +54,14 @@ Partial Module DatabaseHelper
                         objRecordSet.MoveNext()
                         GetConfigPaneSetting = True
                     End While
-                    If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRecordSet, True)
                     Else
                         CloseRecordsetEx(objRecordSet)
                     End If
 
                 End If
-                If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objConnection)
                 Else
                     CloseDBConnectionEx(objConnection)
@@ -73,12 +73,12 @@ Partial Module DatabaseHelper
         Finally
             ' This block runs on every path, so the recordset and connection are also closed when
             ' an exception leaves them open.
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseRecordset(objRecordSet, True)
             Else
                 CloseRecordsetEx(objRecordSet)
             End If
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Access_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConnection)
             Else
                 CloseDBConnectionEx(objConnection)
@@ -115,12 +115,12 @@ Partial Module DatabaseHelper
                 '---start: set Flag values [bug id 1377]
                 If ADConnectionManager.EnumerationMode = 0 Then
                     ' The form may not exist yet, and the buttons are only synced when it does.
-                    If frmConfigurationSettings IsNot Nothing Then
-                        frmConfigurationSettings.optRaw.Checked = True
+                    If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
+                        NTFSAUDITOR.frmConfigurationSettings.NetBrowserRadio.Checked = True
                     End If
                 ElseIf ADConnectionManager.EnumerationMode = 1 Then
-                    If frmConfigurationSettings IsNot Nothing Then
-                        frmConfigurationSettings.optADExt.Checked = True
+                    If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
+                        NTFSAUDITOR.frmConfigurationSettings.AdRadio.Checked = True
                     End If
                 End If
                 '----end
@@ -133,12 +133,12 @@ Partial Module DatabaseHelper
                 End If
                 '---start: set Flag values [bug id 1377]
                 If ADConnectionManager.EnumerationMode = 0 Then
-                    If frmConfigurationSettings IsNot Nothing Then
-                        frmConfigurationSettings.optRaw.Checked = True
+                    If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
+                        NTFSAUDITOR.frmConfigurationSettings.NetBrowserRadio.Checked = True
                     End If
                 ElseIf ADConnectionManager.EnumerationMode = 1 Then
-                    If frmConfigurationSettings IsNot Nothing Then
-                        frmConfigurationSettings.optADExt.Checked = True
+                    If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
+                        NTFSAUDITOR.frmConfigurationSettings.AdRadio.Checked = True
                     End If
                 End If
                 '----end
@@ -159,7 +159,7 @@ Partial Module DatabaseHelper
             Dim TabArray() As String
             Dim strDBSectionName As Object = String.Empty
 
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Sql_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 strDBSectionName = DOM_DB
             End If
             Select Case tabname
@@ -207,14 +207,14 @@ Partial Module DatabaseHelper
     ''' Opens a connection only when the back end is SQL Server. Otherwise it returns False and
     ''' leaves the caller's object unchanged.
     ''' </summary>
-    Public Function OpenSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
+    Public Function OpenSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
 
         Dim bRetValue As Boolean = False
         Dim strConnString As String = String.Empty
 
         Try
 
-            If ADConnectionManager.BackEndDatabase = ADWatchDatabase.Sql_DB Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If ADConnectionManager.CurrentAuthMode = 1 Then
                     strConnString = "Data Source=" & ADConnectionManager.SQLServerName & ";Initial Catalog=" & strDatabaseName & ";User ID=" & ADConnectionManager.SQLServerUserName & ";Password=" & ADConnectionManager.SQLServerUserPassword
                 ElseIf ADConnectionManager.CurrentAuthMode = 0 Then
@@ -240,7 +240,7 @@ Partial Module DatabaseHelper
     ''' Returns True only if an open connection was actually closed. A Nothing or already closed
     ''' connection gives False.
     ''' </summary>
-    Public Function CloseSQLConnection(ByRef objConnectionObject As System.Data.SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False) As Boolean
+    Public Function CloseSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False) As Boolean
 
         Dim bRetValue As Boolean = False
 

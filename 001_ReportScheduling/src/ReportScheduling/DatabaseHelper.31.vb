@@ -31,7 +31,7 @@ Partial Module DatabaseHelper
         If AB_Forced Then
             ATTreeView.Nodes.Clear()
         End If
-        ATTreeView.ImageList = AppHost.AppContext.Forms.MainForm.img16by16
+        ATTreeView.ImageList = My.Forms.MainForm.img16by16
         Dim profileName As String
         Dim computerInfo, computers, domains, domainInfo As Object
         Dim iDomain, iComputer As Integer
@@ -57,7 +57,7 @@ Partial Module DatabaseHelper
             ATTreeView.Nodes("SCANROOTSlash").NodeFont = New Font("Tahoma", 8.0F, FontStyle.Bold)
             ATTreeView.Nodes("SCANROOTSlash").Text &= String.Empty
         End If
-        If GetSavedProfiles(profiles) Then
+        If DomainTreeForms.DomainScanFunctions.GetSavedProfiles(profiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True)) Then
             If profiles Is Nothing AndAlso Not ATTreeView.Nodes("SCANROOTSlash").Nodes.ContainsKey("SCANROOTempty") Then
                 ATTreeView.Nodes("SCANROOTSlash").Nodes.Add("SCANROOTempty", "<No Profile found. Configure using Scan Profiles Manager.>")
                 ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").ImageKey = "dots"
@@ -72,9 +72,9 @@ Partial Module DatabaseHelper
                 computerInfo = Nothing
                 profileName = String.Empty
                 profileName = profiles(iProfile)
-                If GetDomainListForScanProfile(profileName, domains, domainInfo) AndAlso Not IsNothing(domains) Then
+                If DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profileName, domains, domainInfo, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) AndAlso Not IsNothing(domains) Then
                     For iDomain = 0 To UBound(domains, 1)
-                        If GetComputerListForScanProfile(profileName, domains(iDomain), computers, computerInfo) AndAlso Not IsNothing(computers) Then
+                        If DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profileName, domains(iDomain), computers, computerInfo, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) AndAlso Not IsNothing(computers) Then
                             For iComputer = 0 To UBound(computers, 1)
                                 If Not ABWithRoot Then
                                     ' Nodes are keyed by the profile, domain and computer names,
@@ -143,7 +143,7 @@ Partial Module DatabaseHelper
             If bConnected Then
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     rs = CreateObject("ADODB.Recordset")
-                    bOpened = OpenRecordSet(rs, "Select * from [tblAccountsList] where [TaskName]=" & Quotes(strTaskName) & " and [Reportid]= " & Quotes(strReportID), conn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                    bOpened = OpenRecordSet(rs, "Select * from [tblAccountsList] where [TaskName]=" & Quotes(strTaskName) & " and [Reportid]= " & Quotes(strReportID), conn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
                     bOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(conn, rs, "Select * from [" & strResName & "tblAccountsList] where [TaskName]=" & Quotes(strTaskName) & " and [Reportid]= " & Quotes(strReportID))
                 End If

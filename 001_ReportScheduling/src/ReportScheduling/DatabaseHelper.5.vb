@@ -59,6 +59,9 @@ Partial Module DatabaseHelper
     ''' Returns True and sets TaskBarHeight only when the call succeeds. On failure or error it
     ''' returns False and leaves TaskBarHeight unchanged.
     ''' </summary>
+    ''' <summary>shell32's SHAppBarMessage (as 002's mGlob declares it for its own use).</summary>
+    Private Declare Function SHAppBarMessage Lib "shell32.dll" (ByVal dwMessage As Integer, ByRef pData As NTFSAuditorCommon.mGlob.APPBARDATA) As Integer
+
     Public Function GetTaskBarHeight(ByRef TaskBarHeight As Integer) As Boolean
         On Error GoTo ErrExit
         Dim typ As AppBarData
@@ -85,7 +88,7 @@ ErrExit:
             objConn = CreateObject("ADODB.Connection")
             objRs = CreateObject("ADODB.Recordset")
             If OpenConnection(objConn, GObj_DataHandler.DbName("Filter")) Then
-                If OpenRecordSet(objRs, "Select * from [tblTipSetting]", objConn, CursorType.adOpenDynamic, LockType.adLockPessimistic) = True Then
+                If OpenRecordSet(objRs, "Select * from [tblTipSetting]", objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = True Then
                     GetTipSetting = IIf(objRs("ShowTips").Value = "Y", True, False)
                     CloseRecordset(objRs, True)
                 End If
@@ -216,7 +219,7 @@ ErrHandler:
                 objRs = CreateObject("ADODB.Recordset")
                 ' The condition 1=2 matches no rows, so this opens an empty recordset with the
                 ' table's columns, used only for AddNew.
-                blnIsRecordOpen = OpenRecordSet(objRs, "Select * from " & strTableName & " where 1=2", objConn, CursorType.adOpenForwardOnly, LockType.adLockOptimistic)
+                blnIsRecordOpen = OpenRecordSet(objRs, "Select * from " & strTableName & " where 1=2", objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             End If
         Else
             blnIsConnected = OpenDBConnectionEx(objConn, strDBName)
@@ -328,7 +331,7 @@ ErrHandler:
             blnIsConnected = OpenConnection(objConn, strDBName)
             If blnIsConnected Then
                 objRs = CreateObject("ADODB.Recordset")
-                blnIsRecordOpen = OpenRecordSet(objRs, "Select * from " & strTableName & strClause, objConn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
+                blnIsRecordOpen = OpenRecordSet(objRs, "Select * from " & strTableName & strClause, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         Else
             blnIsConnected = OpenDBConnectionEx(objConn, strDBName)

@@ -6,7 +6,7 @@ Imports NTFSAuditorCommon
 Namespace ReportScheduling
 Friend Class DomainSelectionForm
 
-	Private m_oDomainSelectionObject As DomainSelection
+	Private m_oDomainSelectionObject As DomainDialogInfo
 
 	Const THIS_FILE_NAME As String = "NTFSAUDITOR-Main-frmAppEvalDomainSelection"
 
@@ -22,7 +22,7 @@ Friend Class DomainSelectionForm
     Public WriteOnly Property DomainSelectionObject() As Object
         Set(ByVal Value As Object)
             ' Any value that is not a DomainSelection makes this cast throw.
-            m_oDomainSelectionObject = CType(Value, DomainSelection)
+            m_oDomainSelectionObject = CType(Value, DomainDialogInfo)
         End Set
     End Property
 
@@ -57,7 +57,7 @@ Friend Class DomainSelectionForm
 
         ' Once an evaluation domain count of one or more exists, OK does nothing and the dialog
         ' stays open.
-        If ReportConstants.giAppEvaluationDomainCount >= 1 Then
+        If NTFSAuditorCommon.mVariables.giAppEvaluationDomainCount >= 1 Then
             Exit Sub
         End If
 
@@ -68,21 +68,21 @@ Friend Class DomainSelectionForm
         If DatabaseHelper.ISEmpty(sDomainName) Then Exit Sub
 
         ' A name already in the evaluation list ends here with no prompt and no save.
-        If DatabaseHelper.LookupEvaluationDomainList(sDomainName, ReportConstants.gvarAppEvaluationDomainList) Then Exit Sub
+        If NTFSAuditorCommon.mGlob.LookupEvaluationDomainList(sDomainName, NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList) Then Exit Sub
 
         ' DefaultButton2 makes No the default, so pressing Enter does not commit the single trial
         ' domain.
-        If MsgBox("This evaluation version of NTFS Security Auditor generates reports for a single domain only. The domain you select now will be the only domain used by this application for evaluation purposes." & vbCrLf & vbCrLf & "Do you wish to select " & DatabaseHelper.Quotes(sDomainName) & " domain for evaluating NTFS Security Auditor?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "NTFS Security Auditor") = MsgBoxResult.Yes Then
+        If MsgBox("This evaluation version of NTFS Security Auditor generates reports for a single domain only. The domain you select now will be the only domain used by this application for evaluation purposes." & vbCrLf & vbCrLf & "Do you wish to select " & NTFSAuditorCommon.mGlob.Quotes(sDomainName) & " domain for evaluating NTFS Security Auditor?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "NTFS Security Auditor") = MsgBoxResult.Yes Then
 
             If Not m_oDomainSelectionObject Is Nothing Then
 
                 ' The in-memory list and the selection object change only after the save succeeds;
                 ' on failure the dialog stays open for another try.
-                If Not DatabaseHelper.SaveEvaluationDomainName(sDomainName) Then
+                If Not NTFSAuditorCommon.mGlob.SaveEvaluationDomainName(sDomainName) Then
                     MsgBox("An error occurred saving your settings.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "NTFS Security Auditor")
                 Else
 
-                    DatabaseHelper.UpdateAppEvalDomainList(ReportConstants.gvarAppEvaluationDomainList, sDomainName)
+                    NTFSAuditorCommon.mGlob.UpdateAppEvalDomainList(NTFSAuditorCommon.mVariables.gvarAppEvaluationDomainList, sDomainName)
                     m_oDomainSelectionObject.DomainName = sDomainName
                     m_oDomainSelectionObject.IsDialogCanceled = False
                     Me.Close()
@@ -101,14 +101,14 @@ Friend Class DomainSelectionForm
 
         Dim bBackEndMdb As Boolean
 
-        bBackEndMdb = (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.Access)
+        bBackEndMdb = (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB)
 
         ' The first call rebuilds the stored domain list, and the second reloads the combo from
         ' it. The source is the local list file for Access, or the named server connection
         ' otherwise.
         DatabaseHelper.GetDomainList(IIf(bBackEndMdb, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
 
-        LoadAllDomains(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.Access, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
+        LoadAllDomains(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
 
         DatabaseHelper.LockWindowUpdate(0)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
@@ -132,7 +132,7 @@ Friend Class DomainSelectionForm
 
             DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
 
-            LoadAllDomains(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.Access, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
+            LoadAllDomains(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name))
 
         End If
 
@@ -182,36 +182,36 @@ ErrorHandler:
         sDatabase = String.Empty
 
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.SqlServer Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             sDatabase = "MainDB"
         End If
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
             oConnection = CreateObject("ADODB.Connection")
             oRecordSet = CreateObject("ADODB.Recordset")
 
-            bConnOpen = DatabaseHelper.OpenConnection(oConnection, mGlob.CurrentPath("ARKMain.lst", True))
+            bConnOpen = NTFSAuditorCommon.mGlob.OpenConnection(oConnection, mGlob.CurrentPath("ARKMain.lst", True))
 
             If bConnOpen = True Then
                 ' Normal enumeration reads tblDomains; any other mode reads tblADDomains.
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = Enumeration.Normal Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
 
-                    bRSOpen = DatabaseHelper.OpenRecordSet(oRecordSet, "Select * from [" & "tblDomains" & "]", oConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    bRSOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordSet, "Select * from [" & "tblDomains" & "]", oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 Else
 
-                    bRSOpen = DatabaseHelper.OpenRecordSet(oRecordSet, "Select * from [" & "tblADDomains" & "]", oConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                    bRSOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(oRecordSet, "Select * from [" & "tblADDomains" & "]", oConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 End If
 
             End If
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = Database.SqlServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             bConnOpen = DatabaseHelper.OpenDBConnectionEx(oConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
 
             If bConnOpen = True Then
 
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = Enumeration.Normal Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     bRSOpen = mGlob.OpenRecordsetEx(oConnection, oRecordSet, "Select * from " & "[" & sDatabase & "tblDomains" & "]")
                 Else
 
@@ -258,8 +258,8 @@ CleanUp:
         ' re-evaluated through SelectedIndexChanged.
         If cboDomain.Items.Count Then cboDomain.SelectedIndex = 0
 
-        DatabaseHelper.CloseRecordset(oRecordSet, True)
-        DatabaseHelper.CloseConnection(oConnection)
+        NTFSAuditorCommon.mGlob.CloseRecordset(oRecordSet, True)
+        NTFSAuditorCommon.mGlob.CloseConnection(oConnection)
 
         Exit Sub
 

@@ -156,7 +156,7 @@ Friend Class DomainsForm
         Dim Shift As Short = eventArgs.KeyData \ &H10000
 
         If KeyCode = System.Windows.Forms.Keys.F5 Then
-            Call RefreshData(KeyCode, ReportConstants.SourceControl2.SourceControlNothing)
+            Call RefreshData(KeyCode, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
         End If
 
         If KeyCode = System.Windows.Forms.Keys.Enter And txtFind.Focused = True Then
@@ -182,9 +182,9 @@ Friend Class DomainsForm
 
         Call SetDataHandler(Me, mstrResourceCategoryName)
 
-        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             Call GObj_DataHandler.CheckDb(".")
-        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.SQLServer Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             Call GObj_DataHandler.CheckSQLDBTables(".")
             Call GObj_DataHandler.CheckSQLDBTables(".")
         End If
@@ -201,7 +201,7 @@ Friend Class DomainsForm
         If InStr(Tag, "T") = 0 Then Tag = Tag & "T"
 
         ' Set the images in the Tab
-        Call SetImages(Me, MainForm.iml16by16BMP)
+        Call SetImages(Me, MainForm.BitmapImageList16x16)
 
         ' ** Add Toolbar icons
         Call SetToolBarButtonsImage(tbrTools, MainForm.img16by16)
@@ -232,7 +232,7 @@ Friend Class DomainsForm
             ' The width is five sixths of the MDI area, plus the action pane width less the eko
             ' width and 3 when tmrAction runs. For example, with an area of 1200 and panes of 200
             ' and 20, it is 1000 + 200 - 20 - 3 = 1177.
-            Me.Width = (Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6) + MainForm.fraActionPane.Width - MainForm.eko.Width - 3
+            Me.Width = (Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6) + MainForm.fraActionPane.Width - MainForm.Splitter1.Width - 3
         Else
             Me.Width = (Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6)
         End If
@@ -392,7 +392,7 @@ Friend Class DomainsForm
                     If blnBrowse = True Then
                         ' 116 is the value of Keys.F5, so this refresh behaves like pressing F5 in
                         ' KeyDown.
-                        Call RefreshData(116, ReportConstants.SourceControl2.SourceControlNothing)
+                        Call RefreshData(116, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
                     End If
                 Else
                     If tvwEnterprise.Visible = True And tvwEnterprise.Enabled = True Then
@@ -401,7 +401,7 @@ Friend Class DomainsForm
                     End If
 
                     If blnBrowse = True Then
-                        Call RefreshData(116, ReportConstants.SourceControl2.SourceControlTreeView)
+                        Call RefreshData(116, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
                     End If
                 End If
 
@@ -409,14 +409,14 @@ Friend Class DomainsForm
             Case export.Name, MnuPopupExport.Name
 
                 Call GetDomainHost(tvwEnterprise, GObj_DataHandler.GStr_Resource, strHostname, strDomainname)
-                Call ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, "", strHostname, strDomainname, False, ReportDate)
+                Call ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, "", strHostname, strDomainname, False, ReportDate)
 
 
             Case preview.Name, MnuPopupPreview.Name
 
                 Call ShowEvalMessageForPrint()
                 Call GetDomainHost(tvwEnterprise, GObj_DataHandler.GStr_Resource, strHostname, strDomainname)
-                Call ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, "", strHostname, strDomainname, False, ReportDate)
+                Call ShowReportViewerEX(Me, ReportViewerSQLQuery, ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, "", strHostname, strDomainname, False, ReportDate)
 
             Case print.Name
 
@@ -427,8 +427,8 @@ Friend Class DomainsForm
                 objfrmStandardFilter = Nothing
 
             Case customize.Name, MnuPopupCustomize.Name
-                Call frmCustomView.ShowDialog()
-                frmCustomView = Nothing
+                Call CustomViewForm.ShowDialog()
+                CustomViewForm = Nothing
 
             Case email.Name
                 Call GetDomainHost(tvwEnterprise, GObj_DataHandler.GStr_Resource, strHostname, strDomainname)
@@ -568,7 +568,7 @@ ErrHand:
     End Sub
 
     Private Sub MnuPopupPowerExport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MnuPopupPowerExport.Click
-        Call frmSchedule.ShowDialog()
+        Call ScheduleForm.ShowDialog()
     End Sub
 
     Private Sub tsbDomains_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -615,7 +615,7 @@ ErrHand:
 
         Call ADConnectionManager.GetBindingOptions(strComputerName, blnWithCancelOption, Nothing)
 
-        Call RefreshData(116, ReportConstants.SourceControl2.SourceControlTreeView)
+        Call RefreshData(116, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
 
 
     End Sub
@@ -629,7 +629,7 @@ ErrHand:
                 Dim blnWithCancelOption As Boolean = False
                 Call ADConnectionManager.GetBindingOptions(strComputerName, blnWithCancelOption, Nothing)
 
-                Call RefreshData(116, ReportConstants.SourceControl2.SourceControlTreeView)
+                Call RefreshData(116, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlTreeView)
             Else
                 MessageBox.Show("This option is applicable for enumerating computers in a domain using Active Directory Services.", PRODUCT_NAME, MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If

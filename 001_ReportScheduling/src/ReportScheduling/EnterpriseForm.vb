@@ -360,6 +360,7 @@ Partial Friend Class EnterpriseForm
     Private Const DomainHelpText As String = "Select a server to view available users and groups."
     Private Const ServerHelpText As String = "Select one or more servers to view available shared folders."
     Private _isLoaded As Boolean
+    Private gblnCancelUnload As Boolean
     Private _isSyncing As Boolean
     Private _selectedProfileIndex As Short
     Private _canApply As Boolean
@@ -367,8 +368,8 @@ Partial Friend Class EnterpriseForm
     Public gobjReportInfo As SearchInfo
     Private _allowDomainSelection As Boolean
     Private _isClosing As Boolean
-    Private _hostInputOption As ReportConstants.HostInputOption2
+    Private _hostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum
     Private _profileName As String
-    Private _enterpriseModel As ReportConstants.HostListType
+    Private _enterpriseModel As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
 End Class
 End Namespace

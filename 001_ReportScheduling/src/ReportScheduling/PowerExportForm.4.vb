@@ -67,13 +67,13 @@ Namespace ReportScheduling
 					obj_CriteriaData.EnumObjectType = "Reports-Enumeration-UserGroups"
 					obj_CriteriaData.IsPermissionsReport = True
 					obj_CriteriaData.Currentstep = _currentStep2
-					obj_CriteriaData.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peAssignToServer
+					obj_CriteriaData.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection
 					obj_CriteriaData.ReportsTreeview = obj_Option
 				ElseIf bl_FolderPermissionsBuiltInReport Then
 					obj_CriteriaData.EnumObjectType = "Reports-Enumeration-Shares"
 					obj_CriteriaData.EnableApplyToOption = False
 					obj_CriteriaData.IsPermissionsReport = True
-					obj_CriteriaData.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.peAssignActualServerName
+					obj_CriteriaData.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
 					obj_CriteriaData.ReportsTreeview = obj_Option
 				Else
 					obj_CriteriaData.ReportsTreeview = Me.tvwServerReports
@@ -84,21 +84,22 @@ Namespace ReportScheduling
 			' Only built-in permissions tasks use the dialog that also lists shares, and its
 			' selection is collected only when the user presses OK. Every other task uses
 			' frmEnterprise and ignores how it was closed.
-			If Me.gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin And Me.gTaskSettings.ScheduledReportCategory = ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
-				My.Forms.frmEnterpriseWithShares.gobjReportInfo = obj_CriteriaData
+			If Me.gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin And Me.gTaskSettings.ScheduledReportCategory = ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
+				Dim frmEnterpriseWithShares As New DomainTreeForms.DomainTreeForm
+				frmEnterpriseWithShares.gobjReportInfo = obj_CriteriaData
 				Dim i_DialogResult As System.Windows.Forms.DialogResult
-				i_DialogResult = My.Forms.frmEnterpriseWithShares.ShowDialog()
+				i_DialogResult = frmEnterpriseWithShares.ShowDialog()
 				If i_DialogResult = System.Windows.Forms.DialogResult.OK = True Then
-					Call CollectSelectedShares(My.Forms.frmEnterpriseWithShares.tvwEnterprise, False, True)
+					Call CollectSelectedShares(frmEnterpriseWithShares.tvwEnterprise, False, True)
 				End If
 				' Setting a My.Forms instance to Nothing disposes it, so the next ShowDialog gets
 				' a new form with no earlier state. gobjReportInfo must therefore be assigned
 				' again before every call.
-				My.Forms.frmEnterpriseWithShares = Nothing
+				frmEnterpriseWithShares = Nothing
 			Else
-				My.Forms.frmEnterprise.gobjReportInfo = obj_CriteriaData
-				My.Forms.frmEnterprise.ShowDialog()
-				My.Forms.frmEnterprise = Nothing
+				My.Forms.EnterpriseForm.gobjReportInfo = obj_CriteriaData
+				My.Forms.EnterpriseForm.ShowDialog()
+				My.Forms.EnterpriseForm = Nothing
 			End If
 
 			obj_CriteriaData = Nothing
@@ -115,10 +116,10 @@ Namespace ReportScheduling
 				' With the Access back end the Enumerator database is addressed by DbName, with
 				' any other back end by SingleSQLDbName. Accounts are reloaded only when some host
 				' has no status for the report.
-				If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.NTFSAuditorBackEndDatabase.NTFSAuditorBackendDatabase_MicrosoftAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator")) = True Then
+				If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator")) = True Then
 					Call LoadAccountsForReport(tvwReports.SelectedNode.Name)
 				End If
-				Call LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.NTFSAuditorBackEndDatabase.NTFSAuditorBackendDatabase_MicrosoftAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _sharedFolders, GObj_DataHandler.GetTableResName("Enumerator"))
+				Call LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _sharedFolders, GObj_DataHandler.GetTableResName("Enumerator"))
 				Call UpdateFolderControlsEnabled()
 				' Remove and Next stay enabled only while at least one shared folder is listed.
 				RemoveDomainButton.Enabled = lvwFolders.Items.Count > 0
@@ -212,10 +213,10 @@ Namespace ReportScheduling
 
 			' Only the Access and SQL Server back ends get their TempScheduleInfo and Enumerator
 			' storage checked. Any other back end skips this step.
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.NTFSAuditorBackEndDatabase.NTFSAuditorBackendDatabase_MicrosoftAccess Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				Call GObj_DataHandler.CheckDb("TempScheduleInfo")
 				Call GObj_DataHandler.CheckDb("Enumerator")
-			ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.NTFSAuditorBackEndDatabase.NTFSAuditorBackendDatabase_MicrosoftSQLServer Then
+			ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 				Call GObj_DataHandler.CheckSQLDBTables("TempScheduleInfo")
 				Call GObj_DataHandler.CheckSQLDBTables("Enumerator")
 			End If
@@ -249,7 +250,7 @@ Namespace ReportScheduling
 			Call EmailControls(SelectAllCheckBox.CheckState = System.Windows.Forms.CheckState.Checked)
 			Call SetInitialEmailSettings()
 
-			Call LoadSavedProfiles(HourComboBox)
+			Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(HourComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
 			Call LoadSavedAccountProfiles(DayComboBox)
 			Call LoadSavedAccountProfiles(ReportTypeComboBox)
 			Call LoadSavedShareProfiles(TimeZoneComboBox)
@@ -303,14 +304,14 @@ Namespace ReportScheduling
 				cboReportCategory.BackColor = System.Drawing.SystemColors.Control
 			End If
 
-			If gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard Then
+			If gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
 				Me.optReportType0.Checked = True
 			Else
 				Me.optReportType1.Checked = True
 			End If
 
 			_folderValidationRequired = False
-			If gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeBuiltin Then
+			If gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin Then
 				tvwReports.HideSelection = True
 				cboReportCategory.Visible = False
 				tvwReports.Top = cboReportCategory.Top
@@ -358,7 +359,7 @@ Namespace ReportScheduling
 				tvwReports.Height = VB6.TwipsToPixelsY(VB6.PixelsToTwipsY(Me.FraBottomsep.Top) - VB6.PixelsToTwipsY(tvwReports.Top) - 1350)
 			End If
 
-			Me.Text = "Power Export - " & IIf(gTaskSettings.TaskType = DatabaseHelper.TaskType.TaskTypeStandard, "Standard Reports", "Built-in Reports")
+			Me.Text = "Power Export - " & IIf(gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, "Standard Reports", "Built-in Reports")
 			If gTaskSettings.Mode <> "Create" Then
 				Me.Text = Me.Text & " (" & gTaskSettings.TaskName & ")"
 			End If
@@ -373,7 +374,7 @@ Namespace ReportScheduling
 			' The wizard is moved onto its first real step by calling the Next handler directly
 			' once everything above is loaded.
 			Call GoToNextStep(Me.cmdNext, New System.EventArgs())
-			My.Forms.MainForm.msg.Text = ""
+			My.Forms.MainForm.MessageLabel.Text = ""
 		End Sub
 	End Class
 End Namespace

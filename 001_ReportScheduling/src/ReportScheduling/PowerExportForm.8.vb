@@ -23,7 +23,7 @@ Partial Friend Class PowerExportForm
         RowsInserted = False
         If ADConnectionManager.BackEndDatabase = 0 Then
             DBConn = CreateObject("ADODB.Connection")
-            IsConnected = DatabaseHelper.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            IsConnected = NTFSAuditorCommon.mGlob.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             TablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -35,7 +35,7 @@ Partial Friend Class PowerExportForm
         If IsConnected Then
             If ADConnectionManager.BackEndDatabase = 0 Then
                 RS = CreateObject("ADODB.Recordset")
-                RowsInserted = DatabaseHelper.OpenRecordSet(RS, "Select * from tblScheduledReports", DBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                RowsInserted = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, "Select * from tblScheduledReports", DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 RowsInserted = mGlob.OpenRecordsetEx(DBConn, RS, "Select * from [" & TablePrefix & "tblScheduledReports]")
             End If
@@ -50,18 +50,18 @@ Partial Friend Class PowerExportForm
                     TANode7.Checked = True
                     ' Passes a click with no button at 0,0 so each restored report runs through
                     ' the same path as a user click.
-                    Aysxh(tvwReports, New TreeNodeMouseClickEventArgs(TANode7, MouseButtons.None, 0, 0, 0))
+                    tvwReports_NodeMouseClick(tvwReports, New TreeNodeMouseClickEventArgs(TANode7, MouseButtons.None, 0, 0, 0))
                     RS.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(RS, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(DBConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)
             End If
@@ -265,17 +265,17 @@ Partial Friend Class PowerExportForm
         InternalTabName = DatabaseHelper.GetInternalTabNameFromDisplayTabName(TabName)
         If ADConnectionManager.BackEndDatabase = 0 Then
             DBConn = CreateObject("ADODB.Connection")
-            SQLQuery = "Select * from tblSchedules where [STab] = " & DatabaseHelper.Quotes(InternalTabName)
-            IsConnected = DatabaseHelper.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            SQLQuery = "Select * from tblSchedules where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(InternalTabName)
+            IsConnected = NTFSAuditorCommon.mGlob.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             If IsConnected Then
                 RS = CreateObject("ADODB.Recordset")
-                IsOpened = DatabaseHelper.OpenRecordSet(RS, SQLQuery, DBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                IsOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, SQLQuery, DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             TablePrefix = String.Empty
             TablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
-            SQLQuery = "Select * from [" & TablePrefix & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(InternalTabName)
+            SQLQuery = "Select * from [" & TablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(InternalTabName)
             If IsConnected Then
                 IsOpened = mGlob.OpenRecordsetEx(DBConn, RS, SQLQuery)
             End If
@@ -304,13 +304,13 @@ Partial Friend Class PowerExportForm
                     RS.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(RS, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(DBConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)
             End If
@@ -324,8 +324,8 @@ Partial Friend Class PowerExportForm
         Cursor.Current = Cursors.Default
     End Sub
 
-    Private Sub LoadReportHostRows(ByRef grdHosts As Object, ByRef TabName As String, ByRef ShowScanOption As Boolean, ByRef HostType As ReportConstants.ReportHostType)
-        Dim ListType As ReportConstants.HostListType
+    Private Sub LoadReportHostRows(ByRef grdHosts As Object, ByRef TabName As String, ByRef ShowScanOption As Boolean, ByRef HostType As NTFSAuditorCommon.mVariables.ReportHostTypeEnum)
+        Dim ListType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
         On Error GoTo ErrorHandler
         Dim InputOption As Short
         Dim ProfileName As String
@@ -339,9 +339,9 @@ Partial Friend Class PowerExportForm
         ' scan profile filled in by GetReportHostInputOption. Any other value leaves the grid as
         ' it is.
         If InputOption = 0 Then
-            If HostType = ReportConstants.ReportHostType.ReportHostTypeDomain Then
+            If HostType = NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeDomain Then
                 LoadDomainsIntoGrid(grdHosts, InternalTabName, ShowScanOption)
-            ElseIf HostType = ReportConstants.ReportHostType.ReportHostTypeComputer Then
+            ElseIf HostType = NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeComputer Then
                 LoadComputerRows(grdHosts, InternalTabName, ShowScanOption)
             End If
         ElseIf InputOption = 1 Then
@@ -358,7 +358,7 @@ ErrorHandler:
         Resume ExitHandler
     End Sub
 
-    Private Sub AddAppliedScanProfileRow(ByRef grdHosts As Object, ByRef TabName As String, ByRef ShowScanOption As Boolean, ByRef ProfileName As String, ByRef ListType As ReportConstants.HostListType)
+    Private Sub AddAppliedScanProfileRow(ByRef grdHosts As Object, ByRef TabName As String, ByRef ShowScanOption As Boolean, ByRef ProfileName As String, ByRef ListType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
         Cursor.Current = Cursors.WaitCursor
         DatabaseHelper.LockWindowUpdate(grdHosts.Handle.ToInt32())
         ' This always shows exactly one row, the profile name, under its own header.
@@ -383,15 +383,15 @@ ErrorHandler:
         If ADConnectionManager.BackEndDatabase = 0 Then
             DBConn = CreateObject("ADODB.Connection")
             ' TabName is used as given here, with no display-to-internal conversion.
-            SQLQuery = "Select * from tblSchedules where [STab] = " & DatabaseHelper.Quotes(TabName)
-            IsConnected = DatabaseHelper.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            SQLQuery = "Select * from tblSchedules where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(TabName)
+            IsConnected = NTFSAuditorCommon.mGlob.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             If IsConnected Then
                 RS = CreateObject("ADODB.Recordset")
-                IsOpened = DatabaseHelper.OpenRecordSet(RS, SQLQuery, DBConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                IsOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, SQLQuery, DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
-            SQLQuery = "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo") & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(TabName)
+            SQLQuery = "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo") & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(TabName)
             If IsConnected Then
                 IsOpened = mGlob.OpenRecordsetEx(DBConn, RS, SQLQuery)
             End If
@@ -410,13 +410,13 @@ ErrorHandler:
                     RS.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(RS, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(DBConn)
+                NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)
             End If

@@ -33,7 +33,7 @@ Friend Class ReportHostsForm
 	Public gstrReportTitle As String
 	Public gstrReportID As String
     Public gstrTaskName As String
-    Public gTaskType As DatabaseHelper.TaskType
+    Public gTaskType As NTFSAuditorCommon.mGlob.TaskTypeEnum
     Public gblnIsForSchdule As Boolean
     Public gCurrentAction As NTFSAuditorCommon.SearchInfo.PowerExportActionEnum
     ''' <summary>
@@ -41,7 +41,7 @@ Friend Class ReportHostsForm
     ''' </summary>
     Private mblnIsOnlyDomainReport As Boolean
     Private mblnIsActivated As Boolean
-    Private mObjectType As ReportConstants.ObjectType
+    Private mObjectType As NTFSAuditorCommon.mVariables.ObjectTypeEnum
     ''' <summary>
     ''' Title bar and border height in twips, measured in Load.
     ''' </summary>
@@ -80,7 +80,7 @@ Friend Class ReportHostsForm
         'Purpose: Loads group applied to report
 
         Dim nResult As Short
-        Dim objAppliedScanProfile As ReportConstants.HostListType
+        Dim objAppliedScanProfile As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
 
         Dim strFormula As String = String.Empty
 
@@ -100,7 +100,7 @@ Friend Class ReportHostsForm
         End If
     End Sub
 
-    Private Sub LoadAppliedScanProfileForReport(ByRef strReportID As String, ByRef strFormula As String, ByRef objAppliedScanProfile As ReportConstants.HostListType)
+    Private Sub LoadAppliedScanProfileForReport(ByRef strReportID As String, ByRef strFormula As String, ByRef objAppliedScanProfile As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
 
         'Purpose: Shows the scan profile applied to report
 
@@ -154,15 +154,15 @@ ErrHandler:
         Call DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
 
         If gblnIsForSchdule Then
-            strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
-            strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where TaskName=" & DatabaseHelper.Quotes(strTaskName) & " and [STab] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where TaskName=" & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
 
             To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = DatabaseHelper.OpenConnection(To2, strDBPath)
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
 
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
 
@@ -174,7 +174,7 @@ ErrHandler:
 
             If ADConnectionManager.BackEndDatabase = 0 Then
                 rsFillGroupDetail = CreateObject("ADODB.Recordset")
-                blnOpenRecordSet = DatabaseHelper.OpenRecordSet(rsFillGroupDetail, strSQLStatement, To2, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                blnOpenRecordSet = NTFSAuditorCommon.mGlob.OpenRecordSet(rsFillGroupDetail, strSQLStatement, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnOpenRecordSet = mGlob.OpenRecordsetEx(To2, rsFillGroupDetail, strSQLStatement)
             End If
@@ -203,7 +203,7 @@ ErrHandler:
                     Else
                         strDomainName = rsFillGroupDetail("Src Name").value
 
-                        If gTaskType = DatabaseHelper.TaskType.TaskTypeStandard Then
+                        If gTaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
 
                             strFolderDetailTableName = Mid(strReportID, 1, InStr(strReportID, "-") - 1)
                             strSearchFolderDetailTableName = Mid(strReportID, InStr(strReportID, "-") + 1)
@@ -235,16 +235,16 @@ ErrHandler:
                                     flg = True
 
                                     If gblnIsForSchdule Then
-                                        strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & DatabaseHelper.Quotes(strDomainName)
+                                        strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & NTFSAuditorCommon.mGlob.Quotes(strDomainName)
                                     Else
-                                        strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & DatabaseHelper.Quotes(strDomainName) & " and [TaskName]=" & DatabaseHelper.Quotes(strTaskName)
+                                        strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & NTFSAuditorCommon.mGlob.Quotes(strDomainName) & " and [TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(strTaskName)
                                     End If
 
                                     If ADConnectionManager.BackEndDatabase = 0 Then
                                         Rst = CreateObject("ADODB.Recordset")
                                         ' Host rows are read once front to back, so a forward-only
                                         ' read-only cursor is enough.
-                                        blnOpenRecordSetDomain = DatabaseHelper.OpenRecordSet(Rst, strSQLDomains, To2, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                                        blnOpenRecordSetDomain = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLDomains, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                                     Else
                                         blnOpenRecordSetDomain = mGlob.OpenRecordsetEx(To2, Rst, strSQLDomains)
                                     End If
@@ -264,7 +264,7 @@ ErrHandler:
                                         Loop
 
                                         If ADConnectionManager.BackEndDatabase = 0 Then
-                                            DatabaseHelper.CloseRecordset(Rst, True)
+                                            NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                                         Else
                                             DatabaseHelper.CloseRecordsetEx(Rst)
                                         End If
@@ -290,7 +290,7 @@ ErrHandler:
                 Loop
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(rsFillGroupDetail, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(rsFillGroupDetail, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rsFillGroupDetail)
                 End If
@@ -299,7 +299,7 @@ ErrHandler:
 
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
             End If
@@ -311,11 +311,11 @@ ErrHandler:
         ' (flg still False), which hides the second column.
         intCount = 2
 
-        If gTaskType = DatabaseHelper.TaskType.TaskTypeBuiltin Then
+        If gTaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin Then
             If mblnIsOnlyDomainReport Then
                 intCount = 1
             End If
-        ElseIf gTaskType = DatabaseHelper.TaskType.TaskTypeStandard Then
+        ElseIf gTaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard Then
             If flg = False Then
                 intCount = 1
             End If
@@ -361,7 +361,7 @@ ErrHandler:
         ' For built-in tasks the shared data handler's GStr_Tab is set to this report ID, and this
         ' dialog does not restore it. mblnIsOnlyDomainReport must be known before
         ' FillGroupDetailGrid picks the column count.
-        If gTaskType = DatabaseHelper.TaskType.TaskTypeBuiltin Then
+        If gTaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin Then
 
             oDocRpt = New NTFSAuditorManager.Reports
 
@@ -394,9 +394,9 @@ ErrHandler:
             End If
         End If
 
-        If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.NTFSAuditor Then
+        If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection Then
             LoadAppliedScanProfileForReport(dbPath, gstrTaskName, gblnIsForSchdule, gstrReportID, mblnIsOnlyDomainReport, strTableName)
-        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.FoldersAndFiles Then
+        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection Then
             GetFolderDetailsForReport(dbPath, gstrTaskName, gstrReportID, strTableName)
 
             ' The three flags map to the checkboxes below by position. blnShowOnlyLocalGroup sets
@@ -408,7 +408,7 @@ ErrHandler:
             chkHideIdenticalPermissions.CheckState = IIf(blnShowOnlyLocalGroup = True, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
             chkIncludeMembership.CheckState = IIf(blnIsTrusteesIncluded = True, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
             chkIncludeSid.CheckState = IIf(blnIsShowOnlyNetshareEnabled = True, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
-        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.UsersGroups Then
+        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection Then
             Call LoadAccountsForReport(dbPath, gstrTaskName, gstrReportID, strTableName)
         End If
 
@@ -434,11 +434,11 @@ ErrHandler:
         chkHideIdenticalPermissions.Enabled = False
 
         ' Needs the main form and its img16by16 list to be loaded.
-        chkHideIdenticalPermissions.Image = AppHost.AppContext.Forms.MainForm.img16by16.Images("checked")
+        chkHideIdenticalPermissions.Image = My.Forms.MainForm.img16by16.Images("checked")
 
-        If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.NTFSAuditor Then
+        If gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionDefaultHostSelection Then
             Me.Text = "Selected Servers/Domains"
-        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.FoldersAndFiles Then
+        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection Then
             Me.Text = "Selected shared folders"
 
 
@@ -446,9 +446,9 @@ ErrHandler:
             ' text.
             mObjectType = DatabaseHelper.GetPermReportObjectTypeForID(gstrReportID)
 
-            If mObjectType = ReportConstants.ObjectType.ObjectTypeFolders Then
+            If mObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders Then
                 lblHideIdenticalPerm.Text = "&Do not display folders that have the same permissions as the parent folder"
-            ElseIf mObjectType = ReportConstants.ObjectType.ObjectTypeFiles Then
+            ElseIf mObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles Then
                 lblHideIdenticalPerm.Text = "&Do not display files that have the same permissions as the parent folder"
             End If
 
@@ -461,7 +461,7 @@ ErrHandler:
             Me.Height = VB6.TwipsToPixelsY(VB6.PixelsToTwipsY(cmdClose.Top) + VB6.PixelsToTwipsY(cmdClose.Height) + mintExtraHeight + 60)
 
 
-        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.UsersGroups Then
+        ElseIf gCurrentAction = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExportActionUserAndGroupSelection Then
             Me.Text = "Selected user/group accounts"
         End If
 
@@ -527,15 +527,15 @@ ErrHandler:
 
         ' A Nothing or blank task name filters on report ID alone.
         If Len(Trim(strTaskName)) <> 0 Then
-            strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
 
-            strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
             To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = DatabaseHelper.OpenConnection(To2, strDBPath)
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
 
             CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
@@ -545,7 +545,7 @@ ErrHandler:
 
             If ADConnectionManager.BackEndDatabase = 0 Then
                 Rst = CreateObject("ADODB.Recordset")
-                blnOpenRecordSetAccount = DatabaseHelper.OpenRecordSet(Rst, strSQLAccount, To2, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLAccount, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(To2, Rst, strSQLAccount)
             End If
@@ -559,14 +559,14 @@ ErrHandler:
                     Rst.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(Rst, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(Rst)
                 End If
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
             End If
@@ -592,16 +592,16 @@ ErrHandler:
         Call DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
 
         If Len(Trim(strTaskName)) <> 0 Then
-            strSQLFolders = "Select [Folder Path],[Folder Level], [Include subFolders] from [" & strTableName & "tblSharedFoldersList] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName) & " And [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLFolders = "Select [Folder Path],[Folder Level], [Include subFolders] from [" & strTableName & "tblSharedFoldersList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         Else
 
-            strSQLFolders = "Select [Folder Path],[Folder Level], [Include subFolders] from [" & strTableName & "tblSharedFoldersList] where [ReportID] = " & DatabaseHelper.Quotes(strReportID)
+            strSQLFolders = "Select [Folder Path],[Folder Level], [Include subFolders] from [" & strTableName & "tblSharedFoldersList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
 
         If ADConnectionManager.BackEndDatabase = 0 Then
             To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = DatabaseHelper.OpenConnection(To2, strDBPath)
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
 
             CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
@@ -610,7 +610,7 @@ ErrHandler:
         If CntConnectionID Then
             If ADConnectionManager.BackEndDatabase = 0 Then
                 Rst = CreateObject("ADODB.Recordset")
-                blnOpenRecordSetAccount = DatabaseHelper.OpenRecordSet(Rst, strSQLFolders, To2, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+                blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLFolders, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(To2, Rst, strSQLFolders)
             End If
@@ -645,14 +645,14 @@ ErrHandler:
                     Rst.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
-                    DatabaseHelper.CloseRecordset(Rst, True)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(Rst)
                 End If
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
-                DatabaseHelper.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
             End If
