@@ -113,6 +113,32 @@ Public Class UninstallTests
     End Sub
 
     <Fact>
+    Public Sub UninstallAndCleanUp_OnSqlServer_DeletesTheTasksTheDatabaseNames_AndDropsTheProductDatabases()
+        Dim sqlFolder As String = Path.Combine(root, "sql")
+        previous("SECURITY_SQLSERVER_FOLDER") = Environment.GetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER")
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", sqlFolder)
+        Directory.CreateDirectory(sqlFolder)
+        System.IO.File.WriteAllText(Path.Combine(dataFolder, "Settings", "SQLServerDetails.xml"),
+            "<DATABASEPROFILE><Database_x0020_Details><DATABASE>SQL</DATABASE><Iswindows>True</Iswindows><SQLServerName>.</SQLServerName><SQLServerUserName /></Database_x0020_Details></DATABASEPROFILE>")
+        Dim taskDb As String = Path.Combine(sqlFolder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db")
+        Dim tempDb As String = Path.Combine(sqlFolder, "NTFSSecurityAuditortmpSchduleInfo-" & Environment.MachineName & ".db")
+        Using cn As New SqliteConnection("Data Source=" & taskDb)
+            cn.Open()
+            Using cmd As New SqliteCommand("CREATE TABLE InfotblScheduleMain (TaskName TEXT, TaskType TEXT); INSERT INTO InfotblScheduleMain VALUES ('Monthly', 'Standard')", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        System.IO.File.WriteAllBytes(tempDb, New Byte() {})
+        Dim scheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
+        scheduler.AddTask("Monthly")
+        scheduler.SaveTask()
+        WalkWizard(cleanUp:=True)
+        Assert.Equal(New String() {"Busy.job", "Other product's task.job"}, Tasks())
+        Assert.False(System.IO.File.Exists(taskDb), "the task database was not dropped")
+        Assert.False(System.IO.File.Exists(tempDb), "the temporary schedule database was not dropped")
+    End Sub
+
+    <Fact>
     Public Sub Uninstall_KeepsTasksAndDataFiles_AndRunsTheUninstaller()
         WalkWizard(cleanUp:=False)
         Assert.Equal(3, Tasks().Length)
