@@ -53,7 +53,7 @@ Public Class UninstallTests
         Next
         scheduler.SaveTask()
         ' "Busy" is running: a process runs the task's program with its name.
-        runningTask = Process.Start(New ProcessStartInfo("bash", "-c ""sleep 120; true"" " & taskApp & " Busy") With {.UseShellExecute = False})
+        runningTask = Process.Start(New ProcessStartInfo("tail", "-f /dev/null " & taskApp & " Busy") With {.UseShellExecute = False, .RedirectStandardError = True})
         Assert.True(ProfileManagment.AddProfile("CORP\alice", "secret"))
     End Sub
 
