@@ -443,6 +443,29 @@ Public Module Shell32
         Return 1
     End Function
 
+    ''' <summary>
+    ''' Message 5 (ABM_GETTASKBARPOS): pData.rc gets the desktop panel's bounds, the strip of the primary
+    ''' screen below its working area (empty when the screen has none); 1. Other messages: 0.
+    ''' </summary>
+    Public Function SHAppBarMessage(ByVal dwMessage As Integer, ByRef pData As Object) As Integer
+        If dwMessage <> 5 Then Return 0
+        Dim bounds As Rectangle = Screen.PrimaryScreen.Bounds, work As Rectangle = Screen.PrimaryScreen.WorkingArea
+        Dim t As Type = pData.GetType()
+        Dim p As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(t))
+        Try
+            Marshal.StructureToPtr(pData, p, False)
+            Dim rcOffset As Integer = Marshal.OffsetOf(t, "rc").ToInt32()
+            Dim values() As Integer = {bounds.Left, Math.Min(work.Bottom, bounds.Bottom), bounds.Right, bounds.Bottom}
+            For i As Integer = 0 To 3
+                Marshal.WriteInt32(p, rcOffset + 4 * i, values(i))
+            Next
+            pData = Marshal.PtrToStructure(p, t)
+        Finally
+            Marshal.FreeHGlobal(p)
+        End Try
+        Return 1
+    End Function
+
     ''' <summary>ole32's CoTaskMemFree for a token of SHBrowseForFolder.</summary>
     Public Sub CoTaskMemFree(ByVal hMem As Integer)
         SyncLock _picked
