@@ -260,9 +260,19 @@ Public Module NetworkHost
         isGroupAccount = name <> ""
         If name <> "" Then Return True
         Dim a As XElement = FindAccountBySid(sid)
-        If a Is Nothing Then Return False
-        name = Attr(a, "name") : authority = AuthorityOf(a) : isGroupAccount = IsGroup(a)
+        If a IsNot Nothing Then
+            name = Attr(a, "name") : authority = AuthorityOf(a) : isGroupAccount = IsGroup(a)
+            Return True
+        End If
+        Dim c As XElement = FindComputerBySid(sid)
+        If c Is Nothing Then Return False
+        name = Attr(c, "name") & "$" : authority = Attr(DomainOf(c), "name") : isGroupAccount = False
         Return True
+    End Function
+
+    ''' <summary>A computer by the SID of its machine account (the sid attribute of Computer).</summary>
+    Public Function FindComputerBySid(ByVal sid As String) As XElement
+        Return Computers().FirstOrDefault(Function(c) Same(Attr(c, "sid"), sid))
     End Function
 
     ''' <summary>An account by "AUTHORITY\name" or by a bare name (searched in the given domain or computer first).</summary>
@@ -283,6 +293,7 @@ Public Module NetworkHost
         Dim a As XElement = FindAccount(accountName, context)
         If a IsNot Nothing Then Return Attr(a, "sid")
         Dim n As String = accountName.Substring(accountName.IndexOf("\"c) + 1)
+        If n.EndsWith("$") AndAlso FindComputer(n.TrimEnd("$"c)) IsNot Nothing Then Return Attr(FindComputer(n.TrimEnd("$"c)), "sid")
         For Each sid As String In New String() {"S-1-1-0", "S-1-3-0", "S-1-5-18", "S-1-5-11", "S-1-5-32-544", "S-1-5-32-545", "S-1-5-32-546", "S-1-5-32-547", "S-1-5-32-551"}
             Dim auth As String = ""
             If Same(WellKnown(sid, auth), n) Then Return sid

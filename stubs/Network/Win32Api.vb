@@ -217,7 +217,7 @@ Public Module Advapi32
     Private Function NameUse(ByVal sid As String, ByVal isGroupAccount As Boolean) As Integer
         Dim a As XElement = NetworkHost.FindAccountBySid(sid)
         If sid.StartsWith("S-1-5-32-") Then Return 4
-        If a Is Nothing Then Return 5
+        If a Is Nothing Then Return If(NetworkHost.FindComputerBySid(sid) Is Nothing, 5, 1)
         If Not isGroupAccount Then Return 1
         Return If(NTFSSecurityAuditorSupport.ARKInfo.AccountType(a, True) = "Local Group", 4, 2)
     End Function
