@@ -261,7 +261,8 @@ Public Class DirectoryEntry
         Dim crossRef As LdapEntry = CrossRefOf(conn, nc)
         values("defaultnamingcontext") = New Object() {nc}
         If crossRef IsNot Nothing Then
-            Dim configuration As String = crossRef.DN.Substring(crossRef.DN.IndexOf(","c) + 1)
+            Dim configuration As String = AdDn(crossRef.DN)
+            configuration = configuration.Substring(configuration.IndexOf(","c) + 1)
             configuration = configuration.Substring(configuration.IndexOf(","c) + 1)
             values("configurationnamingcontext") = New Object() {configuration}
             values("rootdomainnamingcontext") = New Object() {configuration.Substring(configuration.IndexOf(","c) + 1)}
