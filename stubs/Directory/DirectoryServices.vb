@@ -7,6 +7,7 @@
 ' name System.DirectoryServices.DirectoryEntry/DirectorySearcher in full.
 ' SECURITY_LDAP_SERVER (host:port) is the directory server that every LDAP path's host (a domain
 ' controller or domain name of the sample network, or none) reaches; unset, the path's own host.
+' Of the WinNT provider only the root's children are answered: the domains of the network file.
 Imports System.Collections.Specialized
 Imports System.Runtime.InteropServices
 Imports Novell.Directory.Ldap
@@ -81,11 +82,19 @@ Public Class DirectoryEntry
         End Get
     End Property
 
+    ''' <summary>"WinNT" for the paths of the NT provider, of which only the domains of the network are answered.</summary>
+    Friend ReadOnly Property Provider As String
+        Get
+            Dim p As String = If(Path, "")
+            Dim i As Integer = p.IndexOf(":", StringComparison.Ordinal)
+            Return If(i < 0, p, p.Substring(0, i)).ToUpperInvariant()
+        End Get
+    End Property
+
     Private Function AfterProvider() As String
         Dim p As String = If(Path, "")
         Dim i As Integer = p.IndexOf("://", StringComparison.Ordinal)
-        Dim provider As String = If(i < 0, p.TrimEnd(":"c), p.Substring(0, i))
-        If Not provider.Equals("LDAP", StringComparison.OrdinalIgnoreCase) AndAlso Not provider.Equals("GC", StringComparison.OrdinalIgnoreCase) Then
+        If Provider <> "LDAP" AndAlso Provider <> "GC" AndAlso Provider <> "WINNT" Then
             Throw New COMException("Unknown error (0x80005000)", &H80005000)
         End If
         Return If(i < 0, "", p.Substring(i + 3))
@@ -100,6 +109,7 @@ Public Class DirectoryEntry
 #Region "Connection"
     ''' <summary>A connection to the directory server, bound as Username (anonymous without one).</summary>
     Friend Function Connect() As LdapConnection
+        If Provider = "WINNT" Then Throw New COMException("Unknown error (0x80005000)", &H80005000)
         Dim server As String = Environment.GetEnvironmentVariable(ServerVariable)
         If String.IsNullOrEmpty(server) Then server = If(Host = "", "localhost", Host)
         Dim port As Integer = 389
@@ -304,6 +314,7 @@ Public Class DirectoryEntry
     ''' <summary>The RDN ("CN=Users").</summary>
     Public ReadOnly Property Name As String
         Get
+            If Provider = "WINNT" Then Return AfterProvider().Split("/"c).Last()
             Dim values As Dictionary(Of String, Object()) = Load(New String() {"1.1"})
             If IsRootDse Then Return "RootDSE"
             Return CStr(values("distinguishedname")(0)).Split(","c)(0)
@@ -313,14 +324,18 @@ Public Class DirectoryEntry
     ''' <summary>The most specific object class.</summary>
     Public ReadOnly Property SchemaClassName As String
         Get
+            If Provider = "WINNT" AndAlso WindowsNetwork.NetworkHost.FindDomain(Name) IsNot Nothing Then Return "Domain"
             Dim classes As Object() = Load(New String() {"objectClass"})("objectclass")
             Return CStr(classes(classes.Length - 1))
         End Get
     End Property
 
-    ''' <summary>The objects one level below.</summary>
+    ''' <summary>The objects one level below (of "WinNT:", the domains of the network).</summary>
     Public ReadOnly Property Children As IEnumerable(Of DirectoryEntry)
         Get
+            If Provider = "WINNT" AndAlso AfterProvider() = "" Then
+                Return WindowsNetwork.NetworkHost.Domains().Select(Function(d) New DirectoryEntry("WinNT://" & d.Attribute("name").Value, Username, Password)).ToList()
+            End If
             Dim searcher As New DirectorySearcher(Me) With {.SearchScope = SDS.SearchScope.OneLevel}
             searcher.PropertiesToLoad.Add("1.1")
             Return searcher.FindAll().Cast(Of SearchResult)().Select(Function(r) r.GetDirectoryEntry()).ToList()
