@@ -334,7 +334,7 @@ Partial Public Class BuiltinReports
         Dim strParentPermission As String = String.Empty
         Try
             'Get The acl (access control list items as collection of rules)
-            objFileSecurity = File.GetAccessControl(strFilePath)
+            objFileSecurity = NetworkHost.GetFileSecurity(strFilePath)
             '' get the access rules from the method call, we now have all the users access on this given file
             objRules = objFileSecurity.GetAccessRules(True, True, GetType(SecurityIdentifier))
             '' GET THE USER ACCOUNT NAME WHICH IS GROUP OR USER NAME
@@ -373,7 +373,7 @@ Partial Public Class BuiltinReports
             End If
             '' ONLY ADD THE CURRENT ACE TO OUR LIST IF THE CURRENT ACE IS DIFFERENT FROM PARENT ACE
             If IsEqualACE_File(strFilePath) = False Then
-                If StoreBasicFolderProperties(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
+                If SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
                     '' check whether the current traversed item is a file , if so add it to list of file permissions
                     If strObjectType = TYPE_FILE Then
                         Call dt(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
@@ -388,8 +388,8 @@ Partial Public Class BuiltinReports
                     strParentPermission = SAME_AS_PARENT
                     strInherited = YES
                     ' The result of ea is not checked here, so dy runs whether or not ea succeeds.
-                    StoreBasicFolderProperties(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
-                    StoreFolderSecuritywithDataBase(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
+                    SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
+                    StoreSearchBasicPermission(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
                 End If
             End If
         Catch ex As Exception
@@ -424,6 +424,7 @@ Partial Public Class BuiltinReports
         Try
             '' Change the share folder to Global variable
             ax = strShareFolder
+            Me.strShareFolder = strShareFolder
             SetReportsRichTextInfo(ax, ax, "")
             ' The share root is always processed first, whatever the sub folder level.
             GetFileListedPermission(strHostName, ax, blnHideIdenticalPermissions)

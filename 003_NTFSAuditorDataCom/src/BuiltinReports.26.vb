@@ -12,9 +12,6 @@ Partial Public Class BuiltinReports
     Private m_strStartFolderPath As String
     Private m_strShareName As String
     Private m_strParentFolderPath As String
-    ''' <summary>
-    ''' Reloaded for every share folder before it is searched.
-    ''' </summary>
     Private Dictionary_user_perm_dicts As Dictionary(Of String, List(Of String))
 #End Region
     ''With permisions seleted search for matching permissions of these users and their corresponding groups
@@ -307,8 +304,8 @@ Partial Public Class BuiltinReports
             Cursor.Current = Cursors.Arrow
 
             ' The table names are kept in fields for the helpers that build report rows.
-            m_strShareName = strTableName1
-            m_strParentFolderPath = strTableName2
+            strMainTableName = strTableName1
+            MtFKiZ = strTableName2
             Dim i As Integer = 0
             ' The index runs from 0 to GetUpperBound(0) - 1. For an array with upper bound 3,
             ' indexes 0, 1 and 2 are visited.
@@ -335,7 +332,7 @@ Partial Public Class BuiltinReports
 
                     End If
 
-                    Dictionary_user_perm_dicts = GetAccountsToSearch(ReportName)
+                    bh = GetAccountsToSearch(ReportName)
                     ' The server name comes from this folder's UNC path, not from
                     ' AssignedServerName.
                     SearchSubFolderAuditPermissions(strCurrentServerName, varShareFoldersList(i), varEnumShareFolderslevel(i), varSubFolderlevelList(i), blnHideIdenticalPermissons, varShareDomainList(i))
@@ -371,6 +368,7 @@ Partial Public Class BuiltinReports
 
             ' Stored in a field because the helpers called below read the start path from it.
             m_strStartFolderPath = strFolderPath
+            strShareFolder = strFolderPath
 
             SetReportsRichTextInfo(strFolderPath, m_strStartFolderPath, "")
 
@@ -438,7 +436,7 @@ Partial Public Class BuiltinReports
             ' Reading the Audit section reads the SACL, which Windows allows only when the caller
             ' holds the security privilege. Without it the call throws, and the error is logged
             ' below.
-            objSecurity = System.IO.Directory.GetAccessControl(strFolderpath, AccessControlSections.Audit Or AccessControlSections.Owner)
+            objSecurity = NetworkHost.GetDirectorySecurity(strFolderpath, AccessControlSections.Audit Or AccessControlSections.Owner)
             ' Both explicit and inherited rules are returned, with identities as SIDs rather than
             ' account names.
             AP = objSecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
@@ -463,7 +461,7 @@ Partial Public Class BuiltinReports
             End If
 
             If IsEqualACEForAudit(strFolderpath) = False Then
-                If StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", "") = True Then
+                If SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", "") = True Then
                     SeperateBasicandSpecialPermFromAceListForFolder(strShareName, strShareFolderName, strFolderpath, strServerName, ExisitingNTFSServerName)
                 End If
             Else
@@ -473,8 +471,8 @@ Partial Public Class BuiltinReports
                     ChildFolderObjectType = SAME_AS_PARENT
                     strIdentity = SAME_AS_PARENT
                     strACLFlags = YES
-                    StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", strIdentity)
-                    StoreFolderSecuritywithDataBase(strIdentity, strShareName, strShareFolderName, strFolderpath, strServerName, ChildFolderObjectType, "", "", strACLFlags, TYPE_FOLDER)
+                    SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", strIdentity)
+                    StoreSearchBasicPermission(strIdentity, strShareName, strShareFolderName, strFolderpath, strServerName, ChildFolderObjectType, "", "", strACLFlags, TYPE_FOLDER)
 
                 End If
 

@@ -342,6 +342,7 @@ Partial Public Class BuiltinReports
         Dim strDomainName As String = String.Empty
         Try
             ax = strShareFolderPAth
+            strShareFolder = strShareFolderPAth
             SetReportsRichTextInfo(ax, ax, "")
             GetSharefolderPermissions(strServerName, ax, blnHideIdenticalPermissons)
             ' Only 0 takes this path. Any other value, negative included, collects folders with
@@ -396,7 +397,7 @@ Partial Public Class BuiltinReports
         Try
             ' Reading the Audit section needs the caller to hold SeSecurityPrivilege. Without it
             ' the call throws and only a log entry is written for this path.
-            FSsecurity = File.GetAccessControl(strShareFolderPAth, AccessControlSections.Audit Or AccessControlSections.Owner)
+            FSsecurity = NetworkHost.GetFileSecurity(strShareFolderPAth, AccessControlSections.Audit Or AccessControlSections.Owner)
             ' True, True returns both explicit and inherited rules, with identities as SIDs rather
             ' than account names.
             objFileAccesscontrol = FSsecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
@@ -426,7 +427,7 @@ Partial Public Class BuiltinReports
 
             If Not IsEqualACEForAudit(strShareFolderPAth) Then
 
-                If StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
+                If SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
                     If strFolderType = TYPE_FILE Then
                         SeperateBasicandSpecialPermFromAceFileListForFile(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
                     Else
@@ -443,8 +444,8 @@ Partial Public Class BuiltinReports
                     strFoldersAllowInheritedAccessRight = SAME_AS_PARENT
                     strFoldersNOTInheritedAccessRight = SAME_AS_PARENT
                     strInheritedFrom = YES
-                    StoreBasicFolderProperties(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
-                    StoreFolderSecuritywithDataBase(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
+                    SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
+                    StoreSearchBasicPermission(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
                 End If
 
             End If

@@ -85,7 +85,7 @@ Public Class frmAccLoadDlg
     Private Sub frmAccLoadDlg_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) _
                 Handles MyBase.Load
         Try
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = CommonComponents.EnumerationModes.ePowerEnumerator Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 AddDomainsButton.Visible = True
             Else
                 AddDomainsButton.Visible = False
@@ -115,10 +115,10 @@ Public Class frmAccLoadDlg
         Else
             'if the node is wks root then the first child of the wksroot will be a place holder node
             If Node.FirstNode.ImageKey = "torch" Then
-                MainForm.msg.Text = "Searching servers in '" & Node.Text & "' domain..."
+                MainForm.MessageLabel.Text = "Searching servers in '" & Node.Text & "' domain..."
                 DatabaseHelper.FillTreeWithComputersEXForShares(tvwUserListServers, Node, False, "unchecked", "", True)
                 Application.DoEvents()
-                MainForm.msg.Text = ""
+                MainForm.MessageLabel.Text = ""
 
                 If Node.Checked = True AndAlso (Node.Checked = True Or Node.Checked = False) Then
                     blnSkipExpand = False
@@ -135,7 +135,7 @@ Public Class frmAccLoadDlg
                 End If
                 'if the node is a server or a workstation
                 'call the collect function
-                MainForm.msg.Text = "Searching shares inServers/Workstations '" & Node.Text & "' ..."
+                MainForm.MessageLabel.Text = "Searching shares inServers/Workstations '" & Node.Text & "' ..."
                 If Node.Tag = "server" Then
 
                     Dim strServerToSend As String
@@ -152,7 +152,7 @@ Public Class frmAccLoadDlg
                                 Me.ReferenceTreeNode = Node
                                 Me.ISScanProfile = False
 
-                                Me.AddDCAllAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
+                                Me.AddDCAllAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
                             Else
                                 Dim wksDC As String = String.Empty
                                 If Not Node.Parent.Parent Is Nothing Then wksDC = Node.Parent.Parent.Text
@@ -161,7 +161,7 @@ Public Class frmAccLoadDlg
                                 Me.ReferenceTreeNode = Node
                                 Me.ISScanProfile = False
 
-                                Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
+                                Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
                             End If
                         ElseIf Node.Parent.Tag = "WKC" Then
                             Dim strWKC As String = String.Empty
@@ -173,14 +173,14 @@ Public Class frmAccLoadDlg
                             Me.ReferenceTreeNode = Node
                             Me.ISScanProfile = False
 
-                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
+                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), False)
                         End If
 
                     End If
 
                 End If
                 System.Windows.Forms.Application.DoEvents()
-                MainForm.msg.Text = ""
+                MainForm.MessageLabel.Text = ""
             End If
 
             If Node.Tag = "scanserver" Then
@@ -189,7 +189,7 @@ Public Class frmAccLoadDlg
                 End If
                 'if the node is a server or a workstation
                 'call the collect function
-                MainForm.msg.Text = "Searching shares inServers/Workstations '" & Node.Text & "' ..."
+                MainForm.MessageLabel.Text = "Searching shares inServers/Workstations '" & Node.Text & "' ..."
                 If Node.Tag = "scanserver" Then
                     Dim strServerToSend As String
                     Dim strDCToSend As String
@@ -205,7 +205,7 @@ Public Class frmAccLoadDlg
                                 Me.ReferenceTreeNode = Node
                                 Me.ISScanProfile = True
 
-                                Me.AddDCAllAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                Me.AddDCAllAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                             Else
                                 Dim wksDC As String = String.Empty
                                 If Not Node.Parent Is Nothing Then wksDC = Node.Parent.Text
@@ -214,7 +214,7 @@ Public Class frmAccLoadDlg
                                 Me.ReferenceTreeNode = Node
                                 Me.ISScanProfile = True
 
-                                Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                             End If
                         ElseIf Node.Parent.Tag = "WKC" Then
                             strWKC = String.Empty
@@ -225,7 +225,7 @@ Public Class frmAccLoadDlg
                             Me.ServerName = strServerToSend
                             Me.ReferenceTreeNode = Node
                             Me.ISScanProfile = True
-                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                         Else
                             strWKC = String.Empty
                             If Not Node.Parent Is Nothing Then
@@ -235,7 +235,7 @@ Public Class frmAccLoadDlg
                             Me.ServerName = strServerToSend
                             Me.ReferenceTreeNode = Node
                             Me.ISScanProfile = True
-                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                            Me.AddAllWksAccountsListToListView(Node, strServerToSend, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                         End If
                     End If
                 End If
@@ -244,7 +244,7 @@ Public Class frmAccLoadDlg
                     TraverseEachServerNodeAndEnumerateUsers(Node)
                 End If
                 System.Windows.Forms.Application.DoEvents()
-                MainForm.msg.Text = ""
+                MainForm.MessageLabel.Text = ""
             End If
         End If
 
@@ -397,11 +397,11 @@ Public Class frmAccLoadDlg
             oEnumerator = New Enumerator
             oEnumerator.GObj_DataHandler = GObj_DataHandler
 
-            oEnumerator.ConnectionMGRObject = ReportConstants.gobjConnectionMGR
+            oEnumerator.ConnectionMGRObject = NTFSAuditorCommon.mVariables.gobjConnectionMGR
             oEnumerator.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32()
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
             Dim strUserName As String = String.Empty
@@ -436,9 +436,9 @@ Public Class frmAccLoadDlg
                 Case "AddItems"
                     AddAllItems()
                 Case "AddAllDCAccounts"
-                    Me.AddDCAllAccountsListToListView(Me.ReferenceTreeNode, Me.ServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), Me.ISScanProfile)
+                    Me.AddDCAllAccountsListToListView(Me.ReferenceTreeNode, Me.ServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), Me.ISScanProfile)
                 Case "AddAllWKAccounts"
-                    Me.AddAllWksAccountsListToListView(Me.ReferenceTreeNode, Me.ServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), Me.ISScanProfile)
+                    Me.AddAllWksAccountsListToListView(Me.ReferenceTreeNode, Me.ServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), Me.ISScanProfile)
 
 
             End Select
@@ -487,17 +487,17 @@ Public Class frmAccLoadDlg
         Dim objADORecObject As Object
         objADOConObject = Nothing
         objADORecObject = Nothing
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
-            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
-            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objADOConObject = CreateObject("ADODB.Connection")
             objADORecObject = CreateObject("ADODB.Recordset")
 
             If OpenConnection(objADOConObject, strDBName) Then
-                If OpenRecordSet(objADORecObject, strSelectQuery, objADOConObject, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
+                If OpenRecordSet(objADORecObject, strSelectQuery, objADOConObject, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     Do While objADORecObject.EOF = False
                         If IsCancel Then Exit Do
                         Me.objStatusUpdater.OnProcessStatusUpdate("Loading account: " & objADORecObject("Account Name").value.ToString)
@@ -511,7 +511,7 @@ Public Class frmAccLoadDlg
             End If
 
             CloseConnection(objADOConObject)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             If OpenDBConnectionEx(objADOConObject, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConObject, objADORecObject, strSelectQuery) Then
@@ -556,17 +556,17 @@ Public Class frmAccLoadDlg
         objADOConObject = Nothing
         objADORecObject = Nothing
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
-            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
-            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+            strSelectQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objADOConObject = CreateObject("ADODB.Connection")
             objADORecObject = CreateObject("ADODB.Recordset")
 
             If OpenConnection(objADOConObject, strDBName) Then
-                If OpenRecordSet(objADORecObject, strSelectQuery, objADOConObject, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
+                If OpenRecordSet(objADORecObject, strSelectQuery, objADOConObject, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     Do While objADORecObject.EOF = False
                         If IsCancel Then Exit Do
                         Me.objStatusUpdater.OnProcessStatusUpdate("Loading account: " & objADORecObject("Account Name").value.ToString)
@@ -580,7 +580,7 @@ Public Class frmAccLoadDlg
             End If
 
             CloseConnection(objADOConObject)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             If OpenDBConnectionEx(objADOConObject, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConObject, objADORecObject, strSelectQuery) Then
@@ -633,9 +633,9 @@ Public Class frmAccLoadDlg
             strUserNames(iIndex) = strUserName
             strPasswords(iIndex) = strPassword
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
             oEnumerator.Collect(strDomainNames, strUserNames, strPasswords, blnIsProfile)
@@ -659,9 +659,9 @@ Public Class frmAccLoadDlg
         Dim objSQLDataAdapter As SqlDataAdapter
         Dim strSelectQuery As String = String.Empty
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strSelectQuery = "Select [Account Name],[Account Type],[ServerName] as [Server Name] from [tblDCAllAccounts] where [ServerName] in  (" + strServerName + ")"
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             strSelectQuery = "Select [Account Name],[Account Type],[ServerName] as [Server Name]  from [" + strDBName + "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] in  (" + strServerName + ")"
         End If
 
@@ -674,9 +674,9 @@ Public Class frmAccLoadDlg
         Else
             objgrdview.DataSource = Nothing
         End If
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
-            If DatabaseHelper.OpenOLEDBConnection(objOLEConnection, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objOLEConnection, strDBName) Then
                 objOleDBDataAdapter = New OleDb.OleDbDataAdapter(strSelectQuery, objOLEConnection)
                 objDataSet = New DataSet()
                 objOleDBDataAdapter.Fill(objDataSet, "ResultTable")
@@ -686,9 +686,9 @@ Public Class frmAccLoadDlg
                 End If
                 objgrdview.DataSource = objDataSet.Tables("ResultTable")
             End If
-            DatabaseHelper.CloseOLEDBConnection(objOLEConnection)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objOLEConnection)
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eSQLServer Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
 
             If DatabaseHelper.OpenSQLConnection(objSQLConnection, "") Then
@@ -716,7 +716,7 @@ Public Class frmAccLoadDlg
 
 
     Private Sub optMode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = CommonComponents.EnumerationModes.ePowerEnumerator Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             Dim strDomainNames As String = ""
             Dim realcall As Boolean = False
             NTFSAuditorCommon.ADConnectionManager.GetBindingOptions(strDomainNames, realcall, Nothing)
@@ -805,7 +805,7 @@ Public Class frmAccLoadDlg
     Private Sub cboHostOption_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Try
             tvwUserListServers.Nodes.Clear()
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = CommonComponents.EnumerationModes.ePowerEnumerator Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 AddDomainsButton.Visible = True
             Else
                 AddDomainsButton.Visible = False
@@ -816,7 +816,7 @@ Public Class frmAccLoadDlg
     End Sub
 
     Private Sub cmdAddRoot_Click(sender As Object, e As EventArgs) Handles AddDomainsButton.Click
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = CommonComponents.EnumerationModes.ePowerEnumerator Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             Dim strDomainNames As String = ""
             Dim realcall As Boolean = False
             NTFSAuditorCommon.ADConnectionManager.GetBindingOptions(strDomainNames, realcall, Nothing)
@@ -842,7 +842,7 @@ Public Class frmAccLoadDlg
                                     CollectAllUserAndGroupAccounts(Me.strServerName, strDC, False)
                                     Me.ReferenceTreeNode = ChildTN
                                     Me.ISScanProfile = True
-                                    Me.AddDCAllAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                    Me.AddDCAllAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                                 Else
                                     strWKC = String.Empty
                                     If Not ChildTN.Parent Is Nothing Then
@@ -852,7 +852,7 @@ Public Class frmAccLoadDlg
                                     Me.ServerName = Me.strServerName
                                     Me.ReferenceTreeNode = ChildTN
 
-                                    Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                    Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                                 End If
 
                             ElseIf ChildTN.Parent.Tag = "WKC" Then
@@ -864,7 +864,7 @@ Public Class frmAccLoadDlg
                                 CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                                 Me.ServerName = Me.strServerName
                                 Me.ReferenceTreeNode = ChildTN
-                                Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                             Else
                                 strWKC = String.Empty
                                 If Not ChildTN.Parent Is Nothing Then
@@ -873,7 +873,7 @@ Public Class frmAccLoadDlg
                                 CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                                 Me.ServerName = Me.strServerName
                                 Me.ReferenceTreeNode = ChildTN
-                                Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                                Me.AddAllWksAccountsListToListView(ChildTN, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
 
                             End If
                         End If
@@ -898,7 +898,7 @@ Public Class frmAccLoadDlg
                         Me.ServerName = Me.strServerName
                         CollectAllUserAndGroupAccounts(Me.strServerName, strDC, False)
                         Me.ReferenceTreeNode = SubNode
-                        Me.AddDCAllAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                        Me.AddDCAllAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                     Else
                         strWKC = String.Empty
                         If Not SubNode.Parent Is Nothing Then
@@ -907,7 +907,7 @@ Public Class frmAccLoadDlg
                         CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                         Me.ServerName = Me.strServerName
                         Me.ReferenceTreeNode = SubNode
-                        Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                        Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                     End If
                 ElseIf SubNode.Parent.Tag = "WKC" Then
                     strWKC = String.Empty
@@ -917,7 +917,7 @@ Public Class frmAccLoadDlg
                     CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                     Me.ServerName = Me.strServerName
                     Me.ReferenceTreeNode = SubNode
-                    Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                    Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                 Else
                     strWKC = String.Empty
                     If Not SubNode.Parent Is Nothing Then
@@ -926,7 +926,7 @@ Public Class frmAccLoadDlg
                     CollectAllPrincipalAccounts(strWKC, Me.strServerName, False)
                     Me.ServerName = Me.strServerName
                     Me.ReferenceTreeNode = SubNode
-                    Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = CommonComponents.BackEndType.eMSAccess, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
+                    Me.AddAllWksAccountsListToListView(SubNode, Me.strServerName, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), True)
                 End If
             End If
         End If

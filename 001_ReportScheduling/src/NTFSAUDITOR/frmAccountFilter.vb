@@ -77,7 +77,7 @@ Public Class frmAccountFilter
             StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
             ObjEnum = New NTFSAuditorManager.Enumerator
             ObjEnum.GObj_DataHandler = StartupHelpers.GObj_DataHandler
-            ObjEnum.ConnectionMGRObject = ReportConstants.gobjConnectionMGR
+            ObjEnum.ConnectionMGRObject = NTFSAuditorCommon.mVariables.gobjConnectionMGR
             ObjEnum.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32
             ' BackEndDatabase 0 is the OLE DB store and 1 is SQL Server, as the adapters below
             ' show. Any other value skips the table check.
@@ -127,7 +127,7 @@ Public Class frmAccountFilter
             ' Builds the IN list text. For example, keys A and B give Quotes("\\A") & "," &
             ' Quotes("\\B") once the trailing comma is removed.
             For Each Key As String In SelectedDC.Keys
-                strSrvNames &= DatabaseHelper.Quotes("\\" & Key) & ","
+                strSrvNames &= NTFSAuditorCommon.mGlob.Quotes("\\" & Key) & ","
             Next
             If strSrvNames.EndsWith(",") Then
                 strSrvNames = strSrvNames.Remove(strSrvNames.Length - 1, 1)
@@ -146,7 +146,7 @@ Public Class frmAccountFilter
             Next
 
             For Each srvName As String In SelServerNames.Keys
-                strSrvFolders &= DatabaseHelper.Quotes("\\" & srvName) & ","
+                strSrvFolders &= NTFSAuditorCommon.mGlob.Quotes("\\" & srvName) & ","
             Next
 
             If strSrvFolders.EndsWith(",") Then
@@ -199,7 +199,7 @@ Public Class frmAccountFilter
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If DatabaseHelper.OpenOLEDBConnection(myConn, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
                 dset = New Data.DataSet
@@ -214,7 +214,7 @@ Public Class frmAccountFilter
                 objgrdview.DataSource = dset.Tables("ResultTable")
 
             End If
-            DatabaseHelper.CloseOLEDBConnection(myConn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             ' The query names its table with a three-part [db].dbo name, so the connection needs
             ' no database name.
@@ -247,11 +247,11 @@ Public Class frmAccountFilter
             strFindText = SearchKeyTextBox.Text.Trim()
             If Not String.IsNullOrEmpty(strFindText) Then
                 For Each strKey In SelectedDC.Keys
-                    strSrvNames &= DatabaseHelper.Quotes("\\" & strKey) & ","
+                    strSrvNames &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
                 Next
 
                 For Each strKey In SelServerNames.Keys
-                    strSrvFolders &= DatabaseHelper.Quotes("\\" & strKey) & ","
+                    strSrvFolders &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
                 Next
 
                 If strSrvNames.EndsWith(",") Then
@@ -267,7 +267,7 @@ Public Class frmAccountFilter
             Else
 
                 For Each strKey In SelectedDC.Keys
-                    strSrvNames &= DatabaseHelper.Quotes("\\" & strKey) & ","
+                    strSrvNames &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
                 Next
 
                 If strSrvNames.EndsWith(",") Then
@@ -276,7 +276,7 @@ Public Class frmAccountFilter
                 LoadDCAllAccountsListToListView(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
                 For Each strKey In SelServerNames.Keys
-                    strSrvFolders &= DatabaseHelper.Quotes("\\" & strKey) & ","
+                    strSrvFolders &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
                 Next
                 If strSrvFolders.EndsWith(",") Then
                     strSrvFolders = strSrvFolders.Remove(strSrvFolders.Length - 1, 1)
@@ -329,7 +329,7 @@ Public Class frmAccountFilter
         objgrdview.DataSource = Nothing
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If DatabaseHelper.OpenOLEDBConnection(myConn, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
                 ' OLE DB binds ? markers by position, so the parameter name is ignored and only
@@ -343,7 +343,7 @@ Public Class frmAccountFilter
                 objgrdview.DataSource = dset.Tables("ResultTable")
 
             End If
-            DatabaseHelper.CloseOLEDBConnection(myConn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)
@@ -441,7 +441,7 @@ Public Class frmAccountFilter
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If DatabaseHelper.OpenOLEDBConnection(myConn, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
                 dset = New Data.DataSet
@@ -452,7 +452,7 @@ Public Class frmAccountFilter
                 objgrdview.DataSource = dset.Tables("ResultTable")
 
             End If
-            DatabaseHelper.CloseOLEDBConnection(myConn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)
@@ -506,7 +506,7 @@ Public Class frmAccountFilter
         End If
 
         If ADConnectionManager.BackEndDatabase = 0 Then
-            If DatabaseHelper.OpenOLEDBConnection(myConn, strDBName) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
                 adptr.SelectCommand.Parameters.AddWithValue("@AccountName", strDCUserName)
@@ -518,7 +518,7 @@ Public Class frmAccountFilter
                 objgrdview.DataSource = dset.Tables("ResultTable")
 
             End If
-            DatabaseHelper.CloseOLEDBConnection(myConn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
         ElseIf ADConnectionManager.BackEndDatabase = 1 Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)

@@ -25,7 +25,7 @@ Partial Public Class frmBRWizardForPermission
     Public WithEvents Label10 As System.Windows.Forms.Label
     Friend WithEvents BrowseButton As System.Windows.Forms.Button
     Friend WithEvents ServerLabel As System.Windows.Forms.Label
-    Private WithEvents mobjProcessingDialog As ReportScheduling.ProgressReporter
+    Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
 
 #Region "Properties"
     Public Property DCOption() As Integer
@@ -87,7 +87,7 @@ Partial Public Class frmBRWizardForPermission
         If Not ((_selectedReport.ReportKey = "Report222") Or (_selectedReport.ReportKey = "Report223") Or (_selectedReport.ReportKey = "Report224") Or (_selectedReport.ReportKey = "Report225")) Then
             ' The flag is set at most once per opening and cleared again in OnFormClosed, so later
             ' activations skip this check.
-            If Not DatabaseHelper.IsInputAlreadyGiven Then
+            If Not NTFSAuditorCommon.mGlob.IsInputAlreadyGiven Then
                 If IsInputFromActionPane Then
                     If Me.Visible = True Then
                         ' From here, errors in the rest of this handler are ignored instead of
@@ -98,7 +98,7 @@ Partial Public Class frmBRWizardForPermission
                             Dim objTmp As Object = New Object()
                             ' An empty folder list at step 2 is what marks the input as given.
                             If lvwFolders.Items.Count = 0 Then
-                                DatabaseHelper.IsInputAlreadyGiven = True
+                                NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True
                             End If
 
                         End If
@@ -112,7 +112,7 @@ Partial Public Class frmBRWizardForPermission
     'Resets the input flag when the form is closed
     Private Sub OnFormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Clears the flag so that the next opening of the wizard runs the activation check again.
-        DatabaseHelper.IsInputAlreadyGiven = False
+        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = False
 
     End Sub
 
@@ -124,13 +124,13 @@ Partial Public Class frmBRWizardForPermission
         Dim int_ReportNumber As Integer
         Cursor.Current = Cursors.WaitCursor
 
-        Me.tvwBuiltinReport.ImageList = AppHost.AppContext.Forms.MainForm.ImgListTvw
+        Me.tvwBuiltinReport.ImageList = My.Forms.MainForm.ImgListTvw
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MDB Then
-            If ADConnectionManager.EnumerationMode = EnumerationType.Domain Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                 ' This clearing runs only for an MDB back end in domain enumeration mode.
-                DatabaseHelper.Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
-                DatabaseHelper.Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
+                NTFSAuditorCommon.mGlob.Zap("tblDomains", CurrentPath("ARKMain.lst", True), "")
+                NTFSAuditorCommon.mGlob.Zap("tblServers", CurrentPath("ARKMain.lst", True), "")
             End If
         End If
 
@@ -150,9 +150,9 @@ Partial Public Class frmBRWizardForPermission
 
         _finishPending = False
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb("Reports")
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.SQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Reports")
         End If
 
@@ -194,9 +194,9 @@ Partial Public Class frmBRWizardForPermission
         Me.cmdOK.Enabled = False
         Me.cmdCancel.Enabled = False
 
-        If ADConnectionManager.BackEndDatabase = BackEndDatabaseType.MDB Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabaseType.SQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
         End If
         tvwUserListServers.HideSelection = False
@@ -230,7 +230,7 @@ Partial Public Class frmBRWizardForPermission
             End If
 
             Me.Text = "Built-in Report Wizard (" & _selectedReport.ReportName & ")"
-            DatabaseHelper.LoadSavedProfiles(ServerComboBox)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
 
             ' Report selection is skipped by advancing straight to step 2. Any error raised by
@@ -253,12 +253,12 @@ Partial Public Class frmBRWizardForPermission
             Me.tvwBuiltinReport.SelectedNode = tvwBuiltinReport.Nodes.Item(0)
             UpdateStepBanner()
 
-            DatabaseHelper.LoadSavedProfiles(ServerComboBox)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             DatabaseHelper.LoadSavedAccountProfiles(ReportComboBox)
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
         End If
 
-        If ADConnectionManager.EnumerationMode = EnumerationType.Local Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
             If (LocalRadioButton.Checked = True) Then
                 RefreshToolStripButton.Visible = True

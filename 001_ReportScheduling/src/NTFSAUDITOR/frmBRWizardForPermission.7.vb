@@ -17,18 +17,18 @@ Partial Public Class frmBRWizardForPermission
             If (DatabaseHelper.ISEmpty(strFilter)) Then
                 ' Server names are stored with a leading "\\", so "SRV01" is matched as '\\SRV01'.
                 ' Only the filtered queries are ordered by account name.
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             Else
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
             If (DatabaseHelper.ISEmpty(strFilter)) Then
                 ' In SQL Server the table is qualified with strDBName and the connection below is
                 ' opened with an empty database argument. In Access, strDBName is passed to the
                 ' connection instead.
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             Else
-                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
+                strQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
         End If
 
@@ -45,7 +45,7 @@ Partial Public Class frmBRWizardForPermission
         'that all database records will be shown ot the user.
 
         If (ADConnectionManager.BackEndDatabase = 0) Then
-            If (DatabaseHelper.OpenOLEDBConnection(cnAccess, strDBName)) Then
+            If (DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnAccess, strDBName)) Then
                 moDataDap = New OleDb.OleDbDataAdapter(strQuery, cnAccess)
                 'Instantiate the Dataset object 
                 moDataSet = New DataSet()
@@ -53,7 +53,7 @@ Partial Public Class frmBRWizardForPermission
                 objgrdview.DataSource = moDataSet.Tables.Item("ResultTable")
             End If
             ' Called whether or not the open succeeded.
-            DatabaseHelper.CloseOLEDBConnection(cnAccess)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnAccess)
         ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
             If DatabaseHelper.OpenSQLConnection(cnSQL, "") Then
                 mosqlDataDap = New SqlClient.SqlDataAdapter(strQuery, cnSQL)
@@ -94,7 +94,7 @@ Partial Public Class frmBRWizardForPermission
         UpdateProfileButtonState(eventSender, eventArgs)
         UpdateAccountProfileButtonState(eventSender, eventArgs)
         ' The refresh button is enabled only in cluster mode with Local checked.
-        If ADConnectionManager.EnumerationMode = EnumerationModeEnum.ClusterMode And LocalRadioButton.Checked = True Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory And LocalRadioButton.Checked = True Then
             RefreshToolStripButton.Enabled = True
         Else
             RefreshToolStripButton.Enabled = False
@@ -110,7 +110,7 @@ Partial Public Class frmBRWizardForPermission
             If (ServerComboBox.Items.Count > 0) Then
                 If (ServerComboBox.SelectedIndex >= 0) Then
                     szProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ServerComboBox, ServerComboBox.SelectedIndex)
-                    DatabaseHelper.InvokeScanProfileDialog(ServerComboBox, szProfile, ReportConstants.DispositionType.spDispositionCreateNew, xProfileType, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, szProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, xProfileType, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
 
@@ -129,7 +129,7 @@ Partial Public Class frmBRWizardForPermission
                     ' profile has no such check.
                     If Microsoft.VisualBasic.Compatibility.VB6.GetItemData(ServerComboBox, ServerComboBox.SelectedIndex) <> -1 Then
                         sProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ServerComboBox, ServerComboBox.SelectedIndex)
-                        DatabaseHelper.InvokeScanProfileDialog(ServerComboBox, sProfile, ReportConstants.DispositionType.spDispositionEditExisting, xProfileType, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, sProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, xProfileType, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If
@@ -177,7 +177,7 @@ Partial Public Class frmBRWizardForPermission
                         Else
                             strTblAll = "BR"
                         End If
-                        bReportExist = DatabaseHelper.HasData("Select * from [" & strTblAll & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & ServerName) & "  And [ReportName] = " & DatabaseHelper.Quotes(ReportID), ConnectionStr)
+                        bReportExist = DatabaseHelper.HasData("Select * from [" & strTblAll & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(ReportID), ConnectionStr)
                         If bReportExist = False Then
                             FindHostsWithoutStatus = True
                             If Not String.IsNullOrEmpty(ServerName) AndAlso SrcServerNotfound.Contains(ServerName) = False Then
@@ -295,14 +295,14 @@ Partial Public Class frmBRWizardForPermission
 
         If (ADConnectionManager.BackEndDatabase = 0) Then
 
-            If (DatabaseHelper.OpenOLEDBConnection(cnAccess, strDBName)) Then
+            If (DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnAccess, strDBName)) Then
                 moDataDap = New OleDb.OleDbDataAdapter(strQuery, cnAccess)
                 'Instantiate the Dataset object 
                 moDataSet = New DataSet()
                 moDataDap.Fill(moDataSet, "ResultTable")
                 objgrdview.DataSource = moDataSet.Tables.Item("ResultTable")
             End If
-            DatabaseHelper.CloseOLEDBConnection(cnAccess)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnAccess)
 
         ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
 
@@ -342,7 +342,7 @@ Partial Public Class frmBRWizardForPermission
                 lvwSelectedAccounts.Items.Add(Microsoft.VisualBasic.LCase(sAddAccount), sAddAccount, "")
                 SearchTextBox.Text = String.Empty
             Else
-                System.Windows.Forms.MessageBox.Show(DatabaseHelper.Quotes(sAddAccount) & " already exists in the list.", "NTFS Security Auditor", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
+                System.Windows.Forms.MessageBox.Show(NTFSAuditorCommon.mGlob.Quotes(sAddAccount) & " already exists in the list.", "NTFS Security Auditor", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
             End If
         Else
             System.Windows.Forms.MessageBox.Show("Enter a valid account name in Domain Name\Account Name format.", "NTFS Security Auditor", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
@@ -366,7 +366,7 @@ Partial Public Class frmBRWizardForPermission
         cmdCancel.Enabled = If(lvwSelectedAccounts.Items.Count > 0, True, False)
     End Sub
 
-    Private Sub ShowAccountTooltip(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblAddAccount.Click
+    Private Sub ShowAccountTooltip(ByVal sender As Object, ByVal e As System.EventArgs) Handles ClearSelectionButton.Click
         ShowTooltip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", SearchTextBox, "Specify User/Group Accounts", System.Windows.Forms.ToolTipIcon.Info)
         ShowTooltip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", SearchTextBox, "Specify User/Group Accounts", System.Windows.Forms.ToolTipIcon.Info)
     End Sub
@@ -504,7 +504,7 @@ Partial Public Class frmBRWizardForPermission
         Dim strSrc As String = String.Empty
         Dim strDomainName As String = String.Empty
 
-        DatabaseHelper.ZapSQLTable("[BRtblSharedFoldersList]", strDBName, "[ReportID] = " & DatabaseHelper.Quotes(sReportID))
+        DatabaseHelper.ZapSQLTable("[BRtblSharedFoldersList]", strDBName, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(sReportID))
 
         ' do this for exceptionhandling -This should be the ideal procedure in all the module.so please don't forget this from now onwards.
         If DatabaseHelper.OpenDBConnectionEx(rcServers, strDBName) = False Then Exit Sub
@@ -556,7 +556,7 @@ Partial Public Class frmBRWizardForPermission
     Private Sub OnPlaceholderPaint(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.PaintEventArgs) Handles frUserListServerSelection.Paint
 
     End Sub
-    Private Sub AddDomainsFromForestClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdAddDomain.Click
+    Private Sub AddDomainsFromForestClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BrowseButton2.Click
         Try
             If (ADConnectionManager.EnumerateDomainsInForest()) Then
                 DatabaseHelper.FillTreeWithDomains(tvwUserListServers, False, False, "computers", False)

@@ -6,7 +6,7 @@ Public Class frmHistoryWindow
     'To track the module
     Public Const MODULE_NAME As String = "frmHistoryWindow"
     'User define
-    Private WithEvents objProcessingDlg As New ProgressReporter
+    Private WithEvents objProcessingDlg As New NTFSAuditorDomainScanner.ProcessingDialog
 
     Private mstrEventId As String = String.Empty
     Public Property EventId() As String
@@ -24,10 +24,10 @@ Public Class frmHistoryWindow
     ''' </summary>
     Private Sub ShowProcessingDialog(ByVal EvId As String)
         EventId = EvId
-        Dim frmProgress As New ProgressDialog
-        frmProgress.ProgressIndicator.Style = ProgressBarStyle.Marquee
-        frmProgress.CancelButton.Visible = False
-        objProcessingDlg = New ProgressReporter
+        Dim frmProgress As New NTFSAuditorDomainScanner.frmProgressDialog
+        frmProgress.pbrProgress.Style = ProgressBarStyle.Marquee
+        frmProgress.cmdCancel.Visible = False
+        objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog
         objProcessingDlg.ProgressDialog = frmProgress
         objProcessingDlg.DataCollectorObject = Me
         objProcessingDlg.ShowCancelButton(False)
@@ -183,7 +183,7 @@ Public Class frmHistoryWindow
                     End If
                     ' Every history record with this ExportPath goes, so entries sharing one
                     ' export folder are removed together.
-                    DatabaseHelper.Zap("tblArchiveHistory", mGlob.CurrentPath("Archive.src", True), "ExportPath =" & DatabaseHelper.Quotes(fparent))
+                    NTFSAuditorCommon.mGlob.Zap("tblArchiveHistory", mGlob.CurrentPath("Archive.src", True), "ExportPath =" & NTFSAuditorCommon.mGlob.Quotes(fparent))
                 End If
             End If
         Catch ex As Exception
@@ -271,7 +271,7 @@ Public Class frmHistoryWindow
         Dim ds As New DataSet
         Dim strSql As String = String.Empty
         Try
-            If DatabaseHelper.OpenOLEDBConnection(cn, mGlob.CurrentPath("Archive.src", True)) Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cn, mGlob.CurrentPath("Archive.src", True)) Then
                 ' Distinct works over all three columns, and rows without an archive name are
                 ' never listed.
                 strSql = "Select Distinct [Archive Name],[Exported Date],[ExportPath] from [tblArchiveHistory] where [Archive Name] Is Not Null"
@@ -286,7 +286,7 @@ Public Class frmHistoryWindow
                 AddLinkColumn()
             End If
             ' Called whether or not the connection opened.
-            DatabaseHelper.CloseOLEDBConnection(cn)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cn)
             ' Column 2 is ExportPath, third in the SELECT list. It stays hidden but is still read
             ' by cell clicks and DoCleanUp. This runs even when the connection did not open, and
             ' then throws into the log.
@@ -299,7 +299,7 @@ Public Class frmHistoryWindow
 
     Public Sub ClearArchiveHistory()
         Try
-            DatabaseHelper.Zap("tblArchiveHistory", mGlob.CurrentPath("Archive.src", True), "")
+            NTFSAuditorCommon.mGlob.Zap("tblArchiveHistory", mGlob.CurrentPath("Archive.src", True), "")
         Catch ex As Exception
             'Write the error to log file
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadArchiveHistory")

@@ -19,7 +19,7 @@ Public Class frmPowerSearchReports
     Private mstrFieldDisplayName As String
     Private m_objBRSelectionInfo As BuiltinReportSelectionInfo
 
-    Private WithEvents objProcessingDlg As ProgressReporter
+    Private WithEvents objProcessingDlg As NTFSAuditorDomainScanner.ProcessingDialog
     ''' <summary>
     ''' Carries the refresh flag from Collect to Prepare, which passes it to CollectReport.
     ''' </summary>
@@ -87,7 +87,7 @@ Public Class frmPowerSearchReports
             ' The form is sized from its parent, so Me.Parent must be set when Load runs. A
             ' 1200-pixel-wide parent gives 1200 - 200 = 1000. With the action pane timer on, a
             ' 250-pixel pane and a 4-pixel splitter, it gives 1000 + 250 - 4 - 3 = 1243.
-            Me.Width = Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6 + MainForm.fraActionPane.Width - MainForm.frmSplitter.Width - 3
+            Me.Width = Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6 + MainForm.fraActionPane.Width - MainForm.Splitter1.Width - 3
 
         Else
             Me.Width = Me.Parent.DisplayRectangle.Width - Me.Parent.DisplayRectangle.Width / 6
@@ -171,8 +171,8 @@ Public Class frmPowerSearchReports
         Dim obj As Object
 
         isReferesh = blnRefresh
-        obj = New ProgressDialog
-        objProcessingDlg = New ProgressReporter
+        obj = New NTFSAuditorDomainScanner.frmProgressDialog
+        objProcessingDlg = New NTFSAuditorDomainScanner.ProcessingDialog
         objProcessingDlg.ProgressDialog = obj
         objProcessingDlg.DataCollectorObject = Me
         objProcessingDlg.ShowDialog()
@@ -196,7 +196,7 @@ Public Class frmPowerSearchReports
         clnCollect = New Reports
         Try
             ' The table timestamp is only set for the SQL Server back end.
-            If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.Gstr_TableTimeStamp = "PowerSearch"
             End If
             clnCollect.GObj_DataHandler = GObj_DataHandler
@@ -265,13 +265,13 @@ Public Class frmPowerSearchReports
                 txtCurrentlyProcessedFolderName.Visible = False
                 txtStatus.Text = "Loading data..."
 
-                LockWindowUpdate(Me.Handle.ToInt32)
+                NTFSAuditorCommon.mGlob.LockWindowUpdate(Me.Handle.ToInt32)
                 ' This database name must match the one read by
                 ' GetPowerSearchDataCollectionStatus. For Access that is PowerSearch.dat in the
                 ' current path; for SQL Server it is a database named after this machine.
-                If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     strPermDBName = CurrentPath("PowerSearch.dat", True)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     strPermDBName = "NTFSSecurityAuditor-" & My.Computer.Name
                 End If
 
@@ -286,13 +286,13 @@ Public Class frmPowerSearchReports
                         ' False, so the first fill is treated differently from the ones that add
                         ' to it.
                         blnAccessmask = i = 0
-                        If Not ISEmpty(Trim(m_objBRSelectionInfo.SharedFolderList(i))) Then
+                        If Not NTFSAuditorCommon.mGlob.ISEmpty(Trim(m_objBRSelectionInfo.SharedFolderList(i))) Then
                             clnCollect.PutUNCFolderPathName(m_objBRSelectionInfo.SharedFolderList(i))
                             strPermSQLQuery = clnCollect.Query
 
-                            If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+                            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                 FillDGrid(Grd1, strPermSQLQuery, strPermDBName, clnCollect.GetGridHeader, False, blnAccessmask)
-                            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+                            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 FillDGridSQL(Grd1, strPermSQLQuery, strPermDBName, clnCollect.GetGridHeader, False, blnAccessmask)
                             End If
                             Me.ReportViewerSQLQuery = strPermSQLQuery
@@ -309,13 +309,13 @@ Public Class frmPowerSearchReports
                         i = 1
 
 
-                        If Not ISEmpty(Trim(objwrapper.ShareName)) Then
+                        If Not NTFSAuditorCommon.mGlob.ISEmpty(Trim(objwrapper.ShareName)) Then
 
                             clnCollect.PutUNCFolderPathName(objwrapper.ShareName)
                             strPermSQLQuery = clnCollect.Query
-                            If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+                            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                 FillDGrid(Grd1, strPermSQLQuery, strPermDBName, clnCollect.GetGridHeader, False, blnAccessmask)
-                            ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+                            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 FillDGridSQL(Grd1, strPermSQLQuery, strPermDBName, clnCollect.GetGridHeader, False, blnAccessmask)
                             End If
                             Me.ReportViewerSQLQuery = strPermSQLQuery
@@ -331,7 +331,7 @@ Public Class frmPowerSearchReports
                 txtCurrentlyProcessedFolderName.Visible = False
 
             Else
-                LockWindowUpdate(Me.Handle.ToInt32)
+                NTFSAuditorCommon.mGlob.LockWindowUpdate(Me.Handle.ToInt32)
                 clnCollect.EnumMode = ADConnectionManager.EnumerationMode
                 ' The counters decide which lists reach Collect: both domains and servers, domains
                 ' only, or servers only. GroupsRequired adds the group list. When both counters
@@ -357,11 +357,11 @@ Public Class frmPowerSearchReports
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                     FillDGrid(Grd1, clnCollect.Query, GObj_DataHandler.DbName("Reports"), clnCollect.GetGridHeader, gblnSortColumn2, True)
 
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     FillDGridSQL(Grd1, clnCollect.Query, GObj_DataHandler.SingleSQLDbName("Reports"), clnCollect.GetGridHeader, gblnSortColumn2, True)
 
                 End If
@@ -395,7 +395,7 @@ Public Class frmPowerSearchReports
                 If Not m_objBRSelectionInfo Is Nothing Then
                     ' The status and date come only from the first shared folder, even when
                     ' several were searched.
-                    If Not ISEmpty(Trim(m_objBRSelectionInfo.SharedFolderList(0))) Then
+                    If Not NTFSAuditorCommon.mGlob.ISEmpty(Trim(m_objBRSelectionInfo.SharedFolderList(0))) Then
                         blnIsDomainLevel = False
                         shWhereCondition = 0
                         blnAccessmask = False
@@ -403,29 +403,29 @@ Public Class frmPowerSearchReports
                         strSharedFolderOptions = String.Empty
                         ' IIf evaluates both of its branches, so DbName and SingleSQLDbName are
                         ' both called whichever back end is active.
-                        GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
-                        GetFolderOptionsForSharedFolder(m_objBRSelectionInfo.SharedFolderList(0), IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
+                        GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
+                        GetFolderOptionsForSharedFolder(m_objBRSelectionInfo.SharedFolderList(0), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
                         ' The option string is joined with pipes, and Booleans are written as
                         ' "True" or "False". A folder F with the values left at their defaults
                         ' gives "F|False|0|False".
                         strSharedFolderOptions = m_objBRSelectionInfo.SharedFolderList(0) & "|" & blnIsDomainLevel & "|" & shWhereCondition & "|" & blnAccessmask
-                        GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
+                        GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
 
                     End If
                 End If
             ElseIf m_objBRSelectionInfo.IsSearchReport AndAlso m_objBRSelectionInfo.IsAuditReport Then
                 ' The Count check comes first under AndAlso, so an empty share list never indexes
                 ' element 0.
-                If ASACLInfo.ShareWrapper.Count > 0 AndAlso Not ISEmpty(Trim(ASACLInfo.ShareWrapper(0).ShareName)) Then
+                If ASACLInfo.ShareWrapper.Count > 0 AndAlso Not NTFSAuditorCommon.mGlob.ISEmpty(Trim(ASACLInfo.ShareWrapper(0).ShareName)) Then
                     blnIsDomainLevel = False
                     shWhereCondition = 0
                     blnAccessmask = False
                     strReportStatus = ""
                     strSharedFolderOptions = String.Empty
-                    GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
-                    GetFolderOptionsForSharedFolder(ASACLInfo.ShareWrapper(0).ShareName, IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
+                    GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
+                    GetFolderOptionsForSharedFolder(ASACLInfo.ShareWrapper(0).ShareName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
                     strSharedFolderOptions = ASACLInfo.ShareWrapper(0).ShareName & "|" & blnIsDomainLevel & "|" & shWhereCondition & "|" & blnAccessmask
-                    GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
+                    GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
 
                 End If
             End If
@@ -442,7 +442,7 @@ Public Class frmPowerSearchReports
             ' ReportDate keeps whatever value the status lookup left. If neither lookup branch
             ' ran, it keeps its earlier value, which starts as the empty string.
             lblGenerated.Text = "Generated on: " & ReportDate
-            LockWindowUpdate(0)
+            NTFSAuditorCommon.mGlob.LockWindowUpdate(0)
 
             clnCollect = Nothing
             ' Scan profile and server settings are reset only for permission reports that are not
@@ -499,9 +499,9 @@ Public Class frmPowerSearchReports
                     objPermTable = New System.Data.DataTable
                     SavePermissionDataInTableForReportViwer(Me.Grd1, objPermTable)
 
-                    ShowReportViewerForPermissionReports(Me, objPermTable, ReportConstants.ExportDialogAction.ShowExportDialog, Me.mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
+                    ShowReportViewerForPermissionReports(Me, objPermTable, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, Me.mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
                 Else
-                    ShowReportViewerEX(Me, Me.mstrReportViewerSQLQuery, Me.mstrReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, Me.mstrFieldDisplayName, "Nothing", "Nothing", False, ReportDate)
+                    ShowReportViewerEX(Me, Me.mstrReportViewerSQLQuery, Me.mstrReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, Me.mstrFieldDisplayName, "Nothing", "Nothing", False, ReportDate)
                 End If
             Case "preview"
                 ShowEvalMessageForPrint()
@@ -515,9 +515,9 @@ Public Class frmPowerSearchReports
                     objPermTable = New System.Data.DataTable
                     SavePermissionDataInTableForReportViwer(Me.Grd1, objPermTable)
 
-                    ShowReportViewerForPermissionReports(Me, objPermTable, ReportConstants.ExportDialogAction.ShowReportViewWindow, Me.mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
+                    ShowReportViewerForPermissionReports(Me, objPermTable, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, Me.mstrFieldDisplayName, "Nothing", "Nothing", ReportDate)
                 Else
-                    ShowReportViewerEX(Me, Me.mstrReportViewerSQLQuery, Me.mstrReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, Me.mstrFieldDisplayName, "Nothing", "Nothing", False, ReportDate)
+                    ShowReportViewerEX(Me, Me.mstrReportViewerSQLQuery, Me.mstrReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, Me.mstrFieldDisplayName, "Nothing", "Nothing", False, ReportDate)
                 End If
             ' Print, filter and customize do nothing here, and their buttons are hidden in the
             ' designer.
@@ -600,7 +600,7 @@ L2:
         If e.Button = Windows.Forms.MouseButtons.Right Then
             Grd1.Focus()
             SetMenuFor("Grid", 0, 0)
-            Grd1.ContextMenuStrip = MainForm.mnu
+            Grd1.ContextMenuStrip = MainForm.mnuContextMenu
             Grd1.ContextMenuStrip.Show(Grd1, New Point(e.X, e.Y))
             Grd1.ContextMenuStrip.Close()
         End If
@@ -673,7 +673,7 @@ L2:
                     ' recordset.
                     cnInsight.execute(strsql, , 128S)
                     ' The false condition "1=2" opens an empty recordset used only to append rows.
-                    If OpenRecordSet(rsInsight, "SELECT * FROM [tblPermissions] WHERE 1=2", cnInsight, CursorType.adOpenForwardOnly, LockType.adLockOptimistic) Then
+                    If OpenRecordSet(rsInsight, "SELECT * FROM [tblPermissions] WHERE 1=2", cnInsight, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                         For intRecordNo = 0 To (objGrid.RowCount - 1) Step 1
                             Err.Clear()
                             rsInsight.AddNew()
@@ -804,7 +804,7 @@ L0:
         Dim oRs As Object = Nothing
         Dim strPermDBName As String
         On Error GoTo L1
-        If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             strStatus = ""
             ' Chr(91) and Chr(93) are the square brackets that quote the column name. The Access
             ' status table is tblStatus in PowerSearch.dat.
@@ -814,7 +814,7 @@ L0:
             strPermDBName = "PowerSearch.dat"
 
             If OpenConnection(oConn, CurrentPath(strPermDBName, True)) Then
-                If OpenRecordSet(oRs, strSql, oConn, CursorType.adOpenForwardOnly, LockType.adLockBatchOptimistic) Then
+                If OpenRecordSet(oRs, strSql, oConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     If Not oRs.Eof Then
                         strStatus = oRs("ReportStatus").value
                     End If
@@ -822,8 +822,8 @@ L0:
                 CloseRecordset(oRs, True)
             End If
             CloseConnection(oConn)
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndDatabase.MSSQL Then
-            If OpenDBConnectionEx(oConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+            If NTFSAuditorCommon.mGlob.OpenDBConnectionEx(oConn, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 strStatus = String.Empty
                 ' The SQL Server table is PowerSearchtblStatus, in the database named after this
                 ' machine.
@@ -834,13 +834,13 @@ L0:
                         strStatus = oRs("ReportStatus").value
                     End If
                 End If
-                CloseRecordsetEx(oRs)
+                NTFSAuditorCommon.mGlob.CloseRecordsetEx(oRs)
             End If
-            CloseDBConnectionEx(oConn)
+            NTFSAuditorCommon.mGlob.CloseDBConnectionEx(oConn)
         End If
 ' The cleanup here applies to Access only, because the SQL branch closes its own objects above.
 L0:
-        If ADConnectionManager.BackEndDatabase = BackEndDatabase.MSAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Not oConn Is Nothing Then
                 CloseConnection(oConn)
             End If

@@ -38,23 +38,23 @@ Partial Public Class frmPowerSearchWizard
         ' Stops the list view from redrawing while rows are added. It is released by
         ' LockWindowUpdate(0) at the end of this method.
         DatabaseHelper.LockWindowUpdate(l_hwnd.ToInt32)
-        If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             lobjcon = CreateObject("ADODB.Connection")
-            bret = DatabaseHelper.OpenConnection(lobjcon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+            bret = NTFSAuditorCommon.mGlob.OpenConnection(lobjcon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             bret = DatabaseHelper.OpenDBConnectionEx(lobjcon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             ' Only SQL Server tables carry this prefix. For Jet it stays empty, so the query below
             ' names the table as is.
             lstrTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
-        selQuery = "Select * from [" & lstrTableResName & "tblSharedFoldersList] where [TaskName] = " & DatabaseHelper.Quotes(a_taskname)
+        selQuery = "Select * from [" & lstrTableResName & "tblSharedFoldersList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(a_taskname)
         ' If the connection did not open, nothing is loaded and the list and collection are left
         ' as they were.
         If bret = True Then
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lobjdhrs = CreateObject("ADODB.Recordset")
-                retAllFoldersList = DatabaseHelper.OpenRecordSet(lobjdhrs, selQuery, lobjcon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+                retAllFoldersList = NTFSAuditorCommon.mGlob.OpenRecordSet(lobjdhrs, selQuery, lobjcon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 retAllFoldersList = OpenRecordsetEx(lobjcon, lobjdhrs, selQuery)
             End If
             If retAllFoldersList = True Then
@@ -124,15 +124,15 @@ Partial Public Class frmPowerSearchWizard
                     a_objlstvwreport.Items(LCase(mypath)).Checked = True
                     lobjdhrs.MoveNext()
                 End While
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
-                    Call DatabaseHelper.CloseRecordset(lobjdhrs, True)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(lobjdhrs, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(lobjdhrs)
                 End If
 
             End If
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
-                Call DatabaseHelper.CloseConnection(lobjcon)
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                Call NTFSAuditorCommon.mGlob.CloseConnection(lobjcon)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(lobjcon)
             End If
@@ -162,19 +162,19 @@ Partial Public Class frmPowerSearchWizard
         Dim retHostsListEnum As Boolean = False
         Try
             System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lobjdhconn = CreateObject("ADODB.Connection")
-                bret = DatabaseHelper.OpenConnection(lobjdhconn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+                bret = NTFSAuditorCommon.mGlob.OpenConnection(lobjdhconn, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bret = DatabaseHelper.OpenDBConnectionEx(lobjdhconn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
                 lstrTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
             End If
-            selQuery = "Select distinct * from [" & lstrTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(a_taskname) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(enumobjtype)
+            selQuery = "Select distinct * from [" & lstrTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(a_taskname) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumobjtype)
             If bret = True Then
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     lobjdhrs = CreateObject("ADODB.Recordset")
-                    retHostsListEnum = DatabaseHelper.OpenRecordSet(lobjdhrs, selQuery, lobjdhconn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-                ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+                    retHostsListEnum = NTFSAuditorCommon.mGlob.OpenRecordSet(lobjdhrs, selQuery, lobjdhconn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     retHostsListEnum = mGlob.OpenRecordsetEx(lobjdhconn, lobjdhrs, selQuery)
                 End If
                 If retHostsListEnum = True Then
@@ -204,15 +204,15 @@ Partial Public Class frmPowerSearchWizard
                         End If
                         lobjdhrs.MoveNext()
                     End While
-                    If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
-                        Call DatabaseHelper.CloseRecordset(lobjdhrs, True)
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                        Call NTFSAuditorCommon.mGlob.CloseRecordset(lobjdhrs, True)
                     Else
                         Call DatabaseHelper.CloseRecordsetEx(lobjdhrs)
                     End If
 
                 End If
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
-                    Call DatabaseHelper.CloseConnection(lobjdhconn)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    Call NTFSAuditorCommon.mGlob.CloseConnection(lobjdhconn)
                 Else
                     Call DatabaseHelper.CloseDBConnectionEx(lobjdhconn)
                 End If
@@ -313,9 +313,9 @@ Partial Public Class frmPowerSearchWizard
         Dim lstrTableResName As String = String.Empty
         Try
             'Set dummy connection
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 robjCon = CreateObject("ADODB.Connection")
-                dummyCon = DatabaseHelper.OpenConnection(robjCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+                dummyCon = NTFSAuditorCommon.mGlob.OpenConnection(robjCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
             Else
                 dummyCon = DatabaseHelper.OpenDBConnectionEx(robjCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
                 lstrTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
@@ -325,7 +325,7 @@ Partial Public Class frmPowerSearchWizard
                 robjrs = CreateObject("ADODB.Recordset")
                 ' Report names are matched against the [TaskName] column. The result replaces the
                 ' recordset created on the line above.
-                robjrs = robjCon.Execute("Select count(*) as FldCount from [" & lstrTableResName & "tblSearchReports] where [TaskName]=" & DatabaseHelper.Quotes(SearchRepName))
+                robjrs = robjCon.Execute("Select count(*) as FldCount from [" & lstrTableResName & "tblSearchReports] where [TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(SearchRepName))
                 ' State is nonzero only when Execute returned an open recordset.
                 If robjrs.state Then
                     ' True only when no report of that name exists. For example, a count of 1
@@ -336,14 +336,14 @@ Partial Public Class frmPowerSearchWizard
                         retValue = False
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
-                    Call DatabaseHelper.CloseRecordset(robjrs, True)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(robjrs, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(robjrs)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
-                    Call DatabaseHelper.CloseConnection(robjCon)
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    Call NTFSAuditorCommon.mGlob.CloseConnection(robjCon)
                 Else
                     Call DatabaseHelper.CloseDBConnectionEx(robjCon)
                 End If
@@ -371,15 +371,15 @@ Partial Public Class frmPowerSearchWizard
 
             objEnumerator = New NTFSAuditorManager.Enumerator
             objEnumerator.GObj_DataHandler = StartupHelpers.GObj_DataHandler
-            objEnumerator.ConnectionMGRObject = ReportConstants.gobjConnectionMGR
+            objEnumerator.ConnectionMGRObject = NTFSAuditorCommon.mVariables.gobjConnectionMGR
             ' The enumerator receives this form's window handle as an integer.
             objEnumerator.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32()
 
-            If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' The enumerator's database or tables are checked before collection starts, for
                 ' whichever backend is active.
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+            ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
@@ -415,14 +415,14 @@ Partial Public Class frmPowerSearchWizard
         Dim DstData As DataSet
 
         Dim lstrSelQuery As String = String.Empty
-        If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             ' Server names are stored with a leading "\\", so a bare name is expected here. For
             ' example, "DC01" matches rows stored as "\\DC01".
-            lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+            lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' For SQL Server, strDBName qualifies the table in the query and the connection is
             ' opened without a database name. For Jet it is the database opened below.
-            lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            lstrSelQuery = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
         End If
 
         oConnection = Nothing
@@ -433,16 +433,16 @@ Partial Public Class frmPowerSearchWizard
         ' earlier server.
         objgrdview.DataSource = Nothing
 
-        If ADConnectionManager.BackEndDatabase = BackEndType.MSJET Then
-            If DatabaseHelper.OpenOLEDBConnection(oConnection, strDBName) = True Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(oConnection, strDBName) = True Then
                 DbDataAdap = New OleDb.OleDbDataAdapter(lstrSelQuery, oConnection)
                 DstData = New DataSet
                 DbDataAdap.Fill(DstData, "ResultTable")
                 objgrdview.DataSource = DstData.Tables("ResultTable")
             End If
-            Call DatabaseHelper.CloseOLEDBConnection(oConnection)
+            Call DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(oConnection)
 
-        ElseIf ADConnectionManager.BackEndDatabase = BackEndType.MSSQL Then
+        ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenSQLConnection(objSQLConnection, "") = True Then
                 SQLDBDataAdap = New SqlClient.SqlDataAdapter(lstrSelQuery, objSQLConnection)
                 DstData = New DataSet

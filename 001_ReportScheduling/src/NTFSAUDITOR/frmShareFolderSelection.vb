@@ -160,7 +160,7 @@ Public Class frmShareFolderSelection
     Private Sub frmShareFolderSelection_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
 
         If mobjReportInfo.ReportName = "Report255" And mobjReportInfo.IsSearchLoaded = False Then
-            If DatabaseHelper.IsInputAlreadyGiven = False Then
+            If NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = False Then
 
                 If Me.Visible Then
 
@@ -168,7 +168,7 @@ Public Class frmShareFolderSelection
                     Dim objEvent As New Object
 
                     If ShareTree.Nodes.Count = 0 Then
-                        DatabaseHelper.IsInputAlreadyGiven = True
+                        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True
                         Exit Sub
                     End If
 
@@ -321,15 +321,15 @@ Public Class frmShareFolderSelection
         ' Every step below runs even if an earlier one fails.
         On Error Resume Next
 
-        DatabaseHelper.IsInputAlreadyGiven = True ' flag for dont display AD server display in frmEnterprize
+        NTFSAuditorCommon.mGlob.IsInputAlreadyGiven = True ' flag for dont display AD server display in frmEnterprize
 
         ' To load server enumeration report
-        mobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.ShowExceptionAlone
+        mobjReportInfo.HostSelectionDescriptionType = NTFSAuditorCommon.SearchInfo.PowerExportActionEnum.PowerExoprtActionSharedFolderSelection
         mobjReportInfo.EnumObjectType = "Reports-Enumeration-Shares"
 
-        frmEnterprise.gobjReportInfo = OBJReportInfo
-        frmEnterprise.ShowDialog()
-        frmEnterprise = Nothing
+        EnterpriseForm.gobjReportInfo = OBJReportInfo
+        EnterpriseForm.ShowDialog()
+        EnterpriseForm = Nothing
 
         If Not blnIsSharedModuleLoaded Then
             ' Search reports reload through the user-share path, others through the server path;
@@ -383,7 +383,7 @@ Public Class frmShareFolderSelection
                     If InStr(strServerNames, "\", CompareMethod.Binary) Then
                         strServerNames = Mid(strServerNames, InStr(strServerNames, "\", CompareMethod.Binary) + 1)
                     End If
-                    strQuotedServerNames += DatabaseHelper.Quotes("\\" & strServerNames) & ","
+                    strQuotedServerNames += NTFSAuditorCommon.mGlob.Quotes("\\" & strServerNames) & ","
                 Next
 
             End If
@@ -399,10 +399,10 @@ Public Class frmShareFolderSelection
                 colSharedFoldersInfo = New Collection
 
                 ' BackEnd MS Access
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                     objADOConnection = CreateObject("ADODB.Connection")
-                    blnIsDBconnectionOK = DatabaseHelper.OpenConnection(objADOConnection, strDbName)
+                    blnIsDBconnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, strDbName)
 
                     If blnIsDBconnectionOK Then
 
@@ -410,7 +410,7 @@ Public Class frmShareFolderSelection
                         objADORecordset = CreateObject("ADODB.Recordset")
                         ' Access tables have no name prefix. The SQL Server query below puts
                         ' strBackendResName in front of tblShares.
-                        blnIsDBconnectionOK = DatabaseHelper.OpenRecordSet(objADORecordset, "Select * from [tblShares] where [ServerName] in (" & strQuotedServerNames & ")", objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                        blnIsDBconnectionOK = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, "Select * from [tblShares] where [ServerName] in (" & strQuotedServerNames & ")", objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
                         If blnIsDBconnectionOK Then
                             With objADORecordset
@@ -427,16 +427,16 @@ Public Class frmShareFolderSelection
                             End With
 
                             ' Close resources
-                            Call DatabaseHelper.CloseRecordset(objADORecordset, True)
+                            Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
 
                         End If
 
                         ' Close connection
-                        Call DatabaseHelper.CloseConnection(objADOConnection)
+                        Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
 
                     End If
 
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
                     blnIsDBconnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, strDbName)
 
@@ -495,12 +495,12 @@ Public Class frmShareFolderSelection
         ' Without a hyphen InStr is 0 and the whole text is kept.
         strScannedObjectPath = Mid(strSelectedNodeType, InStr(strSelectedNodeType, "-") + 1)
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
             objADOConnection = CreateObject("ADODB.Connection")
-            blnIsConnectionOK = DatabaseHelper.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             blnIsConnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strBackendTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
@@ -509,14 +509,14 @@ Public Class frmShareFolderSelection
 
         If blnIsConnectionOK Then
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
-                blnIsScanned = DatabaseHelper.OpenRecordSet(objADORecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(strSelectedNodeType), objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnIsScanned = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeType), objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
-                strQuery = "Select * from [" & strBackendTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & DatabaseHelper.Quotes(strSelectedNodeType)
+                strQuery = "Select * from [" & strBackendTableResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strSelectedNodeType)
                 blnIsScanned = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, strQuery)
 
             End If
@@ -535,7 +535,7 @@ Public Class frmShareFolderSelection
 
                         ' With Access, strBackendTableResName stays empty, so the unprefixed
                         ' tblStatus is queried.
-                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strDomainScanned) & "  And [ReportName] = " & DatabaseHelper.Quotes(strScannedObjectPath)
+                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strDomainScanned) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strScannedObjectPath)
 
                         If Not DatabaseHelper.HasData(strQuery, strDbName) Then
                             blnFoundScannedNode = True
@@ -547,10 +547,10 @@ Public Class frmShareFolderSelection
                     Loop
 
                     ' close recordset
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         ' Also reached after Exit Do, so the recordset is closed on an early exit
                         ' too.
-                        Call DatabaseHelper.CloseRecordset(objADORecordset, True)
+                        Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
                     Else
                         Call DatabaseHelper.CloseRecordsetEx(objADORecordset)
                     End If
@@ -560,8 +560,8 @@ Public Class frmShareFolderSelection
             End If
 
             ' close Connection
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                Call DatabaseHelper.CloseConnection(objADOConnection)
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
             End If
@@ -591,7 +591,7 @@ Public Class frmShareFolderSelection
 
             ' strBackendTableResName is passed ByVal, so clearing it for Access does not affect
             ' the caller.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 strBackendTableResName = String.Empty
             End If
 
@@ -603,7 +603,7 @@ Public Class frmShareFolderSelection
 
                     If Not String.IsNullOrEmpty(strComputerName) Then
 
-                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strComputerName) & "  And [ReportName] = " & DatabaseHelper.Quotes(strScannedObjectPath)
+                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strComputerName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strScannedObjectPath)
 
                         If Not DatabaseHelper.HasData(strQuery, strDbName) Then
                             blnHostsSelChanged = True
@@ -643,7 +643,7 @@ Public Class frmShareFolderSelection
         If Not blnIsRefresh Then
             ' Without refresh, enumeration runs only when a host lacks a tblStatus row; a refresh
             ' always re-enumerates. The tree is then reloaded from tblShares either way.
-            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
+            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
                 ProcessShareModule(lstHosts, False)
             End If
         Else
@@ -652,7 +652,7 @@ Public Class frmShareFolderSelection
 
         ' Nodes are added without clearing the tree, so a refresh here keeps existing nodes and
         ' their check marks. AddSharestoRespectiveDomain skips keys already present.
-        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
+        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
 
         OkButton.Enabled = DatabaseHelper.IsAnySharedFolderSelectedInTreeview(ShareTree)
         Cursor.Current = Cursors.Default
@@ -687,7 +687,7 @@ Public Class frmShareFolderSelection
 
         ' Scan this server list.
         If Not blnIsRefresh Then
-            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
+            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
                 ProcessShareModule(lstHosts, False)
             End If
         Else
@@ -700,7 +700,7 @@ Public Class frmShareFolderSelection
             ShareTree.Nodes.Clear()
         End If
 
-        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
+        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
 
         OkButton.Enabled = DatabaseHelper.IsAnySharedFolderSelectedInTreeview(ShareTree)
         Cursor.Current = Cursors.Default
@@ -723,12 +723,12 @@ Public Class frmShareFolderSelection
         Dim strHostName As String
         Dim strBackendTableresName As String = String.Empty
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
             objADOConnection = CreateObject("ADODB.Connection")
-            blnIsConnectionOK = DatabaseHelper.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+            blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
             blnIsConnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strBackendTableresName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
@@ -737,14 +737,14 @@ Public Class frmShareFolderSelection
 
         If blnIsConnectionOK Then ' Open a Task "Reports-Enumeration-Share"
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
-                blnIsRecordsetOK = DatabaseHelper.OpenRecordSet(objADORecordset, "Select * from tblHostsListForObjectEnum where [TaskName] = " & DatabaseHelper.Quotes(strTaskName), objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, "Select * from tblHostsListForObjectEnum where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
 
-                blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, "Select * from [" & strBackendTableresName & "tblHostsListForObjectEnum] where [TaskName] = " & DatabaseHelper.Quotes(strTaskName))
+                blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, "Select * from [" & strBackendTableresName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
 
             End If
 
@@ -765,8 +765,8 @@ Public Class frmShareFolderSelection
                 Loop
 
                 ' close recordset
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                    Call DatabaseHelper.CloseRecordset(objADORecordset, True)
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objADORecordset)
                 End If
@@ -774,8 +774,8 @@ Public Class frmShareFolderSelection
             End If
 
             ' close Connection
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                Call DatabaseHelper.CloseConnection(objADOConnection)
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
             End If
@@ -802,7 +802,7 @@ Public Class frmShareFolderSelection
 
         If lstHosts.Count > 0 Then
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 strBackendTableResName = String.Empty
             End If
 
@@ -816,7 +816,7 @@ Public Class frmShareFolderSelection
                     strServerName = Mid(strHostName, 2)
                 End If
 
-                strQuery = "Select * from [" & strBackendTableResName & "tblStatus]where [Src] = " & DatabaseHelper.Quotes("\\" & strServerName) & "  And [ReportName] = " & DatabaseHelper.Quotes(strScannedObjectPath)
+                strQuery = "Select * from [" & strBackendTableResName & "tblStatus]where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strScannedObjectPath)
 
                 If Not DatabaseHelper.HasData(strQuery, strDbName) Then
                     blnScanRequired = True
@@ -849,14 +849,14 @@ Public Class frmShareFolderSelection
 
             IsNewNodeSelected = False
 
-            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb) Then strDbName = strDbName
+            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then strDbName = strDbName
 
             If lstSelectedHosts.Count > 0 Then
 
                 For Each strComputerName In lstSelectedHosts
                     If Not String.IsNullOrEmpty(strComputerName) Then
 
-                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & DatabaseHelper.Quotes("\\" & strComputerName) & "  And [ReportName] = " & DatabaseHelper.Quotes(strScannedObjectPath)
+                        strQuery = "Select * from [" & strBackendTableResName & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strComputerName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strScannedObjectPath)
 
                         If Not DatabaseHelper.HasData(strQuery, strDbName) Then
                             Return True
@@ -931,9 +931,9 @@ Public Class frmShareFolderSelection
             Next
 
             ' The Enumerator store or tables are checked before collecting.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
@@ -1086,24 +1086,24 @@ Public Class frmShareFolderSelection
 
         Cursor.Current = Cursors.WaitCursor
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objADOConnection = CreateObject("ADODB.Connection")
-            blnIsConnectionOK = DatabaseHelper.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            blnIsConnectionOK = NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnIsConnectionOK = DatabaseHelper.OpenDBConnectionEx(objADOConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
             strBackendTableresName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
         End If
 
-        strTaskName = "Select * from [" & strBackendTableresName & "tblSharedFoldersList] where [TaskName] = " & DatabaseHelper.Quotes(strNodeName)
+        strTaskName = "Select * from [" & strBackendTableresName & "tblSharedFoldersList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strNodeName)
 
         If blnIsConnectionOK Then
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 objADORecordset = CreateObject("ADODB.Recordset")
-                blnIsRecordsetOK = DatabaseHelper.OpenRecordSet(objADORecordset, strTaskName, objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
+                blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordset, strTaskName, objADOConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.SQLServerDb Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 blnIsRecordsetOK = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objADOConnection, objADORecordset, strTaskName)
             End If
 
@@ -1128,8 +1128,8 @@ Public Class frmShareFolderSelection
                 Loop
 
                 ' close recordset
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                    Call DatabaseHelper.CloseRecordset(objADORecordset, True)
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    Call NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordset, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objADORecordset)
                 End If
@@ -1137,8 +1137,8 @@ Public Class frmShareFolderSelection
             End If
 
             ' close Connection
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb Then
-                Call DatabaseHelper.CloseConnection(objADOConnection)
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                Call NTFSAuditorCommon.mGlob.CloseConnection(objADOConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objADOConnection)
             End If
@@ -1297,14 +1297,14 @@ Public Class frmShareFolderSelection
 
         ' Scan this server list.
         If Not blnIsRefresh Then
-            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
+            If (ScanThisHostForSpecificActions(lstHosts, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))) Then
                 ProcessShareModule(lstHosts, False)
             End If
         Else
             ProcessShareModule(lstHosts, True)
         End If
 
-        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.BackEndDatabase.MSAccessDb, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
+        IsHostNodeAlreadyScanned(lstHosts, ShareTree, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"), True)
 
         OkButton.Enabled = DatabaseHelper.IsAnySharedFolderSelectedInTreeview(ShareTree)
         Cursor.Current = Cursors.Default

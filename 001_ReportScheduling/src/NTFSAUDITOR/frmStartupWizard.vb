@@ -11,9 +11,9 @@ Imports System.IO
 Imports System.Xml
 Imports System.Security.Cryptography
 
-Imports NTFSAUDITOR.NTFSAuditorCommon
+Imports NTFSAuditorCommon
 Imports System.ComponentModel
-Imports NTFSAUDITOR.NTFSAuditorManager
+Imports NTFSAuditorManager
 Imports System.Reflection
 Imports ReportScheduling
 
@@ -188,7 +188,7 @@ Public Class frmStartupWizard
     ''' </summary>
     Private Sub frmConfigurationSettings_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         DatabaseHelper.SetStartupWizardVisibleSetting(Me.ShowAtStartupCheckBox.Checked)
-        MainForm.rmsShowConfigsettings.Checked = False
+        MainForm.ColumnsMenuItem.Checked = False
     End Sub 'frmConfigurationSettings_FormClosed
 #End Region
 
@@ -202,7 +202,7 @@ Public Class frmStartupWizard
         Dim strSQLUserName As String = String.Empty
 
         Try
-            MainForm.rmsShowConfigsettings.Checked = True
+            MainForm.ColumnsMenuItem.Checked = True
 
             If ShowWizard = True Then
                 ' Both branches leave the box unchecked. A change of state here raises
@@ -539,7 +539,7 @@ Public Class frmStartupWizard
                     ' The profile name goes through DatabaseHelper.Quotes before it is placed in
                     ' the Select filter. A file without a "Profile Details" table throws here, the
                     ' error is logged, and an empty string is returned.
-                    Dim drProfile() As DataRow = dsProfile.Tables("Profile Details").Select("[Profile Name]=" & DatabaseHelper.Quotes(ProfileName))
+                    Dim drProfile() As DataRow = dsProfile.Tables("Profile Details").Select("[Profile Name]=" & NTFSAuditorCommon.mGlob.Quotes(ProfileName))
                     ' Only the first match is used. A missing file, no tables or no match all
                     ' return an empty string.
                     For Each dr As DataRow In drProfile
@@ -564,7 +564,7 @@ Public Class frmStartupWizard
             If File.Exists(FilePath) Then
                 dsProfile.ReadXml(FilePath)
                 If dsProfile.Tables.Count > 0 Then
-                    Dim drProfile() As DataRow = dsProfile.Tables("Profile Details").Select("[Profile Name]=" & DatabaseHelper.Quotes(ProfileName))
+                    Dim drProfile() As DataRow = dsProfile.Tables("Profile Details").Select("[Profile Name]=" & NTFSAuditorCommon.mGlob.Quotes(ProfileName))
                     ' Every row with the name is removed, and the file is rewritten even when
                     ' nothing matched. The return value is always an empty string.
                     For Each dr As DataRow In drProfile
@@ -1205,13 +1205,13 @@ Public Class frmStartupWizard
             End If
             DatabaseHelper.SetEnumerationSetting()
             'CHECK AND UPDATE EVAL DETAILS
-            StartupHelpers.CheckEval(False)
-            If mGlob.gFennodexEvalType = mGlob.FENNODEXEvalType.vEvalApp Then
-                DatabaseHelper.GetAppEvalComputerListCount(ReportConstants.giAppEvaluationComputerCount)
+            NTFSAuditorCommon.mGlob.CheckEval(False)
+            If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
+                DatabaseHelper.GetAppEvalComputerListCount(DatabaseHelper.giAppEvaluationComputerCount)
             End If
 
             bCheckValidation = True ' -- ALLOW SETTTINGS TO BE SAVED THEN ONLY APP WILL OPEN
-            If mGlob.gFennodexEvalType = mGlob.FENNODEXEvalType.vEvalApp Then
+            If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Then
                 bCheckValidation = True
             End If
         Catch ex As Exception

@@ -73,7 +73,7 @@ Partial Class ArchiveExportForm
             If ComboSelector.Items.Count > 0 Then
                 If ComboSelector.SelectedIndex >= 0 Then
                     ProfileName = Compatibility.VB6.Support.GetItemString(ComboSelector, ComboSelector.SelectedIndex)
-                    InvokeScanProfileDialog(ComboSelector, ProfileName, ReportConstants.DispositionType.spDispositionCreateNew, OutputProfileName, 1)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, OutputProfileName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
 
@@ -91,7 +91,7 @@ Partial Class ArchiveExportForm
                     ' Entries whose item data is -1 cannot be edited.
                     If Compatibility.VB6.Support.GetItemData(ComboSelector, ComboSelector.SelectedIndex) <> -1 Then
                         ProfileName = Compatibility.VB6.Support.GetItemString(ComboSelector, ComboSelector.SelectedIndex)
-                        InvokeScanProfileDialog(ComboSelector, ProfileName, ReportConstants.DispositionType.spDispositionEditExisting, OutputProfileName, 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, OutputProfileName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If
@@ -149,7 +149,7 @@ Partial Class ArchiveExportForm
         Dim strServerName As String
 
         objDB = CreateObject("ADODB.Connection")
-        If OpenConnection(objDB, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             ' Earlier rows for this report and tab are deleted first, so saving again replaces the
             ' host list instead of adding duplicates. 128 is the ADO option for a command that
             ' returns no records.
@@ -157,7 +157,7 @@ Partial Class ArchiveExportForm
             objRS = CreateObject("ADODB.Recordset")
             ' The 1=2 condition matches no rows. The recordset is opened only to get an updatable,
             ' empty set for AddNew.
-            If OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", objDB, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic) = True Then
+            If OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", objDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                 For Each strServer As String In arrSelectedServers
                     strServerName = Nothing
                     strServerName = Mid(strServer, InStr(strServer, "\") + 1)
@@ -224,12 +224,12 @@ Partial Class ArchiveExportForm
         Dim arr3() As String = Nothing
 
         ' These are set on the shared data handler, which is handed to the enumerator below.
-        AppGlobals.GObj_DataHandler.GStr_Resource = "Reports"
-        AppGlobals.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
+        StartupHelpers.GObj_DataHandler.GStr_Resource = "Reports"
+        StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
 
 
         Enum1 = New Enumerator
-        Enum1.GObj_DataHandler = AppGlobals.GObj_DataHandler
+        Enum1.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
         lCount = 0
         If ServerList.Count > 0 Then ReDim arr3(ServerList.Count - 1)
@@ -246,7 +246,7 @@ Partial Class ArchiveExportForm
                 lCount = lCount + 1
             Next
             ' This runs before Collect and only when there is at least one server.
-            Call AppGlobals.GObj_DataHandler.CheckDb("Enumerator")
+            Call StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
             Enum1.Collect(arr3, False)
         End If
         Enum1 = Nothing
@@ -309,7 +309,7 @@ Partial Class ArchiveExportForm
         ' The grid is unbound first, so if the connection fails it shows nothing rather than the
         ' previous results.
         objgrdview.DataSource = Nothing
-        If OpenOLEDBConnection(objConn, strDBName) Then
+        If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objConn, strDBName) Then
             da = New OleDbDataAdapter(SqlStmnt, objConn)
             For Each serverParam As String In serverParams
                 da.SelectCommand.Parameters.AddWithValue("?", serverParam)
@@ -318,7 +318,7 @@ Partial Class ArchiveExportForm
             da.Fill(ds2, "ResultTable")
             objgrdview.DataSource = ds2.Tables("ResultTable")
         End If
-        CloseOLEDBConnection(objConn)
+        DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objConn)
     End Sub
     Private Sub LoadProfileSettings(ByRef HostOptionctr As Integer, ByVal reportname As String, ByVal strTabName As String, ByRef strProfileName As String)
         Dim blnIsEOF As Boolean
@@ -328,9 +328,9 @@ Partial Class ArchiveExportForm
         Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         objDB = CreateObject("ADODB.Connection")
         Dim Sql As String = "Select distinct * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(reportname) & " And [Enum Object Type] = " & Quotes(strTabName)
-        If OpenConnection(objDB, AppGlobals.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
             objRS = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(objRS, Sql, objDB, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) = True Then
+            If OpenRecordSet(objRS, Sql, objDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 blnIsEOF = objRS.EOF
                 ' Every matching row overwrites the outputs, so the last row wins. With no rows,
                 ' the ByRef arguments keep the values they came in with.

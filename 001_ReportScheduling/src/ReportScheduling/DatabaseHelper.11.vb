@@ -21,8 +21,8 @@ Public Const RES_DB As String = "Resource"
             ' enumeration mode. With them empty, the HasData check below starts a new enumeration.
             If blnRefreshList Then
                 'Modified Domain Name enumeration based on enumeration mode
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         Zap("tblDomains", strDatabasePathName, "")
                         Zap("tblServers", strDatabasePathName, "")
                     Else
@@ -30,7 +30,7 @@ Public Const RES_DB As String = "Resource"
                         Zap("tblADServers", strDatabasePathName, "")
                     End If
                 Else
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         ZapSQLTable("[MainDBtblDomains]", strDatabasePathName, "")
                         ZapSQLTable("[MainDBtblServers]", strDatabasePathName, "")
                     Else
@@ -40,14 +40,14 @@ Public Const RES_DB As String = "Resource"
                 End If
             End If
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     strQuery = NTFS_MDB_DOMAIN_QUERY
                 Else
                     strQuery = "Select * from [tblADDomains]"
                 End If
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     strQuery = "Select * from [MainDBtblDomains]"
                 Else
                     strQuery = "Select * from [MainDBtblADDomains]"
@@ -59,11 +59,11 @@ Public Const RES_DB As String = "Resource"
             If Not HasData(strQuery, strDatabasePathName) Then
                 isDomainListRefreshForSql = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
                 isDomainListRefreshForSql.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     isDomainListRefreshForSql.IsMDB = True
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     isDomainListRefreshForSql.IsMDB = False
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         ' "where 1=2" matches no row, so the recordset carries only the table's
                         ' columns for the support object. If it cannot be opened the function
                         ' returns False.
@@ -75,15 +75,15 @@ Public Const RES_DB As String = "Resource"
                 End If
                 ' Outside AllDomains mode nothing is fetched here; only the enumeration status is
                 ' shown, and True is still returned.
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     isDomainListRefreshForSql.GetDomainList(strDatabasePathName)
                 Else
                     NTFSAuditorCommon.ADConnectionManager.ShowStatusForDomainEnumeration()
                 End If
                 ' The recordset and connection are opened only for SQL Server in AllDomains mode,
                 ' so only that case closes them.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = enumEnumerationMode.AllDomains Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         CloseRecordsetEx(rsSQLConnct)
                         CloseDBConnectionEx(objSQLConn)
                     End If
@@ -146,12 +146,12 @@ ErrHandler:
     ''' Any conversion type not handled below returns Nothing. ToLower and ToUpper use the current
     ''' culture.
     ''' </summary>
-    Private Function ConvertText(ByVal strSource As String, ByVal enumType As ReportConstants.CaseConversion) As String
-        If enumType = ReportConstants.CaseConversion.TOLowerCase Then
+    Private Function ConvertText(ByVal strSource As String, ByVal enumType As NTFSAuditorCommon.mVariables.ConversionEnum) As String
+        If enumType = NTFSAuditorCommon.mVariables.ConversionEnum.TOLowerCase Then
             ConvertText = strSource.ToLower
-        ElseIf enumType = ReportConstants.CaseConversion.ToUpperCase Then
+        ElseIf enumType = NTFSAuditorCommon.mVariables.ConversionEnum.ToUpperCase Then
             ConvertText = strSource.ToUpper
-        ElseIf enumType = ReportConstants.CaseConversion.ToUnicode Then
+        ElseIf enumType = NTFSAuditorCommon.mVariables.ConversionEnum.ToUnicode Then
             Dim objBytes() As Byte
             Dim strBytes() As Byte
 
@@ -161,7 +161,7 @@ ErrHandler:
             objBytes = System.Text.Encoding.Unicode.GetBytes(strSource)
             strBytes = System.Text.Encoding.Convert(System.Text.Encoding.Default, System.Text.Encoding.Unicode, objBytes)
             ConvertText = System.Text.Encoding.Unicode.GetString(strBytes)
-        ElseIf enumType = ReportConstants.CaseConversion.FromUniCode Then
+        ElseIf enumType = NTFSAuditorCommon.mVariables.ConversionEnum.FromUniCode Then
             Dim strBytes() As Byte
             ' Reverses the ToUnicode case: each pair of code page 1252 bytes becomes one UTF-16
             ' character, so "A", NUL, "B", NUL gives back "AB". Characters outside code page 1252
@@ -204,7 +204,7 @@ ErrHandler:
     ''' loads it and opens the export dialog. FieldDisplayName defaults to the literal "Nothing",
     ''' which keeps the field names.
     ''' </summary>
-    Public Function ShowReportViewer(ByVal ObjFrm As Object, ByVal strQuery As String, ByVal strDBFullPath As String, ByVal iReportViewerShowType As ReportConstants.ExportDialogAction, Optional ByVal FieldDisplayName As String = "Nothing", Optional ByVal ReportGeneratedDate As String = Nothing) As Boolean
+    Public Function ShowReportViewer(ByVal ObjFrm As Object, ByVal strQuery As String, ByVal strDBFullPath As String, ByVal iReportViewerShowType As NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum, Optional ByVal FieldDisplayName As String = "Nothing", Optional ByVal ReportGeneratedDate As String = Nothing) As Boolean
         Const ProcName As String = "ShowReportViewer"
 
         Dim objCon As Object = True
@@ -239,7 +239,7 @@ ErrHandler:
 
             If OpenConnection(objCon, strDBFullPath) Then
                 Err.Clear()
-                If OpenRecordSet(objRec, strQuery, objCon, CursorType.adOpenForwardOnly, LockType.adLockPessimistic) Then
+                If OpenRecordSet(objRec, strQuery, objCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                     If FieldDisplayName <> "Nothing" Then
                         strCaptions = FieldDisplayName.Split(Chr(9))
                         ' Element 0 of the tab-separated list is skipped and element i renames
@@ -249,7 +249,7 @@ ErrHandler:
                             CallByName(objRec.Fields(lngstrRow - 1), "Name", CallType.Let, strCaptions(lngstrRow))
                         Next
                     End If
-                    If (iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow) Then
+                    If (iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow) Then
                         ' The view and export constructors differ only in the ninth and tenth
                         ' arguments, which are swapped.
                         objCommDatazedSQL = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", NTFS_AUDITOR, NTFSAuditorCommon.mGlob.CurrentPath("", False), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), IsEval, NTFSAuditorCommon.mGlob.gstrLicenseDisplayName, 10, True, False, True, False)
@@ -268,7 +268,7 @@ ErrHandler:
                     End If
 
                     If objCommDatazedSQL.CreateReportUsingRecordSet(objRec) Then
-                        If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                        If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                             If objCommDatazedSQL.LoadReportViewer Then
                                 intReportShowed = True
                             End If
@@ -306,7 +306,7 @@ ErrHandler:
 ''' Reads through OLE DB or SqlClient into a DataSet according to the back end, and can add a Domain
 ''' or Server header. Here an empty FieldDisplayName, not "Nothing", keeps the column names.
 ''' </summary>
-Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As String, ByVal strDBFullPath As String, ByVal iReportViewerShowType As ReportConstants.ExportDialogAction, Optional ByVal FieldDisplayName As String = "", Optional ByVal strDomainName As String = "Nothing", Optional ByVal strHostName As String = "Nothing", Optional ByVal IsPermissionReport As Boolean = False, Optional ByVal ReportGeneratedDate As String = Nothing) As Boolean
+Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As String, ByVal strDBFullPath As String, ByVal iReportViewerShowType As NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum, Optional ByVal FieldDisplayName As String = "", Optional ByVal strDomainName As String = "Nothing", Optional ByVal strHostName As String = "Nothing", Optional ByVal IsPermissionReport As Boolean = False, Optional ByVal ReportGeneratedDate As String = Nothing) As Boolean
         Const ProcName As String = "ShowReportViewerEx"
 
         Dim IsEval As Boolean
@@ -341,27 +341,27 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
             LockWindowUpdate(ObjFrm.Handle.ToInt32)
 
             If Not IsPermissionReport Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
-                    ConnSuccess = OpenOLEDBConnection(objCon, strDBFullPath)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    ConnSuccess = DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objCon, strDBFullPath)
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     ConnSuccess = OpenSQLConnection(objConSql, "")
                 End If
             Else
                 ' Permission reports are always read through OLE DB from strDBFullPath, whatever
                 ' the back end.
-                ConnSuccess = OpenOLEDBConnection(objCon, strDBFullPath)
+                ConnSuccess = DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objCon, strDBFullPath)
             End If
 
             If ConnSuccess Then
                 If Not IsPermissionReport Then
 
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.AccessDatabase Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         objData = New OleDb.OleDbDataAdapter(strQuery, objCon)
                         objRecord = New DataSet
                         ' The table name "ResultTable" must match the lookups used for renaming
                         ' and for building the report.
                         objData.Fill(objRecord, "ResultTable")
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         objDataSql = New SqlClient.SqlDataAdapter(strQuery, objConSql)
                         objRecord = New DataSet
                         objDataSql.Fill(objRecord, "ResultTable")
@@ -373,7 +373,7 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                 End If
 
                 If Not (IsPermissionReport) Then
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = enumBackEndDatabase.SQLDatabase Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         objDataSql = Nothing
                         ' The DataSet holds the rows after Fill, so the SQL Server connection can
                         ' close here. The OLE DB connection closes only at the end.
@@ -400,7 +400,7 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                     IsEval = True
                 End If
 
-                If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                     objCommDatazedSQL = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", NTFS_AUDITOR, NTFSAuditorCommon.mGlob.CurrentPath("", False), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), IsEval, NTFSAuditorCommon.mGlob.gstrLicenseDisplayName, 10, True, False, True, False)
                 Else
                     objCommDatazedSQL = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", NTFS_AUDITOR, NTFSAuditorCommon.mGlob.CurrentPath("", False), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), IsEval, NTFSAuditorCommon.mGlob.gstrLicenseDisplayName, 10, False, True, True, False)
@@ -427,7 +427,7 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                 End If
 
                 If objCommDatazedSQL.CreateReportUsingDataTable(objRecord.Tables("ResultTable")) Then
-                    If iReportViewerShowType = ReportConstants.ExportDialogAction.ShowReportViewWindow Then
+                    If iReportViewerShowType = NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow Then
                         If objCommDatazedSQL.LoadReportViewer Then
                             intReportShowed = True
                         End If
@@ -441,7 +441,7 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                 End If
             End If
 
-            CloseOLEDBConnection(objCon)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objCon)
             LockWindowUpdate(0)
 
         Catch ex As Exception

@@ -41,7 +41,7 @@ Partial Module DatabaseHelper
         Dim isEnterpriseEdition As Boolean = False
 
         Try
-            If gVssEvalType = mGlob.VSSEvalType.EnterpriseEdition Then
+            If gVssEvalType = mGlob.VSSEvalType.VssEvalTypeCorporate Then
                 isEnterpriseEdition = True
             Else
                 isEnterpriseEdition = False
@@ -86,22 +86,22 @@ Partial Module DatabaseHelper
             ' Permission reports always read the OLE DB database file at strDBFullPath, whatever
             ' the configured backend.
             If Not IsPermissionReport Then
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.MDB Then
-                    blnResult = OpenOLEDBConnection(objADOConnection, strDBFullPath)
-                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.SQLSERVER Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    blnResult = DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objADOConnection, strDBFullPath)
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     blnResult = OpenSQLConnection(SqlCon, "")
                 End If
             Else
-                blnResult = OpenOLEDBConnection(objADOConnection, strDBFullPath)
+                blnResult = DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objADOConnection, strDBFullPath)
             End If
 
             If blnResult Then
                 If Not IsPermissionReport Then
-                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.MDB Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         objADODataAdapter = New OleDb.OleDbDataAdapter(strQuery, objADOConnection)
                         Ds1 = New DataSet 'create dataset
                         objADODataAdapter.Fill(Ds1, "ResultTable")
-                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.SQLSERVER Then
+                    ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         SqlDa = New SqlClient.SqlDataAdapter(strQuery, SqlCon)
                         Ds1 = New DataSet 'create dataset
                         SqlDa.Fill(Ds1, "ResultTable")
@@ -115,7 +115,7 @@ Partial Module DatabaseHelper
                 ' The SQL connection can close right after Fill because the DataSet keeps the
                 ' rows. The OLE DB connection is closed further down.
                 If Not IsPermissionReport Then
-                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.SQLSERVER Then
+                    If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         SqlDa = Nothing
                         CloseSQLConnection(SqlCon, True)
                     End If
@@ -150,8 +150,8 @@ Partial Module DatabaseHelper
                     End If
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.ADConnectionManager.BackEndDatabaseType.MDB Or IsPermissionReport Then
-                CloseOLEDBConnection(objADOConnection)
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Or IsPermissionReport Then
+                DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objADOConnection)
             End If
             LockWindowUpdate(0)
             intDialogResult = ObjMailer.ShowEmailDialog(Ds1.Tables("ResultTable"))
@@ -191,7 +191,7 @@ Partial Module DatabaseHelper
         Dim isEnterpriseEdition As Boolean = False
 
         Try
-            If gVssEvalType = mGlob.VSSEvalType.EnterpriseEdition Then
+            If gVssEvalType = mGlob.VSSEvalType.VssEvalTypeCorporate Then
                 isEnterpriseEdition = True
             Else
                 isEnterpriseEdition = False
@@ -283,12 +283,12 @@ Partial Module DatabaseHelper
             ' Cleared first so the list holds only this profile's hosts, even when the domain
             ' lookup fails.
             computerlist.Clear()
-            If (GetDomainListForScanProfile(profilename, strDomain, hostsettings) = True) Then
+            If (DomainTreeForms.DomainScanFunctions.GetDomainListForScanProfile(profilename, strDomain, hostsettings, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) = True) Then
                 If Not strDomain Is Nothing Then
                     For Each domaininput As Object In strDomain
                         Dim locHostList As New Object
                         Dim locShowComp As New Object
-                        GetComputerListForScanProfile(profilename, domaininput, locHostList, locShowComp)
+                        DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(profilename, domaininput, locHostList, locShowComp, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
                         For Each hostname As String In locHostList
                             ' A host listed under several domains is kept once, at its first
                             ' position. Contains is case-sensitive, so "HOST1" and "host1" are
@@ -314,7 +314,7 @@ Partial Module DatabaseHelper
     ''' when no row matches or on error. strProfileName and ProfileType are reset first, so callers
     ''' get Nothing in those cases.
     ''' </summary>
-    Function GetReportHostInputOption_UserScanProfile(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByRef strProfileName As String, ByRef ProfileType As ReportConstants.HostListType) As Short
+    Function GetReportHostInputOption_UserScanProfile(ByVal strReportName As String, ByVal strTaskName As String, ByVal blnFromSchedule As Boolean, ByRef strProfileName As String, ByRef ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum) As Short
         On Error GoTo ErrorHandler
         Dim objConnection As Object 'connection object
         Dim rsReportSettings As Object 'recordset object
@@ -347,7 +347,7 @@ Partial Module DatabaseHelper
         GetReportHostInputOption_UserScanProfile = 0
         If OpenConnection(objConnection, strConnectionString) = True Then
             rsReportSettings = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(rsReportSettings, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strTable & strCriteria, objConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly) = True Then
+            If OpenRecordSet(rsReportSettings, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strTable & strCriteria, objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 If rsReportSettings.EOF = False Then
                     GetReportHostInputOption_UserScanProfile = CShort(rsReportSettings("Host Input Option").Value)
                     strProfileName = rsReportSettings("Profile Name").Value

@@ -11,8 +11,8 @@ Partial Friend Class EnterpriseForm
 	''' with the same STab is deleted before the new one is added, so one row per report remains.
 	''' Execute option 128 is ADO adExecuteNoRecords.
 	''' </summary>
-	Private Sub ApplyScanProfileToSelectedReports2(ByRef tvwReports As Object, ByRef htype As ReportConstants.HostInputOption2, ByRef Hstring As String, _
-							ByRef stringHostOption As ReportConstants.HostListType)
+	Private Sub ApplyScanProfileToSelectedReports2(ByRef tvwReports As Object, ByRef htype As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByRef Hstring As String, _
+							ByRef stringHostOption As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)
 		On Error GoTo Error_Handler
 		' Purpose   : This function copies selected scan profile to search reports   '
 		
@@ -33,7 +33,7 @@ Partial Friend Class EnterpriseForm
 				strFrom = tvwReports.Nodes(intLoop).Name
 				' Deletion runs before SetReportHostInputOption and the insert; if it came after,
 				' the freshly added row would be removed.
-				objAdoCon.Execute("Delete from [" & strReportName & "tblSchedules] where [STab] = " & DatabaseHelper.Quotes(strFrom), , 128S)
+				objAdoCon.Execute("Delete from [" & strReportName & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strFrom), , 128S)
 				
 				DatabaseHelper.SetReportHostInputOption(strFrom, Nothing, True, htype, Hstring, stringHostOption)
 				' WHERE 1=2 returns no rows, only the table's columns, so AddNew has an empty
@@ -102,20 +102,20 @@ Error_Handler:
 		
 		' With Access, the table prefix stays empty and a plain connection is used; other back
 		' ends prefix the table names with GetTableResName.
-		If ADConnectionManager.BackEndDatabase = enmDataBaseTypes.MicrosoftAccess Then
+		If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			objAdoCon = CreateObject("ADODB.Connection")
-			blnOpenConnection = DatabaseHelper.OpenConnection(objAdoCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
+			blnOpenConnection = NTFSAuditorCommon.mGlob.OpenConnection(objAdoCon, StartupHelpers.GObj_DataHandler.DbName("Power Search"))
 		Else
 			blnOpenConnection = DatabaseHelper.OpenDBConnectionEx(objAdoCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))
 			strReportName = StartupHelpers.GObj_DataHandler.GetTableResName("Power Search")
 		End If
 		
 		If blnOpenConnection Then
-			strSqlCmd = "Select * from [" & strReportName & "tblHostsListForObjectEnum] " & "where [TaskName] = " & (DatabaseHelper.Quotes(strReportType))
+			strSqlCmd = "Select * from [" & strReportName & "tblHostsListForObjectEnum] " & "where [TaskName] = " & (NTFSAuditorCommon.mGlob.Quotes(strReportType))
 			
-			If ADConnectionManager.BackEndDatabase = enmDataBaseTypes.MicrosoftAccess Then
+			If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				objAdoRS = CreateObject("ADODB.Recordset")
-				blnEndOfRecordse = DatabaseHelper.OpenRecordSet(objAdoRS, strSqlCmd, objAdoCon, DatabaseHelper.CursorType.adOpenDynamic, DatabaseHelper.LockType.adLockPessimistic)
+				blnEndOfRecordse = NTFSAuditorCommon.mGlob.OpenRecordSet(objAdoRS, strSqlCmd, objAdoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
 			Else
 				blnEndOfRecordse = mGlob.OpenRecordsetEx(objAdoCon, objAdoRS, strSqlCmd)
 			End If
@@ -156,14 +156,14 @@ Error_Handler:
 						objAdoRS.MoveNext()
 					Loop
 				End If
-				If ADConnectionManager.BackEndDatabase = enmDataBaseTypes.MicrosoftAccess Then
-					DatabaseHelper.CloseRecordset(objAdoRS, True)
+				If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+					NTFSAuditorCommon.mGlob.CloseRecordset(objAdoRS, True)
 				Else
 					DatabaseHelper.CloseRecordsetEx(objAdoRS)
 				End If
 			End If
-			If ADConnectionManager.BackEndDatabase = enmDataBaseTypes.MicrosoftAccess Then
-				DatabaseHelper.CloseConnection(objAdoCon)
+			If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+				NTFSAuditorCommon.mGlob.CloseConnection(objAdoCon)
 			Else
 				DatabaseHelper.CloseDBConnectionEx(objAdoCon)
 			End If
@@ -224,7 +224,7 @@ Error_Handler:
 		End If
 	End Sub
 	
-	Private Sub OnLoadDomainsClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles eaq.Click
+	Private Sub OnLoadDomainsClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddDomainsButtonControl.Click
 		Dim strloadddomainname As String = ""
 		Dim blnOFDomainOnly As Boolean = False
 		

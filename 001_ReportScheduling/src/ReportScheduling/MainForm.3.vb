@@ -51,6 +51,16 @@ Partial Friend Class MainForm
 #End Region
 
     ''' <summary>
+    ''' The active report window, late bound: callers read its own members (tvwEnterprise, Grd1,
+    ''' BRSelectionInfoObject, ReportDate ...), which the Form type does not have.
+    ''' </summary>
+    Public Shadows ReadOnly Property ActiveMdiChild() As Object
+        Get
+            Return MyBase.ActiveMdiChild
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Reads and writes the report-loaded flag.
     ''' </summary>
     Public Property ISPrinterAvailable() As Boolean
@@ -130,14 +140,13 @@ Partial Friend Class MainForm
         _isFiltered = True
         _isBusy = False
 
-        MnuViewCopyright.Visible = False
 
         'Added to set Help file name in the help provider namespace property.
-        HlpProvider.HelpNamespace = mGlob.CurrentPath("NTFS Security Auditor.chm", True)
+        HelpProvider1.HelpNamespace = mGlob.CurrentPath("NTFS Security Auditor.chm", True)
 
         Me.Text = "NTFS Security Auditor v2.0"
 
-        If mGlob.gFennodexEvalType = mGlob.FENNODEXEvalType.Evaluation Or mGlob.gFennodexEvalType = mGlob.FENNODEXEvalType.ExpiredEvaluation Then
+        If mGlob.gVssEvalType = mGlob.VSSEvalType.VssEvalTypeEval Or mGlob.gVssEvalType = mGlob.VSSEvalType.VSSEvalTypeExpired Then
             Me.Text = Me.Text & " (Evaluation Version)"
         End If
 
@@ -150,13 +159,13 @@ Partial Friend Class MainForm
 
         ' Makes the progress bar a child of the status bar, so HandleResize places it relative to
         ' the status bar.
-        Call DatabaseHelper.SetParent(fennodexProgBar.Handle.ToInt32, SbrMain.Handle.ToInt32)
+        Call NTFSAuditorCommon.mGlob.SetParent(vssProgBar.Handle.ToInt32, SbrMain.Handle.ToInt32)
 
         Call HidePbar()
         Call LoadReportTree()
 
-        ToolTip1.SetToolTip(Me.LbCloseAction, "Close")
-        ToolTip1.SetToolTip(Me.lbl_AutoHideAction, "Auto Hide")
+        ToolTip1.SetToolTip(Me.pbClose, "Close")
+        ToolTip1.SetToolTip(Me.pbAutoHide, "Auto Hide")
 
         Me.mnuActionPane.Checked = False
         MnuViewTree.Enabled = False
@@ -185,10 +194,10 @@ Partial Friend Class MainForm
             If Me.mnuActionPane.Checked Then
 
                 If IIf(strAutoHide = "Y", True, False) Then
-                    Call lbl_AutoHideAction_Click(Me.lbl_AutoHideAction, New System.EventArgs)
-                    Me.fraParent.Visible = True
+                    Call lbl_AutoHideAction_Click(Me.pbAutoHide, New System.EventArgs)
+                    Me.tbAction.Visible = True
                 Else
-                    Me.fraParent.Visible = False
+                    Me.tbAction.Visible = False
                 End If
             Else
                 Me.fraActionPane.Visible = False
@@ -197,7 +206,7 @@ Partial Friend Class MainForm
 
         ' On a first-time load the wizard is always shown. After that it is shown only when the
         ' saved setting is "Y".
-        If DatabaseHelper.IsFirstTimeLoad = False Then
+        If NTFSAuditorCommon.mGlob.IsFirstTimeLoad = False Then
             If DatabaseHelper.GetStartupWizardSetting(strStartupWiz, "") = True Then
                 If VB.IIf(strStartupWiz = "Y", True, False) Then
                     Me.StartupWizardMenuItem.Checked = True
@@ -220,7 +229,7 @@ Partial Friend Class MainForm
 
         ' An Access back end has its database checked. Any other back end has its SQL tables
         ' checked for the report data.
-        If ADConnectionManager.BackEndDatabase = Databases.asAccess Then
+        If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb("Reports")
         Else
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Reports")
@@ -290,7 +299,7 @@ show_err:
 
         ' With no report window open, all output actions are disabled. Otherwise refresh needs at
         ' least one column, and print, preview, export and email need at least one row.
-        If DatabaseHelper.GI_ActiveWindows = 0 Then
+        If NTFSAuditorCommon.mGlob.GI_ActiveWindows = 0 Then
             MnuReportRefresh.Enabled = False
             print.Enabled = False
             MnuReportPrint.Enabled = False
@@ -327,7 +336,7 @@ ErrHandler:
 
         If _isFiltered Then
 
-            With fennodexProgBar
+            With vssProgBar
                 ' Places the bar 214 pixels from the status bar's right edge. For example, an
                 ' 800-pixel status bar gives Left = 586.
                 .Left = SbrMain.Width - 214
@@ -348,7 +357,7 @@ ErrHandler:
         ' Deletes every .ark file in the application folder.
         Kill(mGlob.CurrentPath("", False) & "\*.ark")
 
-        ReportConstants.gobjConnectionMGR = Nothing
+        NTFSAuditorCommon.mVariables.gobjConnectionMGR = Nothing
 
         My.Forms.frmSplash.Close()
 

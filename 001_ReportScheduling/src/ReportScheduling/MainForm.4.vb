@@ -20,14 +20,14 @@ Partial Friend Class MainForm
             InitializeForAppChanges()
             blnIsPathChanged = False
         End If
-        If gVssEvalType = VSSEvalType.EvalTypeEvaluation Or gVssEvalType = VSSEvalType.EvalTypeFull Then
+        If gVssEvalType = VSSEvalType.VssEvalTypeEval Or gVssEvalType = VSSEvalType.VssEvalTypeFull Then
             Me.Text = "NTFS Security Auditor v2.0 (Evaluation Version)"
         Else
             Me.Text = "NTFS Security Auditor v2.0"
         End If
         ' After the about dialog, the main window closes when there is no evaluation type, the
         ' evaluation has expired or no license type is set.
-        If gVssEvalType = VSSEvalType.EvalTypeNothing Or gblnEvalExpired Or IsNothing(gstrLicenseType) Then Me.Close()
+        If gVssEvalType = VSSEvalType.VSSEvalTypeExpired Or gblnEvalExpired Or IsNothing(gstrLicenseType) Then Me.Close()
 
 
     End Sub
@@ -71,9 +71,9 @@ Partial Friend Class MainForm
 	
 	Public Sub MnuNewReports_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
 		' The built-in reports window opens as a child inside this window.
-		frmViewBuiltinReports.MdiParent = Me
+		NTFSAUDITOR.frmViewBuiltinReports.MdiParent = Me
 		Me.Refresh()
-		frmViewBuiltinReports.Show()
+		NTFSAUDITOR.frmViewBuiltinReports.Show()
 	End Sub
 	Public Sub MnuNewResources_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuNewResources.Click
 		Dim newResources As New ResourcesForm
@@ -89,7 +89,7 @@ Partial Friend Class MainForm
 		Me.Close()
 	End Sub
 	
-    Public Sub mnuReportPreview_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click
+    Public Sub mnuReportPreview_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click, MnuPopupPreview.Click
 
     End Sub
     Public Sub mnuReportPrint_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportPrint.Click
@@ -110,7 +110,7 @@ Partial Friend Class MainForm
             If ActiveMdiChild.BRSelectionInfoObject.IspermissionReport And Not ActiveMdiChild.BRSelectionInfoObject.IsSearchReport Then
                 Dim dt_PermissionData As New Data.DataTable
                 SavePermissionDataInTableForReportViwer(ActiveMdiChild.Grd1, dt_PermissionData)
-                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, ReportConstants.ExportDialogAction.ShowReportViewWindow, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
+                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
 
             Else
                 If ActiveMdiChild.BRSelectionInfoObject.IsSearchReport Then
@@ -125,23 +125,23 @@ Partial Friend Class MainForm
                 End If
                 Dim dt_PermissionData As New Data.DataTable
                 SavePermissionDataInTableForReportViwer(ActiveMdiChild.Grd1, dt_PermissionData)
-                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, ReportConstants.ExportDialogAction.ShowReportViewWindow, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
+                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
             End If
         Else
             ' Any other child prints from its SQL query. Server and domain are filled ByRef from
             ' the child's tree and the current resource.
             Call GetDomainHost(ActiveMdiChild.tvwEnterprise, GObj_DataHandler.GStr_Resource, strServerName, strDomainName)
-            ShowReportViewerEX(ActiveMdiChild, ActiveMdiChild.ReportViewerSQLQuery, ActiveMdiChild.ReportDBName, ReportConstants.ExportDialogAction.ShowReportViewWindow, "", strServerName, strDomainName, False, Nothing)
+            ShowReportViewerEX(ActiveMdiChild, ActiveMdiChild.ReportViewerSQLQuery, ActiveMdiChild.ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowReportViewWindow, "", strServerName, strDomainName, False, Nothing)
         End If
 
         LockWindowUpdate(0)
     End Sub
 	
-    Public Sub MnuReportRefresh_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportRefresh.Click
-        Call RefreshData(Keys.F5, ReportConstants.SourceControl2.SourceControlNothing)
+    Public Sub MnuReportRefresh_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuReportRefresh.Click, MnuPopupRefresh.Click
+        Call RefreshData(Keys.F5, NTFSAuditorCommon.mVariables.SourceControlEnum.SourceControlNothing)
     End Sub
     Private Sub ShowPowerExportDialog()
-        frmPowerExport.ShowDialog()
+        PowerExportForm.ShowDialog()
     End Sub
 
 
@@ -152,7 +152,7 @@ Partial Friend Class MainForm
     ''' One handler serves many items. The action is picked by each item's Tag, not by the sender,
     ''' and a Tag not listed does nothing.
     ''' </summary>
-    Private Sub OnToolStripMenuItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles builtinreports.Click, standardreports.Click, scheduledtasks.Click, customize.Click, filter.Click, preview.Click, export.Click, exportplus.Click, printplus.Click, schedule.Click, compare.Click, customreport.Click, favorites.Click, print.Click, ToolStripButton77.Click
+    Private Sub OnToolStripMenuItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles builtinreports.Click, standardreports.Click, scheduledtasks.Click, customize.Click, filter.Click, preview.Click, export.Click, exportplus.Click, printplus.Click, schedule.Click, compare.Click, customreport.Click, favorites.Click, print.Click, RefreshMenuItem.Click
         Dim oButton As ToolStripItem
         oButton = CType(sender, ToolStripItem)
         Select Case oButton.Tag
@@ -171,41 +171,41 @@ Partial Friend Class MainForm
             Case "standardreports"
                 Dim objTask As New ScheduledTask()
                 objTask.Mode = "Create"
-                objTask.TaskType = DatabaseHelper.TaskType.TaskTypeStandard
+                objTask.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard
                 ' The new task is filled before the export dialog reads gTaskSettings.
                 MoveDataForTaskEx("Temp", objTask)
                 Dim frmStdExport As New PowerExportForm
-                frmPowerExport.gTaskSettings = objTask
-                frmPowerExport.ShowDialog()
+                PowerExportForm.gTaskSettings = objTask
+                PowerExportForm.ShowDialog()
                 objTask = Nothing
                 ' Clearing the default instance gives the next export a new form that carries no
                 ' earlier task settings.
-                frmPowerExport = Nothing
+                PowerExportForm = Nothing
             Case "scheduledtasks"
-                frmSchedule.ShowDialog()
+                ScheduleForm.ShowDialog()
             Case "arkhivestandardreports"
                 Dim objTask As New ScheduledTask()
                 objTask.Mode = "Create"
-                objTask.TaskType = DatabaseHelper.TaskType.TaskTypeStandard
+                objTask.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard
                 MoveDataForTaskEx("Temp", objTask)
-                frmArchiveExport.gTaskSettings = objTask
-                frmArchiveExport.ShowDialog()
+                ArchiveExportForm.gTaskSettings = objTask
+                ArchiveExportForm.ShowDialog()
                 objTask = Nothing
-                frmArchiveExport = Nothing
+                ArchiveExportForm = Nothing
         End Select
     End Sub
-    Public Sub MnuToolCustomize_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolCustomize.Click
+    Public Sub MnuToolCustomize_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolCustomize.Click, MnuPopupCustomize.Click
         If Not ActiveMdiChild Is Nothing Then
             ' Customize is not offered for the AD reports window.
             If ActiveMdiChild.Name <> "frmADReports" Then
-                frmCustomView.ShowDialog()
+                CustomViewForm.ShowDialog()
             End If
 
         End If
     End Sub
 
     
-    Public Sub MnuToolExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolExport.Click
+    Public Sub MnuToolExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolExport.Click, MnuPopupExport.Click
 
         Dim strServerName As String = String.Empty
         Dim strDomainName As String = String.Empty
@@ -216,7 +216,7 @@ Partial Friend Class MainForm
             If ActiveMdiChild.BRSelectionInfoObject.IspermissionReport And Not ActiveMdiChild.BRSelectionInfoObject.IsSearchReport Then
                 Dim dt_PermissionData As New Data.DataTable
                 SavePermissionDataInTableForReportViwer(ActiveMdiChild.Grd1, dt_PermissionData)
-                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, ReportConstants.ExportDialogAction.ShowExportDialog, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
+                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
 
             Else
                 If ActiveMdiChild.BRSelectionInfoObject.IsSearchReport Then
@@ -229,19 +229,19 @@ Partial Friend Class MainForm
                 End If
                 Dim dt_PermissionData As New Data.DataTable
                 SavePermissionDataInTableForReportViwer(ActiveMdiChild.Grd1, dt_PermissionData)
-                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, ReportConstants.ExportDialogAction.ShowExportDialog, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
+                ShowReportViewerForPermissionReports(ActiveMdiChild, dt_PermissionData, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, ActiveMdiChild.FieldDisplayName, "Nothing", "Nothing", ActiveMdiChild.ReportDate)
             End If
 
         Else
             Call GetDomainHost(ActiveMdiChild.tvwEnterprise, GObj_DataHandler.GStr_Resource, strServerName, strDomainName)
-            ShowReportViewerEX(ActiveMdiChild, ActiveMdiChild.ReportViewerSQLQuery, ActiveMdiChild.ReportDBName, ReportConstants.ExportDialogAction.ShowExportDialog, "", strServerName, strDomainName, False, Nothing)
+            ShowReportViewerEX(ActiveMdiChild, ActiveMdiChild.ReportViewerSQLQuery, ActiveMdiChild.ReportDBName, NTFSAuditorCommon.mVariables.ReportViewerShowTypeEnum.ShowExportDialog, "", strServerName, strDomainName, False, Nothing)
         End If
 
 
         LockWindowUpdate(0)
     End Sub
 	
-	Public Sub MnuToolFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolFilter.Click
+	Public Sub MnuToolFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MnuToolFilter.Click, MnuPopupFilter.Click
         Dim dlgFilter As New FilterForm
         dlgFilter.ShowDialog(Me)
         dlgFilter = Nothing
@@ -258,8 +258,8 @@ Partial Friend Class MainForm
 	Private Sub CopyDataHandler()
 		Dim oOldDM As Object = New DataHandler()
 		oOldDM.Copy(GObj_DataHandler)
-		frmSchedule.ShowDialog()
-		frmSchedule = Nothing
+		ScheduleForm.ShowDialog()
+		ScheduleForm = Nothing
 		GObj_DataHandler.Copy(oOldDM)
 		oOldDM = Nothing
 	End Sub
@@ -322,7 +322,7 @@ Partial Friend Class MainForm
     ''' The print button is also wired to the other toolbar handler. That handler has no "print"
     ''' case, so only this one acts on it.
     ''' </summary>
-    Private Sub OnToolStripItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles powerexport.Click, tools.Click, print.Click, HelpButton.Click
+    Private Sub OnToolStripItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles powerexport.Click, tools.Click, print.Click, HelpButton.Click, domains.Click, resourcesEx.Click, builtin.Click
         Dim oButton As ToolStripItem
         oButton = CType(sender, ToolStripItem)
         Select Case oButton.Tag

@@ -10,12 +10,12 @@ Partial Friend Class PowerExportForm
         Dim CurrentNode As System.Windows.Forms.TreeNode
         CurrentNode = eventArgs.Node
         If CurrentNode.FirstNode.ImageKey = "torch" Then
-            AppHost.AppContext.Forms.MainForm.msg.Text = "Searching servers in '" & CurrentNode.Text & "' domain..."
+            My.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & CurrentNode.Text & "' domain..."
             DatabaseHelper.FillTreeWithComputers(DomainsTree, CurrentNode, False, "greencomputer", "", True)
             ' Pumps pending messages before the status text is cleared, which also lets other UI
             ' events run at this point.
             System.Windows.Forms.Application.DoEvents()
-            AppHost.AppContext.Forms.MainForm.msg.Text = ""
+            My.Forms.MainForm.MessageLabel.Text = ""
         End If
         Call SelectExistingInputs()
         ' The Next button is enabled or disabled here only for the weekly option, and only when
@@ -41,12 +41,12 @@ Partial Friend Class PowerExportForm
         Dim strSQL As String = String.Empty
         Dim objConn As Object = Nothing
         Dim objRS As Object = Nothing
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             objConn = CreateObject("ADODB.Connection")
             objRS = CreateObject("ADODB.Recordset")
-            If DatabaseHelper.OpenConnection(objConn, strDBName) Then
-                If DatabaseHelper.OpenRecordSet(objRS, strSQL, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objConn, strDBName) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, strSQL, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     Do While objRS.EOF = False
                         If _cancelRequested Then Exit Do
                         ' Accounts are de-duplicated by name across all servers added so far. The
@@ -59,11 +59,11 @@ Partial Friend Class PowerExportForm
                     Loop
                 End If
             End If
-            DatabaseHelper.CloseConnection(objConn)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+            NTFSAuditorCommon.mGlob.CloseConnection(objConn)
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             ' For SQL Server, strDBName is used as the database part of a three-part table name,
             ' not as a file.
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & DatabaseHelper.Quotes("\\" & strServerName)
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
             If DatabaseHelper.OpenDBConnectionEx(objConn, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConn, objRS, strSQL) Then
                     Do While objRS.EOF = False
@@ -107,12 +107,12 @@ Partial Friend Class PowerExportForm
         Dim strSQL As String = String.Empty
         Dim objConn As Object = Nothing
         Dim objRS As Object = Nothing
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             objConn = CreateObject("ADODB.Connection")
             objRS = CreateObject("ADODB.Recordset")
-            If DatabaseHelper.OpenConnection(objConn, strDBName) Then
-                If DatabaseHelper.OpenRecordSet(objRS, strSQL, objConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockBatchOptimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenConnection(objConn, strDBName) Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, strSQL, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockBatchOptimistic) Then
                     Do While objRS.EOF = False
                         If _cancelRequested Then Exit Do
                         If DatabaseHelper.ListItemPresent(lvwSelectedAccounts, objRS("Account Name").value.ToString) = False Then
@@ -123,9 +123,9 @@ Partial Friend Class PowerExportForm
                     Loop
                 End If
             End If
-            DatabaseHelper.CloseConnection(objConn)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
-            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & DatabaseHelper.Quotes("\\" & ServerName)
+            NTFSAuditorCommon.mGlob.CloseConnection(objConn)
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
+            strSQL = "Select [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
             If DatabaseHelper.OpenDBConnectionEx(objConn, strDBName) Then
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConn, objRS, strSQL) Then
                     Do While objRS.EOF = False
@@ -190,10 +190,10 @@ Partial Friend Class PowerExportForm
         OpenTag = False
         Dim strSQL As String
         Dim strTableResName As String = String.Empty
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             loConn = CreateObject("ADODB.Connection")
-            CheckedTag = DatabaseHelper.OpenConnection(loConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+            CheckedTag = NTFSAuditorCommon.mGlob.OpenConnection(loConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             CheckedTag = DatabaseHelper.OpenDBConnectionEx(loConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -207,17 +207,17 @@ Partial Friend Class PowerExportForm
             ' Rows are written below with the fixed type "Reports-Enumeration-UserGroups", so this
             ' delete clears the report's earlier rows only when sStyle holds that same value.
             ' Option 128 is adExecuteNoRecords, so no recordset is built for the delete.
-            loConn.Execute("Delete from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(strReportName) & " and [Enum Object Type] = " & DatabaseHelper.Quotes(sStyle), , 128S)
+            loConn.Execute("Delete from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sStyle), , 128S)
             For Each key In SelectedDC.Keys
                 strReportName = strSetValueDCInfo
                 Dim lProfileName As String = String.Empty
                 SelectedDC.TryGetValue(key, lProfileName)
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRS = CreateObject("ADODB.Recordset")
                     ' The "1=2" filter returns no rows and only supplies the table's columns, so
                     ' AddNew can append one record without fetching existing data.
-                    OpenTag = DatabaseHelper.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+                    OpenTag = NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loConn, objRS, "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where 1=2")
                 End If
                 If OpenTag Then
@@ -232,8 +232,8 @@ Partial Friend Class PowerExportForm
                     objRS("HostOption") = 0
                     objRS("ProfileName") = "DC"
                     objRS.Update()
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
-                        DatabaseHelper.CloseRecordset(objRS, True)
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRS, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRS)
                     End If
@@ -244,10 +244,10 @@ Partial Friend Class PowerExportForm
             For Each key In SelectedWk.Keys
                 SWk = ""
                 SelectedWk.TryGetValue(key, SWk)
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRS = CreateObject("ADODB.Recordset")
-                    OpenTag = DatabaseHelper.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+                    OpenTag = NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loConn, objRS, "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where 1=2")
                 End If
                 If OpenTag Then
@@ -259,15 +259,15 @@ Partial Friend Class PowerExportForm
                     objRS("HostOption") = 0
                     objRS("ProfileName") = "WKC"
                     objRS.Update()
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
-                        DatabaseHelper.CloseRecordset(objRS, True)
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                        NTFSAuditorCommon.mGlob.CloseRecordset(objRS, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRS)
                     End If
                 End If
             Next
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
-                DatabaseHelper.CloseConnection(loConn)
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                NTFSAuditorCommon.mGlob.CloseConnection(loConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(loConn)
             End If
@@ -296,19 +296,19 @@ Partial Friend Class PowerExportForm
         ' The wait cursor is restored at the end. Under On Error Resume Next, an error inside does
         ' not skip that restore.
         System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             loAppConn = CreateObject("ADODB.Connection")
-            CheckedTag = DatabaseHelper.OpenConnection(loAppConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+            CheckedTag = NTFSAuditorCommon.mGlob.OpenConnection(loAppConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             CheckedTag = DatabaseHelper.OpenDBConnectionEx(loAppConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
-        strSQL = "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & DatabaseHelper.Quotes(strReportName)
+        strSQL = "Select * from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName)
         If CheckedTag Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 loRs = CreateObject("ADODB.Recordset")
-                OpenTag = DatabaseHelper.OpenRecordSet(loRs, strSQL, loAppConn, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.MSSqlServer Then
+                OpenTag = NTFSAuditorCommon.mGlob.OpenRecordSet(loRs, strSQL, loAppConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 OpenTag = NTFSAuditorCommon.mGlob.OpenRecordsetEx(loAppConn, loRs, strSQL)
             End If
             If OpenTag Then
@@ -331,14 +331,14 @@ Partial Friend Class PowerExportForm
                     End If
                     loRs.MoveNext()
                 Loop
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
-                    DatabaseHelper.CloseRecordset(loRs, True)
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    NTFSAuditorCommon.mGlob.CloseRecordset(loRs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(loRs)
                 End If
             End If
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.BackEndDatabase.Access Then
-                DatabaseHelper.CloseConnection(loAppConn)
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                NTFSAuditorCommon.mGlob.CloseConnection(loAppConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(loAppConn)
             End If

@@ -110,13 +110,13 @@ Partial Friend Class PowerExportForm
                     ' blank field replaces both fields with the cached values, even one the user
                     ' filled.
                     If gTaskSettings.Mode = "Create" Then
-                        If _additionalMailSettings.txtMailServer.Text = "" And _additionalMailSettings.txtFromAddress.Text = "" And DatabaseHelper.strmailserver = "" And DatabaseHelper.strfromaddress = "" Then
+                        If _additionalMailSettings.txtMailServer.Text = "" And _additionalMailSettings.txtFromAddress.Text = "" And NTFSAuditorCommon.mGlob.strmailserver = "" And NTFSAuditorCommon.mGlob.strfromaddress = "" Then
                             DatabaseHelper.GetPreviousSettings(_additionalMailSettings.txtMailServer.Text, _
                                     _additionalMailSettings.txtFromAddress.Text)
                         Else
                             If _additionalMailSettings.txtMailServer.Text = "" Or _additionalMailSettings.txtFromAddress.Text = "" Then
-                                _additionalMailSettings.txtMailServer.Text = DatabaseHelper.strmailserver
-                                _additionalMailSettings.txtFromAddress.Text = DatabaseHelper.strfromaddress
+                                _additionalMailSettings.txtMailServer.Text = NTFSAuditorCommon.mGlob.strmailserver
+                                _additionalMailSettings.txtFromAddress.Text = NTFSAuditorCommon.mGlob.strfromaddress
                             End If
                         End If
                     End If
@@ -129,10 +129,10 @@ Partial Friend Class PowerExportForm
                         dlgResult = System.Windows.Forms.DialogResult.None
                         dlgResult = _additionalMailSettings.ShowDialog
                         If dlgResult = Windows.Forms.DialogResult.OK Then
-                            DatabaseHelper.strmailbody = _additionalMailSettings.txtMailBody.Text
-                            DatabaseHelper.strmailsubject = _additionalMailSettings.txtSubject.Text
-                            DatabaseHelper.strfromaddress = _additionalMailSettings.txtFromAddress.Text
-                            DatabaseHelper.strmailserver = _additionalMailSettings.txtMailServer.Text
+                            NTFSAuditorCommon.mGlob.strmailbody = _additionalMailSettings.txtMailBody.Text
+                            NTFSAuditorCommon.mGlob.strmailsubject = _additionalMailSettings.txtSubject.Text
+                            NTFSAuditorCommon.mGlob.strfromaddress = _additionalMailSettings.txtFromAddress.Text
+                            NTFSAuditorCommon.mGlob.strmailserver = _additionalMailSettings.txtMailServer.Text
                         ElseIf dlgResult = Windows.Forms.DialogResult.Cancel Then
                             _currentStep2 = _currentStep2 - 1
                         End If
@@ -247,7 +247,7 @@ Partial Friend Class PowerExportForm
             gTaskSettings.HasCustomData = _currentStep >= 0
             _advancedTaskInfo.m_strTaskParameters = Trim(TxtTaskName.Text)
 
-            My.Forms.MainForm.msg.Text = "Saving task details..."
+            My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
 
             blnSuccess = CreateScheduledTask(gTaskSettings.Mode)
 
@@ -275,7 +275,7 @@ Partial Friend Class PowerExportForm
 
             DatabaseHelper.MoveDataForTaskEx("Source", gTaskSettings)
 
-            My.Forms.MainForm.msg.Text = ""
+            My.Forms.MainForm.MessageLabel.Text = ""
 
             If blnSuccess = True Then
                 'Check for recorded(existing data). Do it for both create and overwrite.
@@ -283,9 +283,9 @@ Partial Friend Class PowerExportForm
                 Dim dbType As String
                 dbType = String.Empty
                 ' dbType stays empty when the back end is neither MDB nor SQL.
-                If ADConnectionManager.BackEndDatabase = ADConnectionManager.DB_TYPE.ADConnectionManager_BackEndDatabase_MDB Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     dbType = "MDB"
-                ElseIf ADConnectionManager.BackEndDatabase = ADConnectionManager.DB_TYPE.ADConnectionManager_BackEndDatabase_SQL Then
+                ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     dbType = "SQL"
                 End If
                 If gTaskSettings.Mode = "Create" Then
@@ -293,7 +293,7 @@ Partial Friend Class PowerExportForm
                     MsgBox("Task created successfully.", MsgBoxStyle.Information, "NTFS Security Auditor")
                 Else
                     DatabaseHelper.CheckandCreateTaskSettings(mGlob.CurrentPath("Schedules.XML", True), Trim(TxtTaskName.Text), dbType)
-                    MsgBox(DatabaseHelper.Quotes(Trim(TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information, "NTFS Security Auditor")
+                    MsgBox(NTFSAuditorCommon.mGlob.Quotes(Trim(TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information, "NTFS Security Auditor")
                 End If
             End If
 

@@ -48,13 +48,13 @@ Namespace ReportScheduling
 
                 gTaskSettings.TaskName = Trim(TxtTaskName.Text)
                 _advancedTaskInfo.m_strTaskName = Trim(TxtTaskName.Text)
-                gTaskSettings.TaskType = IIf(_isStandardReport, TaskType.TaskTypeStandard, TaskType.TaskTypeBuiltin)
+                gTaskSettings.TaskType = IIf(_isStandardReport, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeBuiltin)
                 _advancedTaskInfo.m_strTaskParameters = Trim(TxtTaskName.Text)
 
-                AppHost.AppContext.Forms.MainForm.msg.Text = "Saving task details..."
+                My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
                 ' SaveTask's result only drives TaskError, the message and the XML update. The
                 ' database writes below run whether or not it succeeded.
-                bnlsuccess = SaveTask(gTaskSettings.Mode)
+                bnlsuccess = SaveTask(gTaskSettings.Mode, _advancedTaskInfo)
 
                 gTaskSettings.TaskError = Not bnlsuccess
 
@@ -87,13 +87,13 @@ Namespace ReportScheduling
                 ''************ Both manual and scheduled creations have to follow the same path *****
                 Dim blnHasServerAccess As Boolean
 
-                blnHasServerAccess = IIf(gTaskSettings.TaskType = TaskType.TaskTypeStandard, True, False)
+                blnHasServerAccess = IIf(gTaskSettings.TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeStandard, True, False)
                 ' Both flags are reset before MoveDataForTaskEx reads gTaskSettings.
                 gTaskSettings.HasReportRequiringSharesListSelection = False
                 gTaskSettings.HasReportRequiringUsersListSelection = False
                 MoveDataForTaskEx("Source", gTaskSettings)
 
-                AppHost.AppContext.Forms.MainForm.msg.Text = ""
+                My.Forms.MainForm.MessageLabel.Text = ""
                 If bnlsuccess = True Then
 
                     strBackEndDatabase = String.Empty
@@ -237,7 +237,7 @@ Namespace ReportScheduling
                             ' chosen in cboScheduleTask. Create mode gets defaults; otherwise
                             ' settings are read by the trimmed task name.
                             If cboScheduleTask.SelectedIndex = -1 Then
-                                _advancedTaskInfo = New AdvancedTaskInfo
+                                _advancedTaskInfo = New ScheduledTaskSettings
                                 If gTaskSettings.Mode = "Create" Then
                                     InitializeTaskInfo(_advancedTaskInfo)
                                 Else
@@ -259,7 +259,7 @@ Namespace ReportScheduling
                         If _domainReportsSelected And Me._hasCriteriaStep Then
                             ' Unlike the 5-step path, a new AdvancedTaskInfo is created here
                             ' before the SelectedIndex check.
-                            _advancedTaskInfo = New AdvancedTaskInfo
+                            _advancedTaskInfo = New ScheduledTaskSettings
                             If cboScheduleTask.SelectedIndex = -1 Then
                                 If gTaskSettings.Mode = "Create" Then
                                     InitializeTaskInfo(_advancedTaskInfo)
@@ -585,7 +585,7 @@ ErrorHandler:
 
             If tvwTarget.Nodes.Count > 0 Then
                 tvwTarget.SelectedNode = tvwTarget.Nodes(0)
-                OnServerReportNodeClick(tvwServerReports, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwServerReports.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))
+                tvwServerReports_NodeMouseClick(tvwServerReports, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwServerReports.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))
             End If
 
         End Sub
