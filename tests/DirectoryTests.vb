@@ -19,8 +19,9 @@ Public Class DirectoryTests
         Dim count As Integer = 0
         Using closer As New Timer() With {.Interval = 200}
             AddHandler closer.Tick, Sub()
-                                        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                            If f.Modal Then count += 1 : f.Close()
+                                        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.GetType().Name = "MessageBoxForm").ToList()
+                                            count += 1
+                                            f.Close()
                                         Next
                                     End Sub
             closer.Start()
@@ -28,6 +29,23 @@ Public Class DirectoryTests
         End Using
         Return count
     End Function
+
+    ''' <summary>
+    ''' Runs an action whose progress dialog starts its work when activated: without a window manager
+    ''' (xvfb-run) Mono never activates a window, so each shown form is activated as a desktop would.
+    ''' </summary>
+    Private Shared Sub ActivatingDialogs(ByVal action As Action)
+        Dim activated As New HashSet(Of Form)
+        Using activator As New Timer() With {.Interval = 200}
+            AddHandler activator.Tick, Sub()
+                                           For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Visible AndAlso activated.Add(o)).ToList()
+                                               GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+                                           Next
+                                       End Sub
+            activator.Start()
+            action()
+        End Using
+    End Sub
 
     Private Shared Function Rows(ByVal file As String, ByVal sql As String) As List(Of String)
         Dim result As New List(Of String)
@@ -76,7 +94,9 @@ Public Class DirectoryTests
         handler.CheckDb("Enumerator")
         Dim store As String = mGlob.CurrentPath("Enumeration.ark", True)
         Dim enumerator As New Enumerator() With {.GObj_DataHandler = handler}
-        Assert.True(enumerator.CollectUsersAndGroups("DC01", "CORP", User, Password, True))
+        Dim result As Boolean
+        ActivatingDialogs(Sub() result = enumerator.CollectUsersAndGroups("DC01", "CORP", User, Password, True))
+        Assert.True(result)
         Dim accounts = Rows(store, "SELECT [Account Name], [Account Type] FROM tblDCAllAccounts WHERE ServerName = '\\DC01'")
         Assert.Contains("CORP\alice|User", accounts)
         Assert.Contains("CORP\Finance|Group", accounts)
