@@ -65,9 +65,10 @@ Public Class DirectoryTests
     <Fact>
     Public Sub DomainCredential_BindsWithTheRightPassword_AndIsRefusedWithAWrongOne()
         Dim forest As String = Nothing
-        Assert.True(ADConnectionManager.MakeBinding("CORP", User, Password, False, Nothing, forest))
+        Dim result As Boolean
+        Assert.Equal(0, ClosingMessageBoxes(Sub() result = ADConnectionManager.MakeBinding("CORP", User, Password, False, Nothing, forest)))
+        Assert.True(result)
         Assert.Equal("corp.example.local", forest)
-        Dim result As Boolean = True
         Assert.Equal(1, ClosingMessageBoxes(Sub() result = ADConnectionManager.MakeBinding("CORP", User, "wrong", False, Nothing, forest)))
         Assert.False(result)
         Assert.Equal(1, ClosingMessageBoxes(Sub() result = ADConnectionManager.MakeBinding("NOSUCH", User, Password, False, Nothing, forest)))
@@ -106,10 +107,14 @@ Public Class DirectoryTests
 
     <Fact>
     Public Sub ForestEnumeration_ListsTheForestsDomains()
-        Dim domains = ADConnectionManager.GetADDomainListUsingForestName("", False, "corp.example.local", User, Password, False)
+        Dim domains As Dictionary(Of String, String) = Nothing, labDomains As Dictionary(Of String, String) = Nothing
+        Assert.Equal(0, ClosingMessageBoxes(Sub()
+                                                domains = ADConnectionManager.GetADDomainListUsingForestName("", False, "corp.example.local", User, Password, False)
+                                                labDomains = ADConnectionManager.GetADDomainListUsingForestName("", False, "lab.example.local", "LAB\tester", Password, False)
+                                            End Sub))
         Assert.Equal({"CORP"}, domains.Keys.ToArray())
         Assert.Equal("corp.example.local", domains("CORP"))
-        Assert.Equal({"LAB"}, ADConnectionManager.GetADDomainListUsingForestName("", False, "lab.example.local", "LAB\tester", Password, False).Keys.ToArray())
+        Assert.Equal({"LAB"}, labDomains.Keys.ToArray())
     End Sub
 
     <Fact>
