@@ -127,7 +127,7 @@ Public Class DirectoryEntry
         If Not String.IsNullOrEmpty(Username) OrElse Not String.IsNullOrEmpty(Password) Then
             Try
                 conn.Bind(BindName(conn, If(Username, "")), If(Password, ""))
-            Catch ex As LdapException When ex.ResultCode = LdapException.INVALID_CREDENTIALS
+            Catch ex As LdapException
                 conn.Disconnect()
                 Throw New COMException("Logon failure: unknown user name or bad password.", &H8007052E)
             End Try
@@ -180,7 +180,7 @@ Public Class DirectoryEntry
     ''' </summary>
     Friend Shared Function NamingContextOf(ByVal conn As LdapConnection, ByVal name As String) As String
         If Not String.IsNullOrEmpty(name) Then
-            Dim n As String = Escape(name)
+            Dim n As String = Escape(name.Split(":"c)(0))
             For Each context As String In RootValues(conn, "namingContexts")
                 Dim found As LdapEntry = FindFirst(conn, context, "(|(&(objectClass=crossRef)(|(nETBIOSName=" & n & ")(dnsRoot=" & n & ")))(&(objectClass=computer)(|(cn=" & n & ")(dNSHostName=" & n & "))))", "nCName")
                 If found IsNot Nothing Then
