@@ -2,11 +2,19 @@
 ' DomainCollection), which Mono does not implement (DESIGN.md, stand-in 8): the members that
 ' 002 calls, answered from the directory (slapd, ldap/start-slapd.sh) through DirectoryEntry of
 ' stubs/Directory/DirectoryServices.vb: a domain is a crossRef of CN=Partitions of its forest's
-' configuration. Declared at the global level, the classes are found before a file's
-' Imports System.DirectoryServices.ActiveDirectory.
+' configuration. Members of a module in 002's namespace NTFSAuditorCommon (002 alone uses them),
+' the classes are found there before a file's Imports System.DirectoryServices.ActiveDirectory,
+' while a part that imports NTFSAuditorCommon still finds its own Domain first (005's
+' NTFSAuditorManager.Domain: types of imported namespaces come before their modules' members).
 Imports Novell.Directory.Ldap
 
-Public Enum DirectoryContextType
+<Assembly: Runtime.CompilerServices.InternalsVisibleTo("NTFSAuditorCommon")>
+
+Namespace NTFSAuditorCommon
+
+Friend Module ActiveDirectoryStandIn
+
+Friend Enum DirectoryContextType
     Domain = 0
     Forest = 1
     DirectoryServer = 2
@@ -15,7 +23,7 @@ Public Enum DirectoryContextType
 End Enum
 
 ''' <summary>A domain, forest or domain controller by name, with the credentials to reach it.</summary>
-Public Class DirectoryContext
+Friend Class DirectoryContext
     Public ReadOnly Property ContextType As DirectoryContextType
     Public ReadOnly Property Name As String
     Public ReadOnly Property UserName As String
@@ -46,7 +54,7 @@ Public Class DirectoryContext
     End Function
 End Class
 
-Public Class ActiveDirectoryObjectNotFoundException
+Friend Class ActiveDirectoryObjectNotFoundException
     Inherits Exception
 
     Public Sub New(ByVal message As String)
@@ -54,7 +62,7 @@ Public Class ActiveDirectoryObjectNotFoundException
     End Sub
 End Class
 
-Public Class Domain
+Friend Class Domain
     Implements IDisposable
 
     Private ReadOnly _context As DirectoryContext
@@ -93,7 +101,7 @@ Public Class Domain
     End Sub
 End Class
 
-Public Class DomainCollection
+Friend Class DomainCollection
     Inherits ReadOnlyCollectionBase
 
     Friend Sub New(ByVal domains As IEnumerable(Of Domain))
@@ -107,7 +115,7 @@ Public Class DomainCollection
     End Property
 End Class
 
-Public Class Forest
+Friend Class Forest
     Implements IDisposable
 
     Private ReadOnly _context As DirectoryContext
@@ -159,3 +167,7 @@ Public Class Forest
     Public Sub Dispose() Implements IDisposable.Dispose
     End Sub
 End Class
+
+End Module
+
+End Namespace
