@@ -60,16 +60,16 @@ Partial Public Class ADConnectionManager
                 ' credentials throws here into the Catch.
                 If Not mDoMain.Guid.ToString() Is Nothing Then
                     If Not String.IsNullOrEmpty(mDoMain.Guid.ToString()) Then
-                        Dim mMyCtx As System.DirectoryServices.ActiveDirectory.DirectoryContext
+                        Dim mMyCtx As DirectoryContext
                         ' The forest context must use the same credential choice as the bind
                         ' above, or the two steps could run as different accounts.
                         If Not IsLocal Then
-                            mMyCtx = New System.DirectoryServices.ActiveDirectory.DirectoryContext(System.DirectoryServices.ActiveDirectory.DirectoryContextType.DirectoryServer, mDCName, Username, Password)
+                            mMyCtx = New DirectoryContext(DirectoryContextType.DirectoryServer, mDCName, Username, Password)
                         Else
-                            mMyCtx = New System.DirectoryServices.ActiveDirectory.DirectoryContext(System.DirectoryServices.ActiveDirectory.DirectoryContextType.DirectoryServer, mDCName)
+                            mMyCtx = New DirectoryContext(DirectoryContextType.DirectoryServer, mDCName)
                         End If
-                        Dim mForest As System.DirectoryServices.ActiveDirectory.Forest
-                        mForest = System.DirectoryServices.ActiveDirectory.Forest.GetForest(mMyCtx)
+                        Dim mForest As Forest
+                        mForest = Forest.GetForest(mMyCtx)
                         ' The ByRef forest name is written only on full success; on any
                         ' failure the caller's value is left as it was.
                         strCuurentForestName = mForest.Name

@@ -164,7 +164,7 @@ Partial Public Class ADConnectionManager
     End Sub
 
     Public Shared Function MakeForestBinding(ByVal strDCName As String, ByVal Username As String, ByVal Password As String, Optional ByVal IsLocal As Boolean = False, Optional ByVal ParentWindow As IWin32Window = Nothing) As Boolean
-        Dim ForestdomainEntry As System.DirectoryServices.DirectoryEntry = Nothing
+        Dim ForestdomainEntry As DirectoryEntry = Nothing
         Dim success As Boolean = False
         Try
             If Not IsLocal Then
@@ -418,7 +418,7 @@ Partial Public Class ADConnectionManager
     End Sub
 
     Public Sub LoadADDomainListFromConnectedEntries()
-        Dim oDirEntry As New System.DirectoryServices.DirectoryEntry
+        Dim oDirEntry As New DirectoryEntry
         Dim oConnection As Object = Nothing
         Dim oRecordSet As Object = Nothing
         Dim Success As Boolean = False
@@ -443,12 +443,12 @@ Partial Public Class ADConnectionManager
                 End If
 
                 If bCreate Then
-                    Dim Domain As System.DirectoryServices.ActiveDirectory.Domain
-                    Dim Domains As System.DirectoryServices.ActiveDirectory.DomainCollection
+                    Dim Domain As Domain
+                    Dim Domains As DomainCollection
 
                     ' Domains come from the forest of the current machine, and each NetBIOS lookup
                     ' below uses a serverless bind with no credentials.
-                    Dim ThisForest As System.DirectoryServices.ActiveDirectory.Forest = System.DirectoryServices.ActiveDirectory.Forest.GetCurrentForest()
+                    Dim ThisForest As Forest = Forest.GetCurrentForest()
                     Domains = ThisForest.Domains
                     For Each Domain In Domains
                         Dim CurrentDomainName As String = String.Empty

@@ -22,11 +22,11 @@ Partial Public Class ADConnectionManager
 
     Public Shared Sub GetADDomainListForConnectedEntries(ByVal blnCleanUp As Boolean, ByVal blnIsLocalConnection As Boolean,
                                                          ByVal strDcName As String, ByVal UserName As String, ByVal Password As String)
-        Dim objADConnection As System.DirectoryServices.DirectoryEntry = New System.DirectoryServices.DirectoryEntry()
+        Dim objADConnection As DirectoryEntry = New DirectoryEntry()
         Dim ArkADConnection As Object = Nothing
         Dim RsADBase As Object = Nothing
         Dim blnDbCreated As Boolean = False
-        Dim objForest As System.DirectoryServices.ActiveDirectory.Forest
+        Dim objForest As Forest
         Dim blnRsBaseOpen As Boolean = False
         Dim strConData As String = String.Empty
 
@@ -65,10 +65,10 @@ Partial Public Class ADConnectionManager
                 End If
 
                 If blnRsBaseOpen = True Then
-                    Dim objADDomains As System.DirectoryServices.ActiveDirectory.DomainCollection
+                    Dim objADDomains As DomainCollection
 
 
-                    Dim objForestDomain As System.DirectoryServices.ActiveDirectory.Domain = Nothing
+                    Dim objForestDomain As Domain = Nothing
                     If Not String.IsNullOrEmpty(strDcName) Then
 
                         Dim intUserContex As Integer
@@ -82,18 +82,18 @@ Partial Public Class ADConnectionManager
                         End If
 
                         If (intUserContex = 1) Then
-                            Dim objDirectoryContext As System.DirectoryServices.ActiveDirectory.DirectoryContext = New System.DirectoryServices.ActiveDirectory.DirectoryContext(System.DirectoryServices.ActiveDirectory.DirectoryContextType.DirectoryServer, strDcName, UserName, Password)
-                            objForest = System.DirectoryServices.ActiveDirectory.Forest.GetForest(objDirectoryContext)
+                            Dim objDirectoryContext As DirectoryContext = New DirectoryContext(DirectoryContextType.DirectoryServer, strDcName, UserName, Password)
+                            objForest = Forest.GetForest(objDirectoryContext)
                         Else
-                            Dim objDirectoryContext As System.DirectoryServices.ActiveDirectory.DirectoryContext = New System.DirectoryServices.ActiveDirectory.DirectoryContext(System.DirectoryServices.ActiveDirectory.DirectoryContextType.DirectoryServer, strDcName)
-                            objForest = System.DirectoryServices.ActiveDirectory.Forest.GetForest(objDirectoryContext)
+                            Dim objDirectoryContext As DirectoryContext = New DirectoryContext(DirectoryContextType.DirectoryServer, strDcName)
+                            objForest = Forest.GetForest(objDirectoryContext)
 
                         End If
 
                     Else
                         ' With no DC name, the forest of the current security context is
                         ' enumerated and the credentials are not used for the forest lookup.
-                        objForest = System.DirectoryServices.ActiveDirectory.Forest.GetCurrentForest()
+                        objForest = Forest.GetCurrentForest()
 
                     End If
 

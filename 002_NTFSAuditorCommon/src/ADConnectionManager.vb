@@ -698,12 +698,12 @@ L1:     mGlob.WriteToLog(Err.Number, Err.Description, "NTFS AUDTIOR-mGlob", "Get
     ''' *********************************
 
     Public Shared Sub LoadADDomainList_temp()
-        Dim objDomain As New DirectoryServices.DirectoryEntry
+        Dim objDomain As New DirectoryEntry
         Dim AConnect As Object = Nothing
         Dim ARecordset As Object = Nothing
         Dim ABOK As Boolean = False
         Dim ABContinue As Boolean = False
-        Dim ChildDomain As DirectoryServices.DirectoryEntry
+        Dim ChildDomain As DirectoryEntry
 
         Try
             If (BackEndDatabase = 0) Then

@@ -114,7 +114,7 @@ Public Class frmEnumeration
     ''' <param name="objCombo"></param>
     ''' <remarks></remarks>
     Public Sub LoadDomains(ByRef objCombo As ComboBox)
-        Dim objUserEntry As DirectoryServices.DirectoryEntry
+        Dim objUserEntry As DirectoryEntry
         Try
             objCombo.Items.Clear() 'Clears the combo collection
             ' The placeholder sits at index 0 and SelectedIndex 0 selects it, so callers must

@@ -204,8 +204,8 @@ Public Class frmForestEnumeration
         Dim sUserName As String = String.Empty
         Dim bStoreApp As Boolean = False
         Dim sPassword As String = String.Empty
-        Dim FinalCtx As System.DirectoryServices.ActiveDirectory.DirectoryContext
-        Dim frst As System.DirectoryServices.ActiveDirectory.Forest
+        Dim FinalCtx As DirectoryContext
+        Dim frst As Forest
 
         Try
             If (ValidateConnectionDetails()) Then
@@ -229,13 +229,13 @@ Public Class frmForestEnumeration
                     sPassword = Me.txtPassword.Text.Trim()
                 End If
                 If (bCurrent) Then
-                    FinalCtx = New System.DirectoryServices.ActiveDirectory.DirectoryContext(System.DirectoryServices.ActiveDirectory.DirectoryContextType.DirectoryServer, strDomain)
+                    FinalCtx = New DirectoryContext(DirectoryContextType.DirectoryServer, strDomain)
                 Else
-                    FinalCtx = New System.DirectoryServices.ActiveDirectory.DirectoryContext(System.DirectoryServices.ActiveDirectory.DirectoryContextType.DirectoryServer, strDomain, sUserName, sPassword)
+                    FinalCtx = New DirectoryContext(DirectoryContextType.DirectoryServer, strDomain, sUserName, sPassword)
                 End If
 
                 'Forest information can be retrieved from here
-                frst = System.DirectoryServices.ActiveDirectory.Forest.GetForest(FinalCtx)
+                frst = Forest.GetForest(FinalCtx)
                 ADConnectionManager.GetADDomainListUsingContext(m_Cleanup, False, strDomain, sUserName, sPassword)
 
                 If bStoreApp Then

@@ -384,13 +384,6 @@ Public Module mGlob
         <MarshalAs(UnmanagedType.LPWStr)> Public ClientSiteName As String
     End Structure
 
-    <DllImport("Netapi32.dll", CharSet:=CharSet.Unicode)> _
-    Private Function DsGetDcName(ByVal ComputerName As String, ByVal DomainName As String, ByVal DomainGuid As Integer, ByVal SiteName As String, ByVal Flags As DsGetDcFlags, ByRef pDOMAIN_CONTROLLER_INFO As IntPtr) As Integer
-    End Function
-
-    <DllImport("Netapi32.dll")> _
-    Private Function NetApiBufferFree(ByVal pDOMAIN_CONTROLLER_INFO As IntPtr) As Integer
-    End Function
 #End Region
 
     Public Property StopMerge() As Boolean

@@ -253,7 +253,7 @@ ErrHandler:
         WriteToLog(Err.Number, Err.Description, cstrModuleName, "CollectObjects")
     End Sub
 
-    Public Sub PrepareReport()
+    Public Sub Prepare()
     On Error GoTo ErrHandler
         Dim strStatusCode As String
         objProcessingDlg.ShowCancelButton(False)

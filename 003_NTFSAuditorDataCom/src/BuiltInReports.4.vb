@@ -23,7 +23,7 @@ Partial Public Class BuiltinReports
 
         Dim domaincontroller As String
         Dim tempgroup As String
-        Dim DirEntry As DirectoryServices.DirectoryEntry
+        Dim DirEntry As DirectoryEntry
         Dim sID As Object
         Dim GMember As Boolean
         Dim GroupObj As String
@@ -74,9 +74,9 @@ Partial Public Class BuiltinReports
                             If Not grouptype = 2 Then
 
                                 If yASZeZ = True Then
-                                    DirEntry = New DirectoryServices.DirectoryEntry(tempgroup)
+                                    DirEntry = New DirectoryEntry(tempgroup)
                                 Else
-                                    DirEntry = New DirectoryServices.DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
+                                    DirEntry = New DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
                                 End If
 
                                 sID = DirEntry.Invoke("ismember", New Object() {domaincontroller})
@@ -115,7 +115,7 @@ Partial Public Class BuiltinReports
     End Function
 
     Public Function HasRights() As Boolean
-        Dim ADser As DirectoryServices.DirectoryEntry
+        Dim ADser As DirectoryEntry
         Dim tempstring As String
         Dim flag As Boolean
         flag = False : tempstring = ""
@@ -123,7 +123,7 @@ Partial Public Class BuiltinReports
 
             ' Creating a DirectoryEntry does not contact the server. Reading Guid forces the bind,
             ' so a failure throws here and the rights count as missing.
-            ADser = New DirectoryServices.DirectoryEntry("LDAP://" & AssignedDomainController)
+            ADser = New DirectoryEntry("LDAP://" & AssignedDomainController)
             tempstring = ADser.Guid.ToString
             flag = True
             ' Every later bind in this class reads this flag. When True it binds with the
@@ -146,14 +146,14 @@ Partial Public Class BuiltinReports
     'But if the LDAP:/GG1 is specified then it won't able to find the  primary group token.
     Public Sub GetGroupTokenFrompath(ByVal path As String, ByRef lngGroupToken As Integer)
 
-        Dim ADSGroup As DirectoryServices.DirectoryEntry
+        Dim ADSGroup As DirectoryEntry
         Dim lngCount As Integer
         Try
             'Now get the group tokens for parent group sid and the users primary group Sid
             If yASZeZ = True Then
-                ADSGroup = New DirectoryServices.DirectoryEntry(path)
+                ADSGroup = New DirectoryEntry(path)
             Else
-                ADSGroup = New DirectoryServices.DirectoryEntry(path, OnDZoZ, LfNrPZ)
+                ADSGroup = New DirectoryEntry(path, OnDZoZ, LfNrPZ)
             End If
             ' The token is reset only after the entry is created. When the read fails it stays 0,
             ' which callers treat as unknown.
@@ -182,7 +182,7 @@ Partial Public Class BuiltinReports
     'This function gets the GroupToken or RID for the user passed
     Sub GetUserTokenFormPath(ByVal userpath As String, ByRef lngGroupToken As Integer)
 
-        Dim ADSUser As DirectoryServices.DirectoryEntry
+        Dim ADSUser As DirectoryEntry
         Dim lngCount As Integer
         Try
 
@@ -192,9 +192,9 @@ Partial Public Class BuiltinReports
             ' An empty path leaves the token at 0 without binding or logging.
             If userpath <> "" Then
                 If yASZeZ = True Then
-                    ADSUser = New DirectoryServices.DirectoryEntry(userpath)
+                    ADSUser = New DirectoryEntry(userpath)
                 Else
-                    ADSUser = New DirectoryServices.DirectoryEntry(userpath, OnDZoZ, LfNrPZ)
+                    ADSUser = New DirectoryEntry(userpath, OnDZoZ, LfNrPZ)
                 End If
                 If Not ADSUser Is Nothing Then
                     Dim AttrToFetch() As String = New String() {"primarygroupid"}
@@ -230,9 +230,9 @@ Partial Public Class BuiltinReports
         Dim tempgroupid, tempuserid As Integer
         Dim GMember As Boolean
         Dim tempgroup, tempuser As String
-        Dim DCServer As DirectoryServices.DirectoryEntry
-        Dim DirEntry As DirectoryServices.DirectoryEntry
-        Dim MemberEntry As DirectoryServices.DirectoryEntry
+        Dim DCServer As DirectoryEntry
+        Dim DirEntry As DirectoryEntry
+        Dim MemberEntry As DirectoryEntry
         Dim sID As Object
         tempgroupid = 0 : tempuserid = 0
         tempgroup = "" : tempuser = ""
@@ -252,9 +252,9 @@ Partial Public Class BuiltinReports
                 If tempgroupid = tempuserid Then
                     GMember = True
                     If yASZeZ = True Then
-                        DCServer = New DirectoryServices.DirectoryEntry(tempgroup)
+                        DCServer = New DirectoryEntry(tempgroup)
                     Else
-                        DCServer = New DirectoryServices.DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
+                        DCServer = New DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
                     End If
                     ' allmembers is overwritten with the group's name here and at the later bind,
                     ' not appended to as in the local group walks.
@@ -269,17 +269,17 @@ Partial Public Class BuiltinReports
                 tempgroup = "LDAP://" & tempgroup
             End If
             If yASZeZ = True Then
-                DirEntry = New DirectoryServices.DirectoryEntry(tempgroup)
+                DirEntry = New DirectoryEntry(tempgroup)
             Else
-                DirEntry = New DirectoryServices.DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
+                DirEntry = New DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
             End If
 
             allmembers = DirEntry.Name
             ' even though we looped through all the members. Check if the user passed is membe of the group.
             If yASZeZ = True Then
-                MemberEntry = New DirectoryServices.DirectoryEntry(tempgroup)
+                MemberEntry = New DirectoryEntry(tempgroup)
             Else
-                MemberEntry = New DirectoryServices.DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
+                MemberEntry = New DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
             End If
 
             sID = MemberEntry.Invoke("ismember", New Object() {tempuser})
@@ -334,14 +334,14 @@ Partial Public Class BuiltinReports
 
     Public Sub GetGroupTypeFromPath(ByVal path As String, ByRef lngGroupToken As Integer)
 
-        Dim ADSGroup As DirectoryServices.DirectoryEntry
+        Dim ADSGroup As DirectoryEntry
         Dim lngCount As Integer
         Try
             'Now get the group tokens for parent group sid and the users primary group Sid
             If yASZeZ = True Then
-                ADSGroup = New DirectoryServices.DirectoryEntry(path)
+                ADSGroup = New DirectoryEntry(path)
             Else
-                ADSGroup = New DirectoryServices.DirectoryEntry(path, OnDZoZ, LfNrPZ)
+                ADSGroup = New DirectoryEntry(path, OnDZoZ, LfNrPZ)
             End If
             ' 0 here means the type could not be read. Callers compare only against 2.
             lngGroupToken = 0
@@ -371,12 +371,12 @@ Partial Public Class BuiltinReports
     ''' </summary>
     Private Function IterateLocalGroup(ByVal value As String, ByVal userpath As String, ByRef allmembers As String) As Boolean
         'WinNT://SERVER/Guest  , SERVER/test
-        Dim DCServer As DirectoryServices.DirectoryEntry
+        Dim DCServer As DirectoryEntry
         Dim sID As Object
         Dim GMember As Boolean
         Dim s_group As String
         Dim imPGU As String
-        Dim dirEntry As DirectoryServices.DirectoryEntry
+        Dim dirEntry As DirectoryEntry
         Dim s_memberClass As String
         Dim s_Newuse As String
         Dim tempuserImpo, TempServer As String
@@ -390,14 +390,14 @@ Partial Public Class BuiltinReports
             ' GetGroupName and placed under that server.
             If Not IsFormattedPath(value, AssignedServerName) Then
                 GetGroupName(value, TempServer)
-                DCServer = New DirectoryServices.DirectoryEntry(imPGU & AssignedServerName & "/" & TempServer)
+                DCServer = New DirectoryEntry(imPGU & AssignedServerName & "/" & TempServer)
             Else
-                DCServer = New DirectoryServices.DirectoryEntry(imPGU & value)
+                DCServer = New DirectoryEntry(imPGU & value)
             End If
             Dim AllMemberrs As Object = DCServer.Invoke("members")
             If Not AllMemberrs Is Nothing Then
                 For Each member As Object In AllMemberrs
-                    dirEntry = New DirectoryServices.DirectoryEntry(member)
+                    dirEntry = New DirectoryEntry(member)
                     s_memberClass = dirEntry.SchemaClassName
                     ' Only members of class "Group" are followed; other members are not compared
                     ' with the user here.
@@ -458,12 +458,12 @@ Partial Public Class BuiltinReports
 
     Private Function IterateSubLocalGroup(ByVal value As String, ByVal userpath As String, ByRef allmembers As String) As Boolean
         'WinNT://SERVER/Guest  , SERVER/test
-        Dim DCServer As DirectoryServices.DirectoryEntry
+        Dim DCServer As DirectoryEntry
         Dim sID As Object
         Dim GMember As Boolean
         Dim s_group As String
         Dim imPGU As String
-        Dim dirEntry As DirectoryServices.DirectoryEntry
+        Dim dirEntry As DirectoryEntry
         Dim s_memberClass As String
         Dim s_Newuse As String
         Dim tempuserImpo As String
@@ -472,14 +472,14 @@ Partial Public Class BuiltinReports
         On Error Resume Next
         If Not fsTfN = True Then
             If Not IsFormattedPath(value, AssignedServerName) Then
-                DCServer = New DirectoryServices.DirectoryEntry(imPGU & AssignedServerName & "/" & value)
+                DCServer = New DirectoryEntry(imPGU & AssignedServerName & "/" & value)
             Else
-                DCServer = New DirectoryServices.DirectoryEntry(imPGU & value)
+                DCServer = New DirectoryEntry(imPGU & value)
             End If
             Dim AllMemberrs As Object = DCServer.Invoke("members")
             If Not AllMemberrs Is Nothing Then
                 For Each member As Object In AllMemberrs
-                    dirEntry = New DirectoryServices.DirectoryEntry(member)
+                    dirEntry = New DirectoryEntry(member)
                     s_memberClass = dirEntry.SchemaClassName
                     If s_memberClass = "Group" Then
                         s_Newuse = ""

@@ -544,7 +544,7 @@ CollectPermissions_err:
     ' Purpose   : Collect report data
     '---------------------------------------------------------------------------------------
     '
-    Public Sub PrepareReport()
+    Public Sub Prepare()
 
         Dim strStatus As String
 

@@ -63,8 +63,9 @@ Friend Module ConnectionHelper
     ''' <summary>True when an LDAP bind to strHost with the given account succeeds.</summary>
     Public Function OpenLDAPConnectionEx(ByVal strHost As String, ByVal strUserName As String, ByVal strPassword As String) As Boolean
         Try
-            Using objEntry As New System.DirectoryServices.DirectoryEntry("LDAP://" & strHost, strUserName, strPassword)
-                Return objEntry.NativeObject IsNot Nothing
+            Using objEntry As New DirectoryEntry("LDAP://" & strHost, strUserName, strPassword)
+                objEntry.RefreshCache()
+                Return True
             End Using
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "OpenLDAPConnectionEx")
