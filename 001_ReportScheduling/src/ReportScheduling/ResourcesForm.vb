@@ -36,6 +36,16 @@ Partial Friend Class ResourcesForm
     End Sub
 
     ''' <summary>
+    ''' The report grid under the name the shared report code reads from every report window
+    ''' (frm.Grd1, late bound); the designer names the control "Grd1".
+    ''' </summary>
+    Public ReadOnly Property Grd1() As DataGridView
+        Get
+            Return ResultsGrid
+        End Get
+    End Property
+
+    ''' <summary>
     ''' One handler serves both profile menu items and tells them apart by Name.
     ''' </summary>
     Private Sub applyprofile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles clearprofile.Click, applyprofile.Click
