@@ -44,8 +44,13 @@ Partial Module DatabaseHelper
     Public Sub NodeClicked(ByVal frm As Object, Optional ByVal ABForced As Boolean = False, Optional ByRef ReportDate As String = "", Optional ByRef ReportStatus As String = "", Optional ByVal ShowDialog As Boolean = False)
         If frm Is Nothing OrElse frm.tvwEnterprise.SelectedNode Is Nothing Then Exit Sub
         SetDataHandler(frm, frm.ResourceCategoryName)
-        ' The root node ("Enterprise - ...", image "net") is neither a domain nor a host: no report.
-        If frm.tvwEnterprise.SelectedNode.ImageKey = "net" Then frm.Grd1.ColumnCount = 0 : Exit Sub
+        ' Only a domain (Domains) or a host (Resources) has a report: not the root ("Enterprise - ...",
+        ' image "net"), a placeholder ("torch") nor a domain of the Resources tree.
+        Dim strKey As String = frm.tvwEnterprise.SelectedNode.ImageKey
+        If strKey = "net" OrElse strKey = "torch" OrElse (frm.ResourceCategoryName = "Resources" AndAlso (strKey = "computers" OrElse strKey = "domainerror")) Then
+            frm.Grd1.ColumnCount = 0
+            Exit Sub
+        End If
         SetDomain_Host(frm.tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource)
         ' Window title and report header name ("Domains - Shares") of the tab and node shown.
         SetCaption(frm)
