@@ -1,0 +1,231 @@
+' Tests of 001's standard reports (Reports > Domains, Reports > Shares and Resources) over the network
+' stand-in's sample network (CORP: DC01, FS01 with Finance/Public/Home$, WS01), driving the windows as
+' a user would: menu item, tree node click, the hosts dialog, the toolbar's Filter, Customize, Export
+' and Print/Preview with the dialogs they open.
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports NTFSAuditorCommon
+Imports ReportScheduling
+
+Public Class StandardReportTests
+    Implements IDisposable
+
+    Private Shared started As Boolean
+    Private Shared ReadOnly messages As New List(Of String)
+    Private ReadOnly timers As New List(Of Timer)
+
+    Public Sub New()
+        If Not started Then
+            started = True
+            Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(Path.GetDirectoryName(New Uri(GetType(MainForm).Assembly.CodeBase).LocalPath), "Network", "SampleNetwork.xml"))
+            Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", Path.Combine(Path.GetTempPath(), "p001b-printer"))
+            ' The program's own start (MyApplication_Startup), without the splash.
+            Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
+            Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
+            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+            ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+            Assert.True(StartupHelpers.CheckRequiredDlls())
+            StartupHelpers.CheckMDAC()
+            StartupHelpers.Initialize()
+            DatabaseHelper.TreeLastRefreshed = DateAdd(DateInterval.Day, -1, Now)
+        End If
+        AnswerDialogs()
+        If Not Main.Visible Then Main.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each t As Timer In timers
+            t.Stop()
+        Next
+        For Each child As Form In Main.MdiChildren
+            child.Close()
+        Next
+        ' Saved filters and views would narrow the next test's report.
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & mGlob.CurrentPath("ARKInfo.src", True))
+            cn.Open()
+            Using cmd As New Mono.Data.Sqlite.SqliteCommand("DELETE FROM tblFilter; DELETE FROM tblCustomView", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>The main window, the default instance the program's code names MainForm.</summary>
+    Private Shared ReadOnly Property Main As MainForm
+        Get
+            Dim forms As Object = GetType(MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
+            Return CType(forms.GetType().GetProperty("MainForm").GetValue(forms), MainForm)
+        End Get
+    End Property
+
+    ''' <summary>Acts on each form that fits once it is shown (a modal dialog the program opens).</summary>
+    Private Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal action As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 100}
+        Dim done As New List(Of Form)
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                       If f.Visible AndAlso Not done.Contains(f) AndAlso fits(f) Then
+                                           done.Add(f)
+                                           action(f)
+                                       End If
+                                   Next
+                               End Sub
+        timers.Add(timer)
+        timer.Start()
+    End Sub
+
+    ''' <summary>The configuration wizard of the main window's start, the hosts dialog (all servers of the domain), message boxes (noted).</summary>
+    Private Sub AnswerDialogs()
+        WhenShown(Function(f) f.Name = "frmStartupWizard", Sub(f) f.Close())
+        WhenShown(Function(f) f.Name = "frmSelectHosts", Sub(f) f.AcceptButton.PerformClick())
+        WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
+                  Sub(f)
+                      Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                      messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
+                      f.Close()
+                  End Sub)
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
+        Return CType(owner.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>A click on a tree node (raises NodeMouseClick as the mouse does).</summary>
+    Private Shared Sub ClickNode(ByVal node As TreeNode)
+        GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
+    End Sub
+
+    ''' <summary>Activated, which bare Xvfb (no window manager) never raises.</summary>
+    Private Shared Sub Activate(ByVal f As Form)
+        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+    End Sub
+
+    Private Shared Function Column(ByVal grid As DataGridView, ByVal header As String) As List(Of String)
+        Dim index As Integer = grid.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.HeaderText = header).Index
+        Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(index).Value & "")).ToList()
+    End Function
+
+    ''' <summary>Reports > Domains (Ctrl+D), then a click on domain CORP: its shares report.</summary>
+    Private Shared Function OpenDomainsReport() As DomainsForm
+        Main.MnuNewDomains_Click(Main.MnuNewDomains, EventArgs.Empty)
+        Dim report As DomainsForm = Main.MdiChildren.OfType(Of DomainsForm)().Last()
+        ClickNode(report.tvwEnterprise.Nodes(0).Nodes("CORP"))
+        Return report
+    End Function
+
+    <Fact>
+    Public Sub DomainsReport_ShowsTheSharesOfTheClickedDomain()
+        Main.MnuNewDomains_Click(Main.MnuNewDomains, EventArgs.Empty)
+        Dim report As DomainsForm = Main.MdiChildren.OfType(Of DomainsForm)().Last()
+        Dim root As TreeNode = report.tvwEnterprise.Nodes(0)
+        Assert.Equal({"CORP", "LAB"}, root.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+        ' The root ("Enterprise - DOMAINS") is no domain: no report for it.
+        Assert.Equal(0, report.Grd1.ColumnCount)
+
+        ClickNode(root.Nodes("CORP"))
+        Assert.Equal("Domains - Shares (CORP)", report.Text)
+        Assert.Equal({"Finance", "Home$", "NETLOGON", "Public"}, Column(report.Grd1, "Share Name").Distinct().OrderBy(Function(s) s).ToArray())
+        Assert.Contains("\\FS01", Column(report.Grd1, "Host Name"))
+    End Sub
+
+    <Fact>
+    Public Sub ResourcesReport_ShowsTheSharesOfTheClickedHost()
+        Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
+        Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
+        Dim domain As TreeNode = report.tvwEnterprise.Nodes(0).Nodes("CORP")
+        domain.Expand()
+        Assert.Equal({"DC01", "FS01", "WS01"}, domain.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+        ' A domain of this tree is no host: no report for it.
+        ClickNode(domain)
+        Assert.Equal(0, report.Grd1.ColumnCount)
+
+        ClickNode(domain.Nodes("FS01"))
+        Assert.Equal({"Finance", "Home$", "Public"}, Column(report.Grd1, "Share Name").Distinct().OrderBy(Function(s) s).ToArray())
+        Assert.Contains("Finance department", Column(report.Grd1, "Comment"))
+    End Sub
+
+    <Fact>
+    Public Sub Filter_KeepsOnlyTheRowsOfItsCondition()
+        Dim report As DomainsForm = OpenDomainsReport()
+        WhenShown(Function(f) f.Name = "frmFilter",
+                  Sub(f)
+                      Activate(f)
+                      Find(Of ComboBox)(f, "cbField").Text = "[Share Name]"
+                      Find(Of ComboBox)(f, "cbOperator").Text = "="
+                      Find(Of ComboBox)(f, "cbValues").Text = "Finance"
+                      Find(Of Button)(f, "cbnAdd0").PerformClick()
+                      Find(Of Button)(f, "cbnOk").PerformClick()
+                  End Sub)
+        report.filter.PerformClick()
+
+        Assert.Equal({"Finance"}, Column(report.Grd1, "Share Name").Distinct().ToArray())
+        Assert.Contains("F", CStr(report.Tag))
+    End Sub
+
+    <Fact>
+    Public Sub Filter_WithUnbalancedBrackets_IsRefusedAndNotSaved()
+        Dim report As DomainsForm = OpenDomainsReport()
+        Dim rows As Integer = report.Grd1.RowCount
+        messages.Clear()
+        WhenShown(Function(f) f.Name = "frmFilter",
+                  Sub(f)
+                      Activate(f)
+                      Find(Of ComboBox)(f, "cbField").Text = "[Share Name]"
+                      Find(Of Button)(f, "cbnAdd0").PerformClick()
+                      CType(f, FilterForm).open.PerformClick()
+                      Find(Of Button)(f, "cbnOk").PerformClick()
+                      Assert.True(f.Visible)
+                      Find(Of Button)(f, "cbnCancel").PerformClick()
+                  End Sub)
+        report.filter.PerformClick()
+
+        Assert.Contains("Missing brackets'()' in the expression", messages)
+        Assert.Equal(rows, report.Grd1.RowCount)
+    End Sub
+
+    <Fact>
+    Public Sub CustomView_HidesTheUncheckedColumn()
+        Dim report As DomainsForm = OpenDomainsReport()
+        Assert.Contains("Comment", report.Grd1.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText))
+        WhenShown(Function(f) f.Name = "frmCustomView",
+                  Sub(f)
+                      Dim fields As CheckedListBox = Find(Of CheckedListBox)(f, "LstFields")
+                      fields.SetItemChecked(fields.Items.IndexOf("Comment"), False)
+                      Find(Of Button)(f, "CmdOk").PerformClick()
+                  End Sub)
+        report.customize.PerformClick()
+
+        Dim headers = report.Grd1.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText).ToList()
+        Assert.DoesNotContain("Comment", headers)
+        Assert.Contains("Share Name", headers)
+        Assert.Contains("V", CStr(report.Tag))
+    End Sub
+
+    <Fact>
+    Public Sub Export_WritesTheReportFile()
+        Dim report As DomainsForm = OpenDomainsReport()
+        Dim file As String = Path.Combine(mGlob.CurrentPath("Export", True), "Domains - Shares.html")
+        If IO.File.Exists(file) Then IO.File.Delete(file)
+        WhenShown(Function(f) f.Text = "Export Domains - Shares", Sub(f) f.AcceptButton.PerformClick())
+        report.export.PerformClick()
+
+        Dim html As String = IO.File.ReadAllText(file)
+        Assert.Contains("Domains - Shares", html)
+        Assert.Contains("<td>Finance department</td>", html)
+    End Sub
+
+    <Fact>
+    Public Sub PrintPreview_PrintsToThePrinter()
+        Dim report As DomainsForm = OpenDomainsReport()
+        Dim printer As String = Environment.GetEnvironmentVariable("PELVERA_PRINTER_FOLDER")
+        If Directory.Exists(printer) Then Directory.Delete(printer, True)
+        WhenShown(Function(f) f.GetType().Name = "ViewerWindow",
+                  Sub(f)
+                      f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().First(Function(b) b.Text = "Print").PerformClick()
+                      f.Close()
+                  End Sub)
+        report.preview.PerformClick()
+
+        Assert.Single(Directory.GetFiles(printer, "Domains - Shares_*.pdf", SearchOption.AllDirectories))
+    End Sub
+
+End Class
