@@ -57,14 +57,15 @@ Public Class StandardReportTests
         End Get
     End Property
 
-    ''' <summary>Acts on each form that fits once it is shown (a modal dialog the program opens).</summary>
-    Private Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal action As Action(Of Form))
+    ''' <summary>Acts on the first form that fits once it is shown (a modal dialog the program opens), or on every one.</summary>
+    Private Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal action As Action(Of Form), Optional ByVal everyOne As Boolean = False)
         Dim timer As New Timer With {.Interval = 100}
         Dim done As New List(Of Form)
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
                                        If f.Visible AndAlso Not done.Contains(f) AndAlso fits(f) Then
                                            done.Add(f)
+                                           If Not everyOne Then timer.Stop()
                                            action(f)
                                        End If
                                    Next
@@ -75,14 +76,14 @@ Public Class StandardReportTests
 
     ''' <summary>The configuration wizard of the main window's start, the hosts dialog (all servers of the domain), message boxes (noted).</summary>
     Private Sub AnswerDialogs()
-        WhenShown(Function(f) f.Name = "frmStartupWizard", Sub(f) f.Close())
-        WhenShown(Function(f) f.Name = "frmSelectHosts", Sub(f) f.AcceptButton.PerformClick())
+        WhenShown(Function(f) f.Name = "frmStartupWizard", Sub(f) f.Close(), True)
+        WhenShown(Function(f) f.Name = "frmSelectHosts", Sub(f) f.AcceptButton.PerformClick(), True)
         WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
                   Sub(f)
                       Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                       messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
                       f.Close()
-                  End Sub)
+                  End Sub, True)
     End Sub
 
     Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
@@ -159,6 +160,16 @@ Public Class StandardReportTests
 
         Assert.Equal({"Finance"}, Column(report.Grd1, "Share Name").Distinct().ToArray())
         Assert.Contains("F", CStr(report.Tag))
+
+        ' Cleared again (the saved condition is loaded first): every share is back.
+        WhenShown(Function(f) f.Name = "frmFilter",
+                  Sub(f)
+                      Activate(f)
+                      CType(f, FilterForm).clear.PerformClick()
+                      Find(Of Button)(f, "cbnOk").PerformClick()
+                  End Sub)
+        report.filter.PerformClick()
+        Assert.Equal(4, Column(report.Grd1, "Share Name").Distinct().Count())
     End Sub
 
     <Fact>
@@ -198,6 +209,15 @@ Public Class StandardReportTests
         Assert.DoesNotContain("Comment", headers)
         Assert.Contains("Share Name", headers)
         Assert.Contains("V", CStr(report.Tag))
+
+        ' All columns checked again: the saved view is removed.
+        WhenShown(Function(f) f.Name = "frmCustomView",
+                  Sub(f)
+                      Find(Of Button)(f, "CmdSelectAll").PerformClick()
+                      Find(Of Button)(f, "CmdOk").PerformClick()
+                  End Sub)
+        report.customize.PerformClick()
+        Assert.Contains("Comment", report.Grd1.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText))
     End Sub
 
     <Fact>

@@ -562,7 +562,7 @@ subexit:
             Toolbar1.Items("delclose").Enabled = False
             Toolbar1.Items("delopen").Enabled = False
         Else
-            CNB = IIf(lbConditions.SelectedIndex = -1, VB6.GetItemString(lbConditions, 0), VB6.GetItemString(lbConditions, lbConditions.SelectedIndex))
+            CNB = If(lbConditions.SelectedIndex = -1, VB6.GetItemString(lbConditions, 0), VB6.GetItemString(lbConditions, lbConditions.SelectedIndex))
             If lbConditions.SelectedIndex <= 0 Then
                 Toolbar1.Items("delopen").Enabled = (VB.Left(CNB, 1) = "(")
             Else
