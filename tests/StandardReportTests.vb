@@ -145,6 +145,24 @@ Public Class StandardReportTests
     End Sub
 
     <Fact>
+    Public Sub ResourcesReport_FoldersTab_ListsTheFoldersOfTheHostsShares()
+        Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
+        Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
+        Dim domain As TreeNode = report.tvwEnterprise.Nodes(0).Nodes("CORP")
+        domain.Expand()
+        ClickNode(domain.Nodes("FS01"))
+        WhenShown(Function(f) f.Name = "frmFolder",
+                  Sub(f)
+                      Activate(f)
+                      Find(Of Button)(f, "cmdOK").PerformClick()
+                  End Sub)
+        report.tabMode.SelectedTab = report.tabMode.TabPages("folders")
+
+        Assert.Equal("Resources-Folders", StartupHelpers.GObj_DataHandler.GStr_Tab)
+        Assert.True(report.Grd1.RowCount > 0, String.Join(",", report.Grd1.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText)))
+    End Sub
+
+    <Fact>
     Public Sub Filter_KeepsOnlyTheRowsOfItsCondition()
         Dim report As DomainsForm = OpenDomainsReport()
         WhenShown(Function(f) f.Name = "frmFilter",
