@@ -2290,14 +2290,14 @@ ErrHandler:
         ri.ulFlags = BIF_RETURNONLYFSDIRS
         ' The result is a PIDL, or 0 when the user cancels; in that case an empty string is
         ' returned.
-        ID = SHBrowseForFolder(ri)
+        ID = WindowsNetwork.Shell32.SHBrowseForFolder(ri)
 
         If ID Then
             ' The buffer is MAX_PATH characters of Chr(0). The path is cut at the first
             ' Chr(0), and the PIDL is freed before returning.
             Str = New String(Chr(0), MAX_PATH)
-            SHGetPathFromIDList(ID, Str)
-            CoTaskMemFree(ID)
+            WindowsNetwork.Shell32.SHGetPathFromIDList(ID, Str)
+            WindowsNetwork.Shell32.CoTaskMemFree(ID)
             Lx = InStr(Str, Chr(0))
 
             If Lx Then
