@@ -102,7 +102,7 @@ Friend Class AboutForm
 			AppendColoredText(txtLicenseInfo, "Your " & gstrLicenseDisplayName & " has expired." & vbCrLf & vbCrLf, Color.Red)
 			AppendPlainText(txtLicenseInfo, "Please purchase the product to continue using the software by clicking the 'Purchase' button. " & vbCrLf & vbCrLf & "Click 'Activate' button to activate the product if you have the valid license.")
 			cmdPurchase.Text = "&Purchase..."
-		ElseIf gVssEvalType = VSSEvalType.VssEvalTypeFull Or gVssEvalType = VSSEvalType.VssEvalTypeFullFeature Then 
+		ElseIf gVssEvalType = VSSEvalType.VssEvalTypeFull Or gVssEvalType = VSSEvalType.VssEvalTypeCorporate Then 
 			' The license data is valid, show information
 			AppendPlainText(txtLicenseInfo, "License Type: " & gstrLicenseDisplayName & vbCrLf & vbCrLf & "This product is licensed to: " & gstrCustomerName & vbCrLf & vbCrLf & gstrLicenseDescription)
 			cmdPurchase.Text = "&Upgrade..."

@@ -17,8 +17,8 @@ Friend Class frmSplash
             If Not DatabaseHelper.ISEmpty(gstrLicenseDisplayName) Then
                 sLicense = gstrLicenseDescription + vbCrLf + "(" + gstrLicenseDisplayName + ")"
             End If
-        ElseIf gVssEvalType = VSSEvalType.VssEvalTypeCorporate Or gVssEvalType = VSSEvalType.VssEvalTypeCorporate Then
-            ' Beta and gold releases share this layout, customer name first.
+        ElseIf gVssEvalType = VSSEvalType.VssEvalTypeCorporate Then
+            ' The licensed (gold) release: customer name first. The evaluation types hold no beta release.
             sLicense = "This product is licensed to: " + vbCrLf + gstrCustomerName + vbCrLf + "(" + gstrLicenseDisplayName + ")" + vbCrLf + gstrLicenseDescription
         ElseIf gVssEvalType = VSSEvalType.VssEvalTypeFullFeature Then
             sLicense = gstrLicenseDescription + vbCrLf + "This NFR version is licensed to: " + vbCrLf + gstrCustomerName + vbCrLf + "(" + gstrLicenseDisplayName + ")"
