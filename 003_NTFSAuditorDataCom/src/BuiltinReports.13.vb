@@ -56,7 +56,7 @@ Partial Public Class BuiltinReports
         Dim dic_CumulativePermissionsWKS As New Dictionary(Of String, String)
 
         ' Any failure from here on, such as a folder whose rules Directory.GetAccessControl cannot
-        ' read, is logged by the Catch. The method then returns without calling dz or ec, so
+        ' read, is logged by the Catch. The method then returns without calling DictPostProcessing or SearchAllItemsPermissionFromDictionary, so
         ' whatever tables were built for this folder are dropped.
         Try
 
@@ -104,7 +104,7 @@ Partial Public Class BuiltinReports
                 ' AccessControlType has only Allow and Deny, so the Else branch below handles
                 ' every deny rule.
                 If rule.AccessControlType = AccessControlType.Allow Then
-                    ' Alias and Group share the same GROUP tables. A rule whose type from ch is
+                    ' Alias and Group share the same GROUP tables. A rule whose type from TranslateAccountSid is
                     ' none of Alias, Group, User or Well Known Sid matches no branch and is left
                     ' out of every table.
                     If strIdentityType = "Alias" Or strIdentityType = "Group" Then
@@ -528,7 +528,7 @@ Partial Public Class BuiltinReports
             Next rule
 
             ' bh holds the accounts the search names (SearchSharedFolderPermissions sets
-            ' it). If it holds any entry, all nine tables go to dz; otherwise they go to ec, with
+            ' it). If it holds any entry, all nine tables go to DictPostProcessing; otherwise they go to SearchAllItemsPermissionFromDictionary, with
             ' the same arguments.
             If bh.Count > 0 Then
                 DictPostProcessing(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
@@ -544,7 +544,7 @@ Partial Public Class BuiltinReports
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "SeperatePrincipalsFromAceListUsingDictionary")
         Finally
             ' Setting these locals to Nothing drops only this method's references; dictionaries
-            ' already handed to dz or ec are not emptied by it.
+            ' already handed to DictPostProcessing or SearchAllItemsPermissionFromDictionary are not emptied by it.
             dic_PermissionsWKS = Nothing
             dic_IdentitiesWKS = Nothing
             dic_PermissionsUSER = Nothing

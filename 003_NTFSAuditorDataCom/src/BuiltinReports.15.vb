@@ -66,7 +66,7 @@ Partial Public Class BuiltinReports
             accessRuleCollection = securitySettings.GetAccessRules(True, True, GetType(SecurityIdentifier))
             For Each accessRule As FileSystemAccessRule In accessRuleCollection
                 ' identityType is declared outside the loop, so it keeps the previous entry's
-                ' value unless ch sets it for this entry. Any value other than "Alias", "Group",
+                ' value unless TranslateAccountSid sets it for this entry. Any value other than "Alias", "Group",
                 ' "User" or "Well Known Sid" means the entry is stored in no dictionary at all.
                 TranslateAccountSid(DirectCast(accessRule.IdentityReference, SecurityIdentifier), serverName, identityName, identityType)
                 Dim sidstring As String = String.Empty
@@ -74,9 +74,9 @@ Partial Public Class BuiltinReports
                 principalCSVList = InterpretAccessMaskBasicRights_Special(accessRule.FileSystemRights, rightsFlag, sidstring)
                 permissionSum = InterpretAccesMaskEffectiveRightsSearch(accessRule.FileSystemRights)
                 permissionPrincipalList = principalCSVList
-                ' From here sidstring holds the result of cj, replacing whatever it held after the
-                ' dv call. This value feeds every special-permission dictionary, while
-                ' principalCSVList from dv feeds every basic-permission dictionary.
+                ' From here sidstring holds the result of InterpretAccesMaskEffectiveRightsSearch, replacing whatever it held after the
+                ' InterpretAccessMaskBasicRights_Special call. This value feeds every special-permission dictionary, while
+                ' principalCSVList from InterpretAccessMaskBasicRights_Special feeds every basic-permission dictionary.
                 sidstring = permissionSum
                 ' AccessControlType has only Allow and Deny, so the Else branch handles every deny
                 ' entry.
@@ -452,7 +452,7 @@ Partial Public Class BuiltinReports
                 End If
             Next
             ' bh is never assigned in this method, so it must be set before dt runs. A non-empty
-            ' bh sends the results to dz, otherwise they go to ec. Both receive the same nine
+            ' bh sends the results to DictPostProcessing, otherwise they go to SearchAllItemsPermissionFromDictionary. Both receive the same nine
             ' dictionaries, the ByRef report strings and TYPE_FILE.
             If bh.Count > 0 Then
                 DictPostProcessing(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
@@ -461,12 +461,12 @@ Partial Public Class BuiltinReports
             End If
         Catch ex As Exception
             ' Any failure ends here, including a missing file or an unreadable security descriptor
-            ' in GetAccessControl. The error is logged and neither dz nor ec runs, so the report
+            ' in GetAccessControl. The error is logged and neither DictPostProcessing nor SearchAllItemsPermissionFromDictionary runs, so the report
             ' strings get nothing for this file and the partly filled dictionaries are dropped.
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "SeperateBasicandSpecialPermFromAceFileListForFile")
         Finally
             ' Clearing these locals does not touch the ByRef report strings, which keep whatever
-            ' dz or ec wrote into them.
+            ' DictPostProcessing or SearchAllItemsPermissionFromDictionary wrote into them.
             wellKnownBasicPermissions = Nothing
             wellKnownSidNames = Nothing
             userBasicPermissions = Nothing

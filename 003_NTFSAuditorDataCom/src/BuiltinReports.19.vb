@@ -387,7 +387,7 @@ Partial Public Class BuiltinReports
                     strPermission = SAME_AS_PARENT
                     strParentPermission = SAME_AS_PARENT
                     strInherited = YES
-                    ' The result of ea is not checked here, so dy runs whether or not ea succeeds.
+                    ' The result of SaveSearchTodb is not checked here, so StoreSearchBasicPermission runs whether or not SaveSearchTodb succeeds.
                     SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
                     StoreSearchBasicPermission(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
                 End If
@@ -429,13 +429,13 @@ Partial Public Class BuiltinReports
             ' The share root is always processed first, whatever the sub folder level.
             GetFileListedPermission(strHostName, ax, blnHideIdenticalPermissions)
             ' A level of 0 hands the whole tree to ProcessDirectoryWithFile; any other level walks
-            ' only the folders that kwgAh returns.
+            ' only the folders that TraverseSubFolders returns.
             If lngSubFolderLevel = 0 Then
                 ProcessDirectoryWithFile(ax, strHostName, blnHideIdenticalPermissions, blnEnumShareFolder)
             Else
                 TraverseSubFolders(strShareFolder, lngSubFolderLevel, lstSubFolders)
                 For Each strSubFolder As String In lstSubFolders
-                    ' bx is called for every listed folder, including one equal to the share root.
+                    ' SetReportsRichTextInfo is called for every listed folder, including one equal to the share root.
                     SetReportsRichTextInfo(ax, System.IO.Path.GetFileName(strSubFolder), "")
                     'Call method to get the Permissions for the sub folder
                     If Not String.Equals(ax, strSubFolder) Then

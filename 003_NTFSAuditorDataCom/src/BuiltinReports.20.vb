@@ -38,7 +38,7 @@ Partial Public Class BuiltinReports
         ' filters their entries before anything is stored.
         Dim WLSUserAllowDictionary As New Dictionary(Of String, String)
 
-        ' The NI dictionaries hold permNI strings for entries where UPSUV set the flag, and the
+        ' The NI dictionaries hold permNI strings for entries where InterpretAccessMaskBasicRights set the flag, and the
         ' plain ones hold perm. Both use the same key forms.
         Dim GroupAllowDictionaryNI As New Dictionary(Of String, String)
         Dim UserAllowDictionaryNI As New Dictionary(Of String, String)
@@ -81,9 +81,9 @@ Partial Public Class BuiltinReports
                     ' Declared inside the loop so each entry starts with an empty permNI.
                     Dim permNI As String = String.Empty
                     ' This is reset for each entry so that routing depends only on this entry's
-                    ' UPSUV result and not on a value left over from the previous entry.
+                    ' InterpretAccessMaskBasicRights result and not on a value left over from the previous entry.
                     IsAppReportType_ActualAppRpt = False
-                    ' UPSUV sets the flag that picks the target. False stores perm in the plain
+                    ' InterpretAccessMaskBasicRights sets the flag that picks the target. False stores perm in the plain
                     ' dictionaries and True stores permNI in the NI dictionaries. Each entry goes
                     ' to at most one of the two, and the other string is not kept.
                     perm = InterpretAccessMaskBasicRights(filePermission.FileSystemRights, IsAppReportType_ActualAppRpt, permNI)
@@ -108,7 +108,7 @@ Partial Public Class BuiltinReports
 
                             ' The key suffix follows IsInherited: inherited entries get "$Allow"
                             ' and explicit ones get "$AllowNI". This is separate from the NI in
-                            ' the dictionary name, which follows the UPSUV flag, so an explicit
+                            ' the dictionary name, which follows the InterpretAccessMaskBasicRights flag, so an explicit
                             ' entry can still land in the plain dictionary.
                             If filePermission.IsInherited = True Then
                                 If IsAppReportType_ActualAppRpt = False Then

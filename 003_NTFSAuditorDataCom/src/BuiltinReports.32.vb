@@ -191,7 +191,7 @@ Partial Public Class BuiltinReports
                                     If PresentBaseInheritedPermissions.Count > 0 OrElse ExistingAdvancedPermissions.Count > 0 Then
                                         ' Inherited rows pass YES with marker "I", and
                                         ' not-inherited rows pass NO with NOTINHERITED. Across all
-                                        ' GCvuWZ calls, only these two values and the Allow/Deny
+                                        ' StoreSearchCompactedPermissions calls, only these two values and the Allow/Deny
                                         ' constant change.
                                         StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath, strServerName, ExistingAdvancedPermissions, ExtraAdvancedPermissions, PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, ALLOW_ONLY, YES, ObjectType, "I", PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedExtraPermisions, False)
                                         blnIsFoundinheritedPermission = True
@@ -330,7 +330,7 @@ Partial Public Class BuiltinReports
     End Sub
     ''' <summary>
     ''' Writes rows for the share root, then either hands the share to
-    ''' ProcessDirectoryWithFileForAudit or walks the folders kwgAh collects down to
+    ''' ProcessDirectoryWithFileForAudit or walks the folders TraverseSubFolders collects down to
     ''' varSubFolderlevel. blnIsEnumFolderslevel is used only in the depth-0 path.
     ''' </summary>
     Private Sub SearchFileAuditPermissions(ByVal strServerName As String, ByVal strShareFolderPAth As String, ByVal blnIsEnumFolderslevel As Boolean, ByVal varSubFolderlevel As Long, ByVal blnHideIdenticalPermissons As Boolean, ByVal varDocainName As String)
@@ -346,14 +346,14 @@ Partial Public Class BuiltinReports
             SetReportsRichTextInfo(ax, ax, "")
             GetSharefolderPermissions(strServerName, ax, blnHideIdenticalPermissons)
             ' Only 0 takes this path. Any other value, negative included, collects folders with
-            ' kwgAh instead.
+            ' TraverseSubFolders instead.
             If varSubFolderlevel = 0 Then
                 ProcessDirectoryWithFileForAudit(ax, strServerName, blnHideIdenticalPermissons, blnIsEnumFolderslevel)
             Else
                 TraverseSubFolders(strShareFolderPAth, varSubFolderlevel, allfolders)
                 For Each folder As String In allfolders
                     SetReportsRichTextInfo(ax, IO.Path.GetFileName(folder), "")
-                    ' The root was already reported above, so if kwgAh returned it, it is skipped
+                    ' The root was already reported above, so if TraverseSubFolders returned it, it is skipped
                     ' to avoid a duplicate row.
                     If Not String.Equals(ax, folder) Then
                         GetSharefolderPermissions(strServerName, folder, blnHideIdenticalPermissons)
@@ -374,9 +374,9 @@ Partial Public Class BuiltinReports
         End Try
     End Sub
     ''' <summary>
-    ''' Reads the audit rules and owner of one file or folder and writes its rows. If tDySi is
-    ''' False, the main row is written and, when ea returns True, ex (file) or es (folder) follows.
-    ''' If tDySi is True, a "Same as parent" row is written unless blnHideIdenticalPermissons is
+    ''' Reads the audit rules and owner of one file or folder and writes its rows. If IsEqualACEForAudit is
+    ''' False, the main row is written and, when SaveSearchTodb returns True, SeperateBasicandSpecialPermFromAceFileListForFile (file) or SeperateBasicandSpecialPermFromAceListForFolder (folder) follows.
+    ''' If IsEqualACEForAudit is True, a "Same as parent" row is written unless blnHideIdenticalPermissons is
     ''' set.
     ''' </summary>
     Private Sub GetSharefolderPermissions(strServerName As String, ByVal strShareFolderPAth As String, ByVal blnHideIdenticalPermissons As Boolean)
@@ -405,7 +405,7 @@ Partial Public Class BuiltinReports
             CheckResourceType(strShareFolderPAth, strFolderType)
             strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareName = IO.Path.GetFileName(strShareName)
-            ' If cx yields neither type, strShareFolderName stays empty.
+            ' If CheckResourceType yields neither type, strShareFolderName stays empty.
             If strFolderType = TYPE_FILE Then
                 GetShareFolderNameFromUNCPathForFile(strShareFolderPAth, strCurrentFolderName)
                 strShareFolderName = IO.Path.GetFileName(strCurrentFolderName)
@@ -439,7 +439,7 @@ Partial Public Class BuiltinReports
             Else
 
                 ' This branch writes a placeholder row with "Same as parent" in both rights
-                ' columns and YES for inherited. Here ea's result is not checked before dy runs.
+                ' columns and YES for inherited. Here SaveSearchTodb's result is not checked before StoreSearchBasicPermission runs.
                 If Not blnHideIdenticalPermissons Then
                     strFoldersAllowInheritedAccessRight = SAME_AS_PARENT
                     strFoldersNOTInheritedAccessRight = SAME_AS_PARENT

@@ -320,7 +320,7 @@ Partial Public Class BuiltinReports
 
                     If (Not String.IsNullOrEmpty(UserAccountName)) Then
                         ' Whatever GetAccountSid returns must be in SID string form. Otherwise
-                        ' this constructor throws, the outer Catch ends the whole loop, and dg is
+                        ' this constructor throws, the outer Catch ends the whole loop, and GetUsersEffectivePermissionFromDictionary is
                         ' never reached.
                         groupsid = New SecurityIdentifier(UserAccountName)
                         TranslateAccountSid(groupsid, domainName, translatedacctname, TranslatedAcctType)
@@ -390,7 +390,7 @@ Partial Public Class BuiltinReports
     End Sub
 
     ''' <summary>
-    ''' For each user, every group for which ck is true is passed to dc with its membership text
+    ''' For each user, every group for which CheckNestedGroupMemberShip is true is passed to MergeGroupPermissionsIntoUser with its membership text
     ''' kept as a source, then Authenticated Users and Everyone are checked. Only after that are the
     ''' user's rows stored. Group and well-known rows are written after all users.
     ''' </summary>
@@ -500,7 +500,7 @@ Partial Public Class BuiltinReports
 
     ''' <summary>
     ''' Works out one account's rights from its four buckets and writes one row per right. With SQL
-    ''' Server as the backend, the collected list is also sent through dq.
+    ''' Server as the backend, the collected list is also sent through InsertBulkFolderSecuritySQL.
     ''' </summary>
     Private Sub StoreEffectivePermissionForUser(ByVal permissions As Dictionary(Of String, String), ByRef accountSid As String, ByRef reportName As String, ByRef reportCaption As String, ByRef folderPath As String, ByRef sourceText As String)
         Dim permissionList As List(Of String)
@@ -520,7 +520,7 @@ Partial Public Class BuiltinReports
             allowInherited = String.Empty
             denyInherited = String.Empty
             combined = String.Empty
-            ' A missing bucket comes back as Nothing from TryGetValue and is passed to MkTdbZ as
+            ' A missing bucket comes back as Nothing from TryGetValue and is passed to RemoveRepeatedPermissionsFromString as
             ' such.
             permissions.TryGetValue(accountSid & ALLOW, allowInherited)
             permissions.TryGetValue(accountSid & DENY, denyInherited)
@@ -569,12 +569,12 @@ Partial Public Class BuiltinReports
             ' Only the Access and SQL Server backends write rows; any other backend value stores
             ' nothing.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
-                ' When cl is true, a row with an empty right is written first. The rows below may
+                ' When IsEmptyList is true, a row with an empty right is written first. The rows below may
                 ' still follow it.
                 If IsEmptyList(rightsArray) Then
                     Call StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText)
                 End If
-                ' When uqT7lZ is true, a single "Full control" row stands in for all the
+                ' When IsFullControl is true, a single "Full control" row stands in for all the
                 ' individual rights.
                 If IsFullControl(rightsArray) Then
                     Call StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText)
@@ -589,7 +589,7 @@ Partial Public Class BuiltinReports
 
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                 If IsEmptyList(rightsArray) Then
-                    ' dp also receives permissionList, and that list is joined and sent after all
+                    ' CreateFolderBulkInsertQuery also receives permissionList, and that list is joined and sent after all
                     ' rows are written.
                     Call CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText, permissionList)
                 End If
@@ -608,7 +608,7 @@ Partial Public Class BuiltinReports
                 If (permissionList.Count > 0) Then
                     joinedPermissions = String.Join(";", permissionList.ToArray)
                 End If
-                ' dq is called even when no rights were collected, and then receives an empty
+                ' InsertBulkFolderSecuritySQL is called even when no rights were collected, and then receives an empty
                 ' string.
                 InsertBulkFolderSecuritySQL(MtFKiZ, joinedPermissions)
             End If

@@ -13,7 +13,7 @@ Partial Public Class BuiltinReports
 #Region " Methods For File Security Processing "
     ''' <summary>
     ''' Writes one main-table row for the object, then either one row per access rule or a single
-    ''' "Same as parent" row, depending on what cb returns for the path.
+    ''' "Same as parent" row, depending on what IsEqualACE_File returns for the path.
     ''' </summary>
     Private Sub GetFileObjectPermission(ByVal StrServerName As String, ByVal strFileObject As String, ByVal lhidesampermissions As Boolean)
         '############################################################################################################################
@@ -62,7 +62,7 @@ Partial Public Class BuiltinReports
                 shareFolderType = IO.Path.GetFileName(shareFolderPath)
             ElseIf sidType = TYPE_FOLDER Then
                 isFolderData = True
-                ' The shared root itself is stored with hw as its path; anything below it gets the
+                ' The shared root itself is stored with strShareFolder as its path; anything below it gets the
                 ' parent directory of the helper's result.
                 If String.Equals(strShareFolder, strFileObject) Then
                     shareFolderPath = strShareFolder
