@@ -395,7 +395,6 @@ Partial Public Class BuiltinReports
     ''' ToCompareList, with extras taken from ToCompareList. To get the result of
     ''' IsListMatchesExactly, pass the selected list first and the present list second.
     ''' </summary>
-#If False Then ' repeat (_BACK copy of IsListMatchesExactly)
     Public Function IsListMatchesExactly_BACK(ByVal ReferenceList As List(Of String), ByVal ToCompareList As List(Of String), ByRef IsExtraPermissionsPresent As Boolean, ByRef ExtraPermissionsList As List(Of String)) As Boolean
         Dim permsExists As Boolean = False
         Try
@@ -426,5 +425,4 @@ Partial Public Class BuiltinReports
         End Try
         Return permsExists
     End Function
-#End If
 End Class

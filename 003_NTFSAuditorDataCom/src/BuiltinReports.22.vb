@@ -219,7 +219,7 @@ Partial Public Class BuiltinReports
 	''' InheritanceType, and records every equal permission, and every extra one when
 	''' ExactPermissions is False, with Inherited set to "Yes".
 	''' </summary>
-#If False Then ' repeat (_BACK copy of SearchForAdvancedPermissions)
+#If False Then ' _BACK copy of SearchForAdvancedPermissions; left out: BC30451 'StoreReport' is not declared
 	Public Function SearchForAdvancedPermissions_BACK(ByRef HoldingAdvancePerms As Dictionary(Of String, String), ByVal Username As String, ByVal strFolderPath As String, ByVal strCurrentSID As String, ByVal InheritanceType As String, ByVal strShareName As String, ByVal strShareFolderName As String, ByVal strServerName As String, ByVal ItemObejectType As String) As Boolean
 		Dim lstEqual As New List(Of String)
 		Dim lstExtraPermissions As New List(Of String)
@@ -283,7 +283,7 @@ Partial Public Class BuiltinReports
 	''' Same as the lookup above, but also checks the NI key for the same access type and records
 	''' those matches with Inherited set to "No".
 	''' </summary>
-#If False Then ' repeat (_backup copy of SearchForAdvancedPermissions)
+#If False Then ' _backup copy of SearchForAdvancedPermissions; left out: BC30451 'StoreReport' is not declared
 	Public Function SearchForAdvancedPermissions_backup(ByVal PresentBaseInheritedPermissions As List(Of String), ByVal PresentBaseNotInheritedPermissions As List(Of String), ByRef HoldingAdvancePerms As Dictionary(Of String, String), ByVal Username As String, ByVal strFolderPath As String, ByVal strCurrentSID As String, ByVal InheritanceType As String, ByVal strShareName As String, ByVal strShareFolderName As String, ByVal strServerName As String, ByVal ItemObejectType As String) As Boolean
 		Dim lstEqual As New List(Of String)
 		Dim lstExtraPermissions As New List(Of String)

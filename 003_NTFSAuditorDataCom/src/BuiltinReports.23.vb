@@ -17,7 +17,7 @@ Partial Public Class BuiltinReports
     ''' Permission strings are keyed by SID plus a suffix: "$Allow", "$AllowNI", "$Deny" or
     ''' "$DenyNI". An InheritanceType other than ALLOW_ONLY or DENY_ONLY matches nothing.
     ''' </summary>
-#If False Then ' repeat (_BACK copy of SearchAllItemsForAdvancedPermissions)
+#If False Then ' _BACK copy of SearchAllItemsForAdvancedPermissions; left out: BC30451 'ProcessAdvancedDetails' is not declared
     Public Function SearchAllItemsForAdvancedPermissions_BACK(ByRef HoldingAdvancePerms As Generic.Dictionary(Of String, String), _
                                                         ByVal Username As String, _
                                                         ByVal strFolderPath As String, _

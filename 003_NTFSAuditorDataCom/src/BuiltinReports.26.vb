@@ -15,7 +15,6 @@ Partial Public Class BuiltinReports
     Private Dictionary_user_perm_dicts As Dictionary(Of String, List(Of String))
 #End Region
     ''With permisions seleted search for matching permissions of these users and their corresponding groups
-#If False Then ' repeat (backup copy of SearchAllItemsForPrincipalPermissions)
     Public Function SearchAllItemsForPrincipalPermissions_backupon20_6_2010(ByRef ExistingBasicPermDict As Dictionary(Of String, String),
                                                ByRef ExistingAdvancedPermsDict As Dictionary(Of String, String), _
                                                ByVal Acetypes As List(Of String), _
@@ -285,7 +284,6 @@ Partial Public Class BuiltinReports
         End Try
 
     End Function
-#End If
     ''' <summary>
     ''' Walks the share folder list and audits each folder. The four arrays are read at the same
     ''' index, so they must be parallel.

@@ -780,7 +780,7 @@ Partial Public Class BuiltinReports
     ''' Old function is still used for search because the user to search for 
     ''' is not determined as of now.
     ''' </remarks>
-#If False Then ' repeat (test copy of GetMembershipForLocalGroups)
+#If False Then ' test copy of GetMembershipForLocalGroups; left out: BC30451 'RemoveDomainNameFromAuditGroup', 'GetMembershipWithNestedMembers' are not declared
     Public Function GetMembershipForLocalGroupstestcode(ByRef GroupPath As String, ByVal userpath As String, ByRef strtraversedpath As String) As Boolean
         ' Add condition statement if the local groups path contains the domain name structure 
         ' remove it and build the path in the format of machinename/localgroup 

@@ -16,7 +16,7 @@ Partial Public Class BuiltinReports
     ''' </summary>
     ''' <param name="dicvals">Dictionary for NTFS ACL</param>
     ''' <param name="dictrustees">Dictionary containing the all trustee for SID</param>
-#If False Then ' repeat (bkp copy of the effective ACL store)
+#If False Then ' bkp copy of the effective ACL store; left out: BC30451 'GetOnlyPermissionsDistinct', 'GetEffectivePermission', 'StoreEffectivePermissionAccess' and four more are not declared
     Private Sub StoreEffectiveACLbkp(ByVal dicvals As Dictionary(Of String, String), ByRef dictrustees As Dictionary(Of String, String), ByRef strtenantid As String, ByRef strauditid As String, ByRef straducode As String)
         Dim mygroups As New List(Of String)
         Dim strsummaaryarray() As String
