@@ -20,8 +20,15 @@ Public Class ActivationTests
         manager.ProductVersion = "2.0"
         Dim submitted As DialogResult = DialogResult.None
         Dim typeKey As New Timer With {.Interval = 200}
+        Dim giveUp As Date = Now.AddSeconds(10)
         AddHandler typeKey.Tick,
             Sub()
+                If Now > giveUp Then
+                    typeKey.Stop()
+                    For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                        form.Close()
+                    Next
+                End If
                 For Each form As Form In Application.OpenForms
                     If form.Name = "frmPassword" AndAlso form.Visible Then
                         typeKey.Stop()
