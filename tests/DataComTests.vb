@@ -2,7 +2,6 @@
 ' permission report (effective rights), a permission and an audit (SACL) Power Search finding, and an
 ' unreachable share.
 ' The audited network is a small network file made for each test (the network stand-in reads it).
-Imports Mono.Data.Sqlite
 Imports NTFSAuditorCommon
 Imports NTFSAuditorManager
 
@@ -41,18 +40,7 @@ Public Class DataComTests
     End Sub
 
     Private Function Rows(ByVal store As String, ByVal sql As String) As List(Of String)
-        Dim result As New List(Of String)
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(data, store))
-            cn.Open()
-            Using cmd As New SqliteCommand(sql, cn)
-                Using reader = cmd.ExecuteReader()
-                    While reader.Read()
-                        result.Add(Convert.ToString(reader(0)))
-                    End While
-                End Using
-            End Using
-        End Using
-        Return result
+        Return Query(Path.Combine(data, store), sql)
     End Function
 
     Private Sub Collect(ByVal reportId As String, ByVal folders As Object(), Optional ByVal reports As Reports = Nothing)

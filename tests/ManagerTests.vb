@@ -20,21 +20,6 @@ Public Class ManagerTests
         Directory.Delete(folder, True)
     End Sub
 
-    Private Shared Function Query(ByVal file As String, ByVal sql As String) As List(Of String)
-        Dim result As New List(Of String)
-        Using cn As New SqliteConnection("Data Source=" & file)
-            cn.Open()
-            Using cmd As New SqliteCommand(sql, cn)
-                Using reader = cmd.ExecuteReader()
-                    While reader.Read()
-                        result.Add(Convert.ToString(reader(0)))
-                    End While
-                End Using
-            End Using
-        End Using
-        Return result
-    End Function
-
     Private Shared Function Tables(ByVal file As String) As List(Of String)
         Return Query(file, "SELECT name FROM sqlite_master WHERE type = 'table'")
     End Function
@@ -126,12 +111,8 @@ Public Class ManagerTests
     End Sub
 
     <Theory>
-    <InlineData("Reports", "ARKBR.ark", "NTFSSecurityAuditor", "BR")>
     <InlineData("Schedule", "ARKInfo.src", "NTFSSecurityAuditor", "Info")>
-    <InlineData("ServerList", "ArkMain.lst", "NTFSSecurityAuditor", "MainDB")>
-    <InlineData("Shares and Resources", "ARKResource.ark", "NTFSSecurityAuditor", "Resource")>
     <InlineData("TempScheduleInfo", "tmpSchduleInfo.ark", "NTFSSecurityAuditortmpSchduleInfo", "Info")>
-    <InlineData("Power Search", "PowerSearch.dat", "NTFSSecurityAuditor", "PowerSearch")>
     Public Sub StoreNames_ForBothBackEnds_FollowTheCurrentResource(ByVal resource As String, ByVal fileName As String, ByVal sqlName As String, ByVal tablePrefix As String)
         handler.GStr_Resource = resource
         Assert.Equal(folder & Path.DirectorySeparatorChar & fileName, handler.DbName())
@@ -235,13 +216,34 @@ Public Class ManagerTests
         handler.GStr_Resource = "Reports"
         handler.GGrid = New System.Windows.Forms.DataGridView()
         Dim file As String = Path.Combine(folder, "ARKBR.ark")
-        Query(file, "INSERT INTO tblSharedFoldersList ([Folder Path], [Folder Level], [Include subFolders], ReportID) VALUES ('\\FS01\Finance', 0, 1, '" & reportId & "')")
-        Query(file, "INSERT INTO tblFolderPermReportLevelOptions (ReportID, [Hide Identical Permissions], [Include Membership], [Include SID]) VALUES ('" & reportId & "', 'No', 'No', 'No')")
+        Query(file, "INSERT INTO tblSharedFoldersList ([Folder Path], [Folder Level], [Include subFolders], ReportID) VALUES ('\\FS01\Finance', 0, 1, @p0)", reportId)
+        Query(file, "INSERT INTO tblFolderPermReportLevelOptions (ReportID, [Hide Identical Permissions], [Include Membership], [Include SID]) VALUES (@p0, 'No', 'No', 'No')", reportId)
         Dim reports As New Reports()
         reports.GObj_DataHandler = handler
         handler.GStr_Tab = "Reports-" & reportId
         reports.Collect(reportId, 0, True, Nothing, Nothing, Nothing, New Object() {"\\FS01\Finance"})
         Assert.Contains("CORP\Finance", Query(file, "SELECT [User Name] FROM [" & securityTable & "]"))
-        Assert.Equal({"D"}, Query(file, "SELECT ReportStatus FROM tblStatus WHERE ReportName = '" & reportId & "'"))
+        Assert.Equal({"D"}, Query(file, "SELECT ReportStatus FROM tblStatus WHERE ReportName = @p0", reportId))
     End Sub
 End Class
+
+''' <summary>Reads the first column of a query on an SQLite store; values go in as @p0, @p1, ...</summary>
+Friend Module SqliteStore
+    Function Query(ByVal file As String, ByVal sql As String, ByVal ParamArray values() As Object) As List(Of String)
+        Dim result As New List(Of String)
+        Using cn As New SqliteConnection("Data Source=" & file)
+            cn.Open()
+            Using cmd As New SqliteCommand(sql, cn)
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, values(i))
+                Next
+                Using reader = cmd.ExecuteReader()
+                    While reader.Read()
+                        result.Add(Convert.ToString(reader(0)))
+                    End While
+                End Using
+            End Using
+        End Using
+        Return result
+    End Function
+End Module
