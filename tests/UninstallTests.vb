@@ -96,7 +96,7 @@ Public Class UninstallTests
     Private Shared Function RunShutdown() As String
         Dim wizardAssembly As Assembly = GetType(CleanupUninstallWizard).Assembly
         Dim app As Object = wizardAssembly.GetType("My.MyProject").GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        Dim log As String = CStr(wizardAssembly.GetType("My.WindowsInstaller").GetField("LogPath").GetValue(Nothing))
+        Dim log As String = Global.My.WindowsInstaller.LogPath
         If System.IO.File.Exists(log) Then System.IO.File.Delete(log)
         app.GetType().GetMethod("OnShutdown", BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Type() {GetType(Object), GetType(EventArgs)}, Nothing).Invoke(app, New Object() {app, EventArgs.Empty})
         Return If(System.IO.File.Exists(log), System.IO.File.ReadAllText(log), "")

@@ -86,17 +86,7 @@ Namespace NTFSSecAudScheduleMgr
             Dim app As String = Path.GetFileName(If(CStr(t.Attribute("application")), "").Replace("\"c, "/"c))
             Dim params As String = If(CStr(t.Attribute("parameters")), "")
             If app = "" Then Return False
-            For Each p As Process In Process.GetProcesses()
-                Dim cmdFile As String = "/proc/" & p.Id & "/cmdline"
-                Try
-                    If Not File.Exists(cmdFile) Then Continue For
-                    Dim args() As String = File.ReadAllText(cmdFile).Split(Chr(0))
-                    If args.Any(Function(a) a.EndsWith(app, StringComparison.OrdinalIgnoreCase)) AndAlso (params = "" OrElse String.Join(" ", args).Contains(params)) Then Return True
-                Catch ex As IOException
-                Catch ex As UnauthorizedAccessException
-                End Try
-            Next
-            Return False
+            Return My.RunningPrograms.ProcessesWhere(Function(args) args.Any(Function(a) a.EndsWith(app, StringComparison.OrdinalIgnoreCase)) AndAlso (params = "" OrElse String.Join(" ", args).Contains(params))).Count > 0
         End Function
 
         ''' <summary>Names of the saved tasks as the Tasks folder shows them ("name.job").</summary>

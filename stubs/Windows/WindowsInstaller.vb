@@ -3,7 +3,7 @@
 ' here, so Start only logs the command line that would run, to the console and to
 ' <temp>/UninstallWizard-WindowsInstaller.log.
 Namespace My
-Friend Module WindowsInstaller
+Public Module WindowsInstaller
     Public ReadOnly LogPath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "UninstallWizard-WindowsInstaller.log")
 
     Public Sub Start(ByVal fileName As String, ByVal arguments As String)
