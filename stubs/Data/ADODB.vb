@@ -259,13 +259,6 @@ Namespace ADODB
             Load(CStr(Source), CType(ActiveConnection, Connection), _params)
         End Sub
 
-        Public Sub MoveFirst()
-            CheckOpen()
-            If _editMode <> 0 Then Update()
-            _pos = 0
-            SkipDeleted()
-        End Sub
-
         Public Sub MoveNext()
             CheckOpen()
             If _editMode <> 0 Then Update()
@@ -553,7 +546,6 @@ Namespace ADODB
     Public Class Command
         Public Property ActiveConnection As Object
         Public Property CommandText As String = ""
-        Public Property CommandType As Integer = 1
         Public ReadOnly Property Parameters As New Parameters()
 
         Public Function CreateParameter(Optional ByVal Name As String = "", Optional ByVal Type As Integer = 0, Optional ByVal Direction As Integer = 1, Optional ByVal Size As Integer = 0, Optional ByVal Value As Object = Nothing) As Parameter

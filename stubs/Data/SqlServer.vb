@@ -202,7 +202,6 @@ Public Module SqlClient
         Implements IDisposable
         Public Property CommandText As String
         Public Property Connection As SqlConnection
-        Public Property CommandTimeout As Integer = 30
         Public ReadOnly Property Parameters As New SqlParameterCollection()
 
         Public Sub New()

@@ -83,10 +83,6 @@ Friend Class Domain
         Return New Domain(context, nc, crossRef.getAttribute("dnsRoot").StringValue)
     End Function
 
-    Public Shared Function GetCurrentDomain() As Domain
-        Return GetDomain(New DirectoryContext(DirectoryContextType.Domain, ""))
-    End Function
-
     ''' <summary>The domain object (LDAP://server/DC=...), with the context's credentials.</summary>
     Public Function GetDirectoryEntry() As DirectoryEntry
         Dim server As String = If(_context.ContextType = DirectoryContextType.DirectoryServer, _context.Name, Name)

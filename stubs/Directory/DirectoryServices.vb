@@ -305,12 +305,6 @@ Public Class DirectoryEntry
         End Get
     End Property
 
-    Public ReadOnly Property NativeGuid As String
-        Get
-            Return Guid.ToString("N")
-        End Get
-    End Property
-
     ''' <summary>The RDN ("CN=Users").</summary>
     Public ReadOnly Property Name As String
         Get
