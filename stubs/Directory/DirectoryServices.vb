@@ -127,8 +127,9 @@ Public Class DirectoryEntry
         If Not String.IsNullOrEmpty(Username) OrElse Not String.IsNullOrEmpty(Password) Then
             Try
                 conn.Bind(BindName(conn, If(Username, "")), If(Password, ""))
-            Catch ex As LdapException
+            Catch ex As Exception
                 conn.Disconnect()
+                If TypeOf ex Is COMException Then Throw
                 Throw New COMException("Logon failure: unknown user name or bad password.", &H8007052E)
             End Try
         End If
