@@ -102,6 +102,8 @@ Public Class DirectoryTests
         Assert.Contains("CORP\alice|User", accounts)
         Assert.Contains("CORP\Finance|Group", accounts)
         Assert.Contains("CORP\Domain Admins|Group", accounts)
+        ' objectClass=user also finds the computer accounts; they are stored as users.
+        Assert.Contains("CORP\DC01$|User", accounts)
         Assert.DoesNotContain(accounts, Function(a) a.StartsWith("LAB\"))
     End Sub
 

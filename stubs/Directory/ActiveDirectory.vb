@@ -49,7 +49,7 @@ Friend Class DirectoryContext
             If crossRef Is Nothing Then Throw New ActiveDirectoryObjectNotFoundException("The specified domain or forest does not exist or could not be contacted.")
             Return nc
         Finally
-            conn.Disconnect()
+            DirectoryEntry.Release(conn)
         End Try
     End Function
 End Class
@@ -142,7 +142,7 @@ Friend Class Forest
         Try
             Return New Forest(context, partitions, DirectoryEntry.CrossRefOf(conn, root).getAttribute("dnsRoot").StringValue)
         Finally
-            conn.Disconnect()
+            DirectoryEntry.Release(conn)
         End Try
     End Function
 

@@ -128,13 +128,29 @@ Public Class DirectoryEntry
             Try
                 conn.Bind(BindName(conn, If(Username, "")), If(Password, ""))
             Catch ex As Exception
-                conn.Disconnect()
+                Release(conn)
                 If TypeOf ex Is COMException Then Throw
                 Throw New COMException("Logon failure: unknown user name or bad password.", &H8007052E)
             End Try
         End If
         Return conn
     End Function
+
+    ''' <summary>
+    ''' Ends a connection. Novell's Disconnect aborts the connection's reader thread, and
+    ''' Thread.Abort brings Mono 6.8 down now and then (xunit's test domain); so the socket is
+    ''' closed first, the reader thread ends by itself, and Disconnect has nothing left to abort.
+    ''' </summary>
+    Friend Shared Sub Release(ByVal conn As LdapConnection)
+        Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim connection As Object = GetType(LdapConnection).GetField("conn", Flags)?.GetValue(conn)
+        If connection IsNot Nothing Then
+            Dim reader = TryCast(connection.GetType().GetField("reader", Flags)?.GetValue(connection), Threading.Thread)
+            TryCast(connection.GetType().GetField("socket", Flags)?.GetValue(connection), Net.Sockets.TcpClient)?.Close()
+            reader?.Join(2000)
+        End If
+        conn.Disconnect()
+    End Sub
 
     ''' <summary>
     ''' The DN of a user name written as a DN, DOMAIN\name, name@domain or name (in the domain of
@@ -261,7 +277,7 @@ Public Class DirectoryEntry
             End Try
             Return ReadAttributes(entry, Nothing, PathOf(AdDn(entry.DN)))
         Finally
-            conn.Disconnect()
+            Release(conn)
         End Try
     End Function
 
@@ -494,7 +510,7 @@ Public Class DirectorySearcher
             End If
             Return New SearchResultCollection(found)
         Finally
-            conn.Disconnect()
+            DirectoryEntry.Release(conn)
         End Try
     End Function
 
