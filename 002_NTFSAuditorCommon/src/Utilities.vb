@@ -9,13 +9,6 @@ Public Class Utilities
   Private Const NERR_ACCESS_DENIED As Long = 5&
   Private Const NO_ERROR As Integer = 0 ' -- winerror.h 1000-1300
 
-  ''' <summary>
-  ''' Level 100 fills a buffer the API allocates, which must be released with NetApiBufferFree.
-  ''' </summary>
-  Private Declare Unicode Function NetWkstaGetInfo Lib "netapi32.dll" (ByVal ServerName As String, ByVal intLevel As Integer, ByRef BufPtr As IntPtr) As Integer
-  Private Declare Unicode Function NetApiBufferFree Lib "netapi32.dll" (ByVal Buffer As IntPtr) As Long
-  Private Declare Auto Function WNetAddConnection3 Lib "mpr.dll" (ByVal hWnd As IntPtr, ByRef lpNetResource As NETRESOURCE, ByVal lpPassword As String, ByVal lpUserName As String, ByVal dWFlags As Integer) As Integer
-  Private Declare Auto Function WNetCancelConnection2 Lib "mpr.dll" (ByVal lpName As String, ByVal iFlags As Integer, ByVal fForce As Boolean) As Integer
 
 #Region " -- WNetAddConnection3 Rescources "
   Public Enum ResourceType As Integer

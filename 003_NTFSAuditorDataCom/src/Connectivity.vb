@@ -69,12 +69,13 @@ Public Class Connectivity
         Public lpProvider As String
     End Structure
 
-    ''' <summary>
-    ''' The ANSI entry point matches the default ANSI string marshalling of a Declare statement.
-    ''' Using the W alias would also need Declare Unicode.
-    ''' </summary>
-    Public Declare Function WNetAddConnection2 Lib "Mpr.dll" Alias "WNetAddConnection2A" (ByRef lpNetResource As NETRESOURCE, ByVal lpPassword As String, ByVal lpUserName As String, ByVal dwFlags As Integer) As Integer
+    ''' <summary>mpr.dll's connection calls: the stand-ins of the same names (stubs/Network) answer them.</summary>
+    Public Shared Function WNetAddConnection2(ByRef lpNetResource As NETRESOURCE, ByVal lpPassword As String, ByVal lpUserName As String, ByVal dwFlags As Integer) As Integer
+        Return Mpr.WNetAddConnection2(lpNetResource, lpPassword, lpUserName, dwFlags)
+    End Function
 
-    Public Declare Function WNetAddConnection3 Lib "Mpr.dll" Alias "WNetAddConnection3A" (ByVal hwndOwner As Integer, ByRef lpNetResource As NETRESOURCE, ByVal lpPassword As String, ByVal lpUserName As String, ByVal dwFlags As Integer) As Integer
+    Public Shared Function WNetAddConnection3(ByVal hwndOwner As Integer, ByRef lpNetResource As NETRESOURCE, ByVal lpPassword As String, ByVal lpUserName As String, ByVal dwFlags As Integer) As Integer
+        Return Mpr.WNetAddConnection3(hwndOwner, lpNetResource, lpPassword, lpUserName, dwFlags)
+    End Function
 
 End Class

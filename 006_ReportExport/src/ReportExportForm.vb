@@ -26,8 +26,6 @@ Partial Friend Class ReportExportForm
     Private _lastQuery As String
     Private _exportOptions As EvalType
 
-    Private Declare Function HideCaret Lib "user32" (ByVal hWnd As Integer) As Integer
-
     <STAThread()> Public Shared Sub Main()
         System.Windows.Forms.Application.Run(My.Forms.ReportExportForm)
     End Sub
