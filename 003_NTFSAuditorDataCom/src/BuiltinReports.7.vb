@@ -356,7 +356,7 @@ Partial Public Class BuiltinReports
 
                 warningAccessedFolderPath = GetShareFolderNameFromUNCPath(FolderUNCPath)
                 warningAccessedFolderPath = System.IO.Path.GetDirectoryName(warningAccessedFolderPath)
-                warningAccessedFolderPath = "\\" & warningAccessedFolderPath
+                warningAccessedFolderPath = "\\" & Replace(warningAccessedFolderPath, "/", "\")
                 sharePath = warningAccessedFolderPath
 
             Else
