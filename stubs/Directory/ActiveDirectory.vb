@@ -49,7 +49,7 @@ Friend Class DirectoryContext
             If crossRef Is Nothing Then Throw New ActiveDirectoryObjectNotFoundException("The specified domain or forest does not exist or could not be contacted.")
             Return nc
         Finally
-            conn.Disconnect()
+            DirectoryEntry.Release(conn)
         End Try
     End Function
 End Class
@@ -81,10 +81,6 @@ Friend Class Domain
         Dim crossRef As LdapEntry = Nothing
         Dim nc As String = context.Find(crossRef)
         Return New Domain(context, nc, crossRef.getAttribute("dnsRoot").StringValue)
-    End Function
-
-    Public Shared Function GetCurrentDomain() As Domain
-        Return GetDomain(New DirectoryContext(DirectoryContextType.Domain, ""))
     End Function
 
     ''' <summary>The domain object (LDAP://server/DC=...), with the context's credentials.</summary>
@@ -142,7 +138,7 @@ Friend Class Forest
         Try
             Return New Forest(context, partitions, DirectoryEntry.CrossRefOf(conn, root).getAttribute("dnsRoot").StringValue)
         Finally
-            conn.Disconnect()
+            DirectoryEntry.Release(conn)
         End Try
     End Function
 
