@@ -13,17 +13,22 @@ Public Class StandardReportTests
     Private Shared started As Boolean
     Private Shared ReadOnly messages As New List(Of String)
     Private ReadOnly timers As New List(Of Timer)
+    ' The answer to the hosts dialog (all servers of the domain, OK) unless a test gives another.
+    Private hostsAnswer As Action(Of Form) = Sub(f) f.AcceptButton.PerformClick()
+
+    Private ReadOnly networkFile As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
+    Private ReadOnly enumerationMode As Integer = ADConnectionManager.EnumerationMode
 
     Public Sub New()
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(Path.GetDirectoryName(New Uri(GetType(MainForm).Assembly.CodeBase).LocalPath), "Network", "SampleNetwork.xml"))
+        Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", Path.Combine(Path.GetTempPath(), "p001b-printer"))
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
         If Not started Then
             started = True
-            Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(Path.GetDirectoryName(New Uri(GetType(MainForm).Assembly.CodeBase).LocalPath), "Network", "SampleNetwork.xml"))
-            Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", Path.Combine(Path.GetTempPath(), "p001b-printer"))
             ' The program's own start (MyApplication_Startup), without the splash.
             Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
             Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
-            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
-            ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
             Assert.True(StartupHelpers.CheckRequiredDlls())
             StartupHelpers.CheckMDAC()
             StartupHelpers.Initialize()
@@ -40,6 +45,8 @@ Public Class StandardReportTests
         For Each child As Form In Main.MdiChildren
             child.Close()
         Next
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", networkFile)
+        ADConnectionManager.EnumerationMode = enumerationMode
         ' Saved filters and views would narrow the next test's report.
         Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & mGlob.CurrentPath("ARKInfo.src", True))
             cn.Open()
@@ -77,7 +84,7 @@ Public Class StandardReportTests
     ''' <summary>The configuration wizard of the main window's start, the hosts dialog (all servers of the domain), message boxes (noted).</summary>
     Private Sub AnswerDialogs()
         WhenShown(Function(f) f.Name = "frmStartupWizard", Sub(f) f.Close(), True)
-        WhenShown(Function(f) f.Name = "frmSelectHosts", Sub(f) f.AcceptButton.PerformClick(), True)
+        WhenShown(Function(f) f.Name = "frmSelectHosts", Sub(f) hostsAnswer(f), True)
         WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
                   Sub(f)
                       Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
@@ -126,6 +133,24 @@ Public Class StandardReportTests
         Assert.Equal("Domains - Shares (CORP)", report.Text)
         Assert.Equal({"Finance", "Home$", "NETLOGON", "Public"}, Column(report.Grd1, "Share Name").Distinct().OrderBy(Function(s) s).ToArray())
         Assert.Contains("\\FS01", Column(report.Grd1, "Host Name"))
+    End Sub
+
+    <Fact>
+    Public Sub DomainsReport_HostsDialog_SelectedServersNeedsOne_CancelCollectsNothing()
+        Main.MnuNewDomains_Click(Main.MnuNewDomains, EventArgs.Empty)
+        Dim report As DomainsForm = Main.MdiChildren.OfType(Of DomainsForm)().Last()
+        messages.Clear()
+        hostsAnswer = Sub(f)
+                          CType(f, frmSelectHosts).optSelected.Checked = True
+                          f.AcceptButton.PerformClick()
+                          Assert.True(f.Visible)
+                          f.CancelButton.PerformClick()
+                      End Sub
+        ClickNode(report.tvwEnterprise.Nodes(0).Nodes("LAB"))
+
+        Assert.Contains("Select at least one server.", messages)
+        Assert.True(report.IsCancelled)
+        Assert.Equal(0, report.Grd1.RowCount)
     End Sub
 
     <Fact>
