@@ -10,7 +10,6 @@ Imports ReportScheduling
 Public Class StandardReportTests
     Implements IDisposable
 
-    Private Shared started As Boolean
     Private Shared ReadOnly messages As New List(Of String)
     Private ReadOnly timers As New List(Of Timer)
     ' The answer to the hosts dialog (all servers of the domain, OK) unless a test gives another.
@@ -24,16 +23,14 @@ Public Class StandardReportTests
         Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", Path.Combine(Path.GetTempPath(), "p001b-printer"))
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
         ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
-        If Not started Then
-            started = True
-            ' The program's own start (MyApplication_Startup), without the splash.
-            Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
-            Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
-            Assert.True(StartupHelpers.CheckRequiredDlls())
-            StartupHelpers.CheckMDAC()
-            StartupHelpers.Initialize()
-            DatabaseHelper.TreeLastRefreshed = DateAdd(DateInterval.Day, -1, Now)
-        End If
+        ' The program's own start (MyApplication_Startup), without the splash; each test, as other
+        ' tests may have removed the stores of the shared data folder.
+        Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
+        Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
+        Assert.True(StartupHelpers.CheckRequiredDlls())
+        StartupHelpers.CheckMDAC()
+        StartupHelpers.Initialize()
+        DatabaseHelper.TreeLastRefreshed = DateAdd(DateInterval.Day, -1, Now)
         AnswerDialogs()
         If Not Main.Visible Then Main.Show()
     End Sub
