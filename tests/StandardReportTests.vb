@@ -151,6 +151,28 @@ Public Class StandardReportTests
     End Sub
 
     <Fact>
+    Public Sub DomainsReport_SelectedServers_ReportsOnlyThoseServers()
+        Main.MnuNewDomains_Click(Main.MnuNewDomains, EventArgs.Empty)
+        Dim report As DomainsForm = Main.MdiChildren.OfType(Of DomainsForm)().Last()
+        hostsAnswer = Sub(f)
+                          Dim hosts As frmSelectHosts = CType(f, frmSelectHosts)
+                          hosts.optSelected.Checked = True
+                          ' Select...: the computers of CORP, FS01 ticked by a click.
+                          WhenShown(Function(c) c.Name = "frmChooseComputers",
+                                    Sub(c)
+                                        ClickNode(CType(c, ChooseComputersForm).tvwEnterprise.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "FS01"))
+                                        Find(Of Button)(c, "cbnOK").PerformClick()
+                                    End Sub)
+                          hosts.cmdSelect.PerformClick()
+                          Assert.Equal({"FS01"}, hosts.lstFavourites.Items.Cast(Of String)().ToArray())
+                          f.AcceptButton.PerformClick()
+                      End Sub
+        ClickNode(report.tvwEnterprise.Nodes(0).Nodes("CORP"))
+
+        Assert.Equal({"\\FS01"}, Column(report.Grd1, "Host Name").Distinct().ToArray())
+    End Sub
+
+    <Fact>
     Public Sub ResourcesReport_ShowsTheSharesOfTheClickedHost()
         Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
         Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()

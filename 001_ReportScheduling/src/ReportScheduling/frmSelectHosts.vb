@@ -78,7 +78,7 @@ Friend Class frmSelectHosts
     End Sub
 
     ''' <summary>
-    ''' The chosen servers become the domain's host list (rows without a task), replacing the last
+    ''' The chosen servers become the domain's host list in the Domains store, replacing the last
     ''' choice.
     ''' </summary>
     Private Sub SaveSelectedHosts()
@@ -96,7 +96,7 @@ Friend Class frmSelectHosts
             End If
             Dim cmd As Object = CreateObject("ADODB.Command")
             cmd.ActiveConnection = cn
-            cmd.CommandText = "Delete from [" & strTable & "] Where [Domain Name] = ? And [TaskName] Is Null"
+            cmd.CommandText = "Delete from [" & strTable & "] Where [Domain Name] = ?"
             cmd.Parameters.Append(cmd.CreateParameter("Domain", 200, 1, 255, ocn.GStr_Domain))
             cmd.Execute()
             rs = CreateObject("ADODB.Recordset")
