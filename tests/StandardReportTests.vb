@@ -184,6 +184,7 @@ Public Class StandardReportTests
         Assert.Equal(0, report.Grd1.ColumnCount)
 
         ClickNode(domain.Nodes("FS01"))
+        Assert.Equal("Shares and Resources - Shares (FS01)", report.Text)
         Assert.Equal({"Finance", "Home$", "Public"}, Column(report.Grd1, "Share Name").Distinct().OrderBy(Function(s) s).ToArray())
         Assert.Contains("Finance department", Column(report.Grd1, "Comment"))
     End Sub
