@@ -101,6 +101,7 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         End Function
 
         Public Function GetItemString(ByVal ListBox As Control, ByVal Index As Integer) As String
+            If Index = -1 Then Return "" ' no item selected: VB6's List(-1) gives an empty string
             Dim item As Object = ItemsOf(ListBox)(Index)
             If TypeOf item Is ListBoxItem Then Return DirectCast(item, ListBoxItem).ItemString
             Return DirectCast(ListBox, ListControl).GetItemText(item)

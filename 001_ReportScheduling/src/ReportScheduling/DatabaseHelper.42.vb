@@ -90,35 +90,19 @@ Partial Module DatabaseHelper
     End Function
 
     ''' <summary>
-    ''' Adds the report categories under a node of an export wizard's report tree, each with its
-    ''' reports (node key = report ID, e.g. "Report211"; text = title; image "unchecked"). Domain
-    ''' reports are the categories "Domains" and "Users and Groups", server reports "Shares and
-    ''' Resources" and "Permissions" (005's Reports lists the titles of each).
+    ''' Adds the standard reports under a node of an export wizard's report tree, as the main
+    ''' window's Standard Reports tree holds them: domain reports = category "Domains" with 005's
+    ''' Domain.Categories, server reports = "Shares and Resources" with Resource.Categories; each
+    ''' report keyed "category-tab" (e.g. "Domains-Shares"), as EnterpriseForm's SaveHostSchedules
+    ''' and 006's ExportReports read it; text = tab; image "unchecked".
     ''' </summary>
     Public Sub LoadCategoriesEx(ByVal objTree As TreeView, ByVal objParent As TreeNode, ByVal blnDomainReports As Boolean)
         Try
-            Dim objReports As New NTFSAuditorManager.Reports
-            objReports.GObj_DataHandler = GObj_DataHandler
-            ' Tab names as 005's GetReportTitles knows them: the two domain categories carry a "1".
-            Dim categories() As String
-            Dim tabs() As String
-            If blnDomainReports Then
-                categories = New String() {"Domains", "Users and Groups"}
-                tabs = New String() {"Domains1", "Users and Groups1"}
-            Else
-                categories = New String() {"Shares and Resources", "Permissions"}
-                tabs = New String() {"Shares and Resources", "Permissions"}
-            End If
-            For i As Integer = 0 To categories.Length - 1
-                GObj_DataHandler.GStr_Tab = "Reports-" & tabs(i)
-                Dim titles() As String = objReports.GetReportTitles
-                If titles Is Nothing Then Continue For
-                Dim catNode As TreeNode = objParent.Nodes.Add(categories(i), categories(i), "unchecked", "unchecked")
-                For Each strTitle As String In titles
-                    Dim k As Integer = InStr(strTitle, ";")
-                    If k = 0 Then Continue For
-                    catNode.Nodes.Add(Mid(strTitle, k + 1), Mid(strTitle, 1, k - 1), "unchecked", "unchecked")
-                Next
+            Dim strCategory As String = IIf(blnDomainReports, "Domains", "Shares and Resources")
+            Dim tabs() As String = IIf(blnDomainReports, New NTFSAuditorManager.Domain().Categories, New NTFSAuditorManager.Resource().Categories)
+            Dim catNode As TreeNode = objParent.Nodes.Add(strCategory, strCategory, "unchecked", "unchecked")
+            For Each strTab As String In tabs
+                catNode.Nodes.Add(strCategory & "-" & strTab, strTab, "unchecked", "unchecked")
             Next
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "LoadCategoriesEx")

@@ -34,6 +34,7 @@ Partial Friend Class PowerExportForm
     Private Sub tvwReports_NodeMouseClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwReports.NodeMouseClick
         Dim objNode As TreeNode = eventArgs.Node
         If objNode Is Nothing Then Exit Sub
+        _isExportEnabled = True
         If objNode.ImageKey = "Report" OrElse Not tvwReports.CheckBoxes Then
             tvwReports.Focus()
             tvwReports.SelectedNode = objNode

@@ -1,0 +1,137 @@
+' Tests of 001's Power Export and Scheduled Tasks, driving the forms as a user would: a Standard
+' Reports export saved as a task, listed in Scheduled Tasks and deleted; the wizard's own checks.
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports NTFSAuditorCommon
+Imports ReportScheduling
+
+Public Class PowerExportTests
+    Private Shared started As Boolean
+    Private ReadOnly taskName As String = "p001c " & Guid.NewGuid().ToString("N").Substring(0, 6)
+    Private Shared ReadOnly messages As New List(Of String)
+
+    Public Sub New()
+        If started Then Return
+        started = True
+        Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", Path.Combine(Path.GetTempPath(), "p001c-tasks-" & Guid.NewGuid().ToString("N") & ".xml"))
+        ' The program's own start (MyApplication_Startup), without the splash.
+        Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
+        Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        Assert.True(StartupHelpers.CheckRequiredDlls())
+        StartupHelpers.CheckMDAC()
+        StartupHelpers.Initialize()
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
+        Return CType(owner.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>A click on a tree node (raises NodeMouseClick as the mouse does).</summary>
+    Private Shared Sub ClickNode(ByVal node As TreeNode, Optional ByVal tick As Boolean = True)
+        If tick Then node.Checked = True
+        GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
+    End Sub
+
+    ''' <summary>Activated, which bare Xvfb (no window manager) never raises.</summary>
+    Private Shared Sub Activate(ByVal f As Form)
+        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Answers every message box with the button of that text (or closes it), noting its text.</summary>
+    Private Shared Sub AnswerMessageBoxes(ByVal answer As String)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                       If f.Visible AndAlso f.GetType().Name = "MessageBoxForm" Then
+                                           Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                           messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
+                                           Dim b = f.Controls.OfType(Of Button)().FirstOrDefault(Function(x) x.Text.Replace("&", "") = answer)
+                                           If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>Acts on the form of that Name once it is shown (a modal dialog the program opens).</summary>
+    Private Shared Sub WhenShown(ByVal name As String, ByVal action As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) o.Visible AndAlso o.Name = name)
+                                   If f Is Nothing Then Return
+                                   timer.Stop()
+                                   action(f)
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>Power Export > Standard Reports, as MainForm opens it.</summary>
+    Private Shared Function OpenPowerExport() As PowerExportForm
+        Dim task As New ScheduledTask()
+        task.Mode = "Create"
+        task.TaskType = mGlob.TaskTypeEnum.TaskTypeStandard
+        DatabaseHelper.MoveDataForTaskEx("Temp", task)
+        Dim wizard As New PowerExportForm
+        wizard.gTaskSettings = task
+        wizard.Show()
+        Return wizard
+    End Function
+
+    ''' <summary>Steps 1-2: one domain report ticked, the domain CORP added for it.</summary>
+    Private Shared Sub PickReportAndDomain(ByVal wizard As PowerExportForm)
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Domains-Shares", True)(0))
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        WhenShown("frmEnterprise", Sub(f)
+                                       Activate(f)
+                                       ClickNode(Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP"))
+                                       Find(Of Button)(f, "cmdOK").PerformClick()
+                                   End Sub)
+        Find(Of Button)(wizard, "cmdDomainList0").PerformClick()
+    End Sub
+
+    Private Function ListedTasks() As List(Of String)
+        Dim schedule As New ScheduleForm
+        schedule.Show()
+        Activate(schedule)
+        Dim grid = Find(Of DataGridView)(schedule, "flxSchDetails")
+        ListedTasks = grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+        schedule.Close()
+    End Function
+
+    <Fact>
+    Public Sub PowerExport_SavedAsTask_IsListedInScheduledTasks_AndDeleted()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPowerExport()
+        PickReportAndDomain(wizard)
+        Dim nextButton = Find(Of Button)(wizard, "cmdNext")
+        nextButton.PerformClick()   ' -> export settings
+        Find(Of CheckBox)(wizard, "ChkExport").Checked = True
+        nextButton.PerformClick()   ' -> schedule
+        Find(Of TextBox)(wizard, "TxtTaskName").Text = taskName
+        Find(Of TextBox)(wizard, "txtRunas").Text = "CORP\alice"
+        WhenShown("frmPassword", Sub(f)
+                                     CType(f, frmPassword).txtPassword.Text = "secret"
+                                     CType(f, frmPassword).txtConfirm.Text = "secret"
+                                     CType(f, frmPassword).cmdOK.PerformClick()
+                                 End Sub)
+        nextButton.PerformClick()   ' -> summary
+        Assert.Equal("&Finish", nextButton.Text)
+        nextButton.PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Assert.Contains(taskName, ListedTasks())
+        Dim scheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
+        Assert.True(scheduler.TaskExists(taskName))
+
+        ' Scheduled Tasks: the task's node selected, Delete Task, Yes.
+        Dim schedule As New ScheduleForm
+        schedule.Show()
+        Activate(schedule)
+        Dim tree = Find(Of TreeView)(schedule, "tvwEnterprise")
+        ClickNode(tree.Nodes.Find(taskName, True)(0), tick:=False)
+        Find(Of Button)(schedule, "cmdDelServ").PerformClick()
+        schedule.Close()
+        Assert.DoesNotContain(taskName, ListedTasks())
+        Assert.False(scheduler.TaskExists(taskName))
+    End Sub
+End Class
