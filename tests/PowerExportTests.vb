@@ -17,6 +17,8 @@ Public Class PowerExportTests
         ' The program's own start (MyApplication_Startup), without the splash.
         Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
         Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
+        Dim settings As String = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
+        If Not File.Exists(settings) Then DatabaseHelper.CheckandCreateDatabaseSettings(settings, "MDB", False, "", "", ADConnectionManager.EnumerationMode)
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
         Assert.True(StartupHelpers.CheckRequiredDlls())
         StartupHelpers.CheckMDAC()

@@ -54,7 +54,7 @@ Namespace ReportScheduling
                 My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
                 ' SaveTask's result only drives TaskError, the message and the XML update. The
                 ' database writes below run whether or not it succeeded.
-                bnlsuccess = SaveTask(gTaskSettings.Mode, _advancedTaskInfo)
+                bnlsuccess = CreateScheduledTask(gTaskSettings.Mode)
 
                 gTaskSettings.TaskError = Not bnlsuccess
 

@@ -76,7 +76,9 @@ Namespace ReportScheduling
         End Sub
 
         Public Sub Initialize()
-            ReportName = String.Empty : ExportPath = String.Empty : ExportFormat = String.Empty
+            ' A new task exports as the wizards' own new report rows do (SaveScheduledReport): HTML
+            ' into the data folder's Export folder.
+            ReportName = String.Empty : ExportPath = NTFSAuditorCommon.mGlob.CurrentPath("Export", True) : ExportFormat = "HTML"
             PrinterName = String.Empty : SentAddress = String.Empty : DisplayName = String.Empty
             EmailFormat = String.Empty : SMTPServer = String.Empty : FromAddress = String.Empty
             MailSubject = String.Empty : MailBody = String.Empty
