@@ -40,20 +40,26 @@ Public Class PowerExportTests
         GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
 
-    ''' <summary>Answers every message box with the button of that text (or closes it), noting its text.</summary>
-    Private Shared Sub AnswerMessageBoxes(ByVal answer As String)
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                       If f.Visible AndAlso f.GetType().Name = "MessageBoxForm" Then
-                                           Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                           messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
-                                           Dim b = f.Controls.OfType(Of Button)().FirstOrDefault(Function(x) x.Text.Replace("&", "") = answer)
-                                           If b IsNot Nothing Then b.PerformClick() Else f.Close()
-                                       End If
-                                   Next
-                               End Sub
-        timer.Start()
+    Private Shared answerTimer As Timer
+    Private Shared answer As String
+
+    ''' <summary>From now on answers every message box with the button of that text (or closes it), noting its text.</summary>
+    Private Shared Sub AnswerMessageBoxes(ByVal button As String)
+        answer = button
+        messages.Clear()
+        If answerTimer IsNot Nothing Then Return
+        answerTimer = New Timer With {.Interval = 100}
+        AddHandler answerTimer.Tick, Sub()
+                                         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                             If f.Visible AndAlso f.GetType().Name = "MessageBoxForm" Then
+                                                 Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                                 messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
+                                                 Dim b = f.Controls.OfType(Of Button)().FirstOrDefault(Function(x) x.Text.Replace("&", "") = answer)
+                                                 If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                                             End If
+                                         Next
+                                     End Sub
+        answerTimer.Start()
     End Sub
 
     ''' <summary>Acts on the form of that Name once it is shown (a modal dialog the program opens).</summary>
@@ -101,39 +107,87 @@ Public Class PowerExportTests
         schedule.Close()
     End Function
 
-    <Fact>
-    Public Sub PowerExport_SavedAsTask_IsListedInScheduledTasks_AndDeleted()
-        AnswerMessageBoxes("Yes")
-        Dim wizard = OpenPowerExport()
-        PickReportAndDomain(wizard)
+    ''' <summary>Steps 3-4: export ticked, the task's name and run-as account (its password in frmPassword).</summary>
+    Private Sub FillDeliveryAndSchedule(ByVal wizard As PowerExportForm, ByVal name As String)
         Dim nextButton = Find(Of Button)(wizard, "cmdNext")
-        nextButton.PerformClick()   ' -> export settings
+        nextButton.PerformClick()
         Find(Of CheckBox)(wizard, "ChkExport").Checked = True
-        nextButton.PerformClick()   ' -> schedule
-        Find(Of TextBox)(wizard, "TxtTaskName").Text = taskName
+        nextButton.PerformClick()
+        Find(Of TextBox)(wizard, "TxtTaskName").Text = name
         Find(Of TextBox)(wizard, "txtRunas").Text = "CORP\alice"
         WhenShown("frmPassword", Sub(f)
                                      CType(f, frmPassword).txtPassword.Text = "secret"
                                      CType(f, frmPassword).txtConfirm.Text = "secret"
                                      CType(f, frmPassword).cmdOK.PerformClick()
                                  End Sub)
-        nextButton.PerformClick()   ' -> summary
+        nextButton.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub PowerExport_SavedAsTask_IsListedInScheduledTasks_EditedAndDeleted()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPowerExport()
+        PickReportAndDomain(wizard)
+        FillDeliveryAndSchedule(wizard, taskName)
+        Dim nextButton = Find(Of Button)(wizard, "cmdNext")
         Assert.Equal("&Finish", nextButton.Text)
         nextButton.PerformClick()
         Assert.Contains("Task created successfully.", messages)
         Assert.Contains(taskName, ListedTasks())
         Dim scheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
-        Assert.True(scheduler.TaskExists(taskName))
+        Assert.Equal("CORP\alice", scheduler.Job(taskName).Account)
 
-        ' Scheduled Tasks: the task's node selected, Delete Task, Yes.
+        ' Scheduled Tasks: the task's node selected, Edit Task: the wizard opens on the task; Finish.
         Dim schedule As New ScheduleForm
         schedule.Show()
         Activate(schedule)
         Dim tree = Find(Of TreeView)(schedule, "tvwEnterprise")
         ClickNode(tree.Nodes.Find(taskName, True)(0), tick:=False)
+        Dim edited As Boolean
+        WhenShown("frmPowerExport", Sub(f)
+                                        Assert.Equal(taskName, Find(Of TextBox)(f, "TxtTaskName").Text)
+                                        Dim n = Find(Of Button)(f, "cmdNext")
+                                        Do While n.Text <> "&Finish" AndAlso n.Enabled
+                                            n.PerformClick()
+                                        Loop
+                                        n.PerformClick()
+                                        edited = True
+                                    End Sub)
+        Find(Of Button)(schedule, "cmdEditServ").PerformClick()
+        Assert.True(edited)
+        Assert.Contains(Quotes(taskName) & " has been updated.", messages)
+
+        ' Delete Task, Yes.
         Find(Of Button)(schedule, "cmdDelServ").PerformClick()
         schedule.Close()
         Assert.DoesNotContain(taskName, ListedTasks())
         Assert.False(scheduler.TaskExists(taskName))
+    End Sub
+
+    <Fact>
+    Public Sub DomainReport_WithNoDomainChosen_StaysOnItsStep()
+        AnswerMessageBoxes("OK")
+        Dim wizard = OpenPowerExport()
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Domains-Shares", True)(0))
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Select Domains for each report.", messages)
+        Assert.StartsWith("Step 2 of", Find(Of Label)(wizard, "lblInfo").Text)
+        wizard.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub TaskName_ThatTheSchedulerHasAlready_IsRefused()
+        AnswerMessageBoxes("OK")
+        Dim scheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
+        scheduler.AddTask(taskName)
+        scheduler.SaveTask()
+        Dim wizard = OpenPowerExport()
+        PickReportAndDomain(wizard)
+        FillDeliveryAndSchedule(wizard, taskName)
+        Assert.Contains("The Task Name that you have specified already exists.", messages)
+        Assert.NotEqual("&Finish", Find(Of Button)(wizard, "cmdNext").Text)
+        wizard.Dispose()
+        scheduler.DeleteTask(taskName)
     End Sub
 End Class
