@@ -33,6 +33,9 @@ Public Class ScheduleTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(exportFolder, True)
+        If System.IO.File.Exists(tasksFile) Then System.IO.File.Delete(tasksFile)
+        Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", previousTasksFile)
         For Each table In New String() {"tblScheduleMain", "tblSchedules", "tblScheduledReports"}
             Execute("ARKInfo.src", "DELETE FROM [" & table & "] WHERE TaskName = @p", taskName)
         Next
@@ -43,9 +46,6 @@ Public Class ScheduleTests
             row.Delete()
         Next
         schedules.WriteXml(Path.Combine(dataFolder, "Schedules.XML"))
-        Directory.Delete(exportFolder, True)
-        If System.IO.File.Exists(tasksFile) Then System.IO.File.Delete(tasksFile)
-        Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", previousTasksFile)
     End Sub
 
     ''' <summary>Adds one row to a DataSet XML file ("Database Details"), keeping the rows already there.</summary>
@@ -98,7 +98,10 @@ Public Class ScheduleTests
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("SECURITY_TASKS_FILE") = tasksFile
         Using p As Process = Process.Start(info)
-            Assert.True(p.WaitForExit(180000), "the scheduled task did not end")
+            If Not p.WaitForExit(180000) Then
+                p.Kill()
+                Assert.True(False, "the scheduled task did not end")
+            End If
             Return p.ExitCode
         End Using
     End Function

@@ -217,7 +217,7 @@ Public Module Advapi32
     Private Function NameUse(ByVal sid As String, ByVal isGroupAccount As Boolean) As Integer
         Dim a As XElement = NetworkHost.FindAccountBySid(sid)
         If sid.StartsWith("S-1-5-32-") Then Return 4
-        If a Is Nothing Then Return 5
+        If a Is Nothing Then Return If(NetworkHost.FindComputerBySid(sid) Is Nothing, 5, 1)
         If Not isGroupAccount Then Return 1
         Return If(NTFSSecurityAuditorSupport.ARKInfo.AccountType(a, True) = "Local Group", 4, 2)
     End Function
@@ -440,6 +440,29 @@ Public Module Shell32
             If Not _picked.TryGetValue(pidList, p) Then Return 0
         End SyncLock
         lpBuffer = p & New String(Chr(0), Math.Max(1, If(lpBuffer, "").Length - p.Length))
+        Return 1
+    End Function
+
+    ''' <summary>
+    ''' Message 5 (ABM_GETTASKBARPOS): pData.rc gets the desktop panel's bounds, the strip of the primary
+    ''' screen below its working area (empty when the screen has none); 1. Other messages: 0.
+    ''' </summary>
+    Public Function SHAppBarMessage(ByVal dwMessage As Integer, ByRef pData As Object) As Integer
+        If dwMessage <> 5 Then Return 0
+        Dim bounds As Rectangle = Screen.PrimaryScreen.Bounds, work As Rectangle = Screen.PrimaryScreen.WorkingArea
+        Dim t As Type = pData.GetType()
+        Dim p As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(t))
+        Try
+            Marshal.StructureToPtr(pData, p, False)
+            Dim rcOffset As Integer = Marshal.OffsetOf(t, "rc").ToInt32()
+            Dim values() As Integer = {bounds.Left, Math.Min(work.Bottom, bounds.Bottom), bounds.Right, bounds.Bottom}
+            For i As Integer = 0 To 3
+                Marshal.WriteInt32(p, rcOffset + 4 * i, values(i))
+            Next
+            pData = Marshal.PtrToStructure(p, t)
+        Finally
+            Marshal.FreeHGlobal(p)
+        End Try
         Return 1
     End Function
 
