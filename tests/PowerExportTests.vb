@@ -87,7 +87,7 @@ Public Class PowerExportTests
     End Function
 
     ''' <summary>Steps 1-2: one domain report ticked, the domain CORP added for it.</summary>
-    Private Shared Sub PickReportAndDomain(ByVal wizard As PowerExportForm)
+    Private Shared Sub PickReportAndDomain(ByVal wizard As Form)
         ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Domains-Shares", True)(0))
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         WhenShown("frmEnterprise", Sub(f)
@@ -162,6 +162,46 @@ Public Class PowerExportTests
         schedule.Close()
         Assert.DoesNotContain(taskName, ListedTasks())
         Assert.False(scheduler.TaskExists(taskName))
+    End Sub
+
+    <Fact>
+    Public Sub ArchiveExport_SavedAsArchiveTask_IsListedInScheduledTasks()
+        AnswerMessageBoxes("Yes")
+        ' Archive Manager > Standard reports, as MainForm opens it.
+        Dim task As New ScheduledTask()
+        task.Mode = "Create"
+        task.TaskType = mGlob.TaskTypeEnum.TaskTypeStandard
+        DatabaseHelper.MoveDataForTaskEx("Temp", task)
+        Dim wizard As New ArchiveExportForm
+        wizard.gTaskSettings = task
+        wizard.Show()
+        PickReportAndDomain(wizard)
+        Dim nextButton = Find(Of Button)(wizard, "cmdNext")
+        For i = 1 To 4
+            Find(Of CheckBox)(wizard, "ChkExport").Checked = True
+            If Find(Of TextBox)(wizard, "TxtTaskName").Visible Then
+                Find(Of TextBox)(wizard, "TxtTaskName").Text = taskName
+                Find(Of TextBox)(wizard, "txtRunas").Text = "CORP\alice"
+                WhenShown("frmPassword", Sub(f)
+                                             CType(f, frmPassword).txtPassword.Text = "secret"
+                                             CType(f, frmPassword).txtConfirm.Text = "secret"
+                                             CType(f, frmPassword).cmdOK.PerformClick()
+                                         End Sub)
+            End If
+            If nextButton.Text = "&Finish" Then Exit For
+            nextButton.PerformClick()
+        Next
+        Assert.Equal("&Finish", nextButton.Text)
+        nextButton.PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Assert.Contains(taskName, ListedTasks())
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(mGlob.RetrieveDataFromConfiguration(), "ARKInfo.src"))
+            cn.Open()
+            Using cmd As New Mono.Data.Sqlite.SqliteCommand("SELECT [Export Format] FROM tblScheduledReports WHERE TaskName = @p", cn)
+                cmd.Parameters.AddWithValue("@p", taskName)
+                Assert.Equal("Archive", cmd.ExecuteScalar())
+            End Using
+        End Using
     End Sub
 
     <Fact>

@@ -13,6 +13,63 @@ Namespace ReportScheduling
 ''' </summary>
 Partial Friend Class ArchiveExportForm
 	''' <summary>
+	''' Next (and, from Load, the first step): the checks of the page being left, then one step
+	''' on, shown as Back shows it. The same job as PowerExportForm's GoToNextStep, on this form's
+	''' members: hosts for each report (ValidateFolderSelection), the delivery page into
+	''' _exportOptions (SaveFormToSettings), the task name and schedule (ValidateTaskInput) and the
+	''' run-as password.
+	''' </summary>
+	Private Sub NextButton_Click(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdNext.Click
+		If cmdNext.Text = "OK" Then
+			cmdNext.Text = "&Next>"
+			cmdBack.Visible = True
+			cmdClose.Text = "C&lose"
+		End If
+		If _currentStep = 2 AndAlso (_categoryLocked Or _exportServerReports) Then
+			Dim objTree As TreeView = IIf(_categoryLocked, tvwDomainReports, tvwServerReports)
+			If Not ValidateFolderSelection(objTree, _isStandardReport) Then
+				If _categoryLocked Then LoadDomainGrid(grdDomains, objTree.SelectedNode.Name, _isStandardReport) Else LoadServerRows(grdServers, objTree.SelectedNode.Name, _isStandardReport)
+				MsgBox("Select " & IIf(_categoryLocked, "Domain", "Server") & "s for each report.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+				Exit Sub
+			End If
+		ElseIf _currentStep = 3 AndAlso _categoryLocked AndAlso _exportServerReports Then
+			If Not ValidateFolderSelection(tvwServerReports, _isStandardReport) Then
+				LoadServerRows(grdServers, tvwServerReports.SelectedNode.Name, _isStandardReport)
+				MsgBox("Select Servers for each report", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+				Exit Sub
+			End If
+		End If
+		If _exportSettingsShown AndAlso fraExportSettings.Visible Then
+			If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And CheckBoxSecond.CheckState = CheckState.Unchecked Then
+				MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+				Exit Sub
+			End If
+			SaveFormToSettings(_exportOptions)
+		End If
+		If _isProcessing Then
+			If Not ValidateTaskInput(Trim(TxtTaskName.Text), gTaskSettings.Mode) Then Exit Sub
+			If _scheduleInfo.m_strPassword = "." Or _scheduleInfo.m_strPassword = "" Then
+				If txtRunas.Text <> "" Then
+					OnPasswordClick(cmdSetpassword, New System.EventArgs())
+					If _scheduleInfo.m_strPassword = "." Then Exit Sub
+				Else
+					_scheduleInfo.m_strPassword = ""
+				End If
+			End If
+		End If
+		If _currentStep < _totalSteps Then _currentStep = CShort(_currentStep + 1)
+		lblInfo.Text = "Step " & _currentStep & " of " & _totalSteps
+		If _currentStep > 1 Then cmdBack.Enabled = True
+		If _isStandardReport Then
+			ShowCurrentStep()
+		ElseIf GetSelectedCategory() = ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS Then
+			ShowDomainUserResourceStep()
+		ElseIf GetSelectedCategory() = ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
+			HandleNextClick()
+		End If
+	End Sub
+
+	''' <summary>
 	''' Back on a domain/user/resource report task: the current step's page, as for standard
 	''' reports (ShowCurrentStep shows the page of _currentStep for both).
 	''' </summary>

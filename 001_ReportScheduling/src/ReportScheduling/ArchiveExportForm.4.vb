@@ -153,7 +153,7 @@ Partial Friend Class ArchiveExportForm
 		' Runs the Next handler once at load so the wizard moves off step 0 by itself. It is
 		' called only after the saved settings are loaded and ComboBoxSecond has an index, so the
 		' handler sees those values.
-		HandleNextClick()
+		NextButton_Click(cmdNext, New System.EventArgs())
 		My.Forms.MainForm.MessageLabel.Text = ""
 	End Sub
 

@@ -8,7 +8,7 @@ Namespace ReportScheduling
     Partial Friend Class ArchiveExportForm
         Inherits System.Windows.Forms.Form
 
-        Private Sub HandleNextClick() Handles cmdNext.Click
+        Private Sub HandleNextClick()
 
             Dim lStandardTask As Boolean
 

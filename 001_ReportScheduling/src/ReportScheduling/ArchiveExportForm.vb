@@ -99,7 +99,7 @@ Partial Friend Class ArchiveExportForm
     Private _exportSettingsShown As Boolean
 
     Private _defaultPrinter As String
-    Private _exportFormat As String
+    Private _exportFormat As String = "Archive"
 
     ''' <summary>
     ''' Shares the value 6 with _deliveryStepIndex, and _exportStepIndex shares 7 with
