@@ -127,6 +127,8 @@ Namespace ReportScheduling
                         MsgBox(NTFSAuditorCommon.mGlob.Quotes(Trim(Me.TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "NTFS Security Auditor")
 
                     End If
+                    ' The schedule runner finds the task's back end in Schedules.XML, as Power Export writes it.
+                    DatabaseHelper.CheckandCreateTaskSettings(NTFSAuditorCommon.mGlob.CurrentPath("Schedules.XML", True), Trim(TxtTaskName.Text), IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, "MDB", "SQL"))
 
                 End If
 

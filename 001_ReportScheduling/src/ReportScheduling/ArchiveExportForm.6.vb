@@ -73,6 +73,8 @@ Namespace ReportScheduling
                     Else
                         MsgBox(NTFSAuditorCommon.mGlob.Quotes(Trim(TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information, "NTFS Security Auditor")
                     End If
+                    ' The schedule runner finds the task's back end in Schedules.XML, as Power Export writes it.
+                    DatabaseHelper.CheckandCreateTaskSettings(NTFSAuditorCommon.mGlob.CurrentPath("Schedules.XML", True), Trim(TxtTaskName.Text), IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, "MDB", "SQL"))
                 End If
                 DatabaseHelper.LockWindowUpdate(0)
                 _finishPending = True
