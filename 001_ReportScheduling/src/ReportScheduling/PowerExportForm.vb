@@ -284,7 +284,12 @@ Partial Friend Class PowerExportForm
     Private _criteriaText As String
     Private _closeConfirmed As Boolean
     Private _isSaving As Boolean
-    Private ReportNameFilter As String
+    ''' <summary>The built-in report category the task was opened for: MainForm sets it as SelectedBuiltinReportName.</summary>
+    Private ReadOnly Property ReportNameFilter() As String
+        Get
+            Return SelectedBuiltinReportName
+        End Get
+    End Property
 
     ''' <summary>
     ''' DebuggerNonUserCode makes the debugger step over this member by default.
