@@ -94,6 +94,7 @@ Public Class PowerExportTests
                                        Activate(f)
                                        ClickNode(Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP"))
                                        Find(Of Button)(f, "cmdOK").PerformClick()
+                                       If f.Visible Then f.Close() ' refused: the wizard's own check then fails the test
                                    End Sub)
         Find(Of Button)(wizard, "cmdDomainList0").PerformClick()
     End Sub
@@ -147,9 +148,9 @@ Public Class PowerExportTests
         WhenShown("frmPowerExport", Sub(f)
                                         Assert.Equal(taskName, Find(Of TextBox)(f, "TxtTaskName").Text)
                                         Dim n = Find(Of Button)(f, "cmdNext")
-                                        Do While n.Text <> "&Finish" AndAlso n.Enabled
-                                            n.PerformClick()
-                                        Loop
+                                        For i = 1 To 6
+                                            If n.Text <> "&Finish" Then n.PerformClick()
+                                        Next
                                         n.PerformClick()
                                         edited = True
                                     End Sub)
