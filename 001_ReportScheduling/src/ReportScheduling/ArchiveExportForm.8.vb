@@ -173,77 +173,7 @@ Partial Friend Class ArchiveExportForm
     End Sub
 
     Private Sub SaveReportCriteria(ByRef ConnectionObject As Object, ByRef ReportID As String, ByRef Criteria As Object, ByRef UseCriteria As Boolean, ByRef CriteriaDesc As String, Optional ByRef Criteria2 As Object = Nothing, Optional ByRef CustomList As Object = Nothing)
-        ' Any failing statement is skipped and the method carries on, so callers never see an
-        ' error.
-        On Error Resume Next
-        'Saves the criteria set up for a report in tblCriteria1, tblCriteria2 and tbltCustomList.
-
-        Dim Cnt1Max As Short, Cnt2Max As Short, PosPipe As Short, TextMain As String
-        Dim TagMain As String, RecCount As Short
-
-        Dim AuditCriteria As New ReportExportSettings
-
-        ' 0 is the closed connection state; nothing is written or cached then.
-        If ConnectionObject.state = 0 Then Exit Sub
-        ' When UseCriteria is True, only index 0 is written and existing rows are kept. When
-        ' False, this report's rows are deleted first so that every entry is rewritten.
-        If UseCriteria Then
-            Cnt1Max = 0
-            Cnt2Max = 0
-        Else
-            Cnt1Max = UBound(Criteria)
-            If Not IsNothing(Criteria2) Then
-                Cnt2Max = UBound(Criteria2)
-            End If
-            ' 128 is adExecuteNoRecords, since these statements return no rows.
-            ConnectionObject.Execute("Delete from tblCriteria1 where [ReportID] = " & Quotes(ReportID), , 128S)
-            ConnectionObject.Execute("Delete from tblCriteria2 where [ReportID] = " & Quotes(ReportID), , 128S)
-        End If
-
-        ' Rows already present for this report are not duplicated.
-        If Not HasData("Select [Criteria1] from tblCriteria1 where ReportID = " & Quotes(ReportID), GObj_DataHandler.DbName("TempScheduleInfo")) Then
-            For RecCount = 0 To Cnt1Max
-                ConnectionObject.Execute("Insert into tblCriteria1 ([ReportID], [Criteria1]) values(" & Quotes(ReportID) & "," & Quotes(Criteria(RecCount)) & ")", , 128S)
-            Next RecCount
-        End If
-
-        If Not IsNothing(Criteria2) Then
-            ' An empty first element means no Criteria2 rows are written.
-            If Criteria2(0) <> "" Then
-                If Not HasData("Select [Criteria2] from tblCriteria2 where ReportID = " & Quotes(ReportID), GObj_DataHandler.DbName("TempScheduleInfo")) Then
-                    For RecCount = 0 To Cnt2Max
-                        ConnectionObject.Execute("Insert into tblCriteria2 ([ReportID],[Criteria2]) values(" & Quotes(ReportID) & "," & Quotes(Criteria2(RecCount)) & ")", , 128S)
-                    Next RecCount
-                End If
-            End If
-        End If
-
-        If Not IsNothing(CustomList) Then
-            If CustomList(0) <> "" Then
-                ConnectionObject.Execute("Delete from tbltCustomList where ReportID = " & Quotes(ReportID), , 128S)
-                For RecCount = 0 To UBound(CustomList)
-                    ' Each entry is "text|tag", split at the first pipe; "Users|G1" gives NodeText
-                    ' "Users" and NodeTag "G1". The old list for the report is replaced as a
-                    ' whole.
-                    PosPipe = InStr(CustomList(RecCount), "|")
-                    TextMain = Mid(CustomList(RecCount), 1, PosPipe - 1)
-                    TagMain = Mid(CustomList(RecCount), PosPipe + 1)
-                    ConnectionObject.Execute("Insert into tbltCustomList ([ReportID],[NodeText],[NodeTag]) values(" & Quotes(ReportID) & "," & Quotes(TextMain) & "," & Quotes(TagMain) & " )", , 128S)
-                Next RecCount
-            End If
-        End If
-
-        AuditCriteria.ReportName = ReportID
-        AuditCriteria.CriteriaDesc = CriteriaDesc
-
-        ' Remove raises when the key is absent, and the error is cleared. The result is one cache
-        ' entry per ReportID holding the latest description.
-        Err.Clear()
-        _criteriaCache.Remove(ReportID)
-        Err.Clear()
-        _criteriaCache.Add(AuditCriteria, ReportID)
-        'UPGRADE_NOTE: Object AuditCriteria may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
-        AuditCriteria = Nothing
+        DatabaseHelper.SaveReportCriteria(ConnectionObject, ReportID, Criteria, UseCriteria, CriteriaDesc, "", _criteriaCache, Criteria2, CustomList)
     End Sub
 
     ''' <summary>

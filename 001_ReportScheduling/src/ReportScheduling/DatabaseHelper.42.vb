@@ -60,34 +60,15 @@ Partial Module DatabaseHelper
     Public Sub GetCriteriaSettings(ByVal strReportID As String, ByRef Criteria1 As Object, ByRef Criteria2 As Object, ByVal strWhich As String)
         Dim strDb As String = GObj_DataHandler.DbName("TempScheduleInfo")
         If strWhich <> "1" Then
-            Dim lst As List(Of String) = ReadCriteriaColumn(strDb, "tblCriteria1", "Criteria1", strReportID)
+            Dim lst As List(Of String) = ReadReportColumn(strDb, "Select [Criteria1] from [tblCriteria1] where [ReportID] = ?", "Criteria1", strReportID)
             If lst.Count > 0 Then Criteria1 = lst.ToArray()
         End If
         If strWhich <> "2" Then
-            Dim lst As List(Of String) = ReadCriteriaColumn(strDb, "tblCriteria2", "Criteria2", strReportID)
+            Dim lst As List(Of String) = ReadReportColumn(strDb, "Select [Criteria2] from [tblCriteria2] where [ReportID] = ?", "Criteria2", strReportID)
             If lst.Count > 0 Then Criteria2 = lst.ToArray()
         End If
     End Sub
 
-    Private Function ReadCriteriaColumn(ByVal strDb As String, ByVal strTable As String, ByVal strField As String, ByVal strReportID As String) As List(Of String)
-        Dim result As New List(Of String)
-        Dim cn As Object = CreateObject("ADODB.Connection")
-        Dim rs As Object = CreateObject("ADODB.Recordset")
-        Try
-            If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, strDb) Then Return result
-            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select [" & strField & "] from [" & strTable & "] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID), cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then Return result
-            While Not rs.EOF
-                result.Add(CStr(rs(strField).Value & ""))
-                rs.MoveNext()
-            End While
-        Catch ex As Exception
-            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "GetCriteriaSettings")
-        Finally
-            NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
-            NTFSAuditorCommon.mGlob.CloseConnection(cn)
-        End Try
-        Return result
-    End Function
 
     ''' <summary>
     ''' Adds the standard reports under a node of an export wizard's report tree, as the main
