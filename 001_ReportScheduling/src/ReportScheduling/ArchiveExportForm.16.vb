@@ -7,9 +7,9 @@ Namespace ReportScheduling
 ''' <summary>
 ''' Schedule page of the Archive Export wizard for an existing task: the task's schedule read
 ''' from the scheduler into the settings and the page's controls. Its sibling PowerExportForm
-''' holds the same procedures (LoadTaskIntoForm, ReadTaskDetails, ConvertScheduleDate); these are
-''' those, on this form's controls (UDWeek, OnMonthlyCheckedChanged, OnDayCheckedChanged) and
-''' with LoadDefaultSchedule for the defaults.
+''' reads the scheduler (ReadTaskDetails, shared); LoadExistingSchedule is its LoadTaskIntoForm
+''' on this form's controls (UDWeek, OnMonthlyCheckedChanged, OnDayCheckedChanged) with
+''' LoadDefaultSchedule for the defaults. NextButton_Click is the Next button.
 ''' </summary>
 Partial Friend Class ArchiveExportForm
 	''' <summary>
@@ -100,7 +100,7 @@ Partial Friend Class ArchiveExportForm
 		' Existence is checked before the read. When the task is missing, only the name and run-as
 		' fields are filled, and the task is marked for re-creation.
 		Dim isExists As Boolean = DatabaseHelper.IsTaskExists(taskName)
-		LoadExistingSchedule = ReadTaskDetails(taskName, taskInfo)
+		LoadExistingSchedule = PowerExportForm.ReadTaskDetails(taskName, taskInfo)
 		If LoadExistingSchedule = False Then
 			System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 			Exit Function
@@ -164,139 +164,6 @@ Partial Friend Class ArchiveExportForm
 		
 		System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 		
-		
-	End Function
-	
-	Private Function ReadTaskDetails(ByRef taskName As String, ByRef taskInfo As ScheduledTaskSettings) As Boolean
-		
-		Dim oTask As Object
-		Dim oExec As Object
-		Dim vntEndDate, varTaskTrigger As Object
-		Dim varRunWeek, varWeek, varMonths As Object
-		Dim varRepeatCnt, varRepeatDur As Object
-		
-		
-		On Error Resume Next
-		
-		ReadTaskDetails = True
-		
-		If taskInfo Is Nothing Then
-			ReadTaskDetails = False
-			Exit Function
-		End If
-		
-		Err.Clear()
-		oTask = CreateObject("NTFSSecAudScheduleMgr.JobScheduler", "")
-		oTask.ScheduleHandle = "NTFSSecAudScheduleMgrLIB_1286"
-		
-		If (Err.Number <> 0) Then
-			NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "ModGlob", "GetTaskDetails")
-			Err.Clear()
-			ReadTaskDetails = False
-		End If
-		
-		taskInfo.m_strTaskName = taskName
-		
-		oExec = oTask.Job(taskName)
-		
-		' Only the first trigger of the job is read.
-		varTaskTrigger = oExec.Schedule(1)
-		
-		taskInfo.m_strRunAs = oExec.Account
-		
-		taskInfo.m_lScheduleType = varTaskTrigger.ScheduleType
-		Select Case varTaskTrigger.ScheduleType
-			Case 0 'daily
-				Call varTaskTrigger.GetDaysInterval(taskInfo.m_varvnInterval)
-			Case 1 'weekly
-				Call varTaskTrigger.GetWeekInfo(varWeek, varMonths)
-				taskInfo.m_varvnInterval = varWeek
-				taskInfo.m_varvmsMax = varMonths
-			Case 2 'monthly, by date
-				Call varTaskTrigger.GetMonthlyDateInfo(varWeek, varMonths)
-				taskInfo.m_varvnInterval = varWeek
-				taskInfo.m_varMonthsSel = varMonths
-			Case 3 'monthly, by day of week
-				Call varTaskTrigger.GetMonthlyDOWInfo(varRunWeek, varWeek, varMonths)
-				taskInfo.m_lRunWeek = varRunWeek
-				taskInfo.m_lWeekDays = varWeek
-				taskInfo.m_varMonthsSel = varMonths
-			Case 4 'once
-				taskInfo.m_strStartDate = ConvertScheduleDate(varTaskTrigger.StartDate)
-			Case 5, 6 'start up logon
-			Case 7 'idle
-				Call oExec.GetTaskIdleTime(varWeek, varMonths)
-				taskInfo.m_varvnInterval = varWeek
-				taskInfo.m_varvmsMax = varMonths
-		End Select
-		
-		Select Case varTaskTrigger.ScheduleType
-			Case 0, 1, 2, 3, 4
-				
-				taskInfo.m_strStartDate = VB6.Format(varTaskTrigger.StartDate, "MM/dd/yyyy")
-				taskInfo.m_strEndDate = VB6.Format(varTaskTrigger.EndDate, "MM/dd/yyyy")
-				taskInfo.m_strStartTime = varTaskTrigger.StartTime
-				
-				' An empty end date means the schedule has no end.
-				taskInfo.m_blnEndDate = (varTaskTrigger.EndDate <> "")
-				
-				' These are reset first so that if GetRepeatTask fails, CInt(Nothing) gives 0 and
-				' repeating reads as off.
-				varRepeatCnt = Nothing
-				varRepeatDur = Nothing
-				vntEndDate = Nothing
-				varTaskTrigger.GetRepeatTask(varRepeatCnt, varRepeatDur, vntEndDate)
-				taskInfo.m_varRepeatCnt = CInt(varRepeatCnt)
-				taskInfo.m_varRepeatDur = CInt(varRepeatDur)
-				
-				' Repeating counts as on only when both count and duration are nonzero.
-				taskInfo.m_blnRepeat = ((taskInfo.m_varRepeatCnt <> 0) And (taskInfo.m_varRepeatDur <> 0))
-			Case Else
-				taskInfo.m_blnEndDate = False
-				taskInfo.m_blnRepeat = False
-		End Select
-		
-		varTaskTrigger = Nothing
-		oExec = Nothing
-		oTask = Nothing
-		oTask = Nothing
-		
-	End Function
-	
-	''' <summary>
-	''' Turns a month-first date separated by "/" or "-" into day-monthname-year form. For example,
-	''' "03/15/2024" gives "15-March-2024".
-	''' </summary>
-	Private Function ConvertScheduleDate(ByVal strDate As String) As String
-		
-		Dim mth As Short
-		Dim dy As Short
-		Dim yr As Short
-		
-		On Error Resume Next
-		
-		Err.Clear()
-		' InStr returns 0 when there is no "/", so the length becomes -1 and Mid raises. That
-		' error switches to the "-" parse.
-		mth = CShort(Mid(strDate, 1, InStr(strDate, "/") - 1))
-		
-		If Err.Number <> 0 Then
-			Err.Clear()
-			mth = CShort(Mid(strDate, 1, InStr(strDate, "-") - 1))
-			If Err.Number = 0 Then
-				strDate = Mid(strDate, InStr(strDate, "-") + 1)
-				dy = CShort(Mid(strDate, 1, InStr(strDate, "-") - 1))
-				strDate = Mid(strDate, InStr(strDate, "-") + 1)
-				yr = CShort(strDate)
-			End If
-		Else
-			strDate = Mid(strDate, InStr(strDate, "/") + 1)
-			dy = CShort(Mid(strDate, 1, InStr(strDate, "/") - 1))
-			strDate = Mid(strDate, InStr(strDate, "/") + 1)
-			yr = CShort(strDate)
-		End If
-		
-		ConvertScheduleDate = CStr(dy) & "-" & MonthName(mth, False) & "-" & CStr(yr)
 		
 	End Function
 	

@@ -92,7 +92,7 @@ Partial Friend Class PowerExportForm
 		
 	End Function
 	
-	Private Function ReadTaskDetails(ByRef taskName As String, ByRef taskInfo As ScheduledTaskSettings) As Boolean
+	Friend Shared Function ReadTaskDetails(ByRef taskName As String, ByRef taskInfo As ScheduledTaskSettings) As Boolean
 		
 		Dim oTask As Object
 		Dim oExec As Object
@@ -192,7 +192,7 @@ Partial Friend Class PowerExportForm
 	''' Turns a month-first date separated by "/" or "-" into day-monthname-year form. For example,
 	''' "03/15/2024" gives "15-March-2024".
 	''' </summary>
-	Private Function ConvertScheduleDate(ByVal strDate As String) As String
+	Friend Shared Function ConvertScheduleDate(ByVal strDate As String) As String
 		
 		Dim mth As Short
 		Dim dy As Short
