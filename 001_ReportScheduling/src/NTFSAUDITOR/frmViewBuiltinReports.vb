@@ -35,7 +35,7 @@ Namespace NTFSAUDITOR
             tmpReportCategories = objReports.GetReportCategories
             For cnt = 0 To UBound(tmpReportCategories)
                 ' The node key is the lowercased category name, which OpenButton_Click compares
-                ' against "permissions reports". The image key keeps the name as given, so it has
+                ' against "permissions". The image key keeps the name as given, so it has
                 ' to match a key in ImgListTvw.
                 tmpItem = tvwReportCategories.Nodes.Add(tmpReportCategories(cnt).ToLower, tmpReportCategories(cnt), tmpReportCategories(cnt), tmpReportCategories(cnt))
                 ' The tab string is reset for each category just before its titles are fetched.
@@ -159,7 +159,7 @@ Namespace NTFSAUDITOR
 
                 ' The permission wizard is chosen by the lowercased category key, not by the
                 ' displayed text.
-                If tvwReportCategories.SelectedNode.Parent.Name = "permissions reports" Then
+                If tvwReportCategories.SelectedNode.Parent.Name = "permissions" Then
                     tmpReportselectedInfo.IspermissionReport = True
                     tmpdlgWizard = New NTFSAUDITOR.frmBRWizardForPermission
                     tmpdlgWizard.BRSelectionInfoObject = tmpReportselectedInfo

@@ -30,7 +30,9 @@ Partial Module DatabaseHelper
     ''' <summary>
     ''' Only one window can be locked at a time. Passing 0 releases the lock.
     ''' </summary>
-    Public Declare Function LockWindowUpdate Lib "user32" (ByVal hwndLock As Integer) As Integer
+    Public Function LockWindowUpdate(ByVal hwndLock As Integer) As Integer
+        Return WindowsNetwork.User32.LockWindowUpdate(hwndLock)
+    End Function
 
     Public Function SaveComputerListForScanProfileSQL(ByVal strDatabaseName As String, ByVal strProfileName As String, ByVal strDomainName As String, ByVal StrResName As String) As Boolean
         On Error GoTo ErrHandler

@@ -23,6 +23,8 @@ Partial Module DatabaseHelper
     ''' " Folders" tab of Resources gives "Resources-Folders".
     ''' </summary>
     Public Sub SetTabSel(ByVal frm As Object, ByVal strResource As String, Optional ByVal blnKeepTab As Boolean = False)
+        ' The built-in report windows have no tabs; their tab is set when they collect.
+        If frm.Controls.Find("tabMode", True).Length = 0 Then Exit Sub
         If frm.tabMode.SelectedTab IsNot Nothing Then
             StartupHelpers.GObj_DataHandler.GStr_Tab = strResource & "-" & Trim(frm.tabMode.SelectedTab.Text)
         End If
