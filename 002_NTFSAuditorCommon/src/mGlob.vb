@@ -309,7 +309,9 @@ Public Module mGlob
     Public Declare Sub CoTaskMemFree Lib "ole32.dll" (ByVal hMem As Integer)
     Public Declare Function SHGetPathFromIDList Lib "shell32" (ByVal pidList As Integer, ByVal lpBuffer As String) As Integer
 
-    Public Declare Function LockWindowUpdate Lib "user32" (ByVal hwndLock As Int32) As Int32
+    Public Function LockWindowUpdate(ByVal hwndLock As Int32) As Int32
+        Return WindowsNetwork.User32.LockWindowUpdate(hwndLock)
+    End Function
     Public Declare Function SetParent Lib "user32" (ByVal hWndChild As Int32, ByVal hWndNewParent As Int32) As Int32
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Int32, ByVal wMsg As Int32, ByVal wParam As Int32, <MarshalAs(UnmanagedType.AnsiBStr)> ByRef lParam As String) As Int32
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Int32, ByVal wMsg As Int32, ByVal wParam As Int32, ByRef lParam As Int64) As Int32
