@@ -352,7 +352,7 @@ Partial Public Class BuiltinReports
                 strAbsoluteFolderName = Path.GetFileName(strAbsoluteFolderName)
             Else
                 strHostName = GetShareFolderNameFromUNCPath(strFolder)
-                strHostName = Path.GetDirectoryName(strHostName)
+                strHostName = Path.GetDirectoryName(strHostName).Replace("/", "\")
                 strHostName = "\\" & strHostName
 
                 'Get share name from uNC path

@@ -622,7 +622,7 @@ Partial Public Class BuiltinReports
                     strShareSubFolderName = GetShareFolderNameFromUNCPath(strFileObject)
                     ' GetDirectoryName gives the parent of the object, or Nothing for a root. "\\"
                     ' & Nothing is just "\\" in VB.
-                    strShareSubFolderName = System.IO.Path.GetDirectoryName(strShareSubFolderName)
+                    strShareSubFolderName = System.IO.Path.GetDirectoryName(strShareSubFolderName).Replace("/", "\")
                     strShareSubFolderName = "\\" & strShareSubFolderName
                     strTempFileName = GetShareFolderNameFromUNCPath(strFileObject)
                     strTempFileName = System.IO.Path.GetFileName(strTempFileName)

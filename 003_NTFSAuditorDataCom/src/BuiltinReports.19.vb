@@ -364,7 +364,7 @@ Partial Public Class BuiltinReports
                     strQualifiedPath = GetShareFolderNameFromUNCPath(strFilePath)
                     ' GetDirectoryName drops the folder's own name and leaves its parent; "\\" is
                     ' then added in front, which assumes the value has no leading "\\" already.
-                    strQualifiedPath = System.IO.Path.GetDirectoryName(strQualifiedPath)
+                    strQualifiedPath = System.IO.Path.GetDirectoryName(strQualifiedPath).Replace("/", "\")
                     strQualifiedPath = "\\" & strQualifiedPath
                     '' foldername is the name from qualified path
                     strFileFolderName = GetShareFolderNameFromUNCPath(strFilePath)

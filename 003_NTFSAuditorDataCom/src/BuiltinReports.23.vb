@@ -412,7 +412,7 @@ DoTraversalWithoutAdditionalInfo:
             Else
                 strShareName = GetShareFolderNameFromUNCPath(path)
 
-                strShareName = System.IO.Path.GetDirectoryName(strShareName)
+                strShareName = System.IO.Path.GetDirectoryName(strShareName).Replace("/", "\")
                 strShareName = "\\" & strShareName
 
                 strFolderName = GetShareFolderNameFromUNCPath(path)

@@ -454,7 +454,7 @@ Partial Public Class BuiltinReports
                 strParentFolderName = GetShareFolderNameFromUNCPath(strFolderpath)
                 ' GetDirectoryName drops the last path segment, and the "\\" prefix turns what is
                 ' left back into a UNC-style path.
-                strParentFolderName = System.IO.Path.GetDirectoryName(strParentFolderName)
+                strParentFolderName = System.IO.Path.GetDirectoryName(strParentFolderName).Replace("/", "\")
                 strParentFolderName = "\\" & strParentFolderName
                 strShareFolderName = GetShareFolderNameFromUNCPath(strFolderpath)
                 strShareFolderName = System.IO.Path.GetFileName(strShareFolderName)

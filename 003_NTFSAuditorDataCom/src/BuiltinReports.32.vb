@@ -418,7 +418,7 @@ Partial Public Class BuiltinReports
                     strShareFolderName = IO.Path.GetFileName(strShareFolderName)
                 Else
                     strCurrentFolderName = GetShareFolderNameFromUNCPath(strShareFolderPAth)
-                    strCurrentFolderName = IO.Path.GetDirectoryName(strCurrentFolderName)
+                    strCurrentFolderName = IO.Path.GetDirectoryName(strCurrentFolderName).Replace("/", "\")
                     strCurrentFolderName = "\\" & strCurrentFolderName
                     strShareFolderName = GetShareFolderNameFromUNCPath(strShareFolderPAth)
                     strShareFolderName = IO.Path.GetFileName(strShareFolderName)

@@ -455,7 +455,7 @@ Partial Public Class BuiltinReports
                 strFolderName = Path.GetFileName(strFolderName)
             Else
                 strserver1 = GetShareFolderNameFromUNCPath(strPath)
-                strserver1 = Path.GetDirectoryName(strserver1)
+                strserver1 = Path.GetDirectoryName(strserver1).Replace("/", "\")
                 strserver1 = "\\" & strserver1
                 strFolderName = GetShareFolderNameFromUNCPath(strPath)
                 strFolderName = Path.GetFileName(strFolderName)
@@ -553,7 +553,7 @@ Partial Public Class BuiltinReports
                     tfileName = Path.GetFileName(tfileName)
                 Else
                     tPath = GetShareFolderNameFromUNCPath(strPath)
-                    tPath = Path.GetDirectoryName(tPath)
+                    tPath = Path.GetDirectoryName(tPath).Replace("/", "\")
                     tPath = "\\" & tPath
                     tfileName = GetShareFolderNameFromUNCPath(strPath)
                     tfileName = Path.GetFileName(tfileName)

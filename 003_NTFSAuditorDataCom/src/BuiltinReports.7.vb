@@ -355,7 +355,7 @@ Partial Public Class BuiltinReports
             If Not String.Equals(ax, FolderUNCPath) Then
 
                 warningAccessedFolderPath = GetShareFolderNameFromUNCPath(FolderUNCPath)
-                warningAccessedFolderPath = System.IO.Path.GetDirectoryName(warningAccessedFolderPath)
+                warningAccessedFolderPath = System.IO.Path.GetDirectoryName(warningAccessedFolderPath).Replace("/", "\")
                 warningAccessedFolderPath = "\\" & warningAccessedFolderPath
                 sharePath = warningAccessedFolderPath
 

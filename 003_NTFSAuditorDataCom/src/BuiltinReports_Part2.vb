@@ -70,7 +70,7 @@ Partial Public Class BuiltinReports
                     shareFolderType = IO.Path.GetFileName(shareFolderType)
                 Else
                     shareFolderPath = GetShareFolderNameFromUNCPath(strFileObject)
-                    shareFolderPath = IO.Path.GetDirectoryName(shareFolderPath)
+                    shareFolderPath = IO.Path.GetDirectoryName(shareFolderPath).Replace("/", "\")
                     ' The leading \\ is added back after GetDirectoryName so the stored path stays
                     ' in UNC form.
                     shareFolderPath = "\\" + shareFolderPath
