@@ -122,6 +122,8 @@ Partial Public Class frmPowerSearchWizard
 
                 objSF = New NTFSAuditorCommon.SharedFolderInfo
                 objSF.SharedFolderName = strFolderPath
+                ' Created on first use, as the share pickers do (a new search starts with none).
+                If colSharedFolders Is Nothing Then colSharedFolders = New Collection()
 
                 blnIncludeSubFolders = objSF.IncludeSubFolders
                 shtSubfolderLevels = objSF.SubFolderLevel

@@ -1,0 +1,179 @@
+' Tests of 001's built-in reports and Power Search, driving the forms as a user would over the sample
+' network (bin/Network/SampleNetwork.xml: \\FS01\Finance, CORP\Finance may modify, Payroll and Reports below).
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports NTFSAuditorCommon
+Imports ReportScheduling
+Imports NTFSAUDITOR
+
+Public Class BuiltinReportTests
+    Private Shared started As Boolean
+    Private Shared ReadOnly messages As New List(Of String)
+    Private Shared answer As Timer
+
+    Public Sub New()
+        If started Then Return
+        started = True
+        If Environment.GetEnvironmentVariable("SECURITY_COMMON_APPDATA") Is Nothing Then
+            Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(Path.GetTempPath(), "p001d-" & Guid.NewGuid().ToString("N")))
+        End If
+        ' The program's own start (MyApplication_Startup), without the splash.
+        Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
+        Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
+        Dim settings As String = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
+        If Not File.Exists(settings) Then DatabaseHelper.CheckandCreateDatabaseSettings(settings, "MDB", False, "", "", ADConnectionManager.EnumerationMode)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        Assert.True(StartupHelpers.CheckRequiredDlls())
+        StartupHelpers.CheckMDAC()
+        StartupHelpers.Initialize()
+        ' Answers every message box with Yes/OK, noting its text.
+        answer = New Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If f.Visible AndAlso f.GetType().Name = "MessageBoxForm" Then
+                                            Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                            messages.Add(CStr(text.GetValue(f)))
+                                            Dim b = f.Controls.OfType(Of Button)().FirstOrDefault(Function(x) x.Text.Replace("&", "") = "Yes")
+                                            If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                                        End If
+                                    Next
+                                    ' The progress window starts collecting when activated, which bare Xvfb never does.
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If f.Visible AndAlso f.Name = "frmProgressDialog" AndAlso f.Tag Is Nothing Then
+                                            f.Tag = "activated"
+                                            GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        ' The report windows open inside the shown main window (their progress boxes count only when visible).
+        ProgramMainForm().Show()
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
+        Return CType(owner.Controls.Find(name, True)(0), T)
+    End Function
+
+    ' The program's main window (its My.Forms.MainForm), the report windows' MDI parent.
+    Private Shared Function ProgramMainForm() As Form
+        Dim forms = GetType(MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Return CType(forms.GetType().GetProperty("MainForm").GetValue(forms), Form)
+    End Function
+
+    Private Shared Function Column(ByVal grid As DataGridView, ByVal header As String) As List(Of String)
+        Dim col = grid.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.HeaderText = header)
+        Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(col.Index).Value & "")).ToList()
+    End Function
+
+    ''' <summary>The permission wizard with its report chosen on step 1.</summary>
+    Private Shared Function OpenPermissionWizard(ByVal info As BuiltinReportSelectionInfo) As frmBRWizardForPermission
+        Dim wizard As New frmBRWizardForPermission
+        wizard.BRSelectionInfoObject = info
+        wizard.Show()
+        Dim tree = Find(Of TreeView)(wizard, "tvwBuiltinReport")
+        tree.SelectedNode = tree.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Name = "Report211")
+        Find(Of Button)(wizard, "cmdCancel").PerformClick()
+        Return wizard
+    End Function
+
+    Private Shared Function FolderReportInfo() As BuiltinReportSelectionInfo
+        Return New BuiltinReportSelectionInfo With {.ReportName = "List of permissions for folders", .ReportKey = "Report211",
+            .ReportCategory = "Permissions", .IspermissionReport = True, .IsDialogCancelled = True}
+    End Function
+
+    <Fact>
+    Public Sub BuiltinFolderPermissionReport_ShowsTheShareAndItsSubfoldersAccounts()
+        Dim info = FolderReportInfo()
+        Dim wizard = OpenPermissionWizard(info)
+        Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS01\Finance"
+        Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+        Find(Of Button)(wizard, "cmdCancel").PerformClick()
+        Assert.False(info.IsDialogCancelled)
+
+        ' As frmViewBuiltinReports opens it once the wizard is closed.
+        Dim report As New frmBuiltinReport
+        report.BRSelectionInfoObject = info
+        report.MdiParent = ProgramMainForm()
+        report.Show()
+        report.Collect(False)
+        Dim accounts = Column(report.Grd1, "User Name")
+        Assert.Contains("CORP\Finance", accounts)
+        Assert.Contains("CORP\Payroll", accounts)
+        Assert.Contains("Payroll", Column(report.Grd1, "Sub-Folders"))
+        report.Close()
+    End Sub
+
+    <Fact>
+    Public Sub BuiltinPermissionWizard_NoFolder_FinishStaysOffUntilOneIsAdded()
+        Dim info = FolderReportInfo()
+        Dim wizard = OpenPermissionWizard(info)
+        Dim finish = Find(Of Button)(wizard, "cmdCancel")
+        Assert.False(finish.Enabled)
+        finish.PerformClick()
+        Assert.True(info.IsDialogCancelled)
+        Assert.True(wizard.Visible)
+        Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS01\Public"
+        Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+        Assert.True(finish.Enabled)
+        wizard.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PowerSearch_RunSavedListedReloadedAndDeleted()
+        Dim name As String = "p001d " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim info As New BuiltinReportSelectionInfo With {.ReportCategory = "Power Search", .IspermissionReport = True, .IsSearchReport = True, .IsDialogCancelled = True}
+        DatabaseHelper.IsSearchReport = True
+        Dim wizard As New frmPowerSearchWizard("DACL")
+        wizard.BRSelectionInfoObject = info
+        wizard.ASACLInfo = New AuditInfoSelection
+        wizard.IsInputFromActionPane = False
+        wizard.Show()
+        Dim nextButton = Find(Of Button)(wizard, "cmdCancel")
+        Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS01\Finance"
+        Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+        nextButton.PerformClick()
+        Find(Of TreeView)(wizard, "trvBasicPermissions").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Modify").Checked = True
+        nextButton.PerformClick()
+        nextButton.PerformClick()
+        Find(Of TextBox)(wizard, "txtReportName").Text = name
+        Find(Of TextBox)(wizard, "txtReportDecription").Text = "Modify on Finance"
+        nextButton.PerformClick()
+        Assert.False(info.IsDialogCancelled)
+
+        ' The run, as MainForm opens the results.
+        Dim results As New frmPowerSearchReports
+        results.BRSelectionInfoObject = info
+        results.MdiParent = ProgramMainForm()
+        results.Show()
+        results.Collect(False)
+        Dim found = Column(results.Grd1, "User/Group Name")
+        Assert.Contains("CORP\Finance", found)
+        Assert.Contains("CORP\Payroll", found)
+        results.Close()
+
+        ' Saved Search lists it; Edit loads the folder with its settings as saved.
+        Dim saved As New frmSearchMain
+        saved.MObjReportInfo = New BuiltinReportSelectionInfo
+        saved.MobjAuditInfo = New AuditInfoSelection
+        saved.Show()
+        Dim list = Find(Of ListView)(saved, "lstSavedReports")
+        Dim item = list.Items.Cast(Of ListViewItem)().First(Function(i) i.Text = name)
+        Dim edit As New frmPowerSearchWizard
+        edit.BRSelectionInfoObject = New BuiltinReportSelectionInfo
+        edit.IsSearchLoaded = True
+        edit.SearchReportName = name
+        edit.Show()
+        Dim folder = Find(Of ListView)(edit, "lvwFolders").Items(0)
+        Assert.Equal("\\FS01\Finance", folder.Text)
+        Assert.Equal("True", folder.SubItems(1).Text)
+        Assert.Equal("All", folder.SubItems(2).Text)
+        Assert.True(Find(Of TreeView)(edit, "trvBasicPermissions").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Modify").Checked)
+        edit.Close()
+
+        ' Delete (confirmed): gone from the list.
+        item.Selected = True
+        Find(Of Button)(saved, "CmdDelete").PerformClick()
+        Assert.DoesNotContain(name, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        saved.Close()
+    End Sub
+End Class
