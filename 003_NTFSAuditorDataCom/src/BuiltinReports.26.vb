@@ -369,6 +369,8 @@ Partial Public Class BuiltinReports
             ' Stored in a field because the helpers called below read the start path from it.
             m_strStartFolderPath = strFolderPath
             strShareFolder = strFolderPath
+            ' The row writers tell the share root from its subfolders by ax, as in the other searches.
+            ax = strFolderPath
 
             SetReportsRichTextInfo(strFolderPath, m_strStartFolderPath, "")
 
