@@ -355,8 +355,8 @@ Partial Public Class BuiltinReports
             If Not String.Equals(ax, FolderUNCPath) Then
 
                 warningAccessedFolderPath = GetShareFolderNameFromUNCPath(FolderUNCPath)
-                warningAccessedFolderPath = System.IO.Path.GetDirectoryName(warningAccessedFolderPath).Replace("/", "\")
-                warningAccessedFolderPath = "\\" & warningAccessedFolderPath
+                warningAccessedFolderPath = System.IO.Path.GetDirectoryName(warningAccessedFolderPath)
+                warningAccessedFolderPath = "\\" & Replace(warningAccessedFolderPath, "/", "\")
                 sharePath = warningAccessedFolderPath
 
             Else
