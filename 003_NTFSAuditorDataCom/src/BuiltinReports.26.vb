@@ -367,6 +367,8 @@ Partial Public Class BuiltinReports
             ' Stored in a field because the helpers called below read the start path from it.
             m_strStartFolderPath = strFolderPath
             strShareFolder = strFolderPath
+            ' The row writers tell the share root from its subfolders by ax, as in the other searches.
+            ax = strFolderPath
 
             SetReportsRichTextInfo(strFolderPath, m_strStartFolderPath, "")
 
@@ -452,7 +454,7 @@ Partial Public Class BuiltinReports
                 strParentFolderName = GetShareFolderNameFromUNCPath(strFolderpath)
                 ' GetDirectoryName drops the last path segment, and the "\\" prefix turns what is
                 ' left back into a UNC-style path.
-                strParentFolderName = System.IO.Path.GetDirectoryName(strParentFolderName)
+                strParentFolderName = System.IO.Path.GetDirectoryName(strParentFolderName).Replace("/", "\")
                 strParentFolderName = "\\" & strParentFolderName
                 strShareFolderName = GetShareFolderNameFromUNCPath(strFolderpath)
                 strShareFolderName = System.IO.Path.GetFileName(strShareFolderName)
