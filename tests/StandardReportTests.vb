@@ -10,6 +10,7 @@ Imports ReportScheduling
 Public Class StandardReportTests
     Implements IDisposable
 
+    Private Shared started As Boolean
     Private Shared ReadOnly messages As New List(Of String)
     Private ReadOnly timers As New List(Of Timer)
     ' The answer to the hosts dialog (all servers of the domain, OK) unless a test gives another.
@@ -23,12 +24,15 @@ Public Class StandardReportTests
         Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", Path.Combine(Path.GetTempPath(), "p001b-printer"))
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
         ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
-        ' The program's own start (MyApplication_Startup), without the splash; each test, as other
-        ' tests may have removed the stores of the shared data folder.
-        Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
-        Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
-        Assert.True(StartupHelpers.CheckRequiredDlls())
-        StartupHelpers.CheckMDAC()
+        ' The program's own start (MyApplication_Startup), without the splash: again when another
+        ' test has removed the shared data folder, its last step for each test.
+        If Not started OrElse Not IO.File.Exists(mGlob.CurrentPath("ARKInfo.src", True)) Then
+            started = True
+            Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
+            Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
+            Assert.True(StartupHelpers.CheckRequiredDlls())
+            StartupHelpers.CheckMDAC()
+        End If
         StartupHelpers.Initialize()
         DatabaseHelper.TreeLastRefreshed = DateAdd(DateInterval.Day, -1, Now)
         AnswerDialogs()
@@ -44,11 +48,22 @@ Public Class StandardReportTests
         Next
         Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", networkFile)
         ADConnectionManager.EnumerationMode = enumerationMode
-        ' Saved filters and views would narrow the next test's report.
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & mGlob.CurrentPath("ARKInfo.src", True))
+        ' Saved filters and views would narrow the next test's report, a stored collection skip its hosts dialog.
+        Run("ARKInfo.src", "DELETE FROM tblFilter; DELETE FROM tblCustomView")
+        Run("ArkDom.ark", "DELETE FROM tblStatus")
+        Run("ARKResource.ark", "DELETE FROM tblStatus")
+    End Sub
+
+    Private Shared Sub Run(ByVal store As String, ByVal sql As String)
+        If Not IO.File.Exists(mGlob.CurrentPath(store, True)) Then Return
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & mGlob.CurrentPath(store, True))
             cn.Open()
-            Using cmd As New Mono.Data.Sqlite.SqliteCommand("DELETE FROM tblFilter; DELETE FROM tblCustomView", cn)
-                cmd.ExecuteNonQuery()
+            Using cmd As New Mono.Data.Sqlite.SqliteCommand(sql, cn)
+                Try
+                    cmd.ExecuteNonQuery()
+                Catch ex As Mono.Data.Sqlite.SqliteException
+                    ' A store this test did not fill holds nothing to clear.
+                End Try
             End Using
         End Using
     End Sub
