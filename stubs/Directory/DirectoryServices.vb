@@ -139,14 +139,15 @@ Public Class DirectoryEntry
     ''' <summary>
     ''' Ends a connection. Novell's Disconnect aborts the connection's reader thread, and
     ''' Thread.Abort brings Mono 6.8 down now and then (xunit's test domain); so the socket is
-    ''' closed first, the reader thread ends by itself, and Disconnect has nothing left to abort.
+    ''' shut down first (a closed one would throw in the reader), the reader thread reads the end of
+    ''' the stream and ends by itself, and Disconnect has nothing left to abort.
     ''' </summary>
     Friend Shared Sub Release(ByVal conn As LdapConnection)
         Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim connection As Object = GetType(LdapConnection).GetField("conn", Flags)?.GetValue(conn)
         If connection IsNot Nothing Then
             Dim reader = TryCast(connection.GetType().GetField("reader", Flags)?.GetValue(connection), Threading.Thread)
-            TryCast(connection.GetType().GetField("socket", Flags)?.GetValue(connection), Net.Sockets.TcpClient)?.Close()
+            TryCast(connection.GetType().GetField("socket", Flags)?.GetValue(connection), Net.Sockets.TcpClient)?.Client?.Shutdown(Net.Sockets.SocketShutdown.Both)
             reader?.Join(2000)
         End If
         conn.Disconnect()
