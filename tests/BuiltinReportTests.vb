@@ -37,8 +37,10 @@ Public Class BuiltinReportTests
                                             If b IsNot Nothing Then b.PerformClick() Else f.Close()
                                         End If
                                     Next
-                                    ' The progress window starts collecting when activated, which bare Xvfb never does.
+                                    ' The progress window starts collecting when activated, which bare Xvfb never does;
+                                    ' the configuration wizard the main window may open is closed.
                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If f.Visible AndAlso f.Name = "frmStartupWizard" Then f.Close()
                                         If f.Visible AndAlso f.Name = "frmProgressDialog" AndAlso f.Tag Is Nothing Then
                                             f.Tag = "activated"
                                             GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
