@@ -7,12 +7,16 @@ Imports ReportScheduling
 Imports NTFSAUDITOR
 
 Public Class BuiltinReportTests
+    Implements IDisposable
     Private Shared started As Boolean
     Private Shared ReadOnly messages As New List(Of String)
     Private Shared answer As Timer
 
     Public Sub New()
-        If started Then Return
+        If started Then
+            answer.Start()
+            Return
+        End If
         started = True
         If Environment.GetEnvironmentVariable("SECURITY_COMMON_APPDATA") Is Nothing Then
             Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(Path.GetTempPath(), "p001d-" & Guid.NewGuid().ToString("N")))
@@ -50,6 +54,11 @@ Public Class BuiltinReportTests
         answer.Start()
         ' The report windows open inside the shown main window (their progress boxes count only when visible).
         ProgramMainForm().Show()
+    End Sub
+
+    ' Message boxes are answered only while this class's tests run; other classes count their own.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        answer.Stop()
     End Sub
 
     Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
