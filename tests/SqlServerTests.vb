@@ -1,0 +1,151 @@
+' Tests of the SQL Server back end (BackEndDatabase = 1) through the SQL Server stand-in
+' (stubs/Data/SqlServer.vb: one SQLite file per database in SECURITY_SQLSERVER_FOLDER, the logins of
+' SECURITY_SQLSERVER_LOGINS): the program's start on a SQL settings file, a standard report job on
+' its database, and the startup wizard's check of the SQL password.
+Imports System.Diagnostics
+Imports System.Windows.Forms
+Imports NTFSAuditorCommon
+Imports NTFSAuditorManager
+
+Public Class SqlServerTests
+    Implements IDisposable
+
+    Private Const Login As String = "auditor"
+    Private Const Password As String = "S3cret"
+    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "sql-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+    Private ReadOnly dataFolder As String = Path.Combine(root, "NTFS Security Auditor 2.x")
+    Private ReadOnly sqlFolder As String = Path.Combine(root, "SqlServer")
+    Private ReadOnly mainDb As String = Path.Combine(sqlFolder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db")
+    Private ReadOnly previous As New Dictionary(Of String, String)
+
+    Public Sub New()
+        ' The data folder, the SQL Server's folder and logins, and the user's profile (stored passwords) are this test's own.
+        For Each pair In New Dictionary(Of String, String) From {{"SECURITY_COMMON_APPDATA", root}, {"SECURITY_SQLSERVER_FOLDER", sqlFolder},
+                                                                 {"SECURITY_SQLSERVER_LOGINS", Login & "=" & Password}, {"XDG_CONFIG_HOME", Path.Combine(root, "config")}}
+            previous(pair.Key) = Environment.GetEnvironmentVariable(pair.Key)
+            Environment.SetEnvironmentVariable(pair.Key, pair.Value)
+        Next
+        Directory.CreateDirectory(Path.Combine(dataFolder, "Settings"))
+        mGlob.CommonAppDataPath = Path.Combine(root, "ProgramData")
+        mGlob.CommonUserDataPath = Nothing
+        ADConnectionManager.SQLServerName = "localhost"
+        ADConnectionManager.SQLServerUserName = Login
+        ADConnectionManager.SQLServerUserPassword = Password
+        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.SQLAuthentication
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        mGlob.CommonAppDataPath = Nothing
+        mGlob.CommonUserDataPath = Nothing
+        For Each pair In previous
+            Environment.SetEnvironmentVariable(pair.Key, pair.Value)
+        Next
+        If Directory.Exists(root) Then Directory.Delete(root, True)
+    End Sub
+
+    Private Shared Function Tables(ByVal file As String) As List(Of String)
+        Return Query(file, "SELECT name FROM sqlite_master WHERE type = 'table'")
+    End Function
+
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub Start_OnASqlSettingsFile_CreatesTheDatabasesAndTheirTables(ByVal windowsAuth As Boolean)
+        ' As the startup wizard leaves them: the settings file and, for SQL authentication, the password in the user's profile.
+        ReportScheduling.DatabaseHelper.CheckandCreateDatabaseSettings(Path.Combine(dataFolder, "Settings", "SQLServerDetails.xml"), "SQL", windowsAuth, "localhost", If(windowsAuth, "", Login), 0)
+        If Not windowsAuth Then Assert.True(ProfileManagment.AddProfile(Login, Password))
+        Dim bin As String = Path.GetDirectoryName(New Uri(GetType(ReportScheduling.MainForm).Assembly.CodeBase).LocalPath)
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(bin, "NTFSSecurityAuditor.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = bin}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Dim program As Process = Process.Start(info)
+        Try
+            ' Initialize's last step makes the local enumeration store.
+            Dim deadline As Date = Now.AddSeconds(90)
+            Do While Now < deadline AndAlso Not program.HasExited AndAlso Not File.Exists(Path.Combine(dataFolder, "Enumeration.ark"))
+                Threading.Thread.Sleep(500)
+            Loop
+            Threading.Thread.Sleep(3000)
+            Assert.False(program.HasExited, "the program ended before its main window")
+            Dim created = Tables(mainDb)
+            For Each table In {"MainDBtblDomains", "InfotblFilter", "InfotblCustomPropertySettings", "EvaltblEvalInfo", "EnumerationtblAllAccounts", "PowerSearchtblSearchReports"}
+                Assert.Contains(table, created)
+            Next
+            Assert.Contains("InfotblScheduledReports", Tables(Path.Combine(sqlFolder, "NTFSSecurityAuditortmpSchduleInfo-" & Environment.MachineName & ".db")))
+        Finally
+            If Not program.HasExited Then program.Kill()
+            program.WaitForExit()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ResourceCollect_Shares_StoresItsRowsInTheDatabase_WhereTheWindowsGridReadsThem()
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        ' As the Shares and Resources window sets the handler up (SetDataHandler, Load, ShowReport).
+        Dim handler As New DataHandler() With {.GStr_Path = dataFolder & Path.DirectorySeparatorChar, .GStr_Resource = "Resources"}
+        handler.CheckSQLDBTables("Filter")
+        handler.CheckSQLDBTables(".")
+        handler.GStr_Tab = "Resources-Shares"
+        handler.GStr_Host = "FS01"
+        handler.GStr_Interactive = "N"
+        handler.GGrid = New DataGridView()
+        handler.Gstr_TableTimeStamp = handler.GetTableResName("Resources")
+        Dim resource As New Resource()
+        resource.GObj_DataHandler = handler
+        Dim status As String = "", generated As String = ""
+
+        Assert.True(resource.Collect(status, True, generated))
+
+        Assert.Equal("Done", status)
+        Assert.Equal({"Finance", "Home$", "Public"}, Query(mainDb, "SELECT [Share Name] FROM ResourcetblDisk ORDER BY [Share Name]"))
+        Dim grid As New DataGridView() With {.AllowUserToAddRows = False}
+        ReportScheduling.DatabaseHelper.FillDGridSQL(grid, resource.Query, handler.SingleSQLDbName("."), "DataSource", False, True)
+        Dim column As Integer = grid.Columns.Cast(Of DataGridViewColumn)().Single(Function(c) c.HeaderText = "Share Name").Index
+        Assert.Equal({"Finance", "Home$", "Public"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(column).Value)).Distinct().OrderBy(Function(s) s).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub StartupWizard_DatabaseSettings_RefusesAWrongSqlPassword_AndWithTheRightOneCreatesTheDatabases()
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        Using wizard As New NTFSAUDITOR.frmStartupWizard()
+            wizard.Show()
+            wizard.NextButton.PerformClick()
+            wizard.SqlDatabaseRadioButton.Checked = True
+            wizard.SqlServerNameTextBox.Text = "localhost"
+            wizard.SqlAuthRadioButton.Checked = True
+            wizard.SqlUserNameComboBox.Text = Login
+            wizard.SqlPasswordTextBox.Text = "wrong"
+
+            Assert.Equal(1, ClosingMessageBoxes(Sub() wizard.NextButton.PerformClick()))
+
+            Assert.EndsWith("Database Settings", wizard.HeaderLabel.Text)
+            Assert.Contains("Login failed for user 'auditor'", File.ReadAllText(Path.Combine(dataFolder, "NTFSSecurityAuditorErrorLog.Log")))
+            Assert.False(File.Exists(mainDb))
+            Assert.Equal(mGlob.DatabaseOption.MDB, CType(ADConnectionManager.BackEndDatabase, mGlob.DatabaseOption))
+
+            wizard.SqlPasswordTextBox.Text = Password
+            Assert.Equal(0, ClosingMessageBoxes(Sub() wizard.NextButton.PerformClick()))
+
+            Assert.EndsWith("Computer Enumeration", wizard.HeaderLabel.Text)
+            Assert.Contains("InfotblFilter", Tables(mainDb))
+            Assert.Equal("SQL", ReportScheduling.StartupHelpers.FindDatabase(Path.Combine(dataFolder, "Settings", "SQLServerDetails.xml"), False, "", ""))
+            Assert.Equal(Password, ProfileManagment.GetPasswordForProfile(Login))
+        End Using
+    End Sub
+
+    ''' <summary>Runs an action that may show message boxes; closes each one and returns their count.</summary>
+    Private Shared Function ClosingMessageBoxes(ByVal action As Action) As Integer
+        Dim count As Integer = 0
+        Using closer As New Timer() With {.Interval = 200}
+            AddHandler closer.Tick, Sub()
+                                        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.GetType().Name = "MessageBoxForm").ToList()
+                                            count += 1
+                                            f.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            action()
+        End Using
+        Return count
+    End Function
+End Class
