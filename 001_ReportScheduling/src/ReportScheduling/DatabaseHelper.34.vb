@@ -23,6 +23,8 @@ Partial Module DatabaseHelper
     ''' " Folders" tab of Resources gives "Resources-Folders".
     ''' </summary>
     Public Sub SetTabSel(ByVal frm As Object, ByVal strResource As String, Optional ByVal blnKeepTab As Boolean = False)
+        ' The built-in report windows have no tabs; their tab is set when they collect.
+        If frm.Controls.Find("tabMode", True).Length = 0 Then Exit Sub
         If frm.tabMode.SelectedTab IsNot Nothing Then
             StartupHelpers.GObj_DataHandler.GStr_Tab = strResource & "-" & Trim(frm.tabMode.SelectedTab.Text)
         End If
@@ -44,7 +46,16 @@ Partial Module DatabaseHelper
     Public Sub NodeClicked(ByVal frm As Object, Optional ByVal ABForced As Boolean = False, Optional ByRef ReportDate As String = "", Optional ByRef ReportStatus As String = "", Optional ByVal ShowDialog As Boolean = False)
         If frm Is Nothing OrElse frm.tvwEnterprise.SelectedNode Is Nothing Then Exit Sub
         SetDataHandler(frm, frm.ResourceCategoryName)
+        ' Only a domain (Domains) or a host (Resources) has a report: not the root ("Enterprise - ...",
+        ' image "net"), a placeholder ("torch") nor a domain of the Resources tree.
+        Dim strKey As String = frm.tvwEnterprise.SelectedNode.ImageKey
+        If strKey = "net" OrElse strKey = "torch" OrElse (frm.ResourceCategoryName = "Resources" AndAlso (strKey = "computers" OrElse strKey = "domainerror")) Then
+            frm.Grd1.ColumnCount = 0
+            Exit Sub
+        End If
         SetDomain_Host(frm.tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource)
+        ' Window title and report header name ("Domains - Shares") of the tab and node shown.
+        SetCaption(frm)
         Dim strDate As String = String.Empty
         Dim strStatus As String = String.Empty
         ShowReport(ABForced, ShowDialog, strDate, strStatus)
