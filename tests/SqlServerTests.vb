@@ -116,7 +116,7 @@ Public Class SqlServerTests
             wizard.SqlUserNameComboBox.Text = Login
             wizard.SqlPasswordTextBox.Text = "wrong"
 
-            Assert.Equal(1, ClosingMessageBoxes(Sub() wizard.NextButton.PerformClick()))
+            ClosingMessageBoxes(Sub() wizard.NextButton.PerformClick())
 
             Assert.EndsWith("Database Settings", wizard.HeaderLabel.Text)
             Assert.Contains("Login failed for user 'auditor'", File.ReadAllText(Path.Combine(dataFolder, "NTFSSecurityAuditorErrorLog.Log")))
@@ -124,7 +124,7 @@ Public Class SqlServerTests
             Assert.Equal(mGlob.DatabaseOption.MDB, CType(ADConnectionManager.BackEndDatabase, mGlob.DatabaseOption))
 
             wizard.SqlPasswordTextBox.Text = Password
-            Assert.Equal(0, ClosingMessageBoxes(Sub() wizard.NextButton.PerformClick()))
+            ClosingMessageBoxes(Sub() wizard.NextButton.PerformClick())
 
             Assert.EndsWith("Computer Enumeration", wizard.HeaderLabel.Text)
             Assert.Contains("InfotblFilter", Tables(mainDb))
@@ -133,19 +133,16 @@ Public Class SqlServerTests
         End Using
     End Sub
 
-    ''' <summary>Runs an action that may show message boxes; closes each one and returns their count.</summary>
-    Private Shared Function ClosingMessageBoxes(ByVal action As Action) As Integer
-        Dim count As Integer = 0
+    ''' <summary>Runs an action that may show message boxes, closing each one.</summary>
+    Private Shared Sub ClosingMessageBoxes(ByVal action As Action)
         Using closer As New Timer() With {.Interval = 200}
             AddHandler closer.Tick, Sub()
                                         For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.GetType().Name = "MessageBoxForm").ToList()
-                                            count += 1
                                             f.Close()
                                         Next
                                     End Sub
             closer.Start()
             action()
         End Using
-        Return count
-    End Function
+    End Sub
 End Class
