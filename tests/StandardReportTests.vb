@@ -24,16 +24,17 @@ Public Class StandardReportTests
         Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", Path.Combine(Path.GetTempPath(), "p001b-printer"))
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
         ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
-        If Not started Then
+        ' The program's own start (MyApplication_Startup), without the splash: again when another
+        ' test has removed the shared data folder, its last step for each test.
+        If Not started OrElse Not IO.File.Exists(mGlob.CurrentPath("ARKInfo.src", True)) Then
             started = True
-            ' The program's own start (MyApplication_Startup), without the splash.
             Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
             Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
             Assert.True(StartupHelpers.CheckRequiredDlls())
             StartupHelpers.CheckMDAC()
-            StartupHelpers.Initialize()
-            DatabaseHelper.TreeLastRefreshed = DateAdd(DateInterval.Day, -1, Now)
         End If
+        StartupHelpers.Initialize()
+        DatabaseHelper.TreeLastRefreshed = DateAdd(DateInterval.Day, -1, Now)
         AnswerDialogs()
         If Not Main.Visible Then Main.Show()
     End Sub
@@ -47,11 +48,22 @@ Public Class StandardReportTests
         Next
         Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", networkFile)
         ADConnectionManager.EnumerationMode = enumerationMode
-        ' Saved filters and views would narrow the next test's report.
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & mGlob.CurrentPath("ARKInfo.src", True))
+        ' Saved filters and views would narrow the next test's report, a stored collection skip its hosts dialog.
+        Run("ARKInfo.src", "DELETE FROM tblFilter; DELETE FROM tblCustomView")
+        Run("ArkDom.ark", "DELETE FROM tblStatus")
+        Run("ARKResource.ark", "DELETE FROM tblStatus")
+    End Sub
+
+    Private Shared Sub Run(ByVal store As String, ByVal sql As String)
+        If Not IO.File.Exists(mGlob.CurrentPath(store, True)) Then Return
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & mGlob.CurrentPath(store, True))
             cn.Open()
-            Using cmd As New Mono.Data.Sqlite.SqliteCommand("DELETE FROM tblFilter; DELETE FROM tblCustomView", cn)
-                cmd.ExecuteNonQuery()
+            Using cmd As New Mono.Data.Sqlite.SqliteCommand(sql, cn)
+                Try
+                    cmd.ExecuteNonQuery()
+                Catch ex As Mono.Data.Sqlite.SqliteException
+                    ' A store this test did not fill holds nothing to clear.
+                End Try
             End Using
         End Using
     End Sub
@@ -154,6 +166,28 @@ Public Class StandardReportTests
     End Sub
 
     <Fact>
+    Public Sub DomainsReport_SelectedServers_ReportsOnlyThoseServers()
+        Main.MnuNewDomains_Click(Main.MnuNewDomains, EventArgs.Empty)
+        Dim report As DomainsForm = Main.MdiChildren.OfType(Of DomainsForm)().Last()
+        hostsAnswer = Sub(f)
+                          Dim hosts As frmSelectHosts = CType(f, frmSelectHosts)
+                          hosts.optSelected.Checked = True
+                          ' Select...: the computers of CORP, FS01 ticked by a click.
+                          WhenShown(Function(c) c.Name = "frmChooseComputers",
+                                    Sub(c)
+                                        ClickNode(CType(c, ChooseComputersForm).tvwEnterprise.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "FS01"))
+                                        Find(Of Button)(c, "cbnOK").PerformClick()
+                                    End Sub)
+                          hosts.cmdSelect.PerformClick()
+                          Assert.Equal({"FS01"}, hosts.lstFavourites.Items.Cast(Of String)().ToArray())
+                          f.AcceptButton.PerformClick()
+                      End Sub
+        ClickNode(report.tvwEnterprise.Nodes(0).Nodes("CORP"))
+
+        Assert.Equal({"\\FS01"}, Column(report.Grd1, "Host Name").Distinct().ToArray())
+    End Sub
+
+    <Fact>
     Public Sub ResourcesReport_ShowsTheSharesOfTheClickedHost()
         Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
         Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
@@ -165,6 +199,7 @@ Public Class StandardReportTests
         Assert.Equal(0, report.Grd1.ColumnCount)
 
         ClickNode(domain.Nodes("FS01"))
+        Assert.Equal("Shares and Resources - Shares (FS01)", report.Text)
         Assert.Equal({"Finance", "Home$", "Public"}, Column(report.Grd1, "Share Name").Distinct().OrderBy(Function(s) s).ToArray())
         Assert.Contains("Finance department", Column(report.Grd1, "Comment"))
     End Sub
