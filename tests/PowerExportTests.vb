@@ -6,14 +6,17 @@ Imports NTFSAuditorCommon
 Imports ReportScheduling
 
 Public Class PowerExportTests
+    Implements IDisposable
     Private Shared started As Boolean
+    Private Shared ReadOnly tasksFile As String = Path.Combine(Path.GetTempPath(), "p001c-tasks-" & Guid.NewGuid().ToString("N") & ".xml")
+    Private ReadOnly previousTasksFile As String = Environment.GetEnvironmentVariable("SECURITY_TASKS_FILE")
     Private ReadOnly taskName As String = "p001c " & Guid.NewGuid().ToString("N").Substring(0, 6)
     Private Shared ReadOnly messages As New List(Of String)
 
     Public Sub New()
+        Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", tasksFile)
         If started Then Return
         started = True
-        Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", Path.Combine(Path.GetTempPath(), "p001c-tasks-" & Guid.NewGuid().ToString("N") & ".xml"))
         ' The program's own start (MyApplication_Startup), without the splash.
         Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
         Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
@@ -23,6 +26,16 @@ Public Class PowerExportTests
         Assert.True(StartupHelpers.CheckRequiredDlls())
         StartupHelpers.CheckMDAC()
         StartupHelpers.Initialize()
+    End Sub
+
+    ''' <summary>Other tests' message boxes are theirs again; their task scheduler file too.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If answerTimer IsNot Nothing Then answerTimer.Dispose()
+        answerTimer = Nothing
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            f.Close()
+        Next
+        Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", previousTasksFile)
     End Sub
 
     Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
