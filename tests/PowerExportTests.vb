@@ -7,7 +7,6 @@ Imports ReportScheduling
 
 Public Class PowerExportTests
     Implements IDisposable
-    Private Shared started As Boolean
     Private Shared ReadOnly tasksFile As String = Path.Combine(Path.GetTempPath(), "p001c-tasks-" & Guid.NewGuid().ToString("N") & ".xml")
     Private ReadOnly previousTasksFile As String = Environment.GetEnvironmentVariable("SECURITY_TASKS_FILE")
     Private ReadOnly taskName As String = "p001c " & Guid.NewGuid().ToString("N").Substring(0, 6)
@@ -15,8 +14,7 @@ Public Class PowerExportTests
 
     Public Sub New()
         Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", tasksFile)
-        If started Then Return
-        started = True
+        If StartupHelpers.GObj_DataHandler IsNot Nothing Then Return
         ' The program's own start (MyApplication_Startup), without the splash.
         Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
         Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
@@ -33,7 +31,7 @@ Public Class PowerExportTests
         If answerTimer IsNot Nothing Then answerTimer.Dispose()
         answerTimer = Nothing
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            f.Close()
+            If TypeOf f Is PowerExportForm OrElse TypeOf f Is ArchiveExportForm OrElse TypeOf f Is ScheduleForm Then f.Close()
         Next
         Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", previousTasksFile)
     End Sub
