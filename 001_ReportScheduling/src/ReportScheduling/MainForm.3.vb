@@ -159,7 +159,7 @@ Partial Friend Class MainForm
 
         ' Makes the progress bar a child of the status bar, so HandleResize places it relative to
         ' the status bar.
-        Call NTFSAuditorCommon.mGlob.SetParent(vssProgBar.Handle.ToInt32, SbrMain.Handle.ToInt32)
+        Call WindowsNetwork.User32.SetParent(vssProgBar.Handle.ToInt32, SbrMain.Handle.ToInt32)
 
         Call HidePbar()
         Call LoadReportTree()
