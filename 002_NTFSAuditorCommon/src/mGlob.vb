@@ -999,12 +999,12 @@ Public Module mGlob
             If Not String.IsNullOrEmpty(strInputtedDomainName) Then
                 ' When the domain name is empty or the lookup fails, the structure stays at
                 ' its default, so Nothing is returned and blnIsDNS keeps its incoming value.
-                iResult = DsGetDcName("", strInputtedDomainName, 0, "", DsGetDcFlags.DS_FLAGS_NONE, pBuf)
+                iResult = WindowsNetwork.Netapi32.DsGetDcName("", strInputtedDomainName, 0, "", DsGetDcFlags.DS_FLAGS_NONE, pBuf)
                 If iResult = 0 Then
                     ' PtrToStructure copies the strings into managed memory, which is why the
                     ' buffer can be freed right after.
                     d = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(pBuf, GetType(DomainControllerInfo)), DomainControllerInfo)
-                    NetApiBufferFree(pBuf)
+                    WindowsNetwork.Netapi32.NetApiBufferFree(pBuf)
                     If d.DomainControllerAddressType = DsAddressType.DS_INET_ADDRESS Then
                         blnIsDNS = True
                     Else

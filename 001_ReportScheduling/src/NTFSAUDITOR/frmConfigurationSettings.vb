@@ -486,7 +486,7 @@ Partial Public Class frmConfigurationSettings
                 If lstProfiles.SelectedItems.Count > 0 Then
                     If MessageBox.Show("Are you sure you want to remove the selected user profile(s)?", "Remove Profile", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
 
-                        StoredCredential.Delete(lstProfiles.SelectedItems(0).Text.ToString(), StoredCredentialType.NetPasswordLogon)
+                        StoredCredential.Delete(lstProfiles.SelectedItems(0).Text.ToString(), StoredCredentialType.Generic)
                         strProfileFilePath = Path.Combine(mGlob.CurrentPath("Settings", True), "ProfileDetails.xml")
                         RemoveProfileDetails(lstProfiles.SelectedItems(0).Text.ToString(), strProfileFilePath)
                         lstProfiles.SelectedItems(0).Remove()
