@@ -460,6 +460,7 @@ PROC_ERR:
         GObj_DataHandler.CheckDb("DomainList") ' Create DomainList DB
 		GObj_DataHandler.CheckDb("Enumerator") ' Create Enumerator DB
 		GObj_DataHandler.CheckDb("Power Search") ' Create Query DB
+		GObj_DataHandler.CheckDb("Archive") ' Archive history (Archive.src): kept when it exists
 		If ADConnectionManager.BackEndDatabase = 1 Then
 			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				' Each SQL table name is bracketed, since the names are passed as text into the
