@@ -377,6 +377,7 @@ Namespace ADODB
 
         Friend Sub SetValue(ByVal k As Integer, ByVal value As Object)
             CheckCurrent()
+            CheckWritable() ' as ADO: a field of a read-only recordset refuses the value when it is set
             If _editMode = 0 Then
                 _edit = CType(_rows(_pos).Clone(), Object())
                 ReDim _dirty(Names.Count - 1)
