@@ -39,7 +39,8 @@ Public Class frmProgressDialog
         RaiseEvent OnCancelClicked()
     End Sub
 
-    Private Sub frmProgressDialog_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    ' Shown as well: without a window manager (Xvfb) a form is never activated; bAlreadyActivated keeps it to one run.
+    Private Sub frmProgressDialog_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated, MyBase.Shown
 
         If Not bAlreadyActivated Then
             If Not gProcessingInfo Is Nothing Then

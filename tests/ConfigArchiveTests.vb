@@ -1,0 +1,202 @@
+' Tests of part 001's Configuration Settings and Archive Manager > Compare, driven as a user would:
+' the dialogs' controls set and their buttons clicked, while the program's modal dialogs wait.
+Imports System.Windows.Forms
+Imports Mono.Data.Sqlite
+Imports NTFSAuditorCommon
+Imports NTFSAuditorManager
+Imports ReportScheduling
+Imports NTFSAUDITOR
+
+Public Class ConfigArchiveTests
+    Implements IDisposable
+
+    Private ReadOnly unique As String = "p001e-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), unique)
+    Private ReadOnly settingsFile As String = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
+    Private ReadOnly savedSettings As String
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        Directory.CreateDirectory(mGlob.CurrentPath("Settings", True)) ' as the program's start makes it
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        If System.IO.File.Exists(settingsFile) Then savedSettings = System.IO.File.ReadAllText(settingsFile)
+        ' The archive history store, as the program's start makes it.
+        Dim handler As New DataHandler With {.GStr_Path = mGlob.CurrentPath("", True)}
+        handler.CheckDb("Archive")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Execute("DELETE FROM tblArchiveHistory WHERE [Archive Name] = @p", unique)
+        If savedSettings IsNot Nothing Then System.IO.File.WriteAllText(settingsFile, savedSettings) Else System.IO.File.Delete(settingsFile)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            f.Close()
+        Next
+        Directory.Delete(folder, True)
+    End Sub
+
+    Private Shared Sub Execute(ByVal sql As String, ParamArray values() As Object)
+        Using cn As New SqliteConnection("Data Source=" & mGlob.CurrentPath("Archive.src", True).Replace("\", "/"))
+            cn.Open()
+            Using cmd As New SqliteCommand(sql, cn)
+                For i = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & If(i = 0, "", CStr(i)), values(i))
+                Next
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>An archive as the scheduled archive task leaves it: the report's CSV in a time-stamped folder, a row in tblArchiveHistory.</summary>
+    Private Function MakeArchive(ByVal stamp As String, ByVal publicPermission As String) As String
+        Dim archiveFolder As String = Path.Combine(folder, stamp)
+        Directory.CreateDirectory(archiveFolder)
+        System.IO.File.WriteAllLines(Path.Combine(archiveFolder, "CORP-Domains-Shares.csv"), {
+            """Host Name"",""Share Name"",""Path"",""User Name"",""Security"",""Maximum Uses"",""Comment""",
+            """\\FS01"",""Finance"",""D:\Shares\Finance"",""CORP\Finance"",""Change"",""25"",""Finance department""",
+            """\\FS01"",""Public"",""D:\Shares\Public"",""BUILTIN\Administrators"",""Full Control"",""Unlimited"",""Everyone may read""",
+            """\\FS01"",""Public"",""D:\Shares\Public"",""Everyone"",""" & publicPermission & """,""Unlimited"",""Everyone may read"""})
+        Execute("INSERT INTO tblArchiveHistory ([Archive Name], ServerReportName, ExportPath, ReportName, ReportCategory, [Exported Date], [Source Name]) VALUES (@p, 'CORP-Domains-Shares', @p1, 'Domains-Shares', 'Domain reports', @p2, 'CORP')",
+                unique, archiveFolder, "Tuesday, 15 December 2026  " & stamp.Substring(11))
+        Return archiveFolder
+    End Function
+
+    ' Acts on the first shown form that fits, from a timer, while the program's modal dialog waits.
+    Private Shared Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal action As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim f As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(o) o.Visible AndAlso fits(o))
+                                   If f IsNot Nothing Then
+                                       timer.Stop()
+                                       action(f)
+                                   End If
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>Closes the next message box and keeps its text.</summary>
+    Private Shared Sub CloseMessageBox(ByVal shown As List(Of String))
+        WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
+                  Sub(f)
+                      ' Mono's message box draws its text; the form keeps it in a field.
+                      shown.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)))
+                      f.Close()
+                  End Sub)
+    End Sub
+
+    Private Function ArchiveNode(ByVal tree As TreeView) As TreeNode
+        Return tree.Nodes(0).Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = unique)
+    End Function
+
+
+    ''' <summary>Archive Manager > Compare, "By Date": reference archive, compared archive, show results, Finish.</summary>
+    <Fact>
+    Public Sub ComparisonOfTwoArchives_ShowsTheOneChangedRow()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        MakeArchive("2026-12-15 00.21.04", "Change")
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.CancelButton.PerformClick() ' "Next >>"
+                      ' The archive clicked in the reference tree (its NodeMouseClick handler's call).
+                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
+                      wizard.FilesListView.Items(0).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
+                      wizard.ExcludedListView.Items(1).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick() ' "Finish"
+                  End Sub)
+        wizard.ShowDialog()
+
+        ' The result window is an MDI child of the program's main window.
+        Dim forms As Object = GetType(ReportScheduling.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim result As frmComparison = CType(forms.MainForm, Form).MdiChildren.OfType(Of frmComparison)().Single()
+        Dim rows As String() = result.ResultsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.FormattedValue)))).ToArray()
+        ' Only the Public share's Everyone row differs: it shows under Added records (first tab), from the compared archive.
+        Assert.Equal("Added records", result.CategoryTabControl.SelectedTab.Text)
+        Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may read"}, rows)
+    End Sub
+
+    <Fact>
+    Public Sub ComparisonWithNoReferenceArchiveSelected_SaysSo_AndStaysOnThatStep()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        Dim shown As New List(Of String), stepAfter As String = ""
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.CancelButton.PerformClick()
+                      CloseMessageBox(shown)
+                      wizard.CancelButton.PerformClick() ' Next with no archive ticked
+                      stepAfter = wizard.StatusLabel.Text
+                      wizard.Close()
+                  End Sub)
+        wizard.ShowDialog()
+        Assert.Equal("Step 2 of 5", stepAfter)
+        Assert.Contains("Please select a reference archive for comparison", Assert.Single(shown))
+    End Sub
+
+    ''' <summary>Tools > Configuration Settings: SQL Server (a wrong password first), e-mail, Active Directory; then read at the next start.</summary>
+    <Fact>
+    Public Sub ConfigurationSettings_AreSaved_AndReadBackAtTheNextStart()
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_LOGINS", "sa=Secret1")
+        Dim shown As New List(Of String), stillOpen As Boolean
+        Dim dlg As New frmConfigurationSettings With {.ToSelectNodeTag = frmConfigurationSettings.SQL_NODE}
+        WhenShown(Function(f) f Is dlg AndAlso dlg.Enabled,
+                  Sub(d)
+                      dlg.SqlRadio.Checked = True
+                      dlg.SqlServerNameTextBox.Text = "localhost"
+                      dlg.SqlAuthRadio.Checked = True
+                      dlg.SqlUserComboBox.Text = "sa"
+                      dlg.SqlPasswordTextBox.Text = "wrong"
+                      CloseMessageBox(shown)
+                      dlg.OkButton.PerformClick() ' refused by the server
+                      stillOpen = dlg.Visible AndAlso ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+                      dlg.SqlPasswordTextBox.Text = "Secret1"
+                      dlg.OkButton.PerformClick()
+                  End Sub)
+        dlg.ShowDialog()
+        Assert.True(stillOpen)
+        Assert.Contains("Login failed for user 'sa'", Assert.Single(shown))
+
+        dlg = New frmConfigurationSettings With {.ToSelectNodeTag = frmConfigurationSettings.EMAIL_NODE}
+        WhenShown(Function(f) f Is dlg AndAlso dlg.Enabled,
+                  Sub(d)
+                      dlg.trvSettings.SelectedNode = dlg.trvSettings.Nodes(0).Nodes(frmConfigurationSettings.ENUMERATION_NODE)
+                      dlg.AdRadio.Checked = True
+                      dlg.trvSettings.SelectedNode = dlg.trvSettings.Nodes(0).Nodes(frmConfigurationSettings.EMAIL_NODE)
+                      dlg.SmtpServerTextBox.Text = "mail.corp.example.local"
+                      dlg.FromAddressTextBox.Text = "auditor@corp.example.local"
+                      dlg.OkButton.PerformClick()
+                  End Sub)
+        dlg.ShowDialog()
+
+        ' The next start reads the settings file as the program's Startup does.
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+        Dim windows As Boolean = True, server As String = "", user As String = ""
+        Assert.Equal("SQL", StartupHelpers.FindDatabase(settingsFile, windows, server, user))
+        Assert.Equal({"localhost", "sa"}, {server, user})
+        Assert.False(windows)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        ADConnectionManager.SQLServerName = server : ADConnectionManager.SQLServerUserName = user
+        ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(user)
+        Assert.True(StartupHelpers.FindEnumMode(settingsFile, ADConnectionManager.EnumerationMode))
+        Assert.Equal(CInt(mGlob.ServerEnumeration.ActiveDirectory), ADConnectionManager.EnumerationMode)
+
+        dlg = New frmConfigurationSettings With {.ToSelectNodeTag = frmConfigurationSettings.SQL_NODE}
+        Dim seen As String = ""
+        WhenShown(Function(f) f Is dlg AndAlso dlg.Enabled,
+                  Sub(d)
+                      seen = String.Join("|", dlg.SqlRadio.Checked, dlg.SqlServerNameTextBox.Text, dlg.SqlUserComboBox.Text, dlg.SmtpServerTextBox.Text, dlg.FromAddressTextBox.Text)
+                      dlg.Close()
+                  End Sub)
+        dlg.ShowDialog()
+        Assert.Equal("True|localhost|sa|mail.corp.example.local|auditor@corp.example.local", seen)
+    End Sub
+
+End Class
