@@ -309,7 +309,9 @@ Public Module mGlob
     Public Declare Sub CoTaskMemFree Lib "ole32.dll" (ByVal hMem As Integer)
     Public Declare Function SHGetPathFromIDList Lib "shell32" (ByVal pidList As Integer, ByVal lpBuffer As String) As Integer
 
-    Public Declare Function LockWindowUpdate Lib "user32" (ByVal hwndLock As Int32) As Int32
+    Public Function LockWindowUpdate(ByVal hwndLock As Int32) As Int32
+        Return WindowsNetwork.User32.LockWindowUpdate(hwndLock)
+    End Function
     Public Declare Function SetParent Lib "user32" (ByVal hWndChild As Int32, ByVal hWndNewParent As Int32) As Int32
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Int32, ByVal wMsg As Int32, ByVal wParam As Int32, <MarshalAs(UnmanagedType.AnsiBStr)> ByRef lParam As String) As Int32
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Int32, ByVal wMsg As Int32, ByVal wParam As Int32, ByRef lParam As Int64) As Int32
@@ -384,13 +386,6 @@ Public Module mGlob
         <MarshalAs(UnmanagedType.LPWStr)> Public ClientSiteName As String
     End Structure
 
-    <DllImport("Netapi32.dll", CharSet:=CharSet.Unicode)> _
-    Private Function DsGetDcName(ByVal ComputerName As String, ByVal DomainName As String, ByVal DomainGuid As Integer, ByVal SiteName As String, ByVal Flags As DsGetDcFlags, ByRef pDOMAIN_CONTROLLER_INFO As IntPtr) As Integer
-    End Function
-
-    <DllImport("Netapi32.dll")> _
-    Private Function NetApiBufferFree(ByVal pDOMAIN_CONTROLLER_INFO As IntPtr) As Integer
-    End Function
 #End Region
 
     Public Property StopMerge() As Boolean
@@ -2297,14 +2292,14 @@ ErrHandler:
         ri.ulFlags = BIF_RETURNONLYFSDIRS
         ' The result is a PIDL, or 0 when the user cancels; in that case an empty string is
         ' returned.
-        ID = SHBrowseForFolder(ri)
+        ID = WindowsNetwork.Shell32.SHBrowseForFolder(ri)
 
         If ID Then
             ' The buffer is MAX_PATH characters of Chr(0). The path is cut at the first
             ' Chr(0), and the PIDL is freed before returning.
             Str = New String(Chr(0), MAX_PATH)
-            SHGetPathFromIDList(ID, Str)
-            CoTaskMemFree(ID)
+            WindowsNetwork.Shell32.SHGetPathFromIDList(ID, Str)
+            WindowsNetwork.Shell32.CoTaskMemFree(ID)
             Lx = InStr(Str, Chr(0))
 
             If Lx Then
