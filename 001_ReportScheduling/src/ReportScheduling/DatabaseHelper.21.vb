@@ -182,13 +182,13 @@ Partial Module DatabaseHelper
         Dim objDbConnection As Object = Nothing
         Try
             objDbConnection = CreateObject("ADODB.Connection")
-            ' Mode 1 uses a SQL login against strServerName, and mode 0 uses integrated security
-            ' against ADConnectionManager.SQLServerName. Any other mode leaves the connection
+            ' Mode 1 uses a SQL login and mode 0 integrated security, both against strServerName
+            ' (the server typed in the dialog). Any other mode leaves the connection
             ' string unset, so Open fails and False is returned.
             If iAuthMode = 1 Then
                 objDbConnection.ConnectionString = "Provider=sqloledb;Data Source=" & strServerName & ";Initial Catalog=Master;User ID=" & strUserName & ";Password=" & strPassword
             ElseIf iAuthMode = 0 Then
-                objDbConnection.ConnectionString = "Provider=sqloledb;Data Source=" & ADConnectionManager.SQLServerName & ";Initial Catalog=Master;Integrated Security=SSPI"
+                objDbConnection.ConnectionString = "Provider=sqloledb;Data Source=" & strServerName & ";Initial Catalog=Master;Integrated Security=SSPI"
             End If
             objDbConnection.open()
             blnFlag = True
