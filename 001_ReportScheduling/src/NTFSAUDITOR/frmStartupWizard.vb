@@ -1189,6 +1189,7 @@ Public Class frmStartupWizard
                 strPassword = Me.SqlPasswordTextBox.Text.Trim()
                 If WindowsAuthRadioButton.Checked Then
                     ADConnectionManager.CurrentAuthMode = 0
+                    bIsNTAuth = True
                 Else
                     ADConnectionManager.CurrentAuthMode = 1
                 End If
@@ -1242,6 +1243,7 @@ Public Class frmStartupWizard
                 strPassword = Me.SqlPasswordTextBox.Text.Trim()
                 If WindowsAuthRadioButton.Checked Then
                     ADConnectionManager.CurrentAuthMode = 0
+                    bIsNTAuth = True
                 Else
                     ADConnectionManager.CurrentAuthMode = 1
                 End If
