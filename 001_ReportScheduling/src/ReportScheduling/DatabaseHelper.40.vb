@@ -6,18 +6,18 @@ Namespace ReportScheduling
 ''' </summary>
 Partial Module DatabaseHelper
     ''' <summary>
-    ''' First row of a parameterised query on a report database: the named fields' values
-    ''' (DBNull as Nothing), or Nothing when there is no row or the store cannot be read.
+    ''' Runs a parameterised query on a report database of the active back end and hands its
+    ''' recordset to read; False when the store cannot be opened or the query or the read fails
+    ''' (logged under procedureName).
     ''' </summary>
-    Private Function ReadReportRow(ByVal strDB As String, ByVal strSQL As String, ByVal fields() As String, ByVal ParamArray values() As String) As Object()
+    Private Function QueryReportDb(ByVal strDB As String, ByVal strSQL As String, ByVal values() As String, ByVal procedureName As String, ByVal read As Action(Of Object)) As Boolean
         Dim cn As Object = Nothing
-        Dim rs As Object = Nothing
         Try
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
-                If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, strDB) Then Return Nothing
+                If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, strDB) Then Return False
             Else
-                If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, strDB) Then Return Nothing
+                If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, strDB) Then Return False
             End If
             Dim cmd As Object = CreateObject("ADODB.Command")
             cmd.ActiveConnection = cn
@@ -25,17 +25,11 @@ Partial Module DatabaseHelper
             For i As Integer = 0 To values.Length - 1
                 cmd.Parameters.Append(cmd.CreateParameter("p" & i, 200, 1, 4000, values(i)))
             Next
-            rs = cmd.Execute()
-            If rs Is Nothing OrElse rs.EOF Then Return Nothing
-            Dim result(fields.Length - 1) As Object
-            For i As Integer = 0 To fields.Length - 1
-                Dim v As Object = rs(fields(i)).Value
-                result(i) = If(IsDBNull(v), Nothing, v)
-            Next
-            Return result
+            read(cmd.Execute())
+            Return True
         Catch ex As Exception
-            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "ReadReportRow")
-            Return Nothing
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", procedureName)
+            Return False
         Finally
             If cn IsNot Nothing Then
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
@@ -45,6 +39,25 @@ Partial Module DatabaseHelper
                 End If
             End If
         End Try
+    End Function
+
+    ''' <summary>
+    ''' First row of a parameterised query on a report database: the named fields' values
+    ''' (DBNull as Nothing), or Nothing when there is no row or the store cannot be read.
+    ''' </summary>
+    Private Function ReadReportRow(ByVal strDB As String, ByVal strSQL As String, ByVal fields() As String, ByVal ParamArray values() As String) As Object()
+        Dim result() As Object = Nothing
+        Dim read As Boolean = QueryReportDb(strDB, strSQL, values, "ReadReportRow",
+            Sub(rs As Object)
+                If rs Is Nothing OrElse rs.EOF Then Return
+                Dim row(fields.Length - 1) As Object
+                For i As Integer = 0 To fields.Length - 1
+                    Dim v As Object = rs(fields(i)).Value
+                    row(i) = If(IsDBNull(v), Nothing, v)
+                Next
+                result = row
+            End Sub)
+        Return If(read, result, Nothing)
     End Function
 
     ''' <summary>Table name as the back end stores it: bare on Access, prefixed on SQL Server.</summary>

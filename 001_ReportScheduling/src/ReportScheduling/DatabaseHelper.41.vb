@@ -7,37 +7,13 @@ Partial Module DatabaseHelper
     ''' <summary>One column of every row a query returns from a Power Search / report database.</summary>
     Friend Function ReadReportColumn(ByVal strDB As String, ByVal strSQL As String, ByVal strField As String, ByVal ParamArray values() As String) As List(Of String)
         Dim result As New List(Of String)
-        Dim cn As Object = Nothing
-        Dim rs As Object = Nothing
-        Try
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                cn = CreateObject("ADODB.Connection")
-                If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, strDB) Then Return result
-            Else
-                If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, strDB) Then Return result
-            End If
-            Dim cmd As Object = CreateObject("ADODB.Command")
-            cmd.ActiveConnection = cn
-            cmd.CommandText = strSQL
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.Append(cmd.CreateParameter("p" & i, 200, 1, 4000, values(i)))
-            Next
-            rs = cmd.Execute()
-            While rs IsNot Nothing AndAlso Not rs.EOF
-                result.Add(CStr(rs(strField).Value & ""))
-                rs.MoveNext()
-            End While
-        Catch ex As Exception
-            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "ReadReportColumn")
-        Finally
-            If cn IsNot Nothing Then
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    NTFSAuditorCommon.mGlob.CloseConnection(cn)
-                Else
-                    NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
-                End If
-            End If
-        End Try
+        QueryReportDb(strDB, strSQL, values, "ReadReportColumn",
+            Sub(rs As Object)
+                While rs IsNot Nothing AndAlso Not rs.EOF
+                    result.Add(CStr(rs(strField).Value & ""))
+                    rs.MoveNext()
+                End While
+            End Sub)
         Return result
     End Function
 
