@@ -380,32 +380,16 @@ Public Class DirectoryEntry
 
     ''' <summary>An entry's properties by name (any case); a missing one is empty.</summary>
     Public Class PropertyCollection
-        Private ReadOnly _values As Dictionary(Of String, Object())
+        Inherits ResultPropertyCollection
 
         Friend Sub New(ByVal values As Dictionary(Of String, Object()))
-            _values = values
+            MyBase.New(values)
         End Sub
 
-        Default Public ReadOnly Property Item(ByVal propertyName As String) As PropertyValueCollection
+        Default Public Shadows ReadOnly Property Item(ByVal propertyName As String) As PropertyValueCollection
             Get
                 Dim v As Object() = Nothing
                 Return New PropertyValueCollection(If(_values.TryGetValue(propertyName, v), v, New Object() {}))
-            End Get
-        End Property
-
-        Public ReadOnly Property PropertyNames As ICollection
-            Get
-                Return _values.Keys.ToList()
-            End Get
-        End Property
-
-        Public Function Contains(ByVal propertyName As String) As Boolean
-            Return _values.ContainsKey(propertyName)
-        End Function
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _values.Count
             End Get
         End Property
     End Class
@@ -550,7 +534,7 @@ End Class
 
 ''' <summary>A result's properties by name (any case); a missing one is empty.</summary>
 Public Class ResultPropertyCollection
-    Private ReadOnly _values As Dictionary(Of String, Object())
+    Protected ReadOnly _values As Dictionary(Of String, Object())
 
     Friend Sub New(ByVal values As Dictionary(Of String, Object()))
         _values = values
