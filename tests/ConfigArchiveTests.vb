@@ -15,6 +15,12 @@ Public Class ConfigArchiveTests
     Private ReadOnly settingsFile As String = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
     Private ReadOnly savedSettings As String
 
+    Shared Sub New()
+        ' The class's own data folder, before any path is read: a settings file left in the machine's
+        ' folder by other runs (without the EnumMode column) cannot be updated by the dialog.
+        Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(Path.GetTempPath(), "p001e-data-" & Guid.NewGuid().ToString("N")))
+    End Sub
+
     Public Sub New()
         Directory.CreateDirectory(folder)
         Directory.CreateDirectory(mGlob.CurrentPath("Settings", True)) ' as the program's start makes it
@@ -140,7 +146,7 @@ Public Class ConfigArchiveTests
     End Sub
 
     ''' <summary>Tools > Configuration Settings: SQL Server (a wrong password first), e-mail, Active Directory; then read at the next start.</summary>
-    <Fact(Skip:="Fails in the merged build (the database setting reads back MDB); open for the next session")>
+    <Fact>
     Public Sub ConfigurationSettings_AreSaved_AndReadBackAtTheNextStart()
         Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
         Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_LOGINS", "sa=Secret1")
