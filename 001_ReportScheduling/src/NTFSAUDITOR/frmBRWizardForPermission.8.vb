@@ -192,7 +192,7 @@ ErrHandler:
     End Sub
 
     Private Sub OnLoadDomainAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportButton.Click
-        Dim frmUserDomainLoad As New frmAccLoadDlg
+        Dim frmUserDomainLoad As New NTFSAuditorDomainScanner.frmAccLoadDlg
 
         Dim result As DialogResult
 

@@ -95,7 +95,7 @@ Partial Public Class frmPowerSearchWizard
     ''' dialog returns OK.
     ''' </summary>
     Private Sub BrowseAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SearchButton.Click
-        Dim frmAccount As New frmAccLoadDlg()
+        Dim frmAccount As New NTFSAuditorDomainScanner.frmAccLoadDlg()
 
         Dim ret As DialogResult
 

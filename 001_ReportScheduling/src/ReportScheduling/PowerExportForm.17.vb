@@ -243,7 +243,7 @@ Partial Friend Class PowerExportForm
     End Function
 
     Private Sub cmdBrowse_Click_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
-        Dim objAccLoadDlg As New frmAccLoadDlg
+        Dim objAccLoadDlg As New NTFSAuditorDomainScanner.frmAccLoadDlg
         Dim frmAccLoadDlg_DialogResult As DialogResult = New DialogResult
         Try
             frmAccLoadDlg_DialogResult = objAccLoadDlg.ShowDialog()

@@ -213,8 +213,9 @@ Namespace NTFSAuditorDomainScanner
 
         ''' <summary>
         ''' This chooses how to list the domain's computers from
-        ''' ADConnectionManager.EnumerationMode. LDAP goes to PopulateDomainComputers, NET_ENUM uses
-        ''' stored credentials, and any other mode uses default enumeration.
+        ''' ADConnectionManager.EnumerationMode. The browser service's list (tblServers) goes to
+        ''' PopulateDomainComputers, Active Directory uses stored credentials, and any other mode
+        ''' uses default enumeration.
         ''' </summary>
         Public Sub FillTreeWithComputersEXForShares(ByRef ATTreeView As TreeView, _
                                                     ByRef ANodeDomain As TreeNode, _
@@ -229,11 +230,11 @@ Namespace NTFSAuditorDomainScanner
             DomainScanFunctions.LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32())
             mGlob.Processing = True
 
-            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
 
                 PopulateDomainComputers(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
 
-            ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
+            ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 'To enumerate with user given credential.
 
                 Dim strDomainName As String = String.Empty
