@@ -135,7 +135,8 @@ Namespace Pelvera.Office.Application.UI
                         failure = ex
                     Finally
                         window.Finished = True
-                        window.Close()
+                        ' Ends the modal loop (Mono leaves a dialog opened over another modal one open on Close here).
+                        window.DialogResult = DialogResult.OK
                     End Try
                 End Sub
             Try
