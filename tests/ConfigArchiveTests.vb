@@ -19,6 +19,7 @@ Public Class ConfigArchiveTests
         ' The class's own data folder, before any path is read: a settings file left in the machine's
         ' folder by other runs (without the EnumMode column) cannot be updated by the dialog.
         Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(Path.GetTempPath(), "p001e-data-" & Guid.NewGuid().ToString("N")))
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Path.GetTempPath(), "p001e-profile-" & Guid.NewGuid().ToString("N"))) ' stored credentials
     End Sub
 
     Public Sub New()
@@ -205,4 +206,35 @@ Public Class ConfigArchiveTests
         Assert.Equal("True|localhost|sa|mail.corp.example.local|auditor@corp.example.local", seen)
     End Sub
 
+    ''' <summary>Configuration Settings > User Connection Profiles > Add (frmNewUserProfile): listed with its description, also at the next opening.</summary>
+    <Fact>
+    Public Sub UserConnectionProfile_Added_IsListedWithItsDescription()
+        Dim dlg As New frmConfigurationSettings
+        WhenShown(Function(f) f Is dlg AndAlso dlg.Enabled,
+                  Sub(d)
+                      WhenShown(Function(f) TypeOf f Is frmNewUserProfile,
+                                Sub(f)
+                                    Dim profile As frmNewUserProfile = CType(f, frmNewUserProfile)
+                                    profile.txtUserName.Text = "CORP\auditor"
+                                    profile.txtPassword.Text = "P@ssw0rd" : profile.txtConfirmPassword.Text = "P@ssw0rd"
+                                    profile.txtDescription.Text = "Audit account"
+                                    profile.cmdOK.PerformClick()
+                                End Sub)
+                      ' Selecting the node reloads the list through the status window, over this modal dialog.
+                      dlg.trvSettings.SelectedNode = dlg.trvSettings.Nodes(0).Nodes(frmConfigurationSettings.PROFILE_NODE)
+                      dlg.AddProfileButton.PerformClick()
+                      dlg.Close()
+                  End Sub)
+        dlg.ShowDialog()
+
+        dlg = New frmConfigurationSettings With {.ToSelectNodeTag = frmConfigurationSettings.PROFILE_NODE}
+        Dim listed As String() = Nothing
+        WhenShown(Function(f) f Is dlg AndAlso dlg.Enabled,
+                  Sub(d)
+                      listed = dlg.lstProfiles.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "|" & i.SubItems(1).Text).ToArray()
+                      dlg.Close()
+                  End Sub)
+        dlg.ShowDialog()
+        Assert.Contains("CORP\auditor|Audit account", listed)
+    End Sub
 End Class
