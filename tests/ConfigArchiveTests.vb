@@ -1,4 +1,4 @@
-' Tests of part 001's Configuration Settings and Archive Manager > Compare, driven as a user would:
+' Tests of part 001's Configuration Settings, the wizards' account picker and Archive Manager > Compare, driven as a user would:
 ' the dialogs' controls set and their buttons clicked, while the program's modal dialogs wait.
 Imports System.Windows.Forms
 Imports Mono.Data.Sqlite
@@ -236,5 +236,30 @@ Public Class ConfigArchiveTests
                   End Sub)
         dlg.ShowDialog()
         Assert.Contains("CORP\auditor|Audit account", listed)
+    End Sub
+
+    ''' <summary>The account picker 001's wizards open (004's frmAccLoadDlg), browser service: a domain lists its computers, a controller its accounts.</summary>
+    <Fact>
+    Public Sub AccountPicker_ListsADomainsComputers_AndAControllersAccounts()
+        ' The program's start, as far as the picker's stores need it.
+        Assert.True(StartupHelpers.CheckRequiredDlls())
+        StartupHelpers.CheckMDAC()
+        StartupHelpers.Initialize()
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+        Dim groups As String = "", accounts As New List(Of String)
+        Dim dlg As New NTFSAuditorDomainScanner.frmAccLoadDlg
+        WhenShown(Function(f) f Is dlg,
+                  Sub(d)
+                      Dim corp As TreeNode = dlg.tvwUserListServers.Nodes("Slash").Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "CORP")
+                      corp.Expand()
+                      groups = String.Join("|", corp.Nodes.Cast(Of TreeNode)().Select(Function(g) g.Text & ":" & String.Join(",", g.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))))
+                      Dim dc As TreeNode = corp.Nodes("DC").Nodes(0)
+                      dc.Expand()
+                      accounts.AddRange(dc.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
+                      dlg.Close()
+                  End Sub)
+        dlg.ShowDialog()
+        Assert.Equal("Domain Controllers:DC01|Servers/Workstations:FS01,WS01", groups)
+        Assert.Contains("CORP\alice", accounts)
     End Sub
 End Class
