@@ -11,11 +11,16 @@ Public Class PowerExportTests
     Private ReadOnly previousTasksFile As String = Environment.GetEnvironmentVariable("SECURITY_TASKS_FILE")
     Private ReadOnly taskName As String = "p001c " & Guid.NewGuid().ToString("N").Substring(0, 6)
     Private Shared ReadOnly messages As New List(Of String)
+    Private Shared started As Boolean
 
     Public Sub New()
         Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", tasksFile)
-        If StartupHelpers.GObj_DataHandler IsNot Nothing Then Return
-        ' The program's own start (MyApplication_Startup), without the splash.
+        If started Then Return
+        started = True
+        If Environment.GetEnvironmentVariable("SECURITY_COMMON_APPDATA") Is Nothing Then
+            Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(Path.GetTempPath(), "p001c-" & Guid.NewGuid().ToString("N")))
+        End If
+        ' The program's own start (MyApplication_Startup), without the splash, once for the class.
         Directory.CreateDirectory(mGlob.CurrentPath("Export", True))
         Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
         Dim settings As String = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
@@ -26,13 +31,14 @@ Public Class PowerExportTests
         StartupHelpers.Initialize()
     End Sub
 
-    ''' <summary>Other tests' message boxes are theirs again; their task scheduler file too.</summary>
+    ''' <summary>The forms left open closed (Yes to their question); other tests' message boxes are theirs again, their task scheduler file too.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        If answerTimer IsNot Nothing Then answerTimer.Dispose()
-        answerTimer = Nothing
+        AnswerMessageBoxes("Yes")
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
             If TypeOf f Is PowerExportForm OrElse TypeOf f Is ArchiveExportForm OrElse TypeOf f Is ScheduleForm Then f.Close()
         Next
+        answerTimer.Dispose()
+        answerTimer = Nothing
         Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", previousTasksFile)
     End Sub
 
@@ -135,7 +141,7 @@ Public Class PowerExportTests
         nextButton.PerformClick()
     End Sub
 
-    <Fact(Skip:="Hangs in the merged build (a modal window of the export wizard is left open); open for the next session")>
+    <Fact>
     Public Sub PowerExport_SavedAsTask_IsListedInScheduledTasks_EditedAndDeleted()
         AnswerMessageBoxes("Yes")
         Dim wizard = OpenPowerExport()
@@ -176,7 +182,7 @@ Public Class PowerExportTests
         Assert.False(scheduler.TaskExists(taskName))
     End Sub
 
-    <Fact(Skip:="Hangs in the merged build (a modal window of the archive wizard is left open); open for the next session")>
+    <Fact>
     Public Sub ArchiveExport_SavedAsArchiveTask_IsListedInScheduledTasks()
         AnswerMessageBoxes("Yes")
         ' Archive Manager > Standard reports, as MainForm opens it.
@@ -216,7 +222,7 @@ Public Class PowerExportTests
         End Using
     End Sub
 
-    <Fact(Skip:="Hangs in the merged build (a modal window of the export wizard is left open); open for the next session")>
+    <Fact>
     Public Sub DomainReport_WithNoDomainChosen_StaysOnItsStep()
         AnswerMessageBoxes("OK")
         Dim wizard = OpenPowerExport()
@@ -228,7 +234,7 @@ Public Class PowerExportTests
         wizard.Dispose()
     End Sub
 
-    <Fact(Skip:="Hangs in the merged build (a modal window of the export wizard is left open); open for the next session")>
+    <Fact>
     Public Sub TaskName_ThatTheSchedulerHasAlready_IsRefused()
         AnswerMessageBoxes("OK")
         Dim scheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
