@@ -84,8 +84,8 @@ On Error Resume Next
                     _scheduleInfo.m_varvnInterval = UDMonthDay.Value
                 Else
                     _scheduleInfo.m_lScheduleType = 3
-                    _scheduleInfo.m_lRunWeek = cboday.SelectedIndex
-                    _scheduleInfo.m_lWeekDays = WeekComboBox.SelectedIndex
+                    _scheduleInfo.m_lRunWeek = WeekComboBox.SelectedIndex
+                    _scheduleInfo.m_lWeekDays = cboday.SelectedIndex
                 End If
             Case "Once"
                 _scheduleInfo.m_lScheduleType = 4

@@ -173,6 +173,8 @@ Partial Friend Class PowerExportForm
 				varTaskTrigger.GetRepeatTask(varRepeatCnt, varRepeatDur, vntEndDate)
 				taskInfo.m_varRepeatCnt = CInt(varRepeatCnt)
 				taskInfo.m_varRepeatDur = CInt(varRepeatDur)
+				' The third value is the flag SaveTask gave SetRepeatTask (stop at the end of the duration).
+				taskInfo.m_lRepeatFlag = CInt(vntEndDate)
 				
 				' Repeating counts as on only when both count and duration are nonzero.
 				taskInfo.m_blnRepeat = ((taskInfo.m_varRepeatCnt <> 0) And (taskInfo.m_varRepeatDur <> 0))

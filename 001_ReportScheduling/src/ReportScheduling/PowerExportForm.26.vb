@@ -95,8 +95,8 @@ On Error Resume Next
                     _advancedTaskInfo.m_varvnInterval = UDMonthDay.Value
                 Else
                     _advancedTaskInfo.m_lScheduleType = 3
-                    _advancedTaskInfo.m_lRunWeek = cboday.SelectedIndex
-                    _advancedTaskInfo.m_lWeekDays = WeekComboBox.SelectedIndex
+                    _advancedTaskInfo.m_lRunWeek = WeekComboBox.SelectedIndex
+                    _advancedTaskInfo.m_lWeekDays = cboday.SelectedIndex
                 End If
             Case "Once"
                 _advancedTaskInfo.m_lScheduleType = 4
