@@ -630,7 +630,7 @@ Partial Class MainForm
 		Me.ARKHIVE.Tag = "ARKHIVE"
 		Me.ARKHIVE.Text = "Archive  Manager"
 		Me.ARKHIVE.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-		Me.ARKHIVE.Visible = False
+		Me.ARKHIVE.Visible = True
 		'
 		'ArchiveBuiltinReportsMenuItem
 		'
