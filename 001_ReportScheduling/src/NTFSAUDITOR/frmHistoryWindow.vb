@@ -97,6 +97,7 @@ Public Class frmHistoryWindow
         Dim LinkColumn As DataGridViewLinkColumn
         Try
             LinkColumn = New DataGridViewLinkColumn()
+            HistoryGrid.Columns.Add(LinkColumn) ' first: Mono's link column refuses its colours and text outside a grid
             With LinkColumn
                 .HeaderText = "List of reports"
                 .DataPropertyName = "reportlist"
@@ -110,7 +111,6 @@ Public Class frmHistoryWindow
                 .Tag = "BTR"
                 .Name = "BTR"
             End With
-            HistoryGrid.Columns.Add(LinkColumn)
         Catch ex As Exception
             'Write the error to log file
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "AddLinkColumn")
@@ -145,7 +145,7 @@ Public Class frmHistoryWindow
                 If e.ColumnIndex = HistoryGrid.Columns.Item("BTR").Index Then
                     ' The column names must match the query fields, since the cells are fetched by
                     ' name.
-                    LoadReports(HistoryGrid.Rows(e.RowIndex).Cells("ExportPath").Value, HistoryGrid.Rows(e.RowIndex).Cells("Archive Name").Value, HistoryGrid.Rows(e.RowIndex).Cells("Exported date").Value)
+                    LoadReports(HistoryGrid.Rows(e.RowIndex).Cells("ExportPath").Value, HistoryGrid.Rows(e.RowIndex).Cells("Archive Name").Value, HistoryGrid.Rows(e.RowIndex).Cells("Exported Date").Value)
                 ElseIf e.ColumnIndex = HistoryGrid.Columns.Item("BT").Index Then
                     Dim fparent As String = String.Empty
                     If HistoryGrid.RowCount > 0 Then
