@@ -65,7 +65,7 @@ Public Class frmHistoryWindow
             ' disk are left in place.
             ClearArchiveHistory()
             Dim item As New Object
-            For Each row As DataGridViewRow In HistoryGrid.Rows
+            For Each row As DataGridViewRow In HistoryGrid.Rows.Cast(Of DataGridViewRow)().ToList() ' a copy: Mono refuses removing from the collection it enumerates
                 HistoryGrid.Rows.Remove(row)
             Next
             HistoryGrid.Columns.Clear()
@@ -254,7 +254,7 @@ Public Class frmHistoryWindow
     Private Sub RefreshToolStripButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RefreshButton.Click
         Try
             ' Rows and columns are emptied so the reload does not add a second "BTR" link column.
-            For Each row As DataGridViewRow In HistoryGrid.Rows
+            For Each row As DataGridViewRow In HistoryGrid.Rows.Cast(Of DataGridViewRow)().ToList() ' a copy: Mono refuses removing from the collection it enumerates
                 HistoryGrid.Rows.Remove(row)
             Next
             HistoryGrid.Columns.Clear()
