@@ -127,7 +127,7 @@ Partial Public Class frmArchiveComparisonwizard
 
 
             'Setting export path
-            FilterTextBox.Text = mGlob.CurrentPath("Export", False)
+            FilterTextBox.Text = mGlob.CurrentPath("Export", True)
 
 
             ' Setting SelectedIndex on an empty combo box would throw, so the first archive is

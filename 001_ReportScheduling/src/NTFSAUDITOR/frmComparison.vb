@@ -1182,26 +1182,30 @@ Public Class frmComparison
         combinedresultable.Clear()
         ' Columns are taken from the Added table. Merge adds any extra columns from the other two
         ' tables, because its default schema action is to add missing columns.
-        LoadHeaders(Resultdataset.Tables(0), combinedresultable)
-        LoadEmptyRow(Resultdataset.Tables(0))
-        If Resultdataset.Tables(0).Rows.Count >= 1 Then
+        ' The engine makes only the tables that got rows, Modified first: each is found by its name.
+        For Each tableName As String In {"Added", "Deleted", "Modified"}
+            If Not Resultdataset.Tables.Contains(tableName) Then Resultdataset.Tables.Add(tableName)
+        Next
+        LoadHeaders(Resultdataset.Tables("Added"), combinedresultable)
+        LoadEmptyRow(Resultdataset.Tables("Added"))
+        If Resultdataset.Tables("Added").Rows.Count >= 1 Then
             ' Adding a single value fills only the first column, so the title rows leave the other
             ' columns empty.
             combinedresultable.Rows.Add("ADDED RECORDS")
             combinedresultable.Rows.Add("")
-            combinedresultable.Merge(Resultdataset.Tables(0))
+            combinedresultable.Merge(Resultdataset.Tables("Added"))
         End If
-        LoadEmptyRow(Resultdataset.Tables(1))
-        If Resultdataset.Tables(1).Rows.Count >= 1 Then
+        LoadEmptyRow(Resultdataset.Tables("Deleted"))
+        If Resultdataset.Tables("Deleted").Rows.Count >= 1 Then
             combinedresultable.Rows.Add("DELETED RECORDS")
             combinedresultable.Rows.Add("")
-            combinedresultable.Merge(Resultdataset.Tables(1))
+            combinedresultable.Merge(Resultdataset.Tables("Deleted"))
         End If
-        LoadEmptyRow(Resultdataset.Tables(2))
-        If Resultdataset.Tables(2).Rows.Count >= 1 Then
+        LoadEmptyRow(Resultdataset.Tables("Modified"))
+        If Resultdataset.Tables("Modified").Rows.Count >= 1 Then
             combinedresultable.Rows.Add("MODIFIED RECORDS")
             combinedresultable.Rows.Add("")
-            combinedresultable.Merge(Resultdataset.Tables(2))
+            combinedresultable.Merge(Resultdataset.Tables("Modified"))
         End If
         If combinedresultable.Rows.Count < 1 Then
             ' When all three tables are empty, the export holds just this one row instead of a
