@@ -140,6 +140,69 @@ Public Class ConfigArchiveTests
     End Sub
 
     ''' <summary>Tools > Configuration Settings: SQL Server (a wrong password first), e-mail, Active Directory; then read at the next start.</summary>
+    ''' <summary>Compare, "By Date", "Export compared results": an HTML file per report in a time-stamped folder of the chosen path, the added and the deleted row under their headings.</summary>
+    <Fact>
+    Public Sub ComparisonExported_WritesTheAddedAndDeletedRows()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        MakeArchive("2026-12-15 00.21.04", "Change")
+        Dim exportFolder As String = Path.Combine(folder, "Comparisons"), offered As String = ""
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      offered = wizard.FilterTextBox.Text
+                      wizard.CancelButton.PerformClick()
+                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
+                      wizard.FilesListView.Items(0).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
+                      wizard.ExcludedListView.Items(1).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.ByContentRadio.Checked = True
+                      wizard.FilterTextBox.Text = exportFolder
+                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick() ' "Finish"
+                  End Sub)
+        wizard.ShowDialog()
+
+        Assert.Equal(mGlob.CurrentPath("Export", True), offered)
+        Dim html As String = System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(exportFolder, "CORP-Domains-Shares.Html", SearchOption.AllDirectories)))
+        Assert.InRange(html.IndexOf("ADDED RECORDS"), 0, html.IndexOf("<td>Change</td>"))
+        Assert.InRange(html.IndexOf("DELETED RECORDS"), html.IndexOf("<td>Change</td>"), html.IndexOf("<td>Read</td>"))
+        Assert.DoesNotContain("MODIFIED RECORDS", html)
+    End Sub
+
+    ''' <summary>Archive Manager > History: an archive's link lists its reports; Remove History deletes the selected archive, Refresh shows the rest.</summary>
+    <Fact>
+    Public Sub History_ListsAnArchivesReports_AndRemovesTheSelectedOne()
+        Dim first As String = MakeArchive("2026-12-15 00.11.00", "Read")
+        Dim second As String = MakeArchive("2026-12-15 00.21.04", "Change")
+        ' The window MainForm's History item opens (there as an MDI child of the main window, not shown here).
+        Dim history As New frmHistoryWindow
+        history.Show()
+        Dim rowOf = Function(archive As String) history.HistoryGrid.Rows.Cast(Of DataGridViewRow)().SingleOrDefault(Function(r) CStr(r.Cells("ExportPath").Value) = archive)
+
+        Dim shown As String = ""
+        WhenShown(Function(f) TypeOf f Is frmReportForm,
+                  Sub(f)
+                      Dim reports As frmReportForm = CType(f, frmReportForm)
+                      shown = String.Join("|", reports.lblArchive.Text, reports.lblArchiveDetails.Text, reports.tvReportList.Nodes(0).Text, reports.tvReportList.Nodes.Count)
+                      f.Close()
+                  End Sub)
+        ' A click on the row's "Click here to view reports" link.
+        GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(history.HistoryGrid, {New DataGridViewCellEventArgs(history.HistoryGrid.Columns("BTR").Index, rowOf(second).Index)})
+        Assert.Equal(unique & "|Tuesday, 15 December 2026  00.21.04|CORP-Domains-Shares|1", shown)
+
+        rowOf(first).Selected = True
+        history.RemoveButton.PerformClick()
+        history.RefreshButton.PerformClick()
+        Assert.False(Directory.Exists(first))
+        Assert.Null(rowOf(first))
+        Assert.NotNull(rowOf(second))
+        history.Close()
+    End Sub
+
     <Fact(Skip:="Fails in the merged build (the database setting reads back MDB); open for the next session")>
     Public Sub ConfigurationSettings_AreSaved_AndReadBackAtTheNextStart()
         Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
