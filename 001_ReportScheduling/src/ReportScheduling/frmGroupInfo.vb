@@ -24,7 +24,7 @@ Friend Class frmGroupInfo
         Me.MaximizeBox = False : Me.MinimizeBox = False : Me.ShowInTaskbar = False
         Me.StartPosition = FormStartPosition.CenterParent
         Me.ClientSize = New Size(340, 165)
-        optDomain.Location = New Point(110, 10) : optServer.Location = New Point(200, 10)
+        optDomain.Location = New Point(110, 10) : optServer.Location = New Point(220, 10)
         Me.Controls.Add(New Label With {.Text = "Domain/Server:", .Location = New Point(12, 42), .AutoSize = True})
         Me.Controls.Add(New Label With {.Text = "&Account name:", .Location = New Point(12, 72), .AutoSize = True})
         Me.Controls.Add(New Label With {.Text = "Account &type:", .Location = New Point(12, 102), .AutoSize = True})
