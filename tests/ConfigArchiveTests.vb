@@ -15,6 +15,12 @@ Public Class ConfigArchiveTests
     Private ReadOnly settingsFile As String = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
     Private ReadOnly savedSettings As String
 
+    Shared Sub New()
+        ' The class's own data folder, before any path is read: a settings file left in the machine's
+        ' folder by other runs (without the EnumMode column) cannot be updated by the dialog.
+        Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(Path.GetTempPath(), "p001e-data-" & Guid.NewGuid().ToString("N")))
+    End Sub
+
     Public Sub New()
         Directory.CreateDirectory(folder)
         Directory.CreateDirectory(mGlob.CurrentPath("Settings", True)) ' as the program's start makes it
@@ -139,7 +145,6 @@ Public Class ConfigArchiveTests
         Assert.Contains("Please select a reference archive for comparison", Assert.Single(shown))
     End Sub
 
-    ''' <summary>Tools > Configuration Settings: SQL Server (a wrong password first), e-mail, Active Directory; then read at the next start.</summary>
     ''' <summary>Compare, "By Date", "Export compared results": an HTML file per report in a time-stamped folder of the chosen path, the added and the deleted row under their headings.</summary>
     <Fact>
     Public Sub ComparisonExported_WritesTheAddedAndDeletedRows()
@@ -203,7 +208,8 @@ Public Class ConfigArchiveTests
         history.Close()
     End Sub
 
-    <Fact(Skip:="Fails in the merged build (the database setting reads back MDB); open for the next session")>
+    ''' <summary>Tools > Configuration Settings: SQL Server (a wrong password first), e-mail, Active Directory; then read at the next start.</summary>
+    <Fact>
     Public Sub ConfigurationSettings_AreSaved_AndReadBackAtTheNextStart()
         Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
         Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_LOGINS", "sa=Secret1")
