@@ -145,6 +145,28 @@ Public Class ConfigArchiveTests
         Assert.Contains("Please select a reference archive for comparison", Assert.Single(shown))
     End Sub
 
+    ''' <summary>Compare "By reports": Next while a report's reference and compared domains still read "Add" says so and stays on that step.</summary>
+    <Fact>
+    Public Sub ComparisonByReportsWithNoDomainChosen_SaysSo_AndStaysOnThatStep()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        Dim shown As New List(Of String), stepAfter As String = ""
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
+                      wizard.CancelButton.PerformClick()
+                      wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Domains-Shares").Checked = True
+                      wizard.CancelButton.PerformClick()
+                      CloseMessageBox(shown)
+                      wizard.CancelButton.PerformClick()
+                      stepAfter = wizard.StatusLabel.Text
+                      wizard.Close()
+                  End Sub)
+        wizard.ShowDialog()
+        Assert.Equal("Step 3 of 7", stepAfter)
+        Assert.Contains("Please select server(s) for each report", Assert.Single(shown))
+    End Sub
+
     ''' <summary>Compare, "By Date", "Export compared results": an HTML file per report in a time-stamped folder of the chosen path, the added and the deleted row under their headings.</summary>
     <Fact>
     Public Sub ComparisonExported_WritesTheAddedAndDeletedRows()
