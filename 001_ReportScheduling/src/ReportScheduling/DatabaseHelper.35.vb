@@ -374,7 +374,8 @@ Partial Module DatabaseHelper
     ''' writes them into tblServers of ARKMain.lst, or MainDBtblServers on SQL Server): under
     ''' ANodeDomain, whose "Searching computers..." entry they replace, or at the top of the tree when
     ''' no domain node is given (the domain is then AStr_DomainName). On the computer picker
-    ''' (frmChooseComputers) a node's key is "D" + domain + "\" + computer.
+    ''' (frmChooseComputers) and the report hosts dialog (frmEnterprise, whose saved hosts 006 reads
+    ''' as domain\computer) a node's key is "D" + domain + "\" + computer, as in Active Directory mode.
     ''' </summary>
     Public Sub FillTreeWithComputers(ByRef ATTreeView As TreeView, ByRef ANodeDomain As TreeNode, Optional ByRef ABWithSelectedPicture As Boolean = True, Optional ByRef AStr_SelPict As String = "greencomputer", Optional ByRef AStr_DomainName As String = "", Optional ByRef ABWithRoot As Boolean = True)
         Dim strDomain As String = AStr_DomainName
@@ -410,7 +411,7 @@ Partial Module DatabaseHelper
             Dim objNodes As TreeNodeCollection = ATTreeView.Nodes
             If ANodeDomain IsNot Nothing Then objNodes = ANodeDomain.Nodes
             If objNodes.ContainsKey("Searching computers...") Then objNodes.RemoveByKey("Searching computers...")
-            Dim blnPicker As Boolean = (ATTreeView.FindForm IsNot Nothing AndAlso ATTreeView.FindForm.Name = "frmChooseComputers")
+            Dim blnPicker As Boolean = (ATTreeView.FindForm IsNot Nothing AndAlso (ATTreeView.FindForm.Name = "frmChooseComputers" OrElse ATTreeView.FindForm.Name = "frmEnterprise"))
             Do While rs IsNot Nothing AndAlso Not rs.EOF
                 Dim strHost As String = CStr(rs("Host Name").Value & "")
                 Dim strKey As String = IIf(blnPicker, "D" & strDomain & "\" & strHost, strHost)
