@@ -126,7 +126,7 @@ Public Class PowerExportTests
     End Function
 
     ''' <summary>Steps 3-4: export ticked, the task's name and run-as account (its password in frmPassword).</summary>
-    Private Sub FillDeliveryAndSchedule(ByVal wizard As PowerExportForm, ByVal name As String)
+    Private Sub FillDeliveryAndSchedule(ByVal wizard As PowerExportForm, ByVal name As String, Optional ByVal schedule As Action = Nothing)
         Dim nextButton = Find(Of Button)(wizard, "cmdNext")
         nextButton.PerformClick()
         Find(Of CheckBox)(wizard, "ChkExport").Checked = True
@@ -138,6 +138,7 @@ Public Class PowerExportTests
                                      CType(f, frmPassword).txtConfirm.Text = "secret"
                                      CType(f, frmPassword).cmdOK.PerformClick()
                                  End Sub)
+        If schedule IsNot Nothing Then schedule()
         nextButton.PerformClick()
     End Sub
 
@@ -180,6 +181,74 @@ Public Class PowerExportTests
         schedule.Close()
         Assert.DoesNotContain(taskName, ListedTasks())
         Assert.False(scheduler.TaskExists(taskName))
+    End Sub
+
+    ''' <summary>Monthly on the second Friday of some months, repeating and stopped at the end (frmMonths, frmAdvanced): saved and read back as an edit reads it.</summary>
+    <Fact>
+    Public Sub Schedule_MonthlyWeekDayMonthsAndAdvancedOptions_ComeBackWhenTheTaskIsEdited()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPowerExport()
+        PickReportAndDomain(wizard)
+        FillDeliveryAndSchedule(wizard, taskName, Sub()
+                                                      wizard.cboScheduleTask.SelectedIndex = 2
+                                                      wizard.OptThe.Checked = True
+                                                      wizard.WeekComboBox.SelectedIndex = 1
+                                                      wizard.cboday.SelectedIndex = 4
+                                                      WhenShown("frmMonths", Sub(f)
+                                                                                 CType(f, frmMonths).lstMonths.SetItemChecked(1, False)
+                                                                                 CType(f, frmMonths).cmdOK.PerformClick()
+                                                                             End Sub)
+                                                      wizard.cmdMonths.PerformClick()
+                                                      WhenShown("frmAdvanced", Sub(f)
+                                                                                   CType(f, frmAdvanced).chkRepeat.Checked = True
+                                                                                   CType(f, frmAdvanced).chkStopTask.Checked = True
+                                                                                   CType(f, frmAdvanced).cmdOK.PerformClick()
+                                                                               End Sub)
+                                                      wizard.cmdAdvanced.PerformClick()
+                                                  End Sub)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Dim saved As New ScheduledTaskSettings
+        Assert.True(PowerExportForm.ReadTaskDetails(taskName, saved))
+        Assert.Equal(3, saved.m_lScheduleType)
+        Assert.Equal(1, saved.m_lRunWeek)  ' Second
+        Assert.Equal(4, saved.m_lWeekDays) ' Friday
+        Assert.DoesNotContain("FEBRUARY", CStr(saved.m_varMonthsSel))
+        Assert.Contains("MARCH", CStr(saved.m_varMonthsSel))
+        Assert.True(saved.m_blnRepeat)
+        Assert.Equal(1, saved.m_lRepeatFlag)
+    End Sub
+
+    ''' <summary>Power Export > Built-in Reports > Shares and Resources: one server of a domain chosen in the hosts dialog.</summary>
+    <Fact>
+    Public Sub BuiltinPowerExport_ServerChosenInTheHostsDialog_IsListedWithItsDomain()
+        AnswerMessageBoxes("OK")
+        Dim task As New ScheduledTask()
+        task.Mode = "Create"
+        task.TaskType = mGlob.TaskTypeEnum.TaskTypeBuiltin
+        task.ScheduledReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS
+        DatabaseHelper.MoveDataForTaskEx("Temp", task)
+        Dim wizard As New PowerExportForm
+        wizard.SelectedBuiltinReportName = "Shares and Resources"
+        wizard.gTaskSettings = task
+        wizard.Show()
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report16", True)(0))
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        WhenShown("frmEnterprise", Sub(f)
+                                       Activate(f)
+                                       Dim corp = Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                                       ClickNode(corp) ' its computers are listed, ticked
+                                       For Each computer As TreeNode In corp.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Text <> "FS01").ToList()
+                                           computer.Checked = False
+                                           ClickNode(computer, tick:=False)
+                                       Next
+                                       Find(Of Button)(f, "cmdOK").PerformClick()
+                                       If f.Visible Then f.Close()
+                                   End Sub)
+        Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+        Dim grid = Find(Of DataGridView)(wizard, "grdServers")
+        Assert.Equal({"CORP\FS01"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
+        wizard.Dispose()
     End Sub
 
     <Fact>
