@@ -168,6 +168,8 @@ Partial Friend Class ArchiveExportForm
 		' Reset before the blank-name return, so a blank name leaves defaults rather than the
 		' previous task's values.
 		_exportOptions.Initialize()
+		' An archive is always exported: the form's Export box is hidden and ticked.
+		_exportOptions.ExportReport = True
 
 		If Len(Trim(strTaskName)) = 0 Then
 			Return

@@ -37,7 +37,7 @@ Namespace ReportScheduling
         Public Sub Initialize()
             Mode = String.Empty : TaskName = String.Empty
             TaskType = NTFSAuditorCommon.mGlob.TaskTypeEnum.TaskTypeUnknown
-            TaskExportFormat = String.Empty
+            ' TaskExportFormat is kept: Scheduled Tasks reads it before Initialize to pick the wizard.
             ScheduledReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown
             HasCustomData = False : HasReportRequiringUsersListSelection = False
             HasReportRequiringSharesListSelection = False
