@@ -79,11 +79,11 @@ Public Class PowerExportTests
         answerTimer.Start()
     End Sub
 
-    ''' <summary>Acts on the form of that Name once it is shown (a modal dialog the program opens).</summary>
+    ''' <summary>Acts on the form of that Name (or of one of the names "a|b") once it is shown (a modal dialog the program opens).</summary>
     Private Shared Sub WhenShown(ByVal name As String, ByVal action As Action(Of Form))
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
-                                   Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) o.Visible AndAlso o.Name = name)
+                                   Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) o.Visible AndAlso name.Split("|"c).Contains(o.Name))
                                    If f Is Nothing Then Return
                                    timer.Stop()
                                    action(f)
@@ -265,7 +265,6 @@ Public Class PowerExportTests
         PickReportAndDomain(wizard)
         Dim nextButton = Find(Of Button)(wizard, "cmdNext")
         For i = 1 To 4
-            Find(Of CheckBox)(wizard, "ChkExport").Checked = True
             If Find(Of TextBox)(wizard, "TxtTaskName").Visible Then
                 Find(Of TextBox)(wizard, "TxtTaskName").Text = taskName
                 Find(Of TextBox)(wizard, "txtRunas").Text = "CORP\alice"
@@ -289,6 +288,20 @@ Public Class PowerExportTests
                 Assert.Equal("Archive", cmd.ExecuteScalar())
             End Using
         End Using
+
+        ' Scheduled Tasks > Edit Task opens an archive task in the Archive wizard.
+        Dim schedule As New ScheduleForm
+        schedule.Show()
+        Activate(schedule)
+        ClickNode(Find(Of TreeView)(schedule, "tvwEnterprise").Nodes.Find(taskName, True)(0), tick:=False)
+        Dim opened As String = Nothing
+        WhenShown("frmArchiveExport|frmPowerExport", Sub(f)
+                                                         opened = f.Name
+                                                         f.Close()
+                                                     End Sub)
+        Find(Of Button)(schedule, "cmdEditServ").PerformClick()
+        schedule.Close()
+        Assert.Equal("frmArchiveExport", opened)
     End Sub
 
     <Fact>
