@@ -7,13 +7,15 @@ Namespace ReportScheduling
 ''' </summary>
 Partial Friend Class EnterpriseForm
     ''' <summary>
-    ''' A click on a host node (or a replayed one with no button): a domain with its computers not
-    ''' yet listed ("torch" entry) gets them first when it is checked; its children then follow its
-    ''' check state, and a computer's parent is checked when all its computers are.
+    ''' A click on a host node's check box (or a replayed one with no button): a domain with its
+    ''' computers not yet listed ("torch" entry) gets them first when it is checked; its children
+    ''' then follow its check state, and a computer's parent is checked when all its computers are.
     ''' </summary>
     Private Sub tvwEnterprise_NodeMouseClick(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwEnterprise.NodeMouseClick
         Dim objNode As TreeNode = eventArgs.Node
         If objNode Is Nothing OrElse DatabaseHelper.Processing Then Exit Sub
+        ' A click on a node's +/- or text leaves its check box as it is: nothing follows from it.
+        If eventArgs.Button <> MouseButtons.None AndAlso {TreeViewHitTestLocations.PlusMinus, TreeViewHitTestLocations.Label}.Contains(tvwEnterprise.HitTest(eventArgs.Location).Location) Then Exit Sub
         If objNode.GetNodeCount(False) > 0 Then
             If objNode.Checked AndAlso objNode.FirstNode.ImageKey = "torch" Then
                 DatabaseHelper.FillTreeWithComputersForEnterPrise(Me.tvwEnterprise, objNode, False, "greencomputer", "", True)
@@ -23,6 +25,17 @@ Partial Friend Class EnterpriseForm
         If objNode.Parent IsNot Nothing Then
             DatabaseHelper.SetParentNodeCheckBox(objNode)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' A domain expanded with its computers not yet listed ("torch" entry) gets them, in its check
+    ''' state.
+    ''' </summary>
+    Private Sub tvwEnterprise_AfterExpand(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles tvwEnterprise.AfterExpand
+        Dim objNode As TreeNode = eventArgs.Node
+        If DatabaseHelper.Processing OrElse objNode.FirstNode Is Nothing OrElse objNode.FirstNode.ImageKey <> "torch" Then Exit Sub
+        DatabaseHelper.FillTreeWithComputersForEnterPrise(Me.tvwEnterprise, objNode, False, "greencomputer", "", True)
+        DatabaseHelper.SetChildNodesCheckBox(objNode, objNode.Checked)
     End Sub
 
     ''' <summary>
@@ -51,8 +64,9 @@ Partial Friend Class EnterpriseForm
     End Sub
 
     ''' <summary>
-    ''' Ticks every node whose text is a host saved for the report in the schedule being edited
-    ''' (TempScheduleInfo tblSchedules, as SaveHostSchedules writes it) and replays its click.
+    ''' Ticks every node whose text (a domain) or key (a server) is a host saved for the report in
+    ''' the schedule being edited (TempScheduleInfo tblSchedules, as SaveHostSchedules writes it) and
+    ''' replays its click.
     ''' </summary>
     Private Sub CheckSavedHosts(ByRef objTree As TreeView, ByVal strReportName As String)
         Try
@@ -65,6 +79,13 @@ Partial Friend Class EnterpriseForm
             End If
             For Each strHost As String In DatabaseHelper.ReadReportColumn(strDb, "Select [Src Name] from [" & strPrefix & "tblSchedules] where [STab] = ?", "Src Name", strReportName)
                 Dim objNode As TreeNode = FindNodeByText(objTree.Nodes, strHost)
+                If InStr(strHost, "\") > 1 Then
+                    ' A server is saved under its node key "D<domain>\<computer>": its domain's
+                    ' computers are listed first.
+                    Dim objDomain As TreeNode = FindNodeByText(objTree.Nodes, Mid(strHost, 2, InStr(strHost, "\") - 2))
+                    If objDomain IsNot Nothing Then tvwEnterprise_AfterExpand(objTree, New TreeViewEventArgs(objDomain))
+                    objNode = objTree.Nodes.Find(strHost, True).FirstOrDefault()
+                End If
                 If objNode IsNot Nothing AndAlso Not objNode.Checked Then
                     objNode.Checked = True
                     tvwEnterprise_NodeMouseClick(objTree, New TreeNodeMouseClickEventArgs(objNode, MouseButtons.None, 0, 0, 0))
