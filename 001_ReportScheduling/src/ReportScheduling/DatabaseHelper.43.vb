@@ -83,15 +83,11 @@ Partial Module DatabaseHelper
     End Sub
 
     ''' <summary>
-    ''' Computers of a domain in the enterprise host tree: its "torch" placeholder is removed and
-    ''' the domain is enumerated as FillTreeWithComputersEX does.
+    ''' Computers of a domain in the enterprise host tree, enumerated as FillTreeWithComputersEX
+    ''' does: they replace its "torch" placeholder (AddNodes in Active Directory mode takes the
+    ''' domain's first node for it).
     ''' </summary>
     Public Sub FillTreeWithComputersForEnterPrise(ByRef ATTreeView As TreeView, ByRef ANodeDomain As TreeNode, Optional ByRef ABWithSelectedPicture As Boolean = True, Optional ByRef AStr_SelPict As String = "greencomputer", Optional ByRef AStr_DomainName As String = "", Optional ByRef ABWithRoot As Boolean = True)
-        If ANodeDomain IsNot Nothing Then
-            For i As Integer = ANodeDomain.Nodes.Count - 1 To 0 Step -1
-                If ANodeDomain.Nodes(i).ImageKey = "torch" Then ANodeDomain.Nodes.RemoveAt(i)
-            Next
-        End If
         FillTreeWithComputersEX(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
     End Sub
 
