@@ -330,4 +330,60 @@ Public Class PowerExportTests
         wizard.Dispose()
         scheduler.DeleteTask(taskName)
     End Sub
+
+    ' p001k: the hosts dialog (EnterpriseForm): a domain's computers on expand, saved servers ticked again, Active Directory mode.
+    ''' <summary>Power Export > Standard Reports, server report Shares: CORP expanded (not ticked), FS01 chosen; the dialog reopened.</summary>
+    <Fact>
+    Public Sub HostsDialog_ExpandedDomain_ListsItsComputers_AndTheChosenServerIsTickedAgain()
+        AnswerMessageBoxes("OK")
+        Dim wizard = OpenPowerExport()
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Shares and Resources-Shares", True)(0))
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Dim reopened As TreeNode = Nothing
+        WhenShown("frmEnterprise", Sub(f)
+                                       Activate(f)
+                                       Dim corp = Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                                       corp.Expand()
+                                       ClickNode(corp.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "FS01"))
+                                       Find(Of Button)(f, "cmdOK").PerformClick()
+                                       If f.Visible Then f.Close()
+                                   End Sub)
+        Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+        Assert.Equal({"CORP\FS01"}, Find(Of DataGridView)(wizard, "grdServers").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
+        WhenShown("frmEnterprise", Sub(f)
+                                       Activate(f)
+                                       reopened = Find(Of TreeView)(f, "tvwEnterprise").Nodes.Find("DCORP\FS01", True).SingleOrDefault()
+                                       f.Close()
+                                   End Sub)
+        Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+        Assert.True(reopened IsNot Nothing AndAlso reopened.Checked)
+        wizard.Dispose()
+    End Sub
+
+    ''' <summary>Active Directory enumeration (slapd, SECURITY_LDAP_SERVER), CORP's credentials given: Add Domains takes CORP alone.</summary>
+    <Fact>
+    Public Sub HostsDialog_ActiveDirectoryMode_TakesOneDomain()
+        AnswerMessageBoxes("OK")
+        Dim activated As New HashSet(Of Form)
+        Dim activator As New Timer With {.Interval = 200}
+        AddHandler activator.Tick, Sub()
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Visible AndAlso o.Name <> "frmEnterprise" AndAlso activated.Add(o)).ToList()
+                                           Activate(f)
+                                       Next
+                                   End Sub
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
+        Try
+            ADConnectionManager.SaveInConnectionTable(Nothing, "CORP", "corp.example.local", 0, False, "CORP\Administrator", False, "Connected", "P@ssw0rd", True)
+            ADConnectionManager.SaveInTempTable("CORP", "CORP\Administrator", "P@ssw0rd", False)
+            activator.Start()
+            Dim wizard = OpenPowerExport()
+            PickReportAndDomain(wizard)
+            Assert.DoesNotContain("This evaluation version of NTFS Security Auditor generates reports for a single domain only.", messages)
+            Assert.StartsWith("CORP", CStr(Find(Of DataGridView)(wizard, "grdDomains").Rows(0).Cells(0).Value))
+            wizard.Dispose()
+        Finally
+            activator.Dispose()
+            ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+        End Try
+    End Sub
 End Class
