@@ -45,7 +45,7 @@ Public Class BuiltinReportTests
                                     ' the configuration wizard the main window may open is closed.
                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
                                         If f.Visible AndAlso f.Name = "frmStartupWizard" Then f.Close()
-                                        If f.Visible AndAlso f.Name = "frmProgressDialog" AndAlso f.Tag Is Nothing Then
+                                        If f.Visible AndAlso (f.Name = "frmProgressDialog" OrElse f.Name = "frmFindProgressDialog") AndAlso f.Tag Is Nothing Then
                                             f.Tag = "activated"
                                             GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
                                         End If
@@ -186,5 +186,61 @@ Public Class BuiltinReportTests
         Find(Of Button)(saved, "CmdDelete").PerformClick()
         Assert.DoesNotContain(name, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         saved.Close()
+    End Sub
+
+    <Fact>
+    Public Sub BuiltinReport_Toolbar_FindPreviewPrintAndEmail()
+        DatabaseHelper.IsSearchReport = False
+        Dim info = FolderReportInfo()
+        Dim wizard = OpenPermissionWizard(info)
+        Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS01\Finance"
+        Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+        Find(Of Button)(wizard, "cmdCancel").PerformClick()
+        Dim report As New frmBuiltinReport
+        report.BRSelectionInfoObject = info
+        report.MdiParent = ProgramMainForm()
+        report.Show()
+        report.Collect(False)
+        Assert.Contains(Today.Year.ToString(), report.lblGeneratedDate.Text)
+        Assert.Equal("Status: Success", report.lblStatus.Text)
+
+        ' Find: the cells that hold the text turn yellow, a message counts them.
+        messages.Clear()
+        report.txtFind.Text = "payroll"
+        report.find.PerformClick()
+        Dim hits = report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).ToList()
+        Assert.NotEmpty(hits)
+        Assert.Contains(hits.Count & " occurrence(s) of ""payroll"" found. Scroll down to view other occurrence(s), if any.", messages)
+
+        ' Print/Preview: the viewer with the grid's rows; its Print writes the printer's PDF.
+        Dim printer As String = Path.Combine(Path.GetTempPath(), "p001i-printer-" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", printer)
+        Dim rows As Integer = -1
+        Dim viewer As New Timer With {.Interval = 100}
+        AddHandler viewer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If f.Visible AndAlso f.GetType().Name = "ViewerWindow" Then
+                                            viewer.Stop()
+                                            rows = f.Controls.OfType(Of DataGridView)().Single().RowCount
+                                            f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().First(Function(b) b.Text = "Print").PerformClick()
+                                            f.Close()
+                                        ElseIf f.Visible AndAlso f.Text = "E-mail Report" Then
+                                            viewer.Stop()
+                                            rows = f.Controls.OfType(Of TextBox)().Count(Function(t) t.Text = info.ReportName)
+                                            f.CancelButton.PerformClick()
+                                        End If
+                                    Next
+                                End Sub
+        viewer.Start()
+        report.preview.PerformClick()
+        Assert.Equal(report.Grd1.RowCount, rows)
+        Assert.Single(Directory.GetFiles(printer, "List of permissions for folders_*.pdf", SearchOption.AllDirectories))
+
+        ' E-mail: the e-mail dialog with the report's name as subject.
+        rows = -1
+        viewer.Start()
+        report.email.PerformClick()
+        Assert.Equal(1, rows)
+        report.Close()
     End Sub
 End Class

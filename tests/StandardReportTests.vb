@@ -326,4 +326,40 @@ Public Class StandardReportTests
         Assert.Single(Directory.GetFiles(printer, "Domains - Shares_*.pdf", SearchOption.AllDirectories))
     End Sub
 
+    <Fact>
+    Public Sub StatusLine_ShowsTheReportsDateStatusAndFilter()
+        Dim report As DomainsForm = OpenDomainsReport()
+        Assert.Contains(Today.Year.ToString(), report.ReportDate)
+        Assert.Equal("Generated on : " & report.ReportDate, report.lblGenerate.Text)
+        Assert.Equal("Status: Success", report.lblDcStatus.Text)
+        Assert.Equal("Filtered : No", report.lblFiltered.Text)
+    End Sub
+
+    <Fact>
+    Public Sub Find_MarksTheMatchingCellsAndCountsThem()
+        Dim report As DomainsForm = OpenDomainsReport()
+        messages.Clear()
+        WhenShown(Function(f) f.Name = "frmFindProgressDialog", Sub(f) Activate(f))
+        report.txtFind.Text = "finance"
+        report.FindButtonItem.PerformClick()
+
+        Dim marked = report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).Select(Function(c) CStr(c.Value)).ToList()
+        Assert.Contains("Finance", marked)
+        Assert.Contains("Finance department", marked)
+        Assert.Contains(marked.Count & " occurrence(s) of ""finance"" found. Scroll down to view other occurrence(s), if any.", messages)
+    End Sub
+
+    <Fact>
+    Public Sub Email_OpensTheMailDialogForTheReport()
+        Dim report As DomainsForm = OpenDomainsReport()
+        Dim subject As String = Nothing
+        WhenShown(Function(f) f.Text = "E-mail Report",
+                  Sub(f)
+                      subject = f.Controls.OfType(Of TextBox)().First(Function(t) t.Text <> "").Text
+                      f.CancelButton.PerformClick()
+                  End Sub)
+        report.email.PerformClick()
+        Assert.Equal("Domains - Shares", subject)
+    End Sub
+
 End Class

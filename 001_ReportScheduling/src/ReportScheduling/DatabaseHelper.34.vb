@@ -75,6 +75,12 @@ Partial Module DatabaseHelper
         MainForm.SetFiltered(InStr(strTag, "F") > 0)
         MainForm.SetCustomized(InStr(strTag, "V") > 0)
         MainForm.SetDataAvailable(frm.Grd1.RowCount > 0)
+        ' The window's own status line above the grid (Domains, Shares and Resources), as the
+        ' built-in report windows fill theirs.
+        If frm.Controls.Find("lblGenerate", True).Length = 0 Then Exit Sub
+        frm.lblGenerate.Text = "Generated on : " & frm.ReportDate
+        frm.lblDcStatus.Text = "Status: " & IIf(InStr(strTag, "C") > 0, "Canceled", "Success")
+        frm.lblFiltered.Text = "Filtered : " & IIf(InStr(strTag, "F") > 0, "Yes", "No")
     End Sub
 
     ''' <summary>
