@@ -76,6 +76,37 @@ Public Class BuiltinReportTests
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(col.Index).Value & "")).ToList()
     End Function
 
+    ''' <summary>
+    ''' Print/Preview shows the viewer with the grid's rows, whose Print writes the printer's PDF;
+    ''' E-mail opens the e-mail dialog with the report's name as subject.
+    ''' </summary>
+    Private Shared Sub PreviewPrintAndEmail(ByVal preview As ToolStripItem, ByVal email As ToolStripItem, ByVal rows As Integer, ByVal name As String)
+        Dim printer As String = Path.Combine(Path.GetTempPath(), "p001i-printer-" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", printer)
+        Dim seen As New List(Of String)
+        Dim watch As New Timer With {.Interval = 100}
+        AddHandler watch.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                       If f.Visible AndAlso f.GetType().Name = "ViewerWindow" Then
+                                           watch.Stop()
+                                           seen.Add("viewer " & f.Controls.OfType(Of DataGridView)().Single().RowCount)
+                                           f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().First(Function(b) b.Text = "Print").PerformClick()
+                                           f.Close()
+                                       ElseIf f.Visible AndAlso f.Text = "E-mail Report" Then
+                                           watch.Stop()
+                                           seen.Add("mail " & f.Controls.OfType(Of TextBox)().First(Function(t) t.Text <> "").Text)
+                                           f.CancelButton.PerformClick()
+                                       End If
+                                   Next
+                               End Sub
+        watch.Start()
+        preview.PerformClick()
+        Assert.Single(Directory.GetFiles(printer, name & "_*.pdf", SearchOption.AllDirectories))
+        watch.Start()
+        email.PerformClick()
+        Assert.Equal({"viewer " & rows, "mail " & name}, seen)
+    End Sub
+
     ''' <summary>The permission wizard with its report chosen on step 1.</summary>
     Private Shared Function OpenPermissionWizard(ByVal info As BuiltinReportSelectionInfo) As frmBRWizardForPermission
         Dim wizard As New frmBRWizardForPermission
@@ -160,6 +191,13 @@ Public Class BuiltinReportTests
         Dim found = Column(results.Grd1, "User/Group Name")
         Assert.Contains("CORP\Finance", found)
         Assert.Contains("CORP\Payroll", found)
+        ' Its toolbar: the status line, Find, Print/Preview and E-mail.
+        Assert.Contains(Today.Year.ToString(), results.lblGenerated.Text)
+        messages.Clear()
+        results.txtFind.Text = "payroll"
+        results.find.PerformClick()
+        Assert.Contains(messages, Function(m) m.Contains(" occurrence(s) of ""payroll"" found."))
+        PreviewPrintAndEmail(results.preview, results.email, results.Grd1.RowCount, name)
         results.Close()
 
         ' Saved Search lists it; Edit loads the folder with its settings as saved.
@@ -212,35 +250,7 @@ Public Class BuiltinReportTests
         Assert.NotEmpty(hits)
         Assert.Contains(hits.Count & " occurrence(s) of ""payroll"" found. Scroll down to view other occurrence(s), if any.", messages)
 
-        ' Print/Preview: the viewer with the grid's rows; its Print writes the printer's PDF.
-        Dim printer As String = Path.Combine(Path.GetTempPath(), "p001i-printer-" & Guid.NewGuid().ToString("N"))
-        Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", printer)
-        Dim rows As Integer = -1
-        Dim viewer As New Timer With {.Interval = 100}
-        AddHandler viewer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                        If f.Visible AndAlso f.GetType().Name = "ViewerWindow" Then
-                                            viewer.Stop()
-                                            rows = f.Controls.OfType(Of DataGridView)().Single().RowCount
-                                            f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().First(Function(b) b.Text = "Print").PerformClick()
-                                            f.Close()
-                                        ElseIf f.Visible AndAlso f.Text = "E-mail Report" Then
-                                            viewer.Stop()
-                                            rows = f.Controls.OfType(Of TextBox)().Count(Function(t) t.Text = info.ReportName)
-                                            f.CancelButton.PerformClick()
-                                        End If
-                                    Next
-                                End Sub
-        viewer.Start()
-        report.preview.PerformClick()
-        Assert.Equal(report.Grd1.RowCount, rows)
-        Assert.Single(Directory.GetFiles(printer, "List of permissions for folders_*.pdf", SearchOption.AllDirectories))
-
-        ' E-mail: the e-mail dialog with the report's name as subject.
-        rows = -1
-        viewer.Start()
-        report.email.PerformClick()
-        Assert.Equal(1, rows)
+        PreviewPrintAndEmail(report.preview, report.email, report.Grd1.RowCount, info.ReportName)
         report.Close()
     End Sub
 End Class

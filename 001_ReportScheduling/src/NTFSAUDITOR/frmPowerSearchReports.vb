@@ -404,7 +404,7 @@ Public Class frmPowerSearchReports
                         ' IIf evaluates both of its branches, so DbName and SingleSQLDbName are
                         ' both called whichever back end is active.
                         GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
-                        GetFolderOptionsForSharedFolder(m_objBRSelectionInfo.SharedFolderList(0), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
+                        GetFolderOptionsForSharedFolder(m_objBRSelectionInfo.SharedFolderList(0), IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.SearchReportName, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
                         ' The option string is joined with pipes, and Booleans are written as
                         ' "True" or "False". A folder F with the values left at their defaults
                         ' gives "F|False|0|False".
@@ -423,7 +423,7 @@ Public Class frmPowerSearchReports
                     strReportStatus = ""
                     strSharedFolderOptions = String.Empty
                     GetFolderPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnAccessmask, GObj_DataHandler.GetTableResName("Power Search"))
-                    GetFolderOptionsForSharedFolder(ASACLInfo.ShareWrapper(0).ShareName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.ReportKey, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
+                    GetFolderOptionsForSharedFolder(ASACLInfo.ShareWrapper(0).ShareName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), m_objBRSelectionInfo.SearchReportName, blnIsDomainLevel, shWhereCondition, GObj_DataHandler.GetTableResName("Power Search"))
                     strSharedFolderOptions = ASACLInfo.ShareWrapper(0).ShareName & "|" & blnIsDomainLevel & "|" & shWhereCondition & "|" & blnAccessmask
                     GetBuiltinReportStatus(strSharedFolderOptions, m_objBRSelectionInfo.SearchReportName, IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Power Search"), GObj_DataHandler.SingleSQLDbName("Power Search")), strReportStatus, GObj_DataHandler.GetTableResName("Power Search"), ReportDate)
 
