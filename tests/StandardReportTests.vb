@@ -238,6 +238,7 @@ Public Class StandardReportTests
 
         Assert.Equal({"Finance"}, Column(report.Grd1, "Share Name").Distinct().ToArray())
         Assert.Contains("F", CStr(report.Tag))
+        Assert.Equal("Filtered : Yes", report.lblFiltered.Text)
 
         ' Cleared again (the saved condition is loaded first): every share is back.
         WhenShown(Function(f) f.Name = "frmFilter",
