@@ -228,7 +228,8 @@ Public Class BuiltinReportTests
 
     <Fact>
     Public Sub BuiltinReport_Toolbar_FindPreviewPrintAndEmail()
-        DatabaseHelper.IsSearchReport = False
+        ' After a Power Search (which leaves the shared search flag set).
+        DatabaseHelper.IsSearchReport = True
         Dim info = FolderReportInfo()
         Dim wizard = OpenPermissionWizard(info)
         Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS01\Finance"

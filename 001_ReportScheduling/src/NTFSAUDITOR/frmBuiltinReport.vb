@@ -133,6 +133,9 @@ Public Class frmBuiltinReport
         Call DatabaseHelper.InitializeDataGridView(Grd1, True)
 
         DatabaseHelper.SetDataHandler(Me, "Reports")
+        ' A built-in report is no search (a Power Search leaves the shared flag set): its folder
+        ' options and status are read from the report store.
+        DatabaseHelper.IsSearchReport = False
 
         ' BRSelectionInfoObject must be set before the form loads; it is read here without a
         ' check.
