@@ -1,4 +1,4 @@
-' Tests of part 001's Configuration Settings and Archive Manager > Compare, driven as a user would:
+' Tests of part 001's Configuration Settings, the wizards' account picker and Archive Manager > Compare, driven as a user would:
 ' the dialogs' controls set and their buttons clicked, while the program's modal dialogs wait.
 Imports System.Windows.Forms
 Imports Mono.Data.Sqlite
@@ -19,6 +19,7 @@ Public Class ConfigArchiveTests
         ' The class's own data folder, before any path is read: a settings file left in the machine's
         ' folder by other runs (without the EnumMode column) cannot be updated by the dialog.
         Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(Path.GetTempPath(), "p001e-data-" & Guid.NewGuid().ToString("N")))
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Path.GetTempPath(), "p001e-profile-" & Guid.NewGuid().ToString("N"))) ' stored credentials
     End Sub
 
     Public Sub New()
@@ -145,6 +146,28 @@ Public Class ConfigArchiveTests
         Assert.Contains("Please select a reference archive for comparison", Assert.Single(shown))
     End Sub
 
+    ''' <summary>Compare "By reports": Next while a report's reference and compared domains still read "Add" says so and stays on that step.</summary>
+    <Fact>
+    Public Sub ComparisonByReportsWithNoDomainChosen_SaysSo_AndStaysOnThatStep()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        Dim shown As New List(Of String), stepAfter As String = ""
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
+                      wizard.CancelButton.PerformClick()
+                      wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Domains-Shares").Checked = True
+                      wizard.CancelButton.PerformClick()
+                      CloseMessageBox(shown)
+                      wizard.CancelButton.PerformClick()
+                      stepAfter = wizard.StatusLabel.Text
+                      wizard.Close()
+                  End Sub)
+        wizard.ShowDialog()
+        Assert.Equal("Step 3 of 7", stepAfter)
+        Assert.Contains("Please select server(s) for each report", Assert.Single(shown))
+    End Sub
+
     ''' <summary>Compare, "By Date", "Export compared results": an HTML file per report in a time-stamped folder of the chosen path, the added and the deleted row under their headings.</summary>
     <Fact>
     Public Sub ComparisonExported_WritesTheAddedAndDeletedRows()
@@ -268,4 +291,60 @@ Public Class ConfigArchiveTests
         Assert.Equal("True|localhost|sa|mail.corp.example.local|auditor@corp.example.local", seen)
     End Sub
 
+    ''' <summary>Configuration Settings > User Connection Profiles > Add (frmNewUserProfile): listed with its description, also at the next opening.</summary>
+    <Fact>
+    Public Sub UserConnectionProfile_Added_IsListedWithItsDescription()
+        Dim dlg As New frmConfigurationSettings
+        WhenShown(Function(f) f Is dlg AndAlso dlg.Enabled,
+                  Sub(d)
+                      WhenShown(Function(f) TypeOf f Is frmNewUserProfile,
+                                Sub(f)
+                                    Dim profile As frmNewUserProfile = CType(f, frmNewUserProfile)
+                                    profile.txtUserName.Text = "CORP\auditor"
+                                    profile.txtPassword.Text = "P@ssw0rd" : profile.txtConfirmPassword.Text = "P@ssw0rd"
+                                    profile.txtDescription.Text = "Audit account"
+                                    profile.cmdOK.PerformClick()
+                                End Sub)
+                      ' Selecting the node reloads the list through the status window, over this modal dialog.
+                      dlg.trvSettings.SelectedNode = dlg.trvSettings.Nodes(0).Nodes(frmConfigurationSettings.PROFILE_NODE)
+                      dlg.AddProfileButton.PerformClick()
+                      dlg.Close()
+                  End Sub)
+        dlg.ShowDialog()
+
+        dlg = New frmConfigurationSettings With {.ToSelectNodeTag = frmConfigurationSettings.PROFILE_NODE}
+        Dim listed As String() = Nothing
+        WhenShown(Function(f) f Is dlg AndAlso dlg.Enabled,
+                  Sub(d)
+                      listed = dlg.lstProfiles.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "|" & i.SubItems(1).Text).ToArray()
+                      dlg.Close()
+                  End Sub)
+        dlg.ShowDialog()
+        Assert.Contains("CORP\auditor|Audit account", listed)
+    End Sub
+
+    ''' <summary>The account picker 001's wizards open (004's frmAccLoadDlg), browser service: a domain lists its computers, a controller its accounts.</summary>
+    <Fact>
+    Public Sub AccountPicker_ListsADomainsComputers_AndAControllersAccounts()
+        ' The program's start, as far as the picker's stores need it.
+        Assert.True(StartupHelpers.CheckRequiredDlls())
+        StartupHelpers.CheckMDAC()
+        StartupHelpers.Initialize()
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+        Dim groups As String = "", accounts As New List(Of String)
+        Dim dlg As New NTFSAuditorDomainScanner.frmAccLoadDlg
+        WhenShown(Function(f) f Is dlg,
+                  Sub(d)
+                      Dim corp As TreeNode = dlg.tvwUserListServers.Nodes("Slash").Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "CORP")
+                      corp.Expand()
+                      groups = String.Join("|", corp.Nodes.Cast(Of TreeNode)().Select(Function(g) g.Text & ":" & String.Join(",", g.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))))
+                      Dim dc As TreeNode = corp.Nodes("DC").Nodes(0)
+                      dc.Expand()
+                      accounts.AddRange(dc.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
+                      dlg.Close()
+                  End Sub)
+        dlg.ShowDialog()
+        Assert.Equal("Domain Controllers:DC01|Servers/Workstations:FS01,WS01", groups)
+        Assert.Contains("CORP\alice", accounts)
+    End Sub
 End Class
