@@ -45,7 +45,7 @@ Public Class BuiltinReportTests
                                     ' the configuration wizard the main window may open is closed.
                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
                                         If f.Visible AndAlso f.Name = "frmStartupWizard" Then f.Close()
-                                        If f.Visible AndAlso f.Name = "frmProgressDialog" AndAlso f.Tag Is Nothing Then
+                                        If f.Visible AndAlso (f.Name = "frmProgressDialog" OrElse f.Name = "frmFindProgressDialog") AndAlso f.Tag Is Nothing Then
                                             f.Tag = "activated"
                                             GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
                                         End If
@@ -75,6 +75,37 @@ Public Class BuiltinReportTests
         Dim col = grid.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.HeaderText = header)
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(col.Index).Value & "")).ToList()
     End Function
+
+    ''' <summary>
+    ''' Print/Preview shows the viewer with the grid's rows, whose Print writes the printer's PDF;
+    ''' E-mail opens the e-mail dialog with the report's name as subject.
+    ''' </summary>
+    Private Shared Sub PreviewPrintAndEmail(ByVal preview As ToolStripItem, ByVal email As ToolStripItem, ByVal rows As Integer, ByVal name As String)
+        Dim printer As String = Path.Combine(Path.GetTempPath(), "p001i-printer-" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", printer)
+        Dim seen As New List(Of String)
+        Dim watch As New Timer With {.Interval = 100}
+        AddHandler watch.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                       If f.Visible AndAlso f.GetType().Name = "ViewerWindow" Then
+                                           watch.Stop()
+                                           seen.Add("viewer " & f.Controls.OfType(Of DataGridView)().Single().RowCount)
+                                           f.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().First(Function(b) b.Text = "Print").PerformClick()
+                                           f.Close()
+                                       ElseIf f.Visible AndAlso f.Text = "E-mail Report" Then
+                                           watch.Stop()
+                                           seen.Add("mail " & f.Controls.OfType(Of TextBox)().First(Function(t) t.Text <> "").Text)
+                                           f.CancelButton.PerformClick()
+                                       End If
+                                   Next
+                               End Sub
+        watch.Start()
+        preview.PerformClick()
+        Assert.Single(Directory.GetFiles(printer, name & "_*.pdf", SearchOption.AllDirectories))
+        watch.Start()
+        email.PerformClick()
+        Assert.Equal({"viewer " & rows, "mail " & name}, seen)
+    End Sub
 
     ''' <summary>The permission wizard with its report chosen on step 1.</summary>
     Private Shared Function OpenPermissionWizard(ByVal info As BuiltinReportSelectionInfo) As frmBRWizardForPermission
@@ -160,6 +191,13 @@ Public Class BuiltinReportTests
         Dim found = Column(results.Grd1, "User/Group Name")
         Assert.Contains("CORP\Finance", found)
         Assert.Contains("CORP\Payroll", found)
+        ' Its toolbar: the status line, Find, Print/Preview and E-mail.
+        Assert.Contains(Today.Year.ToString(), results.lblGenerated.Text)
+        messages.Clear()
+        results.txtFind.Text = "payroll"
+        results.find.PerformClick()
+        Assert.Contains(messages, Function(m) m.Contains(" occurrence(s) of ""payroll"" found."))
+        PreviewPrintAndEmail(results.preview, results.email, results.Grd1.RowCount, name)
         results.Close()
 
         ' Saved Search lists it; Edit loads the folder with its settings as saved.
@@ -186,5 +224,34 @@ Public Class BuiltinReportTests
         Find(Of Button)(saved, "CmdDelete").PerformClick()
         Assert.DoesNotContain(name, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         saved.Close()
+    End Sub
+
+    <Fact>
+    Public Sub BuiltinReport_Toolbar_FindPreviewPrintAndEmail()
+        ' After a Power Search (which leaves the shared search flag set).
+        DatabaseHelper.IsSearchReport = True
+        Dim info = FolderReportInfo()
+        Dim wizard = OpenPermissionWizard(info)
+        Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS01\Finance"
+        Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+        Find(Of Button)(wizard, "cmdCancel").PerformClick()
+        Dim report As New frmBuiltinReport
+        report.BRSelectionInfoObject = info
+        report.MdiParent = ProgramMainForm()
+        report.Show()
+        report.Collect(False)
+        Assert.Contains(Today.Year.ToString(), report.lblGeneratedDate.Text)
+        Assert.Equal("Status: Success", report.lblStatus.Text)
+
+        ' Find: the cells that hold the text turn yellow, a message counts them.
+        messages.Clear()
+        report.txtFind.Text = "payroll"
+        report.find.PerformClick()
+        Dim hits = report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).ToList()
+        Assert.NotEmpty(hits)
+        Assert.Contains(hits.Count & " occurrence(s) of ""payroll"" found. Scroll down to view other occurrence(s), if any.", messages)
+
+        PreviewPrintAndEmail(report.preview, report.email, report.Grd1.RowCount, info.ReportName)
+        report.Close()
     End Sub
 End Class
