@@ -123,6 +123,9 @@ Partial Public Class frmBRWizardForPermission
     Private Sub OnFormLoad(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim int_ReportNumber As Integer
         Cursor.Current = Cursors.WaitCursor
+        ' A built-in report is no search (a Power Search leaves the shared flag set): its hosts
+        ' are read from and saved to the report store.
+        DatabaseHelper.IsSearchReport = False
 
         Me.tvwBuiltinReport.ImageList = My.Forms.MainForm.ImgListTvw
 
