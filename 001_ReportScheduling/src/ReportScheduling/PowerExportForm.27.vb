@@ -92,11 +92,51 @@ Partial Friend Class PowerExportForm
     End Sub
 
     ''' <summary>
-    ''' The pages of a permission-report task. They follow the same step layout as the other
-    ''' built-in reports (ShowStepPanels already holds the share-list page these reports use).
+    ''' The pages of a permission-report task, in the layout UpdateActionLabel2 names: the report,
+    ''' (reports above 220) the accounts, the shared folders; then delivery, schedule, summary and
+    ''' Finish, which are ShowStepPanels' steps 4 to 6 of a task with one kind of report.
     ''' </summary>
     Private Sub ShowPermissionStepPanels()
-        ShowStepPanels()
+        If _currentStep2 = 2 And cmdNext.Text <> "&Finish" Then
+            UpdatePermissionTitles()
+            _clickActionsEnabled = True
+            _totalSteps = IIf(IsUserGroupMode, 6S, 5S)
+            lblInfo.Text = "Step " & CStr(_currentStep2) & " of " & CStr(_totalSteps)
+        End If
+        Dim intShift As Short = IIf(_currentStep2 = 1, 0S, 6 - _totalSteps)
+        Dim strDbName As String = IIf(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
+        _folderValidationRequired = False
+        If _currentStep2 + intShift = 6 And cmdNext.Text <> "&Finish" Then
+            SaveSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, Trim(TxtTaskName.Text), _sharedFolders, strDbName, GObj_DataHandler.GetTableResName("TempScheduleInfo"))
+            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(strDbName, tvwReports.SelectedNode.Name, chkHideIdenticalPermissions.Checked, "", chkIncludeMembership.Checked, chkIncludeSid.Checked)
+        End If
+        If _currentStep2 = 1 Or _currentStep2 + intShift >= 4 Or cmdNext.Text = "&Finish" Then
+            _currentStep2 += intShift : _totalSteps += intShift : _hasCriteriaStep = (_currentStep2 > 1)
+            ShowStepPanels()
+            _currentStep2 -= intShift : _totalSteps -= intShift : _hasCriteriaStep = False
+            If _currentStep2 > 1 Then UpdateActionLabel2() : UpdateDescriptionLabel2()
+            Exit Sub
+        End If
+        fraReports.Visible = False
+        fraServerSelForShareList.Visible = False
+        fraUserListSelection.Visible = False
+        cmdBack.Enabled = True
+        If _currentStep2 + intShift = 3 Then
+            If _sharedFolders Is Nothing Then _sharedFolders = New Collection
+            If lvwFolders.Items.Count = 0 Then LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, _sharedFolders)
+            UpdateFolderControlsEnabled()
+            fraServerSelForShareList.Visible = True
+            _folderValidationRequired = True
+        Else
+            fraUserListSelection.Visible = True
+        End If
+        UpdateActionLabel2()
+        UpdateDescriptionLabel2()
+    End Sub
+
+    ''' <summary>Add (a typed share or folder path) is enabled while the path box holds text.</summary>
+    Private Sub txtFolderPath_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtFolderPath.TextChanged
+        cmdAddFolder.Enabled = (Len(Trim(txtFolderPath.Text)) <> 0)
     End Sub
 
     ''' <summary>

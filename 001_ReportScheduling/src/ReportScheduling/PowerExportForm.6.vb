@@ -267,11 +267,11 @@ Partial Friend Class PowerExportForm
                 RefreshReportTree(tvwDomainReports, _isStandardReport, False)
             End If
             If _hasCriteriaStep Then RefreshReportTree(tvwServerReports, _isStandardReport, False)
+            If _clickActionsEnabled Then SaveScheduledReport(tvwReports.SelectedNode.Name, _isStandardReport, False, tvwReports.SelectedNode.Text, tvwReports.SelectedNode.Text)
 
-            ' These flags are cleared before gTaskSettings is passed on, so MoveDataForTaskEx
-            ' receives them as False.
-            gTaskSettings.HasReportRequiringSharesListSelection = False
-            gTaskSettings.HasReportRequiringUsersListSelection = False
+            ' A permission report's shared folders (and, above 220, accounts) go with the task.
+            gTaskSettings.HasReportRequiringSharesListSelection = _clickActionsEnabled
+            gTaskSettings.HasReportRequiringUsersListSelection = _clickActionsEnabled And IsUserGroupMode
 
             DatabaseHelper.MoveDataForTaskEx("Source", gTaskSettings)
 
