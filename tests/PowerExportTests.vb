@@ -251,6 +251,30 @@ Public Class PowerExportTests
         wizard.Dispose()
     End Sub
 
+    ''' <summary>Power Export > Built-in Reports > Permissions: a folder report of one typed share saved as a task, with its share.</summary>
+    <Fact>
+    Public Sub BuiltinPermissionsPowerExport_ShareTyped_IsSavedAsTaskWithItsShare()
+        AnswerMessageBoxes("OK")
+        Dim task As New ScheduledTask()
+        task.Mode = "Create"
+        task.TaskType = mGlob.TaskTypeEnum.TaskTypeBuiltin
+        task.ScheduledReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS
+        DatabaseHelper.MoveDataForTaskEx("Temp", task)
+        Dim wizard As New PowerExportForm
+        wizard.gTaskSettings = task
+        wizard.Show()
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report211", True)(0), tick:=False)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.StartsWith("Step 2 of 5", Find(Of Label)(wizard, "lblInfo").Text)
+        wizard.txtFolderPath.Text = "\\FS01\Finance"
+        wizard.cmdAddFolder.PerformClick()
+        FillDeliveryAndSchedule(wizard, taskName)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Assert.Contains(taskName, ListedTasks())
+        Assert.True(mGlob.HasData("Select * from [tblSharedFoldersList] where [TaskName] = " & Quotes(taskName) & " and [Folder Path] = '\\FS01\Finance'", StartupHelpers.GObj_DataHandler.DbName("Schedule")))
+    End Sub
+
     <Fact>
     Public Sub ArchiveExport_SavedAsArchiveTask_IsListedInScheduledTasks()
         AnswerMessageBoxes("Yes")
