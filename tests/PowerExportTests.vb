@@ -91,13 +91,15 @@ Public Class PowerExportTests
         timer.Start()
     End Sub
 
-    ''' <summary>Power Export > Standard Reports, as MainForm opens it.</summary>
-    Private Shared Function OpenPowerExport() As PowerExportForm
+    ''' <summary>Power Export > Standard Reports (with a category: Built-in Reports > that category), as MainForm opens it.</summary>
+    Private Shared Function OpenPowerExport(Optional ByVal category As PowerExportForm.ReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Optional ByVal builtinName As String = Nothing) As PowerExportForm
         Dim task As New ScheduledTask()
         task.Mode = "Create"
-        task.TaskType = mGlob.TaskTypeEnum.TaskTypeStandard
+        task.TaskType = If(category = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, mGlob.TaskTypeEnum.TaskTypeStandard, mGlob.TaskTypeEnum.TaskTypeBuiltin)
+        task.ScheduledReportCategory = category
         DatabaseHelper.MoveDataForTaskEx("Temp", task)
         Dim wizard As New PowerExportForm
+        wizard.SelectedBuiltinReportName = builtinName
         wizard.gTaskSettings = task
         wizard.Show()
         Return wizard
@@ -223,15 +225,7 @@ Public Class PowerExportTests
     <Fact>
     Public Sub BuiltinPowerExport_ServerChosenInTheHostsDialog_IsListedWithItsDomain()
         AnswerMessageBoxes("OK")
-        Dim task As New ScheduledTask()
-        task.Mode = "Create"
-        task.TaskType = mGlob.TaskTypeEnum.TaskTypeBuiltin
-        task.ScheduledReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS
-        DatabaseHelper.MoveDataForTaskEx("Temp", task)
-        Dim wizard As New PowerExportForm
-        wizard.SelectedBuiltinReportName = "Shares and Resources"
-        wizard.gTaskSettings = task
-        wizard.Show()
+        Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
         ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report16", True)(0))
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         WhenShown("frmEnterprise", Sub(f)
@@ -255,14 +249,7 @@ Public Class PowerExportTests
     <Fact>
     Public Sub BuiltinPermissionsPowerExport_ShareTyped_IsSavedAsTaskWithItsShare()
         AnswerMessageBoxes("OK")
-        Dim task As New ScheduledTask()
-        task.Mode = "Create"
-        task.TaskType = mGlob.TaskTypeEnum.TaskTypeBuiltin
-        task.ScheduledReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS
-        DatabaseHelper.MoveDataForTaskEx("Temp", task)
-        Dim wizard As New PowerExportForm
-        wizard.gTaskSettings = task
-        wizard.Show()
+        Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS)
         ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report211", True)(0), tick:=False)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         Assert.StartsWith("Step 2 of 5", Find(Of Label)(wizard, "lblInfo").Text)
