@@ -91,13 +91,15 @@ Public Class PowerExportTests
         timer.Start()
     End Sub
 
-    ''' <summary>Power Export > Standard Reports, as MainForm opens it.</summary>
-    Private Shared Function OpenPowerExport() As PowerExportForm
+    ''' <summary>Power Export > Standard Reports (with a category: Built-in Reports > that category), as MainForm opens it.</summary>
+    Private Shared Function OpenPowerExport(Optional ByVal category As PowerExportForm.ReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Optional ByVal builtinName As String = Nothing) As PowerExportForm
         Dim task As New ScheduledTask()
         task.Mode = "Create"
-        task.TaskType = mGlob.TaskTypeEnum.TaskTypeStandard
+        task.TaskType = If(category = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, mGlob.TaskTypeEnum.TaskTypeStandard, mGlob.TaskTypeEnum.TaskTypeBuiltin)
+        task.ScheduledReportCategory = category
         DatabaseHelper.MoveDataForTaskEx("Temp", task)
         Dim wizard As New PowerExportForm
+        wizard.SelectedBuiltinReportName = builtinName
         wizard.gTaskSettings = task
         wizard.Show()
         Return wizard
@@ -223,15 +225,7 @@ Public Class PowerExportTests
     <Fact>
     Public Sub BuiltinPowerExport_ServerChosenInTheHostsDialog_IsListedWithItsDomain()
         AnswerMessageBoxes("OK")
-        Dim task As New ScheduledTask()
-        task.Mode = "Create"
-        task.TaskType = mGlob.TaskTypeEnum.TaskTypeBuiltin
-        task.ScheduledReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS
-        DatabaseHelper.MoveDataForTaskEx("Temp", task)
-        Dim wizard As New PowerExportForm
-        wizard.SelectedBuiltinReportName = "Shares and Resources"
-        wizard.gTaskSettings = task
-        wizard.Show()
+        Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
         ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report16", True)(0))
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         WhenShown("frmEnterprise", Sub(f)
@@ -249,6 +243,23 @@ Public Class PowerExportTests
         Dim grid = Find(Of DataGridView)(wizard, "grdServers")
         Assert.Equal({"CORP\FS01"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
         wizard.Dispose()
+    End Sub
+
+    ''' <summary>Power Export > Built-in Reports > Permissions: a folder report of one typed share saved as a task, with its share.</summary>
+    <Fact>
+    Public Sub BuiltinPermissionsPowerExport_ShareTyped_IsSavedAsTaskWithItsShare()
+        AnswerMessageBoxes("OK")
+        Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS)
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report211", True)(0), tick:=False)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.StartsWith("Step 2 of 5", Find(Of Label)(wizard, "lblInfo").Text)
+        wizard.txtFolderPath.Text = "\\FS01\Finance"
+        wizard.cmdAddFolder.PerformClick()
+        FillDeliveryAndSchedule(wizard, taskName)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Assert.Contains(taskName, ListedTasks())
+        Assert.True(mGlob.HasData("Select * from [tblSharedFoldersList] where [TaskName] = " & Quotes(taskName) & " and [Folder Path] = '\\FS01\Finance'", StartupHelpers.GObj_DataHandler.DbName("Schedule")))
     End Sub
 
     <Fact>
