@@ -315,6 +315,11 @@ ErrHandler:
         Dim blnDomainAdded As Boolean
         Dim xColl As New Collection
         Dim x As Windows.Forms.TreeNode
+        ' Active Directory mode lists a domain's computers under "Domain Controllers" / "Servers/Workstations".
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+            Call CopySelectedServersToTree(y, EnterpriseOption)
+            Exit Sub
+        End If
         x = y.FirstNode
         blnDomainAdded = False
         While Not x Is Nothing

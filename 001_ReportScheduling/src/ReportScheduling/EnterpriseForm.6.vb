@@ -507,8 +507,9 @@ Error_Handler:
 	End Sub
 	
 	''' <summary>
-	''' Walks each child of ClickedNode and every sibling after it, copying checked servers into
-	''' tvwSelected and gathering their short names.
+	''' Walks the computers under each child of ClickedNode (Active Directory mode's "Domain
+	''' Controllers" / "Servers/Workstations"), copying checked servers into tvwSelected and gathering
+	''' their short names.
 	''' </summary>
 	Private Sub CopySelectedServersToTree(ByRef ClickedNode As TreeNode, ByRef NoUseCollection As Boolean)
 		Dim blnIsGreenCmputerSelected As Boolean = False
@@ -519,7 +520,7 @@ Error_Handler:
 		For Each MainNode In ClickedNode.Nodes
 			
 			'// Loop through nodes
-			ChildNode = MainNode
+			ChildNode = MainNode.FirstNode
 			blnIsGreenCmputerSelected = False
 			
 			Do While Not ChildNode Is Nothing

@@ -20,7 +20,7 @@ Partial Friend Class EnterpriseForm
             If objNode.Checked AndAlso objNode.FirstNode.ImageKey = "torch" Then
                 DatabaseHelper.FillTreeWithComputersForEnterPrise(Me.tvwEnterprise, objNode, False, "greencomputer", "", True)
             End If
-            DatabaseHelper.SetChildNodesCheckBox(objNode, objNode.Checked)
+            DatabaseHelper.SetChildNodes(objNode, objNode.Checked)
         End If
         If objNode.Parent IsNot Nothing Then
             DatabaseHelper.SetParentNodeCheckBox(objNode)
@@ -35,7 +35,7 @@ Partial Friend Class EnterpriseForm
         Dim objNode As TreeNode = eventArgs.Node
         If DatabaseHelper.Processing OrElse objNode.FirstNode Is Nothing OrElse objNode.FirstNode.ImageKey <> "torch" Then Exit Sub
         DatabaseHelper.FillTreeWithComputersForEnterPrise(Me.tvwEnterprise, objNode, False, "greencomputer", "", True)
-        DatabaseHelper.SetChildNodesCheckBox(objNode, objNode.Checked)
+        DatabaseHelper.SetChildNodes(objNode, objNode.Checked)
     End Sub
 
     ''' <summary>
