@@ -397,4 +397,78 @@ Public Class PowerExportTests
             ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
         End Try
     End Sub
+
+    ' p001m: Active Directory mode, a ticked domain's servers for a server report; a typed account saved with a permissions task.
+    ''' <summary>Active Directory mode (slapd, CORP's credentials given), server report Shares: CORP ticked gives the servers under its Domain Controllers / Servers/Workstations.</summary>
+    <Fact>
+    Public Sub HostsDialog_ActiveDirectoryMode_TickedDomain_GivesItsServers()
+        AnswerMessageBoxes("OK")
+        Dim activated As New HashSet(Of Form)
+        Dim activator As New Timer With {.Interval = 200}
+        AddHandler activator.Tick, Sub()
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Visible AndAlso o.Name <> "frmEnterprise" AndAlso activated.Add(o)).ToList()
+                                           Activate(f)
+                                       Next
+                                   End Sub
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
+        Try
+            ADConnectionManager.SaveInConnectionTable(Nothing, "CORP", "corp.example.local", 0, False, "CORP\Administrator", False, "Connected", "P@ssw0rd", True)
+            ADConnectionManager.SaveInTempTable("CORP", "CORP\Administrator", "P@ssw0rd", False)
+            activator.Start()
+            Dim wizard = OpenPowerExport()
+            ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Shares and Resources-Shares", True)(0))
+            Find(Of Button)(wizard, "cmdNext").PerformClick()
+            WhenShown("frmEnterprise", Sub(f)
+                                           Activate(f)
+                                           ClickNode(Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP"))
+                                           Find(Of Button)(f, "cmdOK").PerformClick()
+                                           If f.Visible Then f.Close()
+                                       End Sub)
+            Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+            Assert.Equal({"CORP\DC01", "CORP\FS01", "CORP\WS01"}, Find(Of DataGridView)(wizard, "grdServers").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).OrderBy(Function(x) x).ToArray())
+            wizard.Dispose()
+        Finally
+            activator.Dispose()
+            ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+        End Try
+    End Sub
+
+    ''' <summary>Built-in Permissions, a report of specific accounts: an account typed on the accounts page is saved with the task and kept when the task is edited.</summary>
+    <Fact>
+    Public Sub BuiltinPermissionsPowerExport_AccountTyped_IsSavedWithTheTask()
+        AnswerMessageBoxes("OK")
+        Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS)
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report222", True)(0), tick:=False)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = "CORP\Finance"
+        Find(Of Button)(wizard, "cmdSpecifyAccountName").PerformClick()
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        wizard.txtFolderPath.Text = "\\FS01\Finance"
+        wizard.cmdAddFolder.PerformClick()
+        FillDeliveryAndSchedule(wizard, taskName)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Dim saved = "Select * from [tblAccountsList] where [TaskName] = " & Quotes(taskName) & " and [ReportID] = 'Report222' and [Account Name] = 'CORP\Finance'"
+        Assert.True(mGlob.HasData(saved, StartupHelpers.GObj_DataHandler.DbName("Schedule")))
+        Dim schedule As New ScheduleForm
+        schedule.Show()
+        Activate(schedule)
+        ClickNode(Find(Of TreeView)(schedule, "tvwEnterprise").Nodes.Find(taskName, True)(0), tick:=False)
+        WhenShown("frmPassword", Sub(f)
+                                     CType(f, frmPassword).txtPassword.Text = "secret"
+                                     CType(f, frmPassword).txtConfirm.Text = "secret"
+                                     CType(f, frmPassword).cmdOK.PerformClick()
+                                 End Sub)
+        WhenShown("frmPowerExport", Sub(f)
+                                        Dim n = Find(Of Button)(f, "cmdNext")
+                                        For i = 1 To 6
+                                            If n.Text <> "&Finish" Then n.PerformClick()
+                                        Next
+                                        n.PerformClick()
+                                    End Sub)
+        Find(Of Button)(schedule, "cmdEditServ").PerformClick()
+        schedule.Close()
+        Assert.Contains(Quotes(taskName) & " has been updated.", messages)
+        Assert.True(mGlob.HasData(saved, StartupHelpers.GObj_DataHandler.DbName("Schedule")))
+    End Sub
 End Class

@@ -109,7 +109,7 @@ Partial Friend Class PowerExportForm
         If _currentStep2 + intShift = 6 And cmdNext.Text <> "&Finish" Then
             SaveSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, Trim(TxtTaskName.Text), _sharedFolders, strDbName, GObj_DataHandler.GetTableResName("TempScheduleInfo"))
             DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(strDbName, tvwReports.SelectedNode.Name, chkHideIdenticalPermissions.Checked, "", chkIncludeMembership.Checked, chkIncludeSid.Checked)
-            If IsUserGroupMode Then SaveSelectedAccounts(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, strDbName, GObj_DataHandler.GetTableResName("TempScheduleInfo"))
+            If IsUserGroupMode Then SaveAccountsAndSettings(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, strDbName, GObj_DataHandler.GetTableResName("TempScheduleInfo"))
         End If
         If _currentStep2 = 1 Or _currentStep2 + intShift >= 4 Or cmdNext.Text = "&Finish" Then
             _currentStep2 += intShift : _totalSteps += intShift : _hasCriteriaStep = (_currentStep2 > 1)
