@@ -147,4 +147,55 @@ Public Class ScheduleTests
         Assert.Contains("Could not find the scheduled task - " & taskName, log)
     End Sub
 
+    <Fact>
+    Public Sub BuiltinListOfShares_OnSqlServer_ExportsTheFolderSharesOfItsServer()
+        ' A Built-in "List of Shares" task of FS01 with both share types, saved with the SQL back end
+        ' (the SQL Server stand-in's folder) in a data folder of its own, as Power Export saves it.
+        Dim root As String = Path.Combine(Path.GetTempPath(), taskName & "-sql")
+        Dim sqlFolder As String = Path.Combine(root, "SqlServer"), data As String = Path.Combine(root, "NTFS Security Auditor 2.x")
+        Dim previous = {"SECURITY_COMMON_APPDATA", "SECURITY_SQLSERVER_FOLDER"}.ToDictionary(Function(v) v, Function(v) Environment.GetEnvironmentVariable(v))
+        Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", root)
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", sqlFolder)
+        Try
+            Directory.CreateDirectory(Path.Combine(data, "Settings"))
+            WriteXml(Path.Combine(data, "Settings", "SQLServerDetails.xml"), "DATABASEPROFILE", {"DATABASE", "Iswindows", "SQLServerName", "SQLServerUserName"}, {"SQL", "True", "localhost", ""})
+            WriteXml(Path.Combine(data, "Schedules.XML"), "Schedules", {"TaskName", "BackEnd"}, {taskName, "SQL"})
+            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+            ADConnectionManager.SQLServerName = "localhost"
+            ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
+            Dim handler As New DataHandler() With {.GStr_Path = data & Path.DirectorySeparatorChar}
+            handler.CheckSQLDBTables("Schedule")
+            Using cn As New SqliteConnection("Data Source=" & Path.Combine(sqlFolder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db"))
+                cn.Open()
+                For Each statement In {"INSERT INTO InfotblScheduleMain VALUES (@p, 'Built-in')",
+                                 "INSERT INTO InfotblSchedules (TaskName, [Src Name], RLevel, STab, [Option]) VALUES (@p, 'DCORP\FS01', 'Reports', 'Report16', 'Selected')",
+                                 "INSERT INTO InfotblScheduledReports VALUES (@p, 'Report16', 'Y', @p1, 'CSV', 'N', '', 'List of Shares', 'List of Shares', 'N', '', '', '', '', '', '', 'N', '')",
+                                 "INSERT INTO InfotblCriteria1 VALUES (@p, 'Report16', 'Folder Share')", "INSERT INTO InfotblCriteria1 VALUES (@p, 'Report16', 'Admin Share')"}
+                    Using cmd As New SqliteCommand(statement, cn)
+                        cmd.Parameters.AddWithValue("@p", taskName)
+                        cmd.Parameters.AddWithValue("@p1", exportFolder)
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
+            Dim scheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
+            scheduler.AddTask(taskName)
+            scheduler.SaveTask()
+
+            Assert.Equal(0, RunTask(taskName))
+
+            Dim text As String = System.IO.File.ReadAllText(Assert.Single(ExportedFiles()))
+            For Each share In {"Finance", "Public", "Home$"}
+                Assert.Contains("""" & share & """", text)
+            Next
+            Assert.DoesNotContain("LJ4250", text)
+        Finally
+            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+            For Each pair In previous
+                Environment.SetEnvironmentVariable(pair.Key, pair.Value)
+            Next
+            If Directory.Exists(root) Then Directory.Delete(root, True)
+        End Try
+    End Sub
+
 End Class

@@ -195,11 +195,12 @@ Public Module NetworkHost
         Return code
     End Function
 
+    ''' <summary>The share type in the words of 005's share criteria ("Folder Share", "Admin Share" = type &amp;H80000000, as 003's SHARES_ADMIN).</summary>
     Public Function ShareTypeText(ByVal share As XElement) As String
         Select Case ShareTypeCode(share) And &HFF
             Case 1 : Return "Printer"
             Case 3 : Return "IPC"
-            Case Else : Return "Disk"
+            Case Else : Return If(ShareTypeCode(share) = &H80000000, "Admin Share", "Folder Share")
         End Select
     End Function
 
