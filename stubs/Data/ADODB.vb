@@ -202,7 +202,7 @@ Namespace ADODB
             Dim blanked As String = Regex.Replace(text, "'([^']|'')*'", "''")
             Dim m As Match = SingleTable.Match(text)
             _table = Nothing
-            If m.Success AndAlso SingleTable.IsMatch(blanked) AndAlso Not Regex.IsMatch(blanked, "\b(distinct|group|union|join|having|count|max|min|sum)\b", RegexOptions.IgnoreCase) Then
+            If m.Success AndAlso SingleTable.IsMatch(blanked) AndAlso Not Regex.IsMatch(blanked, "\b(distinct|group|union|join|having|count|max|min|sum)\b|\(\s*select\b", RegexOptions.IgnoreCase) Then
                 ' The rowid goes last, so that ORDER BY 1 still means the first column.
                 _table = m.Groups(2).Value
                 text = "SELECT " & m.Groups(1).Value & ", rowid AS [__rowid__] FROM " & text.Substring(m.Groups(2).Index)
