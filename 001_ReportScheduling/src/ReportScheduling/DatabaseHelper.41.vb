@@ -94,24 +94,28 @@ Partial Module DatabaseHelper
         SaveAccountsListForScanProfilePowerExport(objListView, strTaskName, strReportID, strDBName, GObj_DataHandler.GetTableResName("Reports"))
     End Sub
     ''' <summary>
-    ''' One report of a task into tblScheduledReports of TempScheduleInfo with the export settings of
+    ''' One report of a task into tblScheduledReports of TempScheduleInfo (its prefixed table on SQL Server) with the export settings of
     ''' the wizard objForm (Power Export or Archive Export: its GetEmailAddress resolves the addresses).
     ''' </summary>
     Friend Sub SaveScheduledReport(ByVal objForm As Object, ByVal objSettings As ReportExportSettings, ByVal strDefaultPrinter As String, ByRef mszHandMString As String, ByRef blnSend As Boolean, ByRef blnisBothReports As Boolean, Optional ByRef mszFileName As String = "", Optional ByRef mvTitle As Object = Nothing)
         Dim adoCon As Object = Nothing
         Dim adoRs As Object = Nothing
+        ' On SQL Server the rows go to the TempScheduleInfo database's prefixed table ([InfotblScheduledReports]).
+        Dim blnSQL As Boolean = ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL
+        Dim strDb As String = If(blnSQL, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"), GObj_DataHandler.DbName("TempScheduleInfo"))
+        Dim strTable As String = "[" & If(blnSQL, GObj_DataHandler.GetTableResName("TempScheduleInfo"), "") & "tblScheduledReports]"
         adoCon = CreateObject("ADODB.Connection")
-        If NTFSAuditorCommon.mGlob.OpenConnection(adoCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If If(blnSQL, OpenDBConnectionEx(adoCon, strDb), NTFSAuditorCommon.mGlob.OpenConnection(adoCon, strDb)) Then
             adoRs = CreateObject("ADODB.Recordset")
             ' The 1=2 filter returns no rows. The recordset is opened only so that AddNew has the
             ' table's columns.
-            If NTFSAuditorCommon.mGlob.OpenRecordSet(adoRs, "Select * from tblScheduledReports where 1=2", adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(adoRs, "Select * from " & strTable & " where 1=2", adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                 If blnisBothReports Then
                     Dim strsql As String
-                    strsql = "Select [Report Name] from tblScheduledReports where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszHandMString)
+                    strsql = "Select [Report Name] from " & strTable & " where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszHandMString)
                     ' The shared-report row is inserted only when none exists by that name, so
                     ' existing settings for it are left untouched.
-                    If Not DatabaseHelper.HasData(strsql, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+                    If Not DatabaseHelper.HasData(strsql, strDb) Then
                         adoRs.AddNew()
                         adoRs("Report Name") = mszHandMString
                         adoRs("Export") = "Y"
@@ -138,7 +142,7 @@ Partial Module DatabaseHelper
                     ArryAddresses = objForm.GetEmailAddress(objSettings.SentAddress)
                     ' Delete-then-insert keeps exactly one row per report name with the current
                     ' export options.
-                    adoCon.Execute("Delete from tblScheduledReports where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszHandMString))
+                    adoCon.Execute("Delete from " & strTable & " where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszHandMString))
                     adoRs.AddNew()
                     adoRs("Report Name") = mszHandMString
                     adoRs("Export") = IIf(objSettings.ExportReport = True, "Y", "N")
@@ -185,7 +189,7 @@ Partial Module DatabaseHelper
                 End If
                 NTFSAuditorCommon.mGlob.CloseRecordset(adoRs, True)
             End If
-            NTFSAuditorCommon.mGlob.CloseConnection(adoCon)
+            If blnSQL Then CloseDBConnectionEx(adoCon) Else NTFSAuditorCommon.mGlob.CloseConnection(adoCon)
         End If
     End Sub
     ''' <summary>
