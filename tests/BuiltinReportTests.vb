@@ -254,4 +254,25 @@ Public Class BuiltinReportTests
         PreviewPrintAndEmail(report.preview, report.email, report.Grd1.RowCount, info.ReportName)
         report.Close()
     End Sub
+
+    ' p001n: Built-in > Shares and Resources > List of Shares, one server ticked in the wizard's domain tree.
+    <Fact>
+    Public Sub BuiltinListOfShares_ServerTickedInTheDomainTree_IsTheReportsServer()
+        Dim info As New BuiltinReportSelectionInfo With {.ReportName = "List of Shares", .ReportKey = "Report16",
+            .ReportCategory = "Shares and Resources", .IsDialogCancelled = True}
+        Dim wizard As New frmBRWizard
+        wizard.BRSelectionInfoObject = info
+        wizard.Show()
+        wizard.tvwBuiltinReports.SelectedNode = wizard.tvwBuiltinReports.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Name = "Report16")
+        wizard.cmdCancel.PerformClick()
+        wizard.optDomServers1.Checked = True
+        Dim corp = wizard.tvwDomServers.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+        corp.Expand()
+        Assert.Equal({"Domain Controllers", "Servers/Workstations"}, corp.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).OrderBy(Function(t) t).ToArray())
+        wizard.tvwDomServers.Nodes.Find("DCORP\FS01", True).Single().Checked = True
+        wizard.cmdCancel.PerformClick()
+        wizard.cmdCancel.PerformClick()
+        Assert.False(info.IsDialogCancelled)
+        Assert.Equal("\\FS01", CStr(info.ServerList(0)))
+    End Sub
 End Class

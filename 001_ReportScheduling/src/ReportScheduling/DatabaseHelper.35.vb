@@ -370,11 +370,85 @@ Partial Module DatabaseHelper
     End Function
 
     ''' <summary>
-    ''' Computers of a domain in a host tree, by the computer browser: GetComputersInDomain (domain >
-    ''' Domain Controllers / Servers/Workstations > computer, each keyed "D" + domain + "\" + computer).
+    ''' Computers of a domain in a host tree, by the computer browser (ARKInfo.GetComputersInDomain
+    ''' writes them into tblServers of ARKMain.lst, or MainDBtblServers on SQL Server): under
+    ''' ANodeDomain, whose "Searching computers..." entry they replace, or at the top of the tree when
+    ''' no domain node is given (the domain is then AStr_DomainName). On the computer picker
+    ''' (frmChooseComputers) and the report hosts dialog (frmEnterprise, whose saved hosts 006 reads
+    ''' as domain\computer) a node's key is "D" + domain + "\" + computer, as in Active Directory mode.
     ''' </summary>
     Public Sub FillTreeWithComputers(ByRef ATTreeView As TreeView, ByRef ANodeDomain As TreeNode, Optional ByRef ABWithSelectedPicture As Boolean = True, Optional ByRef AStr_SelPict As String = "greencomputer", Optional ByRef AStr_DomainName As String = "", Optional ByRef ABWithRoot As Boolean = True)
-        GetComputersInDomain(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
+        Dim strDomain As String = AStr_DomainName
+        If ANodeDomain IsNot Nothing Then strDomain = ANodeDomain.Text
+        Dim cn As Object = Nothing
+        Dim rs As Object = Nothing
+        Dim cnSQL As Object = Nothing
+        Dim rsSQL As Object = Nothing
+        Try
+            If Trim(strDomain & "") = "" Then Exit Sub
+            ' The built-in reports wizard reads domain > Domain Controllers / Servers/Workstations > computer
+            ' (GetSelectedServersInTreeView), the tree GetComputersInDomain makes, as Active Directory mode does.
+            If ATTreeView.FindForm IsNot Nothing AndAlso ATTreeView.FindForm.Name = "frmBRWizard" Then
+                GetComputersInDomain(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
+                Exit Sub
+            End If
+            Dim objARKInfo As Object = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
+            objARKInfo.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath(NTFSAuditorCommon.mVariables.ERROR_LOG_FILE_NAME, True)
+            Dim strTable As String = "tblServers"
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                objARKInfo.IsMDB = True
+                RunDomainCommand(NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "Delete from tblServers Where [Domain Name] = ?", strDomain)
+                objARKInfo.GetComputersInDomain(strDomain, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True))
+                cn = CreateObject("ADODB.Connection")
+                If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True)) Then Exit Sub
+            Else
+                strTable = "[MainDBtblServers]"
+                objARKInfo.IsMDB = False
+                If Not NTFSAuditorCommon.mGlob.GetSQLRecordSet(cnSQL, rsSQL, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") Then Exit Sub
+                objARKInfo.rsSQLConnct = rsSQL
+                objARKInfo.GetComputersInDomain(strDomain, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True))
+                If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, "NTFSSecurityAuditor-" & My.Computer.Name) Then Exit Sub
+            End If
+            Dim cmd As Object = CreateObject("ADODB.Command")
+            cmd.ActiveConnection = cn
+            cmd.CommandText = "Select Distinct [Host Name] from " & strTable & " Where [Domain Name] = ? Order By [Host Name]"
+            cmd.Parameters.Append(cmd.CreateParameter("Domain", 200, 1, 255, strDomain))
+            rs = cmd.Execute()
+            Dim objNodes As TreeNodeCollection = ATTreeView.Nodes
+            If ANodeDomain IsNot Nothing Then objNodes = ANodeDomain.Nodes
+            If objNodes.ContainsKey("Searching computers...") Then objNodes.RemoveByKey("Searching computers...")
+            Dim blnPicker As Boolean = (ATTreeView.FindForm IsNot Nothing AndAlso (ATTreeView.FindForm.Name = "frmChooseComputers" OrElse ATTreeView.FindForm.Name = "frmEnterprise"))
+            Do While rs IsNot Nothing AndAlso Not rs.EOF
+                Dim strHost As String = CStr(rs("Host Name").Value & "")
+                Dim strKey As String = IIf(blnPicker, "D" & strDomain & "\" & strHost, strHost)
+                If strHost <> "" AndAlso Not objNodes.ContainsKey(strKey) Then objNodes.Add(strKey, strHost, AStr_SelPict, AStr_SelPict)
+                rs.MoveNext()
+            Loop
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "FillTreeWithComputers")
+        Finally
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                If cn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseConnection(cn)
+            Else
+                If rsSQL IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseRecordsetEx(rsSQL)
+                If cnSQL IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnSQL)
+                If cn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
+            End If
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs a statement on a local store whose one "?" is a domain name.
+    ''' </summary>
+    Private Sub RunDomainCommand(ByVal strDb As String, ByVal strSQL As String, ByVal strDomain As String)
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, strDb) Then Exit Sub
+        Dim cmd As Object = CreateObject("ADODB.Command")
+        cmd.ActiveConnection = cn
+        cmd.CommandText = strSQL
+        cmd.Parameters.Append(cmd.CreateParameter("Domain", 200, 1, 255, strDomain))
+        cmd.Execute()
+        NTFSAuditorCommon.mGlob.CloseConnection(cn)
     End Sub
 End Module
 End Namespace
