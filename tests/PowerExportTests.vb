@@ -397,4 +397,37 @@ Public Class PowerExportTests
             ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
         End Try
     End Sub
+    ' p001n: Power Export on the SQL Server back end (stand-in folder of its own), Windows authentication.
+    ''' <summary>A task made on SQL Server: its delivery options (export) are in the SQL store's InfotblScheduledReports.</summary>
+    <Fact>
+    Public Sub PowerExport_OnSqlServer_SavesTheTasksDeliveryRowInTheSqlStore()
+        AnswerMessageBoxes("Yes")
+        Dim sqlFolder As String = Path.Combine(Path.GetTempPath(), "p001n-sql-" & Guid.NewGuid().ToString("N"))
+        Dim previous As String = Environment.GetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER")
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", sqlFolder)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        ADConnectionManager.SQLServerName = "localhost"
+        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
+        Try
+            For Each store In {"DomainList", "Reports", "TempScheduleInfo", "Schedule"}
+                StartupHelpers.GObj_DataHandler.CheckSQLDBTables(store)
+            Next
+            Dim wizard = OpenPowerExport()
+            PickReportAndDomain(wizard)
+            FillDeliveryAndSchedule(wizard, taskName)
+            Find(Of Button)(wizard, "cmdNext").PerformClick()
+            Assert.Contains("Task created successfully.", messages)
+            Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(sqlFolder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db"))
+                cn.Open()
+                Using cmd As New Mono.Data.Sqlite.SqliteCommand("SELECT [Export] FROM InfotblScheduledReports WHERE TaskName = @p", cn)
+                    cmd.Parameters.AddWithValue("@p", taskName)
+                    Assert.Equal("Y", CStr(cmd.ExecuteScalar()))
+                End Using
+            End Using
+        Finally
+            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+            Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", previous)
+            If Directory.Exists(sqlFolder) Then Directory.Delete(sqlFolder, True)
+        End Try
+    End Sub
 End Class
