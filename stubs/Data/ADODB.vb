@@ -202,7 +202,8 @@ Namespace ADODB
             Dim blanked As String = Regex.Replace(text, "'([^']|'')*'", "''")
             Dim m As Match = SingleTable.Match(text)
             _table = Nothing
-            If m.Success AndAlso SingleTable.IsMatch(blanked) AndAlso Not Regex.IsMatch(blanked, "\b(distinct|group|union|join|having|count|max|min|sum)\b", RegexOptions.IgnoreCase) Then
+            ' The FROM found must be the statement's own, not a subquery's (its select list closes every bracket it opens).
+            If m.Success AndAlso m.Groups(1).Value.Count(Function(ch) ch = "("c) = m.Groups(1).Value.Count(Function(ch) ch = ")"c) AndAlso SingleTable.IsMatch(blanked) AndAlso Not Regex.IsMatch(blanked, "\b(distinct|group|union|join|having|count|max|min|sum)\b", RegexOptions.IgnoreCase) Then
                 ' The rowid goes last, so that ORDER BY 1 still means the first column.
                 _table = m.Groups(2).Value
                 text = "SELECT " & m.Groups(1).Value & ", rowid AS [__rowid__] FROM " & text.Substring(m.Groups(2).Index)

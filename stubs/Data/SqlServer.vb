@@ -103,6 +103,8 @@ Friend Module SqlServer
         sql = Regex.Replace(sql, "^\s*use\s+master\s+", "", RegexOptions.IgnoreCase)
         sql = ThreePart.Replace(sql, Function(t As Match) Attach(cn, t.Groups(1).Value.Replace("]]", "]")))
         sql = Regex.Replace(sql, "(\[dbo\]|\bdbo)\s*\.\s*", "", RegexOptions.IgnoreCase)
+        ' SQL Server drops the trailing spaces of a name in brackets ([DomainName ] is DomainName).
+        sql = Regex.Replace(sql, "\[((?:[^\]]|\]\])*?)\s+\]", "[$1]")
         If Regex.IsMatch(sql, "\bsys\s*\.\s*objects\b", RegexOptions.IgnoreCase) Then
             Run(cn, "CREATE TEMP VIEW IF NOT EXISTS sys_objects AS SELECT name, CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'IT' END AS type FROM main.sqlite_master WHERE name NOT LIKE 'sqlite%'")
             sql = Regex.Replace(sql, "\bsys\s*\.\s*objects\b", "temp.sys_objects", RegexOptions.IgnoreCase)

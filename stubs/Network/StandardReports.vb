@@ -237,19 +237,24 @@ Namespace NTFSSecurityAuditorRPT
             Return s
         End Function
 
-        ''' <summary>Report16 (tblShare) or, with blnSecurity, Report17's share permissions (tblShareSecurity) of servers or domains.</summary>
-        Public Sub GetAllShares(ByVal varSources As Object, ByVal varParam1 As Object, ByVal varParam2 As Object, ByVal blnSecurity As Boolean, ByVal blnDomain As Boolean)
+        ''' <summary>Report16's share rows (tblShare) of servers or domains. With blnDeleteFirst (Report17's pass) the
+        ''' sources' earlier rows are cleared first (on SQL Server the caller has cleared them) and their share
+        ''' permissions (tblShareSecurity) are written as well.</summary>
+        Public Sub GetAllShares(ByVal varSources As Object, ByVal varParam1 As Object, ByVal varParam2 As Object, ByVal blnDeleteFirst As Boolean, ByVal blnDomain As Boolean)
             Using s As RowSink = SinkFor("tblShare", "tblShareSecurity")
                 For Each p In Sources(varSources, blnDomain)
+                    If blnDeleteFirst Then
+                        s.Execute("DELETE FROM tblShare WHERE DomainName = ? AND ServerName = ?", p.Key, HostName(p.Value))
+                        s.Execute("DELETE FROM tblShareSecurity WHERE DomainName = ? AND ServerName = ?", p.Key, HostName(p.Value))
+                    End If
                     For Each sh As XElement In p.Value.Elements("Share")
                         Dim name As String = NetworkHost.Attr(sh, "name")
-                        If blnSecurity Then
+                        If blnDeleteFirst Then
                             For Each row As String() In NTFSSecurityAuditorSupport.ARKInfo.SharePermissionRows(sh)
                                 s.Add("tblShareSecurity", "DomainName", p.Key, "ServerName", HostName(p.Value), "SecShareName", name, "UserName", row(0), "Security", row(1))
                             Next
-                        Else
-                            s.Add("tblShare", "DomainName", p.Key, "ServerName", HostName(p.Value), "ShareName", name, "ShareType", NetworkHost.ShareTypeText(sh), "Comment", NetworkHost.Attr(sh, "remark"), "Path", NetworkHost.ShareWindowsPath(sh), "MaximumUses", If(NetworkHost.Attr(sh, "maxUses") = "", "Unlimited", NetworkHost.Attr(sh, "maxUses")))
                         End If
+                        s.Add("tblShare", "DomainName", p.Key, "ServerName", HostName(p.Value), "ShareName", name, "ShareType", NetworkHost.ShareTypeText(sh), "Comment", NetworkHost.Attr(sh, "remark"), "Path", NetworkHost.ShareWindowsPath(sh), "MaximumUses", If(NetworkHost.Attr(sh, "maxUses") = "", "Unlimited", NetworkHost.Attr(sh, "maxUses")))
                     Next
                 Next
             End Using
