@@ -386,6 +386,12 @@ Partial Module DatabaseHelper
         Dim rsSQL As Object = Nothing
         Try
             If Trim(strDomain & "") = "" Then Exit Sub
+            ' The built-in reports wizard reads domain > Domain Controllers / Servers/Workstations > computer
+            ' (GetSelectedServersInTreeView), the tree GetComputersInDomain makes, as Active Directory mode does.
+            If ATTreeView.FindForm IsNot Nothing AndAlso ATTreeView.FindForm.Name = "frmBRWizard" Then
+                GetComputersInDomain(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
+                Exit Sub
+            End If
             Dim objARKInfo As Object = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             objARKInfo.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath(NTFSAuditorCommon.mVariables.ERROR_LOG_FILE_NAME, True)
             Dim strTable As String = "tblServers"
