@@ -374,34 +374,39 @@ Public Class PowerExportTests
     ''' <summary>Active Directory enumeration (slapd, SECURITY_LDAP_SERVER), CORP's credentials given: Add Domains takes CORP alone.</summary>
     <Fact>
     Public Sub HostsDialog_ActiveDirectoryMode_TakesOneDomain()
-        AnswerMessageBoxes("OK")
-        Dim activated As New HashSet(Of Form)
-        Dim activator As New Timer With {.Interval = 200}
-        AddHandler activator.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Visible AndAlso o.Name <> "frmEnterprise" AndAlso activated.Add(o)).ToList()
-                                           Activate(f)
-                                       Next
-                                   End Sub
-        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
-        Try
-            ADConnectionManager.SaveInConnectionTable(Nothing, "CORP", "corp.example.local", 0, False, "CORP\Administrator", False, "Connected", "P@ssw0rd", True)
-            ADConnectionManager.SaveInTempTable("CORP", "CORP\Administrator", "P@ssw0rd", False)
-            activator.Start()
-            Dim wizard = OpenPowerExport()
-            PickReportAndDomain(wizard)
-            Assert.DoesNotContain("This evaluation version of NTFS Security Auditor generates reports for a single domain only.", messages)
-            Assert.StartsWith("CORP", CStr(Find(Of DataGridView)(wizard, "grdDomains").Rows(0).Cells(0).Value))
-            wizard.Dispose()
-        Finally
-            activator.Dispose()
-            ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
-        End Try
+        InActiveDirectoryModeWithCorpCredentials(
+            Sub()
+                Dim wizard = OpenPowerExport()
+                PickReportAndDomain(wizard)
+                Assert.DoesNotContain("This evaluation version of NTFS Security Auditor generates reports for a single domain only.", messages)
+                Assert.StartsWith("CORP", CStr(Find(Of DataGridView)(wizard, "grdDomains").Rows(0).Cells(0).Value))
+                wizard.Dispose()
+            End Sub)
     End Sub
 
     ' p001m: Active Directory mode, a ticked domain's servers for a server report; a typed account saved with a permissions task.
     ''' <summary>Active Directory mode (slapd, CORP's credentials given), server report Shares: CORP ticked gives the servers under its Domain Controllers / Servers/Workstations.</summary>
     <Fact>
     Public Sub HostsDialog_ActiveDirectoryMode_TickedDomain_GivesItsServers()
+        InActiveDirectoryModeWithCorpCredentials(
+            Sub()
+                Dim wizard = OpenPowerExport()
+                ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Shares and Resources-Shares", True)(0))
+                Find(Of Button)(wizard, "cmdNext").PerformClick()
+                WhenShown("frmEnterprise", Sub(f)
+                                               Activate(f)
+                                               ClickNode(Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP"))
+                                               Find(Of Button)(f, "cmdOK").PerformClick()
+                                               If f.Visible Then f.Close()
+                                           End Sub)
+                Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+                Assert.Equal({"CORP\DC01", "CORP\FS01", "CORP\WS01"}, Find(Of DataGridView)(wizard, "grdServers").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).OrderBy(Function(x) x).ToArray())
+                wizard.Dispose()
+            End Sub)
+    End Sub
+
+    ''' <summary>Runs a test in Active Directory enumeration (slapd, SECURITY_LDAP_SERVER) with CORP's credentials given, the opened dialogs activated.</summary>
+    Private Sub InActiveDirectoryModeWithCorpCredentials(ByVal body As Action)
         AnswerMessageBoxes("OK")
         Dim activated As New HashSet(Of Form)
         Dim activator As New Timer With {.Interval = 200}
@@ -415,18 +420,7 @@ Public Class PowerExportTests
             ADConnectionManager.SaveInConnectionTable(Nothing, "CORP", "corp.example.local", 0, False, "CORP\Administrator", False, "Connected", "P@ssw0rd", True)
             ADConnectionManager.SaveInTempTable("CORP", "CORP\Administrator", "P@ssw0rd", False)
             activator.Start()
-            Dim wizard = OpenPowerExport()
-            ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Shares and Resources-Shares", True)(0))
-            Find(Of Button)(wizard, "cmdNext").PerformClick()
-            WhenShown("frmEnterprise", Sub(f)
-                                           Activate(f)
-                                           ClickNode(Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP"))
-                                           Find(Of Button)(f, "cmdOK").PerformClick()
-                                           If f.Visible Then f.Close()
-                                       End Sub)
-            Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
-            Assert.Equal({"CORP\DC01", "CORP\FS01", "CORP\WS01"}, Find(Of DataGridView)(wizard, "grdServers").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).OrderBy(Function(x) x).ToArray())
-            wizard.Dispose()
+            body()
         Finally
             activator.Dispose()
             ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
