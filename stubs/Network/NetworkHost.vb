@@ -197,10 +197,11 @@ Public Module NetworkHost
 
     ''' <summary>The share type in the words of 005's share criteria ("Folder Share", "Admin Share" = type &amp;H80000000, as 003's SHARES_ADMIN).</summary>
     Public Function ShareTypeText(ByVal share As XElement) As String
-        Select Case ShareTypeCode(share) And &HFF
+        Dim code As Integer = ShareTypeCode(share)
+        Select Case code And &HFF
             Case 1 : Return "Printer"
             Case 3 : Return "IPC"
-            Case Else : Return If(ShareTypeCode(share) = &H80000000, "Admin Share", "Folder Share")
+            Case Else : Return If(code = &H80000000, "Admin Share", "Folder Share")
         End Select
     End Function
 
