@@ -128,10 +128,11 @@ Public Class PowerExportTests
     End Function
 
     ''' <summary>Steps 3-4: export ticked, the task's name and run-as account (its password in frmPassword).</summary>
-    Private Sub FillDeliveryAndSchedule(ByVal wizard As PowerExportForm, ByVal name As String, Optional ByVal schedule As Action = Nothing)
+    Private Sub FillDeliveryAndSchedule(ByVal wizard As PowerExportForm, ByVal name As String, Optional ByVal schedule As Action = Nothing, Optional ByVal print As Boolean = False)
         Dim nextButton = Find(Of Button)(wizard, "cmdNext")
         nextButton.PerformClick()
         Find(Of CheckBox)(wizard, "ChkExport").Checked = True
+        wizard.ChkPrint.Checked = print
         nextButton.PerformClick()
         Find(Of TextBox)(wizard, "TxtTaskName").Text = name
         Find(Of TextBox)(wizard, "txtRunas").Text = "CORP\alice"
@@ -498,5 +499,26 @@ Public Class PowerExportTests
             Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", previous)
             If Directory.Exists(sqlFolder) Then Directory.Delete(sqlFolder, True)
         End Try
+    End Sub
+    ''' <summary>Print ticked (CUPS's queue listed as a printer): the saved task, run as the task scheduler runs it (the name unquoted), prints the report's rows to the printer stand-in.</summary>
+    <Fact>
+    Public Sub PowerExport_WithPrint_ScheduledRunPrintsTheReportsRows()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPowerExport()
+        PickReportAndDomain(wizard)
+        Assert.True(wizard.ChkPrint.Enabled, "no printer listed (CUPS queue)")
+        FillDeliveryAndSchedule(wizard, taskName, print:=True)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Dim printerFolder As String = Path.Combine(Path.GetTempPath(), "printer-" & Guid.NewGuid().ToString("N"))
+        Dim bin As String = Path.GetDirectoryName(GetType(PowerExportForm).Assembly.Location)
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(bin, "NTFSSecurityAuditorSchedule.exe") & """ " & taskName) With {.UseShellExecute = False}
+        info.EnvironmentVariables("PELVERA_PRINTER_FOLDER") = printerFolder
+        Using p As Process = Process.Start(info)
+            Assert.True(p.WaitForExit(180000), "the scheduled task did not end")
+        End Using
+        Dim pdf As String = System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(printerFolder, "*.pdf", SearchOption.AllDirectories)), Text.Encoding.GetEncoding(28591))
+        Assert.Contains("Finance", pdf)
+        Assert.Contains("NETLOGON", pdf)
     End Sub
 End Class
