@@ -363,4 +363,55 @@ Public Class StandardReportTests
         Assert.Equal("Domains - Shares", subject)
     End Sub
 
+    ' Built-in > Shares and Resources > List of Shares / with permissions, as the main window opens them:
+    ' the wizard with FS01 ticked under "Select Domain/Server", then the report collects.
+    <Fact>
+    Public Sub BuiltinShareReports_SelectedServer_ListTheServersShares()
+        For Each key As String In {"Report16", "Report17"}
+            Dim info As New NTFSAUDITOR.BuiltinReportSelectionInfo With {.ReportCategory = "Shares and Resources", .IsDialogCancelled = True}
+            Dim wizard As New NTFSAUDITOR.frmBRWizard
+            wizard.BRSelectionInfoObject = info
+            wizard.Show()
+            wizard.tvwBuiltinReports.SelectedNode = wizard.tvwBuiltinReports.Nodes(0).Nodes(key)
+            wizard.cmdCancel.PerformClick()
+            wizard.optDomServers1.Checked = True
+            wizard.tvwDomServers.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP").Expand()
+            wizard.tvwDomServers.Nodes.Find("DCORP\FS01", True).Single().Checked = True
+            wizard.cmdCancel.PerformClick()
+            wizard.cmdCancel.PerformClick()
+            Assert.False(info.IsDialogCancelled)
+
+            WhenShown(Function(f) f.Name = "frmProgressDialog", Sub(f) Activate(f))
+            Dim report As New NTFSAUDITOR.frmBuiltinReport
+            report.BRSelectionInfoObject = info
+            report.MdiParent = Main
+            report.Show()
+            report.Collect()
+            Assert.Equal({"Finance", "Home$", "Public"}, Column(report.Grd1, "Share Name").Distinct().OrderBy(Function(s) s).ToArray())
+        Next
+    End Sub
+
+    ' Tools > Configuration Settings > E-mail on the local store, OK: a report's E-mail dialog opens with them.
+    <Fact>
+    Public Sub EmailSettings_SavedInConfiguration_FillTheReportsMailDialog()
+        Dim dlg As New NTFSAUDITOR.frmConfigurationSettings With {.ToSelectNodeTag = NTFSAUDITOR.frmConfigurationSettings.EMAIL_NODE}
+        WhenShown(Function(f) f Is dlg AndAlso dlg.Enabled,
+                  Sub(f)
+                      dlg.SmtpServerTextBox.Text = "mail.corp.example.local"
+                      dlg.FromAddressTextBox.Text = "auditor@corp.example.local"
+                      dlg.OkButton.PerformClick()
+                  End Sub)
+        dlg.ShowDialog()
+        Dim report As DomainsForm = OpenDomainsReport()
+        Dim shown As New List(Of String)
+        WhenShown(Function(f) f.Text = "E-mail Report",
+                  Sub(f)
+                      shown.AddRange(f.Controls.OfType(Of TextBox)().Select(Function(t) t.Text))
+                      f.CancelButton.PerformClick()
+                  End Sub)
+        report.email.PerformClick()
+        Assert.Contains("mail.corp.example.local", shown)
+        Assert.Contains("auditor@corp.example.local", shown)
+    End Sub
+
 End Class

@@ -234,9 +234,9 @@ Partial Public Class Reports
                       "ServerName in (Select detail1 from [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblReportConfig] where [detail1] is not null) and [DomainName] = ' ')"
                 Else
                     strFromQuery = " From tblShare where " & _
-                      "([ShareType] in (Select name from tblReportConfig where name <> null) or ShareName like 'Error:%') And " & _
-                      "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                      "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                      "([ShareType] in (Select name from tblReportConfig where name is not null) or ShareName like 'Error:%') And " & _
+                      "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                      "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
 
                 End If
             ElseIf strLayout = "Report17" Then
@@ -253,10 +253,10 @@ Partial Public Class Reports
                     ' ShareName = SecShareName. Without all three, a share would pick up
                     ' permissions of same-named shares on other machines.
                     strFromQuery = " From tblShare,tblShareSecurity where " & _
-                       "([ShareType] in (Select name from tblReportConfig where name <> null) or " & _
+                       "([ShareType] in (Select name from tblReportConfig where name is not null) or " & _
                        "[ShareName] like 'Error%') And " & _
-                       "(tblShare.DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                       "tblShare.ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and tblShare.DomainName = ' ') And " & _
+                       "(tblShare.DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                       "tblShare.ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and tblShare.DomainName = ' ') And " & _
                        "tblShare.DomainName = tblShareSecurity.DomainName And " & _
                        "tblShare.ServerName = tblShareSecurity.ServerName And " & _
                        "tblShare.ShareName = tblShareSecurity.SecShareName"

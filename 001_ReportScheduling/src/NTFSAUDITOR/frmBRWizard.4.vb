@@ -204,8 +204,9 @@ Partial Public Class frmBRWizard
                 Next
             End If
 
-            ' Working tables are prepared here only for the all-in-domain login mode. Reports 2,
-            ' 3, 5, 6 and 7 use the domain-server list, and the others use the server list.
+            ' The working tables get the scope: in the all-in-domain login mode reports 2, 3, 5,
+            ' 6 and 7 use the domain-server list and the others the server list; in browser mode
+            ' the ticked domains and servers.
             If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then 'AllInDomain based Login
 
                 If _reportSelection.ReportKey = "Report2" Or _reportSelection.ReportKey = "Report3" Or _reportSelection.ReportKey = "Report5" Or _reportSelection.ReportKey = "Report6" Or _reportSelection.ReportKey = "Report7" Then
@@ -214,6 +215,9 @@ Partial Public Class frmBRWizard
                     ADTableZap(GArrServerName)
 
                 End If
+            Else
+                ADTableZap(GArrDomainName)
+                SaveReportConfiguration(_reportSelection.ReportKey, False, GArrServerName)
             End If
         Else
             'Following code is excuted if Enumeration level is neither server nor Domain Level option

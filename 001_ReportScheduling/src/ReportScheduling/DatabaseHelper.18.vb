@@ -65,7 +65,7 @@ Partial Module DatabaseHelper
                 ocon = CreateObject("ADODB.Connection")
                 rstObj = CreateObject("ADODB.Recordset")
 
-                If OpenConnection(ocon, CurrentPath("Valnofen.src", True)) = True Then
+                If OpenConnection(ocon, CurrentPath("ARKInfo.src", True)) = True Then
                     strSQL = "Select * from [tblConfigSettings]"
                     ' Only the first row is read. StoreConfigSettings keeps the table to a single
                     ' row.
@@ -117,11 +117,11 @@ Partial Module DatabaseHelper
                 ocon = CreateObject("ADODB.Connection")
                 rstObj = CreateObject("ADODB.Recordset")
 
-                If OpenConnection(ocon, CurrentPath("Valnofen.src", True)) = True Then
+                If OpenConnection(ocon, CurrentPath("ARKInfo.src", True)) = True Then
                     ' Emptying the table first keeps it to one row, which is all
                     ' GetPreviousSettings reads. This must happen before the insert, or the new
                     ' row would be deleted too.
-                    Zap("tblConfigSettings", CurrentPath("Valnofen.src", True), "")
+                    Zap("tblConfigSettings", CurrentPath("ARKInfo.src", True), "")
                     ' The condition is always false. It opens an empty recordset that carries the
                     ' table schema, so AddNew works without fetching existing rows.
                     ssql = "select * from [tblConfigSettings] where 1=2"
