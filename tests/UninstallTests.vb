@@ -106,7 +106,7 @@ Public Class UninstallTests
     Public Sub UninstallAndCleanUp_RemovesTasksProfilesAndDataFiles_LeavesTheRunningTask_AndRunsTheUninstaller()
         WalkWizard(cleanUp:=True)
         Assert.Equal(New String() {"Busy.job", "Other product's task.job"}, Tasks())
-        Assert.False(StoredCredential.Exists("CORP\alice", StoredCredentialType.DomainPassword))
+        Assert.Empty(ProfileManagment.GetProfiles()) ' CORP\alice, saved before the clean-up
         Assert.False(Directory.Exists(dataFolder), "the data folder is still there")
         Assert.False(Directory.Exists(programData), "the program data folder is still there")
         Assert.Contains("MsiExec.exe /uninstall {50281CAF-FEED-4A15-AB00-DBDDD850CB9B} /qr", RunShutdown())
