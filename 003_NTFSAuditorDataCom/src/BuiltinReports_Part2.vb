@@ -139,7 +139,7 @@ Partial Public Class BuiltinReports
         Dim subdirectoryEntries() As String
         ' Any text in Tboj4Z sets fsTfN. Nothing in this code clears it again, so once it is set
         ' every remaining file, folder and recursion level is skipped.
-        If Not (Me.Tboj4Z.Text.Trim() = System.String.Empty) Then
+        If Not (Me.Tboj4Z Is Nothing) AndAlso Not (Me.Tboj4Z.Text.Trim() = System.String.Empty) Then
             fsTfN = True
             Return
         End If
@@ -151,7 +151,7 @@ Partial Public Class BuiltinReports
 
         If Not (filePaths Is Nothing) Then
             For Each fileName In filePaths
-                If Not (Me.Tboj4Z.Text.Trim() = System.String.Empty) Then
+                If Not (Me.Tboj4Z Is Nothing) AndAlso Not (Me.Tboj4Z.Text.Trim() = System.String.Empty) Then
                     fsTfN = True
                 End If
                 If Not (fileName = System.String.Empty) Then
