@@ -420,7 +420,7 @@ Partial Public Class BuiltinReports
                     Next
                     ' Always appended last, even when the user has no explicit rule.
                     colGroups.Append("Explicitly assigned")
-                    StoreEffectivePermissionForUser(dctUserPermissions, strUser, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName, colGroups.ToString)
+                    StoreEffectivePermissionForUser_File(dctUserPermissions, strUser, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName, colGroups.ToString)
                     ' Clearing here keeps each user's source list to that user's own groups.
                     lstGroups.Clear()
                     colGroups.Length = 0
@@ -428,8 +428,8 @@ Partial Public Class BuiltinReports
             End If
             ' Group and well-known rows are stored after every user row, each from its own
             ' dictionary pair.
-            StoreGroupEffectivePermissions(dctAliasGroupPermissions, dctAliasGroups, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName)
-            StoreGroupEffectivePermissions(dctWellknownSidPermissions, dctWellknownSids, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName)
+            StoreEffectivePermission_File(dctAliasGroupPermissions, dctAliasGroups, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName)
+            StoreEffectivePermission_File(dctWellknownSidPermissions, dctWellknownSids, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName)
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetUsersEffectivePermissionFromDictionary_File")
         Finally

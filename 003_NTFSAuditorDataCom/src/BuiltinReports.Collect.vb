@@ -130,11 +130,9 @@ Partial Public Class BuiltinReports
                                                                     ByRef dictGroupList As Dictionary(Of String, String), ByRef dictGroupAccessList As Dictionary(Of String, String), _
                                                                     ByRef dictWellKnownSidList As Dictionary(Of String, String), ByRef dictWellKnownSidAccessList As Dictionary(Of String, String), _
                                                                     ByRef pServerName As String, ByRef pResourceType As String, ByRef pFolderPath As String)
-        Dim strShareName As String = GetShareFolderNameFromUNCPath(strShareFolder)
         Dim strMembership As String
         Dim strSource As String
         Try
-            strShareName = Path.GetFileName(strShareName)
             For Each strUserSid As String In dictUserList.Keys
                 strSource = String.Empty
                 For Each strGroupSid As String In dictGroupList.Keys
@@ -149,10 +147,10 @@ Partial Public Class BuiltinReports
                         MergeGroupPermissionsIntoUser(strWellKnownSid, strUserSid, dictWellKnownSidAccessList, dictUserAccessList)
                     End If
                 Next
-                StoreEffectivePermissionForUser_File(dictUserAccessList, strUserSid, pServerName, pFolderPath, strShareName, strSource & "Explicitly assigned")
+                StoreEffectivePermissionForUser_File(dictUserAccessList, strUserSid, pServerName, pResourceType, pFolderPath, strSource & "Explicitly assigned")
             Next
-            StoreEffectivePermission_File(dictGroupAccessList, dictGroupList, pServerName, pFolderPath, strShareName)
-            StoreEffectivePermission_File(dictWellKnownSidAccessList, dictWellKnownSidList, pServerName, pFolderPath, strShareName)
+            StoreEffectivePermission_File(dictGroupAccessList, dictGroupList, pServerName, pResourceType, pFolderPath)
+            StoreEffectivePermission_File(dictWellKnownSidAccessList, dictWellKnownSidList, pServerName, pResourceType, pFolderPath)
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, BUILTIN_REPORTS, "FillUserDictionaryAndModifySidDictionary_FOLDERFILE")
         End Try
