@@ -77,7 +77,7 @@ Partial Public Class BuiltinReports
         tbReportCurrentFolderName = PermissionReportFolderTexboxORG_PowerExport
         tbReportSubFolderName = PermissionReportFolderProcessingTexboxORG_PowerExport
         strReportDate = Now.ToString("dd MMM, yyyy hh:mm:ss tt")
-        bh = GetAccountsToSearch(ReportName)
+        bh = GetSelectedAccounts()
     End Sub
 
     ''' <summary>The advanced rights each basic permission of the security dialog stands for.</summary>

@@ -384,12 +384,14 @@ Partial Public Class Reports
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity] Where " &
                             "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity].[Host Name] " &
                              " And [Sub-Folders]=SecFolderName And [Folder Path]=SecFolderPath" &
-                            " And [Share Name]=SecShareName "
+                            " And [Share Name]=SecShareName " &
+                            " And [User/Group Name] in (Select [Account name] from [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblAccountsList] where [ReportID] = " & Quotes(strorString) & ")"
                 Else
                     strFromQuery = " From [tblFolders-Specific-EffectivePermissions], [tblFolders-Specific-EffectivePermissionsSecurity] Where " & _
                         "[tblFolders-Specific-EffectivePermissions].[Host Name] = [tblFolders-Specific-EffectivePermissionsSecurity].[Host Name] " & _
                          " And [Sub-Folders]=SecFolderName And [Folder Path]=SecFolderPath" & _
-                        " And [Share Name]=SecShareName "
+                        " And [Share Name]=SecShareName " & _
+                        " And [User/Group Name] in (Select [Account name] from tblAccountsList where [ReportID] = " & Quotes(strorString) & ")"
                 End If
 
                 If Not IsNothing(strFolderPath) Then strFromQuery = strFromQuery & " And " & strFolderPath
