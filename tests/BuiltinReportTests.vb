@@ -275,4 +275,82 @@ Public Class BuiltinReportTests
         Assert.False(info.IsDialogCancelled)
         Assert.Equal("\\FS01", CStr(info.ServerList(0)))
     End Sub
+
+    ' i23: a network file of its own, \\FS9\Data on a real folder: Finance may modify and bob reads the root; Sub gives
+    ' alice Full Control and denies bob; Sub\own.txt has its own entry for bob; Deep and the other files inherit.
+    Private Shared Function OwnNetworkReport(ByVal key As String, ByVal name As String, ParamArray accounts() As String) As frmBuiltinReport
+        Dim root As String = Path.Combine(Path.GetTempPath(), "i23-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(root, "share", "Sub", "Deep"))
+        For Each f In {"root.txt", "Sub/own.txt", "Sub/Deep/deep.txt"}
+            File.WriteAllText(Path.Combine(root, "share", f), f)
+        Next
+        Const D As String = "S-1-5-21-1000-2000-3000-"
+        File.WriteAllText(Path.Combine(root, "net.xml"),
+            "<Network><Domain name=""CORP"" dns=""corp.example.local"" controller=""DC01"" sid=""S-1-5-21-1000-2000-3000"">" &
+            "<Account type=""User"" name=""alice"" sid=""" & D & "1104"" /><Account type=""User"" name=""bob"" sid=""" & D & "1105"" />" &
+            "<Account type=""Global Group"" name=""Finance"" sid=""" & D & "1108""><Member>alice</Member><Member>bob</Member></Account>" &
+            "<Computer name=""FS9"" role=""Member""><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
+            "<Security path="""" sddl=""O:BAG:SYD:PAI(A;OICI;FA;;;BA)(A;OICI;0x1301bf;;;" & D & "1108)(A;OICI;0x1200a9;;;" & D & "1105)S:(AU;OICISAFA;FA;;;" & D & "1104)"" />" &
+            "<Security path=""Sub"" sddl=""O:BAG:SYD:AI(A;OICI;FA;;;" & D & "1104)(D;OICI;FA;;;" & D & "1105)(A;OICIID;FA;;;BA)(A;OICIID;0x1301bf;;;" & D & "1108)"" />" &
+            "<Security path=""Sub\own.txt"" sddl=""O:BAG:SYD:AI(A;;0x1200a9;;;" & D & "1105)(A;ID;FA;;;BA)(A;ID;FA;;;" & D & "1104)"" />" &
+            "</Share></Computer></Domain></Network>")
+        Dim previous As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(root, "net.xml"))
+        Try
+            ' The wizard as frmViewBuiltinReports opens it: the report, its accounts (if it asks for them), the share.
+            Dim info As New BuiltinReportSelectionInfo With {.ReportName = name, .ReportKey = key, .ReportCategory = "Permissions", .IspermissionReport = True, .IsDialogCancelled = True}
+            Dim wizard As New frmBRWizardForPermission
+            wizard.BRSelectionInfoObject = info
+            wizard.Show()
+            Dim tree = Find(Of TreeView)(wizard, "tvwBuiltinReport")
+            tree.SelectedNode = tree.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Name = key)
+            Dim nextButton = Find(Of Button)(wizard, "cmdCancel")
+            nextButton.PerformClick()
+            For Each account In accounts
+                Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = account
+                Find(Of Button)(wizard, "cmdSpecifyAccountName").PerformClick()
+            Next
+            If accounts.Length > 0 Then nextButton.PerformClick()
+            Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS9\Data"
+            Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+            nextButton.PerformClick()
+            Assert.False(info.IsDialogCancelled)
+            Dim report As New frmBuiltinReport
+            report.BRSelectionInfoObject = info
+            report.MdiParent = ProgramMainForm()
+            report.Show()
+            report.Collect(False)
+            Return report
+        Finally
+            Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", previous)
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub BuiltinFilePermissionReport_ListsTheFileWithItsOwnEntry()
+        Dim report = OwnNetworkReport("Report212", "List of permissions for files")
+        Assert.Contains("own.txt", Column(report.Grd1, "Folder/File Name"))
+        Assert.Contains("File", Column(report.Grd1, "Folder/File Type"))
+        report.Close()
+    End Sub
+
+    <Fact>
+    Public Sub BuiltinEffectiveFilePermissions_ListTheFilesAndFoldersRows()
+        Dim report = OwnNetworkReport("Report215", "List of effective permissions for users and groups on files")
+        Dim names = Column(report.Grd1, "Folder/File Name")
+        Assert.Contains("own.txt", names)
+        Assert.Contains("Sub", names)
+        Assert.Contains("CORP\alice", Column(report.Grd1, "User/Group Name"))
+        report.Close()
+    End Sub
+
+    <Fact>
+    Public Sub BuiltinEffectiveSpecificFolderPermissions_OnlyTheChosenAccount()
+        Dim report = OwnNetworkReport("Report224", "List of effective permissions for specific users and groups on folders", "CORP\alice")
+        Assert.Equal({"CORP\alice"}, Column(report.Grd1, "User/Group Name").Where(Function(u) u <> "").Distinct().ToArray())
+        ' The root, where alice has no entry of her own, is listed too.
+        Assert.Equal({"Data", "Sub"}, Column(report.Grd1, "Sub-Folders").Where(Function(f) f <> "").ToArray())
+        Assert.Contains("Full control", Column(report.Grd1, "Effective Permissions"))
+        report.Close()
+    End Sub
 End Class
