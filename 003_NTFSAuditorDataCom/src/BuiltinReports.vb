@@ -855,7 +855,7 @@ PrepareReport_Err:
 
     Public Sub ProcessDirectoryWithFile(ByVal targetDirectory As String, ByVal StrServerName As String, ByVal lbhidesamperm As Boolean, ByVal blnEnumSubFolders As Boolean)
         On Error Resume Next
-        If PermissionReportCancel IsNot Nothing AndAlso Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
+        If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
         'Process the list of files found in the directory.
         Dim fileEntries() As String = NetworkHost.GetFiles(targetDirectory)
         Dim fileName As String
@@ -866,7 +866,7 @@ PrepareReport_Err:
             For Each fileName In fileEntries
                 ' This sets the flag but does not leave the loop. The remaining files are skipped
                 ' by the fCancelled check rather than by an exit.
-                If PermissionReportCancel IsNot Nothing AndAlso Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True
+                If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True
                 If Not String.IsNullOrEmpty(fileName) Then
                     'Stop collecting permissions if report collection is canceled
                     If Not fCancelled Then
@@ -917,12 +917,12 @@ PrepareReport_Err:
                         If blnEnumSubFolders Then
                             ProcessDirectoryWithFile(subdirectoryName, StrServerName, lbhidesamperm, blnEnumSubFolders)
                         Else
-                            If PermissionReportCancel IsNot Nothing AndAlso Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
+                            If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True : Exit Sub
                             Dim fileEntries1() As String = NetworkHost.GetFiles(subdirectoryName)
                             Dim fileName1 As String
                             If fileEntries1 IsNot Nothing Then
                                 For Each fileName1 In fileEntries1
-                                    If PermissionReportCancel IsNot Nothing AndAlso Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True
+                                    If Not String.IsNullOrEmpty(PermissionReportCancel.Text.Trim()) Then fCancelled = True
                                     If Not String.IsNullOrEmpty(fileName1) Then
                                         'Stop collecting permissions if report collection is canceled
                                         If Not fCancelled Then
