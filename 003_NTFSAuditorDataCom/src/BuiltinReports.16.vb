@@ -631,12 +631,13 @@ Partial Public Class BuiltinReports
             End If
             '''''Update report
             If Not IsEqualACE_File(strFileObject) Then
-                ' Basic permission values are added only when the row insert reports success.
-                If StoreFileProperties(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObjectType, strFileObject, strAceSource) Then
+                ' The search's own writers (as GetFileListedPermission): the property row in the
+                ' search store, then the matching permission rows, only when the row insert reports success.
+                If SaveSearchTodb(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strAceSource, strFileObjectType, "") Then
                     If strFileObjectType = TYPE_FILE Then
-                        SeperateUserAndGroupsFromAceListUsingDictionaryFile(strShareFolderName, strTempFileName, strFileObject, strServerName)
+                        dt(strShareFolderName, strTempFileName, strFileObject, strServerName, strAceSource)
                     Else
-                        SeperateUserAndGroupsFromAceListUsingDictionary_FolderFile(strShareFolderName, strTempFileName, strFileObject, strServerName)
+                        SeperatePrincipalsFromAceListUsingDictionary_FILE(strShareFolderName, strTempFileName, strFileObject, strServerName, strAceSource)
                     End If
                 End If
             Else
@@ -644,11 +645,10 @@ Partial Public Class BuiltinReports
                     strInheritance = SAME_AS_PARENT
                     strInheritThisObjectFolderOnly = SAME_AS_PARENT
                     strFolderSpecificPermissionToReport = YES
-                    ' The insert result is ignored here, so the lookup update runs even if no row
-                    ' was added. strTypeOfEntity is still empty, because nothing in this method
-                    ' sets it.
-                    StoreFileProperties(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObjectType, strFileObject, strAceSource)
-                    StoreFolderSecuritywithDataBase(MtFKiZ, strServerName, strShareFolderName, strTempFileName, strFileObject, strInheritance, strInheritThisObjectFolderOnly, strFolderSpecificPermissionToReport, strTypeOfEntity, strFileObjectType)
+                    ' The insert result is ignored here, so the "Same as parent" row is written even
+                    ' if no property row was added.
+                    SaveSearchTodb(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strAceSource, strFileObjectType, "")
+                    StoreSearchBasicPermission(strInheritance, strShareFolderName, strTempFileName, strFileObject, strServerName, strInheritThisObjectFolderOnly, "", "", strFolderSpecificPermissionToReport, strFileObjectType)
                 End If
             End If
 

@@ -769,10 +769,10 @@ Partial Public Class BuiltinReports
 
                     ' Items whose folder path cannot be found are skipped without logging.
                     If Not String.IsNullOrEmpty(ItemFolderPath) Then
-                        ' When any basic or advanced right was chosen, only those rights are
-                        ' searched. With none chosen, all of the principal's permissions are
+                        ' When any basic, common (Full Control) or advanced right was chosen, only
+                        ' those rights are searched. With none chosen, all of the principal's permissions are
                         ' searched, and IsBasic is passed on.
-                        If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Then
+                        If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Or Me.CommonPermissions.Count > 0 Then
                             Me.SearchAllItemsForPrincipalPermissions(HoldingAllowNotInherited, HoldingAllowInheritedAllFolders, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _
@@ -811,7 +811,7 @@ Partial Public Class BuiltinReports
                     Me.TranslateAccountSidwithouttype(ItemSID, TableName, ItemFolderPath)
 
                     If Not String.IsNullOrEmpty(ItemFolderPath) Then
-                        If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Then
+                        If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Or Me.CommonPermissions.Count > 0 Then
                             Me.SearchAllItemsForPrincipalPermissions(HoldingDenyNotInherited, HoldingDenyInheritedAllFolders, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _
@@ -850,7 +850,7 @@ Partial Public Class BuiltinReports
                     Me.TranslateAccountSidwithouttype(ItemSID, TableName, ItemFolderPath)
 
                     If Not String.IsNullOrEmpty(ItemFolderPath) Then
-                        If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Then
+                        If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Or Me.CommonPermissions.Count > 0 Then
                             Me.SearchAllItemsForPrincipalPermissions(HoldingActualSubSelectedPermission, HoldingActualConfigurationPermission, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _

@@ -541,18 +541,19 @@ Partial Public Class BuiltinReports
                 If bh.Count > 0 Then
                     ' bh holds the accounts the search names (SearchShareFilePermissions sets it).
                     ' When it holds any entries, DictPostProcessing handles the
-                    ' results; otherwise DictPostProcess does. Both receive the same nine
-                    ' dictionaries plus TYPE_FILE.
+                    ' results; otherwise SearchAllItemsPermissionFromDictionary does. Both receive
+                    ' the same nine dictionaries plus TYPE_FOLDER (this split serves the folders
+                    ' of a search with files; dt serves its files).
                     DictPostProcessing(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
                           GroupSIDDictionary, GroupAllowDictionary, GroupAllowDictionaryNI, _
                           WLSSIDDictionary, WLSUserAllowDictionary, WLSUserAllowDictionaryNI, _
-                          strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FILE)
+                          strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FOLDER)
                 Else
 
                     SearchAllItemsPermissionFromDictionary(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
                           GroupSIDDictionary, GroupAllowDictionary, GroupAllowDictionaryNI, _
                           WLSSIDDictionary, WLSUserAllowDictionary, WLSUserAllowDictionaryNI, _
-                          strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FILE)
+                          strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FOLDER)
 
                 End If
             Catch ex As Exception

@@ -103,11 +103,11 @@ Partial Public Class BuiltinReports
                 'get permission string for the permission enum mentioned.
                 FldrbasicPermString = InterpretAccessMaskBasicRights(objAr.FileSystemRights, False, FldrPermString)
 
-                TempFldrPermString = InterpretAccessMask(objAr.FileSystemRights)
+                TempFldrPermString = InterpretAccesMaskEffectiveRightsSearch(objAr.FileSystemRights)
 
                 FldrBasePermTypeString = FldrbasicPermString
-                ' From here FldrPermString holds the ConvertBaseTypePermToString text, which
-                ' goes into the second dictionary of each pair. FldrbasicPermString goes into
+                ' From here FldrPermString holds the "#"-list of rights (as the permission split dt
+                ' keeps), which goes into the second dictionary of each pair. FldrbasicPermString goes into
                 ' the first.
                 FldrPermString = TempFldrPermString
 

@@ -67,10 +67,10 @@ Partial Public Class BuiltinReports
                 Dim flag As Boolean = False
 
                 strPermissions = InterpretAccessMaskBasicRights(rule.FileSystemRights, flag, strNTFSPerm)
-                strNTFSPermissions = InterpretAccessMask(rule.FileSystemRights)
+                strNTFSPermissions = InterpretAccesMaskEffectiveRightsSearch(rule.FileSystemRights)
                 strDispPerm = strPermissions
-                ' From here on strNTFSPerm holds the GetNTFSPermissionAsString text, and that text
-                ' is what goes into the special dictionaries. strPermissions goes into the basic
+                ' From here on strNTFSPerm holds the "#"-list of rights, and that text is what goes
+                ' into the special dictionaries. strPermissions goes into the basic
                 ' ones.
                 strNTFSPerm = strNTFSPermissions
                 ' Rules are routed by the exact AuditFlags value: Success, Failure, or both

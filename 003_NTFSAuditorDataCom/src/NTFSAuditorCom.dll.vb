@@ -173,10 +173,10 @@ Partial Public Class BuiltinReports
                     Select Case strAccountType
                         Case "User"
                             If UsersDictionary.ContainsKey(strSid) Then
-                                ' If any basic or advanced permission was selected, only those are
-                                ' searched. With no selection, all permissions of the principal
+                                ' If any basic, common or advanced permission was selected, only those
+                                ' are searched. With no selection, all permissions of the principal
                                 ' are reported.
-                                If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Then
+                                If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Or CommonPermissions.Count > 0 Then
                                     SearchEntriesForPrincipalPermissions(UserBasicPermDictionary, UserAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType)
                                 Else
                                     SearchEntriesForAllPrincipalPermissions(UserBasicPermDictionary, UserAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType, IsBasic)
@@ -185,7 +185,7 @@ Partial Public Class BuiltinReports
                         ' Alias accounts are looked up in the group dictionaries.
                         Case "Group", "Alias"
                             If GroupsDictionary.ContainsKey(strSid) Then
-                                If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Then
+                                If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Or CommonPermissions.Count > 0 Then
                                     SearchEntriesForPrincipalPermissions(GroupBasicPermDictionary, GroupAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType)
                                 Else
                                     SearchEntriesForAllPrincipalPermissions(GroupBasicPermDictionary, GroupAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType, IsBasic)
@@ -195,7 +195,7 @@ Partial Public Class BuiltinReports
                             ' Unlike users and groups, well known SIDs are searched only when the
                             ' SID is not a key of WellknownDictionary.
                             If Not WellknownDictionary.ContainsKey(strSid) Then
-                                If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Then
+                                If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Or CommonPermissions.Count > 0 Then
                                     SearchEntriesForPrincipalPermissions(wellknownPermDictionary, WellknownAdvPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType)
                                 Else
                                     SearchEntriesForAllPrincipalPermissions(wellknownPermDictionary, WellknownAdvPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType, IsBasic)
