@@ -54,9 +54,9 @@ Partial Public Class BuiltinReports
                     strSqlValue = "SELECT * FROM  [" & strTableName & "] Where 1=2"
                     cnConnection = OpenRecordSet(rsReportData, strSqlValue, cnReportData, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseServer)
                 Else
-                    ' On SQL Server the table name gets the TimeStampName prefix. Any "]" in the
-                    ' prefix is doubled so it stays inside the single bracket-quoted identifier.
-                    strSqlValue = "SELECT * FROM  [" & Replace(TimeStampName, "]", "]]") & strTableName & "] Where 1=2"
+                    ' On SQL Server the table name 005 hands over already carries the resource's
+                    ' prefix ("PowerSearch..."), as the other search writers use it.
+                    strSqlValue = "SELECT * FROM  [" & strTableName & "] Where 1=2"
                     cnConnection = OpenRecordsetEx(cnReportData, rsReportData, strSqlValue)
                 End If
 
