@@ -1,0 +1,90 @@
+' Tests of Power Search (issue 24) through the wizard and results window as MainForm opens them, over a
+' network file of its own: share \\FS9\Data (Administrators Full Control, Engineers Modify, bob Read &
+' Execute, carol special Delete; Engineers' deletes audited) and its sub-folder Projects (alice allowed
+' and dave denied Full Control). The program's start and the message/progress handling are BuiltinReportTests'.
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports NTFSAuditorCommon
+Imports ReportScheduling
+Imports NTFSAUDITOR
+
+Public Class PowerSearchTests
+    Implements IDisposable
+    Private Shared ReadOnly root As String = Path.Combine(Path.GetTempPath(), "i24-" & Guid.NewGuid().ToString("N"))
+    Private Shared program As BuiltinReportTests
+
+    Public Sub New()
+        If program Is Nothing Then
+            Dim share As String = Path.Combine(root, "share")
+            Directory.CreateDirectory(Path.Combine(share, "Projects"))
+            Dim d As String = "S-1-5-21-7-8-9-"
+            File.WriteAllText(Path.Combine(root, "net.xml"),
+                "<Network><Domain name=""CORP"" sid=""S-1-5-21-7-8-9"" controller=""DC9"">" &
+                "<Account type=""User"" name=""alice"" sid=""" & d & "1104"" /><Account type=""User"" name=""bob"" sid=""" & d & "1105"" />" &
+                "<Account type=""User"" name=""dave"" sid=""" & d & "1106"" /><Account type=""User"" name=""carol"" sid=""" & d & "1107"" />" &
+                "<Account type=""Global Group"" name=""Engineers"" sid=""" & d & "1110"" />" &
+                "<Computer name=""FS9"" role=""Member""><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
+                "<Security path="""" sddl=""O:BAG:SYD:PAI(A;OICI;FA;;;BA)(A;OICI;0x1301bf;;;" & d & "1110)(A;OICI;0x1200a9;;;" & d & "1105)(A;OICI;SDRC;;;" & d & "1107)S:(AU;OICISA;SD;;;" & d & "1110)"" />" &
+                "<Security path=""Projects"" sddl=""O:BAG:SYD:AI(D;OICI;FA;;;" & d & "1106)(A;OICI;FA;;;" & d & "1104)(A;OICIID;FA;;;BA)(A;OICIID;0x1301bf;;;" & d & "1110)(A;OICIID;0x1200a9;;;" & d & "1105)"" />" &
+                "</Share></Computer></Domain></Network>")
+            Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(root, "net.xml"))
+        End If
+        program = New BuiltinReportTests()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        program.Dispose()
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
+        Return CType(owner.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>The wizard as MainForm opens it for \\FS9\Data, the given tree's permission ticked, then the results window's grid.</summary>
+    Private Shared Function Search(ByVal acl As String, ByVal tree As String, ByVal permission As String, Optional ByVal advancedRadio As Boolean = False) As DataGridView
+        Dim info As New BuiltinReportSelectionInfo With {.ReportCategory = "Power Search", .IspermissionReport = True, .IsSearchReport = True, .IsDialogCancelled = True}
+        Dim audit As New AuditInfoSelection
+        DatabaseHelper.IsSearchReport = True
+        Dim wizard As New frmPowerSearchWizard(acl)
+        wizard.BRSelectionInfoObject = info
+        wizard.ASACLInfo = audit
+        wizard.IsInputFromActionPane = False
+        wizard.Show()
+        Dim nextButton = Find(Of Button)(wizard, "cmdCancel")
+        Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS9\Data"
+        Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+        nextButton.PerformClick()
+        If advancedRadio Then Find(Of RadioButton)(wizard, "optAdvPermission").Checked = True
+        Find(Of TreeView)(wizard, tree).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = permission).Checked = True
+        nextButton.PerformClick()
+        nextButton.PerformClick()
+        Find(Of TextBox)(wizard, "txtReportName").Text = "i24 " & acl & " " & permission & " " & Guid.NewGuid().ToString("N").Substring(0, 4)
+        nextButton.PerformClick()
+        Assert.False(info.IsDialogCancelled)
+        Dim results As New frmPowerSearchReports
+        results.BRSelectionInfoObject = info
+        If info.IsAuditReport Then results.ASACLInfo = audit
+        results.MdiParent = Application.OpenForms.Cast(Of Form)().First(Function(f) f.IsMdiContainer)
+        results.Show()
+        results.Collect(False)
+        Return results.Grd1
+    End Function
+
+    Private Shared Function Rows(ByVal grid As DataGridView, ParamArray headers() As String) As List(Of String)
+        Dim cols = headers.Select(Function(h) grid.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.HeaderText = h).Index).ToList()
+        Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", cols.Select(Function(c) CStr(r.Cells(c).Value & "").Trim()))).ToList()
+    End Function
+
+    <Fact>
+    Public Sub PermissionSearch_FullControl_ListsTheFullControlEntriesOfTheShareAndItsSubFolder()
+        Dim found = Rows(Search("DACL", "trvBasicPermissions", "Full Control"), "User/Group Name", "Access Control Type")
+        Assert.Equal({"BUILTIN\Administrators|Allow", "BUILTIN\Administrators|Allow", "CORP\alice|Allow", "CORP\dave|Deny"}, found.OrderBy(Function(s) s).ToArray())
+    End Sub
+
+    <Theory>
+    <InlineData("DACL", "trvAdvancedPermissions", "CORP\carol")>
+    <InlineData("SACL", "trvAuditPermissions", "CORP\Engineers")>
+    Public Sub SpecialPermissionSearch_Delete_FindsTheEntryThatHoldsIt(ByVal acl As String, ByVal tree As String, ByVal account As String)
+        Assert.Contains(account, Rows(Search(acl, tree, "Delete", acl = "DACL"), "User/Group Name"))
+    End Sub
+End Class
