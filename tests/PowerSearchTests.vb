@@ -17,6 +17,7 @@ Public Class PowerSearchTests
         If program Is Nothing Then
             Dim share As String = Path.Combine(root, "share")
             Directory.CreateDirectory(Path.Combine(share, "Projects"))
+            File.WriteAllText(Path.Combine(share, "Projects", "plan.txt"), "plan")
             Dim d As String = "S-1-5-21-7-8-9-"
             File.WriteAllText(Path.Combine(root, "net.xml"),
                 "<Network><Domain name=""CORP"" sid=""S-1-5-21-7-8-9"" controller=""DC9"">" &
@@ -26,13 +27,18 @@ Public Class PowerSearchTests
                 "<Computer name=""FS9"" role=""Member""><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
                 "<Security path="""" sddl=""O:BAG:SYD:PAI(A;OICI;FA;;;BA)(A;OICI;0x1301bf;;;" & d & "1110)(A;OICI;0x1200a9;;;" & d & "1105)(A;OICI;SDRC;;;" & d & "1107)S:(AU;OICISA;SD;;;" & d & "1110)"" />" &
                 "<Security path=""Projects"" sddl=""O:BAG:SYD:AI(D;OICI;FA;;;" & d & "1106)(A;OICI;FA;;;" & d & "1104)(A;OICIID;FA;;;BA)(A;OICIID;0x1301bf;;;" & d & "1110)(A;OICIID;0x1200a9;;;" & d & "1105)"" />" &
+                "<Security path=""Projects\plan.txt"" sddl=""O:BAG:SYD:AI(A;;FA;;;" & d & "1105)(A;ID;FA;;;BA)"" />" &
                 "</Share></Computer></Domain></Network>")
             Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(root, "net.xml"))
         End If
         program = New BuiltinReportTests()
     End Sub
 
+    ' The results windows are closed while the display is there (left to Mono's finaliser, they end the run with an error).
     Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Name = "frmPowerSearchReports").ToArray()
+            f.Close()
+        Next
         program.Dispose()
     End Sub
 
@@ -41,7 +47,7 @@ Public Class PowerSearchTests
     End Function
 
     ''' <summary>The wizard as MainForm opens it for \\FS9\Data, the given tree's permission ticked, then the results window's grid.</summary>
-    Private Shared Function Search(ByVal acl As String, ByVal tree As String, ByVal permission As String, Optional ByVal advancedRadio As Boolean = False) As DataGridView
+    Private Shared Function Search(ByVal acl As String, ByVal tree As String, ByVal permission As String, Optional ByVal advancedRadio As Boolean = False, Optional ByVal files As Boolean = False) As DataGridView
         Dim info As New BuiltinReportSelectionInfo With {.ReportCategory = "Power Search", .IspermissionReport = True, .IsSearchReport = True, .IsDialogCancelled = True}
         Dim audit As New AuditInfoSelection
         DatabaseHelper.IsSearchReport = True
@@ -53,6 +59,7 @@ Public Class PowerSearchTests
         Dim nextButton = Find(Of Button)(wizard, "cmdCancel")
         Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS9\Data"
         Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+        Find(Of CheckBox)(wizard, "chkFiles").Checked = files
         nextButton.PerformClick()
         If advancedRadio Then Find(Of RadioButton)(wizard, "optAdvPermission").Checked = True
         Find(Of TreeView)(wizard, tree).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = permission).Checked = True
@@ -86,5 +93,29 @@ Public Class PowerSearchTests
     <InlineData("SACL", "trvAuditPermissions", "CORP\Engineers")>
     Public Sub SpecialPermissionSearch_Delete_FindsTheEntryThatHoldsIt(ByVal acl As String, ByVal tree As String, ByVal account As String)
         Assert.Contains(account, Rows(Search(acl, tree, "Delete", acl = "DACL"), "User/Group Name"))
+    End Sub
+
+    <Fact>
+    Public Sub PermissionSearch_WithFiles_ListsTheFilesEntries()
+        Assert.Contains("plan.txt|File|CORP\bob", Rows(Search("DACL", "trvBasicPermissions", "Full Control", files:=True), "Folder/File Name", "Object Type", "User/Group Name"))
+    End Sub
+
+    ''' <summary>The same on the SQL Server back end (stand-in folder of its own, Windows authentication), whose search writers are the SQL ones.</summary>
+    <Fact>
+    Public Sub PermissionSearch_WithFiles_OnSqlServer_ListsTheFilesEntries()
+        Dim sqlFolder As String = Path.Combine(root, "sql")
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", sqlFolder)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        ADConnectionManager.SQLServerName = "localhost"
+        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
+        Try
+            For Each store In {"DomainList", "Reports", "Power Search"}
+                StartupHelpers.GObj_DataHandler.CheckSQLDBTables(store)
+            Next
+            Assert.Contains("plan.txt|File|CORP\bob", Rows(Search("DACL", "trvBasicPermissions", "Full Control", files:=True), "Folder/File Name", "Object Type", "User/Group Name"))
+        Finally
+            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+            Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", Nothing)
+        End Try
     End Sub
 End Class
