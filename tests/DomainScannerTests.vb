@@ -143,4 +143,47 @@ Public Class DomainScannerTests
         Assert.True(profiles.GetProfileDetails(name, shares))
         Assert.Single(shares)
     End Sub
+
+    ' Issue 25: computer profiles made on the Scan Profile form.
+    ''' <summary>Scan Profiles Manager (Computers) > New: the Scan Profile form handed to the action.</summary>
+    Private Shared Sub OnNewComputerProfile(ByVal scanner As ScanProfile, ByVal action As Action(Of Form))
+        WhenShown(Function(f) f.Name = "frmScanProfileMgr",
+                  Sub(manager)
+                      WhenShown(Function(f) f.Name = "frmScanProfile", action)
+                      Find(Of Button)(manager, "cmdNew").PerformClick()
+                      manager.Close()
+                  End Sub)
+        scanner.ShowProfileMgrDialog(Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub ComputerProfile_ComputerChosenOnTheForm_IsSaved_AndReadBack()
+        Dim scanner As ScanProfile = NewScanner()
+        Dim name As String = "Chosen " & unique
+        OnNewComputerProfile(scanner, Sub(form)
+                                          Find(Of TextBox)(form, "txtProfileName").Text = name
+                                          Find(Of RadioButton)(form, "_optProfileType_0").Checked = True
+                                          Find(Of TextBox)(form, "txtComputer").Text = "CORP\FS01"
+                                          Find(Of Button)(form, "cmdAdd").PerformClick()
+                                          CloseMessageBox()
+                                          Find(Of Button)(form, "cmdOk").PerformClick()
+                                          If form.Visible Then form.Close()
+                                      End Sub)
+        Dim computers As Object = Nothing, count As Object = 0
+        Assert.True(scanner.GetProfileComputerList(name, "CORP", computers, count))
+        Assert.Equal({"FS01"}, CType(computers, Object()).Cast(Of String)().ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ComputerProfile_WindowsVersions_InBrowserMode_ListsTheNetworksDomains()
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+        Dim domains As String() = Nothing
+        OnNewComputerProfile(NewScanner(), Sub(form)
+                                               CloseMessageBox()
+                                               Find(Of RadioButton)(form, "_optProfileType_1").Checked = True
+                                               domains = Find(Of ListBox)(form, "lstDomainList").Items.Cast(Of Object)().Select(Function(d) CStr(d)).ToArray()
+                                               form.Close()
+                                           End Sub)
+        Assert.Equal({"CORP", "LAB"}, domains.OrderBy(Function(d) d).ToArray())
+    End Sub
 End Class

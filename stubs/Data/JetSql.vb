@@ -115,8 +115,8 @@ Friend Module JetSql
     Private ReadOnly TextType As New Regex("\b(memo|ntext|text|nvarchar|varchar|nchar|char|longtext)\b(\s*\(\s*(\d+|max)\s*\))?", RegexOptions.IgnoreCase)
     Private ReadOnly AlterColumn As New Regex("^\s*alter\s+table\s+(\[[^\]]+\]|\S+)\s+alter\s+column\s+(\[[^\]]+\]|\S+)", RegexOptions.IgnoreCase)
 
-    ''' <summary>Jet SQL as SQLite reads it: '&amp;' joins, "strings", #dates#, lcase/ucase, text
-    ''' column types, and ALTER COLUMN (Jet only widens Text there: SQLite text has no width).</summary>
+    ''' <summary>Jet SQL as SQLite reads it: '&amp;' joins, "strings", #dates#, lcase/ucase, DELETE * FROM,
+    ''' text column types, and ALTER COLUMN (Jet only widens Text there: SQLite text has no width).</summary>
     Friend Function Translate(ByVal sql As String, Optional ByVal tsql As Boolean = False) As String
         Dim m As Match = AlterColumn.Match(sql)
         ' Still fails, as Jet does, when the table or column is missing.
@@ -176,6 +176,7 @@ Friend Module JetSql
         s = s.Replace("&", "||")
         s = Regex.Replace(s, "\blcase\s*\(", "lower(", RegexOptions.IgnoreCase)
         s = Regex.Replace(s, "\bucase\s*\(", "upper(", RegexOptions.IgnoreCase)
+        s = Regex.Replace(s, "\bdelete\s+\*\s*from\b", "DELETE FROM", RegexOptions.IgnoreCase)
         If isDdl Then
             s = TextType.Replace(s, Function(t As Match)
                                         Dim name As String = t.Groups(1).Value

@@ -136,7 +136,8 @@ Namespace NTFSSecurityAuditorSupport
                 Dim domain As String = NetworkHost.Attr(NetworkHost.DomainOf(c), "name")
                 If table = "tblShares" Then
                     For Each sh As XElement In NetworkHost.Shares(host)
-                        s.Add(table, "DomainName", domain, "ServerName", "\\" & host, "Share Name", NetworkHost.Attr(sh, "name"), "Share Path", NetworkHost.ShareWindowsPath(sh))
+                        ' [Share Path] is the share's UNC path: the pickers and folder lists name the share by it.
+                        s.Add(table, "DomainName", domain, "ServerName", "\\" & host, "Share Name", NetworkHost.Attr(sh, "name"), "Share Path", "\\" & host & "\" & NetworkHost.Attr(sh, "name"))
                     Next
                 Else
                     ' A domain controller holds the domain's accounts, any other computer its own.

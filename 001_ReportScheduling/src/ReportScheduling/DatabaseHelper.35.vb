@@ -376,6 +376,7 @@ Partial Module DatabaseHelper
     ''' no domain node is given (the domain is then AStr_DomainName). On the computer picker
     ''' (frmChooseComputers) and the report hosts dialog (frmEnterprise, whose saved hosts 006 reads
     ''' as domain\computer) a node's key is "D" + domain + "\" + computer, as in Active Directory mode.
+    ''' In Active Directory mode it hands on to FillTreeWithComputersEX.
     ''' </summary>
     Public Sub FillTreeWithComputers(ByRef ATTreeView As TreeView, ByRef ANodeDomain As TreeNode, Optional ByRef ABWithSelectedPicture As Boolean = True, Optional ByRef AStr_SelPict As String = "greencomputer", Optional ByRef AStr_DomainName As String = "", Optional ByRef ABWithRoot As Boolean = True)
         Dim strDomain As String = AStr_DomainName
@@ -386,6 +387,11 @@ Partial Module DatabaseHelper
         Dim rsSQL As Object = Nothing
         Try
             If Trim(strDomain & "") = "" Then Exit Sub
+            ' Active Directory mode: the directory's computers, as FillTreeWithComputersEX lists them.
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
+                FillTreeWithComputersEX(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
+                Exit Sub
+            End If
             ' The built-in reports wizard reads domain > Domain Controllers / Servers/Workstations > computer
             ' (GetSelectedServersInTreeView), the tree GetComputersInDomain makes, as Active Directory mode does.
             If ATTreeView.FindForm IsNot Nothing AndAlso ATTreeView.FindForm.Name = "frmBRWizard" Then
@@ -438,7 +444,43 @@ Partial Module DatabaseHelper
     End Sub
 
     ''' <summary>
-    ''' Runs a statement on a local store whose one "?" is a domain name.
+    ''' Local-store twin of SaveComputerListForScanProfileSQL: the scan profile's computers in one
+    ''' domain replace the profile's rows of tblProfileComputerList in strDatabaseName (the Domains
+    ''' store), which the domain collector reads for scan option 2.
+    ''' </summary>
+    Public Function SaveComputerListForScanProfile(ByVal strDatabaseName As String, ByVal strProfileName As String, ByVal strDomainName As String) As Boolean
+        Dim cn As Object = Nothing
+        Dim rs As Object = Nothing
+        Dim arrComputerList As Object = Nothing
+        Dim arrEntries As Object = Nothing
+        Dim PropType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum
+        If Trim(strProfileName & "") = "" Then Return False
+        Try
+            RunDomainCommand(strDatabaseName, "Delete from tblProfileComputerList Where [Profile Name] = ?", strProfileName)
+            If Not GetScanProfileType(strProfileName, PropType) Then Return False
+            If Not DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(strProfileName, strDomainName, arrComputerList, arrEntries, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)) OrElse IsNothing(arrComputerList) Then Return False
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(cn, strDatabaseName) Then Return False
+            If Not NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblProfileComputerList Where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then Return False
+            For Each strHost As Object In arrComputerList
+                rs.AddNew()
+                rs("Profile Name").Value = strProfileName
+                rs("Profile Type").Value = PropType
+                rs("Domain Name").Value = strDomainName
+                rs("Host Name").Value = strHost
+                rs.Update()
+            Next
+            Return True
+        Catch ex As Exception
+            NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "SaveComputerListForScanProfile")
+            Return False
+        Finally
+            If rs IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
+            If cn IsNot Nothing Then NTFSAuditorCommon.mGlob.CloseConnection(cn)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Runs a statement on a local store whose one "?" is a domain (or profile) name.
     ''' </summary>
     Private Sub RunDomainCommand(ByVal strDb As String, ByVal strSQL As String, ByVal strDomain As String)
         Dim cn As Object = CreateObject("ADODB.Connection")

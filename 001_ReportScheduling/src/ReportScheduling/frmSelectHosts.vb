@@ -3,7 +3,7 @@ Namespace ReportScheduling
 ''' Domains report: which servers of the selected domain are scanned - all of them, the servers
 ''' chosen here (through ChooseComputersForm, into lstFavourites; saved as the domain's
 ''' tblDomainSummaryHostsList, which 005's Domain.Collect reads for option 1) or a scan profile's
-''' computers. OK hands ScanOption (0, 1, 2) and ScanProfileName to the report window; Cancel marks it
+''' computers (saved as its rows of tblProfileComputerList, read for option 2). OK hands ScanOption (0, 1, 2) and ScanProfileName to the report window; Cancel marks it
 ''' canceled. ShowReport opens it as the default instance.
 ''' </summary>
 Friend Class frmSelectHosts
@@ -67,6 +67,15 @@ Friend Class frmSelectHosts
             Exit Sub
         End If
         If optSelected.Checked Then SaveSelectedHosts()
+        ' The profile's computers in this domain, which the collector reads for option 2.
+        Dim ocn As NTFSAuditorManager.DataHandler = StartupHelpers.GObj_DataHandler
+        If optProfile.Checked Then
+            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                DatabaseHelper.SaveComputerListForScanProfile(ocn.DbName("Domains"), cboProfiles.Text, ocn.GStr_Domain)
+            Else
+                DatabaseHelper.SaveComputerListForScanProfileSQL(ocn.SingleSQLDbName("Domains"), cboProfiles.Text, ocn.GStr_Domain, ocn.GetTableResName("Domains"))
+            End If
+        End If
         frmReport.ScanOption = IIf(optAll.Checked, 0, IIf(optSelected.Checked, 1, 2))
         frmReport.ScanProfileName = IIf(optProfile.Checked, cboProfiles.Text, "")
         frmReport.IsCancelled = False

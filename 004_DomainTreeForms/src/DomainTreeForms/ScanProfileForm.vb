@@ -792,7 +792,7 @@ errhandler:
                 ' Domains load once, on the first switch to the OS filter. If none are found, the
                 ' list stays empty and the next switch tries again.
                 If lstDomainList.Items.Count = 0 Then
-                    If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
+                    If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                         Call LoadAllDomains()
                     Else
                         Call LoadAllDomainsForAD()
@@ -1632,7 +1632,7 @@ errhandler:
     End Function
 
     ''' <summary>
-    ''' Re-enumerates and reloads only in the network resources enumeration mode, and only when the
+    ''' Re-enumerates and reloads only in the Active Directory enumeration mode, and only when the
     ''' enumeration succeeds.
     ''' </summary>
     Private Sub BrowseDomainsInADForest(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
@@ -1643,7 +1643,7 @@ errhandler:
         'Side effects: None.
         'NOTES: None
         '==========================================================================
-        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             If ADConnectionManager.EnumerateDomainsInForest() Then
                 LoadAllDomainsForAD()
             End If
