@@ -91,14 +91,14 @@ Partial Friend Class ArchiveExportForm
         Dim objADOConnection1 As Object
         Dim objFolderPaths As Object = Nothing
         Dim objADORecordSet1 As Object
-        Dim htHostsList As System.Collections.Generic.Dictionary(Of String, String)
+        Dim htHostsList As System.Collections.Generic.List(Of NTFSAuditorCommon.DomainUserNameandPasswordInfo)
         Dim strFolder As String
         Dim hostsArray() As String = Nothing
         Dim strHostName As String
 
         objADOConnection1 = Nothing
         objADORecordSet1 = Nothing
-        htHostsList = New System.Collections.Generic.Dictionary(Of String, String)
+        htHostsList = New System.Collections.Generic.List(Of NTFSAuditorCommon.DomainUserNameandPasswordInfo)
 
         objADOConnection1 = CreateObject("ADODB.Connection")
         If NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
@@ -146,9 +146,8 @@ Partial Friend Class ArchiveExportForm
                     icount = icount + 1
 
                     hostsArray(icount) = strFolder
-                    ' Keyed on the full host name as stored, so two records with the same name
-                    ' make Add throw.
-                    htHostsList.Add(strHostName, strFolder)
+                    ' The host's domain (before the backslash) and credentials, as PowerExportForm hands them on.
+                    htHostsList.Add(DatabaseHelper.GetComputerDomainNameUserNamePasswordList(strFolder, Me.Handle.ToInt32, If(InStr(strHostName, "") <> 0, Mid(strHostName, 1, InStr(strHostName, "") - 1), String.Empty)))
                     objADORecordSet1.MoveNext()
                 Loop
                 NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordSet1, True)

@@ -85,7 +85,8 @@ Namespace ReportScheduling
                         ' _isExportValid is cleared only when the report type changes, so
                         ' returning to step 1 keeps the user's checked reports.
                         If Not _isExportValid Then
-                            LoadReportCategories()
+                            ' A built-in task's tree is the built-in reports of its category (005's catalogue).
+                            If _isStandardReport Then LoadReportCategories() Else LoadReportCategories(CShort(gTaskSettings.ScheduledReportCategory))
                             LoadScheduledReports("unchecked")
                             UpdateNextButtonState()
                             _isExportValid = True
@@ -101,8 +102,18 @@ Namespace ReportScheduling
                             PopulateReportList()
                             ' The keys "Domains" and "Servers Reports" must match the root keys
                             ' added in LoadReportCategories.
-                            _categoryLocked = IsNodeOrChildChecked(tvwReports.Nodes("Domains").FirstNode, 3)
-                            _exportServerReports = IsNodeOrChildChecked(tvwReports.Nodes("Servers Reports"), 3)
+                            ' A built-in tree has one root, its category: Domains reports go to the
+                            ' domain page, the others to the server page.
+                            If _isStandardReport Then
+                                _categoryLocked = IsNodeOrChildChecked(tvwReports.Nodes("Domains").FirstNode, 3)
+                                _exportServerReports = IsNodeOrChildChecked(tvwReports.Nodes("Servers Reports"), 3)
+                            Else
+                                _categoryLocked = _currentReportCategory = "Domains" AndAlso IsNodeOrChildChecked(tvwReports.Nodes(0), 3)
+                                _exportServerReports = _currentReportCategory <> "Domains" AndAlso IsNodeOrChildChecked(tvwReports.Nodes(0), 3)
+                                ' The category's reports get their default criteria (this form has no
+                                ' criteria page); Finish keeps those of the checked reports.
+                                LoadReportCriteria(tvwReports.Nodes(0))
+                            End If
                             ' Domain and server reports each get their own target page when both
                             ' are chosen. Both checked gives 6 steps; otherwise 5, because the
                             ' domain and server pages share step 2. This replaces the count set
@@ -112,10 +123,10 @@ Namespace ReportScheduling
                             UpdateActionLabel2()
                             UpdateDescriptionLabel()
                             If _categoryLocked Then
-                                PopulateDomainTree(True)
+                                PopulateDomainTree(_isStandardReport)
                             End If
                             If _exportServerReports Then
-                                LoadServerReportNodes(True)
+                                LoadServerReportNodes(_isStandardReport)
                             End If
                         End If
                         If _categoryLocked Then
