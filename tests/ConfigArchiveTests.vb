@@ -347,4 +347,56 @@ Public Class ConfigArchiveTests
         Assert.Equal("Domain Controllers:DC01|Servers/Workstations:FS01,WS01", groups)
         Assert.Contains("CORP\alice", accounts)
     End Sub
+
+    ''' <summary>Compare "By reports": Domains-Shares, CORP as reference and compared domain, an earlier and a later time period, show results.</summary>
+    <Fact>
+    Public Sub ComparisonByReports_ShowsTheChangedRowOfTheChosenTimePeriods()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        MakeArchive("2026-12-15 00.21.04", "Change")
+        Dim wizard As New frmArchiveComparisonwizard, summary As String = ""
+        ' The wizard's domain or time period dialog: the item with that text ticked, OK.
+        Dim pick = Sub(dialog As Type, item As String)
+                       WhenShown(Function(f) f.GetType() Is dialog,
+                                 Sub(f)
+                                     Dim list As CheckedListBox = If(TypeOf f Is frmServerSelection, CType(f, frmServerSelection).ServerListBox, CType(f, frmTimePeriodSelectionByreports).TimePeriodList)
+                                     list.SetItemChecked(list.Items.Cast(Of String)().ToList().FindIndex(Function(i) i.Contains(item)), True)
+                                     If TypeOf f Is frmServerSelection Then CType(f, frmServerSelection).OkButton.PerformClick() Else CType(f, frmTimePeriodSelectionByreports).OkButton.PerformClick()
+                                 End Sub)
+                   End Sub
+        Dim click = Sub(node As TreeNode)
+                        node.TreeView.SelectedNode = node
+                        GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
+                    End Sub
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
+                      wizard.CancelButton.PerformClick()
+                      wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Domains-Shares").Checked = True
+                      wizard.CancelButton.PerformClick()
+                      For Each column In {"Refdomain", "Compdomain"} ' a click on the report's domain cells
+                          pick(GetType(frmServerSelection), "CORP")
+                          GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(wizard.DifferencesGrid, {New DataGridViewCellEventArgs(wizard.DifferencesGrid.Columns(column).Index, 0)})
+                      Next
+                      wizard.CancelButton.PerformClick()
+                      click(wizard.LeftTreeView.Nodes(0).Nodes(0)) ' the reference domain
+                      pick(GetType(frmTimePeriodSelectionByreports), "00.11.00")
+                      wizard.PrintButton.PerformClick() ' "Select time period"
+                      wizard.CancelButton.PerformClick()
+                      click(wizard.RightTreeView.Nodes(0).Nodes(0))
+                      pick(GetType(frmTimePeriodSelectionByreports), "00.21.04")
+                      wizard.CloseButton.PerformClick() ' "Add" compared time periods
+                      wizard.CancelButton.PerformClick()
+                      wizard.CancelButton.PerformClick()
+                      summary = wizard.DetailsTextBox.Text
+                      wizard.NextButton.PerformClick() ' "Finish"
+                  End Sub)
+        wizard.ShowDialog()
+
+        Assert.Contains("00.11.00", summary)
+        Assert.Contains("00.21.04", summary)
+        Dim forms As Object = GetType(ReportScheduling.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim result As frmComparison = CType(forms.MainForm, Form).MdiChildren.OfType(Of frmComparison)().Single()
+        Dim rows As String() = result.ResultsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.FormattedValue)))).ToArray()
+        Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may read"}, rows)
+    End Sub
 End Class

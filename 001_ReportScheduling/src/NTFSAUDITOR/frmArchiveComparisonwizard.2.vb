@@ -451,6 +451,13 @@ Partial Public Class frmArchiveComparisonwizard
 
                     'increase the steps
                     IncreaseStepByReports()
+
+                    ' The chosen time periods' archives, as step 4 of "By Date" takes its own
+                    ReferenceArchiveForReports = ArchivesOfTimePeriods(LeftTreeView, "").FirstOrDefault()
+                    CompareArchiveForReports = ArchivesOfTimePeriods(RightTreeView, "")
+
+                    'writing to summary
+                    WriteSummaryPanel_Byreprots()
                     Me.GetSummaryPanel_Forward_Byreports()
 
                     SetStepDetails(_currentStep, True)

@@ -382,15 +382,15 @@ Partial Public Class frmArchiveComparisonwizard
 
 
         ElseIf DatabaseHelper.SelectedCategory = "By reports" Then
-            For arcount As Integer = 0 To 2
+            ' One comparison per chosen report: the archive of its reference server's time period
+            ' against those of its compared time periods; the report's file is "server-report".
+            For Each reportnode As TreeNode In LeftTreeView.Nodes
                 Dim intnitiate_Scan_Per_Files As New ComparisonInputs
-                ReportNameList.Clear()
 
-                ReportNameList.Add(CStr(arcount))
-                intnitiate_Scan_Per_Files.ReferenceArchive = "TempReportName" & arcount
-                intnitiate_Scan_Per_Files.CompareArchive = CompareArchiveForReports
-                intnitiate_Scan_Per_Files.Absolutereports = ReportNameList
-                intnitiate_Scan_Per_Files.Exportpath = "TempExportPath" & arcount
+                intnitiate_Scan_Per_Files.ReferenceArchive = ArchivesOfTimePeriods(LeftTreeView, reportnode.Text).FirstOrDefault()
+                intnitiate_Scan_Per_Files.CompareArchive = ArchivesOfTimePeriods(RightTreeView, reportnode.Text)
+                intnitiate_Scan_Per_Files.Absolutereports = New List(Of String) From {reportnode.Nodes(0).Text & "-" & reportnode.Text}
+                intnitiate_Scan_Per_Files.Exportpath = FilterTextBox.Text
                 intnitiate_Scans.Add(intnitiate_Scan_Per_Files)
 
             Next
@@ -517,6 +517,7 @@ Partial Public Class frmArchiveComparisonwizard
 
             End If
             If objresultwindow.ReportsTreeView.Nodes.Count > 0 Then
+                objresultwindow.ReportsTreeView.SelectedNode = objresultwindow.ReportsTreeView.Nodes(0).Nodes(0).Nodes(0)
             End If
             ' The guard keeps an empty compared list from throwing here. Failures in this variant
             ' are logged instead of shown.
@@ -614,14 +615,19 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
 
+    ''' <summary>
+    ''' The result window compares one reference archive (CompareParmater): a window for each
+    ''' report's inputs.
+    ''' </summary>
     Public Sub StartProcedure_ForReports(ByVal objInputs As List(Of ComparisonInputs))
         Me.Close()
-        Dim objresults As New frmComparison
-        objresults.ReportCompareParameters = objInputs
+        For Each objInput As ComparisonInputs In objInputs
+            Dim objresults As New frmComparison
+            objresults.ReportCompareParameters = objInputs
+            objresults.CompareParmater = objInput
 
-
-        IntalizeresultwindowByReports(objresults)
-
+            IntalizeresultwindowByReports(objresults)
+        Next
     End Sub
 
     Public Sub StartExporting(ByVal objInputs As ComparisonInputs)
@@ -636,10 +642,33 @@ Partial Public Class frmArchiveComparisonwizard
     Public Sub StartExporting_ForReports(ByVal objInputs As List(Of ComparisonInputs))
 
         Me.Close()
-        Dim objresults As New frmComparison
-        objresults.ReportCompareParameters = objInputs
-        objresults.ExportDetails()
+        For Each objInput As ComparisonInputs In objInputs
+            Dim objresults As New frmComparison
+            objresults.ReportCompareParameters = objInputs
+            objresults.CompareParmater = objInput
+            objresults.ExportDetails()
+        Next
     End Sub
+
+    ''' <summary>
+    ''' The archive folders of the time periods chosen in the reference or compared tree (report,
+    ''' server, time period) for a report, or for all reports when it is empty: each period's
+    ''' folder from the archive history of its "server-report".
+    ''' </summary>
+    Private Function ArchivesOfTimePeriods(ByVal tree As TreeView, ByVal reportname As String) As List(Of String)
+        Dim archives As New List(Of String)
+        For Each reportnode As TreeNode In tree.Nodes
+            If reportname = "" OrElse reportnode.Text = reportname Then
+                For Each servernode As TreeNode In reportnode.Nodes
+                    Dim folders As Dictionary(Of String, String) = GetExportedTimeperiodsUsingDictionary(servernode.Text & "-" & reportnode.Text, New List(Of String))
+                    For Each periodnode As TreeNode In servernode.Nodes
+                        If folders.ContainsKey(periodnode.Text) AndAlso Not archives.Contains(folders(periodnode.Text)) Then archives.Add(folders(periodnode.Text))
+                    Next
+                Next
+            End If
+        Next
+        Return archives
+    End Function
 
     Public Sub ShowFilteredReports(ByRef validreportlist As List(Of String))
 
