@@ -397,6 +397,62 @@ Public Class ConfigArchiveTests
         Dim forms As Object = GetType(ReportScheduling.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
         Dim result As frmComparison = CType(forms.MainForm, Form).MdiChildren.OfType(Of frmComparison)().Single()
         Dim rows As String() = result.ResultsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.FormattedValue)))).ToArray()
+        result.Dispose() ' the main window's other comparison tests look for theirs
         Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may read"}, rows)
+    End Sub
+
+    ''' <summary>Archive > Builtin Reports (as MainForm opens ArchiveExportForm for a category), the program started.</summary>
+    Private Shared Function OpenBuiltinArchive(ByVal category As PowerExportForm.ReportCategory, ByVal name As String) As ArchiveExportForm
+        Assert.True(StartupHelpers.CheckRequiredDlls())
+        StartupHelpers.CheckMDAC()
+        StartupHelpers.Initialize()
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService ' the hosts dialog's domain > computers tree
+        Dim task As New ScheduledTask With {.Mode = "Create", .TaskType = mGlob.TaskTypeEnum.TaskTypeBuiltin, .ScheduledReportCategory = category}
+        DatabaseHelper.MoveDataForTaskEx("Temp", task)
+        Dim wizard As New ArchiveExportForm With {.SelectedBuiltinReportName = name, .gTaskSettings = task}
+        wizard.Show()
+        Return wizard
+    End Function
+
+    Private Shared Sub Click(ByVal node As TreeNode)
+        GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
+    End Sub
+
+    ''' <summary>Archive > Builtin Reports > Shares and Resources: its built-in reports, the one ticked on the server page with its default criteria.</summary>
+    <Fact>
+    Public Sub BuiltinArchiveOfSharesAndResources_TakesItsBuiltinReports()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
+        Dim reports As TreeView = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView)
+        Assert.Equal({"Report16", "Report17"}, reports.Nodes("Shares and Resources").Nodes.Cast(Of TreeNode)().Select(Function(n) n.Name).ToArray())
+        reports.Nodes.Find("Report17", True)(0).Checked = True
+        Click(reports.Nodes.Find("Report17", True)(0))
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        Assert.Equal({"Report17"}, CType(wizard.Controls.Find("tvwServerReports", True)(0), TreeView).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Name).ToArray())
+        Assert.True(mGlob.HasData("Select * from [tblCriteria1] where [ReportID] = 'Report17' and [Criteria1] = 'Folder Share'", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")))
+        wizard.Dispose()
+    End Sub
+
+    ''' <summary>Archive > Builtin Reports > Permissions: a folder report, FS01 ticked in the hosts dialog: its shares are collected and listed.</summary>
+    <Fact>
+    Public Sub BuiltinArchiveOfPermissions_ListsTheSharesOfTheServerTicked()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS, Nothing)
+        Click(CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Report213", True)(0))
+        WhenShown(Function(f) f.Name = "frmEnterprise",
+                  Sub(f)
+                      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                      Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                      corp.Checked = True
+                      Click(corp) ' its computers are listed, ticked
+                      For Each computer As TreeNode In corp.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Text <> "FS01").ToList()
+                          computer.Checked = False
+                          Click(computer)
+                      Next
+                      CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        Dim folders As String() = CType(wizard.Controls.Find("lvwFolders", True)(0), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
+        wizard.Dispose()
+        Assert.Contains("d:\shares\finance", folders)
+        Assert.Contains("d:\shares\public", folders)
     End Sub
 End Class
