@@ -452,7 +452,6 @@ Public Class ConfigArchiveTests
         CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
         Dim folders As String() = CType(wizard.Controls.Find("lvwFolders", True)(0), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
         wizard.Dispose()
-        Assert.Contains("d:\shares\finance", folders)
-        Assert.Contains("d:\shares\public", folders)
+        Assert.Equal({"\\fs01\finance", "\\fs01\home$", "\\fs01\public"}, folders.OrderBy(Function(x) x).ToArray())
     End Sub
 End Class

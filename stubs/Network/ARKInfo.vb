@@ -135,8 +135,9 @@ Namespace NTFSSecurityAuditorSupport
                 End If
                 Dim domain As String = NetworkHost.Attr(NetworkHost.DomainOf(c), "name")
                 If table = "tblShares" Then
-                    For Each sh As XElement In NetworkHost.Shares(host)
-                        ' [Share Path] is the share's UNC path: the pickers and folder lists name the share by it.
+                    ' The shared folders (disk shares), each with its UNC path in [Share Path]: the pickers and
+                    ' folder lists name the share by it and scan it as a folder.
+                    For Each sh As XElement In NetworkHost.Shares(host).Where(Function(x) (NetworkHost.ShareTypeCode(x) And &HFF) = 0)
                         s.Add(table, "DomainName", domain, "ServerName", "\\" & host, "Share Name", NetworkHost.Attr(sh, "name"), "Share Path", "\\" & host & "\" & NetworkHost.Attr(sh, "name"))
                     Next
                 Else
