@@ -42,17 +42,17 @@ Public Class ConfigArchiveTests
         Directory.Delete(folder, True)
     End Sub
 
-    Private Shared Sub Execute(ByVal sql As String, ParamArray values() As Object)
+    Private Shared Function Execute(ByVal sql As String, ParamArray values() As Object) As Object
         Using cn As New SqliteConnection("Data Source=" & mGlob.CurrentPath("Archive.src", True).Replace("\", "/"))
             cn.Open()
             Using cmd As New SqliteCommand(sql, cn)
                 For i = 0 To values.Length - 1
                     cmd.Parameters.AddWithValue("@p" & If(i = 0, "", CStr(i)), values(i))
                 Next
-                cmd.ExecuteNonQuery()
+                Return cmd.ExecuteScalar()
             End Using
         End Using
-    End Sub
+    End Function
 
     ''' <summary>An archive as the scheduled archive task leaves it: the report's CSV in a time-stamped folder, a row in tblArchiveHistory.</summary>
     Private Function MakeArchive(ByVal stamp As String, ByVal publicPermission As String) As String
@@ -402,7 +402,8 @@ Public Class ConfigArchiveTests
     End Sub
 
     ''' <summary>Archive > Builtin Reports (as MainForm opens ArchiveExportForm for a category), the program started.</summary>
-    Private Shared Function OpenBuiltinArchive(ByVal category As PowerExportForm.ReportCategory, ByVal name As String) As ArchiveExportForm
+    Private Function OpenBuiltinArchive(ByVal category As PowerExportForm.ReportCategory, ByVal name As String) As ArchiveExportForm
+        DatabaseHelper.CheckandCreateDatabaseSettings(settingsFile, "MDB", False, "", "", ADConnectionManager.EnumerationMode)
         Assert.True(StartupHelpers.CheckRequiredDlls())
         StartupHelpers.CheckMDAC()
         StartupHelpers.Initialize()
@@ -414,11 +415,39 @@ Public Class ConfigArchiveTests
         Return wizard
     End Function
 
+    ''' <summary>The wizard's steps to Finish, the task saved under the class's name (run as CORP\alice), then run by the schedule runner (006) as the task scheduler runs it: the CSV of its archive (the folder of its tblArchiveHistory row).</summary>
+    Private Function SaveAndRunArchive(ByVal wizard As ArchiveExportForm) As String
+        Dim nextButton As Button = CType(wizard.Controls.Find("cmdNext", True)(0), Button), shown As New List(Of String)
+        Do Until nextButton.Text = "&Finish"
+            If wizard.TxtTaskName.Visible Then
+                wizard.TxtTaskName.Text = unique
+                wizard.txtRunas.Text = "CORP\alice"
+                WhenShown(Function(f) f.Name = "frmPassword",
+                          Sub(f)
+                              CType(f, frmPassword).txtPassword.Text = "secret"
+                              CType(f, frmPassword).txtConfirm.Text = "secret"
+                              CType(f, frmPassword).cmdOK.PerformClick()
+                          End Sub)
+            End If
+            nextButton.PerformClick()
+        Loop
+        CloseMessageBox(shown)
+        nextButton.PerformClick()
+        Assert.Equal({"Task created successfully."}, shown)
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(ArchiveExportForm).Assembly.Location), "NTFSSecurityAuditorSchedule.exe") & """ " & unique) With {.UseShellExecute = False}
+        Using p As Process = Process.Start(info)
+            Assert.True(p.WaitForExit(180000), "the scheduled task did not end")
+        End Using
+        Dim archive As String = CStr(Execute("SELECT ExportPath FROM tblArchiveHistory WHERE [Archive Name] = @p", unique))
+        Assert.NotNull(archive)
+        Return String.Concat(Directory.GetFiles(archive.Replace("\", "/"), "*.csv").Select(AddressOf System.IO.File.ReadAllText))
+    End Function
+
     Private Shared Sub Click(ByVal node As TreeNode)
         GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
     End Sub
 
-    ''' <summary>Archive > Builtin Reports > Shares and Resources: its built-in reports, the one ticked on the server page with its default criteria.</summary>
+    ''' <summary>Archive > Builtin Reports > Shares and Resources: its built-in reports, the one ticked on the server page with its default criteria; saved with FS01 and run, its archive holds FS01's shares.</summary>
     <Fact>
     Public Sub BuiltinArchiveOfSharesAndResources_TakesItsBuiltinReports()
         Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
@@ -429,10 +458,23 @@ Public Class ConfigArchiveTests
         CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
         Assert.Equal({"Report17"}, CType(wizard.Controls.Find("tvwServerReports", True)(0), TreeView).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Name).ToArray())
         Assert.True(mGlob.HasData("Select * from [tblCriteria1] where [ReportID] = 'Report17' and [Criteria1] = 'Folder Share'", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")))
+        WhenShown(Function(f) f.Name = "frmEnterprise",
+                  Sub(f)
+                      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                      Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                      corp.Expand()
+                      Dim fs01 As TreeNode = corp.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "FS01")
+                      fs01.Checked = True
+                      Click(fs01)
+                      CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdDomainList1", True)(0), Button).PerformClick() ' the report's servers: FS01
+        Dim csv As String = SaveAndRunArchive(wizard)
         wizard.Dispose()
+        Assert.Contains("""FS01"",""Finance"",""D:\Shares\Finance"",""CORP\Finance"",""Change""", csv)
     End Sub
 
-    ''' <summary>Archive > Builtin Reports > Permissions: a folder report, FS01 ticked in the hosts dialog: its shares are collected and listed.</summary>
+    ''' <summary>Archive > Builtin Reports > Permissions: a folder report, FS01 ticked in the hosts dialog: its shares are collected and listed; saved with one ticked and run, its archive holds that share's permissions.</summary>
     <Fact>
     Public Sub BuiltinArchiveOfPermissions_ListsTheSharesOfTheServerTicked()
         Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS, Nothing)
@@ -450,8 +492,11 @@ Public Class ConfigArchiveTests
                       CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                   End Sub)
         CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
-        Dim folders As String() = CType(wizard.Controls.Find("lvwFolders", True)(0), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
+        Dim listed As ListViewItem() = CType(wizard.Controls.Find("lvwFolders", True)(0), ListView).Items.Cast(Of ListViewItem)().ToArray()
+        Assert.Equal({"\\fs01\finance", "\\fs01\home$", "\\fs01\public"}, listed.Select(Function(i) i.Text).OrderBy(Function(x) x).ToArray())
+        listed.Single(Function(i) i.Text = "\\fs01\finance").Checked = True
+        Dim csv As String = SaveAndRunArchive(wizard)
         wizard.Dispose()
-        Assert.Equal({"\\fs01\finance", "\\fs01\home$", "\\fs01\public"}, folders.OrderBy(Function(x) x).ToArray())
+        Assert.Contains("CORP\Finance", csv)
     End Sub
 End Class

@@ -592,6 +592,7 @@ Ex_Proc:
                     If report.CreateReportUsingDataTable(strDt) Then
                         If report.LoadReportViewer = True Then
                             report.Export(varDisplay, RIM, strFormat, True, "")
+                            If strFormat = "Archive" Then SaveArchiveHistory(RIM, varDisplay, RIM, _archiveFolder, GetArchive_FormatDetails(varDisplay), srcTable)
                         End If
                         If strPrint = "Y" Then
                             report.PrintReportData(strPrinter, cText, RIM, strFormat, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)
