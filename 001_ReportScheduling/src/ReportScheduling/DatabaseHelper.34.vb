@@ -47,9 +47,10 @@ Partial Module DatabaseHelper
         If frm Is Nothing OrElse frm.tvwEnterprise.SelectedNode Is Nothing Then Exit Sub
         SetDataHandler(frm, frm.ResourceCategoryName)
         ' Only a domain (Domains) or a host (Resources) has a report: not the root ("Enterprise - ...",
-        ' image "net"), a placeholder ("torch") nor a domain of the Resources tree.
+        ' image "net"), a placeholder ("torch") nor a domain of the Resources tree, nor its Active
+        ' Directory groups (Domain Controllers, Servers/Workstations).
         Dim strKey As String = frm.tvwEnterprise.SelectedNode.ImageKey
-        If strKey = "net" OrElse strKey = "torch" OrElse (frm.ResourceCategoryName = "Resources" AndAlso (strKey = "computers" OrElse strKey = "domainerror")) Then
+        If strKey = "net" OrElse strKey = "torch" OrElse (frm.ResourceCategoryName = "Resources" AndAlso (strKey = "computers" OrElse strKey = "domainerror" OrElse frm.tvwEnterprise.SelectedNode.Name = DC_KEY OrElse frm.tvwEnterprise.SelectedNode.Name = WK_KEY)) Then
             frm.Grd1.ColumnCount = 0
             Exit Sub
         End If
