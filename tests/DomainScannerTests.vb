@@ -147,13 +147,20 @@ Public Class DomainScannerTests
     ' Issue 25: computer profiles made on the Scan Profile form.
     ''' <summary>Scan Profiles Manager (Computers) > New: the Scan Profile form handed to the action.</summary>
     Private Shared Sub OnNewComputerProfile(ByVal scanner As ScanProfile, ByVal action As Action(Of Form))
+        Dim opened As New List(Of Form)
         WhenShown(Function(f) f.Name = "frmScanProfileMgr",
                   Sub(manager)
-                      WhenShown(Function(f) f.Name = "frmScanProfile", action)
+                      opened.Add(manager)
+                      WhenShown(Function(f) f.Name = "frmScanProfile", Sub(form)
+                                                                           opened.Add(form)
+                                                                           action(form)
+                                                                       End Sub)
                       Find(Of Button)(manager, "cmdNew").PerformClick()
                       manager.Close()
                   End Sub)
         scanner.ShowProfileMgrDialog(Nothing)
+        ' Disposed here: left to Mono's finaliser after the display has gone, they end the run with an error.
+        opened.ForEach(Sub(f) f.Dispose())
     End Sub
 
     <Fact>
