@@ -414,4 +414,48 @@ Public Class StandardReportTests
         Assert.Contains("auditor@corp.example.local", shown)
     End Sub
 
+    ' Issue 25: a computer scan profile of the Scan Profiles Manager (F9) chosen in the Domains report's hosts dialog.
+    <Fact>
+    Public Sub DomainsReport_ScanProfile_ReportsOnlyTheProfilesComputers()
+        Dim name As String = "FS01 only " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim opened As New List(Of Form)
+        WhenShown(Function(f) f.Name = "frmScanProfileMgr",
+                  Sub(manager)
+                      WhenShown(Function(f) f.Name = "frmScanProfile",
+                                Sub(form)
+                                    Find(Of TextBox)(form, "txtProfileName").Text = name
+                                    Find(Of RadioButton)(form, "_optProfileType_0").Checked = True
+                                    Find(Of TextBox)(form, "txtComputer").Text = "CORP\FS01"
+                                    Find(Of Button)(form, "cmdAdd").PerformClick()
+                                    Find(Of Button)(form, "cmdOk").PerformClick()
+                                    opened.Add(form)
+                                End Sub)
+                      Find(Of Button)(manager, "cmdNew").PerformClick()
+                      manager.Close()
+                      opened.Add(manager)
+                  End Sub)
+        Main.ToolStripMenuItem1.PerformClick()
+        opened.ForEach(Sub(f) f.Dispose())
+        hostsAnswer = Sub(f)
+                          CType(f, frmSelectHosts).optProfile.Checked = True
+                          CType(f, frmSelectHosts).cboProfiles.SelectedIndex = CType(f, frmSelectHosts).cboProfiles.FindStringExact(name)
+                          f.AcceptButton.PerformClick()
+                      End Sub
+        Assert.Equal({"\\FS01"}, Column(OpenDomainsReport().Grd1, "Host Name").Distinct().ToArray())
+    End Sub
+
+    ' Issue 25: in Active Directory mode (slapd, CORP's credentials given) the Shares and Resources tree lists the directory's computers in its groups.
+    <Fact>
+    Public Sub ResourcesTree_ActiveDirectoryMode_ListsTheDirectorysComputersInItsGroups()
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
+        ADConnectionManager.SaveInConnectionTable(Nothing, "CORP", "corp.example.local", 0, False, "CORP\Administrator", False, "Connected", "P@ssw0rd", True)
+        ADConnectionManager.SaveInTempTable("CORP", "CORP\Administrator", "P@ssw0rd", False)
+        Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
+        Dim domain As TreeNode = Main.MdiChildren.OfType(Of ResourcesForm)().Last().tvwEnterprise.Nodes(0).Nodes("CORP")
+        domain.Expand()
+        Dim groups = domain.Nodes.Cast(Of TreeNode)().ToDictionary(Function(g) g.Text, Function(g) g.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).OrderBy(Function(n) n).ToArray())
+        Assert.Equal({"DC01"}, groups("Domain Controllers"))
+        Assert.Equal({"FS01", "WS01"}, groups("Servers/Workstations"))
+    End Sub
+
 End Class
