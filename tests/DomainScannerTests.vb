@@ -193,4 +193,45 @@ Public Class DomainScannerTests
                                            End Sub)
         Assert.Equal({"CORP", "LAB"}, domains.OrderBy(Function(d) d).ToArray())
     End Sub
+
+    ' Issue 25: Scan Profiles Manager (Shares) > New > Add From: a share ticked in the picker's tree (Domains > CORP > group > FS01) is saved by its UNC path.
+    <Fact>
+    Public Sub ShareProfile_ShareChosenInTheTree_IsSavedAsItsUncPath()
+        ' The program's start (the network's domains, which the picker shows) and its main window's report store.
+        Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
+        Assert.True(ReportScheduling.StartupHelpers.CheckRequiredDlls())
+        ReportScheduling.StartupHelpers.CheckMDAC()
+        ReportScheduling.StartupHelpers.Initialize()
+        ReportScheduling.StartupHelpers.GObj_DataHandler.CheckDb("Reports")
+        Dim profiles As New ShareProfile With {.AppPath = mGlob.CurrentPath("", False), .ErrorLogFileName = logFile}
+        Dim name As String = "Tree " & unique
+        Dim opened As New List(Of Form)
+        Dim click = Sub(node As TreeNode) GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
+        WhenShown(Function(f) TypeOf f Is frmShareProfile,
+                  Sub(form)
+                      Find(Of TextBox)(form, "txtProfileName").Text = name
+                      WhenShown(Function(f) f.Name = "frmEnterpriseWithShares",
+                                Sub(picker)
+                                    opened.Add(picker)
+                                    ' Activated fills the tree; bare Xvfb never raises it.
+                                    GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(picker, {EventArgs.Empty})
+                                    Dim corp As TreeNode = Find(Of TreeView)(picker, "tvwEnterprise").Nodes.Cast(Of TreeNode)().Last().Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                                    corp.Expand()
+                                    Dim fs01 As TreeNode = corp.Nodes.Cast(Of TreeNode)().SelectMany(Function(g) g.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "FS01")
+                                    fs01.Expand()
+                                    click(fs01.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.EndsWith("Finance")))
+                                    Find(Of Button)(picker, "cmdOK").PerformClick()
+                                    If picker.Visible Then picker.Close()
+                                End Sub)
+                      Find(Of Button)(form, "AddServer").PerformClick()
+                      Find(Of Button)(form, "cmdOK").PerformClick()
+                      If form.Visible Then form.Close()
+                  End Sub)
+        profiles.InvokeShareProfileDialog()
+        opened.ForEach(Sub(f) f.Dispose())
+
+        Dim shares As New List(Of ShareDomainWrapper)
+        Assert.True(profiles.GetProfileDetails(name, shares))
+        Assert.Equal({"\\FS01\Finance"}, shares.Select(Function(x) x.SharePath).ToArray())
+    End Sub
 End Class
