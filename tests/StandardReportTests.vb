@@ -456,6 +456,9 @@ Public Class StandardReportTests
         Dim groups = domain.Nodes.Cast(Of TreeNode)().ToDictionary(Function(g) g.Text, Function(g) g.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).OrderBy(Function(n) n).ToArray())
         Assert.Equal({"DC01"}, groups("Domain Controllers"))
         Assert.Equal({"FS01", "WS01"}, groups("Servers/Workstations"))
+        ' A group is no host: no report for it.
+        ClickNode(domain.Nodes(0))
+        Assert.Equal(0, Main.MdiChildren.OfType(Of ResourcesForm)().Last().Grd1.ColumnCount)
     End Sub
 
 End Class
