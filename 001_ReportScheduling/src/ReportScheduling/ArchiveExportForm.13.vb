@@ -147,7 +147,7 @@ Partial Friend Class ArchiveExportForm
 
                     hostsArray(icount) = strFolder
                     ' The host's domain (before the backslash) and credentials, as PowerExportForm hands them on.
-                    htHostsList.Add(DatabaseHelper.GetComputerDomainNameUserNamePasswordList(strFolder, Me.Handle.ToInt32, If(InStr(strHostName, "") <> 0, Mid(strHostName, 1, InStr(strHostName, "") - 1), String.Empty)))
+                    htHostsList.Add(DatabaseHelper.GetComputerDomainNameUserNamePasswordList(strFolder, Me.Handle.ToInt32, If(InStr(strHostName, "\") <> 0, Mid(strHostName, 1, InStr(strHostName, "\") - 1), String.Empty)))
                     objADORecordSet1.MoveNext()
                 Loop
                 NTFSAuditorCommon.mGlob.CloseRecordset(objADORecordSet1, True)
