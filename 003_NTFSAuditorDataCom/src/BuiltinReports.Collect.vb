@@ -78,6 +78,7 @@ Partial Public Class BuiltinReports
         tbReportSubFolderName = PermissionReportFolderProcessingTexboxORG_PowerExport
         strReportDate = Now.ToString("dd MMM, yyyy hh:mm:ss tt")
         bh = GetSelectedAccounts()
+        dctDictionaryAccounts = bh
     End Sub
 
     ''' <summary>The advanced rights each basic permission of the security dialog stands for.</summary>

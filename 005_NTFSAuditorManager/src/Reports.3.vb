@@ -417,11 +417,13 @@ Partial Public Class Reports
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions], [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity] Where " &
                             "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity].[Host Name] " &
-                             " And [Folder/File Name]=[SecFolder/FileName] And [Folder/File Path]=[SecFolder/FilePath] And [Share Name]=[SecShareName]"
+                             " And [Folder/File Name]=[SecFolder/FileName] And [Folder/File Path]=[SecFolder/FilePath] And [Share Name]=[SecShareName]" &
+                            " And [User/Group Name] in (Select [Account name] from [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblAccountsList] where [ReportID] = " & Quotes(strorString) & ")"
                 Else
                     strFromQuery = " From [tblFiles-Specific-EffectivePermissions], [tblFiles-Specific-EffectivePermissionsSecurity] Where " & _
                             "[tblFiles-Specific-EffectivePermissions].[Host Name] = [tblFiles-Specific-EffectivePermissionsSecurity].[Host Name] " & _
-                             " And [Folder/File Name]=[SecFolder/FileName] And [Folder/File Path]=[SecFolder/FilePath] And [Share Name]=[SecShareName]"
+                             " And [Folder/File Name]=[SecFolder/FileName] And [Folder/File Path]=[SecFolder/FilePath] And [Share Name]=[SecShareName]" & _
+                            " And [User/Group Name] in (Select [Account name] from tblAccountsList where [ReportID] = " & Quotes(strorString) & ")"
                 End If
                 If Not IsNothing(strFolderPath) Then strFromQuery = strFromQuery & " And " & strFolderPath
 
