@@ -153,11 +153,11 @@ Partial Public Class BuiltinReports
 
                 If strDname = "" Then
                     strDname = AssignedDomainName
-                    If (IsFormattedPath(strAccname, strDname)) Then
+                    If (IsFormattedPathForLDAP(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
                 Else
-                    If (IsFormattedPath(strAccname, strDname)) Then
+                    If (IsFormattedPathForLDAP(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
 
@@ -222,7 +222,7 @@ Partial Public Class BuiltinReports
 
                 If strDname = "" Then
                     strDname = AssignedDomainName
-                    If (IsFormattedPath(strAccname, strDname)) Then
+                    If (IsFormattedPathForLDAP(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
                     ' Separators are stripped only in this branch. In the Else branch the name
@@ -231,7 +231,7 @@ Partial Public Class BuiltinReports
                     strAccname = Trim(strAccname.Replace("\", ""))
                     strAccname = Trim(strAccname.Replace("/", ""))
                 Else
-                    If (IsFormattedPath(strAccname, strDname)) Then
+                    If (IsFormattedPathForLDAP(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
                 End If
