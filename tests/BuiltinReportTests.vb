@@ -278,6 +278,8 @@ Public Class BuiltinReportTests
 
     ' i23: a network file of its own, \\FS9\Data on a real folder: Finance may modify and bob reads the root; Sub gives
     ' alice Full Control and denies bob; Sub\own.txt has its own entry for bob; Deep and the other files inherit.
+    ' Ticks "Include group membership information" on the folder page.
+    Private Shared membership As Boolean
     Private Shared Function OwnNetworkReport(ByVal key As String, ByVal name As String, ParamArray accounts() As String) As frmBuiltinReport
         Dim root As String = Path.Combine(Path.GetTempPath(), "i23-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(root, "share", "Sub", "Deep"))
@@ -313,6 +315,7 @@ Public Class BuiltinReportTests
             If accounts.Length > 0 Then nextButton.PerformClick()
             Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS9\Data"
             Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+            Find(Of CheckBox)(wizard, "chkIncludeMembership").Checked = membership
             nextButton.PerformClick()
             Assert.False(info.IsDialogCancelled)
             Dim report As New frmBuiltinReport
@@ -348,9 +351,40 @@ Public Class BuiltinReportTests
     Public Sub BuiltinEffectiveSpecificFolderPermissions_OnlyTheChosenAccount()
         Dim report = OwnNetworkReport("Report224", "List of effective permissions for specific users and groups on folders", "CORP\alice")
         Assert.Equal({"CORP\alice"}, Column(report.Grd1, "User/Group Name").Where(Function(u) u <> "").Distinct().ToArray())
-        ' The root, where alice has no entry of her own, is listed too.
-        Assert.Equal({"Data", "Sub"}, Column(report.Grd1, "Sub-Folders").Where(Function(f) f <> "").ToArray())
+        ' The root, where alice has no entry of her own, is listed too, with Finance's Modify (one row a right; slapd
+        ' serves CORP, issue 28).
+        Dim folders = Column(report.Grd1, "Sub-Folders")
+        Assert.Equal({"Data", "Sub"}, folders.Where(Function(f) f <> "").Distinct().ToArray())
         Assert.Contains("Full control", Column(report.Grd1, "Effective Permissions"))
+        Assert.Contains("Delete", Column(report.Grd1, "Effective Permissions").Where(Function(r, i) folders(i) = "Data"))
         report.Close()
+    End Sub
+
+    ' Issue 28: only the chosen accounts, on the folders and on the file with its own entry.
+    <Fact>
+    Public Sub BuiltinEffectiveSpecificFilePermissions_TheChosenAccountsFilesAndFolders()
+        Dim report = OwnNetworkReport("Report225", "List of effective permissions for specific users and groups on files", "CORP\bob", "CORP\Finance")
+        Assert.Equal({"CORP\bob", "CORP\Finance"}, Column(report.Grd1, "User/Group Name").Where(Function(u) u <> "").Distinct().ToArray())
+        Assert.Equal({"Data", "own.txt", "Sub"}, Column(report.Grd1, "Folder/File Name").Where(Function(f) f <> "").Distinct().ToArray())
+        report.Close()
+    End Sub
+
+    ' Issue 28: in Active Directory mode, Member of holds the chosen account's groups from the directory.
+    <Fact>
+    Public Sub BuiltinSpecificFolderPermissions_ActiveDirectoryMode_MemberOfShowsTheGroups()
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
+        ADConnectionManager.SaveInConnectionTable(Nothing, "CORP", "corp.example.local", 0, False, "CORP\Administrator", False, "Connected", "P@ssw0rd", True)
+        ADConnectionManager.SaveInTempTable("CORP", "CORP\Administrator", "P@ssw0rd", False)
+        membership = True
+        Try
+            Dim report = OwnNetworkReport("Report222", "List of permissions for specific users and groups on folders", "CORP\bob")
+            Dim memberOf = Column(report.Grd1, "Member of")(0)
+            Assert.Contains("CN=Finance", memberOf)
+            Assert.Contains("CN=Payroll", memberOf)
+            report.Close()
+        Finally
+            membership = False
+            ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+        End Try
     End Sub
 End Class
