@@ -142,29 +142,41 @@ Partial Friend Class PowerExportForm
     End Sub
 
     ''' <summary>
-    ''' The criteria descriptions of the reports in the task being edited (tblCriteria1/2 of
-    ''' TempScheduleInfo through DatabaseHelper.GetCriteriaSettings, described by 005's Reports),
-    ''' kept by report for the criteria page (ShowReportCriteria).
+    ''' The criteria of the report tree's built-in reports (criteria apply up to Report200, as
+    ''' OnCriteriaClick says), as the archive wizard's LoadReportCriteria keeps them: those saved
+    ''' in TempScheduleInfo (the task being edited), else 005's defaults (only their first element,
+    ''' ".." before a report above 100's Criteria2), written back through SaveReportCriteria, which
+    ''' keeps each description by report for the criteria page (ShowReportCriteria). Finish keeps
+    ''' those of the ticked reports (DeleteScheduleRows).
     ''' </summary>
     Private Sub LoadReportsListWithCriteriaEx()
+        Dim objCon As Object = CreateObject("ADODB.Connection")
         Try
             If _criteriaDescriptions Is Nothing Then _criteriaDescriptions = New Collection
+            If Not NTFSAuditorCommon.mGlob.OpenConnection(objCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then Exit Sub
             Dim objReports As New NTFSAuditorManager.Reports
             objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
-            For Each strReportID As String In CheckedReportIDs(tvwReports.Nodes)
+            For Each strReportID As String In ReportIDs(tvwReports.Nodes)
+                Dim intReport As Short = CShort(Replace(strReportID, "Report", ""))
+                If intReport > 200 Then Continue For
                 Dim Criteria1 As Object = Nothing
                 Dim Criteria2 As Object = Nothing
                 StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-" & strReportID
                 DatabaseHelper.GetCriteriaSettings(strReportID, Criteria1, Criteria2, "")
-                If Criteria1 Is Nothing Then Continue For
-                Dim objSettings As New ReportExportSettings
-                objSettings.ReportName = strReportID
-                objSettings.CriteriaDesc = objReports.GetCriteriaDescription(strReportID, Criteria1, Criteria2, False)
-                If _criteriaDescriptions.Contains(strReportID) Then _criteriaDescriptions.Remove(strReportID)
-                _criteriaDescriptions.Add(objSettings, strReportID)
+                Dim blnDefault As Boolean = (Criteria1 Is Nothing)
+                If blnDefault Then Criteria1 = VB6.CopyArray(objReports.GetCriteria1)
+                If Not objReports.IsCriteria2Required(strReportID) Then
+                    Criteria2 = Nothing
+                ElseIf blnDefault Then
+                    Criteria2 = VB6.CopyArray(objReports.GetCriteria2)
+                    If intReport > 100 Then Criteria2(0) = ".." & Criteria2(0)
+                End If
+                SaveReportSettingsToDatabase(objCon, strReportID, Criteria1, blnDefault, objReports.GetCriteriaDescription(strReportID, Criteria1, Criteria2, blnDefault), "", Criteria2)
             Next
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "LoadReportsListWithCriteriaEx")
+        Finally
+            NTFSAuditorCommon.mGlob.CloseConnection(objCon)
         End Try
     End Sub
 
@@ -173,13 +185,13 @@ Partial Friend Class PowerExportForm
         LoadReportsListWithCriteriaEx()
     End Sub
 
-    Private Function CheckedReportIDs(ByVal objNodes As TreeNodeCollection) As List(Of String)
+    Private Function ReportIDs(ByVal objNodes As TreeNodeCollection) As List(Of String)
         Dim result As New List(Of String)
         For Each objNode As TreeNode In objNodes
             If objNode.GetNodeCount(False) = 0 Then
-                If objNode.Checked AndAlso objNode.Name.StartsWith("Report") Then result.Add(objNode.Name)
+                If objNode.Name.StartsWith("Report") Then result.Add(objNode.Name)
             Else
-                result.AddRange(CheckedReportIDs(objNode.Nodes))
+                result.AddRange(ReportIDs(objNode.Nodes))
             End If
         Next
         Return result
