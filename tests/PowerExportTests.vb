@@ -510,6 +510,13 @@ Public Class PowerExportTests
         FillDeliveryAndSchedule(wizard, taskName, print:=True)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         Assert.Contains("Task created successfully.", messages)
+        Dim pdf As String = System.IO.File.ReadAllText(Assert.Single(RunTaskPrinted()), Text.Encoding.GetEncoding(28591))
+        Assert.Contains("Finance", pdf)
+        Assert.Contains("NETLOGON", pdf)
+    End Sub
+
+    ''' <summary>The saved task run as the task scheduler runs it (the name unquoted): the PDFs it printed to the printer stand-in.</summary>
+    Private Function RunTaskPrinted() As String()
         Dim printerFolder As String = Path.Combine(Path.GetTempPath(), "printer-" & Guid.NewGuid().ToString("N"))
         Dim bin As String = Path.GetDirectoryName(GetType(PowerExportForm).Assembly.Location)
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(bin, "NTFSSecurityAuditorSchedule.exe") & """ " & taskName) With {.UseShellExecute = False}
@@ -517,8 +524,36 @@ Public Class PowerExportTests
         Using p As Process = Process.Start(info)
             Assert.True(p.WaitForExit(180000), "the scheduled task did not end")
         End Using
-        Dim pdf As String = System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(printerFolder, "*.pdf", SearchOption.AllDirectories)), Text.Encoding.GetEncoding(28591))
-        Assert.Contains("Finance", pdf)
-        Assert.Contains("NETLOGON", pdf)
+        Return Directory.GetFiles(printerFolder, "*.pdf", SearchOption.AllDirectories)
+    End Function
+
+    ''' <summary>Built-in Shares and Resources, both reports on FS01, the criteria page left as it is: it shows the reports' default criteria, and the scheduled run exports (HTML) and prints FS01's shares.</summary>
+    <Fact>
+    Public Sub BuiltinSharesPowerExport_CriteriaLeftAsTheyAre_ScheduledRunExportsAndPrintsTheShares()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes("Shares and Resources"))
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        For Each report As TreeNode In Find(Of TreeView)(wizard, "tvwServerReports").Nodes
+            ClickNode(report, tick:=False)
+            WhenShown("frmEnterprise", Sub(f)
+                                           Activate(f)
+                                           Dim corp = Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                                           corp.Expand()
+                                           ClickNode(corp.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "FS01"))
+                                           Find(Of Button)(f, "cmdOK").PerformClick()
+                                       End Sub)
+            Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+        Next
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("'Folder Share'", wizard.txtCriteriaDesc.Text)
+        FillDeliveryAndSchedule(wizard, taskName, print:=True)
+        Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Assert.Equal(2, RunTaskPrinted().Count(Function(pdf) System.IO.File.ReadAllText(pdf, Text.Encoding.GetEncoding(28591)).Contains("Finance")))
+        Dim html = Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)
+        Assert.Equal({"List of Shares with permissions.html", "List of Shares.html"}, html.Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
+        Assert.All(html, Sub(f) Assert.Contains("Finance", System.IO.File.ReadAllText(f)))
     End Sub
 End Class
