@@ -103,10 +103,10 @@ Public Class UninstallTests
     End Function
 
     <Fact>
-    Public Sub UninstallAndCleanUp_RemovesTasksProfilesAndDataFiles_LeavesTheRunningTask_AndRunsTheUninstaller()
+    Public Sub UninstallAndCleanUp_RemovesTasksAndDataFiles_KeepsStoredProfiles_LeavesTheRunningTask_AndRunsTheUninstaller()
         WalkWizard(cleanUp:=True)
         Assert.Equal(New String() {"Busy.job", "Other product's task.job"}, Tasks())
-        Assert.Empty(ProfileManagment.GetProfiles()) ' CORP\alice, saved before the clean-up
+        Assert.Equal("secret", ProfileManagment.GetPasswordForProfile("CORP\alice"))
         Assert.False(Directory.Exists(dataFolder), "the data folder is still there")
         Assert.False(Directory.Exists(programData), "the program data folder is still there")
         Assert.Contains("MsiExec.exe /uninstall {50281CAF-FEED-4A15-AB00-DBDDD850CB9B} /qr", RunShutdown())
@@ -139,9 +139,10 @@ Public Class UninstallTests
     End Sub
 
     <Fact>
-    Public Sub Uninstall_KeepsTasksAndDataFiles_AndRunsTheUninstaller()
+    Public Sub Uninstall_KeepsTasksDataFilesAndStoredProfiles_AndRunsTheUninstaller()
         WalkWizard(cleanUp:=False)
         Assert.Equal(3, Tasks().Length)
+        Assert.Equal("secret", ProfileManagment.GetPasswordForProfile("CORP\alice"))
         Assert.True(System.IO.File.Exists(Path.Combine(dataFolder, "ArkInfo.src")))
         Assert.True(System.IO.File.Exists(Path.Combine(dataFolder, "Export", "Weekly", "CORP-Domains-Shares.csv")))
         Assert.Contains("MsiExec.exe /uninstall", RunShutdown())

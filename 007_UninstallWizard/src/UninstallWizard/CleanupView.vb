@@ -196,8 +196,8 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
 
 
     ''' <summary>
-    ''' Removes the Generic credentials stored under each profile name, as ProfileManagment.AddProfile
-    ''' saves them; profiles without one are skipped. A failing profile is logged and the loop continues.
+    ''' Removes only DomainPassword credentials stored under each profile name; profiles without one
+    ''' are skipped. A failing profile is logged and the loop continues.
     ''' </summary>
     Function CleanStoredUserProfiles() As Boolean
 
@@ -215,8 +215,8 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
             For Each StrProfile As String In strProfiles
                 Try
                     OnProcessStatusUpdate("Deleting stored user profile " & StrProfile & "'")
-                    If StoredCredential.Exists(StrProfile, StoredCredentialType.Generic) Then
-                        StoredCredential.Delete(StrProfile, StoredCredentialType.Generic)
+                    If StoredCredential.Exists(StrProfile, StoredCredentialType.DomainPassword) Then
+                        StoredCredential.Delete(StrProfile, StoredCredentialType.DomainPassword)
                     End If
                 Catch ex As Exception
                     blnRetVal = False
