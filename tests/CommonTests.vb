@@ -6,9 +6,9 @@ Imports NTFSAuditorCommon
 Public Class CommonTests
 
     <Fact>
-    Public Sub DataFolderIsCreatedUnderApplicationData()
+    Public Sub DataFolderIsUnderApplicationData()
+        ' Named only: the program's start makes it (ProgramStartTests), as on Windows.
         Dim folder As String = mGlob.CurrentPath("", True)
-        Assert.True(Directory.Exists(folder), folder)
         Assert.EndsWith(mGlob.APPDATA_FOLDER & "\", folder)
         Assert.True(Directory.Exists(mGlob.CommonAppDataPath), mGlob.CommonAppDataPath)
     End Sub

@@ -12,6 +12,8 @@ Public Class DirectoryTests
 
     Public Sub New()
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+        ' The data folder, as the program's start makes it.
+        Directory.CreateDirectory(mGlob.CurrentPath("", False))
     End Sub
 
     ''' <summary>Runs an action that may show message boxes; closes each one and returns their count.</summary>

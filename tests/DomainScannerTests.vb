@@ -16,6 +16,8 @@ Public Class DomainScannerTests
 
     Public Sub New()
         Directory.CreateDirectory(folder)
+        ' The data folder, as the program's start makes it.
+        Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
         ' The sample network in bin/, also when the runner shadow-copies the assemblies.
         Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(Path.GetDirectoryName(New Uri(GetType(ScanProfile).Assembly.CodeBase).LocalPath), "Network", "SampleNetwork.xml"))

@@ -19,12 +19,13 @@ Public Class UninstallTests
     Private runningTask As Process
 
     Public Sub New()
-        For Each name In New String() {"XDG_CONFIG_HOME", "SECURITY_TASKS_FILE"}
+        For Each name In New String() {"XDG_CONFIG_HOME", "SECURITY_TASKS_FILE", "SECURITY_COMMON_APPDATA"}
             previous(name) = Environment.GetEnvironmentVariable(name)
         Next
         ' The user's profile (stored credentials, task scheduler) and the data folder are this test's own.
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(root, "config"))
         Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", Path.Combine(root, "tasks.xml"))
+        Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(root, "Data"))
         Directory.CreateDirectory(programData)
         Directory.CreateDirectory(Path.Combine(dataFolder, "Settings"))
         Directory.CreateDirectory(Path.Combine(dataFolder, "Export", "Weekly"))
@@ -107,9 +108,9 @@ Public Class UninstallTests
         WalkWizard(cleanUp:=True)
         Assert.Equal(New String() {"Busy.job", "Other product's task.job"}, Tasks())
         Assert.Equal("secret", ProfileManagment.GetPasswordForProfile("CORP\alice"))
-        Assert.False(Directory.Exists(dataFolder), "the data folder is still there")
         Assert.False(Directory.Exists(programData), "the program data folder is still there")
         Assert.Contains("MsiExec.exe /uninstall {50281CAF-FEED-4A15-AB00-DBDDD850CB9B} /qr", RunShutdown())
+        Assert.False(Directory.Exists(dataFolder), "the data folder is still there")
     End Sub
 
     <Fact>

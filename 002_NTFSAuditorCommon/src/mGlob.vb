@@ -327,13 +327,14 @@ Public Module mGlob
 
     ''' <summary>
     ''' shell32 cannot be loaded here, so the folder comes from .NET: the common application data
-    ''' folder (or the folder that the setting SECURITY_COMMON_APPDATA names) where the data folder
-    ''' can be created in it, else the user's application data folder.
+    ''' folder (or the folder that the setting SECURITY_COMMON_APPDATA names) where it can be
+    ''' written, else the user's application data folder. Like Windows, it makes no data folder.
     ''' </summary>
     Private Function SHGetFolderPath(ByVal hwndOwner As IntPtr, ByVal nFolder As Integer, ByVal hToken As IntPtr, ByVal dwFlags As Integer, ByVal lpszPath As StringBuilder) As Integer
         Dim folder As String = If(Environment.GetEnvironmentVariable("SECURITY_COMMON_APPDATA"), Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData))
         Try
-            Directory.CreateDirectory(Path.Combine(folder, APPDATA_FOLDER))
+            Directory.CreateDirectory(folder)
+            File.Create(Path.Combine(folder, Path.GetRandomFileName()), 1, FileOptions.DeleteOnClose).Dispose()
         Catch ex As Exception
             folder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
         End Try
