@@ -196,6 +196,46 @@ Public Class DomainScannerTests
         Assert.Equal({"CORP", "LAB"}, domains.OrderBy(Function(d) d).ToArray())
     End Sub
 
+    ' Issue 30: Scan Profiles Manager (Computers) > New > Browse and Select, the whole domain CORP ticked (its computers not yet loaded), in both enumeration modes.
+    <Fact>
+    Public Sub ComputerProfile_DomainTickedInTheBrowseTree_HoldsOnlyItsComputers()
+        ' The program's start (the stores the directory's domains are listed in).
+        Assert.True(ReportScheduling.StartupHelpers.CheckRequiredDlls())
+        ReportScheduling.StartupHelpers.CheckMDAC()
+        ReportScheduling.StartupHelpers.Initialize()
+        ADConnectionManager.SaveInConnectionTable(Nothing, "CORP", "corp.example.local", 0, False, "CORP\Administrator", False, "Connected", "P@ssw0rd", True)
+        ADConnectionManager.SaveInTempTable("CORP", "CORP\Administrator", "P@ssw0rd", False)
+        For Each mode In {mGlob.ServerEnumeration.BrowserService, mGlob.ServerEnumeration.ActiveDirectory}
+            ADConnectionManager.EnumerationMode = mode
+            Dim scanner As ScanProfile = NewScanner()
+            Dim name As String = "Ticked " & mode & unique
+            Dim opened As New List(Of Form)
+            OnNewComputerProfile(scanner, Sub(form)
+                                              Find(Of TextBox)(form, "txtProfileName").Text = name
+                                              Find(Of RadioButton)(form, "_optProfileType_0").Checked = True
+                                              WhenShown(Function(f) f.Name = "frmBrowseComputers",
+                                                        Sub(picker)
+                                                            opened.Add(picker)
+                                                            GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(picker, {EventArgs.Empty})
+                                                            Dim tree As TreeView = Find(Of TreeView)(picker, "tvwEnterprise")
+                                                            Dim corp As TreeNode = tree.Nodes(0).Nodes("corp")
+                                                            corp.Checked = True
+                                                            GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tree, {New TreeNodeMouseClickEventArgs(corp, MouseButtons.Left, 1, 0, 0)})
+                                                            Find(Of Button)(picker, "cmdOK").PerformClick()
+                                                        End Sub)
+                                              Find(Of Button)(form, "cmdAddFrom").PerformClick()
+                                              CloseMessageBox()
+                                              Find(Of Button)(form, "cmdOk").PerformClick()
+                                              If form.Visible Then form.Close()
+                                          End Sub)
+            opened.ForEach(Sub(f) f.Dispose())
+            Dim computers As Object = Nothing, count As Object = 0
+            Assert.True(scanner.GetProfileComputerList(name, "CORP", computers, count))
+            Assert.Equal({"DC01", "FS01", "WS01"}, CType(computers, Object()).Cast(Of String)().OrderBy(Function(c) c).ToArray())
+        Next
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+    End Sub
+
     ' Issue 25: Scan Profiles Manager (Shares) > New > Add From: a share ticked in the picker's tree (Domains > CORP > group > FS01) is saved by its UNC path.
     <Fact>
     Public Sub ShareProfile_ShareChosenInTheTree_IsSavedAsItsUncPath()

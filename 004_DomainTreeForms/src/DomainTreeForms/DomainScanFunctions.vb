@@ -291,7 +291,7 @@ err_Handler:
                         If Not varRecordset.EOF Then
                             blnComputerFund = True
                             'fetch computers in that domain from the def
-                            tvwEnterprise.Nodes.Remove(domainNode.FirstNode)
+                            domainNode.FirstNode.Remove()
                         End If
                         Do While Not varRecordset.EOF
                             strHostName = varRecordset("Host Name").Value
@@ -1367,7 +1367,7 @@ Err_Init:
             If dictComputerList.Count > 0 Then
                 blnComputerFound = True
                 'fetch computers in that domain from the def
-                tvwEnterprise.Nodes.Remove(domainNode.FirstNode)
+                domainNode.FirstNode.Remove()
             End If
             For Each strComputerName As String In dictComputerList.Keys
                 domainNode.Nodes.Add(LCase(strDomainName & "\" & strComputerName), UCase(strComputerName), domainNode.ImageKey, domainNode.ImageKey)
