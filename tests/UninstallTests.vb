@@ -19,12 +19,13 @@ Public Class UninstallTests
     Private runningTask As Process
 
     Public Sub New()
-        For Each name In New String() {"XDG_CONFIG_HOME", "SECURITY_TASKS_FILE"}
+        For Each name In New String() {"XDG_CONFIG_HOME", "SECURITY_TASKS_FILE", "SECURITY_COMMON_APPDATA"}
             previous(name) = Environment.GetEnvironmentVariable(name)
         Next
         ' The user's profile (stored credentials, task scheduler) and the data folder are this test's own.
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(root, "config"))
         Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", Path.Combine(root, "tasks.xml"))
+        Environment.SetEnvironmentVariable("SECURITY_COMMON_APPDATA", Path.Combine(root, "Data"))
         Directory.CreateDirectory(programData)
         Directory.CreateDirectory(Path.Combine(dataFolder, "Settings"))
         Directory.CreateDirectory(Path.Combine(dataFolder, "Export", "Weekly"))
@@ -103,13 +104,13 @@ Public Class UninstallTests
     End Function
 
     <Fact>
-    Public Sub UninstallAndCleanUp_RemovesTasksProfilesAndDataFiles_LeavesTheRunningTask_AndRunsTheUninstaller()
+    Public Sub UninstallAndCleanUp_RemovesTasksAndDataFiles_KeepsStoredProfiles_LeavesTheRunningTask_AndRunsTheUninstaller()
         WalkWizard(cleanUp:=True)
         Assert.Equal(New String() {"Busy.job", "Other product's task.job"}, Tasks())
-        Assert.Empty(ProfileManagment.GetProfiles()) ' CORP\alice, saved before the clean-up
-        Assert.False(Directory.Exists(dataFolder), "the data folder is still there")
+        Assert.Equal("secret", ProfileManagment.GetPasswordForProfile("CORP\alice"))
         Assert.False(Directory.Exists(programData), "the program data folder is still there")
         Assert.Contains("MsiExec.exe /uninstall {50281CAF-FEED-4A15-AB00-DBDDD850CB9B} /qr", RunShutdown())
+        Assert.False(Directory.Exists(dataFolder), "the data folder is still there")
     End Sub
 
     <Fact>
@@ -139,9 +140,10 @@ Public Class UninstallTests
     End Sub
 
     <Fact>
-    Public Sub Uninstall_KeepsTasksAndDataFiles_AndRunsTheUninstaller()
+    Public Sub Uninstall_KeepsTasksDataFilesAndStoredProfiles_AndRunsTheUninstaller()
         WalkWizard(cleanUp:=False)
         Assert.Equal(3, Tasks().Length)
+        Assert.Equal("secret", ProfileManagment.GetPasswordForProfile("CORP\alice"))
         Assert.True(System.IO.File.Exists(Path.Combine(dataFolder, "ArkInfo.src")))
         Assert.True(System.IO.File.Exists(Path.Combine(dataFolder, "Export", "Weekly", "CORP-Domains-Shares.csv")))
         Assert.Contains("MsiExec.exe /uninstall", RunShutdown())
