@@ -122,11 +122,12 @@ Partial Class frmServerSelection
         Me.ClientSize = New System.Drawing.Size(457, 227)
         Me.ControlBox = False
         Me.Controls.Add(Me.HolderPanel)
+        ' The title before the border style: Mono sizes a dialog with no control box and no title without a caption, and keeps that size when the title comes.
+        Me.Text = "Select Server(s)"
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.Name = "frmServerSelection"
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Select Server(s)"
         Me.HolderPanel.ResumeLayout(False)
         Me.ControlsGroupBox.ResumeLayout(False)
         Me.ResumeLayout(False)
