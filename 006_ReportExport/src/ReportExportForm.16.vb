@@ -222,7 +222,7 @@ ErrFailed:
         Dim SubCategory As String = String.Empty
         Try
             ' Ensures the file exists so the ReadXml below has something to load on the first run.
-            CreateSettingsFileIfMissing(ApplicationPath("NTFSAUDITOREXPORTSETTINGS.XML"))
+            CreateSettingsFileIfMissing(CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True))
             If dTable.Columns.Contains("ArchiveName") = False Then
                 dTable.Columns.Add("ArchiveName")
             End If
@@ -256,7 +256,7 @@ ErrFailed:
             drow = Nothing
             ' Existing settings are loaded before the new row is added, so earlier entries are
             ' kept when the file is written back.
-            dsetting.ReadXml(ApplicationPath("NTFSAUDITOREXPORTSETTINGS.XML"))
+            dsetting.ReadXml(CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True))
             dsetting.AcceptChanges()
             If dsetting.Tables.Contains(dTable.TableName) = False Then
                 dsetting.Tables.Add(dTable)
@@ -265,7 +265,7 @@ ErrFailed:
                 ' entry rather than replacing a matching one.
                 dsetting.Merge(dTable)
             End If
-            dsetting.WriteXml(ApplicationPath("NTFSAUDITOREXPORTSETTINGS.XML"))
+            dsetting.WriteXml(CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True))
         Catch ex As Exception
             WriteToLogFile(CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), _
                            Err.Number, Err.Description, "Schedule", "CreateXML File", "")

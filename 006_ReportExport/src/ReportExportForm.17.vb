@@ -128,6 +128,8 @@ Partial Friend Class ReportExportForm
                     objAppRecordSet("Exported Date").Value = strExportedDate.ToString
                     objAppRecordSet("Source Name").value = strSourceName.ToString
                     objAppRecordSet.Update()
+                    ' The export settings file lists each archived report for the comparison wizard's server pickers.
+                    SaveExportSettings(strReportName, strFolderPath, "", "", strInternalReportName, "")
 
                 End If
             End If
