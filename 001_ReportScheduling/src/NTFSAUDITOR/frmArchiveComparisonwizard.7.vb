@@ -515,6 +515,7 @@ Partial Public Class frmArchiveComparisonwizard
                 objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & LeftTreeView.SelectedNode.Text
                 objtimeperiodselection.ShowDialog()
                 If objtimeperiodselection.DialogResult = Windows.Forms.DialogResult.OK Then
+                    AddTimePeriodtoDomain_Reference(LeftTreeView.SelectedNode, objtimeperiodselection.TimePeriodList.CheckedItems(0).ToString)
                 End If
             End If
         Catch ex As Exception
