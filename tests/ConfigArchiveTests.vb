@@ -348,19 +348,20 @@ Public Class ConfigArchiveTests
         Assert.Contains("CORP\alice", accounts)
     End Sub
 
-    ''' <summary>Compare "By reports": Domains-Shares, CORP as reference and compared domain, an earlier and a later time period, show results.</summary>
-    <Fact>
-    Public Sub ComparisonByReports_ShowsTheChangedRowOfTheChosenTimePeriods()
-        MakeArchive("2026-12-15 00.11.00", "Read")
-        MakeArchive("2026-12-15 00.21.04", "Change")
+    ''' <summary>Compare "By reports": the category's report ticked, the item with that text chosen in its reference and compared pickers (what each picker lists noted in listed,
+    ''' with whether its OK button lies inside it), an earlier and a later time period, show results. Gives the result window's added and deleted rows, and the summary step's text.</summary>
+    Private Function CompareByReports(ByVal category As String, ByVal report As String, ByVal item As String, ByVal referencePeriod As String, ByVal comparedPeriod As String,
+                                      ByVal listed As List(Of String)) As String()()
         Dim wizard As New frmArchiveComparisonwizard, summary As String = ""
-        ' The wizard's domain or time period dialog: the item with that text ticked, OK.
-        Dim pick = Sub(dialog As Type, item As String)
+        ' The wizard's domain, server or time period dialog: the item with that text ticked, OK.
+        Dim pick = Sub(dialog As Type, text As String)
                        WhenShown(Function(f) f.GetType() Is dialog,
                                  Sub(f)
                                      Dim list As CheckedListBox = If(TypeOf f Is frmServerSelection, CType(f, frmServerSelection).ServerListBox, CType(f, frmTimePeriodSelectionByreports).TimePeriodList)
-                                     list.SetItemChecked(list.Items.Cast(Of String)().ToList().FindIndex(Function(i) i.Contains(item)), True)
-                                     If TypeOf f Is frmServerSelection Then CType(f, frmServerSelection).OkButton.PerformClick() Else CType(f, frmTimePeriodSelectionByreports).OkButton.PerformClick()
+                                     Dim ok As Button = If(TypeOf f Is frmServerSelection, CType(f, frmServerSelection).OkButton, CType(f, frmTimePeriodSelectionByreports).OkButton)
+                                     If TypeOf f Is frmServerSelection Then listed.Add(f.Text & ": " & String.Join(", ", list.Items.Cast(Of String)()) & If(f.ClientRectangle.Contains(f.RectangleToClient(ok.RectangleToScreen(ok.ClientRectangle))), "", " (OK outside)"))
+                                     list.SetItemChecked(list.Items.Cast(Of String)().ToList().FindIndex(Function(i) i.Contains(text)), True)
+                                     ok.PerformClick()
                                  End Sub)
                    End Sub
         Dim click = Sub(node As TreeNode)
@@ -371,19 +372,21 @@ Public Class ConfigArchiveTests
                   Sub(w)
                       wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
                       wizard.CancelButton.PerformClick()
-                      wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Domains-Shares").Checked = True
+                      wizard.ArchiveComboBox.SelectedItem = category
+                      wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = report).Checked = True
                       wizard.CancelButton.PerformClick()
-                      For Each column In {"Refdomain", "Compdomain"} ' a click on the report's domain cells
-                          pick(GetType(frmServerSelection), "CORP")
+                      ' A click on the report's reference and compared cells.
+                      For Each column In If(category = "Server reports", {"Refserver", "Compserver"}, {"Refdomain", "Compdomain"})
+                          pick(GetType(frmServerSelection), item)
                           GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(wizard.DifferencesGrid, {New DataGridViewCellEventArgs(wizard.DifferencesGrid.Columns(column).Index, 0)})
                       Next
                       wizard.CancelButton.PerformClick()
-                      click(wizard.LeftTreeView.Nodes(0).Nodes(0)) ' the reference domain
-                      pick(GetType(frmTimePeriodSelectionByreports), "00.11.00")
+                      click(wizard.LeftTreeView.Nodes(0).Nodes(0)) ' the reference domain or server
+                      pick(GetType(frmTimePeriodSelectionByreports), referencePeriod)
                       wizard.PrintButton.PerformClick() ' "Select time period"
                       wizard.CancelButton.PerformClick()
                       click(wizard.RightTreeView.Nodes(0).Nodes(0))
-                      pick(GetType(frmTimePeriodSelectionByreports), "00.21.04")
+                      pick(GetType(frmTimePeriodSelectionByreports), comparedPeriod)
                       wizard.CloseButton.PerformClick() ' "Add" compared time periods
                       wizard.CancelButton.PerformClick()
                       wizard.CancelButton.PerformClick()
@@ -392,23 +395,37 @@ Public Class ConfigArchiveTests
                   End Sub)
         wizard.ShowDialog()
 
-        Assert.Contains("00.11.00", summary)
-        Assert.Contains("00.21.04", summary)
         Dim forms As Object = GetType(ReportScheduling.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
         Dim result As frmComparison = CType(forms.MainForm, Form).MdiChildren.OfType(Of frmComparison)().Single()
-        Dim rows As String() = result.ResultsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.FormattedValue)))).ToArray()
+        Dim rows = Function() result.ResultsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.FormattedValue)))).ToArray()
+        Dim added As String() = rows()
+        result.CategoryTabControl.SelectedTab = result.DeletedTab ' as a click on the tab (the hidden window's tab control raises no event)
+        GetType(TabControl).GetMethod("OnSelectedIndexChanged", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(result.CategoryTabControl, {EventArgs.Empty})
+        Dim deleted As String() = rows()
         result.Dispose() ' the main window's other comparison tests look for theirs
-        Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may read"}, rows)
+        Return {added, deleted, New String() {summary}}
+    End Function
+
+    ''' <summary>Compare "By reports": Domains-Shares, CORP as reference and compared domain, an earlier and a later time period, show results.</summary>
+    <Fact>
+    Public Sub ComparisonByReports_ShowsTheChangedRowOfTheChosenTimePeriods()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        MakeArchive("2026-12-15 00.21.04", "Change")
+        Dim rows = CompareByReports("Domain reports", "Domains-Shares", "CORP", "00.11.00", "00.21.04", New List(Of String))
+        Assert.Contains("00.11.00", rows(2)(0))
+        Assert.Contains("00.21.04", rows(2)(0))
+        Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may read"}, rows(0))
     End Sub
 
-    ''' <summary>Archive > Builtin Reports (as MainForm opens ArchiveExportForm for a category), the program started.</summary>
+    ''' <summary>Archive > Builtin Reports (as MainForm opens ArchiveExportForm for a category; with none, Archive > Standard reports), the program started.</summary>
     Private Function OpenBuiltinArchive(ByVal category As PowerExportForm.ReportCategory, ByVal name As String) As ArchiveExportForm
         DatabaseHelper.CheckandCreateDatabaseSettings(settingsFile, "MDB", False, "", "", ADConnectionManager.EnumerationMode)
         Assert.True(StartupHelpers.CheckRequiredDlls())
         StartupHelpers.CheckMDAC()
         StartupHelpers.Initialize()
         ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService ' the hosts dialog's domain > computers tree
-        Dim task As New ScheduledTask With {.Mode = "Create", .TaskType = mGlob.TaskTypeEnum.TaskTypeBuiltin, .ScheduledReportCategory = category}
+        Dim task As New ScheduledTask With {.Mode = "Create", .ScheduledReportCategory = category,
+                                            .TaskType = If(category = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, mGlob.TaskTypeEnum.TaskTypeStandard, mGlob.TaskTypeEnum.TaskTypeBuiltin)}
         DatabaseHelper.MoveDataForTaskEx("Temp", task)
         Dim wizard As New ArchiveExportForm With {.SelectedBuiltinReportName = name, .gTaskSettings = task}
         wizard.Show()
@@ -434,14 +451,19 @@ Public Class ConfigArchiveTests
         CloseMessageBox(shown)
         nextButton.PerformClick()
         Assert.Equal({"Task created successfully."}, shown)
-        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(ArchiveExportForm).Assembly.Location), "NTFSSecurityAuditorSchedule.exe") & """ " & unique) With {.UseShellExecute = False}
-        Using p As Process = Process.Start(info)
-            Assert.True(p.WaitForExit(180000), "the scheduled task did not end")
-        End Using
+        RunArchive()
         Dim archive As String = CStr(Execute("SELECT ExportPath FROM tblArchiveHistory WHERE [Archive Name] = @p", unique))
         Assert.NotNull(archive)
         Return String.Concat(Directory.GetFiles(archive.Replace("\", "/"), "*.csv").Select(AddressOf System.IO.File.ReadAllText))
     End Function
+
+    ''' <summary>The archive task run by the schedule runner (006) as the task scheduler runs it.</summary>
+    Private Sub RunArchive()
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(ArchiveExportForm).Assembly.Location), "NTFSSecurityAuditorSchedule.exe") & """ " & unique) With {.UseShellExecute = False}
+        Using p As Process = Process.Start(info)
+            Assert.True(p.WaitForExit(180000), "the scheduled task did not end")
+        End Using
+    End Sub
 
     Private Shared Sub Click(ByVal node As TreeNode)
         GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
@@ -498,5 +520,42 @@ Public Class ConfigArchiveTests
         Dim csv As String = SaveAndRunArchive(wizard)
         wizard.Dispose()
         Assert.Contains("CORP\Finance", csv)
+    End Sub
+
+    ''' <summary>Archive > Standard reports, Shares and Resources-Shares of DC01 and FS01, run twice by the schedule runner (a share added to FS01 and one removed between the runs); Compare by reports, Server reports: both pickers list both computers, and FS01 at the two time periods shows the added and the deleted share.</summary>
+    <Fact>
+    Public Sub ComparisonByReports_ServerReportsOfTwoRuns_ListTheComputers_AndShowTheAddedAndDeletedShares()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
+        Dim report As TreeNode = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Shares and Resources-Shares", True)(0)
+        report.Checked = True
+        Click(report)
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        WhenShown(Function(f) f.Name = "frmEnterprise",
+                  Sub(f)
+                      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                      Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                      corp.Expand()
+                      For Each computer In corp.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Text = "DC01" OrElse n.Text = "FS01")
+                          computer.Checked = True
+                          Click(computer)
+                      Next
+                      CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdDomainList1", True)(0), Button).PerformClick()
+        SaveAndRunArchive(wizard)
+        wizard.Dispose()
+        Dim network As String = Path.Combine(Path.GetDirectoryName(GetType(ArchiveExportForm).Assembly.Location), "Network")
+        System.IO.File.WriteAllText(Path.Combine(folder, "net.xml"), System.IO.File.ReadAllText(Path.Combine(network, "SampleNetwork.xml")).Replace("folder=""SampleShares", "folder=""" & network & "/SampleShares").Replace("name=""Home$""", "name=""Projects"""))
+        Dim previous As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(folder, "net.xml"))
+        Threading.Thread.Sleep(1000) ' the next run's time-stamped folder
+        RunArchive()
+        Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", previous)
+        Dim period = Function(order As String) CStr(Execute("SELECT [Exported Date] FROM tblArchiveHistory WHERE [Archive Name] = @p ORDER BY rowid " & order, unique))
+        Dim listed As New List(Of String)
+        Dim rows = CompareByReports("Server reports", "Shares and Resources-Shares", "FS01", period("ASC"), period("DESC"), listed)
+        Assert.Equal({"Select reference server: DC01 (CORP), FS01 (CORP)", "Select compared server(s): DC01 (CORP), FS01 (CORP)"}, listed)
+        Assert.Contains("|Projects|D:\Shares\Home|", Assert.Single(rows(0)))
+        Assert.Contains("|Home$|D:\Shares\Home|", Assert.Single(rows(1)))
     End Sub
 End Class
