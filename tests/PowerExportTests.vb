@@ -79,6 +79,18 @@ Public Class PowerExportTests
         answerTimer.Start()
     End Sub
 
+    ''' <summary>The hosts dialog (EnterpriseForm), when it shows: CORP expanded, FS01 chosen, OK.</summary>
+    Private Shared Sub ChooseFS01WhenHostsDialogShows()
+        WhenShown("frmEnterprise", Sub(f)
+                                       Activate(f)
+                                       Dim corp = Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                                       corp.Expand()
+                                       ClickNode(corp.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "FS01"))
+                                       Find(Of Button)(f, "cmdOK").PerformClick()
+                                       If f.Visible Then f.Close()
+                                   End Sub)
+    End Sub
+
     ''' <summary>Acts on the form of that Name (or of one of the names "a|b") once it is shown (a modal dialog the program opens).</summary>
     Private Shared Sub WhenShown(ByVal name As String, ByVal action As Action(Of Form))
         Dim timer As New Timer With {.Interval = 100}
@@ -352,14 +364,7 @@ Public Class PowerExportTests
         ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Shares and Resources-Shares", True)(0))
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         Dim reopened As TreeNode = Nothing
-        WhenShown("frmEnterprise", Sub(f)
-                                       Activate(f)
-                                       Dim corp = Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
-                                       corp.Expand()
-                                       ClickNode(corp.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "FS01"))
-                                       Find(Of Button)(f, "cmdOK").PerformClick()
-                                       If f.Visible Then f.Close()
-                                   End Sub)
+        ChooseFS01WhenHostsDialogShows()
         Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
         Assert.Equal({"CORP\FS01"}, Find(Of DataGridView)(wizard, "grdServers").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
         WhenShown("frmEnterprise", Sub(f)
@@ -536,13 +541,7 @@ Public Class PowerExportTests
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         For Each report As TreeNode In Find(Of TreeView)(wizard, "tvwServerReports").Nodes
             ClickNode(report, tick:=False)
-            WhenShown("frmEnterprise", Sub(f)
-                                           Activate(f)
-                                           Dim corp = Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
-                                           corp.Expand()
-                                           ClickNode(corp.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "FS01"))
-                                           Find(Of Button)(f, "cmdOK").PerformClick()
-                                       End Sub)
+            ChooseFS01WhenHostsDialogShows()
             Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
         Next
         Find(Of Button)(wizard, "cmdNext").PerformClick()
