@@ -80,7 +80,7 @@ Public Class BuiltinReportTests
     ''' Print/Preview shows the viewer with the grid's rows, whose Print writes the printer's PDF;
     ''' E-mail opens the e-mail dialog with the report's name as subject.
     ''' </summary>
-    Private Shared Sub PreviewPrintAndEmail(ByVal preview As ToolStripItem, ByVal email As ToolStripItem, ByVal rows As Integer, ByVal name As String)
+    Private Shared Function PreviewPrintAndEmail(ByVal preview As ToolStripItem, ByVal email As ToolStripItem, ByVal rows As Integer, ByVal name As String) As String
         Dim printer As String = Path.Combine(Path.GetTempPath(), "p001i-printer-" & Guid.NewGuid().ToString("N"))
         Environment.SetEnvironmentVariable("PELVERA_PRINTER_FOLDER", printer)
         Dim seen As New List(Of String)
@@ -101,11 +101,12 @@ Public Class BuiltinReportTests
                                End Sub
         watch.Start()
         preview.PerformClick()
-        Assert.Single(Directory.GetFiles(printer, name & "_*.pdf", SearchOption.AllDirectories))
+        Dim pdf As String = Assert.Single(Directory.GetFiles(printer, name & "_*.pdf", SearchOption.AllDirectories))
         watch.Start()
         email.PerformClick()
         Assert.Equal({"viewer " & rows, "mail " & name}, seen)
-    End Sub
+        Return pdf
+    End Function
 
     ''' <summary>The permission wizard with its report chosen on step 1.</summary>
     Private Shared Function OpenPermissionWizard(ByVal info As BuiltinReportSelectionInfo) As frmBRWizardForPermission
@@ -251,7 +252,11 @@ Public Class BuiltinReportTests
         Assert.NotEmpty(hits)
         Assert.Contains(hits.Count & " occurrence(s) of ""payroll"" found. Scroll down to view other occurrence(s), if any.", messages)
 
-        PreviewPrintAndEmail(report.preview, report.email, report.Grd1.RowCount, info.ReportName)
+        ' The printed page carries a line wider than the page over the next lines: every column is printed.
+        Dim pdf As String = PreviewPrintAndEmail(report.preview, report.email, report.Grd1.RowCount, info.ReportName)
+        Dim printed As String = String.Concat(Text.RegularExpressions.Regex.Matches(IO.File.ReadAllText(pdf), "^\((.*)\) Tj T\*$", Text.RegularExpressions.RegexOptions.Multiline).Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value))
+        Assert.Contains("| Inherited | Security", printed)
+        Assert.Contains("| Modify | This folder, subfolders and files", Text.RegularExpressions.Regex.Replace(printed, " +\|", " |"))
         report.Close()
     End Sub
 

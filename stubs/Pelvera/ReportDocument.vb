@@ -181,9 +181,9 @@ Namespace Pelvera.ReportViewer.Manager
                 Return lines
             End If
             Dim widths As Integer() = Table.Columns.Cast(Of DataColumn)().Select(
-                Function(c) Math.Min(30, Math.Max(c.ColumnName.Length, Table.Rows.Cast(Of DataRow)().Select(Function(r) Text(r(c)).Length).DefaultIfEmpty(0).Max()))).ToArray()
+                Function(c) Math.Max(c.ColumnName.Length, Table.Rows.Cast(Of DataRow)().Select(Function(r) Text(r(c)).Length).DefaultIfEmpty(0).Max())).ToArray()
             Dim format As Func(Of IEnumerable(Of String), String) =
-                Function(values) String.Join(" | ", values.Select(Function(v, i) If(v.Length > widths(i), v.Substring(0, widths(i)), v.PadRight(widths(i)))))
+                Function(values) String.Join(" | ", values.Select(Function(v, i) v.PadRight(widths(i))))
             lines.Add(format(Table.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName)))
             lines.Add(New String("-"c, Math.Max(1, widths.Sum() + 3 * (widths.Length - 1))))
             For Each row As DataRow In Table.Rows
@@ -194,7 +194,7 @@ Namespace Pelvera.ReportViewer.Manager
 
         ''' <summary>
         ''' Writes the lines as PDF pages of the given size and margins (inches), Courier, as many
-        ''' lines a page as fit; lines longer than the page are cut.
+        ''' lines a page as fit; a line longer than the page goes on over the next lines.
         ''' </summary>
         Public Shared Sub WritePdf(ByVal fileName As String, ByVal lines As List(Of String), ByVal pageWidth As Decimal, ByVal pageHeight As Decimal,
                                    ByVal horizontalMargin As Decimal, ByVal verticalMargin As Decimal, Optional ByVal footer As String = "")
@@ -205,13 +205,14 @@ Namespace Pelvera.ReportViewer.Manager
             Dim perPage As Integer = Math.Max(1, (height - 2 * top - 2 * Leading) \ Leading)
             Dim perLine As Integer = Math.Max(10, CInt((width - 2 * left) / (FontSize * 0.6)))
             Dim escape As Func(Of String, String) = Function(s) s.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)")
+            lines = lines.SelectMany(Function(l) Enumerable.Range(0, Math.Max(1, CInt(Math.Ceiling(l.Length / perLine)))).Select(Function(i) l.Substring(i * perLine, Math.Min(perLine, l.Length - i * perLine)))).ToList()
             Dim pages As New List(Of String)
             Dim pageCount As Integer = Math.Max(1, CInt(Math.Ceiling(lines.Count / perPage)))
             For p As Integer = 0 To pageCount - 1
                 Dim content As New System.Text.StringBuilder()
                 content.AppendFormat("BT /F1 {0} Tf {1} TL {2} {3} Td", FontSize, Leading, left, height - top).AppendLine()
                 For Each line As String In lines.Skip(p * perPage).Take(perPage)
-                    content.Append("(").Append(escape(If(line.Length > perLine, line.Substring(0, perLine), line))).AppendLine(") Tj T*")
+                    content.Append("(").Append(escape(line)).AppendLine(") Tj T*")
                 Next
                 content.AppendFormat("ET BT /F1 {0} Tf {1} {2} Td ({3}Page {4} of {5}) Tj ET", FontSize, left, top \ 2, escape(If(footer = "", "", footer & "   ")), p + 1, pageCount).AppendLine()
                 pages.Add(content.ToString())

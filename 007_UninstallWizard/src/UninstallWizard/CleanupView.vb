@@ -571,6 +571,10 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
     ''' <param name="sender">Originator of the event.</param>
     ''' <param name="e">Arguments of the event.</param>
     Private Sub updatableObject_ProcessStatusUpdate(ByVal sender As Object, ByVal e As ProcessStatusUpdateEventArgs) Handles updatableObject.ProcessStatusUpdate
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(Sub() updatableObject_ProcessStatusUpdate(sender, e)))
+            Return
+        End If
         Me.CleanupProcessLabel.Text = e.StatusText
         Me.CleanupProcessLabel.Refresh()
         ' With Marquee style the bar ignores Value for display. Value must stay within the bar's 0
