@@ -278,7 +278,8 @@ Public Class BuiltinReportTests
 
     ' i23: a network file of its own, \\FS9\Data on a real folder: Finance may modify and bob reads the root; Sub gives
     ' alice Full Control and denies bob; Sub\own.txt has its own entry for bob; Deep and the other files inherit.
-    ' Ticks "Include group membership information" on the folder page.
+    ' FS9's local Administrators (BUILTIN\Administrators, Full Control everywhere) holds carol, a domain user in no other
+    ' group, and dave, a user of FS9 (issue 35). Ticks "Include group membership information" on the folder page.
     Private Shared membership As Boolean
     Private Shared Function OwnNetworkReport(ByVal key As String, ByVal name As String, ParamArray accounts() As String) As frmBuiltinReport
         Dim root As String = Path.Combine(Path.GetTempPath(), "i23-" & Guid.NewGuid().ToString("N"))
@@ -291,7 +292,9 @@ Public Class BuiltinReportTests
             "<Network><Domain name=""CORP"" dns=""corp.example.local"" controller=""DC01"" sid=""S-1-5-21-1000-2000-3000"">" &
             "<Account type=""User"" name=""alice"" sid=""" & D & "1104"" /><Account type=""User"" name=""bob"" sid=""" & D & "1105"" />" &
             "<Account type=""Global Group"" name=""Finance"" sid=""" & D & "1108""><Member>alice</Member><Member>bob</Member></Account>" &
-            "<Computer name=""FS9"" role=""Member""><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
+            "<Account type=""User"" name=""carol"" sid=""" & D & "1106"" />" &
+            "<Computer name=""FS9"" role=""Member"" sid=""S-1-5-21-9000-9000-9000""><Account type=""User"" name=""dave"" sid=""S-1-5-21-9000-9000-9000-1001"" />" &
+            "<Account type=""Local Group"" name=""Administrators"" sid=""S-1-5-32-544""><Member>CORP\carol</Member><Member>dave</Member></Account><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
             "<Security path="""" sddl=""O:BAG:SYD:PAI(A;OICI;FA;;;BA)(A;OICI;0x1301bf;;;" & D & "1108)(A;OICI;0x1200a9;;;" & D & "1105)S:(AU;OICISAFA;FA;;;" & D & "1104)"" />" &
             "<Security path=""Sub"" sddl=""O:BAG:SYD:AI(A;OICI;FA;;;" & D & "1104)(D;OICI;FA;;;" & D & "1105)(A;OICIID;FA;;;BA)(A;OICIID;0x1301bf;;;" & D & "1108)"" />" &
             "<Security path=""Sub\own.txt"" sddl=""O:BAG:SYD:AI(A;;0x1200a9;;;" & D & "1105)(A;ID;FA;;;BA)(A;ID;FA;;;" & D & "1104)"" />" &
@@ -357,6 +360,17 @@ Public Class BuiltinReportTests
         Assert.Equal({"Data", "Sub"}, folders.Where(Function(f) f <> "").Distinct().ToArray())
         Assert.Contains("Full control", Column(report.Grd1, "Effective Permissions"))
         Assert.Contains("Delete", Column(report.Grd1, "Effective Permissions").Where(Function(r, i) folders(i) = "Data"))
+        report.Close()
+    End Sub
+
+    ' Issue 35: carol and dave have no entry of their own; BUILTIN\Administrators' Full Control is theirs through FS9's
+    ' local group (the WinNT provider's IsMember for carol, netapi32 for dave).
+    <Fact>
+    Public Sub BuiltinEffectiveSpecificFolderPermissions_RightsThroughTheComputersLocalGroup()
+        Dim report = OwnNetworkReport("Report224", "List of effective permissions for specific users and groups on folders", "CORP\carol", "FS9\dave")
+        Dim users = Column(report.Grd1, "User/Group Name"), folders = Column(report.Grd1, "Sub-Folders"), rights = Column(report.Grd1, "Effective Permissions")
+        Dim seen = Enumerable.Range(0, rights.Count).Where(Function(i) rights(i) = "Full control").Select(Function(i) users(i) & " " & folders(i))
+        Assert.Equal({"CORP\carol Data", "CORP\carol Sub", "FS9\dave Data", "FS9\dave Sub"}, seen.OrderBy(Function(x) x).ToArray())
         report.Close()
     End Sub
 

@@ -278,7 +278,7 @@ Partial Public Class BuiltinReports
                             ' Only the entriesRead entries from this single call are examined;
                             ' totalEntries is not read.
                             For itr As Integer = 0 To entriesRead - 1 Step 1
-                                iptr = New System.IntPtr(bufptr.ToInt32 + i)
+                                iptr = New System.IntPtr(bufptr.ToInt64 + i)
                                 groupinfo = CType(System.Runtime.InteropServices.Marshal. _
                                 PtrToStructure(iptr, GetType(LOCALGROUP_USERS_INFO_0)), _
                                 LOCALGROUP_USERS_INFO_0)
@@ -309,7 +309,7 @@ Partial Public Class BuiltinReports
                         Return Isuser
                     End If
                     For itr As Integer = 0 To entriesRead - 1 Step 1
-                        iptr = New System.IntPtr(bufptr.ToInt32 + i)
+                        iptr = New System.IntPtr(bufptr.ToInt64 + i)
                         groupinfo = CType(System.Runtime.InteropServices.Marshal. _
                         PtrToStructure(iptr, GetType(LOCALGROUP_USERS_INFO_0)), _
                         LOCALGROUP_USERS_INFO_0)

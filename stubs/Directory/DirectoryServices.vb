@@ -7,7 +7,8 @@
 ' name System.DirectoryServices.DirectoryEntry/DirectorySearcher in full.
 ' SECURITY_LDAP_SERVER (host:port) is the directory server that every LDAP path's host (a domain
 ' controller or domain name of the sample network, or none) reaches; unset, the path's own host.
-' Of the WinNT provider only the root's children are answered: the domains of the network file.
+' Of the WinNT provider only the root's children (the domains of the network file) and a computer's or
+' domain's group (WinNT://HOLDER/group: its class and IsMember, from the network file) are answered.
 Imports System.Collections.Specialized
 Imports System.Runtime.InteropServices
 Imports Novell.Directory.Ldap
@@ -82,7 +83,7 @@ Public Class DirectoryEntry
         End Get
     End Property
 
-    ''' <summary>"WinNT" for the paths of the NT provider, of which only the domains of the network are answered.</summary>
+    ''' <summary>"WinNT" for the paths of the NT provider, of which only the domains and the groups of the network are answered.</summary>
     Friend ReadOnly Property Provider As String
         Get
             Dim p As String = If(Path, "")
@@ -337,6 +338,7 @@ Public Class DirectoryEntry
     Public ReadOnly Property SchemaClassName As String
         Get
             If Provider = "WINNT" AndAlso WindowsNetwork.NetworkHost.FindDomain(Name) IsNot Nothing Then Return "Domain"
+            If Provider = "WINNT" AndAlso WindowsNetwork.NetworkHost.IsGroup(WinNTAccount(Path)) Then Return "Group"
             Dim classes As Object() = Load(New String() {"objectClass"})("objectclass")
             Return CStr(classes(classes.Length - 1))
         End Get
@@ -356,9 +358,11 @@ Public Class DirectoryEntry
 
     ''' <summary>
     ''' The group methods of ADSI's IADsGroup: "IsMember"(member's path) - whether the member
-    ''' attribute holds that object; "Members" - the paths of the objects it holds.
+    ''' attribute holds that object; "Members" - the paths of the objects it holds. Of a WinNT group, IsMember
+    ''' (WinNT://HOLDER/name) by the group's members in the network file.
     ''' </summary>
     Public Function Invoke(ByVal methodName As String, ParamArray args As Object()) As Object
+        If Provider = "WINNT" AndAlso methodName.ToLowerInvariant() = "ismember" Then Return WindowsNetwork.NetworkHost.Members(WinNTAccount(Path)).Contains(WinNTAccount(CStr(args(0))))
         Dim members As IEnumerable(Of String) = Properties("member").Cast(Of String)()
         Select Case methodName.ToLowerInvariant()
             Case "ismember"
@@ -369,6 +373,12 @@ Public Class DirectoryEntry
             Case Else
                 Throw New COMException("Unknown name.", &H80020006)
         End Select
+    End Function
+
+    ''' <summary>The account of the network file that a WinNT path "WinNT://HOLDER/name" names (Nothing when none).</summary>
+    Private Shared Function WinNTAccount(ByVal winNTPath As String) As XElement
+        Dim parts As String() = New DirectoryEntry(winNTPath).AfterProvider().Split("/"c)
+        Return If(parts.Length = 2, WindowsNetwork.NetworkHost.FindAccount(parts(0) & "\" & parts(1)), Nothing)
     End Function
 
     Public Sub Close()
