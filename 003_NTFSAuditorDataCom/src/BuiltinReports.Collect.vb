@@ -72,6 +72,11 @@ Partial Public Class BuiltinReports
         MtFKiZ = strFolderSecTableName
         AssignedDomainName = strDomainName
         interactiveMode = IsInteractive
+        ' Not interactive (the schedule runner): the domain's stored credentials and the current user's rights, as GetSubFoldersAndfiles takes them.
+        If IsInteractive <> "Y" Then
+            ADConnectionManager.GetUserNamePasswordForDomain(strDomainName, OnDZoZ, LfNrPZ)
+            yASZeZ = HasRights()
+        End If
         rtReportCurrentFolderName = PermissionReportFolderTexboxORG
         rtReportSubFolderName = PermissionReportFolderProcessingTexboxORG
         tbReportCurrentFolderName = PermissionReportFolderTexboxORG_PowerExport
