@@ -555,4 +555,25 @@ Public Class PowerExportTests
         Assert.Equal({"List of Shares with permissions.html", "List of Shares.html"}, html.Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
         Assert.All(html, Sub(f) Assert.Contains("Finance", System.IO.File.ReadAllText(f)))
     End Sub
+
+    ' Issue 37: the runner's effective rights through a group (slapd serves CORP): alice's Modify on \\FS01\Finance comes from Finance.
+    <Fact>
+    Public Sub BuiltinEffectivePermissionsPowerExport_ScheduledRunExportsTheRightsThroughAGroup()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS)
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report224", True)(0), tick:=False)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = "CORP\alice"
+        Find(Of Button)(wizard, "cmdSpecifyAccountName").PerformClick()
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        wizard.txtFolderPath.Text = "\\FS01\Finance"
+        wizard.cmdAddFolder.PerformClick()
+        FillDeliveryAndSchedule(wizard, taskName, print:=True)
+        Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        RunTaskPrinted()
+        Dim html As String = System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)))
+        Assert.Contains("Delete", html)
+    End Sub
 End Class
