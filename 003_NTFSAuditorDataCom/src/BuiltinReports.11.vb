@@ -203,7 +203,7 @@ Partial Public Class BuiltinReports
                             ' Entries sit back to back in the buffer, so each step advances by the
                             ' marshalled size of LOCALGROUP_MEMBERS_INFO_3.
                             For i As Integer = 0 To entriesread - 1 Step 1
-                                iptr = New System.IntPtr(bufptr.ToInt32 + itr)
+                                iptr = New System.IntPtr(bufptr.ToInt64 + itr)
                                 groupinfo = CType(System.Runtime.InteropServices.Marshal. _
                                 PtrToStructure(iptr, GetType(LOCALGROUP_MEMBERS_INFO_3)), _
                                 LOCALGROUP_MEMBERS_INFO_3)
@@ -227,7 +227,7 @@ Partial Public Class BuiltinReports
                 bufptr, -1, entriesread, totalentries, GRBYREF)
                 If result = 0 Then
                     For i As Integer = 0 To entriesread - 1 Step 1
-                        iptr = New System.IntPtr(bufptr.ToInt32 + totalitr)
+                        iptr = New System.IntPtr(bufptr.ToInt64 + totalitr)
                         groupinfo = CType(System.Runtime.InteropServices.Marshal. _
                             PtrToStructure(iptr, GetType(LOCALGROUP_MEMBERS_INFO_3)), _
                             LOCALGROUP_MEMBERS_INFO_3)
