@@ -377,6 +377,51 @@ Public Class PowerExportTests
         wizard.Dispose()
     End Sub
 
+    ' Issue 34: the hosts dialog's "Select Scan Profile".
+    ''' <summary>Server report Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: the task is saved and the scheduled run exports the shares of those two computers alone.</summary>
+    <Fact>
+    Public Sub PowerExport_ServersFromAScanProfile_ScheduledRunExportsJustItsComputersShares()
+        AnswerMessageBoxes("Yes")
+        Dim profile As String = "Two computers " & taskName, opened As New List(Of Form)
+        WhenShown("frmScanProfileMgr", Sub(manager)
+                                           opened.Add(manager)
+                                           WhenShown("frmScanProfile", Sub(f)
+                                                                           opened.Add(f)
+                                                                           Find(Of TextBox)(f, "txtProfileName").Text = profile
+                                                                           Find(Of RadioButton)(f, "_optProfileType_0").Checked = True
+                                                                           For Each computer In {"CORP\FS01", "CORP\WS01"}
+                                                                               Find(Of TextBox)(f, "txtComputer").Text = computer
+                                                                               Find(Of Button)(f, "cmdAdd").PerformClick()
+                                                                           Next
+                                                                           Find(Of Button)(f, "cmdOk").PerformClick()
+                                                                       End Sub)
+                                           Find(Of Button)(manager, "cmdNew").PerformClick()
+                                           manager.Close()
+                                       End Sub)
+        DatabaseHelper.InvokeScanProfileMgr(DatabaseHelper.DialogStyle.ScanProfile)
+        opened.ForEach(Sub(f) f.Dispose()) ' left to Mono's finaliser after the display has gone, they end the run with an error
+        Dim wizard = OpenPowerExport()
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Shares and Resources-Shares", True)(0))
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        WhenShown("frmEnterprise", Sub(f)
+                                       Activate(f)
+                                       Find(Of RadioButton)(f, "optScanOption1").PerformClick()
+                                       Dim profiles = Find(Of ComboBox)(f, "cboScanProfiles")
+                                       profiles.SelectedIndex = profiles.FindStringExact(profile)
+                                       Find(Of Button)(f, "cmdOK").PerformClick()
+                                       If f.Visible Then f.Close()
+                                   End Sub)
+        Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+        FillDeliveryAndSchedule(wizard, taskName, print:=True)
+        Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        RunTaskPrinted()
+        Dim html = Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)
+        Assert.Equal({"FS01-Shares and Resources-Shares.html", "WS01-Shares and Resources-Shares.html"}, html.Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
+        Assert.Contains("Finance", System.IO.File.ReadAllText(html.First(Function(f) f.Contains("FS01"))))
+    End Sub
+
     ''' <summary>Active Directory enumeration (slapd, SECURITY_LDAP_SERVER), CORP's credentials given: Add Domains takes CORP alone.</summary>
     <Fact>
     Public Sub HostsDialog_ActiveDirectoryMode_TakesOneDomain()

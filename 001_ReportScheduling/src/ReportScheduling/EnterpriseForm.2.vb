@@ -204,7 +204,9 @@ ErrHandler:
     End Sub
 
 
-    Private Sub OnScanOptionChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboScanProfiles.SelectedIndexChanged
+    Private Sub OnScanOptionChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboScanProfiles.SelectedIndexChanged, optScanOption0.CheckedChanged, optScanOption1.CheckedChanged
+        ' The checked option button chooses where OK takes the hosts from: the tree or the scan profile.
+        _hostInputOption = If(optScanOption1.Checked, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork)
         UpdateButtonStates()
     End Sub
 
