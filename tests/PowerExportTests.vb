@@ -412,6 +412,7 @@ Public Class PowerExportTests
                                        If f.Visible Then f.Close()
                                    End Sub)
         Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+        Assert.Equal({profile}, Find(Of DataGridView)(wizard, "grdServers").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
         FillDeliveryAndSchedule(wizard, taskName, print:=True)
         Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
         Find(Of Button)(wizard, "cmdNext").PerformClick()

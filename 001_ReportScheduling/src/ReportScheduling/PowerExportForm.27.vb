@@ -12,18 +12,18 @@ Namespace ReportScheduling
 ''' OnReportTreeNodeMouseClick, UpdateNextButtonState) the code is that, on this form's members.
 ''' </summary>
 Partial Friend Class PowerExportForm
-    ''' <summary>A domain report clicked: the grid shows the domains chosen for it.</summary>
+    ''' <summary>A domain report clicked: the grid shows the domains chosen for it, or the scan profile applied to it.</summary>
     Private Sub tvwDomainReports_NodeMouseClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwDomainReports.NodeMouseClick
         If eventArgs.Node Is Nothing Then Exit Sub
         tvwDomainReports.SelectedNode = eventArgs.Node
-        LoadDomainsIntoGrid(grdDomains, eventArgs.Node.Name, _isStandardReport)
+        LoadReportHostRows(grdDomains, eventArgs.Node.Name, _isStandardReport, NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeDomain)
     End Sub
 
-    ''' <summary>A server report clicked: the grid shows the servers chosen for it.</summary>
+    ''' <summary>A server report clicked: the grid shows the servers chosen for it, or the scan profile applied to it.</summary>
     Private Sub tvwServerReports_NodeMouseClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwServerReports.NodeMouseClick
         If eventArgs.Node Is Nothing Then Exit Sub
         tvwServerReports.SelectedNode = eventArgs.Node
-        LoadComputerRows(grdServers, eventArgs.Node.Name, _isStandardReport)
+        LoadReportHostRows(grdServers, eventArgs.Node.Name, _isStandardReport, NTFSAuditorCommon.mVariables.ReportHostTypeEnum.ReportHostTypeComputer)
     End Sub
 
     ''' <summary>
