@@ -58,13 +58,14 @@ Partial Module DatabaseHelper
     ''' Criteria1, "1" only Criteria2. An argument stays as it was when its table has no rows.
     ''' </summary>
     Public Sub GetCriteriaSettings(ByVal strReportID As String, ByRef Criteria1 As Object, ByRef Criteria2 As Object, ByVal strWhich As String)
-        Dim strDb As String = GObj_DataHandler.DbName("TempScheduleInfo")
+        Dim strDb As String = If(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
+        Dim strTable As String = If(ADConnectionManager.BackEndDatabase = 0, "", GObj_DataHandler.GetTableResName("TempScheduleInfo"))
         If strWhich <> "1" Then
-            Dim lst As List(Of String) = ReadReportColumn(strDb, "Select [Criteria1] from [tblCriteria1] where [ReportID] = ?", "Criteria1", strReportID)
+            Dim lst As List(Of String) = ReadReportColumn(strDb, "Select [Criteria1] from [" & strTable & "tblCriteria1] where [ReportID] = ?", "Criteria1", strReportID)
             If lst.Count > 0 Then Criteria1 = lst.ToArray()
         End If
         If strWhich <> "2" Then
-            Dim lst As List(Of String) = ReadReportColumn(strDb, "Select [Criteria2] from [tblCriteria2] where [ReportID] = ?", "Criteria2", strReportID)
+            Dim lst As List(Of String) = ReadReportColumn(strDb, "Select [Criteria2] from [" & strTable & "tblCriteria2] where [ReportID] = ?", "Criteria2", strReportID)
             If lst.Count > 0 Then Criteria2 = lst.ToArray()
         End If
     End Sub

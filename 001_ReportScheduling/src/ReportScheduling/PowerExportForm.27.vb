@@ -153,7 +153,8 @@ Partial Friend Class PowerExportForm
         Dim objCon As Object = CreateObject("ADODB.Connection")
         Try
             If _criteriaDescriptions Is Nothing Then _criteriaDescriptions = New Collection
-            If Not NTFSAuditorCommon.mGlob.OpenConnection(objCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then Exit Sub
+            If Not If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(objCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then Exit Sub
+            Dim strTable As String = If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
             Dim objReports As New NTFSAuditorManager.Reports
             objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
             For Each strReportID As String In ReportIDs(tvwReports.Nodes)
@@ -171,7 +172,7 @@ Partial Friend Class PowerExportForm
                     Criteria2 = VB6.CopyArray(objReports.GetCriteria2)
                     If intReport > 100 Then Criteria2(0) = ".." & Criteria2(0)
                 End If
-                SaveReportSettingsToDatabase(objCon, strReportID, Criteria1, blnDefault, objReports.GetCriteriaDescription(strReportID, Criteria1, Criteria2, blnDefault), "", Criteria2)
+                SaveReportSettingsToDatabase(objCon, strReportID, Criteria1, blnDefault, objReports.GetCriteriaDescription(strReportID, Criteria1, Criteria2, blnDefault), strTable, Criteria2)
             Next
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "LoadReportsListWithCriteriaEx")
