@@ -42,12 +42,12 @@ Public Class PowerExportTests
         Environment.SetEnvironmentVariable("SECURITY_TASKS_FILE", previousTasksFile)
     End Sub
 
-    Private Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
+    Friend Shared Function Find(Of T As Control)(ByVal owner As Control, ByVal name As String) As T
         Return CType(owner.Controls.Find(name, True)(0), T)
     End Function
 
     ''' <summary>A click on a tree node (raises NodeMouseClick as the mouse does).</summary>
-    Private Shared Sub ClickNode(ByVal node As TreeNode, Optional ByVal tick As Boolean = True)
+    Friend Shared Sub ClickNode(ByVal node As TreeNode, Optional ByVal tick As Boolean = True)
         If tick Then node.Checked = True
         GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
     End Sub
@@ -80,7 +80,7 @@ Public Class PowerExportTests
     End Sub
 
     ''' <summary>The hosts dialog (EnterpriseForm), when it shows: CORP expanded, FS01 chosen, OK.</summary>
-    Private Shared Sub ChooseFS01WhenHostsDialogShows()
+    Friend Shared Sub ChooseFS01WhenHostsDialogShows()
         WhenShown("frmEnterprise", Sub(f)
                                        Activate(f)
                                        Dim corp = Find(Of TreeView)(f, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
@@ -104,7 +104,7 @@ Public Class PowerExportTests
     End Sub
 
     ''' <summary>Power Export > Standard Reports (with a category: Built-in Reports > that category), as MainForm opens it.</summary>
-    Private Shared Function OpenPowerExport(Optional ByVal category As PowerExportForm.ReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Optional ByVal builtinName As String = Nothing) As PowerExportForm
+    Friend Shared Function OpenPowerExport(Optional ByVal category As PowerExportForm.ReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Optional ByVal builtinName As String = Nothing) As PowerExportForm
         Dim task As New ScheduledTask()
         task.Mode = "Create"
         task.TaskType = If(category = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, mGlob.TaskTypeEnum.TaskTypeStandard, mGlob.TaskTypeEnum.TaskTypeBuiltin)
@@ -140,7 +140,7 @@ Public Class PowerExportTests
     End Function
 
     ''' <summary>Steps 3-4: export ticked, the task's name and run-as account (its password in frmPassword).</summary>
-    Private Sub FillDeliveryAndSchedule(ByVal wizard As PowerExportForm, ByVal name As String, Optional ByVal schedule As Action = Nothing, Optional ByVal print As Boolean = False)
+    Friend Shared Sub FillDeliveryAndSchedule(ByVal wizard As PowerExportForm, ByVal name As String, Optional ByVal schedule As Action = Nothing, Optional ByVal print As Boolean = False)
         Dim nextButton = Find(Of Button)(wizard, "cmdNext")
         nextButton.PerformClick()
         Find(Of CheckBox)(wizard, "ChkExport").Checked = True
@@ -515,13 +515,13 @@ Public Class PowerExportTests
         FillDeliveryAndSchedule(wizard, taskName, print:=True)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         Assert.Contains("Task created successfully.", messages)
-        Dim pdf As String = System.IO.File.ReadAllText(Assert.Single(RunTaskPrinted()), Text.Encoding.GetEncoding(28591))
+        Dim pdf As String = System.IO.File.ReadAllText(Assert.Single(RunTaskPrinted(taskName)), Text.Encoding.GetEncoding(28591))
         Assert.Contains("Finance", pdf)
         Assert.Contains("NETLOGON", pdf)
     End Sub
 
     ''' <summary>The saved task run as the task scheduler runs it (the name unquoted): the PDFs it printed to the printer stand-in.</summary>
-    Private Function RunTaskPrinted() As String()
+    Friend Shared Function RunTaskPrinted(ByVal taskName As String) As String()
         Dim printerFolder As String = Path.Combine(Path.GetTempPath(), "printer-" & Guid.NewGuid().ToString("N"))
         Dim bin As String = Path.GetDirectoryName(GetType(PowerExportForm).Assembly.Location)
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(bin, "NTFSSecurityAuditorSchedule.exe") & """ " & taskName) With {.UseShellExecute = False}
@@ -532,10 +532,8 @@ Public Class PowerExportTests
         Return Directory.GetFiles(printerFolder, "*.pdf", SearchOption.AllDirectories)
     End Function
 
-    ''' <summary>Built-in Shares and Resources, both reports on FS01, the criteria page left as it is: it shows the reports' default criteria, and the scheduled run exports (HTML) and prints FS01's shares.</summary>
-    <Fact>
-    Public Sub BuiltinSharesPowerExport_CriteriaLeftAsTheyAre_ScheduledRunExportsAndPrintsTheShares()
-        AnswerMessageBoxes("Yes")
+    ''' <summary>Power Export > Built-in Reports > Shares and Resources, both reports on FS01, the criteria page left as it is (its text in criteria), export and print ticked, Finish: the task's export folder.</summary>
+    Friend Shared Function SaveBuiltinSharesTaskOnFS01(ByVal name As String, ByRef criteria As String) As String
         Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
         ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes("Shares and Resources"))
         Find(Of Button)(wizard, "cmdNext").PerformClick()
@@ -545,12 +543,21 @@ Public Class PowerExportTests
             Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
         Next
         Find(Of Button)(wizard, "cmdNext").PerformClick()
-        Assert.Contains("'Folder Share'", wizard.txtCriteriaDesc.Text)
-        FillDeliveryAndSchedule(wizard, taskName, print:=True)
-        Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
+        criteria = wizard.txtCriteriaDesc.Text
+        FillDeliveryAndSchedule(wizard, name, print:=True)
+        SaveBuiltinSharesTaskOnFS01 = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), name)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
+    End Function
+
+    ''' <summary>Built-in Shares and Resources, both reports on FS01, the criteria page left as it is: it shows the reports' default criteria, and the scheduled run exports (HTML) and prints FS01's shares.</summary>
+    <Fact>
+    Public Sub BuiltinSharesPowerExport_CriteriaLeftAsTheyAre_ScheduledRunExportsAndPrintsTheShares()
+        AnswerMessageBoxes("Yes")
+        Dim criteria As String = Nothing
+        Dim exportFolder As String = SaveBuiltinSharesTaskOnFS01(taskName, criteria)
+        Assert.Contains("'Folder Share'", criteria)
         Assert.Contains("Task created successfully.", messages)
-        Assert.Equal(2, RunTaskPrinted().Count(Function(pdf) System.IO.File.ReadAllText(pdf, Text.Encoding.GetEncoding(28591)).Contains("Finance")))
+        Assert.Equal(2, RunTaskPrinted(taskName).Count(Function(pdf) System.IO.File.ReadAllText(pdf, Text.Encoding.GetEncoding(28591)).Contains("Finance")))
         Dim html = Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)
         Assert.Equal({"List of Shares with permissions.html", "List of Shares.html"}, html.Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
         Assert.All(html, Sub(f) Assert.Contains("Finance", System.IO.File.ReadAllText(f)))

@@ -1,7 +1,8 @@
 ' Tests of the SQL Server back end (BackEndDatabase = 1) through the SQL Server stand-in
 ' (stubs/Data/SqlServer.vb: one SQLite file per database in SECURITY_SQLSERVER_FOLDER, the logins of
 ' SECURITY_SQLSERVER_LOGINS): the program's start on a SQL settings file, a standard report job on
-' its database, and the startup wizard's check of the SQL password.
+' its database, the startup wizard's check of the SQL password, and a built-in Power Export task run by
+' the schedule runner.
 Imports System.Diagnostics
 Imports System.Windows.Forms
 Imports NTFSAuditorCommon
@@ -21,7 +22,7 @@ Public Class SqlServerTests
     Public Sub New()
         ' The data folder, the SQL Server's folder and logins, and the user's profile (stored passwords) are this test's own.
         For Each pair In New Dictionary(Of String, String) From {{"SECURITY_COMMON_APPDATA", root}, {"SECURITY_SQLSERVER_FOLDER", sqlFolder},
-                                                                 {"SECURITY_SQLSERVER_LOGINS", Login & "=" & Password}, {"XDG_CONFIG_HOME", Path.Combine(root, "config")}}
+                                                                 {"SECURITY_SQLSERVER_LOGINS", Login & "=" & Password}, {"XDG_CONFIG_HOME", Path.Combine(root, "config")}, {"SECURITY_TASKS_FILE", Path.Combine(root, "tasks.xml")}}
             previous(pair.Key) = Environment.GetEnvironmentVariable(pair.Key)
             Environment.SetEnvironmentVariable(pair.Key, pair.Value)
         Next
@@ -131,6 +132,23 @@ Public Class SqlServerTests
             Assert.Equal("SQL", ReportScheduling.StartupHelpers.FindDatabase(Path.Combine(dataFolder, "Settings", "SQLServerDetails.xml"), False, "", ""))
             Assert.Equal(Password, ProfileManagment.GetPasswordForProfile(Login))
         End Using
+    End Sub
+
+    ''' <summary>The program started on SQL Server (SQL login), Power Export > Built-in Reports > Shares and Resources on FS01, the criteria page left as it is: it shows the default criteria, and the schedule runner exports and prints FS01's shares.</summary>
+    <Fact>
+    Public Sub BuiltinSharesPowerExport_OnSqlServer_ShowsTheDefaultCriteria_AndTheScheduledRunExportsTheShares()
+        ReportScheduling.DatabaseHelper.CheckandCreateDatabaseSettings(Path.Combine(dataFolder, "Settings", "SQLServerDetails.xml"), "SQL", False, "localhost", Login, 0)
+        Assert.True(ProfileManagment.AddProfile(Login, Password))
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        Assert.True(ReportScheduling.StartupHelpers.CheckRequiredDlls())
+        ReportScheduling.StartupHelpers.CheckMDAC()
+        ReportScheduling.StartupHelpers.Initialize()
+        Dim criteria As String = Nothing, exportFolder As String = Nothing
+        ClosingMessageBoxes(Sub() exportFolder = PowerExportTests.SaveBuiltinSharesTaskOnFS01("sql shares", criteria))
+
+        Assert.Contains("'Folder Share'", criteria)
+        Assert.Equal(2, PowerExportTests.RunTaskPrinted("sql shares").Count(Function(pdf) File.ReadAllText(pdf, Text.Encoding.GetEncoding(28591)).Contains("Finance")))
+        Assert.All(Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories), Sub(f) Assert.Contains("Finance", File.ReadAllText(f)))
     End Sub
 
     ''' <summary>Runs an action that may show message boxes, closing each one.</summary>
