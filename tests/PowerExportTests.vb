@@ -417,7 +417,7 @@ Public Class PowerExportTests
         Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         Assert.Contains("Task created successfully.", messages)
-        RunTaskPrinted()
+        RunTaskPrinted(taskName)
         Dim html = Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)
         Assert.Equal({"FS01-Shares and Resources-Shares.html", "WS01-Shares and Resources-Shares.html"}, html.Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
         Assert.Contains("Finance", System.IO.File.ReadAllText(html.First(Function(f) f.Contains("FS01"))))
@@ -625,7 +625,7 @@ Public Class PowerExportTests
         Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         Assert.Contains("Task created successfully.", messages)
-        RunTaskPrinted()
+        RunTaskPrinted(taskName)
         Dim html As String = System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)))
         Assert.Contains("Delete", html)
     End Sub
