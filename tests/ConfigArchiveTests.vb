@@ -14,6 +14,8 @@ Public Class ConfigArchiveTests
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), unique)
     Private ReadOnly settingsFile As String = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
     Private ReadOnly savedSettings As String
+    Private ReadOnly exportSettingsFile As String = mGlob.CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True) ' the archived reports the schedule runner lists
+    Private ReadOnly savedExportSettings As String
 
     Shared Sub New()
         ' The class's own data folder, before any path is read: a settings file left in the machine's
@@ -27,6 +29,7 @@ Public Class ConfigArchiveTests
         Directory.CreateDirectory(mGlob.CurrentPath("Settings", True)) ' as the program's start makes it
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
         If System.IO.File.Exists(settingsFile) Then savedSettings = System.IO.File.ReadAllText(settingsFile)
+        If System.IO.File.Exists(exportSettingsFile) Then savedExportSettings = System.IO.File.ReadAllText(exportSettingsFile)
         ' The archive history store, as the program's start makes it.
         Dim handler As New DataHandler With {.GStr_Path = mGlob.CurrentPath("", True)}
         handler.CheckDb("Archive")
@@ -35,6 +38,7 @@ Public Class ConfigArchiveTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Execute("DELETE FROM tblArchiveHistory WHERE [Archive Name] = @p", unique)
         If savedSettings IsNot Nothing Then System.IO.File.WriteAllText(settingsFile, savedSettings) Else System.IO.File.Delete(settingsFile)
+        If savedExportSettings IsNot Nothing Then System.IO.File.WriteAllText(exportSettingsFile, savedExportSettings) Else System.IO.File.Delete(exportSettingsFile)
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             f.Close()
@@ -520,6 +524,32 @@ Public Class ConfigArchiveTests
         Dim csv As String = SaveAndRunArchive(wizard)
         wizard.Dispose()
         Assert.Contains("CORP\Finance", csv)
+    End Sub
+
+    ' Issue 34: an archive whose servers come from a scan profile.
+    ''' <summary>Archive > Standard reports, Shares and Resources-Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: saved and run, each computer's archive has its history row.</summary>
+    <Fact>
+    Public Sub StandardArchive_ServersFromAScanProfile_EachComputersArchiveIsInTheHistory()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
+        CloseMessageBox(New List(Of String)) ' "... has been created."
+        PowerExportTests.MakeScanProfile(unique, "CORP\FS01", "CORP\WS01")
+        Dim report As TreeNode = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Shares and Resources-Shares", True)(0)
+        report.Checked = True
+        Click(report)
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        WhenShown(Function(f) f.Name = "frmEnterprise",
+                  Sub(f)
+                      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                      CType(f.Controls.Find("optScanOption1", True)(0), RadioButton).PerformClick()
+                      Dim profiles As ComboBox = CType(f.Controls.Find("cboScanProfiles", True)(0), ComboBox)
+                      profiles.SelectedIndex = profiles.FindStringExact(unique)
+                      CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdDomainList1", True)(0), Button).PerformClick()
+        Assert.Contains("""Finance""", SaveAndRunArchive(wizard))
+        wizard.Dispose()
+        Assert.Equal("FS01-Shares and Resources-Shares|FS01;WS01-Shares and Resources-Shares|WS01",
+                     CStr(Execute("SELECT group_concat(ServerReportName || '|' || [Source Name], ';') FROM (SELECT * FROM tblArchiveHistory WHERE [Archive Name] = @p ORDER BY ServerReportName)", unique)))
     End Sub
 
     ''' <summary>Archive > Standard reports, Shares and Resources-Shares of DC01 and FS01, run twice by the schedule runner (a share added to FS01 and one removed between the runs); Compare by reports, Server reports: both pickers list both computers, and FS01 at the two time periods shows the added and the deleted share.</summary>

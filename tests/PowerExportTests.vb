@@ -377,19 +377,16 @@ Public Class PowerExportTests
         wizard.Dispose()
     End Sub
 
-    ' Issue 34: the hosts dialog's "Select Scan Profile".
-    ''' <summary>Server report Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: the task is saved and the scheduled run exports the shares of those two computers alone.</summary>
-    <Fact>
-    Public Sub PowerExport_ServersFromAScanProfile_ScheduledRunExportsJustItsComputersShares()
-        AnswerMessageBoxes("Yes")
-        Dim profile As String = "Two computers " & taskName, opened As New List(Of Form)
+    ''' <summary>F9's Scan Profiles Manager: New, a computers profile of that name with those computers, OK (its message box is the caller's to close), the manager closed.</summary>
+    Friend Shared Sub MakeScanProfile(ByVal profile As String, ParamArray computers() As String)
+        Dim opened As New List(Of Form)
         WhenShown("frmScanProfileMgr", Sub(manager)
                                            opened.Add(manager)
                                            WhenShown("frmScanProfile", Sub(f)
                                                                            opened.Add(f)
                                                                            Find(Of TextBox)(f, "txtProfileName").Text = profile
                                                                            Find(Of RadioButton)(f, "_optProfileType_0").Checked = True
-                                                                           For Each computer In {"CORP\FS01", "CORP\WS01"}
+                                                                           For Each computer In computers
                                                                                Find(Of TextBox)(f, "txtComputer").Text = computer
                                                                                Find(Of Button)(f, "cmdAdd").PerformClick()
                                                                            Next
@@ -400,6 +397,15 @@ Public Class PowerExportTests
                                        End Sub)
         DatabaseHelper.InvokeScanProfileMgr(DatabaseHelper.DialogStyle.ScanProfile)
         opened.ForEach(Sub(f) f.Dispose()) ' left to Mono's finaliser after the display has gone, they end the run with an error
+    End Sub
+
+    ' Issue 34: the hosts dialog's "Select Scan Profile".
+    ''' <summary>Server report Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: the task is saved and the scheduled run exports the shares of those two computers alone.</summary>
+    <Fact>
+    Public Sub PowerExport_ServersFromAScanProfile_ScheduledRunExportsJustItsComputersShares()
+        AnswerMessageBoxes("Yes")
+        Dim profile As String = "Two computers " & taskName
+        MakeScanProfile(profile, "CORP\FS01", "CORP\WS01")
         Dim wizard = OpenPowerExport()
         ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Shares and Resources-Shares", True)(0))
         Find(Of Button)(wizard, "cmdNext").PerformClick()

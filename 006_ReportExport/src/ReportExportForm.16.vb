@@ -361,6 +361,7 @@ ErrFailed:
             If report.CreateReportUsingDataTable(adoDs.Tables("ResultTable")) Then
                 If report.LoadReportViewer Then
                     report.Export(strFormat, RIM, strType, True, "")
+                    If strType = "Archive" Then SaveArchiveHistory(RIM, strFormat, RIM, _archiveFolder, GetArchive_FormatDetails(strFormat), srcTable)
                 End If
                 ' Printing depends only on the report being created; it runs even when the viewer
                 ' fails to load.
