@@ -526,13 +526,8 @@ Public Class ConfigArchiveTests
         Assert.Contains("CORP\Finance", csv)
     End Sub
 
-    ' Issue 34: an archive whose servers come from a scan profile.
-    ''' <summary>Archive > Standard reports, Shares and Resources-Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: saved and run, each computer's archive has its history row.</summary>
-    <Fact>
-    Public Sub StandardArchive_ServersFromAScanProfile_EachComputersArchiveIsInTheHistory()
-        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
-        CloseMessageBox(New List(Of String)) ' "... has been created."
-        PowerExportTests.MakeScanProfile(unique, "CORP\FS01", "CORP\WS01")
+    ''' <summary>Archive wizard: Shares and Resources-Shares ticked, Next, its hosts chosen by choose in the hosts dialog (activated) and OK, then added.</summary>
+    Private Shared Sub ChooseSharesReportHosts(ByVal wizard As Form, ByVal choose As Action(Of Form))
         Dim report As TreeNode = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Shares and Resources-Shares", True)(0)
         report.Checked = True
         Click(report)
@@ -540,12 +535,24 @@ Public Class ConfigArchiveTests
         WhenShown(Function(f) f.Name = "frmEnterprise",
                   Sub(f)
                       GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
-                      CType(f.Controls.Find("optScanOption1", True)(0), RadioButton).PerformClick()
-                      Dim profiles As ComboBox = CType(f.Controls.Find("cboScanProfiles", True)(0), ComboBox)
-                      profiles.SelectedIndex = profiles.FindStringExact(unique)
+                      choose(f)
                       CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                   End Sub)
         CType(wizard.Controls.Find("cmdDomainList1", True)(0), Button).PerformClick()
+    End Sub
+
+    ' Issue 34: an archive whose servers come from a scan profile.
+    ''' <summary>Archive > Standard reports, Shares and Resources-Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: saved and run, each computer's archive has its history row.</summary>
+    <Fact>
+    Public Sub StandardArchive_ServersFromAScanProfile_EachComputersArchiveIsInTheHistory()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
+        CloseMessageBox(New List(Of String)) ' "... has been created."
+        PowerExportTests.MakeScanProfile(unique, "CORP\FS01", "CORP\WS01")
+        ChooseSharesReportHosts(wizard, Sub(f)
+                                            CType(f.Controls.Find("optScanOption1", True)(0), RadioButton).PerformClick()
+                                            Dim profiles As ComboBox = CType(f.Controls.Find("cboScanProfiles", True)(0), ComboBox)
+                                            profiles.SelectedIndex = profiles.FindStringExact(unique)
+                                        End Sub)
         Assert.Contains("""Finance""", SaveAndRunArchive(wizard))
         wizard.Dispose()
         Assert.Equal("FS01-Shares and Resources-Shares|FS01;WS01-Shares and Resources-Shares|WS01",
@@ -556,22 +563,14 @@ Public Class ConfigArchiveTests
     <Fact>
     Public Sub ComparisonByReports_ServerReportsOfTwoRuns_ListTheComputers_AndShowTheAddedAndDeletedShares()
         Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
-        Dim report As TreeNode = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Shares and Resources-Shares", True)(0)
-        report.Checked = True
-        Click(report)
-        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
-        WhenShown(Function(f) f.Name = "frmEnterprise",
-                  Sub(f)
-                      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
-                      Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
-                      corp.Expand()
-                      For Each computer In corp.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Text = "DC01" OrElse n.Text = "FS01")
-                          computer.Checked = True
-                          Click(computer)
-                      Next
-                      CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
-                  End Sub)
-        CType(wizard.Controls.Find("cmdDomainList1", True)(0), Button).PerformClick()
+        ChooseSharesReportHosts(wizard, Sub(f)
+                                            Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                                            corp.Expand()
+                                            For Each computer In corp.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Text = "DC01" OrElse n.Text = "FS01")
+                                                computer.Checked = True
+                                                Click(computer)
+                                            Next
+                                        End Sub)
         SaveAndRunArchive(wizard)
         wizard.Dispose()
         Dim network As String = Path.Combine(Path.GetDirectoryName(GetType(ArchiveExportForm).Assembly.Location), "Network")

@@ -485,18 +485,24 @@ Public Class PowerExportTests
         End Try
     End Sub
 
-    ''' <summary>Built-in Permissions, a report of specific accounts: an account typed on the accounts page is saved with the task and kept when the task is edited.</summary>
-    <Fact>
-    Public Sub BuiltinPermissionsPowerExport_AccountTyped_IsSavedWithTheTask()
-        AnswerMessageBoxes("OK")
+    ''' <summary>Power Export > Built-in Reports > Permissions, a report of specific accounts: the account typed on the accounts page, \\FS01\Finance added on the folders page.</summary>
+    Private Shared Function OpenPermissionsTaskOnFinance(ByVal report As String, ByVal account As String) As PowerExportForm
         Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS)
-        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report222", True)(0), tick:=False)
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find(report, True)(0), tick:=False)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
-        Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = "CORP\Finance"
+        Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = account
         Find(Of Button)(wizard, "cmdSpecifyAccountName").PerformClick()
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         wizard.txtFolderPath.Text = "\\FS01\Finance"
         wizard.cmdAddFolder.PerformClick()
+        Return wizard
+    End Function
+
+    ''' <summary>Built-in Permissions, a report of specific accounts: an account typed on the accounts page is saved with the task and kept when the task is edited.</summary>
+    <Fact>
+    Public Sub BuiltinPermissionsPowerExport_AccountTyped_IsSavedWithTheTask()
+        AnswerMessageBoxes("OK")
+        Dim wizard = OpenPermissionsTaskOnFinance("Report222", "CORP\Finance")
         FillDeliveryAndSchedule(wizard, taskName)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         Assert.Contains("Task created successfully.", messages)
@@ -619,14 +625,7 @@ Public Class PowerExportTests
     <Fact>
     Public Sub BuiltinEffectivePermissionsPowerExport_ScheduledRunExportsTheRightsThroughAGroup()
         AnswerMessageBoxes("Yes")
-        Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS)
-        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report224", True)(0), tick:=False)
-        Find(Of Button)(wizard, "cmdNext").PerformClick()
-        Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = "CORP\alice"
-        Find(Of Button)(wizard, "cmdSpecifyAccountName").PerformClick()
-        Find(Of Button)(wizard, "cmdNext").PerformClick()
-        wizard.txtFolderPath.Text = "\\FS01\Finance"
-        wizard.cmdAddFolder.PerformClick()
+        Dim wizard = OpenPermissionsTaskOnFinance("Report224", "CORP\alice")
         FillDeliveryAndSchedule(wizard, taskName, print:=True)
         Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
