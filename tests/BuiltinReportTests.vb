@@ -284,7 +284,8 @@ Public Class BuiltinReportTests
     ' i23: a network file of its own, \\FS9\Data on a real folder: Finance may modify and bob reads the root; Sub gives
     ' alice Full Control and denies bob; Sub\own.txt has its own entry for bob; Deep and the other files inherit.
     ' FS9's local Administrators (BUILTIN\Administrators, Full Control everywhere) holds carol, a domain user in no other
-    ' group, and dave, a user of FS9 (issue 35). Ticks "Include group membership information" on the folder page.
+    ' group, and dave, a user of FS9 (issue 35), who may modify Sub\own.txt (issue 42). Ticks "Include group membership information"
+    ' on the folder page.
     Private Shared membership As Boolean
     Private Shared Function OwnNetworkReport(ByVal key As String, ByVal name As String, ParamArray accounts() As String) As frmBuiltinReport
         Dim root As String = Path.Combine(Path.GetTempPath(), "i23-" & Guid.NewGuid().ToString("N"))
@@ -302,7 +303,7 @@ Public Class BuiltinReportTests
             "<Account type=""Local Group"" name=""Administrators"" sid=""S-1-5-32-544""><Member>CORP\carol</Member><Member>dave</Member></Account><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
             "<Security path="""" sddl=""O:BAG:SYD:PAI(A;OICI;FA;;;BA)(A;OICI;0x1301bf;;;" & D & "1108)(A;OICI;0x1200a9;;;" & D & "1105)S:(AU;OICISAFA;FA;;;" & D & "1104)"" />" &
             "<Security path=""Sub"" sddl=""O:BAG:SYD:AI(A;OICI;FA;;;" & D & "1104)(D;OICI;FA;;;" & D & "1105)(A;OICIID;FA;;;BA)(A;OICIID;0x1301bf;;;" & D & "1108)"" />" &
-            "<Security path=""Sub\own.txt"" sddl=""O:BAG:SYD:AI(A;;0x1200a9;;;" & D & "1105)(A;ID;FA;;;BA)(A;ID;FA;;;" & D & "1104)"" />" &
+            "<Security path=""Sub\own.txt"" sddl=""O:BAG:SYD:AI(A;;0x1200a9;;;" & D & "1105)(A;;0x1301bf;;;S-1-5-21-9000-9000-9000-1001)(A;ID;FA;;;BA)(A;ID;FA;;;" & D & "1104)"" />" &
             "</Share></Computer></Domain></Network>")
         Dim previous As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
         Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(root, "net.xml"))
@@ -386,6 +387,19 @@ Public Class BuiltinReportTests
         Assert.Equal({"CORP\bob", "CORP\Finance"}, Column(report.Grd1, "User/Group Name").Where(Function(u) u <> "").Distinct().ToArray())
         Assert.Equal({"Data", "own.txt", "Sub"}, Column(report.Grd1, "Folder/File Name").Where(Function(f) f <> "").Distinct().ToArray())
         report.Close()
+    End Sub
+
+    ' Issue 42: with group membership, FS9's own dave's row on own.txt has FS9's local group he is in as Member of.
+    <Fact>
+    Public Sub BuiltinSpecificFilePermissions_MemberOfShowsTheComputersLocalGroups()
+        membership = True
+        Try
+            Dim report = OwnNetworkReport("Report223", "List of permissions for specific users and groups on files", "FS9\dave")
+            Assert.Equal({"Administrators"}, Column(report.Grd1, "Member of").Where(Function(m) m <> "").Select(Function(m) m.Trim()).Distinct().ToArray())
+            report.Close()
+        Finally
+            membership = False
+        End Try
     End Sub
 
     ' Issue 28: in Active Directory mode, Member of holds the chosen account's groups from the directory.

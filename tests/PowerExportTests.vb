@@ -485,14 +485,16 @@ Public Class PowerExportTests
         End Try
     End Sub
 
-    ''' <summary>Power Export > Built-in Reports > Permissions, a report of specific accounts: the account typed on the accounts page, \\FS01\Finance added on the folders page.</summary>
+    ''' <summary>Power Export > Built-in Reports > Permissions, a report (of specific accounts: the account typed on the accounts page), \\FS01\Finance added on the folders page.</summary>
     Private Shared Function OpenPermissionsTaskOnFinance(ByVal report As String, ByVal account As String) As PowerExportForm
         Dim wizard = OpenPowerExport(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS)
         ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find(report, True)(0), tick:=False)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
-        Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = account
-        Find(Of Button)(wizard, "cmdSpecifyAccountName").PerformClick()
-        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        If account IsNot Nothing Then
+            Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = account
+            Find(Of Button)(wizard, "cmdSpecifyAccountName").PerformClick()
+            Find(Of Button)(wizard, "cmdNext").PerformClick()
+        End If
         wizard.txtFolderPath.Text = "\\FS01\Finance"
         wizard.cmdAddFolder.PerformClick()
         Return wizard
@@ -621,17 +623,31 @@ Public Class PowerExportTests
         Assert.All(html, Sub(f) Assert.Contains("Finance", System.IO.File.ReadAllText(f)))
     End Sub
 
-    ' Issue 37: the runner's effective rights through a group (slapd serves CORP): alice's Modify on \\FS01\Finance comes from Finance.
-    <Fact>
-    Public Sub BuiltinEffectivePermissionsPowerExport_ScheduledRunExportsTheRightsThroughAGroup()
-        AnswerMessageBoxes("Yes")
-        Dim wizard = OpenPermissionsTaskOnFinance("Report224", "CORP\alice")
+    ''' <summary>The permissions task saved (export and print ticked) and run as the task scheduler runs it: the HTML it exported.</summary>
+    Private Function SaveAndRunTaskExport(ByVal wizard As PowerExportForm) As String
         FillDeliveryAndSchedule(wizard, taskName, print:=True)
         Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), taskName)
         Find(Of Button)(wizard, "cmdNext").PerformClick()
         Assert.Contains("Task created successfully.", messages)
         RunTaskPrinted(taskName)
-        Dim html As String = System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)))
-        Assert.Contains("Delete", html)
+        Return System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)))
+    End Function
+
+    ' Issue 37: the runner's effective rights through a group (slapd serves CORP): alice's Modify on \\FS01\Finance comes from Finance.
+    <Fact>
+    Public Sub BuiltinEffectivePermissionsPowerExport_ScheduledRunExportsTheRightsThroughAGroup()
+        AnswerMessageBoxes("Yes")
+        Assert.Contains("Delete", SaveAndRunTaskExport(OpenPermissionsTaskOnFinance("Report224", "CORP\alice")))
+    End Sub
+
+    ' Issue 42: group membership ticked, the runner's Member of (slapd serves CORP): alice's row (her deny on Payroll) holds her directory groups.
+    <Fact>
+    Public Sub BuiltinFolderPermissionsPowerExport_ScheduledRunExportsTheMemberOfGroups()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPermissionsTaskOnFinance("Report211", Nothing)
+        wizard.chkIncludeMembership.Checked = True
+        Dim html As String = SaveAndRunTaskExport(wizard)
+        Assert.Contains("CN=Domain Users", html)
+        Assert.Contains("CN=Finance", html)
     End Sub
 End Class

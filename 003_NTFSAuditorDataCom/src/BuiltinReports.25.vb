@@ -9,14 +9,8 @@ Imports NTFSAuditorCommon
 
 Partial Public Class BuiltinReports
 
-    ''' <summary>
-    ''' These are used for every DC bind when blnUseCurrentDCCredentials is False.
-    ''' </summary>
-    Dim g_DCUsername As String
-    Dim g_DCPassword As String
     Dim blnPermisForDc As Boolean
     Dim DCConnectionManager As NTFSAuditorCommon.ConnectionManager
-    Dim blnUseCurrentDCCredentials As Boolean
 
     ''' <summary>
     ''' To Get the Builtin Group membership form Workstations 
@@ -63,7 +57,7 @@ Partial Public Class BuiltinReports
                                 ' The entries lie back to back in one buffer, so entry i starts at
                                 ' base + i * SizeOf(LOCALGROUP_USERS_INFO_0). For example, i = 2
                                 ' starts two struct sizes past the base.
-                                ptrIterator = New System.IntPtr(nBuffPtr.ToInt32 + NextStructureOffset)
+                                ptrIterator = New System.IntPtr(nBuffPtr.ToInt64 + NextStructureOffset)
                                 lghoIterator = Marshal.PtrToStructure(ptrIterator, GetType(LOCALGROUP_USERS_INFO_0))
                                 structLocalgroupusersinfo0out = lghoIterator
                                 NextStructureOffset = NextStructureOffset + Marshal.SizeOf(GetType(LOCALGROUP_USERS_INFO_0))
@@ -84,7 +78,7 @@ Partial Public Class BuiltinReports
                 If lRet = 0 Then
                     intLoopEnder = iEntriesRead - 1
                     For i = 0 To intLoopEnder
-                        ptrIterator = New System.IntPtr(nBuffPtr.ToInt32 + NextStructureOffset)
+                        ptrIterator = New System.IntPtr(nBuffPtr.ToInt64 + NextStructureOffset)
                         lghoIterator = Marshal.PtrToStructure(ptrIterator, GetType(LOCALGROUP_USERS_INFO_0))
                         structLocalgroupusersinfo0out = lghoIterator
                         NextStructureOffset = NextStructureOffset + Marshal.SizeOf(GetType(LOCALGROUP_USERS_INFO_0))
@@ -121,7 +115,7 @@ Partial Public Class BuiltinReports
         Dim DirEntry As DirectoryEntry
         Try
             'Path should be DC path
-            If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso blnUseCurrentDCCredentials = False Then
+            If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso yASZeZ = False Then
                 mGlob.WriteToLog(5, "Unable to access domain controller with current credentials", "Built-in Reports", "GetUserMembershipForUserFromDC")
             Else
                 ' When blnPermisForDc is True, nothing is queried and the list comes back empty.
@@ -132,10 +126,10 @@ Partial Public Class BuiltinReports
                         If Not (intTokenType = 2) Then
                             ' Current credentials bind as the running account. Otherwise the
                             ' stored DC user name and password are used.
-                            If blnUseCurrentDCCredentials = True Then
+                            If yASZeZ = True Then
                                 DirEntry = New DirectoryEntry(path)
                             Else
-                                DirEntry = New DirectoryEntry(path, g_DCUsername, g_DCPassword)
+                                DirEntry = New DirectoryEntry(path, OnDZoZ, LfNrPZ)
                             End If
                             str_Properties = New String() {"samaccountname", "memberof"}
                             ' Only samaccountname and memberof are loaded for each result, which
@@ -144,13 +138,13 @@ Partial Public Class BuiltinReports
                             For Each objSearchresult As SearchResult In objSearch.FindAll
                                 For Each objMemberOf As String In objSearchresult.Properties("memberof")
                                     Dim objGroupDirEntry As New DirectoryEntry
-                                    If blnUseCurrentDCCredentials = True Then
+                                    If yASZeZ = True Then
                                         ' memberof values are bare DNs. Putting the assigned
                                         ' domain controller in front makes each one a bindable
                                         ' LDAP path.
                                         objGroupDirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf)
                                     Else
-                                        objGroupDirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf, g_DCUsername, g_DCPassword)
+                                        objGroupDirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf, OnDZoZ, LfNrPZ)
                                     End If
                                     ' CheckBinding forces the bind by reading Name. On success the
                                     ' entry's name is stored, for example "CN=Sales" for
@@ -215,7 +209,7 @@ Partial Public Class BuiltinReports
             Dim objSearch As DirectorySearcher
             Dim DirEntry As DirectoryEntry
             'Path should be DC path
-            If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso blnUseCurrentDCCredentials = False Then
+            If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso yASZeZ = False Then
                 mGlob.WriteToLog(5, "Unable to access domain controller with current credentials", "Built-in Reports", "GetUsersMemberShipFromDcgroups")
             Else
                 If blnPermisForDc = False Then
@@ -223,20 +217,20 @@ Partial Public Class BuiltinReports
                     If Not String.IsNullOrEmpty(path) Then
                         GetGroupTokenFrompath(path, user_sid)
                         If Not (intTokenType = 2) Then
-                            If blnUseCurrentDCCredentials = True Then
+                            If yASZeZ = True Then
                                 DirEntry = New DirectoryEntry(path)
                             Else
-                                DirEntry = New DirectoryEntry(path, g_DCUsername, g_DCPassword)
+                                DirEntry = New DirectoryEntry(path, OnDZoZ, LfNrPZ)
                             End If
                             str_Properties = New String() {"samaccountname", "memberof"}
                             objSearch = New DirectorySearcher(DirEntry, "(objectclass=*)", str_Properties)
                             For Each objSearchresult As SearchResult In objSearch.FindAll
                                 For Each objMemberOf As String In objSearchresult.Properties("memberof")
                                     Dim objGroupDirEntry As New DirectoryEntry
-                                    If blnUseCurrentDCCredentials = True Then
+                                    If yASZeZ = True Then
                                         DirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf)
                                     Else
-                                        DirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf, g_DCUsername, g_DCPassword)
+                                        DirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf, OnDZoZ, LfNrPZ)
                                     End If
                                     ' Reading Name binds here without CheckBinding, so a failed
                                     ' bind throws out of both loops, and the groups gathered so
@@ -285,10 +279,10 @@ Partial Public Class BuiltinReports
             End If
 
             If Not blnPermisForDc Then
-                If blnUseCurrentDCCredentials = True Then
+                If yASZeZ = True Then
                     objDirEntry = New DirectoryEntry(strDomainGroupPath)
                 Else
-                    objDirEntry = New DirectoryEntry(strDomainGroupPath, g_DCUsername, g_DCPassword)
+                    objDirEntry = New DirectoryEntry(strDomainGroupPath, OnDZoZ, LfNrPZ)
                 End If
 
                 ' The DirectoryEntry is built from the group path with the same credential choice
@@ -433,7 +427,7 @@ Partial Public Class BuiltinReports
                         If lRet = 0 Then
                             Dim intLoopEnder As Integer = iEntriesRead - 1
                             For i = 0 To intLoopEnder
-                                ptrIterator = New System.IntPtr(nBuffPtr.ToInt32 + NextStructureOffset)
+                                ptrIterator = New System.IntPtr(nBuffPtr.ToInt64 + NextStructureOffset)
                                 lghoIterator = Marshal.PtrToStructure(ptrIterator, GetType(LOCALGROUP_MEMBERS_INFO_3))
                                 structLocalgroupmembersinfo3out = lghoIterator
                                 NextStructureOffset = NextStructureOffset + Marshal.SizeOf(GetType(LOCALGROUP_MEMBERS_INFO_3))
@@ -453,7 +447,7 @@ Partial Public Class BuiltinReports
                 If lRet = 0 Then
                     Dim intLoopEnder As Integer = iEntriesRead - 1
                     For i = 0 To intLoopEnder
-                        ptrIterator = New System.IntPtr(nBuffPtr.ToInt32 + NextStructureOffset)
+                        ptrIterator = New System.IntPtr(nBuffPtr.ToInt64 + NextStructureOffset)
                         lghoIterator = Marshal.PtrToStructure(ptrIterator, GetType(LOCALGROUP_MEMBERS_INFO_3))
                         structLocalgroupmembersinfo3out = lghoIterator
                         NextStructureOffset = NextStructureOffset + Marshal.SizeOf(GetType(LOCALGROUP_MEMBERS_INFO_3))
