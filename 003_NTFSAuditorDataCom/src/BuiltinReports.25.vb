@@ -9,8 +9,11 @@ Imports NTFSAuditorCommon
 
 Partial Public Class BuiltinReports
 
+    Dim g_DCUsername As String
+    Dim g_DCPassword As String
     Dim blnPermisForDc As Boolean
     Dim DCConnectionManager As NTFSAuditorCommon.ConnectionManager
+    Dim blnUseCurrentDCCredentials As Boolean
 
     ''' <summary>
     ''' To Get the Builtin Group membership form Workstations 
