@@ -332,6 +332,7 @@ Partial Friend Class ArchiveExportForm
     Dim I As Short
     Dim strTabIds As String = ""
     Dim objDBConnection As Object = Nothing
+    Dim strTable As String = If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
 
     'Check item count for Listbox/ combo box
     If e.Items.Count = 0 Then Exit Sub
@@ -343,41 +344,41 @@ Partial Friend Class ArchiveExportForm
     'Create Object of database connection
     objDBConnection = CreateObject("ADODB.Connection")
     'Open database connection to delete the unchecked report information
-    If NTFSAuditorCommon.mGlob.OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+    If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objDBConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) = True Then
       ' With a task name, deletes are limited to that task. Without one, rows for all tasks that
       ' are not in the list are deleted. The 128 option is ADO's adExecuteNoRecords, so no
       ' recordset is returned.
       If DatabaseHelper.ISEmpty(strTaskName) = False Then
         ' Delete unchecked reports in report info table
-        objDBConnection.Execute("Delete from tblScheduledReports where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from [" & strTable & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & strTabIds & ")", , CShort(128))
 
-        objDBConnection.Execute("Delete from tblSchedules where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from [" & strTable & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & strTabIds & ")", , CShort(128))
 
       Else
         ' Delete unchecked reports in report info table
-        objDBConnection.Execute("Delete from tblScheduledReports where [Report Name] not in (" & strTabIds & ")", , CShort(128))
-        objDBConnection.Execute("Delete from tblSchedules where [STab] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from [" & strTable & "tblScheduledReports] where [Report Name] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from [" & strTable & "tblSchedules] where [STab] not in (" & strTabIds & ")", , CShort(128))
       End If
       ' Standard reports clear the domain scan tables. All other reports clear the criteria
       ' tables, which are matched on ReportID instead of Report Name.
       If p_blnStdReport Then
         'Domain scan built-in reports delete queries
         If DatabaseHelper.ISEmpty(strTaskName) = False Then
-          objDBConnection.Execute("Delete from tblDomainScanOption where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from tblDomainSummaryHostsList where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblDomainScanOption] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblDomainSummaryHostsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
         Else
-          objDBConnection.Execute("Delete from tblDomainScanOption where [Report Name] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from tblDomainSummaryHostsList where [Report Name] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblDomainScanOption] where [Report Name] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblDomainSummaryHostsList] where [Report Name] not in (" & strTabIds & ")", , CShort(128))
         End If
       Else
 
         'Delete scan options for unchecked report
         If DatabaseHelper.ISEmpty(strTaskName) = False Then
-          objDBConnection.Execute("Delete from tblCriteria1 where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from tblCriteria2 where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria1] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria2] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
         Else
-          objDBConnection.Execute("Delete from tblCriteria1 where [ReportID] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from tblCriteria2 where [ReportID] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria1] where [ReportID] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria2] where [ReportID] not in (" & strTabIds & ")", , CShort(128))
         End If
       End If
       'Close open database connection

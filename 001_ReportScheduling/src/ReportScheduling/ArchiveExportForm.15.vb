@@ -149,15 +149,16 @@ Partial Class ArchiveExportForm
         Dim strServerName As String
 
         objDB = CreateObject("ADODB.Connection")
-        If OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        Dim strTable As String = If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
+        If If(ADConnectionManager.BackEndDatabase = 0, OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objDB, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
             ' Earlier rows for this report and tab are deleted first, so saving again replaces the
             ' host list instead of adding duplicates. 128 is the ADO option for a command that
             ' returns no records.
-            objDB.Execute("Delete from tblHostsListForObjectEnum where [Report Name] = " & Quotes(strReportName) & " and [Enum Object Type] = " & Quotes(strTabName), , 128)
+            objDB.Execute("Delete from [" & strTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " and [Enum Object Type] = " & Quotes(strTabName), , 128)
             objRS = CreateObject("ADODB.Recordset")
             ' The 1=2 condition matches no rows. The recordset is opened only to get an updatable,
             ' empty set for AddNew.
-            If OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", objDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
+            If OpenRecordSet(objRS, "Select * from [" & strTable & "tblHostsListForObjectEnum] where 1=2", objDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                 For Each strServer As String In arrSelectedServers
                     strServerName = Nothing
                     strServerName = Mid(strServer, InStr(strServer, "\") + 1)

@@ -22,9 +22,9 @@ Partial Friend Class ArchiveExportForm
         Dim varConn As Object
         Dim varRS As Object
         varConn = CreateObject("ADODB.Connection")
-        If OpenConnection(varConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If If(ADConnectionManager.BackEndDatabase = 0, OpenConnection(varConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(varConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
             varRS = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(varRS, "Select * from tblScheduledReports", varConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
+            If OpenRecordSet(varRS, "Select * from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblScheduledReports]", varConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                 With varRS
                     Do While Not .EOF
                         ' Find matches on the node's Name (its key), not its Text, and with True
@@ -326,8 +326,8 @@ e_Err:
 
         PrepareGridColumns(objDataGrid, False)
         objConn = CreateObject("ADODB.Connection")
-        strQry = "Select * from tblSchedules where [STab] = " & Quotes((strTabCaption))
-        If OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        strQry = "Select * from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblSchedules] where [STab] = " & Quotes((strTabCaption))
+        If If(ADConnectionManager.BackEndDatabase = 0, OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
             objRS = CreateObject("ADODB.Recordset")
             If OpenRecordSet(objRS, strQry, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                 With objRS

@@ -110,7 +110,7 @@ Partial Friend Class ArchiveExportForm
         Dim ConnectionObject As Object = Nothing
 
         ConnectionObject = CreateObject("ADODB.Connection")
-        If OpenConnection(ConnectionObject, GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If If(ADConnectionManager.BackEndDatabase = 0, OpenConnection(ConnectionObject, GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(ConnectionObject, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
             Reports = New NTFSAuditorManager.Reports
             'UPGRADE_NOTE: Object Reports may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
             Reports.GObj_DataHandler = GObj_DataHandler
@@ -126,7 +126,7 @@ Partial Friend Class ArchiveExportForm
 
                 If PosAtSign < 300 Then
                     GObj_DataHandler.GStr_Tab = "Reports-" & ReportID
-                    UserNameCriteriaExists = HasData("Select * from [tblCriteria1] where [ReportID] = " & Quotes(ReportID), GObj_DataHandler.DbName("TempScheduleInfo"))
+                    UserNameCriteriaExists = HasData("Select * from [" & If(ADConnectionManager.BackEndDatabase = 0, "", GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblCriteria1] where [ReportID] = " & Quotes(ReportID), If(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")))
                     ' With no saved rows, the defaults are used and Siblings is True, which makes
                     ' the save write only element 0 of each array.
                     Siblings = Not UserNameCriteriaExists
@@ -173,7 +173,7 @@ Partial Friend Class ArchiveExportForm
     End Sub
 
     Private Sub SaveReportCriteria(ByRef ConnectionObject As Object, ByRef ReportID As String, ByRef Criteria As Object, ByRef UseCriteria As Boolean, ByRef CriteriaDesc As String, Optional ByRef Criteria2 As Object = Nothing, Optional ByRef CustomList As Object = Nothing)
-        DatabaseHelper.SaveReportCriteria(ConnectionObject, ReportID, Criteria, UseCriteria, CriteriaDesc, "", _criteriaCache, Criteria2, CustomList)
+        DatabaseHelper.SaveReportCriteria(ConnectionObject, ReportID, Criteria, UseCriteria, CriteriaDesc, If(ADConnectionManager.BackEndDatabase = 0, "", GObj_DataHandler.GetTableResName("TempScheduleInfo")), _criteriaCache, Criteria2, CustomList)
     End Sub
 
     ''' <summary>
