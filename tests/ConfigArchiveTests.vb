@@ -424,6 +424,11 @@ Public Class ConfigArchiveTests
     ''' <summary>Archive > Builtin Reports (as MainForm opens ArchiveExportForm for a category; with none, Archive > Standard reports), the program started.</summary>
     Private Function OpenBuiltinArchive(ByVal category As PowerExportForm.ReportCategory, ByVal name As String) As ArchiveExportForm
         DatabaseHelper.CheckandCreateDatabaseSettings(settingsFile, "MDB", False, "", "", ADConnectionManager.EnumerationMode)
+        Return ShowArchiveWizard(category, name)
+    End Function
+
+    ''' <summary>The program started on the settings file as it is, Archive > Builtin Reports for a category (with none, Archive > Standard reports) as MainForm opens it.</summary>
+    Friend Shared Function ShowArchiveWizard(ByVal category As PowerExportForm.ReportCategory, ByVal name As String) As ArchiveExportForm
         Assert.True(StartupHelpers.CheckRequiredDlls())
         StartupHelpers.CheckMDAC()
         StartupHelpers.Initialize()
@@ -436,12 +441,12 @@ Public Class ConfigArchiveTests
         Return wizard
     End Function
 
-    ''' <summary>The wizard's steps to Finish, the task saved under the class's name (run as CORP\alice), then run by the schedule runner (006) as the task scheduler runs it: the CSV of its archive (the folder of its tblArchiveHistory row).</summary>
-    Private Function SaveAndRunArchive(ByVal wizard As ArchiveExportForm) As String
+    ''' <summary>The wizard's steps to Finish, the task saved under that name (run as CORP\alice), then run by the schedule runner (006) as the task scheduler runs it: the CSV of its archive (the folder of its tblArchiveHistory row).</summary>
+    Friend Shared Function SaveAndRunArchive(ByVal wizard As ArchiveExportForm, ByVal name As String) As String
         Dim nextButton As Button = CType(wizard.Controls.Find("cmdNext", True)(0), Button), shown As New List(Of String)
         Do Until nextButton.Text = "&Finish"
             If wizard.TxtTaskName.Visible Then
-                wizard.TxtTaskName.Text = unique
+                wizard.TxtTaskName.Text = name
                 wizard.txtRunas.Text = "CORP\alice"
                 WhenShown(Function(f) f.Name = "frmPassword",
                           Sub(f)
@@ -455,15 +460,15 @@ Public Class ConfigArchiveTests
         CloseMessageBox(shown)
         nextButton.PerformClick()
         Assert.Equal({"Task created successfully."}, shown)
-        RunArchive()
-        Dim archive As String = CStr(Execute("SELECT ExportPath FROM tblArchiveHistory WHERE [Archive Name] = @p", unique))
+        RunArchive(name)
+        Dim archive As String = CStr(Execute("SELECT ExportPath FROM tblArchiveHistory WHERE [Archive Name] = @p", name))
         Assert.NotNull(archive)
         Return String.Concat(Directory.GetFiles(archive.Replace("\", "/"), "*.csv").Select(AddressOf System.IO.File.ReadAllText))
     End Function
 
     ''' <summary>The archive task run by the schedule runner (006) as the task scheduler runs it.</summary>
-    Private Sub RunArchive()
-        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(ArchiveExportForm).Assembly.Location), "NTFSSecurityAuditorSchedule.exe") & """ " & unique) With {.UseShellExecute = False}
+    Private Shared Sub RunArchive(ByVal name As String)
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(ArchiveExportForm).Assembly.Location), "NTFSSecurityAuditorSchedule.exe") & """ " & name) With {.UseShellExecute = False}
         Using p As Process = Process.Start(info)
             Assert.True(p.WaitForExit(180000), "the scheduled task did not end")
         End Using
@@ -495,7 +500,7 @@ Public Class ConfigArchiveTests
                       CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                   End Sub)
         CType(wizard.Controls.Find("cmdDomainList1", True)(0), Button).PerformClick() ' the report's servers: FS01
-        Dim csv As String = SaveAndRunArchive(wizard)
+        Dim csv As String = SaveAndRunArchive(wizard, unique)
         wizard.Dispose()
         Assert.Contains("""FS01"",""Finance"",""D:\Shares\Finance"",""CORP\Finance"",""Change""", csv)
     End Sub
@@ -521,14 +526,14 @@ Public Class ConfigArchiveTests
         Dim listed As ListViewItem() = CType(wizard.Controls.Find("lvwFolders", True)(0), ListView).Items.Cast(Of ListViewItem)().ToArray()
         Assert.Equal({"\\fs01\finance", "\\fs01\home$", "\\fs01\public"}, listed.Select(Function(i) i.Text).OrderBy(Function(x) x).ToArray())
         listed.Single(Function(i) i.Text = "\\fs01\finance").Checked = True
-        Dim csv As String = SaveAndRunArchive(wizard)
+        Dim csv As String = SaveAndRunArchive(wizard, unique)
         wizard.Dispose()
         Assert.Contains("CORP\Finance", csv)
     End Sub
 
-    ''' <summary>Archive wizard: Shares and Resources-Shares ticked, Next, its hosts chosen by choose in the hosts dialog (activated) and OK, then added.</summary>
-    Private Shared Sub ChooseSharesReportHosts(ByVal wizard As Form, ByVal choose As Action(Of Form))
-        Dim report As TreeNode = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Shares and Resources-Shares", True)(0)
+    ''' <summary>Archive wizard: Shares and Resources-Shares (or the report of that key) ticked, Next, its hosts chosen by choose in the hosts dialog (activated) and OK, then added.</summary>
+    Friend Shared Sub ChooseSharesReportHosts(ByVal wizard As Form, ByVal choose As Action(Of Form), Optional ByVal key As String = "Shares and Resources-Shares")
+        Dim report As TreeNode = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find(key, True)(0)
         report.Checked = True
         Click(report)
         CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
@@ -539,6 +544,16 @@ Public Class ConfigArchiveTests
                       CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                   End Sub)
         CType(wizard.Controls.Find("cmdDomainList1", True)(0), Button).PerformClick()
+    End Sub
+
+    ''' <summary>The hosts dialog's CORP expanded, DC01 and FS01 ticked.</summary>
+    Friend Shared Sub TickDC01AndFS01(ByVal f As Form)
+        Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+        corp.Expand()
+        For Each computer In corp.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Text = "DC01" OrElse n.Text = "FS01")
+            computer.Checked = True
+            Click(computer)
+        Next
     End Sub
 
     ' Issue 34: an archive whose servers come from a scan profile.
@@ -553,7 +568,7 @@ Public Class ConfigArchiveTests
                                             Dim profiles As ComboBox = CType(f.Controls.Find("cboScanProfiles", True)(0), ComboBox)
                                             profiles.SelectedIndex = profiles.FindStringExact(unique)
                                         End Sub)
-        Assert.Contains("""Finance""", SaveAndRunArchive(wizard))
+        Assert.Contains("""Finance""", SaveAndRunArchive(wizard, unique))
         wizard.Dispose()
         Assert.Equal("FS01-Shares and Resources-Shares|FS01;WS01-Shares and Resources-Shares|WS01",
                      CStr(Execute("SELECT group_concat(ServerReportName || '|' || [Source Name], ';') FROM (SELECT * FROM tblArchiveHistory WHERE [Archive Name] = @p ORDER BY ServerReportName)", unique)))
@@ -563,22 +578,15 @@ Public Class ConfigArchiveTests
     <Fact>
     Public Sub ComparisonByReports_ServerReportsOfTwoRuns_ListTheComputers_AndShowTheAddedAndDeletedShares()
         Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
-        ChooseSharesReportHosts(wizard, Sub(f)
-                                            Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
-                                            corp.Expand()
-                                            For Each computer In corp.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Text = "DC01" OrElse n.Text = "FS01")
-                                                computer.Checked = True
-                                                Click(computer)
-                                            Next
-                                        End Sub)
-        SaveAndRunArchive(wizard)
+        ChooseSharesReportHosts(wizard, AddressOf TickDC01AndFS01)
+        SaveAndRunArchive(wizard, unique)
         wizard.Dispose()
         Dim network As String = Path.Combine(Path.GetDirectoryName(GetType(ArchiveExportForm).Assembly.Location), "Network")
         System.IO.File.WriteAllText(Path.Combine(folder, "net.xml"), System.IO.File.ReadAllText(Path.Combine(network, "SampleNetwork.xml")).Replace("folder=""SampleShares", "folder=""" & network & "/SampleShares").Replace("name=""Home$""", "name=""Projects"""))
         Dim previous As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
         Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(folder, "net.xml"))
         Threading.Thread.Sleep(1000) ' the next run's time-stamped folder
-        RunArchive()
+        RunArchive(unique)
         Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", previous)
         Dim period = Function(order As String) CStr(Execute("SELECT [Exported Date] FROM tblArchiveHistory WHERE [Archive Name] = @p ORDER BY rowid " & order, unique))
         Dim listed As New List(Of String)

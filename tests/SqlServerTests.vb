@@ -1,8 +1,8 @@
 ' Tests of the SQL Server back end (BackEndDatabase = 1) through the SQL Server stand-in
 ' (stubs/Data/SqlServer.vb: one SQLite file per database in SECURITY_SQLSERVER_FOLDER, the logins of
 ' SECURITY_SQLSERVER_LOGINS): the program's start on a SQL settings file, a standard report job on
-' its database, the startup wizard's check of the SQL password, and a built-in Power Export task run by
-' the schedule runner.
+' its database, the startup wizard's check of the SQL password, and a built-in Power Export task and
+' archive tasks run by the schedule runner.
 Imports System.Diagnostics
 Imports System.Windows.Forms
 Imports NTFSAuditorCommon
@@ -20,6 +20,8 @@ Public Class SqlServerTests
     Private ReadOnly previous As New Dictionary(Of String, String)
 
     Public Sub New()
+        ' ConfigArchiveTests' helpers set their class's data folder once, before this test's own.
+        Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(ConfigArchiveTests).TypeHandle)
         ' The data folder, the SQL Server's folder and logins, and the user's profile (stored passwords) are this test's own.
         For Each pair In New Dictionary(Of String, String) From {{"SECURITY_COMMON_APPDATA", root}, {"SECURITY_SQLSERVER_FOLDER", sqlFolder},
                                                                  {"SECURITY_SQLSERVER_LOGINS", Login & "=" & Password}, {"XDG_CONFIG_HOME", Path.Combine(root, "config")}, {"SECURITY_TASKS_FILE", Path.Combine(root, "tasks.xml")}}
@@ -137,9 +139,7 @@ Public Class SqlServerTests
     ''' <summary>The program started on SQL Server (SQL login), Power Export > Built-in Reports > Shares and Resources on FS01, the criteria page left as it is: it shows the default criteria, and the schedule runner exports and prints FS01's shares.</summary>
     <Fact>
     Public Sub BuiltinSharesPowerExport_OnSqlServer_ShowsTheDefaultCriteria_AndTheScheduledRunExportsTheShares()
-        ReportScheduling.DatabaseHelper.CheckandCreateDatabaseSettings(Path.Combine(dataFolder, "Settings", "SQLServerDetails.xml"), "SQL", False, "localhost", Login, 0)
-        Assert.True(ProfileManagment.AddProfile(Login, Password))
-        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        UseSqlServer()
         Assert.True(ReportScheduling.StartupHelpers.CheckRequiredDlls())
         ReportScheduling.StartupHelpers.CheckMDAC()
         ReportScheduling.StartupHelpers.Initialize()
@@ -149,6 +149,34 @@ Public Class SqlServerTests
         Assert.Contains("'Folder Share'", criteria)
         Assert.Equal(2, PowerExportTests.RunTaskPrinted("sql shares").Count(Function(pdf) File.ReadAllText(pdf, Text.Encoding.GetEncoding(28591)).Contains("Finance")))
         Assert.All(Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories), Sub(f) Assert.Contains("Finance", File.ReadAllText(f)))
+    End Sub
+
+    ''' <summary>The settings file of SQL Server with the SQL login (its password in the user's profile), as the startup wizard leaves them, and the back end the program's start then reads.</summary>
+    Private Sub UseSqlServer()
+        ReportScheduling.DatabaseHelper.CheckandCreateDatabaseSettings(Path.Combine(dataFolder, "Settings", "SQLServerDetails.xml"), "SQL", False, "localhost", Login, 0)
+        Assert.True(ProfileManagment.AddProfile(Login, Password))
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+    End Sub
+
+    ' Issue 43: the archive wizard on SQL Server.
+    ''' <summary>On SQL Server, Archive > Builtin Reports > Shares and Resources (List of Shares with permissions) and Archive > Standard reports (Shares), each on DC01 and FS01 chosen in the hosts dialog: saved and run by the schedule runner, each archive holds both servers' shares, and Archive Manager's History lists both.</summary>
+    <Fact>
+    Public Sub ArchiveTasks_OnSqlServer_TakeTheServersOfTheHostsDialog_AndTheirRunsAreInTheHistory()
+        UseSqlServer()
+        For Each task In {Tuple.Create("SqlBuiltinArchive", ReportScheduling.PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Report17"),
+                          Tuple.Create("SqlStandardArchive", ReportScheduling.PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, "Shares and Resources-Shares")}
+            Dim wizard = ConfigArchiveTests.ShowArchiveWizard(task.Item2, If(task.Item3 = "Report17", "Shares and Resources", Nothing))
+            ConfigArchiveTests.ChooseSharesReportHosts(wizard, AddressOf ConfigArchiveTests.TickDC01AndFS01, task.Item3)
+            Assert.Equal({"CORP\DC01", "CORP\FS01"}, CType(wizard.Controls.Find("grdServers", True)(0), DataGridView).Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
+            Dim csv As String = ConfigArchiveTests.SaveAndRunArchive(wizard, task.Item1)
+            wizard.Dispose()
+            Assert.Contains("""NETLOGON""", csv)
+            Assert.Contains("""Finance""", csv)
+        Next
+        Using history As New NTFSAUDITOR.frmHistoryWindow
+            history.Show()
+            Assert.Equal({"SqlBuiltinArchive", "SqlStandardArchive"}, history.HistoryGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("Archive Name").Value)).Distinct().OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
+        End Using
     End Sub
 
     ''' <summary>Runs an action that may show message boxes, closing each one.</summary>
