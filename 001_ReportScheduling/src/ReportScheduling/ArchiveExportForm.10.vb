@@ -332,7 +332,7 @@ Partial Friend Class ArchiveExportForm
     Dim I As Short
     Dim strTabIds As String = ""
     Dim objDBConnection As Object = Nothing
-    Dim strTable As String = If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
+    Dim strTable As String = BackEndTablePrefix("TempScheduleInfo")
 
     'Check item count for Listbox/ combo box
     If e.Items.Count = 0 Then Exit Sub
@@ -344,7 +344,7 @@ Partial Friend Class ArchiveExportForm
     'Create Object of database connection
     objDBConnection = CreateObject("ADODB.Connection")
     'Open database connection to delete the unchecked report information
-    If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objDBConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) = True Then
+    If OpenBackEndStore(objDBConnection, "TempScheduleInfo") = True Then
       ' With a task name, deletes are limited to that task. Without one, rows for all tasks that
       ' are not in the list are deleted. The 128 option is ADO's adExecuteNoRecords, so no
       ' recordset is returned.

@@ -31,7 +31,7 @@ Partial Friend Class ArchiveExportForm
 
         sQuery = "Select * from [tblSharedFoldersList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId)
 
-        If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(Connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) = True Then
+        If OpenBackEndStore(Connection, "TempScheduleInfo") = True Then
             Recordset = CreateObject("ADODB.Recordset")
 
             If NTFSAuditorCommon.mGlob.OpenRecordSet(Recordset, _
@@ -405,11 +405,11 @@ Partial Friend Class ArchiveExportForm
 
         objCon = CreateObject("ADODB.Connection")
 
-        sQuery = "Select * from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType)
+        sQuery = "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType)
 
         objListView.Text = ""
 
-        If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(objCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
+        If OpenBackEndStore(objCon, "TempScheduleInfo") Then
             objRs = CreateObject("ADODB.Recordset")
 
             If NTFSAuditorCommon.mGlob.OpenRecordSet(objRs, sQuery, objCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
@@ -459,9 +459,9 @@ Partial Friend Class ArchiveExportForm
 
         Connection = CreateObject("ADODB.Connection")
 
-        If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(Connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) = True Then
+        If OpenBackEndStore(Connection, "TempScheduleInfo") = True Then
             Recordset = CreateObject("ADODB.Recordset")
-            Recordset = Connection.Execute("Select count(*) as FldCount from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType))
+            Recordset = Connection.Execute("Select count(*) as FldCount from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType))
 
             ' A nonzero State means the Execute result is open. A closed result leaves the True
             ' default in place.
@@ -503,10 +503,10 @@ Partial Friend Class ArchiveExportForm
 
         Connection = CreateObject("ADODB.Connection")
 
-        If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(Connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(Connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) = True Then
+        If OpenBackEndStore(Connection, "TempScheduleInfo") = True Then
             Recordset = CreateObject("ADODB.Recordset")
 
-            If NTFSAuditorCommon.mGlob.OpenRecordSet(Recordset, "Select * from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType), Connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(Recordset, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sEnumType), Connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 While Not Recordset.EOF()
                     sItemName = Recordset("Host Name").Value
 

@@ -210,10 +210,10 @@ Partial Friend Class ArchiveExportForm
         ObjADORs1 = Nothing
 
         objADOCon1 = CreateObject("ADODB.Connection")
-        If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(objADOCon1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objADOCon1, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) = True Then
+        If OpenBackEndStore(objADOCon1, "TempScheduleInfo") = True Then
             ObjADORs1 = CreateObject("ADODB.Recordset")
             ' Unlike LoadHostsForReport, this query does not filter on [Enum Object Type].
-            If NTFSAuditorCommon.mGlob.OpenRecordSet(ObjADORs1, "Select * from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(ReportName), objADOCon1, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(ObjADORs1, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(ReportName), objADOCon1, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 Do While Not ObjADORs1.EOF
 
                     strHostname = ObjADORs1("Host Name").Value

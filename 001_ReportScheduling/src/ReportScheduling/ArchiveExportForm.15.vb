@@ -149,8 +149,8 @@ Partial Class ArchiveExportForm
         Dim strServerName As String
 
         objDB = CreateObject("ADODB.Connection")
-        Dim strTable As String = If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
-        If If(ADConnectionManager.BackEndDatabase = 0, OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objDB, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
+        Dim strTable As String = BackEndTablePrefix("TempScheduleInfo")
+        If OpenBackEndStore(objDB, "TempScheduleInfo") Then
             ' Earlier rows for this report and tab are deleted first, so saving again replaces the
             ' host list instead of adding duplicates. 128 is the ADO option for a command that
             ' returns no records.

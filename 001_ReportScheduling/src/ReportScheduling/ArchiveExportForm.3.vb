@@ -134,7 +134,7 @@ Partial Friend Class ArchiveExportForm
         ' Criteria are saved only if the criteria dialog marked the report dirty.
         If _currentReport.IsDirty Then
             objRpts = CreateObject("ADODB.Connection")
-            If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(objRpts, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objRpts, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) = False Then Exit Sub
+            If OpenBackEndStore(objRpts, "TempScheduleInfo") = False Then Exit Sub
             Dim strReportname As String = _currentReport.ReportName
             Dim objReports As Object = New NTFSAuditorManager.Reports
             objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler

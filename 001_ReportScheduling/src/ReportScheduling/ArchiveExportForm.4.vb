@@ -230,13 +230,13 @@ Partial Friend Class ArchiveExportForm
 
 		db_cn = CreateObject("ADODB.Connection")
 
-		If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(db_cn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
+		If OpenBackEndStore(db_cn, "TempScheduleInfo") Then
 
 			rstemp = CreateObject("ADODB.Recordset")
 
 			For indx = 0 To CShort(objFolderTree.Nodes.Count - 1)
 
-				rstemp = db_cn.Execute("Select count(*) as FldCount from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblSchedules] where " & FieldName & " = " & NTFSAuditorCommon.mGlob.Quotes(objFolderTree.Nodes(indx).Name))
+				rstemp = db_cn.Execute("Select count(*) as FldCount from [" & BackEndTablePrefix("TempScheduleInfo") & "tblSchedules] where " & FieldName & " = " & NTFSAuditorCommon.mGlob.Quotes(objFolderTree.Nodes(indx).Name))
 				' The count is read only when the returned recordset is open (nonzero State);
 				' otherwise that node counts as valid.
 				If rstemp.state Then

@@ -239,12 +239,12 @@ Namespace ReportScheduling
             Dim objCmd As Object
             objConn = CreateObject("ADODB.Connection")
             Dim strTaskType As String = CStr(IIf(blnIsStandard, "Standard", "Built-in"))
-            If If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("Schedule")), DatabaseHelper.OpenDBConnectionEx(objConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule"))) Then
+            If OpenBackEndStore(objConn, "Schedule") Then
                 objCmd = CreateObject("ADODB.Command")
                 objCmd.ActiveConnection = objConn
                 ' This is a positional insert, so tblScheduleMain must have exactly these two
                 ' columns in this order.
-                objCmd.CommandText = "Insert Into [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("Schedule")) & "tblScheduleMain] Values (?, ?)"
+                objCmd.CommandText = "Insert Into [" & BackEndTablePrefix("Schedule") & "tblScheduleMain] Values (?, ?)"
                 ' 202 is adVarWChar and 1 is adParamInput. The size is kept at least 1 because ADO
                 ' rejects a variable-length parameter of size zero.
                 objCmd.Parameters.Append(objCmd.CreateParameter("TaskName", 202, 1, Math.Max(1, Len(strTaskName)), strTaskName))

@@ -22,9 +22,9 @@ Partial Friend Class ArchiveExportForm
         Dim varConn As Object
         Dim varRS As Object
         varConn = CreateObject("ADODB.Connection")
-        If If(ADConnectionManager.BackEndDatabase = 0, OpenConnection(varConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(varConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
+        If OpenBackEndStore(varConn, "TempScheduleInfo") Then
             varRS = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(varRS, "Select * from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblScheduledReports]", varConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
+            If OpenRecordSet(varRS, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblScheduledReports]", varConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                 With varRS
                     Do While Not .EOF
                         ' Find matches on the node's Name (its key), not its Text, and with True
@@ -326,8 +326,8 @@ e_Err:
 
         PrepareGridColumns(objDataGrid, False)
         objConn = CreateObject("ADODB.Connection")
-        strQry = "Select * from [" & If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")) & "tblSchedules] where [STab] = " & Quotes((strTabCaption))
-        If If(ADConnectionManager.BackEndDatabase = 0, OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then
+        strQry = "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblSchedules] where [STab] = " & Quotes((strTabCaption))
+        If OpenBackEndStore(objConn, "TempScheduleInfo") Then
             objRS = CreateObject("ADODB.Recordset")
             If OpenRecordSet(objRS, strQry, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                 With objRS
