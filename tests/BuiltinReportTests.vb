@@ -110,11 +110,11 @@ Public Class BuiltinReportTests
 
     ''' <summary>The permission wizard with its report chosen on step 1.</summary>
     Private Shared Function OpenPermissionWizard(ByVal info As BuiltinReportSelectionInfo) As frmBRWizardForPermission
-        Dim wizard As New frmBRWizardForPermission
+        Dim wizard As New frmBRWizardForPermission, key As String = info.ReportKey
         wizard.BRSelectionInfoObject = info
         wizard.Show()
         Dim tree = Find(Of TreeView)(wizard, "tvwBuiltinReport")
-        tree.SelectedNode = tree.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Name = "Report211")
+        tree.SelectedNode = tree.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Name = key)
         Find(Of Button)(wizard, "cmdCancel").PerformClick()
         Return wizard
     End Function
@@ -144,6 +144,26 @@ Public Class BuiltinReportTests
         Assert.Contains("CORP\Payroll", accounts)
         Assert.Contains("Payroll", Column(report.Grd1, "Sub-Folders"))
         report.Close()
+    End Sub
+
+    ' Issue 49: Report213 goes to the folder collector with each folder's sub-folder options and the report's "Do not
+    ' display folders ..." box. Unticked: Finance and all its sub-folders; ticked: Reports\2026 (nothing of its own) left out.
+    <Fact>
+    Public Sub BuiltinAllFolderPermissions_SubfoldersListedOrHiddenByTheSamePermissionsBox()
+        For Each hide In {False, True}
+            Dim info As New BuiltinReportSelectionInfo With {.ReportName = "List of all permissions for folders (Inherited & Explicit)", .ReportKey = "Report213",
+                .ReportCategory = "Permissions", .IspermissionReport = True, .IsDialogCancelled = True}
+            Dim wizard = OpenPermissionWizard(info)
+            Find(Of TextBox)(wizard, "txtFolderPath").Text = "\\FS01\Finance"
+            Find(Of Button)(wizard, "cmdAddFolder").PerformClick()
+            Find(Of CheckBox)(wizard, "chkHideIdenticalPermissions").Checked = hide
+            Find(Of Button)(wizard, "cmdCancel").PerformClick()
+            Dim report As New frmBuiltinReport With {.BRSelectionInfoObject = info, .MdiParent = ProgramMainForm()}
+            report.Show()
+            report.Collect(False)
+            Assert.Equal({"2026", "Finance", "Payroll", "Reports"}.Skip(If(hide, 1, 0)), Column(report.Grd1, "Sub-Folders").Where(Function(f) f <> "").Distinct().OrderBy(Function(f) f))
+            report.Close()
+        Next
     End Sub
 
     <Fact>

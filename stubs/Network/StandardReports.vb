@@ -263,19 +263,21 @@ Namespace NTFSSecurityAuditorRPT
         ''' <summary>
         ''' Folder permissions (Report213 and the like) of the queued folders ("\\HOST\Share\path" or a
         ''' computer's Windows path): one properties row per folder, one security row per ACE; sub-folders
-        ''' when blnIncludeSub, down to the folder's level (0 = all).
+        ''' when the folder's flag in varIncludeSub is set, down to the folder's level (0 = all). With
+        ''' blnHideIdentical a sub-folder or file with no explicit entry (the same permissions as its parent,
+        ''' as 003's IsEqualACE_File decides) is left out.
         ''' </summary>
-        Public Sub GetFolderPermissions(ByVal varFolders As Object, ByVal varCancel As Object, ByVal varLevels As Object, ByVal strPropTable As String, ByVal strSecTable As String, ByVal blnIncludeSub As Boolean)
-            Collect(varFolders, varLevels, strPropTable, strSecTable, blnIncludeSub, False)
+        Public Sub GetFolderPermissions(ByVal varFolders As Object, ByVal varIncludeSub As Object, ByVal varLevels As Object, ByVal strPropTable As String, ByVal strSecTable As String, ByVal blnHideIdentical As Boolean)
+            Collect(varFolders, varIncludeSub, varLevels, strPropTable, strSecTable, blnHideIdentical, False)
         End Sub
 
         ''' <summary>As GetFolderPermissions, with the files of each folder.</summary>
-        Public Sub GetFilePermissions(ByVal varFolders As Object, ByVal varCancel As Object, ByVal varLevels As Object, ByVal strPropTable As String, ByVal strSecTable As String, ByVal blnIncludeSub As Boolean)
-            Collect(varFolders, varLevels, strPropTable, strSecTable, blnIncludeSub, True)
+        Public Sub GetFilePermissions(ByVal varFolders As Object, ByVal varIncludeSub As Object, ByVal varLevels As Object, ByVal strPropTable As String, ByVal strSecTable As String, ByVal blnHideIdentical As Boolean)
+            Collect(varFolders, varIncludeSub, varLevels, strPropTable, strSecTable, blnHideIdentical, True)
         End Sub
 
-        Private Sub Collect(ByVal varFolders As Object, ByVal varLevels As Object, ByVal propTable As String, ByVal secTable As String, ByVal includeSub As Boolean, ByVal files As Boolean)
-            Dim folders As List(Of String) = Items(varFolders)
+        Private Sub Collect(ByVal varFolders As Object, ByVal varIncludeSub As Object, ByVal varLevels As Object, ByVal propTable As String, ByVal secTable As String, ByVal hideIdentical As Boolean, ByVal files As Boolean)
+            Dim folders As List(Of String) = Items(varFolders), subs As List(Of String) = Items(varIncludeSub)
             Dim levels As New List(Of Integer)
             If varLevels IsNot Nothing AndAlso Not TypeOf varLevels Is String Then
                 For Each o As Object In CType(varLevels, IEnumerable)
@@ -292,22 +294,24 @@ Namespace NTFSSecurityAuditorRPT
                         LogError(ErrorLogFileName, 3, "The system cannot find the path specified: " & folder, "Resources.GetFolderPermissions")
                         Continue For
                     End If
-                    Dim maxDepth As Integer = If(i < levels.Count, levels(i), 0)
+                    Dim maxDepth As Integer = If(i < levels.Count, levels(i), 0), includeSub As Boolean = i < subs.Count AndAlso CBool(subs(i))
                     Dim visit As Action(Of String, String, Integer) = Nothing
                     visit = Sub(localDir As String, netDir As String, depth As Integer)
                                 Dim sddl As String = NetworkHost.GetSddl(netDir)
                                 If sddl = "" Then LogError(ErrorLogFileName, 5, "Access is denied: " & netDir, "Resources.GetFolderPermissions")
                                 Dim name As String = netDir.TrimEnd("\"c).Substring(netDir.TrimEnd("\"c).LastIndexOf("\"c) + 1)
+                                Dim hidden As Boolean = depth > 0 AndAlso hideIdentical AndAlso SameAsParent(sddl)
                                 If files Then
-                                    s.Add(propTable, "Host Name", "\\" & host, "Share Name", share, "Folder/File Name", name, "Folder/File Type", "Folder", "Folder/File Path", netDir, "Owner", OwnerOf(sddl))
-                                    WriteAces(s, secTable, host, share, name, netDir, sddl, True, True)
+                                    If Not hidden Then s.Add(propTable, "Host Name", "\\" & host, "Share Name", share, "Folder/File Name", name, "Folder/File Type", "Folder", "Folder/File Path", netDir, "Owner", OwnerOf(sddl))
+                                    If Not hidden Then WriteAces(s, secTable, host, share, name, netDir, sddl, True, True)
                                     For Each f As String In Directory.GetFiles(localDir).OrderBy(Function(x) x)
                                         Dim fNet As String = netDir & "\" & Path.GetFileName(f)
                                         Dim fSddl As String = NetworkHost.GetSddl(fNet)
+                                        If hideIdentical AndAlso SameAsParent(fSddl) Then Continue For
                                         s.Add(propTable, "Host Name", "\\" & host, "Share Name", share, "Folder/File Name", Path.GetFileName(f), "Folder/File Type", "File", "Folder/File Path", netDir, "Owner", OwnerOf(fSddl))
                                         WriteAces(s, secTable, host, share, Path.GetFileName(f), netDir, fSddl, False, True)
                                     Next
-                                Else
+                                ElseIf Not hidden Then
                                     s.Add(propTable, "Host Name", "\\" & host, "Share Name", share, "Sub-Folders", name, "Folder Path", netDir, "Owner", OwnerOf(sddl))
                                     WriteAces(s, secTable, host, share, name, netDir, sddl, True, False)
                                 End If
@@ -321,6 +325,11 @@ Namespace NTFSSecurityAuditorRPT
                 Next
             End Using
         End Sub
+
+        ''' <summary>No explicit entry (003's IsEqualACE_File); an unreadable descriptor counts as its own.</summary>
+        Private Shared Function SameAsParent(ByVal sddl As String) As Boolean
+            Return sddl <> "" AndAlso Not AceRows(sddl, True).Any(Function(r) r(2) = "No")
+        End Function
 
         Private Shared Sub WriteAces(ByVal s As RowSink, ByVal table As String, ByVal host As String, ByVal share As String, ByVal name As String, ByVal netPath As String, ByVal sddl As String, ByVal isFolder As Boolean, ByVal files As Boolean)
             For Each row As String() In AceRows(sddl, isFolder)
