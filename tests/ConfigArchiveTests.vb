@@ -531,7 +531,7 @@ Public Class ConfigArchiveTests
         Assert.Contains("CORP\Finance", csv)
     End Sub
 
-    ''' <summary>Archive wizard: Shares and Resources-Shares (or the report of that key) ticked, Next, its hosts chosen by choose in the hosts dialog (activated) and OK, then added.</summary>
+    ''' <summary>Archive wizard: Shares and Resources-Shares (or the report of that key) ticked, Next, its hosts (a Domains report's domains) chosen by choose in the hosts dialog (activated) and OK, then added.</summary>
     Friend Shared Sub ChooseSharesReportHosts(ByVal wizard As Form, ByVal choose As Action(Of Form), Optional ByVal key As String = "Shares and Resources-Shares")
         Dim report As TreeNode = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find(key, True)(0)
         report.Checked = True
@@ -543,7 +543,7 @@ Public Class ConfigArchiveTests
                       choose(f)
                       CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                   End Sub)
-        CType(wizard.Controls.Find("cmdDomainList1", True)(0), Button).PerformClick()
+        CType(wizard.Controls.Find(If(key.StartsWith("Domains-"), "cmdDomainList0", "cmdDomainList1"), True)(0), Button).PerformClick()
     End Sub
 
     ''' <summary>The hosts dialog's CORP expanded, DC01 and FS01 ticked.</summary>
@@ -554,6 +554,26 @@ Public Class ConfigArchiveTests
             computer.Checked = True
             Click(computer)
         Next
+    End Sub
+
+    ' Issue 48: a Domains report restricted to two of the domain's three computers.
+    ''' <summary>Archive > Standard reports, Domains-Shares, CORP added with FS01 and WS01 ticked (a restricted scan): saved and run by the schedule runner, its archive holds FS01's shares and not the third computer's (DC01's NETLOGON).</summary>
+    <Fact>
+    Public Sub StandardArchive_DomainRestrictedToTwoComputers_ArchivesJustTheirShares()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
+        ChooseSharesReportHosts(wizard, Sub(f)
+                                            Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                                            corp.Expand()
+                                            For Each computer In corp.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Text <> "DC01")
+                                                computer.Checked = True
+                                                Click(computer)
+                                            Next
+                                        End Sub, "Domains-Shares")
+        Assert.Equal("CORP [Restricted Scan]", CStr(CType(wizard.Controls.Find("grdDomains", True)(0), DataGridView).Rows(0).Cells(0).Value))
+        Dim csv As String = SaveAndRunArchive(wizard, unique)
+        wizard.Dispose()
+        Assert.Contains("""Finance""", csv)
+        Assert.DoesNotContain("NETLOGON", csv)
     End Sub
 
     ' Issue 34: an archive whose servers come from a scan profile.

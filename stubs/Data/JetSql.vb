@@ -176,6 +176,9 @@ Friend Module JetSql
         s = s.Replace("&", "||")
         s = Regex.Replace(s, "\blcase\s*\(", "lower(", RegexOptions.IgnoreCase)
         s = Regex.Replace(s, "\bucase\s*\(", "upper(", RegexOptions.IgnoreCase)
+        ' Jet, and SQL Server with its default collation, compare lcase/LOWER's result without regard to case:
+        ' an expression has no collation in SQLite, a COLLATE joined to it gives it one.
+        s = Regex.Replace(s, "\b(lower|upper)\s*\(", "'' COLLATE NOCASE || $1(", RegexOptions.IgnoreCase)
         s = Regex.Replace(s, "\bdelete\s+\*\s*from\b", "DELETE FROM", RegexOptions.IgnoreCase)
         If isDdl Then
             s = TextType.Replace(s, Function(t As Match)
