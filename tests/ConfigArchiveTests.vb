@@ -73,7 +73,7 @@ Public Class ConfigArchiveTests
     End Function
 
     ' Acts on the first shown form that fits, from a timer, while the program's modal dialog waits.
-    Private Shared Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal action As Action(Of Form))
+    Friend Shared Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal action As Action(Of Form))
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim f As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(o) o.Visible AndAlso fits(o))
@@ -441,7 +441,7 @@ Public Class ConfigArchiveTests
         Return wizard
     End Function
 
-    ''' <summary>The wizard's steps to Finish, the task saved under that name (run as CORP\alice), then run by the schedule runner (006) as the task scheduler runs it: the CSV of its archive (the folder of its tblArchiveHistory row).</summary>
+    ''' <summary>The wizard's steps to Finish, the task saved (edited: updated) under that name (run as CORP\alice), then run by the schedule runner (006) as the task scheduler runs it: the CSV of its archive (the folder of its latest tblArchiveHistory row).</summary>
     Friend Shared Function SaveAndRunArchive(ByVal wizard As ArchiveExportForm, ByVal name As String) As String
         Dim nextButton As Button = CType(wizard.Controls.Find("cmdNext", True)(0), Button), shown As New List(Of String)
         Do Until nextButton.Text = "&Finish"
@@ -459,9 +459,9 @@ Public Class ConfigArchiveTests
         Loop
         CloseMessageBox(shown)
         nextButton.PerformClick()
-        Assert.Equal({"Task created successfully."}, shown)
+        Assert.Equal({If(wizard.gTaskSettings.Mode = "Create", "Task created successfully.", "'" & name & "' has been updated.")}, shown)
         RunArchive(name)
-        Dim archive As String = CStr(Execute("SELECT ExportPath FROM tblArchiveHistory WHERE [Archive Name] = @p", name))
+        Dim archive As String = CStr(Execute("SELECT ExportPath FROM tblArchiveHistory WHERE [Archive Name] = @p ORDER BY rowid DESC", name))
         Assert.NotNull(archive)
         Return String.Concat(Directory.GetFiles(archive.Replace("\", "/"), "*.csv").Select(AddressOf System.IO.File.ReadAllText))
     End Function
@@ -474,7 +474,7 @@ Public Class ConfigArchiveTests
         End Using
     End Sub
 
-    Private Shared Sub Click(ByVal node As TreeNode)
+    Friend Shared Sub Click(ByVal node As TreeNode)
         GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
     End Sub
 

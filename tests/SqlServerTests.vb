@@ -179,6 +179,60 @@ Public Class SqlServerTests
         End Using
     End Sub
 
+    ' Issue 46: the archive wizard's other paths on SQL Server.
+    ''' <summary>On SQL Server, a built-in archive task (List of Shares with permissions) of DC01 and FS01, opened in Archive Scheduled Tasks by Edit Task..., FS01 unticked in the hosts dialog: updated, the schedule runner archives DC01's shares only.</summary>
+    <Fact>
+    Public Sub BuiltinArchiveTask_OnSqlServer_EditedWithAServerRemoved_ArchivesTheOtherServerOnly()
+        UseSqlServer()
+        Dim wizard = ConfigArchiveTests.ShowArchiveWizard(ReportScheduling.PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
+        ConfigArchiveTests.ChooseSharesReportHosts(wizard, AddressOf ConfigArchiveTests.TickDC01AndFS01, "Report17")
+        Assert.Contains("""Finance""", ConfigArchiveTests.SaveAndRunArchive(wizard, "SqlEditedArchive"))
+        wizard.Dispose()
+        Dim schedule As New ReportScheduling.ScheduleForm, csv As String = Nothing
+        schedule.Show()
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(schedule, {EventArgs.Empty})
+        PowerExportTests.ClickNode(PowerExportTests.Find(Of TreeView)(schedule, "tvwEnterprise").Nodes.Find("SqlEditedArchive", True)(0), tick:=False)
+        ConfigArchiveTests.WhenShown(Function(f) f.Name = "frmArchiveExport",
+                                     Sub(f)
+                                         ConfigArchiveTests.ChooseSharesReportHosts(f, Sub(h)
+                                                                                           Dim corp As TreeNode = PowerExportTests.Find(Of TreeView)(h, "tvwEnterprise").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                                                                                           corp.Expand()
+                                                                                           Dim fs01 As TreeNode = corp.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "FS01")
+                                                                                           fs01.Checked = False
+                                                                                           ConfigArchiveTests.Click(fs01)
+                                                                                       End Sub, "Report17")
+                                         csv = ConfigArchiveTests.SaveAndRunArchive(CType(f, ReportScheduling.ArchiveExportForm), "SqlEditedArchive")
+                                     End Sub)
+        PowerExportTests.Find(Of Button)(schedule, "cmdEditServ").PerformClick()
+        schedule.Close()
+        Assert.Contains("""NETLOGON""", csv)
+        Assert.DoesNotContain("""Finance""", csv)
+    End Sub
+
+    ''' <summary>On SQL Server, Archive > Builtin Reports > Permissions > List of permissions for folders, DC01 and FS01 chosen in the hosts dialog: the servers' shares are listed; saved with FS01's Home$ and Public ticked and run, the archive holds both folders' rights.</summary>
+    <Fact>
+    Public Sub FolderPermissionsArchive_OnSqlServer_ListsTheServersShares_AndArchivesTheTickedFoldersRights()
+        UseSqlServer()
+        Dim wizard = ConfigArchiveTests.ShowArchiveWizard(ReportScheduling.PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS, Nothing)
+        ConfigArchiveTests.Click(PowerExportTests.Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report211", True)(0))
+        ConfigArchiveTests.WhenShown(Function(f) f.Name = "frmEnterprise",
+                                     Sub(f)
+                                         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                                         ConfigArchiveTests.TickDC01AndFS01(f)
+                                         PowerExportTests.Find(Of Button)(f, "cmdOK").PerformClick()
+                                     End Sub)
+        PowerExportTests.Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Dim listed As ListViewItem() = PowerExportTests.Find(Of ListView)(wizard, "lvwFolders").Items.Cast(Of ListViewItem)().ToArray()
+        Assert.Equal({"\\dc01\netlogon", "\\fs01\finance", "\\fs01\home$", "\\fs01\public"}, listed.Select(Function(i) i.Text).OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())
+        For Each share In listed.Where(Function(i) i.Text = "\\fs01\home$" OrElse i.Text = "\\fs01\public")
+            share.Checked = True
+        Next
+        Dim csv As String = ConfigArchiveTests.SaveAndRunArchive(wizard, "SqlFolderArchive")
+        wizard.Dispose()
+        Assert.Contains("""\\fs01\home$"",""home$"",""BUILTIN\Administrators"",""NT AUTHORITY\Authenticated Users""", csv)
+        Assert.Contains("""\\fs01\public"",""public"",""BUILTIN\Administrators"",""Everyone""", csv)
+    End Sub
+
     ''' <summary>Runs an action that may show message boxes, closing each one.</summary>
     Private Shared Sub ClosingMessageBoxes(ByVal action As Action)
         Using closer As New Timer() With {.Interval = 200}

@@ -29,7 +29,7 @@ Partial Friend Class ArchiveExportForm
 
         Connection = CreateObject("ADODB.Connection")
 
-        sQuery = "Select * from [tblSharedFoldersList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId)
+        sQuery = "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblSharedFoldersList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(sTaskId)
 
         If OpenBackEndStore(Connection, "TempScheduleInfo") = True Then
             Recordset = CreateObject("ADODB.Recordset")
@@ -516,7 +516,7 @@ Partial Friend Class ArchiveExportForm
 
                     ' The stripped host name is given a "\\" prefix, so "X\HOST1" is matched as
                     ' Src "\\HOST1".
-                    If Not DatabaseHelper.HasData("Select * from tblStatus where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & sItemName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(sSelectReportName), sTaskType) Then
+                    If Not DatabaseHelper.HasData("Select * from [" & BackEndTablePrefix("Enumerator") & "tblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & sItemName) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(sSelectReportName), sTaskType) Then
                         bReturn = True
                         Exit While
                     End If

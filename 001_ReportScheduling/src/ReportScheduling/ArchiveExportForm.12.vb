@@ -30,7 +30,7 @@ Partial Friend Class ArchiveExportForm
         ObjDBConn = CreateObject("ADODB.Connection")
 
         'Open the database connection
-        If (OpenConnection(ObjDBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
+        If (OpenBackEndStore(ObjDBConn, "TempScheduleInfo")) Then
             '*******Open a recordset for temp report host names
             'Create the object for resultset
             objRS1 = CreateObject("ADODB.Recordset")
@@ -39,7 +39,7 @@ Partial Friend Class ArchiveExportForm
             ' not give a usable count.
             objRS1.CursorLocation = 3
             'open a recordset of temp table to get the hostnames..
-            If (OpenRecordSet(objRS1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(ReportName) & _
+            If (OpenRecordSet(objRS1, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(ReportName) & _
                 " And [Enum Object Type] = " & Quotes(EnumObjType), ObjDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
 
                 'Check for the Eof. If EOF, then there are no host names
@@ -139,12 +139,12 @@ Partial Friend Class ArchiveExportForm
         'Create the object for connection
         objDBConn = CreateObject("ADODB.Connection")
         'Open the database connection
-        If (OpenConnection(objDBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))) Then
+        If (OpenBackEndStore(objDBConn, "TempScheduleInfo")) Then
             'Create the object for resultset
             objRSHostList = CreateObject("ADODB.Recordset")
 
             'open a recordset of the host list to get the hosts for the report..
-            If (OpenRecordSet(objRSHostList, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & _
+            If (OpenRecordSet(objRSHostList, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & _
                 " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSHostList.EOF)
 
@@ -181,11 +181,11 @@ Partial Friend Class ArchiveExportForm
         'Create the object for connection
         objDBConn = CreateObject("ADODB.Connection")
         'Open the database connection
-        If (OpenConnection(objDBConn, strTempTaskName)) Then
+        If (OpenBackEndDb(objDBConn, strTempTaskName)) Then
             'Create the object for resultset
             objRSTemp = CreateObject("ADODB.Recordset")
             'open a recordset of tblAccountsList to get the AccountsListed for the Reportid..
-            If (OpenRecordSet(objRSTemp, "Select * from [tblAccountsList] where " & _
+            If (OpenRecordSet(objRSTemp, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblAccountsList] where " & _
                 "[ReportID] = " & Quotes(strTempReportName), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSTemp.EOF)
                     ' The key is the lower-cased account name, and the displayed text keeps its
@@ -218,18 +218,18 @@ Partial Friend Class ArchiveExportForm
         'Create the object for connection
         objDBConn = CreateObject("ADODB.Connection")
         'Open the database connection
-        If (OpenConnection(objDBConn, strTempTaskName)) Then
+        If (OpenBackEndDb(objDBConn, strTempTaskName)) Then
             'Create the object for resultset
             objRSTemp = CreateObject("ADODB.Recordset")
 
             'open a recordset of the host list to get the records..
-            If (OpenRecordSet(objRSTemp, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportType), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
+            If (OpenRecordSet(objRSTemp, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportType), objDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                 While Not (objRSTemp.EOF)
                     strComputerName = objRSTemp("Host Name").Value
 
                     ' Receives the whole selected list once for every host of the report type.
                     ' Host names are passed with any "DOMAIN\" prefix left in place.
-                    SaveAccountsList(lvwSelectedAccounts, strTempReportName, strTempReportType, strComputerName, strTempTaskName, "")
+                    SaveAccountsList(lvwSelectedAccounts, strTempReportName, strTempReportType, strComputerName, strTempTaskName, BackEndTablePrefix("TempScheduleInfo"))
 
                     objRSTemp.MoveNext()
                 End While
@@ -373,7 +373,7 @@ Partial Friend Class ArchiveExportForm
                         ' selected report node name as the report type, and the temp schedule
                         ' database name as the task name. tvwReports must have a selected node
                         ' here.
-                        SaveSelectedAccounts(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                        SaveSelectedAccounts(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, BackEndDbName("TempScheduleInfo"))
                     End If
                 Next
             End If
@@ -391,8 +391,12 @@ Partial Friend Class ArchiveExportForm
             ' before the list item, while SelectedItems(0) still refers to that account.
             If (lvwSelectedAccounts.SelectedItems.Count > 0) Then
                 'Remove the account from Tbl_AccountsList table
-                Zap("tblAccountsList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & _
-                    " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems.Item(0).Text))
+                If ADConnectionManager.BackEndDatabase = 0 Then
+                    Zap("tblAccountsList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & _
+                        " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems.Item(0).Text))
+                Else
+                    DatabaseHelper.ZapSQLTable("[" & BackEndTablePrefix("TempScheduleInfo") & "tblAccountsList]", BackEndDbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems.Item(0).Text))
+                End If
 
                 'Remove the listview value
                 RemoveItemAt(lvwSelectedAccounts, lvwSelectedAccounts.SelectedItems.Item(0).Index)

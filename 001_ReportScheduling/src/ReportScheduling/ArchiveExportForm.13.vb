@@ -101,12 +101,12 @@ Partial Friend Class ArchiveExportForm
         htHostsList = New System.Collections.Generic.List(Of NTFSAuditorCommon.DomainUserNameandPasswordInfo)
 
         objADOConnection1 = CreateObject("ADODB.Connection")
-        If NTFSAuditorCommon.mGlob.OpenConnection(objADOConnection1, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = True Then
+        If OpenBackEndStore(objADOConnection1, "TempScheduleInfo") = True Then
             objADORecordSet1 = CreateObject("ADODB.Recordset")
             ' Client-side cursor (adUseClient), so RecordCount is known before the loop. A
             ' forward-only server cursor reports -1 and could not size hostsArray.
             objADORecordSet1.CursorLocation = 3
-            If NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordSet1, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(ReportName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares"), objADOConnection1, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordSet1, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(ReportName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares"), objADOConnection1, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 ' EOF right after opening means the report has no share hosts, and the folder
                 ' collection further down is then skipped.
                 RSfoundERROR = objADORecordSet1.EOF
@@ -177,9 +177,9 @@ Partial Friend Class ArchiveExportForm
         SelectedserversList = BuildHostList(strReportName)
         If Not DatabaseHelper.ISEmpty(SelectedserversList) Then
             objADOCon = CreateObject("ADODB.Connection")
-            If NTFSAuditorCommon.mGlob.OpenConnection(objADOCon, strConnStr) = True Then
+            If OpenBackEndDb(objADOCon, strConnStr) = True Then
                 objADORs = CreateObject("ADODB.Recordset")
-                If NTFSAuditorCommon.mGlob.OpenRecordSet(objADORs, "Select * from [tblShares] where [ServerName] in " & SelectedserversList, objADOCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
+                If NTFSAuditorCommon.mGlob.OpenRecordSet(objADORs, "Select * from [" & BackEndTablePrefix("Enumerator") & "tblShares] where [ServerName] in " & SelectedserversList, objADOCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                     Do While Not objADORs.EOF
                         ' Paths are lower-cased here so they match the collection keys used when a
                         ' folder is edited or saved.
@@ -372,13 +372,13 @@ Partial Friend Class ArchiveExportForm
 
         ' Every stored row for this report is deleted first, so afterwards the table holds only
         ' the items checked now.
-        NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", ConnStr, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName))
+        If ADConnectionManager.BackEndDatabase = 0 Then NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", ConnStr, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName)) Else DatabaseHelper.ZapSQLTable("[" & BackEndTablePrefix("TempScheduleInfo") & "tblSharedFoldersList]", ConnStr, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName))
 
-        If NTFSAuditorCommon.mGlob.OpenConnection(ObjADOCon, ConnStr) = True Then
+        If OpenBackEndDb(ObjADOCon, ConnStr) = True Then
             ObjADORs = CreateObject("ADODB.Recordset")
             ' The 1=2 filter opens an empty, updatable recordset used only to append rows through
             ' AddNew.
-            If NTFSAuditorCommon.mGlob.OpenRecordSet(ObjADORs, "Select * from [tblSharedFoldersList] where 1=2", ObjADOCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
+            If NTFSAuditorCommon.mGlob.OpenRecordSet(ObjADORs, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblSharedFoldersList] where 1=2", ObjADOCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) = True Then
                 For i = 0 To lvwSharedFolders.Items.Count - 1
                     If lvwSharedFolders.Items.Item(i).Checked = True Then
                         strFolder = lvwSharedFolders.Items(i).Text

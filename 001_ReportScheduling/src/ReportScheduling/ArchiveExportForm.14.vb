@@ -182,9 +182,9 @@ Err_Handler:
 
         objDBConnection = CreateObject("ADODB.Connection")
 
-        If OpenConnection(objDBConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        If OpenBackEndStore(objDBConnection, "TempScheduleInfo") Then
             objRecordSet = CreateObject("ADODB.Recordset")
-            If OpenRecordSet(objRecordSet, "Select * from tblScheduledReports", objDBConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
+            If OpenRecordSet(objRecordSet, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblScheduledReports]", objDBConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 ' Every Case ends with Exit Do, so the category comes from the first row only and
                 ' MoveNext is never reached.
                 Do While objRecordSet.EOF = False

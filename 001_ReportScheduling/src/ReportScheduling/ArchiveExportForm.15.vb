@@ -192,7 +192,7 @@ Partial Class ArchiveExportForm
                         ' Src values in tblStatus carry a leading "\\", so it is added before
                         ' matching. Servers that already have a status row for this report are
                         ' left out.
-                        If Not HasData("Select * from tblStatus where [Src] = " & Quotes("\\" & item) & "  And [ReportName] = " & Quotes(strReportName), strDBName) Then
+                        If Not HasData("Select * from [" & BackEndTablePrefix("Enumerator") & "tblStatus] where [Src] = " & Quotes("\\" & item) & "  And [ReportName] = " & Quotes(strReportName), strDBName) Then
                             If Not String.IsNullOrEmpty(item) Then
                                 ' New hosts are added to the list the caller passed in, skipping
                                 ' names already there.
@@ -290,10 +290,10 @@ Partial Class ArchiveExportForm
         Dim SqlStmnt As String = String.Empty
         Dim strList As String = String.Empty
         Dim serverParams As List(Of String) = New List(Of String)
-        ' Each server adds one "?" placeholder. OLE DB parameters are positional, so serverParams
-        ' must be added in this same order.
+        ' Each server adds one "?" placeholder (on SQL Server a named "@p<n>"). OLE DB parameters are
+        ' positional, so serverParams must be added in this same order.
         For Each strServer In Servernames
-            strList = strList + "?,"
+            strList = strList + If(ADConnectionManager.BackEndDatabase = 0, "?", "@p" & serverParams.Count) + ","
             serverParams.Add("\\" + strServer)
         Next
         If ISEmpty(strList) = False Then
@@ -301,16 +301,29 @@ Partial Class ArchiveExportForm
         End If
         If ISEmpty(strFilter) Then
             ' This branch has no ORDER BY, so rows come back in the database's order.
-            SqlStmnt = "Select distinct [Account Name],[Account Type] from [tblAllAccounts] where [ServerName] in ( " + strList + ")"
+            SqlStmnt = "Select distinct [Account Name],[Account Type] from [" & BackEndTablePrefix("Enumerator") & "tblAllAccounts] where [ServerName] in ( " + strList + ")"
         Else
-            SqlStmnt = "Select distinct [Account Name],[Account Type] from [tblAllAccounts] where [ServerName] in (" & strList & ")  And [Account Type] in (" & strFilter & ") order by [Account Name]"
+            SqlStmnt = "Select distinct [Account Name],[Account Type] from [" & BackEndTablePrefix("Enumerator") & "tblAllAccounts] where [ServerName] in (" & strList & ")  And [Account Type] in (" & strFilter & ") order by [Account Name]"
         End If
         Dim objConn As OleDbConnection = Nothing
         Dim da As OleDbDataAdapter = Nothing
         ' The grid is unbound first, so if the connection fails it shows nothing rather than the
         ' previous results.
         objgrdview.DataSource = Nothing
-        If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objConn, strDBName) Then
+        If ADConnectionManager.BackEndDatabase = 1 Then
+            ' On SQL Server the Enumerator database is read through SqlClient, as Power Export does.
+            Dim sqlConn As SqlClient.SqlConnection = Nothing
+            If DatabaseHelper.OpenSQLConnection(sqlConn, strDBName) Then
+                Dim sqlDa As New SqlClient.SqlDataAdapter(SqlStmnt, sqlConn)
+                For i As Integer = 0 To serverParams.Count - 1
+                    sqlDa.SelectCommand.Parameters.AddWithValue("@p" & i, serverParams(i))
+                Next
+                Dim dsSql As DataSet = New DataSet
+                sqlDa.Fill(dsSql, "ResultTable")
+                objgrdview.DataSource = dsSql.Tables("ResultTable")
+            End If
+            DatabaseHelper.CloseSQLConnection(sqlConn, False)
+        ElseIf DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(objConn, strDBName) Then
             da = New OleDbDataAdapter(SqlStmnt, objConn)
             For Each serverParam As String In serverParams
                 da.SelectCommand.Parameters.AddWithValue("?", serverParam)
@@ -328,8 +341,8 @@ Partial Class ArchiveExportForm
 
         Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         objDB = CreateObject("ADODB.Connection")
-        Dim Sql As String = "Select distinct * from tblHostsListForObjectEnum where [Report Name] = " & Quotes(reportname) & " And [Enum Object Type] = " & Quotes(strTabName)
-        If OpenConnection(objDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        Dim Sql As String = "Select distinct * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(reportname) & " And [Enum Object Type] = " & Quotes(strTabName)
+        If OpenBackEndStore(objDB, "TempScheduleInfo") Then
             objRS = CreateObject("ADODB.Recordset")
             If OpenRecordSet(objRS, Sql, objDB, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 blnIsEOF = objRS.EOF

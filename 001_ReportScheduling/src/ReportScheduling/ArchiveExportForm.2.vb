@@ -221,7 +221,7 @@ Partial Friend Class ArchiveExportForm
             Exit Sub
         Else
             ' A report node must be selected in the tree, because its Name is passed as the key.
-            Me.LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"))
+            Me.LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, BackEndDbName("Enumerator"))
         End If
 
         ' The first account is preselected, so an add right after loading has an item to act on.

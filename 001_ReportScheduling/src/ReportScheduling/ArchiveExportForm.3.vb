@@ -292,7 +292,7 @@ Partial Friend Class ArchiveExportForm
                 If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))) Then
                     LoadHostsForReport(tvwReports.SelectedNode.Name)
                 End If
-                LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), _folderCache)
+                LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, BackEndDbName("Enumerator"), _folderCache)
                 ' Button states depend on the folder list that was just loaded, so this must
                 ' follow LoadSharedFolders.
                 UpdateFolderButtonStates()

@@ -119,7 +119,7 @@ Partial Friend Class ArchiveExportForm
 					cboReportCategory.Enabled = False
 					cboReportCategory.BackColor = System.Drawing.SystemColors.Control
 					tvwReports.Enabled = False
-					DatabaseHelper.GetFolderPermBuiltinReportLevelOptions(StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), Nothing, blnIdenticalCheck, "", False, False, gTaskSettings.TaskName)
+					DatabaseHelper.GetFolderPermBuiltinReportLevelOptions(BackEndDbName("TempScheduleInfo"), Nothing, blnIdenticalCheck, BackEndTablePrefix("TempScheduleInfo"), False, False, gTaskSettings.TaskName)
 					chkHideIdenticalPermissions.CheckState = CInt(IIf(blnIdenticalCheck, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked))
 				End If
 			End If
@@ -176,10 +176,10 @@ Partial Friend Class ArchiveExportForm
 		End If
 
 		db_cn = CreateObject("ADODB.Connection")
-		If NTFSAuditorCommon.mGlob.OpenConnection(db_cn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) = False Then Return
+		If OpenBackEndStore(db_cn, "TempScheduleInfo") = False Then Return
 
 		rsSchedule = CreateObject("ADODB.Recordset")
-		If NTFSAuditorCommon.mGlob.OpenRecordSet(rsSchedule, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body]," & " [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports" & " Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), db_cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = False Then
+		If NTFSAuditorCommon.mGlob.OpenRecordSet(rsSchedule, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body]," & " [SMTP Server], [Is Zip], [Display Name] from [" & BackEndTablePrefix("TempScheduleInfo") & "tblscheduledreports]" & " Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), db_cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = False Then
 			Return
 		End If
 

@@ -249,11 +249,11 @@ Namespace ReportScheduling
 
                             ' Hosts are enumerated again only when at least one has no recorded
                             ' status.
-                            If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", StartupHelpers.GObj_DataHandler.DbName("Enumerator")) Then
+                            If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", BackEndDbName("Enumerator")) Then
                                 Call LoadHostsForReport(tvwReports.SelectedNode.Name)
                             End If
 
-                            Call Me.LoadSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), _folderCache)
+                            Call Me.LoadSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, BackEndDbName("Enumerator"), _folderCache)
 
                             ' The cache-based load runs only once per wizard session. The database
                             ' load above runs on every visit.
@@ -288,10 +288,10 @@ Namespace ReportScheduling
                             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
                             If OptionSecondary.Checked Then
-                                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups", StartupHelpers.GObj_DataHandler.DbName("Enumerator")) Then
+                                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups", BackEndDbName("Enumerator")) Then
                                     Call EnumerateReportHosts(tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
                                 End If
-                                Call LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"))
+                                Call LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, BackEndDbName("Enumerator"))
 
                             ElseIf Me.OptionPrimary.Checked Then
 
@@ -314,7 +314,7 @@ Namespace ReportScheduling
 
                                 End If
 
-                                Call RefreshAccountList(lvwAccountsList, lMachineList, StartupHelpers.GObj_DataHandler.DbName("Enumerator"))
+                                Call RefreshAccountList(lvwAccountsList, lMachineList, BackEndDbName("Enumerator"))
 
                             End If
 
@@ -324,7 +324,7 @@ Namespace ReportScheduling
 
                             End If
 
-                            Call LoadAccountsList(lvwSelectedAccounts, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                            Call LoadAccountsList(lvwSelectedAccounts, tvwReports.SelectedNode.Name, BackEndDbName("TempScheduleInfo"))
 
                             If lvwAccountsList.Items.Count > 0 Then
                                 lvwAccountsList.Items(0).Selected = True
@@ -351,11 +351,11 @@ Namespace ReportScheduling
 
                             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
-                            If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", StartupHelpers.GObj_DataHandler.DbName("Enumerator")) Then
+                            If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", BackEndDbName("Enumerator")) Then
                                 Call LoadHostsForReport(tvwReports.SelectedNode.Name)
                             End If
 
-                            Call Me.LoadSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), _folderCache)
+                            Call Me.LoadSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, BackEndDbName("Enumerator"), _folderCache)
 
 
                             If _folderListInitialized = False Then
@@ -417,9 +417,9 @@ Namespace ReportScheduling
 
                             ' Shares and the hide-identical option are written to the temporary
                             ' schedule store before the summary is shown.
-                            SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                            SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, BackEndDbName("TempScheduleInfo"))
 
-                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
+                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), BackEndTablePrefix("TempScheduleInfo"), False, False)
                             Call CollectReportSelections()
 
                             fraSummary.Visible = True
@@ -460,12 +460,12 @@ Namespace ReportScheduling
 
                         If _cellActionsEnabled Then
 
-                            SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                            SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, BackEndDbName("TempScheduleInfo"))
 
-                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), "", False, False)
+                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), BackEndTablePrefix("TempScheduleInfo"), False, False)
                             ' In the 7-step layout, selected accounts are saved too, keyed by task
                             ' name and report.
-                            Call SaveSelectedAccounts(Trim(Me.TxtTaskName.Text), tvwReports.SelectedNode.Name, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                            Call SaveSelectedAccounts(Trim(Me.TxtTaskName.Text), tvwReports.SelectedNode.Name, BackEndDbName("TempScheduleInfo"))
 
                             Call CollectReportSelections()
 

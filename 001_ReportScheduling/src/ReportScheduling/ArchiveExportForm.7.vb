@@ -204,8 +204,8 @@ Partial Friend Class ArchiveExportForm
 
         objConn = CreateObject("ADODB.Connection")
         strSTab = GetInternalTabNameFromDisplayTabName(strTabCaption)
-        strQry = "Select * from tblSchedules where [STab] = " & Quotes(strSTab)
-        If OpenConnection(objConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")) Then
+        strQry = "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblSchedules] where [STab] = " & Quotes(strSTab)
+        If OpenBackEndStore(objConn, "TempScheduleInfo") Then
             objRS = CreateObject("ADODB.Recordset")
             If OpenRecordSet(objRS, strQry, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                 With objRS

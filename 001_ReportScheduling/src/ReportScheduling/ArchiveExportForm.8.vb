@@ -187,6 +187,17 @@ Partial Friend Class ArchiveExportForm
         Return If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName(resource))
     End Function
 
+    ''' <summary>The database name of the resource's store on the back end in use, as it is handed on: the local file's, or its SQL Server database's.</summary>
+    Private Shared Function BackEndDbName(ByVal resource As String) As String
+        Return If(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName(resource), StartupHelpers.GObj_DataHandler.SingleSQLDbName(resource))
+    End Function
+
+    ''' <summary>Opens the database a BackEndDbName names, on the back end in use.</summary>
+    Private Shared Function OpenBackEndDb(ByRef connection As Object, ByVal dbName As String) As Boolean
+        If ADConnectionManager.BackEndDatabase = 0 Then Return NTFSAuditorCommon.mGlob.OpenConnection(connection, dbName)
+        Return DatabaseHelper.OpenDBConnectionEx(connection, dbName)
+    End Function
+
     ''' <summary>
     ''' With KeepParentText True, NodeText and ParentText stay empty for every child. Otherwise both
     ''' take the child's own Text.
