@@ -85,9 +85,9 @@ Public Class ConfigArchiveTests
         timer.Start()
     End Sub
 
-    ''' <summary>Closes the next message box and keeps its text.</summary>
-    Private Shared Sub CloseMessageBox(ByVal shown As List(Of String))
-        WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
+    ''' <summary>Closes the next message box and keeps its text (with a dialog given, only one shown while that dialog is open).</summary>
+    Private Shared Sub CloseMessageBox(ByVal shown As List(Of String), Optional ByVal dialog As Form = Nothing)
+        WhenShown(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso (dialog Is Nothing OrElse dialog.Visible),
                   Sub(f)
                       ' Mono's message box draws its text; the form keeps it in a field.
                       shown.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)))
@@ -529,6 +529,44 @@ Public Class ConfigArchiveTests
         Dim csv As String = SaveAndRunArchive(wizard, unique)
         wizard.Dispose()
         Assert.Contains("CORP\Finance", csv)
+    End Sub
+
+    ' Issue 47: the accounts step's server chosen with "Select Server..." (the hosts dialog with one server to choose).
+    ''' <summary>Archive > Builtin Reports > Permissions, effective permissions for specific users and groups on folders (an evaluation copy of CORP): DC01 selected in the hosts
+    ''' dialog, its CORP\alice (denied on Finance\Payroll) and CORP\bob (a right there only through the Payroll group) added, \\FS01\Finance\Payroll typed: saved and run,
+    ''' the archive has bob's rights through Payroll and no right of alice's.</summary>
+    <Fact>
+    Public Sub BuiltinArchiveOfEffectivePermissions_AccountsOfTheServerSelected()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS, Nothing)
+        mVariables.gvarAppEvaluationDomainList = {"CORP"} ' the evaluation copy's one domain
+        Click(CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Report224", True)(0))
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        Dim shown As New List(Of String)
+        WhenShown(Function(f) f.Name = "frmEnterprise",
+                  Sub(f)
+                      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                      Dim corp As TreeNode = CType(f.Controls.Find("tvwEnterprise", True)(0), TreeView).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "CORP")
+                      corp.Expand()
+                      corp.TreeView.SelectedNode = corp.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "DC01")
+                      CloseMessageBox(shown, f)
+                      CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                      If f.Visible Then f.Close()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdDomainList2", True)(0), Button).PerformClick() ' Select Server...
+        Assert.Empty(shown)
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        For Each row In CType(wizard.Controls.Find("dgAccountList", True)(0), DataGridView).Rows.Cast(Of DataGridViewRow)()
+            row.Selected = {"CORP\alice", "CORP\bob"}.Contains(CStr(row.Cells(0).Value))
+        Next
+        CType(wizard.Controls.Find("cmdAddAccntToList", True)(0), Button).PerformClick()
+        WhenShown(Function(f) f.Name = "frmEnterprise", Sub(f) f.Close()) ' the shares' servers: none, the folder typed
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        CType(wizard.Controls.Find("txtFolderPath", True)(0), TextBox).Text = "\\FS01\Finance\Payroll"
+        CType(wizard.Controls.Find("cmdAddFolder", True)(0), Button).PerformClick()
+        Dim csv As String = SaveAndRunArchive(wizard, unique)
+        wizard.Dispose()
+        Assert.Contains("""CORP\alice"",""Explicitly assigned"",""""", csv) ' denied: no right
+        Assert.Matches("""CORP\\bob"",""Inherited from: CORP\\Payroll\s+Explicitly assigned"",""Create Files / Write Data""", csv)
     End Sub
 
     ''' <summary>Archive wizard: Shares and Resources-Shares (or the report of that key) ticked, Next, its hosts chosen by choose in the hosts dialog (activated) and OK, then added.</summary>

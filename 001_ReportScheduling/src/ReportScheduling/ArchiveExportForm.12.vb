@@ -94,8 +94,8 @@ Partial Friend Class ArchiveExportForm
         'If the recordset is not empty Then call collect procedure
         'to store the values in the collection object
         If (IsEmptyRecordSet = False) Then
-            'Collect the accounts into a collection
-            objAccountsPickerTemp.Collect(ArrComputerName, False)
+            'Collect the accounts into a collection (no user names or passwords: the current credentials)
+            objAccountsPickerTemp.Collect(ArrComputerName, New String(UBound(ArrComputerName)) {}, New String(UBound(ArrComputerName)) {}, False)
         End If
 
         objAccountsPickerTemp = Nothing

@@ -248,7 +248,8 @@ Partial Class ArchiveExportForm
             Next
             ' This runs before Collect and only when there is at least one server.
             Call StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            Enum1.Collect(arr3, False)
+            ' No user names or passwords: the servers are enumerated with the current credentials.
+            Enum1.Collect(arr3, New String(UBound(arr3)) {}, New String(UBound(arr3)) {}, False)
         End If
         Enum1 = Nothing
 

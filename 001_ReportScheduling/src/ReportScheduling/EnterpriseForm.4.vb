@@ -183,8 +183,9 @@ Partial Friend Class EnterpriseForm
 #End Region
 #Region "Node Checks"
     ''' <summary>
-    ''' When _isClosing is set, this returns True if a node at any depth is checked. Otherwise the
-    ''' tree is not searched, and the result is True only when _selectedProfileIndex is 1.
+    ''' When _isClosing is set, this returns True if a node at any depth is checked. Otherwise (one
+    ''' server to choose) the result is True only when the selected node is a computer, keyed
+    ''' "D<domain>\<computer>".
     ''' </summary>
     Private Function HasAnyCheckedServer() As Boolean
         Dim blnFound As Boolean
@@ -200,7 +201,7 @@ Partial Friend Class EnterpriseForm
                     Exit For
                 End If
             Next objNode
-        ElseIf _selectedProfileIndex = 1 Then
+        ElseIf tvwEnterprise.SelectedNode IsNot Nothing AndAlso InStr(tvwEnterprise.SelectedNode.Name, "\") > 1 Then
             blnFound = True
         End If
         HasAnyCheckedServer = blnFound
