@@ -126,7 +126,7 @@ Partial Friend Class ArchiveExportForm
 
                 If PosAtSign < 300 Then
                     GObj_DataHandler.GStr_Tab = "Reports-" & ReportID
-                    UserNameCriteriaExists = HasData("Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblCriteria1] where [ReportID] = " & Quotes(ReportID), If(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")))
+                    UserNameCriteriaExists = HasData("Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblCriteria1] where [ReportID] = " & Quotes(ReportID), BackEndDbName("TempScheduleInfo"))
                     ' With no saved rows, the defaults are used and Siblings is True, which makes
                     ' the save write only element 0 of each array.
                     Siblings = Not UserNameCriteriaExists
@@ -175,28 +175,6 @@ Partial Friend Class ArchiveExportForm
     Private Sub SaveReportCriteria(ByRef ConnectionObject As Object, ByRef ReportID As String, ByRef Criteria As Object, ByRef UseCriteria As Boolean, ByRef CriteriaDesc As String, Optional ByRef Criteria2 As Object = Nothing, Optional ByRef CustomList As Object = Nothing)
         DatabaseHelper.SaveReportCriteria(ConnectionObject, ReportID, Criteria, UseCriteria, CriteriaDesc, BackEndTablePrefix("TempScheduleInfo"), _criteriaCache, Criteria2, CustomList)
     End Sub
-
-    ''' <summary>Opens the store of the resource (e.g. "TempScheduleInfo") on the back end in use: the local file, or its SQL Server database, where its tables carry BackEndTablePrefix.</summary>
-    Private Shared Function OpenBackEndStore(ByRef connection As Object, ByVal resource As String) As Boolean
-        If ADConnectionManager.BackEndDatabase = 0 Then Return NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName(resource))
-        Return DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName(resource))
-    End Function
-
-    ''' <summary>The prefix of the resource's table names on the back end in use: none in the local file, the resource's table name prefix on SQL Server.</summary>
-    Private Shared Function BackEndTablePrefix(ByVal resource As String) As String
-        Return If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName(resource))
-    End Function
-
-    ''' <summary>The database name of the resource's store on the back end in use, as it is handed on: the local file's, or its SQL Server database's.</summary>
-    Private Shared Function BackEndDbName(ByVal resource As String) As String
-        Return If(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName(resource), StartupHelpers.GObj_DataHandler.SingleSQLDbName(resource))
-    End Function
-
-    ''' <summary>Opens the database a BackEndDbName names, on the back end in use.</summary>
-    Private Shared Function OpenBackEndDb(ByRef connection As Object, ByVal dbName As String) As Boolean
-        If ADConnectionManager.BackEndDatabase = 0 Then Return NTFSAuditorCommon.mGlob.OpenConnection(connection, dbName)
-        Return DatabaseHelper.OpenDBConnectionEx(connection, dbName)
-    End Function
 
     ''' <summary>
     ''' With KeepParentText True, NodeText and ParentText stay empty for every child. Otherwise both

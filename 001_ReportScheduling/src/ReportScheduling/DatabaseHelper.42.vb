@@ -52,14 +52,35 @@ Partial Module DatabaseHelper
         End Try
     End Sub
 
+    ''' <summary>The database name of the resource's store (e.g. "TempScheduleInfo") on the back end in use, as it is handed on: the local file's, or its SQL Server database's.</summary>
+    Friend Function BackEndDbName(ByVal resource As String) As String
+        Return If(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName(resource), StartupHelpers.GObj_DataHandler.SingleSQLDbName(resource))
+    End Function
+
+    ''' <summary>The prefix of the resource's table names on the back end in use: none in the local file, the resource's table name prefix on SQL Server.</summary>
+    Friend Function BackEndTablePrefix(ByVal resource As String) As String
+        Return If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName(resource))
+    End Function
+
+    ''' <summary>Opens the database a BackEndDbName names, on the back end in use.</summary>
+    Friend Function OpenBackEndDb(ByRef connection As Object, ByVal dbName As String) As Boolean
+        If ADConnectionManager.BackEndDatabase = 0 Then Return NTFSAuditorCommon.mGlob.OpenConnection(connection, dbName)
+        Return OpenDBConnectionEx(connection, dbName)
+    End Function
+
+    ''' <summary>Opens the store of the resource on the back end in use, where its tables carry BackEndTablePrefix.</summary>
+    Friend Function OpenBackEndStore(ByRef connection As Object, ByVal resource As String) As Boolean
+        Return OpenBackEndDb(connection, BackEndDbName(resource))
+    End Function
+
     ''' <summary>
     ''' The saved criteria of a report in the schedule being edited (tblCriteria1 / tblCriteria2
     ''' of TempScheduleInfo, by ReportID), as arrays of strings. strWhich "" reads both, "2" only
     ''' Criteria1, "1" only Criteria2. An argument stays as it was when its table has no rows.
     ''' </summary>
     Public Sub GetCriteriaSettings(ByVal strReportID As String, ByRef Criteria1 As Object, ByRef Criteria2 As Object, ByVal strWhich As String)
-        Dim strDb As String = If(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
-        Dim strTable As String = If(ADConnectionManager.BackEndDatabase = 0, "", GObj_DataHandler.GetTableResName("TempScheduleInfo"))
+        Dim strDb As String = BackEndDbName("TempScheduleInfo")
+        Dim strTable As String = BackEndTablePrefix("TempScheduleInfo")
         If strWhich <> "1" Then
             Dim lst As List(Of String) = ReadReportColumn(strDb, "Select [Criteria1] from [" & strTable & "tblCriteria1] where [ReportID] = ?", "Criteria1", strReportID)
             If lst.Count > 0 Then Criteria1 = lst.ToArray()

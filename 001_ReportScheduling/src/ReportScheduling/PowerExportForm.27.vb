@@ -153,8 +153,8 @@ Partial Friend Class PowerExportForm
         Dim objCon As Object = CreateObject("ADODB.Connection")
         Try
             If _criteriaDescriptions Is Nothing Then _criteriaDescriptions = New Collection
-            If Not If(ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.OpenConnection(objCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")), DatabaseHelper.OpenDBConnectionEx(objCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))) Then Exit Sub
-            Dim strTable As String = If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo"))
+            If Not DatabaseHelper.OpenBackEndStore(objCon, "TempScheduleInfo") Then Exit Sub
+            Dim strTable As String = DatabaseHelper.BackEndTablePrefix("TempScheduleInfo")
             Dim objReports As New NTFSAuditorManager.Reports
             objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
             For Each strReportID As String In ReportIDs(tvwReports.Nodes)
