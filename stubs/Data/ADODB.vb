@@ -203,7 +203,8 @@ Namespace ADODB
             Dim m As Match = SingleTable.Match(text)
             _table = Nothing
             If m.Success AndAlso SingleTable.IsMatch(blanked) AndAlso Not Regex.IsMatch(blanked, "\b(distinct|group|union|join|having|count|max|min|sum)\b|\(\s*select\b", RegexOptions.IgnoreCase) Then
-                ' The rowid goes last, so that ORDER BY 1 still means the first column.
+                ' The rowid goes last, so that ORDER BY 1 still means the first column. A view's rows have
+                ' none (NULL): they cannot be written back.
                 _table = m.Groups(2).Value
                 text = "SELECT " & m.Groups(1).Value & ", rowid AS [__rowid__] FROM " & text.Substring(m.Groups(2).Index)
             End If
@@ -224,7 +225,7 @@ Namespace ADODB
                                 row(k) = ReadValue(r, k)
                             Next
                             _rows.Add(row)
-                            _rowIds.Add(If(_table Is Nothing, -1L, Convert.ToInt64(r.GetValue(last))))
+                            _rowIds.Add(If(_table Is Nothing OrElse r.IsDBNull(last), -1L, Convert.ToInt64(r.GetValue(last))))
                             _deleted.Add(False)
                         End While
                     End Using

@@ -60,6 +60,23 @@ Friend Module JetSql
         Return cur.Substring(2)
     End Function
 
+    ' SQL Server's default collation on the T-SQL path: text compares without regard to case or to
+    ' trailing spaces ('' = ' '). Registered here, so each SQLite connection opened after JetSql's first
+    ' use has it.
+    Friend Const SqlServerCollation As String = "SQL_Latin1_General_CP1_CI_AS"
+
+    <SqliteFunction(Name:=SqlServerCollation, FuncType:=FunctionType.Collation)>
+    Friend Class SqlServerText
+        Inherits SqliteFunction
+        Public Overrides Function Compare(ByVal param1 As String, ByVal param2 As String) As Integer
+            Return String.Compare(param1.TrimEnd(" "c), param2.TrimEnd(" "c), StringComparison.OrdinalIgnoreCase)
+        End Function
+    End Class
+
+    Sub New()
+        SqliteFunction.RegisterFunction(GetType(SqlServerText))
+    End Sub
+
     ''' <summary>Opens the SQLite file that stands for a Jet database (created when missing).</summary>
     Friend Function OpenFile(ByVal dataSource As String) As SqliteConnection
         Dim file As String = LocalPath(dataSource.Trim())
@@ -110,8 +127,8 @@ Friend Module JetSql
         Return Regex.IsMatch(sql, "^\s*\(*\s*(select|pragma|with)\b", RegexOptions.IgnoreCase)
     End Function
 
-    ' Jet text types, which compare without regard to case; memo and nvarchar(max) keep a name
-    ' that still says "text" to SQLite (else '0042' would be stored as 42).
+    ' Jet text types, which compare without regard to case (SQL Server's also without trailing spaces);
+    ' memo and nvarchar(max) keep a name that still says "text" to SQLite (else '0042' would be stored as 42).
     Private ReadOnly TextType As New Regex("\b(memo|ntext|text|nvarchar|varchar|nchar|char|longtext)\b(\s*\(\s*(\d+|max)\s*\))?", RegexOptions.IgnoreCase)
     Private ReadOnly AlterColumn As New Regex("^\s*alter\s+table\s+(\[[^\]]+\]|\S+)\s+alter\s+column\s+(\[[^\]]+\]|\S+)", RegexOptions.IgnoreCase)
 
@@ -128,7 +145,7 @@ Friend Module JetSql
         While i < sql.Length
             Dim c As Char = sql(i)
             If c = "'"c OrElse (c = """"c AndAlso Not tsql) OrElse c = "["c OrElse (c = "#"c AndAlso Not tsql) Then
-                Dim before As String = TranslatePlain(plain.ToString(), isDdl)
+                Dim before As String = TranslatePlain(plain.ToString(), isDdl, tsql)
                 ' SQL Server joins strings with '+': next to a string literal it is a join.
                 If tsql AndAlso c = "'"c AndAlso before.TrimEnd().EndsWith("+") Then before = before.TrimEnd().TrimEnd("+"c) & " || "
                 sb.Append(before) : plain.Clear()
@@ -167,25 +184,26 @@ Friend Module JetSql
                 plain.Append(c) : i += 1
             End If
         End While
-        sb.Append(TranslatePlain(plain.ToString(), isDdl))
+        sb.Append(TranslatePlain(plain.ToString(), isDdl, tsql))
         Return sb.ToString()
     End Function
 
-    Private Function TranslatePlain(ByVal s As String, ByVal isDdl As Boolean) As String
+    Private Function TranslatePlain(ByVal s As String, ByVal isDdl As Boolean, ByVal tsql As Boolean) As String
         If s.Length = 0 Then Return s
+        Dim collate As String = "COLLATE " & If(tsql, SqlServerCollation, "NOCASE")
         s = s.Replace("&", "||")
         s = Regex.Replace(s, "\blcase\s*\(", "lower(", RegexOptions.IgnoreCase)
         s = Regex.Replace(s, "\bucase\s*\(", "upper(", RegexOptions.IgnoreCase)
         ' Jet, and SQL Server with its default collation, compare lcase/LOWER's result without regard to case:
         ' an expression has no collation in SQLite, a COLLATE joined to it gives it one.
-        s = Regex.Replace(s, "\b(lower|upper)\s*\(", "'' COLLATE NOCASE || $1(", RegexOptions.IgnoreCase)
+        s = Regex.Replace(s, "\b(lower|upper)\s*\(", "'' " & collate & " || $1(", RegexOptions.IgnoreCase)
         s = Regex.Replace(s, "\bdelete\s+\*\s*from\b", "DELETE FROM", RegexOptions.IgnoreCase)
         If isDdl Then
             s = TextType.Replace(s, Function(t As Match)
                                         Dim name As String = t.Groups(1).Value
-                                        If t.Groups(3).Value.ToLowerInvariant() = "max" Then Return "ntext COLLATE NOCASE"
-                                        If name.ToLowerInvariant() = "memo" Then Return "memo text COLLATE NOCASE"
-                                        Return t.Value & " COLLATE NOCASE"
+                                        If t.Groups(3).Value.ToLowerInvariant() = "max" Then Return "ntext " & collate
+                                        If name.ToLowerInvariant() = "memo" Then Return "memo text " & collate
+                                        Return t.Value & " " & collate
                                     End Function)
         End If
         Return s
