@@ -245,4 +245,30 @@ Public Class SqlServerTests
             action()
         End Using
     End Sub
+
+    ' Issue 52: the options of a built-in folder-permission task on SQL Server, honoured by the schedule runner.
+    ''' <summary>On SQL Server, Power Export > Built-in Reports > Permissions > List of permissions for folders on \\FS01\Finance, the first box (identical permissions) and Include SID ticked:
+    ''' the runner's export leaves out Reports\2026 (nothing of its own) and has a SID column but no Member of.</summary>
+    <Fact>
+    Public Sub BuiltinFolderPermissionsPowerExport_OnSqlServer_RunnerHonoursTheTicksOfTheTask()
+        UseSqlServer()
+        Assert.True(ReportScheduling.StartupHelpers.CheckRequiredDlls())
+        ReportScheduling.StartupHelpers.CheckMDAC()
+        ReportScheduling.StartupHelpers.Initialize()
+        Dim wizard = PowerExportTests.OpenPowerExport(ReportScheduling.PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS)
+        PowerExportTests.ClickNode(PowerExportTests.Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Report211", True)(0), tick:=False)
+        PowerExportTests.Find(Of Button)(wizard, "cmdNext").PerformClick()
+        wizard.txtFolderPath.Text = "\\FS01\Finance"
+        wizard.cmdAddFolder.PerformClick()
+        wizard.chkHideIdenticalPermissions.Checked = True
+        wizard.chkIncludeSid.Checked = True
+        ClosingMessageBoxes(Sub() PowerExportTests.FillDeliveryAndSchedule(wizard, "sql options", print:=True))
+        Dim exportFolder As String = Path.Combine(wizard.txtExportPath.Text.Replace("\", "/"), "sql options")
+        ClosingMessageBoxes(Sub() PowerExportTests.Find(Of Button)(wizard, "cmdNext").PerformClick())
+        PowerExportTests.RunTaskPrinted("sql options")
+        Dim html As String = File.ReadAllText(Assert.Single(Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)))
+        Assert.DoesNotContain("\\FS01\Finance\Reports", html) ' the folder of Reports\2026's "Same as parent" row
+        Assert.Contains("S-1-5-21-1000-2000-3000-1108", html) ' CORP\Finance's SID on Finance
+        Assert.DoesNotContain("Member of", html)
+    End Sub
 End Class

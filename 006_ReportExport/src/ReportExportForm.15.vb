@@ -24,9 +24,9 @@ Partial Friend Class ReportExportForm
         IncludeMembership = False
         IncludeSID = False
         blnPermitted = False
-        ' IncludeMembership, IncludeSID and blnPermitted start False before this call. Only
-        ' the first two are used later.
-        Call GetFolderPermBuiltinReportLevelOptions(astr_Domain, Callingmodule, IncludeMembership, _dataHandler.Gstr_TableTimeStamp, IncludeSID, blnPermitted, Astr_FormNameStr)
+        ' blnPermitted takes Hide Identical Permissions, which is not used here: Reports.Collect
+        ' reads it itself from the copy WriteFolderPermOptions made in the report store.
+        Call GetFolderPermBuiltinReportLevelOptions(astr_Domain, Callingmodule, blnPermitted, _dataHandler.Gstr_TableTimeStamp, IncludeMembership, IncludeSID, Astr_FormNameStr)
         If PrepareSharedFoldersList(Callingmodule, Astr_FormNameStr, astr_Domain, tmpDbPath, astrSubFldIncluded) Then
             ' BackEndDatabase 0 selects Access. Any other value selects SQL Server, both here
             ' and for the database name below.

@@ -108,7 +108,7 @@ Partial Friend Class PowerExportForm
         _folderValidationRequired = False
         If _currentStep2 + intShift = 6 And cmdNext.Text <> "&Finish" Then
             SaveSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, Trim(TxtTaskName.Text), _sharedFolders, strDbName, GObj_DataHandler.GetTableResName("TempScheduleInfo"))
-            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(strDbName, tvwReports.SelectedNode.Name, chkHideIdenticalPermissions.Checked, "", chkIncludeMembership.Checked, chkIncludeSid.Checked)
+            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(strDbName, tvwReports.SelectedNode.Name, chkHideIdenticalPermissions.Checked, GObj_DataHandler.GetTableResName("TempScheduleInfo"), chkIncludeMembership.Checked, chkIncludeSid.Checked)
             If IsUserGroupMode Then SaveAccountsAndSettings(Trim(TxtTaskName.Text), tvwReports.SelectedNode.Name, strDbName, GObj_DataHandler.GetTableResName("TempScheduleInfo"))
         End If
         If _currentStep2 = 1 Or _currentStep2 + intShift >= 4 Or cmdNext.Text = "&Finish" Then
