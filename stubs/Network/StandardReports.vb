@@ -302,8 +302,10 @@ Namespace NTFSSecurityAuditorRPT
                                 Dim name As String = netDir.TrimEnd("\"c).Substring(netDir.TrimEnd("\"c).LastIndexOf("\"c) + 1)
                                 Dim hidden As Boolean = depth > 0 AndAlso hideIdentical AndAlso SameAsParent(sddl)
                                 If files Then
-                                    If Not hidden Then s.Add(propTable, "Host Name", "\\" & host, "Share Name", share, "Folder/File Name", name, "Folder/File Type", "Folder", "Folder/File Path", netDir, "Owner", OwnerOf(sddl))
-                                    If Not hidden Then WriteAces(s, secTable, host, share, name, netDir, sddl, True, True)
+                                    If Not hidden Then
+                                        s.Add(propTable, "Host Name", "\\" & host, "Share Name", share, "Folder/File Name", name, "Folder/File Type", "Folder", "Folder/File Path", netDir, "Owner", OwnerOf(sddl))
+                                        WriteAces(s, secTable, host, share, name, netDir, sddl, True, True)
+                                    End If
                                     For Each f As String In Directory.GetFiles(localDir).OrderBy(Function(x) x)
                                         Dim fNet As String = netDir & "\" & Path.GetFileName(f)
                                         Dim fSddl As String = NetworkHost.GetSddl(fNet)

@@ -289,7 +289,7 @@ Partial Friend Class ArchiveExportForm
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
                 ' The database name depends on the back end: the Access file name or the single
                 ' SQL database name. Hosts are reloaded only when some host has no status.
-                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))) Then
+                If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", BackEndDbName("Enumerator")) Then
                     LoadHostsForReport(tvwReports.SelectedNode.Name)
                 End If
                 LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, BackEndDbName("Enumerator"), _folderCache)

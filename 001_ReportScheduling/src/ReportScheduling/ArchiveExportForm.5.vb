@@ -304,7 +304,7 @@ Namespace ReportScheduling
                                     ' IIf evaluates both arguments, so DbName and SingleSQLDbName
                                     ' are both called whatever the back end is. Only the matching
                                     ' name is passed on.
-                                    Call Me.FilterNewHosts(lMachineList, "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), lListCollection)
+                                    Call Me.FilterNewHosts(lMachineList, "Reports-Enumeration-UserGroups", BackEndDbName("Enumerator"), lListCollection)
                                     ' The selected accounts are cleared only when the profile
                                     ' brings hosts that were not enumerated before.
                                     If lListCollection.Count > 0 Then
@@ -419,7 +419,7 @@ Namespace ReportScheduling
                             ' schedule store before the summary is shown.
                             SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, BackEndDbName("TempScheduleInfo"))
 
-                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), BackEndTablePrefix("TempScheduleInfo"), False, False)
+                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(BackEndDbName("TempScheduleInfo"), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), BackEndTablePrefix("TempScheduleInfo"), False, False)
                             Call CollectReportSelections()
 
                             fraSummary.Visible = True
@@ -462,7 +462,7 @@ Namespace ReportScheduling
 
                             SaveSharedFolders(Me.lvwFolders, tvwReports.SelectedNode.Name, Trim(Me.TxtTaskName.Text), Me._folderCache, BackEndDbName("TempScheduleInfo"))
 
-                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), BackEndTablePrefix("TempScheduleInfo"), False, False)
+                            DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(BackEndDbName("TempScheduleInfo"), tvwReports.SelectedNode.Name, (chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked), BackEndTablePrefix("TempScheduleInfo"), False, False)
                             ' In the 7-step layout, selected accounts are saved too, keyed by task
                             ' name and report.
                             Call SaveSelectedAccounts(Trim(Me.TxtTaskName.Text), tvwReports.SelectedNode.Name, BackEndDbName("TempScheduleInfo"))
