@@ -247,9 +247,10 @@ Public Class SqlServerTests
     End Sub
 
     ' Issue 53: the SQL Server stand-in compares text without its trailing spaces, as SQL Server does; the runner drops its working tables.
-    ''' <summary>On SQL Server, an archive task of List of Shares on DC01 and FS01 run by the schedule runner: each share's Domain/Server cell is its server (whose rows have the one-space domain name), as on the local store.</summary>
+    ''' <summary>On SQL Server, an archive task of List of Shares on DC01 and FS01 run by the schedule runner: each share's Domain/Server cell is its server (whose rows have the one-space domain name), as on the local store;
+    ''' the run reads the names of its working tables (named after its time stamp) without an error, and drops them.</summary>
     <Fact>
-    Public Sub ListOfSharesArchive_OnSqlServer_NamesTheServerAsDomainServer()
+    Public Sub ListOfSharesArchive_OnSqlServer_NamesTheServerAsDomainServer_AndDropsItsWorkingTables()
         UseSqlServer()
         Dim wizard = ConfigArchiveTests.ShowArchiveWizard(ReportScheduling.PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
         ConfigArchiveTests.ChooseSharesReportHosts(wizard, AddressOf ConfigArchiveTests.TickDC01AndFS01, "Report16")
@@ -257,16 +258,6 @@ Public Class SqlServerTests
         wizard.Dispose()
         Assert.Contains("""DC01"",""NETLOGON""", csv)
         Assert.Contains("""FS01"",""Finance""", csv)
-    End Sub
-
-    ''' <summary>On SQL Server, a run of the schedule runner (a built-in archive task): it reads the names of the working tables named after its time stamp without an error, and drops them.</summary>
-    <Fact>
-    Public Sub ScheduledRun_OnSqlServer_DropsItsWorkingTables()
-        UseSqlServer()
-        Dim wizard = ConfigArchiveTests.ShowArchiveWizard(ReportScheduling.PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS, "Shares and Resources")
-        ConfigArchiveTests.ChooseSharesReportHosts(wizard, AddressOf ConfigArchiveTests.TickDC01AndFS01, "Report17")
-        ConfigArchiveTests.SaveAndRunArchive(wizard, "SqlRunArchive")
-        wizard.Dispose()
         Assert.Empty(Tables(mainDb).Where(Function(t) Char.IsDigit(t(0))))
         Assert.DoesNotContain("DBNull", File.ReadAllText(Path.Combine(dataFolder, "NTFSSecurityAuditorErrorLog.Log")))
     End Sub
