@@ -63,7 +63,7 @@ Public Class FennodexProgressControl
         fennodexProgBar.Refresh()
       End If
 
-      If iPerct >= 11 Then
+      If iPerct >= 13 Then
         fennodexProgBar.Rows(0).Cells(12).Style.ForeColor = Drawing.Color.White
       Else
         fennodexProgBar.Rows(0).Cells(12).Style.ForeColor = Drawing.SystemColors.WindowText
