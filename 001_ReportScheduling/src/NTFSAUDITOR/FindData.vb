@@ -183,6 +183,9 @@ Public Class FindData
         For intTempCtr = 0 To UBound(arrString)
             If (arrString(intTempCtr) <> "*") And Not (IsNothing(arrString(intTempCtr))) Then
                 arrOccurences(intTempCtr) = InStr(strSearchInto, arrString(intTempCtr))
+                If intTempCtr > 0 And intTempCtr = UBound(arrString) Then
+                    arrOccurences(intTempCtr) = InStrRev(strSearchInto, CStr(arrString(intTempCtr)))
+                End If
                 If intTempCtr = 0 Then
                     ' The first piece must be a prefix of the text. -1 marks a failed anchor,
                     ' which the final check rejects just as it rejects 0 for "not found".
@@ -289,7 +292,7 @@ Public Class FindData
             Do While intnextrow < mobjDataGrid.ColumnCount And mblnIsProcessFine
 
                 'convert it to lowercase
-                strDGItem = Microsoft.VisualBasic.LCase(mobjDataGrid.Rows(intloopctr).Cells(intnextrow).Value.ToString)
+                strDGItem = Microsoft.VisualBasic.LCase(Convert.ToString(mobjDataGrid.Rows(intloopctr).Cells(intnextrow).Value))
 
                 If GetInputState() <> 0 Then
                     System.Windows.Forms.Application.DoEvents()

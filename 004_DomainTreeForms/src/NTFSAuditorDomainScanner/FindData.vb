@@ -139,7 +139,7 @@ Public Class FindData
                 Dim strLCASE As String
 
                 'technique improves performance and yields control
-                strLCASE = LCase(mobjGrid.Rows(intRowCounts).Cells(intColIndex).Value.ToString())
+                strLCASE = LCase(Convert.ToString(mobjGrid.Rows(intRowCounts).Cells(intColIndex).Value))
 
                 If (GetInputState() <> INPUT_WAIT) Then
                     Application.DoEvents()
@@ -217,6 +217,9 @@ Public Class FindData
 
                 If (Not IsNothing(varCharArray(intIndex))) Then
                     varValueCharArray(intIndex) = InStr(strValue, varCharArray(intIndex))
+                    If (intIndex > 0 And intIndex = UBound(varCharArray)) Then
+                        varValueCharArray(intIndex) = InStrRev(strValue, CStr(varCharArray(intIndex)))
+                    End If
 
                     'Change - Start
                     'Check if "Aaaa*" filter is applied and data does not start with the filter
