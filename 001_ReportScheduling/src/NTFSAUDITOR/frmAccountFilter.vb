@@ -60,8 +60,8 @@ Public Class frmAccountFilter
     End Sub
     ''' <summary>
     ''' The parameter hides the field of the same name, so the loop walks whatever dictionary the
-    ''' caller passes. An exception from any DC ends the loop for the remaining DCs and is only
-    ''' logged.
+    ''' caller passes. An exception from one DC is logged and the loop goes on with the remaining
+    ''' DCs.
     ''' </summary>
     Private Sub CollectAllUserAndGroupAccounts(ByVal m_HashSelectedDC As Dictionary(Of String, String), ByVal bIsWksEnum As Boolean)
         Try
@@ -88,6 +88,7 @@ Public Class frmAccountFilter
             End If
 
             For Each key As String In m_HashSelectedDC.Keys
+              Try
 
                 srvName = String.Empty
                 ' The key comes from Keys, so the lookup always finds a value.
@@ -102,6 +103,9 @@ Public Class frmAccountFilter
 
                 ObjEnum.CollectUsersAndGroups(key, srvName, strDCName, strTargetDC, bIsWksEnum)
 
+              Catch exDC As Exception
+                WriteToLog(Err.Number, Err.Description, MODULE_NAME, "CollectAllUserAndGroupAccounts")
+              End Try
 
             Next
             ObjEnum = Nothing
@@ -263,7 +267,9 @@ Public Class frmAccountFilter
 
                 LoadDCAllAccountsFiltered(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), strFindText)
 
-                LoadAllAccountsListFiltered(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), strFindText)
+                If SelServerNames.Keys.Count > 0 Then
+                    LoadAllAccountsListFiltered(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), strFindText)
+                End If
             Else
 
                 For Each strKey In SelectedDC.Keys
@@ -273,6 +279,7 @@ Public Class frmAccountFilter
                 If strSrvNames.EndsWith(",") Then
                     strSrvNames = strSrvNames.Remove(strSrvNames.Length - 1, 1)
                 End If
+                AccountsGrid.DataSource = Nothing
                 LoadDCAllAccountsListToListView(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
                 For Each strKey In SelServerNames.Keys
@@ -281,7 +288,9 @@ Public Class frmAccountFilter
                 If strSrvFolders.EndsWith(",") Then
                     strSrvFolders = strSrvFolders.Remove(strSrvFolders.Length - 1, 1)
                 End If
-                LoadAllAccountsListToListView(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                If SelServerNames.Keys.Count > 0 Then
+                    LoadAllAccountsListToListView(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                End If
 
             End If
 
@@ -362,21 +371,24 @@ Public Class frmAccountFilter
     End Sub
 
     ''' <summary>
-    ''' Each key is passed as the IN list text on its own. Every call merges with the rows already
-    ''' bound, so the grid keeps its current rows plus each reload.
+    ''' Each key is quoted and passed as the IN list text on its own. The grid is cleared first, and
+    ''' every call merges with the rows already bound, so the grid ends with all reloads together.
     ''' </summary>
     Private Sub tsbClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearButton.Click
         Try
             Dim strKey As String
             SearchKeyTextBox.Clear()
+            AccountsGrid.DataSource = Nothing
 
             For Each strKey In SelectedDC.Keys
-                LoadDCAllAccountsListToListView(AccountsGrid, strKey, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                LoadDCAllAccountsListToListView(AccountsGrid, NTFSAuditorCommon.mGlob.Quotes("\\" & strKey), CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
             Next
 
             For Each strKey In SelServerNames.Keys
-                LoadAllAccountsListToListView(AccountsGrid, strKey, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                LoadAllAccountsListToListView(AccountsGrid, NTFSAuditorCommon.mGlob.Quotes("\\" & strKey), CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
             Next
+
+            SetNoItemCaption()
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "tsbClear.Click")
