@@ -285,10 +285,14 @@ Partial Public Class frmArchiveComparisonwizard
 
     Private Sub OnCompTimeSelectionNodeMouseClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles RightTreeView.NodeMouseClick
         Try
-            ' Any node other than a report node enables add and disables remove.
+            ' A selected time period node enables remove only. Any other node except a report node
+            ' enables add and disables remove.
             If eventArgs.Node.Name = "Comptimeperiodreport" & eventArgs.Node.Text Then
                 Me.HelpButton.Enabled = False
                 Me.CloseButton.Enabled = False
+            ElseIf eventArgs.Node.Name = "CompTimePeriodSelected" & eventArgs.Node.Text Then
+                Me.CloseButton.Enabled = False
+                Me.HelpButton.Enabled = True
             Else
                 Me.HelpButton.Enabled = False
                 Me.CloseButton.Enabled = True
