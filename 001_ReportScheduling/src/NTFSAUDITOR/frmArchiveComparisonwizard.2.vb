@@ -299,6 +299,7 @@ Partial Public Class frmArchiveComparisonwizard
 
                                 End If
 
+                                objvalidation.Dispose()
 
                             Else
                                 ' Only checked rows whose ImageKey matches a missing folder turn
@@ -548,6 +549,7 @@ Partial Public Class frmArchiveComparisonwizard
                         blnDescisionMaker = True
                     Else
                         blnDescisionMaker = False
+                        Exit For
                     End If
 
                 Next
