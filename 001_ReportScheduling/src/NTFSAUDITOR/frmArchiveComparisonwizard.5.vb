@@ -308,8 +308,7 @@ Partial Public Class frmArchiveComparisonwizard
                 DifferencesGrid.Columns.Add("ReportName", "Report Name")
             End If
 
-            ' With no checked reports nothing is added or removed, so the grid keeps whatever rows
-            ' it had.
+            ' With no checked reports nothing is added, and every row is removed.
             If itemlist.Count > 0 Then
                 For Each itmValue In itemlist
                     Dim rowOk() As String = New String() {itmValue}
@@ -346,6 +345,8 @@ Partial Public Class frmArchiveComparisonwizard
                 ' IsServerSelected_ForAllReports finds unfilled cells by comparing with that
                 ' string.
                 FillEmptyCellsWithAdd()
+            Else
+                RemoveUnwnatedReports_GridView(itemlist)
             End If
 
         Catch ex As Exception
