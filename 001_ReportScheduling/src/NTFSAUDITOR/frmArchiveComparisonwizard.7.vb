@@ -459,9 +459,11 @@ Partial Public Class frmArchiveComparisonwizard
                 ExportButton.Enabled = False
                 PrintButton.Enabled = False
 
+            ElseIf e.Node.Name = "RefTimePeriodSelected" & e.Node.Text Then
+                PrintButton.Enabled = False
+                ExportButton.Enabled = True
             Else
-                ' Every node below report level enables PrintButton on a click, time-period nodes
-                ' included.
+                ' Every other node below report level enables PrintButton on a click.
                 ExportButton.Enabled = False
                 PrintButton.Enabled = True
             End If
