@@ -469,6 +469,7 @@ Partial Public Class frmArchiveComparisonwizard
                     validationdlg.ReportListView.Items.Add(item)
                 Next
                 validationdlg.ShowDialog()
+                validationdlg.Dispose()
             End If
         Catch ex As Exception
 

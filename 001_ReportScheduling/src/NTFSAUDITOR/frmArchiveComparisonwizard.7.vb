@@ -86,6 +86,8 @@ Partial Public Class frmArchiveComparisonwizard
 
         Catch ex As Exception
 
+        Finally
+            objvaldialog.Dispose()
         End Try
     End Sub
 

@@ -61,6 +61,8 @@ Partial Public Class frmArchiveComparisonwizard
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "ApplyTimePeriodAccrossDomainsCompared")
+        Finally
+            objvaldgbox.Dispose()
         End Try
     End Sub
 
