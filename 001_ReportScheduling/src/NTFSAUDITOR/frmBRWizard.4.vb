@@ -143,8 +143,9 @@ Partial Public Class frmBRWizard
                         ' after the call, replacing the dictionary just passed in. Keys are
                         ' machine names and values are their domains.
                         DomainMachines = NTFSAuditorCommon.ADConnectionManager.DomainMachines
-                        ' For these reports no servers are collected from a checked domain here.
+                        ' For these reports the checked domain's servers go to the domain-server list.
                         If _reportSelection.ReportKey = "Report2" Or _reportSelection.ReportKey = "Report3" Or _reportSelection.ReportKey = "Report5" Or _reportSelection.ReportKey = "Report6" Or _reportSelection.ReportKey = "Report7" Then
+                            GetAllInDomainServersFormat(Node.Text, GArrServerName, GArrDomainName, GArrDomainServerName, _checkedNodeTotal, _checkedServerCount, domServerUserName, domServerPassword, GArrUserName, GArrPassword)
                         Else
                             For Each server In DomainMachines.Keys
                                 'Increments Servercounter by 1
@@ -332,7 +333,7 @@ Partial Public Class frmBRWizard
 
                 If tvwAccounts.Nodes(GetTreeElementCounter).Checked Then
                     'Redim the accountlist
-                    ReDim Preserve arrAccounts(GetTreeElementCounter + 1)
+                    ReDim Preserve arrAccounts(GetDomainNodeCounter + 1)
                     'treeViewString is stored with Treeview tag
                     treeViewString = tvwAccounts.Nodes(GetTreeElementCounter).Tag
 
@@ -348,7 +349,7 @@ Partial Public Class frmBRWizard
                     'If the treeViewString is empty then
                     'the account is prefixed with ".." else
                     'it is prefixed with the tag.
-                    arrAccounts(GetTreeElementCounter) = IIf(treeViewString = "", ".." & varAccount, treeViewString & varAccount)
+                    arrAccounts(GetDomainNodeCounter) = IIf(treeViewString = "", ".." & varAccount, treeViewString & varAccount)
 
                     '"D" for domain based
                     If VB.Left(treeViewString, "1") = "D" Then
@@ -423,6 +424,8 @@ Partial Public Class frmBRWizard
                 ReportScheduling.DatabaseHelper.LockWindowUpdate(0)
 
                 Me.Close()
+            Else
+                ReportScheduling.DatabaseHelper.LockWindowUpdate(0)
             End If
         Else
             _reportSelection.DomainCounter = (_checkedServerCount)
