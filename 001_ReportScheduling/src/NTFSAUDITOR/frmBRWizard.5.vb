@@ -355,7 +355,7 @@ Partial Public Class frmBRWizard
         ' The selection moves to the following node, or to the previous one when the removed node
         ' is last.
         If tvwAccounts.Nodes.Item(strNodeKey).NextNode Is Nothing Then
-            strNextNodeKey = tvwAccounts.Nodes.Item(strNodeKey).PrevNode.Name
+            If Not tvwAccounts.Nodes.Item(strNodeKey).PrevNode Is Nothing Then strNextNodeKey = tvwAccounts.Nodes.Item(strNodeKey).PrevNode.Name
         Else
             strNextNodeKey = tvwAccounts.Nodes.Item(strNodeKey).NextNode.Name
         End If
@@ -368,7 +368,11 @@ Partial Public Class frmBRWizard
         tvwAccounts.Nodes.RemoveByKey((strNodeKey))
         tvwAccounts.SelectedNode = tvwAccounts.Nodes.Item(strNextNodeKey)
 
-        UpdateRemoveEnabled(tvwAccounts, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwAccounts.SelectedNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+        If tvwAccounts.SelectedNode Is Nothing Then
+            cmdRemove.Enabled = False
+        Else
+            UpdateRemoveEnabled(tvwAccounts, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwAccounts.SelectedNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+        End If
 
         ' The removed node raises no AfterCheck, so the counter is rebuilt from the remaining
         ' nodes.
