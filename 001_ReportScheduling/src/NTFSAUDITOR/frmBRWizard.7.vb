@@ -181,7 +181,7 @@ Partial Public Class frmBRWizard
                     Dim varCompList As New Object()
 
                     DomainTreeForms.DomainScanFunctions.GetComputerListForScanProfile(ProfileCombo.SelectedItem.ToString, varNames(domainIndex), varDomObj, varCompList, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
-                    For compIndex As Integer = 0 To varDomObj - 1
+                    For compIndex As Integer = 0 To varCompList - 1
 
                         iServerCounter = iServerCounter + 1
                         ReDim Preserve varServer(iServerCounter)
@@ -348,12 +348,11 @@ Partial Public Class frmBRWizard
                 End If
                 If Not objComputerNode Is Nothing Then
                     Do While True
-                        ' Each node walked must have a child, because ImageKey is read before any
-                        ' Nothing check. A node without children ends in ErrHandler and the
-                        ' function returns False.
+                        ' A node without children has nothing to walk, and its children are
+                        ' skipped.
                         objDomainNode = objComputerNode.FirstNode
                         ' Children of nodes whose image key is "torch" are not walked.
-                        If objDomainNode.ImageKey <> "torch" Then
+                        If Not objDomainNode Is Nothing AndAlso objDomainNode.ImageKey <> "torch" Then
                             While Not objDomainNode Is Nothing
 
                                 blnIsChecked = False
