@@ -528,6 +528,8 @@ Partial Public Class frmBRWizardForPermission
         If _currentStep >= 2 Then
             If MsgBox("Are you sure you want to close the Built-in Reports Wizard?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "NTFS Security Auditor") = MsgBoxResult.Yes Then
                 Close()
+            Else
+                Exit Sub
             End If
         Else
             Close()
