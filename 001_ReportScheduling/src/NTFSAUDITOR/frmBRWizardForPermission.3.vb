@@ -86,6 +86,8 @@ ErrorHandler:
     Public Sub ToggleFrames()
         Dim reportNumber, answer As Short
         Dim dbPath As String
+        Dim finishStarted As Boolean = False
+        Dim foldersWereVisible, accountsWereVisible As Boolean
         dbPath = ""
         Try
             UpdateStepBanner()
@@ -118,6 +120,9 @@ ErrorHandler:
                 ' Repainting is suspended while the panels are hidden. Passing 0 below releases
                 ' the lock, so the two calls must stay paired.
                 DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32())
+                finishStarted = True
+                foldersWereVisible = frFolders.Visible
+                accountsWereVisible = frSelectAccounts.Visible
                 cmdOK.Enabled = False
                 cmdClose.Enabled = False
                 cmdCancel.Enabled = False
@@ -278,9 +283,19 @@ ErrorHandler:
                 cmdCancel.Text = "&Finish"
             End If
         Catch ex As Exception
-            ' Any failure, including a report key that is not numeric, is logged, and the panels
-            ' are left as they were at that point.
+            ' Any failure, including a report key that is not numeric, is logged. A failure during
+            ' the finish pass restores the buttons and panels and tells the user; otherwise the
+            ' panels are left as they were at that point.
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizardForPermission", "ToggleFrames")
+            If finishStarted Then
+                DatabaseHelper.LockWindowUpdate(0)
+                frFolders.Visible = foldersWereVisible
+                frSelectAccounts.Visible = accountsWereVisible
+                cmdOK.Enabled = True
+                cmdClose.Enabled = True
+                cmdCancel.Enabled = True
+                MsgBox("The report settings could not be saved." & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+            End If
         End Try
     End Sub
 
