@@ -38,9 +38,11 @@ Partial Public Class frmBRWizardForPermission
             UpdateStepBanner()
 
             ' ReportKey is expected to be "Report" followed by a number, e.g. "Report225" gives
-            ' 225. An empty or non-numeric key makes CShort throw here, before the ReportKey <> ""
-            ' check further down. The Catch then logs the error and the wizard does not change.
-            intAccessRightOption = CShort(VB.Replace(_selectedReport.ReportKey, "Report", ""))
+            ' 225. An empty key leaves the value at 0. A non-numeric key makes CShort throw here,
+            ' and the Catch then logs the error and the wizard does not change.
+            If _selectedReport.ReportKey <> "" Then
+                intAccessRightOption = CShort(VB.Replace(_selectedReport.ReportKey, "Report", ""))
+            End If
 
             ' Only report numbers 201 to 299 have steps in this wizard. Above 220 the report also
             ' asks for accounts from the "dc" tree; 201 to 220 go straight from shares to folders.
@@ -71,6 +73,8 @@ Partial Public Class frmBRWizardForPermission
                 Me.cmdClose.Enabled = False
                 Me.cmdCancel.Enabled = False
 
+                Dim blnFoldersVisible As Boolean = Me.frFolders.Visible
+                Dim blnAccountsVisible As Boolean = Me.frSelectAccounts.Visible
                 Me.frFolders.Visible = False
                 Me.frSelectAccounts.Visible = False
 
@@ -107,6 +111,10 @@ Partial Public Class frmBRWizardForPermission
                     AcceptSharedFolderSelection(_selectedReport.ReportKey, Me.lvwFolders)
                 End If
 
+                If Not Me.IsDisposed Then
+                    Me.frFolders.Visible = blnFoldersVisible
+                    Me.frSelectAccounts.Visible = blnAccountsVisible
+                End If
                 Me.cmdOK.Enabled = True
                 Me.cmdClose.Enabled = True
                 _finishPending = False
@@ -178,7 +186,7 @@ Partial Public Class frmBRWizardForPermission
                         ' Finish is enabled only once at least one server is chosen in the tree
                         ' this report type uses.
                         Me.cmdCancel.Enabled = (Me.tvwSelected.Nodes("dc").GetNodeCount(False) > 0)
-                        Me.frSelectAccounts.Visible = True
+                        Me.frUserListServerSelection.Visible = True
                         Me.frShareListServerSelection.Visible = False
                     Else
                         Me.cmdCancel.Enabled = (Me.tvwSelected.Nodes("shares").GetNodeCount(False) > 0)
