@@ -170,9 +170,9 @@ Partial Public Class frmBRWizard
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         Select Case KeyCode
             Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                ' Arrow, Home and End keys set _isDirty, so the next NodeMouseClick is skipped
-                ' once (see the check in the click handler). Any other key clears the flag.
-                _isDirty = True
+                ' Navigational keys do not raise NodeMouseClick, so the flag is cleared for every
+                ' key.
+                _isDirty = False
             Case Else
                 _isDirty = False
         End Select

@@ -218,10 +218,10 @@ Partial Public Class frmBRWizardForPermission
     Private Sub OnSharedFolderTreeKeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tvwSharedFolderListServers.KeyDown
         Dim KeyCode As Short = e.KeyCode
         Dim Shift As Short = e.KeyData \ &H10000 'Loading shift state
-        'Check for Navigational keys and set value to not fire the event for Navigation
+        'Navigational keys do not raise NodeMouseClick, so the flag is cleared for every key
         Select Case KeyCode
             Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                _isDirty = True
+                _isDirty = False
             Case Else
                 _isDirty = False
         End Select
@@ -234,8 +234,7 @@ Partial Public Class frmBRWizardForPermission
         ' so KeyChar can be compared against them directly.
         If KeyAscii = System.Windows.Forms.Keys.Enter Or KeyAscii = System.Windows.Forms.Keys.Space Then
             KeyAscii = 0
-            ' The flag is cleared before the handler is called, or a preceding arrow key would
-            ' make it return early.
+            ' The flag is cleared before the handler is called, so it does not return early.
             _isDirty = False  'Allow the click event as SpaceBar or Enter fires from NodeMouseClick procedure
             OnSharedFolderNodeClick(tvwSharedFolderListServers, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwSharedFolderListServers.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))
         End If
@@ -251,8 +250,8 @@ Partial Public Class frmBRWizardForPermission
         Dim nodX As System.Windows.Forms.TreeNode = e.Node
 
         On Error Resume Next
-        ' A navigation key in the KeyDown handler sets this flag, so the next call here does
-        ' nothing once and clears it. Enter and Space clear it before calling this handler
+        ' When this flag is set, the next call here does nothing once and clears it.
+        ' Enter and Space clear it before calling this handler
         ' themselves, so that call always goes through.
         If _isDirty = True Then 'If Click event fires from the KeyDown or KeyPress then exit
             _isDirty = False

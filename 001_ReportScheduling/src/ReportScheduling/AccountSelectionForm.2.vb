@@ -239,7 +239,7 @@ ErrHandler:
         End If
     End Sub
     ''' <summary>
-    ''' Navigation keys set the flag, so the next node click only clears it and toggles nothing.
+    ''' Navigation keys do not raise NodeMouseClick, so the flag is cleared for every key.
     ''' Enter and Space clear it before toggling.
     ''' </summary>
     Private Sub OnDomainServersKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwDomServers.KeyDown
@@ -247,7 +247,7 @@ ErrHandler:
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         Select Case KeyCode
             Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                _navigatingWithKeys = True
+                _navigatingWithKeys = False
             Case Else
                 _navigatingWithKeys = False
         End Select
@@ -340,7 +340,7 @@ ErrHandler:
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         Select Case KeyCode
             Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                _navigatingWithKeys = True
+                _navigatingWithKeys = False
             Case Else
                 _navigatingWithKeys = False
         End Select
