@@ -143,7 +143,7 @@ Partial Public Class frmBRWizardForPermission
             If (ServerComboBox.Items.Count > 0) Then
                 ' The "--Select a Profile--" entry and a blank entry both count as no selection.
                 ' And evaluates both comparisons.
-                If ServerComboBox.SelectedItem.ToString() <> "--Select a Profile--" And ServerComboBox.SelectedItem.ToString() <> "" Then
+                If ServerComboBox.SelectedItem IsNot Nothing AndAlso (ServerComboBox.SelectedItem.ToString() <> "--Select a Profile--" And ServerComboBox.SelectedItem.ToString() <> "") Then
                     cmdCancel.Enabled = True
                 Else
                     cmdCancel.Enabled = False
@@ -243,6 +243,7 @@ Partial Public Class frmBRWizardForPermission
             ' Cuts the trailing comma, so "'User'," becomes "'User'".
             szTokens = Microsoft.VisualBasic.Left$(szTokens, Len(szTokens) - 1)
         End If
+        strFilter = szTokens
 
         UpdateSelectedAccountButtons()
     End Sub
@@ -404,6 +405,7 @@ Partial Public Class frmBRWizardForPermission
         Try
             DatabaseHelper.CreateAccountProfile(ReportComboBox)
         Catch ex As Exception
+            mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizardForPermission", "cmdCreateAccountProf_Click")
         End Try
     End Sub
 
