@@ -51,7 +51,7 @@ Partial Public Class frmBRWizardForPermission
 
                         ' When the first child carries the "torch" image, that node's children are
                         ' not examined.
-                        If Not objCurChildNode.ImageKey = "torch" Then
+                        If objCurChildNode Is Nothing OrElse Not objCurChildNode.ImageKey = "torch" Then
                             Do While (objCurChildNode IsNot Nothing)
                                 isChecked = False
                                 ' With checkboxes shown, the Checked property decides; otherwise a
@@ -202,6 +202,7 @@ ErrHandler:
             If result = System.Windows.Forms.DialogResult.OK Then
                 CollectSelectedUsers(frmUserDomainLoad.tvwUserListServers, False, False)
             End If
+            frmUserDomainLoad.Dispose()
             frmUserDomainLoad = Nothing
             UpdateSelectedAccountButtons()
 

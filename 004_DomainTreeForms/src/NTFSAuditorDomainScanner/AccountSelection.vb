@@ -1017,6 +1017,7 @@ ErrHandler:
             If dlgreturm = DialogResult.OK Then
                 CollectSelectedUsers(objfrmAccLoadDlg.tvwUserListServers, False, False)
             End If
+            objfrmAccLoadDlg.Dispose()
             objfrmAccLoadDlg = Nothing
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "cmdBrowse_Click_Click")
