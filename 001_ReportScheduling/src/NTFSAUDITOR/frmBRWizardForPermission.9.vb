@@ -439,7 +439,7 @@ Partial Public Class frmBRWizardForPermission
                     strUserName = nodTree.Tag
 
                     ''Getting the username
-                    strFoldername = strUserName.Replace("*$^&@", "").Trim()
+                    strFoldername = If(strUserName, String.Empty).Replace("*$^&@", "").Trim()
                     If blnIsCanelled = False Then
 
                         If Not String.IsNullOrEmpty(strUserName) Then
@@ -489,7 +489,7 @@ Partial Public Class frmBRWizardForPermission
                 strUserName = PresentNode.Tag
             End If
             ''Getting the username
-            strFoldername = strUserName.Replace("*$^&@", "").Trim()
+            strFoldername = If(strUserName, String.Empty).Replace("*$^&@", "").Trim()
             ''Adding selected sharefolders to listview
             If blnIsCancelled = False Then
                 If Not String.IsNullOrEmpty(strUserName) Then
@@ -511,7 +511,7 @@ Partial Public Class frmBRWizardForPermission
                         If aObjSharedNode.ImageKey = "checked1" _
                                         And Not (aObjSharedNode.Tag = "server" Or aObjSharedNode.Tag = "scanserver") Then
                             strUserName = aObjSharedNode.Tag
-                            strFoldername = strUserName.Replace("*$^&@", "").Trim()
+                            strFoldername = If(strUserName, String.Empty).Replace("*$^&@", "").Trim()
                             If blnIsCancelled = False Then
                                 ''Adding selected folders to listview
                                 If Not String.IsNullOrEmpty(strUserName) Then
