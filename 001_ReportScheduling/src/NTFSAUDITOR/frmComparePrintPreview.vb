@@ -101,7 +101,7 @@ Public Class frmComparePrintPreview
                     For stritem = 0 To dgComparedresult.Columns.Count - 1
                         ' Cell values are HTML-encoded so text such as "<" or "&" in a path shows
                         ' literally instead of breaking the table.
-                        sbHtml.Append("<TD style=border-right:1Px Solid style=border-bottom:1Px Solid>" & System.Net.WebUtility.HtmlEncode(dgComparedresult.Rows(counter).Cells(stritem).Value.ToString()) & "</td>")
+                        sbHtml.Append("<TD style=border-right:1Px Solid style=border-bottom:1Px Solid>" & System.Net.WebUtility.HtmlEncode(Convert.ToString(dgComparedresult.Rows(counter).Cells(stritem).Value)) & "</td>")
                     Next
 
                     sbHtml.Append("</tr>")
@@ -121,9 +121,11 @@ Public Class frmComparePrintPreview
             ' ShowDialog blocks until the form closes, so the document must be loaded before this
             ' call.
             Me.ShowDialog()
-
+            Return True
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Return False
         End Try
 
     End Function

@@ -914,7 +914,7 @@ Public Class frmComparison
                 For i = 0 To Me.ResultsGrid.Rows.Count - 1
                     PrintLine(objfile, "<tr height=1>")
                     For j = 0 To Me.ResultsGrid.Columns.Count - 1
-                        PrintLine(objfile, "<td>" & System.Net.WebUtility.HtmlEncode(Me.ResultsGrid.Rows(i).Cells(j).Value.ToString) & "</td>")
+                        PrintLine(objfile, "<td>" & System.Net.WebUtility.HtmlEncode(Convert.ToString(Me.ResultsGrid.Rows(i).Cells(j).Value)) & "</td>")
                     Next
                     PrintLine(objfile, "</tr>")
                 Next
