@@ -128,11 +128,12 @@ Public Class frmComparison
 
             End Select
             objProcessingDlg.SetTitle("Closing...")
-            objProcessingDlg.CloseDialog()
 
         Catch ex As Exception
 
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "Prepare")
+        Finally
+            objProcessingDlg.CloseDialog()
         End Try
     End Sub
 
@@ -644,6 +645,8 @@ Public Class frmComparison
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetPrimayKeyList")
         Finally
+            NTFSAuditorCommon.mGlob.CloseRecordset(oRs, True)
+            NTFSAuditorCommon.mGlob.CloseConnection(oCon)
             If Not oCon Is Nothing Then oCon = Nothing
             If Not oRs Is Nothing Then oRs = Nothing
         End Try
@@ -931,7 +934,10 @@ Public Class frmComparison
             End If
 
         Catch ex As Exception
-
+            FileClose(objfile)
+            If isinteractiveexport Then
+                MessageBox.Show("Report export failed: " + ex.Message, "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
         End Try
     End Function
 #End Region
@@ -1121,6 +1127,7 @@ Public Class frmComparison
     Public Sub ExportWithStatus()
         Dim rowcount As Integer = 0
         Dim comparedtable As DataTable
+        Cancelled = False
 
         ' ExportInHTML_Allrecords builds its file name from this field rather than from its path
         ' argument, so the field must be set before any report is exported.
@@ -1247,7 +1254,8 @@ Public Class frmComparison
 
 #Region "ExportInHTML_Allrecords"
     ''' <summary>
-    ''' Always writes to exportFolderPath\&lt;report&gt;.Html and ignores Userexportpath. Opening in
+    ''' Always writes into exportFolderPath as &lt;report&gt;.Html, or as &lt;report&gt;_&lt;archive folder&gt;.Html
+    ''' when there are several compared archives, and ignores Userexportpath. Opening in
     ''' Output mode replaces any existing file of that name.
     ''' </summary>
     Public Function ExportInHTML_Allrecords(ByVal SelectedReport As String, ByVal RefArchive As String, ByVal CompArchive As String, ByVal Userexportpath As String, ByVal isinteractiveexport As Boolean, ByVal resultable As DataTable) As Boolean
@@ -1262,7 +1270,11 @@ Public Class frmComparison
             objfile = FreeFile()
 
 
-            HtmlFile = exportFolderPath + "\" + SelectedReport & ".Html"
+            HtmlFile = exportFolderPath + "\" + SelectedReport
+            If CompareParmater.CompareArchive.Count > 1 Then
+                HtmlFile = HtmlFile + "_" + System.IO.Path.GetFileName(CompArchive)
+            End If
+            HtmlFile = HtmlFile & ".Html"
 
             FileOpen(objfile, HtmlFile, OpenMode.Output)
 
@@ -1316,7 +1328,7 @@ Public Class frmComparison
             End If
 
         Catch ex As Exception
-
+            FileClose(objfile)
         End Try
     End Function
 #End Region
