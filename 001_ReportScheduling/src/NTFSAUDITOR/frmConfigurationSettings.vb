@@ -1151,14 +1151,14 @@ Partial Public Class frmConfigurationSettings
                 strViewName = "SQL"
             End If
             ' This writes the same settings file as ValidateSQLSettings, but without testing the
-            ' connection. Server and user name are written only under SQL Server authentication;
-            ' otherwise they are written as empty strings.
-            If SqlAuthRadio.Checked = True Then
+            ' connection. The server name is written under either authentication and the user name
+            ' only under SQL Server authentication; otherwise they are written as empty strings.
+            If SqlAuthRadio.Checked = True OrElse WindowsAuthRadio.Checked Then
+                strSQLServerName = SqlServerNameTextBox.Text.Trim()
                 If WindowsAuthRadio.Checked Then
                     blnIsWindows = True
                 Else
                     blnIsWindows = False
-                    strSQLServerName = SqlServerNameTextBox.Text.Trim()
                     strSQLUserName = SqlUserComboBox.Text.Trim()
                 End If
             End If

@@ -1264,12 +1264,12 @@ Public Class frmConfigurationSettings_org
                 DBType = "SQL"
             End If
 
-            If SqlAuthRadioButton.Checked Then
+            If SqlAuthRadioButton.Checked OrElse WindowsAuthRadioButton.Checked Then
+                SQLServerName = SqlServerNameTextBox.Text.Trim
                 If WindowsAuthRadioButton.Checked Then
                     IsWindowsAuth = True  'Windows Authentication Selected
                 Else
                     IsWindowsAuth = False 'SQL Authentication Selected
-                    SQLServerName = SqlServerNameTextBox.Text.Trim
                     SQLUserName = SqlUserNameComboBox.Text.Trim
                 End If
             End If

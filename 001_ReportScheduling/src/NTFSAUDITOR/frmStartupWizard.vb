@@ -976,12 +976,12 @@ Public Class frmStartupWizard
             Else
                 strDatabaseType = "SQL"
             End If
-            If SqlAuthRadioButton.Checked Then
+            If SqlAuthRadioButton.Checked OrElse WindowsAuthRadioButton.Checked Then
+                strSqlserverName = Me.SqlServerNameTextBox.Text.Trim()
                 If WindowsAuthRadioButton.Checked Then
                     bIsNTAuth = True
                 Else
                     bIsNTAuth = False
-                    strSqlserverName = Me.SqlServerNameTextBox.Text.Trim()
                     strUserName = Me.SqlUserNameComboBox.Text.Trim()
                 End If
             End If
