@@ -63,12 +63,12 @@ Namespace NTFSAUDITOR
                 For Each trvNode In trvItems.Nodes
                     If String.Equals(trvNode.Text, ItemToSelect, StringComparison.InvariantCultureIgnoreCase) Then
                         strNodeTag = CStr(trvNode.Tag)
-                        ' A text match ends the top-level scan even when its Tag lacks the
-                        ' expected prefix, so no other node with the same text is tried.
+                        ' A text match ends the top-level scan only when its Tag has the
+                        ' expected prefix, so other nodes with the same text are still tried.
                         If strNodeTag.StartsWith(itemTag) Then
                             trvNode.Checked = True
+                            Exit For
                         End If
-                        Exit For
                     End If
                     'Check the Sub Nodes
                     SelectSubNodePermissions(trvNode, ItemToSelect, itemTag)
@@ -278,7 +278,7 @@ L0:
                 vAdoRs = Nothing
             ElseIf ADConnectionManager.BackEndDatabase = 1 Then
                 DatabaseHelper.CloseRecordsetEx(vAdoRs)
-                DatabaseHelper.CloseDBConnectionEx(objConnection)
+                DatabaseHelper.CloseDBConnectionEx(vAdoCn)
                 objCommand = Nothing
             End If
         End Sub
