@@ -222,6 +222,16 @@ Partial Public Class frmPowerSearchWizard
         Catch ex As Exception
             ' Errors are only logged. The caller cannot tell a failure from an empty result.
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "LoadSelectedProfileForObjectEnum")
+            If bret = True Then
+                If ADConnectionManager.BackEndDatabase = 0 Then
+                    If Not lobjdhrs Is Nothing Then Call NTFSAuditorCommon.mGlob.CloseRecordset(lobjdhrs, True)
+                    Call NTFSAuditorCommon.mGlob.CloseConnection(lobjdhconn)
+                Else
+                    If Not lobjdhrs Is Nothing Then Call DatabaseHelper.CloseRecordsetEx(lobjdhrs)
+                    Call DatabaseHelper.CloseDBConnectionEx(lobjdhconn)
+                End If
+            End If
+            System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default
         End Try
     End Sub
 
@@ -351,6 +361,13 @@ Partial Public Class frmPowerSearchWizard
             End If
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "IsValidSearchReport")
+            If dummyCon = True Then
+                If ADConnectionManager.BackEndDatabase = 0 Then
+                    Call NTFSAuditorCommon.mGlob.CloseConnection(robjCon)
+                Else
+                    Call DatabaseHelper.CloseDBConnectionEx(robjCon)
+                End If
+            End If
         End Try
         Return retValue
     End Function
