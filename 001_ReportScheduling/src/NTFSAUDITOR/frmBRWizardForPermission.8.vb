@@ -308,9 +308,9 @@ ErrHandler:
 #Region "SCANNING DOMAIN ACCOUNTS IN THREAD"
 
     Public Sub AddDCAllAccountsListToListView(ByRef strServerName As String, ByRef strDBName As String)
-        ' Errors do not stop this method; execution continues with the next statement, so a
-        ' failing row still reaches MoveNext and the close call at the end still runs.
-        On Error Resume Next
+        ' Errors are logged and do not stop this method; execution continues with the next
+        ' statement, so a failing row still reaches MoveNext and the close call at the end still runs.
+        On Error GoTo ErrHandler
         Dim strSQL As String = String.Empty
         Dim FD As Object = Nothing
         Dim RS As Object = Nothing
@@ -379,7 +379,10 @@ ErrHandler:
             End If
 
         End If
-
+        Exit Sub
+ErrHandler:
+        WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizardForPermission", "AddDCAllAccountsListToListView")
+        Resume Next
     End Sub
     Private Sub AddAccountRow(ByRef lv As ListView, ByVal acc As String, ByVal acctype As String, ByVal Mu As String)
         Dim itm As ListViewItem = lv.Items.Add(acc, acc, "")
@@ -402,11 +405,11 @@ ErrHandler:
     ''' <summary>
     ''' Same flow as AddDCAllAccountsListToListView, reading tblAllAccounts or
     ''' EnumerationtblAllAccounts. Cancel is checked per row, names already listed are skipped, new
-    ''' rows are selected, and errors continue to the next statement.
+    ''' rows are selected, and errors are logged and continue to the next statement.
     ''' </summary>
     Public Sub AddAllWksAccountsListToListView(ByRef ServerName As String, ByRef strDBName As String)
 
-        On Error Resume Next
+        On Error GoTo ErrHandler
 
         Dim strSQL As String = String.Empty
         Dim FD As Object = Nothing
@@ -461,7 +464,10 @@ ErrHandler:
             End If
 
         End If
-
+        Exit Sub
+ErrHandler:
+        WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizardForPermission", "AddAllWksAccountsListToListView")
+        Resume Next
     End Sub
 #End Region
 

@@ -258,12 +258,11 @@ Partial Public Class frmPowerSearchWizard
     End Sub
 
     ''' <summary>
-    ''' Adds the local accounts that the earlier scan stored for one workstation. On Error Resume
-    ''' Next means failures are neither logged nor raised, and execution goes on at the next
-    ''' statement.
+    ''' Adds the local accounts that the earlier scan stored for one workstation. A failure is
+    ''' logged, and execution goes on at the next statement.
     ''' </summary>
     Public Sub AddAllWksAccountsListToListView(ByRef ServerName As String, ByRef strDBName As String)
-        On Error Resume Next
+        On Error GoTo ErrHandler
         Dim obj_Connection
         Dim obj_RecordSet
         Dim strSQL As String = String.Empty
@@ -328,14 +327,17 @@ Partial Public Class frmPowerSearchWizard
             End While
             DatabaseHelper.CloseDBConnectionEx(obj_Connection)
         End If
-
+        Exit Sub
+ErrHandler:
+        NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "AddAllWksAccountsListToListView")
+        Resume Next
     End Sub
 
     ''' <summary>
     ''' Same flow as the workstation loader, but it reads the domain-controller account table.
     ''' </summary>
     Public Sub AddDCAllAccountsListToListView(ByRef strServerName As String, ByRef strDBName As String)
-        On Error Resume Next
+        On Error GoTo ErrHandler
         Dim obj_Connection
         Dim obj_RecordSet
         Dim strSQL As String = String.Empty
@@ -396,7 +398,10 @@ Partial Public Class frmPowerSearchWizard
             End While
             DatabaseHelper.CloseDBConnectionEx(obj_Connection)
         End If
-
+        Exit Sub
+ErrHandler:
+        NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "AddDCAllAccountsListToListView")
+        Resume Next
     End Sub
 
     ''' <summary>

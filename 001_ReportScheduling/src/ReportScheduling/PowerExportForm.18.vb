@@ -33,11 +33,11 @@ Partial Friend Class PowerExportForm
     ''' <summary>
     ''' Loads the accounts stored for one server into lvwSelectedAccounts. ServerName is stored with
     ''' a leading "\\", so strServerName must be the bare name: "SRV1" matches "\\SRV1". Errors are
-    ''' passed over, so a failure can leave the list partly filled.
+    ''' logged and passed over, so a failure can leave the list partly filled.
     ''' </summary>
     Public Sub AddDCAllAccountsListToListView(ByRef strServerName As String, ByRef strDBName As String)
         '''''This procedure reads account details from tblDCAllAccounts table
-        On Error Resume Next
+        On Error GoTo ErrHandler
         Dim strSQL As String = String.Empty
         Dim objConn As Object = Nothing
         Dim objRS As Object = Nothing
@@ -78,6 +78,10 @@ Partial Friend Class PowerExportForm
                 DatabaseHelper.CloseDBConnectionEx(objConn)
             End If
         End If
+        Exit Sub
+ErrHandler:
+        NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "frmPowerExport", "AddDCAllAccountsListToListView")
+        Resume Next
     End Sub
     ''' <summary>
     ''' Items.Add takes (key, text, imageKey), so the account name is both the key and the visible
@@ -103,7 +107,7 @@ Partial Friend Class PowerExportForm
     ''' </summary>
     Public Sub AddAllWksAccountsListToListView(ByRef ServerName As String, ByRef strDBName As String)
         '''''This procedure reads account details from tblAllAccounts table for input servers
-        On Error Resume Next
+        On Error GoTo ErrHandler
         Dim strSQL As String = String.Empty
         Dim objConn As Object = Nothing
         Dim objRS As Object = Nothing
@@ -140,6 +144,10 @@ Partial Friend Class PowerExportForm
                 DatabaseHelper.CloseDBConnectionEx(objConn)
             End If
         End If
+        Exit Sub
+ErrHandler:
+        NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "frmPowerExport", "AddAllWksAccountsListToListView")
+        Resume Next
     End Sub
     ''' <summary>
     ''' Depth-first search that stops at the first checked node at any level. An empty tree returns
