@@ -104,6 +104,7 @@ Partial Public Class frmPowerSearchWizard
             If ret = DialogResult.OK Then
                 CollectSelectedUsers(frmAccount.tvwUserListServers, False, False)
             End If
+            frmAccount.Dispose()
             frmAccount = Nothing
             ' Runs whether the dialog was accepted or cancelled.
             OnSearchReset()
@@ -193,7 +194,7 @@ Partial Public Class frmPowerSearchWizard
 
                 ' Recursion handles this node a second time as PresentNode and then walks its
                 ' subtree.
-                SearchSharesSubNodes(PresentNode, blnIsCanelled, blnCollect)
+                SearchSharesSubNodes34(PresentNode, blnIsCanelled, blnCollect)
             Next
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "CollectSelectedShares")
@@ -284,7 +285,7 @@ Partial Public Class frmPowerSearchWizard
                         End If
 
                     End If
-                    SearchSharesSubNodes(subNode, blnIsCancelled, blnCollect)
+                    SearchSharesSubNodes34(subNode, blnIsCancelled, blnCollect)
                 Next
             End If
         Catch ex As Exception
