@@ -282,6 +282,7 @@ Partial Public Class frmPowerSearchWizard
                         strServerName = strServerName & Quotes("\\" & strHostName) & ","
                         objRs.MoveNext()
                     End While
+                    bRecordsetOpen = False
 
                     If ADConnectionManager.BackEndDatabase = 0 Then
                         CloseRecordset(objRs, True)
@@ -289,6 +290,7 @@ Partial Public Class frmPowerSearchWizard
                         NTFSAuditorCommon.mGlob.CloseRecordsetEx(objRs)
                     End If
                 End If
+                bConnOpen = False
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     CloseConnection(cn)
                 Else
@@ -304,6 +306,21 @@ Partial Public Class frmPowerSearchWizard
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "PrepareSelectedServersListForShareEnum")
+            strServerName = String.Empty
+            If bRecordsetOpen Then
+                If ADConnectionManager.BackEndDatabase = 0 Then
+                    CloseRecordset(objRs, True)
+                Else
+                    DatabaseHelper.CloseRecordsetEx(objRs)
+                End If
+            End If
+            If bConnOpen Then
+                If ADConnectionManager.BackEndDatabase = 0 Then
+                    CloseConnection(cn)
+                Else
+                    DatabaseHelper.CloseDBConnectionEx(cn)
+                End If
+            End If
         End Try
         PrepareSelectedServersList = strServerName
     End Function
