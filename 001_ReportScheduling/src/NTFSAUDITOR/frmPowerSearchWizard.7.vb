@@ -86,6 +86,20 @@ Partial Public Class frmPowerSearchWizard
         Catch ex As Exception
             ' Errors are only logged. The caller gets no sign that the save failed.
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "SaveReportDetails")
+            If objRecordSet IsNot Nothing Then
+                If BackEndDatabase = 0 Then
+                    Call CloseRecordset(objRecordSet, True)
+                Else
+                    Call CloseRecordsetEx(objRecordSet)
+                End If
+            End If
+            If objConnection IsNot Nothing Then
+                If BackEndDatabase = 0 Then
+                    Call CloseConnection(objConnection)
+                Else
+                    Call CloseDBConnectionEx(objConnection)
+                End If
+            End If
         End Try
     End Sub
 
@@ -249,7 +263,7 @@ L1:
 
         Dim blnDBOpen As Boolean = False
         ' The Short counter limits the loop to 32,767 list items. A larger list overflows the
-        ' counter, and this routine has no handler to catch the exception.
+        ' counter, and the exception is logged by the handler around the loop.
         Dim intCount As Short
         Dim objConnection As Object = Nothing
         Dim objRecordSet As Object = Nothing
@@ -273,6 +287,7 @@ L1:
                 blnRecordSetOpen = mGlob.OpenRecordsetEx(objConnection, objRecordSet, "Select * from [PowerSearchtblAccountsList] where 1=2")
             End If
             If blnRecordSetOpen = True Then
+                Try
                 For intCount = 0 To objListView.Items.Count() - 1
                     objRecordSet.AddNew()
                     ' A blank task name leaves the TaskName column at its default for every row.
@@ -287,6 +302,9 @@ L1:
                     objRecordSet("ReportID").Value = strReportID
                     objRecordSet.Update()
                 Next intCount
+                Catch ex As Exception
+                    Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "SaveAccountsListForSearch")
+                End Try
                 If BackEndDatabase = 0 Then
                     Call CloseRecordset(objRecordSet, True) ':Close the recordset
                 Else
@@ -376,6 +394,7 @@ L1:
                     ' The server name comes from the Tag of the item's second column. If that read
                     ' fails, the name stays empty because of the reset above.
                     strMachineName = objListView.Items(intCount).SubItems(1).Tag
+                    Err.Clear()
 
                     If Not String.IsNullOrEmpty(strMachineName) Then
                         ' A leading UNC prefix is removed, so "\\FS01" is saved as "FS01". Only
@@ -389,6 +408,9 @@ L1:
                     objRecordSet("Account Name").Value = objListView.Items(intCount).Text
                     objRecordSet("ReportID").Value = strReportID
                     objRecordSet.Update()
+                    If Err.Number <> 0 Then
+                        Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "SaveAccountsListForScanProfileSQLSearch")
+                    End If
                 Next intCount
                 Call CloseRecordsetEx(objRecordSet) ':Close the recordset
             End If
