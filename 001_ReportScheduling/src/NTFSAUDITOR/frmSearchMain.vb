@@ -159,8 +159,8 @@ Public Class frmSearchMain
 
     ''' <summary>
     ''' Fills the two ByRef settings objects from the stored rows of the named search. Any error is
-    ''' logged and cleanup still runs, but nothing is rethrown. Callers therefore continue as if it
-    ''' succeeded. BRSelectionInfoobject must be non-Nothing before the call.
+    ''' logged and cleanup still runs, then an exception is thrown so callers do not continue with
+    ''' incomplete settings. BRSelectionInfoobject must be non-Nothing before the call.
     ''' </summary>
     Private Sub PrepareFolderPermissionsReport(ByRef Strtaskname As String, ByRef BRSelectionInfoobject As BuiltinReportSelectionInfo, ByRef PSearchpermissionselectioninfo As AuditInfoSelection)
 
@@ -177,6 +177,7 @@ Public Class frmSearchMain
         Dim blnAllLevels As Boolean = False
 
         Dim blnIsADAuditReport As Boolean = False
+        Dim blnFailed As Boolean = False
         Dim intInheritanceMode As Integer
         Dim strPermissionType As String = Nothing
         Dim strTableName As String = String.Empty
@@ -272,10 +273,15 @@ L0:
         Cursor.Current = Cursors.Default
         DatabaseHelper.LockWindowUpdate(0)
         Call closeactivitywindow()
+        If blnFailed Then
+            On Error GoTo 0
+            Throw New ApplicationException("Search settings could not be read for " & Strtaskname & ".")
+        End If
         Exit Sub
 
 L1:
         WriteToLog(Err.Number, Err.Description, MODULE_NAME, "PrepareFolderPermissionsReport")
+        blnFailed = True
         Resume L0
     End Sub
 
@@ -289,7 +295,7 @@ L1:
             End If
             strSearchName = Me.lstSavedReports.SelectedItems(0).Text
             PrepareFolderPermissionsReport(strSearchName, MObjReportInfo, MobjAuditInfo)
-            ' Runs even when preparation failed, because errors there are logged rather than
+            ' Runs only when preparation succeeded, because errors there are logged and then
             ' thrown.
             MObjReportInfo.ReportCategory = "Power Search"
             MObjReportInfo.IspermissionReport = True
@@ -311,7 +317,7 @@ L1:
     ''' </summary>
     Public Sub GetSearchPermReportLevelOptions(ByVal strDBFullPath As String, ByVal strReportID As String, ByRef blnHideIdenticalPermissions As Boolean, ByRef blnIncludeFiles As Boolean, ByRef blnExactpermissions As Boolean)
 
-        On Error GoTo L0
+        On Error GoTo L1
         Dim objADODBConnection As Object
         Dim objrecordset As Object
 
@@ -362,7 +368,11 @@ L0:
 
         objADODBConnection = Nothing
         objrecordset = Nothing
+        Exit Sub
 
+L1:
+        WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetSearchPermReportLevelOptions")
+        GoTo L0
     End Sub
 
     Private Sub CmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdDelete.Click
@@ -453,6 +463,7 @@ L0:
                 objEditSearch.IsSearchLoaded = True
                 objEditSearch.SearchReportName = strSearchName
                 editsearch = objEditSearch.ShowDialog
+                objEditSearch.Dispose()
                 objEditSearch = Nothing
                 ' The user can cancel either by dialog result or by the wizard setting
                 ' IsDialogCancelled. Both must be clear to offer a run.
@@ -495,6 +506,7 @@ L0:
             strSearchName = Me.lstSavedReports.SelectedItems(0).Text
             objSearchSummary.LoadSearchSummary(strSearchName)
             objSearchSummary.ShowDialog()
+            objSearchSummary.Dispose()
             objSearchSummary = Nothing
         Catch ex As Exception
             ' Logged under a different handler name than this method's.
