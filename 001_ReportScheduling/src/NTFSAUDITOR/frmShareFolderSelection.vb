@@ -199,12 +199,14 @@ Public Class frmShareFolderSelection
                     strNodeName = String.Empty
                     strNodeName = lsvItem.Text
                     ' Checked list items are matched to share nodes by the prefixed key at any
-                    ' depth. A name with no node makes the (0) index throw; the Catch logs it, and
-                    ' the remaining items are not restored.
-                    nodTempNode = ShareTree.Nodes.Find("*$^&@" & strNodeName, True)(0)
-                    nodTempNode.Checked = True
-                    ' Parents are updated so host and domain nodes reflect the restored share.
-                    Call DatabaseHelper.SetParentNode(nodTempNode)
+                    ' depth. A name with no node is skipped, and the remaining items are restored.
+                    Dim arrFoundNodes() As TreeNode = ShareTree.Nodes.Find("*$^&@" & strNodeName, True)
+                    If arrFoundNodes.Length > 0 Then
+                        nodTempNode = arrFoundNodes(0)
+                        nodTempNode.Checked = True
+                        ' Parents are updated so host and domain nodes reflect the restored share.
+                        Call DatabaseHelper.SetParentNode(nodTempNode)
+                    End If
                 Next
             End If
 
@@ -395,8 +397,8 @@ Public Class frmShareFolderSelection
                 If strQuotedServerNames.EndsWith(",") Then strQuotedServerNames = strQuotedServerNames.Remove(Len(strQuotedServerNames) - 1, 1)
 
                 ' Only shares that get a new tree node are added to this collection. Shares
-                ' already shown before this call are not in it until the tree is cleared.
-                colSharedFoldersInfo = New Collection
+                ' already shown before this call keep their entries.
+                If colSharedFoldersInfo Is Nothing Then colSharedFoldersInfo = New Collection
 
                 ' BackEnd MS Access
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
