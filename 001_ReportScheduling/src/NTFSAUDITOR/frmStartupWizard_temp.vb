@@ -905,12 +905,12 @@ Public Class frmStartupWizard_temp
             Else
                 strDatabase = "SQL"
             End If
-            If SqlAuthOption.Checked = True Then
+            If SqlDatabaseOption.Checked = True Then
+                strSQLServerName = SqlServerNameBox.Text.Trim()
                 If WindowsAuthOption.Checked Then
                     bIsWindowsAuth = True
                 Else
                     bIsWindowsAuth = False
-                    strSQLServerName = SqlServerNameBox.Text.Trim()
                     strSQLUserName = SqlUserNameBox.Text.Trim()
                 End If
             End If
@@ -1136,13 +1136,16 @@ Public Class frmStartupWizard_temp
                 strSQLUserPassword = SqlPasswordBox.Text.Trim()
 
                 If WindowsAuthOption.Checked = True Then
+                    bIsWindowsAuth = True
                     NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0
                 Else
                     NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1
                 End If
                 strFilePath = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
                 DatabaseHelper.CheckandCreateDatabaseSettings(strFilePath, "SQL", bIsWindowsAuth, strSQLServerName, strSQLUserName, NTFSAuditorCommon.ADConnectionManager.EnumerationMode)
-                ProfileManagment.AddProfile(strSQLUserName, strSQLUserPassword)
+                If Not bIsWindowsAuth Then
+                    ProfileManagment.AddProfile(strSQLUserName, strSQLUserPassword)
+                End If
                 NTFSAuditorCommon.ADConnectionManager.SQLServerName = strSQLServerName
                 NTFSAuditorCommon.ADConnectionManager.SQLServerUserName = strSQLUserName
                 NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strSQLUserName)
@@ -1202,6 +1205,7 @@ Public Class frmStartupWizard_temp
                 strSQLUserPassword = SqlPasswordBox.Text.Trim()
 
                 If WindowsAuthOption.Checked = True Then
+                    bIsWindowsAuth = True
                     NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0
                 Else
                     NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1
