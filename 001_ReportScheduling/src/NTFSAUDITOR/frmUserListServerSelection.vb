@@ -113,7 +113,7 @@ Public Class frmUserListServerSelection
                         txtTreeNodeLevel1 = Mid(value, 1, InStr(value, "\") - 1)
                         txtTreeNodeLevel1 = txtTreeNodeLevel1.Remove(0, 1)
 
-                        Call ScrollThrughNodes(tvwUserListServers, txtTreeNodeLevel1)
+                        Call ScrollThrughNodes(value, txtTreeNodeLevel1)
 
                     ElseIf Key = UserEnumMode.ComputerProfile Then
                         ProfileComputerRadio.Checked = True
@@ -423,10 +423,10 @@ Public Class frmUserListServerSelection
             Call FindAndExpand(sDomainName, False)
         End If
 
-        ' Domain node keys carry a "D" prefix. Find returns an array, and indexing (0) errors when
-        ' nothing matches, which is skipped under On Error Resume Next.
-        tvwUserListServers.Nodes.Find(Trim("D" & sDomainName), True)(0).Checked = IIf(tvwUserListServers.Nodes.Find(Trim("D" & sDomainName), True)(0).IsSelected = True, False, True)
-        Call tvwUserListServers_NodeMouseClick(tvwUserListServers, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwUserListServers.Nodes.Find(Trim(sDomainName), True)(0), System.Windows.Forms.MouseButtons.None, 0, 0, 0))
+        ' vNode is the saved computer's key ("D" & domain & "\" & host). Find returns an array, and
+        ' indexing (0) errors when nothing matches, which is skipped under On Error Resume Next.
+        tvwUserListServers.Nodes.Find(Trim(vNode), True)(0).Checked = IIf(tvwUserListServers.Nodes.Find(Trim(vNode), True)(0).IsSelected = True, False, True)
+        Call tvwUserListServers_NodeMouseClick(tvwUserListServers, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwUserListServers.Nodes.Find(Trim(vNode), True)(0), System.Windows.Forms.MouseButtons.None, 0, 0, 0))
         DatabaseHelper.LockWindowUpdate(0)
         Cursor.Current = Cursors.Default
     End Sub
