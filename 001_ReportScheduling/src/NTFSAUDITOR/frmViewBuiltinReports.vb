@@ -164,6 +164,7 @@ Namespace NTFSAUDITOR
                     tmpdlgWizard = New NTFSAUDITOR.frmBRWizardForPermission
                     tmpdlgWizard.BRSelectionInfoObject = tmpReportselectedInfo
                     tmpdlgWizard.ShowDialog()
+                    tmpdlgWizard.Dispose()
                     tmpdlgWizard = Nothing
                     If tmpReportselectedInfo.IsDialogCancelled = False Then
                         tmpDlgBuiltinReports = New NTFSAUDITOR.frmBuiltinReport
