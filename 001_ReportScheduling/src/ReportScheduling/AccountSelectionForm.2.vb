@@ -30,6 +30,7 @@ Partial Friend Class AccountSelectionForm
         Exit Sub
 ErrHandler:
         NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "frmARKBuiltinReport", "FormUnload")
+        DatabaseHelper.LockWindowUpdate(0)
     End Sub
     Private Sub HandleEmptyEvent1(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
         On Error Resume Next
@@ -149,7 +150,7 @@ ErrHandler:
             optAcctType0.Enabled = index = 58
             optAcctType1.Enabled = True
             If index = 0 Then
-                If optDom0.Tag = "" Or optDom0.Tag = "-1" Then
+                If CStr(optDom0.Tag) = "" Or CStr(optDom0.Tag) = "-1" Then
                     optAcctType0.Checked = False
                     optAcctType1.Checked = False
                 Else
