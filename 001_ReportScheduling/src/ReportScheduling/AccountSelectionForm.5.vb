@@ -80,7 +80,7 @@ Partial Friend Class AccountSelectionForm
             Do While Not tnx Is Nothing
                 _selectedDomainCount = _selectedDomainCount + 1
                 ReDim Preserve strDummy(_selectedDomainCount)
-                strDummy(_selectedDomainCount) = tnx.Text
+                strDummy(_selectedDomainCount - 1) = tnx.Text
                 tnx = tnx.NextNode
             Loop
             Call DatabaseHelper.Zap("tblReportConfig", StartupHelpers.GObj_DataHandler.DbName("Reports"), "TaskName is null")
