@@ -204,7 +204,7 @@ Partial Friend Class AccountSelectionForm
         If VTempItem.SubItems.Count() > 1 Then
             VTempItem.SubItems.Item(0).Text = VAddedItem.SubItems(0).Text
         Else
-            VTempItem.SubItems.Insert(1, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, VAddedItem.SubItems(0).Text))
+            VTempItem.SubItems.Insert(1, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, VAddedItem.SubItems(1).Text))
         End If
 
     End Sub
