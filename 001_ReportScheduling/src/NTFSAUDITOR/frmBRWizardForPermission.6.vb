@@ -25,6 +25,8 @@ Partial Public Class frmBRWizardForPermission
         My.Forms.MainForm.OpenFileDialog1.Filter = "Text Documents (*.txt)|*.txt"
         If My.Forms.MainForm.OpenFileDialog1.ShowDialog() = DialogResult.OK Then
             _importFilePath = My.Forms.MainForm.OpenFileDialog1.FileName
+        Else
+            Exit Sub
         End If
 
         If Not ISEmpty(_importFilePath) Then

@@ -496,9 +496,11 @@ Partial Public Class frmPowerSearchWizard
         MainForm.OpenFileDialog1.FileName = ""
         MainForm.OpenFileDialog1.Filter = "Text Documents (*.txt)|*.txt"
         If MainForm.OpenFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then     'Checking whether the user cancelled the operation
-            ' _currentDomain holds the import file path. On cancel it keeps any earlier value, and
-            ' Prepare reads it.
+            ' _currentDomain holds the import file path. On cancel it keeps any earlier value and
+            ' nothing is imported.
             _currentDomain = MainForm.OpenFileDialog1.FileName 'Copy file name if not cancel
+        Else
+            Exit Sub
         End If
 
         If Not DatabaseHelper.ISEmpty(_currentDomain) Then

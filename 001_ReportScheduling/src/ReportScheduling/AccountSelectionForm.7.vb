@@ -267,8 +267,10 @@ ErrHandler:
         My.Forms.MainForm.dlgSharedFolderUNCPath.FileName = ""
         If My.Forms.MainForm.dlgSharedFolderUNCPath.ShowDialog() = Windows.Forms.DialogResult.OK Then
             ' _currentServer holds the chosen file path. When the dialog is cancelled it keeps its
-            ' earlier value, and the check below tests that value.
+            ' earlier value and nothing is imported.
             _currentServer = My.Forms.MainForm.dlgSharedFolderUNCPath.FileName
+        Else
+            Exit Sub
         End If
 
         If Not DatabaseHelper.ISEmpty(_currentServer) Then

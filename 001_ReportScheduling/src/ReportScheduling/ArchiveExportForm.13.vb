@@ -464,6 +464,8 @@ Partial Friend Class ArchiveExportForm
 
         If My.Forms.MainForm.OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Me._importFilePath = My.Forms.MainForm.OpenFileDialog1.FileName
+        Else
+            Exit Sub
         End If
 
         If Not IsNothing(_importFilePath) Then

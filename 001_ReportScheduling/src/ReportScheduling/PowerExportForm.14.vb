@@ -376,6 +376,8 @@ Partial Friend Class PowerExportForm
         MainForm.OpenFileDialog1.Filter = "Text Documents (*.txt)|*.txt"
         If MainForm.OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
             _criteriaText = MainForm.OpenFileDialog1.FileName
+        Else
+            Exit Sub
         End If
         If Not IsNothing(_criteriaText) Then
             mobjProcessingDialog = New NTFSAuditorDomainScanner.ProcessingDialog()
