@@ -204,8 +204,8 @@ ErrHandler:
     Private Sub UpdateRemoveButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwAccounts.NodeMouseClick
         Dim Node As System.Windows.Forms.TreeNode
         Node = eventArgs.Node
-        ' Trim of a missing Tag gives "", so nodes without a Tag disable Remove.
-        cmdRemove.Enabled = Len(Trim(Node.Tag)) > 0
+        ' Trim of a missing Tag gives "", so nodes without a Tag (or no node) disable Remove.
+        cmdRemove.Enabled = Node IsNot Nothing AndAlso Len(Trim(Node.Tag)) > 0
     End Sub
     Private Sub OnDomainServerNodeChecked(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles tvwCriteria1.AfterCheck
         Dim Node As System.Windows.Forms.TreeNode

@@ -459,7 +459,9 @@ cmdCancel_Click_Error:
         lsNodeName = tvwAccounts.SelectedNode.Name
 
 
-        If tvwAccounts.Nodes(lsNodeName).NextNode Is Nothing Then
+        If tvwAccounts.Nodes(lsNodeName).NextNode Is Nothing And tvwAccounts.Nodes(lsNodeName).PrevNode Is Nothing Then
+            lsNewSelection = ""
+        ElseIf tvwAccounts.Nodes(lsNodeName).NextNode Is Nothing Then
             lsNewSelection = tvwAccounts.Nodes(lsNodeName).PrevNode.Name
         Else
             lsNewSelection = tvwAccounts.Nodes(lsNodeName).NextNode.Name
@@ -599,6 +601,8 @@ cmdCancel_Click_Error:
         Exit Sub
 
 Err_Handler:
+        Cursor.Current = Cursors.Default
+        mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-BuiltinReportWizard", "Form_Load")
     End Sub
 
     '' Find Printer
