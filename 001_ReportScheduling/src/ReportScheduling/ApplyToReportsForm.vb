@@ -8,6 +8,7 @@ Friend Class ApplyToReportsForm
     Public gSourceTree As Object
     Public gApplyToReportsTree As Object
     Private mblnLoadFlag As Boolean
+    Private mListedNodes As New System.Collections.Generic.List(Of System.Windows.Forms.TreeNode)
 
 
     Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
@@ -33,8 +34,8 @@ Friend Class ApplyToReportsForm
         Dim strkey As String
         For lstIndex = 0 To lstReports.Items.Count - 1
             If lstReports.GetItemChecked(lstIndex) Then
-                ' Item data holds the node's Index among its siblings, stored by AddChildNodes.
-                strkey = gSourceTree.Nodes(GetItemData(lstReports, lstIndex)).Name
+                ' Item data holds the node's position in mListedNodes, stored by AddChildNodes.
+                strkey = mListedNodes(GetItemData(lstReports, lstIndex)).Name
                 pTree.Nodes.Add(strkey, lstReports.Items(lstIndex).ToString)
             End If
         Next
@@ -50,6 +51,7 @@ Friend Class ApplyToReportsForm
         If mblnLoadFlag Then Exit Sub
         mblnLoadFlag = True
         lstReports.Items.Clear()
+        mListedNodes.Clear()
 
         ' If the first root has children, the children of every root are listed. Otherwise the
         ' roots themselves are listed. The source tree must hold at least one node.
@@ -93,7 +95,8 @@ Friend Class ApplyToReportsForm
 
             lstindex = lstReports.Items.Add(nodex.Text)
             ' Items.Add returns the new item's index.
-            SetItemData(lstReports, lstindex, CInt(nodex.Index))
+            SetItemData(lstReports, lstindex, mListedNodes.Count)
+            mListedNodes.Add(nodex)
             nodex = nodex.NextNode
         Loop
     End Sub
