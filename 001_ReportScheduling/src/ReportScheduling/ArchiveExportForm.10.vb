@@ -191,7 +191,7 @@ Partial Friend Class ArchiveExportForm
 
   ''' <summary>
   ''' Converts 24-hour time to 12-hour time. Hours 13 to 23 lose 12, so 14:05 shows as 02 and 05
-  ''' with PM. Hour 12 stays 12 with PM, and hour 0 stays 00 with AM.
+  ''' with PM. Hour 12 stays 12 with PM, and hour 0 shows as 12 with AM.
   ''' </summary>
   Private Function FormatTimeOfDay(ByVal p_dtDateTime As Date) As String
     'Assign Hour to intHour
@@ -201,6 +201,7 @@ Partial Friend Class ArchiveExportForm
     Dim AMPM As String
     AMPM = IIf(intHour <= 11, " AM", " PM")
     If intHour > 12 Then intHour = intHour - 12
+    If intHour = 0 Then intHour = 12
     FormatTimeOfDay = VB6.Format(intHour, "0#") & ":" & VB6.Format(intMin, "0#") & " " & AMPM
   End Function
   Private Sub CollectReportSelections()

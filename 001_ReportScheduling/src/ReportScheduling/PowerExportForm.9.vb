@@ -131,7 +131,7 @@ Partial Friend Class PowerExportForm
 
 	''' <summary>
 	''' Builds a 12-hour "hh:mm" string plus an AM/PM suffix. For example, 13:05 gives 01:05 with
-	''' PM; hour 0 stays 00 and hour 12 stays 12.
+	''' PM; hour 0 shows as 12 and hour 12 stays 12.
 	''' </summary>
 	Private Function FormatTimeOfDay(ByVal SettingTime As Date) As String
 		Dim Hours As Short
@@ -145,6 +145,7 @@ Partial Friend Class PowerExportForm
 		If Hours > 12 Then
 			Hours = Hours - 12
 		End If
+		If Hours = 0 Then Hours = 12
 		Result = VB6.Format(Hours, "0#") & ":" & VB6.Format(Minutes, "0#") & " " & AMPM
 		FormatTimeOfDay = Result
 		
