@@ -21,7 +21,7 @@ Partial Friend Class ArchiveExportForm
         Dim intIndex As Short
         Dim strConnectedServer As String
 
-        IsEmptyRecordSet = False
+        IsEmptyRecordSet = True
 
         ObjDBConn = Nothing
         objRS1 = Nothing
