@@ -167,6 +167,7 @@ Err_Handler:
             grid.Cursor = Cursors.Default
         End If
         grid = Nothing
+        gr.Dispose()
         gr = Nothing
     End Sub
 

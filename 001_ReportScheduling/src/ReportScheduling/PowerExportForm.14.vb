@@ -568,6 +568,7 @@ errHandler:
                 .Cursor = System.Windows.Forms.Cursors.Default
             End If
         End With
+        mgDataGrid.Dispose()
     End Sub
 #End Region
 
