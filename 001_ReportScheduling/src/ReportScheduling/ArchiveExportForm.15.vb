@@ -56,9 +56,8 @@ Partial Class ArchiveExportForm
             If OptionSecondary.Checked Then
                 If Not String.IsNullOrEmpty(TextBoxFilter.Text.Trim) Then cmdNext.Enabled = True Else cmdNext.Enabled = False
             ElseIf OptionPrimary.Checked Then
-                ' If nothing is selected, SelectedItem is Nothing. The exception is logged and
-                ' cmdNext keeps its previous state.
-                If ComboSelector.SelectedItem.ToString <> "--Select a Profile--" Then cmdNext.Enabled = True Else cmdNext.Enabled = False
+                ' If nothing is selected, SelectedItem is Nothing and cmdNext is disabled.
+                If ComboSelector.SelectedItem IsNot Nothing AndAlso ComboSelector.SelectedItem.ToString <> "--Select a Profile--" Then cmdNext.Enabled = True Else cmdNext.Enabled = False
             End If
 
         Catch ex As Exception
@@ -213,7 +212,7 @@ Partial Class ArchiveExportForm
         End Try
     End Sub
     Private Sub UpdateNextEnabled(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ComboSelector.SelectedIndexChanged
-        ' This checks for Nothing first, unlike the check in UpdateControlStates.
+        ' This checks for Nothing first, like the check in UpdateControlStates.
         If ComboSelector.SelectedItem IsNot Nothing AndAlso ComboSelector.SelectedItem.ToString <> "--Select a Profile--" Then cmdNext.Enabled = True Else cmdNext.Enabled = False
     End Sub
 
