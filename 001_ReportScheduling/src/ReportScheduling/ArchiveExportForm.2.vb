@@ -161,6 +161,11 @@ Partial Friend Class ArchiveExportForm
 
         txtExportPath.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(IIf(blnExport, System.Drawing.ColorTranslator.ToOle(System.Drawing.SystemColors.Window), System.Drawing.ColorTranslator.ToOle(System.Drawing.SystemColors.Control))))
         OptExportType0.Enabled = blnExport
+        OptExportType1.Enabled = blnExport
+        OptExportType2.Enabled = blnExport
+        OptExportType3.Enabled = blnExport
+        OptExportType4.Enabled = blnExport
+        OptExportType5.Enabled = blnExport
     End Sub
     '  PURPOSE:  Enables or disables the printer combo box
     Private Sub OnPrintCheckChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ChkPrint.CheckStateChanged
