@@ -34,7 +34,7 @@ Partial Friend Class ArchiveExportForm
         settings.ExportPath = txtExportPath.Text.Trim
         settings.ExportFormat = _exportFormat
         settings.PrinterName = VB6.GetItemString(cboPrinters, cboPrinters.SelectedIndex)
-        settings.ExportPath = txtExportPath.Text
+        settings.ExportPath = txtExportPath.Text.Trim
         ' After the format is copied, it goes back to Archive, so the next report starts from
         ' Archive unless a format button is checked again.
         _exportFormat = "Archive"
@@ -76,7 +76,24 @@ Partial Friend Class ArchiveExportForm
         Select Case settings.ExportFormat
             Case "Archive"
                 OptExportType0.Checked = True
+            Case "CSV"
+                CheckExportFormatButton(21, "CSV")
+            Case "PDF"
+                CheckExportFormatButton(22, "PDF")
+            Case "MDB"
+                CheckExportFormatButton(23, "MDB")
+            Case "XLS"
+                CheckExportFormatButton(24, "XLS")
+            Case "TIFF"
+                CheckExportFormatButton(25, "TIFF")
         End Select
+    End Sub
+    Private Sub CheckExportFormatButton(ByVal tabIndexValue As Integer, ByVal format As String)
+        Dim optButton As Object
+        For Each optButton In New Object() {OptExportType0, OptExportType1, OptExportType2, OptExportType3, OptExportType4, OptExportType5}
+            If optButton.TabIndex = tabIndexValue Then optButton.Checked = True
+        Next optButton
+        _exportFormat = format
     End Sub
     Private Sub OnScheduleTaskChanged(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cboScheduleTask.SelectedIndexChanged
         ' Index 6 shows FrmScheduleInfo4, and indexes 4 and 5 show no panel. The combo item order
