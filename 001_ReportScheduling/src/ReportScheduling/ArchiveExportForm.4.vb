@@ -180,6 +180,7 @@ Partial Friend Class ArchiveExportForm
 
 		rsSchedule = CreateObject("ADODB.Recordset")
 		If NTFSAuditorCommon.mGlob.OpenRecordSet(rsSchedule, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body]," & " [SMTP Server], [Is Zip], [Display Name] from [" & BackEndTablePrefix("TempScheduleInfo") & "tblscheduledreports]" & " Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), db_cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) = False Then
+			NTFSAuditorCommon.mGlob.CloseConnection(db_cn)
 			Return
 		End If
 
