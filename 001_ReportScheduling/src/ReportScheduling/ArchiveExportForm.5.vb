@@ -528,14 +528,22 @@ Namespace ReportScheduling
 
             lAvailable = True
 
-            ' The loop ends only when IsTaskExists reports the candidate name as free.
+            ' The loop ends when IsTaskExists reports the candidate name as free, or returns
+            ' False with an empty name if the lookup or the counter fails.
             While lAvailable
                 taskName = "__@ARKVolatileTask" & i & "@__"
+                Err.Clear()
                 lAvailable = DatabaseHelper.IsTaskExists(taskName)
                 If lAvailable = False Then
                     Exit While
                 End If
                 i = i + 1
+                If Err.Number Then
+                    Call mGlob.WriteToLog(Err.Number, Err.Description, "PowerExport", "GetUniqueTempTaskName")
+                    Err.Clear()
+                    taskName = ""
+                    Exit Function
+                End If
             End While
 
             GetUniqueTempTaskName = True
