@@ -43,12 +43,13 @@ Namespace ReportScheduling
                 _scheduleInfo.m_strTaskParameters = Trim(TxtTaskName.Text)
                 My.Forms.MainForm.MessageLabel.Text = "Saving task details..."
                 ' The save result is kept in TaskError. The success messages below appear only
-                ' when SaveSchedule returned True.
+                ' when SaveSchedule returned True and no save error was recorded.
                 blnSaved = SaveSchedule(gTaskSettings.Mode)
                 gTaskSettings.TaskError = Not blnSaved
                 ' The task row is inserted into tblScheduleMain only when a new task is created.
                 If gTaskSettings.Mode = "Create" Then
                     SaveTaskInDb(Trim(TxtTaskName.Text), _isStandardReport)
+                    blnSaved = Not gTaskSettings.TaskError
                 End If
                 If gTaskSettings.Mode <> "Create" Then
                     DeleteOldSchedules(cboReports, _isStandardReport, Trim(TxtTaskName.Text), gTaskSettings.HasCustomData)
@@ -199,8 +200,8 @@ Namespace ReportScheduling
                         End If
                     Case 5
                         If _categoryLocked And _exportServerReports Then
-                            _scheduleInfo = New ScheduledTaskSettings
                             If cboScheduleTask.SelectedIndex = -1 Then
+                                _scheduleInfo = New ScheduledTaskSettings
                                 If gTaskSettings.Mode = "Create" Then
                                     LoadDefaultSchedule(_scheduleInfo)
                                 Else
@@ -232,8 +233,8 @@ Namespace ReportScheduling
         End Sub
 
         Private Sub SaveTaskInDb(ByRef strTaskName As String, ByRef blnIsStandard As Boolean)
-            ' Errors are logged and swallowed, so the caller cannot tell whether the insert
-            ' failed.
+            ' Errors are logged and recorded in gTaskSettings.TaskError, so the caller can tell
+            ' whether the insert failed.
             On Error GoTo ErrorHandler
             Dim objConn As Object = Nothing
             Dim objCmd As Object
@@ -260,6 +261,7 @@ ExitHandler:
             Exit Sub
 ErrorHandler:
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "frmArchiveExport", "SaveTaskInDB")
+            gTaskSettings.TaskError = True
             Resume ExitHandler
         End Sub
 
