@@ -29,13 +29,16 @@ Partial Friend Class ArchiveExportForm
                     Do While Not .EOF
                         ' Find matches on the node's Name (its key), not its Text, and with True
                         ' it also searches every descendant; the first match is used.
-                        Dim objTreeNode As System.Windows.Forms.TreeNode = tvwReports.Nodes.Find(CStr(varRS("Report Name").Value), True)(0)
-                        ' Setting Checked raises AfterCheck, so OnReportNodeSelected runs here and
-                        ' recomputes cmdNext.Enabled for each restored report.
-                        objTreeNode.Checked = True
-                        ' Calls the click handler directly with MouseButtons.None, so a restored
-                        ' report takes the same path as a user click.
-                        OnReportTreeNodeMouseClick(tvwReports, New System.Windows.Forms.TreeNodeMouseClickEventArgs(objTreeNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+                        Dim objTreeNode As System.Windows.Forms.TreeNode = Nothing
+                        objTreeNode = tvwReports.Nodes.Find(CStr(varRS("Report Name").Value), True)(0)
+                        If Not objTreeNode Is Nothing Then
+                            ' Setting Checked raises AfterCheck, so OnReportNodeSelected runs here and
+                            ' recomputes cmdNext.Enabled for each restored report.
+                            objTreeNode.Checked = True
+                            ' Calls the click handler directly with MouseButtons.None, so a restored
+                            ' report takes the same path as a user click.
+                            OnReportTreeNodeMouseClick(tvwReports, New System.Windows.Forms.TreeNodeMouseClickEventArgs(objTreeNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+                        End If
                         .MoveNext()
                     Loop
                     Call CloseRecordset(varRS, True)

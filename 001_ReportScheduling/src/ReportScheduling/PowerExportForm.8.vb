@@ -46,11 +46,14 @@ Partial Friend Class PowerExportForm
                 Do While Not RS.EOF
                     ' Find matches the node Name, not its Text, at every depth; only the first
                     ' match is ticked. The stored report name must equal the node key.
+                    TANode7 = Nothing
                     TANode7 = tvwReports.Nodes.Find(RS("Report Name").Value, True)(0)
-                    TANode7.Checked = True
-                    ' Passes a click with no button at 0,0 so each restored report runs through
-                    ' the same path as a user click.
-                    tvwReports_NodeMouseClick(tvwReports, New TreeNodeMouseClickEventArgs(TANode7, MouseButtons.None, 0, 0, 0))
+                    If Not TANode7 Is Nothing Then
+                        TANode7.Checked = True
+                        ' Passes a click with no button at 0,0 so each restored report runs through
+                        ' the same path as a user click.
+                        tvwReports_NodeMouseClick(tvwReports, New TreeNodeMouseClickEventArgs(TANode7, MouseButtons.None, 0, 0, 0))
+                    End If
                     RS.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
