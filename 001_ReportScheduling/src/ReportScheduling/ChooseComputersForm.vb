@@ -221,7 +221,7 @@ Friend Class ChooseComputersForm
         Do
 
             If InStr(ndeTree.Name, ndeParent.Text & "\") Then
-                tvwEnterprise.Nodes(ndeTree.Name).ImageKey = "checkednew"
+                tvwEnterprise.Nodes.Find(ndeTree.Name, True)(0).ImageKey = "checkednew"
             End If
 
             ndeTree = ndeTree.NextNode
