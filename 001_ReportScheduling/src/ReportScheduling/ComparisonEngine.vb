@@ -347,7 +347,7 @@ Module ComparisonEngine
         Dim objCurrentColumn As DataColumn
         Dim bReturnValue As Boolean = False
         Dim nextItemInRow As DataRow
-        Dim swWriter As StreamWriter
+        Dim swWriter As StreamWriter = Nothing
         Dim dtTableData As DataTable
         Dim actualColumnCount As Integer
         Dim actualRowCount As Integer
@@ -407,7 +407,7 @@ Module ComparisonEngine
                             If objCurrentColumn.ToString() = _FOLDER_DATE_COLUMN_ALIAS Then
 
                                 Dim val As Date = CDate(nextItemInRow(1))
-                                nextItemInRow(1) = Format(val, "dddd, MMM d yyyy HH:mm:ss tt")
+                                nextItemInRow(1) = Format(val, "dddd, MMM d yyyy hh:mm:ss tt")
                                 strSpace = CStr(nextItemInRow(1))
 
                             End If
@@ -438,6 +438,9 @@ Module ComparisonEngine
             WriteToLog(Err().Number, Err().Description, ClassName, "WriteToCsv")
         Finally
             dtTableData = Nothing
+            If Not swWriter Is Nothing Then
+                swWriter.Dispose()
+            End If
         End Try
 
         WriteToCsv = bReturnValue
@@ -450,7 +453,7 @@ Module ComparisonEngine
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function AddDoubleQuotes(ByVal strInput As Object) As String
-        AddDoubleQuotes = """" & strInput.ToString() & """"
+        AddDoubleQuotes = """" & strInput.ToString().Replace("""", """""") & """"
     End Function
 
     ''' <summary>
@@ -468,6 +471,7 @@ Module ComparisonEngine
         Dim lstImportantFields As List(Of String) = Nothing
 
         Try
+            bReturnValue = True
             If File.Exists(OutPutFilePath) Then
                 If Not PrimaryKeys Is Nothing AndAlso PrimaryKeys.Count > 0 Then
 
@@ -477,6 +481,7 @@ Module ComparisonEngine
                                 strPrimaryKey = lstImportantFields.Item(I)
                                 If Not strPrimaryKey Is Nothing Then
                                     bReturnValue = DoSubstitution(strPrimaryKey)
+                                    If Not bReturnValue Then Exit For
                                 End If
                             Next
                         End If
@@ -484,7 +489,6 @@ Module ComparisonEngine
 
                 End If
             End If
-            bReturnValue = True
         Catch exc As Exception
             bReturnValue = False
             WriteToLog(Err().Number, Err().Description, ClassName, "ProcessComparedFileForNullVlaueSubstitution")
@@ -986,6 +990,7 @@ Module ComparisonEngine
                         strTemp = PrimaryKeys.Item(I)
                         If Not strTemp Is Nothing Then
                             bReturnValue = dsComparedDataSet.Tables(0).Columns.Contains(strTemp)
+                            If Not bReturnValue Then Exit For
                         End If
                     Next
                 End If
