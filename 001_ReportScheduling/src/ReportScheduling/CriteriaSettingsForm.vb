@@ -77,7 +77,7 @@ Partial Friend Class CriteriaSettingsForm
             ParentNode = tvwAccounts
             IsCriteria2Treeview = True
         End If
-        ParentNode.Nodes.Clear()
+        If Not ParentNode Is Nothing Then ParentNode.Nodes.Clear()
 
 
         If bIsCriteriaRequired Then
@@ -202,7 +202,7 @@ Partial Friend Class CriteriaSettingsForm
         gReportSettings.Criteria1 = CriteriaValue
 
         '--- Get Selected Criteria2's Items from Temp tvwCriteria2 treeview
-        For EndPos = 0 To CShort(DestTreeView.Nodes.Count - 1)
+        For EndPos = 0 To CShort(If(DestTreeView Is Nothing, 0, DestTreeView.Nodes.Count) - 1)
             NodeTag = CStr(DestTreeView.Nodes.Item(EndPos).Tag)
 
             ' Every tagged node is listed whether checked or not, as "Text|Tag" entries joined by
@@ -273,7 +273,7 @@ Partial Friend Class CriteriaSettingsForm
             TreeView = tvwAccounts
         End If
 
-        For i = 0 To CShort(TreeView.Nodes.Count - 1)
+        For i = 0 To CShort(If(TreeView Is Nothing, 0, TreeView.Nodes.Count) - 1)
             If TreeView.Nodes.Item(i).Checked Then
                 CHKITMS = CHKITMS + 1
                 Exit For
@@ -308,7 +308,9 @@ Partial Friend Class CriteriaSettingsForm
         Dim NextNodeKey As String
         ' The neighbour is found before removal so the selection can move to the next node, or to
         ' the previous one when the removed node was last.
-        If tvwAccounts.Nodes(CurKey).NextNode Is Nothing Then
+        If tvwAccounts.Nodes(CurKey).NextNode Is Nothing And tvwAccounts.Nodes(CurKey).PrevNode Is Nothing Then
+            NextNodeKey = ""
+        ElseIf tvwAccounts.Nodes(CurKey).NextNode Is Nothing Then
             NextNodeKey = tvwAccounts.Nodes(CurKey).PrevNode.Name
         Else
             NextNodeKey = tvwAccounts.Nodes(CurKey).NextNode.Name
