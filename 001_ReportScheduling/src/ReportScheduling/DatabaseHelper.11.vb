@@ -94,6 +94,8 @@ Public Const RES_DB As String = "Resource"
 
 ExitHandler:
 
+        CloseRecordsetEx(rsSQLConnct)
+        CloseDBConnectionEx(objSQLConn)
         isDomainListRefreshForSql = Nothing
         Exit Function
 
@@ -293,6 +295,9 @@ ErrHandler:
 
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", ProcName)
+            LockWindowUpdate(0)
+            CloseRecordset(objRec, True)
+            CloseConnection(objCon)
             intReportShowed = 0
         Finally
             objCommDatazedSQL = Nothing
@@ -416,10 +421,10 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
                 End If
 
                 ' No extra header is added only when both names keep their "Nothing" default.
-                ' Otherwise a non-empty domain wins, and the server is shown only when the domain
-                ' is "".
+                ' Otherwise a domain other than "" or "Nothing" wins, and the server is shown in
+                ' its place.
                 If Not (strDomainName = "Nothing" And strHostName = "Nothing") Then
-                    If strDomainName <> "" Then
+                    If strDomainName <> "" And strDomainName <> "Nothing" Then
                         objCommDatazedSQL.AddReportHeader("Domain ", strDomainName)
                     Else
                         objCommDatazedSQL.AddReportHeader("Server ", strHostName)
@@ -446,6 +451,9 @@ Public Function ShowReportViewerEX(ByVal ObjFrm As Object, ByVal strQuery As Str
 
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", ProcName)
+            LockWindowUpdate(0)
+            DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(objCon)
+            CloseSQLConnection(objConSql, True)
             intReportShowed = 0
         Finally
             objCommDatazedSQL = Nothing
