@@ -36,11 +36,13 @@ Partial Friend Module DatabaseHelper
                             Dim otherRowPrevColValue As String = ""
                             Dim currentRowPrevColValue As String = ""
                             Try
-                                If Not IsDBNull(e.Value) Then
+                                If e.Value IsNot Nothing AndAlso Not IsDBNull(e.Value) Then
                                     currentValue = Trim(e.Value.ToString())
                                 End If
-                                nextValue = Trim(DataGridView.Rows(e.RowIndex + 1).Cells(ColumnIndex).Value.ToString())
-                                If e.RowIndex < DataGridView.Rows.Count - 1 AndAlso nextValue <> currentValue Then
+                                If e.RowIndex < DataGridView.Rows.Count - 1 AndAlso DataGridView.Rows(e.RowIndex + 1).Cells(ColumnIndex).Value IsNot Nothing Then
+                                    nextValue = Trim(DataGridView.Rows(e.RowIndex + 1).Cells(ColumnIndex).Value.ToString())
+                                End If
+                                If e.RowIndex >= DataGridView.Rows.Count - 1 OrElse nextValue <> currentValue Then
                                     If Not IsDBNull(nextValue) OrElse Not IsDBNull(currentValue) Then
                                         e.Graphics.DrawLine(gridLinePen, e.CellBounds.Left, e.CellBounds.Bottom - 1, e.CellBounds.Right - 1, e.CellBounds.Bottom - 1)
                                         result = True
@@ -139,7 +141,7 @@ Partial Friend Module DatabaseHelper
             If Not IsDBNull(e.Value) Then
                 Dim backColor As Color = e.CellStyle.BackColor
                 ' Only the cell that is both in ColumnIndex and current gets the LightBlue fill.
-                If DGridView.CurrentCell.ColumnIndex = e.ColumnIndex AndAlso DGridView.CurrentCell.RowIndex = e.RowIndex Then
+                If DGridView.CurrentCell IsNot Nothing AndAlso DGridView.CurrentCell.ColumnIndex = e.ColumnIndex AndAlso DGridView.CurrentCell.RowIndex = e.RowIndex Then
                     backColor = Color.LightBlue
                 End If
                 Dim prevColumn As Integer
@@ -290,13 +292,13 @@ Partial Friend Module DatabaseHelper
                         ' spacing is ignored.
                         Select Case rs("Property Name").Value
                             Case "ShowActionPane"
-                                strShowActionPane = rs("Property Value").Value
+                                strShowActionPane = Convert.ToString(rs("Property Value").Value)
                             Case "AutoHideMode"
-                                strAutoHideMode = rs("Property Value").Value
+                                strAutoHideMode = Convert.ToString(rs("Property Value").Value)
                             Case "ActionPaneAlertMSG"
-                                strActionPaneALertMSG = rs("Property Value").Value
+                                strActionPaneALertMSG = Convert.ToString(rs("Property Value").Value)
                             Case "EnumMode"
-                                strEnumMode = rs("Property Value").Value
+                                strEnumMode = Convert.ToString(rs("Property Value").Value)
                         End Select
                         rs.MoveNext()
                         ' This is set inside the loop, so an empty recordset leaves the result at
