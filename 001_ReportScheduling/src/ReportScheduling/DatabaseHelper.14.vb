@@ -67,6 +67,7 @@ Partial Module DatabaseHelper
                 ' The "1=2" filter returns no rows, so the recordset only carries the table's
                 ' columns. If it cannot be opened, the function leaves without touching the tree.
                 If Not GetSQLRecordSet(cnSQL, rsSQL, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblDomains] where 1=2") Then
+                    LoadDomainTree = False
                     Exit Function
                 Else
                     DomainObject.rsSQLConnct = rsSQL
@@ -102,9 +103,11 @@ Partial Module DatabaseHelper
         If OpenedConnection = False Then GoTo CleanUp
         If OpenedRecordset = False Then GoTo CleanUp
         Do While Not rsDomains.EOF
+            Dim DomainKey As String = CStr(rsDomains("Domain Name").Value)
+            If ShowComputers = False AndAlso MyTree.FindForm.Name = "frmChooseComputers" Then DomainKey = "D" & DomainKey
             If AddNode = True Then
                 If AddNode = True Then
-                    If Not MyTree.Nodes(0).Nodes.ContainsKey(CStr(rsDomains("Domain Name").Value)) Then _
+                    If Not MyTree.Nodes(0).Nodes.ContainsKey(DomainKey) Then _
                         NewNodeR = MyTree.Nodes(0).Nodes.Add(CStr(rsDomains("Domain Name").Value), _
                         CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey)
                 Else
@@ -112,8 +115,8 @@ Partial Module DatabaseHelper
                         NewNodeR = MyTree.Nodes.Add("", CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey)
                 End If
             Else
-                If Not MyTree.Nodes.ContainsKey(CStr(rsDomains("Domain Name").Value)) Then _
-                    NewNodeR = MyTree.Nodes.Add("", CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey)
+                If Not MyTree.Nodes.ContainsKey(DomainKey) Then _
+                    NewNodeR = MyTree.Nodes.Add(CStr(rsDomains("Domain Name").Value), CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey)
             End If
             ' A child node gives the domain an expand button before any computers are listed.
             If ShowComputers = False Then
@@ -130,6 +133,8 @@ Partial Module DatabaseHelper
 
 CleanUp:
         ' Each backend closes its objects with the helpers that match how they were opened.
+        If rsSQL IsNot Nothing Then CloseRecordsetEx(rsSQL)
+        If cnSQL IsNot Nothing Then CloseDBConnectionEx(cnSQL)
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             CloseRecordset(rsDomains, True)
             CloseConnection(cnDomains)
@@ -140,6 +145,7 @@ CleanUp:
         Exit Function
 ErrHand:
         WriteToLog(Err.Number, Err.Description, "mGlob", "GetDomainEx")
+        LoadDomainTree = False
         ' Resuming at CleanUp closes the recordset and connection even after an error.
         Resume CleanUp
     End Function
