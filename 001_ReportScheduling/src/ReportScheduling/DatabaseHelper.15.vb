@@ -506,7 +506,8 @@ ByVal Stepno As Integer, Optional ByVal IsSearchReport As Boolean = False, Optio
                 ' Items are keyed by their display text, so two exports with the same date and
                 ' time appear once.
                 If Displayarea.Items.ContainsKey(strPath) = False Then
-                    Displayarea.Items.Add(strPath, strPath, "")
+                    itm1.Name = strPath
+                    Displayarea.Items.Add(itm1)
                 End If
             Next
         Catch ex As Exception
