@@ -82,6 +82,7 @@ Partial Module DatabaseHelper
                 For Each editdr In dre
                     datas.Tables("Selecteddetails").Rows.Remove(editdr)
                 Next
+                datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
 
                 If Not subitems.Count = 0 Then
                     CheckCreateTempFileForReference()
@@ -320,6 +321,7 @@ Partial Module DatabaseHelper
                 For Each editdr In dre
                     datas.Tables("SelectedReportdetails").Rows.Remove(editdr)
                 Next
+                datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
 
                 If Not subitems.Count = 0 Then
                     CheckCreateTempFileForReference()
@@ -383,7 +385,7 @@ Partial Module DatabaseHelper
         Try
             If Not IsPresentAlready = True Then
                 If Not subitems.Count = 0 Then
-                    CheckCreateTempFileForReference()
+                    CheckCreateTempFileForCompared()
                     datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
                     If Not select1.Columns.Contains("mainitem") = True Then
                         select1.Columns.Add("mainitem")
@@ -421,6 +423,7 @@ Partial Module DatabaseHelper
                 For Each editdr In dre
                     datas.Tables("Selecteddetails").Rows.Remove(editdr)
                 Next
+                datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
 
                 If Not subitems.Count = 0 Then
                     CheckCreateTempFileForReference()
