@@ -182,9 +182,12 @@ Partial Module DatabaseHelper
                             End If
                         Next
                     End If
+                    psrs.Close()
                 End If
+                psconn.Close()
             End If
         Catch ex As Exception
+            listprimarykey.Clear()
         End Try
     End Sub
 
@@ -248,6 +251,8 @@ Partial Module DatabaseHelper
                         If Not trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes.ContainsKey("ArchiveNamesSubNodes1" & stritem) Then
                             trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes.Add("ArchiveNamesSubNodes1" & stritem, stritem)
                         End If
+                        trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes("ArchiveNamesSubNodes1" & stritem).ImageKey = "root2"
+                        trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes("ArchiveNamesSubNodes1" & stritem).SelectedImageKey = "root2"
                     Else
                         If Not trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes.ContainsKey("ArchiveNamesSubNodes1" & stritem) Then
                             trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes.Add("ArchiveNamesSubNodes1" & stritem, stritem)
@@ -292,6 +297,8 @@ Partial Module DatabaseHelper
                         If Not trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes.ContainsKey("ArchiveNamesSubNodes1" & stritem) Then
                             trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes.Add("ArchiveNamesSubNodes1" & stritem, stritem)
                         End If
+                        trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes("ArchiveNamesSubNodes1" & stritem).ImageKey = "root2"
+                        trvview.Nodes("ArchiveNamesRootNode").Nodes("ArchiveNamesSubNodes" & roottext).Nodes("ArchiveNamesSubNodes1" & stritem).SelectedImageKey = "root2"
                     Else
                         ' The existence check keeps repeated report names from adding a second
                         ' leaf.
