@@ -134,13 +134,11 @@ Partial Module DatabaseHelper
                             rstObj("Server Name") = SmtpServerName.ToString
                         End If
 
-                        rstObj("Email Address") = emailaddress.ToString
+                        rstObj("Email Address") = If(emailaddress, "")
 
                         rstObj.update()
                     End If
-                    CloseRecordset(rstObj, True)
                 End If
-                CloseConnection(ocon)
 
             Else
                 If OpenDBConnectionEx(ocon, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
@@ -157,17 +155,23 @@ Partial Module DatabaseHelper
                             rstObj("Server Name") = SmtpServerName.ToString
                         End If
                        
-                        rstObj("Email Address") = emailaddress.ToString
+                        rstObj("Email Address") = If(emailaddress, "")
 
                         rstObj.update()
                     End If
-                    CloseRecordsetEx(rstObj)
                 End If
-                CloseDBConnectionEx(ocon)
 
             End If
         Catch eml As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "StoreConfigSettings")
+        Finally
+            If ADConnectionManager.BackEndDatabase = 0 Then
+                If rstObj IsNot Nothing Then CloseRecordset(rstObj, True)
+                If ocon IsNot Nothing Then CloseConnection(ocon)
+            Else
+                CloseRecordsetEx(rstObj)
+                CloseDBConnectionEx(ocon)
+            End If
         End Try
     End Sub
 
