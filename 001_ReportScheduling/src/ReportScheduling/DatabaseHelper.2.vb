@@ -238,6 +238,8 @@ LeaveHere:
         Else
             NTFSAuditorCommon.mGlob.CloseRecordsetEx(lObjRecordSet)
             NTFSAuditorCommon.mGlob.CloseDBConnectionEx(lObjConnection)
+            If Not lObjRecSet Is Nothing Then NTFSAuditorCommon.mGlob.CloseRecordsetEx(lObjRecSet)
+            If Not lObjConnect Is Nothing Then NTFSAuditorCommon.mGlob.CloseDBConnectionEx(lObjConnect)
         End If
 
         GetComputersInDomain = lBlnParameterCheck
