@@ -124,9 +124,9 @@ ErrHandler:
         GetSavedUserAccounts = blnResult
     End Function
     Public Sub SaveAccountsListForScanProfile(ByRef objListView As System.Windows.Forms.ListView, ByVal strTaskName As String, ByVal strReportID As String, ByVal strDBName As String)
-        ' Any failing step is skipped silently, including a failed AddNew or Update for a single
-        ' row.
-        On Error Resume Next
+        ' A failing step stops the save, closes the recordset and connection, and is raised to
+        ' the caller.
+        On Error GoTo ErrHandler
         Dim x As Short
         Dim cnDB As Object
         Dim rsTemp As Object
@@ -154,8 +154,8 @@ ErrHandler:
                     End If
                     Dim objtag As String = String.Empty
                     ' The server name is read from the Tag of the second column, not from the
-                    ' item's own Tag.
-                    objtag = objListView.Items(x).SubItems(1).Tag
+                    ' item's own Tag. An account typed in has no second column and no server.
+                    If objListView.Items(x).SubItems.Count > 1 Then objtag = objListView.Items(x).SubItems(1).Tag
                     If Not String.IsNullOrEmpty(objtag) Then
                         ' A leading "\\" is stripped, so "\\SRV01" is stored as "SRV01".
                         If objtag.StartsWith("\\") Then
@@ -172,6 +172,13 @@ ErrHandler:
             End If
             Call CloseConnection(cnDB)
         End If
+        Exit Sub
+ErrHandler:
+        Dim exSave As Exception = Err.GetException()
+        WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "SaveAccountsListForScanProfile")
+        Call CloseRecordset(rsTemp, True)
+        Call CloseConnection(cnDB)
+        Throw exSave
     End Sub
 
     Public Sub SaveAccountsListForScanProfilePowerExport(ByRef objListView As System.Windows.Forms.ListView, ByVal strTaskName As String, ByVal strReportID As String, ByVal strDBName As String, ByVal strResName As String)
@@ -255,6 +262,14 @@ ErrHandler:
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "SaveAccountsListForScanProfilePowerExport")
+        Finally
+            If ADConnectionManager.BackEndDatabase = 0 Then
+                Call CloseRecordset(rsTemp, True)
+                Call CloseConnection(cnDB)
+            Else
+                Call CloseRecordsetEx(rsTemp)
+                Call CloseDBConnectionEx(cnDB)
+            End If
         End Try
 
     End Sub
