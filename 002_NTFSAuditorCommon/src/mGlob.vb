@@ -1441,6 +1441,10 @@ ErrHandler:
             CheckSQLExistence = False
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "CheckSQLExistence")
             MessageBox.Show("Error occured while opening connection " & vbCrLf & ErrNumber & vbCrLf & errSource, "NTFSSecurityAuditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Finally
+            If CheckSQLExistence Then
+                objConnectionObject.Close()
+            End If
         End Try
     End Function
 
@@ -1656,6 +1660,7 @@ ErrHandler:
             CloseDBConnectionEx(objCN)
         Catch exp As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "ZapSQLTable")
+            CloseDBConnectionEx(objCN)
         End Try
     End Function
 

@@ -524,6 +524,7 @@ ErrHandler:
             Call CloseDBConnectionEx(Adodbcon)
         Catch ex As Exception
             Call WriteToLogFile(NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), Err.Number, Err.Description, "Schedule", "ZapSQLTable", "")
+            Call CloseDBConnectionEx(Adodbcon)
         End Try
     End Function
 

@@ -198,6 +198,10 @@ Partial Module DatabaseHelper
             blnFlag = False
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "CheckSQLExistence")
             MessageBox.Show("Error occured while opening connection " & vbCrLf & lngErrNo & vbCrLf & strErrDesc, NTFS_AUDITOR, MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Finally
+            If blnFlag Then
+                objDbConnection.Close()
+            End If
         End Try
         CheckSQLExistence = blnFlag
     End Function
@@ -279,6 +283,7 @@ Partial Module DatabaseHelper
             CloseDBConnectionEx(m_objConnection)
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "ZapSQLTable")
+            CloseDBConnectionEx(m_objConnection)
         End Try
         ' True only when the delete ran without an error.
         ZapSQLTable = m_blnStatus

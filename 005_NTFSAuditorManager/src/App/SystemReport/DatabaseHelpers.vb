@@ -977,6 +977,7 @@ ErrorTrap:
             End If
         Catch ex As Exception
             NTFSAuditorCommon.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "ZapSQLTable")
+            NTFSAuditorCommon.CloseDBConnectionEx(Obj_Connection)
         End Try
 
         Return BFlag
