@@ -1779,12 +1779,9 @@ ErrHandler:
     ByVal strQuery As String) As Boolean
         GetSQLRecordSet = False
         Try
-            ' True means only that the connection opened. The result of opening the recordset
-            ' does not affect it, so callers that need rows must test the recordset
-            ' themselves.
+            ' True only when both the connection and the recordset opened.
             If OpenDBConnectionEx(objCnSRC, strSQLDatabaseName) Then
-                OpenRecordsetEx(objCnSRC, objSQLRS, strQuery)
-                GetSQLRecordSet = True
+                GetSQLRecordSet = OpenRecordsetEx(objCnSRC, objSQLRS, strQuery)
             End If
         Catch exp As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "GetSQLRecordSet")

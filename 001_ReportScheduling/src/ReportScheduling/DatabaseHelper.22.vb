@@ -213,8 +213,7 @@ ErrorHandler:
         Try
 
             If OpenDBConnectionEx(objCnSRC, strSQLDatabaseName) Then
-                Call NTFSAuditorCommon.mGlob.OpenRecordsetEx(objCnSRC, objSQLRS, strQuery)
-                blnSuccess = True
+                blnSuccess = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objCnSRC, objSQLRS, strQuery)
             End If
 
         Catch exp As Exception
