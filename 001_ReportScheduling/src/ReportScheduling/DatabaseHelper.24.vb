@@ -122,6 +122,7 @@ Partial Module DatabaseHelper
                             targetConnection.Execute("INSERT INTO " & hostInputTarget & "([TaskName], [Report Name], [Host Input Option], [Profile Name], [Profile Type]) VALUES(" & Quotes(taskName) & "," & Quotes(sourceRecordset("Report Name").value) & "," & Quotes(sourceRecordset("Host Input Option").value) & "," & Quotes(sourceRecordset("Profile Name").value) & "," & Quotes(sourceRecordset("Profile Type").value) & ")")
                             sourceRecordset.MoveNext()
                         Loop
+                        sourceRecordset.Close()
                     End If
                 End If
                 ' The target is closed before the source, the reverse of the order they were
