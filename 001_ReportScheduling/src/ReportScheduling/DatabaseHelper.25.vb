@@ -19,6 +19,7 @@ Partial Module DatabaseHelper
         Dim SourceConn As Object
         Dim SourceRecordSet As Object
         Dim DestConn As Object
+        Dim bTransActive As Boolean = False
 
         ' Starting from Nothing lets ExitHandler tell which objects were actually opened.
         SourceConn = Nothing
@@ -28,6 +29,9 @@ Partial Module DatabaseHelper
         If OpenDBConnectionEx(SourceConn, i_szSourceReportsDBPath) Then
 
             If OpenDBConnectionEx(DestConn, i_szDestReportDBPath) Then
+
+                DestConn.BeginTrans()
+                bTransActive = True
 
                 Dim i_szSQLCriteria1 As String
                 Dim i_szSQLCriteria2 As String
@@ -110,6 +114,9 @@ Partial Module DatabaseHelper
 
                 End If
 
+                DestConn.CommitTrans()
+                bTransActive = False
+
                 CloseDBConnectionEx(DestConn)
 
             End If
@@ -136,11 +143,16 @@ ExitHandler:
 
         Exit Sub
 
-' No transaction wraps these steps. Rows deleted before a failure stay deleted, and inserts made
-' so far remain.
+' A transaction wraps the deletes and inserts. On failure it is rolled back, so the destination
+' tables keep the rows they had before.
 ErrHandler:
 
         WriteToLog(Err.Number, Err.Description, "mGlob", "MoveCriteriaInfoOfReportsForTaskSQL")
+
+        If bTransActive Then
+            bTransActive = False
+            DestConn.RollbackTrans()
+        End If
 
         Resume ExitHandler
 
