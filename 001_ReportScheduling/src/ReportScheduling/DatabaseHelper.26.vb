@@ -17,8 +17,8 @@ Partial Module DatabaseHelper
     ''' <summary>
     ''' Copies the report options, host list and, when flagged, the account and shared-folder lists
     ''' from the source database to the target. Report options are copied before accounts, then
-    ''' shared folders, then hosts. Errors are logged, not raised, so the caller cannot tell whether
-    ''' the copy finished.
+    ''' shared folders, then hosts. Errors are logged, and a transaction on the target rolls back
+    ''' its deletes and inserts, so the target keeps the rows it had.
     ''' </summary>
     Private Sub MoveSettingsInfoOfPermissionsReportForTaskSql(ByRef taskMode As String, ByRef sourceDbPath As String, ByRef targetDbPath As String, Optional ByVal taskName As String = "", Optional ByVal copyAccounts As Boolean = False, Optional ByVal copySharedFolders As Boolean = False)
         On Error GoTo Err_
@@ -29,6 +29,7 @@ Partial Module DatabaseHelper
         Dim DBConn5 As Object
         Dim DBConn4 As Object
         Dim DBConn3 As Object
+        Dim blnInTrans As Boolean = False
 
         lDBConn = Nothing
         DBConn5 = Nothing
@@ -36,6 +37,8 @@ Partial Module DatabaseHelper
         DBConn3 = Nothing
         If OpenDBConnectionEx(lDBConn, sourceDbPath) Then
             If OpenDBConnectionEx(DBConn5, targetDbPath) Then
+                DBConn5.BeginTrans()
+                blnInTrans = True
                 Dim LvReportType As String , objTable As String , objTable1 As String, objTable2 As String
                 objTable = "[InfotblAccountsList]"
                 LvReportType = objTable
@@ -181,6 +184,8 @@ Partial Module DatabaseHelper
                     Loop
                     CloseRecordsetEx(DBConn4)
                 End If
+                DBConn5.CommitTrans()
+                blnInTrans = False
                 CloseDBConnectionEx(DBConn5)
             End If
             CloseDBConnectionEx(lDBConn)
@@ -194,10 +199,13 @@ Cleanup:
         If Not DBConn5 Is Nothing Then CloseDBConnectionEx(DBConn5)
         Exit Sub
 Err_:
-        ' Deletes and inserts already run against the target stay in place after a failure,
-        ' because nothing here rolls them back. The target can be left partly cleared or partly
-        ' refilled.
+        ' Deletes and inserts already run against the target are rolled back, so the target is
+        ' not left partly cleared or partly refilled.
         Call NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "mGlob", "MoveSettingsInfoOfPermissionsReportForTaskSQL")
+        If blnInTrans Then
+            blnInTrans = False
+            DBConn5.RollbackTrans()
+        End If
         Resume Cleanup
     End Sub
 End Module
