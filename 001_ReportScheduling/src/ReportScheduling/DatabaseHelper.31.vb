@@ -50,7 +50,7 @@ Partial Module DatabaseHelper
         DomainProfileName = String.Empty
         ' From here on, a node keyed "SCANROOTSlash" must exist, either added here or left from an
         ' earlier call.
-        If ShowLine AndAlso Not ATTreeView.Nodes.ContainsKey("SCANROOTSlash") Then
+        If Not ATTreeView.Nodes.ContainsKey("SCANROOTSlash") Then
             ATTreeView.Nodes.Add("SCANROOTSlash", "Scan Profiles (Computers)")
             ATTreeView.Nodes("SCANROOTSlash").ImageKey = "dots"
             ATTreeView.Nodes("SCANROOTSlash").SelectedImageKey = "dots"
@@ -63,6 +63,7 @@ Partial Module DatabaseHelper
                 ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").ImageKey = "dots"
                 ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").SelectedImageKey = "dots"
             End If
+            If profiles IsNot Nothing Then
             For iProfile = 0 To UBound(profiles, 1)
                 ' Reset for each profile, so values from the previous profile are not reused if a
                 ' lookup leaves its output untouched.
@@ -103,6 +104,7 @@ Partial Module DatabaseHelper
                     Next
                 End If
             Next
+            End If
         ElseIf profiles Is Nothing AndAlso Not ATTreeView.Nodes("SCANROOTSlash").Nodes.ContainsKey("SCANROOTempty") Then
             ATTreeView.Nodes("SCANROOTSlash").Nodes.Add("SCANROOTempty", "<No Profile found. Configure using Scan Profiles Manager.>")
             ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").ImageKey = "dots"
@@ -163,15 +165,31 @@ Partial Module DatabaseHelper
                     Else
                         CloseRecordsetEx(rs)
                     End If
+                    bOpened = False
                 End If
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     CloseConnection(conn)
                 Else
                     CloseDBConnectionEx(conn)
                 End If
+                bConnected = False
             End If
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "LoadAccountsListForScanProfilePowerExport")
+            If bOpened Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    CloseRecordset(rs, True)
+                Else
+                    CloseRecordsetEx(rs)
+                End If
+            End If
+            If bConnected Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    CloseConnection(conn)
+                Else
+                    CloseDBConnectionEx(conn)
+                End If
+            End If
         End Try
     End Sub
 
