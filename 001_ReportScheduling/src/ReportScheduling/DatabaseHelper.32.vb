@@ -222,6 +222,16 @@ Partial Module DatabaseHelper
             End If
 
         Catch ex As Exception
+            Try
+                If ADConnectionManager.BackEndDatabase = 0 Then
+                    If Not oRs Is Nothing Then CloseRecordset(oRs)
+                    If Not oCn Is Nothing Then CloseConnection(oCn)
+                Else
+                    If Not oRs Is Nothing Then CloseRecordsetEx(oRs)
+                    If Not oCn Is Nothing Then CloseDBConnectionEx(oCn)
+                End If
+            Catch
+            End Try
             If Not oCn Is Nothing Then
                 oCn = Nothing
             End If
