@@ -154,6 +154,7 @@ Namespace ReportScheduling
                         ' call with 0 releases the lock; only one window can be locked at a time.
                         LockWindowUpdate(ocn.GFrm.Handle.ToInt32)
                         .ShowDialog(MainForm)
+                        .Dispose()
                     End With
                     LockWindowUpdate(0)
                     ocn.GFrm.Refresh()
@@ -196,9 +197,11 @@ Namespace ReportScheduling
             ' gives "Domain". An empty GStr_Resource makes Left fail, and that failure is skipped,
             ' leaving HN unset.
             HN = Left(ocn.GStr_Resource, Len(ocn.GStr_Resource) - 1)
-            ' The C, V and F flags are removed before collecting so the Tag reflects only this
+            ' The C, D, V and F flags are removed before collecting so the Tag reflects only this
             ' run's result. They are added back below.
             ocn.GFrm.Tag = Replace(ocn.GFrm.Tag, "C", "")
+            ' The first character is kept, so the Tag "Domains" keeps its own D.
+            ocn.GFrm.Tag = Left(ocn.GFrm.Tag, 1) & Replace(Mid(ocn.GFrm.Tag, 2), "D", "")
             ocn.GFrm.Tag = Replace(ocn.GFrm.Tag, "V", "")
             ocn.GFrm.Tag = Replace(ocn.GFrm.Tag, "F", "")
 
