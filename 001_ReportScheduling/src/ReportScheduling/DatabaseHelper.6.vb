@@ -369,7 +369,7 @@ ErrHnd:
                 If strNode = strReportName Then
                     ' file found remove it from the list
                     .Nodes.Remove(iCount)
-                    iCount = 1
+                    iCount = 0
                 Else
                     iCount = iCount + 1
                 End If
@@ -436,12 +436,9 @@ ErrHnd:
         For iIndex = 0 To SourceControl.Items.Count - 1
             'comparing item with strItem
             If UCase(SourceControl.Items(iIndex).ToString) = UCase(strItem) Then
-                ' varIndex is written only when it arrives holding a value. A caller passing a
-                ' variable that is Nothing gets no index back, and on no match varIndex is never
+                ' varIndex receives the index of the match; on no match varIndex is never
                 ' touched.
-                If Not IsNothing(varIndex) Then
-                    varIndex = iIndex
-                End If
+                varIndex = iIndex
                 Exit Function
             End If
         Next
