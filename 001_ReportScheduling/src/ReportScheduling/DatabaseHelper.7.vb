@@ -127,7 +127,14 @@ Partial Module DatabaseHelper
                 End If
         End Select
 
-        ' Err is cleared here so that only the error from SaveTask decides the result and the
+        If Err.Number <> 0 Then
+            WriteToLog(Err.Number, Err.Description, "ModGlob", "SaveTask")
+            Cursor.Current = Cursors.Default
+            SaveTask = False
+            Exit Function
+        End If
+
+        ' Err is cleared here so that only the error from SaveTask decides the
         ' warning shown below.
         Err.Clear()
         objScheduleTask.SaveTask()
