@@ -80,6 +80,28 @@ Namespace ADODB
             Db = Nothing
         End Sub
 
+        ''' <summary>One level of transaction on this connection (SQLite's BEGIN, COMMIT, ROLLBACK).</summary>
+        Public Function BeginTrans() As Integer
+            Transaction("BEGIN")
+            Return 1
+        End Function
+
+        Public Sub CommitTrans()
+            Transaction("COMMIT")
+        End Sub
+
+        Public Sub RollbackTrans()
+            Transaction("ROLLBACK")
+        End Sub
+
+        Private Sub Transaction(ByVal sql As String)
+            If Db Is Nothing Then Throw JetSql.AdoError(JetSql.E_FAIL, "Operation is not allowed when the object is closed.")
+            Using cmd As SqliteCommand = Db.CreateCommand()
+                cmd.CommandText = sql
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
+
         ''' <summary>Runs a statement; a row-returning one gives an open Recordset unless Options has
         ''' adExecuteNoRecords (128).</summary>
         Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Object

@@ -15,6 +15,7 @@ Partial Module DatabaseHelper
         Dim NewConn As Object
         Dim OldRs As Object
         Dim NewRs As Object
+        Dim blnInTrans As Boolean = False
         OldConn = Nothing
         NewConn = Nothing
         OldRs = Nothing
@@ -34,6 +35,8 @@ Partial Module DatabaseHelper
 
         If OpenConnection(OldConn, strTempDbPath) Then
             If OpenConnection(NewConn, strPermissionsDbPath) Then
+                NewConn.BeginTrans()
+                blnInTrans = True
                 ' Temp mode reads only this task's rows from the source but clears every row from
                 ' the destination tables. Other modes read every source row and delete only this
                 ' task's destination rows.
@@ -181,6 +184,8 @@ Partial Module DatabaseHelper
 
                     CloseRecordset(OldRs, True)
                 End If
+                NewConn.CommitTrans()
+                blnInTrans = False
                 CloseConnection(NewConn)
 
             End If
@@ -188,8 +193,8 @@ Partial Module DatabaseHelper
 
             CloseConnection(OldConn)
         End If
-' Success and error both end up here. No transaction wraps the deletes and inserts, so an error
-' part-way leaves the deletes done and only the rows inserted so far.
+' Success and error both end up here. A transaction wraps the deletes and inserts, so an error
+' part-way rolls them all back and leaves the destination as it was.
 endofthis:
         If Not OldRs Is Nothing Then
             CloseRecordset(OldRs, True)
@@ -208,6 +213,10 @@ ErrHandler:
         ' The error is logged and execution resumes at the shared cleanup, so the caller never
         ' sees the exception.
         WriteToLog(Err.Number, Err.Description, "mGlob", "MoveSettingsInfoOfPermissionsReportForTask")
+        If blnInTrans Then
+            blnInTrans = False
+            NewConn.RollbackTrans()
+        End If
         Resume endofthis
     End Sub
 
