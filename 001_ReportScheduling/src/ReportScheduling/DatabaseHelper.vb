@@ -65,8 +65,8 @@ Namespace ReportScheduling
                     arkInfo.IsMDB = False
                     ' The "where 1=2" filter returns no rows, giving the component an empty
                     ' recordset with the table's columns to fill. If it cannot be opened, the
-                    ' function returns True without filling the tree.
-                    If Not GetSQLRecordSet(TempConnection, tempRecordset, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblDomains] where 1=2") Then Exit Function
+                    ' function returns False without filling the tree.
+                    If Not GetSQLRecordSet(TempConnection, tempRecordset, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblDomains] where 1=2") Then GetDomains = False : Exit Function
                     arkInfo.rsSQLConnct = tempRecordset
                 End If
 
@@ -75,6 +75,8 @@ Namespace ReportScheduling
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     Call CloseRecordsetEx(tempRecordset)
                     Call CloseDBConnectionEx(TempConnection)
+                    tempRecordset = Nothing
+                    TempConnection = Nothing
                 End If
                 arkInfo = Nothing
             End If
@@ -111,9 +113,8 @@ Namespace ReportScheduling
                             ' act on that node.
                             If ATree.Nodes.Item(0).Nodes.ContainsKey(localOpenConnection("Domain Name").Value) = False Then TempNode = ATree.Nodes.Item(0).Nodes.Add(localOpenConnection("Domain Name").Value, localOpenConnection("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                         Else
-                            ' Without a root, the node is added with an empty key, so this check
-                            ' only finds it once its Name has been set below.
-                            If ATree.Nodes.ContainsKey(localOpenConnection("Domain Name").Value) = False Then TempNode = ATree.Nodes.Add("", localOpenConnection("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                            ' Without a root, the node is added with the domain name as its key.
+                            If ATree.Nodes.ContainsKey(localOpenConnection("Domain Name").Value) = False Then TempNode = ATree.Nodes.Add(localOpenConnection("Domain Name").Value, localOpenConnection("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                         End If
                         If ABOnlyDomains = False Then
                             ' A placeholder child gives the domain node an expand marker.
@@ -139,13 +140,18 @@ L0:
 
                 'Close Connection
                 Call CloseDBConnectionEx(localFindRecordSet)
+
+                'Close the temporary recordset and connection if still open
+                If Not tempRecordset Is Nothing Then Call CloseRecordsetEx(tempRecordset)
+                If Not TempConnection Is Nothing Then Call CloseDBConnectionEx(TempConnection)
             End If
 
             Exit Function
-' Any runtime error is logged and control resumes at the cleanup, so the function still returns
-' True.
+' Any runtime error is logged and control resumes at the cleanup, and the function returns
+' False.
 L1:
             WriteToLog(Err.Number, Err.Description, "mGlob", "GetDomains")
+            GetDomains = False
             Resume L0
         End Function
 
