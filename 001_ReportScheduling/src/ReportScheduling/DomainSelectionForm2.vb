@@ -263,7 +263,7 @@ PROC_ERR:
         My.Forms.MainForm.msg.Text = ""
         If (objTVNode.Checked = True) AndAlso ((objTVNode.Checked = True) Or (Not objTVNode.Checked) = True) Then
             mbBrowseLastClick = False
-            objTVNode.Checked = CBool(IIf(objTVNode.Checked = True, False, True))
+            objTVNode.Checked = True
             tvwEvalDomains_NodeMouseClick(DomainTree, New System.Windows.Forms.TreeNodeMouseClickEventArgs(objTVNode, MouseButtons.None, 0, 0, 0))
         End If
     End Sub
@@ -276,7 +276,7 @@ PROC_ERR:
         ' &H10000 = 3.
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         mbBrowseLastClick = DatabaseHelper.IgnoreKeyboardInputForNodeSelection(KeyCode)
-        If Not mbBrowseLastClick Then
+        If Not mbBrowseLastClick AndAlso DomainTree.SelectedNode IsNot Nothing Then
             KeyCode = 0
             DomainTree.SelectedNode.Checked = CBool(IIf(DomainTree.SelectedNode.Checked, False, True))
             tvwEvalDomains_NodeMouseClick(DomainTree, New System.Windows.Forms.TreeNodeMouseClickEventArgs(DomainTree.SelectedNode, MouseButtons.None, 0, 0, 0))
