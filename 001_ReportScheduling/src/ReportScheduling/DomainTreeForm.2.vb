@@ -96,8 +96,9 @@ ErrHnd:
 
                 Next
 
-                ValidateScanProfileTargets = blnReportsAreValid
             End If
+
+            ValidateScanProfileTargets = blnReportsAreValid
 
         End Function
 

@@ -14,9 +14,8 @@ Partial Public Class DomainTreeForm
 		
 		flgReturn = True
 		
-		' With ShowMessage False the function leaves before the final assignment and returns the
-		' Boolean default False.
-		If Not ShowMessage Then Exit Function
+		' With ShowMessage False no report is checked and the function returns True.
+		If Not ShowMessage Then Return flgReturn
 		
 		For iCounter = 0 To objNode.Nodes.Count - 1
 			
