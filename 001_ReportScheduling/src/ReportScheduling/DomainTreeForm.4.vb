@@ -40,7 +40,7 @@ Namespace ReportScheduling
             '-----------------------------------------------------------------------------------------------------------------------------------
             '*** SAVE SELECTED SERVERS FOR EACH NODE
             If bConnected = True Then
-
+                Try
 
                 ' wloop and mloop are Short, so more than 32767 nodes would overflow the counter.
                 For wloop = 0 To (p_Node.Nodes.Count - 1)
@@ -112,15 +112,26 @@ Namespace ReportScheduling
                         Else
                             DatabaseHelper.CloseRecordsetEx(rsSelSer)
                         End If
+                        rs1 = False
                     End If
 
                 Next
+
+                Finally
+                If rs1 = True Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        DatabaseHelper.CloseRecordset(rsSelSer, True)
+                    Else
+                        DatabaseHelper.CloseRecordsetEx(rsSelSer)
+                    End If
+                End If
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     DatabaseHelper.CloseConnection(conSelSer)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(conSelSer)
                 End If
+                End Try
 
             End If
         End Sub
@@ -157,6 +168,7 @@ Namespace ReportScheduling
             '*** SELECT SERVER FROM DATABASE
             If bLoadWithDomains = True Then
                 Dim strValAfterSlash As String
+                Try
 
                 For wloop = 0 To (p_Node.Nodes.Count - 1)
                     strVal = p_Node.Nodes(wloop).Name
@@ -205,14 +217,25 @@ Namespace ReportScheduling
                         Else
                             DatabaseHelper.CloseRecordsetEx(rsSelSer)
                         End If
+                        rs1 = False
                     End If
                 Next
+
+                Finally
+                If rs1 = True Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        DatabaseHelper.CloseRecordset(rsSelSer, True)
+                    Else
+                        DatabaseHelper.CloseRecordsetEx(rsSelSer)
+                    End If
+                End If
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     DatabaseHelper.CloseConnection(conSelSer)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(conSelSer)
                 End If
+                End Try
             End If
         End Sub
 

@@ -45,6 +45,7 @@ Partial Public Class DomainTreeForm
         End If
         ' If neither backend opened, nothing is saved and no connection is closed.
         If isConnected Then
+            Try
 
             For reportIndex = 0 To reportTree.Nodes.Count - 1
                 tabName = reportTree.Nodes(reportIndex).Name
@@ -110,14 +111,24 @@ Partial Public Class DomainTreeForm
                     Else
                         mGlob.CloseRecordsetEx(recordset)
                     End If
+                    isRecordsetOpen = False
                 End If
             Next reportIndex
+            Finally
+            If isRecordsetOpen Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    mGlob.CloseRecordset(recordset, True)
+                Else
+                    mGlob.CloseRecordsetEx(recordset)
+                End If
+            End If
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 mGlob.CloseConnection(connection)
             Else
                 mGlob.CloseDBConnectionEx(connection)
             End If
+            End Try
 
         End If
 
@@ -147,6 +158,7 @@ Partial Public Class DomainTreeForm
             tablePrefix = _dataHandler.GetTableResName("TempScheduleInfo")
         End If
         If isConnected Then
+            Try
 
             For reportIndex = 0 To reportTree.Nodes.Count - 1
 
@@ -193,15 +205,24 @@ Partial Public Class DomainTreeForm
                     Else
                         mGlob.CloseRecordsetEx(recordset)
                     End If
+                    isRecordsetOpen = False
                 End If
             Next reportIndex
 
-
+            Finally
+            If isRecordsetOpen Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                    mGlob.CloseRecordset(recordset, True)
+                Else
+                    mGlob.CloseRecordsetEx(recordset)
+                End If
+            End If
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(connection)
             Else
                 mGlob.CloseDBConnectionEx(connection)
             End If
+            End Try
 
         End If
 
