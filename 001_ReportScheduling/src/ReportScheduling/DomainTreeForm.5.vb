@@ -103,10 +103,11 @@ Partial Friend Class DomainTreeForm
             ' listed servers follow the domain's state.
             If objSelectedNode.Checked = True AndAlso (objSelectedNode.Checked = True Or objSelectedNode.Checked = False) Then
                 ' Cleared first, otherwise HandleNodeMouseClick returns at once. Checked is
-                ' inverted before the call and is not restored.
+                ' inverted before the call and put back after it.
                 _isRecordLoading = False
                 objSelectedNode.Checked = Not objSelectedNode.Checked
                 HandleNodeMouseClick(tvwEnterprise, New System.Windows.Forms.TreeNodeMouseClickEventArgs(objSelectedNode, Nothing, 0, 0, 0))
+                objSelectedNode.Checked = Not objSelectedNode.Checked
             End If
         End If
 
@@ -272,7 +273,7 @@ Partial Friend Class DomainTreeForm
         If objNode.ImageKey <> "unchecked" And objNode.ImageKey <> "checked" And objNode.Tag <> "DC" And objNode.Tag <> "WKC" And objNode.Tag <> "scanserver" And objNode.ImageKey <> "unchecked1" And objNode.ImageKey <> "checked1" Then
             If objNode.ImageKey = "greencomputer" Then
                 _checkedNodeCount = 1
-            Else
+            ElseIf _checkedNodeCount > 0 Then
                 _checkedNodeCount -= 1
             End If
             Exit Sub

@@ -221,6 +221,7 @@ ErrHandler1:
                         _ignoreNodeClick = False
                         objnode.Checked = IIf(objnode.Checked, False, True)
                         Call ToggleNodeCheck(tvwEnterprise, New TreeNodeMouseClickEventArgs(objnode, MouseButtons.None, 0, 0, 0))
+                        objnode.Checked = IIf(objnode.Checked, False, True)
                     End If
                 End If
             End If
@@ -365,14 +366,14 @@ ErrHandler1:
         cmdOK.Enabled = HasCheckedServers()
 
         ' Nodes outside both image schemes and not DC, WKC or scanserver only adjust the count:
-        ' "greencomputer" resets it to 1, any other decrements it.
+        ' "greencomputer" resets it to 1, any other decrements it down to 0.
         If objNode.ImageKey <> "unchecked" And objNode.ImageKey <> "checked" _
             And objNode.Tag <> "DC" And objNode.Tag <> "WKC" And objNode.Tag <> "scanserver" _
                 And objNode.ImageKey <> "unchecked1" And objNode.ImageKey <> "checked1" Then
 
             If objNode.ImageKey = "greencomputer" Then
                 _checkedNodeCount = 1
-            Else
+            ElseIf _checkedNodeCount > 0 Then
                 _checkedNodeCount = _checkedNodeCount - 1
             End If
             Exit Sub
