@@ -63,6 +63,7 @@ Partial Friend Class DomainTreeForm
                                         ' CORP and host FS01 give "DCORP\FS01"; the same key is
                                         ' looked up in both trees.
                                         nodeKey = "D" & hostRs("Domain Name").value & "\" & hostRs("Host Name").value
+                                        hostNode = Nothing
                                         hostNode = hostTree.Nodes.Find(nodeKey, True)(0)
                                         If hostNode Is Nothing = False Then
                                             hostNode.Checked = False

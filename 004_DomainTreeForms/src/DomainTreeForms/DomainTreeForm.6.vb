@@ -145,6 +145,7 @@ Partial Public Class DomainTreeForm
                                         ' Node keys have the form "D" & domain & "\" & host. For
                                         ' example, domain CORP and host HOST1 give "DCORP\HOST1".
                                         Dim hostKey As String = "D" & hostRecords("Domain Name").value & "\" & hostRecords("Host Name").value
+                                        xParentNode = Nothing
                                         xParentNode = targetTree.Nodes.Find(hostKey, True)(0)
                                         If Not xParentNode Is Nothing Then
                                             xParentNode.Checked = False
