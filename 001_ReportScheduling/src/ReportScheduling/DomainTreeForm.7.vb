@@ -41,6 +41,7 @@ Partial Friend Class DomainTreeForm
         End If
 
         If blnConnectionOpenEnumObj = True Then
+            Try
 
             For nodIndex = 0 To varTree.Nodes.Count - 1
 
@@ -63,6 +64,7 @@ Partial Friend Class DomainTreeForm
                 ' A failed open skips this node's inserts but the loop still goes on to the next
                 ' node.
                 If blnErrEnumObj = True Then
+                    Try
 
                     For Each strCopy In arrHosts
 
@@ -77,21 +79,25 @@ Partial Friend Class DomainTreeForm
 
                     Next
 
+                    Finally
                     If ADConnectionManager.BackEndDatabase = 0 Then
                         CloseRecordset(objRSenumobj, True)
                     Else
                         CloseRecordsetEx(objRSenumobj)
                     End If
+                    End Try
 
                 End If
 
             Next
 
+            Finally
             If ADConnectionManager.BackEndDatabase = 0 Then
                 CloseConnection(objConnenumobj)
             Else
                 CloseDBConnectionEx(objConnenumobj)
             End If
+            End Try
 
         End If
 
@@ -203,6 +209,7 @@ L1:
             End If
 
             If blnConnectionOpenPerm = True Then
+                Try
 
                 strTempReportNamePerm = varRptType
 
@@ -224,6 +231,7 @@ L1:
                 End If
 
                 If blnErrRSPerm = True Then
+                    Try
 
                     For nodIndex = 0 To varTree.Nodes.Count - 1
                         strHostNamePerm = Nothing
@@ -242,18 +250,22 @@ L1:
                         objRSPerm.Update()
                     Next
 
+                    Finally
                     If ADConnectionManager.BackEndDatabase = 0 Then
                         CloseRecordset(objRSPerm, True)
                     Else
                         CloseRecordsetEx(objRSPerm)
                     End If
+                    End Try
                 End If
 
+                Finally
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     CloseConnection(objConPerm)
                 Else
                     CloseDBConnectionEx(objConPerm)
                 End If
+                End Try
 
                 ' Runs after the connection is closed, and whenever the connection opened, even if
                 ' the recordset did not. It marks the report as taking its hosts from the network.
@@ -308,6 +320,7 @@ L1:
         End If
 
         If blnConnectionEnumOpen = True Then
+            Try
 
             strTempReportNameEnum = varTreeName
 
@@ -328,6 +341,7 @@ L1:
 
 
             If blnErrEnum = True Then
+                Try
 
                 For Each strCopy In arrTempReportNames
                     strHostNameEnum = Nothing
@@ -343,19 +357,23 @@ L1:
                     objRSEnum.Update()
                 Next
 
+                Finally
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     CloseRecordset(objRSEnum, True)
                 Else
                     CloseRecordsetEx(objRSEnum)
                 End If
+                End Try
 
             End If
 
+            Finally
             If ADConnectionManager.BackEndDatabase = 0 Then
                 CloseConnection(objConEnum)
             Else
                 CloseDBConnectionEx(objConEnum)
             End If
+            End Try
 
         End If
 

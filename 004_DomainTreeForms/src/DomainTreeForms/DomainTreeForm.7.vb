@@ -45,6 +45,7 @@ Partial Public Class DomainTreeForm
 
         End If
         If isConnected Then
+            Try
             ' Short indexes cap the loops at 32,767 nodes; a larger tree overflows the counter.
             For reportIndex = 0 To reportTree.Nodes.Count - 1
                 reportName = reportTree.Nodes(reportIndex).name
@@ -77,6 +78,7 @@ Partial Public Class DomainTreeForm
                 ' If the recordset fails to open, the delete above has already run, so this report
                 ' is left with no rows for this object type.
                 If isRecordsetOpen Then
+                    Try
 
                     For hostIndex = 0 To hostTree.Nodes.Count - 1
                         shortHostName = Nothing
@@ -89,6 +91,7 @@ Partial Public Class DomainTreeForm
                         recordset.Update()
 
                     Next
+                    Finally
                     ' Each recordset is closed with the helper matching the backend that opened
                     ' it.
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
@@ -100,9 +103,11 @@ Partial Public Class DomainTreeForm
                         NTFSAuditorCommon.mGlob.CloseRecordsetEx(recordset)
 
                     End If
+                    End Try
                 End If
             Next
 
+            Finally
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
@@ -112,6 +117,7 @@ Partial Public Class DomainTreeForm
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
 
             End If
+            End Try
 
             ' Receives the name of the last report node only, or an empty string when reportTree
             ' has no nodes; skipped entirely when the connection failed.
@@ -149,6 +155,7 @@ Partial Public Class DomainTreeForm
 
         End If
         If isConnected Then
+            Try
             For reportIndex = 0 To reportTree.Nodes.Count - 1
                 reportName = reportTree.Nodes(reportIndex).name
 
@@ -175,6 +182,7 @@ Partial Public Class DomainTreeForm
                 End If
 
                 If isRecordsetOpen Then
+                    Try
 
                     For Each host In hostList
                         shortHostName = Nothing
@@ -189,6 +197,7 @@ Partial Public Class DomainTreeForm
                         recordset.Update()
                     Next
 
+                    Finally
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
@@ -200,9 +209,11 @@ Partial Public Class DomainTreeForm
                         NTFSAuditorCommon.mGlob.CloseRecordsetEx(recordset)
 
                     End If
+                    End Try
                 End If
 
             Next
+            Finally
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
@@ -214,6 +225,7 @@ Partial Public Class DomainTreeForm
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
 
             End If
+            End Try
         End If
     End Sub
 
@@ -330,6 +342,7 @@ ErrDesc:
         End If
 
         If isConnected Then
+            Try
             reportName = strReportName
             If gobjReportInfo.IsSearchReport = False Then
                 connection.Execute("Delete from [" & tablePrefix & "tblHostsListForObjectEnum] where [Report Name] = " & _
@@ -361,6 +374,7 @@ ErrDesc:
 
             End If
             If isRecordsetOpen Then
+                Try
 
                 For hostIndex = 0 To hostTree.Nodes.Count - 1
                     shortHostName = Nothing
@@ -377,6 +391,7 @@ ErrDesc:
                     recordset("Enum Object Type") = enumObjectType
                     recordset.Update()
                 Next
+                Finally
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
@@ -388,7 +403,9 @@ ErrDesc:
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(recordset)
 
                 End If
+                End Try
             End If
+            Finally
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
 
@@ -400,6 +417,7 @@ ErrDesc:
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
 
             End If
+            End Try
 
             ' Like the delete, this depends on IsSearchReport and TempReportName, so both must
             ' still hold the values used above.
