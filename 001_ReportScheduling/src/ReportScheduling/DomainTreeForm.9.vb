@@ -112,9 +112,13 @@ Partial Friend Class DomainTreeForm
 
             End If
 
+            isSucessful = True
         Catch ex As Exception
             Call mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmEnterpriseWithShare", "LoadSharesToTreeView")
+            If vvrs IsNot Nothing AndAlso vvrs.State <> 0 Then vvrs.Close()
+            If vvcon IsNot Nothing AndAlso vvcon.State <> 0 Then vvcon.Close()
         End Try
+        Return isSucessful
     End Function
 
     Public Sub TraverseEachServerNodeAndEnumerateShares(ByRef RootNode As TreeNode)
@@ -139,7 +143,9 @@ Partial Friend Class DomainTreeForm
                         Application.DoEvents()
                         MainForm.msg.Text = ""
                     End If
-                    TraverseSubNodeAndEnumerateShares(NodeToTraverse)
+                    For Each ChildNode As TreeNode In NodeToTraverse.Nodes
+                        TraverseSubNodeAndEnumerateShares(ChildNode)
+                    Next
                 Next
             End If
 

@@ -329,8 +329,11 @@ Partial Public Class DomainTreeForm
                 End If
             End If
 
+            LoadSharesIntoTree = True
         Catch ex As Exception
             Call NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmEnterpriseWithShare", "LoadSharesToTreeView")
+            If oDTAdo IsNot Nothing AndAlso oDTAdo.State <> 0 Then oDTAdo.Close()
+            If adoCon IsNot Nothing AndAlso adoCon.State <> 0 Then adoCon.Close()
         End Try
 
     End Function
@@ -353,7 +356,9 @@ Partial Public Class DomainTreeForm
                         ' tree while the loop is still running.
                         System.Windows.Forms.Application.DoEvents()
                     End If
-                    TraverseSubNodeAndEnumerateShares(SubNode)
+                    For Each ChildNode As System.Windows.Forms.TreeNode In SubNode.Nodes
+                        TraverseSubNodeAndEnumerateShares(ChildNode)
+                    Next
                 Next
             End If
         Catch ex As Exception
