@@ -16,13 +16,13 @@ Partial Friend Class EnterpriseForm
                 _anyNodeChecked = True
                 If gobjReportInfo.IsDomainReport = True And blnStandardReport Then
                     If blnServerAdded = False Then
-                        If PresentNode.Tag = "server" Then
+                        If PresentNode.Tag = "server" AndAlso Not tvwSelected.Nodes.ContainsKey(PresentNode.Name) Then
                             tvwSelected.Nodes.Add(PresentNode.Name, PresentNode.Text)
                             blnServerAdded = True
                         End If
                     End If
                 Else
-                    If PresentNode.Tag = "server" Then
+                    If PresentNode.Tag = "server" AndAlso Not tvwSelected.Nodes.ContainsKey(PresentNode.Name) Then
                         tvwSelected.Nodes.Add(PresentNode.Name, PresentNode.Text)
                     End If
                 End If
