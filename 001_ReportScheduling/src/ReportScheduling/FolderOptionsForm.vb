@@ -16,7 +16,7 @@ Friend Class FolderOptionsForm
     Private Sub evChkIncludeStateChnage(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkinclude.CheckStateChanged
         chkTraverse.Enabled = (chkinclude.CheckState <> System.Windows.Forms.CheckState.Unchecked)
         lblLevel.Enabled = (chkinclude.CheckState <> System.Windows.Forms.CheckState.Unchecked)
-        UDLevel.Enabled = (chkinclude.CheckState <> System.Windows.Forms.CheckState.Unchecked)
+        UDLevel.Enabled = (chkinclude.CheckState <> System.Windows.Forms.CheckState.Unchecked) AndAlso (chkTraverse.CheckState <> System.Windows.Forms.CheckState.Unchecked)
         ' Enabled level box gets the Window colour, disabled gets Control.
         UDLevel.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(IIf(UDLevel.Enabled, System.Drawing.ColorTranslator.ToOle(System.Drawing.SystemColors.Window), System.Drawing.ColorTranslator.ToOle(System.Drawing.SystemColors.Control))))
     End Sub
