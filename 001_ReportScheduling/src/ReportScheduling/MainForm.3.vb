@@ -212,6 +212,7 @@ Partial Friend Class MainForm
                     Me.StartupWizardMenuItem.Checked = True
                     Dim frmStartupWiz As New NTFSAUDITOR.frmStartupWizard(True)
                     frmStartupWiz.ShowDialog()
+                    frmStartupWiz.Dispose()
                     frmStartupWiz = Nothing
                 Else
                     Me.StartupWizardMenuItem.Checked = False
@@ -220,6 +221,7 @@ Partial Friend Class MainForm
         Else
             Dim frmStartupWiz As New NTFSAUDITOR.frmStartupWizard(True)
             frmStartupWiz.ShowDialog()
+            frmStartupWiz.Dispose()
             frmStartupWiz = Nothing
 
             Me.StartupWizardMenuItem.Checked = True

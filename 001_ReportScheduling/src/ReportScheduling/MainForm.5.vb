@@ -81,6 +81,7 @@ Partial Friend Class MainForm
                 fL2Ml.BRSelectionInfoObject = MObjReportInfo
                 fL2Ml.IsInputFromActionPane = True
                 fL2Ml.ShowDialog()
+                fL2Ml.Dispose()
                 fL2Ml = Nothing
                 If MObjReportInfo.IsDialogCancelled Then
                 Else
@@ -101,6 +102,7 @@ Partial Friend Class MainForm
                 fL2Ml.BRSelectionInfoObject = MObjReportInfo
                 fL2Ml.IsInputFromActionPane = True
                 fL2Ml.ShowDialog()
+                fL2Ml.Dispose()
                 fL2Ml = Nothing
 
                 If MObjReportInfo.IsDialogCancelled Then
@@ -270,6 +272,7 @@ Partial Friend Class MainForm
         frmwizard.IsInputFromActionPane = False
 
         frmwizard.ShowDialog()
+        frmwizard.Dispose()
         frmwizard = Nothing
 
         If Not MObjReportInfo.IsDialogCancelled Then
@@ -571,6 +574,7 @@ Partial Friend Class MainForm
         frmArkhiveComparisionwizard = New frmArchiveComparisonwizard
 
         frmArkhiveComparisionwizard.ShowDialog()
+        frmArkhiveComparisionwizard.Dispose()
         frmArkhiveComparisionwizard = Nothing
     End Sub
     Private Sub OnPanelPaint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Picture2.Paint
@@ -613,6 +617,7 @@ Partial Friend Class MainForm
 
 
             BFlag = searchForm.ShowDialog()
+            searchForm.Dispose()
             searchForm = Nothing
 
 

@@ -78,6 +78,7 @@ L0:
             objPowerSearchWizard.ASACLInfo = AuditInfoSelection
             objPowerSearchWizard.IsInputFromActionPane = False
             objPowerSearchWizard.ShowDialog()
+            objPowerSearchWizard.Dispose()
             objPowerSearchWizard = Nothing
             ' The wizard is modal, so this check runs only after the wizard has closed.
             If bRSelectionInfo.IsDialogCancelled = False Then
@@ -120,6 +121,7 @@ L0:
             objPowerSearchMain.MObjReportInfo = bRSelectionInfo
             objPowerSearchMain.MobjAuditInfo = AuditInfoSelection
             result = objPowerSearchMain.ShowDialog()
+            objPowerSearchMain.Dispose()
             objPowerSearchMain = Nothing
             ' Both OK and Yes count as accepting the search; any other result opens no report.
             If result = Windows.Forms.DialogResult.OK Or result = Windows.Forms.DialogResult.Yes Then
@@ -200,6 +202,7 @@ L0:
         Try
             Dim objClsconfig As New NTFSAUDITOR.frmStartupWizard(True)
             objClsconfig.ShowDialog()
+            objClsconfig.Dispose()
             objClsconfig = Nothing
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "mdifrm", "ConfigurationWizardToolStripMenuItem")
@@ -254,6 +257,7 @@ L0:
             objPowerSearchWizard.ASACLInfo = AuditInfoSelection
             objPowerSearchWizard.IsInputFromActionPane = False
             objPowerSearchWizard.ShowDialog()
+            objPowerSearchWizard.Dispose()
             objPowerSearchWizard = Nothing
             If bRSelectionInfo.IsDialogCancelled = False Then
 
