@@ -158,7 +158,7 @@ Partial Friend Class PowerExportForm
 		Select Case varTaskTrigger.ScheduleType
 			Case 0, 1, 2, 3, 4
 				
-				taskInfo.m_strStartDate = VB6.Format(varTaskTrigger.StartDate, "MM/dd/yyyy")
+				If varTaskTrigger.ScheduleType <> 4 Then taskInfo.m_strStartDate = VB6.Format(varTaskTrigger.StartDate, "MM/dd/yyyy")
 				taskInfo.m_strEndDate = VB6.Format(varTaskTrigger.EndDate, "MM/dd/yyyy")
 				taskInfo.m_strStartTime = varTaskTrigger.StartTime
 				
