@@ -158,6 +158,7 @@ Partial Friend Class PowerExportForm
                         strHostName = Mid(strHostName, InStr(strHostName, "\") + 1)
                     End If
                     ServerListArray(intArrayCount) = strHostName
+                    intArrayCount = intArrayCount + 1
                     RsReportsSRs.MoveNext()
                 Loop
                 If ADConnectionManager.BackEndDatabase = 0 Then
