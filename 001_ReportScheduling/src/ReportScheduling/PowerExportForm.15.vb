@@ -48,7 +48,7 @@ Partial Friend Class PowerExportForm
 					' last row read. An empty table, or a last row whose name matches no case,
 					' yields an empty string.
 					Select Case recordset.Fields("Report Name").Value
-						Case "Report222", " Report211", "Report223", "Report212", "Report213", "Report214", "Report215", "Report224", "Report225"
+						Case "Report222", "Report211", "Report223", "Report212", "Report213", "Report214", "Report215", "Report224", "Report225"
 							GetReportCategory = "Permissions"
 						Case "Report16", "Report17", "Report302", "Report303", "Report304", "Report305"
 							GetReportCategory = "Shares and Resources"
