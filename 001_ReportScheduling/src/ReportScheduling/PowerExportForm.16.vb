@@ -272,6 +272,7 @@ Namespace ReportScheduling
                 ' "'User','<global caption>'".
                 strGroupName = Strings.Left(strGroupName, Len(strGroupName) - 1)
             End If
+            strFilter = strGroupName
 
             UpdateRemoveButtonState()
         End Sub
