@@ -131,6 +131,20 @@ Partial Friend Class PowerExportForm
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "AddAccountProfileToDBUserEnumeration")
+            If blnRecExist AndAlso objTempRecordset IsNot Nothing Then
+                If ADConnectionManager.BackEndDatabase = 0 Then
+                    CloseRecordset(objTempRecordset)
+                Else
+                    CloseRecordsetEx(objTempRecordset)
+                End If
+            End If
+            If blnConnected AndAlso objTempConnection IsNot Nothing Then
+                If ADConnectionManager.BackEndDatabase = 0 Then
+                    CloseConnection(objTempConnection)
+                Else
+                    CloseDBConnectionEx(objTempConnection)
+                End If
+            End If
         End Try
     End Sub
 
@@ -252,6 +266,7 @@ Partial Friend Class PowerExportForm
                 CollectSelectedUsers(objAccLoadDlg.tvwUserListServers, False, False)
 
             End If
+            objAccLoadDlg.Dispose()
             objAccLoadDlg = Nothing
 
             ' Runs after Cancel as well as OK, so the button state always matches the list after
