@@ -294,7 +294,7 @@ Partial Public Class frmBRWizardForPermission
                     If aObjSharedNode IsNot Nothing Then
                         strTag = String.Empty
                         strTag = aObjSharedNode.Tag
-                        If blnCollect Then
+                        If blnCollect And aObjSharedNode.ImageKey = "checked1" And Not (aObjSharedNode.Tag = "server" Or aObjSharedNode.Tag = "scanserver") Then
                             If Not String.IsNullOrEmpty(strTag) AndAlso strTag.StartsWith("*$^&@") Then
                                 objSelectedSharedFolderInfo = New SharedFolderInfo
                                 objSelectedSharedFolderInfo.SharedFolderName = aObjSharedNode.Text

@@ -402,7 +402,7 @@ Partial Public Class frmPowerSearchWizard
                         ' tag.
                         strTagName = String.Empty
                         strTagName = CType(subNode.Tag, String)
-                        If blnCollect Then
+                        If blnCollect And subNode.ImageKey = "checked1" And Not (subNode.Tag = "server" Or subNode.Tag = "scanserver") Then
                             If Not String.IsNullOrEmpty(strTagName) AndAlso strTagName.StartsWith("*$^&@") Then
                                 formObj = New NTFSAuditorCommon.SharedFolderInfo
                                 formObj.SharedFolderName = subNode.Text

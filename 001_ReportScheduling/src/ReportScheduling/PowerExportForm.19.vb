@@ -116,6 +116,7 @@ Partial Friend Class PowerExportForm
         For Each childNode In tv.Nodes
             If childNode.Tag = "server" And childNode.Text = ctrl Then
                 childNode.Checked = True
+                blnFound = True
                 Exit For
             End If
             Call CheckNodeRecursive(ctrl, childNode, blnFound)
@@ -133,6 +134,7 @@ Partial Friend Class PowerExportForm
         ' is searched depth first.
         If Presentnode.Text = ctrl And Presentnode.Tag = "server" Then
             Presentnode.Checked = True
+            pFound = True
         Else
             For Each selectedNode In Presentnode.Nodes
                 Call CheckNodeRecursive(ctrl, selectedNode, pFound)
@@ -443,7 +445,7 @@ Partial Friend Class PowerExportForm
                     If Not selectedNode Is Nothing Then
                         strTag = String.Empty
                         strTag = selectedNode.Tag
-                        If blnCollect Then
+                        If blnCollect And selectedNode.ImageKey = "checked1" And Not (selectedNode.Tag = "server" Or selectedNode.Tag = "scanserver") Then
                             If Not String.IsNullOrEmpty(strTag) AndAlso strTag.StartsWith("*$^&@") Then
                                 objSharedFolder = New NTFSAuditorCommon.SharedFolderInfo
                                 objSharedFolder.SharedFolderName = selectedNode.Text

@@ -453,7 +453,7 @@ ErrHandler:
                     If Not Node Is Nothing Then
                         Tag = String.Empty
                         Tag = Node.Tag
-                        If blnCollect AndAlso Not String.IsNullOrEmpty(Tag) AndAlso (Tag.StartsWith("*$^&@")) Then
+                        If blnCollect AndAlso (Node.ImageKey = "checked1") AndAlso Not (Node.Tag = "server" Or Node.Tag = "scanserver") AndAlso Not String.IsNullOrEmpty(Tag) AndAlso (Tag.StartsWith("*$^&@")) Then
                             srcShareFolder = New NTFSAuditorCommon.SharedFolderInfo()
                             srcShareFolder.SharedFolderName = Node.Text
                             blnIncludeSubFolders = srcShareFolder.IncludeSubFolders
