@@ -414,7 +414,7 @@ Partial Public Class frmBRWizardForPermission
     ''' <summary>
     ''' An account is taken when its node has ImageKey "checked1" and its tag begins with the marker
     ''' prefix. The prefix is removed and the rest trimmed before being passed on with the node
-    ''' text. The parent's text is passed as the domain, so an account node must not be a root.
+    ''' text. Root-level accounts have no parent node, so the domain is left empty.
     ''' blnCollect is only forwarded.
     ''' </summary>
     Public Sub CollectSelectedUsers(ByRef trvShareFolder As TreeView, ByVal blnIsCanelled As Boolean, ByVal blnCollect As Boolean)
@@ -446,7 +446,7 @@ Partial Public Class frmBRWizardForPermission
                             If strUserName.StartsWith("*$^&@") Then
                                 ''Adding selected User to listview control
 
-                                AddAccountToSelection(lvwFolders, nodTree.Text, strFoldername, nodTree.Parent.Text)
+                                AddAccountToSelection(lvwFolders, nodTree.Text, strFoldername, "")
 
                             End If
                         End If

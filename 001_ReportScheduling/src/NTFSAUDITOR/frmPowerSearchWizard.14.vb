@@ -518,9 +518,8 @@ Partial Public Class frmPowerSearchWizard
         End Try
     End Sub
     ''' <summary>
-    ''' Root walk that leaves out nodes tagged "server" or "scanserver". The name passed alongside
-    ''' comes from the direct parent, one level up rather than two. Top-level nodes have no Parent,
-    ''' so this branch expects marked nodes not to sit at the root.
+    ''' Root walk that leaves out nodes tagged "server" or "scanserver". Top-level nodes have no
+    ''' Parent, so the name passed alongside them is left empty.
     ''' </summary>
     Public Sub CollectSelectedUsers(ByRef trvShareFolder As TreeView,
                                     ByVal blnIsCanelled As Boolean,
@@ -542,10 +541,10 @@ Partial Public Class frmPowerSearchWizard
                 If objNode.ImageKey = "checked1" And
          Not (objNode.Tag = "server" Or objNode.Tag = "scanserver") Then
                     strSelectednode = objNode.Tag
-                    Dim strFinalef As String = strSelectednode.Replace("*$^&@", "").Trim
+                    Dim strFinalef As String = If(strSelectednode, String.Empty).Replace("*$^&@", "").Trim
                     If Not (blnIsCanelled) Then
                         If Not String.IsNullOrEmpty(strSelectednode) AndAlso strSelectednode.StartsWith("*$^&@") Then
-                            AddCollectedUsersToListview(lvwFolders, objNode.Text, strFinalef, objNode.Parent.Text)
+                            AddCollectedUsersToListview(lvwFolders, objNode.Text, strFinalef, "")
                         End If
                     End If
                 End If

@@ -63,7 +63,7 @@ Partial Public Class frmPowerSearchWizard
             End If
 
             ' ParentNodeTag stays empty when the node is not checked, so the add below is skipped.
-            strUserAccount = ParentNodeTag.Replace("*$^&@", "").Trim()
+            strUserAccount = If(ParentNodeTag, String.Empty).Replace("*$^&@", "").Trim()
             'Updating the ListView for the parent folder node if the parent is checked
             If Not blnIsCancelled AndAlso Not String.IsNullOrEmpty(ParentNodeTag) AndAlso ParentNodeTag.StartsWith("*$^&@") Then
                 AddCollectedUsersToListview(lvwFolders, PresentNode.Text, strUserAccount, PresentNode.Parent.Text)
@@ -80,7 +80,7 @@ Partial Public Class frmPowerSearchWizard
                         'Check the child node is checked
                         If objChildNode.ImageKey = "checked1" And Not (objChildNode.Tag = "server" Or objChildNode.Tag = "scanserver") Then
                             ChildNodeTag = objChildNode.Tag
-                            Dim strAccountModified As String = ChildNodeTag.Replace("*$^&@", "").Trim()
+                            Dim strAccountModified As String = If(ChildNodeTag, String.Empty).Replace("*$^&@", "").Trim()
                             'Updating the ListView for the child folder node if the child is checked
                             If Not blnIsCancelled AndAlso Not String.IsNullOrEmpty(ChildNodeTag) AndAlso ChildNodeTag.StartsWith("*$^&@") Then
                                 AddCollectedUsersToListview(lvwFolders, objChildNode.Text, strAccountModified, objChildNode.Parent.Text)

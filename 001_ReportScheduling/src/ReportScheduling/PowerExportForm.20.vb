@@ -190,7 +190,7 @@ Partial Friend Class PowerExportForm
                     strNodeName = tmpNode.Tag
                     If Not blnIsCanelled Then
                         If Not String.IsNullOrEmpty(strNodeName) AndAlso strNodeName.StartsWith("*$^&@") Then
-                            AddCollectedFolderToListView(lvwFolders, tmpNode.Text, tmpNode.Parent.Parent.Text)
+                            AddCollectedFolderToListView(lvwFolders, tmpNode.Text, "")
                         End If
                     End If
                 End If
@@ -224,11 +224,11 @@ Partial Friend Class PowerExportForm
                     strNodeName = tmpNode.Tag
                     ' Every occurrence of the marker is removed and the rest is trimmed. For
                     ' example, a Tag of "*$^&@ Sales" gives "Sales".
-                    strShare = strNodeName.Replace("*$^&@", "").Trim
+                    strShare = If(strNodeName, String.Empty).Replace("*$^&@", "").Trim
                     If Not blnIsCanelled Then
                         If Not String.IsNullOrEmpty(strNodeName) AndAlso strNodeName.StartsWith("*$^&@") Then
-                            ' For root-level accounts the domain is the parent node's text.
-                            AddCollectedUserToListView(lvwFolders, tmpNode.Text, strShare, tmpNode.Parent.Text)
+                            ' Root-level accounts have no parent node, so the domain is left empty.
+                            AddCollectedUserToListView(lvwFolders, tmpNode.Text, strShare, "")
                         End If
                     End If
                 End If
@@ -264,7 +264,7 @@ Partial Friend Class PowerExportForm
 
             ' When PresentNode is not a checked account node, strNodeName stays empty. The
             ' IsNullOrEmpty test then skips the add.
-            strShare = strNodeName.Replace("*$^&@", "").Trim
+            strShare = If(strNodeName, String.Empty).Replace("*$^&@", "").Trim
             If Not blnIsCancelled Then
                 If Not String.IsNullOrEmpty(strNodeName) AndAlso strNodeName.StartsWith("*$^&@") Then
                     AddCollectedUserToListView(lvwFolders, PresentNode.Text, strShare, PresentNode.Parent.Text)
@@ -283,7 +283,7 @@ Partial Friend Class PowerExportForm
                             'Get the Shared name
                             strNodeName = tmpNode.Tag
                             Dim StrShared As String
-                            StrShared = strNodeName.Replace("*$^&@", "").Trim
+                            StrShared = If(strNodeName, String.Empty).Replace("*$^&@", "").Trim
                             If Not blnIsCancelled Then
                                 If Not String.IsNullOrEmpty(strNodeName) AndAlso strNodeName.StartsWith("*$^&@") Then
                                     AddCollectedUserToListView(lvwFolders, tmpNode.Text, StrShared, tmpNode.Parent.Text)

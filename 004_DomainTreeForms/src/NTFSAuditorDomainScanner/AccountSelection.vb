@@ -1050,10 +1050,10 @@ ErrHandler:
 
                 If (nodeShare.ImageKey = "checked1") And Not (nodeShare.Tag = "server" Or nodeShare.Tag = "scanserver") Then
                     strSharePath = nodeShare.Tag
-                    strshareName = strSharePath.Replace("*$^&@", "").Trim
+                    strshareName = If(strSharePath, String.Empty).Replace("*$^&@", "").Trim
 
                     If Not blnIsCanelled AndAlso Not String.IsNullOrEmpty(strSharePath) AndAlso strSharePath.StartsWith("*$^&@") Then
-                        AddCollectedUsersToListview(lvwSelectedAccounts, nodeShare.Text, strshareName, nodeShare.Parent.Text)
+                        AddCollectedUsersToListview(lvwSelectedAccounts, nodeShare.Text, strshareName, "")
                     End If
                 End If
 
@@ -1092,7 +1092,7 @@ ErrHandler:
                 strSharePath = PresentNode.Tag
             End If
 
-            strShareName = strSharePath.Replace("*$^&@", "").Trim
+            strShareName = If(strSharePath, String.Empty).Replace("*$^&@", "").Trim
 
             If Not blnIsCancelled AndAlso Not String.IsNullOrEmpty(strSharePath) AndAlso strSharePath.StartsWith("*$^&@") Then
                 AddCollectedUsersToListview(lvwSelectedAccounts, PresentNode.Text, strShareName, PresentNode.Parent.Text)
@@ -1106,7 +1106,7 @@ ErrHandler:
                         strSharePath = String.Empty
                         If (nodeShare.ImageKey = "checked1") And Not (nodeShare.Tag = "server" Or nodeShare.Tag = "scanserver") Then
                             strSharePath = nodeShare.Tag
-                            strShareName = strSharePath.Replace("*$^&@", "").Trim
+                            strShareName = If(strSharePath, String.Empty).Replace("*$^&@", "").Trim
                             If Not blnIsCancelled AndAlso Not String.IsNullOrEmpty(strSharePath) AndAlso strSharePath.StartsWith("*$^&@") Then
                                 AddCollectedUsersToListview(lvwSelectedAccounts, nodeShare.Text, strShareName, nodeShare.Parent.Text)
                             End If
