@@ -116,10 +116,12 @@ Namespace ReportScheduling
 				' With the Access back end the Enumerator database is addressed by DbName, with
 				' any other back end by SingleSQLDbName. Accounts are reloaded only when some host
 				' has no status for the report.
+				If tvwReports.SelectedNode IsNot Nothing Then
 				If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-Shares", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator")) = True Then
 					Call LoadAccountsForReport(tvwReports.SelectedNode.Name)
 				End If
 				Call LoadSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), _sharedFolders, GObj_DataHandler.GetTableResName("Enumerator"))
+				End If
 				Call UpdateFolderControlsEnabled()
 				' Remove and Next stay enabled only while at least one shared folder is listed.
 				RemoveDomainButton.Enabled = lvwFolders.Items.Count > 0
