@@ -151,8 +151,10 @@ Partial Friend Class PowerExportForm
                     If pObjRS("FldCount").Value = 0 Then
                         CheckTaskNameAvailable = False
                         FilterTreeView.SelectedNode = FilterTreeView.nodes(ind)
+                        pObjRS.Close()
                         Exit For
                     End If
+                    pObjRS.Close()
                 End If
             Next ind
             If ADConnectionManager.BackEndDatabase = 0 Then
