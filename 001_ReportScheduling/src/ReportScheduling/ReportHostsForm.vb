@@ -149,6 +149,8 @@ ErrHandler:
         Dim strFolderDetailTableName As String
         Dim strSearchFolderDetailTableName As String
 
+        On Error GoTo ErrHandler
+
         ' Repainting stays frozen until the LockWindowUpdate(0) at the end; every way out of this
         ' routine has to reach that call.
         Call DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
@@ -184,11 +186,11 @@ ErrHandler:
     
                 Do While Not rsFillGroupDetail.EOF
 
-                    ' A Src Name with a backslash holds a computer and a domain. The first
-                    ' character is skipped, the text up to the first backslash becomes the
-                    ' computer and the rest becomes the domain: "xSRV1\CORP" gives "SRV1" and
-                    ' "CORP". A backslash in first position makes the Mid length -1, and Mid
-                    ' raises an error.
+                    ' A Src Name with a backslash holds a domain and a computer. The first
+                    ' character is skipped, the text up to the first backslash is the domain
+                    ' (held in strLocalComputerName) and the rest the computer: "DCORP\SRV1"
+                    ' gives "CORP" and "SRV1". A backslash in first position makes the Mid
+                    ' length -1, and Mid raises an error.
                     If InStr(rsFillGroupDetail("Src Name").value, "\") Then
                         strLocalComputerName = Mid(rsFillGroupDetail("Src Name").value, 2, InStr(rsFillGroupDetail("Src Name").value, "\") - 2)
                         strDestDomainName = Mid(rsFillGroupDetail("Src Name").value, InStr(rsFillGroupDetail("Src Name").value, "\") + 1)
@@ -325,6 +327,36 @@ ErrHandler:
         ' filling stay. Cutting to one column drops the values already placed in the second
         ' column.
         AddColsTOGridHeaders(False, COLUMN_HEADERS, intCount)
+
+        Call DatabaseHelper.LockWindowUpdate(0)
+        Exit Sub
+
+ErrHandler:
+        mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "FillGroupDetailGrid")
+        Resume CloseObjects
+CloseObjects:
+        On Error Resume Next
+        If blnOpenRecordSetDomain Then
+            If ADConnectionManager.BackEndDatabase = 0 Then
+                NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
+            Else
+                DatabaseHelper.CloseRecordsetEx(Rst)
+            End If
+        End If
+        If blnOpenRecordSet Then
+            If ADConnectionManager.BackEndDatabase = 0 Then
+                NTFSAuditorCommon.mGlob.CloseRecordset(rsFillGroupDetail, True)
+            Else
+                DatabaseHelper.CloseRecordsetEx(rsFillGroupDetail)
+            End If
+        End If
+        If CntConnectionID Then
+            If ADConnectionManager.BackEndDatabase = 0 Then
+                NTFSAuditorCommon.mGlob.CloseConnection(To2)
+            Else
+                DatabaseHelper.CloseDBConnectionEx(To2)
+            End If
+        End If
 
 
         Call DatabaseHelper.LockWindowUpdate(0)
@@ -521,6 +553,8 @@ ErrHandler:
         Dim strSQLAccount As String
         Dim blnOpenRecordSetAccount As Boolean = False
 
+        On Error GoTo ErrHandler
+
         AddColsTOGridHeaders(True, "Account Name", 1)
 
         Call DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
@@ -573,6 +607,21 @@ ErrHandler:
         End If
 
         Call DatabaseHelper.LockWindowUpdate(0)
+        Exit Sub
+
+ErrHandler:
+        mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadAccountsForReport")
+        Resume CloseObjects
+CloseObjects:
+        On Error Resume Next
+        If ADConnectionManager.BackEndDatabase = 0 Then
+            NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
+            NTFSAuditorCommon.mGlob.CloseConnection(To2)
+        Else
+            DatabaseHelper.CloseRecordsetEx(Rst)
+            DatabaseHelper.CloseDBConnectionEx(To2)
+        End If
+        Call DatabaseHelper.LockWindowUpdate(0)
 #End If
 
     End Sub
@@ -586,6 +635,8 @@ ErrHandler:
         Dim To2 As Object = Nothing
         Dim strSQLFolders As String
         Dim blnOpenRecordSetAccount As Boolean = False
+
+        On Error GoTo ErrHandler
 
         AddColsTOGridHeaders(True, "Folder Path" & vbTab & "Include sub-folders" & vbTab & "Folder level", 3)
 
@@ -659,6 +710,21 @@ ErrHandler:
         End If
 
         Call DatabaseHelper.LockWindowUpdate(0)
+        Exit Sub
+
+ErrHandler:
+        mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetFolderDetailsForReport")
+        Resume CloseObjects
+CloseObjects:
+        On Error Resume Next
+        If ADConnectionManager.BackEndDatabase = 0 Then
+            NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
+            NTFSAuditorCommon.mGlob.CloseConnection(To2)
+        Else
+            DatabaseHelper.CloseRecordsetEx(Rst)
+            DatabaseHelper.CloseDBConnectionEx(To2)
+        End If
+        Call DatabaseHelper.LockWindowUpdate(0)
 
     End Sub
 
@@ -706,6 +772,7 @@ ErrHandler:
                 RecNum = e.RowIndex
             End If
         End If
+        objGraphics.Dispose()
         objThisGrid = Nothing
     End Sub
 End Class

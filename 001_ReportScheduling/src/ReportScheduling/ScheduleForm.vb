@@ -1145,6 +1145,7 @@ EndGetParentNode:
         End If
       End If
     End With
+    objGraphics.Dispose()
     Err.Clear()
     Exit Sub
 
