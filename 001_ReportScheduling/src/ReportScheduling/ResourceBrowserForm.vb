@@ -466,7 +466,7 @@ Namespace ReportScheduling
                     My.Forms.frmFilter = Nothing
                 Case "customize", "MnuPopupCustomize"
                     My.Forms.frmCustomView.ShowDialog()
-                    My.Forms.frmFilter = Nothing
+                    My.Forms.frmCustomView = Nothing
                 Case "email"
                     Call GetDomainHost(Me.tvwEnterprise, GObj_DataHandler.GStr_Resource, domain, host)
                     EmailReportViewerDataEX(Me, Me.ReportViewerSQLQuery, Me.ReportDBName, "", domain, host, False, False, ReportDate)

@@ -340,7 +340,7 @@ Partial Friend Class ResourcesForm
                 FilterForm = Nothing
             Case "customize", "MnuPopupCustomize"
                 CustomViewForm.ShowDialog()
-                FilterForm = Nothing
+                CustomViewForm = Nothing
             Case "email"
                 GetDomainHost(tvwEnterprise, StartupHelpers.GObj_DataHandler.GStr_Resource, strServer, strDomain)
                 EmailReportViewerDataEX(Me, ReportViewerSQLQuery, ReportDBName, , strServer, strDomain, , , mstrReportDate)
