@@ -52,7 +52,7 @@ Public Const GB_EnableCompareTool As Boolean = False
 		Dim Obj As Object
 		Dim sErrMsg As String
 		
-		Dim sComponents() As Object = New Object() {"ADODB.Connection", "ADOX.Catalog", "ADODB.Recordset", "NTFSSecurityAuditorRPT.ARKStandardReports", "NNTFSSecurityAuditorSupport.ARKInfo", "NTFSSecAudScheduleMgr.JobScheduler", "VssARK70Lic.Vss_ARK70Evaluation", "NTFSSecurityAuditorUtility.PingUtil"}
+		Dim sComponents() As Object = New Object() {"ADODB.Connection", "ADOX.Catalog", "ADODB.Recordset", "NTFSSecurityAuditorRPT.ARKStandardReports", "NTFSSecurityAuditorSupport.ARKInfo", "NTFSSecAudScheduleMgr.JobScheduler", "VssARK70Lic.Vss_ARK70Evaluation", "NTFSSecurityAuditorUtility.PingUtil"}
 		
 		CheckRequiredDlls_tmp = True
 		sErrMsg = "Date: " & Now & vbCrLf & "The following dll(s)/ocx(s) not found/not registered properly" & vbCrLf & vbCrLf
@@ -431,7 +431,7 @@ PROC_ERR:
 			End If
 		End If
 		
-		If ADConnectionManager.BackEndDatabase = 0 Then
+		If ADConnectionManager.BackEndDatabase = 1 Then
 			CloseRecordsetEx(mstSQLRS)
 			CloseDBConnectionEx(mstSQLCN)
 		End If
@@ -860,7 +860,7 @@ PROC_ERR:
             End If
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = 1 Then
             CloseRecordsetEx(mstSQLRS)
             CloseDBConnectionEx(mstSQLCN)
         End If
