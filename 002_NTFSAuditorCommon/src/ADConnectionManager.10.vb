@@ -279,14 +279,14 @@ Error_Handler:
                         If Not String.IsNullOrEmpty(strNetBios) Then
                             oRs.Addnew()
                             oRs("Domain Name") = strNetBios
-                            ' The Forest Name column receives the domain's own DNS name.
+                            ' The Forest Name column receives the name of the forest.
                             ' GetDomainsForSelectedForestComboAD filters on that column.
-                            oRs("Forest Name") = objDomain.Name.ToString()
+                            oRs("Forest Name") = objFrs.Name
                             oRs.Update()
                             ' Edit mode is off, so a domain already in ConnectionTable keeps its
                             ' existing row and the False result is ignored. Saved-credential mode
                             ' means no password is stored.
-                            SaveInConnectionTableForEnumDomains(strNetBios, objDomain.Name.ToString(), 0, True, "", True, "Not Connected", "", False)
+                            SaveInConnectionTableForEnumDomains(strNetBios, objFrs.Name, 0, True, "", True, "Not Connected", "", False)
                         End If
                     Next
                 End If
@@ -305,6 +305,13 @@ Error_Handler:
             Exit Sub
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetADDomainListUsingContextFromForest")
+            If BackEndDatabase = 0 Then
+                CloseRecordset(oRs, True)
+                CloseConnection(oConn)
+            Else
+                CloseRecordsetEx(oRs)
+                CloseDBConnectionEx(oConn)
+            End If
         Finally
             If Not oConn Is Nothing Then
                 oConn = Nothing
