@@ -212,6 +212,8 @@ Partial Public Class ADConnectionManager
                         ' is not added again.
                         If Not ATree.Nodes(0).Nodes("Slash").Nodes.ContainsKey(mObjRs("Domain Name").Value) Then
                             mDomainNode = ATree.Nodes(0).Nodes("Slash").Nodes.Add(mObjRs("Domain Name").Value, mObjRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                        Else
+                            mDomainNode = ATree.Nodes(0).Nodes("Slash").Nodes(CStr(mObjRs("Domain Name").Value))
                         End If
                     Else
 
@@ -225,6 +227,8 @@ Partial Public Class ADConnectionManager
 
                         If Not ATree.Nodes("Slash").Nodes.ContainsKey(mObjRs("Domain Name").Value) Then
                             mDomainNode = ATree.Nodes("Slash").Nodes.Add(mObjRs("Domain Name").Value, mObjRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                        Else
+                            mDomainNode = ATree.Nodes("Slash").Nodes(CStr(mObjRs("Domain Name").Value))
                         End If
                     End If
                     If Not ABOnlyDomains Then

@@ -99,10 +99,14 @@ Partial Public Class ADConnectionManager
                         ' the node is added.
                         If Not ATree.Nodes(0).Nodes.ContainsKey(ADomainsRecordset("Domain Name").Value) Then
                             Anode = ATree.Nodes(0).Nodes.Add(ADomainsRecordset("Domain Name").Value, ADomainsRecordset("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                        Else
+                            Anode = ATree.Nodes(0).Nodes(CStr(ADomainsRecordset("Domain Name").Value))
                         End If
                     Else
                         If Not ATree.Nodes.ContainsKey(ADomainsRecordset("Domain Name").Value) Then
                             Anode = ATree.Nodes.Add(ADomainsRecordset("Domain Name").Value, ADomainsRecordset("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                        Else
+                            Anode = ATree.Nodes(CStr(ADomainsRecordset("Domain Name").Value))
                         End If
                     End If
 
@@ -314,6 +318,7 @@ L1:
                             Next
 
                             Dim hasLastLogon As Boolean = False
+                            value_Renamed = 0
 
                             For Each llValue In direntries("lastlogon")
                                 value_Renamed = llValue
@@ -330,8 +335,8 @@ L1:
                             ' disabled accounts are skipped.
                             If Not ((mflag And 2) = 2) Then
                                 ' The branches are tested in order, so an account with the 0x1000
-                                ' bit is "Member" whatever other bits it has.
-                                If (mflag And &H1000) = &H1000 Then 'WORKSTATION_TRUST_ACCOUNT 
+                                ' bit is "Member" unless it also has the 0x4000000 bit.
+                                If (mflag And &H1000) = &H1000 AndAlso (mflag And &H4000000) <> &H4000000 Then 'WORKSTATION_TRUST_ACCOUNT 
                                     strServerType = "Member"
                                 ElseIf (mflag And &H82010) = &H82010 Then ' DCs
                                     strServerType = "DC"
@@ -372,9 +377,12 @@ L1:
         Finally
 
             mdcontext = Nothing
+            If results IsNot Nothing Then results.Dispose()
             results = Nothing
             mDomain = Nothing
+            If rooDSE IsNot Nothing Then rooDSE.Dispose()
             rooDSE = Nothing
+            If search IsNot Nothing Then search.Dispose()
             search = Nothing
 
         End Try
@@ -463,6 +471,13 @@ L1:
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "SaveADComputerListToDB")
+            If BackEndDatabase = 0 Then
+                mGlob.CloseRecordset(ARs, True)
+                mGlob.CloseConnection(AConnection)
+            Else
+                mGlob.CloseRecordsetEx(ARs)
+                mGlob.CloseDBConnectionEx(AConnection)
+            End If
         Finally
 
             If Not (AConnection Is Nothing) Then

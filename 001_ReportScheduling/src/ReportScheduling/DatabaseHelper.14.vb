@@ -109,14 +109,14 @@ Partial Module DatabaseHelper
                 If AddNode = True Then
                     If Not MyTree.Nodes(0).Nodes.ContainsKey(DomainKey) Then _
                         NewNodeR = MyTree.Nodes(0).Nodes.Add(CStr(rsDomains("Domain Name").Value), _
-                        CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey)
+                        CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey) Else NewNodeR = MyTree.Nodes(0).Nodes(DomainKey)
                 Else
                     If Not MyTree.Nodes.ContainsKey(CStr(rsDomains("Domain Name").Value)) Then _
-                        NewNodeR = MyTree.Nodes.Add("", CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey)
+                        NewNodeR = MyTree.Nodes.Add("", CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey) Else NewNodeR = MyTree.Nodes(CStr(rsDomains("Domain Name").Value))
                 End If
             Else
                 If Not MyTree.Nodes.ContainsKey(DomainKey) Then _
-                    NewNodeR = MyTree.Nodes.Add(CStr(rsDomains("Domain Name").Value), CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey)
+                    NewNodeR = MyTree.Nodes.Add(CStr(rsDomains("Domain Name").Value), CStr(rsDomains("Domain Name").Value), ImageKey, ImageKey) Else NewNodeR = MyTree.Nodes(DomainKey)
             End If
             ' A child node gives the domain an expand button before any computers are listed.
             If ShowComputers = False Then

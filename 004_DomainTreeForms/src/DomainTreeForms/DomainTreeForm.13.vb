@@ -180,6 +180,8 @@ Partial Public Class DomainTreeForm
                             If Not ATTreeView.Nodes(0).Nodes.ContainsKey(Connection("Domain Name").Value) Then
                                 LocNode = ATTreeView.Nodes(0).Nodes.Add(Connection("Domain Name").Value, Connection("Domain Name").Value,
                                                                          strTagString, strTagString)
+                            Else
+                                LocNode = ATTreeView.Nodes(0).Nodes(CStr(Connection("Domain Name").Value))
                             End If
                         Else
                             If Not ATTreeView.Nodes.ContainsKey(Connection("Domain Name").Value) Then
@@ -187,6 +189,8 @@ Partial Public Class DomainTreeForm
                                 ' later ContainsKey checks find them.
                                 LocNode = ATTreeView.Nodes.Add("", Connection("Domain Name").Value,
                                                                 strTagString, strTagString)
+                            Else
+                                LocNode = ATTreeView.Nodes(CStr(Connection("Domain Name").Value))
                             End If
                         End If
 
@@ -194,6 +198,8 @@ Partial Public Class DomainTreeForm
                         If Not ATTreeView.Nodes.ContainsKey(Connection("Domain Name").Value) Then
                             LocNode = ATTreeView.Nodes.Add("", Connection("Domain Name").Value,
                                                       strTagString, strTagString)
+                        Else
+                            LocNode = ATTreeView.Nodes(CStr(Connection("Domain Name").Value))
                         End If
                     End If
                     If Not ABOnlyDomains Then

@@ -325,7 +325,8 @@ Partial Public Class frmAccLoadDlg
                             If Not (oTREEVW.Nodes(0).Nodes.ContainsKey(oRs("Domain Name").Value)) Then
                                 oDomNode = oTREEVW.Nodes(0).Nodes.Add(oRs("Domain Name").Value, oRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                                 oDomNode.Tag = "scanserver"
-
+                            Else
+                                oDomNode = oTREEVW.Nodes(0).Nodes(CStr(oRs("Domain Name").Value))
                             End If
 
                         Else
@@ -343,6 +344,8 @@ Partial Public Class frmAccLoadDlg
                                 ' Name equals the domain text.
                                 oDomNode = oTREEVW.Nodes("Slash").Nodes.Add("", oRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                                 oDomNode.Tag = "scanserver"
+                            Else
+                                oDomNode = oTREEVW.Nodes("Slash").Nodes(CStr(oRs("Domain Name").Value))
                             End If
                         End If
 
@@ -361,13 +364,13 @@ Partial Public Class frmAccLoadDlg
                         If Not (oTREEVW.Nodes("Slash").Nodes.ContainsKey(oRs("Domain Name").Value)) Then
                             oDomNode = oTREEVW.Nodes("Slash").Nodes.Add("", oRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                             oDomNode.Tag = "scanserver"
-
+                        Else
+                            oDomNode = oTREEVW.Nodes("Slash").Nodes(CStr(oRs("Domain Name").Value))
                         End If
 
                     End If
 
-                    ' When a row adds no node, oDomNode still refers to the previously added node,
-                    ' or to the unattached node created at declaration, and these steps act on it.
+                    ' When a row adds no node, oDomNode refers to the domain's existing node.
                     If Not AB_Forced Then
                         If Not oDomNode.Nodes.ContainsKey("Searching computers...") Then
                             ' Placeholder child shown under each domain. The key check keeps it
