@@ -118,7 +118,7 @@ Partial Public Class ADConnectionManager
     Public Shared Function MakeBinding(ByRef strDomainName As String, ByVal Username As String, ByVal Password As String, Optional ByVal IsLocal As Boolean = False, Optional ByVal ParentWindow As IWin32Window = Nothing, Optional ByRef strCuurentForestName As String = Nothing) As Boolean
         Const [METHOD_NAME] As String = "MakeBinding"
         Dim returnValue As Boolean = False
-        Dim ldapEnrty As New DirectoryEntry()
+        Dim ldapEnrty As DirectoryEntry = Nothing
         Dim strpdcserver As String = String.Empty
         Dim IsServerName As Boolean = False
         Try
@@ -170,6 +170,7 @@ Partial Public Class ADConnectionManager
                         Dim objForest As Forest = Forest.GetForest(objctxt)
                         Dim ErrorMSg As String = String.Empty
                         strCuurentForestName = objForest.Name
+                        objForest.Dispose()
                         returnValue = True
                     End If
                 End If
@@ -207,6 +208,10 @@ Partial Public Class ADConnectionManager
             End If
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, METHOD_NAME & " for domain=" & strDomainName)
             returnValue = False
+        Finally
+            If ldapEnrty IsNot Nothing Then
+                ldapEnrty.Dispose()
+            End If
         End Try
         Return returnValue
     End Function
@@ -372,6 +377,8 @@ Partial Public Class ADConnectionManager
         Catch ex As Exception
             WriteToLog(Err.Number, "Domain=" & strDomainName & Space(1) & Err.Description, MODULE_NAME, METHOD_NAME)
 
+        Finally
+            objConnectioManager.Dispose()
         End Try
         Return returnvalue
     End Function
@@ -598,6 +605,8 @@ Partial Public Class ADConnectionManager
 
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "EstablishLDAPConnection")
         End Try
+        returnvalue = isconnected
+        Return returnvalue
     End Function
     Public Shared Function CollectADComputersInDomain(ByVal strDomainName As String, ByVal strDatabaseName As String) As Boolean
         Dim blnRetVal As Boolean = False
