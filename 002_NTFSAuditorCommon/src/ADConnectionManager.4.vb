@@ -85,9 +85,23 @@ Partial Public Class ADConnectionManager
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "SaveADComputersInDomainToDB")
+            If blnOpenRecordSet Then
+                If BackEndDatabase = 0 Then
+                    mGlob.CloseRecordset(rcMain, True)
+                Else
+                    mGlob.CloseRecordsetEx(rcMain)
+                End If
+            End If
+            If blnNoDataBase Then
+                If BackEndDatabase = 0 Then
+                    mGlob.CloseConnection(cnMain)
+                Else
+                    mGlob.CloseDBConnectionEx(cnMain)
+                End If
+            End If
         Finally
             ' The Finally only drops the references. After an exception, the recordset and
-            ' connection are not closed here.
+            ' connection are closed by the Catch, not here.
             If Not (cnMain Is Nothing) Then cnMain = Nothing
             If Not (rcMain Is Nothing) Then rcMain = Nothing
         End Try
@@ -148,8 +162,8 @@ Partial Public Class ADConnectionManager
                                 ProcessUpdater.OnProcessStatusUpdate("Enumerating servers for:" + Space(1) + strDomainName)
                                 ' Dictionary.Add throws on a duplicate Host Name. The Catch
                                 ' then logs it, skips the remaining rows, and leaves both
-                                ' dctServerItems and w as they were. The connection is also
-                                ' left open. Here the value stored is the domain name, not the
+                                ' dctServerItems and w as they were. The connection is then
+                                ' closed. Here the value stored is the domain name, not the
                                 ' server type.
                                 dcComputerItems.Add(rcMain("Host Name").value, strDomainName)
                                 rcMain.MoveNext()
@@ -192,6 +206,20 @@ Partial Public Class ADConnectionManager
             dctServerItems = dcComputerItems
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "EnumerateADComputersForDomain")
+            If blnOpenRecordSet Then
+                If BackEndDatabase = 0 Then
+                    mGlob.CloseRecordset(rcMain, True)
+                Else
+                    mGlob.CloseRecordsetEx(rcMain)
+                End If
+            End If
+            If blnNoDataBase Then
+                If BackEndDatabase = 0 Then
+                    mGlob.CloseConnection(cnMain)
+                Else
+                    mGlob.CloseDBConnectionEx(cnMain)
+                End If
+            End If
         End Try
     End Sub
     ''' <summary>
@@ -394,6 +422,20 @@ Partial Public Class ADConnectionManager
             dctServerItems = dcComputerItems
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "StoredADComputersForDomain")
+            If blnOpenRecordSet Then
+                If BackEndDatabase = 0 Then
+                    mGlob.CloseRecordset(rcMain, True)
+                Else
+                    mGlob.CloseRecordsetEx(rcMain)
+                End If
+            End If
+            If blnNoDataBase Then
+                If BackEndDatabase = 0 Then
+                    mGlob.CloseConnection(cnMain)
+                Else
+                    mGlob.CloseDBConnectionEx(cnMain)
+                End If
+            End If
         Finally
             If Not (cnMain Is Nothing) Then cnMain = Nothing
             If Not (rcMain Is Nothing) Then rcMain = Nothing
