@@ -298,6 +298,7 @@ ErrHandler:
                 frmConnect.ConnectInfo = cnToEdit
                 frmConnect.Text = "Edit domain"
                 frmConnect.ShowDialog()
+                frmConnect.Dispose()
                 frmConnect = Nothing
                 ' Only the first matching row is edited. If nothing matches, no form is shown
                 ' but the grid is still reloaded.
@@ -337,8 +338,8 @@ ErrHandler:
                                 ItemFound = True
                                 Exit For
                             End If
-                            If ItemFound Then Exit For
                         Next
+                        If ItemFound Then Exit For
                     Next
                 End If
                 ' CheckedFound stays 0 when nothing matches or DomainToProcess is empty, so
