@@ -322,6 +322,13 @@ ErrHandler:
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err().Description, MODULE_NAME, "LoadADDomainList")
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
+                NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
+            Else
+                NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
+                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
+            End If
         Finally
             If connection IsNot Nothing Then connection = Nothing
             If Recordset IsNot Nothing Then Recordset = Nothing
@@ -409,6 +416,13 @@ ErrHandler:
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err().Description, MODULE_NAME, "LoadADDomainList")
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
+                NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
+            Else
+                NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
+                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
+            End If
         Finally
             If connection IsNot Nothing Then connection = Nothing
             If Recordset IsNot Nothing Then Recordset = Nothing
@@ -519,6 +533,13 @@ ErrHandler:
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err().Description, MODULE_NAME, "GetADDomainListUsingContext")
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
+                NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
+            Else
+                NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
+                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
+            End If
         Finally
             If connection IsNot Nothing Then connection = Nothing
             If Recordset IsNot Nothing Then Recordset = Nothing
