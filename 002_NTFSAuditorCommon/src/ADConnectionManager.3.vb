@@ -544,7 +544,7 @@ Partial Public Class ADConnectionManager
                         If MakeBinding(selectedDomain, selectedusername, strpwd, False, processupdater.UpdaterUI) = True Then
                             processupdater.OnProcessStatusUpdate("Binding to domain:" & Space(1) & selectedDomain)
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.BackColor = Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.ForeColor = Color.Green
 
                             ServerEnumUserName = selectedusername
                             ServerEnumPassword = strpwd

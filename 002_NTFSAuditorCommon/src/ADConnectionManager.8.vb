@@ -128,26 +128,27 @@ Partial Public Class ADConnectionManager
                         End If
                     Next
                 End If
-                ' The recordset is closed only when the connection opened. The connection close
-                ' below runs either way.
-                If BackEndDatabase = 0 Then
-                    CloseRecordset(RsADBase, True)
-                Else
-                    CloseRecordsetEx(RsADBase)
-                End If
-            End If
-            If BackEndDatabase = 0 Then
-                CloseConnection(ArkADConnection)
-            Else
-                CloseDBConnectionEx(ArkADConnection)
             End If
         Catch ex As Exception
             ' Any failure, such as an unreachable controller, is logged and not rethrown, so the
             ' caller gets no sign of it. Domains added before the failure remain in the table.
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetADDomainListForConnectedEntries")
         Finally
-            ' This only drops the COM references. Closing is done inside the Try block.
+            ' The recordset is closed only when the connection opened. The connection is closed
+            ' whenever it was created. The COM references are then dropped.
+            If blnDbCreated = True Then
+                If BackEndDatabase = 0 Then
+                    CloseRecordset(RsADBase, True)
+                Else
+                    CloseRecordsetEx(RsADBase)
+                End If
+            End If
             If Not ArkADConnection Is Nothing Then
+                If BackEndDatabase = 0 Then
+                    CloseConnection(ArkADConnection)
+                Else
+                    CloseDBConnectionEx(ArkADConnection)
+                End If
                 ArkADConnection = Nothing
             End If
             If Not RsADBase Is Nothing Then
@@ -278,7 +279,7 @@ Partial Public Class ADConnectionManager
                         If MakeForestBinding(strDCName, strUserName, strPassword, False, processupdater.UpdaterUI) = True Then
                             processupdater.OnProcessStatusUpdate("Binding to domain controller:" & Space(1) & strDCName)
                             dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Style.BackColor = Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Style.ForeColor = Color.Green
                             ForestEnumUserName = strUserName
                             ForestEnumPassword = strPassword
                             processupdater.OnProcessStatusUpdate("Updating connection information....")
@@ -339,6 +340,7 @@ Partial Public Class ADConnectionManager
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "EstablishLDAPForestConnection")
         End Try
+        Return blnResult
 
     End Function
 

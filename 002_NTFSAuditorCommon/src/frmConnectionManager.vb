@@ -109,7 +109,7 @@ Public Class frmConnectionManager
                         strPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                         If ADConnectionManager.MakeBinding(strDomainName, strUserName, strPassword, False, statusupdater.UpdaterUI, strMessage) = True Then
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.BackColor = System.Drawing.Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.ForeColor = System.Drawing.Color.Green
                             ADConnectionManager.ServerEnumUserName = strUserName
                             ADConnectionManager.ServerEnumPassword = strPassword
                             ADConnectionManager.UpdateConnectionTable(strDomainName, "Connected")
@@ -430,7 +430,7 @@ Public Class frmConnectionManager
                         strPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                         If ADConnectionManager.MakeBinding(strDomainName, strUserName, strPassword, False, statusupdater.UpdaterUI, strMessage) = True Then
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.BackColor = System.Drawing.Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.ForeColor = System.Drawing.Color.Green
                             ADConnectionManager.ServerEnumUserName = strUserName
                             ADConnectionManager.ServerEnumPassword = strPassword
                             ADConnectionManager.UpdateConnectionTable(strDomainName, "Connected")
@@ -550,7 +550,7 @@ Public Class frmConnectionManager
                         strPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                         If ADConnectionManager.MakeBinding(strDomainName, strUserName, strPassword, IsLocal, statusupdater.UpdaterUI, strMessage) = True Then
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.BackColor = System.Drawing.Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.ForeColor = System.Drawing.Color.Green
                             ADConnectionManager.ServerEnumUserName = strUserName
                             ADConnectionManager.ServerEnumPassword = strPassword
                             ADConnectionManager.UpdateConnectionTable(strDomainName, "Connected")

@@ -457,7 +457,7 @@ Public Class frmForestManager
                         strDCPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                         If ADConnectionManager.MakeForestBinding(strDCName, strUserName, strDCPassword, False, statusupdater.UpdaterUI) = True Then
                             dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Style.BackColor = Drawing.Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Style.ForeColor = Drawing.Color.Green
 
                             ADConnectionManager.ForestEnumUserName = strUserName
                             ADConnectionManager.ForestEnumPassword = strDCPassword
