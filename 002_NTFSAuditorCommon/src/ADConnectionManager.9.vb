@@ -114,7 +114,7 @@ ErrLabs:
     ''' <remarks></remarks>
     Public Shared Function MakeBindingInvisibleMode(ByVal strDomainName As String, ByVal Username As String, ByVal Password As String, Optional ByVal IsLocal As Boolean = False, Optional ByVal ParentWindow As IWin32Window = Nothing) As Boolean
         Dim ADCheck As Boolean = False          'Used as Flag
-        Dim RootDSE As New DirectoryEntry()     'Directory Entry for forest
+        Dim RootDSE As DirectoryEntry = Nothing     'Directory Entry for forest
         Dim strDomainServer As String = String.Empty    'Domain Server
         Dim bUpdateDomain As Boolean            'Flag to update domain
         Try
@@ -166,6 +166,10 @@ ErrLabs:
             ' Every exception is logged and the function returns False, whatever the error number.
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "MakeBindingInvisibleMode for domain=" & strDomainName)
             ADCheck = False
+        Finally
+            If RootDSE IsNot Nothing Then
+                RootDSE.Dispose()
+            End If
         End Try
         Return ADCheck
     End Function
@@ -182,7 +186,7 @@ ErrLabs:
     ''' <remarks></remarks>
     Public Shared Function MakeForestBindingInvisibleMode(ByVal strDCName As String, ByVal Username As String, ByVal Password As String, Optional ByVal IsLocal As Boolean = False, Optional ByVal ParentWindow As IWin32Window = Nothing) As Boolean
         Dim ADCheck As Boolean = False  'Flag helps to get Forest Checking status
-        Dim RootDSE As DirectoryEntry   'Directory Entry for forest
+        Dim RootDSE As DirectoryEntry = Nothing   'Directory Entry for forest
         Try
             If IsLocal = False Then 'If it is not local domain 
 
@@ -216,6 +220,10 @@ ErrLabs:
         Catch ex As System.Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "MakeForestBindingInvisibleMode for DC=" & strDCName)
             ADCheck = False
+        Finally
+            If RootDSE IsNot Nothing Then
+                RootDSE.Dispose()
+            End If
         End Try
         Return ADCheck
     End Function
@@ -327,6 +335,13 @@ ErrLabs:
             End If
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadADDomainListWithUpdater")
+            If BackEndDatabase = 0 Then   'Access Database
+                Call CloseRecordset(insRecordset, True)
+                Call CloseConnection(insConnection)
+            Else
+                Call CloseRecordsetEx(insRecordset)
+                Call CloseDBConnectionEx(insConnection)
+            End If
         Finally
             If Not insConnection Is Nothing Then
                 insConnection = Nothing
