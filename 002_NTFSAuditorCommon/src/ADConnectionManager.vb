@@ -583,8 +583,8 @@ Partial Public Class ADConnectionManager
         Dim ABContinue As Boolean = False
         Dim SQLServer As Object = String.Empty
 
-        ' The result is set to True here and never set to False, so callers always get True, even
-        ' when the store could not be opened or a row failed.
+        ' The result is set to True here and is set to False when the store could not be opened
+        ' or a row failed.
         GetDomainsAD = True
 
         ' A forced load empties both the domain and server tables first, so the tree is rebuilt
@@ -640,10 +640,14 @@ Partial Public Class ADConnectionManager
                         ' added.
                         If Not ATree.Nodes(0).Nodes.ContainsKey(ARecordset("Domain Name").Value) Then
                             ANodeDomain = ATree.Nodes(0).Nodes.Add(ARecordset("Domain Name").Value, ARecordset("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                        Else
+                            ANodeDomain = ATree.Nodes(0).Nodes(CStr(ARecordset("Domain Name").Value))
                         End If
                     Else
                         If Not ATree.Nodes.ContainsKey(ARecordset("Domain Name").Value) Then
                             ANodeDomain = ATree.Nodes.Add(ARecordset("Domain Name").Value, ARecordset("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                        Else
+                            ANodeDomain = ATree.Nodes(CStr(ARecordset("Domain Name").Value))
                         End If
                     End If
                     If Not ABOnlyDomains Then
@@ -667,6 +671,8 @@ Partial Public Class ADConnectionManager
                     ARecordset.MoveNext()
                 End While
             End If
+        Else
+            GetDomainsAD = False
         End If
 ' This is reached both on the normal path and after an error. Close must therefore accept a
 ' recordset or connection that was never opened.
@@ -684,8 +690,9 @@ L0:     If BackEndDatabase = 0 Then
 
         Exit Function
 L1:     mGlob.WriteToLog(Err.Number, Err.Description, "NTFS AUDTIOR-mGlob", "GetDomainsAD")
+        GetDomainsAD = False
         ' Resume clears the error and jumps back to L0, so the recordset and connection are still
-        ' closed after a failure. The caller only sees the entry in the log.
+        ' closed after a failure. The caller also gets False.
         Resume L0
 
     End Function
@@ -738,6 +745,7 @@ L1:     mGlob.WriteToLog(Err.Number, Err.Description, "NTFS AUDTIOR-mGlob", "Get
                                 ARecordset.Update()
                             End If
                         End If
+                        ChildDomain.Dispose()
                     Next
                 End If
                 ' The recordset is closed only when the connection opened. The connection close
@@ -755,9 +763,20 @@ L1:     mGlob.WriteToLog(Err.Number, Err.Description, "NTFS AUDTIOR-mGlob", "Get
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadADDomainList_temp")
+            If (BackEndDatabase = 0) Then
+                mGlob.CloseRecordset(ARecordset, True)
+                mGlob.CloseConnection(AConnect)
+            Else
+                mGlob.CloseRecordsetEx(ARecordset)
+                mGlob.CloseDBConnectionEx(AConnect)
+            End If
         Finally
-            ' These lines only drop the local references. The objects were closed above through
-            ' mGlob.
+            ' These lines drop the local references and release the directory entries. The
+            ' objects were closed through mGlob above or in the Catch block.
+            If ChildDomain IsNot Nothing Then
+                ChildDomain.Dispose()
+            End If
+            objDomain.Dispose()
             If AConnect IsNot Nothing Then
                 AConnect = Nothing
             End If
