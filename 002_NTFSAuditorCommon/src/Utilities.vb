@@ -112,7 +112,7 @@ Public Class Utilities
       If dReturnValue <> NO_ERROR Then
         Dim e As New System.ComponentModel.Win32Exception(dReturnValue)
         ErrorMessage = e.Message
-        WriteToLog(Err.Number, "Error occurred while binding to the computer: " & ServerName & "-" & e.Message, DllVar, "GetNetBiosName")
+        WriteToLog(dReturnValue, "Error occurred while binding to the computer: " & ServerName & "-" & e.Message, DllVar, "GetNetBiosName")
         ' -- GC hack
         e = Nothing
         success = False
