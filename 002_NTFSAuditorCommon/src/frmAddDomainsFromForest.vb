@@ -136,6 +136,7 @@ Public Class frmAddDomainsFromForest
                 If (Not String.IsNullOrEmpty(oChildren.Name.ToString())) Then
                     objCombo.Items.Add(oChildren.Name)
                 End If
+                oChildren.Dispose()
             Next
             If (objCombo.Items.Count > 0) Then
                 objCombo.SelectedIndex = 0
@@ -143,6 +144,7 @@ Public Class frmAddDomainsFromForest
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadDomains")
         Finally
+            If Not o Is Nothing Then o.Dispose()
             o = Nothing
         End Try
     End Sub
@@ -385,10 +387,10 @@ Public Class frmAddDomainsFromForest
         Dim iRowCount As Integer = 0
         Try
             iRowCount = m_HideGrid.Rows.Count
-            m_HideGrid.Rows.Add()
-            m_HideGrid.Rows(iRowCount + 1).Cells(0).Value = DomainName
-            m_HideGrid.Rows(iRowCount + 1).Cells(1).Value = UserName
-            m_HideGrid.Rows(iRowCount + 1).Cells(2).Value = Password
+            iRowCount = m_HideGrid.Rows.Add()
+            m_HideGrid.Rows(iRowCount).Cells(0).Value = DomainName
+            m_HideGrid.Rows(iRowCount).Cells(1).Value = UserName
+            m_HideGrid.Rows(iRowCount).Cells(2).Value = Password
             m_HideGrid.Update()
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "AddNewRowToGrid")
@@ -450,6 +452,7 @@ Public Class frmAddDomainsFromForest
                 ' saving run only after the forest has answered, and the error text is shown in
                 ' the message box below.
                 objForest = Forest.GetForest(ctxDirectory)
+                objForest.Dispose()
                 ' The name may come back with leading backslashes. Every "\\" is removed, so
                 ' "\\DC01" becomes "DC01".
                 DcName = GetPDCName(ForestName, False)
@@ -461,11 +464,12 @@ Public Class frmAddDomainsFromForest
                 ' to build the tree.
                 m_DomainList = ADConnectionManager.GetADDomainListUsingForestName(DcName, False, ForestName, UserName, Password, loggedInasCurrentUser, Updater.UpdaterUI)
                 ' With storing off, an existing profile for this user is still overwritten with
-                ' the password just used. A user without a profile gets none.
-                If StoreAsProfile = True Then
+                ' the password just used, unless the current logon is used. A user without a
+                ' profile gets none.
+                If StoreAsProfile = True AndAlso Not loggedInasCurrentUser Then
                     ProfileManagment.AddProfile(UserName, Password)
                 Else
-                    If ProfileManagment.IsProfileExists(UserName) Then
+                    If ProfileManagment.IsProfileExists(UserName) AndAlso Not loggedInasCurrentUser Then
                         ProfileManagment.AddProfile(UserName, Password)
                     End If
                 End If
@@ -914,6 +918,7 @@ Public Class frmAddDomainsFromForest
                                                         )
                 End If
                 objForest = Forest.GetForest(ctxDirectory)
+                objForest.Dispose()
                 Dim DcName As String = String.Empty
                 DcName = GetPDCName(ForestName, False)
                 If (Not String.IsNullOrEmpty(DcName)) Then
@@ -921,10 +926,10 @@ Public Class frmAddDomainsFromForest
                 End If
 
                 m_DomainList = ADConnectionManager.GetADDomainListUsingForestName(DcName, False, ForestName, UserName, Password, loggedInasCurrentUser, Updater.UpdaterUI)
-                If StoreAsProfile = True Then
+                If StoreAsProfile = True AndAlso Not loggedInasCurrentUser Then
                     ProfileManagment.AddProfile(UserName, Password)
                 Else
-                    If ProfileManagment.IsProfileExists(UserName) Then
+                    If ProfileManagment.IsProfileExists(UserName) AndAlso Not loggedInasCurrentUser Then
                         ProfileManagment.AddProfile(UserName, Password)
                     End If
                 End If

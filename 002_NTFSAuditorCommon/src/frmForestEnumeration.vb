@@ -472,14 +472,14 @@ Public Class frmForestEnumeration
             If ADConnectionManager.MakeForestBinding(sd, sUsername, sPassword, bCurrent, Updater.UpdaterUI) Then
                 sStatus = "Connected"
                 ' A profile is written when storing is requested, or when one already exists for
-                ' this user so its password is refreshed. The temporary entry for this DC is then
-                ' removed.
+                ' this user so its password is refreshed, unless the current logon is used. The
+                ' temporary entry for this DC is then removed.
                 If bStoreApp Then
-                    ProfileManagment.AddProfile(sUsername, sPassword)
+                    If Not bCurrent Then ProfileManagment.AddProfile(sUsername, sPassword)
                     ADConnectionManager.RemoveEntryFromForestTempTable(sd)
                 Else
                     If ProfileManagment.IsProfileExists(sUsername) Then
-                        ProfileManagment.AddProfile(sUsername, sPassword)
+                        If Not bCurrent Then ProfileManagment.AddProfile(sUsername, sPassword)
                         ADConnectionManager.RemoveEntryFromForestTempTable(sd)
                     End If
                 End If
