@@ -588,6 +588,7 @@ Partial Public Class ADConnectionManager
                                     ServerEnumUserName = selectedusername
                                     ServerEnumPassword = objPasswordReq.txtPassword.Text.Trim()
                                 End If
+                                objPasswordReq.Dispose()
                             End If
                         End If
 

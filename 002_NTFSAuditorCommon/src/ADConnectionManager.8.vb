@@ -321,6 +321,7 @@ Partial Public Class ADConnectionManager
                                     ForestEnumUserName = strUserName
                                     ForestEnumPassword = objfrmLogin.txtPassword.Text.Trim()
                                 End If
+                                objfrmLogin.Dispose()
                             End If
                         End If
                         If IsLocal <> True Then

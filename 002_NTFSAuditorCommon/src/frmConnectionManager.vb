@@ -146,7 +146,7 @@ Public Class frmConnectionManager
                             ' Cancelling it leaves the password empty, so the check below skips
                             ' the bind and the row status stays as it was.
                             If String.IsNullOrEmpty(ADConnectionManager.ServerEnumPassword) = True Then
-                                Dim objPasswordConnect As New frmPasswordConnect(strDomainName, strUserName)
+                                Using objPasswordConnect As New frmPasswordConnect(strDomainName, strUserName)
 
                                 If objPasswordConnect.ShowDialog(statusupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ServerEnumUserName = strUserName
@@ -154,6 +154,7 @@ Public Class frmConnectionManager
                                     ' before binding.
                                     ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
                                 End If
+                                End Using
                             End If
                         End If
                         If IsLocal = False Then
@@ -463,6 +464,7 @@ Public Class frmConnectionManager
                                     ADConnectionManager.ServerEnumUserName = strUserName
                                     ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
                                 End If
+                                objPasswordConnect.Dispose()
                             End If
                         End If
                         If IsLocal = False Then
@@ -581,6 +583,7 @@ Public Class frmConnectionManager
                                     ADConnectionManager.ServerEnumUserName = strUserName
                                     ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
                                 End If
+                                objPasswordConnect.Dispose()
                             End If
                         End If
                         If IsLocal = False Then
