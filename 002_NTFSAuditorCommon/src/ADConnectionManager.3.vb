@@ -586,7 +586,7 @@ Partial Public Class ADConnectionManager
 
                                 If objPasswordReq.ShowDialog(processupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ServerEnumUserName = selectedusername
-                                    ServerEnumPassword = objPasswordReq.txtPassword.Text.Trim()
+                                    ServerEnumPassword = objPasswordReq.txtPassword.Text
                                 End If
                                 objPasswordReq.Dispose()
                             End If

@@ -319,7 +319,7 @@ Partial Public Class ADConnectionManager
                                 objfrmLogin.IsForestEnum = True
                                 If objfrmLogin.ShowDialog(processupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ForestEnumUserName = strUserName
-                                    ForestEnumPassword = objfrmLogin.txtPassword.Text.Trim()
+                                    ForestEnumPassword = objfrmLogin.txtPassword.Text
                                 End If
                                 objfrmLogin.Dispose()
                             End If

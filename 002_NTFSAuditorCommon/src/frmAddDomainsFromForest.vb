@@ -315,8 +315,7 @@ Public Class frmAddDomainsFromForest
                 End If
                 If (IsValidAccountName(cboUserName.Text.Trim().ToString())) Then
                     ValidateContextDetails = True
-                    ' A password made only of spaces counts as empty. Passwords are also trimmed
-                    ' when used, so surrounding spaces are never sent.
+                    ' A password made only of spaces counts as empty.
                     If (String.IsNullOrEmpty(txtPassword.Text.Trim().ToString())) Then
                         ShowTip(Me.StatusTip, "Password field cannot be empty.", Me.txtPassword, "NTFS Security Auditor", ToolTipIcon.Info)
                         ShowTip(Me.StatusTip, "Password field cannot be empty.", Me.txtPassword, "NTFS Security Auditor", ToolTipIcon.Info)
@@ -429,7 +428,7 @@ Public Class frmAddDomainsFromForest
                     ' the process's own security context.
                     Password = System.Net.CredentialCache.DefaultNetworkCredentials.Password
                 Else
-                    Password = txtPassword.Text.Trim()
+                    Password = txtPassword.Text
                 End If
 
                 Dim ctxDirectory As DirectoryContext
@@ -899,7 +898,7 @@ Public Class frmAddDomainsFromForest
                 If (loggedInasCurrentUser = True) Then
                     Password = System.Net.CredentialCache.DefaultNetworkCredentials.Password
                 Else
-                    Password = txtPassword.Text.Trim()
+                    Password = txtPassword.Text
                 End If
 
                 Dim ctxDirectory As DirectoryContext

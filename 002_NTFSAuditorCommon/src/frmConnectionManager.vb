@@ -150,9 +150,9 @@ Public Class frmConnectionManager
 
                                 If objPasswordConnect.ShowDialog(statusupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ServerEnumUserName = strUserName
-                                    ' Leading and trailing spaces typed in the prompt are dropped
-                                    ' before binding.
-                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
+                                    ' The typed password is taken as entered, so leading and
+                                    ' trailing spaces are kept.
+                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text
                                 End If
                                 End Using
                             End If
@@ -462,7 +462,7 @@ Public Class frmConnectionManager
 
                                 If objPasswordConnect.ShowDialog(statusupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ServerEnumUserName = strUserName
-                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
+                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text
                                 End If
                                 objPasswordConnect.Dispose()
                             End If
@@ -581,7 +581,7 @@ Public Class frmConnectionManager
 
                                 If objPasswordConnect.ShowDialog(statusupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ServerEnumUserName = strUserName
-                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
+                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text
                                 End If
                                 objPasswordConnect.Dispose()
                             End If

@@ -491,8 +491,8 @@ Public Class frmEnumeration
                 ' the current user strPwd is empty and neither profile branch below runs.
                 strPwd = System.Net.CredentialCache.DefaultNetworkCredentials.Password
             Else
-                ' Trimmed like the validation check, so leading and trailing spaces are not sent.
-                strPwd = txtPassword.Text.Trim
+                ' Taken as entered, so leading and trailing spaces are kept.
+                strPwd = txtPassword.Text
             End If
             Updater.OnProcessStatusUpdate("Contacting domain:" & Space(1) & strServerName)
             If MakeBinding(strServerName, strUserName, strPwd, useCurrentCredentials, Updater.UpdaterUI, GUID) Then

@@ -463,7 +463,7 @@ Public Class frmForestEnumeration
             If bCurrent Then
                 sPassword = System.Net.CredentialCache.DefaultNetworkCredentials.Password
             Else
-                sPassword = Me.txtPassword.Text.Trim()
+                sPassword = Me.txtPassword.Text
             End If
             sd = Me.txtDomainName.Text
             Updater.OnProcessStatusUpdate("Contacting global catalog server:" & Space(1) & sd)

@@ -173,9 +173,9 @@ Public Class frmForestManager
                                 frmPassword.IsForestEnum = True
                                 If frmPassword.ShowDialog(statusupdater.UpdaterUI) = System.Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ForestEnumUserName = strUserName
-                                    ' Leading and trailing spaces in the typed password are
-                                    ' dropped.
-                                    ADConnectionManager.ForestEnumPassword = frmPassword.txtPassword.Text.Trim
+                                    ' The typed password is taken as entered, so leading and
+                                    ' trailing spaces are kept.
+                                    ADConnectionManager.ForestEnumPassword = frmPassword.txtPassword.Text
                                 End If
                             End If
                         End If
@@ -494,7 +494,7 @@ Public Class frmForestManager
                                 frmPassword = New frmPasswordConnect(strDCName, strUserName)
                                 If frmPassword.ShowDialog(statusupdater.UpdaterUI) = System.Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ForestEnumUserName = strUserName
-                                    ADConnectionManager.ForestEnumPassword = frmPassword.txtPassword.Text.Trim
+                                    ADConnectionManager.ForestEnumPassword = frmPassword.txtPassword.Text
                                 End If
                             End If
                         End If
