@@ -141,6 +141,7 @@ Public Class frmForestEnumeration
                 If Not String.IsNullOrEmpty(oDomain.Name.ToString()) Then
                     objCombo.Items.Add(oDomain.Name)
                 End If
+                oDomain.Dispose()
             Next oDomain
             If (objCombo.Items.Count > 0) Then
                 objCombo.SelectedIndex = 0
@@ -148,6 +149,9 @@ Public Class frmForestEnumeration
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadDomains")
         Finally
+            If Not objDomain Is Nothing Then
+                objDomain.Dispose()
+            End If
             objDomain = Nothing
         End Try
     End Sub
@@ -421,10 +425,10 @@ Public Class frmForestEnumeration
         Dim nIndex As Integer = 0
         Try
             nIndex = GridTobeFilled.Rows.Count
-            GridTobeFilled.Rows.Add()
-            GridTobeFilled.Rows(nIndex + 1).Cells(0).Value = DomainName
-            GridTobeFilled.Rows(nIndex + 1).Cells(1).Value = UserName
-            GridTobeFilled.Rows(nIndex + 1).Cells(2).Value = Password
+            nIndex = GridTobeFilled.Rows.Add()
+            GridTobeFilled.Rows(nIndex).Cells(0).Value = DomainName
+            GridTobeFilled.Rows(nIndex).Cells(1).Value = UserName
+            GridTobeFilled.Rows(nIndex).Cells(2).Value = Password
             GridTobeFilled.Update()
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "AddNewRowToGrid")
