@@ -397,10 +397,10 @@ Public Class frmConnectionManager
                                 blnDomainFound = True
                                 Exit For
                             End If
-                            If blnDomainFound = True Then
-                                Exit For
-                            End If
                         Next
+                        If blnDomainFound = True Then
+                            Exit For
+                        End If
                     Next
                 End If
                 ' Rows.Count > 0 was checked above, so row 0 exists for the fallback.

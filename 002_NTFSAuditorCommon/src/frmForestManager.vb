@@ -130,6 +130,7 @@ Public Class frmForestManager
                         strDCPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                         If ADConnectionManager.MakeForestBinding(strDCName, strUserName, strDCPassword, False, statusupdater.UpdaterUI) = True Then
                             dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Value = "Connected"
+                            dgConnectEntries.SelectedRows(0).Cells("forestConnectionStatus").Style.ForeColor = Drawing.Color.Green
 
                             ADConnectionManager.ForestEnumUserName = strUserName
                             ADConnectionManager.ForestEnumPassword = strDCPassword
@@ -177,6 +178,7 @@ Public Class frmForestManager
                                     ' trailing spaces are kept.
                                     ADConnectionManager.ForestEnumPassword = frmPassword.txtPassword.Text
                                 End If
+                                frmPassword.Dispose()
                             End If
                         End If
 
@@ -413,8 +415,8 @@ Public Class frmForestManager
                                 blnResult = True
                                 Exit For
                             End If
-                            If blnResult = True Then Exit For
                         Next
+                        If blnResult = True Then Exit For
                     Next
 
                 End If
@@ -492,10 +494,12 @@ Public Class frmForestManager
                         If IsLocal = False Then
                             If String.IsNullOrEmpty(ADConnectionManager.ForestEnumPassword) = True Then
                                 frmPassword = New frmPasswordConnect(strDCName, strUserName)
+                                frmPassword.IsForestEnum = True
                                 If frmPassword.ShowDialog(statusupdater.UpdaterUI) = System.Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ForestEnumUserName = strUserName
                                     ADConnectionManager.ForestEnumPassword = frmPassword.txtPassword.Text
                                 End If
+                                frmPassword.Dispose()
                             End If
                         End If
 
