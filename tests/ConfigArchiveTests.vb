@@ -531,6 +531,30 @@ Public Class ConfigArchiveTests
         Assert.Contains("CORP\Finance", csv)
     End Sub
 
+    ' Issue 56: the level box of Folder Options follows "Traverse" as well as "Include sub-folders".
+    ''' <summary>Archive > Builtin Reports > Permissions: a folder report, FS01 ticked in the hosts dialog, the first listed share's Folder Options (all sub-folders): the level box is off while traverse is unticked.</summary>
+    <Fact>
+    Public Sub BuiltinArchive_FolderOptionsOfAListedShare_LevelIsOffWhileTraverseIsUnticked()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS, Nothing)
+        Click(CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Report213", True)(0))
+        WhenShown(Function(f) f.Name = "frmEnterprise",
+                  Sub(f)
+                      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                      TickDC01AndFS01(f)
+                      CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        Dim states As Boolean() = Nothing
+        WhenShown(Function(f) f.Name = "frmFolderOptions",
+                  Sub(f)
+                      states = {CType(f.Controls.Find("chkinclude", True)(0), CheckBox).Checked, CType(f.Controls.Find("chkTraverse", True)(0), CheckBox).Checked, f.Controls.Find("UDLevel", True)(0).Enabled}
+                      f.Close()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdEditFolderSettings", True)(0), Button).PerformClick()
+        wizard.Dispose()
+        Assert.Equal({True, False, False}, states)
+    End Sub
+
     ' Issue 47: the accounts step's server chosen with "Select Server..." (the hosts dialog with one server to choose).
     ''' <summary>Archive > Builtin Reports > Permissions, effective permissions for specific users and groups on folders (an evaluation copy of CORP): DC01 selected in the hosts
     ''' dialog, its CORP\alice (denied on Finance\Payroll) and CORP\bob (a right there only through the Payroll group) added, \\FS01\Finance\Payroll typed: saved and run,
