@@ -234,6 +234,30 @@ Public Class PowerExportTests
         Assert.Equal(1, saved.m_lRepeatFlag)
     End Sub
 
+    ''' <summary>Once, on the 15th: an edit in a day-first locale reads the same day back.</summary>
+    <Fact>
+    Public Sub Schedule_Once_ComesBackOnItsDayInADayFirstLocale()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPowerExport()
+        PickReportAndDomain(wizard)
+        Dim day As New Date(Today.Year + 1, 4, 15)
+        FillDeliveryAndSchedule(wizard, taskName, Sub()
+                                                      wizard.cboScheduleTask.SelectedIndex = 3
+                                                      wizard.DtpOnce.Value = day
+                                                  End Sub)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        Assert.Contains("Task created successfully.", messages)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Dim saved As New ScheduledTaskSettings
+            Assert.True(PowerExportForm.ReadTaskDetails(taskName, saved))
+            Assert.Equal(day, CDate(saved.m_strStartDate))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     ''' <summary>Power Export > Built-in Reports > Shares and Resources: one server of a domain chosen in the hosts dialog.</summary>
     <Fact>
     Public Sub BuiltinPowerExport_ServerChosenInTheHostsDialog_IsListedWithItsDomain()
