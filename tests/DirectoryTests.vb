@@ -122,6 +122,21 @@ Public Class DirectoryTests
     End Sub
 
     <Fact>
+    Public Sub ForestAddedWithTheCurrentLogon_KeepsTheUsersProfilePassword()
+        Assert.True(ProfileManagment.AddProfile(My.User.Name, Password))
+        Try
+            Using form As New frmAddDomainsFromForest()
+                form.chkConnectas.Checked = True
+                form.txtDomainName.Text = "corp.example.local"
+                Assert.Equal(0, ClosingMessageBoxes(Sub() form.ConnectToDCWithUpdater()))
+            End Using
+            Assert.Equal(Password, ProfileManagment.GetPasswordForProfile(My.User.Name))
+        Finally
+            Pelvera.Office.Application.WindowsManagement.StoredCredential.Delete(My.User.Name, Pelvera.Office.Application.WindowsManagement.StoredCredentialType.Generic)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ADLookup_GivesDisplayNamesAndEMailAddresses()
         Dim lookup As New Pelvera.DirectoryServices.ActiveDirectory("NTFS Security Auditor", "", mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
         Dim address As String = "unchanged"
