@@ -132,6 +132,37 @@ Public Class ConfigArchiveTests
         Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may read"}, rows)
     End Sub
 
+    ' Issue 56: a value with double quotes.
+    ''' <summary>Compare "By Date" of two archives whose Public share's comment holds double quotes: the one changed row is shown with that comment.</summary>
+    <Fact>
+    Public Sub ComparisonOfTwoArchives_CommentWithQuotes_ShowsTheChangedRow()
+        For Each archive In {MakeArchive("2026-12-15 00.11.00", "Read"), MakeArchive("2026-12-15 00.21.04", "Change")}
+            Dim csv As String = Path.Combine(archive, "CORP-Domains-Shares.csv")
+            System.IO.File.WriteAllText(csv, System.IO.File.ReadAllText(csv).Replace("Everyone may read", "Everyone may """"read"""""))
+        Next
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.CancelButton.PerformClick()
+                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
+                      wizard.FilesListView.Items(0).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
+                      wizard.ExcludedListView.Items(1).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
+                  End Sub)
+        wizard.ShowDialog()
+        Dim forms As Object = GetType(ReportScheduling.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim result As frmComparison = CType(forms.MainForm, Form).MdiChildren.OfType(Of frmComparison)().Single()
+        Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may ""read"""},
+                     result.ResultsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.FormattedValue)))).ToArray())
+        result.Close()
+    End Sub
+
     <Fact>
     Public Sub ComparisonWithNoReferenceArchiveSelected_SaysSo_AndStaysOnThatStep()
         MakeArchive("2026-12-15 00.11.00", "Read")
