@@ -669,6 +669,42 @@ Public Class ConfigArchiveTests
         Assert.DoesNotContain("NETLOGON", csv)
     End Sub
 
+    ' Issue 56: the schedule step left and come back to.
+    ''' <summary>Archive > Standard reports, Domains-Shares and Shares and Resources-Shares (DC01 and FS01 each), a repeating schedule (frmAdvanced), Back and Next on the schedule step: the saved task keeps the repetition.</summary>
+    <Fact>
+    Public Sub StandardArchive_ScheduleStepLeftAndComeBackTo_KeepsTheRepetition()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
+        Dim reports As TreeView = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView)
+        Dim nextButton As Button = CType(wizard.Controls.Find("cmdNext", True)(0), Button)
+        For Each report In {"Domains-Shares", "Shares and Resources-Shares"}
+            reports.Nodes.Find(report, True)(0).Checked = True
+            Click(reports.Nodes.Find(report, True)(0))
+        Next
+        For Each hosts In {"cmdDomainList0", "cmdDomainList1"}
+            nextButton.PerformClick()
+            WhenShown(Function(f) f.Name = "frmEnterprise",
+                      Sub(f)
+                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                          TickDC01AndFS01(f)
+                          CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                      End Sub)
+            CType(wizard.Controls.Find(hosts, True)(0), Button).PerformClick()
+        Next
+        nextButton.PerformClick()
+        nextButton.PerformClick() ' the schedule step
+        WhenShown(Function(f) f.Name = "frmAdvanced", Sub(f)
+                                                         CType(f, frmAdvanced).chkRepeat.Checked = True
+                                                         CType(f, frmAdvanced).cmdOK.PerformClick()
+                                                     End Sub)
+        CType(wizard.Controls.Find("cmdAdvanced", True)(0), Button).PerformClick()
+        CType(wizard.Controls.Find("cmdBack", True)(0), Button).PerformClick()
+        SaveAndRunArchive(wizard, unique)
+        wizard.Dispose()
+        Dim saved As New ScheduledTaskSettings
+        Assert.True(PowerExportForm.ReadTaskDetails(unique, saved))
+        Assert.True(saved.m_blnRepeat)
+    End Sub
+
     ' Issue 34: an archive whose servers come from a scan profile.
     ''' <summary>Archive > Standard reports, Shares and Resources-Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: saved and run, each computer's archive has its history row.</summary>
     <Fact>
