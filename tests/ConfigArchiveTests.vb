@@ -236,6 +236,38 @@ Public Class ConfigArchiveTests
         Assert.DoesNotContain("MODIFIED RECORDS", html)
     End Sub
 
+    ' Issue 56: against two compared archives, each one's results are kept in a file of its own.
+    <Fact>
+    Public Sub ComparisonExportedAgainstTwoArchives_WritesAFileForEach()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        MakeArchive("2026-12-15 00.21.04", "Change")
+        MakeArchive("2026-12-15 00.31.00", "Full Control")
+        Dim exportFolder As String = Path.Combine(folder, "Comparisons")
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.CancelButton.PerformClick()
+                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
+                      wizard.FilesListView.Items(0).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
+                      wizard.ExcludedListView.Items(1).Checked = True
+                      wizard.ExcludedListView.Items(2).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.ByContentRadio.Checked = True
+                      wizard.FilterTextBox.Text = exportFolder
+                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick() ' "Finish"
+                  End Sub)
+        wizard.ShowDialog()
+
+        Dim files As String() = Directory.GetFiles(exportFolder, "CORP-Domains-Shares*.Html", SearchOption.AllDirectories)
+        Assert.Contains("<td>Change</td>", System.IO.File.ReadAllText(files.Single(Function(f) f.Contains("00.21.04"))))
+        Assert.Contains("<td>Full Control</td>", System.IO.File.ReadAllText(files.Single(Function(f) f.Contains("00.31.00"))))
+    End Sub
+
     ''' <summary>Archive Manager > History: an archive's link lists its reports; Remove History deletes the selected archive, Refresh shows the rest.</summary>
     <Fact>
     Public Sub History_ListsAnArchivesReports_AndRemovesTheSelectedOne()
