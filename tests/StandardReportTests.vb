@@ -350,6 +350,16 @@ Public Class StandardReportTests
         Assert.Contains(marked.Count & " occurrence(s) of ""finance"" found. Scroll down to view other occurrence(s), if any.", messages)
     End Sub
 
+    ' Issue 56: a pattern that begins and ends with the same piece finds the cells that begin and end with it.
+    <Fact>
+    Public Sub Find_PatternWithTheSameFirstAndLastPiece_MarksTheCell()
+        Dim report As DomainsForm = OpenDomainsReport()
+        WhenShown(Function(f) f.Name = "frmFindProgressDialog", Sub(f) Activate(f))
+        report.txtFind.Text = "n*n"
+        report.FindButtonItem.PerformClick()
+        Assert.Contains("NETLOGON", report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).Select(Function(c) CStr(c.Value)))
+    End Sub
+
     <Fact>
     Public Sub Email_OpensTheMailDialogForTheReport()
         Dim report As DomainsForm = OpenDomainsReport()
