@@ -118,4 +118,42 @@ Public Class PowerSearchTests
             Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", Nothing)
         End Try
     End Sub
+
+    ''' <summary>Folders imported from a file and removed; Import again, its file dialog cancelled: nothing is imported.</summary>
+    <Fact>
+    Public Sub ImportFromFile_CancelledAfterAnEarlierImport_ImportsNothing()
+        Dim list As String = Path.Combine(root, "folders.txt")
+        File.WriteAllText(list, "\\FS9\Data" & vbCrLf)
+        Dim wizard As New frmPowerSearchWizard("DACL")
+        wizard.BRSelectionInfoObject = New BuiltinReportSelectionInfo With {.ReportCategory = "Power Search", .IspermissionReport = True, .IsSearchReport = True, .IsDialogCancelled = True}
+        wizard.ASACLInfo = New AuditInfoSelection
+        wizard.IsInputFromActionPane = False
+        wizard.Show()
+        Dim folders = Find(Of ListView)(wizard, "lvwFolders")
+        For Each chosen In {list, Nothing}
+            ' The file dialog (Mono's own form): the file typed and Open, or closed (Cancel).
+            Dim dialog As New Timer With {.Interval = 100}
+            AddHandler dialog.Tick, Sub()
+                                        Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = "DialogForm")
+                                        If f Is Nothing Then Return
+                                        dialog.Stop()
+                                        If chosen Is Nothing Then f.Close() : Return
+                                        Controls(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = chosen ' File name
+                                        Controls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
+                                    End Sub
+            dialog.Start()
+            Find(Of Button)(wizard, "cmdImportFolderUNCPathFromFile").PerformClick()
+            If chosen IsNot Nothing Then
+                Assert.Equal({"\\FS9\Data"}, folders.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+                folders.Items(0).Selected = True
+                Find(Of Button)(wizard, "cmdRemove").PerformClick()
+            End If
+        Next
+        Assert.Empty(folders.Items)
+        wizard.Close()
+    End Sub
+
+    Private Shared Function Controls(ByVal owner As Control) As IEnumerable(Of Control)
+        Return owner.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
+    End Function
 End Class
