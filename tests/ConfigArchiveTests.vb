@@ -132,6 +132,37 @@ Public Class ConfigArchiveTests
         Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may read"}, rows)
     End Sub
 
+    ' Issue 56: a value with double quotes.
+    ''' <summary>Compare "By Date" of two archives whose Public share's comment holds double quotes: the one changed row is shown with that comment.</summary>
+    <Fact>
+    Public Sub ComparisonOfTwoArchives_CommentWithQuotes_ShowsTheChangedRow()
+        For Each archive In {MakeArchive("2026-12-15 00.11.00", "Read"), MakeArchive("2026-12-15 00.21.04", "Change")}
+            Dim csv As String = Path.Combine(archive, "CORP-Domains-Shares.csv")
+            System.IO.File.WriteAllText(csv, System.IO.File.ReadAllText(csv).Replace("Everyone may read", "Everyone may """"read"""""))
+        Next
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.CancelButton.PerformClick()
+                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
+                      wizard.FilesListView.Items(0).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
+                      wizard.ExcludedListView.Items(1).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
+                  End Sub)
+        wizard.ShowDialog()
+        Dim forms As Object = GetType(ReportScheduling.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim result As frmComparison = CType(forms.MainForm, Form).MdiChildren.OfType(Of frmComparison)().Single()
+        Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may ""read"""},
+                     result.ResultsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.FormattedValue)))).ToArray())
+        result.Close()
+    End Sub
+
     <Fact>
     Public Sub ComparisonWithNoReferenceArchiveSelected_SaysSo_AndStaysOnThatStep()
         MakeArchive("2026-12-15 00.11.00", "Read")
@@ -203,6 +234,38 @@ Public Class ConfigArchiveTests
         Assert.InRange(html.IndexOf("ADDED RECORDS"), 0, html.IndexOf("<td>Change</td>"))
         Assert.InRange(html.IndexOf("DELETED RECORDS"), html.IndexOf("<td>Change</td>"), html.IndexOf("<td>Read</td>"))
         Assert.DoesNotContain("MODIFIED RECORDS", html)
+    End Sub
+
+    ' Issue 56: against two compared archives, each one's results are kept in a file of its own.
+    <Fact>
+    Public Sub ComparisonExportedAgainstTwoArchives_WritesAFileForEach()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        MakeArchive("2026-12-15 00.21.04", "Change")
+        MakeArchive("2026-12-15 00.31.00", "Full Control")
+        Dim exportFolder As String = Path.Combine(folder, "Comparisons")
+        Dim wizard As New frmArchiveComparisonwizard
+        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+                  Sub(w)
+                      wizard.CancelButton.PerformClick()
+                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
+                      wizard.FilesListView.Items(0).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
+                      wizard.ExcludedListView.Items(1).Checked = True
+                      wizard.ExcludedListView.Items(2).Checked = True
+                      wizard.CancelButton.PerformClick()
+                      wizard.ByContentRadio.Checked = True
+                      wizard.FilterTextBox.Text = exportFolder
+                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick() ' "Finish"
+                  End Sub)
+        wizard.ShowDialog()
+
+        Dim files As String() = Directory.GetFiles(exportFolder, "CORP-Domains-Shares*.Html", SearchOption.AllDirectories)
+        Assert.Contains("<td>Change</td>", System.IO.File.ReadAllText(files.Single(Function(f) f.Contains("00.21.04"))))
+        Assert.Contains("<td>Full Control</td>", System.IO.File.ReadAllText(files.Single(Function(f) f.Contains("00.31.00"))))
     End Sub
 
     ''' <summary>Archive Manager > History: an archive's link lists its reports; Remove History deletes the selected archive, Refresh shows the rest.</summary>
@@ -531,6 +594,30 @@ Public Class ConfigArchiveTests
         Assert.Contains("CORP\Finance", csv)
     End Sub
 
+    ' Issue 56: the level box of Folder Options follows "Traverse" as well as "Include sub-folders".
+    ''' <summary>Archive > Builtin Reports > Permissions: a folder report, FS01 ticked in the hosts dialog, the first listed share's Folder Options (all sub-folders): the level box is off while traverse is unticked.</summary>
+    <Fact>
+    Public Sub BuiltinArchive_FolderOptionsOfAListedShare_LevelIsOffWhileTraverseIsUnticked()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS, Nothing)
+        Click(CType(wizard.Controls.Find("tvwReports", True)(0), TreeView).Nodes.Find("Report213", True)(0))
+        WhenShown(Function(f) f.Name = "frmEnterprise",
+                  Sub(f)
+                      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                      TickDC01AndFS01(f)
+                      CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdNext", True)(0), Button).PerformClick()
+        Dim states As Boolean() = Nothing
+        WhenShown(Function(f) f.Name = "frmFolderOptions",
+                  Sub(f)
+                      states = {CType(f.Controls.Find("chkinclude", True)(0), CheckBox).Checked, CType(f.Controls.Find("chkTraverse", True)(0), CheckBox).Checked, f.Controls.Find("UDLevel", True)(0).Enabled}
+                      f.Close()
+                  End Sub)
+        CType(wizard.Controls.Find("cmdEditFolderSettings", True)(0), Button).PerformClick()
+        wizard.Dispose()
+        Assert.Equal({True, False, False}, states)
+    End Sub
+
     ' Issue 47: the accounts step's server chosen with "Select Server..." (the hosts dialog with one server to choose).
     ''' <summary>Archive > Builtin Reports > Permissions, effective permissions for specific users and groups on folders (an evaluation copy of CORP): DC01 selected in the hosts
     ''' dialog, its CORP\alice (denied on Finance\Payroll) and CORP\bob (a right there only through the Payroll group) added, \\FS01\Finance\Payroll typed: saved and run,
@@ -612,6 +699,42 @@ Public Class ConfigArchiveTests
         wizard.Dispose()
         Assert.Contains("""Finance""", csv)
         Assert.DoesNotContain("NETLOGON", csv)
+    End Sub
+
+    ' Issue 56: the schedule step left and come back to.
+    ''' <summary>Archive > Standard reports, Domains-Shares and Shares and Resources-Shares (DC01 and FS01 each), a repeating schedule (frmAdvanced), Back and Next on the schedule step: the saved task keeps the repetition.</summary>
+    <Fact>
+    Public Sub StandardArchive_ScheduleStepLeftAndComeBackTo_KeepsTheRepetition()
+        Dim wizard = OpenBuiltinArchive(PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Nothing)
+        Dim reports As TreeView = CType(wizard.Controls.Find("tvwReports", True)(0), TreeView)
+        Dim nextButton As Button = CType(wizard.Controls.Find("cmdNext", True)(0), Button)
+        For Each report In {"Domains-Shares", "Shares and Resources-Shares"}
+            reports.Nodes.Find(report, True)(0).Checked = True
+            Click(reports.Nodes.Find(report, True)(0))
+        Next
+        For Each hosts In {"cmdDomainList0", "cmdDomainList1"}
+            nextButton.PerformClick()
+            WhenShown(Function(f) f.Name = "frmEnterprise",
+                      Sub(f)
+                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                          TickDC01AndFS01(f)
+                          CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                      End Sub)
+            CType(wizard.Controls.Find(hosts, True)(0), Button).PerformClick()
+        Next
+        nextButton.PerformClick()
+        nextButton.PerformClick() ' the schedule step
+        WhenShown(Function(f) f.Name = "frmAdvanced", Sub(f)
+                                                         CType(f, frmAdvanced).chkRepeat.Checked = True
+                                                         CType(f, frmAdvanced).cmdOK.PerformClick()
+                                                     End Sub)
+        CType(wizard.Controls.Find("cmdAdvanced", True)(0), Button).PerformClick()
+        CType(wizard.Controls.Find("cmdBack", True)(0), Button).PerformClick()
+        SaveAndRunArchive(wizard, unique)
+        wizard.Dispose()
+        Dim saved As New ScheduledTaskSettings
+        Assert.True(PowerExportForm.ReadTaskDetails(unique, saved))
+        Assert.True(saved.m_blnRepeat)
     End Sub
 
     ' Issue 34: an archive whose servers come from a scan profile.

@@ -136,6 +136,7 @@ Public Class frmAddDomainsFromForest
                 If (Not String.IsNullOrEmpty(oChildren.Name.ToString())) Then
                     objCombo.Items.Add(oChildren.Name)
                 End If
+                oChildren.Dispose()
             Next
             If (objCombo.Items.Count > 0) Then
                 objCombo.SelectedIndex = 0
@@ -143,6 +144,7 @@ Public Class frmAddDomainsFromForest
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadDomains")
         Finally
+            If Not o Is Nothing Then o.Dispose()
             o = Nothing
         End Try
     End Sub
@@ -313,8 +315,7 @@ Public Class frmAddDomainsFromForest
                 End If
                 If (IsValidAccountName(cboUserName.Text.Trim().ToString())) Then
                     ValidateContextDetails = True
-                    ' A password made only of spaces counts as empty. Passwords are also trimmed
-                    ' when used, so surrounding spaces are never sent.
+                    ' A password made only of spaces counts as empty.
                     If (String.IsNullOrEmpty(txtPassword.Text.Trim().ToString())) Then
                         ShowTip(Me.StatusTip, "Password field cannot be empty.", Me.txtPassword, "NTFS Security Auditor", ToolTipIcon.Info)
                         ShowTip(Me.StatusTip, "Password field cannot be empty.", Me.txtPassword, "NTFS Security Auditor", ToolTipIcon.Info)
@@ -385,10 +386,10 @@ Public Class frmAddDomainsFromForest
         Dim iRowCount As Integer = 0
         Try
             iRowCount = m_HideGrid.Rows.Count
-            m_HideGrid.Rows.Add()
-            m_HideGrid.Rows(iRowCount + 1).Cells(0).Value = DomainName
-            m_HideGrid.Rows(iRowCount + 1).Cells(1).Value = UserName
-            m_HideGrid.Rows(iRowCount + 1).Cells(2).Value = Password
+            iRowCount = m_HideGrid.Rows.Add()
+            m_HideGrid.Rows(iRowCount).Cells(0).Value = DomainName
+            m_HideGrid.Rows(iRowCount).Cells(1).Value = UserName
+            m_HideGrid.Rows(iRowCount).Cells(2).Value = Password
             m_HideGrid.Update()
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "AddNewRowToGrid")
@@ -427,7 +428,7 @@ Public Class frmAddDomainsFromForest
                     ' the process's own security context.
                     Password = System.Net.CredentialCache.DefaultNetworkCredentials.Password
                 Else
-                    Password = txtPassword.Text.Trim()
+                    Password = txtPassword.Text
                 End If
 
                 Dim ctxDirectory As DirectoryContext
@@ -450,6 +451,7 @@ Public Class frmAddDomainsFromForest
                 ' saving run only after the forest has answered, and the error text is shown in
                 ' the message box below.
                 objForest = Forest.GetForest(ctxDirectory)
+                objForest.Dispose()
                 ' The name may come back with leading backslashes. Every "\\" is removed, so
                 ' "\\DC01" becomes "DC01".
                 DcName = GetPDCName(ForestName, False)
@@ -461,11 +463,12 @@ Public Class frmAddDomainsFromForest
                 ' to build the tree.
                 m_DomainList = ADConnectionManager.GetADDomainListUsingForestName(DcName, False, ForestName, UserName, Password, loggedInasCurrentUser, Updater.UpdaterUI)
                 ' With storing off, an existing profile for this user is still overwritten with
-                ' the password just used. A user without a profile gets none.
-                If StoreAsProfile = True Then
+                ' the password just used, unless the current logon is used. A user without a
+                ' profile gets none.
+                If StoreAsProfile = True AndAlso Not loggedInasCurrentUser Then
                     ProfileManagment.AddProfile(UserName, Password)
                 Else
-                    If ProfileManagment.IsProfileExists(UserName) Then
+                    If ProfileManagment.IsProfileExists(UserName) AndAlso Not loggedInasCurrentUser Then
                         ProfileManagment.AddProfile(UserName, Password)
                     End If
                 End If
@@ -895,7 +898,7 @@ Public Class frmAddDomainsFromForest
                 If (loggedInasCurrentUser = True) Then
                     Password = System.Net.CredentialCache.DefaultNetworkCredentials.Password
                 Else
-                    Password = txtPassword.Text.Trim()
+                    Password = txtPassword.Text
                 End If
 
                 Dim ctxDirectory As DirectoryContext
@@ -914,6 +917,7 @@ Public Class frmAddDomainsFromForest
                                                         )
                 End If
                 objForest = Forest.GetForest(ctxDirectory)
+                objForest.Dispose()
                 Dim DcName As String = String.Empty
                 DcName = GetPDCName(ForestName, False)
                 If (Not String.IsNullOrEmpty(DcName)) Then
@@ -921,10 +925,10 @@ Public Class frmAddDomainsFromForest
                 End If
 
                 m_DomainList = ADConnectionManager.GetADDomainListUsingForestName(DcName, False, ForestName, UserName, Password, loggedInasCurrentUser, Updater.UpdaterUI)
-                If StoreAsProfile = True Then
+                If StoreAsProfile = True AndAlso Not loggedInasCurrentUser Then
                     ProfileManagment.AddProfile(UserName, Password)
                 Else
-                    If ProfileManagment.IsProfileExists(UserName) Then
+                    If ProfileManagment.IsProfileExists(UserName) AndAlso Not loggedInasCurrentUser Then
                         ProfileManagment.AddProfile(UserName, Password)
                     End If
                 End If

@@ -109,7 +109,7 @@ Public Class frmConnectionManager
                         strPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                         If ADConnectionManager.MakeBinding(strDomainName, strUserName, strPassword, False, statusupdater.UpdaterUI, strMessage) = True Then
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.BackColor = System.Drawing.Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.ForeColor = System.Drawing.Color.Green
                             ADConnectionManager.ServerEnumUserName = strUserName
                             ADConnectionManager.ServerEnumPassword = strPassword
                             ADConnectionManager.UpdateConnectionTable(strDomainName, "Connected")
@@ -146,14 +146,15 @@ Public Class frmConnectionManager
                             ' Cancelling it leaves the password empty, so the check below skips
                             ' the bind and the row status stays as it was.
                             If String.IsNullOrEmpty(ADConnectionManager.ServerEnumPassword) = True Then
-                                Dim objPasswordConnect As New frmPasswordConnect(strDomainName, strUserName)
+                                Using objPasswordConnect As New frmPasswordConnect(strDomainName, strUserName)
 
                                 If objPasswordConnect.ShowDialog(statusupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ServerEnumUserName = strUserName
-                                    ' Leading and trailing spaces typed in the prompt are dropped
-                                    ' before binding.
-                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
+                                    ' The typed password is taken as entered, so leading and
+                                    ' trailing spaces are kept.
+                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text
                                 End If
+                                End Using
                             End If
                         End If
                         If IsLocal = False Then
@@ -396,10 +397,10 @@ Public Class frmConnectionManager
                                 blnDomainFound = True
                                 Exit For
                             End If
-                            If blnDomainFound = True Then
-                                Exit For
-                            End If
                         Next
+                        If blnDomainFound = True Then
+                            Exit For
+                        End If
                     Next
                 End If
                 ' Rows.Count > 0 was checked above, so row 0 exists for the fallback.
@@ -430,7 +431,7 @@ Public Class frmConnectionManager
                         strPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                         If ADConnectionManager.MakeBinding(strDomainName, strUserName, strPassword, False, statusupdater.UpdaterUI, strMessage) = True Then
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.BackColor = System.Drawing.Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.ForeColor = System.Drawing.Color.Green
                             ADConnectionManager.ServerEnumUserName = strUserName
                             ADConnectionManager.ServerEnumPassword = strPassword
                             ADConnectionManager.UpdateConnectionTable(strDomainName, "Connected")
@@ -461,8 +462,9 @@ Public Class frmConnectionManager
 
                                 If objPasswordConnect.ShowDialog(statusupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ServerEnumUserName = strUserName
-                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
+                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text
                                 End If
+                                objPasswordConnect.Dispose()
                             End If
                         End If
                         If IsLocal = False Then
@@ -550,7 +552,7 @@ Public Class frmConnectionManager
                         strPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                         If ADConnectionManager.MakeBinding(strDomainName, strUserName, strPassword, IsLocal, statusupdater.UpdaterUI, strMessage) = True Then
                             dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Value = "Connected"
-                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.BackColor = System.Drawing.Color.Green
+                            dgConnectEntries.SelectedRows(0).Cells("ConnectionStatus").Style.ForeColor = System.Drawing.Color.Green
                             ADConnectionManager.ServerEnumUserName = strUserName
                             ADConnectionManager.ServerEnumPassword = strPassword
                             ADConnectionManager.UpdateConnectionTable(strDomainName, "Connected")
@@ -579,8 +581,9 @@ Public Class frmConnectionManager
 
                                 If objPasswordConnect.ShowDialog(statusupdater.UpdaterUI) = Windows.Forms.DialogResult.OK Then
                                     ADConnectionManager.ServerEnumUserName = strUserName
-                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text.Trim
+                                    ADConnectionManager.ServerEnumPassword = objPasswordConnect.txtPassword.Text
                                 End If
+                                objPasswordConnect.Dispose()
                             End If
                         End If
                         If IsLocal = False Then

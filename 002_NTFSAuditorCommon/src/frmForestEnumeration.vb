@@ -141,6 +141,7 @@ Public Class frmForestEnumeration
                 If Not String.IsNullOrEmpty(oDomain.Name.ToString()) Then
                     objCombo.Items.Add(oDomain.Name)
                 End If
+                oDomain.Dispose()
             Next oDomain
             If (objCombo.Items.Count > 0) Then
                 objCombo.SelectedIndex = 0
@@ -148,6 +149,9 @@ Public Class frmForestEnumeration
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadDomains")
         Finally
+            If Not objDomain Is Nothing Then
+                objDomain.Dispose()
+            End If
             objDomain = Nothing
         End Try
     End Sub
@@ -421,10 +425,10 @@ Public Class frmForestEnumeration
         Dim nIndex As Integer = 0
         Try
             nIndex = GridTobeFilled.Rows.Count
-            GridTobeFilled.Rows.Add()
-            GridTobeFilled.Rows(nIndex + 1).Cells(0).Value = DomainName
-            GridTobeFilled.Rows(nIndex + 1).Cells(1).Value = UserName
-            GridTobeFilled.Rows(nIndex + 1).Cells(2).Value = Password
+            nIndex = GridTobeFilled.Rows.Add()
+            GridTobeFilled.Rows(nIndex).Cells(0).Value = DomainName
+            GridTobeFilled.Rows(nIndex).Cells(1).Value = UserName
+            GridTobeFilled.Rows(nIndex).Cells(2).Value = Password
             GridTobeFilled.Update()
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "AddNewRowToGrid")
@@ -463,7 +467,7 @@ Public Class frmForestEnumeration
             If bCurrent Then
                 sPassword = System.Net.CredentialCache.DefaultNetworkCredentials.Password
             Else
-                sPassword = Me.txtPassword.Text.Trim()
+                sPassword = Me.txtPassword.Text
             End If
             sd = Me.txtDomainName.Text
             Updater.OnProcessStatusUpdate("Contacting global catalog server:" & Space(1) & sd)
@@ -472,14 +476,14 @@ Public Class frmForestEnumeration
             If ADConnectionManager.MakeForestBinding(sd, sUsername, sPassword, bCurrent, Updater.UpdaterUI) Then
                 sStatus = "Connected"
                 ' A profile is written when storing is requested, or when one already exists for
-                ' this user so its password is refreshed. The temporary entry for this DC is then
-                ' removed.
+                ' this user so its password is refreshed, unless the current logon is used. The
+                ' temporary entry for this DC is then removed.
                 If bStoreApp Then
-                    ProfileManagment.AddProfile(sUsername, sPassword)
+                    If Not bCurrent Then ProfileManagment.AddProfile(sUsername, sPassword)
                     ADConnectionManager.RemoveEntryFromForestTempTable(sd)
                 Else
                     If ProfileManagment.IsProfileExists(sUsername) Then
-                        ProfileManagment.AddProfile(sUsername, sPassword)
+                        If Not bCurrent Then ProfileManagment.AddProfile(sUsername, sPassword)
                         ADConnectionManager.RemoveEntryFromForestTempTable(sd)
                     End If
                 End If

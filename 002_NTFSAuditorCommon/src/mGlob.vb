@@ -1441,6 +1441,10 @@ ErrHandler:
             CheckSQLExistence = False
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "CheckSQLExistence")
             MessageBox.Show("Error occured while opening connection " & vbCrLf & ErrNumber & vbCrLf & errSource, "NTFSSecurityAuditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Finally
+            If CheckSQLExistence Then
+                objConnectionObject.Close()
+            End If
         End Try
     End Function
 
@@ -1656,6 +1660,7 @@ ErrHandler:
             CloseDBConnectionEx(objCN)
         Catch exp As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "ZapSQLTable")
+            CloseDBConnectionEx(objCN)
         End Try
     End Function
 
@@ -1774,12 +1779,9 @@ ErrHandler:
     ByVal strQuery As String) As Boolean
         GetSQLRecordSet = False
         Try
-            ' True means only that the connection opened. The result of opening the recordset
-            ' does not affect it, so callers that need rows must test the recordset
-            ' themselves.
+            ' True only when both the connection and the recordset opened.
             If OpenDBConnectionEx(objCnSRC, strSQLDatabaseName) Then
-                OpenRecordsetEx(objCnSRC, objSQLRS, strQuery)
-                GetSQLRecordSet = True
+                GetSQLRecordSet = OpenRecordsetEx(objCnSRC, objSQLRS, strQuery)
             End If
         Catch exp As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "GetSQLRecordSet")

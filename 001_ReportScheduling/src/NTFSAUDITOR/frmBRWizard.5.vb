@@ -170,9 +170,9 @@ Partial Public Class frmBRWizard
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         Select Case KeyCode
             Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                ' Arrow, Home and End keys set _isDirty, so the next NodeMouseClick is skipped
-                ' once (see the check in the click handler). Any other key clears the flag.
-                _isDirty = True
+                ' Navigational keys do not raise NodeMouseClick, so the flag is cleared for every
+                ' key.
+                _isDirty = False
             Case Else
                 _isDirty = False
         End Select
@@ -355,7 +355,7 @@ Partial Public Class frmBRWizard
         ' The selection moves to the following node, or to the previous one when the removed node
         ' is last.
         If tvwAccounts.Nodes.Item(strNodeKey).NextNode Is Nothing Then
-            strNextNodeKey = tvwAccounts.Nodes.Item(strNodeKey).PrevNode.Name
+            If Not tvwAccounts.Nodes.Item(strNodeKey).PrevNode Is Nothing Then strNextNodeKey = tvwAccounts.Nodes.Item(strNodeKey).PrevNode.Name
         Else
             strNextNodeKey = tvwAccounts.Nodes.Item(strNodeKey).NextNode.Name
         End If
@@ -368,7 +368,11 @@ Partial Public Class frmBRWizard
         tvwAccounts.Nodes.RemoveByKey((strNodeKey))
         tvwAccounts.SelectedNode = tvwAccounts.Nodes.Item(strNextNodeKey)
 
-        UpdateRemoveEnabled(tvwAccounts, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwAccounts.SelectedNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+        If tvwAccounts.SelectedNode Is Nothing Then
+            cmdRemove.Enabled = False
+        Else
+            UpdateRemoveEnabled(tvwAccounts, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwAccounts.SelectedNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+        End If
 
         ' The removed node raises no AfterCheck, so the counter is rebuilt from the remaining
         ' nodes.

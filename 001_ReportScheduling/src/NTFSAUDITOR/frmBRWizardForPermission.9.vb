@@ -294,7 +294,7 @@ Partial Public Class frmBRWizardForPermission
                     If aObjSharedNode IsNot Nothing Then
                         strTag = String.Empty
                         strTag = aObjSharedNode.Tag
-                        If blnCollect Then
+                        If blnCollect And aObjSharedNode.ImageKey = "checked1" And Not (aObjSharedNode.Tag = "server" Or aObjSharedNode.Tag = "scanserver") Then
                             If Not String.IsNullOrEmpty(strTag) AndAlso strTag.StartsWith("*$^&@") Then
                                 objSelectedSharedFolderInfo = New SharedFolderInfo
                                 objSelectedSharedFolderInfo.SharedFolderName = aObjSharedNode.Text
@@ -414,7 +414,7 @@ Partial Public Class frmBRWizardForPermission
     ''' <summary>
     ''' An account is taken when its node has ImageKey "checked1" and its tag begins with the marker
     ''' prefix. The prefix is removed and the rest trimmed before being passed on with the node
-    ''' text. The parent's text is passed as the domain, so an account node must not be a root.
+    ''' text. Root-level accounts have no parent node, so the domain is left empty.
     ''' blnCollect is only forwarded.
     ''' </summary>
     Public Sub CollectSelectedUsers(ByRef trvShareFolder As TreeView, ByVal blnIsCanelled As Boolean, ByVal blnCollect As Boolean)
@@ -439,14 +439,14 @@ Partial Public Class frmBRWizardForPermission
                     strUserName = nodTree.Tag
 
                     ''Getting the username
-                    strFoldername = strUserName.Replace("*$^&@", "").Trim()
+                    strFoldername = If(strUserName, String.Empty).Replace("*$^&@", "").Trim()
                     If blnIsCanelled = False Then
 
                         If Not String.IsNullOrEmpty(strUserName) Then
                             If strUserName.StartsWith("*$^&@") Then
                                 ''Adding selected User to listview control
 
-                                AddAccountToSelection(lvwFolders, nodTree.Text, strFoldername, nodTree.Parent.Text)
+                                AddAccountToSelection(lvwFolders, nodTree.Text, strFoldername, "")
 
                             End If
                         End If
@@ -489,7 +489,7 @@ Partial Public Class frmBRWizardForPermission
                 strUserName = PresentNode.Tag
             End If
             ''Getting the username
-            strFoldername = strUserName.Replace("*$^&@", "").Trim()
+            strFoldername = If(strUserName, String.Empty).Replace("*$^&@", "").Trim()
             ''Adding selected sharefolders to listview
             If blnIsCancelled = False Then
                 If Not String.IsNullOrEmpty(strUserName) Then
@@ -511,7 +511,7 @@ Partial Public Class frmBRWizardForPermission
                         If aObjSharedNode.ImageKey = "checked1" _
                                         And Not (aObjSharedNode.Tag = "server" Or aObjSharedNode.Tag = "scanserver") Then
                             strUserName = aObjSharedNode.Tag
-                            strFoldername = strUserName.Replace("*$^&@", "").Trim()
+                            strFoldername = If(strUserName, String.Empty).Replace("*$^&@", "").Trim()
                             If blnIsCancelled = False Then
                                 ''Adding selected folders to listview
                                 If Not String.IsNullOrEmpty(strUserName) Then

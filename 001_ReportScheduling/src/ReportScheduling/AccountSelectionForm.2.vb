@@ -30,6 +30,7 @@ Partial Friend Class AccountSelectionForm
         Exit Sub
 ErrHandler:
         NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "frmARKBuiltinReport", "FormUnload")
+        DatabaseHelper.LockWindowUpdate(0)
     End Sub
     Private Sub HandleEmptyEvent1(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
         On Error Resume Next
@@ -149,7 +150,7 @@ ErrHandler:
             optAcctType0.Enabled = index = 58
             optAcctType1.Enabled = True
             If index = 0 Then
-                If optDom0.Tag = "" Or optDom0.Tag = "-1" Then
+                If CStr(optDom0.Tag) = "" Or CStr(optDom0.Tag) = "-1" Then
                     optAcctType0.Checked = False
                     optAcctType1.Checked = False
                 Else
@@ -203,8 +204,8 @@ ErrHandler:
     Private Sub UpdateRemoveButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwAccounts.NodeMouseClick
         Dim Node As System.Windows.Forms.TreeNode
         Node = eventArgs.Node
-        ' Trim of a missing Tag gives "", so nodes without a Tag disable Remove.
-        cmdRemove.Enabled = Len(Trim(Node.Tag)) > 0
+        ' Trim of a missing Tag gives "", so nodes without a Tag (or no node) disable Remove.
+        cmdRemove.Enabled = Node IsNot Nothing AndAlso Len(Trim(Node.Tag)) > 0
     End Sub
     Private Sub OnDomainServerNodeChecked(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles tvwCriteria1.AfterCheck
         Dim Node As System.Windows.Forms.TreeNode
@@ -239,7 +240,7 @@ ErrHandler:
         End If
     End Sub
     ''' <summary>
-    ''' Navigation keys set the flag, so the next node click only clears it and toggles nothing.
+    ''' Navigation keys do not raise NodeMouseClick, so the flag is cleared for every key.
     ''' Enter and Space clear it before toggling.
     ''' </summary>
     Private Sub OnDomainServersKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwDomServers.KeyDown
@@ -247,7 +248,7 @@ ErrHandler:
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         Select Case KeyCode
             Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                _navigatingWithKeys = True
+                _navigatingWithKeys = False
             Case Else
                 _navigatingWithKeys = False
         End Select
@@ -340,7 +341,7 @@ ErrHandler:
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         Select Case KeyCode
             Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                _navigatingWithKeys = True
+                _navigatingWithKeys = False
             Case Else
                 _navigatingWithKeys = False
         End Select
