@@ -166,16 +166,8 @@ Partial Public Class frmBRWizard
     End Sub
 
     Private Sub OnDomServersKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwDomServers.KeyDown
-        Dim KeyCode As Short = eventArgs.KeyCode
-        Dim Shift As Short = eventArgs.KeyData \ &H10000
-        Select Case KeyCode
-            Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                ' Navigational keys do not raise NodeMouseClick, so the flag is cleared for every
-                ' key.
-                _isDirty = False
-            Case Else
-                _isDirty = False
-        End Select
+        ' Navigational keys do not raise NodeMouseClick, so the flag is cleared for every key.
+        _isDirty = False
     End Sub
 
     Private Sub OnDomServersKeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles tvwDomServers.KeyPress

@@ -216,15 +216,8 @@ Partial Public Class frmBRWizardForPermission
         End With
     End Sub
     Private Sub OnSharedFolderTreeKeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tvwSharedFolderListServers.KeyDown
-        Dim KeyCode As Short = e.KeyCode
-        Dim Shift As Short = e.KeyData \ &H10000 'Loading shift state
         'Navigational keys do not raise NodeMouseClick, so the flag is cleared for every key
-        Select Case KeyCode
-            Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                _isDirty = False
-            Case Else
-                _isDirty = False
-        End Select
+        _isDirty = False
 
     End Sub
     Private Sub OnSharedFolderTreeKeyPress(ByVal sender As System.Object, _

@@ -419,7 +419,7 @@ Public Class frmBuiltinReport
             End If
 
             ReportViewerSQLQuery = objReports.Query
-            ReportDBName = CStr(IIf(ADConnectionManager.BackEndDatabase = 1, GObj_DataHandler.SingleSQLDbName("Reports"), GObj_DataHandler.DbName("Reports")))
+            ReportDBName = DatabaseHelper.BackEndDbName("Reports")
             ReportHeaderName = BRSelectionInfoObject.ReportName
             FieldDisplayName = objReports.GetGridHeader
         End If

@@ -244,14 +244,7 @@ ErrHandler:
     ''' Enter and Space clear it before toggling.
     ''' </summary>
     Private Sub OnDomainServersKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwDomServers.KeyDown
-        Dim KeyCode As Short = eventArgs.KeyCode
-        Dim Shift As Short = eventArgs.KeyData \ &H10000
-        Select Case KeyCode
-            Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                _navigatingWithKeys = False
-            Case Else
-                _navigatingWithKeys = False
-        End Select
+        _navigatingWithKeys = False
     End Sub
     Private Sub OnDomainServersKeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles tvwDomServers.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
@@ -337,14 +330,7 @@ ErrHandler:
         End If
     End Sub
     Private Sub OnSharedFolderKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwSharedFolderListServers.KeyDown
-        Dim KeyCode As Short = eventArgs.KeyCode
-        Dim Shift As Short = eventArgs.KeyData \ &H10000
-        Select Case KeyCode
-            Case System.Windows.Forms.Keys.End, System.Windows.Forms.Keys.Home, System.Windows.Forms.Keys.Left, System.Windows.Forms.Keys.Up, System.Windows.Forms.Keys.Right, System.Windows.Forms.Keys.Down
-                _navigatingWithKeys = False
-            Case Else
-                _navigatingWithKeys = False
-        End Select
+        _navigatingWithKeys = False
     End Sub
     Private Sub OnSharedFolderKeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles tvwSharedFolderListServers.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)

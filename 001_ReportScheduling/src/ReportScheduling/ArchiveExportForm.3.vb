@@ -34,7 +34,6 @@ Partial Friend Class ArchiveExportForm
         settings.ExportPath = txtExportPath.Text.Trim
         settings.ExportFormat = _exportFormat
         settings.PrinterName = VB6.GetItemString(cboPrinters, cboPrinters.SelectedIndex)
-        settings.ExportPath = txtExportPath.Text.Trim
         ' After the format is copied, it goes back to Archive, so the next report starts from
         ' Archive unless a format button is checked again.
         _exportFormat = "Archive"
