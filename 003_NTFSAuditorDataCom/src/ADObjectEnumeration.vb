@@ -424,7 +424,8 @@ ErrHandler:
         objCOMGroupsSearcher.PageSize = 1000
         objProcessingDlg.EnableCancelButton(False)
 
-        For Each objCOMGroupResults In objCOMGroupsSearcher.FindAll
+        Dim objCOMGroupResultCollection As SearchResultCollection = objCOMGroupsSearcher.FindAll
+        For Each objCOMGroupResults In objCOMGroupResultCollection
             If mblnCancelEnumeration = True Then
                 Exit For
             End If
@@ -509,6 +510,9 @@ ErrHandler:
         If Not objCOMUserPath Is Nothing Then
             objCOMUserPath = Nothing
         End If
+        objCOMGroupResultCollection.Dispose()
+        objCOMGroupsSearcher.Dispose()
+        objCOMGroupEntry.Dispose()
         objCOMGroupEntry = Nothing
         objCOMGroupsSearcher = Nothing
         strSQL = Nothing
@@ -564,7 +568,8 @@ ErrHandler:
         objCOMGroupsSearcher.PageSize = 1000
         objProcessingDlg.EnableCancelButton(False)
 
-        For Each objCOMGroupResults In objCOMGroupsSearcher.FindAll
+        Dim objCOMGroupResultCollection As SearchResultCollection = objCOMGroupsSearcher.FindAll
+        For Each objCOMGroupResults In objCOMGroupResultCollection
             If mblnCancelEnumeration = True Then
                 Exit For
             End If
@@ -637,6 +642,9 @@ ErrHandler:
         If Not objCOMUserPath Is Nothing Then
             objCOMUserPath = Nothing
         End If
+        objCOMGroupResultCollection.Dispose()
+        objCOMGroupsSearcher.Dispose()
+        objCOMGroupEntry.Dispose()
         objCOMGroupEntry = Nothing
         objCOMGroupsSearcher = Nothing
         strSQL = Nothing
@@ -666,6 +674,7 @@ ErrHandler:
                 mblnHasRights = False
             End Try
         Finally
+            If objCOMGroupEntry IsNot Nothing Then objCOMGroupEntry.Dispose()
             objCOMGroupEntry = Nothing
         End Try
 
