@@ -502,6 +502,8 @@ Partial Public Class BuiltinReports
             End If
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreFileSecuirty")
+            If rs IsNot Nothing Then Call CloseRecordset(rs, True)
+            If cn IsNot Nothing Then Call CloseConnection(cn)
         Finally
             rs = Nothing
             cn = Nothing
@@ -563,6 +565,8 @@ Partial Public Class BuiltinReports
             ' Any exception makes the result False, even after a row was written.
             rc = False
             Call WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreFileProperties")
+            If rs IsNot Nothing Then Call CloseRecordset(rs, True)
+            If cn IsNot Nothing Then Call CloseConnection(cn)
         Finally
             cn = Nothing
             rs = Nothing
