@@ -65,14 +65,13 @@ Partial Public Class BuiltinReports
                 StoreFileSecuritySQl = True
             End If
 
-            CloseSQLConnection(p_SQLConnection, True)
-
             Exit Try
 
         Catch exerror As Exception
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreFileSecuirtySQl")
             Exit Try
         Finally
+            CloseSQLConnection(p_SQLConnection, True)
             p_SQLConnection = Nothing
             p_SQLInsertCommand = Nothing
             strTableQuery = Nothing
@@ -159,14 +158,13 @@ Partial Public Class BuiltinReports
                 InsertBulkFolderSecuritySQL = True
             End If
 
-            CloseSQLConnection(p_SQLConnection, True)
-
             Exit Try
 
         Catch exerror As Exception
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "InsertBulkFolderSecuritySQL")
             Exit Try
         Finally
+            CloseSQLConnection(p_SQLConnection, True)
             p_SQLConnection = Nothing
             p_SQLInsertCommand = Nothing
             strSqlquery = Nothing
@@ -248,14 +246,13 @@ Partial Public Class BuiltinReports
                 InsertBulkFileSecurity = True
             End If
 
-            CloseSQLConnection(p_SQLConnection, True)
-
             Exit Try
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "InsertBulkFileSecurity")
             Exit Try
         Finally
+            CloseSQLConnection(p_SQLConnection, True)
             p_SQLConnection = Nothing
             p_SQLInsertCommand = Nothing
             strTableQuery = Nothing
