@@ -116,6 +116,7 @@ Partial Public Class BuiltinReports
                                         ' This flag keeps the fallback below from writing a second
                                         ' "I" row for the same principal and item.
                                         AdvancedmatchFound = True
+                                        Issearch = True
 
                                     End If
                                 End If
@@ -155,6 +156,7 @@ Partial Public Class BuiltinReports
                                          PresentBaseNotInheritedExtraPermisions, _
                                          False _
                                          )
+                        Issearch = True
                     End If
 
                     'Case for the Not Inherited.
@@ -212,6 +214,7 @@ Partial Public Class BuiltinReports
                                         ' This flag keeps the fallback below from writing a second
                                         ' NOTINHERITED row for the same principal and item.
                                         BasicmatchFound = True
+                                        Issearch = True
                                     End If
                                 End If
 
@@ -246,6 +249,7 @@ Partial Public Class BuiltinReports
                                          PresentBaseNotInheritedExtraPermisions, _
                                          False _
                                          )
+                        Issearch = True
                     End If
 
                 ' Same two-half sequence as the allow case, keyed on DENY instead of ALLOW and
@@ -291,6 +295,7 @@ Partial Public Class BuiltinReports
                                                          False _
                                                         )
                                         AdvancedmatchFound = True
+                                        Issearch = True
                                     End If
                                 End If
 
@@ -322,6 +327,7 @@ Partial Public Class BuiltinReports
                                          PresentBaseNotInheritedExtraPermisions, _
                                          False _
                                          )
+                        Issearch = True
                     End If
 
                     'Reset Values
@@ -368,6 +374,7 @@ Partial Public Class BuiltinReports
                                                          False _
                                                         )
                                         BasicmatchFound = True
+                                        Issearch = True
                                     End If
                                 End If
                             End If
@@ -398,6 +405,7 @@ Partial Public Class BuiltinReports
                                          PresentBaseNotInheritedExtraPermisions, _
                                          False _
                                          )
+                        Issearch = True
                     End If
             End Select
         Catch ex As Exception
@@ -571,6 +579,23 @@ Partial Public Class BuiltinReports
         Catch ex As Exception
             SaveSearchTodb = False
             Call mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreSearchProperties")
+            If RSSearchStore IsNot Nothing Then
+                Try
+                    RSSearchStore.CancelUpdate()
+                Catch
+                End Try
+                Try
+                    IsClosed = True
+                    mGlob.CloseRecordset(RSSearchStore, IsClosed)
+                Catch
+                End Try
+            End If
+            If CNSearchStore IsNot Nothing Then
+                Try
+                    mGlob.CloseConnection(CNSearchStore)
+                Catch
+                End Try
+            End If
         Finally
             CNSearchStore = Nothing
             RSSearchStore = Nothing
@@ -646,6 +671,7 @@ Partial Public Class BuiltinReports
         Catch ex As Exception
             SaveSearchTodbSQL = False
             Call mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreSearchPropertiesInSQL")
+            CNSearchStore.Close()
         Finally
             CNSearchStore = Nothing
             SQLCommand = Nothing
