@@ -42,6 +42,8 @@ Partial Public Class BuiltinReports
 
                         If Not String.IsNullOrEmpty(strPermissions) Then
                             SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strPermissions, HoldingAdvancePermissions, MemberItems)
+                            ProcessAdvancedDetails(Username, strShareName, strShareFolderName, strFolderPath, strServerName, _
+                                                    HoldingAdvancePermissions, MemberItems, strCurrentSID, ALLOW_ONLY, YES, ObjectType)
                         End If
                     End If
                     ' Cleared between the two lookups so the "NI" results are not mixed with the
@@ -54,6 +56,8 @@ Partial Public Class BuiltinReports
 
                         If Not String.IsNullOrEmpty(strPermissions) Then
                             SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strPermissions, HoldingAdvancePermissions, MemberItems)
+                            ProcessAdvancedDetails(Username, strShareName, strShareFolderName, strFolderPath, strServerName, _
+                                                    HoldingAdvancePermissions, MemberItems, strCurrentSID, ALLOW_ONLY, NO, ObjectType)
                         End If
 
                     End If
@@ -63,6 +67,8 @@ Partial Public Class BuiltinReports
 
                         If Not String.IsNullOrEmpty(strPermissions) Then
                             SearchForEqualityPermissions(AdvancedPermissions, strCurrentSID, strPermissions, HoldingAdvancePermissions, MemberItems)
+                            ProcessAdvancedDetails(Username, strShareName, strShareFolderName, strFolderPath, strServerName, _
+                                                    HoldingAdvancePermissions, MemberItems, strCurrentSID, DENY_ONLY, YES, ObjectType)
                         End If
                     End If
                     HoldingAdvancePermissions.Clear()
@@ -500,6 +506,7 @@ DoTraversalWithoutAdditionalInfo:
                 End If
                 If Err.Number Then
                     WriteToLog(Err.Number, Err.Description, "Built-in Reports", "TraverseDirectory")
+                    Err.Clear()
                 End If
             Next fileName
         End If
@@ -574,10 +581,10 @@ DoTraversalWithoutAdditionalInfo:
                 End If
 
                 ' Unresolved accounts are not looked up. Membership text is cleared for each
-                ' resolved rule so members from one account do not join another's.
+                ' rule so members from one account do not join another's.
+                AceWithMembershipInfo.Length = 0
                 If IncludeMembership And Not strUserOnlyName = UNKNOWN_ACCOUNT Then
                     HoldingMemberInfo.Clear()
-                    AceWithMembershipInfo.Length = 0
 
                     HoldingMemberInfo = GetMemberShipInformation(accountObjectType, strUserOnlyName, AssignedServerName)
                     Dim strAccntTypeEntry As String

@@ -546,12 +546,12 @@ Partial Public Class BuiltinReports
                 End If
 
                 ' Membership is looked up only when it is switched on and the account resolved to
-                ' a name; an unresolved account has nothing to look up.
+                ' a name; an unresolved account has nothing to look up. The builder is shared by
+                ' every rule in the loop, so it is emptied first for every rule to keep one
+                ' account's members out of the next account's row.
+                strGroupMemberCollection.Length = 0
                 If IncludeMembership = True And ObjAceName <> UNKNOWN_ACCOUNT Then
                     strMemberList.Clear()
-                    ' The builder is shared by every rule in the loop, so it is emptied first to
-                    ' keep one account's members out of the next account's row.
-                    strGroupMemberCollection.Length = 0
                     strMemberList = GetMemberShipInformation(who, ObjAceName, AssignedServerName)
                     For Each strGroupMember In strMemberList
                         If Not String.IsNullOrEmpty(strGroupMemberCollection.ToString()) Then
