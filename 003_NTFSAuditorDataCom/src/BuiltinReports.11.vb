@@ -223,6 +223,7 @@ Partial Public Class BuiltinReports
             Else
                 ' Any result other than 0 leaves Isuser False.
                 totalitr = 0
+                If bufptr <> IntPtr.Zero Then NetApiBufferFree(bufptr)
                 result = NetGroupGetUsers(ServerName, GroupName, 0, _
                 bufptr, -1, entriesread, totalentries, GRBYREF)
                 If result = 0 Then
@@ -261,14 +262,14 @@ Partial Public Class BuiltinReports
         Dim Isuser As Boolean = False
         Try
             result = NetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
-            1024, entriesRead, totalEntries)
+            -1, entriesRead, totalEntries)
 
             ' Same retry rule as in CheckLocalCustomGroupMemberhip.
             If result = 5 Then
                 If CheckSessionStatus(Servername, Me.IsInteractive) Then
                     If New CredentialManager.CredUI().IsRegistryAccessAllowed(Servername, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
                         result = NetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
-                       1024, entriesRead, totalEntries)
+                       -1, entriesRead, totalEntries)
                         If result = 0 Then
                             ' Users returns True before the buffer is walked.
                             If tempgroupname = "Users" Then
@@ -301,8 +302,9 @@ Partial Public Class BuiltinReports
                     End If
                 End If
             Else
+                If bufptr <> IntPtr.Zero Then NetApiBufferFree(bufptr)
                 result = NetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
-                1024, entriesRead, totalEntries)
+                -1, entriesRead, totalEntries)
                 If result = 0 Then
                     If tempgroupname = "Users" Then
                         Isuser = True

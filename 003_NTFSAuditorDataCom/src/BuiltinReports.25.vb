@@ -39,8 +39,8 @@ Partial Public Class BuiltinReports
         NextStructureOffset = 0
         Try
             ' Flag 1 (LG_INCLUDE_INDIRECT) also returns groups the user belongs to through other
-            ' groups. The 1024-byte cap can leave iEntriesRead below iTotalEntries.
-            lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries)
+            ' groups. -1 (MAX_PREFERRED_LENGTH) lets the API allocate enough for every group in one call.
+            lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, -1, iEntriesRead, iTotalEntries)
             ' 5 is ERROR_ACCESS_DENIED. The call is retried only when the session check and a
             ' remote registry read both succeed. Otherwise the list is returned empty.
             If lRet = 5 Then
@@ -52,7 +52,7 @@ Partial Public Class BuiltinReports
                 If blnIsServiceRunning Then
                     RegAdvapi32_Accessible = New CredentialManager.CredUI().IsRegistryAccessAllowed(strServername, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
                     If RegAdvapi32_Accessible Then
-                        lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries) 'Second attempt to get group membership.
+                        lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, -1, iEntriesRead, iTotalEntries) 'Second attempt to get group membership.
                         ' Only a return of 0 is read. Any other code leaves the list empty.
                         If lRet = 0 Then
                             intLoopEnder = iEntriesRead - 1
@@ -77,7 +77,8 @@ Partial Public Class BuiltinReports
                     End If
                 End If
             Else
-                lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, 1024, iEntriesRead, iTotalEntries)
+                If nBuffPtr <> IntPtr.Zero Then NetApiBufferFree(nBuffPtr)
+                lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, -1, iEntriesRead, iTotalEntries)
                 If lRet = 0 Then
                     intLoopEnder = iEntriesRead - 1
                     For i = 0 To intLoopEnder
@@ -138,7 +139,8 @@ Partial Public Class BuiltinReports
                             ' Only samaccountname and memberof are loaded for each result, which
                             ' keeps the reply small.
                             objSearch = New DirectorySearcher(DirEntry, "(objectclass=*)", str_Properties)
-                            For Each objSearchresult As SearchResult In objSearch.FindAll
+                            Using objSearchResults As SearchResultCollection = objSearch.FindAll
+                            For Each objSearchresult As SearchResult In objSearchResults
                                 For Each objMemberOf As String In objSearchresult.Properties("memberof")
                                     Dim objGroupDirEntry As New DirectoryEntry
                                     If yASZeZ = True Then
@@ -160,8 +162,10 @@ Partial Public Class BuiltinReports
                                             lstUserMemberOf.Add(objMemberOf)
                                         End If
                                     End If
+                                    objGroupDirEntry.Dispose()
                                 Next
                             Next
+                            End Using
                         End If
                     End If
                 End If
@@ -169,6 +173,8 @@ Partial Public Class BuiltinReports
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetMembershipForUserFromDC")
         Finally
+            If objSearch IsNot Nothing Then objSearch.Dispose()
+            If DirEntry IsNot Nothing Then DirEntry.Dispose()
             objSearch = Nothing
             DirEntry = Nothing
         End Try
@@ -208,9 +214,9 @@ Partial Public Class BuiltinReports
         Dim user_sid As Int32 = 0
         Dim str_Properties() As String
         Dim lstGroupMemberOf As New List(Of String)
+        Dim objSearch As DirectorySearcher
+        Dim DirEntry As DirectoryEntry
         Try
-            Dim objSearch As DirectorySearcher
-            Dim DirEntry As DirectoryEntry
             'Path should be DC path
             If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso yASZeZ = False Then
                 mGlob.WriteToLog(5, "Unable to access domain controller with current credentials", "Built-in Reports", "GetUsersMemberShipFromDcgroups")
@@ -227,7 +233,8 @@ Partial Public Class BuiltinReports
                             End If
                             str_Properties = New String() {"samaccountname", "memberof"}
                             objSearch = New DirectorySearcher(DirEntry, "(objectclass=*)", str_Properties)
-                            For Each objSearchresult As SearchResult In objSearch.FindAll
+                            Using objSearchResults As SearchResultCollection = objSearch.FindAll
+                            For Each objSearchresult As SearchResult In objSearchResults
                                 For Each objMemberOf As String In objSearchresult.Properties("memberof")
                                     Dim objGroupDirEntry As New DirectoryEntry
                                     If yASZeZ = True Then
@@ -241,8 +248,10 @@ Partial Public Class BuiltinReports
                                     If Not lstGroupMemberOf.Contains(DirEntry.Name) Then
                                         lstGroupMemberOf.Add(DirEntry.Name)
                                     End If
+                                    DirEntry.Dispose()
                                 Next
                             Next
+                            End Using
                         End If
                     End If
                 End If
@@ -250,6 +259,11 @@ Partial Public Class BuiltinReports
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetMembershipForGroupFromDC")
         Finally
+            If objSearch IsNot Nothing Then
+                objSearch.SearchRoot.Dispose()
+                objSearch.Dispose()
+            End If
+            If DirEntry IsNot Nothing Then DirEntry.Dispose()
         End Try
         Return lstGroupMemberOf
     End Function
@@ -326,7 +340,9 @@ Partial Public Class BuiltinReports
                             If flag Then
                                 Exit For
                             End If
-                            strGroupMemberOf = strGroupMemberOf.Replace("->" & strMemberOfGroup, "")
+                            If strMemberOfGroup <> "" AndAlso strGroupMemberOf.EndsWith("->" & strMemberOfGroup, StringComparison.Ordinal) Then
+                                strGroupMemberOf = strGroupMemberOf.Substring(0, strGroupMemberOf.Length - ("->" & strMemberOfGroup).Length)
+                            End If
                         End If
                     End If
                 Next
@@ -446,6 +462,7 @@ Partial Public Class BuiltinReports
             Else
                 Dim i As Integer
                 Dim NextStructureOffset As Integer = 0
+                If nBuffPtr <> IntPtr.Zero Then NetApiBufferFree(nBuffPtr)
                 lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
                 If lRet = 0 Then
                     Dim intLoopEnder As Integer = iEntriesRead - 1
