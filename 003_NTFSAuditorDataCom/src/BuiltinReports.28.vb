@@ -137,7 +137,7 @@ Partial Public Class BuiltinReports
                                 End If
                             End If
                         Case "Well Known Sid"
-                            If Not ExistingfolderADVSuccessDict.ContainsKey(strObjectSID) Then
+                            If ExistingfolderADVSuccessDict.ContainsKey(strObjectSID) Then
                                 If AdvancedPermissions.Count > 0 Then
                                     Call SearchAuditEntriesForPrincipalPermissions(ExistingfolderADVFailureDict, ExistingFolderADVAllDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strFoldername, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
                                 Else
@@ -265,9 +265,8 @@ Partial Public Class BuiltinReports
 
                 End If
 
-                ' The failure pass and the all pass fill the same four lists, and nothing clears
-                ' them in between. When both IsFailure and IsAll are set, the ALL rows therefore
-                ' also contain the permissions gathered from the failure keys.
+                ' The failure pass and the all pass fill the same four lists, so the all pass
+                ' starts them afresh before it reads the ALL keys.
                 If IsFailure Then
                     If ExistingBasicPermDict.ContainsKey(SearchObjectSID & FAILURE) Then
                         Call ExistingBasicPermDict.TryGetValue(SearchObjectSID & FAILURE, strExistingPermissions)
@@ -320,6 +319,10 @@ Partial Public Class BuiltinReports
 
 
                 If IsAll Then
+                    PresentBaseInheritedExtraPermisions = New List(Of String)
+                    PresentBaseNotInheritedPExtraPermisions = New List(Of String)
+                    HoldingBaseInheritedExtraPermisions = New List(Of String)
+                    HoldingBaseNotInheritedExtraPermisions = New List(Of String)
                     If ExistingBasicPermDict.ContainsKey(SearchObjectSID & ALL) Then
                         Call ExistingBasicPermDict.TryGetValue(SearchObjectSID & ALL, strExistingPermissions)
                         If Not String.IsNullOrEmpty(strExistingPermissions) Then
