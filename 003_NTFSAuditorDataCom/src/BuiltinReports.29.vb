@@ -367,6 +367,11 @@ Partial Public Class BuiltinReports
 
                 If IsAll Then
 
+                    currentUserBasicInheritedFailurePermissions = New List(Of String)()
+                    currentUserBaseInheritedFailurePermissions = New List(Of String)()
+                    currentUserNotInheritedFailurePermissions = New List(Of String)()
+                    currentUserBaseNotInheritedFailurePermissions = New List(Of String)()
+
                     If ExistingBasicPermDict.ContainsKey(SearchObjectSID & ALL) Then
 
                         ExistingBasicPermDict.TryGetValue((SearchObjectSID & ALL), retStoredBasicPerms)
@@ -658,7 +663,7 @@ Partial Public Class BuiltinReports
 
                         StoreSearchCompactedPermissions(Username, strShareName, strShareFolderName, strFolderPath,
                             strServerName, currentUserCurrentSidInheritedAdvancedPermissions, currentUserCurrentSidNotInheritedAdvancedPermissions,
-                            PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, DENY_ONLY,
+                            PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, strCurrentSID, FAILURE_ONLY,
                             YES, ObjectType, "I", PresentBaseInheritedExtraPermisions,
                             PresentBaseNotInheritedExtraPermisions, True)
 
