@@ -122,10 +122,10 @@ Partial Public Class BuiltinReports
                 ' implies R, W, X, D and L, so this matches any mask containing 0xF01BF (Modify
                 ' plus ChangePermissions and TakeOwnership). That mask lacks
                 ' DeleteSubdirectoriesAndFiles (0x40) and Synchronize (0x100000), so the first
-                ' check rejected it, yet it is still reported here as "Full Control". The exact
+                ' check rejected it, so it is reported here as special access, not "Full Control". The exact
                 ' comparison works because letters are always appended in this fixed order.
                 If String.Equals(strSpecialRights, "R-W-X-D-P-O-L-M") Then
-                    FilePermissionRights &= "Full Control"
+                    FilePermissionRights &= "Special Access(" & strSpecialRights & ")"
                 Else
                     ' With no letters matched, e.g. a mask of 0 or of Synchronize alone, this
                     ' gives "Special Access()".
@@ -758,6 +758,7 @@ Partial Public Class BuiltinReports
             strConstructpath = Nothing
             strGrppath = Nothing
             strGrptype = Nothing
+            If ldapDirectryentry IsNot Nothing Then ldapDirectryentry.Dispose()
             ldapDirectryentry = Nothing
 
         End Try
@@ -909,6 +910,8 @@ Partial Public Class BuiltinReports
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetMembershipForLocalGroups")
+        Finally
+            If Localgroups IsNot Nothing Then Localgroups.Dispose()
         End Try
 
         Return bGetMembershipForLocalGroups
