@@ -249,6 +249,10 @@ Partial Public Class BuiltinReports
                 End If
 
                 If IsAll Then
+                    ListOfBasicPermissionsInheritedSearched = New List(Of String)
+                    ListOfBasicPermissionsInheritedSearched1 = New List(Of String)
+                    ListOfBasicPermissionsNotInheritedSearched = New List(Of String)
+                    ListOfBasicPermissionsNotInheritedSearched1 = New List(Of String)
                     If ExistingBasicPermDict.ContainsKey(SearchObjectSID & ALL) Then
                         ExistingBasicPermDict.TryGetValue(SearchObjectSID & ALL, strFullBasicPermissionsString)
                         If Not String.IsNullOrEmpty(strFullBasicPermissionsString) Then
