@@ -173,14 +173,18 @@ Partial Public Class BuiltinReports
             objSearch = New DirectorySearcher(objDomainEntry, "( & (objectclass=group)" + "(samaccountname=" + strAccname.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") + "))")
             ' The path of the last match is kept. With no match, strGroupPath is left as passed
             ' in.
-            For Each objResults In objSearch.FindAll()
-                strGroupPath = objResults.Path
+            Using colResults As SearchResultCollection = objSearch.FindAll()
+                For Each objResults In colResults
+                    strGroupPath = objResults.Path
 
-            Next
+                Next
+            End Using
         Catch ex As System.Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetGroupPathInDomainController")
 
         Finally
+            If objSearch IsNot Nothing Then objSearch.Dispose()
+            If objDomainEntry IsNot Nothing Then objDomainEntry.Dispose()
             objDomainEntry = Nothing
             objSearch = Nothing
         End Try
@@ -225,29 +229,34 @@ Partial Public Class BuiltinReports
                     If (IsFormattedPathForLDAP(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
-                    ' Separators are stripped only in this branch. In the Else branch the name
-                    ' reaches the filter as getNameNDomainName and RemoveFirstOccurence left it,
-                    ' with any backslash escaped as \5c.
+                    ' Separators are stripped in both branches so that only the bare account name
+                    ' goes into the filter.
                     strAccname = Trim(strAccname.Replace("\", ""))
                     strAccname = Trim(strAccname.Replace("/", ""))
                 Else
                     If (IsFormattedPathForLDAP(strAccname, strDname)) Then
                         strAccname = RemoveFirstOccurence(strAccname, strDname, "")
                     End If
+                    strAccname = Trim(strAccname.Replace("\", ""))
+                    strAccname = Trim(strAccname.Replace("/", ""))
                 End If
             End With
             ' The same escaping as the group search, with the backslash handled first, so "a*b"
             ' becomes "a\2ab".
             objSearch = New DirectorySearcher(objDomainEntry, "(& (objectclass=user)" + "(samaccountname=" + strAccname.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") + "))")
             ' The path of the last match is kept. With no match, strUserPath is left as passed in.
-            For Each objResults In objSearch.FindAll()
-                strUserPath = objResults.Path
+            Using colResults As SearchResultCollection = objSearch.FindAll()
+                For Each objResults In colResults
+                    strUserPath = objResults.Path
 
-            Next
+                Next
+            End Using
         Catch ex As System.Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetUserPathInDomainController")
 
         Finally
+            If objSearch IsNot Nothing Then objSearch.Dispose()
+            If objDomainEntry IsNot Nothing Then objDomainEntry.Dispose()
             objDomainEntry = Nothing
             objSearch = Nothing
             strDname = Nothing
@@ -411,6 +420,7 @@ Partial Public Class BuiltinReports
         Catch ex As System.Exception
             ShowConnectAsDialog = False
         Finally
+            If acc IsNot Nothing Then acc.Dispose()
             credUIInfo = Nothing
         End Try
 
