@@ -200,6 +200,7 @@ Partial Public Class BuiltinReports
             Dim trustee As DirectoryEntry
             Dim MyObject As Object
             For Each MyObject In objmember
+                If trustee IsNot Nothing Then trustee.Dispose()
                 trustee = New DirectoryEntry(MyObject)
                 If trustee.SchemaClassName = "Group" Then
                     StrSamAccount = Trim(StrSamAccount.Replace(sPrefix, ""))
@@ -225,10 +226,15 @@ Partial Public Class BuiltinReports
                         strtrusteegroup = strtrusteegroup.Replace("/", "\")
                         StrSamAccount = StrSamAccount.Replace("/", "\")
                         blnResult = GetUserMembershipFromDCgroups(strtrusteegroup, StrSamAccount, GroupName)
+                        If blnResult Then
+                            Exit For
+                        End If
                     End If
                 End If
             Next
+            If trustee IsNot Nothing Then trustee.Dispose()
         End If
+        If directoryEntry IsNot Nothing Then directoryEntry.Dispose()
         Return blnResult
     End Function
 
@@ -496,6 +502,7 @@ Partial Public Class BuiltinReports
                 ' per-request limit are still returned.
                 sch.PageSize = 999
                 sch.SizeLimit = 0
+                sch.SearchScope = SearchScope.Base
                 sch.AttributeScopeQuery = "member" 'This will only enumerate the groups and not users in the groups.
 
                 For Each groupResult In sch.FindAll
