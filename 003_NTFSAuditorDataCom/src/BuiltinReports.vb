@@ -498,7 +498,7 @@ Partial Public Class BuiltinReports
 
         Me.strBaseLevelFolderPermissions = varShareFoldersList
         Me.strSubFolderLevelList = varSubFolderlevelList
-        Me.strBaseEnumSubfolderlevel = varSubFolderlevelList
+        Me.strBaseEnumSubfolderlevel = varEnumShareFolderslevel
 
         strMainTableName = strTableName1
         strFolderSecTableName = strTableName2
