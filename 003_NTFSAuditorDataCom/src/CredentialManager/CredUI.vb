@@ -181,11 +181,13 @@ ByRef password As String, ByRef save As Boolean, ByVal flags As CREDUI_FLAGS) As
                 ' Connect to the target computer's HKEY_LOCAL_MACHINE registry hive.
 
                 ' Open the Desired key in the Registry
-                Dim rootHive As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, _
+                Using rootHive As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, _
                                     strHostName)
-                ' Opened read-only, since only readability is being tested.
-                Dim InstalledRegistryKey As RegistryKey = rootHive.OpenSubKey(Registrypath, False)
-                bAuth = True
+                    ' Opened read-only, since only readability is being tested.
+                    Using InstalledRegistryKey As RegistryKey = rootHive.OpenSubKey(Registrypath, False)
+                        bAuth = True
+                    End Using
+                End Using
                 Return bAuth
 
             Catch ex As Exception
