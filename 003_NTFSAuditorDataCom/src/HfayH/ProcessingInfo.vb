@@ -92,7 +92,7 @@ err_handler:
             If Not objProgressDlg Is Nothing Then
                 If gblnValidControl Then
                     ' For example, 37 of 120 gives 3700 / 120 = 30.83, which CInt rounds to 31.
-                    lngPercentage = CInt((lngCompleted * 100) / lngTotal)
+                    lngPercentage = CInt((CLng(lngCompleted) * 100) / lngTotal)
                     ' lngCompleted must lie within the range set by SetMaxProgressBarValue. An
                     ' out-of-range value raises an error, and the rest of this update is skipped.
                     objProgressDlg.prgProgress.Value = lngCompleted

@@ -312,7 +312,7 @@ Public Class ProcessingDialog
             If Not objProgressDlg Is Nothing Then
                 If blnProcessingDialogIsActive = True Then
 
-                    intNewPercentComplete = CInt((lngCompleted * 100) / lngTotal)
+                    intNewPercentComplete = CInt((CLng(lngCompleted) * 100) / lngTotal)
                     ' The bar takes the raw count, not the percent, so SetMaxProgressBarValue must
                     ' first be called with the total. A count above Maximum raises an error here,
                     ' and the caption and label are then skipped.
@@ -334,8 +334,7 @@ Public Class ProcessingDialog
             End If
         End If
 
-' Normal flow also falls through to this label, and any error, including lngCompleted * 100
-' overflowing Integer, ends the update silently.
+' Normal flow also falls through to this label, and any error ends the update silently.
 ErrorHandler:
 
         Return
