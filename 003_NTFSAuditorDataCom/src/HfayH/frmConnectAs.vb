@@ -20,6 +20,7 @@ Friend Class frmConnectAs
     Private mobjConnectAsInfo As Object
     Private mblnConnecting As Boolean
     Private mblnActivated As Boolean
+    Private mblnAccepted As Boolean
 
     <System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
         MyBase.New()
@@ -136,6 +137,13 @@ Friend Class frmConnectAs
                     ' Credentials are stored only when the LDAP connection opens.
                     Call mobjConnectAsInfo.SetInfo(ConMGRPropertyPassword, strPassword)
 
+                Else
+
+                    Cursor.Current = Cursors.Default
+                    mblnConnecting = False
+                    Call MsgBox("Unable to connect with the specified credentials.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+                    Exit Sub
+
                 End If
 
             Else
@@ -159,6 +167,7 @@ Friend Class frmConnectAs
 
             Call mobjConnectAsInfo.SetInfo(ConMGRPropertyConnectionStatus, ConMGRConnectionStatusConnected)
 
+            mblnAccepted = True
             Me.Close()
 
         End If
@@ -192,6 +201,7 @@ Friend Class frmConnectAs
         mblnConnecting = False
         ' Reset in Load so the one-time setup in Activated runs for this showing.
         mblnActivated = False
+        mblnAccepted = False
 
         Me.lblBanner.Text = mconBannerInfo
 
@@ -221,7 +231,7 @@ Friend Class frmConnectAs
 
             ' This path records only LoginCanceled; unlike the Cancel button, it leaves the
             ' connection status unchanged.
-            If UnloadMode = System.Windows.Forms.CloseReason.None Then
+            If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Not mblnAccepted Then
                 If Not mobjConnectAsInfo Is Nothing Then
                     Call mobjConnectAsInfo.SetInfo(ConMGRPropertyLoginCanceled, True)
                 End If
