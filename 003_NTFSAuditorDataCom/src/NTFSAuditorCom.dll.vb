@@ -111,6 +111,16 @@ Partial Public Class BuiltinReports
             ' Any exception is logged and swallowed. The caller gets no signal that the row was
             ' not stored.
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreSearchBasicPermission")
+            Try
+                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
+                    CloseRecordset(rsReportData, True)
+                    CloseConnection(cnReportData)
+                Else
+                    CloseRecordsetEx(rsReportData)
+                    CloseDBConnectionEx(cnReportData)
+                End If
+            Catch
+            End Try
         End Try
 
     End Sub
@@ -192,9 +202,9 @@ Partial Public Class BuiltinReports
                                 End If
                             End If
                         Case "Well Known Sid"
-                            ' Unlike users and groups, well known SIDs are searched only when the
-                            ' SID is not a key of WellknownDictionary.
-                            If Not WellknownDictionary.ContainsKey(strSid) Then
+                            ' Like users and groups, well known SIDs are searched only when the
+                            ' SID is a key of WellknownDictionary.
+                            If WellknownDictionary.ContainsKey(strSid) Then
                                 If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Or CommonPermissions.Count > 0 Then
                                     SearchEntriesForPrincipalPermissions(wellknownPermDictionary, WellknownAdvPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType)
                                 Else
