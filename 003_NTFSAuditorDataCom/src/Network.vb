@@ -23,7 +23,7 @@ Public Class Network
     ''' Finally blocks below do that.
     ''' </summary>
     Private Declare Auto Function NetApiBufferFree Lib "netapi32.dll" ( _
-        ByRef p0 As IntPtr) As Long
+        ByVal p0 As IntPtr) As Long
     Private Declare Auto Function NetApiBufferFreeInt Lib "Netapi32.dll" Alias "NetApiBufferFree" ( _
         ByVal p0 As Integer) As Integer
 
@@ -98,7 +98,7 @@ Public Class Network
                         DomainNames(i) = sv100.sv100_name
                         ' Entries lie back to back, so each step moves forward by the marshaled
                         ' size of SERVER_INFO_100.
-                        tmpBuff = CType(tmpBuff.ToInt32 + Marshal.SizeOf(sv100), System.IntPtr)
+                        tmpBuff = New IntPtr(tmpBuff.ToInt64 + Marshal.SizeOf(sv100))
                     Next
                 Catch ex As Exception
                     dwTotalCount = Err.Number
@@ -140,6 +140,7 @@ Public Class Network
     Private Function GetList(ByVal o As String, ByVal dwLevel As Integer, ByRef by As String()) As Integer
         Dim retVal As Integer = -1
         Dim preferedMaxLength As Integer = 101
+        Dim pDomain As IntPtr = IntPtr.Zero
         Dim BufPtr As IntPtr
         Dim i As Integer
         Dim rt As New SERVER_INFO_101
@@ -150,7 +151,8 @@ Public Class Network
         Dim dwTotalCount As Integer = 0
         Try
             BufPtr = Nothing
-            res = NetServerEnum(pTmpBuf, preferedMaxLength, BufPtr, retVal, intEntriesRead, totalEntries, dwLevel, System.Runtime.InteropServices.Marshal.StringToHGlobalAuto(o), System.IntPtr.Zero)
+            pDomain = System.Runtime.InteropServices.Marshal.StringToHGlobalAuto(o)
+            res = NetServerEnum(pTmpBuf, preferedMaxLength, BufPtr, retVal, intEntriesRead, totalEntries, dwLevel, pDomain, System.IntPtr.Zero)
             If res = NERR_Success OrElse res = ERROR_MORE_DATA Then
                 Try
                     Array.Resize(by, intEntriesRead)
@@ -158,7 +160,7 @@ Public Class Network
                     For i = 0 To intEntriesRead - 1
                         rt = CType(Marshal.PtrToStructure(pTmpBuf, GetType(SERVER_INFO_101)), SERVER_INFO_101)
                         by(i) = rt.sv101_name.ToString
-                        pTmpBuf = CType(pTmpBuf.ToInt32 + Marshal.SizeOf(rt), System.IntPtr)
+                        pTmpBuf = New IntPtr(pTmpBuf.ToInt64 + Marshal.SizeOf(rt))
                     Next
                 Catch ex As Exception
                     dwTotalCount = Err.Number
@@ -171,6 +173,9 @@ Public Class Network
         Finally
             If IntPtr.Zero <> BufPtr Then
                 NetApiBufferFree(BufPtr)
+            End If
+            If IntPtr.Zero <> pDomain Then
+                Marshal.FreeHGlobal(pDomain)
             End If
         End Try
         Return dwTotalCount
@@ -203,7 +208,7 @@ Public Class Network
         Dim ret As Integer
         Dim lngResumeHandle As Integer = 0
         Dim bufptr As IntPtr = IntPtr.Zero
-        Dim counter As Integer, tmpbuf As Integer, structsize As Integer, ShareBuf As SHARE_INFO_01
+        Dim counter As Integer, tmpbuf As Long, structsize As Integer, ShareBuf As SHARE_INFO_01
         Dim dwTotalCount As Integer = 0
         Try
             ret = NetShareEnum(ServerName, 1, bufptr, -1, intEntriesRead, _
@@ -211,7 +216,7 @@ Public Class Network
             If ret = NERR_Success OrElse ret = ERROR_MORE_DATA Then
                 Dim t As System.Type = GetType(SHARE_INFO_01)
                 structsize = Marshal.SizeOf(t)
-                tmpbuf = bufptr.ToInt32
+                tmpbuf = bufptr.ToInt64
                 Dim sBuff As New List(Of String)
                 Do While counter < intEntriesRead
 
