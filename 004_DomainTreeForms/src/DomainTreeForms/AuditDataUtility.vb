@@ -348,6 +348,8 @@ ErrorRoutine:
                     blnReturn = SaveComputerList(strDatabaseName, strDomainName, varComputerList)
                 End If
             End If
+        ElseIf iRecCount < 0 Then
+            blnReturn = False
         End If
 ExitRoutine:
         If Not IsNothing(varComputerList) Then
