@@ -50,7 +50,7 @@ Friend Class BrowseComputersForm
 
     Dim mProfileName As String
     ''' <summary>
-    ''' Set by KeyDown and consumed by the next NodeMouseClick.
+    ''' Set by KeyDown and cleared again before KeyDown returns.
     ''' </summary>
     Dim mblnSelection As Boolean
     Dim mblnFormCreationStatus As Boolean
@@ -390,7 +390,7 @@ Friend Class BrowseComputersForm
 
                 If mNode Is Nothing Then
                     'Add the Domain Node
-                    mNode = pHiddenTreeView.Nodes.Find(iNode.Name, True)(0).Nodes.Add(LCase(strParent), UCase(strParent))
+                    mNode = iNode.Nodes.Add(LCase(strParent), UCase(strParent))
                 End If
 
                 If Not mNode Is Nothing Then
@@ -445,8 +445,8 @@ ErrLine:
 
     ''' <summary>
     ''' A key that is not ignored replays the click logic on the selected node, so toggling a check
-    ''' box from the keyboard cascades like a mouse click. When the key is ignored, mblnSelection
-    ''' stays True and the next NodeMouseClick only clears it.
+    ''' box from the keyboard cascades like a mouse click. When the key is ignored, nothing is
+    ''' replayed and mblnSelection is cleared before KeyDown returns.
     ''' </summary>
     Private Sub tvwEnterprise_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwEnterprise.KeyDown
 
@@ -461,6 +461,7 @@ ErrLine:
                 KeyAscii = 0
                 Call tvwEnterprise_NodeMouseClick(tvwEnterprise, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwEnterprise.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))
             End If
+            mblnSelection = False
         End If
 
     End Sub
