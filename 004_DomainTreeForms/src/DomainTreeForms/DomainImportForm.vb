@@ -48,6 +48,7 @@ Friend Class DomainImportForm
 
             ' Queued domains are listed first, then the failed ones. A domain present in both
             ' dictionaries gets two rows.
+            Call PrepareImportedEntriesListView(Me.lvwImportedItems, Nothing)
             Call LoadImportedEntries(mqueuedDomainList, mcontainersWithErrors)
 
         End If
@@ -92,8 +93,8 @@ EventErrHandler:
     End Sub
 
     ''' <summary>
-    ''' Clears rows so a repeat call cannot duplicate them, and ignores a Nothing list view. Unlike
-    ''' the entry form's version, this one adds no columns.
+    ''' Clears rows so a repeat call cannot duplicate them, and ignores a Nothing list view. It also
+    ''' adds the domain and status columns.
     ''' </summary>
     Private Sub PrepareImportedEntriesListView(ByRef lvwtoPrepare As System.Windows.Forms.ListView, ByRef tProfileType As ScanProfile.ScanProfileTypeEnum)
 
@@ -104,6 +105,11 @@ EventErrHandler:
 
             'Set the ListView control's view to report
             lvwtoPrepare.View = System.Windows.Forms.View.Details
+
+            'Add the domain and status columns, sized to their headers
+            lvwtoPrepare.Columns.Clear()
+            lvwtoPrepare.Columns.Add("Domain", -2, System.Windows.Forms.HorizontalAlignment.Left)
+            lvwtoPrepare.Columns.Add("Status", -2, System.Windows.Forms.HorizontalAlignment.Left)
 
             'Allow the user to highlight the entire row only, not just a cell
             lvwtoPrepare.FullRowSelect = True
