@@ -304,6 +304,8 @@ err_Handler:
                     End If
                 End If
             End If
+        Else
+            blnComputerFund = True
         End If
 Exit_Init:
         ' This block also runs after an error. If the error came before the placeholder was
@@ -604,7 +606,7 @@ err_Init:
                     CloseDBConnectionEx(varConnection)
                 End If
             End If
-            bSucess = True
+            bSucess = bRecordsetStatus
         Catch exp As Exception
             If Not ISEmpty(mstrErrorLogFileName) Then WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetSavedProfileListFromDB", Nothing)
             bSucess = False
@@ -679,7 +681,7 @@ Exit_Init:
                     CloseDBConnectionEx(varConnection)
                 End If
             End If
-            bSucess = True
+            bSucess = bRecordsetStatus
         Catch exp As Exception
             If Not ISEmpty(mstrErrorLogFileName) Then WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetSavedShareProfileListFromDB", Nothing)
             bSucess = False
@@ -895,6 +897,7 @@ err_Init:
                     End If
                     varRecordset.MoveNext()
                 Loop
+                bSucess = True
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     CloseRecordset(varRecordset, True)
                 Else
@@ -949,7 +952,7 @@ Err_Init:
             If ADConnectionManager.BackEndDatabase = 0 Then
                 bRecordsetStatus = OpenRecordSet(varRecordset, "SELECT * FROM [tblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strProfileName), varConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             Else
-                bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT * FROM [SCPRUSERtblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strProfileName), mGlob.CursorLocationEnum.adUseClient)
+                bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT * FROM [SCPRSHAREtblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strProfileName), mGlob.CursorLocationEnum.adUseClient)
             End If
             If bRecordsetStatus Then
                 Do While Not varRecordset.EOF
@@ -1045,6 +1048,7 @@ Err_Init:
         Dim strQueryArray As Object
         Dim iIndex As Short, arrstrLikeOperator As Object
         Dim bFound As Boolean
+        Dim iStart As Integer = 1
 
         ' Wrapping each * in + makes every wildcard its own piece after the split. For example
         ' "ab*cd" becomes "ab+*+cd", which splits into "ab", "*" and "cd".
@@ -1069,7 +1073,8 @@ Err_Init:
             If strQueryArray(iIndex) <> "*" And Not IsNothing(strQueryArray(iIndex)) Then
                 ' InStr is 1-based and returns 0 when the piece is absent. Later checks reject 0
                 ' and -1, so any missing piece fails the match.
-                arrstrLikeOperator(iIndex) = InStr(strToBeSearched, strQueryArray(iIndex))
+                ' Each piece is searched from the end of the previous literal piece onward.
+                arrstrLikeOperator(iIndex) = InStr(iStart, strToBeSearched, strQueryArray(iIndex))
                 ' The first literal piece must sit at the very start of the text. If it does not,
                 ' its slot is forced to -1.
                 If iIndex = 0 Then
@@ -1077,6 +1082,7 @@ Err_Init:
                         arrstrLikeOperator(iIndex) = -1
                     End If
                 End If
+                If arrstrLikeOperator(iIndex) > 0 Then iStart = arrstrLikeOperator(iIndex) + Len(strQueryArray(iIndex))
                 If arrstrLikeOperator(iIndex) <> 0 Then
                     ' When the last piece is literal (no trailing *), the text must also end with
                     ' it. For "ab*cd" against "abxcd", "ab" is at 1 and "cd" at 4, and the text
@@ -1162,6 +1168,7 @@ Err_Init:
         Catch exp As Exception
             CloseSQLConnection(objConnection)
         Finally
+            CloseSQLConnection(objConnection)
         End Try
         CheckSQLExistence = bExistStatus
     End Function
@@ -1199,6 +1206,8 @@ Err_Init:
             End If
         Catch exp As Exception
             If Not ISEmpty(ErrorLogFileName) Then WriteToLogFile(ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "CreateSQLDatabase", "")
+        Finally
+            CloseSQLConnection(objConnection)
         End Try
 
 
@@ -1336,6 +1345,7 @@ Err_Init:
         Catch exp As Exception
             CloseSQLConnection(objConnection)
         Finally
+            CloseSQLConnection(objConnection)
         End Try
         CheckProfileTableExistence = bExistStatus
     End Function
@@ -1373,6 +1383,8 @@ Err_Init:
                 domainNode.Nodes.Add(LCase(strDomainName & "\" & strComputerName), UCase(strComputerName), domainNode.ImageKey, domainNode.ImageKey)
             Next
 
+        Else
+            blnComputerFound = True
         End If
 Exit_Init:
         If Not blnComputerFound Then

@@ -502,6 +502,7 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
             ErrorLog.ActiveErrorLogWriter.WriteToLog("TaskCleaner.Startup", "CleanSQLExistence", ex.Message)
             CloseSQLConnection(sqlCnn, False)
         Finally
+            CloseSQLConnection(sqlCnn, False)
             sqlCnn = Nothing
             SQLCmd = Nothing
             sqlCnn = Nothing

@@ -927,6 +927,7 @@ ErrorTrap:
             NTFSAuditorCommon.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "CheckSQLExistence")
             NTFSAuditorCommon.CloseSQLConnection(Scon, False)
         Finally
+            NTFSAuditorCommon.CloseSQLConnection(Scon, False)
             Scon = Nothing
             sCmd = Nothing
         End Try
