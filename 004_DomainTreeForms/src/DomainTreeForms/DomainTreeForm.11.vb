@@ -198,6 +198,24 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
             End If
             Exit Sub
         Catch exc As Exception
+            Try
+                If lOpenRS = True Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        ITYP = True
+                        NTFSAuditorCommon.mGlob.CloseRecordset(lRSet, ITYP)
+                    Else
+                        NTFSAuditorCommon.mGlob.CloseRecordsetEx(lRSet)
+                    End If
+                End If
+                If lConn Is Nothing = False Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        NTFSAuditorCommon.mGlob.CloseConnection(lConn)
+                    Else
+                        NTFSAuditorCommon.mGlob.CloseDBConnectionEx(lConn)
+                    End If
+                End If
+            Catch
+            End Try
             If lConn Is Nothing = False Then
                 lConn = Nothing
             End If
