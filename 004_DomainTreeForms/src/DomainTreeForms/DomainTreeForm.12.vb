@@ -8,7 +8,7 @@ Partial Public Class DomainTreeForm
     ''' Fills the tree with the hosts of one domain, read from the MDB or SQL cache selected by
     ''' ADConnectionManager.BackEndDatabase (0 = MDB, 1 = SQL). If the cache has no rows for the
     ''' domain, it runs discovery first and then reads the stored rows. The return value is set to
-    ''' True before the cache check and is not changed afterwards.
+    ''' True before the cache check and is set to False only when a runtime error occurs.
     ''' </summary>
     Private Function PopulateDomainNodes(ByRef tvTreeViewP As System.Windows.Forms.TreeView, ByRef tndNode As System.Windows.Forms.TreeNode, ByRef blnLoadIcons As Boolean, ByRef strStatus As String, Optional ByRef strDomainNameP As String = "", Optional ByRef blnForceLoad As Boolean = True) As Boolean
 
@@ -90,6 +90,8 @@ Partial Public Class DomainTreeForm
             If ADConnectionManager.BackEndDatabase = 1 Then
                 Call CloseRecordsetEx(rs1new)
                 Call CloseDBConnectionEx(objConynew)
+                rs1new = Nothing
+                objConynew = Nothing
             End If
 
 
@@ -329,6 +331,9 @@ ExitHere:
             Call CloseRecordsetEx(rsSQLConnctNew)
             Call CloseDBConnectionEx(conSQLConnctNew)
 
+            If Not rs1new Is Nothing Then Call CloseRecordsetEx(rs1new)
+            If Not objConynew Is Nothing Then Call CloseDBConnectionEx(objConynew)
+
         End If
 
         Exit Function
@@ -336,6 +341,7 @@ ExitHere:
 Error_:
         ' After logging, execution resumes at ExitHere so the recordset and connection are closed.
         Call WriteToLog(Err.Number, Err.Description, "mGlob", "GetComputersInDomainexForShares")
+        PopulateDomainNodes = False
         Resume ExitHere
 
     End Function
