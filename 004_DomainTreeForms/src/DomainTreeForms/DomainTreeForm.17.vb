@@ -31,6 +31,7 @@ Partial Public Class DomainTreeForm
         ' Stops the form from redrawing while many nodes are added. The matching
         ' LockWindowUpdate(False) at the end passes zero, which releases the lock.
         LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32)
+        Try
 
         Dim aProfileArray As Object = Nothing
         ' Stays True for the whole fill and is reset only at the end of this method.
@@ -55,14 +56,14 @@ Partial Public Class DomainTreeForm
         If GetSavedProfiles(aProfileArray, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True)) = True Then
             If aProfileArray Is Nothing Then
 
-                ' Relies on the "SCANROOTSlash" root already existing, either from ShowLine or
+                ' Only added when the "SCANROOTSlash" root exists, either from ShowLine or
                 ' from an earlier fill.
-                If Not ATTreeView.Nodes("SCANROOTSlash").Nodes.ContainsKey("SCANROOTempty") Then
+                If ATTreeView.Nodes.ContainsKey("SCANROOTSlash") AndAlso Not ATTreeView.Nodes("SCANROOTSlash").Nodes.ContainsKey("SCANROOTempty") Then
                     ATTreeView.Nodes("SCANROOTSlash").Nodes.Add("SCANROOTempty", "<No Profile found. Configure using Scan Profiles Manager.>")
                     ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").ImageKey = "dots"
                     ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").SelectedImageKey = "dots"
                 End If
-            End If
+            Else
             Dim p As Integer
             For i = 0 To UBound(aProfileArray)
                 Dim j As Integer
@@ -84,7 +85,7 @@ Partial Public Class DomainTreeForm
                                 If Not (IsNothing(sComputerFromProfile)) Then
                                     For j = 0 To UBound(sComputerFromProfile)
 
-                                        If ABWithRoot = False Then
+                                        If ABWithRoot = False AndAlso ATTreeView.Nodes.ContainsKey("SCANROOTSlash") Then
                                             ' The profile name is both the node key and its text,
                                             ' so a profile appears once however many domains and
                                             ' computers it holds.
@@ -129,10 +130,11 @@ Partial Public Class DomainTreeForm
                     End If
                 End If
             Next i
+            End If
         Else
             If aProfileArray Is Nothing Then
 
-                If Not ATTreeView.Nodes("SCANROOTSlash").Nodes.ContainsKey("SCANROOTempty") Then
+                If ATTreeView.Nodes.ContainsKey("SCANROOTSlash") AndAlso Not ATTreeView.Nodes("SCANROOTSlash").Nodes.ContainsKey("SCANROOTempty") Then
                     ATTreeView.Nodes("SCANROOTSlash").Nodes.Add("SCANROOTempty", "<No Profile found. Configure using Scan Profiles Manager.>")
                     ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").ImageKey = "dots"
                     ATTreeView.Nodes("SCANROOTSlash").Nodes("SCANROOTempty").SelectedImageKey = "dots"
@@ -151,9 +153,11 @@ Partial Public Class DomainTreeForm
                 ATTreeView.Nodes("SCANROOTSlash").Expand()
             End If
         End If
+        Finally
         NTFSAuditorCommon.mGlob.Processing = False
         LockWindowUpdate(False)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
+        End Try
     End Sub
     Public Sub FillTreeWithDomainsEXWithSeperator(ByRef ATTreeView As System.Windows.Forms.TreeView, ByRef ABOnlyDomains As Boolean, Optional ByRef ABWithRoot As Boolean = True, Optional ByRef AStr_SelPict As String = "computers", Optional ByRef AB_Forced As Boolean = False)
         Dim LTreeNode As System.Windows.Forms.TreeNode
