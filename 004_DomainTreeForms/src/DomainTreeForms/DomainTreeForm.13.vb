@@ -233,6 +233,8 @@ LERR_:
         Else
             mGlob.CloseRecordsetEx(Connection)
             mGlob.CloseDBConnectionEx(RecordSet)
+            mGlob.CloseRecordsetEx(LocAdoRecordSet)
+            mGlob.CloseDBConnectionEx(LocAdoConnection)
         End If
 
         Return bResult
