@@ -42,7 +42,7 @@ Partial Public Class DomainTreeForm
 			If cboScanProfiles.Items.Count > 0 Then
 				' ItemData -1 marks an entry that is not a profile, so OK and Edit are disabled
 				' while it is selected.
-				If VB6.GetItemData(cboScanProfiles, cboScanProfiles.SelectedIndex) = -1 Then
+				If cboScanProfiles.SelectedIndex < 0 OrElse VB6.GetItemData(cboScanProfiles, cboScanProfiles.SelectedIndex) = -1 Then
 					cmdOK.Enabled = False
 					cmdEditProfile.Enabled = False
 				Else
