@@ -240,13 +240,12 @@ Partial Public Class DomainTreeForm
                                     If gobjReportInfo.IsPermissionsReport Then
                                         Dim strPermissionReportName As String = String.Empty
 
-                                        ' Leaves the Name of the last node only, e.g. nodes named
-                                        ' "R1" and "R2" give "R2". A node added without a "|" key
-                                        ' has an empty Name.
+                                        ' Saves the option under the Name of every node, e.g. nodes
+                                        ' named "R1" and "R2" each get it, as the hosts above are.
                                         For lintI As Integer = 0 To tvwApplyToReports.Nodes.Count - 1
                                             strPermissionReportName = tvwApplyToReports.Nodes(lintI).Name
+                                            Call SaveReportHostInputOption(strPermissionReportName, Nothing, True, _hostInputOption, lstrScanProfileName, lenmScanProfileType)
                                         Next
-                                        Call SaveReportHostInputOption(strPermissionReportName, Nothing, True, _hostInputOption, lstrScanProfileName, lenmScanProfileType)
                                     End If
                                 End If
                             End If
