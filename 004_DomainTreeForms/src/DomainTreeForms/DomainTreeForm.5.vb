@@ -297,8 +297,8 @@ ErrHandler1:
                                 ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwEnterprise.NodeMouseClick
         Dim Button As Short
         Dim objNode As System.Windows.Forms.TreeNode = e.Node
-        ' A runtime error in any statement below, such as reading FirstNode or Parent.Parent on a
-        ' node that lacks them, skips only that statement and carries on.
+        ' A runtime error in any statement below, such as reading Parent.Parent on a node that
+        ' lacks it, skips only that statement and carries on.
         On Error Resume Next
 
         If _ignoreNodeClick Then Exit Sub
@@ -330,7 +330,7 @@ ErrHandler1:
         If objNode.Tag = "server" Or _
             (objNode.Tag = "scanserver" And _
             objNode.ImageKey = "checked1") Then
-            If objNode.Tag = "server" And objNode.FirstNode.Tag = "#SHARE#" Then
+            If objNode.Tag = "server" And (objNode.FirstNode IsNot Nothing AndAlso objNode.FirstNode.Tag = "#SHARE#") Then
 
                 If objNode.Nodes.ContainsKey("#SHARE#") Then
                     objNode.Nodes.Item("#SHARE#").Remove()
@@ -345,7 +345,7 @@ ErrHandler1:
 
             End If
 
-            If objNode.Tag = "scanserver" And objNode.FirstNode.Tag = "#USER_NAME#" Then
+            If objNode.Tag = "scanserver" And (objNode.FirstNode IsNot Nothing AndAlso objNode.FirstNode.Tag = "#USER_NAME#") Then
                 If objNode.Nodes.ContainsKey("#SHARE#") Then
                     objNode.Nodes.Item("#SHARE#").Remove()
                 End If
