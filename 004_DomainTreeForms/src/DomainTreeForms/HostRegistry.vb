@@ -71,10 +71,12 @@ Friend Class HostRegistry
                 If Err.Number = 0 Then
                     oHostInfo.DomainName = strDomainName
                     oHostInfo.HostName = strHostName
-                    ' The error count drops only when a failed entry is set back to error number
-                    ' zero.
+                    ' The error count drops when a failed entry is set back to error number zero
+                    ' and rises when an entry without error fails.
                     If (lngErrorNumber = 0) And (oHostInfo.ErrorNumber <> 0) Then
                         m_lErrorCount = m_lErrorCount - 1
+                    ElseIf (lngErrorNumber <> 0) And (oHostInfo.ErrorNumber = 0) Then
+                        m_lErrorCount = m_lErrorCount + 1
                     End If
                     oHostInfo.ErrorNumber = lngErrorNumber
                     oHostInfo.ErrorMessage = strErrorMessage
