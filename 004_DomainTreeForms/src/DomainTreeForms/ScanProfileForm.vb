@@ -164,9 +164,11 @@ ExitHandler:
         Exit Sub
 
 errhandler:
+        Dim errDescription As String = Err.Description
         If Not ISEmpty(m_ErrorLogFileName) Then
             WriteToLogFile(m_ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "cmdImportEntries_Click", Nothing)
         End If
+        MsgBox("The following error occurred during the import:" & vbNewLine & errDescription, vbExclamation, "Scan Profile (Computers)")
         Resume ExitHandler
     End Sub
 
@@ -783,6 +785,8 @@ errhandler:
 
         If eventSender.Checked Then
             index = optProfileType.GetIndex(eventSender)
+            ' Entries imported for one type do not carry over to another type.
+            m_ImportedEntries = Nothing
             For frameIndex = 0 To fraProfileCriteria.Count - 1
                 fraProfileCriteria(frameIndex).Visible = False
             Next
@@ -805,6 +809,7 @@ errhandler:
             ' frames must stay paired.
             fraProfileCriteria(index).Visible = True
             fraProfileCriteria(index).BringToFront()
+            UpdateImportButtons()
         End If
 
     End Sub
