@@ -136,7 +136,7 @@ Public Class FindData
             intColIndex = 0
             Do While intColIndex < mobjGrid.ColumnCount And mblnSearching
 
-                Dim strLCASE As String
+                Dim strLCASE As String = ""
 
                 'technique improves performance and yields control
                 strLCASE = LCase(Convert.ToString(mobjGrid.Rows(intRowCounts).Cells(intColIndex).Value))
@@ -187,6 +187,7 @@ Public Class FindData
         Dim varValueCharArray As Object
         Dim intIndex As Short
         Dim intSearchIndex As Short
+        Dim intStart As Integer = 1
 
         'Find Value
         strFindValue = Replace(strFindValue, "*", "+*+")
@@ -216,8 +217,9 @@ Public Class FindData
             If (varCharArray(intIndex) <> "*") Then
 
                 If (Not IsNothing(varCharArray(intIndex))) Then
-                    varValueCharArray(intIndex) = InStr(strValue, varCharArray(intIndex))
-                    If (intIndex > 0 And intIndex = UBound(varCharArray)) Then
+                    varValueCharArray(intIndex) = InStr(intStart, strValue, varCharArray(intIndex))
+                    If (varValueCharArray(intIndex) > 0) Then intStart = varValueCharArray(intIndex) + Len(varCharArray(intIndex))
+                    If (intIndex > 0 And intIndex = UBound(varCharArray) And varValueCharArray(intIndex) > 0) Then
                         varValueCharArray(intIndex) = InStrRev(strValue, CStr(varCharArray(intIndex)))
                     End If
 
