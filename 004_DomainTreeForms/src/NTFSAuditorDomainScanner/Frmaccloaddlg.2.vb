@@ -55,11 +55,13 @@ Partial Public Class frmAccLoadDlg
                     ' ToggleNodeCheck returns at once while _hasPendingChange is set, so it is
                     ' cleared before the simulated click below.
                     _hasPendingChange = False
+                    _nodeExpanded = False
                     aNode.Checked = IIf(aNode.Checked = True, False, True)
                     ' A synthetic click with no button and zero coordinates runs the same check
                     ' logic as a user click, so the newly loaded children pick up the parent's
                     ' check state.
                     Call ToggleNodeCheck(tvwUserListServers, New TreeNodeMouseClickEventArgs(aNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+                    _nodeExpanded = True
                 End If
 
             End If
