@@ -246,7 +246,11 @@ Public Class ProcessingDialog
     Public Sub ShowMarquee(ByVal blnShow As Boolean)
         If Not objProgressDlg Is Nothing Then
             If blnProcessingDialogIsActive = True Then
-                objProgressDlg.pbrProgress.Style = System.Windows.Forms.ProgressBarStyle.Marquee
+                If blnShow Then
+                    objProgressDlg.pbrProgress.Style = System.Windows.Forms.ProgressBarStyle.Marquee
+                Else
+                    objProgressDlg.pbrProgress.Style = System.Windows.Forms.ProgressBarStyle.Blocks
+                End If
             End If
         End If
     End Sub
