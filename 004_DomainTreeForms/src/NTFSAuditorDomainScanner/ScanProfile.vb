@@ -415,6 +415,7 @@ Public Class ScanProfile
 ' function then returns whatever result was set.
 ErrorHandler_Exit:
         ShowProfileMgrDialog = mintDialogResult
+        If frmCaller IsNot Nothing Then frmCaller.Dispose()
         frmCaller = Nothing
         ' Interactive mode is on only while a dialog is open.
         mblnInteractiveMode = False
@@ -481,7 +482,7 @@ ErrorHandler:
         frmCaller.ShowDialog()
 
         If mintDialogResult = ScanProfileDialogResultEnum.spDialogResultApply Then
-            If IsNothing(Trim(mstrProfileName)) = False And mintScanProfileType <> ScanProfileTypeEnum.spTypeUnknown Then
+            If DomainScanFunctions.ISEmpty(Trim(mstrProfileName)) = False And mintScanProfileType <> ScanProfileTypeEnum.spTypeUnknown Then
                 varProfileInfo = New ProfileInfo
                 varProfileInfo.ProfileName = mstrProfileName
                 varProfileInfo.profileType = mintScanProfileType
@@ -496,6 +497,7 @@ ErrorHandler_Exit:
         End If
 
         InvokeDialog = mintDialogResult
+        If frmCaller IsNot Nothing Then frmCaller.Dispose()
         frmCaller = Nothing
         mblnInteractiveMode = False
         Exit Function
@@ -612,7 +614,7 @@ ErrorHandler:
                 "ScanProfile", strErrMsg)
         End If
 
-        If IsNothing(Trim(strProfileName)) Then
+        If DomainScanFunctions.ISEmpty(Trim(strProfileName)) Then
             strErrMsg = ERROR_MSG_INVALID_PROFILE_NAME
             Err.Raise(ScanProfileErrorConstants.spErrorInvalidArgument, _
                 "ScanProfile", strErrMsg)
@@ -694,7 +696,7 @@ ErrorHandler:
                 "ScanProfile", strErrMsg)
         End If
 
-        If IsNothing(Trim(strProfileName)) Then
+        If DomainScanFunctions.ISEmpty(Trim(strProfileName)) Then
             strErrMsg = ERROR_MSG_INVALID_PROFILE_NAME
             Err.Raise(ScanProfileErrorConstants.spErrorInvalidArgument, _
                 "ScanProfile", strErrMsg)
@@ -986,7 +988,7 @@ ErrorHandler:
 
                         If profileType = ScanProfileTypeEnum.spTypeGenericOSFilterWithDomains Then
                             If blnResult = True Then
-                                If Not ("IsNothing" = varDataSource) Then
+                                If Not ("Nothing".Equals(varDataSource)) Then
                                     blnResult = GetProfileSelectedDomainList(profileName, varDataSource)
                                 End If
                             End If
@@ -2484,7 +2486,7 @@ ErrorHandler:
 
         intPos = 0
 
-        If IsNothing(Trim(strHostName)) = True Then
+        If DomainScanFunctions.ISEmpty(Trim(strHostName)) = True Then
             ISValidName = False
             Exit Function
         End If
@@ -3083,6 +3085,7 @@ ErrorHandler:
 
         ShowPreview = blnResult
         mblnInteractiveMode = False
+        If frmCaller IsNot Nothing Then frmCaller.Dispose()
         frmCaller = Nothing
 
     End Function
@@ -3180,7 +3183,7 @@ ErrorHandler:
                 "ScanProfile", strErrMsg)
         End If
 
-        If IsNothing(Trim(strProfileName)) Then
+        If DomainScanFunctions.ISEmpty(Trim(strProfileName)) Then
             strErrMsg = ERROR_MSG_INVALID_PROFILE_NAME
             Err.Raise(ScanProfileErrorConstants.spErrorInvalidArgument, _
                 "ScanProfile", strErrMsg)
@@ -3683,11 +3686,11 @@ ErrorHandler:
         Dim blnResult As Boolean
 
         blnResult = False
-        If IsNothing(Trim(mstrAppPath)) = True Then
+        If DomainScanFunctions.ISEmpty(Trim(mstrAppPath)) = True Then
             Exit Function
         End If
 
-        If IsNothing(Trim(mstrErrorLogPathFileName)) = True Then
+        If DomainScanFunctions.ISEmpty(Trim(mstrErrorLogPathFileName)) = True Then
             Exit Function
         End If
 
