@@ -287,7 +287,7 @@ LoadErrHandler:
                 If oCheckNode.Checked = True Then
                     If oCheckNode.Checked = True Or Not oCheckNode.Checked Then
                         IsNodeClicked = False
-                        oCheckNode.Checked = IIf(oCheckNode.Checked, False, True)
+                        oCheckNode.Checked = True
                         Call tvwEnterprise_NodeMouseClick(tvwEnterprise, New TreeNodeMouseClickEventArgs(oCheckNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
                     End If
                 End If
@@ -304,7 +304,7 @@ LoadErrHandler:
     End Sub
     ''' <summary>
     ''' Keys go through the same bookkeeping as clicks. When IgnoreKeyboardInputForNodeSelection
-    ''' returns True, the flag stays set, and the next NodeMouseClick call is swallowed instead.
+    ''' returns True, the key is ignored and the flag is cleared again.
     ''' </summary>
     Private Sub tvwEnterprise_KeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwEnterprise.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
@@ -318,6 +318,7 @@ LoadErrHandler:
                 KeyCode = 0
                 Call tvwEnterprise_NodeMouseClick(tvwEnterprise, New TreeNodeMouseClickEventArgs(tvwEnterprise.SelectedNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
             End If
+            IsNodeClicked = False
         End If
 
     End Sub
@@ -704,7 +705,7 @@ CheckExit:
             bln = 0 = Len(Dir(mGlob.CurrentPath(HostsFileName, True), FileAttribute.System + FileAttribute.ReadOnly + FileAttribute.Hidden))
             ComputerTableName = "[tblServers]"
         Else
-            bln = DomainScanFunctions.CheckSQLExistence("NTFSSecurityAuditor-" & My.Computer.Name, UserProfInfoObject.ErrorLogFileName)
+            bln = Not DomainScanFunctions.CheckSQLExistence("NTFSSecurityAuditor-" & My.Computer.Name, UserProfInfoObject.ErrorLogFileName)
             ComputerTableName = "[SCPRCOMPtblServers]"
         End If
 
@@ -818,15 +819,15 @@ CheckExit:
 
     ''' <summary>
     ''' Returns True once any checked node that has a parent is found, searching depth first and
-    ''' stopping at the first hit. A checked top-level domain alone does not count. The placeholder
-    ''' child of an unexpanded domain does count, because SetChildNodes checks it too.
+    ''' stopping at the first hit. A checked top-level domain alone does not count, nor does the
+    ''' 'torch' placeholder child of an unexpanded domain, which SetChildNodes checks too.
     ''' </summary>
     Private Function ServersSelected(ByRef o As Object) As Boolean
         Dim r As Boolean = False
         ' o is late bound, so any object with a Nodes collection works here.
         For Each n As TreeNode In o.nodes
 
-            If n.Checked And Not n.Parent Is Nothing Then
+            If n.Checked And Not n.Parent Is Nothing And n.ImageKey <> "torch" Then
                 r = True
                 Exit For
             End If
@@ -843,7 +844,7 @@ CheckExit:
     Private Sub GetPresentNodes(ByVal Snode As TreeNode, ByRef rb As Boolean)
         Dim n As TreeNode
 
-        If Snode.Checked And Not Snode.Parent Is Nothing Then
+        If Snode.Checked And Not Snode.Parent Is Nothing And Snode.ImageKey <> "torch" Then
             rb = True
         Else
 
@@ -996,7 +997,7 @@ CheckExit:
     ''' is domain\host, with the domain taken from the grandparent, which matches the domain, group,
     ''' computer layout built by AddNodes. Example: DC1 under 'Domain Controller(s)' under LABDOMAIN
     ''' gives key 'LABDOMAIN\DC1' and value 'DC1'. In a flat domain, computer layout there is no
-    ''' grandparent, and the key starts with a backslash, as in '\RD45'.
+    ''' grandparent, and the domain is taken from the parent instead.
     ''' </summary>
     Public Sub AddSelecetedPermisisonstoDictionary(ByVal CurrentNode As TreeNode, ByRef SelectedComputers As Dictionary(Of String, String))
 
@@ -1012,6 +1013,8 @@ CheckExit:
                 HostName = CurrentNode.Text
                 If CurrentNode.Parent.Parent IsNot Nothing Then
                     Domainname = CurrentNode.Parent.Parent.Text
+                Else
+                    Domainname = CurrentNode.Parent.Text
                 End If
                 If Not SelectedComputers.ContainsKey(Domainname & "\" & HostName) Then
                     SelectedComputers.Add(Domainname & "\" & HostName, HostName)
@@ -1077,9 +1080,8 @@ CheckExit:
             Call GetSelectedServers(Serverlist)
             UserProfInfoObject.SelectedServers = Serverlist
 
-            ' IIf evaluates both arguments, so SelectedItem.ToString runs in server mode too, and
-            ' it throws when no entry is selected.
-            UserProfInfoObject.SelectedScanProfileName = IIf(optServers.Checked = True, String.Empty, cboScanprofiles.SelectedItem.ToString)
+            ' Server mode keeps no profile name.
+            UserProfInfoObject.SelectedScanProfileName = String.Empty
             UserProfInfoObject.ScanProfileMode = IIf(optServers.Checked = True, UserProfileInfo.ProfileType.Server, UserProfileInfo.ProfileType.ScanProfile)
         Else
             Serverlist = New Dictionary(Of String, String)
@@ -1691,6 +1693,8 @@ AddRootTreeNodeErrorHandler:
         Dim myRst = New Object
         Dim myn As TreeNode
         Dim myL_DoWork As Boolean
+        Dim bConOpen As Boolean = False
+        Dim bRstOpen As Boolean = False
         Dim mystrDomainName As String = String.Empty
         GetComputersInDomainex = True
         myL_DoWork = False
@@ -1706,6 +1710,7 @@ AddRootTreeNodeErrorHandler:
             Else
                 myL_DoWork = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(myDatabase, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
+            bConOpen = myL_DoWork
 
 
             If myL_DoWork = True Then
@@ -1714,6 +1719,7 @@ AddRootTreeNodeErrorHandler:
                 Else
                     myL_DoWork = mGlob.OpenRecordsetEx(myDatabase, myRst, "SELECT [Host Name] FROM [SCPRCOMPtblServers] WHERE [Domain Name]=" & DomainScanFunctions.Quotes(mystrDomainName))
                 End If
+                bRstOpen = myL_DoWork
                 If myL_DoWork = True Then
                     ln_Srns = 0
 
@@ -1770,6 +1776,22 @@ AddRootTreeNodeErrorHandler:
             End If
         End If
 GetComputersInDomainexExit:
+        On Error Resume Next
+        ' The recordset is closed before its connection.
+        If bRstOpen Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = 0 Then
+                mGlob.CloseRecordset(myRst, True)
+            Else
+                NTFSAuditorCommon.mGlob.CloseRecordsetEx(myRst)
+            End If
+        End If
+        If bConOpen Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = 0 Then
+                mGlob.CloseConnection(myDatabase)
+            Else
+                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(myDatabase)
+            End If
+        End If
 
         Exit Function
 
@@ -1805,7 +1827,7 @@ ByMeErrorHandler:
         ' Host nodes are keyed 'D' + domain + '\' + host, so 'LABDOMAIN\DC1' is found as
         ' 'DLABDOMAIN\DC1'. The node's check is flipped, not set.
         Me.tvwEnterprise.Nodes.Find(Trim("D" & DoName), True)(0).Checked = IIf(Me.tvwEnterprise.Nodes.Find(Trim("D" & DoName), True)(0).Checked = True, False, True)
-        tvwEnterprise_NodeMouseClick(tvwEnterprise, New TreeNodeMouseClickEventArgs(tvwEnterprise.Nodes.Find(Trim(DoName), True)(0), Windows.Forms.MouseButtons.None, 0, 0, 0))
+        tvwEnterprise_NodeMouseClick(tvwEnterprise, New TreeNodeMouseClickEventArgs(tvwEnterprise.Nodes.Find(Trim("D" & DoName), True)(0), Windows.Forms.MouseButtons.None, 0, 0, 0))
 
         DomainScanFunctions.LockWindowUpdate(0&)
 
