@@ -134,6 +134,7 @@ Public Class UserProfile
             objUserProfile.ReLoadProfiles()
             ' The dialog is modal, so this call returns only after the form is closed.
             objUserProfile.ShowDialog()
+            objUserProfile.Dispose()
 
         Catch ex As Exception
             WriteToLogFile(ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileDialog", Nothing)
@@ -151,6 +152,8 @@ Public Class UserProfile
             InitializeUserProfileDB()
             Dim objAccProp As New frmAccountProfile
             objAccProp.ShowDialog()
+            objAccProp.Dispose()
+            InvokeUserProfileManager = True
 
         Catch ex As Exception
             WriteToLogFile(ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "InvokeUserProfileManager", Nothing)
@@ -212,6 +215,7 @@ Public Class UserProfile
             Else
                 flgValue = True
             End If
+            InitializeUserProfileDB = flgValue
 
         Catch ex As Exception
             WriteToLogFile(ErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, CStr(InitializeUserProfileDB), String.Empty)
