@@ -199,8 +199,11 @@ Partial Public Class frmAccLoadDlg
 
     End Sub
 
+    Private _blnSearchMatched As Boolean = False
+
     Public Function FindTreeViewItem(ByVal strItemText As String, ByRef tvwItem As TreeView, ByVal blnIgnore As Boolean) As Boolean
         Dim blnExists As Boolean = False
+        _blnSearchMatched = False
         Try
 
             Dim itemNode As TreeNode
@@ -212,6 +215,7 @@ Partial Public Class frmAccLoadDlg
                     blnCondition = (strItemName.Contains(strItemText) Or strItemName.StartsWith(strItemText) Or String.Equals(itemNode.Text, strItemText, StringComparison.InvariantCultureIgnoreCase))
                     If (blnCondition = True) Then
                         itemNode.BackColor = Color.Yellow
+                        blnExists = True
                     Else
                         itemNode.BackColor = Color.White
                     End If
@@ -221,6 +225,7 @@ Partial Public Class frmAccLoadDlg
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "FindTreeViewItem")
         End Try
+        blnExists = blnExists Or _blnSearchMatched
         Return blnExists
     End Function
 
@@ -233,6 +238,7 @@ Partial Public Class frmAccLoadDlg
                 blnCondition = (strItemName.Contains(strSearchText) Or strItemName.StartsWith(strSearchText) Or String.Equals(Node.Text, strSearchText, StringComparison.InvariantCultureIgnoreCase))
                 If (blnCondition = True) Then
                     Node.BackColor = Color.Yellow
+                    _blnSearchMatched = True
                 Else
                     Node.BackColor = Color.White
                 End If
