@@ -75,8 +75,10 @@ Partial Public Class frmAccLoadDlg
                         End If
                     End If
                     ' The whole subtree of this node is walked next. That walk applies the same
-                    ' tag test to this node first and then to every descendant in pre-order.
-                    TraverseSubNodeAndEnumerateUsers(NewDomainNode)
+                    ' tag test to every descendant in pre-order.
+                    For Each ChildNode As TreeNode In NewDomainNode.Nodes
+                        TraverseSubNodeAndEnumerateUsers(ChildNode)
+                    Next
 
                 Next
 
@@ -273,6 +275,8 @@ Partial Public Class frmAccLoadDlg
                     ' Only SQL mode opened a connection above, so only SQL mode closes one here.
                     CloseRecordsetEx(oRecordset)
                     CloseDBConnectionEx(oDBConnection)
+                    oRecordset = Nothing
+                    oDBConnection = Nothing
                 End If
             End With
 
@@ -339,10 +343,9 @@ Partial Public Class frmAccLoadDlg
                                 oDomNodeSlash.Text &= ""
                             End If
                             If Not (oTREEVW.Nodes("Slash").Nodes.ContainsKey(oRs("Domain Name").Value)) Then
-                                ' The node is added with an empty key. The duplicate check matches
-                                ' only after its Name is assigned further down, and only when that
-                                ' Name equals the domain text.
-                                oDomNode = oTREEVW.Nodes("Slash").Nodes.Add("", oRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                                ' The node is keyed by its domain name, so the duplicate check
+                                ' matches it unless its Name is changed further down.
+                                oDomNode = oTREEVW.Nodes("Slash").Nodes.Add(oRs("Domain Name").Value, oRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                                 oDomNode.Tag = "scanserver"
                             Else
                                 oDomNode = oTREEVW.Nodes("Slash").Nodes(CStr(oRs("Domain Name").Value))
@@ -362,7 +365,7 @@ Partial Public Class frmAccLoadDlg
                         End If
 
                         If Not (oTREEVW.Nodes("Slash").Nodes.ContainsKey(oRs("Domain Name").Value)) Then
-                            oDomNode = oTREEVW.Nodes("Slash").Nodes.Add("", oRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                            oDomNode = oTREEVW.Nodes("Slash").Nodes.Add(oRs("Domain Name").Value, oRs("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                             oDomNode.Tag = "scanserver"
                         Else
                             oDomNode = oTREEVW.Nodes("Slash").Nodes(CStr(oRs("Domain Name").Value))
@@ -417,6 +420,8 @@ ExitProc:
         Else
             CloseRecordsetEx(oRs)
             CloseDBConnectionEx(oCnn)
+            CloseRecordsetEx(oRecordset)
+            CloseDBConnectionEx(oDBConnection)
         End If
 
         LoadDomainTree = lb_OpenRecordsetSucceeds
