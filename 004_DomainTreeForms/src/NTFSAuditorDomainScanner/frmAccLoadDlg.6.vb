@@ -49,8 +49,8 @@ Partial Public Class frmAccLoadDlg
             End If
         End If
 
-        ' Once this is set, the function returns True even if a later step fails, because the
-        ' error handler does not reset it.
+        ' Once this is set, the function returns True unless a later step raises an error, in
+        ' which case the error handler resets it to False.
         PopulateDomainComputers = True
 
         ' Doubling single quotes keeps a domain name such as O'Neil a valid SQL literal. The
@@ -84,6 +84,8 @@ Partial Public Class frmAccLoadDlg
             If ADConnectionManager.BackEndDatabase = 1 Then
                 Call CloseRecordsetEx(objRecordSet)
                 Call CloseDBConnectionEx(objDBConnection)
+                objRecordSet = Nothing
+                objDBConnection = Nothing
             End If
 
             objArkInfo = Nothing
@@ -232,12 +234,15 @@ CleanUp:
         Else
             Call CloseRecordsetEx(objServerRecordSet)
             Call CloseDBConnectionEx(objServerConnection)
+            If Not objRecordSet Is Nothing Then Call CloseRecordsetEx(objRecordSet)
+            If Not objDBConnection Is Nothing Then Call CloseDBConnectionEx(objDBConnection)
         End If
         Exit Function
 
 ErrHand:
         ' The error is logged and cleanup still runs.
         WriteToLog(Err.Number, Err.Description, "mGlob", "GetComputersInDomainexForShares")
+        PopulateDomainComputers = False
 
         Resume CleanUp
 
