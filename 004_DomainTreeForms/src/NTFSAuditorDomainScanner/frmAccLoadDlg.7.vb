@@ -130,14 +130,17 @@ ErrorHandler:
                     ' The "where 1=2" filter returns no rows, only the table's column layout. This
                     ' gives the component an empty recordset it can add rows to.
                     If Not GetSQLRecordSet(objSQLConnection, rsSQLConnct, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [EnumerationtblAllAccounts] where 1=2") Then
+                        Collect = False
                         Exit Function
                     End If
 
                     If Not GetSQLRecordSet(objSQLConnection, rsStatus, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [EnumerationtblStatus] where 1=2") Then
+                        Collect = False
                         Exit Function
                     End If
 
                     If Not GetSQLRecordSet(objSQLConnection, rsErrorInfo, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [EnumerationtblError] where 1=2") Then
+                        Collect = False
                         Exit Function
                     End If
 
@@ -165,6 +168,7 @@ ErrorHandler:
         Catch ex As Exception
 
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "Collect")
+            Collect = False
 
         Finally
 
