@@ -350,6 +350,7 @@ ErrHandler:
         If dlgResult = Windows.Forms.DialogResult.OK Then
             CollectSelectedShares(frmPowerSearchObj.tvwEnterprise, False, True)
         End If
+        frmPowerSearchObj.Dispose()
         frmPowerSearchObj = Nothing
         cmdRemove.Enabled = lvwFolders.Items.Count > 0
         cmdOK.Enabled = lvwFolders.Items.Count > 0
@@ -593,6 +594,7 @@ ErrHandler:
     Private Sub cmdImportFolderUNCPathFromFile_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdImportFolderUNCPathFromFile.Click
         On Error GoTo ErrHandler
         dlgOpenFileDialog.FileName = ""
+        strImportfileName = ""
         dlgOpenFileDialog.Filter = "Text Documents (*.txt)|*.txt"
 
         If dlgOpenFileDialog.ShowDialog = DialogResult.OK Then
@@ -774,9 +776,11 @@ ErrHandler:
                 DeleteProfileDetails(ShareInfo.ProfileName, ShareInfo.DatabasePath, ShareInfo.ErrorLogFile)
                 ShareProfileObj = CollectShareFolders(lvwFolders)
 
-                SaveProfileInDB(ShareInfo, ShareProfileObj)
-
-                DialogResult = Windows.Forms.DialogResult.OK
+                If SaveProfileInDB(ShareInfo, ShareProfileObj) Then
+                    DialogResult = Windows.Forms.DialogResult.OK
+                Else
+                    MsgBox("Unable to save the profile.", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
+                End If
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "cmdOK_Click")
