@@ -32,6 +32,8 @@ Partial Public Class DataHandler
         ' matters.
         Rst.Open("Select " & FieldName & " from " & TableName, conn, 3, 2)
 
+        Rst.Close()
+        conn.Close()
         conn = Nothing
         Rst = Nothing
         Exit Function
@@ -75,6 +77,8 @@ ERRORHANDLER:
         rst = CreateObject("ADODB.Connection")
 
         rst.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & currDBpath)
+
+        Try
 
         'Auditing Power Search Task Related Enhancements
 
@@ -302,8 +306,10 @@ ERRORHANDLER:
 
                 ' Only labels stored with the exact "ex:" wording are changed to the "e.g."
                 ' wording; any other text in criteria1 is left as it is.
-                rst.execute("Update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128)
-                rst.execute("update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128)
+                If TableExists(currDBpath, "tblCriteria1") Then
+                    rst.execute("Update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128)
+                    rst.execute("update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128)
+                End If
 
             Else
 
@@ -413,6 +419,13 @@ ERRORHANDLER:
 
 
         End If
+
+        Finally
+            If Not rst Is Nothing Then
+                If rst.State <> 0 Then rst.Close()
+                rst = Nothing
+            End If
+        End Try
 
     End Sub
 
