@@ -158,8 +158,16 @@ Partial Public Class DataHandler
             mGlob.WriteToLog(Err.Number, Err.Description, "DataHandler", "UpdateNewPrimaryKeys")
 
         Finally
-            ' Only the references are dropped here, because closing is done inside the Try block.
+            ' Anything still open, for example after a failure in the Try block, is closed here
+            ' before the references are dropped.
+            If Not adoManagerRes Is Nothing AndAlso adoManagerRes.State <> 0 Then
+                DatabaseHelpers.CloseRecordset(adoManagerRes, True)
+            End If
+
             If Not adoManagerConn Is Nothing Then
+                If adoManagerConn.State <> 0 Then
+                    DatabaseHelpers.CloseConnection(adoManagerConn)
+                End If
                 adoManagerConn = Nothing
             End If
 
