@@ -156,8 +156,10 @@ Partial Public Class DataHandler
                     ' Stored criteria text is rewritten from the "ex:" wording to the "e.g."
                     ' wording. The WHERE clause matches only the old text, so rows that already
                     ' have the new text are left alone.
-                    objRs.execute("Update [" & strTableRes & "tblcriteria1] set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128S)
-                    objRs.execute("update [" & strTableRes & "tblcriteria1] set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128S)
+                    If ObjectExists(objRs, strTableRes & "tblCriteria1") Then
+                        objRs.execute("Update [" & strTableRes & "tblcriteria1] set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128S)
+                        objRs.execute("update [" & strTableRes & "tblcriteria1] set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128S)
+                    End If
                 Else
                     ' On databases that already had the new tables, their name columns are widened
                     ' to nvarchar(255) instead.
@@ -189,10 +191,12 @@ Partial Public Class DataHandler
                     objRs.execute("Create table [" & strTableRes & "tblReportHostInputSettings] ([Domain Name] nvarchar(255), [TaskName] nvarchar(255), [Report Name] nvarchar(55), [Host Input Option] Integer, [Profile Name] nvarchar(150), [Profile Type] Integer)", , 128S)
                 End If
 
-                ' No ObjectExists check guards this; the column is added whenever CanReadColumns
+                ' When the table exists, the column is added whenever CanReadColumns
                 ' reports it unreadable.
-                If Not CanReadColumns(pszCS, "[" & strTableRes & "tblSchedules]", "[Host Input Option]") Then
-                    objRs.execute("ALTER TABLE [" & strTableRes & "tblSchedules] ADD [Host Input Option] Integer", , 128S)
+                If ObjectExists(objRs, strTableRes & "tblSchedules") Then
+                    If Not CanReadColumns(pszCS, "[" & strTableRes & "tblSchedules]", "[Host Input Option]") Then
+                        objRs.execute("ALTER TABLE [" & strTableRes & "tblSchedules] ADD [Host Input Option] Integer", , 128S)
+                    End If
                 End If
 
                 If ObjectExists(objRs, strTableRes & "tblFilter") Then
