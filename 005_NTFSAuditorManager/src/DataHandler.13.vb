@@ -304,11 +304,13 @@ Partial Public Class DataHandler
 			' anyway. The Catch closes it too, so an exception during creation does not leave it
 			' open.
 			CloseDBConnectionEx(lObj_Conn)
+			CloseDBConnectionEx(lObj_SQLConn)
 		Catch ex As Exception
 			' Err is filled from the caught exception, so the logged number and text are those of
 			' the failing Execute or helper call.
 			WriteToLog(Err.Number, Err.Description, MODULE_NAME, "CheckSQLDB")
 			CloseDBConnectionEx(lObj_Conn)
+			CloseDBConnectionEx(lObj_SQLConn)
         End Try
 	End Function
 
