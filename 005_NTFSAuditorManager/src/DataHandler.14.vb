@@ -116,6 +116,7 @@ Partial Public Class DataHandler
             Next
             objCatalog = Nothing
             obj1Table = Nothing
+            ObjCon.Close()
             ObjCon = Nothing
         End If
         TableExists2 = FoundTable
@@ -138,6 +139,7 @@ Partial Public Class DataHandler
             ElseIf ObjRecordset("FldCount").Value > 0 Then
                 fndTable = True
             End If
+            ObjRecordset.Close()
         End If
         ObjectExists = fndTable
     End Function
@@ -159,6 +161,8 @@ Partial Public Class DataHandler
         Else
             CanReadColumns = False
         End If
+        If ObjRs IsNot Nothing AndAlso ObjRs.State <> 0 Then ObjRs.Close()
+        If objcon IsNot Nothing AndAlso objcon.State <> 0 Then objcon.Close()
         objcon = Nothing
         ObjRs = Nothing
         Exit Function
