@@ -141,6 +141,8 @@ ErrorHandler:
         Catch Excep As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "MoveDomainScanHostsListToNewTableSQL")
         Finally
+            If objTable IsNot Nothing AndAlso objTable.State Then objTable.Close()
+            If rs1 IsNot Nothing AndAlso rs1.State Then rs1.Close()
             objTable = Nothing
             rs1 = Nothing
         End Try
