@@ -67,6 +67,7 @@ Partial Public Class DataHandler
                 OpenRecordsetEx(cn, rsRecs, "Select [TaskName], [STab] from [" & sTable & "tblSchedules] where [Option] is null group by [STab], [TaskName] order by [TaskName]")
                 If rsRecs.State Then
                     ' Cursor type 0 is forward-only and lock type 2 is pessimistic in ADO.
+                    If rsNew Is Nothing Then rsNew = CreateObject("ADODB.Recordset")
                     rsNew.Open("Select * from " & sNewTableName & " where 1=2", cn, 0, 2)
                     If rsNew.State Then
                         Do While Not rsRecs.EOF
@@ -92,6 +93,7 @@ Partial Public Class DataHandler
             ' Update stay in the new table.
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "MoveScheduledReportsToNewTableSQL")
         Finally
+            If cn IsNot Nothing AndAlso cn.State <> 0 Then cn.Close()
             rsRecs = Nothing
             rsNew = Nothing
             cn = Nothing
