@@ -121,7 +121,11 @@ Partial Public Class DataHandler
                                 If Not HasData("Select * from [" & TablePref & "tblServers] where [Domain name]=" & Quotes(rLevel), IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("ServerList"), SQLDbName("ServerList"))) Then LoadDomainComputers(rLevel)
 
                                 'Save any New Server to tblServer on ServerList.mdb
-                                If Not OpenDBConnectionEx(mDomainsServers, SingleSQLDbName("ServerList")) Then Exit Sub
+                                If Not OpenDBConnectionEx(mDomainsServers, SingleSQLDbName("ServerList")) Then
+                                    CloseIfOpen(mco)
+                                    CloseIfOpen(mcoDo)
+                                    Exit Sub
+                                End If
                                 If mDomainsServers.State Then
 
                                     'Open Domains &Server
@@ -177,13 +181,23 @@ Partial Public Class DataHandler
         Catch ex As Exception
             ' The exception is not rethrown, so the caller cannot tell that the sync stopped
             ' partway.
-            mco = Nothing
-            mcoDomain = Nothing
-            mcoDo = Nothing
-            mDomainsServers = Nothing
+            CloseIfOpen(mcoTemp)
+            CloseIfOpen(mco)
+            CloseIfOpen(mcoDomain)
+            CloseIfOpen(mcoDo)
+            CloseIfOpen(mDomainsServers)
+            CloseIfOpen(mDomains)
 
         End Try
 
+    End Sub
+
+    Private Sub CloseIfOpen(ByRef obj As Object)
+        Try
+            If obj IsNot Nothing AndAlso obj.State <> 0 Then obj.Close()
+        Catch
+        End Try
+        obj = Nothing
     End Sub
 
 #End Region
