@@ -61,6 +61,7 @@ Partial Public Class DataHandler
                                     Return bCheckSQLExistence
                                 End If
                         End Select
+                        mGlob.CloseDBConnectionEx(NewObj)
                     End If
             End Select
 
@@ -70,8 +71,10 @@ Partial Public Class DataHandler
                 End If
             End If
 
-            bCheckSQLExistence = False
-            bSQLDBCreated = False
+            If bCheckSQLExistence = True Then
+                bSQLDBCreated = False
+            End If
+            bCheckSQLExistence = Not bSQLDBCreated
 
             ' Tables are created only when the connection opens; otherwise control falls through
             ' to the close call with nothing created.
@@ -326,11 +329,13 @@ Partial Public Class DataHandler
             mGlob.CloseDBConnectionEx(objADOConn)
 
         Catch e As Exception
-            ' Err.Number and Err.Description carry the caught exception's details. The connection
-            ' is closed here too, because the close at the end of the Try block is skipped once an
+            ' Err.Number and Err.Description carry the caught exception's details. The connections
+            ' are closed here too, because the closes in the Try block are skipped once an
             ' exception is thrown.
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "CheckScheduleSQLDB")
             mGlob.CloseDBConnectionEx(objADOConn)
+            mGlob.CloseDBConnectionEx(NewObj)
+            bCheckSQLExistence = False
         End Try
 
         Return bCheckSQLExistence
