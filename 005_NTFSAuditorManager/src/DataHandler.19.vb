@@ -90,8 +90,10 @@ Partial Public Class DataHandler
                     SyncScheduleRecords(sDB, "")
                     ' Existing criteria rows are switched from the "ex:" wording to the "e.g."
                     ' wording. This runs in the same one-time branch as the data move.
-                    ObjConnection.execute("Update tblcriteria1 set criteria1 = " & DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128)
-                    ObjConnection.execute("update tblcriteria1 set criteria1 = " & DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128)
+                    If TableExists2(sDB, "tblCriteria1") = True Then
+                        ObjConnection.execute("Update tblcriteria1 set criteria1 = " & DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128)
+                        ObjConnection.execute("update tblcriteria1 set criteria1 = " & DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128)
+                    End If
                 Else
                     ' Tables created by an earlier version may have narrower Domain Name and Host
                     ' Name columns. New tables are already created at 255.
