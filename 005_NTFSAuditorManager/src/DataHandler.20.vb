@@ -46,8 +46,7 @@ Partial Public Class DataHandler
                                 Case "Filter", "CustomView", "CustomReport", "Favorites", "Schedule"
                                     If CheckSQLDBTables = True Then
                                         Call EnsureDefaultSettingRows(lCon_DefDBConnection, lStr_TableRes)
-                                        ' The Catch block closes only lCon_DBConnection, so this
-                                        ' connection has to be closed here before the early exit.
+                                        ' This connection is closed here before the early exit.
                                         lCon_DefDBConnection.Close()
                                         lCon_DefDBConnection = Nothing
                                         Exit Function
@@ -56,6 +55,7 @@ Partial Public Class DataHandler
                         End If
                     End If
             End Select
+            CloseDBConnectionEx(lCon_DefDBConnection)
 
             If CheckSQLDBTables = False Then
                 ' The result of creating the database does not stop the flow. Tables are built
@@ -320,10 +320,10 @@ Partial Public Class DataHandler
             Exit Function
         Catch exp As Exception
             ' In a VB.NET Catch block the Err object reflects the caught exception, so its number
-            ' and description go to the log. The return value is whatever it held when the
-            ' exception was raised: the existence result before the reset to False, False after
-            ' it.
+            ' and description go to the log. The return value is False.
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "CheckSQLDBTables")
+            CheckSQLDBTables = False
+            CloseDBConnectionEx(lCon_DefDBConnection)
             CloseDBConnectionEx(lCon_DBConnection)
             Exit Function
         End Try
