@@ -41,12 +41,16 @@ Partial Public Class DataHandler
             ' containing "]" cannot end the identifier early.
             Dim stTableName As String = Replace(strResourceName, "]", "]]")
             ' Option 128 is adExecuteNoRecords, so no recordset is built for the DDL.
-            ObjSqlConnection.Execute("Create Table [" & stTableName & "tblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber bigint, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , 128)
-            ObjSqlConnection.Execute("Create Table [" & stTableName & "tblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", , 128)
-            ObjSqlConnection.Execute("Create Table [" & stTableName & "tblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , 128)
+            For Each stCreate As String In New String() {"Create Table [" & stTableName & "tblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber bigint, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", "Create Table [" & stTableName & "tblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", "Create Table [" & stTableName & "tblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)"}
+                ' Each Create Table is tried on its own, so one failing does not skip the others.
+                Try
+                    ObjSqlConnection.Execute(stCreate, , 128)
+                Catch oCreate As Exception
+                    WriteToLog(Err.Number, Err.Description, MODULE_NAME, "MakeDefaultSQLTablesWithRes")
+                End Try
+            Next
         Catch oExec As Exception
-            ' A failing Create Table skips the ones after it, and the error is only logged, never
-            ' rethrown.
+            ' The error is only logged, never rethrown.
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "MakeDefaultSQLTablesWithRes")
         End Try
     End Sub
@@ -135,6 +139,9 @@ Partial Public Class DataHandler
         Catch oExec As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "ResourceTableExistsSQL")
         End Try
+        If objRecordset IsNot Nothing Then
+            If objRecordset.state Then objRecordset.Close()
+        End If
         ' After a logged exception the result is False.
         Exit Function
     End Function
