@@ -42,7 +42,7 @@ Partial Public Class DataHandler
         rsSQLConnct = Nothing
         lngDLResult = False
         isAuditingDomain = False
-        strServers = String.Empty
+        strServers = CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, String.Empty, "MainDB"))
 
         ' Clearing both tables leaves tblDomains empty, so the HasData check below always triggers
         ' a rebuild.
@@ -53,7 +53,7 @@ Partial Public Class DataHandler
             Else
                 ' SQL table names take this prefix; in the Mdb case it stays empty and the plain
                 ' table names are used.
-                strServers = "MAIN_DB"
+                strServers = "MainDB"
 
 
                 DatabaseHelpers.ZapSQLTable("[" & strServers & "tblDomains]", SingleSQLDbName("DomainList"), "")
@@ -66,7 +66,7 @@ Partial Public Class DataHandler
         TempStr = "Select * from [" & strServers & "tblDomains]"
         ' The list is built only when tblDomains holds no rows, so an existing list is kept unless
         ' ForceReset cleared it.
-        If Not DatabaseHelpers.HasData(TempStr, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("DomainList"), SQLDbName("DomainList")))) Then
+        If Not DatabaseHelpers.HasData(TempStr, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("DomainList"), SingleSQLDbName("DomainList")))) Then
             DomainList = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             '--------------- ARKInfo Constructor -----------------
             DomainList.ErrorLogFileName = mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
@@ -76,7 +76,7 @@ Partial Public Class DataHandler
                 DomainList.IsMDB = False
                 ' The condition 1=2 returns no rows, which gives ARKInfo an empty recordset with
                 ' the table's columns to add to. If it cannot be opened, nothing is built.
-                If Not mGlob.GetSQLRecordSet(conSQLConnct, rsSQLConnct, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblDomains] where 1=2") Then
+                If Not mGlob.GetSQLRecordSet(conSQLConnct, rsSQLConnct, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & strServers & "tblDomains] where 1=2") Then
                     Exit Sub
                 End If
                 DomainList.rsSQLConnct = rsSQLConnct
