@@ -56,6 +56,8 @@ Partial Public Class DataHandler
 								Exit Function
 							End If
 					End Select
+					ATmp.Close()
+					ATmp = Nothing
 				End If
 		End Select
 		
