@@ -61,7 +61,7 @@ Partial Public Class DataHandler
                 LnIn_FileHandler = FreeFile
                 FileOpen(LnIn_FileHandler, LStr_FileName, OpenMode.Append)
                 If _isCancelled = True Then
-                    PrintLine(LnIn_FileHandler, "   <br><br><font <font style='width:98%;background-color:#ffeee0;text-align:center'>End of report</font>")
+                    PrintLine(LnIn_FileHandler, "   <br><br><font style='width:98%;background-color:#ffeee0;text-align:center'>End of report</font>")
                 Else
                     PrintLine(LnIn_FileHandler, "   <br/><br/><Font Color='Red'>Error in collecting data for all selected items.</Font>")
                 End If
