@@ -70,6 +70,7 @@ Partial Public Class DataHandler
         rsTemp.Open("Select * from [tbl" & Replace(tbl, "]", "]]") & "]", cnTo, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockOptimistic)
         If Err.Number Then
             MsgBox(Err.Description)
+            cnTo.Close()
             Exit Function
         End If
 
@@ -104,6 +105,11 @@ Partial Public Class DataHandler
             ' and the function still returns True.
             If bError = False Then
                 rsTemp.Update()
+                If Err.Number Then
+                    NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "DataHandler", GStr_Tab & "- ExportAsMDB")
+                    rsTemp.CancelUpdate()
+                    Err.Clear()
+                End If
             Else
                 rsTemp.CancelUpdate()
             End If
@@ -163,7 +169,7 @@ Partial Public Class DataHandler
 
                 'insert values
                 For j = 1 To GFrm.grd1.Cols - 1
-                    strTempHtmlVar = Replace(Replace(GFrm.grd1.Get_TextMatrix(intLoopHTML, j), "<", "&lt;"), ">", "&gt;")
+                    strTempHtmlVar = Replace(Replace(Replace(GFrm.grd1.Get_TextMatrix(intLoopHTML, j), "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
                     ' Empty cells get a non-breaking space so the cell is still drawn.
                     If strTempHtmlVar = "" Then strTempHtmlVar = "&nbsp;"
                     PrintLine(iHTML, "       <Td style='background-color:White;'>" & strTempHtmlVar & "</Td>")
