@@ -208,6 +208,7 @@ Partial Public Class DataHandler
 
             LObj_Cat = Nothing
             LObj_Tbl = Nothing
+            LObj_Cn.Close()
             LObj_Cn = Nothing
 
         End If
