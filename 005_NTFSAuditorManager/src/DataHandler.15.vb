@@ -33,7 +33,7 @@ Partial Public Class DataHandler
             lngCount = 0
             ' Option 0 rows of the summary task are always copied, and never carry a task name.
             OpenRecordsetExWithLocation(rs1, objTable, "Select [TaskName], [Domain Name], [Option Number] from " & mysourcetable & " Where [TaskName] = " & DatabaseHelpers.Quotes("summary") & " And [Option Number] = " & lngCount, mGlob.CursorLocationEnum.adUseClient)
-            While (Not objTable.EOF)
+            While objTable.State <> 0 AndAlso Not objTable.EOF
                 s_innerSQL = s_SQLQuery & ") Values(" & DatabaseHelpers.Quotes((objTable("Domain Name").Value)) & ", " & lngCount & ", " & DatabaseHelpers.Quotes("Domains-Summary") & ")"
                 ' 128 is the ADO adExecuteNoRecords option, so no recordset is built for an
                 ' insert.
@@ -47,7 +47,7 @@ Partial Public Class DataHandler
 
             lngCount = 1
             OpenRecordsetEx(rs1, objTable, "Select [TaskName], [Domain Name], [Option Number] from " & mysourcetable & " Where [TaskName] = " & DatabaseHelpers.Quotes("summary") & " And [Option Number] = " & lngCount)
-            While (Not objTable.EOF)
+            While objTable.State <> 0 AndAlso Not objTable.EOF
                 ' The taskTable prefix goes inside the brackets, so it becomes part of the table
                 ' name itself.
                 bIsExistinTask = DatabaseHelpers.HasData("Select [TaskName] from [" & taskTable & "tblDomSummaryHostsList]  where [TaskName] = " & DatabaseHelpers.Quotes("summary") & " and [Domain Name] = " & DatabaseHelpers.Quotes(objTable("Domain Name").Value), external_conn)
@@ -75,7 +75,7 @@ Partial Public Class DataHandler
 
             'move only if task selected
             OpenRecordsetEx(rs1, objTable, "Select [TaskName], [Domain Name], [Option Number] from " & mysourcetable & " Where [TaskName] <> " & DatabaseHelpers.Quotes("summary"))
-            While (Not objTable.EOF)
+            While objTable.State <> 0 AndAlso Not objTable.EOF
                 'check if this task present in tblScheduleMain
                 If DatabaseHelpers.HasData("Select [TaskName] from [" & taskTable & "tblScheduleMain] where [TaskName] = " & DatabaseHelpers.Quotes(objTable("TaskName").Value), external_conn) Then
                     s_innerSQL = s_SQLQuery & ", [TaskName]) Values(" & DatabaseHelpers.Quotes(objTable("Domain Name").Value) & ", " & DatabaseHelpers.Quotes(objTable("Option Number").Value) & ", " & DatabaseHelpers.Quotes("Domains-Summary") & ", " & DatabaseHelpers.Quotes(objTable("TaskName").Value) & ")"

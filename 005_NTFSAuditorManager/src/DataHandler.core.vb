@@ -129,7 +129,7 @@ ErrLine:
             lngCnt = 0
             ' Option 0 rows are always copied, and never with a task name.
             rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] = " & Quotes("summary") & " And [Option Number] = " & lngCnt, conADO, 0, 1)
-            While Not rds.EOF
+            While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = strSubSQL & ") Values(" & Quotes(rds("Domain Name").Value) & ", " & lngCnt & ", " & Quotes("Domains-Summary") & ")"
                 ' 128 is the ADO adExecuteNoRecords option: the insert returns no recordset.
                 conADO.execute(strSQL, , CShort(128))
@@ -142,7 +142,7 @@ ErrLine:
             hasTask = HasData(strSQL, strFile)
             lngCnt = 1
             rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] = " & Quotes("summary") & " And [Option Number] = " & lngCnt, conADO, 0, 1)
-            While Not rds.EOF
+            While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = "Select [TaskName] from tblDomSummaryHostsList  where [TaskName] = " & Quotes("summary") & " and [Domain Name] = " & Quotes(rds("Domain Name").Value)
                 blnExists = HasData(strSQL, strFile)
                 ' Cleared so that a domain with a host list but no Standard "summary" schedule
@@ -163,7 +163,7 @@ ErrLine:
             ' Rows of other tasks are copied only if their task still exists in tblScheduleMain.
             ' Their option number is taken from the source row.
             rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] <> " & Quotes("summary"), conADO, 0, 1)
-            While Not rds.EOF
+            While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = "Select [TaskName] from tblScheduleMain where [TaskName] = " & Quotes(rds("TaskName").Value)
                 If HasData(strSQL, strFile) Then strSQL = strSubSQL & ", [TaskName]) Values(" & Quotes(rds("Domain Name").Value) & ", " & Quotes(rds("Option Number").Value) & ", " & Quotes("Domains-Summary") & ", " & Quotes(rds("TaskName").Value) & ")" : conADO.execute(strSQL, , CShort(128))
                 rds.MoveNext()
@@ -181,8 +181,8 @@ ErrLine:
     End Sub
 
     ''' <summary>
-    ''' There is no error handler here, so any ADO error goes to the caller and leaves the
-    ''' connection open.
+    ''' There is no error handler here, so any ADO error goes to the caller after the
+    ''' connection is closed.
     ''' </summary>
     Private Sub MoveHostScanSettingsToNewTable(ByRef strFile As String, ByRef strSourceTable As String, ByRef strDestinationTable As String)
         Dim rds As Object
@@ -192,6 +192,7 @@ ErrLine:
 
         strSubSQL = "Insert into " & strDestinationTable & "([Domain Name], [Host Name], [Report Name]"
         conADO = CreateObject("ADODB.Connection")
+        Try
         conADO.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strFile)
         If conADO.State Then
             rds = CreateObject("ADODB.Recordset")
@@ -220,6 +221,10 @@ ErrLine:
             End If
             conADO.Close()
         End If
+        Finally
+            If rds IsNot Nothing AndAlso rds.State <> 0 Then rds.Close()
+            If conADO.State <> 0 Then conADO.Close()
+        End Try
         rds = Nothing
         conADO = Nothing
     End Sub
