@@ -54,7 +54,7 @@ Partial Public Class DataHandler
                             rsNew.Update()
                             ' Keeps the first printer found so the default rows below can reuse
                             ' it.
-                            If DatabaseHelpers.ISEmpty(psPrinter) Then
+                            If DatabaseHelpers.ISEmpty(psPrinter) AndAlso Not IsDBNull(rsRecs("Printer").value) Then
                                 psPrinter = rsRecs("Printer").value
                             End If
                             rsRecs.MoveNext()

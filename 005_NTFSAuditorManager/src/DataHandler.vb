@@ -18,6 +18,7 @@ Partial Public Class DataHandler
         'connect to old database
         cnData = CreateObject("ADODB.Connection")
         cnData.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDB)
+        Try
 
         ' State is nonzero once the connection is open, so the If reads it as True.
         If cnData.State Then
@@ -61,7 +62,7 @@ Partial Public Class DataHandler
 
                         ' Keeps the first copied printer not reported empty, which becomes the
                         ' default printer for the audit rows added below.
-                        If DatabaseHelpers.ISEmpty(sPrinter) Then
+                        If DatabaseHelpers.ISEmpty(sPrinter) AndAlso Not IsDBNull(rsData("Printer").value) Then
                             sPrinter = rsData("Printer").value
                         End If
 
@@ -104,9 +105,17 @@ Partial Public Class DataHandler
             cnData.Close()
         End If
 
+        Finally
+            If rsData1 IsNot Nothing AndAlso rsData1.State Then
+                If rsData1.EditMode <> 0 Then rsData1.CancelUpdate()
+                rsData1.Close()
+            End If
+            If rsData IsNot Nothing AndAlso rsData.State Then rsData.Close()
+            If cnData.State Then cnData.Close()
         rsData = Nothing
         rsData1 = Nothing
         cnData = Nothing
+        End Try
 
     End Sub
 
