@@ -103,7 +103,7 @@ Partial Public Class Reports
                                 ' are skipped, so a rerun queries only unreported ones. With
                                 ' NameLess the rows were just deleted, so every listed source runs
                                 ' again.
-                                If Not DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(Arr3(srcIndex)) & "And ReportName Like " & DatabaseHelpers.Quotes(reportId & "%" & Arr4(scopeIndex) & "%"), .DbName(".")) Then
+                                If Not DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(Arr3(srcIndex)) & " And ReportName = " & DatabaseHelpers.Quotes(reportId & "-" & Arr4(scopeIndex)), .DbName(".")) Then
                                     serverCount = serverCount + 1
                                     ' ReDim Preserve to serverCount leaves one spare trailing
                                     ' slot, so the array always ends with an empty element that
@@ -146,7 +146,7 @@ Partial Public Class Reports
                         accountCount = 0
                         For srcIndex = 0 To UBound(Arr2)
                             If Trim(Arr2(srcIndex)) <> "" Then
-                                If Not DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(Arr2(srcIndex)) & "And ReportName Like " & DatabaseHelpers.Quotes(reportId & "%" & Arr4(scopeIndex) & "%"), .DbName(".")) Then
+                                If Not DatabaseHelpers.HasData("Select ReportStatus from tblStatus Where Src=" & DatabaseHelpers.Quotes(Arr2(srcIndex)) & " And ReportName = " & DatabaseHelpers.Quotes(reportId & "-" & Arr4(scopeIndex)), .DbName(".")) Then
                                     accountCount = accountCount + 1
                                     ReDim Preserve accountMembers(accountCount)
                                     accountMembers(accountCount - 1) = Arr2(srcIndex)
