@@ -50,9 +50,9 @@ Partial Public Class Reports
             ElseIf strLayout = "Report4" Then
                 strFromQuery = " From tblDomainMaster Where DomainName in (Select detail1 from tblReportConfig where " & _
                        "detail1 is not null) And servertype in (select detail from tblReportConfig where detail is not null) " & _
-                       "And " & _
+                       "And (" & _
                        " ostype in (select name from tblReportConfig where name is not null) or " & _
-                       "servername like 'Error%'"
+                       "servername like 'Error%')"
             ElseIf strLayout = "Report5" Then
                 strFromQuery = " From tblAppServers,tblDomainMaster Where " & _
                    "tblAppServers.DomainName = tblDomainMaster.DomainName  And " & _
@@ -117,7 +117,7 @@ Partial Public Class Reports
                 ' server name. Every tbluser, share and Report3xx branch repeats this pattern, so
                 ' any edit has to keep the grouping the same.
                 strFromQuery = " From tbluser where " & _
-                  "(type in (Select name from tblReportConfig where name <> null) or " & strTYPE & ") And " & _
+                  "(type in (Select name from tblReportConfig where name <> null)" & If(strTYPE = "", "", " or " & strTYPE) & ") And " & _
                   "ReportID = 'Report8' And " & _
                   "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
                   "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
@@ -152,8 +152,8 @@ Partial Public Class Reports
                     End If
 
                 Next iRep10
-                ' When no criterion matched, this is "()".
-                strType = "(" & strTypesRep10 & ")"
+                ' When no criterion matched, this is "(Null)", which matches no type.
+                strType = If(strTypesRep10 = "", "(Null)", "(" & strTypesRep10 & ")")
 
                 strFromQuery = " From tbluser where " & _
                   "(type in (Select name from tblReportConfig where name <> null) or " & _
