@@ -277,7 +277,7 @@ Partial Public Class Reports
                     GetGridHeader = strHeader
 
                 Case "Report5"          'Application Servers Report in a Domain
-                    Dim arrColumnNames(3) As String 'Create a Array of 
+                    Dim arrColumnNames(2) As String 'Create a Array of 
                     'required Columns
                     arrColumnNames(0) = "IIS Server"
                     arrColumnNames(1) = "Exchange Server"
