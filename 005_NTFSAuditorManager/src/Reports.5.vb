@@ -124,6 +124,11 @@ Partial Public Class Reports
                 Next
             End If
 
+            If DomainServerCount > 0 Then
+                ' The rows of a forced run were deleted above; Collect runs the report's own collector.
+                Collect(strReportID, WndHandle, False, Nothing, varProcessingServers)
+            End If
+
             varProcessingServers = Nothing
             varProcessingServersUserName = Nothing
             varProcessingServersPassword = Nothing
