@@ -179,6 +179,8 @@ Partial Public Class Reports
                         Exit Sub
                     End If
                     If NTFSAuditorCommon.mGlob.GetSQLRecordSet(ConnectionObject, RSPermissions, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from " & varArr(1) & " Where 1=2") = False Then
+                        NTFSAuditorCommon.mGlob.CloseRecordsetEx(RSProperties)
+                        NTFSAuditorCommon.mGlob.CloseDBConnectionEx(ConnectionObject)
                         Exit Sub
                     End If
                     ReportResources.rsShareProp = RSProperties
@@ -282,9 +284,8 @@ Partial Public Class Reports
                     End If
                 End If
 
-                ' Only the SQL backend opened these. Reports 214, 224, 215 and 225 leave them
-                ' unclosed here.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 AndAlso Not (ReportId = "Report214" Or ReportId = "Report224" Or ReportId = "Report215" Or ReportId = "Report225") Then
+                ' Only the SQL backend opened these.
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(RSProperties)
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(RSPermissions)
                     NTFSAuditorCommon.mGlob.CloseDBConnectionEx(ConnectionObject)
