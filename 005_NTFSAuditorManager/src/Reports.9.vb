@@ -33,7 +33,7 @@ Partial Public Class Reports
             strSQL = strSQL & IIf(strSQL = "", "", " or ") & "(" & sFolderNameFiledParam & " like " & DatabaseHelpers.Quotes("%" & rs("folder path").Value & "%") & ")"
             rs.MoveNext()
         Loop
-        If Not IsNothing(strSQL) Then strReturn = "(" & strSQL & ")"
+        If strSQL <> "" Then strReturn = "(" & strSQL & ")"
 Exit_Err:
         GetSelectedSharedFolders = strReturn
         If Not rs Is Nothing Then
@@ -235,6 +235,7 @@ Err_Handler:
 
 ' This block runs after success as well as after an error, because nothing exits before the label.
 ErrHandler:
+        If Err.Number <> 0 Then mGlob.WriteToLog(Err.Number, Err.Description, "Reports", "LoadFolderPermissionOptions")
         If ADConnectionManager.BackEndDatabase = 0 Then
             If Not rs Is Nothing Then
                 If rs.State Then
