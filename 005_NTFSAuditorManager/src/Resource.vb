@@ -130,7 +130,11 @@ Imports VB = Microsoft.VisualBasic
                     ' Every selected column is grouped, so identical rows from the folder and
                     ' security join collapse into one. A custom field list on this tab must stay
                     ' within these columns.
-                    WhereGroupBy = " GROUP BY [Share Name], [Folder Path], [Sub-Folders], [Owner], [User Name], [Security], [Inherited], [Apply To]"
+                    If ListOption = "Contents" Then
+                        WhereGroupBy = " GROUP BY [Sub-Folders], [Folder Path]"
+                    Else
+                        WhereGroupBy = " GROUP BY [Share Name], [Folder Path], [Sub-Folders], [Owner], [User Name], [Security], [Inherited], [Apply To]"
+                    End If
                 Case "Files"
                     ' [SNo] is grouped so that WhereOrder can sort on it. Any column added to
                     ' Fields for Files must also be added here.
@@ -188,7 +192,7 @@ Imports VB = Microsoft.VisualBasic
                         End If
                     Else
                         If ListOption = "Contents" Then
-                            WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.tblFolders Where [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.tblFolders.[Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
+                            WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFolders] Where [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFolders].[Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                         Else
                             WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFolders],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFolderSecurity] Where [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFolders].[Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host) & " And [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFolders].[Host Name] =[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFolderSecurity].[Host Name] And [Sub-Folders]= [SecFolderName] And [Folder Path]=[SecFolderPath] And [Share Name]=[SecShareName]"
                         End If
@@ -200,8 +204,8 @@ Imports VB = Microsoft.VisualBasic
                         WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFiles],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFileSecurity] Where [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFiles].[Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host) & " And [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFiles].[Host Name] =[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblFileSecurity].[Host Name] And [Folder/File Name]=[SecFolder/FileName] And [Folder/File Path]= [SecFolder/FilePath] And [Share Name]=[SecShareName]"
                     End If
                 Case "Disks"
-                    ' This branch, Replication, Data Sources and Scheduled Tasks use the same
-                    ' unprefixed table name for both back ends.
+                    ' This branch and Replication use the same unprefixed table name for both
+                    ' back ends.
                     WhereFrom = " From tblDrive Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                 Case "Printers"
                     If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
@@ -224,9 +228,17 @@ Imports VB = Microsoft.VisualBasic
                         WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblOpenFiles] Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
                     End If
                 Case "Data Sources"
-                    WhereFrom = " From tblDSN Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
+                        WhereFrom = " From tblDSN Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
+                    Else
+                        WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblDSN] Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
+                    End If
                 Case "Scheduled Tasks"
-                    WhereFrom = " From tblScheduledTasks Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
+                        WhereFrom = " From tblScheduledTasks Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
+                    Else
+                        WhereFrom = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" + mObjDataHandler.Gstr_TableTimeStamp + "tblScheduledTasks] Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
+                    End If
                 Case "Others"
                     If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         WhereFrom = " From tblOther Where [Host Name]=" & DatabaseHelpers.Quotes("\\" & mObjDataHandler.GStr_Host)
@@ -309,7 +321,7 @@ Imports VB = Microsoft.VisualBasic
                     ' "Contents" must match the Contents branch of WhereFrom, which reads
                     ' tblFolders alone.
                     If ListOption = "Contents" Then
-                        Fields = "[Folder Name], [Folder Path]"
+                        Fields = "[Sub-Folders], [Folder Path]"
                     Else
                         Fields = "[Share Name], [Folder Path], [Sub-Folders], [Owner], [User Name], [Security], [Inherited], [Apply To]"
                     End If
@@ -526,8 +538,13 @@ Imports VB = Microsoft.VisualBasic
                             Else
                                 Exit Function
                             End If
+                        Else
+                            Exit Function
                         End If
                     ElseIf AStr_Status = "Canceled" Then
+                        If .GStr_Interactive <> "Y" Then
+                            Exit Function
+                        End If
                         Const NTFSSecAdt As String = "NTFS Security Auditor"
                         Dim ResponseVariable As VB.MsgBoxResult
 
@@ -814,7 +831,14 @@ Imports VB = Microsoft.VisualBasic
             ' SubFolderLevel and HideIdenticalPermissions are also used by GetFileDetails.
             ARKObj.GetFolderDetails(.GStr_Host, .CollectionKey, ListOfShares, ListOption, ListWhat, Enumerate, SubFolderLevel, HideIdenticalPermissions, .DbName("."))
 
-            ' The recordsets opened above are not closed in this method.
+            ' The recordsets are closed before the shared connection that they use.
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
+                CloseRecordsetEx(RsLstShr)
+                CloseRecordsetEx(RsShareothers)
+                CloseRecordsetEx(rsStatus)
+                CloseRecordsetEx(rsErrorInfo)
+                CloseDBConnectionEx(RecSetConnect)
+            End If
             ARKObj = Nothing
 
             AStr_Status = DatabaseHelpers.GetReportStatusWithTableName("\\" & .GStr_Host, .CollectionKey, lStr_DBName, LStr_Interactive, .Gstr_TableTimeStamp & "tblError", .Gstr_TableTimeStamp & "tblStatus", ReportGeneratedDate)
@@ -953,6 +977,15 @@ Imports VB = Microsoft.VisualBasic
             ' Takes the same share list and depth options as the folder collector, but not
             ' ListOption or ListWhat.
             ARKObj.GetFileDetails(.GStr_Host, .CollectionKey, ListOfShares, Enumerate, SubFolderLevel, HideIdenticalPermissions, .DbName("."))
+
+            ' The recordsets are closed before the shared connection that they use.
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
+                CloseRecordsetEx(RsLstShr)
+                CloseRecordsetEx(RsShareothers)
+                CloseRecordsetEx(rsStatus)
+                CloseRecordsetEx(rsErrorInfo)
+                CloseDBConnectionEx(RecSetConnect)
+            End If
 
             ARKObj = Nothing
 
