@@ -213,7 +213,7 @@ Imports App.SystemReport
 
             ' Status is reported only for the first collected server. strDBConnct still holds the
             ' connection chosen in the status loop.
-            Call DatabaseHelpers.GetReportStatusWithTableName(varDBs(0), moDataHandler.CollectionKey, strDBConnct, (moDataHandler.GStr_Interactive = "Y"), "EnumerationtblError", "EnumerationtblStatus", strMessage)
+            Call DatabaseHelpers.GetReportStatusWithTableName("\\" & varDBs(0), moDataHandler.CollectionKey, strDBConnct, (moDataHandler.GStr_Interactive = "Y"), "EnumerationtblError", "EnumerationtblStatus", strMessage)
 
             varDBs = Nothing
         End With
@@ -333,6 +333,13 @@ Imports App.SystemReport
                     DatabaseHelpers.UpdateSharesWithDomainInfo(strServerName, moDataHandler.CollectionKey, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, moDataHandler.DbName(MstrModuleName), moDataHandler.SingleSQLDbName(MstrModuleName)), lServer.DomainName, "Enumeration")
                 Next
                 objARKInfo = Nothing
+
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
+                    Call mGlob.CloseRecordsetEx(rsADAllAccounts)
+                    Call mGlob.CloseRecordsetEx(rsStatus)
+                    Call mGlob.CloseRecordsetEx(rsErrorInfo)
+                    Call mGlob.CloseDBConnectionEx(rsTemp)
+                End If
 
                 ' The "\\" is added here because varDBs holds bare server names.
                 Call DatabaseHelpers.GetReportStatusWithTableName("\\" & varDBs(0), moDataHandler.CollectionKey, strDBConnct, (moDataHandler.GStr_Interactive = "Y"), "EnumerationtblError", "EnumerationtblStatus", strMessage)
