@@ -50,7 +50,9 @@ Partial Friend Class ReportExportForm
 			End If
 			db.Close()
 		End If
-		Tcd.Close()
+		If Tcd IsNot Nothing Then
+			Tcd.Close()
+		End If
 		db = Nothing
 		Tcd2 = Nothing
 		Tcd = Nothing
