@@ -48,8 +48,8 @@ Partial Friend Class ReportExportForm
     ''' where the target table name carries the Gstr_TableTimeStamp prefix.
     ''' </summary>
     Private Sub SaveDomainSummaryHosts(ByVal domainName As String, ByVal reportName As String)
-        ' Any runtime error jumps to the cleanup block and is not reported. Rows inserted before
-        ' the error stay in the target.
+        ' Any runtime error is written to the error log and then jumps to the cleanup block. Rows
+        ' inserted before the error stay in the target.
         On Error GoTo ErrLine
         Dim DD As Object = Nothing
         Dim targetConnection As Object = Nothing
@@ -115,6 +115,7 @@ Continue_Renamed:
         targetConnection = Nothing
         Exit Sub
 ErrLine:
+        WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "ReportExportForm", "SaveDomainSummaryHosts", "")
         ' Resume clears the error state before the cleanup runs.
         Resume Continue_Renamed
     End Sub
