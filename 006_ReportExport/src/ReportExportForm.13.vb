@@ -165,6 +165,7 @@ Partial Friend Class ReportExportForm
 		objAccountsRecordset = CreateObject("ADODB.Recordset")
 		Dim strSqlServerTablePrefix As String = String.Empty
 
+		Try
 		If ScheduleHelpers.BackEndDatabase = 0 Then
 			objInfoConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True))
 			objReportsConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
@@ -187,9 +188,12 @@ Partial Friend Class ReportExportForm
 				Loop
 				objAccountsRecordset.Close()
 			End If
-			objInfoConnection.Close()
 		End If
+		Finally
+		If objAccountsRecordset.State Then objAccountsRecordset.Close()
+		If objInfoConnection.State Then objInfoConnection.Close()
 		If objReportsConnection.State Then objReportsConnection.Close()
+		End Try
 
 		objInfoConnection = Nothing
 		objAccountsRecordset = Nothing
