@@ -219,7 +219,7 @@ Partial Friend Class ReportExportForm
 
         End If
 
-        If Not rs Is Nothing Then
+        If Not rsReports Is Nothing Then
             If BackEndDatabase = 0 Then
                 CloseRecordset(rsReports, True)
             Else
@@ -227,7 +227,7 @@ Partial Friend Class ReportExportForm
             End If
         End If
 
-        If Not rsReports Is Nothing Then
+        If Not rs Is Nothing Then
             If BackEndDatabase = 0 Then
                 CloseRecordset(rs, True)
             Else
@@ -326,6 +326,11 @@ Partial Friend Class ReportExportForm
             ' After logging, the function returns False, the default for a Boolean.
             WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Schedule", "PrepareSharedFoldersList", Nothing)
 		Finally
+			Try
+				If Not rs Is Nothing AndAlso rs.State <> 0 Then rs.Close()
+				If Not ADOConnect Is Nothing AndAlso ADOConnect.State <> 0 Then ADOConnect.Close()
+			Catch
+			End Try
 	        rs = Nothing
 	        ADOConnect = Nothing
 		End Try
