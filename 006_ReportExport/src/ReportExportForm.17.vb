@@ -58,8 +58,8 @@ Partial Friend Class ReportExportForm
                     MyColumnnames += DoubleQuotes(Col.ColumnName) + ","
                 Next
 
-                ' Only the header loses its trailing comma. Each data line below still ends
-                ' with one.
+                ' The header loses its trailing comma here. Each data line below loses its
+                ' own in the same way.
                 If MyColumnnames.EndsWith(",") Then
                     MyColumnnames = MyColumnnames.Remove(MyColumnnames.Length - 1, 1)
                 End If
@@ -85,12 +85,16 @@ Partial Friend Class ReportExportForm
                         End If
                         colList = colList + DoubleQuotes(strCellValue) + ","
                     Next
+                    If colList.EndsWith(",") Then
+                        colList = colList.Remove(colList.Length - 1, 1)
+                    End If
                     objStrmWr.WriteLine(colList)
                 Next
 
                 objStrmWr.Close()
             End Using
             FileClose(lngFileNum)
+            ExportasCSVUsingdatatable = True
 
         Catch ex As Exception
             WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), Err.Number, Err.Description, "Schedule", "ExportasCSVUsingdatatable", "")
@@ -137,6 +141,13 @@ Partial Friend Class ReportExportForm
 
         Catch ex As Exception
             WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), Err.Number, Err.Description, "Schedule", "MaintainHistoryInMDB", "")
+        Finally
+            If Not objAppRecordSet Is Nothing Then
+                Call CloseRecordset(objAppRecordSet, True)
+            End If
+            If Not objAppConnection Is Nothing Then
+                Call CloseConnection(objAppConnection)
+            End If
         End Try
     End Sub
 
@@ -209,6 +220,7 @@ Partial Friend Class ReportExportForm
                             Else
                                 hReport.Export(strExportPath, strReportName, strFormat, True, "")
                             End If
+                            ShowReportViewer = True
                         End If
 
                         ' Printing needs the exact value "Y" and happens whether or not
@@ -230,7 +242,7 @@ Partial Friend Class ReportExportForm
         Finally
             hReport = Nothing
 
-            If Not objRst = Nothing Then
+            If Not objRst Is Nothing Then
                 Call CloseRecordset(objRst, True)
             End If
 
@@ -347,6 +359,8 @@ Partial Friend Class ReportExportForm
             End If
         Catch ex As Exception
             WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), Err.Number, Err.Description, "Schedule", "DropSQLTables", "")
+            CloseRecordsetEx(objRst)
+            CloseDBConnectionEx(objConn)
         End Try
     End Function
 
@@ -376,6 +390,13 @@ Partial Friend Class ReportExportForm
             End If
         Catch ex As Exception
             WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), Err.Number, Err.Description, "Schedule", "DropSQLTables", "")
+        Finally
+            If Not objRst Is Nothing Then
+                CloseRecordsetEx(objRst)
+            End If
+            If Not objConn Is Nothing Then
+                CloseDBConnectionEx(objConn)
+            End If
         End Try
     End Function
 
