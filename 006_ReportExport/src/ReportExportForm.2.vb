@@ -128,7 +128,7 @@ Partial Friend Class ReportExportForm
                     OpenRecordsetEx_WithLocation(_connection, rsCriteria, "Select Criteria2 from [InfotblCriteria2] where TaskName =" & Quotes(_taskName) _
                         & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), CursorLocation.adUseClient)
                 End If
-                Do While Not rsCriteria.EOF
+                Do While rsCriteria IsNot Nothing AndAlso rsCriteria.State <> 0 AndAlso Not rsCriteria.EOF
                     ' Each criterion is collected on its own, with a single-entry criteria list.
                     ReDim criteriaList(0)
                     ' The first two characters are a prefix. ".." values are passed whole.
