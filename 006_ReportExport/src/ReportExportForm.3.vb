@@ -2,9 +2,9 @@ Partial Friend Class ReportExportForm
     Inherits System.Windows.Forms.Form
 
     Private Sub ExecuteScheduledReport(ByVal Str_SendMail As String, ByVal FromAddress As String, ByVal Toaddress As String, ByVal Subject As String, ByVal ccAddress As String, ByVal bccAddress As String, ByVal Attachement As String, ByVal ZipReport As String, ByVal ProfileName As String, ByVal ArgProfileType As ScheduleHelpers.ProfileType2, ByVal ArgHostOption As ScheduleHelpers.HostInputOption)
-        ' A failing statement is skipped and the next one runs, so a failed open or query does not
-        ' stop the collect, export and mail steps.
-        On Error Resume Next
+        ' A failing statement stops the run and the error is written to the log file, so a failed
+        ' open or query skips the collect, export and mail steps.
+        On Error GoTo ErrHandler
         Dim IsCriteriaRequired As Boolean
         Dim CriteriaFlag As Short
         Dim PrinterExists As Boolean = False
@@ -158,9 +158,9 @@ Partial Friend Class ReportExportForm
                         End If
                         rsProfile.MoveNext()
                     End While
-
+                    rsProfile.Close()
                 End If
-
+                RstProfileList.Close()
             End If
 
         End If
@@ -318,6 +318,9 @@ Partial Friend Class ReportExportForm
         rsTemp = Nothing
 
         DataHandler = Nothing
+        Exit Sub
+ErrHandler:
+        Call WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), 0, Err.Description, "Schedule", "ExecuteScheduledReport", _taskName)
     End Sub
 
 End Class
