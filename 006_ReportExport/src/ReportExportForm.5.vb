@@ -11,9 +11,8 @@ Partial Friend Class ReportExportForm
     ''' as the task settings ask.
     ''' </summary>
     Private Sub CollectAndExportReport(ByVal sendMail As String, ByVal mailBody As String, ByVal mailServer As String, ByVal mailFrom As String, ByVal mailTo As String, ByVal mailCc As String, ByVal mailSubject As String, ByVal mailOption As String)
-        ' A failing statement does not stop the job, so later steps run on whatever state was
-        ' reached before the failure.
-        On Error Resume Next
+        ' A failing statement ends the job before anything is exported or mailed.
+        On Error GoTo ReportFailed
 
         Dim criteriaRequired, onlyDomainReport As Boolean
         Dim criteriaIndex As Int16
@@ -349,6 +348,21 @@ Partial Friend Class ReportExportForm
             rsSchedule = Nothing
 
         End With
+
+        Exit Sub
+
+ReportFailed:
+        ' The error is shown in the status line, then open recordsets and the connection
+        ' are closed.
+        LblStatus.Text = "Report failed: " & Err.Description
+        Resume ReportCleanup
+
+ReportCleanup:
+        On Error Resume Next
+        If rsCriteria IsNot Nothing Then rsCriteria.Close()
+        If rsDomains IsNot Nothing Then rsDomains.Close()
+        If rsSchedule IsNot Nothing Then rsSchedule.Close()
+        If conn IsNot Nothing Then conn.Close()
 
     End Sub
 
