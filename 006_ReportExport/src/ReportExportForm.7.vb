@@ -54,7 +54,7 @@ Partial Friend Class ReportExportForm
                 gstrReportName = _dbRecordset("Report Name").Value
                 ' A name such as "Users and Groups-Members" gives the resource "Users and Groups"
                 ' here and "Members" below.
-                strResource = Mid(gstrReportName, 1, InStr(gstrReportName, "-") - 1)
+                strResource = Mid(gstrReportName, 1, Math.Max(InStr(gstrReportName, "-") - 1, 0))
 
                 Dim gstrResourceName As String
 
