@@ -306,7 +306,9 @@ Err_Fill:
             If lbool_RecordsetFlag Then
                 ' One report object is created and reused for every host. Only the data handler's
                 ' domain and host change per row.
+                Err.Clear()
                 Do While Not lobj_Recordset.EOF
+                    If Err.Number <> 0 Then Exit Do
                     'Initialize the Report based on Resource
                     LblStatus.Text = "Collecting..."
                     _dataHandler.GStr_Resource = lstr_ReportResource
@@ -320,6 +322,7 @@ Err_Fill:
                         _dataHandler.GStr_Domain = lstr_Domain
                         _dataHandler.GStr_Host = lstr_Host
                     End If
+                    lbool_FillFlag = False
                     If _dataHandler.GStr_Resource = "Events" Then
                         ' The Events report takes an extra empty argument.
                         lbool_FillFlag = lobj_ReportClass.Collect(lstr_Components, False, "")
@@ -372,6 +375,7 @@ Err_Fill:
                     End If
                     lstr_Components = Nothing
                     ' Without this MoveNext the loop would never reach EOF.
+                    Err.Clear()
                     lobj_Recordset.MoveNext()
                 Loop
             End If
