@@ -70,9 +70,9 @@ Partial Friend Class ReportExportForm
                     If strResource = "Domains" Then
                         ' Only set for SQL Server; Domains tables get the "STDDOMREP" prefix
                         ' before the date and time stamp.
-                        _dataHandler.Gstr_TableTimeStamp = "STDDOMREP" & VB6.Format(Today, "yyyymmdd").Trim() & Format(TimeOfDay, "hhmmss")
+                        _dataHandler.Gstr_TableTimeStamp = "STDDOMREP" & VB6.Format(Today, "yyyymmdd").Trim() & Format(TimeOfDay, "HHmmss")
                     Else
-                        _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim() & Format(TimeOfDay, "hhmmss")
+                        _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim() & Format(TimeOfDay, "HHmmss")
                     End If
                 End If
                 ' The two combined resource names are mapped to their short forms, which the

@@ -58,6 +58,9 @@ Partial Friend Class ReportExportForm
             Else
                 OpenRecordsetEx_WithLocation(_connection, recordset, "Select * from [InfotblSchedules] Where LOWER(TaskName)=" & Quotes(LCase(taskName)) & " And  [STab]=" & Quotes(tabName), CursorLocation.adUseClient)
             End If
+            If recordset Is Nothing OrElse recordset.State = 0 Then
+                Exit Sub
+            End If
             Do While (Not recordset.EOF)
                 LblStatus.Text = "Collecting..."
                 .GStr_Resource = resourceType
@@ -129,7 +132,11 @@ Partial Friend Class ReportExportForm
                     domainOption = 0
                     domainOption = GetScanOption(.GStr_Domain, .GStr_Tab, _taskName)
                     If domainOption = 1 Then
-                        Zap("tblDomainSummaryHostsList", .DbName(.GStr_Resource), "lcase([Domain Name]) = " & Quotes(LCase(.GStr_Domain)))
+                        If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
+                            Zap("tblDomainSummaryHostsList", .DbName(.GStr_Resource), "lcase([Domain Name]) = " & Quotes(LCase(.GStr_Domain)))
+                        Else
+                            ZapSQLTable("[" & .Gstr_TableTimeStamp & "" & "tblDomainSummaryHostsList]", .SingleSQLDbName(.GStr_Resource), "LOWER([Domain Name]) = " & Quotes(LCase(.GStr_Domain)))
+                        End If
                         SaveDomainSummaryHosts(.GStr_Domain, .GStr_Resource)
                     End If
                     collector.ConnectionMGRObject = Nothing
@@ -276,14 +283,14 @@ ErrPrint:
             ExportReports()
         ElseIf _scheduleMode = 1 Then
             If ScheduleHelpers.BackEndDatabase = DatabaseKind.SQL Then
-                ' The timestamp is 14 characters: date as yyyymmdd, then time as hhmmss. It is set
+                ' The timestamp is 14 characters: date as yyyymmdd, then 24-hour time as HHmmss. It is set
                 ' only for SQL Server, where it prefixes table names.
-                _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim & Format$(TimeOfDay, "hhmmss")
+                _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim & Format$(TimeOfDay, "HHmmss")
             End If
             ExportReports2()
         ElseIf _scheduleMode = 2 Then
             If ScheduleHelpers.BackEndDatabase = DatabaseKind.SQL Then
-                _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim & Format$(TimeOfDay, "hhmmss")
+                _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim & Format$(TimeOfDay, "HHmmss")
             End If
             RunReportExport()
         End If
