@@ -215,7 +215,8 @@ Partial Friend Class ReportExportForm
 
     Private Sub ExportReports2()
         ' Any statement that fails is skipped and the next one runs, so one failing report
-        ' does not stop the remaining records from being exported.
+        ' does not stop the remaining records from being exported. The failures are collected
+        ' and written to the error log once every record has been handled.
         On Error Resume Next
 
         Dim iReportOpt As Short
@@ -224,6 +225,7 @@ Partial Friend Class ReportExportForm
 
         Dim objNetCredential As ScheduleHelpers.ProfileType2
         Dim strFromAddr As String = ""
+        Dim strErrors As String = ""
         With _dataHandler
             strExportPath = _dbRecordset("Export Path").value & "\" & _taskName
             MkDir(strExportPath)
@@ -234,6 +236,10 @@ Partial Friend Class ReportExportForm
             ' "14.05.09" in the dated folder name.
             .Gstr_ExportPath = strExportPath & "\" & VB6.Format(Today, "yyyy-mm-dd") & " " & Replace(TimeOfDay, ":", ".")
             MkDir(.Gstr_ExportPath)
+            If Err.Number <> 0 Then
+                WriteToLogFile(mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), Err.Number, "Cannot create export folder " & .Gstr_ExportPath & ": " & Err.Description, "Schedule", "ExportReports2", _taskName)
+                Exit Sub
+            End If
             ScheduleHelpers.ReportExportPath = .Gstr_ExportPath
             ' The work tables are checked once, before the loop, in the store that matches the
             ' back end.
@@ -270,14 +276,24 @@ Partial Friend Class ReportExportForm
                 ElseIf iReportOpt = 1 Then  ''Host with input options
                     Me.ExecuteScheduledReport(_dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value, strFromAddr, objNetCredential, ScheduleHelpers.HostInputOption.HostInputOptionFromScanProfile)
                 End If
+                If Err.Number <> 0 Then
+                    strErrors = strErrors & Err.Description & "; "
+                    Err.Clear()
+                End If
                 ' Only .ark files are removed from the dated folder; the exported report files
                 ' stay.
                 Kill(.GStr_Path & "*.ark")
+                ' A folder without .ark files is not a failure.
+                Err.Clear()
                 ' Without this the loop never reaches EOF.
                 _dbRecordset.MoveNext()
             Loop ''end of do loop
             ' The task's work tables are dropped once, after every record has been handled.
             DropTaskSQLTables_test(_dataHandler.SingleSQLDbName("."))
+            If Err.Number <> 0 Then strErrors = strErrors & Err.Description & "; "
+            If strErrors <> "" Then
+                WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), 0, "Report export failed: " & strErrors, "Schedule", "ExportReports2", _taskName)
+            End If
         End With
     End Sub
 
