@@ -1206,7 +1206,7 @@ Error_Resume:
             Exit Function
         End If
         Dim columnName As DataColumn
-        If (Dgrid.Rows.Count = 1) Then
+        If (Dgrid.Columns.Count = 0) Then
 
         Else
             Dim intRowCount As Integer = Dgrid.Rows.Count
@@ -1319,7 +1319,8 @@ Error_Resume:
 
                     End If
                 End If
-
+                CloseRecordset(Archivelist)
+                CloseConnection(DBconnection)
             End If
         Catch ex As Exception
 
@@ -1385,6 +1386,7 @@ Error_Resume:
 
                 mailer.AddReportHeader("Report Name", strReportTitle)
                 mailer.SendMailInScheduleMode(oDataSet.Tables("ResultTable"), ToAddress, Subject, body, strExportFormat, IsZipNeed)
+                ShowStatus = True
 
                 If BackEndDatabase = DatabaseKind.MDB Then  ' Access
                     CloseOLEDBConnection(Strconn)
@@ -1399,6 +1401,12 @@ Error_Resume:
         Catch ex As Exception
             WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Main", "ShowReportViewer_Email", "")
             ShowStatus = False
+            If BackEndDatabase = DatabaseKind.MDB Then  ' Access
+                CloseOLEDBConnection(Strconn)
+            ElseIf sqlConnection IsNot Nothing Then
+                'SQL Server
+                ReportExportForm.CloseSQLConnection(sqlConnection, False)
+            End If
         Finally
             ShowReportViewer_Email = ShowStatus
             mailer = Nothing
@@ -1430,6 +1438,7 @@ Error_Resume:
 
             mailer.AddReportHeader("Report Name", strReportTitle)
             mailer.SendMailInScheduleMode(dtResultTable, ToAddress, Subject, body, strExportFormat, IsZipNeed)
+            ShowStatus = True
 
         Catch ex As Exception
             WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Main", "ShowReportViewerPermissionEmail", "")
@@ -1508,7 +1517,7 @@ Error_Resume:
         Dim ErrorMessage As String = ""
         Try
             Dim compressedFile As Boolean = False
-            If String.IsNullOrEmpty(smtpServerName) Then smtpServerName = "Default"
+            If String.IsNullOrEmpty(smtpServerName) Then smtpServerName = String.Empty
 
             EmailStatus = smtpServerName
             If Not String.IsNullOrEmpty(EmailStatus) Then
@@ -1572,6 +1581,9 @@ Error_Resume:
                     ErrorMessage &= ex.Message
                     WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Mglob", "SendEmail", "")
 
+                Finally
+                    att.Dispose()
+                    _MailMessage.Dispose()
                 End Try
             Else
                 ErrorMessage &= "SMTP Server name is not set. Go to Tools menu and click E-mail Settings to Enter SMTP Server name."
@@ -1825,6 +1837,7 @@ Error_Resume:
                 mailer.AddReportHeader("Report Name", strTemporaryString)
 
                 mailer.SendMailInScheduleMode(oDataSet.Tables("ResultTable"), ToAddress, Subject, body, strExportFormat, IsZipNeed)
+                iMsgReturn = 1
             End If
 
             If BackEndDatabase = DatabaseKind.MDB Then  ' Access
@@ -1838,6 +1851,12 @@ Error_Resume:
 
             WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Main", "ShowReportViewerEx_Email", "")
             iMsgReturn = 0
+            If BackEndDatabase = DatabaseKind.MDB Then  ' Access
+                CloseOLEDBConnection(Strconn)
+            ElseIf sqlConnection IsNot Nothing Then
+                'SQL Server
+                ReportExportForm.CloseSQLConnection(sqlConnection, False)
+            End If
         Finally
             mailer = Nothing
             ShowReportViewerEX_Email = iMsgReturn <> 0
