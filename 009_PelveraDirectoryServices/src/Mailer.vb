@@ -351,10 +351,12 @@ Public Class Mailer
 				' Attach the default logo
 				Dim ms As New IO.MemoryStream()
 				Dim objEmail As New ReportViewerManager.IKYvb
+				Dim memStreamResource As Stream = Nothing
+				Try
 				objEmail.PicPelveraLogo.Image.Save(ms, objEmail.PicPelveraLogo.Image.RawFormat)
 				Dim byteImage As Byte() = ms.ToArray()
 
-				Dim memStreamResource As Stream = New IO.MemoryStream(byteImage)
+				memStreamResource = New IO.MemoryStream(byteImage)
 
 				'' Add the alternative views to the email object
 				msg.AlternateViews.Add(altPlainText)
@@ -411,10 +413,17 @@ Public Class Mailer
 					SendMail_Success = False
 					szFailures += ex.Message
 					ReportViewerManager.I2CLB.WriteToLogFile(ClassName, "SendEmail", ex.Message, Me.ErrorLogFileName, 0)
+				Finally
+					attachments.Dispose()
+					msg.Dispose()
+					Dim clientDisposable As IDisposable = TryCast(vcSMTPClient, IDisposable)
+					If clientDisposable IsNot Nothing Then clientDisposable.Dispose()
 				End Try
-				memStreamResource.Dispose()
-				ms.Dispose()
-				objEmail.Dispose()
+				Finally
+					If memStreamResource IsNot Nothing Then memStreamResource.Dispose()
+					ms.Dispose()
+					objEmail.Dispose()
+				End Try
 			Else
 				szFailures += "SMTP Server name is not set. Go to Tools menu and click E-mail Settings to Enter SMTP Server name."
 				ReportViewerManager.I2CLB.WriteToLogFile(ClassName, "SendEmail", "SMTP Server name is not set. Go to Tools menu and click E-mail Settings to Enter SMTP Server name.", Me.ErrorLogFileName, 0)
