@@ -784,6 +784,7 @@ Public Module mGlob
             Dim direcotories As DirectoryInfo() = existingDirectory.GetDirectories()
             For Each dir As DirectoryInfo In direcotories
                 Try
+                    If String.Compare(dir.FullName, New DirectoryInfo(CommonUserDataPath).FullName.TrimEnd("\"c), StringComparison.InvariantCultureIgnoreCase) = 0 Then Continue For
                     ' CreateSubdirectory returns the existing folder if it is already there,
                     ' so re-running into a partly filled target still recurses.
                     CopyDirectoryRecursively(dir, newDirectory.CreateSubdirectory(dir.Name), moveFiles)
@@ -1153,7 +1154,7 @@ Public Module mGlob
                     End If
                 End If
                 ' The database is closed here only after a successful open. On an exception
-                ' the Catch block just drops the references without closing them.
+                ' the Catch block closes them.
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(AObjRS)
                     CloseConnection(ObjRsSRC)
@@ -1163,6 +1164,13 @@ Public Module mGlob
                 End If
             End If
         Catch ex As Exception
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
+                CloseRecordset(AObjRS)
+                CloseConnection(ObjRsSRC)
+            Else
+                CloseRecordsetEx(AObjRS)
+                CloseDBConnectionEx(ObjRsSRC)
+            End If
             If Not (ObjRsSRC Is Nothing) Then
                 ObjRsSRC = Nothing
             End If
@@ -1553,6 +1561,7 @@ ErrHandler:
         CloseConnection(objCn)
         Return True
 ErrHandler:
+        CloseConnection(objCn)
         Return False
     End Function
 
@@ -2221,6 +2230,7 @@ final:
         Exit Function
 ErrHandler:
         WriteToLog(Err.Number, Err.Description, "mGlob", "GetComputersInDomainOnlyDC")
+        GetComputersInDomainOnlyDC = False
         Resume final
     End Function
 

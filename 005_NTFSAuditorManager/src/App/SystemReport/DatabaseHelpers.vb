@@ -564,6 +564,7 @@ PROC_EXIT:
         Exit Function
 PROC_ERR:
         'Ignore
+        NTFSAuditorCommon.CloseConnection(Obj_Connection)
         Resume PROC_EXIT
     End Function
 #End Region 'Function Completed
