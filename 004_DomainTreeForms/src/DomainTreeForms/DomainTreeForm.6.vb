@@ -174,9 +174,17 @@ Partial Public Class DomainTreeForm
                         Loop
                     End If
                 End If
-                NTFSAuditorCommon.mGlob.CloseRecordset(scheduleRecords, True)
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    NTFSAuditorCommon.mGlob.CloseRecordset(scheduleRecords, True)
+                Else
+                    NTFSAuditorCommon.mGlob.CloseRecordsetEx(scheduleRecords)
+                End If
             End If
-            NTFSAuditorCommon.mGlob.CloseConnection(connection)
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
+            Else
+                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
+            End If
         End If
         LockWindowUpdate(0)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
