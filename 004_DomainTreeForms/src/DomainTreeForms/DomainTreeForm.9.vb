@@ -305,7 +305,7 @@ Partial Public Class DomainTreeForm
                         NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
                         If bOpen Then
                             Do While Not oDTAdo.EOF
-                                AddShareNode(oDTAdo("DomainName").Value, oDTAdo("ServerName").Value, oDTAdo("Share Path").Value, ReferenceNode, blnIsNew, blnIsProfile)
+                                AddShareNode(oDTAdo("DomainName").Value, oDTAdo("ServerName").Value, oDTAdo("Share Path").Value, ReferenceNode, blnIsProfile, blnIsNew)
                                 oDTAdo.MoveNext()
                             Loop
                             bClose = True
@@ -319,7 +319,7 @@ Partial Public Class DomainTreeForm
                         bOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(adoCon, oDTAdo, "Select * from [" & SourceName & "tblShares] where [ServerName] in (" & templist & ")")
                         If bOpen Then
                             Do While Not oDTAdo.EOF
-                                AddShareNode(oDTAdo("DomainName").Value, oDTAdo("ServerName").Value, oDTAdo("Share Path").Value, ReferenceNode, blnIsNew, blnIsProfile)
+                                AddShareNode(oDTAdo("DomainName").Value, oDTAdo("ServerName").Value, oDTAdo("Share Path").Value, ReferenceNode, blnIsProfile, blnIsNew)
                                 oDTAdo.MoveNext()
                             Loop
                             Call NTFSAuditorCommon.mGlob.CloseRecordsetEx(oDTAdo)
@@ -402,6 +402,7 @@ Partial Public Class DomainTreeForm
         ATTreeView.Refresh()
         DomainScanFunctions.LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32)
         NTFSAuditorCommon.mGlob.Processing = True
+        Try
 
         If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             LoadDomainServers(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
@@ -458,12 +459,14 @@ Partial Public Class DomainTreeForm
             End If
 
         End If
+        Finally
         ' The form is enabled on every path through here, whatever state the calls above left it
         ' in.
         ATTreeView.FindForm.Enabled = True
         NTFSAuditorCommon.mGlob.Processing = False
         DomainScanFunctions.LockWindowUpdate(0)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
+        End Try
 
     End Sub
 #End Region
