@@ -216,6 +216,7 @@ ErrHandler:
                     If strPrintOption = "Y" Then
                         gobj_MainObjcManager.PrintReportData(strPrinterName, ExcelFileName, strReportTitle, strExportFormat, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)
                     End If
+                    boolResult = True
                 End If
                 If BackEndDatabase = 0 Then
                     CloseOLEDBConnection(OLEDBDbConn)
@@ -507,6 +508,9 @@ ErrHandler:
         Exit Function
 
 ErrHandler:
+        If Not IsNothing(GADORec) Then
+            Call CloseConnection(GADORec)
+        End If
         Zap = False
     End Function
 
