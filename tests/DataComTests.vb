@@ -86,6 +86,22 @@ Public Class DataComTests
         Assert.Contains("CORP\alice", found)
     End Sub
 
+    <Fact>
+    Public Sub PermissionPowerSearch_ForAWellKnownAccount_FindsItsEntry()
+        Rows("PowerSearch.dat", "INSERT INTO tblAccountsList (TaskName, ReportID, ServerName, [Account Name]) VALUES ('Authenticated', 'Report255', 'FS9', 'NT AUTHORITY\Authenticated Users')")
+        Dim search As New Reports()
+        search.IsSearchReport = True
+        search.ReportName = "Authenticated"
+        search.SelectedAceTypes = New List(Of String) From {"Allow"}
+        search.BasicPermissions = New List(Of String)
+        search.CommonPermissions = New List(Of String)
+        search.AdvancedPermissions = New List(Of String)
+        Collect("Report255", {"\\FS9\Data", ""}, search)
+
+        Dim found = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-PowerSearch-Security]")
+        Assert.Contains("NT AUTHORITY\Authenticated Users", found)
+    End Sub
+
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
