@@ -119,4 +119,20 @@ Public Class DataComTests
         Assert.Contains("CORP\alice", audited)
     End Sub
 
+    ' With group membership on, a rule whose SID does not resolve follows dave's: its row has no "Member of" of its own.
+    <Fact>
+    Public Sub FolderPermissionReport_WithMembership_AnUnresolvedAccountGetsNoMembershipOfTheRuleBefore()
+        File.WriteAllText(Path.Combine(root, "net.xml"),
+            "<Network><Domain name=""CORP"" sid=""S-1-5-21-7-8-9"" controller=""DC9""><Computer name=""FS9"" role=""Member"" sid=""S-1-5-21-6-6-6"">" &
+            "<Account type=""User"" name=""dave"" sid=""S-1-5-21-6-6-6-1001"" /><Account type=""Local Group"" name=""Administrators"" sid=""S-1-5-32-544""><Member>dave</Member></Account>" &
+            "<Share name=""Data"" path=""D:\Data"" folder=""share""><Security path="""" sddl=""O:BAG:SYD:(A;OICI;FA;;;S-1-5-21-6-6-6-1001)(A;OICI;FA;;;S-1-5-21-6-6-6-4242)"" />" &
+            "</Share></Computer></Domain></Network>")
+        Query(Path.Combine(data, "ARKBR.ark"), "INSERT INTO tblFolderPermReportLevelOptions (ReportID, [Hide Identical Permissions], [Include Membership], [Include SID]) VALUES ('Report211', 'No', 'Y', 'No')")
+        handler.GStr_Resource = "Reports"
+        Collect("Report211", {"\\FS9\Data", ""})
+
+        Dim memberOf = Rows("ARKBR.ark", "SELECT [User Name] || '=' || [Member of] FROM [tblFolders-UserGroups-FolderSecurity] WHERE [SecFolderName] = 'Data'")
+        Assert.Equal({"FS9\dave=Administrators", "Unknown Account="}, memberOf.Select(Function(r) r.Trim()).ToArray())
+    End Sub
+
 End Class
