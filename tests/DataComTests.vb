@@ -135,4 +135,23 @@ Public Class DataComTests
         Assert.Equal({"FS9\dave=Administrators", "Unknown Account="}, memberOf.Select(Function(r) r.Trim()).ToArray())
     End Sub
 
+    ' An audit search for a chosen well-known account lists its audit entry.
+    <Fact>
+    Public Sub AuditPowerSearch_ForAChosenWellKnownAccount_FindsItsEntry()
+        Dim net As String = Path.Combine(root, "net.xml")
+        File.WriteAllText(net, File.ReadAllText(net).Replace("S:(", "S:(AU;OICISAFA;FA;;;WD)("))
+        Query(Path.Combine(data, "PowerSearch.dat"), "INSERT INTO tblAccountsList (TaskName, ServerName, [Account Name]) VALUES ('Audited access', 'FS9', 'Everyone')")
+        Dim search As New Reports()
+        search.IsSearchReport = True
+        search.IsAuditReport = True
+        search.ReportName = "Audited access"
+        search.AuditReportInfoSelection = New AuditInfoSelection() With {.IsAll = True, .IsSuccess = True, .IsFailure = True,
+            .Permissions = New List(Of String) From {"Full Control"},
+            .ShareWrapper = New List(Of ShareFolderWrapper) From {New ShareFolderWrapper() With {.ShareName = "\\FS9\Data", .DomainName = "CORP"}}}
+        Collect("Report256", {"\\FS9\Data", ""}, search)
+
+        Dim audited = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-AuditPowerSearch-Security]")
+        Assert.Contains("Everyone", audited)
+    End Sub
+
 End Class
