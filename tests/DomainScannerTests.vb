@@ -183,6 +183,39 @@ Public Class DomainScannerTests
         Assert.Equal({"FS01"}, CType(computers, Object()).Cast(Of String)().ToArray())
     End Sub
 
+    ' Issue 58: a computer list imported, then the IP-address type chosen with its file but not yet imported.
+    <Fact>
+    Public Sub ComputerProfile_IPAddressTypeAfterAnImportedComputerList_SavesOnlyTheIPAddressList()
+        Dim scanner As ScanProfile = NewScanner()
+        Dim name As String = "Switched " & unique
+        Dim computersFile As String = Path.Combine(folder, "computers.txt"), addressesFile As String = Path.Combine(folder, "addresses.txt")
+        System.IO.File.WriteAllLines(computersFile, {"CORP\DC01"})
+        System.IO.File.WriteAllLines(addressesFile, {"10.0.0.20"})
+        Dim import = Sub(form As Form, index As Integer)
+                         CloseMessageBox()
+                         form.GetType().GetMethod("cmdImportEntries_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {Find(Of Button)(form, "_cmdImportEntries_" & index), EventArgs.Empty})
+                     End Sub
+        OnNewComputerProfile(scanner, Sub(form)
+                                          Find(Of TextBox)(form, "txtProfileName").Text = name
+                                          Find(Of RadioButton)(form, "_optProfileType_2").Checked = True
+                                          Find(Of TextBox)(form, "txtComputerListFileName").Text = computersFile
+                                          import(form, 0)
+                                          Find(Of RadioButton)(form, "_optProfileType_3").Checked = True
+                                          Find(Of TextBox)(form, "txtIPAddressListFileName").Text = addressesFile
+                                          CloseMessageBox()
+                                          Find(Of Button)(form, "cmdOk").PerformClick()
+                                          If form.Visible Then
+                                              import(form, 1)
+                                              CloseMessageBox()
+                                              Find(Of Button)(form, "cmdOk").PerformClick()
+                                          End If
+                                          If form.Visible Then form.Close()
+                                      End Sub)
+        Dim computers As Object = Nothing, count As Object = 0
+        Assert.True(scanner.GetProfileComputerList(name, Nothing, computers, count))
+        Assert.Equal({"CORP\FS01"}, CType(computers, Object()).Cast(Of String)().ToArray())
+    End Sub
+
     <Fact>
     Public Sub ComputerProfile_WindowsVersions_InBrowserMode_ListsTheNetworksDomains()
         ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
