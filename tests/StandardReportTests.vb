@@ -360,6 +360,16 @@ Public Class StandardReportTests
         Assert.Contains("NETLOGON", report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).Select(Function(c) CStr(c.Value)))
     End Sub
 
+    ' Issue 58: a piece repeated around a "*" is looked for again after its first occurrence.
+    <Fact>
+    Public Sub Find_PatternRepeatingAPiece_MarksTheCellThatHoldsItTwice()
+        Dim report As DomainsForm = OpenDomainsReport()
+        WhenShown(Function(f) f.Name = "frmFindProgressDialog", Sub(f) Activate(f))
+        report.txtFind.Text = "*n*n*"
+        report.FindButtonItem.PerformClick()
+        Assert.Contains("Finance", report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).Select(Function(c) CStr(c.Value)))
+    End Sub
+
     <Fact>
     Public Sub Email_OpensTheMailDialogForTheReport()
         Dim report As DomainsForm = OpenDomainsReport()
