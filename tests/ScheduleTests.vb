@@ -134,6 +134,19 @@ Public Class ScheduleTests
         Assert.Equal(Path.GetDirectoryName(files(0)), CStr(Execute("Archive.src", "SELECT ExportPath FROM tblArchiveHistory WHERE [Archive Name] = @p", taskName)).Replace("\", "/"))
     End Sub
 
+    ' The CSV the archive writes for the effective-permissions reports: each row has the header's fields.
+    <Fact>
+    Public Sub ArchiveCsvOfATable_EachRowHasTheHeadersFields()
+        Dim table As New DataTable("ResultTable")
+        table.Columns.Add("Folder") : table.Columns.Add("Account")
+        table.Rows.Add("\\FS01\Finance", "CORP\Finance")
+        Using form As New ReportExport.ReportExportForm()
+            Assert.True(form.ExportasCSVUsingdatatable("Effective", exportFolder, table))
+        End Using
+        Dim lines() As String = System.IO.File.ReadAllLines(Path.Combine(exportFolder, "Effective.CSV"))
+        Assert.Equal({"""Folder"",""Account""", """\\FS01\Finance"",""CORP\Finance"""}, lines.Skip(lines.Length - 2))
+    End Sub
+
     <Fact>
     Public Sub TaskTheSchedulerDoesNotKnow_EndsWithItsLoggedError_AndExportsNothing()
         SaveTask("CSV", scheduled:=False)
