@@ -76,6 +76,30 @@ Public Class ManagerTests
     End Sub
 
     <Fact>
+    Public Sub CheckDb_SettingsStore_UpgradeOfAStoreWithoutTheCriteriaTables_AddsThem()
+        handler.CheckDb("Filter")
+        Dim file As String = Path.Combine(folder, "ARKInfo.src")
+        Query(file, "DROP TABLE tblCriteria1")
+        Query(file, "DROP TABLE tblCriteria2")
+
+        handler.CheckDb("Filter")
+
+        Assert.Contains("tblCriteria1", Tables(file))
+        Assert.Contains("tblCriteria2", Tables(file))
+    End Sub
+
+    <Fact>
+    Public Sub CheckDb_SettingsStore_UpgradeCopiesEverySchedule_AlsoOneWithoutAPrinter()
+        handler.CheckDb("Filter")
+        Dim file As String = Path.Combine(folder, "ARKInfo.src")
+        Query(file, "INSERT INTO tblScheduleMast (TaskName, [Src Name], [File Name], [Report Title], Printer) VALUES ('nightly', 'Shares', 'a', 'A', NULL), ('weekly', 'Users', 'b', 'B', 'Office')")
+
+        handler.CheckDb("Filter")
+
+        Assert.Equal({"nightly", "weekly"}, Query(file, "SELECT TaskName FROM tblScheduledReports ORDER BY TaskName"))
+    End Sub
+
+    <Fact>
     Public Sub CheckDb_InAFolderThatDoesNotExist_ReturnsFalse()
         handler.GStr_Path = Path.Combine(folder, "missing") & Path.DirectorySeparatorChar
         Assert.False(handler.CheckDb("Reports"))
