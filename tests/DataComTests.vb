@@ -86,6 +86,22 @@ Public Class DataComTests
         Assert.Contains("CORP\alice", found)
     End Sub
 
+    <Fact>
+    Public Sub PermissionPowerSearch_ForAWellKnownAccount_FindsItsEntry()
+        Rows("PowerSearch.dat", "INSERT INTO tblAccountsList (TaskName, ReportID, ServerName, [Account Name]) VALUES ('Authenticated', 'Report255', 'FS9', 'NT AUTHORITY\Authenticated Users')")
+        Dim search As New Reports()
+        search.IsSearchReport = True
+        search.ReportName = "Authenticated"
+        search.SelectedAceTypes = New List(Of String) From {"Allow"}
+        search.BasicPermissions = New List(Of String)
+        search.CommonPermissions = New List(Of String)
+        search.AdvancedPermissions = New List(Of String)
+        Collect("Report255", {"\\FS9\Data", ""}, search)
+
+        Dim found = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-PowerSearch-Security]")
+        Assert.Contains("NT AUTHORITY\Authenticated Users", found)
+    End Sub
+
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
@@ -101,6 +117,41 @@ Public Class DataComTests
 
         Dim audited = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-AuditPowerSearch-Security] WHERE [SecShareName] = 'Data'")
         Assert.Contains("CORP\alice", audited)
+    End Sub
+
+    ' With group membership on, a rule whose SID does not resolve follows dave's: its row has no "Member of" of its own.
+    <Fact>
+    Public Sub FolderPermissionReport_WithMembership_AnUnresolvedAccountGetsNoMembershipOfTheRuleBefore()
+        File.WriteAllText(Path.Combine(root, "net.xml"),
+            "<Network><Domain name=""CORP"" sid=""S-1-5-21-7-8-9"" controller=""DC9""><Computer name=""FS9"" role=""Member"" sid=""S-1-5-21-6-6-6"">" &
+            "<Account type=""User"" name=""dave"" sid=""S-1-5-21-6-6-6-1001"" /><Account type=""Local Group"" name=""Administrators"" sid=""S-1-5-32-544""><Member>dave</Member></Account>" &
+            "<Share name=""Data"" path=""D:\Data"" folder=""share""><Security path="""" sddl=""O:BAG:SYD:(A;OICI;FA;;;S-1-5-21-6-6-6-1001)(A;OICI;FA;;;S-1-5-21-6-6-6-4242)"" />" &
+            "</Share></Computer></Domain></Network>")
+        Query(Path.Combine(data, "ARKBR.ark"), "INSERT INTO tblFolderPermReportLevelOptions (ReportID, [Hide Identical Permissions], [Include Membership], [Include SID]) VALUES ('Report211', 'No', 'Y', 'No')")
+        handler.GStr_Resource = "Reports"
+        Collect("Report211", {"\\FS9\Data", ""})
+
+        Dim memberOf = Rows("ARKBR.ark", "SELECT [User Name] || '=' || [Member of] FROM [tblFolders-UserGroups-FolderSecurity] WHERE [SecFolderName] = 'Data'")
+        Assert.Equal({"FS9\dave=Administrators", "Unknown Account="}, memberOf.Select(Function(r) r.Trim()).ToArray())
+    End Sub
+
+    ' An audit search for a chosen well-known account lists its audit entry.
+    <Fact>
+    Public Sub AuditPowerSearch_ForAChosenWellKnownAccount_FindsItsEntry()
+        Dim net As String = Path.Combine(root, "net.xml")
+        File.WriteAllText(net, File.ReadAllText(net).Replace("S:(", "S:(AU;OICISAFA;FA;;;WD)("))
+        Query(Path.Combine(data, "PowerSearch.dat"), "INSERT INTO tblAccountsList (TaskName, ServerName, [Account Name]) VALUES ('Audited access', 'FS9', 'Everyone')")
+        Dim search As New Reports()
+        search.IsSearchReport = True
+        search.IsAuditReport = True
+        search.ReportName = "Audited access"
+        search.AuditReportInfoSelection = New AuditInfoSelection() With {.IsAll = True, .IsSuccess = True, .IsFailure = True,
+            .Permissions = New List(Of String) From {"Full Control"},
+            .ShareWrapper = New List(Of ShareFolderWrapper) From {New ShareFolderWrapper() With {.ShareName = "\\FS9\Data", .DomainName = "CORP"}}}
+        Collect("Report256", {"\\FS9\Data", ""}, search)
+
+        Dim audited = Rows("PowerSearch.dat", "SELECT [User/Group Name] FROM [tblFolders-AuditPowerSearch-Security]")
+        Assert.Contains("Everyone", audited)
     End Sub
 
 End Class

@@ -54,7 +54,7 @@ Partial Friend Class ReportExportForm
                 gstrReportName = _dbRecordset("Report Name").Value
                 ' A name such as "Users and Groups-Members" gives the resource "Users and Groups"
                 ' here and "Members" below.
-                strResource = Mid(gstrReportName, 1, InStr(gstrReportName, "-") - 1)
+                strResource = Mid(gstrReportName, 1, Math.Max(InStr(gstrReportName, "-") - 1, 0))
 
                 Dim gstrResourceName As String
 
@@ -70,9 +70,9 @@ Partial Friend Class ReportExportForm
                     If strResource = "Domains" Then
                         ' Only set for SQL Server; Domains tables get the "STDDOMREP" prefix
                         ' before the date and time stamp.
-                        _dataHandler.Gstr_TableTimeStamp = "STDDOMREP" & VB6.Format(Today, "yyyymmdd").Trim() & Format(TimeOfDay, "hhmmss")
+                        _dataHandler.Gstr_TableTimeStamp = "STDDOMREP" & VB6.Format(Today, "yyyymmdd").Trim() & Format(TimeOfDay, "HHmmss")
                     Else
-                        _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim() & Format(TimeOfDay, "hhmmss")
+                        _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim() & Format(TimeOfDay, "HHmmss")
                     End If
                 End If
                 ' The two combined resource names are mapped to their short forms, which the

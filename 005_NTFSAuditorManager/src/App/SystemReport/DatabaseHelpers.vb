@@ -564,6 +564,7 @@ PROC_EXIT:
         Exit Function
 PROC_ERR:
         'Ignore
+        NTFSAuditorCommon.CloseConnection(Obj_Connection)
         Resume PROC_EXIT
     End Function
 #End Region 'Function Completed
@@ -927,6 +928,7 @@ ErrorTrap:
             NTFSAuditorCommon.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "CheckSQLExistence")
             NTFSAuditorCommon.CloseSQLConnection(Scon, False)
         Finally
+            NTFSAuditorCommon.CloseSQLConnection(Scon, False)
             Scon = Nothing
             sCmd = Nothing
         End Try
