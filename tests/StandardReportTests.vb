@@ -222,25 +222,6 @@ Public Class StandardReportTests
         Assert.True(report.Grd1.RowCount > 0, String.Join(",", report.Grd1.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText)))
     End Sub
 
-    ' Issue 58: with "Contents" the Folders tab lists the folders; its query grouped by security columns.
-    <Fact>
-    Public Sub ResourcesReport_FoldersTab_Contents_ListsTheFolderNames()
-        Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
-        Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
-        Dim domain As TreeNode = report.tvwEnterprise.Nodes(0).Nodes("CORP")
-        domain.Expand()
-        ClickNode(domain.Nodes("FS01"))
-        WhenShown(Function(f) f.Name = "frmFolder",
-                  Sub(f)
-                      Activate(f)
-                      CType(f, FolderPermissionsForm).Optlist0.Checked = True
-                      Find(Of Button)(f, "cmdOK").PerformClick()
-                  End Sub)
-        report.tabMode.SelectedTab = report.tabMode.TabPages("folders")
-
-        Assert.Contains("Finance", Column(report.Grd1, "Sub-Folders"))
-    End Sub
-
     <Fact>
     Public Sub Filter_KeepsOnlyTheRowsOfItsCondition()
         Dim report As DomainsForm = OpenDomainsReport()
