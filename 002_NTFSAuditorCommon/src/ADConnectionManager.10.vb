@@ -305,13 +305,7 @@ Error_Handler:
             Exit Sub
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetADDomainListUsingContextFromForest")
-            If BackEndDatabase = 0 Then
-                CloseRecordset(oRs, True)
-                CloseConnection(oConn)
-            Else
-                CloseRecordsetEx(oRs)
-                CloseDBConnectionEx(oConn)
-            End If
+            CloseRecordsetAndConnection(oRs, oConn)
         Finally
             If Not oConn Is Nothing Then
                 oConn = Nothing

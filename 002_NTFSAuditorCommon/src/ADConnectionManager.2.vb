@@ -471,13 +471,7 @@ L1:
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "SaveADComputerListToDB")
-            If BackEndDatabase = 0 Then
-                mGlob.CloseRecordset(ARs, True)
-                mGlob.CloseConnection(AConnection)
-            Else
-                mGlob.CloseRecordsetEx(ARs)
-                mGlob.CloseDBConnectionEx(AConnection)
-            End If
+            mGlob.CloseRecordsetAndConnection(ARs, AConnection)
         Finally
 
             If Not (AConnection Is Nothing) Then

@@ -85,20 +85,7 @@ Partial Public Class ADConnectionManager
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "SaveADComputersInDomainToDB")
-            If blnOpenRecordSet Then
-                If BackEndDatabase = 0 Then
-                    mGlob.CloseRecordset(rcMain, True)
-                Else
-                    mGlob.CloseRecordsetEx(rcMain)
-                End If
-            End If
-            If blnNoDataBase Then
-                If BackEndDatabase = 0 Then
-                    mGlob.CloseConnection(cnMain)
-                Else
-                    mGlob.CloseDBConnectionEx(cnMain)
-                End If
-            End If
+            mGlob.CloseRecordsetAndConnection(rcMain, cnMain)
         Finally
             ' The Finally only drops the references. After an exception, the recordset and
             ' connection are closed by the Catch, not here.
@@ -206,20 +193,7 @@ Partial Public Class ADConnectionManager
             dctServerItems = dcComputerItems
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "EnumerateADComputersForDomain")
-            If blnOpenRecordSet Then
-                If BackEndDatabase = 0 Then
-                    mGlob.CloseRecordset(rcMain, True)
-                Else
-                    mGlob.CloseRecordsetEx(rcMain)
-                End If
-            End If
-            If blnNoDataBase Then
-                If BackEndDatabase = 0 Then
-                    mGlob.CloseConnection(cnMain)
-                Else
-                    mGlob.CloseDBConnectionEx(cnMain)
-                End If
-            End If
+            mGlob.CloseRecordsetAndConnection(rcMain, cnMain)
         End Try
     End Sub
     ''' <summary>
@@ -422,20 +396,7 @@ Partial Public Class ADConnectionManager
             dctServerItems = dcComputerItems
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "StoredADComputersForDomain")
-            If blnOpenRecordSet Then
-                If BackEndDatabase = 0 Then
-                    mGlob.CloseRecordset(rcMain, True)
-                Else
-                    mGlob.CloseRecordsetEx(rcMain)
-                End If
-            End If
-            If blnNoDataBase Then
-                If BackEndDatabase = 0 Then
-                    mGlob.CloseConnection(cnMain)
-                Else
-                    mGlob.CloseDBConnectionEx(cnMain)
-                End If
-            End If
+            mGlob.CloseRecordsetAndConnection(rcMain, cnMain)
         Finally
             If Not (cnMain Is Nothing) Then cnMain = Nothing
             If Not (rcMain Is Nothing) Then rcMain = Nothing

@@ -322,13 +322,7 @@ ErrHandler:
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err().Description, MODULE_NAME, "LoadADDomainList")
-            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
-                NTFSAuditorCommon.mGlob.CloseConnection(connection)
-            Else
-                NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
-                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
-            End If
+            NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Recordset, connection)
         Finally
             If connection IsNot Nothing Then connection = Nothing
             If Recordset IsNot Nothing Then Recordset = Nothing
@@ -416,13 +410,7 @@ ErrHandler:
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err().Description, MODULE_NAME, "LoadADDomainList")
-            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
-                NTFSAuditorCommon.mGlob.CloseConnection(connection)
-            Else
-                NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
-                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
-            End If
+            NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Recordset, connection)
         Finally
             If connection IsNot Nothing Then connection = Nothing
             If Recordset IsNot Nothing Then Recordset = Nothing
@@ -533,13 +521,7 @@ ErrHandler:
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err().Description, MODULE_NAME, "GetADDomainListUsingContext")
-            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                NTFSAuditorCommon.mGlob.CloseRecordset(Recordset, True)
-                NTFSAuditorCommon.mGlob.CloseConnection(connection)
-            Else
-                NTFSAuditorCommon.mGlob.CloseRecordsetEx(Recordset)
-                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
-            End If
+            NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Recordset, connection)
         Finally
             If connection IsNot Nothing Then connection = Nothing
             If Recordset IsNot Nothing Then Recordset = Nothing

@@ -1164,13 +1164,7 @@ Public Module mGlob
                 End If
             End If
         Catch ex As Exception
-            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                CloseRecordset(AObjRS)
-                CloseConnection(ObjRsSRC)
-            Else
-                CloseRecordsetEx(AObjRS)
-                CloseDBConnectionEx(ObjRsSRC)
-            End If
+            CloseRecordsetAndConnection(AObjRS, ObjRsSRC)
             If Not (ObjRsSRC Is Nothing) Then
                 ObjRsSRC = Nothing
             End If
@@ -1644,6 +1638,19 @@ ErrHandler:
 ErrHandler:
         WriteToLog(Err.Number, Err.Description, "mGlob", "CloseRecordset")
         Resume Next
+    End Sub
+
+    ''' <summary>
+    ''' Closes a recordset and then its connection with the close helpers of the back end in use.
+    ''' </summary>
+    Public Sub CloseRecordsetAndConnection(ByRef aObjRs As Object, ByRef aObjCn As Object)
+        If ADConnectionManager.BackEndDatabase = DatabaseOption.MDB Then
+            CloseRecordset(aObjRs, True)
+            CloseConnection(aObjCn)
+        Else
+            CloseRecordsetEx(aObjRs)
+            CloseDBConnectionEx(aObjCn)
+        End If
     End Sub
 
     ''' <summary>

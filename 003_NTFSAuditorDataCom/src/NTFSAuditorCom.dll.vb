@@ -112,13 +112,7 @@ Partial Public Class BuiltinReports
             ' not stored.
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "StoreSearchBasicPermission")
             Try
-                If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
-                    CloseRecordset(rsReportData, True)
-                    CloseConnection(cnReportData)
-                Else
-                    CloseRecordsetEx(rsReportData)
-                    CloseDBConnectionEx(cnReportData)
-                End If
+                CloseRecordsetAndConnection(rsReportData, cnReportData)
             Catch
             End Try
         End Try

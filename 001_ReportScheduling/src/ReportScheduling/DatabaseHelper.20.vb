@@ -263,13 +263,7 @@ ErrHandler:
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "SaveAccountsListForScanProfilePowerExport")
         Finally
-            If ADConnectionManager.BackEndDatabase = 0 Then
-                Call CloseRecordset(rsTemp, True)
-                Call CloseConnection(cnDB)
-            Else
-                Call CloseRecordsetEx(rsTemp)
-                Call CloseDBConnectionEx(cnDB)
-            End If
+            CloseRecordsetAndConnection(rsTemp, cnDB)
         End Try
 
     End Sub

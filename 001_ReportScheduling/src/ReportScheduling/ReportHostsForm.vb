@@ -614,13 +614,7 @@ ErrHandler:
         Resume CloseObjects
 CloseObjects:
         On Error Resume Next
-        If ADConnectionManager.BackEndDatabase = 0 Then
-            NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
-            NTFSAuditorCommon.mGlob.CloseConnection(To2)
-        Else
-            DatabaseHelper.CloseRecordsetEx(Rst)
-            DatabaseHelper.CloseDBConnectionEx(To2)
-        End If
+        NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Rst, To2)
         Call DatabaseHelper.LockWindowUpdate(0)
 #End If
 
@@ -717,13 +711,7 @@ ErrHandler:
         Resume CloseObjects
 CloseObjects:
         On Error Resume Next
-        If ADConnectionManager.BackEndDatabase = 0 Then
-            NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
-            NTFSAuditorCommon.mGlob.CloseConnection(To2)
-        Else
-            DatabaseHelper.CloseRecordsetEx(Rst)
-            DatabaseHelper.CloseDBConnectionEx(To2)
-        End If
+        NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Rst, To2)
         Call DatabaseHelper.LockWindowUpdate(0)
 
     End Sub

@@ -111,23 +111,10 @@ Partial Public Class DomainTreeForm
                     Else
                         mGlob.CloseRecordsetEx(recordset)
                     End If
-                    isRecordsetOpen = False
                 End If
             Next reportIndex
             Finally
-            If isRecordsetOpen Then
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    mGlob.CloseRecordset(recordset, True)
-                Else
-                    mGlob.CloseRecordsetEx(recordset)
-                End If
-            End If
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-
-                mGlob.CloseConnection(connection)
-            Else
-                mGlob.CloseDBConnectionEx(connection)
-            End If
+            mGlob.CloseRecordsetAndConnection(recordset, connection)
             End Try
 
         End If
@@ -205,23 +192,11 @@ Partial Public Class DomainTreeForm
                     Else
                         mGlob.CloseRecordsetEx(recordset)
                     End If
-                    isRecordsetOpen = False
                 End If
             Next reportIndex
 
             Finally
-            If isRecordsetOpen Then
-                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    mGlob.CloseRecordset(recordset, True)
-                Else
-                    mGlob.CloseRecordsetEx(recordset)
-                End If
-            End If
-            If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                mGlob.CloseConnection(connection)
-            Else
-                mGlob.CloseDBConnectionEx(connection)
-            End If
+            mGlob.CloseRecordsetAndConnection(recordset, connection)
             End Try
 
         End If

@@ -1666,13 +1666,7 @@ AddRootTreeNodeErrorHandler:
             Exit Sub
 
         Catch ex As Exception
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                mGlob.CloseRecordset(oRst)
-                mGlob.CloseConnection(cn)
-            Else
-                NTFSAuditorCommon.mGlob.CloseRecordsetEx(oRst)
-                NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
-            End If
+            mGlob.CloseRecordsetAndConnection(oRst, cn)
             If Not cn Is Nothing Then
                 cn = Nothing
             End If
