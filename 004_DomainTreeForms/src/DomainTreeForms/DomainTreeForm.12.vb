@@ -90,8 +90,6 @@ Partial Public Class DomainTreeForm
             If ADConnectionManager.BackEndDatabase = 1 Then
                 Call CloseRecordsetEx(rs1new)
                 Call CloseDBConnectionEx(objConynew)
-                rs1new = Nothing
-                objConynew = Nothing
             End If
 
 
@@ -331,8 +329,8 @@ ExitHere:
             Call CloseRecordsetEx(rsSQLConnctNew)
             Call CloseDBConnectionEx(conSQLConnctNew)
 
-            If Not rs1new Is Nothing Then Call CloseRecordsetEx(rs1new)
-            If Not objConynew Is Nothing Then Call CloseDBConnectionEx(objConynew)
+            Call CloseRecordsetEx(rs1new)
+            Call CloseDBConnectionEx(objConynew)
 
         End If
 

@@ -63,8 +63,6 @@ Partial Public Class DomainTreeForm
             If (ADConnectionManager.BackEndDatabase = 1) Then
                 mGlob.CloseRecordsetEx(rsSQLConnct)
                 mGlob.CloseDBConnectionEx(cnSQLConnct)
-                rsSQLConnct = Nothing
-                cnSQLConnct = Nothing
             End If
             ARKInfo = Nothing
         End If
@@ -197,8 +195,8 @@ Partial Public Class DomainTreeForm
 ' This is reached on success and, through Resume, after an error. Each close call must match how
 ' the objects were opened for that backend.
 out:
-        If Not rsSQLConnct Is Nothing Then mGlob.CloseRecordsetEx(rsSQLConnct)
-        If Not cnSQLConnct Is Nothing Then mGlob.CloseDBConnectionEx(cnSQLConnct)
+        mGlob.CloseRecordsetEx(rsSQLConnct)
+        mGlob.CloseDBConnectionEx(cnSQLConnct)
         If (ADConnectionManager.BackEndDatabase = 0) Then
             mGlob.CloseRecordset(oADODBRecordset, True)
             mGlob.CloseConnection(oADODBConnection)

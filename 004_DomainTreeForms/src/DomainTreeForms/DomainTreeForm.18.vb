@@ -83,8 +83,6 @@ Partial Public Class DomainTreeForm
       If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase <> NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
         Call CloseRecordsetEx(rsSQL)
         Call CloseDBConnectionEx(cnSQL)
-        rsSQL = Nothing
-        cnSQL = Nothing
       End If
       PreLookup = Nothing
     End If
@@ -169,8 +167,8 @@ PopulateDomainTree_Cleanup:
 PopulateDomainTreeErr:
     ' Logged under these names, not this method's.
     WriteToLog(Err.Number, Err.Description, "mGlob", "GetDomainsEXWithSeperator")
-    If Not rsSQL Is Nothing Then Call CloseRecordsetEx(rsSQL)
-    If Not cnSQL Is Nothing Then Call CloseDBConnectionEx(cnSQL)
+    Call CloseRecordsetEx(rsSQL)
+    Call CloseDBConnectionEx(cnSQL)
     Resume PopulateDomainTree_Cleanup
   End Function
 
