@@ -1388,26 +1388,19 @@ Error_Resume:
                 mailer.SendMailInScheduleMode(oDataSet.Tables("ResultTable"), ToAddress, Subject, body, strExportFormat, IsZipNeed)
                 ShowStatus = True
 
-                If BackEndDatabase = DatabaseKind.MDB Then  ' Access
-                    CloseOLEDBConnection(Strconn)
-                Else
-                    'SQL Server
-                    ReportExportForm.CloseSQLConnection(sqlConnection, False)
-                End If
-
             End If
 
 
         Catch ex As Exception
             WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Main", "ShowReportViewer_Email", "")
             ShowStatus = False
+        Finally
             If BackEndDatabase = DatabaseKind.MDB Then  ' Access
                 CloseOLEDBConnection(Strconn)
-            ElseIf sqlConnection IsNot Nothing Then
+            Else
                 'SQL Server
                 ReportExportForm.CloseSQLConnection(sqlConnection, False)
             End If
-        Finally
             ShowReportViewer_Email = ShowStatus
             mailer = Nothing
         End Try
@@ -1840,24 +1833,17 @@ Error_Resume:
                 iMsgReturn = 1
             End If
 
+        Catch ex As Exception
+
+            WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Main", "ShowReportViewerEx_Email", "")
+            iMsgReturn = 0
+        Finally
             If BackEndDatabase = DatabaseKind.MDB Then  ' Access
                 CloseOLEDBConnection(Strconn)
             Else
                 'SQL Server
                 ReportExportForm.CloseSQLConnection(sqlConnection, False)
             End If
-
-        Catch ex As Exception
-
-            WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Main", "ShowReportViewerEx_Email", "")
-            iMsgReturn = 0
-            If BackEndDatabase = DatabaseKind.MDB Then  ' Access
-                CloseOLEDBConnection(Strconn)
-            ElseIf sqlConnection IsNot Nothing Then
-                'SQL Server
-                ReportExportForm.CloseSQLConnection(sqlConnection, False)
-            End If
-        Finally
             mailer = Nothing
             ShowReportViewerEX_Email = iMsgReturn <> 0
 
