@@ -99,15 +99,15 @@ Public Class ConfigArchiveTests
         Return tree.Nodes(0).Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = unique)
     End Function
 
-
-    ''' <summary>Archive Manager > Compare, "By Date": reference archive, compared archive, show results, Finish.</summary>
-    <Fact>
-    Public Sub ComparisonOfTwoArchives_ShowsTheOneChangedRow()
-        MakeArchive("2026-12-15 00.11.00", "Read")
-        MakeArchive("2026-12-15 00.21.04", "Change")
+    ''' <summary>Archive Manager > Compare, "By Date": the first archive as reference against the compared archives at the given places of
+    ''' the compared list, then Finish: with an export folder, "Export compared results" to it, else the results are shown.
+    ''' Returns the export folder the wizard offered.</summary>
+    Private Function CompareByDate(ByVal exportFolder As String, ByVal ParamArray compared As Integer()) As String
+        Dim offered As String = ""
         Dim wizard As New frmArchiveComparisonwizard
         WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
                   Sub(w)
+                      offered = wizard.FilterTextBox.Text
                       wizard.CancelButton.PerformClick() ' "Next >>"
                       ' The archive clicked in the reference tree (its NodeMouseClick handler's call).
                       wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
@@ -116,12 +116,27 @@ Public Class ConfigArchiveTests
                       wizard.CancelButton.PerformClick()
                       wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
                       wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
-                      wizard.ExcludedListView.Items(1).Checked = True
+                      For Each item As Integer In compared
+                          wizard.ExcludedListView.Items(item).Checked = True
+                      Next
                       wizard.CancelButton.PerformClick()
+                      If exportFolder IsNot Nothing Then
+                          wizard.ByContentRadio.Checked = True
+                          wizard.FilterTextBox.Text = exportFolder
+                      End If
                       wizard.CancelButton.PerformClick()
                       wizard.NextButton.PerformClick() ' "Finish"
                   End Sub)
         wizard.ShowDialog()
+        Return offered
+    End Function
+
+    ''' <summary>Archive Manager > Compare, "By Date": reference archive, compared archive, show results, Finish.</summary>
+    <Fact>
+    Public Sub ComparisonOfTwoArchives_ShowsTheOneChangedRow()
+        MakeArchive("2026-12-15 00.11.00", "Read")
+        MakeArchive("2026-12-15 00.21.04", "Change")
+        CompareByDate(Nothing, 1)
 
         ' The result window is an MDI child of the program's main window.
         Dim forms As Object = GetType(ReportScheduling.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
@@ -140,22 +155,7 @@ Public Class ConfigArchiveTests
             Dim csv As String = Path.Combine(archive, "CORP-Domains-Shares.csv")
             System.IO.File.WriteAllText(csv, System.IO.File.ReadAllText(csv).Replace("Everyone may read", "Everyone may """"read"""""))
         Next
-        Dim wizard As New frmArchiveComparisonwizard
-        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
-                  Sub(w)
-                      wizard.CancelButton.PerformClick()
-                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
-                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
-                      wizard.FilesListView.Items(0).Checked = True
-                      wizard.CancelButton.PerformClick()
-                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
-                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
-                      wizard.ExcludedListView.Items(1).Checked = True
-                      wizard.CancelButton.PerformClick()
-                      wizard.CancelButton.PerformClick()
-                      wizard.NextButton.PerformClick()
-                  End Sub)
-        wizard.ShowDialog()
+        CompareByDate(Nothing, 1)
         Dim forms As Object = GetType(ReportScheduling.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
         Dim result As frmComparison = CType(forms.MainForm, Form).MdiChildren.OfType(Of frmComparison)().Single()
         Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may ""read"""},
@@ -208,26 +208,8 @@ Public Class ConfigArchiveTests
     Public Sub ComparisonExported_WritesTheAddedAndDeletedRows()
         MakeArchive("2026-12-15 00.11.00", "Read")
         MakeArchive("2026-12-15 00.21.04", "Change")
-        Dim exportFolder As String = Path.Combine(folder, "Comparisons"), offered As String = ""
-        Dim wizard As New frmArchiveComparisonwizard
-        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
-                  Sub(w)
-                      offered = wizard.FilterTextBox.Text
-                      wizard.CancelButton.PerformClick()
-                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
-                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
-                      wizard.FilesListView.Items(0).Checked = True
-                      wizard.CancelButton.PerformClick()
-                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
-                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
-                      wizard.ExcludedListView.Items(1).Checked = True
-                      wizard.CancelButton.PerformClick()
-                      wizard.ByContentRadio.Checked = True
-                      wizard.FilterTextBox.Text = exportFolder
-                      wizard.CancelButton.PerformClick()
-                      wizard.NextButton.PerformClick() ' "Finish"
-                  End Sub)
-        wizard.ShowDialog()
+        Dim exportFolder As String = Path.Combine(folder, "Comparisons")
+        Dim offered As String = CompareByDate(exportFolder, 1)
 
         Assert.Equal(mGlob.CurrentPath("Export", True), offered)
         Dim html As String = System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(exportFolder, "CORP-Domains-Shares.Html", SearchOption.AllDirectories)))
@@ -243,25 +225,7 @@ Public Class ConfigArchiveTests
         MakeArchive("2026-12-15 00.21.04", "Change")
         MakeArchive("2026-12-15 00.31.00", "Full Control")
         Dim exportFolder As String = Path.Combine(folder, "Comparisons")
-        Dim wizard As New frmArchiveComparisonwizard
-        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
-                  Sub(w)
-                      wizard.CancelButton.PerformClick()
-                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
-                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
-                      wizard.FilesListView.Items(0).Checked = True
-                      wizard.CancelButton.PerformClick()
-                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
-                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
-                      wizard.ExcludedListView.Items(1).Checked = True
-                      wizard.ExcludedListView.Items(2).Checked = True
-                      wizard.CancelButton.PerformClick()
-                      wizard.ByContentRadio.Checked = True
-                      wizard.FilterTextBox.Text = exportFolder
-                      wizard.CancelButton.PerformClick()
-                      wizard.NextButton.PerformClick() ' "Finish"
-                  End Sub)
-        wizard.ShowDialog()
+        CompareByDate(exportFolder, 1, 2)
 
         Dim files As String() = Directory.GetFiles(exportFolder, "CORP-Domains-Shares*.Html", SearchOption.AllDirectories)
         Assert.Contains("<td>Change</td>", System.IO.File.ReadAllText(files.Single(Function(f) f.Contains("00.21.04"))))

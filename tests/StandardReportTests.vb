@@ -336,15 +336,19 @@ Public Class StandardReportTests
         Assert.Equal("Filtered : No", report.lblFiltered.Text)
     End Sub
 
+    ' Find with the pattern on a new Domains report: the values of the cells it marks.
+    Private Function FindMarked(ByVal pattern As String) As List(Of String)
+        Dim report As DomainsForm = OpenDomainsReport()
+        WhenShown(Function(f) f.Name = "frmFindProgressDialog", Sub(f) Activate(f))
+        report.txtFind.Text = pattern
+        report.FindButtonItem.PerformClick()
+        Return report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).Select(Function(c) CStr(c.Value)).ToList()
+    End Function
+
     <Fact>
     Public Sub Find_MarksTheMatchingCellsAndCountsThem()
-        Dim report As DomainsForm = OpenDomainsReport()
         messages.Clear()
-        WhenShown(Function(f) f.Name = "frmFindProgressDialog", Sub(f) Activate(f))
-        report.txtFind.Text = "finance"
-        report.FindButtonItem.PerformClick()
-
-        Dim marked = report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).Select(Function(c) CStr(c.Value)).ToList()
+        Dim marked = FindMarked("finance")
         Assert.Contains("Finance", marked)
         Assert.Contains("Finance department", marked)
         Assert.Contains(marked.Count & " occurrence(s) of ""finance"" found. Scroll down to view other occurrence(s), if any.", messages)
@@ -353,21 +357,13 @@ Public Class StandardReportTests
     ' Issue 56: a pattern that begins and ends with the same piece finds the cells that begin and end with it.
     <Fact>
     Public Sub Find_PatternWithTheSameFirstAndLastPiece_MarksTheCell()
-        Dim report As DomainsForm = OpenDomainsReport()
-        WhenShown(Function(f) f.Name = "frmFindProgressDialog", Sub(f) Activate(f))
-        report.txtFind.Text = "n*n"
-        report.FindButtonItem.PerformClick()
-        Assert.Contains("NETLOGON", report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).Select(Function(c) CStr(c.Value)))
+        Assert.Contains("NETLOGON", FindMarked("n*n"))
     End Sub
 
     ' Issue 58: a piece repeated around a "*" is looked for again after its first occurrence.
     <Fact>
     Public Sub Find_PatternRepeatingAPiece_MarksTheCellThatHoldsItTwice()
-        Dim report As DomainsForm = OpenDomainsReport()
-        WhenShown(Function(f) f.Name = "frmFindProgressDialog", Sub(f) Activate(f))
-        report.txtFind.Text = "*n*n*"
-        report.FindButtonItem.PerformClick()
-        Assert.Contains("Finance", report.Grd1.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Where(Function(c) c.Style.BackColor = Drawing.Color.Yellow).Select(Function(c) CStr(c.Value)))
+        Assert.Contains("Finance", FindMarked("*n*n*"))
     End Sub
 
     <Fact>
