@@ -146,7 +146,7 @@ Public Class BuiltinReportTests
         report.Close()
     End Sub
 
-    ' Issue 49: Report213 goes to the folder collector with each folder's sub-folder options and the report's "Do not
+    ' Report213 goes to the folder collector with each folder's sub-folder options and the report's "Do not
     ' display folders ..." box. Unticked: Finance and all its sub-folders; ticked: Reports\2026 (nothing of its own) left out.
     <Fact>
     Public Sub BuiltinAllFolderPermissions_SubfoldersListedOrHiddenByTheSamePermissionsBox()
@@ -304,7 +304,7 @@ Public Class BuiltinReportTests
     ' i23: a network file of its own, \\FS9\Data on a real folder: Finance may modify and bob reads the root; Sub gives
     ' alice Full Control and denies bob; Sub\own.txt has its own entry for bob; Deep and the other files inherit.
     ' FS9's local Administrators (BUILTIN\Administrators, Full Control everywhere) holds carol, a domain user in no other
-    ' group, and dave, a user of FS9 (issue 35), who may modify Sub\own.txt (issue 42). Ticks "Include group membership information"
+    ' group, and dave, a user of FS9, who may modify Sub\own.txt. Ticks "Include group membership information"
     ' on the folder page.
     Private Shared membership As Boolean
     Private Shared Function OwnNetworkReport(ByVal key As String, ByVal name As String, ParamArray accounts() As String) As frmBuiltinReport
@@ -381,7 +381,7 @@ Public Class BuiltinReportTests
         Dim report = OwnNetworkReport("Report224", "List of effective permissions for specific users and groups on folders", "CORP\alice")
         Assert.Equal({"CORP\alice"}, Column(report.Grd1, "User/Group Name").Where(Function(u) u <> "").Distinct().ToArray())
         ' The root, where alice has no entry of her own, is listed too, with Finance's Modify (one row a right; slapd
-        ' serves CORP, issue 28).
+        ' serves CORP).
         Dim folders = Column(report.Grd1, "Sub-Folders")
         Assert.Equal({"Data", "Sub"}, folders.Where(Function(f) f <> "").Distinct().ToArray())
         Assert.Contains("Full control", Column(report.Grd1, "Effective Permissions"))
@@ -389,7 +389,7 @@ Public Class BuiltinReportTests
         report.Close()
     End Sub
 
-    ' Issue 35: carol and dave have no entry of their own; BUILTIN\Administrators' Full Control is theirs through FS9's
+    ' carol and dave have no entry of their own; BUILTIN\Administrators' Full Control is theirs through FS9's
     ' local group (the WinNT provider's IsMember for carol, netapi32 for dave).
     <Fact>
     Public Sub BuiltinEffectiveSpecificFolderPermissions_RightsThroughTheComputersLocalGroup()
@@ -400,7 +400,7 @@ Public Class BuiltinReportTests
         report.Close()
     End Sub
 
-    ' Issue 28: only the chosen accounts, on the folders and on the file with its own entry.
+    ' Only the chosen accounts, on the folders and on the file with its own entry.
     <Fact>
     Public Sub BuiltinEffectiveSpecificFilePermissions_TheChosenAccountsFilesAndFolders()
         Dim report = OwnNetworkReport("Report225", "List of effective permissions for specific users and groups on files", "CORP\bob", "CORP\Finance")
@@ -409,7 +409,7 @@ Public Class BuiltinReportTests
         report.Close()
     End Sub
 
-    ' Issue 42: with group membership, FS9's own dave's row on own.txt has FS9's local group he is in as Member of.
+    ' With group membership, FS9's own dave's row on own.txt has FS9's local group he is in as Member of.
     <Fact>
     Public Sub BuiltinSpecificFilePermissions_MemberOfShowsTheComputersLocalGroups()
         membership = True
@@ -422,7 +422,7 @@ Public Class BuiltinReportTests
         End Try
     End Sub
 
-    ' Issue 28: in Active Directory mode, Member of holds the chosen account's groups from the directory.
+    ' In Active Directory mode, Member of holds the chosen account's groups from the directory.
     <Fact>
     Public Sub BuiltinSpecificFolderPermissions_ActiveDirectoryMode_MemberOfShowsTheGroups()
         ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory

@@ -147,7 +147,7 @@ Public Class ConfigArchiveTests
         Assert.Equal({"2026-12-15 00.21.04|\\FS01|Public|D:\Shares\Public|Everyone|Change|Unlimited|Everyone may read"}, rows)
     End Sub
 
-    ' Issue 56: a value with double quotes.
+    ' A value with double quotes.
     ''' <summary>Compare "By Date" of two archives whose Public share's comment holds double quotes: the one changed row is shown with that comment.</summary>
     <Fact>
     Public Sub ComparisonOfTwoArchives_CommentWithQuotes_ShowsTheChangedRow()
@@ -218,7 +218,7 @@ Public Class ConfigArchiveTests
         Assert.DoesNotContain("MODIFIED RECORDS", html)
     End Sub
 
-    ' Issue 56: against two compared archives, each one's results are kept in a file of its own.
+    ' Against two compared archives, each one's results are kept in a file of its own.
     <Fact>
     Public Sub ComparisonExportedAgainstTwoArchives_WritesAFileForEach()
         MakeArchive("2026-12-15 00.11.00", "Read")
@@ -558,7 +558,7 @@ Public Class ConfigArchiveTests
         Assert.Contains("CORP\Finance", csv)
     End Sub
 
-    ' Issue 56: the level box of Folder Options follows "Traverse" as well as "Include sub-folders".
+    ' The level box of Folder Options follows "Traverse" as well as "Include sub-folders".
     ''' <summary>Archive > Builtin Reports > Permissions: a folder report, FS01 ticked in the hosts dialog, the first listed share's Folder Options (all sub-folders): the level box is off while traverse is unticked.</summary>
     <Fact>
     Public Sub BuiltinArchive_FolderOptionsOfAListedShare_LevelIsOffWhileTraverseIsUnticked()
@@ -582,7 +582,7 @@ Public Class ConfigArchiveTests
         Assert.Equal({True, False, False}, states)
     End Sub
 
-    ' Issue 47: the accounts step's server chosen with "Select Server..." (the hosts dialog with one server to choose).
+    ' The accounts step's server chosen with "Select Server..." (the hosts dialog with one server to choose).
     ''' <summary>Archive > Builtin Reports > Permissions, effective permissions for specific users and groups on folders (an evaluation copy of CORP): DC01 selected in the hosts
     ''' dialog, its CORP\alice (denied on Finance\Payroll) and CORP\bob (a right there only through the Payroll group) added, \\FS01\Finance\Payroll typed: saved and run,
     ''' the archive has bob's rights through Payroll and no right of alice's.</summary>
@@ -645,7 +645,7 @@ Public Class ConfigArchiveTests
         Next
     End Sub
 
-    ' Issue 48: a Domains report restricted to two of the domain's three computers.
+    ' A Domains report restricted to two of the domain's three computers.
     ''' <summary>Archive > Standard reports, Domains-Shares, CORP added with FS01 and WS01 ticked (a restricted scan): saved and run by the schedule runner, its archive holds FS01's shares and not the third computer's (DC01's NETLOGON).</summary>
     <Fact>
     Public Sub StandardArchive_DomainRestrictedToTwoComputers_ArchivesJustTheirShares()
@@ -665,7 +665,7 @@ Public Class ConfigArchiveTests
         Assert.DoesNotContain("NETLOGON", csv)
     End Sub
 
-    ' Issue 56: the schedule step left and come back to.
+    ' The schedule step left and come back to.
     ''' <summary>Archive > Standard reports, Domains-Shares and Shares and Resources-Shares (DC01 and FS01 each), a repeating schedule (frmAdvanced), Back and Next on the schedule step: the saved task keeps the repetition.</summary>
     <Fact>
     Public Sub StandardArchive_ScheduleStepLeftAndComeBackTo_KeepsTheRepetition()
@@ -701,7 +701,7 @@ Public Class ConfigArchiveTests
         Assert.True(saved.m_blnRepeat)
     End Sub
 
-    ' Issue 34: an archive whose servers come from a scan profile.
+    ' An archive whose servers come from a scan profile.
     ''' <summary>Archive > Standard reports, Shares and Resources-Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: saved and run, each computer's archive has its history row.</summary>
     <Fact>
     Public Sub StandardArchive_ServersFromAScanProfile_EachComputersArchiveIsInTheHistory()

@@ -146,7 +146,7 @@ Public Class DomainScannerTests
         Assert.Single(shares)
     End Sub
 
-    ' Issue 25: computer profiles made on the Scan Profile form.
+    ' Computer profiles made on the Scan Profile form.
     ''' <summary>Scan Profiles Manager (Computers) > New: the Scan Profile form handed to the action.</summary>
     Private Shared Sub OnNewComputerProfile(ByVal scanner As ScanProfile, ByVal action As Action(Of Form))
         Dim opened As New List(Of Form)
@@ -183,7 +183,7 @@ Public Class DomainScannerTests
         Assert.Equal({"FS01"}, CType(computers, Object()).Cast(Of String)().ToArray())
     End Sub
 
-    ' Issue 58: a computer list imported, then the IP-address type chosen with its file but not yet imported.
+    ' A computer list imported, then the IP-address type chosen with its file but not yet imported.
     <Fact>
     Public Sub ComputerProfile_IPAddressTypeAfterAnImportedComputerList_SavesOnlyTheIPAddressList()
         Dim scanner As ScanProfile = NewScanner()
@@ -229,7 +229,7 @@ Public Class DomainScannerTests
         Assert.Equal({"CORP", "LAB"}, domains.OrderBy(Function(d) d).ToArray())
     End Sub
 
-    ' Issue 30: Scan Profiles Manager (Computers) > New > Browse and Select, the whole domain CORP ticked (its computers not yet loaded), in both enumeration modes.
+    ' Scan Profiles Manager (Computers) > New > Browse and Select, the whole domain CORP ticked (its computers not yet loaded), in both enumeration modes.
     <Fact>
     Public Sub ComputerProfile_DomainTickedInTheBrowseTree_HoldsOnlyItsComputers()
         ' The program's start (the stores the directory's domains are listed in).
@@ -269,7 +269,7 @@ Public Class DomainScannerTests
         ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
     End Sub
 
-    ' Issue 25: Scan Profiles Manager (Shares) > New > Add From: a share ticked in the picker's tree (Domains > CORP > group > FS01) is saved by its UNC path.
+    ' Scan Profiles Manager (Shares) > New > Add From: a share ticked in the picker's tree (Domains > CORP > group > FS01) is saved by its UNC path.
     <Fact>
     Public Sub ShareProfile_ShareChosenInTheTree_IsSavedAsItsUncPath()
         ' The program's start (the network's domains, which the picker shows) and its main window's report store.

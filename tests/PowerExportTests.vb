@@ -423,7 +423,7 @@ Public Class PowerExportTests
         opened.ForEach(Sub(f) f.Dispose()) ' left to Mono's finaliser after the display has gone, they end the run with an error
     End Sub
 
-    ' Issue 34: the hosts dialog's "Select Scan Profile".
+    ' The hosts dialog's "Select Scan Profile".
     ''' <summary>Server report Shares, its servers from a scan profile of FS01 and WS01 (made in F9's Scan Profiles Manager) chosen in the hosts dialog: the task is saved and the scheduled run exports the shares of those two computers alone.</summary>
     <Fact>
     Public Sub PowerExport_ServersFromAScanProfile_ScheduledRunExportsJustItsComputersShares()
@@ -657,14 +657,14 @@ Public Class PowerExportTests
         Return System.IO.File.ReadAllText(Assert.Single(Directory.GetFiles(exportFolder, "*.html", SearchOption.AllDirectories)))
     End Function
 
-    ' Issue 37: the runner's effective rights through a group (slapd serves CORP): alice's Modify on \\FS01\Finance comes from Finance.
+    ' The runner's effective rights through a group (slapd serves CORP): alice's Modify on \\FS01\Finance comes from Finance.
     <Fact>
     Public Sub BuiltinEffectivePermissionsPowerExport_ScheduledRunExportsTheRightsThroughAGroup()
         AnswerMessageBoxes("Yes")
         Assert.Contains("Delete", SaveAndRunTaskExport(OpenPermissionsTaskOnFinance("Report224", "CORP\alice")))
     End Sub
 
-    ' Issue 42: group membership ticked, the runner's Member of (slapd serves CORP): alice's row (her deny on Payroll) holds her directory groups.
+    ' Group membership ticked, the runner's Member of (slapd serves CORP): alice's row (her deny on Payroll) holds her directory groups.
     <Fact>
     Public Sub BuiltinFolderPermissionsPowerExport_ScheduledRunExportsTheMemberOfGroups()
         AnswerMessageBoxes("Yes")

@@ -1,4 +1,4 @@
-' Tests of Power Search (issue 24) through the wizard and results window as MainForm opens them, over a
+' Tests of Power Search through the wizard and results window as MainForm opens them, over a
 ' network file of its own: share \\FS9\Data (Administrators Full Control, Engineers Modify, bob Read &
 ' Execute, carol special Delete; Engineers' deletes audited) and its sub-folder Projects (alice allowed
 ' and dave denied Full Control). The program's start and the message/progress handling are BuiltinReportTests'.

@@ -158,7 +158,7 @@ Public Class SqlServerTests
         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
     End Sub
 
-    ' Issue 43: the archive wizard on SQL Server.
+    ' The archive wizard on SQL Server.
     ''' <summary>On SQL Server, Archive > Builtin Reports > Shares and Resources (List of Shares with permissions) and Archive > Standard reports (Shares), each on DC01 and FS01 chosen in the hosts dialog: saved and run by the schedule runner, each archive holds both servers' shares, and Archive Manager's History lists both.</summary>
     <Fact>
     Public Sub ArchiveTasks_OnSqlServer_TakeTheServersOfTheHostsDialog_AndTheirRunsAreInTheHistory()
@@ -179,7 +179,7 @@ Public Class SqlServerTests
         End Using
     End Sub
 
-    ' Issue 46: the archive wizard's other paths on SQL Server.
+    ' The archive wizard's other paths on SQL Server.
     ''' <summary>On SQL Server, a built-in archive task (List of Shares with permissions) of DC01 and FS01, opened in Archive Scheduled Tasks by Edit Task..., FS01 unticked in the hosts dialog: updated, the schedule runner archives DC01's shares only.</summary>
     <Fact>
     Public Sub BuiltinArchiveTask_OnSqlServer_EditedWithAServerRemoved_ArchivesTheOtherServerOnly()
@@ -246,7 +246,7 @@ Public Class SqlServerTests
         End Using
     End Sub
 
-    ' Issue 53: the SQL Server stand-in compares text without its trailing spaces, as SQL Server does; the runner drops its working tables.
+    ' The SQL Server stand-in compares text without its trailing spaces, as SQL Server does; the runner drops its working tables.
     ''' <summary>On SQL Server, an archive task of List of Shares on DC01 and FS01 run by the schedule runner: each share's Domain/Server cell is its server (whose rows have the one-space domain name), as on the local store;
     ''' the run reads the names of its working tables (named after its time stamp) without an error, and drops them.</summary>
     <Fact>
@@ -262,7 +262,7 @@ Public Class SqlServerTests
         Assert.DoesNotContain("DBNull", File.ReadAllText(Path.Combine(dataFolder, "NTFSSecurityAuditorErrorLog.Log")))
     End Sub
 
-    ' Issue 52: the options of a built-in folder-permission task on SQL Server, honoured by the schedule runner.
+    ' The options of a built-in folder-permission task on SQL Server, honoured by the schedule runner.
     ''' <summary>On SQL Server, Power Export > Built-in Reports > Permissions > List of permissions for folders on \\FS01\Finance, the first box (identical permissions) and Include SID ticked:
     ''' the runner's export leaves out Reports\2026 (nothing of its own) and has a SID column but no Member of.</summary>
     <Fact>

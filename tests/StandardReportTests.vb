@@ -354,13 +354,13 @@ Public Class StandardReportTests
         Assert.Contains(marked.Count & " occurrence(s) of ""finance"" found. Scroll down to view other occurrence(s), if any.", messages)
     End Sub
 
-    ' Issue 56: a pattern that begins and ends with the same piece finds the cells that begin and end with it.
+    ' A pattern that begins and ends with the same piece finds the cells that begin and end with it.
     <Fact>
     Public Sub Find_PatternWithTheSameFirstAndLastPiece_MarksTheCell()
         Assert.Contains("NETLOGON", FindMarked("n*n"))
     End Sub
 
-    ' Issue 58: a piece repeated around a "*" is looked for again after its first occurrence.
+    ' A piece repeated around a "*" is looked for again after its first occurrence.
     <Fact>
     Public Sub Find_PatternRepeatingAPiece_MarksTheCellThatHoldsItTwice()
         Assert.Contains("Finance", FindMarked("*n*n*"))
@@ -430,7 +430,7 @@ Public Class StandardReportTests
         Assert.Contains("auditor@corp.example.local", shown)
     End Sub
 
-    ' Issue 25: a computer scan profile of the Scan Profiles Manager (F9) chosen in the Domains report's hosts dialog.
+    ' A computer scan profile of the Scan Profiles Manager (F9) chosen in the Domains report's hosts dialog.
     <Fact>
     Public Sub DomainsReport_ScanProfile_ReportsOnlyTheProfilesComputers()
         Dim name As String = "FS01 only " & Guid.NewGuid().ToString("N").Substring(0, 6)
@@ -460,7 +460,7 @@ Public Class StandardReportTests
         Assert.Equal({"\\FS01"}, Column(OpenDomainsReport().Grd1, "Host Name").Distinct().ToArray())
     End Sub
 
-    ' Issue 25: in Active Directory mode (slapd, CORP's credentials given) the Shares and Resources tree lists the directory's computers in its groups.
+    ' In Active Directory mode (slapd, CORP's credentials given) the Shares and Resources tree lists the directory's computers in its groups.
     <Fact>
     Public Sub ResourcesTree_ActiveDirectoryMode_ListsTheDirectorysComputersInItsGroups()
         ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
