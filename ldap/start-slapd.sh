@@ -1,6 +1,6 @@
 #!/bin/bash
 # Starts Debian's slapd (apt-get install slapd ldap-utils) as the domain controllers of the sample
-# network (stand-in 8 of DESIGN.md): schema ad.schema, data corp.ldif and lab.ldif, on
+# network: schema ad.schema, data corp.ldif and lab.ldif, on
 # 127.0.0.1:<port> (default 3890), all its files in /tmp/security-slapd-<port>. Installs nothing.
 # The program reaches it through SECURITY_LDAP_SERVER=127.0.0.1:<port> (stubs/Directory).
 # Stop it with ldap/stop-slapd.sh [port].

@@ -89,7 +89,7 @@ Friend Module JetSql
     End Function
 
     ''' <summary>Runs a statement that returns no rows; returns the rows affected. tsql: the
-    ''' statement is SQL Server's (stand-in 3), not Jet's.</summary>
+    ''' statement is SQL Server's, not Jet's.</summary>
     Friend Function ExecuteNonQuery(ByVal cn As SqliteConnection, ByVal sql As String, Optional ByVal params As IList(Of Object) = Nothing, Optional ByVal tsql As Boolean = False) As Integer
         Try
             Dim text As String = Prepare(cn, sql, tsql)

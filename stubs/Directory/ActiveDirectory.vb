@@ -1,5 +1,5 @@
 ' Stand-in for System.DirectoryServices.ActiveDirectory (DirectoryContext, Forest, Domain,
-' DomainCollection), which Mono does not implement (DESIGN.md, stand-in 8): the members that
+' DomainCollection), which Mono does not implement: the members that
 ' 002 calls, answered from the directory (slapd, ldap/start-slapd.sh) through DirectoryEntry of
 ' stubs/Directory/DirectoryServices.vb: a domain is a crossRef of CN=Partitions of its forest's
 ' configuration. Members of a module in 002's namespace NTFSAuditorCommon (002 alone uses them),

@@ -1,5 +1,5 @@
 ' Stand-in for System.DirectoryServices' DirectoryEntry and DirectorySearcher with their results
-' (DESIGN.md, stand-in 8), over Novell.Directory.Ldap (Mono's LDAP client) and Debian's slapd
+' over Novell.Directory.Ldap (Mono's LDAP client) and Debian's slapd
 ' (ldap/start-slapd.sh). Mono's own DirectoryEntry throws on Guid, gives binary values (objectSid)
 ' as text, refuses "LDAP://RootDSE" and "DOMAIN\user" bind names and throws LDAP errors where the
 ' code expects the COM errors of Windows: declared at the global level, these classes are found

@@ -1,4 +1,4 @@
-' Stand-in for the product's COM server NTFSSecurityAuditorSupport.ARKInfo (DESIGN.md, stand-ins 6):
+' Stand-in for the product's COM server NTFSSecurityAuditorSupport.ARKInfo:
 ' it collects domains, computers, shares, folders, files and accounts. Here every answer comes from
 ' the network stand-in (NetworkHost, the XML file) and is written as rows to the store the caller
 ' names (IsMDB) or into the recordsets the caller hands over (SQL Server).

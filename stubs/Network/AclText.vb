@@ -1,4 +1,4 @@
-' Shared helpers of the network collectors (stand-ins 6): status and error rows, the error log, and
+' Shared helpers of the network collectors: status and error rows, the error log, and
 ' the text a report shows for an access control entry read from the network file's SDDL.
 Imports System.IO
 Imports System.Security.AccessControl

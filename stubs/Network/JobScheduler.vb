@@ -1,5 +1,5 @@
 ' Stand-in for the product's COM server NTFSSecAudScheduleMgr.JobScheduler, a wrapper of Windows'
-' Task Scheduler (DESIGN.md, stand-ins 6). Tasks are kept in one XML file, SECURITY_TASKS_FILE
+' Task Scheduler. Tasks are kept in one XML file, SECURITY_TASKS_FILE
 ' (default: ScheduledTasks.xml in the user's application-data folder, Security/), so the list
 ' survives a restart. Running a task is what the scheduler would do: start its ApplicationName with
 ' its Parameters (README: the command to run one by hand).

@@ -1,4 +1,4 @@
-' Stand-in for the Windows network (DESIGN.md, stand-in 7): domains, computers, shares, accounts and
+' Stand-in for the Windows network: domains, computers, shares, accounts and
 ' security descriptors are read from ONE XML file, SECURITY_NETWORK_FILE (default: SampleNetwork.xml
 ' in bin/Network/ beside Stubs.dll). A share names a local folder of this machine (relative to the XML file's folder
 ' or absolute), so its folders and files are real; their security descriptors are SDDL in the file,

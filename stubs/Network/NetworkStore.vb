@@ -1,4 +1,4 @@
-' Row writer for the network collectors (stand-ins 6): a local store (IsMDB) is the SQLite file the
+' Row writer for the network collectors: a local store (IsMDB) is the SQLite file the
 ' caller names, written through Mono.Data.Sqlite; on SQL Server the caller hands an open ADODB
 ' recordset (rsSQLConnct, rsStatus, ...) and the rows go through AddNew / Fields / Update.
 Imports System.IO

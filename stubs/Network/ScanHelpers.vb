@@ -1,6 +1,6 @@
 ' Stand-ins for the product's COM helpers NTFSSecurityAuditorDomainScannerHelper.ScanProfileHelper and
 ' NTFSSecurityAuditorUtility.PingUtil, and for WMI's WbemScripting.SWbemLocator (Win32_PingStatus):
-' they answer from the network stand-in (NetworkHost, the XML file). DESIGN.md, stand-ins 6.
+' they answer from the network stand-in (NetworkHost, the XML file).
 Imports WindowsNetwork
 
 Namespace NTFSSecurityAuditorDomainScannerHelper

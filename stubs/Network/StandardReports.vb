@@ -1,6 +1,6 @@
 ' Stand-ins for the product's report collectors NTFSSecurityAuditorRPT.ARKStandardReports,
-' NTFSSecurityAuditorRPT.Resources, ARKRpt70.UsersGroups and ARKRpt70.SystemInfo (DESIGN.md,
-' stand-ins 6): each reads the network stand-in (NetworkHost, the XML file) and writes the rows the
+' NTFSSecurityAuditorRPT.Resources, ARKRpt70.UsersGroups and ARKRpt70.SystemInfo:
+' each reads the network stand-in (NetworkHost, the XML file) and writes the rows the
 ' standard and built-in reports read from the report store (DBFileName). A server source is written
 ' with DomainName " " and its bare name, a domain source with the domain and each computer's name.
 Imports System.IO

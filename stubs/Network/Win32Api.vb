@@ -1,5 +1,5 @@
 ' Stand-ins for the Windows DLL functions the parts Declare (netapi32, advapi32, mpr, credui, kernel32,
-' shell32, ole32, user32), which cannot load under Mono (DESIGN.md, stand-in 7). Same names and
+' shell32, ole32, user32), which cannot load under Mono. Same names and
 ' argument order as the Declares, one module per DLL: the network's work is answered from the
 ' network stand-in (NetworkHost, the XML file), the rest with .NET. Buffers the callers read with
 ' Marshal.PtrToStructure are laid out as the native structures (Unicode strings, natural alignment)
