@@ -267,7 +267,7 @@ Partial Public Class DataHandler
                             ' TempScheduleInfo and Power Search versions. Queries that filter by
                             ' TaskName only work on those.
                             lCon_DBConnection.Execute("Create Table  [" & lStr_TableRes & "tblReportHostInputSettings] ([Domain Name] nvarchar(255), [Report Name] nvarchar(55), [Host Input Option] int, [Profile Name] nvarchar(150), [Profile Type] Int)", , 128S)
-                            'Issue 74 - Profile name Column added into the below tables.
+                            'Profile name Column added into the below tables.
                             lCon_DBConnection.Execute("Create Table  [" & lStr_TableRes & "tblHostsListForObjectEnum]     ([TaskName] nvarchar(255), [Host Name] nvarchar(255), [Report Name] nvarchar(50), [Enum Object Type] nvarchar(40),[HostOption] Int,[ProfileName] nvarchar(255))", , 128S)
                             lCon_DBConnection.Execute("Create Table  [" & lStr_TableRes & "tblProfileComputerList] ([Profile Name] nvarchar(150), [Profile Type] Int, [Domain Name] nvarchar(255), [Host Name] nvarchar(255))", , 128S)
                         End If
