@@ -92,11 +92,11 @@ Partial Public Class Reports
 
         TabStr = RepName
 
-        Dim gll As String = Replace(_dataHandler.GStr_Tab, "Reports-", "")
-        If gll = "Report1" Or gll = "Report2" Then
+        Dim reportId As String = Replace(_dataHandler.GStr_Tab, "Reports-", "")
+        If reportId = "Report1" Or reportId = "Report2" Then
             CF = Compatibility.VB6.Support.CopyArray(GetCriteria1)
             ColName = "Name"
-        ElseIf gll = "Report5" Or gll = "Report6" Then
+        ElseIf reportId = "Report5" Or reportId = "Report6" Then
             CF = Compatibility.VB6.Support.CopyArray(GetCriteria2)
             ColName = "Detail"
         End If
@@ -132,11 +132,11 @@ Partial Public Class Reports
         TabStr = RepName
 
         With _dataHandler
-            Dim gll As String = Replace(.GStr_Tab, "Reports-", "")
-            If gll = "Report1" Or gll = "Report2" Then
+            Dim reportId As String = Replace(.GStr_Tab, "Reports-", "")
+            If reportId = "Report1" Or reportId = "Report2" Then
                 CF = Compatibility.VB6.Support.CopyArray(GetCriteria1)
                 ColName = "Name"
-            ElseIf gll = "Report5" Or gll = "Report6" Then
+            ElseIf reportId = "Report5" Or reportId = "Report6" Then
                 CF = Compatibility.VB6.Support.CopyArray(GetCriteria2)
                 ColName = "Detail"
             End If
@@ -197,8 +197,7 @@ Partial Public Class Reports
 
     Public Function MergeColumn2() As Boolean
         MergeColumn2 = False
-        Dim pq3 As String = Replace(_dataHandler.GStr_Tab, "Reports-", "")
-        Select Case pq3
+        Select Case Replace(_dataHandler.GStr_Tab, "Reports-", "")
             Case "Report318", "Report114", "Report16", "Report17" ''Share security data
                 MergeColumn2 = True
             Case Else
