@@ -85,7 +85,7 @@ Partial Public Class Reports
                 ' UBound is -1 and the loop body does not run. The loop index is a Short, which
                 ' limits how many criteria it can step through.
                 Criteria1 = CopyArray(GetCriteria1)
-                For iRep8 = 0 To UBound(CType(Criteria1, System.Array))
+                For iRep8 = 0 To UBound(Criteria1)
                     ' A criterion counts only if it also appears in tblreportconfig.name in the
                     ' database named by .DbName("."). This issues one lookup query per criterion.
                     If HasData("Select name from tblreportconfig where name = " & Quotes(Criteria1(iRep8)), .DbName(".")) Then
@@ -142,7 +142,7 @@ Partial Public Class Reports
 
 
                 Criteria1 = CopyArray(GetCriteria1)
-                For iRep10 = 0 To UBound(CType(Criteria1, System.Array))
+                For iRep10 = 0 To UBound(Criteria1)
                     If HasData("Select name from tblreportconfig where name = " & Quotes(Criteria1(iRep10)), .DbName(".")) Then
                         ' Each matched criterion gets " Info." appended and is passed through
                         ' Quotes, and the results are joined with commas. Two matches A and B give
