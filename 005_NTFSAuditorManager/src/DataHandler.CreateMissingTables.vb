@@ -24,7 +24,7 @@ Partial Public Class DataHandler
 
             ' Only a BackEndDatabase value of 1 is updated; any other back end leaves the method
             ' without touching the database.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(objRs, pszCS) Then Exit Sub
                 ' Power Search uses its own set of tables and returns early, so none of the
                 ' general tables below are created for it.

@@ -10,7 +10,7 @@ Partial Public Class DataHandler
     Private Sub CheckScheduleNewTables(ByRef sDB As String, ByRef sDBType As String, ByVal sEMachineName As String)
         Dim ObjConnection As Object = Nothing
         Try
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If NTFSAuditorCommon.mGlob.OpenDBConnectionEx(ObjConnection, sDB) = False Then Exit Sub
                 ' Host-list databases hold only tblServers and tblDomains. They get just these
                 ' column changes and return before the schedule tables below are touched.

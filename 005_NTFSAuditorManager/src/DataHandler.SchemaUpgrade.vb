@@ -18,7 +18,7 @@ Partial Public Class DataHandler
 
         ' The empty-path shortcut applies only when BackEndDatabase is 0; with any other value the
         ' Jet connection is still attempted with the path as given.
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Len(CurrentDatabasePath) = 0 Then Exit Function
         End If
 

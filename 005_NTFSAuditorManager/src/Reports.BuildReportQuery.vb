@@ -226,7 +226,7 @@ Partial Public Class Reports
                 ' table name is prefixed with .Gstr_TableTimeStamp, so that value decides which
                 ' run's tables are read. Square brackets are required because the names contain
                 ' hyphens, spaces and slashes.
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'SQL SERVER TYPE OF DATABASE
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblShare] where " &
                       "([ShareType] in (Select [name] from [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblReportConfig] where name is not null) or ShareName like 'Error:%') And " &
@@ -241,7 +241,7 @@ Partial Public Class Reports
                 End If
             ElseIf strLayout = "Report17" Then
 
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'SQL SERVER TYPE OF DATABASE
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & _
                         .Gstr_TableTimeStamp & "tblShare],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblShareSecurity] where " & _
@@ -268,7 +268,7 @@ Partial Public Class Reports
                 ' The column passed here must match the column used in this branch's join. Folder
                 ' reports use [Folder Path], and file reports use [Folder/File Path].
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblUserGroups-Folders], [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblUserGroups-FolderSecurity] Where " &
                         "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblUserGroups-Folders].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblUserGroups-FolderSecurity].[Host Name] " &
@@ -295,7 +295,7 @@ Partial Public Class Reports
             ElseIf strLayout = "Report211" Then 'Folders-Groups-ViewAccounts
                 strorString = Replace(.GStr_Tab, "Reports-", "")
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-UserGroups], [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-UserGroups-FolderSecurity] Where " &
                            "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-UserGroups].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-UserGroups-FolderSecurity].[Host Name] " &
@@ -315,7 +315,7 @@ Partial Public Class Reports
             ElseIf strLayout = "Report213" Then 'Folders-Users-AllPermissions
                 strorString = Replace(.GStr_Tab, "Reports-", "")
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Users-FolderPermissions], [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-User-FolderPermissionsSecurity] Where " &
                                 "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Users-FolderPermissions].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-User-FolderPermissionsSecurity].[Host Name] " &
@@ -331,7 +331,7 @@ Partial Public Class Reports
             ElseIf strLayout = "Report223" Then 'Files-Users-ViewAccounts
                 strorString = Replace(.GStr_Tab, "Reports-", "")
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder/File Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblUserGroups-Files], [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblUserGroups-FileSecurity] Where " &
                            "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblUserGroups-Files].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblUserGroups-FileSecurity].[Host Name] " &
@@ -349,7 +349,7 @@ Partial Public Class Reports
             ElseIf strLayout = "Report212" Then 'Files-Groups-ViewAccounts
                 strorString = Replace(.GStr_Tab, "Reports-", "")
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder/File Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-UserGroups], [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-UserGroups-FileSecurity] Where " &
                         "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-UserGroups].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-UserGroups-FileSecurity].[Host Name] " &
@@ -363,7 +363,7 @@ Partial Public Class Reports
             ElseIf strLayout = "Report214" Then 'Folders-Users-EffectivePermissions
                 strorString = Replace(.GStr_Tab, "Reports-", "")
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Users-EffectivePermissions],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-User-EffectivePermissionsSecurity] Where " &
                             "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Users-EffectivePermissions].[Host Name] =[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-User-EffectivePermissionsSecurity].[Host Name] " &
@@ -379,7 +379,7 @@ Partial Public Class Reports
             ElseIf strLayout = "Report224" Then 'Folders-Specific-EffectivePermissions
                 strorString = Replace(.GStr_Tab, "Reports-", "")
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity] Where " &
                             "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity].[Host Name] " &
@@ -399,7 +399,7 @@ Partial Public Class Reports
             ElseIf strLayout = "Report215" Then 'Files-User-EffectivePermissions
                 strorString = Replace(.GStr_Tab, "Reports-", "")
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder/File Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Users-EffectivePermissions], [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-User-EffectivePermissionsSecurity] Where " &
                             "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Users-EffectivePermissions].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-User-EffectivePermissionsSecurity].[Host Name] " &
@@ -413,7 +413,7 @@ Partial Public Class Reports
             ElseIf strLayout = "Report225" Then 'Files-Specific-EffectivePermissions
                 strorString = Replace(.GStr_Tab, "Reports-", "")
                 strFolderPath = BuildFolderPathCondition(ID, "[Folder/File Path]")
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'Sql server back end database
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions], [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity] Where " &
                             "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions].[Host Name] = [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity].[Host Name] " &
@@ -458,7 +458,7 @@ Partial Public Class Reports
                 ' IsAuditReport switches to the AuditPowerSearch tables. The shape of the query is
                 ' otherwise identical.
                 If Not IsAuditReport Then
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         'Sql server back end database
                         strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-PowerSearch-Property],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-PowerSearch-Security] Where " &
                                 "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-PowerSearch-Security].[TaskName]=" & Quotes(ReportName) &
@@ -475,7 +475,7 @@ Partial Public Class Reports
                                 " And [Share Name]=SecShareName "
                     End If
                 Else
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         'Sql server back end database
                         strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-AuditPowerSearch-Property],[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-AuditPowerSearch-Security] Where " &
                                                       "[NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblFolders-AuditPowerSearch-Security].[TaskName]=" & Quotes(ReportName) &

@@ -79,7 +79,7 @@ Partial Public Class Reports
 
                 'Correction 17-Mar-2008
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     'V2.0
                     If Not IsNothing(varServers) And IsArray(varServers) Then
 
@@ -118,7 +118,7 @@ Partial Public Class Reports
                 Else
                     ' SQL back end: the database is named "NTFSSecurityAuditor-" followed by this
                     ' machine's name, and status rows live in [BRtblStatus].
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         If Not IsNothing(varServers) And IsArray(varServers) Then
                             For VarCtr = 0 To UBound(varServers)
                                 If Trim(varServers(VarCtr)) <> "" Then
@@ -604,7 +604,7 @@ Partial Public Class Reports
                             ' IIf evaluates both arguments, so DbName() and SingleSQLDbName() are
                             ' both called. The file database name is used only when
                             ' BackEndDatabase is 0.
-                            WriteReportStatus(VarSrcLocalGroup(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = 0, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
+                            WriteReportStatus(VarSrcLocalGroup(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
                         End If
                     Next VarCtr
                 End If
@@ -617,7 +617,7 @@ Partial Public Class Reports
                     For VarCtr = 0 To l - 1
 
                         If Trim(VarSrc(VarCtr)) <> "" Then
-                            WriteReportStatus(VarSrc(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = 0, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
+                            WriteReportStatus(VarSrc(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
                         End If
                     Next VarCtr
                 End If
@@ -634,7 +634,7 @@ Partial Public Class Reports
                         For VarCtr = 0 To k - 1
 
                             If Trim(VarServersSelection(VarCtr)) <> "" Then
-                                WriteReportStatus(VarServersSelection(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = 0, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
+                                WriteReportStatus(VarServersSelection(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
                             End If
                         Next VarCtr
                     End If
@@ -646,7 +646,7 @@ Partial Public Class Reports
                         For VarCtr = 0 To k - 1
 
                             If Trim(VarSrcLocalGroup(VarCtr)) <> "" Then
-                                WriteReportStatus(VarSrcLocalGroup(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = 0, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
+                                WriteReportStatus(VarSrcLocalGroup(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
                             End If
                         Next VarCtr
                     End If
@@ -657,7 +657,7 @@ Partial Public Class Reports
                     If strReportID <> "Report114" Then
                         For VarCtr = 0 To l - 1
                             If Trim(VarSrc(VarCtr)) <> "" Then
-                                WriteReportStatus(VarSrc(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = 0, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
+                                WriteReportStatus(VarSrc(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
                             End If
                         Next VarCtr
                     End If

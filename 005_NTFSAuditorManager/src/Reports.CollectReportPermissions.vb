@@ -61,7 +61,7 @@ Partial Public Class Reports
             If ClearPrevious Then
                 ' Backend 0 is the MDB file (IsMDB is set True below). Any other value takes the
                 ' SQL path here.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     If Not IsNothing(Folders) And IsArray(Folders) Then
                         For iX = 0 To UBound(Folders)
                             If Trim(Folders(iX)) <> "" Then
@@ -93,16 +93,16 @@ Partial Public Class Reports
             iRows = 0
             iRow = 0
             If Not IsNothing(Folders) And IsArray(Folders) Then
-                LoadFolderPermissionOptions(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName(".")), ReportId, IncludeSub, False, IncludeMembership, IncludeSID)
+                LoadFolderPermissionOptions(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName(".")), ReportId, IncludeSub, False, IncludeMembership, IncludeSID)
                 For iX = 0 To UBound(Folders)
                     If Trim(Folders(iX)) <> "" Then
                         ' CancelStatus, FolderCount and TempStr are refreshed for each folder
                         ' before being queued below.
-                        GetFolderOptionsForSharedFolder(Folders(iX), IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName(".")), ReportId, CancelStatus, FolderCount, TempStr)
+                        GetFolderOptionsForSharedFolder(Folders(iX), IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName(".")), ReportId, CancelStatus, FolderCount, TempStr)
                         ' The status key is folder|cancel|count|subfolders, e.g.
                         ' "D:\Share|False|3|True". Booleans concatenate as True/False.
                         Entry = Folders(iX) & "|" & CancelStatus & "|" & FolderCount & "|" & IncludeSub
-                        DatabaseHelpers.GetBuiltinReportStatus(Entry, ReportId, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName(".")), FileStatus, _dataHandler.Gstr_TableTimeStamp)
+                        DatabaseHelpers.GetBuiltinReportStatus(Entry, ReportId, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName(".")), FileStatus, _dataHandler.Gstr_TableTimeStamp)
 
                         ' l_Response is never reset between folders. One answer to this prompt
                         ' also decides every later folder, including those with no prompt of their
@@ -171,7 +171,7 @@ Partial Public Class Reports
                 'Call The DataGathering ROUTINES
                 varArr = VB6.CopyArray(Tables)
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     ReportResources.IsMDB = False
                     ' "Where 1=2" returns no rows, only the column layout the engine writes into.
                     ' If it fails, the method exits without writing any status.
@@ -185,12 +185,12 @@ Partial Public Class Reports
                     End If
                     ReportResources.rsShareProp = RSProperties
                     ReportResources.rsShareSecurity = RSPermissions
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ReportResources.IsMDB = True
                 End If
 
                 ' Old entries for the queued folders are purged before the engine writes new ones.
-                PurgeReportEntries(ReportId, arrHeaderHolder, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName(".")))
+                PurgeReportEntries(ReportId, arrHeaderHolder, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName(".")))
 
                 If ObjectType = ObjectTypeEnum.ObjectTypeFolders Then
                     ' Reports 214, 224, 211 and 222 go to the built-in share engine. Every other
@@ -285,7 +285,7 @@ Partial Public Class Reports
                 End If
 
                 ' Only the SQL backend opened these.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(RSProperties)
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(RSPermissions)
                     NTFSAuditorCommon.mGlob.CloseDBConnectionEx(ConnectionObject)
@@ -307,7 +307,7 @@ Partial Public Class Reports
                         If _cancelTextBox IsNot Nothing AndAlso _cancelTextBox.Text <> "" Then
                             CurrentDate = Date.Now
                             FormattedCurrentDate = CurrentDate.ToString("dd MMM, yyyy hh:mm:ss tt")
-                            SetFolderPermissionReportStatus(Entry, ReportId, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName(".")), _cancelTextBox.Text, CurrentWindowHandle, FormattedCurrentDate)
+                            SetFolderPermissionReportStatus(Entry, ReportId, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName(".")), _cancelTextBox.Text, CurrentWindowHandle, FormattedCurrentDate)
 
                             Exit For
                         Else
@@ -315,7 +315,7 @@ Partial Public Class Reports
                             ' formatted as day, short month, four-digit year and 12-hour clock.
                             CurrStatusEndDate = Date.Now
                             FormattedCurrEndDate = CurrStatusEndDate.ToString("dd MMM, yyyy hh:mm:ss tt")
-                            SetFolderPermissionReportStatus(Entry, ReportId, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName(".")), "D", CurrentWindowHandle, FormattedCurrEndDate)
+                            SetFolderPermissionReportStatus(Entry, ReportId, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName(".")), "D", CurrentWindowHandle, FormattedCurrEndDate)
                         End If
                     End If
                 Next

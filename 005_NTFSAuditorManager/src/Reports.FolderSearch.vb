@@ -51,7 +51,7 @@ Partial Public Class Reports
             If purgeData Then
                 ' Back end 0 keeps results in the file database from DbName("."). Otherwise it
                 ' uses the SQL database named "NTFSSecurityAuditor-" plus the computer name.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' IsArray is False for Nothing, so a missing folder list skips the purge.
                     If Not IsNothing(sharedFolders) And IsArray(sharedFolders) Then
                         For i = 0 To UBound(sharedFolders, 1)
@@ -85,15 +85,15 @@ Partial Public Class Reports
             If Not IsNothing(sharedFolders) And IsArray(sharedFolders) Then
                 ' IIf evaluates both branches, so DbName and SingleSQLDbName are both called
                 ' whatever the back end is.
-                Me.LoadFolderPermissionOptions(CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName("."))), reportId, includeSubFolders, folderOption, False, False)
+                Me.LoadFolderPermissionOptions(CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName("."))), reportId, includeSubFolders, folderOption, False, False)
                 For i = 0 To UBound(sharedFolders, 1)
                     If Trim(CStr(sharedFolders(i))) <> "" Then
-                        Me.GetFolderOptionsForSharedFolder(sharedFolders(i), CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName("."))), reportId, folderFlag, folderLevel, folderDetails)
+                        Me.GetFolderOptionsForSharedFolder(sharedFolders(i), CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName("."))), reportId, folderFlag, folderLevel, folderDetails)
                         ' The key has the form folder|flag|level|subfolders, e.g.
                         ' "\\srv\data|True|2|False". It must match the key built when statuses are
                         ' written, or a cancelled run is never found.
                         statusKey = sharedFolders(i) & "|" & folderFlag & "|" & folderLevel & "|" & includeSubFolders
-                        DatabaseHelpers.GetBuiltinReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName("."))), reportStatus, .GetTableResName("Power Search"))
+                        DatabaseHelpers.GetBuiltinReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName("."))), reportStatus, .GetTableResName("Power Search"))
                         ' "C" marks a run that was cancelled. Without a prompt, answer keeps its
                         ' default (None) or the previous folder's reply, and None falls to the
                         ' Else branch, which still queues the folder.
@@ -151,7 +151,7 @@ Partial Public Class Reports
                 ' Search reports and these report ids skip the engine recordsets. The built-in
                 ' search or a plain engine call handles them instead.
                 If Not IsSearchReport And Not (reportId = "Report214") And Not (reportId = "Report224") And Not (reportId = "Report215") And Not (reportId = "Report225") And Not (reportId = "Report255") Then
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         reportResources.IsMDB = False
                         ' "Where 1=2" returns no rows, so the engine gets an empty recordset
                         ' carrying the table's columns. If this fails, the sub exits before any
@@ -164,13 +164,13 @@ Partial Public Class Reports
                         End If
                         reportResources.rsShareProp = rsShareProp
                         reportResources.rsShareSecurity = rsShareSecurity
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         reportResources.IsMDB = True
                     End If
                 End If
 
                 ' This runs before any collection starts, for the queued folders only.
-                Me.PurgeReportEntries(reportId, folders, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName("."))))
+                Me.PurgeReportEntries(reportId, folders, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName("."))))
 
                 If objectType = ObjectTypeEnum.ObjectTypeFolders Then
                     If Not IsSearchReport And Not (reportId = "Report214") And Not (reportId = "Report224") And Not (reportId = "Report255") Then
@@ -254,7 +254,7 @@ Partial Public Class Reports
 
                 ' Connection and recordsets are opened only for the SQL back end, so only that
                 ' back end closes them.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 AndAlso Not (reportId = "Report214" Or reportId = "Report224" Or reportId = "Report215" Or reportId = "Report225") Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL AndAlso Not (reportId = "Report214" Or reportId = "Report224" Or reportId = "Report215" Or reportId = "Report225") Then
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(rsShareProp)
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(rsShareSecurity)
                     NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
@@ -274,13 +274,13 @@ Partial Public Class Reports
                             ' hh is a 12-hour clock paired with the tt designator. Month and
                             ' designator names follow the current culture.
                             cancelTime = DateTime.Now.ToString("dd MMM, yyyy hh:mm:ss tt")
-                            Me.SetFolderPermissionReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName("."))), _cancelTextBox.Text, CurrentWindowHandle, cancelTime)
+                            Me.SetFolderPermissionReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName("."))), _cancelTextBox.Text, CurrentWindowHandle, cancelTime)
                             Exit For
                         End If
                         doneTime = DateTime.Now.ToString("dd MMM, yyyy hh:mm:ss tt")
                         ' "D" marks a finished folder. A later run does not prompt for it, because
                         ' only "C" triggers the question.
-                        Me.SetFolderPermissionReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, .DbName("."), .SingleSQLDbName("."))), "D", CurrentWindowHandle, doneTime)
+                        Me.SetFolderPermissionReportStatus(statusKey, reportId, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, .DbName("."), .SingleSQLDbName("."))), "D", CurrentWindowHandle, doneTime)
                     End If
                 Next
             End If

@@ -104,7 +104,7 @@ Partial Public Class Reports
                     ' When BackEndDatabase is 1, each table name is prefixed with
                     ' Gstr_TableTimeStamp inside the brackets. A stamp of "T1" gives
                     ' "[T1tblShare]". For any other value, the plain table name is used.
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblShare]"
                     Else
                         ' Brackets let names with hyphens, such as tblUserGroups-Folders, be used
@@ -113,7 +113,7 @@ Partial Public Class Reports
                     End If
                 Case "Report17" 'Share Security
                     ReDim arrTables(0)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblShareSecurity]"
                     Else
                         arrTables(0) = "[tblShareSecurity]"
@@ -122,7 +122,7 @@ Partial Public Class Reports
                     ' ReDim arrTables(1) gives two elements, indexes 0 and 1. Each two-table report
                     ' pairs a data table at index 0 with its matching security table at index 1.
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Folders]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FolderSecurity]"
                     Else
@@ -131,7 +131,7 @@ Partial Public Class Reports
                     End If
                 Case "Report211" 'Folders in each Folder
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-UserGroups-FolderSecurity]"
                     Else
@@ -140,7 +140,7 @@ Partial Public Class Reports
                     End If
                 Case "Report223" 'Files User owns
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-Files]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblUserGroups-FileSecurity]"
                     Else
@@ -149,7 +149,7 @@ Partial Public Class Reports
                     End If
                 Case "Report212" 'Files in each Folder
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-UserGroups-FileSecurity]"
                     Else
@@ -158,7 +158,7 @@ Partial Public Class Reports
                     End If
                 Case "Report213" 'Folder - User Direct Permission report
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-FolderPermissions]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-FolderPermissionsSecurity]"
                     Else
@@ -167,7 +167,7 @@ Partial Public Class Reports
                     End If
                 Case "Report214" 'Folder - User - Effective Permissions Report on subfolders
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Users-EffectivePermissions]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-User-EffectivePermissionsSecurity]"
                     Else
@@ -176,7 +176,7 @@ Partial Public Class Reports
                     End If
                 Case "Report224" 'Folder specific permission Report on Parent folder
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissions]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFolders-Specific-EffectivePermissionsSecurity]"
                     Else
@@ -185,7 +185,7 @@ Partial Public Class Reports
                     End If
                 Case "Report215" 'File - User - Effective Permissions Report on files
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Users-EffectivePermissions]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-User-EffectivePermissionsSecurity]"
                     Else
@@ -194,7 +194,7 @@ Partial Public Class Reports
                     End If
                 Case "Report225" 'File specific permissions Report on files
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissions]"
                         arrTables(1) = "[" & _dataHandler.Gstr_TableTimeStamp & "tblFiles-Specific-EffectivePermissionsSecurity]"
                     Else
@@ -203,7 +203,7 @@ Partial Public Class Reports
                     End If
                 Case "Report255" 'Simple Search on Folders
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         ' The search reports use the fixed "PowerSearch" prefix instead of
                         ' Gstr_TableTimeStamp, so their table names do not change with the stamp.
                         arrTables(0) = "[PowerSearchtblFolders-PowerSearch-Property]"
@@ -214,7 +214,7 @@ Partial Public Class Reports
                     End If
                 Case "Report256" 'Audit Search on Folders
                     ReDim arrTables(1)
-                    If ADConnectionManager.BackEndDatabase = 1 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         arrTables(0) = "[PowerSearchtblFolders-AuditPowerSearch-Property]"
                         arrTables(1) = "[PowerSearchtblFolders-AuditPowerSearch-Security]"
                     Else

@@ -70,7 +70,7 @@ Err_Handler:
 
             ' 0 means Access through Jet and 1 means SQL Server. Any other value reads nothing and
             ' leaves the defaults.
-            If ADConnectionManager.BackEndDatabase = 0 Then   'Access database
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then   'Access database
 
                 DB = CreateObject("ADODB.Connection")
 
@@ -103,7 +103,7 @@ Err_Handler:
                     DB.Close()
                 End If
 
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                 mGlob.OpenDBConnectionEx(DB, strDBConnectionName)
                 If DB.State Then
@@ -166,7 +166,7 @@ Err_Handler:
 
         bAppendAll = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then       'ACCESS DATABASE
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then       'ACCESS DATABASE
 
             If DatabaseHelpers.OpenConnection(DB, strDBConnectionName) Then
 
@@ -202,7 +202,7 @@ Err_Handler:
             End If
 
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then 'SqlServer
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then 'SqlServer
 
             If mGlob.OpenDBConnectionEx(DB, strDBConnectionName) Then
 
@@ -236,7 +236,7 @@ Err_Handler:
 ' This block runs after success as well as after an error, because nothing exits before the label.
 ErrHandler:
         If Err.Number <> 0 Then mGlob.WriteToLog(Err.Number, Err.Description, "Reports", "LoadFolderPermissionOptions")
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If Not rs Is Nothing Then
                 If rs.State Then
                     rs.Close()
@@ -251,7 +251,7 @@ ErrHandler:
 
             DB = Nothing
             rs = Nothing
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             mGlob.CloseRecordsetEx(rs)
             mGlob.CloseDBConnectionEx(DB)
         End If
@@ -274,7 +274,7 @@ ErrHandler:
         strSQL = strReportName
 
 
-        If ADConnectionManager.BackEndDatabase = 0 Then       'ACCESS DATABASE
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then       'ACCESS DATABASE
 
             If DatabaseHelpers.OpenConnection(DB, strConnectionName) Then
                 ' Single quotes are doubled to keep the values inside their SQL literals. 128 is
@@ -284,7 +284,7 @@ ErrHandler:
             End If
 
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then       'SQL SERVER DATABASE
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then       'SQL SERVER DATABASE
             If mGlob.OpenDBConnectionEx(DB, strConnectionName) Then
                 DB.Execute("insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblstatus] ([Folder Path], [ReportName], [ReportStatus],[CurrentWindowHandle],[ReportDate])  values('" & Replace(strFolder, "'", "''") & "','" & Replace(strReportName, "'", "''") & "','" & Replace(sStatus, "'", "''") & "','" & Replace(strCurrentWindowHandle, "'", "''") & "'," & DatabaseHelpers.Quotes(dtReportDate) & ")", , 128S)
                 mGlob.CloseDBConnectionEx(DB)
@@ -297,7 +297,7 @@ Exit_Err:
         If Not DB Is Nothing Then
             Call DatabaseHelpers.CloseConnection(DB)
         End If
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             Cmd = Nothing
             mGlob.CloseDBConnectionEx(oSQLServerDB1)
 
