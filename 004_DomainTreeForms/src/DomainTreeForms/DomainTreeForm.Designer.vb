@@ -44,12 +44,12 @@ Partial Public Class DomainTreeForm
 	Private Const ShareSelectionDescription As String = "View and select Shares and Folders available from computers displayed below."
 	Private _activated As Boolean
 	Private _ignoreNodeClick As Boolean
-	Private _isDirty As Boolean
-	Private _isApplyingSelection As Boolean
+	Private _nodeExpanded As Boolean
+	Private _nodeCollapsed As Boolean
 	Private _hasSelection As Boolean
 	Private _checkedNodeCount As Short
-	Private _isScanningEnabled As Boolean
-	Private _descriptionShown As Boolean
+	Private _domainChecked As Boolean
+	Private _hostChecked As Boolean
 	Public gobjReportInfo As NTFSAuditorCommon.SearchInfo
 	Private _allowDomainSelection As Boolean
 	Private _isProfileChanged As Boolean

@@ -83,8 +83,8 @@ ErrHandler1:
     Private Sub InitializeScanOptions(ByVal sender As Object, _
                                       ByVal e As System.EventArgs) Handles MyBase.Load
         _activated = False
-        _isScanningEnabled = False
-        _descriptionShown = False
+        _domainChecked = False
+        _hostChecked = False
         optScanOption0.Checked = True
         Dim strSelectedReportName As String
         ' Computer selection picks a single server, so checkboxes are turned off and icons are
@@ -141,7 +141,7 @@ ErrHandler1:
         ' Drops the reference to the reports tree when this form closes.
         gobjReportInfo.ReportsTreeview = Nothing
     End Sub
-    Private Sub OnScanOptionChanged2(ByVal sender As Object, _
+    Private Sub OnScanOptionChanged(ByVal sender As Object, _
                                      ByVal e As System.EventArgs) Handles optScanOption1.CheckedChanged, optScanOption0.CheckedChanged
         Dim Index As Short
         If sender.Checked Then
@@ -179,22 +179,22 @@ ErrHandler1:
         End If
     End Sub
 
-    Private Sub OnTreeNodeMouseDown(ByVal sender As Object, _
+    Private Sub OnTreeNodeAfterCollapse(ByVal sender As Object, _
                                     ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvwEnterprise.AfterCollapse
         ' Clicking the expander also raises NodeMouseClick; this flag makes ToggleNodeCheck
         ' swallow that one click on a node with a check image instead of flipping it.
-        _isApplyingSelection = True
-        _isDirty = False
+        _nodeCollapsed = True
+        _nodeExpanded = False
     End Sub
-    Private Sub OnTreeNodeBeforeExpand(ByVal sender As Object, _
+    Private Sub OnTreeNodeAfterExpand(ByVal sender As Object, _
                                        ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvwEnterprise.AfterExpand
 
 
         Dim objnode As System.Windows.Forms.TreeNode = e.Node
         ' Same one-click swallow after an expand, but only for nodes that use the check images.
         If objnode.ImageKey = "unchecked1" Or objnode.ImageKey = "checked1" Then
-            _isDirty = True
-            _isApplyingSelection = False
+            _nodeExpanded = True
+            _nodeCollapsed = False
         End If
         If objnode.ImageKey = "net" Then
 
@@ -305,15 +305,15 @@ ErrHandler1:
         ' Each flag consumes exactly one click, and both are cleared so the next real click
         ' toggles.
         If objNode.ImageKey = "unchecked1" Or objNode.ImageKey = "checked1" Then
-            If _isDirty Then
-                _isDirty = False
-                _isApplyingSelection = False
+            If _nodeExpanded Then
+                _nodeExpanded = False
+                _nodeCollapsed = False
                 Exit Sub
             End If
 
-            If _isApplyingSelection Then
-                _isApplyingSelection = False
-                _isDirty = False
+            If _nodeCollapsed Then
+                _nodeCollapsed = False
+                _nodeExpanded = False
                 Exit Sub
             End If
         End If

@@ -335,8 +335,8 @@ Partial Public Class DomainTreeForm
 
     ''' <summary>
     ''' Returns False, the Boolean default, when the report is not a domain report. For a domain
-    ''' report it returns False only when a node's text is "Domains-Trust" while the description is
-    ''' shown and scanning is disabled. The tree is late bound, so any object exposing Nodes with
+    ''' report it returns False only when a node's text is "Domains-Trust" while a host is checked
+    ''' and no whole domain is. The tree is late bound, so any object exposing Nodes with
     ''' Text works, and anything else fails at run time.
     ''' </summary>
     Private Function ValidateDomainSelection(ByRef objTree As Object, ByRef blnIsDomainReport As Boolean) As Boolean
@@ -350,7 +350,7 @@ Partial Public Class DomainTreeForm
 
         For i = 0 To objTree.Nodes.Count - 1
             If (objTree.Nodes(i).Text = "Domains-Trust") Then
-                If (_descriptionShown = True And _isScanningEnabled = False) Then
+                If (_hostChecked = True And _domainChecked = False) Then
                     ' This message is shown once for every matching node, not once per call.
                     MsgBox("Selected server(s) may not be applicable for all the reports", MsgBoxStyle.Information, "NTFS Security Auditor")
                     bIsAllOK = False

@@ -150,7 +150,7 @@ Partial Public Class DomainTreeForm
 		
 	End Sub
 	
-	Private Sub OnScanOptionChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboScanProfiles.SelectedIndexChanged
+	Private Sub OnScanProfileChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboScanProfiles.SelectedIndexChanged
 		
 		UpdateButtonStates()
 		
@@ -180,7 +180,7 @@ Partial Public Class DomainTreeForm
 				If ContainsDomains = True Then
 					
 					If objTemNode.Checked = True Then
-						_isScanningEnabled = True
+						_domainChecked = True
 						tvwSelected.Nodes.Add(objTemNode.Name, objTemNode.Text)
 						' 0 marks a whole checked domain; AddCheckedChildNodes passes 1 when only
 						' some of its hosts are chosen.
@@ -271,7 +271,7 @@ Partial Public Class DomainTreeForm
 		Do While Not objItem Is Nothing
 			
 			If objItem.Checked = True Then
-				_descriptionShown = True
+				_hostChecked = True
 				If gobjReportInfo.IsDomainReport = True And ContainsDomains = True Then
 					' Only the first checked host is listed in tvwSelected; every checked host
 					' still goes into colDomains.
