@@ -59,7 +59,7 @@ Partial Public Class DomainTreeForm
         isConnected = False
         isOpen = False
         Dim strSQL As String
-        Dim strDatabaseQyery As String
+        Dim strDatabaseName As String
         Dim strDBPath As String = String.Empty
         Dim strTemp As String
 
@@ -68,20 +68,20 @@ Partial Public Class DomainTreeForm
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If blnFromSchedule Then
                 strTemp = "tblDomainScanOption"
-                strDatabaseQyery = _dataHandler.DbName("TempScheduleInfo")
+                strDatabaseName = _dataHandler.DbName("TempScheduleInfo")
             Else
                 strTemp = "tblDomainScanOption"
-                strDatabaseQyery = _dataHandler.DbName("Schedule")
+                strDatabaseName = _dataHandler.DbName("Schedule")
             End If
         Else
             If blnFromSchedule Then
                 strDBPath = _dataHandler.GetTableResName("TempScheduleInfo")
                 strTemp = "[" & strDBPath & "tblDomainScanOption" & "]"
-                strDatabaseQyery = _dataHandler.SingleSQLDbName("TempScheduleInfo")
+                strDatabaseName = _dataHandler.SingleSQLDbName("TempScheduleInfo")
             Else
                 strDBPath = _dataHandler.GetTableResName("Schedule")
                 strTemp = "[" & strDBPath & "tblDomainScanOption" & "]"
-                strDatabaseQyery = _dataHandler.SingleSQLDbName("Schedule")
+                strDatabaseName = _dataHandler.SingleSQLDbName("Schedule")
             End If
         End If
         ' Delete-then-insert keeps one row per domain, report and task. When strReport or
@@ -98,7 +98,7 @@ Partial Public Class DomainTreeForm
 
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             Conn = CreateObject("ADODB.Connection")
-            isConnected = OpenConnection(Conn, strDatabaseQyery)
+            isConnected = OpenConnection(Conn, strDatabaseName)
             If isConnected Then
                 Rs = CreateObject("ADODB.Recordset")
                 ' The 1=2 filter returns no rows; the recordset is opened only to get the table's
@@ -106,7 +106,7 @@ Partial Public Class DomainTreeForm
                 isOpen = OpenRecordSet(Rs, "Select * from " & strTemp & " where 1=2", Conn, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
             End If
         Else
-            isConnected = OpenDBConnectionEx(Conn, strDatabaseQyery)
+            isConnected = OpenDBConnectionEx(Conn, strDatabaseName)
             If isConnected Then
                 isOpen = OpenRecordsetEx(Conn, Rs, "Select * from " & strTemp & " where 1=2")
             End If
