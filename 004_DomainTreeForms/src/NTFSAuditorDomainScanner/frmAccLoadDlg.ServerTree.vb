@@ -403,10 +403,10 @@ JUMPTOSKIP:
     ''' <summary>
     ''' Copies the accounts of one ListView control to another without duplicate user names.
     ''' </summary>
-    ''' <param name="ctlode">source listview control</param>
-    ''' <param name="ctlLstView2">target listview control</param>
+    ''' <param name="sourceListView">source listview control</param>
+    ''' <param name="targetListView">target listview control</param>
     ''' <remarks></remarks>
-    Private Sub MergeListViewItems(ByRef ctlode As ListView, ByRef ctlLstView2 As ListView)
+    Private Sub MergeListViewItems(ByRef sourceListView As ListView, ByRef targetListView As ListView)
 
         ' Items are matched by their Text only; a user name already in the target is skipped,
         ' keeping the first entry's second column.
@@ -415,11 +415,11 @@ JUMPTOSKIP:
         Dim listWklevelTag As String = String.Empty
 
         Try
-            For Each lview As ListViewItem In ctlode.Items
-                If ListItemPresent(ctlLstView2, lview.Text) = False Then
+            For Each lview As ListViewItem In sourceListView.Items
+                If ListItemPresent(targetListView, lview.Text) = False Then
                     ' The user name is used as both key and text, so the new item can later be
                     ' found by key.
-                    listItm = ctlLstView2.Items.Add(lview.Text, lview.Text, "")
+                    listItm = targetListView.Items.Add(lview.Text, lview.Text, "")
                     If listItm.SubItems.Count > 2 Then
                         listWklevel = lview.SubItems(1).Text
                         listWklevelTag = lview.SubItems(1).Tag
