@@ -64,8 +64,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
                                 ' Only the exact value "DC" goes to the controllers group; any
                                 ' other value, including an empty one, goes to
                                 ' Servers/Workstations.
-                                Dim StrMystr As String = lRSet("Server Type").Value.ToString
-                                Select Case StrMystr
+                                Select Case lRSet("Server Type").Value.ToString
                                     Case "DC"
                                         If ANodeDomain Is Nothing = False Then
                                             ' The group node is created on the first matching row;
@@ -128,8 +127,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
                             ATree.Nodes.Add("", "No Servers/Workstations found", "domainerror")
                         Else
                             While Not lRSet.EOF
-                                Dim StrMystr As String = lRSet("Server Type").Value.ToString
-                                Select Case StrMystr
+                                Select Case lRSet("Server Type").Value.ToString
                                     Case "DC"
                                         ' A domain node passed without root mode still gets the
                                         ' grouped layout; without one, computers are added flat at
