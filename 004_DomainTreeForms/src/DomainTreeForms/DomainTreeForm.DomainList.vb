@@ -16,7 +16,7 @@ Partial Public Class DomainTreeForm
   Private Function PopulateDomainTree(ByRef TreeCntl As System.Windows.Forms.TreeView, _
                                           ByRef locGetAllServers As Boolean, _
                                           ByRef locIsDragDrop As Boolean, _
-                                          ByRef StrSeperator As String, _
+                                          ByRef strImageKey As String, _
                                           ByRef locSkipNullDN As Boolean _
                                          ) As Boolean
     
@@ -63,7 +63,7 @@ Partial Public Class DomainTreeForm
     ' SQL Server is addressed by a name that includes the machine name, and Access by the
     ' ARKMain.lst file.
     If mGlob.HasData(sSQLDomain, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL, "NTFSSecurityAuditor-" & My.Computer.Name, CurrentPath("ARKMain.lst", True))) = False Then
-      If StrSeperator = "greencomputer" Then TreeLastRefreshed = VB.Now()
+      If strImageKey = "greencomputer" Then TreeLastRefreshed = VB.Now()
       Dim PreLookup As Object
       PreLookup = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
       PreLookup.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
@@ -113,18 +113,18 @@ Partial Public Class DomainTreeForm
             ' In drag-drop mode, domains go directly under the first root node, beside the
             ' "Domains" header. This requires TreeCntl.Nodes(0) to exist.
             If TreeCntl.Nodes(0).Nodes.ContainsKey("Slash") = False Then
-              tmpNode = TreeCntl.Nodes(0).Nodes.Add("Slash", "Domains", CStr(StrSeperator), CStr(StrSeperator))
+              tmpNode = TreeCntl.Nodes(0).Nodes.Add("Slash", "Domains", strImageKey, strImageKey)
               tmpNode.ImageKey = "dots"
               tmpNode.SelectedImageKey = "dots"
               tmpNode.NodeFont = New Font("Tahoma", 8, FontStyle.Bold)
               tmpNode.Text = tmpNode.Text & Chr(0)
             End If
             If TreeCntl.Nodes(0).Nodes.ContainsKey(oRST("Domain Name").Value) = False Then
-              fNode = TreeCntl.Nodes(0).Nodes.Add(oRST("Domain Name").Value, oRST("Domain Name").Value, CStr(StrSeperator), CStr(StrSeperator))
+              fNode = TreeCntl.Nodes(0).Nodes.Add(oRST("Domain Name").Value, oRST("Domain Name").Value, strImageKey, strImageKey)
             End If
           Else
             If TreeCntl.Nodes.ContainsKey("Slash") = False Then
-              tmpNode = TreeCntl.Nodes.Add("Slash", "Domains", CStr(StrSeperator), CStr(StrSeperator))
+              tmpNode = TreeCntl.Nodes.Add("Slash", "Domains", strImageKey, strImageKey)
               tmpNode.ImageKey = "dots"
               tmpNode.SelectedImageKey = "dots"
               tmpNode.NodeFont = New Font("Tahoma", 8, FontStyle.Bold)
@@ -133,7 +133,7 @@ Partial Public Class DomainTreeForm
             If TreeCntl.Nodes.Item("Slash").Nodes.ContainsKey(oRST("Domain Name").Value) = False Then
               ' Nodes are added with an empty key. The ContainsKey check above can only match once
               ' Name has been set to the domain text.
-              fNode = TreeCntl.Nodes.Item("Slash").Nodes.Add("", oRST("Domain Name").Value, CStr(StrSeperator), CStr(StrSeperator))
+              fNode = TreeCntl.Nodes.Item("Slash").Nodes.Add("", oRST("Domain Name").Value, strImageKey, strImageKey)
             End If
           End If
           If locGetAllServers = False Then
