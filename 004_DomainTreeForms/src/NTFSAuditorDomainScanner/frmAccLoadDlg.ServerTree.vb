@@ -52,9 +52,9 @@ Partial Public Class frmAccLoadDlg
 
             If aNode.Checked = True Then
                 If (aNode.Checked = True Or aNode.Checked = False) Then
-                    ' ToggleNodeCheck returns at once while _hasPendingChange is set, so it is
+                    ' ToggleNodeCheck returns at once while _ignoreNodeClick is set, so it is
                     ' cleared before the simulated click below.
-                    _hasPendingChange = False
+                    _ignoreNodeClick = False
                     _nodeExpanded = False
                     aNode.Checked = IIf(aNode.Checked = True, False, True)
                     ' A synthetic click with no button and zero coordinates runs the same check
@@ -222,7 +222,7 @@ JUMPTOSKIP:
         Dim nodeCount As Short
         Dim aNode As TreeNode = e.Node
         On Error Resume Next
-        If _hasPendingChange Then
+        If _ignoreNodeClick Then
             Exit Sub
         End If
 

@@ -301,7 +301,7 @@ Partial Public Class frmAccLoadDlg
 
 #Region "Private Variables"
 
-    Private _hasPendingChange As Boolean
+    Private _ignoreNodeClick As Boolean
     Private _checkedCount As Short
     Private _nodeCollapsed As Boolean
     Private _nodeExpanded As Boolean
