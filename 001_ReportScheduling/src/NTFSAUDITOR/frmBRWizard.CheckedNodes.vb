@@ -77,7 +77,7 @@ Partial Public Class frmBRWizard
     Public Sub GetSelectedServerinSubNodes(ByRef tvwChildReference As TreeNode, ByRef varServer As Dictionary(Of String, String))
         Try
             Dim tvwSelectedChildItem0 As TreeNode
-            'Checks for a tag to be servertype  and (bug id 7153)
+            'Checks for a tag to be servertype
             If tvwChildReference.Checked = True And Not tvwChildReference.ImageKey = "domainerror" Then
                 If (tvwChildReference.Tag = "server") Then
                     If Not varServer.ContainsKey("\\" & tvwChildReference.Text) Then
@@ -85,7 +85,6 @@ Partial Public Class frmBRWizard
                     End If
                 End If
             End If
-            'End of bug id (7153)
             If tvwChildReference.Nodes.Count > 0 Then
                 For Each tvwSelectedChildItem0 In tvwChildReference.Nodes
                     GetSelectedServerinSubNodes(tvwSelectedChildItem0, varServer)

@@ -336,7 +336,6 @@ Partial Public Class frmBRWizardForPermission
             bValidName = DatabaseHelper.IsValidAccountName(sAddAccount)
         End If
 
-        'BUG.NO.1590: Enhancement of being able to specify option to Resolve Local Accounts against multiple server - Start
         If (bValidName) Then
             If Not DatabaseHelper.ListItemPresent(lvwSelectedAccounts, sAddAccount) Then
                 ' The key is the lower-cased name, while the shown text keeps the typed case.
@@ -348,7 +347,6 @@ Partial Public Class frmBRWizardForPermission
         Else
             System.Windows.Forms.MessageBox.Show("Enter a valid account name in Domain Name\Account Name format.", "NTFS Security Auditor", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
         End If
-        'BUG.NO.1590: Enhancement of being able to specify option to Resolve Local Accounts against multiple server - End
 
         If lvwSelectedAccounts.Items.Count > 0 Then
             cmdRemoveAccntFromList.Enabled = True

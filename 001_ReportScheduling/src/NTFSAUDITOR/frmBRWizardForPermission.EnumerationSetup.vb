@@ -27,7 +27,6 @@ Partial Public Class frmBRWizardForPermission
 #Region " Controls "
 #End Region
 
-    'BugFixID: BFV10SEP08_FOLDERPERM_01
     Public Sub ToggleFrames_12_5_2010()
         Dim intAccessRightOption As Short
         Dim intDialogResult As Short
@@ -47,7 +46,6 @@ Partial Public Class frmBRWizardForPermission
             ' Only report numbers 201 to 299 have steps in this wizard. Above 220 the report also
             ' asks for accounts from the "dc" tree; 201 to 220 go straight from shares to folders.
             If intAccessRightOption > 200 And intAccessRightOption < 300 Then
-                ' Issue 189
 
                 If Me.cmdCancel.Text = "&Finish" AndAlso Me._currentObjectType = NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFiles AndAlso _hideIdenticalEnabled AndAlso Me.chkHideIdenticalPermissions.CheckState = CheckState.Unchecked Then
                     ' DefaultButton2 makes No the default, so pressing Enter cancels the finish.
@@ -67,7 +65,6 @@ Partial Public Class frmBRWizardForPermission
                 _currentStep = _initialStep
                 intAccessRightOption = CShort(VB.Replace(_selectedReport.ReportKey, "Report", ""))
 
-                'Issue 97
                 DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
                 Me.cmdOK.Enabled = False
                 Me.cmdClose.Enabled = False
@@ -118,7 +115,6 @@ Partial Public Class frmBRWizardForPermission
                 Me.cmdOK.Enabled = True
                 Me.cmdClose.Enabled = True
                 _finishPending = False
-                'Issue 97
 
                 Exit Sub
             End If
@@ -293,7 +289,6 @@ Partial Public Class frmBRWizardForPermission
                 Me.frFolders.Visible = False
                 Me.fraReportSelection.Visible = False
 
-                'Issue 97
                 If intAccessRightOption > 200 And intAccessRightOption < 300 Then
                     ' Step 4 is used only by reports above 220, which choose share servers after
                     ' accounts.

@@ -323,7 +323,7 @@ Public Class frmBuiltinReport
                 If txtCurrentlyProcessedFolderName.Visible Then
                     objReports.PermissionReportFolderProcessingTexbox = objProcessingDlg.GetReportItemIndicatorTextControl
                 End If
-            ElseIf String.Equals(strReportFolderPathName, "Report224") Then 'This is for Group access rights report(ref#693)
+            ElseIf String.Equals(strReportFolderPathName, "Report224") Then 'This is for Group access rights report
                 objReports.ConnectionMGRObject = gobjConnectionMGR
                 objReports.IncludeMembership = BRSelectionInfoObject.IncludeMembership
                 objReports.IncludeSID = BRSelectionInfoObject.IncludeSID
@@ -404,7 +404,7 @@ Public Class frmBuiltinReport
                 End If
 
             ElseIf BRSelectionInfoObject.ServerCounter > 0 Then
-                If BRSelectionInfoObject.GroupsRequired = False Then 'Ref #16
+                If BRSelectionInfoObject.GroupsRequired = False Then
                     objReports.CollectBuiltinReports(BRSelectionInfoObject.ReportKey, intPtr.ToInt32(), blnRefresh, Nothing, Nothing, Nothing, BRSelectionInfoObject.ServerList, BRSelectionInfoObject.ServerUserNameList, BRSelectionInfoObject.ServerPasswordList)
                 Else
                     objReports.CollectBuiltinReports(BRSelectionInfoObject.ReportKey, intPtr.ToInt32(), blnRefresh, Nothing, Nothing, Nothing, BRSelectionInfoObject.ServerList, BRSelectionInfoObject.ServerUserNameList, BRSelectionInfoObject.ServerPasswordList)

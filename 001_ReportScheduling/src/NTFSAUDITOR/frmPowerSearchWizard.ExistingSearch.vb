@@ -25,7 +25,7 @@ Namespace NTFSAUDITOR
 
                 'Select the Corresponding Permissions
                 If ACEOption = "DACL" Then
-                    '#5.4.2. Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Common & Basic)
+                    'Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Common & Basic)
                     For Each strItemToSelect As String In commonPermissions
                         SelectPermissions(AccountTreeView, strItemToSelect, "F1")
                     Next
@@ -43,7 +43,7 @@ Namespace NTFSAUDITOR
                     ' choice is applied last.
                     If advancedPermissions.Count > 0 Then FullAccessRadio.Checked = True
                 ElseIf ACEOption = "SACL" Then
-                    '#5.4.2. Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Common & Basic)
+                    'Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Common & Basic)
                     For Each strItemToSelect As String In advancedPermissions
                         ' For SACL only advanced selections are restored; for any other ACEOption
                         ' value nothing is selected.
@@ -158,7 +158,7 @@ Namespace NTFSAUDITOR
                 ' Accounts are restored only for searches that do not include shares.
                 If blnIncludeShares = False Then
                     ' NTFS security auditor 4.0 Enumerator
-                    '#5.4.2. Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Preselected values wont load while changing the accounts and clicking the add accounts button in power search wizard)
+                    'Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Preselected values wont load while changing the accounts and clicking the add accounts button in power search wizard)
                     SelectedUserEnumMode.Clear()
                     ' Replaces the field with the freshly loaded dictionary instead of filling the
                     ' cleared one.
@@ -168,7 +168,7 @@ Namespace NTFSAUDITOR
                     LoadAccountsIntoList(lvwSelectedAccounts, strReportName, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")))
                 End If
                 chkHideIdenticalPermissions.CheckState = CheckState.Checked
-                ' #5.4.3. Search fails to display the results for the report created based on 5.3.X search
+                ' Search fails to display the results for the report created based on 5.3.X search
                 GetSearchPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")), strReportName, blnHideIdenticalPermissions:=blnHideIdenticalPermissions, blnIncludeFiles:=blnIncludeFiles, blnExactpermissions:=blnExactPermissions)
                 chkHideIdenticalPermissions.Checked = blnHideIdenticalPermissions
                 ShowAllCheckBox.Checked = blnIncludeFiles
@@ -237,10 +237,9 @@ Namespace NTFSAUDITOR
                 If NTFSAuditorCommon.mGlob.OpenConnection(vAdoCn, strDBFullPath) Then
                     If NTFSAuditorCommon.mGlob.OpenRecordSet(vAdoRs, "SELECT * FROM [tblFolderPermReportLevelOptions] WHERE [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID), vAdoCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                         If vAdoRs.EOF = False Then
-                            ' ''##5.3.17.1
                             blnHideIdenticalPermissions = IIf(vAdoRs("Hide Identical Permissions").Value = "Y", True, False)
                             blnIncludeFiles = IIf(vAdoRs("Include Files").Value = "Y", True, False)
-                            ' #5.4.3. Search fails to display the results for the report created based on 5.3.X search
+                            ' Search fails to display the results for the report created based on 5.3.X search
                             blnExactpermissions = IIf(vAdoRs("Show Exact Permissions").Value = "Y", True, False)
                         End If
                         NTFSAuditorCommon.mGlob.CloseRecordset(vAdoRs, True)
@@ -253,10 +252,9 @@ Namespace NTFSAUDITOR
                     ' are the same.
                     If mGlob.OpenRecordsetEx(vAdoCn, vAdoRs, "SELECT * FROM [PowerSearchtblFolderPermReportLevelOptions] WHERE [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)) Then
                         If vAdoRs.EOF = False Then
-                            ' ''##5.3.17.1
                             blnHideIdenticalPermissions = IIf(vAdoRs("Hide Identical Permissions").Value = "Y", True, False)
                             blnIncludeFiles = IIf(vAdoRs("Include Files").Value = "Y", True, False)
-                            ' #5.4.3. Search fails to display the results for the report created based on 5.3.X search
+                            ' Search fails to display the results for the report created based on 5.3.X search
                             blnExactpermissions = IIf(vAdoRs("Show Exact Permissions").Value = "Y", True, False)
                         End If
                         DatabaseHelper.CloseRecordsetEx(vAdoRs)
