@@ -107,25 +107,25 @@ Public Class ConfigArchiveTests
         Dim wizard As New frmArchiveComparisonwizard
         WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
                   Sub(w)
-                      offered = wizard.FilterTextBox.Text
-                      wizard.CancelButton.PerformClick() ' "Next >>"
+                      offered = wizard.ExportPathTextBox.Text
+                      wizard.NextButton.PerformClick() ' "Next >>"
                       ' The archive clicked in the reference tree (its NodeMouseClick handler's call).
                       wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
                       wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
                       wizard.FilesListView.Items(0).Checked = True
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
                       wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
                       For Each item As Integer In compared
                           wizard.ExcludedListView.Items(item).Checked = True
                       Next
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       If exportFolder IsNot Nothing Then
-                          wizard.ByContentRadio.Checked = True
-                          wizard.FilterTextBox.Text = exportFolder
+                          wizard.ExportResultsRadio.Checked = True
+                          wizard.ExportPathTextBox.Text = exportFolder
                       End If
-                      wizard.CancelButton.PerformClick()
-                      wizard.NextButton.PerformClick() ' "Finish"
+                      wizard.NextButton.PerformClick()
+                      wizard.FinishButton.PerformClick() ' "Finish"
                   End Sub)
         wizard.ShowDialog()
         Return offered
@@ -170,9 +170,9 @@ Public Class ConfigArchiveTests
         Dim wizard As New frmArchiveComparisonwizard
         WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
                   Sub(w)
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       CloseMessageBox(shown)
-                      wizard.CancelButton.PerformClick() ' Next with no archive ticked
+                      wizard.NextButton.PerformClick() ' Next with no archive ticked
                       stepAfter = wizard.StatusLabel.Text
                       wizard.Close()
                   End Sub)
@@ -190,11 +190,11 @@ Public Class ConfigArchiveTests
         WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
                   Sub(w)
                       wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Domains-Shares").Checked = True
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       CloseMessageBox(shown)
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       stepAfter = wizard.StatusLabel.Text
                       wizard.Close()
                   End Sub)
@@ -402,27 +402,27 @@ Public Class ConfigArchiveTests
         WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
                   Sub(w)
                       wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       wizard.ArchiveComboBox.SelectedItem = category
                       wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = report).Checked = True
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       ' A click on the report's reference and compared cells.
                       For Each column In If(category = "Server reports", {"Refserver", "Compserver"}, {"Refdomain", "Compdomain"})
                           pick(GetType(frmServerSelection), item)
                           GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(wizard.DifferencesGrid, {New DataGridViewCellEventArgs(wizard.DifferencesGrid.Columns(column).Index, 0)})
                       Next
-                      wizard.CancelButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       click(wizard.LeftTreeView.Nodes(0).Nodes(0)) ' the reference domain or server
                       pick(GetType(frmTimePeriodSelectionByreports), referencePeriod)
-                      wizard.PrintButton.PerformClick() ' "Select time period"
-                      wizard.CancelButton.PerformClick()
+                      wizard.AddReferenceTimeButton.PerformClick() ' "Select time period"
+                      wizard.NextButton.PerformClick()
                       click(wizard.RightTreeView.Nodes(0).Nodes(0))
                       pick(GetType(frmTimePeriodSelectionByreports), comparedPeriod)
-                      wizard.CloseButton.PerformClick() ' "Add" compared time periods
-                      wizard.CancelButton.PerformClick()
-                      wizard.CancelButton.PerformClick()
+                      wizard.AddComparedTimeButton.PerformClick() ' "Add" compared time periods
+                      wizard.NextButton.PerformClick()
+                      wizard.NextButton.PerformClick()
                       summary = wizard.DetailsTextBox.Text
-                      wizard.NextButton.PerformClick() ' "Finish"
+                      wizard.FinishButton.PerformClick() ' "Finish"
                   End Sub)
         wizard.ShowDialog()
 

@@ -26,23 +26,23 @@ Partial Public Class frmArchiveComparisonwizard
         Return bRV
     End Function
 
-    Private Sub OnCategorySelectionLoad(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click
+    Private Sub OnNextClick(ByVal sender As Object, ByVal e As EventArgs) Handles NextButton.Click
         TogglePanelForSteps(DatabaseHelper.SelectedCategory)
     End Sub
 
-    Private Sub OnCategorySelectionReports(ByVal sender As Object, ByVal e As EventArgs) Handles FinishButton.Click
+    Private Sub OnBackClick(ByVal sender As Object, ByVal e As EventArgs) Handles BackButton.Click
         TogglePanelForStepsBackWard(DatabaseHelper.SelectedCategory)
     End Sub
 
     ''' <summary>
     ''' Runs on form Load and opens the wizard at its first step.
     ''' </summary>
-    Private Sub OnStartClicked(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         'default selected form
         LoadItemWithProgress("Start")
     End Sub
 
-    Private Sub OnCloseRequested(ByVal sender As Object, ByVal e As EventArgs) Handles BackButton.Click
+    Private Sub OnCloseRequested(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click
         GetCloseConfirmation()
     End Sub
 

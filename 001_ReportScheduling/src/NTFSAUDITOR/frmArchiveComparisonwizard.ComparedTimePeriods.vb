@@ -115,7 +115,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub CollapseComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveToolStripButton.Click
+    Private Sub CollapseComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HideReportsToolStripButton.Click
         Try
             ' The status strip takes the place of the collapsed comparison panel.
             ' ShowComparisonPanel reverses both steps.
@@ -127,7 +127,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
 
-    Private Sub ShowComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenToolStripButton.Click
+    Private Sub ShowComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowReportsToolStripButton.Click
         Try
             RightSplitContainer.Panel2Collapsed = False
             StatusToolStrip.Visible = False
@@ -158,7 +158,7 @@ Partial Public Class frmArchiveComparisonwizard
 
     Private Sub OnClearAllCheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            If IncludeSubfoldersCheckBox.Checked Then
+            If SelectAllComparedCheckBox.Checked Then
                 SetItemsChecked(ExcludedListView, True, False)
             End If
         Catch ex As Exception

@@ -6,10 +6,10 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents TitleLabel As Label
     Friend WithEvents StatusLabel As Label
     Friend WithEvents LogoPictureBox As PictureBox
-    Friend WithEvents BackButton As Button
-    Friend WithEvents NextButton As Button
     Friend WithEvents CancelButton As Button
     Friend WithEvents FinishButton As Button
+    Friend WithEvents NextButton As Button
+    Friend WithEvents BackButton As Button
     Friend WithEvents WizardPagePanel As Panel
     Friend WithEvents FirstOptionRadio As RadioButton
     Friend WithEvents SecondOptionRadio As RadioButton
@@ -22,14 +22,14 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents ComparisonSplitContainer As SplitContainer
     Friend WithEvents TargetPanel As Panel
     Friend WithEvents TargetTreeView As TreeView
-    Friend WithEvents ByNameRadio As RadioButton
-    Friend WithEvents ByContentRadio As RadioButton
+    Friend WithEvents ShowResultsRadio As RadioButton
+    Friend WithEvents ExportResultsRadio As RadioButton
     Friend WithEvents OptionsGroupBox As GroupBox
-    Friend WithEvents CompareButton As Button
-    Friend WithEvents FilterTextBox As TextBox
-    Friend WithEvents FilterLabel As Label
-    Friend WithEvents ResultLabel As Label
-    Friend WithEvents ProgressLabel As Label
+    Friend WithEvents ExportBrowseButton As Button
+    Friend WithEvents ExportPathTextBox As TextBox
+    Friend WithEvents ExportFormatValueLabel As Label
+    Friend WithEvents ExportFormatLabel As Label
+    Friend WithEvents ExportPathLabel As Label
     Friend WithEvents SummaryPanel As Panel
     Friend WithEvents DetailsTextBox As RichTextBox
     Friend WithEvents DetailsLabel As Label
@@ -44,18 +44,18 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents ArchiveSplitContainer As SplitContainer
     Friend WithEvents ArchiveDetailsTreeView As TreeView
     Friend WithEvents MainToolStrip As ToolStrip
-    Friend WithEvents RefreshToolStripButton As ToolStripButton
+    Friend WithEvents CollapseToolStripButton As ToolStripButton
     Friend WithEvents DifferencesGrid As DataGridView
     Friend WithEvents DifferenceTextColumn As DataGridViewTextBoxColumn
     Friend WithEvents GridPanel As Panel
     Friend WithEvents GridSplitContainer As SplitContainer
     Friend WithEvents LeftTreeView As TreeView
-    Friend WithEvents ExportButton As Button
-    Friend WithEvents PrintButton As Button
+    Friend WithEvents RemoveReferenceTimeButton As Button
+    Friend WithEvents AddReferenceTimeButton As Button
     Friend WithEvents ToolbarPanel As Panel
     Friend WithEvents ListSplitContainer As SplitContainer
-    Friend WithEvents CloseButton As Button
-    Friend WithEvents HelpButton As Button
+    Friend WithEvents AddComparedTimeButton As Button
+    Friend WithEvents RemoveComparedTimeButton As Button
     Friend WithEvents RightTreeView As TreeView
     Friend WithEvents RightSplitContainer As SplitContainer
     Friend WithEvents FilesListView As ListView
@@ -63,13 +63,13 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents HistoryTreeView As TreeView
     Friend WithEvents SecondaryToolStrip As ToolStrip
     Friend WithEvents ToolStripStatusLabel As ToolStripLabel
-    Friend WithEvents SaveToolStripButton As ToolStripButton
+    Friend WithEvents HideReportsToolStripButton As ToolStripButton
     Friend WithEvents StatusToolStrip As ToolStrip
     Friend WithEvents FirstToolStripSeparator As ToolStripSeparator
-    Friend WithEvents OpenToolStripButton As ToolStripButton
+    Friend WithEvents ShowReportsToolStripButton As ToolStripButton
     Friend WithEvents SecondToolStripSeparator As ToolStripSeparator
     Friend WithEvents OuterSplitContainer As SplitContainer
-    Friend WithEvents IncludeSubfoldersCheckBox As CheckBox
+    Friend WithEvents SelectAllComparedCheckBox As CheckBox
     Friend WithEvents ExcludedListView As ListView
     Friend WithEvents SizeColumnHeader As ColumnHeader
     Friend WithEvents NavigationToolStrip As ToolStrip

@@ -116,18 +116,18 @@ Partial Public Class frmArchiveComparisonwizard
             ReportScheduling.DatabaseHelper.SelectedCategory = "By Date"
             WizardPagePanel.BringToFront()
             OptionsPanel.SendToBack()
+            BackButton.Enabled = False
+            Me.NextButton.Enabled = True
             FinishButton.Enabled = False
-            Me.CancelButton.Enabled = True
-            NextButton.Enabled = False
 
             SetStepDetails(_currentStep, True)
 
             'Disabling the target selection
-            SetTargetEnabled(False)
+            SetExportOptionsEnabled(False)
 
 
             'Setting export path
-            FilterTextBox.Text = mGlob.CurrentPath("Export", True)
+            ExportPathTextBox.Text = mGlob.CurrentPath("Export", True)
 
 
             ' Setting SelectedIndex on an empty combo box would throw, so the first archive is
@@ -358,7 +358,7 @@ Partial Public Class frmArchiveComparisonwizard
 
                     ' Cancel stays enabled only while at least one node in ArchiveTreeView is
                     ' checked.
-                    Me.CancelButton.Enabled = Me.HasCheckedNodes(ArchiveTreeView)
+                    Me.NextButton.Enabled = Me.HasCheckedNodes(ArchiveTreeView)
 
                     ''Increase STEP
                     IncreaseStepByReports()
@@ -638,9 +638,9 @@ Partial Public Class frmArchiveComparisonwizard
                     'list back the search panel and its heading
                     WizardPagePanel.BringToFront()
 
+                    BackButton.Enabled = False
+                    Me.NextButton.Enabled = True
                     FinishButton.Enabled = False
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep + 1
@@ -651,9 +651,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     WizardPagePanel.BringToFront()
 
+                    BackButton.Enabled = False
+                    Me.NextButton.Enabled = True
                     FinishButton.Enabled = False
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
 
 
                     ''Setting the backward param
@@ -665,9 +665,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     OptionsPanel.BringToFront()
 
-                    FinishButton.Enabled = True
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
+                    BackButton.Enabled = True
+                    Me.NextButton.Enabled = True
+                    FinishButton.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep - 1
@@ -683,9 +683,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     SetStepDetails(_currentStep, False)
 
-                    FinishButton.Enabled = True
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
+                    BackButton.Enabled = True
+                    Me.NextButton.Enabled = True
+                    FinishButton.Enabled = False
 
                 ElseIf _currentStep = 5 Then
                     Me.SourceTreePanel.BringToFront()
@@ -696,9 +696,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     SetStepDetails(_currentStep, False)
 
-                    FinishButton.Enabled = True
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
+                    BackButton.Enabled = True
+                    Me.NextButton.Enabled = True
+                    FinishButton.Enabled = False
 
                 End If
 
@@ -709,9 +709,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     'list back the search panel and its heading
                     WizardPagePanel.BringToFront()
+                    BackButton.Enabled = False
+                    Me.NextButton.Enabled = True
                     FinishButton.Enabled = False
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep + 1
@@ -721,9 +721,9 @@ Partial Public Class frmArchiveComparisonwizard
                 ElseIf _currentStep = 2 Then
 
                     WizardPagePanel.BringToFront()
+                    BackButton.Enabled = False
+                    Me.NextButton.Enabled = True
                     FinishButton.Enabled = False
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep - 1
@@ -734,9 +734,9 @@ Partial Public Class frmArchiveComparisonwizard
                 ElseIf _currentStep = 3 Then
 
                     ButtonPanel.BringToFront()
-                    FinishButton.Enabled = True
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
+                    BackButton.Enabled = True
+                    Me.NextButton.Enabled = True
+                    FinishButton.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep - 1
@@ -752,9 +752,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     SetStepDetails(_currentStep, False)
 
-                    FinishButton.Enabled = True
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
+                    BackButton.Enabled = True
+                    Me.NextButton.Enabled = True
+                    FinishButton.Enabled = False
 
                 ElseIf _currentStep = 5 Then
 
@@ -765,9 +765,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     SetStepDetails(_currentStep, False)
 
-                    FinishButton.Enabled = True
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
+                    BackButton.Enabled = True
+                    Me.NextButton.Enabled = True
+                    FinishButton.Enabled = False
 
 
                 ElseIf _currentStep = 6 Then
@@ -782,9 +782,9 @@ Partial Public Class frmArchiveComparisonwizard
                     ' the panel being shown.
                     Me.ToolbarPanel.BringToFront()
                     SummaryPanel.SendToBack()
-                    FinishButton.Enabled = True
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
+                    BackButton.Enabled = True
+                    Me.NextButton.Enabled = True
+                    FinishButton.Enabled = False
 
                 ElseIf _currentStep = 7 Then
 
@@ -796,9 +796,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     SourceTreePanel.BringToFront()
                     SummaryPanel.SendToBack()
-                    FinishButton.Enabled = True
-                    Me.CancelButton.Enabled = True
-                    NextButton.Enabled = False
+                    BackButton.Enabled = True
+                    Me.NextButton.Enabled = True
+                    FinishButton.Enabled = False
 
                 End If
 

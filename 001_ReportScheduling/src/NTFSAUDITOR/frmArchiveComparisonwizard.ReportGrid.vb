@@ -209,7 +209,7 @@ Partial Public Class frmArchiveComparisonwizard
 
     Private Sub OnTreeViewChanged(sender As Object, e As TreeViewEventArgs) Handles ArchiveTreeView.AfterCheck
         ' Enabled while any root node or any of its direct children is checked.
-        CancelButton.Enabled = HasCheckedNodes(ArchiveTreeView)
+        NextButton.Enabled = HasCheckedNodes(ArchiveTreeView)
     End Sub
 #Region "checkchildnodes based on checkedState"
 
@@ -271,7 +271,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Function
 #End Region
 
-    Private Sub CollapseRightPanel(sender As Object, e As EventArgs) Handles RefreshToolStripButton.Click
+    Private Sub CollapseRightPanel(sender As Object, e As EventArgs) Handles CollapseToolStripButton.Click
         ArchiveSplitContainer.Panel2Collapsed = True
     End Sub
     Public Sub LoadSelectedreportsinTreeview(ByVal trvReference As TreeView, ByRef selectedreports As List(Of String))

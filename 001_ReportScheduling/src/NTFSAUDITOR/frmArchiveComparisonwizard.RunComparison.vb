@@ -92,17 +92,17 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
 
-    Private Sub OnSourceOptionChecked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ByNameRadio.CheckedChanged, ByContentRadio.CheckedChanged
+    Private Sub OnResultOptionChecked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowResultsRadio.CheckedChanged, ExportResultsRadio.CheckedChanged
 
-        If ByNameRadio.Checked = True Then
-            SetTargetEnabled(False)
+        If ShowResultsRadio.Checked = True Then
+            SetExportOptionsEnabled(False)
         Else
-            SetTargetEnabled(True)
+            SetExportOptionsEnabled(True)
         End If
 
     End Sub
 
-    Private Sub SetTargetEnabled(ByVal bEnbalelocationSection As Boolean)
+    Private Sub SetExportOptionsEnabled(ByVal bEnbalelocationSection As Boolean)
         OptionsGroupBox.Enabled = bEnbalelocationSection
     End Sub
 
@@ -124,9 +124,9 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub OnBrowseExportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CompareButton.Click
-        ' FilterTextBox holds the export folder that RunComparison passes as Exportpath.
-        BrowseFolderToTextBox(FilterTextBox)
+    Private Sub OnBrowseExportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportBrowseButton.Click
+        ' ExportPathTextBox holds the export folder that RunComparison passes as Exportpath.
+        BrowseFolderToTextBox(ExportPathTextBox)
     End Sub
 
 
@@ -170,9 +170,9 @@ Partial Public Class frmArchiveComparisonwizard
 
             WizardPagePanel.SendToBack()
             OptionsPanel.BringToFront()
-            FinishButton.Enabled = True
-            CancelButton.Enabled = True
-            NextButton.Enabled = False
+            BackButton.Enabled = True
+            NextButton.Enabled = True
+            FinishButton.Enabled = False
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetReferenceselectionForwardByarchives")
         End Try
@@ -185,9 +185,9 @@ Partial Public Class frmArchiveComparisonwizard
             WizardPagePanel.SendToBack()
             OptionsPanel.SendToBack()
             TargetPanel.BringToFront()
-            FinishButton.Enabled = True
-            CancelButton.Enabled = True
-            NextButton.Enabled = False
+            BackButton.Enabled = True
+            NextButton.Enabled = True
+            FinishButton.Enabled = False
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetComparedSelectionForwardByarchives")
         End Try
@@ -201,9 +201,9 @@ Partial Public Class frmArchiveComparisonwizard
             OptionsPanel.SendToBack()
             TargetPanel.SendToBack()
             SourceTreePanel.BringToFront()
-            FinishButton.Enabled = True
-            CancelButton.Enabled = True
-            NextButton.Enabled = False
+            BackButton.Enabled = True
+            NextButton.Enabled = True
+            FinishButton.Enabled = False
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetExporSettingsForwardByarchives")
         End Try
@@ -217,10 +217,10 @@ Partial Public Class frmArchiveComparisonwizard
             TargetPanel.SendToBack()
             SourceTreePanel.SendToBack()
             SummaryPanel.BringToFront()
-            FinishButton.Enabled = True
+            BackButton.Enabled = True
             ' On the summary page Cancel is disabled and Next becomes the run button.
-            CancelButton.Enabled = False
-            NextButton.Enabled = True
+            NextButton.Enabled = False
+            FinishButton.Enabled = True
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetSummaryPanelForwardByarchives")
         End Try
@@ -232,9 +232,9 @@ Partial Public Class frmArchiveComparisonwizard
 
         WizardPagePanel.SendToBack()
         ButtonPanel.BringToFront()
-        FinishButton.Enabled = True
-        CancelButton.Enabled = False
+        BackButton.Enabled = True
         NextButton.Enabled = False
+        FinishButton.Enabled = False
     End Sub
 
     Public Sub GetServerSelection_Forward_Byreports()
@@ -251,18 +251,18 @@ Partial Public Class frmArchiveComparisonwizard
         UpdateTreeview()
         UpdateTreeview_Domains()
 
-        FinishButton.Enabled = True
-        CancelButton.Enabled = True
-        NextButton.Enabled = False
+        BackButton.Enabled = True
+        NextButton.Enabled = True
+        FinishButton.Enabled = False
     End Sub
 
     Public Sub GetExporSettings_Forward_Byreports()
 
         WizardPagePanel.SendToBack()
         SourceTreePanel.BringToFront()
-        FinishButton.Enabled = True
-        CancelButton.Enabled = True
-        NextButton.Enabled = False
+        BackButton.Enabled = True
+        NextButton.Enabled = True
+        FinishButton.Enabled = False
     End Sub
 
     Public Sub GetReferenceServer_TimePeriods_byreports()
@@ -271,9 +271,9 @@ Partial Public Class frmArchiveComparisonwizard
         ArchiveTreePanel.SendToBack()
         GridPanel.BringToFront()
 
-        FinishButton.Enabled = True
-        CancelButton.Enabled = True
+        BackButton.Enabled = True
         NextButton.Enabled = True
+        FinishButton.Enabled = True
     End Sub
 
     Public Sub GetComparedServer_TimePeriods_byreports()
@@ -283,9 +283,9 @@ Partial Public Class frmArchiveComparisonwizard
         GridPanel.SendToBack()
         ToolbarPanel.BringToFront()
 
-        FinishButton.Enabled = True
-        CancelButton.Enabled = True
+        BackButton.Enabled = True
         NextButton.Enabled = True
+        FinishButton.Enabled = True
     End Sub
 
     Public Sub GetSummaryPanel_Forward_Byreports()
@@ -293,9 +293,9 @@ Partial Public Class frmArchiveComparisonwizard
         WizardPagePanel.SendToBack()
         SourceTreePanel.SendToBack()
         SummaryPanel.BringToFront()
+        BackButton.Enabled = True
+        NextButton.Enabled = False
         FinishButton.Enabled = True
-        CancelButton.Enabled = False
-        NextButton.Enabled = True
     End Sub
 
 
@@ -365,10 +365,10 @@ Partial Public Class frmArchiveComparisonwizard
     End Function
 
     ''' <summary>
-    ''' NextButton runs the comparison, which is why the panel methods enable Next only on the
+    ''' FinishButton runs the comparison, which is why the panel methods enable Next only on the
     ''' summary and time-period pages.
     ''' </summary>
-    Private Sub RunComparison(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NextButton.Click
+    Private Sub RunComparison(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FinishButton.Click
 
 
         Dim intnitiate_Scan As New ComparisonInputs
@@ -378,7 +378,7 @@ Partial Public Class frmArchiveComparisonwizard
             intnitiate_Scan.ReferenceArchive = ReferenceArchivePath
             intnitiate_Scan.CompareArchive = CompareArchiveList
             intnitiate_Scan.Absolutereports = AbsoluteReportList
-            intnitiate_Scan.Exportpath = FilterTextBox.Text
+            intnitiate_Scan.Exportpath = ExportPathTextBox.Text
 
 
         ElseIf DatabaseHelper.SelectedCategory = "By reports" Then
@@ -390,7 +390,7 @@ Partial Public Class frmArchiveComparisonwizard
                 intnitiate_Scan_Per_Files.ReferenceArchive = ArchivesOfTimePeriods(LeftTreeView, reportnode.Text).FirstOrDefault()
                 intnitiate_Scan_Per_Files.CompareArchive = ArchivesOfTimePeriods(RightTreeView, reportnode.Text)
                 intnitiate_Scan_Per_Files.Absolutereports = New List(Of String) From {reportnode.Nodes(0).Text & "-" & reportnode.Text}
-                intnitiate_Scan_Per_Files.Exportpath = FilterTextBox.Text
+                intnitiate_Scan_Per_Files.Exportpath = ExportPathTextBox.Text
                 intnitiate_Scans.Add(intnitiate_Scan_Per_Files)
 
             Next
@@ -401,14 +401,14 @@ Partial Public Class frmArchiveComparisonwizard
         ' The content option exports to the chosen folder. The name option opens the result window
         ' instead.
         If DatabaseHelper.SelectedCategory = "By Date" Then
-            If ByContentRadio.Checked Then
+            If ExportResultsRadio.Checked Then
                 StartExporting(intnitiate_Scan)
             Else
                 StartProcedure(intnitiate_Scan)
             End If
 
         Else
-            If ByContentRadio.Checked Then
+            If ExportResultsRadio.Checked Then
                 StartExporting_ForReports(intnitiate_Scans)
             Else
                 StartProcedure_ForReports(intnitiate_Scans)
@@ -565,12 +565,12 @@ Partial Public Class frmArchiveComparisonwizard
 
     End Sub
 
-    Private Sub OnSelectAllCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles IncludeSubfoldersCheckBox.CheckedChanged
+    Private Sub OnSelectAllCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelectAllComparedCheckBox.CheckedChanged
         Try
             ' Checking the box checks every unchecked non-reference item. Clearing it unchecks
             ' every checked one. Each change raises ItemChecked and rebuilds the report tree once
             ' per item.
-            If (IncludeSubfoldersCheckBox.Checked) Then
+            If (SelectAllComparedCheckBox.Checked) Then
                 SetCheckedExceptReference(TempReferenceArchive, ExcludedListView, False, True)
             Else
                 SetCheckedExceptReference(TempReferenceArchive, ExcludedListView, True, False)

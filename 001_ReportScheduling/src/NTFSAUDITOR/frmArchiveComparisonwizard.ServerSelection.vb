@@ -438,17 +438,17 @@ Partial Public Class frmArchiveComparisonwizard
             ' Node kinds are told apart by Name, which is a fixed prefix followed by the node's
             ' Text; these prefixes must match the ones used when the nodes are added.
             If e.Node.Name = "Reftimeperiodreport" & e.Node.Text Then
-                ExportButton.Enabled = False
-                PrintButton.Enabled = False
+                RemoveReferenceTimeButton.Enabled = False
+                AddReferenceTimeButton.Enabled = False
 
             ElseIf e.Node.Name = "RefTimePeriodSelected" & e.Node.Text Then
                 ' A chosen reference period enables only Export; a server node enables
-                ' PrintButton, which opens the time-period selection.
-                PrintButton.Enabled = False
-                ExportButton.Enabled = True
+                ' AddReferenceTimeButton, which opens the time-period selection.
+                AddReferenceTimeButton.Enabled = False
+                RemoveReferenceTimeButton.Enabled = True
             ElseIf e.Node.Name = "Reftimeperiodserver" & e.Node.Text Then
-                ExportButton.Enabled = False
-                PrintButton.Enabled = True
+                RemoveReferenceTimeButton.Enabled = False
+                AddReferenceTimeButton.Enabled = True
             End If
         Catch exp As Exception
 
@@ -458,23 +458,23 @@ Partial Public Class frmArchiveComparisonwizard
     Private Sub OnReportTreeNodeMouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles LeftTreeView.NodeMouseClick
         Try
             If e.Node.Name = "Reftimeperiodreport" & e.Node.Text Then
-                ExportButton.Enabled = False
-                PrintButton.Enabled = False
+                RemoveReferenceTimeButton.Enabled = False
+                AddReferenceTimeButton.Enabled = False
 
             ElseIf e.Node.Name = "RefTimePeriodSelected" & e.Node.Text Then
-                PrintButton.Enabled = False
-                ExportButton.Enabled = True
+                AddReferenceTimeButton.Enabled = False
+                RemoveReferenceTimeButton.Enabled = True
             Else
-                ' Every other node below report level enables PrintButton on a click.
-                ExportButton.Enabled = False
-                PrintButton.Enabled = True
+                ' Every other node below report level enables AddReferenceTimeButton on a click.
+                RemoveReferenceTimeButton.Enabled = False
+                AddReferenceTimeButton.Enabled = True
             End If
 
         Catch exp As Exception
         End Try
     End Sub
 
-    Private Sub OnSelectTimePeriodClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PrintButton.Click
+    Private Sub OnSelectTimePeriodClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddReferenceTimeButton.Click
         Try
             If ArchiveComboBox.SelectedItem = "Domain reports" Then
                 objtimeperiodselection.TimePeriodList.Items.Clear()

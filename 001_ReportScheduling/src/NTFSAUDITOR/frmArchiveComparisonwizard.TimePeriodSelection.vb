@@ -133,7 +133,7 @@ Partial Public Class frmArchiveComparisonwizard
     ''' Remove also drops every child of the selected node, so removing a server drops its chosen
     ''' time periods.
     ''' </summary>
-    Private Sub OnRemoveRefServerTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ExportButton.Click
+    Private Sub OnRemoveRefServerTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RemoveReferenceTimeButton.Click
         Try
             Me.LeftTreeView.SelectedNode.Remove()
         Catch ex As Exception
@@ -261,7 +261,7 @@ Partial Public Class frmArchiveComparisonwizard
 
 
     ''' <summary>
-    ''' HelpButton removes compared nodes and CloseButton adds time periods (see their Click
+    ''' RemoveComparedTimeButton removes compared nodes and AddComparedTimeButton adds time periods (see their Click
     ''' handlers). Report nodes allow neither action, selected time period nodes allow remove only,
     ''' and server nodes allow add only.
     ''' </summary>
@@ -269,14 +269,14 @@ Partial Public Class frmArchiveComparisonwizard
 
         Try
             If eventArgs.Node.Name = "Comptimeperiodreport" & eventArgs.Node.Text Then
-                Me.HelpButton.Enabled = False
-                Me.CloseButton.Enabled = False
+                Me.RemoveComparedTimeButton.Enabled = False
+                Me.AddComparedTimeButton.Enabled = False
             ElseIf eventArgs.Node.Name = "CompTimePeriodSelected" & eventArgs.Node.Text Then
-                Me.CloseButton.Enabled = False
-                Me.HelpButton.Enabled = True
+                Me.AddComparedTimeButton.Enabled = False
+                Me.RemoveComparedTimeButton.Enabled = True
             ElseIf eventArgs.Node.Name = "Comptimeperiodserver" & eventArgs.Node.Text Then
-                Me.HelpButton.Enabled = False
-                Me.CloseButton.Enabled = True
+                Me.RemoveComparedTimeButton.Enabled = False
+                Me.AddComparedTimeButton.Enabled = True
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "trvCompTimeSelection.AfterSelect")
@@ -288,14 +288,14 @@ Partial Public Class frmArchiveComparisonwizard
             ' A selected time period node enables remove only. Any other node except a report node
             ' enables add and disables remove.
             If eventArgs.Node.Name = "Comptimeperiodreport" & eventArgs.Node.Text Then
-                Me.HelpButton.Enabled = False
-                Me.CloseButton.Enabled = False
+                Me.RemoveComparedTimeButton.Enabled = False
+                Me.AddComparedTimeButton.Enabled = False
             ElseIf eventArgs.Node.Name = "CompTimePeriodSelected" & eventArgs.Node.Text Then
-                Me.CloseButton.Enabled = False
-                Me.HelpButton.Enabled = True
+                Me.AddComparedTimeButton.Enabled = False
+                Me.RemoveComparedTimeButton.Enabled = True
             Else
-                Me.HelpButton.Enabled = False
-                Me.CloseButton.Enabled = True
+                Me.RemoveComparedTimeButton.Enabled = False
+                Me.AddComparedTimeButton.Enabled = True
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "trvCompTimeSelection.NodeMouseClick")
@@ -306,7 +306,7 @@ Partial Public Class frmArchiveComparisonwizard
     ''' The selected node must be a server or domain node under a report node. Its text and its
     ''' parent's text form the archive key, for example "FS01-Permissions".
     ''' </summary>
-    Private Sub OnAddComparedTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CloseButton.Click
+    Private Sub OnAddComparedTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddComparedTimeButton.Click
         Try
             If Me.ArchiveComboBox.SelectedItem = "Domain reports" Then
                 ' The selection dialog is reused, so its old items are cleared before the dates
@@ -420,7 +420,7 @@ Partial Public Class frmArchiveComparisonwizard
         Return result
     End Function
 
-    Private Sub OnRemoveComparedNodeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles HelpButton.Click
+    Private Sub OnRemoveComparedNodeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RemoveComparedTimeButton.Click
         ' Removes the selected compared node together with all of its children.
         Me.RightTreeView.SelectedNode.Remove()
     End Sub

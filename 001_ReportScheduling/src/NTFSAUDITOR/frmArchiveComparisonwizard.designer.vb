@@ -14,10 +14,10 @@ Partial Class frmArchiveComparisonwizard
         Me.LogoPictureBox = New System.Windows.Forms.PictureBox()
         Me.TitleLabel = New System.Windows.Forms.Label()
         Me.StatusLabel = New System.Windows.Forms.Label()
-        Me.BackButton = New System.Windows.Forms.Button()
-        Me.NextButton = New System.Windows.Forms.Button()
         Me.CancelButton = New System.Windows.Forms.Button()
         Me.FinishButton = New System.Windows.Forms.Button()
+        Me.NextButton = New System.Windows.Forms.Button()
+        Me.BackButton = New System.Windows.Forms.Button()
         Me.WizardPagePanel = New System.Windows.Forms.Panel()
         Me.SummaryLabel = New System.Windows.Forms.Label()
         Me.DetailsLabel = New System.Windows.Forms.Label()
@@ -35,25 +35,25 @@ Partial Class frmArchiveComparisonwizard
         Me.HistoryTreeView = New System.Windows.Forms.TreeView()
         Me.SecondaryToolStrip = New System.Windows.Forms.ToolStrip()
         Me.ToolStripStatusLabel = New System.Windows.Forms.ToolStripLabel()
-        Me.SaveToolStripButton = New System.Windows.Forms.ToolStripButton()
+        Me.HideReportsToolStripButton = New System.Windows.Forms.ToolStripButton()
         Me.StatusToolStrip = New System.Windows.Forms.ToolStrip()
         Me.FirstToolStripSeparator = New System.Windows.Forms.ToolStripSeparator()
-        Me.OpenToolStripButton = New System.Windows.Forms.ToolStripButton()
+        Me.ShowReportsToolStripButton = New System.Windows.Forms.ToolStripButton()
         Me.SecondToolStripSeparator = New System.Windows.Forms.ToolStripSeparator()
         Me.SourceTreePanel = New System.Windows.Forms.Panel()
         Me.OptionsGroupBox = New System.Windows.Forms.GroupBox()
-        Me.CompareButton = New System.Windows.Forms.Button()
-        Me.FilterTextBox = New System.Windows.Forms.TextBox()
-        Me.FilterLabel = New System.Windows.Forms.Label()
-        Me.ResultLabel = New System.Windows.Forms.Label()
-        Me.ProgressLabel = New System.Windows.Forms.Label()
-        Me.ByContentRadio = New System.Windows.Forms.RadioButton()
-        Me.ByNameRadio = New System.Windows.Forms.RadioButton()
+        Me.ExportBrowseButton = New System.Windows.Forms.Button()
+        Me.ExportPathTextBox = New System.Windows.Forms.TextBox()
+        Me.ExportFormatValueLabel = New System.Windows.Forms.Label()
+        Me.ExportFormatLabel = New System.Windows.Forms.Label()
+        Me.ExportPathLabel = New System.Windows.Forms.Label()
+        Me.ExportResultsRadio = New System.Windows.Forms.RadioButton()
+        Me.ShowResultsRadio = New System.Windows.Forms.RadioButton()
         Me.TargetPanel = New System.Windows.Forms.Panel()
         Me.ComparisonSplitContainer = New System.Windows.Forms.SplitContainer()
         Me.TargetTreeView = New System.Windows.Forms.TreeView()
         Me.OuterSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.IncludeSubfoldersCheckBox = New System.Windows.Forms.CheckBox()
+        Me.SelectAllComparedCheckBox = New System.Windows.Forms.CheckBox()
         Me.ExcludedListView = New System.Windows.Forms.ListView()
         Me.SizeColumnHeader = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
         Me.NavigationToolStrip = New System.Windows.Forms.ToolStrip()
@@ -79,17 +79,17 @@ Partial Class frmArchiveComparisonwizard
         Me.DifferenceTextColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.ArchiveDetailsTreeView = New System.Windows.Forms.TreeView()
         Me.MainToolStrip = New System.Windows.Forms.ToolStrip()
-        Me.RefreshToolStripButton = New System.Windows.Forms.ToolStripButton()
+        Me.CollapseToolStripButton = New System.Windows.Forms.ToolStripButton()
         Me.GridPanel = New System.Windows.Forms.Panel()
         Me.GridSplitContainer = New System.Windows.Forms.SplitContainer()
         Me.LeftTreeView = New System.Windows.Forms.TreeView()
-        Me.ExportButton = New System.Windows.Forms.Button()
-        Me.PrintButton = New System.Windows.Forms.Button()
+        Me.RemoveReferenceTimeButton = New System.Windows.Forms.Button()
+        Me.AddReferenceTimeButton = New System.Windows.Forms.Button()
         Me.ToolbarPanel = New System.Windows.Forms.Panel()
         Me.ListSplitContainer = New System.Windows.Forms.SplitContainer()
         Me.RightTreeView = New System.Windows.Forms.TreeView()
-        Me.CloseButton = New System.Windows.Forms.Button()
-        Me.HelpButton = New System.Windows.Forms.Button()
+        Me.AddComparedTimeButton = New System.Windows.Forms.Button()
+        Me.RemoveComparedTimeButton = New System.Windows.Forms.Button()
         Me.ComparedArchiveGroup = New System.Windows.Forms.GroupBox()
         Me.GroupBox2 = New System.Windows.Forms.GroupBox()
         Me.TopPanel.SuspendLayout()
@@ -182,45 +182,45 @@ Partial Class frmArchiveComparisonwizard
         Me.StatusLabel.TabIndex = 1
         Me.StatusLabel.Text = "Step"
         '
-        'BackButton
-        '
-        Me.BackButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.BackButton.Location = New System.Drawing.Point(631, 9)
-        Me.BackButton.Name = "cmdClose"
-        Me.BackButton.Size = New System.Drawing.Size(73, 25)
-        Me.BackButton.TabIndex = 8
-        Me.BackButton.Text = "&Cancel"
-        Me.BackButton.UseVisualStyleBackColor = True
-        '
-        'NextButton
-        '
-        Me.NextButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.NextButton.Location = New System.Drawing.Point(552, 9)
-        Me.NextButton.Name = "cmdFinish"
-        Me.NextButton.Size = New System.Drawing.Size(73, 25)
-        Me.NextButton.TabIndex = 7
-        Me.NextButton.Text = "&Finish"
-        Me.NextButton.UseVisualStyleBackColor = True
-        '
         'CancelButton
         '
         Me.CancelButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CancelButton.Location = New System.Drawing.Point(473, 9)
-        Me.CancelButton.Name = "cmdNext"
+        Me.CancelButton.Location = New System.Drawing.Point(631, 9)
+        Me.CancelButton.Name = "cmdClose"
         Me.CancelButton.Size = New System.Drawing.Size(73, 25)
-        Me.CancelButton.TabIndex = 6
-        Me.CancelButton.Text = "&Next >>"
+        Me.CancelButton.TabIndex = 8
+        Me.CancelButton.Text = "&Cancel"
         Me.CancelButton.UseVisualStyleBackColor = True
         '
         'FinishButton
         '
         Me.FinishButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.FinishButton.Location = New System.Drawing.Point(392, 9)
-        Me.FinishButton.Name = "cmdBack"
-        Me.FinishButton.Size = New System.Drawing.Size(65, 25)
-        Me.FinishButton.TabIndex = 5
-        Me.FinishButton.Text = "<< &Back"
+        Me.FinishButton.Location = New System.Drawing.Point(552, 9)
+        Me.FinishButton.Name = "cmdFinish"
+        Me.FinishButton.Size = New System.Drawing.Size(73, 25)
+        Me.FinishButton.TabIndex = 7
+        Me.FinishButton.Text = "&Finish"
         Me.FinishButton.UseVisualStyleBackColor = True
+        '
+        'NextButton
+        '
+        Me.NextButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.NextButton.Location = New System.Drawing.Point(473, 9)
+        Me.NextButton.Name = "cmdNext"
+        Me.NextButton.Size = New System.Drawing.Size(73, 25)
+        Me.NextButton.TabIndex = 6
+        Me.NextButton.Text = "&Next >>"
+        Me.NextButton.UseVisualStyleBackColor = True
+        '
+        'BackButton
+        '
+        Me.BackButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.BackButton.Location = New System.Drawing.Point(392, 9)
+        Me.BackButton.Name = "cmdBack"
+        Me.BackButton.Size = New System.Drawing.Size(65, 25)
+        Me.BackButton.TabIndex = 5
+        Me.BackButton.Text = "<< &Back"
+        Me.BackButton.UseVisualStyleBackColor = True
         '
         'WizardPagePanel
         '
@@ -401,7 +401,7 @@ Partial Class frmArchiveComparisonwizard
         '
         Me.SecondaryToolStrip.BackColor = System.Drawing.SystemColors.GradientInactiveCaption
         Me.SecondaryToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel, Me.SaveToolStripButton})
+        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel, Me.HideReportsToolStripButton})
         Me.SecondaryToolStrip.Location = New System.Drawing.Point(0, 0)
         Me.SecondaryToolStrip.Name = "ToolStripReports"
         Me.SecondaryToolStrip.RenderMode = System.Windows.Forms.ToolStripRenderMode.System
@@ -416,16 +416,16 @@ Partial Class frmArchiveComparisonwizard
         Me.ToolStripStatusLabel.Size = New System.Drawing.Size(89, 22)
         Me.ToolStripStatusLabel.Text = "List of reports "
         '
-        'SaveToolStripButton
+        'HideReportsToolStripButton
         '
-        Me.SaveToolStripButton.Alignment = System.Windows.Forms.ToolStripItemAlignment.Right
-        Me.SaveToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.SaveToolStripButton.Image = CType(resources.GetObject("TlbutHide.Image"), System.Drawing.Image)
-        Me.SaveToolStripButton.ImageTransparentColor = System.Drawing.SystemColors.ControlLightLight
-        Me.SaveToolStripButton.Name = "TlbutHide"
-        Me.SaveToolStripButton.Size = New System.Drawing.Size(23, 22)
-        Me.SaveToolStripButton.Text = "ToolStripButton3"
-        Me.SaveToolStripButton.ToolTipText = "Hide "
+        Me.HideReportsToolStripButton.Alignment = System.Windows.Forms.ToolStripItemAlignment.Right
+        Me.HideReportsToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.HideReportsToolStripButton.Image = CType(resources.GetObject("TlbutHide.Image"), System.Drawing.Image)
+        Me.HideReportsToolStripButton.ImageTransparentColor = System.Drawing.SystemColors.ControlLightLight
+        Me.HideReportsToolStripButton.Name = "TlbutHide"
+        Me.HideReportsToolStripButton.Size = New System.Drawing.Size(23, 22)
+        Me.HideReportsToolStripButton.Text = "ToolStripButton3"
+        Me.HideReportsToolStripButton.ToolTipText = "Hide "
         '
         'StatusToolStrip
         '
@@ -433,7 +433,7 @@ Partial Class frmArchiveComparisonwizard
         Me.StatusToolStrip.CanOverflow = False
         Me.StatusToolStrip.Dock = System.Windows.Forms.DockStyle.Right
         Me.StatusToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.StatusToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FirstToolStripSeparator, Me.OpenToolStripButton, Me.SecondToolStripSeparator})
+        Me.StatusToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FirstToolStripSeparator, Me.ShowReportsToolStripButton, Me.SecondToolStripSeparator})
         Me.StatusToolStrip.LayoutStyle = System.Windows.Forms.ToolStripLayoutStyle.VerticalStackWithOverflow
         Me.StatusToolStrip.Location = New System.Drawing.Point(477, 0)
         Me.StatusToolStrip.Name = "toolstripShowReport"
@@ -448,15 +448,15 @@ Partial Class frmArchiveComparisonwizard
         Me.FirstToolStripSeparator.Size = New System.Drawing.Size(22, 6)
         Me.FirstToolStripSeparator.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
         '
-        'OpenToolStripButton
+        'ShowReportsToolStripButton
         '
-        Me.OpenToolStripButton.BackgroundImageLayout = System.Windows.Forms.ImageLayout.None
-        Me.OpenToolStripButton.ImageTransparentColor = System.Drawing.Color.LightGray
-        Me.OpenToolStripButton.Name = "toolstripShow"
-        Me.OpenToolStripButton.Size = New System.Drawing.Size(22, 70)
-        Me.OpenToolStripButton.Text = "Show report"
-        Me.OpenToolStripButton.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
-        Me.OpenToolStripButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        Me.ShowReportsToolStripButton.BackgroundImageLayout = System.Windows.Forms.ImageLayout.None
+        Me.ShowReportsToolStripButton.ImageTransparentColor = System.Drawing.Color.LightGray
+        Me.ShowReportsToolStripButton.Name = "toolstripShow"
+        Me.ShowReportsToolStripButton.Size = New System.Drawing.Size(22, 70)
+        Me.ShowReportsToolStripButton.Text = "Show report"
+        Me.ShowReportsToolStripButton.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
+        Me.ShowReportsToolStripButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
         '
         'SecondToolStripSeparator
         '
@@ -470,8 +470,8 @@ Partial Class frmArchiveComparisonwizard
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         Me.SourceTreePanel.Controls.Add(Me.OptionsGroupBox)
-        Me.SourceTreePanel.Controls.Add(Me.ByContentRadio)
-        Me.SourceTreePanel.Controls.Add(Me.ByNameRadio)
+        Me.SourceTreePanel.Controls.Add(Me.ExportResultsRadio)
+        Me.SourceTreePanel.Controls.Add(Me.ShowResultsRadio)
         Me.SourceTreePanel.Location = New System.Drawing.Point(1, 70)
         Me.SourceTreePanel.Name = "pnlExportSettings"
         Me.SourceTreePanel.Size = New System.Drawing.Size(711, 327)
@@ -479,87 +479,87 @@ Partial Class frmArchiveComparisonwizard
         '
         'OptionsGroupBox
         '
-        Me.OptionsGroupBox.Controls.Add(Me.CompareButton)
-        Me.OptionsGroupBox.Controls.Add(Me.FilterTextBox)
-        Me.OptionsGroupBox.Controls.Add(Me.FilterLabel)
-        Me.OptionsGroupBox.Controls.Add(Me.ResultLabel)
-        Me.OptionsGroupBox.Controls.Add(Me.ProgressLabel)
+        Me.OptionsGroupBox.Controls.Add(Me.ExportBrowseButton)
+        Me.OptionsGroupBox.Controls.Add(Me.ExportPathTextBox)
+        Me.OptionsGroupBox.Controls.Add(Me.ExportFormatValueLabel)
+        Me.OptionsGroupBox.Controls.Add(Me.ExportFormatLabel)
+        Me.OptionsGroupBox.Controls.Add(Me.ExportPathLabel)
         Me.OptionsGroupBox.Location = New System.Drawing.Point(74, 89)
         Me.OptionsGroupBox.Name = "gbExport"
         Me.OptionsGroupBox.Size = New System.Drawing.Size(414, 96)
         Me.OptionsGroupBox.TabIndex = 2
         Me.OptionsGroupBox.TabStop = False
         '
-        'CompareButton
+        'ExportBrowseButton
         '
-        Me.CompareButton.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CompareButton.Location = New System.Drawing.Point(350, 14)
-        Me.CompareButton.Name = "cmdExportBrowse"
-        Me.CompareButton.Size = New System.Drawing.Size(32, 21)
-        Me.CompareButton.TabIndex = 18
-        Me.CompareButton.Text = "..."
-        Me.CompareButton.TextAlign = System.Drawing.ContentAlignment.TopCenter
-        Me.CompareButton.TextImageRelation = System.Windows.Forms.TextImageRelation.TextAboveImage
-        Me.CompareButton.UseCompatibleTextRendering = True
-        Me.CompareButton.UseVisualStyleBackColor = True
+        Me.ExportBrowseButton.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ExportBrowseButton.Location = New System.Drawing.Point(350, 14)
+        Me.ExportBrowseButton.Name = "cmdExportBrowse"
+        Me.ExportBrowseButton.Size = New System.Drawing.Size(32, 21)
+        Me.ExportBrowseButton.TabIndex = 18
+        Me.ExportBrowseButton.Text = "..."
+        Me.ExportBrowseButton.TextAlign = System.Drawing.ContentAlignment.TopCenter
+        Me.ExportBrowseButton.TextImageRelation = System.Windows.Forms.TextImageRelation.TextAboveImage
+        Me.ExportBrowseButton.UseCompatibleTextRendering = True
+        Me.ExportBrowseButton.UseVisualStyleBackColor = True
         '
-        'FilterTextBox
+        'ExportPathTextBox
         '
-        Me.FilterTextBox.Location = New System.Drawing.Point(90, 15)
-        Me.FilterTextBox.Name = "txtExportpath"
-        Me.FilterTextBox.Size = New System.Drawing.Size(254, 20)
-        Me.FilterTextBox.TabIndex = 17
+        Me.ExportPathTextBox.Location = New System.Drawing.Point(90, 15)
+        Me.ExportPathTextBox.Name = "txtExportpath"
+        Me.ExportPathTextBox.Size = New System.Drawing.Size(254, 20)
+        Me.ExportPathTextBox.TabIndex = 17
         '
-        'FilterLabel
+        'ExportFormatValueLabel
         '
-        Me.FilterLabel.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.FilterLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.FilterLabel.Location = New System.Drawing.Point(94, 52)
-        Me.FilterLabel.Name = "lblformat"
-        Me.FilterLabel.Size = New System.Drawing.Size(91, 15)
-        Me.FilterLabel.TabIndex = 2
-        Me.FilterLabel.Text = "HTML"
+        Me.ExportFormatValueLabel.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.ExportFormatValueLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ExportFormatValueLabel.Location = New System.Drawing.Point(94, 52)
+        Me.ExportFormatValueLabel.Name = "lblformat"
+        Me.ExportFormatValueLabel.Size = New System.Drawing.Size(91, 15)
+        Me.ExportFormatValueLabel.TabIndex = 2
+        Me.ExportFormatValueLabel.Text = "HTML"
         '
-        'ResultLabel
+        'ExportFormatLabel
         '
-        Me.ResultLabel.AutoSize = True
-        Me.ResultLabel.Location = New System.Drawing.Point(6, 54)
-        Me.ResultLabel.Name = "lblExportFormat"
-        Me.ResultLabel.Size = New System.Drawing.Size(69, 13)
-        Me.ResultLabel.TabIndex = 1
-        Me.ResultLabel.Text = "Export format"
+        Me.ExportFormatLabel.AutoSize = True
+        Me.ExportFormatLabel.Location = New System.Drawing.Point(6, 54)
+        Me.ExportFormatLabel.Name = "lblExportFormat"
+        Me.ExportFormatLabel.Size = New System.Drawing.Size(69, 13)
+        Me.ExportFormatLabel.TabIndex = 1
+        Me.ExportFormatLabel.Text = "Export format"
         '
-        'ProgressLabel
+        'ExportPathLabel
         '
-        Me.ProgressLabel.AutoSize = True
-        Me.ProgressLabel.Location = New System.Drawing.Point(6, 18)
-        Me.ProgressLabel.Name = "lblExportPath"
-        Me.ProgressLabel.Size = New System.Drawing.Size(61, 13)
-        Me.ProgressLabel.TabIndex = 0
-        Me.ProgressLabel.Text = "Export path"
+        Me.ExportPathLabel.AutoSize = True
+        Me.ExportPathLabel.Location = New System.Drawing.Point(6, 18)
+        Me.ExportPathLabel.Name = "lblExportPath"
+        Me.ExportPathLabel.Size = New System.Drawing.Size(61, 13)
+        Me.ExportPathLabel.TabIndex = 0
+        Me.ExportPathLabel.Text = "Export path"
         '
-        'ByContentRadio
+        'ExportResultsRadio
         '
-        Me.ByContentRadio.AutoSize = True
-        Me.ByContentRadio.Location = New System.Drawing.Point(63, 66)
-        Me.ByContentRadio.Name = "optExportresults"
-        Me.ByContentRadio.Size = New System.Drawing.Size(138, 17)
-        Me.ByContentRadio.TabIndex = 16
-        Me.ByContentRadio.TabStop = True
-        Me.ByContentRadio.Text = "&Export compared results"
-        Me.ByContentRadio.UseVisualStyleBackColor = True
+        Me.ExportResultsRadio.AutoSize = True
+        Me.ExportResultsRadio.Location = New System.Drawing.Point(63, 66)
+        Me.ExportResultsRadio.Name = "optExportresults"
+        Me.ExportResultsRadio.Size = New System.Drawing.Size(138, 17)
+        Me.ExportResultsRadio.TabIndex = 16
+        Me.ExportResultsRadio.TabStop = True
+        Me.ExportResultsRadio.Text = "&Export compared results"
+        Me.ExportResultsRadio.UseVisualStyleBackColor = True
         '
-        'ByNameRadio
+        'ShowResultsRadio
         '
-        Me.ByNameRadio.AutoSize = True
-        Me.ByNameRadio.Checked = True
-        Me.ByNameRadio.Location = New System.Drawing.Point(63, 25)
-        Me.ByNameRadio.Name = "optShowresults"
-        Me.ByNameRadio.Size = New System.Drawing.Size(135, 17)
-        Me.ByNameRadio.TabIndex = 15
-        Me.ByNameRadio.TabStop = True
-        Me.ByNameRadio.Text = "&Show compared results"
-        Me.ByNameRadio.UseVisualStyleBackColor = True
+        Me.ShowResultsRadio.AutoSize = True
+        Me.ShowResultsRadio.Checked = True
+        Me.ShowResultsRadio.Location = New System.Drawing.Point(63, 25)
+        Me.ShowResultsRadio.Name = "optShowresults"
+        Me.ShowResultsRadio.Size = New System.Drawing.Size(135, 17)
+        Me.ShowResultsRadio.TabIndex = 15
+        Me.ShowResultsRadio.TabStop = True
+        Me.ShowResultsRadio.Text = "&Show compared results"
+        Me.ShowResultsRadio.UseVisualStyleBackColor = True
         '
         'TargetPanel
         '
@@ -614,7 +614,7 @@ Partial Class frmArchiveComparisonwizard
         '
         'OuterSplitContainer.Panel1
         '
-        Me.OuterSplitContainer.Panel1.Controls.Add(Me.IncludeSubfoldersCheckBox)
+        Me.OuterSplitContainer.Panel1.Controls.Add(Me.SelectAllComparedCheckBox)
         Me.OuterSplitContainer.Panel1.Controls.Add(Me.ExcludedListView)
         Me.OuterSplitContainer.Panel1.Controls.Add(Me.NavigationToolStrip)
         '
@@ -626,15 +626,15 @@ Partial Class frmArchiveComparisonwizard
         Me.OuterSplitContainer.SplitterDistance = 210
         Me.OuterSplitContainer.TabIndex = 2
         '
-        'IncludeSubfoldersCheckBox
+        'SelectAllComparedCheckBox
         '
-        Me.IncludeSubfoldersCheckBox.AutoSize = True
-        Me.IncludeSubfoldersCheckBox.Location = New System.Drawing.Point(3, 306)
-        Me.IncludeSubfoldersCheckBox.Name = "ChkSelallCompSelByArchives"
-        Me.IncludeSubfoldersCheckBox.Size = New System.Drawing.Size(69, 17)
-        Me.IncludeSubfoldersCheckBox.TabIndex = 14
-        Me.IncludeSubfoldersCheckBox.Text = "Select all"
-        Me.IncludeSubfoldersCheckBox.UseVisualStyleBackColor = True
+        Me.SelectAllComparedCheckBox.AutoSize = True
+        Me.SelectAllComparedCheckBox.Location = New System.Drawing.Point(3, 306)
+        Me.SelectAllComparedCheckBox.Name = "ChkSelallCompSelByArchives"
+        Me.SelectAllComparedCheckBox.Size = New System.Drawing.Size(69, 17)
+        Me.SelectAllComparedCheckBox.TabIndex = 14
+        Me.SelectAllComparedCheckBox.Text = "Select all"
+        Me.SelectAllComparedCheckBox.UseVisualStyleBackColor = True
         '
         'ExcludedListView
         '
@@ -909,7 +909,7 @@ Partial Class frmArchiveComparisonwizard
         'MainToolStrip
         '
         Me.MainToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RefreshToolStripButton})
+        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CollapseToolStripButton})
         Me.MainToolStrip.Location = New System.Drawing.Point(0, 0)
         Me.MainToolStrip.Name = "ToolStrip4"
         Me.MainToolStrip.RightToLeft = System.Windows.Forms.RightToLeft.Yes
@@ -917,14 +917,14 @@ Partial Class frmArchiveComparisonwizard
         Me.MainToolStrip.TabIndex = 1
         Me.MainToolStrip.Text = "ToolStrip4"
         '
-        'RefreshToolStripButton
+        'CollapseToolStripButton
         '
-        Me.RefreshToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.RefreshToolStripButton.Image = CType(resources.GetObject("CloseToolStripButton.Image"), System.Drawing.Image)
-        Me.RefreshToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.RefreshToolStripButton.Name = "CloseToolStripButton"
-        Me.RefreshToolStripButton.Size = New System.Drawing.Size(23, 22)
-        Me.RefreshToolStripButton.Text = "ToolStripButton1"
+        Me.CollapseToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.CollapseToolStripButton.Image = CType(resources.GetObject("CloseToolStripButton.Image"), System.Drawing.Image)
+        Me.CollapseToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.CollapseToolStripButton.Name = "CloseToolStripButton"
+        Me.CollapseToolStripButton.Size = New System.Drawing.Size(23, 22)
+        Me.CollapseToolStripButton.Text = "ToolStripButton1"
         '
         'GridPanel
         '
@@ -950,8 +950,8 @@ Partial Class frmArchiveComparisonwizard
         '
         'GridSplitContainer.Panel2
         '
-        Me.GridSplitContainer.Panel2.Controls.Add(Me.ExportButton)
-        Me.GridSplitContainer.Panel2.Controls.Add(Me.PrintButton)
+        Me.GridSplitContainer.Panel2.Controls.Add(Me.RemoveReferenceTimeButton)
+        Me.GridSplitContainer.Panel2.Controls.Add(Me.AddReferenceTimeButton)
         Me.GridSplitContainer.Size = New System.Drawing.Size(711, 327)
         Me.GridSplitContainer.SplitterDistance = 284
         Me.GridSplitContainer.TabIndex = 0
@@ -966,23 +966,23 @@ Partial Class frmArchiveComparisonwizard
         Me.LeftTreeView.Size = New System.Drawing.Size(711, 284)
         Me.LeftTreeView.TabIndex = 0
         '
-        'ExportButton
+        'RemoveReferenceTimeButton
         '
-        Me.ExportButton.Location = New System.Drawing.Point(546, 2)
-        Me.ExportButton.Name = "cmdRemoveRefServerTimeByreports"
-        Me.ExportButton.Size = New System.Drawing.Size(85, 23)
-        Me.ExportButton.TabIndex = 1
-        Me.ExportButton.Text = "&Remove"
-        Me.ExportButton.UseVisualStyleBackColor = True
+        Me.RemoveReferenceTimeButton.Location = New System.Drawing.Point(546, 2)
+        Me.RemoveReferenceTimeButton.Name = "cmdRemoveRefServerTimeByreports"
+        Me.RemoveReferenceTimeButton.Size = New System.Drawing.Size(85, 23)
+        Me.RemoveReferenceTimeButton.TabIndex = 1
+        Me.RemoveReferenceTimeButton.Text = "&Remove"
+        Me.RemoveReferenceTimeButton.UseVisualStyleBackColor = True
         '
-        'PrintButton
+        'AddReferenceTimeButton
         '
-        Me.PrintButton.Location = New System.Drawing.Point(392, 3)
-        Me.PrintButton.Name = "cmdAddRefServerTimeByreports"
-        Me.PrintButton.Size = New System.Drawing.Size(142, 23)
-        Me.PrintButton.TabIndex = 0
-        Me.PrintButton.Text = "&Select archive time period"
-        Me.PrintButton.UseVisualStyleBackColor = True
+        Me.AddReferenceTimeButton.Location = New System.Drawing.Point(392, 3)
+        Me.AddReferenceTimeButton.Name = "cmdAddRefServerTimeByreports"
+        Me.AddReferenceTimeButton.Size = New System.Drawing.Size(142, 23)
+        Me.AddReferenceTimeButton.TabIndex = 0
+        Me.AddReferenceTimeButton.Text = "&Select archive time period"
+        Me.AddReferenceTimeButton.UseVisualStyleBackColor = True
         '
         'ToolbarPanel
         '
@@ -1008,8 +1008,8 @@ Partial Class frmArchiveComparisonwizard
         '
         'ListSplitContainer.Panel2
         '
-        Me.ListSplitContainer.Panel2.Controls.Add(Me.CloseButton)
-        Me.ListSplitContainer.Panel2.Controls.Add(Me.HelpButton)
+        Me.ListSplitContainer.Panel2.Controls.Add(Me.AddComparedTimeButton)
+        Me.ListSplitContainer.Panel2.Controls.Add(Me.RemoveComparedTimeButton)
         Me.ListSplitContainer.Size = New System.Drawing.Size(711, 326)
         Me.ListSplitContainer.SplitterDistance = 292
         Me.ListSplitContainer.TabIndex = 2
@@ -1022,32 +1022,32 @@ Partial Class frmArchiveComparisonwizard
         Me.RightTreeView.Size = New System.Drawing.Size(711, 292)
         Me.RightTreeView.TabIndex = 0
         '
-        'CloseButton
+        'AddComparedTimeButton
         '
-        Me.CloseButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.CloseButton.Location = New System.Drawing.Point(489, 7)
-        Me.CloseButton.Name = "cmdAddComparedTimeByreports"
-        Me.CloseButton.Size = New System.Drawing.Size(130, 23)
-        Me.CloseButton.TabIndex = 0
-        Me.CloseButton.Text = "&Select time period(s)"
-        Me.CloseButton.UseVisualStyleBackColor = True
+        Me.AddComparedTimeButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.AddComparedTimeButton.Location = New System.Drawing.Point(489, 7)
+        Me.AddComparedTimeButton.Name = "cmdAddComparedTimeByreports"
+        Me.AddComparedTimeButton.Size = New System.Drawing.Size(130, 23)
+        Me.AddComparedTimeButton.TabIndex = 0
+        Me.AddComparedTimeButton.Text = "&Select time period(s)"
+        Me.AddComparedTimeButton.UseVisualStyleBackColor = True
         '
-        'HelpButton
+        'RemoveComparedTimeButton
         '
-        Me.HelpButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.HelpButton.Location = New System.Drawing.Point(629, 7)
-        Me.HelpButton.Name = "cmdRemove"
-        Me.HelpButton.Size = New System.Drawing.Size(75, 23)
-        Me.HelpButton.TabIndex = 1
-        Me.HelpButton.Text = "&Remove"
-        Me.HelpButton.UseVisualStyleBackColor = True
+        Me.RemoveComparedTimeButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.RemoveComparedTimeButton.Location = New System.Drawing.Point(629, 7)
+        Me.RemoveComparedTimeButton.Name = "cmdRemove"
+        Me.RemoveComparedTimeButton.Size = New System.Drawing.Size(75, 23)
+        Me.RemoveComparedTimeButton.TabIndex = 1
+        Me.RemoveComparedTimeButton.Text = "&Remove"
+        Me.RemoveComparedTimeButton.UseVisualStyleBackColor = True
         '
         'ComparedArchiveGroup
         '
+        Me.ComparedArchiveGroup.Controls.Add(Me.BackButton)
+        Me.ComparedArchiveGroup.Controls.Add(Me.NextButton)
         Me.ComparedArchiveGroup.Controls.Add(Me.FinishButton)
         Me.ComparedArchiveGroup.Controls.Add(Me.CancelButton)
-        Me.ComparedArchiveGroup.Controls.Add(Me.NextButton)
-        Me.ComparedArchiveGroup.Controls.Add(Me.BackButton)
         Me.ComparedArchiveGroup.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.ComparedArchiveGroup.Location = New System.Drawing.Point(0, 394)
         Me.ComparedArchiveGroup.Name = "GroupBox1"
