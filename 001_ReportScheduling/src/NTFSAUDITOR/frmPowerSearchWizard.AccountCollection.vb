@@ -295,10 +295,10 @@ Partial Public Class frmPowerSearchWizard
 
     Public Sub IntializeReportInfo(ByVal ReportName As String, ByVal ReportDescription As String)
         Try
-            Me.DescriptionTextBox.Text = ReportName
+            Me.ReportNameTextBox.Text = ReportName
             ' The report name cannot be edited on this page.
-            Me.DescriptionTextBox.ReadOnly = True
-            Me.FolderNameTextBox.Text = ReportDescription
+            Me.ReportNameTextBox.ReadOnly = True
+            Me.ReportDescriptionTextBox.Text = ReportDescription
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "IntializeReportInfo")
         End Try

@@ -22,25 +22,25 @@ Partial Public Class frmPowerSearchWizard
         Next
     End Sub
 
-    Private Sub HandleTreeViewAction(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles FolderTreeView.AfterCheck
+    Private Sub HandleTreeViewAction(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles AdvancedPermissionsTreeView.AfterCheck
 
     End Sub
 
     ' Toggles the check state of the selected node and its related nodes when a key is pressed
-    Private Sub HandleTreeKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles FolderTreeView.KeyDown
+    Private Sub HandleTreeKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles AdvancedPermissionsTreeView.KeyDown
 
         Dim mKeyCode As Short = e.KeyCode
         Dim mk As System.Windows.Forms.TreeNode
         Dim ShiftState As Short = e.KeyData \ &H10000
 
         _isDomainMode = False
-        If FolderTreeView.SelectedNode IsNot Nothing Then
-            If Not FolderTreeView.SelectedNode.ImageKey = "Report" Then
+        If AdvancedPermissionsTreeView.SelectedNode IsNot Nothing Then
+            If Not AdvancedPermissionsTreeView.SelectedNode.ImageKey = "Report" Then
                 _isDomainMode = DatabaseHelper.IgnoreKeyboardInputForNodeSelection(mKeyCode)
 
                 If Not _isDomainMode Then
                     mKeyCode = 0
-                    mk = FolderTreeView.SelectedNode
+                    mk = AdvancedPermissionsTreeView.SelectedNode
                     ' The node is flipped here only so SetParentNode and SetChildNodes see the
                     ' state it is about to take. The flip further down undoes it, so this handler
                     ' changes parents and children while leaving the node's own Checked value as
@@ -60,7 +60,7 @@ Partial Public Class frmPowerSearchWizard
         End If
     End Sub
 
-    Private Sub HandleTreeNodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles FolderTreeView.NodeMouseClick
+    Private Sub HandleTreeNodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles AdvancedPermissionsTreeView.NodeMouseClick
         Dim m As System.Windows.Forms.TreeNode = e.Node
 
         ' A flag left by the key handler consumes exactly one click, and propagation is skipped
@@ -78,8 +78,8 @@ Partial Public Class frmPowerSearchWizard
                 End If
             End If
         Else
-            FolderTreeView.Focus()
-            FolderTreeView.SelectedNode = m
+            AdvancedPermissionsTreeView.Focus()
+            AdvancedPermissionsTreeView.SelectedNode = m
         End If
 
     End Sub
@@ -305,31 +305,31 @@ Partial Public Class frmPowerSearchWizard
     End Sub
 
     ''' <summary>
-    ''' Returns the checkbox captions, not stored names. For DACL, ExtraCheckBox pairs with Allow
-    ''' and RecursiveCheckBox with Deny. For SACL, ShowDeniedCheckBox pairs with Failure,
-    ''' ShowInheritedCheckBox with Success and ExpandAllCheckBox with Both Success and Failure,
+    ''' Returns the checkbox captions, not stored names. For DACL, AllowCheckBox pairs with Allow
+    ''' and DenyCheckBox with Deny. For SACL, FailureCheckBox pairs with Failure,
+    ''' SuccessCheckBox with Success and SuccessAndFailureCheckBox with Both Success and Failure,
     ''' matching InitializeSelectedAceType. Any other ACEOption gives an empty list.
     ''' </summary>
     Public Function GetSelectedAceType() As List(Of String)
         Dim lstSelectedAceType As New List(Of String)
         Try
             If ACEOption = "DACL" Then
-                If ExtraCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(ExtraCheckBox.Text)
+                If AllowCheckBox.Checked = True Then
+                    lstSelectedAceType.Add(AllowCheckBox.Text)
                 End If
-                If RecursiveCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(RecursiveCheckBox.Text)
+                If DenyCheckBox.Checked = True Then
+                    lstSelectedAceType.Add(DenyCheckBox.Text)
                 End If
 
             ElseIf ACEOption = "SACL" Then
-                If ShowDeniedCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(ShowDeniedCheckBox.Text)
+                If FailureCheckBox.Checked = True Then
+                    lstSelectedAceType.Add(FailureCheckBox.Text)
                 End If
-                If ShowInheritedCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(ShowInheritedCheckBox.Text)
+                If SuccessCheckBox.Checked = True Then
+                    lstSelectedAceType.Add(SuccessCheckBox.Text)
                 End If
-                If ExpandAllCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(ExpandAllCheckBox.Text)
+                If SuccessAndFailureCheckBox.Checked = True Then
+                    lstSelectedAceType.Add(SuccessAndFailureCheckBox.Text)
                 End If
             End If
         Catch ex As Exception
@@ -477,17 +477,17 @@ Partial Public Class frmPowerSearchWizard
             For Each SelectedAceName As String In strAceName
                 If ACEOption = "DACL" Then
                     If SelectedAceName = "Allow" Then
-                        ExtraCheckBox.Checked = True
+                        AllowCheckBox.Checked = True
                     ElseIf SelectedAceName = "Deny" Then
-                        RecursiveCheckBox.Checked = True
+                        DenyCheckBox.Checked = True
                     End If
                 ElseIf ACEOption = "SACL" Then
                     If SelectedAceName = "Success" Then
-                        ShowInheritedCheckBox.Checked = True
+                        SuccessCheckBox.Checked = True
                     ElseIf SelectedAceName = "Failure" Then
-                        ShowDeniedCheckBox.Checked = True
+                        FailureCheckBox.Checked = True
                     ElseIf SelectedAceName = "Both Success and Failure" Then
-                        ExpandAllCheckBox.Checked = True
+                        SuccessAndFailureCheckBox.Checked = True
                     End If
                 End If
             Next

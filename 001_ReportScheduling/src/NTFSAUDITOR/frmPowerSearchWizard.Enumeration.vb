@@ -153,13 +153,13 @@ Partial Public Class frmPowerSearchWizard
                 .AdvancedPermissions = AdvancedPermissions
                 .SearchReportName = strReportName
                 .IncludeFiles = IIf(ShowAllCheckBox.CheckState = CheckState.Checked, True, False)
-                .ExactPermissions = IIf(ReadOnlyCheckBox.CheckState = CheckState.Checked, True, False)
+                .ExactPermissions = IIf(ExactPermissionsCheckBox.CheckState = CheckState.Checked, True, False)
                 .HideIdenticalPermissions = IIf(chkHideIdenticalPermissions.CheckState = CheckState.Checked, True, False)
                 .IsDialogCancelled = False
                 .SelectedAccounts = ObjUserSIDAccountCollection
                 .IsAuditReport = False
 
-                If ReadAccessRadio.Checked = True Then
+                If BasicPermissionsRadio.Checked = True Then
                     .IsBasic = True
                 Else
                     .IsBasic = False
@@ -203,9 +203,9 @@ Partial Public Class frmPowerSearchWizard
             _auditInfoSelection.Permissions = AdvancedPermissions
             _auditInfoSelection.UserList = ObjUserSIDAccountCollection
             _auditInfoSelection.ReportName = strReportName
-            _auditInfoSelection.IsSuccess = ShowInheritedCheckBox.Checked
-            _auditInfoSelection.IsFailure = ShowDeniedCheckBox.Checked
-            _auditInfoSelection.IsAll = ExpandAllCheckBox.Checked
+            _auditInfoSelection.IsSuccess = SuccessCheckBox.Checked
+            _auditInfoSelection.IsFailure = FailureCheckBox.Checked
+            _auditInfoSelection.IsAll = SuccessAndFailureCheckBox.Checked
             _auditInfoSelection.ReportID = _reportKey
 
             _reportSelection.ReportKey = _reportKey

@@ -472,11 +472,11 @@ Partial Public Class frmPowerSearchWizard
             If Me.ACEOption = "DACL" Then
                 InnerPanel.Visible = True
                 InnerPanel.BringToFront()
-                FolderTreeView.ExpandAll()
+                AdvancedPermissionsTreeView.ExpandAll()
             ElseIf Me.ACEOption = "SACL" Then
                 FooterPanel.Visible = True
                 FooterPanel.BringToFront()
-                InheritanceTreeView.ExpandAll()
+                AuditPermissionsTreeView.ExpandAll()
             End If
         ElseIf _currentPage = 3 Then
             pnlAccountsSelection.Visible = True

@@ -27,27 +27,27 @@ Namespace NTFSAUDITOR
                 If ACEOption = "DACL" Then
                     'Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Common & Basic)
                     For Each strItemToSelect As String In commonPermissions
-                        SelectPermissions(AccountTreeView, strItemToSelect, "F1")
+                        SelectPermissions(BasicPermissionsTreeView, strItemToSelect, "F1")
                     Next
                     For Each strItemToSelect As String In basicPermissions
-                        SelectPermissions(AccountTreeView, strItemToSelect, "b")
+                        SelectPermissions(BasicPermissionsTreeView, strItemToSelect, "b")
                     Next
                     For Each strItemToSelect As String In advancedPermissions
                         ' Advanced permissions are looked up in a different tree from common and
                         ' basic ones; the Tag prefix ("F1", "b" or "a") keeps same-named nodes of
                         ' another kind from being checked.
-                        SelectPermissions(FolderTreeView, strItemToSelect, "a")
+                        SelectPermissions(AdvancedPermissionsTreeView, strItemToSelect, "a")
                     Next
-                    If basicPermissions.Count > 0 Then ReadAccessRadio.Checked = True
-                    ' Set after ReadAccessRadio, so when both lists have entries the full-access
+                    If basicPermissions.Count > 0 Then BasicPermissionsRadio.Checked = True
+                    ' Set after BasicPermissionsRadio, so when both lists have entries the full-access
                     ' choice is applied last.
-                    If advancedPermissions.Count > 0 Then FullAccessRadio.Checked = True
+                    If advancedPermissions.Count > 0 Then SpecialPermissionsRadio.Checked = True
                 ElseIf ACEOption = "SACL" Then
                     'Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Common & Basic)
                     For Each strItemToSelect As String In advancedPermissions
                         ' For SACL only advanced selections are restored; for any other ACEOption
                         ' value nothing is selected.
-                        SelectPermissions(InheritanceTreeView, strItemToSelect, "a")
+                        SelectPermissions(AuditPermissionsTreeView, strItemToSelect, "a")
                     Next
                 End If
             Catch ex As Exception
@@ -142,9 +142,9 @@ Namespace NTFSAUDITOR
                     End If
                     ' Anything but "Y", including an empty flag, restores the full-access choice.
                     If strBasicPermissionsFlag = "Y" Then
-                        ReadAccessRadio.Checked = True
+                        BasicPermissionsRadio.Checked = True
                     Else
-                        FullAccessRadio.Checked = True
+                        SpecialPermissionsRadio.Checked = True
                     End If
                 ElseIf ACEOption = "SACL" Then
                     If intReportType = 0 Then
@@ -174,7 +174,7 @@ Namespace NTFSAUDITOR
                 ShowAllCheckBox.Checked = blnIncludeFiles
                 ' One stored flag drives a different checkbox depending on the ACE type.
                 If ACEOption = "DACL" Then
-                    ReadOnlyCheckBox.Checked = blnExactPermissions
+                    ExactPermissionsCheckBox.Checked = blnExactPermissions
                 Else
                     IncludeSubfoldersCheckBox.Checked = blnExactPermissions
                 End If

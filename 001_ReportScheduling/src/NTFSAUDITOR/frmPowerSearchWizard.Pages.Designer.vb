@@ -63,22 +63,22 @@ Partial Class frmPowerSearchWizard
 		Me.FolderToolTip = New System.Windows.Forms.ToolTip(Me._components)
 		Me.PathToolTip = New System.Windows.Forms.ToolTip(Me._components)
 		Me.InnerPanel = New System.Windows.Forms.Panel
-		Me.ReadOnlyCheckBox = New System.Windows.Forms.CheckBox
+		Me.ExactPermissionsCheckBox = New System.Windows.Forms.CheckBox
 		Me.ContentPanel = New System.Windows.Forms.Panel
 		Me.OptionsGroupBox = New System.Windows.Forms.GroupBox
 		Me.WriteAccessRadio = New System.Windows.Forms.RadioButton
 		Me.ExecuteAccessRadio = New System.Windows.Forms.RadioButton
 		Me.NoAccessRadio = New System.Windows.Forms.RadioButton
-		Me.ExtraCheckBox = New System.Windows.Forms.CheckBox
-		Me.RecursiveCheckBox = New System.Windows.Forms.CheckBox
+		Me.AllowCheckBox = New System.Windows.Forms.CheckBox
+		Me.DenyCheckBox = New System.Windows.Forms.CheckBox
 		Me.PermissionsGroupBox = New System.Windows.Forms.GroupBox
-		Me.AccountTreeView = New System.Windows.Forms.TreeView
-		Me.FolderTreeView = New System.Windows.Forms.TreeView
-		Me.FullAccessRadio = New System.Windows.Forms.RadioButton
-		Me.ReadAccessRadio = New System.Windows.Forms.RadioButton
+		Me.BasicPermissionsTreeView = New System.Windows.Forms.TreeView
+		Me.AdvancedPermissionsTreeView = New System.Windows.Forms.TreeView
+		Me.SpecialPermissionsRadio = New System.Windows.Forms.RadioButton
+		Me.BasicPermissionsRadio = New System.Windows.Forms.RadioButton
 		Me.SecondaryPanel = New System.Windows.Forms.Panel
-		Me.FolderNameTextBox = New System.Windows.Forms.TextBox
-		Me.DescriptionTextBox = New System.Windows.Forms.TextBox
+		Me.ReportDescriptionTextBox = New System.Windows.Forms.TextBox
+		Me.ReportNameTextBox = New System.Windows.Forms.TextBox
 		Me.DescriptionLabel = New System.Windows.Forms.Label
 		Me.StatusLabel = New System.Windows.Forms.Label
 		Me.ButtonLayoutPanel = New System.Windows.Forms.TableLayoutPanel
@@ -105,14 +105,14 @@ Partial Class frmPowerSearchWizard
 		Me.IncludeSubfoldersCheckBox = New System.Windows.Forms.CheckBox
 		Me.HeaderPanel = New System.Windows.Forms.Panel
 		Me.ScopeGroupBox = New System.Windows.Forms.GroupBox
-		Me.ExpandAllCheckBox = New System.Windows.Forms.CheckBox
+		Me.SuccessAndFailureCheckBox = New System.Windows.Forms.CheckBox
 		Me.ScopeFolderRadio = New System.Windows.Forms.RadioButton
 		Me.ScopeAccountRadio = New System.Windows.Forms.RadioButton
 		Me.ScopeDomainRadio = New System.Windows.Forms.RadioButton
-		Me.ShowInheritedCheckBox = New System.Windows.Forms.CheckBox
-		Me.ShowDeniedCheckBox = New System.Windows.Forms.CheckBox
+		Me.SuccessCheckBox = New System.Windows.Forms.CheckBox
+		Me.FailureCheckBox = New System.Windows.Forms.CheckBox
 		Me.InheritanceGroupBox = New System.Windows.Forms.GroupBox
-		Me.InheritanceTreeView = New System.Windows.Forms.TreeView
+		Me.AuditPermissionsTreeView = New System.Windows.Forms.TreeView
 		Me.pnlFolders.SuspendLayout()
 		Me.InnerPanel.SuspendLayout()
 		Me.ContentPanel.SuspendLayout()
@@ -414,7 +414,7 @@ Partial Class frmPowerSearchWizard
 		'
 		'InnerPanel
 		'
-		Me.InnerPanel.Controls.Add(Me.ReadOnlyCheckBox)
+		Me.InnerPanel.Controls.Add(Me.ExactPermissionsCheckBox)
 		Me.InnerPanel.Controls.Add(Me.ContentPanel)
 		Me.InnerPanel.Location = New System.Drawing.Point(0, 87)
 		Me.InnerPanel.Name = "pnlPermissions"
@@ -422,15 +422,15 @@ Partial Class frmPowerSearchWizard
 		Me.InnerPanel.TabIndex = 163
 		Me.InnerPanel.Tag = "permissions"
 		'
-		'ReadOnlyCheckBox
+		'ExactPermissionsCheckBox
 		'
-		Me.ReadOnlyCheckBox.AutoSize = True
-		Me.ReadOnlyCheckBox.Location = New System.Drawing.Point(23, 347)
-		Me.ReadOnlyCheckBox.Name = "chkExactPerms"
-		Me.ReadOnlyCheckBox.Size = New System.Drawing.Size(347, 17)
-		Me.ReadOnlyCheckBox.TabIndex = 3
-		Me.ReadOnlyCheckBox.Text = "Show exact match (folders/files that have exactly these permissions)"
-		Me.ReadOnlyCheckBox.UseVisualStyleBackColor = True
+		Me.ExactPermissionsCheckBox.AutoSize = True
+		Me.ExactPermissionsCheckBox.Location = New System.Drawing.Point(23, 347)
+		Me.ExactPermissionsCheckBox.Name = "chkExactPerms"
+		Me.ExactPermissionsCheckBox.Size = New System.Drawing.Size(347, 17)
+		Me.ExactPermissionsCheckBox.TabIndex = 3
+		Me.ExactPermissionsCheckBox.Text = "Show exact match (folders/files that have exactly these permissions)"
+		Me.ExactPermissionsCheckBox.UseVisualStyleBackColor = True
 		'
 		'ContentPanel
 		'
@@ -446,8 +446,8 @@ Partial Class frmPowerSearchWizard
 		Me.OptionsGroupBox.Controls.Add(Me.WriteAccessRadio)
 		Me.OptionsGroupBox.Controls.Add(Me.ExecuteAccessRadio)
 		Me.OptionsGroupBox.Controls.Add(Me.NoAccessRadio)
-		Me.OptionsGroupBox.Controls.Add(Me.ExtraCheckBox)
-		Me.OptionsGroupBox.Controls.Add(Me.RecursiveCheckBox)
+		Me.OptionsGroupBox.Controls.Add(Me.AllowCheckBox)
+		Me.OptionsGroupBox.Controls.Add(Me.DenyCheckBox)
 		Me.OptionsGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.OptionsGroupBox.Location = New System.Drawing.Point(8, 4)
 		Me.OptionsGroupBox.Name = "GroupBox3"
@@ -489,32 +489,32 @@ Partial Class frmPowerSearchWizard
 		Me.NoAccessRadio.Text = "Show both inherited and explicitly assigned"
 		Me.NoAccessRadio.UseVisualStyleBackColor = True
 		'
-		'ExtraCheckBox
+		'AllowCheckBox
 		'
-		Me.ExtraCheckBox.AutoSize = True
-		Me.ExtraCheckBox.Location = New System.Drawing.Point(15, 17)
-		Me.ExtraCheckBox.Name = "chkAllow"
-		Me.ExtraCheckBox.Size = New System.Drawing.Size(51, 17)
-		Me.ExtraCheckBox.TabIndex = 4
-		Me.ExtraCheckBox.Text = "Allow"
-		Me.ExtraCheckBox.UseVisualStyleBackColor = True
+		Me.AllowCheckBox.AutoSize = True
+		Me.AllowCheckBox.Location = New System.Drawing.Point(15, 17)
+		Me.AllowCheckBox.Name = "chkAllow"
+		Me.AllowCheckBox.Size = New System.Drawing.Size(51, 17)
+		Me.AllowCheckBox.TabIndex = 4
+		Me.AllowCheckBox.Text = "Allow"
+		Me.AllowCheckBox.UseVisualStyleBackColor = True
 		'
-		'RecursiveCheckBox
+		'DenyCheckBox
 		'
-		Me.RecursiveCheckBox.AutoSize = True
-		Me.RecursiveCheckBox.Location = New System.Drawing.Point(87, 17)
-		Me.RecursiveCheckBox.Name = "chkDeny"
-		Me.RecursiveCheckBox.Size = New System.Drawing.Size(51, 17)
-		Me.RecursiveCheckBox.TabIndex = 5
-		Me.RecursiveCheckBox.Text = "Deny"
-		Me.RecursiveCheckBox.UseVisualStyleBackColor = True
+		Me.DenyCheckBox.AutoSize = True
+		Me.DenyCheckBox.Location = New System.Drawing.Point(87, 17)
+		Me.DenyCheckBox.Name = "chkDeny"
+		Me.DenyCheckBox.Size = New System.Drawing.Size(51, 17)
+		Me.DenyCheckBox.TabIndex = 5
+		Me.DenyCheckBox.Text = "Deny"
+		Me.DenyCheckBox.UseVisualStyleBackColor = True
 		'
 		'PermissionsGroupBox
 		'
-		Me.PermissionsGroupBox.Controls.Add(Me.AccountTreeView)
-		Me.PermissionsGroupBox.Controls.Add(Me.FolderTreeView)
-		Me.PermissionsGroupBox.Controls.Add(Me.FullAccessRadio)
-		Me.PermissionsGroupBox.Controls.Add(Me.ReadAccessRadio)
+		Me.PermissionsGroupBox.Controls.Add(Me.BasicPermissionsTreeView)
+		Me.PermissionsGroupBox.Controls.Add(Me.AdvancedPermissionsTreeView)
+		Me.PermissionsGroupBox.Controls.Add(Me.SpecialPermissionsRadio)
+		Me.PermissionsGroupBox.Controls.Add(Me.BasicPermissionsRadio)
 		Me.PermissionsGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.PermissionsGroupBox.Location = New System.Drawing.Point(9, 79)
 		Me.PermissionsGroupBox.Name = "GroupBox1"
@@ -523,11 +523,11 @@ Partial Class frmPowerSearchWizard
 		Me.PermissionsGroupBox.TabStop = False
 		Me.PermissionsGroupBox.Text = "Permissions"
 		'
-		'AccountTreeView
+		'BasicPermissionsTreeView
 		'
-		Me.AccountTreeView.CheckBoxes = True
-		Me.AccountTreeView.Location = New System.Drawing.Point(19, 40)
-		Me.AccountTreeView.Name = "trvBasicPermissions"
+		Me.BasicPermissionsTreeView.CheckBoxes = True
+		Me.BasicPermissionsTreeView.Location = New System.Drawing.Point(19, 40)
+		Me.BasicPermissionsTreeView.Name = "trvBasicPermissions"
 		TreeNode1.Name = "Node0"
 		TreeNode1.Tag = "F1"
 		TreeNode1.Text = "Full Control"
@@ -546,15 +546,15 @@ Partial Class frmPowerSearchWizard
 		TreeNode6.Name = "Node8"
 		TreeNode6.Tag = "b7"
 		TreeNode6.Text = "Write"
-		Me.AccountTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode1, TreeNode2, TreeNode3, TreeNode4, TreeNode5, TreeNode6})
-		Me.AccountTreeView.Size = New System.Drawing.Size(249, 200)
-		Me.AccountTreeView.TabIndex = 15
+		Me.BasicPermissionsTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode1, TreeNode2, TreeNode3, TreeNode4, TreeNode5, TreeNode6})
+		Me.BasicPermissionsTreeView.Size = New System.Drawing.Size(249, 200)
+		Me.BasicPermissionsTreeView.TabIndex = 15
 		'
-		'FolderTreeView
+		'AdvancedPermissionsTreeView
 		'
-		Me.FolderTreeView.CheckBoxes = True
-		Me.FolderTreeView.Location = New System.Drawing.Point(309, 40)
-		Me.FolderTreeView.Name = "trvAdvancedPermissions"
+		Me.AdvancedPermissionsTreeView.CheckBoxes = True
+		Me.AdvancedPermissionsTreeView.Location = New System.Drawing.Point(309, 40)
+		Me.AdvancedPermissionsTreeView.Name = "trvAdvancedPermissions"
 		TreeNode7.Name = "Node11"
 		TreeNode7.Tag = "a2"
 		TreeNode7.Text = "Traverse Folder / Execute File"
@@ -594,36 +594,36 @@ Partial Class frmPowerSearchWizard
 		TreeNode19.Name = "Node23"
 		TreeNode19.Tag = "a14"
 		TreeNode19.Text = "Take Ownership"
-		Me.FolderTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode7, TreeNode8, TreeNode9, TreeNode10, TreeNode11, TreeNode12, TreeNode13, TreeNode14, TreeNode15, TreeNode16, TreeNode17, TreeNode18, TreeNode19})
-		Me.FolderTreeView.Size = New System.Drawing.Size(292, 200)
-		Me.FolderTreeView.TabIndex = 15
+		Me.AdvancedPermissionsTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode7, TreeNode8, TreeNode9, TreeNode10, TreeNode11, TreeNode12, TreeNode13, TreeNode14, TreeNode15, TreeNode16, TreeNode17, TreeNode18, TreeNode19})
+		Me.AdvancedPermissionsTreeView.Size = New System.Drawing.Size(292, 200)
+		Me.AdvancedPermissionsTreeView.TabIndex = 15
 		'
-		'FullAccessRadio
+		'SpecialPermissionsRadio
 		'
-		Me.FullAccessRadio.AutoSize = True
-		Me.FullAccessRadio.Location = New System.Drawing.Point(291, 17)
-		Me.FullAccessRadio.Name = "optAdvPermission"
-		Me.FullAccessRadio.Size = New System.Drawing.Size(118, 17)
-		Me.FullAccessRadio.TabIndex = 19
-		Me.FullAccessRadio.TabStop = True
-		Me.FullAccessRadio.Text = "Special Permissions"
-		Me.FullAccessRadio.UseVisualStyleBackColor = True
+		Me.SpecialPermissionsRadio.AutoSize = True
+		Me.SpecialPermissionsRadio.Location = New System.Drawing.Point(291, 17)
+		Me.SpecialPermissionsRadio.Name = "optAdvPermission"
+		Me.SpecialPermissionsRadio.Size = New System.Drawing.Size(118, 17)
+		Me.SpecialPermissionsRadio.TabIndex = 19
+		Me.SpecialPermissionsRadio.TabStop = True
+		Me.SpecialPermissionsRadio.Text = "Special Permissions"
+		Me.SpecialPermissionsRadio.UseVisualStyleBackColor = True
 		'
-		'ReadAccessRadio
+		'BasicPermissionsRadio
 		'
-		Me.ReadAccessRadio.AutoSize = True
-		Me.ReadAccessRadio.Location = New System.Drawing.Point(4, 17)
-		Me.ReadAccessRadio.Name = "optBasicPermission"
-		Me.ReadAccessRadio.Size = New System.Drawing.Size(109, 17)
-		Me.ReadAccessRadio.TabIndex = 18
-		Me.ReadAccessRadio.TabStop = True
-		Me.ReadAccessRadio.Text = "Basic Permissions"
-		Me.ReadAccessRadio.UseVisualStyleBackColor = True
+		Me.BasicPermissionsRadio.AutoSize = True
+		Me.BasicPermissionsRadio.Location = New System.Drawing.Point(4, 17)
+		Me.BasicPermissionsRadio.Name = "optBasicPermission"
+		Me.BasicPermissionsRadio.Size = New System.Drawing.Size(109, 17)
+		Me.BasicPermissionsRadio.TabIndex = 18
+		Me.BasicPermissionsRadio.TabStop = True
+		Me.BasicPermissionsRadio.Text = "Basic Permissions"
+		Me.BasicPermissionsRadio.UseVisualStyleBackColor = True
 		'
 		'SecondaryPanel
 		'
-		Me.SecondaryPanel.Controls.Add(Me.FolderNameTextBox)
-		Me.SecondaryPanel.Controls.Add(Me.DescriptionTextBox)
+		Me.SecondaryPanel.Controls.Add(Me.ReportDescriptionTextBox)
+		Me.SecondaryPanel.Controls.Add(Me.ReportNameTextBox)
 		Me.SecondaryPanel.Controls.Add(Me.DescriptionLabel)
 		Me.SecondaryPanel.Controls.Add(Me.StatusLabel)
 		Me.SecondaryPanel.Location = New System.Drawing.Point(0, 87)
@@ -631,19 +631,19 @@ Partial Class frmPowerSearchWizard
 		Me.SecondaryPanel.Size = New System.Drawing.Size(674, 371)
 		Me.SecondaryPanel.TabIndex = 15
 		'
-		'FolderNameTextBox
+		'ReportDescriptionTextBox
 		'
-		Me.FolderNameTextBox.Location = New System.Drawing.Point(152, 64)
-		Me.FolderNameTextBox.Name = "txtReportDecription"
-		Me.FolderNameTextBox.Size = New System.Drawing.Size(371, 20)
-		Me.FolderNameTextBox.TabIndex = 3
+		Me.ReportDescriptionTextBox.Location = New System.Drawing.Point(152, 64)
+		Me.ReportDescriptionTextBox.Name = "txtReportDecription"
+		Me.ReportDescriptionTextBox.Size = New System.Drawing.Size(371, 20)
+		Me.ReportDescriptionTextBox.TabIndex = 3
 		'
-		'DescriptionTextBox
+		'ReportNameTextBox
 		'
-		Me.DescriptionTextBox.Location = New System.Drawing.Point(152, 30)
-		Me.DescriptionTextBox.Name = "txtReportName"
-		Me.DescriptionTextBox.Size = New System.Drawing.Size(241, 20)
-		Me.DescriptionTextBox.TabIndex = 2
+		Me.ReportNameTextBox.Location = New System.Drawing.Point(152, 30)
+		Me.ReportNameTextBox.Name = "txtReportName"
+		Me.ReportNameTextBox.Size = New System.Drawing.Size(241, 20)
+		Me.ReportNameTextBox.TabIndex = 2
 		'
 		'DescriptionLabel
 		'
@@ -921,12 +921,12 @@ Partial Class frmPowerSearchWizard
 		'
 		'ScopeGroupBox
 		'
-		Me.ScopeGroupBox.Controls.Add(Me.ExpandAllCheckBox)
+		Me.ScopeGroupBox.Controls.Add(Me.SuccessAndFailureCheckBox)
 		Me.ScopeGroupBox.Controls.Add(Me.ScopeFolderRadio)
 		Me.ScopeGroupBox.Controls.Add(Me.ScopeAccountRadio)
 		Me.ScopeGroupBox.Controls.Add(Me.ScopeDomainRadio)
-		Me.ScopeGroupBox.Controls.Add(Me.ShowInheritedCheckBox)
-		Me.ScopeGroupBox.Controls.Add(Me.ShowDeniedCheckBox)
+		Me.ScopeGroupBox.Controls.Add(Me.SuccessCheckBox)
+		Me.ScopeGroupBox.Controls.Add(Me.FailureCheckBox)
 		Me.ScopeGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.ScopeGroupBox.Location = New System.Drawing.Point(8, 4)
 		Me.ScopeGroupBox.Name = "grpAuditType"
@@ -935,15 +935,15 @@ Partial Class frmPowerSearchWizard
 		Me.ScopeGroupBox.TabStop = False
 		Me.ScopeGroupBox.Text = "Audit Type"
 		'
-		'ExpandAllCheckBox
+		'SuccessAndFailureCheckBox
 		'
-		Me.ExpandAllCheckBox.AutoSize = True
-		Me.ExpandAllCheckBox.Location = New System.Drawing.Point(150, 17)
-		Me.ExpandAllCheckBox.Name = "chkAll"
-		Me.ExpandAllCheckBox.Size = New System.Drawing.Size(147, 17)
-		Me.ExpandAllCheckBox.TabIndex = 11
-		Me.ExpandAllCheckBox.Text = "Both Success and Failure"
-		Me.ExpandAllCheckBox.UseVisualStyleBackColor = True
+		Me.SuccessAndFailureCheckBox.AutoSize = True
+		Me.SuccessAndFailureCheckBox.Location = New System.Drawing.Point(150, 17)
+		Me.SuccessAndFailureCheckBox.Name = "chkAll"
+		Me.SuccessAndFailureCheckBox.Size = New System.Drawing.Size(147, 17)
+		Me.SuccessAndFailureCheckBox.TabIndex = 11
+		Me.SuccessAndFailureCheckBox.Text = "Both Success and Failure"
+		Me.SuccessAndFailureCheckBox.UseVisualStyleBackColor = True
 		'
 		'ScopeFolderRadio
 		'
@@ -978,29 +978,29 @@ Partial Class frmPowerSearchWizard
 		Me.ScopeDomainRadio.Text = "Show both inherited and explicitly assigned"
 		Me.ScopeDomainRadio.UseVisualStyleBackColor = True
 		'
-		'ShowInheritedCheckBox
+		'SuccessCheckBox
 		'
-		Me.ShowInheritedCheckBox.AutoSize = True
-		Me.ShowInheritedCheckBox.Location = New System.Drawing.Point(15, 17)
-		Me.ShowInheritedCheckBox.Name = "chkSuccess"
-		Me.ShowInheritedCheckBox.Size = New System.Drawing.Size(67, 17)
-		Me.ShowInheritedCheckBox.TabIndex = 4
-		Me.ShowInheritedCheckBox.Text = "Success"
-		Me.ShowInheritedCheckBox.UseVisualStyleBackColor = True
+		Me.SuccessCheckBox.AutoSize = True
+		Me.SuccessCheckBox.Location = New System.Drawing.Point(15, 17)
+		Me.SuccessCheckBox.Name = "chkSuccess"
+		Me.SuccessCheckBox.Size = New System.Drawing.Size(67, 17)
+		Me.SuccessCheckBox.TabIndex = 4
+		Me.SuccessCheckBox.Text = "Success"
+		Me.SuccessCheckBox.UseVisualStyleBackColor = True
 		'
-		'ShowDeniedCheckBox
+		'FailureCheckBox
 		'
-		Me.ShowDeniedCheckBox.AutoSize = True
-		Me.ShowDeniedCheckBox.Location = New System.Drawing.Point(87, 17)
-		Me.ShowDeniedCheckBox.Name = "chkFailure"
-		Me.ShowDeniedCheckBox.Size = New System.Drawing.Size(57, 17)
-		Me.ShowDeniedCheckBox.TabIndex = 5
-		Me.ShowDeniedCheckBox.Text = "Failure"
-		Me.ShowDeniedCheckBox.UseVisualStyleBackColor = True
+		Me.FailureCheckBox.AutoSize = True
+		Me.FailureCheckBox.Location = New System.Drawing.Point(87, 17)
+		Me.FailureCheckBox.Name = "chkFailure"
+		Me.FailureCheckBox.Size = New System.Drawing.Size(57, 17)
+		Me.FailureCheckBox.TabIndex = 5
+		Me.FailureCheckBox.Text = "Failure"
+		Me.FailureCheckBox.UseVisualStyleBackColor = True
 		'
 		'InheritanceGroupBox
 		'
-		Me.InheritanceGroupBox.Controls.Add(Me.InheritanceTreeView)
+		Me.InheritanceGroupBox.Controls.Add(Me.AuditPermissionsTreeView)
 		Me.InheritanceGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.InheritanceGroupBox.Location = New System.Drawing.Point(9, 79)
 		Me.InheritanceGroupBox.Name = "grpPermissions"
@@ -1009,11 +1009,11 @@ Partial Class frmPowerSearchWizard
 		Me.InheritanceGroupBox.TabStop = False
 		Me.InheritanceGroupBox.Text = "Permissions"
 		'
-		'InheritanceTreeView
+		'AuditPermissionsTreeView
 		'
-		Me.InheritanceTreeView.CheckBoxes = True
-		Me.InheritanceTreeView.Location = New System.Drawing.Point(6, 18)
-		Me.InheritanceTreeView.Name = "trvAuditPermissions"
+		Me.AuditPermissionsTreeView.CheckBoxes = True
+		Me.AuditPermissionsTreeView.Location = New System.Drawing.Point(6, 18)
+		Me.AuditPermissionsTreeView.Name = "trvAuditPermissions"
 		TreeNode20.Name = "FullControl"
 		TreeNode20.Tag = "a1"
 		TreeNode20.Text = "Full Control"
@@ -1056,9 +1056,9 @@ Partial Class frmPowerSearchWizard
 		TreeNode33.Name = "Node23"
 		TreeNode33.Tag = "a14"
 		TreeNode33.Text = "Take Ownership"
-		Me.InheritanceTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode20, TreeNode21, TreeNode22, TreeNode23, TreeNode24, TreeNode25, TreeNode26, TreeNode27, TreeNode28, TreeNode29, TreeNode30, TreeNode31, TreeNode32, TreeNode33})
-		Me.InheritanceTreeView.Size = New System.Drawing.Size(377, 207)
-		Me.InheritanceTreeView.TabIndex = 15
+		Me.AuditPermissionsTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode20, TreeNode21, TreeNode22, TreeNode23, TreeNode24, TreeNode25, TreeNode26, TreeNode27, TreeNode28, TreeNode29, TreeNode30, TreeNode31, TreeNode32, TreeNode33})
+		Me.AuditPermissionsTreeView.Size = New System.Drawing.Size(377, 207)
+		Me.AuditPermissionsTreeView.TabIndex = 15
 		'
 		'frmPowerSearchWizard
 		'

@@ -321,7 +321,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
             pnlFolders.BringToFront()
             ' These radio defaults apply to new and loaded searches alike. LoadExistingSearch runs
             ' afterwards, so a loaded search can override them.
-            ReadAccessRadio.Checked = True
+            BasicPermissionsRadio.Checked = True
             NoAccessRadio.Checked = True
             ScopeDomainRadio.Checked = True
 
@@ -329,10 +329,10 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
             ' its own values.
             If IsSearchLoaded = False Then
 
-                ExtraCheckBox.Checked = True
-                RecursiveCheckBox.Checked = True
-                ShowDeniedCheckBox.Checked = True
-                ShowInheritedCheckBox.Checked = True
+                AllowCheckBox.Checked = True
+                DenyCheckBox.Checked = True
+                FailureCheckBox.Checked = True
+                SuccessCheckBox.Checked = True
 
             End If
 
@@ -672,18 +672,18 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
         On Error GoTo cmdCancel_Click_Error
         Dim strSelectedAT As Object = Nothing
         Me.FolderToolTip.RemoveAll()
-        ' On page 2, a DACL search with ReadAccessRadio or FullAccessRadio selected needs
-        ' ExtraCheckBox or RecursiveCheckBox ticked; other radio choices skip this check. A SACL
+        ' On page 2, a DACL search with BasicPermissionsRadio or SpecialPermissionsRadio selected needs
+        ' AllowCheckBox or DenyCheckBox ticked; other radio choices skip this check. A SACL
         ' search needs at least one of the three audit checkboxes.
         If _currentPage = 2 Then
             If Me.ACEOption = "DACL" Then
-                If Me.ReadAccessRadio.Checked = True Then
-                    If Not (Me.ExtraCheckBox.Checked Or Me.RecursiveCheckBox.Checked) Then
+                If Me.BasicPermissionsRadio.Checked = True Then
+                    If Not (Me.AllowCheckBox.Checked Or Me.DenyCheckBox.Checked) Then
                         MessageBox.Show("Select atleast one ACE type to search", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
-                ElseIf (Me.FullAccessRadio.Checked = True) Then
-                    If Not (Me.ExtraCheckBox.Checked Or Me.RecursiveCheckBox.Checked) Then
+                ElseIf (Me.SpecialPermissionsRadio.Checked = True) Then
+                    If Not (Me.AllowCheckBox.Checked Or Me.DenyCheckBox.Checked) Then
                         MessageBox.Show("Select atleast one ACE type to search", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
@@ -691,7 +691,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
 
             Else
 
-                If Not (Me.ShowInheritedCheckBox.Checked Or Me.ShowDeniedCheckBox.Checked Or Me.ExpandAllCheckBox.Checked) Then
+                If Not (Me.SuccessCheckBox.Checked Or Me.FailureCheckBox.Checked Or Me.SuccessAndFailureCheckBox.Checked) Then
                     MessageBox.Show("Select atleast one audit type to search", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
                 End If
@@ -704,13 +704,13 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
         ' not match an existing search.
         If _currentPage = 4 Then
             If IsSearchLoaded Then
-                If String.IsNullOrEmpty(Me.DescriptionTextBox.Text.Trim()) Then
+                If String.IsNullOrEmpty(Me.ReportNameTextBox.Text.Trim()) Then
                     MessageBox.Show("Enter a name for the report", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
                 End If
             Else
-                If (Not String.IsNullOrEmpty(Me.DescriptionTextBox.Text.Trim())) Then
-                    If (Not IsValidSearchReport(Me.DescriptionTextBox.Text.Trim())) Then
+                If (Not String.IsNullOrEmpty(Me.ReportNameTextBox.Text.Trim())) Then
+                    If (Not IsValidSearchReport(Me.ReportNameTextBox.Text.Trim())) Then
                         MessageBox.Show("Search already exists.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
@@ -873,7 +873,7 @@ cmdAddFolder_Click_Error:
                 If Me.cmdCancel.Text = "&Finish" Then
 
                     Dim strSearchName As String
-                    strSearchName = Me.DescriptionTextBox.Text.Trim()
+                    strSearchName = Me.ReportNameTextBox.Text.Trim()
                     ' An empty name gets through only for a new search, because OnNextClick
                     ' rejects an empty name on page 4 when editing. In that case the placeholder
                     ' name is passed to SaveSearch.
@@ -921,12 +921,12 @@ cmdAddFolder_Click_Error:
                         Me.InnerPanel.Visible = True
                         'Bringing the ACE frame on top
                         InnerPanel.BringToFront()
-                        FolderTreeView.ExpandAll()
+                        AdvancedPermissionsTreeView.ExpandAll()
                     ElseIf Me.ACEOption = "SACL" Then
                         FooterPanel.Visible = True
                         'Bringing the Audit Frame to the Top
                         FooterPanel.BringToFront()
-                        InheritanceTreeView.ExpandAll()
+                        AuditPermissionsTreeView.ExpandAll()
                     End If
                 Else
                     If _currentPage = 3 Then

@@ -17,7 +17,7 @@ Partial Public Class frmPowerSearchWizard
     Public Sub SaveSearch(ByVal blnPrepareOnly As Boolean, ByVal strSearchName As String)
         Try
             Cursor.Current = Cursors.WaitCursor
-            PrepareFolderPermissionsReport(strSearchName, lvwFolders, FolderTreeView, strSearchName)
+            PrepareFolderPermissionsReport(strSearchName, lvwFolders, AdvancedPermissionsTreeView, strSearchName)
             If blnPrepareOnly Then Exit Sub
 
             ' Type "Y" = all security principals (no accounts chosen); the inheritance mode and the
@@ -30,7 +30,7 @@ Partial Public Class frmPowerSearchWizard
             End If
             Dim strProfile As String = String.Empty
             If AccountComboBox.SelectedItem IsNot Nothing AndAlso AccountComboBox.SelectedItem.ToString() <> "--Select a Profile--" Then strProfile = AccountComboBox.SelectedItem.ToString()
-            SaveReportDetails(strSearchName, FolderNameTextBox.Text.Trim(), IIf(lvwSelectedAccounts.Items.Count = 0, "Y", "N"), intInheritance, strProfile, IsUser, IsLocalGroup, IsGlobalGroup, ACEOption, IIf(ReadAccessRadio.Checked, "Y", "N"))
+            SaveReportDetails(strSearchName, ReportDescriptionTextBox.Text.Trim(), IIf(lvwSelectedAccounts.Items.Count = 0, "Y", "N"), intInheritance, strProfile, IsUser, IsLocalGroup, IsGlobalGroup, ACEOption, IIf(BasicPermissionsRadio.Checked, "Y", "N"))
 
             ' Accounts (server of each in its Tag, as LoadAccountsIntoList puts it back).
             Dim rows As New List(Of Object())
@@ -59,7 +59,7 @@ Partial Public Class frmPowerSearchWizard
             ReplaceSearchRows(strSearchName, "tblSharedFoldersList", New String() {"TaskName", "ServerName", "Folder Path", "Include subFolders", "Folder Level", "ReportID", "DomainName"}, rows)
 
             ' Report-level options (one flag shows exact permissions for DACL, subfolders for SACL).
-            Dim blnExact As Boolean = IIf(ACEOption = "DACL", ReadOnlyCheckBox.Checked, IncludeSubfoldersCheckBox.Checked)
+            Dim blnExact As Boolean = IIf(ACEOption = "DACL", ExactPermissionsCheckBox.Checked, IncludeSubfoldersCheckBox.Checked)
             rows = New List(Of Object())
             rows.Add(New Object() {strSearchName, _reportKey, IIf(chkHideIdenticalPermissions.Checked, "Y", "N"), IIf(ShowAllCheckBox.Checked, "Y", "N"), IIf(blnExact, "Y", "N")})
             ReplaceSearchRows(strSearchName, "tblFolderPermReportLevelOptions", New String() {"TaskName", "ReportID", "Hide Identical Permissions", "Include Files", "Show Exact Permissions"}, rows)

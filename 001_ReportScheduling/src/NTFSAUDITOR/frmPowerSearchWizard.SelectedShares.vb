@@ -118,22 +118,22 @@ Partial Public Class frmPowerSearchWizard
     ''' Handles both radio buttons. It fires for the one being unchecked as well as the one being
     ''' checked, and ends in the same state either way.
     ''' </summary>
-    Private Sub UpdateAdvancedPermissions(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles FullAccessRadio.CheckedChanged, ReadAccessRadio.CheckedChanged
+    Private Sub UpdateAdvancedPermissions(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SpecialPermissionsRadio.CheckedChanged, BasicPermissionsRadio.CheckedChanged
         Try
             ' The trees are switched only when ACEOption is "DACL". Otherwise they keep their
             ' current enabled state.
             If ACEOption = "DACL" Then
-                ' Read access enables AccountTreeView and full access enables FolderTreeView. With
+                ' Read access enables BasicPermissionsTreeView and full access enables AdvancedPermissionsTreeView. With
                 ' only one radio checked, one tree is enabled and the other disabled.
-                AccountTreeView.Enabled = CBool(IIf(ReadAccessRadio.Checked, True, False))
-                FolderTreeView.Enabled = CBool(IIf(FullAccessRadio.Checked, True, False))
+                BasicPermissionsTreeView.Enabled = CBool(IIf(BasicPermissionsRadio.Checked, True, False))
+                AdvancedPermissionsTreeView.Enabled = CBool(IIf(SpecialPermissionsRadio.Checked, True, False))
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "optAdvPermission_CheckedChanged")
         End Try
     End Sub
 
-    Private Sub HandleBasicPermissionAfterCheck(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles AccountTreeView.AfterCheck
+    Private Sub HandleBasicPermissionAfterCheck(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles BasicPermissionsTreeView.AfterCheck
         Try
 
         Catch ex As Exception

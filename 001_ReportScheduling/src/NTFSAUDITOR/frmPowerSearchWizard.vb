@@ -35,16 +35,16 @@ Partial Public Class frmPowerSearchWizard
     Friend WithEvents ShowAllCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents InnerPanel As System.Windows.Forms.Panel
     Friend WithEvents OptionsGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents ExtraCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents RecursiveCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents ReadOnlyCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents AllowCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents DenyCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents ExactPermissionsCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents SecondaryPanel As System.Windows.Forms.Panel
-    Friend WithEvents FolderNameTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents DescriptionTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents ReportDescriptionTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents ReportNameTextBox As System.Windows.Forms.TextBox
     Friend WithEvents DescriptionLabel As System.Windows.Forms.Label
     Friend WithEvents StatusLabel As System.Windows.Forms.Label
     Friend WithEvents ButtonLayoutPanel As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents FolderTreeView As System.Windows.Forms.TreeView
+    Friend WithEvents AdvancedPermissionsTreeView As System.Windows.Forms.TreeView
     Public WithEvents pnlAccountsSelection As System.Windows.Forms.Panel
     Friend WithEvents AccountComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents AddAccountButton As System.Windows.Forms.Button
@@ -56,9 +56,9 @@ Partial Public Class frmPowerSearchWizard
     Friend WithEvents MoveUpButton As System.Windows.Forms.Button
     Friend WithEvents MoveDownButton As System.Windows.Forms.Button
     Friend WithEvents SearchButton As System.Windows.Forms.Button
-    Friend WithEvents AccountTreeView As System.Windows.Forms.TreeView
-    Friend WithEvents FullAccessRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents ReadAccessRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents BasicPermissionsTreeView As System.Windows.Forms.TreeView
+    Friend WithEvents SpecialPermissionsRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents BasicPermissionsRadio As System.Windows.Forms.RadioButton
     Friend WithEvents WriteAccessRadio As System.Windows.Forms.RadioButton
     Friend WithEvents ExecuteAccessRadio As System.Windows.Forms.RadioButton
     Friend WithEvents NoAccessRadio As System.Windows.Forms.RadioButton
@@ -81,11 +81,11 @@ Partial Public Class frmPowerSearchWizard
     Friend WithEvents ScopeFolderRadio As System.Windows.Forms.RadioButton
     Friend WithEvents ScopeAccountRadio As System.Windows.Forms.RadioButton
     Friend WithEvents ScopeDomainRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents ShowInheritedCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents ShowDeniedCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents SuccessCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents FailureCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents InheritanceGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents InheritanceTreeView As System.Windows.Forms.TreeView
-    Friend WithEvents ExpandAllCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents AuditPermissionsTreeView As System.Windows.Forms.TreeView
+    Friend WithEvents SuccessAndFailureCheckBox As System.Windows.Forms.CheckBox
 #End Region
 
     ''' <summary>
