@@ -100,7 +100,7 @@ Partial Public Class ADConnectionManager
 
                     If Not String.IsNullOrEmpty(strDomainControler) Then
                         Dim a_s As String = "\\" & strDomainControler
-                        mStatus = InSQMZ(a_s, 0, True)
+                        mStatus = WindowsNetwork.Mpr.WNetCancelConnection2(a_s, 0, True)
                     End If
 
                 End If

@@ -196,7 +196,7 @@ Partial Public Class ADConnectionManager
                     pdcServer = strpdcserver
                     If Not String.IsNullOrEmpty(pdcServer) Then
                         Dim pl1 As String = "\\" & pdcServer
-                        returnValue = InSQMZ(pl1, 0, True) <> 0
+                        returnValue = WindowsNetwork.Mpr.WNetCancelConnection2(pl1, 0, True) <> 0
                     End If
                 End If
             Else

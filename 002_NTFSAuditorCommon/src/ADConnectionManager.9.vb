@@ -158,7 +158,7 @@ ErrLabs:
                     Dim StrCheckServerNameTemp As String = String.Empty
                     StrCheckServerNameTemp = strDomainServer
                     If Not String.IsNullOrEmpty(StrCheckServerNameTemp) Then
-                        ADCheck = InSQMZ("\\" & StrCheckServerNameTemp, 0, True) <> 0
+                        ADCheck = WindowsNetwork.Mpr.WNetCancelConnection2("\\" & StrCheckServerNameTemp, 0, True) <> 0
                     End If
                 End If
             Else
