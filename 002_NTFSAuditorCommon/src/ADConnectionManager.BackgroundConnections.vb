@@ -38,7 +38,7 @@ Partial Public Class ADConnectionManager
                 ' BackEndDatabase 0 selects the local ARKMain.lst file through ADODB, and 1
                 ' selects the SQL database named after this computer. No other value opens a
                 ' connection.
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
                 Else
                     ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
@@ -47,20 +47,20 @@ Partial Public Class ADConnectionManager
 
             End If
 
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ArkADConnection = CreateObject("ADODB.Connection")
                 RsADBase = CreateObject("ADODB.Recordset")
                 blnDbCreated = OpenConnection(ArkADConnection, CurrentPath("ARKMain.lst", True))
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnDbCreated = OpenDBConnectionEx(ArkADConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
 
             If blnDbCreated = True Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' The "where 1=2" filter opens an empty recordset that carries the table's
                     ' columns, so AddNew can append rows without reading any existing ones.
                     blnRsBaseOpen = OpenRecordSet(RsADBase, "Select * from [tblADDomains] where 1=2", ArkADConnection, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
-                ElseIf BackEndDatabase = 1 Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     blnRsBaseOpen = OpenRecordsetEx(ArkADConnection, RsADBase, "Select * from [MainDBtblADDomains] where 1=2")
                 End If
 
@@ -105,7 +105,7 @@ Partial Public Class ADConnectionManager
                         Dim strCondition As String = String.Empty
                         strNetBiosName = ADConnectionManager.GetNetBiosDomainName(objForestDomain.Name.ToString(), strDcName, UserName, Password, Nothing)
 
-                        If BackEndDatabase = 0 Then
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             strTable = "[tblADDomains]"
                             strCondition = "[Domain Name]=" & Quotes(strNetBiosName.ToUpper())
                             strConData = "Select distinct [Domain Name] from [tblADDomains] where [Domain Name]=" & Quotes(strNetBiosName.ToUpper())
@@ -117,7 +117,7 @@ Partial Public Class ADConnectionManager
                         ' A NetBIOS name already in the domain table is skipped, so running this
                         ' again adds only newly found domains. The check compares the upper-cased
                         ' name, while the row stores the name as returned.
-                        If HasData(strConData, IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
+                        If HasData(strConData, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
                             ' A domain whose NetBIOS name comes back empty is not stored.
                             If Not String.IsNullOrEmpty(strNetBiosName) Then
                                 RsADBase.AddNew()
@@ -137,14 +137,14 @@ Partial Public Class ADConnectionManager
             ' The recordset is closed only when the connection opened. The connection is closed
             ' whenever it was created. The COM references are then dropped.
             If blnDbCreated = True Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(RsADBase, True)
                 Else
                     CloseRecordsetEx(RsADBase)
                 End If
             End If
             If Not ArkADConnection Is Nothing Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(ArkADConnection)
                 Else
                     CloseDBConnectionEx(ArkADConnection)

@@ -618,7 +618,7 @@ Partial Public Class ADConnectionManager
 
             ' When BackEndDatabase is 1, the table name gets the "MainDB" prefix. For example,
             ' the query reads [MainDBtblADServers] instead of [tblADServers].
-            If BackEndDatabase = 1 Then
+            If BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strPrefixTableName = "MainDB"
             End If
 
@@ -643,7 +643,7 @@ Partial Public Class ADConnectionManager
                 Else
                     ' When binding fails, any stored computers for this domain are deleted,
                     ' using the delete routine that matches the backend.
-                    If Not BackEndDatabase = 1 Then
+                    If Not BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         Zap("tblADServers", strDatabaseName, "[Domain Name]=" & Quotes(strDomainName))
                     Else
                         ZapSQLTable("[" & strPrefixTableName & "tblADServers]", strDatabaseName, "[Domain Name]=" & Quotes(strDomainName))

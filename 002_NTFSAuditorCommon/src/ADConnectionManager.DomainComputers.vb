@@ -50,11 +50,11 @@ Partial Public Class ADConnectionManager
 
             ' BackEndDatabase 0 is the local database file and 1 is SQL Server. Any other value
             ' opens no connection and adds no nodes.
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.Zap("tblADDomains", mGlob.CurrentPath("ARKMain.lst", True), "")
                 mGlob.Zap("tblADServers", mGlob.CurrentPath("ARKMain.lst", True), "")
             Else
-                If BackEndDatabase = 1 Then
+                If BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     mGlob.ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                     mGlob.ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 End If
@@ -65,18 +65,18 @@ Partial Public Class ADConnectionManager
         ' On the SQL Server backend the table names carry a "MainDB" prefix, for example
         ' "MainDBtblADDomains".
         Dim PrefixBackendTable As Object = String.Empty
-        If BackEndDatabase = 1 Then
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             PrefixBackendTable = "MainDB"
         End If
         LoadADDomainList()
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             AADDConnection = CreateObject("ADODB.Connection")
             ADomainsRecordset = CreateObject("ADODB.Recordset")
             AOpenSuccessful = mGlob.OpenConnection(AADDConnection, mGlob.CurrentPath("ArkMain.lst", True))
 
         Else
-            If BackEndDatabase = 1 Then
+            If BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                 AOpenSuccessful = mGlob.OpenDBConnectionEx(AADDConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
@@ -85,10 +85,10 @@ Partial Public Class ADConnectionManager
 
         If AOpenSuccessful Then
 
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 HasData = mGlob.OpenRecordSet(ADomainsRecordset, "Select distinct * from tblADDomains", AADDConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             Else
-                If BackEndDatabase = 1 Then
+                If BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     HasData = mGlob.OpenRecordsetEx(AADDConnection, ADomainsRecordset, "Select distinct * from [" & PrefixBackendTable & "tblADDomains]")
                 End If
             End If
@@ -144,12 +144,12 @@ Partial Public Class ADConnectionManager
 ' Both the normal path and the error path (through Resume L0) run this cleanup, so the recordset
 ' and connection are closed either way.
 L0:
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseRecordset(ADomainsRecordset, True)
         Else
             mGlob.CloseRecordsetEx(ADomainsRecordset)
         End If
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseConnection(AADDConnection)
         Else
             mGlob.CloseDBConnectionEx(AADDConnection)
@@ -202,7 +202,7 @@ L1:
 
 
             Dim PrefixBackendTable As Object = String.Empty
-            If BackEndDatabase = 1 Then
+            If BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                 PrefixBackendTable = "MainDB"
             End If
@@ -213,7 +213,7 @@ L1:
 
             ' Any existing row for the domain counts as a cache hit. A refresh therefore needs the
             ' forced clear in GetADDomainsEX.
-            If Not mGlob.HasData(strSelectCommand, IIf(BackEndDatabase = 0, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+            If Not mGlob.HasData(strSelectCommand, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
                 AServerDictionary = EnumerateComputersTreeNode(str_Domain, UserName, Password, LocalBinding)
                 ' A cancelled enumeration is not saved, so a partial list never becomes the cached
                 ' one.
@@ -410,12 +410,12 @@ L1:
 
         Try
 
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 AConnection = CreateObject("ADODB.Connection")
                 ARs = CreateObject("ADODB.Recordset")
                 AOpenSuccessful = mGlob.OpenConnection(AConnection, mGlob.CurrentPath("ARKMain.lst", True))
             Else
-                If BackEndDatabase = 1 Then
+                If BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                     AOpenSuccessful = mGlob.OpenDBConnectionEx(AConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
                 End If
@@ -423,12 +423,12 @@ L1:
             End If
             If AOpenSuccessful Then
 
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' "where 1=2" opens an empty recordset with the table's columns, ready for
                     ' AddNew without reading any rows.
                     ASuccess = mGlob.OpenRecordSet(ARs, "Select * from [tblADServers] where 1=2", AConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
                 Else
-                    If BackEndDatabase = 1 Then
+                    If BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         ASuccess = mGlob.OpenRecordsetEx(AConnection, ARs, "Select * from [MainDBtblADServers] where 1=2")
                     End If
 
@@ -455,7 +455,7 @@ L1:
 
                 End If
 
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(ARs, True)
                 Else
                     mGlob.CloseRecordsetEx(ARs)
@@ -463,7 +463,7 @@ L1:
 
             End If
 
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(AConnection)
             Else
                 mGlob.CloseDBConnectionEx(AConnection)
@@ -511,12 +511,12 @@ L1:
         processupdater.OnProcessStatusUpdate("Enumerating servers in" & Space(1) & str_Domain)
 
         Dim PrefixBackendTable As Object = String.Empty
-        If BackEndDatabase = 1 Then
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             PrefixBackendTable = "MainDB"
         End If
         Dim strSelectCommand As String = "Select * from [" & PrefixBackendTable & "tblADServers] where [Domain Name]='" & Replace(str_Domain, "'", "''") & "'"
-        If Not mGlob.HasData(strSelectCommand, IIf(BackEndDatabase = 0, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+        If Not mGlob.HasData(strSelectCommand, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
 
             AServerDictionary = EnumerateComputersTreeNode(str_Domain, UserName, Password, LocalBinding)
             If Not isCancelled Then

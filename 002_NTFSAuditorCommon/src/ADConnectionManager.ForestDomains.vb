@@ -28,36 +28,36 @@ Partial Public Class ADConnectionManager
         ' Clearing both tables here makes the HasData check below fail, so LoadADDomainList
         ' refills the domain table before it is read.
         If ABForced Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
                 Zap("tblADServers", CurrentPath("ARKMain.lst", True), "")
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
             End If
         End If
 
 
-        If BackEndDatabase = 1 Then
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strmainDBName = "MainDB"
         End If
         ' The table name gets the MainDB prefix only for the SQL Server back end. Back end 0 reads
         ' [tblADDomains] and back end 1 reads [MainDBtblADDomains].
-        If Not HasData("Select * from [" & strmainDBName & "tblADDomains]", IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), ("NTFSSecurityAuditor-" & My.Computer.Name))) Then
+        If Not HasData("Select * from [" & strmainDBName & "tblADDomains]", IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), ("NTFSSecurityAuditor-" & My.Computer.Name))) Then
             LoadADDomainList()
         End If
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             oConn = CreateObject("ADODB.Connection")
             oRs = CreateObject("ADODB.Recordset")
             blnConn = OpenConnection(oConn, CurrentPath("ArkMain.lst", True))
-        ElseIf BackEndDatabase = 1 Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnConn = OpenDBConnectionEx(oConn, "NTFSSecurityAuditor-" & My.Computer.Name)
         End If
 
         If blnConn Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 blnReadSuccess = OpenRecordSet(oRs, "Select distinct * from tblADDomains where [Forest Name]=" & Quotes(strForestName), oConn, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly, CursorLocationEnum.adUseClient)
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnReadSuccess = OpenRecordsetEx(oConn, oRs, "Select distinct * from [" & strmainDBName & "tblADDomains] where [Forest Name]=" & Quotes(strForestName))
             End If
             If blnReadSuccess Then
@@ -75,12 +75,12 @@ Partial Public Class ADConnectionManager
 ' Reached after normal completion and, through Resume, after an error. The close helpers may
 ' therefore get objects that were never opened.
 CleanUp:
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseRecordset(oRs, True)
         Else
             CloseRecordsetEx(oRs)
         End If
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseConnection(oConn)
         Else
             CloseDBConnectionEx(oConn)
@@ -235,25 +235,25 @@ Error_Handler:
         Dim objContext As DirectoryContext
         Try
             If blnCleanUp Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
                 Else
                     ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 End If
             End If
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 oConn = CreateObject("ADODB.Connection")
                 oRs = CreateObject("ADODB.Recordset")
                 blnConn = OpenConnection(oConn, CurrentPath("ARKMain.lst", True))
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnConn = OpenDBConnectionEx(oConn, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
             If blnConn = True Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' The 1=2 condition opens an empty, updatable recordset that is used only for
                     ' AddNew.
                     blnforest = OpenRecordSet(oRs, "select * from [tblADDomains] where 1=2", oConn, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
-                ElseIf BackEndDatabase = 1 Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     blnforest = OpenRecordsetEx(oConn, oRs, "select * from [MainDBtblADDomains] where 1=2")
                 End If
                 If blnforest = True Then
@@ -291,13 +291,13 @@ Error_Handler:
                     Next
                 End If
 
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(oRs, True)
                 Else
                     CloseRecordsetEx(oRs)
                 End If
             End If
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(oConn)
             Else
                 CloseDBConnectionEx(oConn)

@@ -31,10 +31,10 @@ Partial Public Class ADConnectionManager
         ' When ABForced is set, both the domain and server tables are emptied first. The HasData
         ' check below then finds no rows, and the domain list is rebuilt from the directory.
         If ABForced Then
-            If BackEndDatabase = 0 Then  'Access Database
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then  'Access Database
                 Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
                 Zap("tblADServers", CurrentPath("ARKMain.lst", True), "")
-            ElseIf BackEndDatabase = 1 Then    ' Sql Server Database 
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then    ' Sql Server Database 
                 ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
             End If
@@ -42,28 +42,28 @@ Partial Public Class ADConnectionManager
 
         ' On SQL Server the table names carry a "MainDB" prefix, so "tblADDomains" becomes
         ' "[MainDBtblADDomains]". On Access the prefix stays empty.
-        If BackEndDatabase = 1 Then    ' Sql Server Database 
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then    ' Sql Server Database 
             strBackEndDatabase = "MainDB"
         End If
 
         ' Enumeration runs only when the table has no rows at all. Stored rows are never refreshed
         ' unless ABForced cleared them.
-        If HasData("Select * from [" & strBackEndDatabase & "tblADDomains]", IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
+        If HasData("Select * from [" & strBackEndDatabase & "tblADDomains]", IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
             Call LoadADDomainList()
         End If
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             insConnection = CreateObject("ADODB.Connection")
             insRecordset = CreateObject("ADODB.Recordset")
             ABOK = OpenConnection(insConnection, CurrentPath("ArkMain.lst", True))
-        ElseIf BackEndDatabase = 1 Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             ABOK = OpenDBConnectionEx(insConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
         End If
 
         If ABOK Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 bOpenRecordSet = OpenRecordSet(insRecordset, "Select distinct * from tblADDomains", insConnection, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly, CursorLocationEnum.adUseClient)
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 bOpenRecordSet = OpenRecordsetEx(insConnection, insRecordset, "Select distinct * from [" & strBackEndDatabase & "tblADDomains]")
             End If
 
@@ -83,13 +83,13 @@ Partial Public Class ADConnectionManager
 ' This label is reached both on normal completion and through Resume after an error, so the close
 ' helpers run on every path, even when the connection or recordset never opened.
 ErrHelper:
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call CloseRecordset(insRecordset, True)
         Else
             Call CloseRecordsetEx(insRecordset)
         End If
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call CloseConnection(insConnection)
         Else
             Call CloseDBConnectionEx(insConnection)
@@ -267,21 +267,21 @@ ErrLabs:
         Dim strFilter As String = String.Empty
 
         Try
-            If BackEndDatabase = 0 Then  'Access Database
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then  'Access Database
                 insConnection = CreateObject("ADODB.Connection")
                 insRecordset = CreateObject("ADODB.Recordset")
                 ABOK = OpenConnection(insConnection, CurrentPath("ARKMain.lst", True))
-            ElseIf BackEndDatabase = 1 Then    ' Sql Server Database 
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then    ' Sql Server Database 
 
                 ABOK = OpenDBConnectionEx(insConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
 
             If ABOK Then
-                If BackEndDatabase = 0 Then  'Access Database
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then  'Access Database
                     ' "where 1=2" returns no rows. The recordset is opened only to get the table's
                     ' columns, so that AddNew can insert into it.
                     bOpenRecordSet = OpenRecordSet(insRecordset, "select * from [tblADDomains] where 1=2", insConnection, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockOptimistic, CursorLocationEnum.adUseClient)
-                ElseIf BackEndDatabase = 1 Then    ' Sql Server Database 
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then    ' Sql Server Database 
                     bOpenRecordSet = OpenRecordsetEx(insConnection, insRecordset, "select * from [MainDBtblADDomains] where 1=2")
                 End If
 
@@ -299,7 +299,7 @@ ErrLabs:
                         ' Domain Name holds the NetBIOS name from GetNetBiosDomainName. Forest
                         ' Name receives fin.Name, the DNS name of the domain itself.
                         strDomain = GetNetBiosDomainName(fin.Name.ToString, "", "", "", Nothing)
-                        If BackEndDatabase = 0 Then   'Access Database
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then   'Access Database
                             strFilter = "Select * from [tblADDomains] where [Domain Name]=" & Quotes(strDomain)
                         Else
                             strFilter = "Select * from [MainDBtblADDomains] where [Domain Name]=" & Quotes(strDomain)
@@ -307,7 +307,7 @@ ErrLabs:
 
                         ' A domain already stored is skipped, and an empty NetBIOS name is never
                         ' written.
-                        If HasData(strFilter, IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
+                        If HasData(strFilter, IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
                             If Not String.IsNullOrEmpty(strDomain) Then
                                 insRecordset.Addnew()
                                 insRecordset("Domain Name") = strDomain
@@ -322,20 +322,20 @@ ErrLabs:
                 End If
 
                 'Close all connections
-                If BackEndDatabase = 0 Then   'Access Database
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then   'Access Database
                     Call CloseRecordset(insRecordset, True)
                 Else
                     Call CloseRecordsetEx(insRecordset)
                 End If
             End If
-            If BackEndDatabase = 0 Then   'Access Database
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then   'Access Database
                 Call CloseConnection(insConnection)
             Else
                 Call CloseDBConnectionEx(insConnection)
             End If
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadADDomainListWithUpdater")
-            If BackEndDatabase = 0 Then   'Access Database
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then   'Access Database
                 Call CloseRecordset(insRecordset, True)
                 Call CloseConnection(insConnection)
             Else
@@ -403,35 +403,35 @@ ErrLabs:
         GetDomainsandForestComboAD = True
 
         If ABForced Then
-            If BackEndDatabase = 0 Then  'Access Database
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then  'Access Database
                 Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
                 Zap("tblADServers", CurrentPath("ARKMain.lst", True), "")
-            ElseIf BackEndDatabase = 1 Then    ' Sql Server Database 
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then    ' Sql Server Database 
                 ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
             End If
         End If
 
-        If BackEndDatabase = 1 Then    ' Sql Server Database 
+        If BackEndDatabase = mGlob.DatabaseOption.SQL Then    ' Sql Server Database 
             strBackEndDatabase = "MainDB"
         End If
 
-        If HasData("Select * from [" & strBackEndDatabase & "tblADDomains]", IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
+        If HasData("Select * from [" & strBackEndDatabase & "tblADDomains]", IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
             Call LoadADDomainList()
         End If
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             insConnection = CreateObject("ADODB.Connection")
             insRecordset = CreateObject("ADODB.Recordset")
             ABOK = OpenConnection(insConnection, CurrentPath("ArkMain.lst", True))
-        ElseIf BackEndDatabase = 1 Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             ABOK = OpenDBConnectionEx(insConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
         End If
 
         If ABOK Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 bOpenRecordSet = OpenRecordSet(insRecordset, "Select distinct * from tblADDomains", insConnection, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly, CursorLocationEnum.adUseClient)
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 bOpenRecordSet = OpenRecordsetEx(insConnection, insRecordset, "Select distinct * from [" & strBackEndDatabase & "tblADDomains]")
             End If
 
@@ -447,13 +447,13 @@ ErrLabs:
             End If
         End If
 ErrHelper:
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call CloseRecordset(insRecordset, True)
         Else
             Call CloseRecordsetEx(insRecordset)
         End If
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call CloseConnection(insConnection)
         Else
             Call CloseDBConnectionEx(insConnection)

@@ -32,21 +32,21 @@ Partial Public Class ADConnectionManager
             ' BackEndDatabase 0 uses the local ARKMain.lst file through ADODB. 1 uses the
             ' server database named NTFSSecurityAuditor- plus the machine name, whose table
             ' names carry the MainDB prefix.
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 cnMain = CreateObject("ADODB.Connection")
                 rcMain = CreateObject("ADODB.Recordset")
                 blnNoDataBase = mGlob.OpenConnection(cnMain, strDatabaseName)
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnNoDataBase = mGlob.OpenDBConnectionEx(cnMain, strDatabaseName)
             End If
             If blnNoDataBase Then
 
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' The condition 1=2 matches no rows. It opens an empty, updatable
                     ' recordset used only to append new rows.
                     blnOpenRecordSet = mGlob.OpenRecordSet(rcMain, "Select * from [tblADServers] where 1=2", cnMain, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
 
-                ElseIf BackEndDatabase = 1 Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                     ' Same empty-recordset approach on the server backend, using the
                     ' MainDB-prefixed table.
@@ -68,7 +68,7 @@ Partial Public Class ADConnectionManager
                     Next
                 End If
 
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rcMain, True)
                 Else
                     mGlob.CloseRecordsetEx(rcMain)
@@ -77,7 +77,7 @@ Partial Public Class ADConnectionManager
             End If
             ' The connection is closed even when opening it failed. The close helpers for each
             ' backend must therefore accept a connection that never opened.
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(cnMain)
             Else
                 mGlob.CloseDBConnectionEx(cnMain)
@@ -110,13 +110,13 @@ Partial Public Class ADConnectionManager
         Try
             ProcessUpdater.OnProcessStatusUpdate("Enumerating servers...")
             ProcessUpdater.OnProcessStatusUpdate("Enumerating servers for:" + Space(1) + strDomainName)
-            If BackEndDatabase = 1 Then strDBName = "MainDB"
+            If BackEndDatabase = mGlob.DatabaseOption.SQL Then strDBName = "MainDB"
             If GetBindingOptions(strDomainName, blnWithAlternateCredentials, ProcessUpdater.UpdaterUI) Then
                 ' Single quotes are doubled to keep the literal valid. For example, O'Neil
                 ' becomes 'O''Neil'. The table name gets the MainDB prefix only when
                 ' BackEndDatabase is 1.
                 strSQLQuery = "Select * from [" & strDBName & "tblADServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'"
-                strLstName = IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)
+                strLstName = IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)
                 ' The cache decides the source. If the table holds no rows for this domain,
                 ' servers are read live from the directory. Otherwise only the cached rows are
                 ' used. This method never writes the live results back to the cache.
@@ -124,23 +124,23 @@ Partial Public Class ADConnectionManager
                     ProcessUpdater.OnProcessStatusUpdate("Enumerating servers for:" + Space(1) + strDomainName)
                     dcComputerItems = EnumerateComputersTreeNode(strDomainName, ADConnectionManager.ServerEnumUserName, ADConnectionManager.ServerEnumPassword, blnWithAlternateCredentials)
                 Else
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         cnMain = CreateObject("ADODB.Connection")
                         rcMain = CreateObject("ADODB.Recordset")
                         strDatabaseName = "ARKMain.lst"
                         ' Both cache branches open their own connection because HasData above
                         ' does not leave one open.
                         blnNoDataBase = mGlob.OpenConnection(cnMain, mGlob.CurrentPath(strDatabaseName, True))
-                    ElseIf BackEndDatabase = 1 Then
+                    ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         blnNoDataBase = mGlob.OpenDBConnectionEx(cnMain, "NTFSSecurityAuditor-" & My.Computer.Name)
                     End If
                     If blnNoDataBase Then
-                        If BackEndDatabase = 0 Then
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             ' The cache is read-only and forward-only because it is scanned
                             ' once and never edited here.
                             blnOpenRecordSet = mGlob.OpenRecordSet(rcMain, "Select * from tblADServers where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", cnMain, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
 
-                        ElseIf BackEndDatabase = 1 Then
+                        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                             blnOpenRecordSet = mGlob.OpenRecordsetEx(cnMain, rcMain, "Select * from [MainDBtblADServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'")
 
                         End If
@@ -156,7 +156,7 @@ Partial Public Class ADConnectionManager
                                 rcMain.MoveNext()
                             Loop
                         End If
-                        If BackEndDatabase = 0 Then
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             mGlob.CloseRecordset(rcMain, True)
 
                         Else
@@ -167,7 +167,7 @@ Partial Public Class ADConnectionManager
 
                     End If
 
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         mGlob.CloseConnection(cnMain)
 
                     Else
@@ -180,9 +180,9 @@ Partial Public Class ADConnectionManager
 
                 ' Binding options could not be obtained, so this domain's cached server rows
                 ' are deleted. The caller then gets an empty dictionary.
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.Zap("tblADServers", CurrentPath("ARKMain.lst", True), "[Domain Name]=" & mGlob.Quotes(strDomainName))
-                ElseIf BackEndDatabase = 1 Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     mGlob.ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Domain Name]=" & mGlob.Quotes(strDomainName))
                 End If
             End If
@@ -341,22 +341,22 @@ Partial Public Class ADConnectionManager
             ProcessUpdater.OnProcessStatusUpdate("Enumerating servers...")
             ProcessUpdater.OnProcessStatusUpdate("Enumerating servers for:" + Space(1) + strDomainName)
             If GetBindingOptions(strDomainName, blnWithAlternateCredentials, ProcessUpdater.UpdaterUI) Then
-                If BackEndDatabase = 1 Then strDBName = "MainDB"
-                If HasData("Select * from [" & strDBName & "tblADServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", IIf(BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
+                If BackEndDatabase = mGlob.DatabaseOption.SQL Then strDBName = "MainDB"
+                If HasData("Select * from [" & strDBName & "tblADServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
                     ProcessUpdater.OnProcessStatusUpdate("Enumerating servers for:" + Space(1) + strDomainName)
                     dcComputerItems = EnumerateComputersTreeNode(strDomainName, ADConnectionManager.ServerEnumUserName, ADConnectionManager.ServerEnumPassword, blnWithAlternateCredentials)
                 Else
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         cnMain = CreateObject("ADODB.Connection")
                         rcMain = CreateObject("ADODB.Recordset")
                         blnNoDataBase = mGlob.OpenConnection(cnMain, mGlob.CurrentPath("ARKMain.lst", True))
-                    ElseIf BackEndDatabase = 1 Then
+                    ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         blnNoDataBase = mGlob.OpenDBConnectionEx(cnMain, "NTFSSecurityAuditor-" & My.Computer.Name)
                     End If
                     If blnNoDataBase = True Then
-                        If BackEndDatabase = 0 Then
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             blnOpenRecordSet = mGlob.OpenRecordSet(rcMain, "Select * from tblADServers where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", cnMain, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
-                        ElseIf BackEndDatabase = 1 Then
+                        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                             blnOpenRecordSet = mGlob.OpenRecordsetEx(cnMain, rcMain, "Select * from [MainDBtblADServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'")
 
                         End If
@@ -370,14 +370,14 @@ Partial Public Class ADConnectionManager
                                 rcMain.MoveNext()
                             Loop
                         End If
-                        If BackEndDatabase = 0 Then
+                        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             mGlob.CloseRecordset(rcMain, True)
                         Else
                             mGlob.CloseRecordsetEx(rcMain)
 
                         End If
                     End If
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         mGlob.CloseConnection(cnMain)
                     Else
                         mGlob.CloseDBConnectionEx(cnMain)
@@ -385,11 +385,11 @@ Partial Public Class ADConnectionManager
 
                 End If
             Else
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' When binding options fail, this domain's cached rows are removed and an
                     ' empty dictionary is returned.
                     mGlob.Zap("tblADServers", CurrentPath("ARKMain.lst", True), "[Domain Name]=" & mGlob.Quotes(strDomainName))
-                ElseIf BackEndDatabase = 1 Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     mGlob.ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Domain Name]=" & mGlob.Quotes(strDomainName))
                 End If
             End If

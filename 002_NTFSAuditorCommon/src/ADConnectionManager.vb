@@ -591,10 +591,10 @@ Partial Public Class ADConnectionManager
         ' only from what is loaded now. BackEndDatabase 0 uses the local list file, and 1 uses the
         ' SQL Server database named after this computer.
         If ABForced Then
-            If (BackEndDatabase = 0) Then
+            If (BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                 mGlob.Zap("tblADDomains", mGlob.CurrentPath("ARKMain.lst", True), "")
                 mGlob.Zap("tblADServers", mGlob.CurrentPath("ARKMain.lst", True), "")
-            ElseIf (BackEndDatabase = 1) Then
+            ElseIf (BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 mGlob.ZapSQLTable("[MainDBtblADDomains]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 mGlob.ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
             End If
@@ -602,7 +602,7 @@ Partial Public Class ADConnectionManager
 
         ' On SQL Server the table names carry a "MainDB" prefix. For example, "[" & "MainDB" &
         ' "tblADDomains]" gives "[MainDBtblADDomains]", the same name the zap calls above use.
-        If (BackEndDatabase = 1) Then
+        If (BackEndDatabase = mGlob.DatabaseOption.SQL) Then
             SQLServer = "MainDB"
         End If
 
@@ -615,20 +615,20 @@ Partial Public Class ADConnectionManager
         ' written.
         LoadADDomainList()
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             AConnect = CreateObject("ADODB.Connection")
             ARecordset = CreateObject("ADODB.Recordset")
             ABOK = mGlob.OpenConnection(AConnect, mGlob.CurrentPath("ArkMain.lst", True))
-        ElseIf BackEndDatabase = 1 Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             ABOK = mGlob.OpenDBConnectionEx(AConnect, "NTFSSecurityAuditor-" & My.Computer.Name)
         End If
 
         If ABOK Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' The query uses distinct because the domain table is appended to without a check
                 ' for existing names. Duplicate rows would otherwise be read more than once.
                 ABContinue = mGlob.OpenRecordSet(ARecordset, "Select distinct * from tblADDomains", AConnect, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ABContinue = mGlob.OpenRecordsetEx(AConnect, ARecordset, "Select distinct * from [" & SQLServer & "tblADDomains]")
             End If
             If ABContinue Then
@@ -676,12 +676,12 @@ Partial Public Class ADConnectionManager
         End If
 ' This is reached both on the normal path and after an error. Close must therefore accept a
 ' recordset or connection that was never opened.
-L0:     If BackEndDatabase = 0 Then
+L0:     If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseRecordset(ARecordset, True)
         Else
             mGlob.CloseRecordsetEx(ARecordset)
         End If
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseConnection(AConnect)
         Else
             mGlob.CloseDBConnectionEx(AConnect)
@@ -713,20 +713,20 @@ L1:     mGlob.WriteToLog(Err.Number, Err.Description, "NTFS AUDTIOR-mGlob", "Get
         Dim ChildDomain As DirectoryEntry
 
         Try
-            If (BackEndDatabase = 0) Then
+            If (BackEndDatabase = mGlob.DatabaseOption.MDB) Then
 
                 AConnect = CreateObject("ADODB.Connection")
                 ARecordset = CreateObject("ADODB.Recordset")
                 ABOK = mGlob.OpenConnection(AConnect, mGlob.CurrentPath("ARKMain.lst", True))
-            ElseIf (BackEndDatabase = 1) Then
+            ElseIf (BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 ABOK = mGlob.OpenDBConnectionEx(AConnect, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
             If ABOK Then
-                If (BackEndDatabase = 0) Then
+                If (BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                     ' The condition 1=2 returns no rows. The recordset is opened only for its
                     ' columns, so new rows can be added without reading the existing ones.
                     ABContinue = mGlob.OpenRecordSet(ARecordset, "select * from [tblADDomains] where 1=2", AConnect, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockOptimistic, mGlob.CursorLocationEnum.adUseClient)
-                ElseIf (BackEndDatabase = 1) Then
+                ElseIf (BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                     ABContinue = mGlob.OpenRecordsetEx(AConnect, ARecordset, "select * from [" & "MainDBtblADDomains" & "] where 1=2")
                 End If
                 If ABContinue Then
@@ -750,20 +750,20 @@ L1:     mGlob.WriteToLog(Err.Number, Err.Description, "NTFS AUDTIOR-mGlob", "Get
                 End If
                 ' The recordset is closed only when the connection opened. The connection close
                 ' below runs in both cases.
-                If (BackEndDatabase = 0) Then
+                If (BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                     mGlob.CloseRecordset(ARecordset, True)
                 Else
                     mGlob.CloseRecordsetEx(ARecordset)
                 End If
             End If
-            If (BackEndDatabase = 0) Then
+            If (BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                 mGlob.CloseConnection(AConnect)
             Else
                 mGlob.CloseDBConnectionEx(AConnect)
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadADDomainList_temp")
-            If (BackEndDatabase = 0) Then
+            If (BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                 mGlob.CloseRecordset(ARecordset, True)
                 mGlob.CloseConnection(AConnect)
             Else
