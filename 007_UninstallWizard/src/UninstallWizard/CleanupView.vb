@@ -654,9 +654,9 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
             ' Auth mode 0 means integrated Windows login; 1 means SQL login with the user name and
             ' password; OpenSQLConnection builds its string on exactly these two values.
             If blnIsWindows Then
-                ADConnectionManager.CurrentAuthMode = 0
+                ADConnectionManager.CurrentAuthMode = DatabaseAccess.AuthenticationType.WindowsAuthentication
             Else
-                ADConnectionManager.CurrentAuthMode = 1
+                ADConnectionManager.CurrentAuthMode = DatabaseAccess.AuthenticationType.SQLAuthentication
                 ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(ADConnectionManager.SQLServerUserName)
             End If
 
@@ -709,10 +709,10 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
         Dim StrSQLServerConn As String = String.Empty
 
         Try
-            If ADConnectionManager.CurrentAuthMode = 1 Then
+            If ADConnectionManager.CurrentAuthMode = DatabaseAccess.AuthenticationType.SQLAuthentication Then
                 StrSQLServerConn = "Data Source=" & ADConnectionManager.SQLServerName & _
                 ";Initial Catalog=" & strDatabaseName & ";User ID=" & ADConnectionManager.SQLServerUserName & ";Password=" & ADConnectionManager.SQLServerUserPassword
-            ElseIf ADConnectionManager.CurrentAuthMode = 0 Then
+            ElseIf ADConnectionManager.CurrentAuthMode = DatabaseAccess.AuthenticationType.WindowsAuthentication Then
                 StrSQLServerConn = "Data Source=" & ADConnectionManager.SQLServerName & _
                 ";Initial Catalog=" & strDatabaseName & ";Integrated Security=SSPI"
             End If
@@ -819,7 +819,7 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
         Try
             If Not String.IsNullOrEmpty(ADConnectionManager.SQLServerName) Then
 
-                If ADConnectionManager.CurrentAuthMode = 1 Then
+                If ADConnectionManager.CurrentAuthMode = DatabaseAccess.AuthenticationType.SQLAuthentication Then
                     SQLCn = New SqlConnection("Data Source=" & _
                         ADConnectionManager.SQLServerName & _
                     ";Initial catalog=" & _
@@ -829,7 +829,7 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
                    ";pwd=" & ADConnectionManager.SQLServerUserPassword)
                     SQLCn.Open()
                     blnRetValue = True
-                ElseIf ADConnectionManager.CurrentAuthMode = 0 Then
+                ElseIf ADConnectionManager.CurrentAuthMode = DatabaseAccess.AuthenticationType.WindowsAuthentication Then
                     SQLCn = New SqlConnection("Data Source=" & _
                  ADConnectionManager.SQLServerName & _
                  ";Initial catalog=" & _
