@@ -18,7 +18,7 @@ Imports System.Data.SqlClient
 Partial Public Class ADConnectionManager
 
 
-    Private Shared q As String
+    Private Shared ConnectedEntryPassword As String
 
     Public Shared Sub GetADDomainListForConnectedEntries(ByVal blnCleanUp As Boolean, ByVal blnIsLocalConnection As Boolean,
                                                          ByVal strDcName As String, ByVal UserName As String, ByVal Password As String)
@@ -440,7 +440,7 @@ Partial Public Class ADConnectionManager
                         strPassword = drConValues.Item(4).ToString
                         blnStoreApplet = CBool(drConValues.Item(5).ToString)
                         If blnConnected = True Then
-                            MakeBindingInvisibleMode(strDCName, strPassword, q, True, processupdater.UpdaterUI)
+                            MakeBindingInvisibleMode(strDCName, strPassword, ConnectedEntryPassword, True, processupdater.UpdaterUI)
                         Else
                             If blnStoreApplet = True Then
                                 Dim strActualPassword As String = String.Empty
@@ -512,7 +512,7 @@ Partial Public Class ADConnectionManager
                         strUserName = drConValues.Item(3).ToString
                         blnStoreApplet = CBool(drConValues.Item(4).ToString)
                         If blnConnected = True Then
-                            MakeForestBindingInvisibleMode(strDCName, strUserName, q, True, processupdater.UpdaterUI)
+                            MakeForestBindingInvisibleMode(strDCName, strUserName, ConnectedEntryPassword, True, processupdater.UpdaterUI)
                         Else
                             If blnStoreApplet = True Then
                                 Dim strActualPassword As String = String.Empty

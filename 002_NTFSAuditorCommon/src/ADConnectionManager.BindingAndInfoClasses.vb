@@ -99,8 +99,8 @@ Partial Public Class ADConnectionManager
                     strDomainControler = mDCName
 
                     If Not String.IsNullOrEmpty(strDomainControler) Then
-                        Dim a_s As String = "\\" & strDomainControler
-                        mStatus = WindowsNetwork.Mpr.WNetCancelConnection2(a_s, 0, True)
+                        Dim remoteName As String = "\\" & strDomainControler
+                        mStatus = WindowsNetwork.Mpr.WNetCancelConnection2(remoteName, 0, True)
                     End If
 
                 End If

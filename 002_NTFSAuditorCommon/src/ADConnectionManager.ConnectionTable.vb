@@ -195,8 +195,8 @@ Partial Public Class ADConnectionManager
                     Dim pdcServer As String = String.Empty
                     pdcServer = strpdcserver
                     If Not String.IsNullOrEmpty(pdcServer) Then
-                        Dim pl1 As String = "\\" & pdcServer
-                        returnValue = WindowsNetwork.Mpr.WNetCancelConnection2(pl1, 0, True) <> 0
+                        Dim remoteName As String = "\\" & pdcServer
+                        returnValue = WindowsNetwork.Mpr.WNetCancelConnection2(remoteName, 0, True) <> 0
                     End If
                 End If
             Else

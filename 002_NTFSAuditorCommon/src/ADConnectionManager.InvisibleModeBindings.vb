@@ -287,18 +287,18 @@ ErrLabs:
 
                 If bOpenRecordSet Then
                     Dim forestCollection As DomainCollection
-                    Dim fin As Domain
+                    Dim forestDomain As Domain
                     ' Only the domains of the forest the process runs in are enumerated here.
                     ' Failing to reach that forest throws, and the Catch logs it before any row is
                     ' added.
                     Dim objForest As Forest = Forest.GetCurrentForest
 
                     forestCollection = objForest.Domains
-                    For Each fin In forestCollection
+                    For Each forestDomain In forestCollection
                         strDomain = String.Empty
                         ' Domain Name holds the NetBIOS name from GetNetBiosDomainName. Forest
-                        ' Name receives fin.Name, the DNS name of the domain itself.
-                        strDomain = GetNetBiosDomainName(fin.Name.ToString, "", "", "", Nothing)
+                        ' Name receives forestDomain.Name, the DNS name of the domain itself.
+                        strDomain = GetNetBiosDomainName(forestDomain.Name.ToString, "", "", "", Nothing)
                         If BackEndDatabase = mGlob.DatabaseOption.MDB Then   'Access Database
                             strFilter = "Select * from [tblADDomains] where [Domain Name]=" & Quotes(strDomain)
                         Else
@@ -311,7 +311,7 @@ ErrLabs:
                             If Not String.IsNullOrEmpty(strDomain) Then
                                 insRecordset.Addnew()
                                 insRecordset("Domain Name") = strDomain
-                                insRecordset("Forest Name") = fin.Name.ToString
+                                insRecordset("Forest Name") = forestDomain.Name.ToString
                                 insRecordset.Update()
                             End If
                         End If

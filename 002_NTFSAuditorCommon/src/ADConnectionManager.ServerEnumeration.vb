@@ -14,7 +14,7 @@ Partial Public Class ADConnectionManager
     ''' Holds the server list from the last EnumerateADComputersForDomain call. Host name is the
     ''' key.
     ''' </summary>
-    Private Shared w As Dictionary(Of String, String)
+    Private Shared LastEnumeratedServers As Dictionary(Of String, String)
 
 #End Region
 #Region " Class helper Functions "
@@ -149,7 +149,7 @@ Partial Public Class ADConnectionManager
                                 ProcessUpdater.OnProcessStatusUpdate("Enumerating servers for:" + Space(1) + strDomainName)
                                 ' Dictionary.Add throws on a duplicate Host Name. The Catch
                                 ' then logs it, skips the remaining rows, and leaves both
-                                ' dctServerItems and w as they were. The connection is then
+                                ' dctServerItems and LastEnumeratedServers as they were. The connection is then
                                 ' closed. Here the value stored is the domain name, not the
                                 ' server type.
                                 dcComputerItems.Add(rcMain("Host Name").value, strDomainName)
@@ -186,10 +186,10 @@ Partial Public Class ADConnectionManager
                     mGlob.ZapSQLTable("[MainDBtblADServers]", "NTFSSecurityAuditor-" & My.Computer.Name, "[Domain Name]=" & mGlob.Quotes(strDomainName))
                 End If
             End If
-            ' The result is also kept in the shared field w. The "AllDomains" task passes w
+            ' The result is also kept in the shared field LastEnumeratedServers. The "AllDomains" task passes LastEnumeratedServers
             ' itself ByRef, so that field is replaced by whichever result this method
             ' produces.
-            w = dcComputerItems
+            LastEnumeratedServers = dcComputerItems
             dctServerItems = dcComputerItems
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "EnumerateADComputersForDomain")
@@ -326,7 +326,7 @@ Partial Public Class ADConnectionManager
     ''' <summary>
     ''' This follows the same cache-or-directory rule as EnumerateADComputersForDomain. It
     ''' resolves binding options before choosing the table prefix and does not update the shared
-    ''' field w.
+    ''' field LastEnumeratedServers.
     ''' </summary>
     Public Shared Sub StoredADComputersForDomain(ByVal strDomainName As String, ByRef dctServerItems As Dictionary(Of String, String))
         Dim blnWithAlternateCredentials As Boolean = False
@@ -442,8 +442,8 @@ Partial Public Class ADConnectionManager
                     GetADComputersInDomainsEx(ADConnectionManager.UserName, ADConnectionManager.Password, ADConnectionManager.LocalBinding, ADConnectionManager.ATree, ADConnectionManager.ANodeDomain, ADConnectionManager.ABWithSelectedPicture, ADConnectionManager.AStr_SelPict, ADConnectionManager.AStr_DomainName, ADConnectionManager.ABWithRoot)
 
                 Case "AllDomains"
-                    ' The result replaces the shared field w through the ByRef argument.
-                    EnumerateADComputersForDomain(ADConnectionManager.BuiltDomainName, w)
+                    ' The result replaces the shared field LastEnumeratedServers through the ByRef argument.
+                    EnumerateADComputersForDomain(ADConnectionManager.BuiltDomainName, LastEnumeratedServers)
 
                 Case "LDAPCONNECTION"
                     EstablishLDAPConnection(ADConnectionManager.CommonGrid)

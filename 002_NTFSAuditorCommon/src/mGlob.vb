@@ -2126,17 +2126,17 @@ ErrHandler:
         On Error GoTo ErrHandler
         Dim blnExecuteQuery As Boolean
         Dim counter As Short
-        Dim ByResult As Object
-        Dim aridcnt As Object = Nothing
+        Dim objArkInfo As Object
+        Dim objCnSrc As Object = Nothing
         Dim _treeNode As System.Windows.Forms.TreeNode
-        Dim ARIRsSrc As Object = Nothing
-        Dim RessVS, RessialsVS As Object
+        Dim objRsSrc As Object = Nothing
+        Dim objCn, objRs As Object
         Dim blnSet As Boolean
         Dim StrDomain As String
         Dim strQuery As String = String.Empty
 
-        RessVS = Nothing
-        RessialsVS = Nothing
+        objCn = Nothing
+        objRs = Nothing
         blnExecuteQuery = False
         blnSet = False
 
@@ -2160,79 +2160,79 @@ ErrHandler:
         ' Computers are fetched from the support component only when none are stored yet for
         ' this domain. Later calls reuse the stored rows.
         If (HasData(strQuery, IIf(ADConnectionManager.BackEndDatabase = DatabaseOption.MDB, CurrentPath("ARKMain.lst"), "NTFSSecurityAuditor-" & My.Computer.Name))) = False Then
-            ByResult = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
-            ByResult.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log")
+            objArkInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
+            objArkInfo.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log")
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                ByResult.IsMDB = True
+                objArkInfo.IsMDB = True
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                ByResult.IsMDB = False
-                If GetSQLRecordSet(RessVS, RessialsVS, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") = False Then
+                objArkInfo.IsMDB = False
+                If GetSQLRecordSet(objCn, objRs, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") = False Then
                     Exit Function
                 End If
-                ByResult.rsSQLConnct = RessialsVS
+                objArkInfo.rsSQLConnct = objRs
             End If
 
-            ByResult.GetComputersInDomain(StrDomain, CurrentPath("ARKMain.lst"), 0)
+            objArkInfo.GetComputersInDomain(StrDomain, CurrentPath("ARKMain.lst"), 0)
 
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                CloseRecordsetEx(RessialsVS)
-                CloseDBConnectionEx(RessVS)
+                CloseRecordsetEx(objRs)
+                CloseDBConnectionEx(objCn)
             End If
 
-            ByResult = Nothing
+            objArkInfo = Nothing
         End If
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-            aridcnt = CreateObject("ADODB.Connection")
-            ARIRsSrc = CreateObject("ADODB.Recordset")
-            OpenConnection(aridcnt, CurrentPath("ARKMain.lst"))
+            objCnSrc = CreateObject("ADODB.Connection")
+            objRsSrc = CreateObject("ADODB.Recordset")
+            OpenConnection(objCnSrc, CurrentPath("ARKMain.lst"))
             ' Only rows with [Server Type] = 'DC' are read. These come from tblServers, not
             ' the Active Directory tables used by AddNodes.
-            OpenRecordSet(ARIRsSrc, "Select * from tblServers where [Domain Name]=" & Quotes(StrDomain) & " and [Server Type]='DC'", aridcnt, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
+            OpenRecordSet(objRsSrc, "Select * from tblServers where [Domain Name]=" & Quotes(StrDomain) & " and [Server Type]='DC'", objCnSrc, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-            If OpenDBConnectionEx(aridcnt, "NTFSSecurityAuditor-" & My.Computer.Name) Then
-                OpenRecordsetEx(aridcnt, ARIRsSrc, "Select * from [MainDBtblServers] where [Domain Name]=" & Quotes(StrDomain) & " and [Server Type]='DC'")
+            If OpenDBConnectionEx(objCnSrc, "NTFSSecurityAuditor-" & My.Computer.Name) Then
+                OpenRecordsetEx(objCnSrc, objRsSrc, "Select * from [MainDBtblServers] where [Domain Name]=" & Quotes(StrDomain) & " and [Server Type]='DC'")
             End If
         End If
         counter = 0
         ' As in AddNodes, a domain node must already hold a placeholder first child, which
         ' becomes the error entry or is removed.
         If (ABWithRoot And (Not ANodeDomain Is Nothing)) Then
-            If ARIRsSrc.EOF Then
+            If objRsSrc.EOF Then
                 ANodeDomain.FirstNode.Text = "No Servers/Workstations found"
                 ANodeDomain.ImageKey = "domainerror"
                 ANodeDomain.FirstNode.ImageKey = "computererror" 'ComputersError
                 ANodeDomain.FirstNode.SelectedImageKey = "computererror"
             Else
                 ANodeDomain.Nodes(0).Remove()
-                Do While Not ARIRsSrc.EOF
-                    _treeNode = ANodeDomain.Nodes.Add("D" + ANodeDomain.Text + "\" & ARIRsSrc("Host Name").value, ARIRsSrc("Host Name").value, AStr_SelPict, AStr_SelPict)
+                Do While Not objRsSrc.EOF
+                    _treeNode = ANodeDomain.Nodes.Add("D" + ANodeDomain.Text + "\" & objRsSrc("Host Name").value, objRsSrc("Host Name").value, AStr_SelPict, AStr_SelPict)
                     If (ABWithSelectedPicture = True) Then
                         _treeNode.SelectedImageKey = "greencomputersel"
                     End If
-                    ARIRsSrc.MoveNext()
+                    objRsSrc.MoveNext()
                 Loop
             End If
         Else
             ATree.Nodes.Clear()
-            If ARIRsSrc.EOF Then
+            If objRsSrc.EOF Then
                 ATree.Nodes.Add("", "No Servers/Workstations found", "domainerror")
             Else
-                Do While Not ARIRsSrc.EOF
-                    _treeNode = ATree.Nodes.Add("D" + StrDomain + "\" & ARIRsSrc("Host Name").Value, ARIRsSrc("Host Name").Value, AStr_SelPict, AStr_SelPict)
+                Do While Not objRsSrc.EOF
+                    _treeNode = ATree.Nodes.Add("D" + StrDomain + "\" & objRsSrc("Host Name").Value, objRsSrc("Host Name").Value, AStr_SelPict, AStr_SelPict)
                     If (ABWithSelectedPicture = True) Then
                         _treeNode.SelectedImageKey = "greencomputersel"
                     End If
-                    ARIRsSrc.MoveNext()
+                    objRsSrc.MoveNext()
                 Loop
             End If
         End If
 final:
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-            CloseRecordset(ARIRsSrc)
-            CloseConnection(aridcnt)
+            CloseRecordset(objRsSrc)
+            CloseConnection(objCnSrc)
         Else
-            CloseRecordsetEx(ARIRsSrc)
-            CloseDBConnectionEx(aridcnt)
+            CloseRecordsetEx(objRsSrc)
+            CloseDBConnectionEx(objCnSrc)
         End If
         Exit Function
 ErrHandler:
