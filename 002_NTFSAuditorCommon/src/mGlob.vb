@@ -425,7 +425,7 @@ Public Module mGlob
         Dim strCheckList As String
         Try
             HasInvalidAccountNameChars = False
-            strCheckList = CType(strAccountName, String)
+            strCheckList = strAccountName
             ' Nothing as input raises inside IndexOfAny. That is caught and logged, and the
             ' result stays False.
             If (strCheckList.IndexOfAny(New Char() {"/"c, """"c, "["c, "]"c, ":"c, "|"c, "<"c, ">"c, "+"c, "="c, ";"c, ","c, "?"c, "*"c, "@"c}) = -1) Then
