@@ -10,7 +10,7 @@ Imports System.Drawing
 Imports System.Windows.Forms
 
 Public Module mGlob
-    Private Const ir As String = "NTFSAUDITOR-Main-mGlob"
+    Private Const MODULE_NAME As String = "NTFSAUDITOR-Main-mGlob"
 
     ''' <summary>
     ''' These values mirror the ADO constants, because they are assigned to late-bound ADODB
@@ -434,7 +434,7 @@ Public Module mGlob
             End If
             HasInvalidAccountNameChars = True
         Catch ex As Exception
-            WriteToLog(Err.Number, Err.Description, ir, "HasInvalidAccountNameChars")
+            WriteToLog(Err.Number, Err.Description, MODULE_NAME, "HasInvalidAccountNameChars")
         End Try
     End Function
 
@@ -469,7 +469,7 @@ Public Module mGlob
                 End If
             End If
         Catch ex As Exception
-            WriteToLog(Err.Number, Err.Description, ir, "IsValidAccountNamer")
+            WriteToLog(Err.Number, Err.Description, MODULE_NAME, "IsValidAccountNamer")
             IsValidAccountName = False
         End Try
     End Function
@@ -490,7 +490,7 @@ Public Module mGlob
                 .Show(msg, wnd)
             End With
         Catch ex As Exception
-            WriteToLog(Err.Number, Err.Description, ir, "ShowTip")
+            WriteToLog(Err.Number, Err.Description, MODULE_NAME, "ShowTip")
         End Try
 
     End Sub
@@ -1010,7 +1010,7 @@ Public Module mGlob
                 End If
             End If
         Catch ex As Exception
-            WriteToLog(Err.Number, Err.Description, ir, "GetPDCName")
+            WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetPDCName")
         End Try
         Return d.DomainControllerName
     End Function
