@@ -29,7 +29,7 @@ Partial Friend Class CriteriaSettingsForm
         XCon = Nothing
         XRS = Nothing
 
-        Dim bIsCriteriaRequired As Boolean 'TV-309
+        Dim bIsCriteriaRequired As Boolean
         Dim nReportNo As Int16
         ParentNode = Nothing
         GrobjTreeNode = Nothing
@@ -52,13 +52,13 @@ Partial Friend Class CriteriaSettingsForm
         MyArr = Nothing
         Me.lblCriteria1.Text = XVal.GetCriteria1Caption
 
-        bIsCriteriaRequired = XVal.IsCriteria2Required(nReportName) 'TV-309
+        bIsCriteriaRequired = XVal.IsCriteria2Required(nReportName)
         ' The report number comes from the name, e.g. "Report105" gives 105. CShort raises an
         ' error if anything other than digits is left.
-        nReportNo = CShort(Replace(nReportName, "Report", "")) 'TV-309
+        nReportNo = CShort(Replace(nReportName, "Report", ""))
         ' Below 100 uses the criteria2 tree, 101 to 299 uses the custom group tree, and exactly
         ' 100 or 300 and above use neither.
-        If nReportNo < 100 Then 'TV-309
+        If nReportNo < 100 Then
             ' Both helpers set lblCriteria2.Visible, so the second call in each branch decides the
             ' label's visibility.
             EnableDisable_Exclude_GrpTree(False)
@@ -148,7 +148,7 @@ Partial Friend Class CriteriaSettingsForm
         tvwAccounts.Visible = bIsEnable
         lblCriteria2.Visible = bIsEnable
     End Sub
-    Private Sub EnableDisable_Criteria_Settings(ByVal bIsEnable As Boolean) 'VC003
+    Private Sub EnableDisable_Criteria_Settings(ByVal bIsEnable As Boolean)
         fraCriteria2.Visible = bIsEnable
         tvwCriteria2.Visible = bIsEnable
         lblCriteria2.Visible = bIsEnable
@@ -216,7 +216,7 @@ Partial Friend Class CriteriaSettingsForm
                     ' tag plus its text. Loading strips the first two characters, so the prefix is
                     ' expected to be two characters long.
                     Criteria2Value = Criteria2Value & VB.IIf(NodeTag = "", ".." & DestTreeView.Nodes.Item(EndPos).Text, NodeTag & DestTreeView.Nodes.Item(EndPos).Text) & "|"
-                Else 'TV-127
+                Else
                     Criteria2Value = Criteria2Value & DestTreeView.Nodes.Item(EndPos).Text & "|"
                 End If
             End If
@@ -337,7 +337,7 @@ Partial Friend Class CriteriaSettingsForm
         ' A saved value with no matching node makes the key lookup return Nothing. The resulting
         ' error is skipped, so stale values are ignored instead of aborting the load.
         On Error Resume Next
-        Dim bIsCriteriaRequired As Boolean 'TV-309
+        Dim bIsCriteriaRequired As Boolean
         Dim ReportNo As Short
         Dim sCriteria2 As String
         Dim ParentTreeView As System.Windows.Forms.TreeView
@@ -352,7 +352,7 @@ Partial Friend Class CriteriaSettingsForm
         XVal.GObj_DataHandler = StartupHelpers.GObj_DataHandler
         StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-" & nReportName
 
-        bIsCriteriaRequired = XVal.IsCriteria2Required(nReportName) 'TV-309
+        bIsCriteriaRequired = XVal.IsCriteria2Required(nReportName)
         If bIsCriteriaRequired Then
             DatabaseHelper.GetCriteriaSettings(nReportName, RetVal, Criteria2, "")
         Else

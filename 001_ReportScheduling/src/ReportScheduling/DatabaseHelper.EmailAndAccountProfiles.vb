@@ -141,7 +141,7 @@ Partial Module DatabaseHelper
                     ObjMailer.AddReportHeader("Generated on", ReportGeneratedDate)
                 End If
 
-                '15512   Email Reports should contain domain or system name
+                'Email Reports should contain domain or system name
                 If (Not String.IsNullOrEmpty(strDomainName) Or Not String.IsNullOrEmpty(strHostName)) And (Not strDomainName = "Nothing" Or Not strHostName = "Nothing") Then
                     If strDomainName <> "" Then
                         ObjMailer.AddReportHeader("Domain ", strDomainName)
@@ -240,7 +240,7 @@ Partial Module DatabaseHelper
                     ObjMailer.AddReportHeader("Generated on", ReportGeneratedDate)
                 End If
 
-                '15512   Email Reports should contain domain or system name
+                'Email Reports should contain domain or system name
                 If (Not String.IsNullOrEmpty(strDomainName) Or Not String.IsNullOrEmpty(strHostName)) And (Not strDomainName = "Nothing" Or Not strHostName = "Nothing") Then
                     If strDomainName <> "" Then
                         ObjMailer.AddReportHeader("Domain ", strDomainName)

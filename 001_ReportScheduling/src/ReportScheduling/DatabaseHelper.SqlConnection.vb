@@ -112,7 +112,7 @@ Partial Module DatabaseHelper
                 Else
                     ADConnectionManager.EnumerationMode = 1
                 End If
-                '---start: set Flag values [bug id 1377]
+                '---start: set Flag values
                 If ADConnectionManager.EnumerationMode = 0 Then
                     ' The form may not exist yet, and the buttons are only synced when it does.
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
@@ -131,7 +131,7 @@ Partial Module DatabaseHelper
                 Else
                     ADConnectionManager.EnumerationMode = 1
                 End If
-                '---start: set Flag values [bug id 1377]
+                '---start: set Flag values
                 If ADConnectionManager.EnumerationMode = 0 Then
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
                         NTFSAUDITOR.frmConfigurationSettings.NetBrowserRadio.Checked = True
