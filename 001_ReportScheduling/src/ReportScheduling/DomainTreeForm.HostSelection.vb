@@ -142,7 +142,7 @@ Partial Friend Class DomainTreeForm
         End If
     End Sub
 
-    Private Sub RefreshScanProfileTree(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ear.Click
+    Private Sub RefreshScanProfileTree(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddDomainsButton.Click
 
         Dim strExprLDAP As String = ""
         Dim RootSelected As Boolean = False

@@ -370,7 +370,7 @@ Namespace ReportScheduling
 
                         ' Permissions reports get no restored server checks here.
                         If Not gobjReportInfo.IsPermissionsReport Then
-                            Scrvo(tvwEnterprise, strReportNameAfterSlash, gobjReportInfo.IsStandardReport)
+                            ToggleScheduleHostChecks(tvwEnterprise, strReportNameAfterSlash, gobjReportInfo.IsStandardReport)
                         End If
 
                     End If
