@@ -123,18 +123,18 @@ Partial Module DatabaseHelper
     ''' collected so far.
     ''' </summary>
     Public Sub GetPreviousSelectedItems(ByVal mainitem As String, ByRef selecteditems As List(Of String))
-        Dim spreddat As DataSet = New DataSet("ReferenceSelection")
-        Dim strname As String = String.Empty
+        Dim SelectionsFromXml As DataSet = New DataSet("ReferenceSelection")
+        Dim selectcriteria As String = String.Empty
         Dim count As Integer
         Dim no As Integer
         Dim dr As DataRow
         Dim ex As Exception
-        Dim ad As DataRow()
+        Dim getrows As DataRow()
         Try
-            spreddat.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
-            strname = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
-            ad = spreddat.Tables("Selecteddetails").[Select](strname)
-            For Each dr In ad
+            SelectionsFromXml.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+            selectcriteria = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
+            getrows = SelectionsFromXml.Tables("Selecteddetails").[Select](selectcriteria)
+            For Each dr In getrows
                 ' With Option Strict Off the stored text converts to Integer here; a non-numeric
                 ' value throws and ends the loop, leaving any items already added in the list.
                 count = dr(1).ToString
@@ -153,18 +153,18 @@ Partial Module DatabaseHelper
     ''' file.
     ''' </summary>
     Public Sub GetPreviousSelectedReportItems(ByVal mainitem As String, ByRef selecteditems As List(Of String))
-        Dim spreddat As DataSet = New DataSet("ReferenceReportSelection")
-        Dim strname As String = String.Empty
+        Dim SelectionsFromXml As DataSet = New DataSet("ReferenceReportSelection")
+        Dim selectcriteria As String = String.Empty
         Dim count As Integer
         Dim no As Integer
         Dim dr As DataRow
         Dim ex As Exception
-        Dim ad As DataRow()
+        Dim getrows As DataRow()
         Try
-            spreddat.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
-            strname = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
-            ad = spreddat.Tables("SelectedReportdetails").[Select](strname)
-            For Each dr In ad
+            SelectionsFromXml.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
+            selectcriteria = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
+            getrows = SelectionsFromXml.Tables("SelectedReportdetails").[Select](selectcriteria)
+            For Each dr In getrows
                 count = dr(1).ToString
                 For no = 0 To count - 1
                     selecteditems.Add(dr(no + 2).ToString())
@@ -179,14 +179,14 @@ Partial Module DatabaseHelper
     ''' Checked can raise the ListView's ItemCheck and ItemChecked events.
     ''' </summary>
     Public Sub SelectPreviousItems(ByVal items As List(Of String), ByVal displayarea As ListView)
-        Dim forumss As String
-        Dim ide As ListViewItem
+        Dim savedItem As String
+        Dim listItem As ListViewItem
         Dim ex As Exception
         Try
-            For Each forumss In items
-                For Each ide In displayarea.Items
-                    If String.Equals(forumss, ide.Text) Then
-                        ide.Checked = True
+            For Each savedItem In items
+                For Each listItem In displayarea.Items
+                    If String.Equals(savedItem, listItem.Text) Then
+                        listItem.Checked = True
                     End If
                 Next
             Next
@@ -197,14 +197,14 @@ Partial Module DatabaseHelper
     ''' Same matching as SelectPreviousItems, across all items of displayarea.
     ''' </summary>
     Public Sub SelectPreviousItemsbygroup(ByVal items As List(Of String), ByVal displayarea As ListView, ByVal groupname As ListViewGroup)
-        Dim forumss As String
-        Dim ide As ListViewItem
+        Dim savedItem As String
+        Dim listItem As ListViewItem
         Dim ex As Exception
         Try
-            For Each forumss In items
-                For Each ide In displayarea.Items
-                    If String.Equals(forumss, ide.Text) Then
-                        ide.Checked = True
+            For Each savedItem In items
+                For Each listItem In displayarea.Items
+                    If String.Equals(savedItem, listItem.Text) Then
+                        listItem.Checked = True
                     End If
                 Next
             Next
@@ -463,42 +463,42 @@ Partial Module DatabaseHelper
     ''' Selecteddetails table, gives False; the latter through the swallowed exception.
     ''' </summary>
     Public Function IsAlreadySelected_Compared(ByVal mainitem As String) As Boolean
-        Dim ronvg As New DataSet("ComparedSelection")
-        Dim strrde As String = String.Empty
-        Dim stringse As Boolean = False
+        Dim SelectionsFromXml As New DataSet("ComparedSelection")
+        Dim selectcriteria As String = String.Empty
+        Dim isSelected As Boolean = False
         Dim dre As DataRow()
         Dim dr As DataRow
         Dim ex As Exception
         Try
-            ronvg.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
-            strrde = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
+            SelectionsFromXml.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+            selectcriteria = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
             ' A file holding only its root element reads back with no tables.
-            If ronvg.Tables.Count > 0 Then
-                dre = ronvg.Tables("Selecteddetails").[Select](strrde)
+            If SelectionsFromXml.Tables.Count > 0 Then
+                dre = SelectionsFromXml.Tables("Selecteddetails").[Select](selectcriteria)
                 For Each dr In dre
-                    stringse = True
+                    isSelected = True
                 Next
-                If Not stringse Then
-                    stringse = False
+                If Not isSelected Then
+                    isSelected = False
                 End If
             End If
         Catch ex
         End Try
-        Return stringse
+        Return isSelected
     End Function
     Public Sub GetPreviousSelectedItems_Compared(ByVal mainitem As String, ByRef selecteditems As List(Of String))
-        Dim spreddat As DataSet = New DataSet("ComparedSelection")
-        Dim strname As String = String.Empty
+        Dim SelectionsFromXml As DataSet = New DataSet("ComparedSelection")
+        Dim selectcriteria As String = String.Empty
         Dim count As Integer
         Dim no As Integer
         Dim dr As DataRow
         Dim ex As Exception
-        Dim ad As DataRow()
+        Dim getrows As DataRow()
         Try
-            spreddat.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
-            strname = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
-            ad = spreddat.Tables("Selecteddetails").[Select](strname)
-            For Each dr In ad
+            SelectionsFromXml.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
+            selectcriteria = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
+            getrows = SelectionsFromXml.Tables("Selecteddetails").[Select](selectcriteria)
+            For Each dr In getrows
                 count = dr(1).ToString
                 For no = 0 To count - 1
                     selecteditems.Add(dr(no + 2).ToString())
