@@ -93,7 +93,7 @@ Partial Friend Class AccountSelectionForm
             vItems = CreateObject("ADODB.Connection")
 
             If OpenConnection(vItems, GObj_DataHandler.DbName("Schedule")) Then
-                vItems.Execute("insert into tbltCustomList (ReportID,NodeText,NodeTag) values (" & Quotes(tvwInput.SelectedNode.Name) & "," & Quotes(lsAcctName) & "," & Quotes(lsType2Save) & ")", , CShort(128))
+                vItems.Execute("insert into tbltCustomList (ReportID,NodeText,NodeTag) values (" & Quotes(tvwInput.SelectedNode.Name) & "," & Quotes(lsAcctName) & "," & Quotes(lsType2Save) & ")", , adExecuteNoRecords)
                 CloseConnection(vItems)
             End If
 

@@ -28,7 +28,7 @@ Partial Module DatabaseHelper
                 ' recordset. The setting is stored as "Y" or "N".
                 ConnectionObj.Execute("Update tblCustomPropertySettings set [Property Value] = '" _
                                       & IIf(blnActionPaneAlertSetting, "Y", "N") _
-                                      & "' WHERE [Property Name] = 'ActionPaneAlertMSG'", , 128S)
+                                      & "' WHERE [Property Name] = 'ActionPaneAlertMSG'", , adExecuteNoRecords)
                 Call CloseConnection(ConnectionObj)
             Else
                 If OpenDBConnectionEx(ConnectionObj, GObj_DataHandler.SingleSQLDbName("Filter")) = False Then
@@ -39,7 +39,7 @@ Partial Module DatabaseHelper
                 ConnectionObj.Execute("Update [" & GObj_DataHandler.GetTableResName("Filter") _
                                       & "tblCustomPropertySettings] set [Property Value] = '" _
                                       & IIf(blnActionPaneAlertSetting, "Y", "N") _
-                                      & "' WHERE [Property Name] = 'ActionPaneAlertMSG'", , 128S)
+                                      & "' WHERE [Property Name] = 'ActionPaneAlertMSG'", , adExecuteNoRecords)
 
                 Call CloseDBConnectionEx(ConnectionObj)
             End If
@@ -70,14 +70,14 @@ Partial Module DatabaseHelper
 
                 ConnectionObj.Execute("Update tblCustomPropertySettings set [Property Value] = '" _
                                       & IIf(blnShowActionPaneSetting, "Y", "N") _
-                                      & "' WHERE [Property Name] = 'ShowActionPane'", , 128S)
+                                      & "' WHERE [Property Name] = 'ShowActionPane'", , adExecuteNoRecords)
                 Call CloseConnection(ConnectionObj)
             Else
                 If OpenDBConnectionEx(ConnectionObj, GObj_DataHandler.SingleSQLDbName("Filter")) = False Then Exit Sub
 
                 ConnectionObj.Execute("Update [InfotblCustomPropertySettings] set [Property Value] = '" _
                                       & IIf(blnShowActionPaneSetting, "Y", "N") _
-                                      & "' WHERE [Property Name] = 'ShowActionPane'", , 128S)
+                                      & "' WHERE [Property Name] = 'ShowActionPane'", , adExecuteNoRecords)
                 Call CloseDBConnectionEx(ConnectionObj)
             End If
         Catch ex As Exception
@@ -101,7 +101,7 @@ Partial Module DatabaseHelper
 
                 ConnectionObj.Execute("Update tblCustomPropertySettings set [Property Value] = '" _
                                 & IIf(blnAutoHideModeSetting, "Y", "N") _
-                                & "' WHERE [Property Name] = 'AutoHideMode'", , 128S)
+                                & "' WHERE [Property Name] = 'AutoHideMode'", , adExecuteNoRecords)
 
                 Call CloseConnection(ConnectionObj)
             Else
@@ -110,7 +110,7 @@ Partial Module DatabaseHelper
 
                 ConnectionObj.Execute("Update [" & strResourceName & "tblCustomPropertySettings] set [Property Value] = '" _
                                 & IIf(blnAutoHideModeSetting, "Y", "N") _
-                                & "' WHERE [Property Name] = 'AutoHideMode'", , 128S)
+                                & "' WHERE [Property Name] = 'AutoHideMode'", , adExecuteNoRecords)
 
                 Call CloseDBConnectionEx(ConnectionObj)
             End If

@@ -33,12 +33,12 @@ If success = True Then
             sourceTableName = tableName
             strSelectSourceTable = "Select * from " & tableName & " Where [TaskName] = " & Quotes(TaskName)
             ' 128 is the ADO adExecuteNoRecords option, so the delete builds no recordset.
-            cnObj.Execute("Delete from " & sourceTableName & "", , 128S)
+            cnObj.Execute("Delete from " & sourceTableName & "", , adExecuteNoRecords)
         Else
             tableName = "[InfotblScheduledReports]"
             sourceTableName = tableName
             strSelectSourceTable = "Select * from " & tableName
-            cnObj.Execute("Delete from " & sourceTableName & " Where [TaskName] =" & Quotes(TaskName), , 128S)
+            cnObj.Execute("Delete from " & sourceTableName & " Where [TaskName] =" & Quotes(TaskName), , adExecuteNoRecords)
         End If
         ' The delete has already run and nothing here wraps it and the inserts in a transaction.
         ' An error part-way leaves the target with its old rows gone and only the rows inserted so

@@ -62,10 +62,10 @@ Partial Module DatabaseHelper
                     ObjQRepID3 = "SELECT * FROM " & hostReporttable & " WHERE [TaskName] = " & Quotes(taskName)
                     ' Option 128 is ADO's adExecuteNoRecords, so no recordset is built for these
                     ' statements.
-                    DBConn5.Execute("Delete from " & LvReportType, , 128)
-                    DBConn5.Execute("Delete from " & objTable1, , 128)
-                    DBConn5.Execute("Delete from " & objTable2, , 128)
-                    DBConn5.Execute("DELETE FROM " & hostReporttable, , 128)
+                    DBConn5.Execute("Delete from " & LvReportType, , adExecuteNoRecords)
+                    DBConn5.Execute("Delete from " & objTable1, , adExecuteNoRecords)
+                    DBConn5.Execute("Delete from " & objTable2, , adExecuteNoRecords)
+                    DBConn5.Execute("DELETE FROM " & hostReporttable, , adExecuteNoRecords)
                 Else
                     ObjQRepID = "Select * from " & objTable
                     ObjQRepID1 = "Select * from " & objTable1
@@ -73,10 +73,10 @@ Partial Module DatabaseHelper
                     ObjQRepID3 = "SELECT * FROM " & hostReporttable
                     ' Target rows of other tasks are kept. Only the rows tagged with taskName are
                     ' removed, and they are then refilled with that same name.
-                    DBConn5.Execute("Delete from " & LvReportType & " Where [TaskName] =" & Quotes(taskName), , 128)
-                    DBConn5.Execute("Delete from " & objTable1 & " Where [TaskName] =" & Quotes(taskName), , 128)
-                    DBConn5.Execute("Delete from " & objTable2 & " Where [TaskName] =" & Quotes(taskName), , 128)
-                    DBConn5.Execute("DELETE FROM " & hostReporttable & " WHERE [TaskName] = " & Quotes(taskName), , 128)
+                    DBConn5.Execute("Delete from " & LvReportType & " Where [TaskName] =" & Quotes(taskName), , adExecuteNoRecords)
+                    DBConn5.Execute("Delete from " & objTable1 & " Where [TaskName] =" & Quotes(taskName), , adExecuteNoRecords)
+                    DBConn5.Execute("Delete from " & objTable2 & " Where [TaskName] =" & Quotes(taskName), , adExecuteNoRecords)
+                    DBConn5.Execute("DELETE FROM " & hostReporttable & " WHERE [TaskName] = " & Quotes(taskName), , adExecuteNoRecords)
                 End If
                 ' Report options and the host list are always copied. Accounts and shared folders
                 ' are copied only when their flags are set.

@@ -53,20 +53,20 @@ Partial Module DatabaseHelper
                     ' The value 128 is ADO's adExecuteNoRecords, so no recordset is built for the
                     ' delete. Deleting before the inserts below makes the copy replace the task's
                     ' settings rather than add to them.
-                    NewConn.Execute("Delete from " & Const_AccountsList, , CShort(128))
-                    NewConn.Execute("Delete from " & Const_SharedFoldersList, , CShort(128))
-                    NewConn.Execute("Delete from " & Const_HostsListForObjectEnum, , CShort(128))
-                    NewConn.Execute("DELETE FROM " & Const_FolderPermReportParams, , CShort(128))
+                    NewConn.Execute("Delete from " & Const_AccountsList, , adExecuteNoRecords)
+                    NewConn.Execute("Delete from " & Const_SharedFoldersList, , adExecuteNoRecords)
+                    NewConn.Execute("Delete from " & Const_HostsListForObjectEnum, , adExecuteNoRecords)
+                    NewConn.Execute("DELETE FROM " & Const_FolderPermReportParams, , adExecuteNoRecords)
                 Else
                     strSelectFromAccountsTable = "Select * from " & Const_AccountsList
                     strSelectFromSharedFoldersTable = "Select * from " & Const_SharedFoldersList
                     strSelectFromEnumObjectsTypeTable = "Select * from " & Const_HostsListForObjectEnum
                     strInsertIntoReportParamsTable = "SELECT * FROM " & Const_FolderPermReportParams
 
-                    NewConn.Execute("Delete from " & Const_AccountsList & " Where [TaskName] =" & Quotes(strTaskName), , CShort(128))
-                    NewConn.Execute("Delete from " & Const_SharedFoldersList & " Where [TaskName] =" & Quotes(strTaskName), , CShort(128))
-                    NewConn.Execute("Delete from " & Const_HostsListForObjectEnum & " Where [TaskName] =" & Quotes(strTaskName), , CShort(128))
-                    NewConn.Execute("DELETE FROM " & Const_FolderPermReportParams & " WHERE [TaskName] = " & Quotes(strTaskName), , CShort(128))
+                    NewConn.Execute("Delete from " & Const_AccountsList & " Where [TaskName] =" & Quotes(strTaskName), , adExecuteNoRecords)
+                    NewConn.Execute("Delete from " & Const_SharedFoldersList & " Where [TaskName] =" & Quotes(strTaskName), , adExecuteNoRecords)
+                    NewConn.Execute("Delete from " & Const_HostsListForObjectEnum & " Where [TaskName] =" & Quotes(strTaskName), , adExecuteNoRecords)
+                    NewConn.Execute("DELETE FROM " & Const_FolderPermReportParams & " WHERE [TaskName] = " & Quotes(strTaskName), , adExecuteNoRecords)
 
 
                 End If

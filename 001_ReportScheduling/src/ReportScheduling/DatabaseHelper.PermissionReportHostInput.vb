@@ -239,7 +239,7 @@ PROC_ERR1:
         If blnConOpen Then
             ' 128 is ADO's adExecuteNoRecords, so the delete builds no recordset. The delete runs
             ' before the insert so each key is left with a single row.
-            adoCon.Execute(strSQL, , CShort(128))
+            adoCon.Execute(strSQL, , adExecuteNoRecords)
 
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 adoRec = CreateObject("ADODB.Recordset")

@@ -26,14 +26,14 @@ Partial Module DatabaseHelper
                     schedulesTarget = schedulesSource
                     selectSql = "Select * from " & schedulesSource & " Where [TaskName] = " & Quotes(taskName)
                     ' 128 tells ADO to run the statement without returning records.
-                    targetConnection.Execute("Delete from " & schedulesTarget, , 128)
+                    targetConnection.Execute("Delete from " & schedulesTarget, , adExecuteNoRecords)
                 Else
                     schedulesSource = "[InfotblSchedules]"
                     schedulesTarget = schedulesSource
                     selectSql = "Select * from " & schedulesSource
                     ' Only this task's rows are replaced here; rows of other tasks stay in the
                     ' target.
-                    targetConnection.Execute("Delete from " & schedulesTarget & " Where [TaskName] =" & Quotes(taskName), , 128)
+                    targetConnection.Execute("Delete from " & schedulesTarget & " Where [TaskName] =" & Quotes(taskName), , adExecuteNoRecords)
                 End If
 
                 If NTFSAuditorCommon.mGlob.OpenRecordsetEx(sourceConnection, sourceRecordset, selectSql) Then
@@ -72,8 +72,8 @@ Partial Module DatabaseHelper
                         hostsListTarget = hostsListSource
                         selectSql = "Select * from " & scanOptionSource & " Where [TaskName] = " & Quotes(taskName)
                         hostsListSql = "Select * from " & hostsListSource & " Where [TaskName] = " & Quotes(taskName)
-                        targetConnection.Execute("Delete from " & scanOptionTarget, , 128)
-                        targetConnection.Execute("Delete from " & hostsListTarget, , 128)
+                        targetConnection.Execute("Delete from " & scanOptionTarget, , adExecuteNoRecords)
+                        targetConnection.Execute("Delete from " & hostsListTarget, , adExecuteNoRecords)
                     Else
                         scanOptionSource = "[InfotblDomainScanOption]"
                         scanOptionTarget = scanOptionSource
@@ -81,8 +81,8 @@ Partial Module DatabaseHelper
                         hostsListTarget = hostsListSource
                         selectSql = "Select * from " & scanOptionSource
                         hostsListSql = "Select * from " & hostsListSource
-                        targetConnection.Execute("Delete from " & scanOptionTarget & " Where [TaskName] =" & Quotes(taskName), , 128)
-                        targetConnection.Execute("Delete from " & hostsListTarget & " Where [TaskName] =" & Quotes(taskName), , 128)
+                        targetConnection.Execute("Delete from " & scanOptionTarget & " Where [TaskName] =" & Quotes(taskName), , adExecuteNoRecords)
+                        targetConnection.Execute("Delete from " & hostsListTarget & " Where [TaskName] =" & Quotes(taskName), , adExecuteNoRecords)
                     End If
 
                     If NTFSAuditorCommon.mGlob.OpenRecordsetEx(sourceConnection, sourceRecordset, selectSql) Then
@@ -109,12 +109,12 @@ Partial Module DatabaseHelper
                         hostInputSource = "[InfotblReportHostInputSettings]"
                         hostInputTarget = "[InfotblReportHostInputSettings]"
                         hostInputSql = "SELECT * FROM " & hostInputSource & " WHERE [TaskName] = " & Quotes(taskName)
-                        targetConnection.Execute("DELETE FROM " & hostInputTarget, , 128)
+                        targetConnection.Execute("DELETE FROM " & hostInputTarget, , adExecuteNoRecords)
                     Else
                         hostInputSource = "[InfotblReportHostInputSettings]"
                         hostInputTarget = "[InfotblReportHostInputSettings]"
                         hostInputSql = "SELECT * FROM " & hostInputSource
-                        targetConnection.Execute("DELETE FROM " & hostInputTarget & " WHERE [TaskName] =" & Quotes(taskName), , 128)
+                        targetConnection.Execute("DELETE FROM " & hostInputTarget & " WHERE [TaskName] =" & Quotes(taskName), , adExecuteNoRecords)
                     End If
 
                     If NTFSAuditorCommon.mGlob.OpenRecordsetEx(sourceConnection, sourceRecordset, hostInputSql) Then

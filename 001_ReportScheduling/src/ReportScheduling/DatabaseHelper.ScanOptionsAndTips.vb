@@ -133,12 +133,12 @@ ErrHandler:
             objRs = CreateObject("ADODB.Recordset")
             If OpenConnection(objConn, GObj_DataHandler.DbName("Filter")) Then
                 ' 128 is adExecuteNoRecords: the statement returns no rows.
-                objConn.Execute("Update [tblTipSetting] set ShowTips = '" & IIf(blnTipSetting, "Y", "N") & "'", , CShort(128))
+                objConn.Execute("Update [tblTipSetting] set ShowTips = '" & IIf(blnTipSetting, "Y", "N") & "'", , adExecuteNoRecords)
                 CloseConnection(objConn)
             End If
         Else
             If OpenDBConnectionEx(objConn, GObj_DataHandler.SingleSQLDbName("Filter")) Then
-                objConn.Execute("Update [" & GObj_DataHandler.GetTableResName("Filter") & "tblTipSetting] set ShowTips = '" & IIf(blnTipSetting, "Y", "N") & "'", , CShort(128))
+                objConn.Execute("Update [" & GObj_DataHandler.GetTableResName("Filter") & "tblTipSetting] set ShowTips = '" & IIf(blnTipSetting, "Y", "N") & "'", , adExecuteNoRecords)
                 CloseDBConnectionEx(objConn)
             End If
         End If
@@ -231,7 +231,7 @@ ErrHandler:
         If blnIsConnected Then
             ' The delete runs even when the empty recordset failed to open, and in that case no
             ' new row is written.
-            objConn.Execute(strDeleteSQL, , CShort(128))
+            objConn.Execute(strDeleteSQL, , adExecuteNoRecords)
             If blnIsRecordOpen Then
                 objRs.AddNew()
                 objRs("Domain Name") = strDomainName

@@ -416,14 +416,14 @@ ErrHandler:
                 If OpenConnection(cnDB, StartupHelpers.GObj_DataHandler.DbName("Filter")) Then
                     ' The setting is stored as "Y" or "N". 128 is the ADO adExecuteNoRecords
                     ' option, so no recordset is built for the update.
-                    cnDB.Execute("Update tblCustomPropertySettings set [Property Value] = '" & IIf(blnActionPaneAlertSetting, "Y", "N") & "' WHERE [Property Name] = 'ShowConfigPane'", , CShort(128))
+                    cnDB.Execute("Update tblCustomPropertySettings set [Property Value] = '" & IIf(blnActionPaneAlertSetting, "Y", "N") & "' WHERE [Property Name] = 'ShowConfigPane'", , adExecuteNoRecords)
                     Call CloseConnection(cnDB)
                 End If
             Else
                 If OpenDBConnectionEx(cnDB, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Filter")) Then
                     ' On SQL Server the table name takes the prefix returned by GetTableResName
                     ' for "Filter".
-                    cnDB.Execute("Update [" & StartupHelpers.GObj_DataHandler.GetTableResName("Filter") & "tblCustomPropertySettings" & "] set [Property Value] = '" & IIf(blnActionPaneAlertSetting, "Y", "N") & "' WHERE [Property Name] = 'ShowConfigPane'", , CShort(128))
+                    cnDB.Execute("Update [" & StartupHelpers.GObj_DataHandler.GetTableResName("Filter") & "tblCustomPropertySettings" & "] set [Property Value] = '" & IIf(blnActionPaneAlertSetting, "Y", "N") & "' WHERE [Property Name] = 'ShowConfigPane'", , adExecuteNoRecords)
                     Call CloseDBConnectionEx(cnDB)
                 End If
 

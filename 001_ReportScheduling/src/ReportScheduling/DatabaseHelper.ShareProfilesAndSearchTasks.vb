@@ -220,14 +220,14 @@ Partial Module DatabaseHelper
                 Cnt2Max = UBound(Criteria2)
             End If
             ' 128 is adExecuteNoRecords, since these statements return no rows.
-            ConnectionObject.Execute("Delete from [" & table & "tblCriteria1] where [ReportID] = " & Quotes(ReportID), , 128S)
-            ConnectionObject.Execute("Delete from [" & table & "tblCriteria2] where [ReportID] = " & Quotes(ReportID), , 128S)
+            ConnectionObject.Execute("Delete from [" & table & "tblCriteria1] where [ReportID] = " & Quotes(ReportID), , adExecuteNoRecords)
+            ConnectionObject.Execute("Delete from [" & table & "tblCriteria2] where [ReportID] = " & Quotes(ReportID), , adExecuteNoRecords)
         End If
 
         ' Rows already present for this report are not duplicated.
         If Not HasData("Select [Criteria1] from [" & table & "tblCriteria1] where ReportID = " & Quotes(ReportID), GObj_DataHandler.DbName("TempScheduleInfo")) Then
             For RecCount = 0 To Cnt1Max
-                ConnectionObject.Execute("Insert into [" & table & "tblCriteria1] ([ReportID], [Criteria1]) values(" & Quotes(ReportID) & "," & Quotes(Criteria(RecCount)) & ")", , 128S)
+                ConnectionObject.Execute("Insert into [" & table & "tblCriteria1] ([ReportID], [Criteria1]) values(" & Quotes(ReportID) & "," & Quotes(Criteria(RecCount)) & ")", , adExecuteNoRecords)
             Next RecCount
         End If
 
@@ -236,7 +236,7 @@ Partial Module DatabaseHelper
             If Criteria2(0) <> "" Then
                 If Not HasData("Select [Criteria2] from [" & table & "tblCriteria2] where ReportID = " & Quotes(ReportID), GObj_DataHandler.DbName("TempScheduleInfo")) Then
                     For RecCount = 0 To Cnt2Max
-                        ConnectionObject.Execute("Insert into [" & table & "tblCriteria2] ([ReportID],[Criteria2]) values(" & Quotes(ReportID) & "," & Quotes(Criteria2(RecCount)) & ")", , 128S)
+                        ConnectionObject.Execute("Insert into [" & table & "tblCriteria2] ([ReportID],[Criteria2]) values(" & Quotes(ReportID) & "," & Quotes(Criteria2(RecCount)) & ")", , adExecuteNoRecords)
                     Next RecCount
                 End If
             End If
@@ -244,7 +244,7 @@ Partial Module DatabaseHelper
 
         If Not IsNothing(CustomList) Then
             If CustomList(0) <> "" Then
-                ConnectionObject.Execute("Delete from [" & table & "tbltCustomList] where ReportID = " & Quotes(ReportID), , 128S)
+                ConnectionObject.Execute("Delete from [" & table & "tbltCustomList] where ReportID = " & Quotes(ReportID), , adExecuteNoRecords)
                 For RecCount = 0 To UBound(CustomList)
                     ' Each entry is "text|tag", split at the first pipe; "Users|G1" gives NodeText
                     ' "Users" and NodeTag "G1". The old list for the report is replaced as a
@@ -252,7 +252,7 @@ Partial Module DatabaseHelper
                     PosPipe = InStr(CustomList(RecCount), "|")
                     TextMain = Mid(CustomList(RecCount), 1, PosPipe - 1)
                     TagMain = Mid(CustomList(RecCount), PosPipe + 1)
-                    ConnectionObject.Execute("Insert into [" & table & "tbltCustomList] ([ReportID],[NodeText],[NodeTag]) values(" & Quotes(ReportID) & "," & Quotes(TextMain) & "," & Quotes(TagMain) & " )", , 128S)
+                    ConnectionObject.Execute("Insert into [" & table & "tbltCustomList] ([ReportID],[NodeText],[NodeTag]) values(" & Quotes(ReportID) & "," & Quotes(TextMain) & "," & Quotes(TagMain) & " )", , adExecuteNoRecords)
                 Next RecCount
             End If
         End If

@@ -277,7 +277,7 @@ Partial Module DatabaseHelper
             If OpenDBConnectionEx(m_objConnection, Astr_DbName) Then
                 ' An empty condition deletes every row. Option 128 is ADO's adExecuteNoRecords, so
                 ' no recordset is built for the delete.
-                m_objConnection.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , CShort(128))
+                m_objConnection.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , adExecuteNoRecords)
                 m_blnStatus = True
             End If
             CloseDBConnectionEx(m_objConnection)

@@ -100,7 +100,7 @@ Partial Module DatabaseHelper
             If Not objScanProfile.ScanProfileExists(PROFILE_NAME) Then
                 If Not objScanProfile.CreateProfileFromComputerList(PROFILE_NAME, NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeSelectedComputerList, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, lstHosts.ToArray()) Then Exit Sub
             End If
-            objCn.Execute("Delete from " & strTable, , 128)
+            objCn.Execute("Delete from " & strTable, , adExecuteNoRecords)
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-DatabaseHelper", "CreateScanProfileFromFavorites")
         Finally

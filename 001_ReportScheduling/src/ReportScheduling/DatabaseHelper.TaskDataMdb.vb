@@ -43,7 +43,7 @@ Partial Module DatabaseHelper
             If Not NTFSAuditorCommon.mGlob.OpenConnection(cnSource, strSourceDb) Then Exit Sub
             If Not NTFSAuditorCommon.mGlob.OpenConnection(cnTarget, strTargetDb) Then Exit Sub
             If strMode = "Temp" Then
-                cnTarget.Execute("Delete from [" & strTable & "]", , 128)
+                cnTarget.Execute("Delete from [" & strTable & "]", , adExecuteNoRecords)
                 rsSource = RunTaskCommand(cnSource, "Select * from [" & strTable & "] Where [TaskName] = ?", strTaskName)
             Else
                 RunTaskCommand(cnTarget, "Delete from [" & strTable & "] Where [TaskName] = ?", strTaskName)

@@ -50,7 +50,7 @@ Partial Friend Class DomainTreeForm
                 ' 128 is ADO adExecuteNoRecords, because the delete returns no rows. The delete
                 ' runs before the recordset opens, so if the open fails this report is left with
                 ' no host rows.
-                objConnenumobj.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportNameEnum) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , 128S)
+                objConnenumobj.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportNameEnum) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     objRSenumobj = CreateObject("ADODB.Recordset")
@@ -216,11 +216,11 @@ L1:
                 If gobjReportInfo.IsSearchReport = False Then
                     ' Clears only this report's rows for this option before re-adding, so saving
                     ' twice leaves no duplicates.
-                    objConPerm.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportNamePerm) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , 128S)
+                    objConPerm.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportNamePerm) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
                 Else
                     ' Search tasks delete by TaskName, so rows of other tasks that share the same
                     ' Report Name are kept.
-                    objConPerm.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , 128S)
+                    objConPerm.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
                 End If
 
                 If ADConnectionManager.BackEndDatabase = 0 Then
@@ -325,11 +325,11 @@ L1:
             strTempReportNameEnum = varTreeName
 
             If gobjReportInfo.IsSearchReport = False Then
-                objConEnum.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportNameEnum) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , 128S)
+                objConEnum.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportNameEnum) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
             Else
                 ' The search-task branch keys on TaskName, matching the TaskName column set during
                 ' the inserts below.
-                objConEnum.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , 128S)
+                objConEnum.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
             End If
 
             If ADConnectionManager.BackEndDatabase = 0 Then
@@ -404,7 +404,7 @@ L1:
 
                 ' Removes earlier schedule rows for this report so only the row added below
                 ' remains.
-                objConenumobj.Execute("Delete from [" & strDBTableName & "tblSchedules] where [STab] = " & Quotes(strTempReportNameEnum), , 128S)
+                objConenumobj.Execute("Delete from [" & strDBTableName & "tblSchedules] where [STab] = " & Quotes(strTempReportNameEnum), , adExecuteNoRecords)
 
                 ' Runs between the delete and the insert, once per node. Any failure jumps to L1
                 ' and stops the remaining nodes.

@@ -37,7 +37,7 @@ Namespace ReportScheduling
                     ' Clearing this report's schedule rows first means the insert below leaves one
                     ' row per report instead of adding a duplicate each time. 128 is ADO's
                     ' adExecuteNoRecords, so no result set is built.
-                    conTemp.Execute("Delete from tblSchedules where [STab] = " & DatabaseHelper.Quotes(strApplyToReportName), , 128S)
+                    conTemp.Execute("Delete from tblSchedules where [STab] = " & DatabaseHelper.Quotes(strApplyToReportName), , adExecuteNoRecords)
 
                     Call DatabaseHelper.SetReportHostInputOption(strApplyToReportName, Nothing, True, HostInputOption, ScheduleName, bHerited)
 
@@ -382,7 +382,7 @@ ErrHnd:
 
             If blnTargetHasChildren Then
                 'Delete the entries corresponding to this domain
-                objADOConnection.Execute("Delete from [" & strTempName & "tblDomainSummaryHostsList" & "] where [Domain Name] = " & DatabaseHelper.Quotes(strTargetName), , 128S)
+                objADOConnection.Execute("Delete from [" & strTempName & "tblDomainSummaryHostsList" & "] where [Domain Name] = " & DatabaseHelper.Quotes(strTargetName), , adExecuteNoRecords)
                 If blnRecordsetopen Then
                     ' Collection is 1-based. Items are removed as they are written, so the
                     ' caller's collection is empty afterwards.

@@ -205,7 +205,7 @@ Partial Friend Class DomainTreeForm
                 ' Old rows for this report and object type are deleted first, so saving again
                 ' replaces the host list instead of adding duplicates. Option 128 is
                 ' adExecuteNoRecords, since a delete returns no rows.
-                connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " + DatabaseHelper.Quotes(reportName) + " and [Enum Object Type] = " + DatabaseHelper.Quotes(enumObjectType), , 128S)
+                connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " + DatabaseHelper.Quotes(reportName) + " and [Enum Object Type] = " + DatabaseHelper.Quotes(enumObjectType), , adExecuteNoRecords)
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorManager.BackEndDBType.MsAccess Then
                     hostRs = CreateObject("ADODB.Recordset")

@@ -56,7 +56,7 @@ Namespace ReportScheduling
                         ' Deleting before inserting means a second save replaces the tab's rows
                         ' instead of duplicating them. 128 is ADO's adExecuteNoRecords, since the
                         ' delete returns no rows.
-                        conSelSer.Execute("Delete from [" + mTbl + "tblSchedules] where [STab] = " + DatabaseHelper.Quotes(strVal), , CShort(128))
+                        conSelSer.Execute("Delete from [" + mTbl + "tblSchedules] where [STab] = " + DatabaseHelper.Quotes(strVal), , adExecuteNoRecords)
                     End If
                     DatabaseHelper.SaveReportHostInputOption(strVal, , True, p_HostInputOption, p_sportSpeed, p_TabType)
 
@@ -172,7 +172,7 @@ Namespace ReportScheduling
 
                 For wloop = 0 To (p_Node.Nodes.Count - 1)
                     strVal = p_Node.Nodes(wloop).Name
-                    conSelSer.Execute("Delete from [" + mTbl + "tblSchedules] where [STab] = " + DatabaseHelper.Quotes(strVal), , CShort(128))
+                    conSelSer.Execute("Delete from [" + mTbl + "tblSchedules] where [STab] = " + DatabaseHelper.Quotes(strVal), , adExecuteNoRecords)
                     DatabaseHelper.SaveReportHostInputOption(strVal, , True, p_HostInputOption, p_sportSpeed, p_TabType)
 
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then

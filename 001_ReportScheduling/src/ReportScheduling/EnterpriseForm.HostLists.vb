@@ -39,7 +39,7 @@ Namespace ReportScheduling
                     ' adExecuteNoRecords option, since the delete returns no rows. The delete has
                     ' already run if the recordset then fails to open, which leaves this report
                     ' with no hosts for this object type.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , adExecuteNoRecords)
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         recordset = CreateObject("ADODB.Recordset")
                         ' The 1=2 filter matches no rows, so this opens an empty recordset that
@@ -114,7 +114,7 @@ Namespace ReportScheduling
                     reportName = reportTree.Nodes(reportIndex).name
                     ' Deleting first keeps each report's rows equal to the current list, so a
                     ' repeat save adds no duplicates.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , adExecuteNoRecords)
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         recordset = CreateObject("ADODB.Recordset")
                         ' The 1=2 filter opens an empty recordset used only for AddNew.
@@ -242,12 +242,12 @@ ErrHandler:
                 reportName = reportNameValue
 
                 If gobjReportInfo.IsSearchReport = False Then
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , adExecuteNoRecords)
                 Else
                     ' Search reports are matched by TaskName, not by report name. Every row
                     ' inserted below gets TaskName from TempReportName, so this delete finds the
                     ' rows from the previous save.
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , adExecuteNoRecords)
                 End If
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
@@ -328,9 +328,9 @@ ErrHandler:
                 reportName = reportNameValue
 
                 If gobjReportInfo.IsSearchReport = False Then
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , adExecuteNoRecords)
                 Else
-                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , 128S)
+                    connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , adExecuteNoRecords)
                 End If
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then

@@ -47,7 +47,7 @@ Partial Friend Class EnterpriseForm
                     ' Existing rows for the tab are removed first so the save replaces the host
                     ' list rather than appending to it. The value 128 is ADO's adExecuteNoRecords,
                     ' since the delete returns no rows.
-                    objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , CShort(128))
+                    objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , adExecuteNoRecords)
                 End If
                 ' This runs for every tab, including a trust tab skipped above, so that tab's host
                 ' input option is still updated.
@@ -137,7 +137,7 @@ Partial Friend Class EnterpriseForm
         If blnConnected Then
             For intReport = 0 To reportsTree.Nodes.Count - 1
                 strTab = reportsTree.Nodes(intReport).Name
-                objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , CShort(128))
+                objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , adExecuteNoRecords)
                 DatabaseHelper.SaveReportHostInputOption(strTab, Nothing, True, hostInputOption, profileName, hostListType)
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
                     objRecordset = CreateObject("ADODB.Recordset")

@@ -33,7 +33,7 @@ Partial Friend Class EnterpriseForm
 				strFrom = tvwReports.Nodes(intLoop).Name
 				' Deletion runs before SetReportHostInputOption and the insert; if it came after,
 				' the freshly added row would be removed.
-				objAdoCon.Execute("Delete from [" & strReportName & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strFrom), , 128S)
+				objAdoCon.Execute("Delete from [" & strReportName & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strFrom), , adExecuteNoRecords)
 				
 				DatabaseHelper.SetReportHostInputOption(strFrom, Nothing, True, htype, Hstring, stringHostOption)
 				' WHERE 1=2 returns no rows, only the table's columns, so AddNew has an empty

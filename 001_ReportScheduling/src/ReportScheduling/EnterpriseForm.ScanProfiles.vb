@@ -34,7 +34,7 @@ Partial Friend Class EnterpriseForm
 
                 lstrTempString = tvw.Nodes(intcntr).Name
                 'Delete old entries
-                adocn.Execute("Delete from tblSchedules where [STab] = " & Quotes(lstrTempString), , 128S)
+                adocn.Execute("Delete from tblSchedules where [STab] = " & Quotes(lstrTempString), , adExecuteNoRecords)
                 'Set enterprise scan option- i.e host input option
                 SetReportHostInputOption(lstrTempString, Nothing, True, enmHostInputOption, strScheduleName, enmDatabaseBackend)
 
@@ -393,7 +393,7 @@ ErrHandler:
         'Check the Backend Database is connected  
         If lblnBackendConnection = True Then
             'Delete Old Entiry from DB
-            adocn.Execute("Delete from [" & lstrTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & Quotes(strDomainName), , 128S)
+            adocn.Execute("Delete from [" & lstrTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & Quotes(strDomainName), , adExecuteNoRecords)
             'Check the Databse connection
             If lblnOpenRecordSet = True Then
                 While colHostList.Count <> 0
@@ -457,7 +457,7 @@ ErrHandler:
         'Check the Backend Database is connected  
         If lblnBackendConnection = True Then
             'Delete Old Entiry from DB
-            adocn.Execute("Delete from [" & lstrTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & Quotes(strDomainName), , 128S)
+            adocn.Execute("Delete from [" & lstrTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & Quotes(strDomainName), , adExecuteNoRecords)
             'Check the Databse connection
             If lblnOpenRecordSet = True Then
                 While ArrListRemoveDomain.Count <> 0
