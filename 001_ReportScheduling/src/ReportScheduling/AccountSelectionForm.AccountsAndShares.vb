@@ -336,9 +336,9 @@ Partial Friend Class AccountSelectionForm
             End While
             ' The enumerator tables are checked for the active back end (0 or 1) before Collect
             ' writes to them.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
             oEnumerator.Collect(sShareArr, False)
@@ -425,9 +425,9 @@ Partial Friend Class AccountSelectionForm
                 myCurrentNode = myCurrentNode.NextNode
                 siIndex = siIndex + 1
             End While
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
             oEnumerator.Collect(sShareArr, False)

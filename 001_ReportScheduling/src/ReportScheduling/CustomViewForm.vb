@@ -60,9 +60,9 @@ Friend Class CustomViewForm
 FillOnly:
         ' Only backend 0 (local) or 1 (SQL Server) opens a connection. For any other value nothing
         ' is saved and the form just closes.
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             bConnStat = NTFSAuditorCommon.mGlob.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("CustomView"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             bConnStat = DatabaseHelper.OpenDBConnectionEx(pConnectionD, StartupHelpers.GObj_DataHandler.SingleSQLDbName("CustomView"))
             strPrefix = StartupHelpers.GObj_DataHandler.GetTableResName("CustomView")
         End If
@@ -72,7 +72,7 @@ FillOnly:
             ' and the other name. This must match the query in FillCustomFields.
             sSql = sSql & IIf(Len(strViewDomain) = 0, "", " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(strViewDomain))
             sSql = sSql & IIf(Len(strViewHost) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(strViewHost))
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 bRecordSetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(pRecordSet, sSql, pConnectionD, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             Else
                 bRecordSetStatus = NTFSAuditorCommon.mGlob.OpenRecordsetEx(pConnectionD, pRecordSet, sSql)
@@ -106,14 +106,14 @@ FillOnly:
                         pRecordSet.CancelUpdate()
                     End If
                 End If
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(pRecordSet, False)
                 Else
                     DatabaseHelper.CloseRecordsetEx(pRecordSet)
                 End If
             End If
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(pConnectionD)
             Else
                 DatabaseHelper.CloseDBConnectionEx(pConnectionD)
@@ -131,7 +131,7 @@ FillOnly:
 ' recordset or connection still referenced.
 Leave:
         If Not pRecordSet Is Nothing Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseRecordset(pRecordSet, False)
             Else
                 DatabaseHelper.CloseRecordsetEx(pRecordSet)
@@ -139,7 +139,7 @@ Leave:
             pRecordSet = Nothing
         End If
         If Not pConnectionD Is Nothing Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(pConnectionD)
             Else
                 DatabaseHelper.CloseDBConnectionEx(pConnectionD)
@@ -164,7 +164,7 @@ ErrHand:
         Dim bOpenConnection As Boolean = False
         Dim bRset As Boolean = False
         Dim strTabName As String
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             pConnectionD = CreateObject("ADODB.Connection")
             pRecordSet = CreateObject("ADODB.Recordset")
         End If
@@ -206,10 +206,10 @@ ErrHand:
     End Sub
 	
     Private Sub FillRecordset()
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             NTFSAuditorCommon.mGlob.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("."))
             NTFSAuditorCommon.mGlob.OpenRecordSet(pRecordSet, StrFind, pConnectionD, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenDBConnectionEx(pConnectionD, StartupHelpers.GObj_DataHandler.SingleSQLDbName(".")) Then
                 NTFSAuditorCommon.mGlob.OpenRecordsetEx(pConnectionD, pRecordSet, StrFind)
             End If
@@ -227,7 +227,7 @@ ErrHand:
             LstFields.SetItemChecked(LstFields.Items.Count - 1, True)
             lCount = lCount + 1
         End While
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             NTFSAuditorCommon.mGlob.CloseRecordset(pRecordSet, False)
         Else
             DatabaseHelper.CloseRecordsetEx(pRecordSet)
@@ -242,16 +242,16 @@ ErrHand:
         Dim lCount As Short
         Dim sSql As String
         Dim strPrefix As String = String.Empty
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             strPrefix = StartupHelpers.GObj_DataHandler.GetTableResName("CustomView")
         End If
         sSql = "Select SFields from [" & strPrefix & "tblCustomView] Where RLevel=" & NTFSAuditorCommon.mGlob.Quotes(strViewRtype) & " And STab=" & NTFSAuditorCommon.mGlob.Quotes(strViewTab)
         sSql = sSql & IIf(Len(strViewDomain) = 0, "", " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(strViewDomain))
         sSql = sSql & IIf(Len(strViewHost) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(strViewHost))
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             NTFSAuditorCommon.mGlob.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("CustomView"))
             NTFSAuditorCommon.mGlob.OpenRecordSet(pRecordSet, sSql, pConnectionD, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenDBConnectionEx(pConnectionD, StartupHelpers.GObj_DataHandler.SingleSQLDbName("CustomView")) Then
                 NTFSAuditorCommon.mGlob.OpenRecordsetEx(pConnectionD, pRecordSet, sSql)
             End If
@@ -268,7 +268,7 @@ ErrHand:
             'UPGRADE_WARNING: Couldn't resolve default property of object pRecordSet.MoveNext. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             pRecordSet.MoveNext()
         End While
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             NTFSAuditorCommon.mGlob.CloseRecordset(pRecordSet, False)
         Else
             DatabaseHelper.CloseRecordsetEx(pRecordSet)

@@ -223,7 +223,7 @@ Partial Module DatabaseHelper
 
         Catch ex As Exception
             Try
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     If Not oRs Is Nothing Then CloseRecordset(oRs)
                     If Not oCn Is Nothing Then CloseConnection(oCn)
                 Else

@@ -82,7 +82,7 @@ ErrorHandler1:
 
             ' Only BackEndDatabase = 1 is handled; for any other value the function returns False
             ' and objCnSrc stays Nothing.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 objCnSrc = CreateObject("ADODB.Connection")
 
                 ' Auth mode 1 signs in with the stored SQL user name and password, and mode 0 uses
@@ -116,7 +116,7 @@ ErrorHandler1:
 
         On Error GoTo ErrorHandler
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             Err.Clear()
             If objCnSrc IsNot Nothing Then
                 Err.Clear()
@@ -145,7 +145,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             Err.Clear()
             If objRsSrc IsNot Nothing Then
                 Err.Clear()
@@ -178,7 +178,7 @@ ErrorHandler:
 
         Try
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If objRsSrc Is Nothing Then
                     objRsSrc = CreateObject("ADODB.Recordset")
                     objRsSrc.CursorLocation = Location

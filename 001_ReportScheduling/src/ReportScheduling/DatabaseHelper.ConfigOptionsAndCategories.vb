@@ -54,17 +54,17 @@ Partial Module DatabaseHelper
 
     ''' <summary>The database name of the resource's store (e.g. "TempScheduleInfo") on the back end in use, as it is handed on: the local file's, or its SQL Server database's.</summary>
     Friend Function BackEndDbName(ByVal resource As String) As String
-        Return If(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName(resource), StartupHelpers.GObj_DataHandler.SingleSQLDbName(resource))
+        Return If(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName(resource), StartupHelpers.GObj_DataHandler.SingleSQLDbName(resource))
     End Function
 
     ''' <summary>The prefix of the resource's table names on the back end in use: none in the local file, the resource's table name prefix on SQL Server.</summary>
     Friend Function BackEndTablePrefix(ByVal resource As String) As String
-        Return If(ADConnectionManager.BackEndDatabase = 0, "", StartupHelpers.GObj_DataHandler.GetTableResName(resource))
+        Return If(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, "", StartupHelpers.GObj_DataHandler.GetTableResName(resource))
     End Function
 
     ''' <summary>Opens the database a BackEndDbName names, on the back end in use.</summary>
     Friend Function OpenBackEndDb(ByRef connection As Object, ByVal dbName As String) As Boolean
-        If ADConnectionManager.BackEndDatabase = 0 Then Return NTFSAuditorCommon.mGlob.OpenConnection(connection, dbName)
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then Return NTFSAuditorCommon.mGlob.OpenConnection(connection, dbName)
         Return OpenDBConnectionEx(connection, dbName)
     End Function
 

@@ -17,7 +17,7 @@ Partial Module DatabaseHelper
         On Error GoTo ERR_TRAP
 
         ' A value of 0 selects the plain ADO helpers; any other value uses the Ex helpers.
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             lObj_Connection = CreateObject("ADODB.Connection")
             lObj_RecordSet = CreateObject("ADODB.Recordset")
 
@@ -52,7 +52,7 @@ EXIT_HERE:
         ' This cleanup runs after both the normal path and an error trap, so whatever recordset or
         ' connection is still set gets closed with the helper that matches the back end.
         If (Not lObj_RecordSet Is Nothing) Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lBool_Succeeded = True
                 CloseRecordset(lObj_RecordSet, lBool_Succeeded)
             Else
@@ -60,7 +60,7 @@ EXIT_HERE:
             End If
         End If
         If Not lObj_Connection Is Nothing Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 CloseConnection(lObj_Connection)
             Else
                 CloseDBConnectionEx(lObj_Connection)

@@ -165,7 +165,7 @@ Partial Module DatabaseHelper
         Catch eml As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "StoreConfigSettings")
         Finally
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 If rstObj IsNot Nothing Then CloseRecordset(rstObj, True)
                 If ocon IsNot Nothing Then CloseConnection(ocon)
             Else

@@ -84,7 +84,7 @@ ErrExit:
         On Error GoTo ErrHandler
         Dim objConn As Object = Nothing
         Dim objRs As Object = Nothing
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objConn = CreateObject("ADODB.Connection")
             objRs = CreateObject("ADODB.Recordset")
             If OpenConnection(objConn, GObj_DataHandler.DbName("Filter")) Then
@@ -105,12 +105,12 @@ ErrExit:
         End If
 ' This block also runs on the normal path, so objects already closed above are closed again here.
 CleanUp:
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseRecordset(objRs, True)
         Else
             CloseRecordsetEx(objRs)
         End If
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseConnection(objConn)
         Else
             CloseDBConnectionEx(objConn)
@@ -128,7 +128,7 @@ ErrHandler:
         On Error GoTo ErrHandler
         Dim objConn As Object = Nothing
         Dim objRs As Object = Nothing
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objConn = CreateObject("ADODB.Connection")
             objRs = CreateObject("ADODB.Recordset")
             If OpenConnection(objConn, GObj_DataHandler.DbName("Filter")) Then
@@ -143,12 +143,12 @@ ErrHandler:
             End If
         End If
 CleanUp:
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseRecordset(objRs, True)
         Else
             CloseRecordsetEx(objRs)
         End If
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseConnection(objConn)
         Else
             CloseDBConnectionEx(objConn)
@@ -175,7 +175,7 @@ ErrHandler:
         Dim strTableName As String
         strResName = String.Empty
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             If blnFromSchedule Then
                 strTableName = "tblDomainScanOption"
@@ -212,7 +212,7 @@ ErrHandler:
             strDeleteSQL = strDeleteSQL & " And [TaskName] = " & Quotes(strTaskName)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objConn = CreateObject("ADODB.Connection")
             blnIsConnected = OpenConnection(objConn, strDBName)
             If blnIsConnected Then
@@ -245,7 +245,7 @@ ErrHandler:
 
                 objRs.Update()
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(objRs, True)
                 Else
                     CloseRecordsetEx(objRs)
@@ -253,7 +253,7 @@ ErrHandler:
 
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConn)
             Else
                 CloseDBConnectionEx(objConn)
@@ -291,7 +291,7 @@ ErrHandler:
         blnIsConnected = False
         blnIsRecordOpen = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             If blnFromSchedule Then
                 strTableName = "tblDomainScanOption"
@@ -326,7 +326,7 @@ ErrHandler:
             strClause = strClause & " And [Report Name] = " & Quotes(strReport)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objConn = CreateObject("ADODB.Connection")
             blnIsConnected = OpenConnection(objConn, strDBName)
             If blnIsConnected Then
@@ -346,13 +346,13 @@ ErrHandler:
                 If Not objRs.EOF Then
                     iScanOption = objRs("Scan Option").Value
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(objRs, True)
                 Else
                     CloseRecordsetEx(objRs)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConn)
             Else
                 CloseDBConnectionEx(objConn)
@@ -362,12 +362,12 @@ CleanUp:
         ' Set here so the error path returns iScanOption too, which is 0 unless the error came
         ' after the read.
         GetDomainScanOption = iScanOption
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseRecordset(objRs, True)
         Else
             CloseRecordsetEx(objRs)
         End If
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             CloseConnection(objConn)
         Else
             CloseDBConnectionEx(objConn)

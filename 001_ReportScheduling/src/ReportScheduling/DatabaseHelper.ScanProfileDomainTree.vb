@@ -136,14 +136,14 @@ Partial Module DatabaseHelper
         Try
             ' BackEndDatabase 0 uses late-bound ADODB objects; any other value uses the Ex helpers
             ' and a table name prefixed with strResName, e.g. "R1" gives [R1tblAccountsList].
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 conn = CreateObject("ADODB.Connection")
                 bConnected = OpenConnection(conn, strDBName)
             Else
                 bConnected = OpenDBConnectionEx(conn, strDBName)
             End If
             If bConnected Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     rs = CreateObject("ADODB.Recordset")
                     bOpened = OpenRecordSet(rs, "Select * from [tblAccountsList] where [TaskName]=" & Quotes(strTaskName) & " and [Reportid]= " & Quotes(strReportID), conn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
@@ -160,14 +160,14 @@ Partial Module DatabaseHelper
                     End While
                     ' The recordset is closed only when it was opened, but the connection is
                     ' closed whenever it was opened.
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         CloseRecordset(rs, True)
                     Else
                         CloseRecordsetEx(rs)
                     End If
                     bOpened = False
                 End If
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(conn)
                 Else
                     CloseDBConnectionEx(conn)
@@ -177,14 +177,14 @@ Partial Module DatabaseHelper
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-mGlob", "LoadAccountsListForScanProfilePowerExport")
             If bOpened Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(rs, True)
                 Else
                     CloseRecordsetEx(rs)
                 End If
             End If
             If bConnected Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(conn)
                 Else
                     CloseDBConnectionEx(conn)

@@ -37,7 +37,7 @@ Namespace ReportScheduling
                         With MainForm.ActiveMdiChild
                             Call SetDomain_Host(.tvwEnterprise, ocn.GStr_Resource)
                         End With
-                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                             ' Resource status rows are keyed by UNC host, e.g. host SRV1 gives Src
                             ' "\\SRV1". Domain rows use the bare domain name.
                             strCommand = "Select ReportStatus from tblStatus Where Src=" & Quotes("\\" & ocn.GStr_Host) & " And ReportName = " & Quotes("Folders")
@@ -49,17 +49,17 @@ Namespace ReportScheduling
 
                         ' A stored status row for this host means results already exist, so the
                         ' scan dialog is skipped. No row means the dialog must be shown.
-                        ShowDialog = Not HasData(strCommand, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")))
+                        ShowDialog = Not HasData(strCommand, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")))
 
                         If Not ShowDialog Then
 
-                            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                 ' IIf is an ordinary function, so both DbName and SingleSQLDbName
                                 ' are evaluated on every call. Only the result picked by
                                 ' BackEndDatabase is used.
-                                GetReportStatusWithTableName(strCommand2, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")), ReportGenerated, ReportStatus)
+                                GetReportStatusWithTableName(strCommand2, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")), ReportGenerated, ReportStatus)
                             Else
-                                GetReportStatusWithTableName(strCommand2, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")), ReportGenerated, ReportStatus)
+                                GetReportStatusWithTableName(strCommand2, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")), ReportGenerated, ReportStatus)
                             End If
 
                             'get the report date also here check w you get empty report for the first time
@@ -72,7 +72,7 @@ Namespace ReportScheduling
                         With MainForm.ActiveMdiChild
                             Call SetDomain_Host(.tvwEnterprise, ocn.GStr_Resource)
                         End With
-                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                             strCommand3 = "Select ReportStatus from tblStatus Where Src=" & Quotes("\\" & ocn.GStr_Host) & " And ReportName = " & Quotes("Files")
                             strCommand4 = "Select ReportStatus,ReportDate from tblStatus Where Src=" & Quotes("\\" & ocn.GStr_Host) & " And ReportName = " & Quotes("Files")
                         Else
@@ -80,13 +80,13 @@ Namespace ReportScheduling
                             strCommand4 = "Select ReportStatus,ReportDate from [ResourcetblStatus] Where Src=" & Quotes("\\" & ocn.GStr_Host) & " And ReportName = " & Quotes("Files")
                         End If
 
-                        ShowDialog = Not HasData(strCommand3, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")))
+                        ShowDialog = Not HasData(strCommand3, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")))
 
                         If Not ShowDialog Then
-                            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                                GetReportStatusWithTableName(strCommand4, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")), ReportGenerated, ReportStatus)
+                            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                                GetReportStatusWithTableName(strCommand4, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")), ReportGenerated, ReportStatus)
                             Else
-                                GetReportStatusWithTableName(strCommand4, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")), ReportGenerated, ReportStatus)
+                                GetReportStatusWithTableName(strCommand4, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Resources"), ocn.SingleSQLDbName("Resources")), ReportGenerated, ReportStatus)
                             End If
 
                             'get the report date also here check w you get empty report for the first time
@@ -102,27 +102,27 @@ Namespace ReportScheduling
                         TableNameR = Mid(ocn.GStr_Tab, InStr(ocn.GStr_Tab, "-") + 1)
                         strCommand7 = "" : strCommand8 = ""
 
-                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                             strCommand7 = "Select ReportStatus from tblStatus Where Src=" & Quotes(ocn.GStr_Domain) & " And ReportName = " & Quotes(TableNameR)
                             strCommand8 = "Select ReportStatus,ReportDate from tblStatus Where Src=" & Quotes(ocn.GStr_Domain) & " And ReportName = " & Quotes(TableNameR)
                         Else
                             ' Only BackEndDatabase 1 builds these queries. Any other non-zero
                             ' value leaves strCommand7 empty.
-                            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 strCommand7 = "Select ReportStatus from [DomtblStatus] Where Src=" & Quotes(ocn.GStr_Domain) & " And ReportName = " & Quotes(TableNameR)
                                 strCommand8 = "Select ReportStatus,ReportDate from [DomtblStatus] Where Src=" & Quotes(ocn.GStr_Domain) & " And ReportName = " & Quotes(TableNameR)
                             End If
                         End If
 
 
-                        ShowDialog = Not HasData(strCommand7, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Domains"), ocn.SingleSQLDbName("Domains")))
+                        ShowDialog = Not HasData(strCommand7, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Domains"), ocn.SingleSQLDbName("Domains")))
 
                         If Not ShowDialog Then
 
-                            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
-                                GetReportStatusWithTableName(strCommand8, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Domains"), ocn.SingleSQLDbName("Domains")), ReportGenerated, ReportStatus)
+                            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
+                                GetReportStatusWithTableName(strCommand8, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Domains"), ocn.SingleSQLDbName("Domains")), ReportGenerated, ReportStatus)
                             Else
-                                GetReportStatusWithTableName(strCommand8, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, ocn.DbName("Domains"), ocn.SingleSQLDbName("Domains")), ReportGenerated, ReportStatus)
+                                GetReportStatusWithTableName(strCommand8, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, ocn.DbName("Domains"), ocn.SingleSQLDbName("Domains")), ReportGenerated, ReportStatus)
                             End If
 
                             'get the report date also here check w you get empty report for the first time
@@ -212,7 +212,7 @@ Namespace ReportScheduling
             End With
 
             ' A table timestamp is set only for the SQL Server back end.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.Gstr_TableTimeStamp = SetTimeStamp(ocn.GStr_Resource)
             End If
             objMCO.GObj_DataHandler = StartupHelpers.GObj_DataHandler
@@ -227,7 +227,7 @@ Namespace ReportScheduling
                 objMCO.Enumerate = ocn.GFrm.Enumerate
                 objMCO.SubFolderLevel = ocn.GFrm.SubFolderLevel
                 objMCO.HideIdenticalPermissions = ocn.GFrm.HideIdenticalPermissions
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then StartupHelpers.GObj_DataHandler.Gstr_TableTimeStamp = RES_DB
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then StartupHelpers.GObj_DataHandler.Gstr_TableTimeStamp = RES_DB
 
                 isWanted = True
                 If bWanted Then
@@ -253,7 +253,7 @@ Namespace ReportScheduling
 
                 isWanted = True
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then StartupHelpers.GObj_DataHandler.Gstr_TableTimeStamp = DOM_DB
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then StartupHelpers.GObj_DataHandler.Gstr_TableTimeStamp = DOM_DB
                 ' In enumeration mode 1, a first-time whole-domain scan (ScanConfiguration 0)
                 ' saves the domain's computer list before collecting. It then passes
                 ' ScanConfiguration 1 to Collect. This only happens after a confirmed dialog.
@@ -288,7 +288,7 @@ Namespace ReportScheduling
                 ' tblADServers holds no row for the domain.
                 If bWanted = False AndAlso ocn.GFrm.IsCancelled Then
                     TableName = ""
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         TableName = MAIN_DB
                     End If
                     If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
@@ -296,18 +296,18 @@ Namespace ReportScheduling
                         ' Doubling single quotes keeps a domain name containing an apostrophe
                         ' inside the SQL string literal.
                         strCommand = "Select * from [" & TableName & "tblADServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'"
-                        If Not HasData(strCommand, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+                        If Not HasData(strCommand, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, NTFSAuditorCommon.mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
                             If ocn.GStr_Tab <> "Domains-Trust" Then
                                 ' The loop bound is computed once at loop start. GetTables is
                                 ' still called again for each element.
                                 For intCount = 0 To UBound(GetTables(ocn.GStr_Tab))
-                                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                         Call Zap(GetTables(ocn.GStr_Tab)(intCount), ocn.DbName("."), "[Domain Name]=" & Quotes(ocn.GStr_Domain))
                                     Else
                                         Call ZapSQLTable(GetTables(ocn.GStr_Tab)(intCount), ocn.SingleSQLDbName("."), "[Domain Name]=" & Quotes(ocn.GStr_Domain))
                                     End If
                                 Next
-                                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                     Call Zap("tblStatus", ocn.DbName("."), "Src=" & Quotes(ocn.GStr_Domain) & " And ReportName=" & Quotes(ocn.CollectionKey))
                                 Else
                                     Call ZapSQLTable("[" & ocn.GetTableResName(".") & "tblStatus]", ocn.SingleSQLDbName("."), "Src=" & Quotes(ocn.GStr_Domain) & " And ReportName=" & Quotes(ocn.CollectionKey))
@@ -350,9 +350,9 @@ Namespace ReportScheduling
                 If objMCO.IsCustomized Then ocn.GFrm.Tag = ocn.GFrm.Tag & "V"
                 If objMCO.IsFiltered Then ocn.GFrm.Tag = ocn.GFrm.Tag & "F"
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     FillDGrid(ocn.GGrid, objMCO.Query, ocn.DbName("."), "DataSource", False, True)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     FillDGridSQL(ocn.GGrid, objMCO.Query, ocn.SingleSQLDbName("."), "DataSource", False, True)
                 End If
 

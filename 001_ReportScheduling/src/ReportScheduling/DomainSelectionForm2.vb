@@ -82,8 +82,8 @@ Partial Friend Class DomainSelectionForm2
         ' When BackEndDatabase is 0, the local ARKMain.lst file is used. Any other value uses
         ' "NTFSSecurityAuditor-" plus this computer's name, the same name LoadAllDomains opens
         ' through OpenDBConnectionEx.
-        DatabaseHelper.GetDomainList(CStr(IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)), True)
-        LoadAllDomains(CStr(IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)))
+        DatabaseHelper.GetDomainList(CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)), True)
+        LoadAllDomains(CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)))
         DatabaseHelper.LockWindowUpdate(0)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub
@@ -146,11 +146,11 @@ PROC_ERR:
 
         ' With BackEndDatabase 1, table names get the "MainDB" prefix, for example
         ' [MainDBtblDomains].
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             lcl_sAppName = "MainDB"
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             objADOC = CreateObject("ADODB.Connection")
             objADOR = CreateObject("ADODB.Recordset")
@@ -167,7 +167,7 @@ PROC_ERR:
                 End If
             End If
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             bSucceed = DatabaseHelper.OpenDBConnectionEx(objADOC, "NTFSSecurityAuditor-" & My.Computer.Name)
 

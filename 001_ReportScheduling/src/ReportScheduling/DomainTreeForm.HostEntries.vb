@@ -32,10 +32,10 @@ Partial Friend Class DomainTreeForm
 
         ' Only 0 and 1 are handled. With any other value no connection opens and the method does
         ' nothing.
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objConnenumobj = CreateObject("ADODB.Connection")
             blnConnectionOpenEnumObj = OpenConnection(objConnenumobj, GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnConnectionOpenEnumObj = OpenDBConnectionEx(objConnenumobj, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strDBTableName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -52,12 +52,12 @@ Partial Friend Class DomainTreeForm
                 ' no host rows.
                 objConnenumobj.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportNameEnum) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     objRSenumobj = CreateObject("ADODB.Recordset")
                     ' The 1=2 filter matches nothing. The recordset carries only the table's
                     ' columns, so it can take AddNew without reading existing rows.
                     blnErrEnumObj = OpenRecordSet(objRSenumobj, "Select * from tblHostsListForObjectEnum where 1=2", objConnenumobj, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     blnErrEnumObj = mGlob.OpenRecordsetEx(objConnenumobj, objRSenumobj, "Select * from [" & strDBTableName & "tblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -80,7 +80,7 @@ Partial Friend Class DomainTreeForm
                     Next
 
                     Finally
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRSenumobj, True)
                     Else
                         CloseRecordsetEx(objRSenumobj)
@@ -92,7 +92,7 @@ Partial Friend Class DomainTreeForm
             Next
 
             Finally
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConnenumobj)
             Else
                 CloseDBConnectionEx(objConnenumobj)
@@ -188,7 +188,7 @@ L1:
         Try
 
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objConPerm = CreateObject("ADODB.Connection")
 
                 If gobjReportInfo.IsSearchReport = False Then
@@ -196,7 +196,7 @@ L1:
                 Else
                     blnConnectionOpenPerm = OpenConnection(objConPerm, GObj_DataHandler.DbName("Power Search"))
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
                 If gobjReportInfo.IsSearchReport = False Then
                     blnConnectionOpenPerm = OpenDBConnectionEx(objConPerm, GObj_DataHandler.SingleSQLDbName("Reports"))
@@ -223,10 +223,10 @@ L1:
                     objConPerm.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     objRSPerm = CreateObject("ADODB.Recordset")
                     blnErrRSPerm = OpenRecordSet(objRSPerm, "Select * from [" & strDBTableName & "tblHostsListForObjectEnum] where 1=2", objConPerm, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     blnErrRSPerm = mGlob.OpenRecordsetEx(objConPerm, objRSPerm, "Select * from [" & strDBTableName & "tblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -251,7 +251,7 @@ L1:
                     Next
 
                     Finally
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRSPerm, True)
                     Else
                         CloseRecordsetEx(objRSPerm)
@@ -260,7 +260,7 @@ L1:
                 End If
 
                 Finally
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(objConPerm)
                 Else
                     CloseDBConnectionEx(objConPerm)
@@ -298,7 +298,7 @@ L1:
         Dim strTempReportName As String
         Dim strDBTableName As String = String.Empty
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objConEnum = CreateObject("ADODB.Connection")
 
             If gobjReportInfo.IsSearchReport = False Then
@@ -307,7 +307,7 @@ L1:
                 blnConnectionEnumOpen = OpenConnection(objConEnum, GObj_DataHandler.DbName("Power Search"))
             End If
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             If gobjReportInfo.IsSearchReport = False Then
                 blnConnectionEnumOpen = OpenDBConnectionEx(objConEnum, GObj_DataHandler.SingleSQLDbName("Reports"))
@@ -332,10 +332,10 @@ L1:
                 objConEnum.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objRSEnum = CreateObject("ADODB.Recordset")
                 blnErrEnum = OpenRecordSet(objRSEnum, "Select * from tblHostsListForObjectEnum where 1=2", objConEnum, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnErrEnum = mGlob.OpenRecordsetEx(objConEnum, objRSEnum, "Select * from [" & strDBTableName & "tblHostsListForObjectEnum] where 1=2")
             End If
 
@@ -358,7 +358,7 @@ L1:
                 Next
 
                 Finally
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(objRSEnum, True)
                 Else
                     CloseRecordsetEx(objRSEnum)
@@ -368,7 +368,7 @@ L1:
             End If
 
             Finally
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(objConEnum)
             Else
                 CloseDBConnectionEx(objConEnum)

@@ -27,7 +27,7 @@ Partial Friend Class DomainTreeForm
         Call LockWindowUpdate(Me.Handle.ToInt32)
         ' Backend 0 uses the ADO file database with no table prefix (Tabname stays empty). Any
         ' other value uses the SQL database and a per-resource table prefix.
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             connection = CreateObject("ADODB.Connection")
             isConnected = OpenConnection(connection, GObj_DataHandler.DbName("Power Search"))
         Else
@@ -36,7 +36,7 @@ Partial Friend Class DomainTreeForm
         End If
         If isConnected Then
             Sql = "Select * from [" & Tabname & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(taskName)
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 recordset = CreateObject("ADODB.Recordset")
                 HasData = OpenRecordSet(recordset, Sql, connection, CursorType.adOpenDynamic, LockType.adLockPessimistic)
             Else
@@ -76,13 +76,13 @@ Partial Friend Class DomainTreeForm
                         recordset.MoveNext()
                     Loop
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(recordset, True)
                 Else
                     Call CloseRecordsetEx(recordset)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(connection)
             Else
                 Call CloseDBConnectionEx(connection)
@@ -450,14 +450,14 @@ Errorhandler:
             ' database.
             If Not blnIsRefresh Then
 
-                If HasMissingShareRecords(ClnSeletedComputer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator")) Then
+                If HasMissingShareRecords(ClnSeletedComputer, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator")) Then
                     Call CollectFolderSelections(ClnSeletedComputer, False)
                 End If
             Else
                 Call CollectFolderSelections(ClnSeletedComputer, True)
             End If
 
-            Call LoadSharesForServers(ClnSeletedComputer, ReferenceNode, IIf(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator"), True, ISProfile)
+            Call LoadSharesForServers(ClnSeletedComputer, ReferenceNode, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Enumerator"), GObj_DataHandler.SingleSQLDbName("Enumerator")), GObj_DataHandler.GetTableResName("Enumerator"), True, ISProfile)
             ' OK is usable only while at least one shared folder is selected.
             Me.cmdOK.Enabled = IsAnySharedFolderSelectedInTreeview(Me.tvwEnterprise)
 
@@ -474,7 +474,7 @@ Errorhandler:
         reportName = Mid(RepName, InStr(RepName, "-") + 1)
         If SeletedComputers.Count > 0 Then
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Restab = String.Empty
             End If
             For Each EnumeratedComputer In SeletedComputers
@@ -540,9 +540,9 @@ Errorhandler:
             Next
             ' Makes sure the Enumerator storage exists before collecting. Backend values other
             ' than 0 and 1 skip this check.
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 

@@ -157,9 +157,9 @@ Partial Friend Class DomainTreeForm
 
                             ' Only BackEndDatabase values 0 and 1 apply the profile. Any other
                             ' value applies nothing, yet the dialog still closes with OK.
-                            If ADConnectionManager.BackEndDatabase = 0 Then
+                            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                 Call ApplyScanProfileToSelectedReports(tvwApplyToReports, _hostInputOption, strscanprofile, scanProfileType)
-                            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                                 Call ApplyProfileToSchedules(tvwApplyToReports, _hostInputOption, strscanprofile, scanProfileType)
 
                             End If
@@ -181,9 +181,9 @@ Partial Friend Class DomainTreeForm
                                     Exit Sub
                                 End If
 
-                                If ADConnectionManager.BackEndDatabase = 0 Then
+                                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                     Call ApplyScanProfileToSelectedReports(tvwApplyToReports, _hostInputOption, strscanprofile, scanProfileType)
-                                ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                                     Call ApplyProfileToSchedules(tvwApplyToReports, _hostInputOption, strscanprofile, scanProfileType)
 
                                 End If

@@ -361,7 +361,7 @@ ErrHnd:
 
             ' Only BackEndDatabase values 0 and 1 are handled. Any other value leaves
             ' blnTargetHasChildren False and nothing is written.
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
                 objADOConnection = CreateObject("ADODB.Connection")
                 blnTargetHasChildren = DatabaseHelper.OpenConnection(objADOConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
@@ -370,7 +370,7 @@ ErrHnd:
                     objADORecordSet = CreateObject("ADODB.Recordset")
                     blnRecordsetopen = DatabaseHelper.OpenRecordSet(objADORecordSet, "Select * from tblDomainSummaryHostsList where 1=2", objADOConnection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnTargetHasChildren = DatabaseHelper.OpenDBConnectionEx(objADOConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 ' The SQL backend puts this prefix in front of the table name. For the local
                 ' database strTempName stays empty and the bare name is used.
@@ -393,14 +393,14 @@ ErrHnd:
                         objADORecordSet.Update()
                         colUncheckedHosts.Remove(1)
                     Loop
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(objADORecordSet, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objADORecordSet)
                     End If
 
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(objADOConnection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(objADOConnection)

@@ -29,10 +29,10 @@ Namespace ReportScheduling
             bTrustSelectable = CheckDomainTrustNodes(tvwApplyToReports, gobjReportInfo.IsDomainReport)
             '-----------------------------------------------------------------------------------------------------------------------------------
             '*** OPEN CONNECTION WITH DATABASE
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 conSelSer = VB.CreateObject("ADODB.Connection")
                 bConnected = DatabaseHelper.OpenConnection(conSelSer, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bConnected = DatabaseHelper.OpenDBConnectionEx(conSelSer, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 ' mTbl stays empty for backend 0, so there the table name is plain tblSchedules.
                 mTbl = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -60,12 +60,12 @@ Namespace ReportScheduling
                     End If
                     DatabaseHelper.SaveReportHostInputOption(strVal, , True, p_HostInputOption, p_sportSpeed, p_TabType)
 
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         rsSelSer = VB.CreateObject("ADODB.Recordset")
                         ' The "1=2" condition opens an empty recordset that carries only the
                         ' table's columns, used just for AddNew.
                         rs1 = DatabaseHelper.OpenRecordSet(rsSelSer, "Select * from tblSchedules where 1=2", conSelSer, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         rs1 = NTFSAuditorCommon.mGlob.OpenRecordsetEx(conSelSer, rsSelSer, "Select * from [" + mTbl + "tblSchedules] where 1=2")
                     End If
 
@@ -107,7 +107,7 @@ Namespace ReportScheduling
                             End If
                         Next
 
-                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                             DatabaseHelper.CloseRecordset(rsSelSer, True)
                         Else
                             DatabaseHelper.CloseRecordsetEx(rsSelSer)
@@ -119,14 +119,14 @@ Namespace ReportScheduling
 
                 Finally
                 If rs1 = True Then
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(rsSelSer, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rsSelSer)
                     End If
                 End If
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(conSelSer)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(conSelSer)
@@ -155,11 +155,11 @@ Namespace ReportScheduling
 
             '-----------------------------------------------------------------------------------------------------------------------------------
             '*** OPEN CONNECTION WITH DATABASE
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 conSelSer = VB.CreateObject("ADODB.Connection")
                 ' Here bLoadWithDomains only records whether the connection opened.
                 bLoadWithDomains = DatabaseHelper.OpenConnection(conSelSer, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bLoadWithDomains = DatabaseHelper.OpenDBConnectionEx(conSelSer, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 mTbl = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             End If
@@ -175,10 +175,10 @@ Namespace ReportScheduling
                     conSelSer.Execute("Delete from [" + mTbl + "tblSchedules] where [STab] = " + DatabaseHelper.Quotes(strVal), , adExecuteNoRecords)
                     DatabaseHelper.SaveReportHostInputOption(strVal, , True, p_HostInputOption, p_sportSpeed, p_TabType)
 
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         rsSelSer = VB.CreateObject("ADODB.Recordset")
                         rs1 = DatabaseHelper.OpenRecordSet(rsSelSer, "Select * from tblSchedules where 1=2", conSelSer, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockOptimistic)
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         rs1 = NTFSAuditorCommon.mGlob.OpenRecordsetEx(conSelSer, rsSelSer, "Select * from [" + mTbl + "tblSchedules] where 1=2")
                     End If
 
@@ -212,7 +212,7 @@ Namespace ReportScheduling
 
                         Next
 
-                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                             DatabaseHelper.CloseRecordset(rsSelSer, True)
                         Else
                             DatabaseHelper.CloseRecordsetEx(rsSelSer)
@@ -223,14 +223,14 @@ Namespace ReportScheduling
 
                 Finally
                 If rs1 = True Then
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.CloseRecordset(rsSelSer, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(rsSelSer)
                     End If
                 End If
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     DatabaseHelper.CloseConnection(conSelSer)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(conSelSer)

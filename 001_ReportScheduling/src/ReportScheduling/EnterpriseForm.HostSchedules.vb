@@ -27,10 +27,10 @@ Partial Friend Class EnterpriseForm
         blnIncludeTrusts = WarnAboutTrustedDomains(tvwApplyToReports, gobjReportInfo.IsDomainReport)
         ' Only back ends 0 and 1 open a connection. Any other value leaves blnConnected False, and
         ' nothing is saved.
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objConnection = CreateObject("ADODB.Connection")
             blnConnected = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnConnected = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -52,13 +52,13 @@ Partial Friend Class EnterpriseForm
                 ' This runs for every tab, including a trust tab skipped above, so that tab's host
                 ' input option is still updated.
                 DatabaseHelper.SaveReportHostInputOption(strTab, Nothing, True, hostInputOption, profileName, hostListType)
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRecordset = CreateObject("ADODB.Recordset")
                     ' The 1=2 filter opens an empty recordset that only supplies the table schema
                     ' for AddNew. The table is named without the prefix here because the prefix is
                     ' set only for the SQL back end.
                     blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConnection, objRecordset, "Select * from [" & strTablePrefix & "tblSchedules] where 1=2")
                 End If
                 If blnRecordsetOpen Then
@@ -99,14 +99,14 @@ Partial Friend Class EnterpriseForm
                     Next intHost
                     ' A new recordset is created and closed for each report, using the close call
                     ' that matches the back end that opened it.
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         NTFSAuditorCommon.mGlob.CloseRecordset(objRecordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRecordset)
                     End If
                 End If
             Next intReport
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             Else
                 DatabaseHelper.CloseDBConnectionEx(objConnection)
@@ -127,10 +127,10 @@ Partial Friend Class EnterpriseForm
         Dim blnRecordsetOpen As Boolean = False
         Dim strHost, strTab As String
         Dim strTablePrefix As String = String.Empty
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objConnection = CreateObject("ADODB.Connection")
             blnConnected = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
             blnConnected = DatabaseHelper.OpenDBConnectionEx(objConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -139,10 +139,10 @@ Partial Friend Class EnterpriseForm
                 strTab = reportsTree.Nodes(intReport).Name
                 objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , adExecuteNoRecords)
                 DatabaseHelper.SaveReportHostInputOption(strTab, Nothing, True, hostInputOption, profileName, hostListType)
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRecordset = CreateObject("ADODB.Recordset")
                     blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from tblSchedules where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     blnRecordsetOpen = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConnection, objRecordset, "Select * from [" & strTablePrefix & "tblSchedules] where 1=2")
                 End If
                 If blnRecordsetOpen Then
@@ -166,14 +166,14 @@ Partial Friend Class EnterpriseForm
                             objRecordset.Update()
                         End If
                     Next intHost
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         NTFSAuditorCommon.mGlob.CloseRecordset(objRecordset, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRecordset)
                     End If
                 End If
             Next intReport
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             Else
                 DatabaseHelper.CloseDBConnectionEx(objConnection)

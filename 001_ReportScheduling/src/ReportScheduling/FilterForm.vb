@@ -65,7 +65,7 @@ Friend Class FilterForm
         myStr = myStr & cbField.Text & " " & cbOperator.Text & " "
         ' "Is Null" and "Is Not Null" take no value, so nothing follows the operator.
         If InStr(cbOperator.Text, "Null") = 0 Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
                 ' ItemData holds the ADO field type stored by LoadFields. For Access, adVarWChar
                 ' (202) is quoted, adDate (7) is wrapped in '#', and any other type is appended
@@ -78,7 +78,7 @@ Friend Class FilterForm
                 Else
                     myStr = myStr & cbValues.Text
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 lItemData = VB6.GetItemData(cbField, cbField.SelectedIndex)
                 ' For SQL Server, every type other than adDate is quoted, including numbers.
                 If lItemData = 200 Then
@@ -179,7 +179,7 @@ Friend Class FilterForm
 
         ' For Access, the shared connection and recordset are created here before LoadFields.
         ' GetValues, which runs when a field is selected, and SaveSettings reuse them.
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mCn = CreateObject("ADODB.Connection")
             mRs = CreateObject("ADODB.Recordset")
         End If
@@ -252,9 +252,9 @@ Friend Class FilterForm
         Dim gId As Short
         Dim SQ_STR As String
         Try
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("."))
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 Call DatabaseHelper.OpenDBConnectionEx(mCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("."))
             End If
 
@@ -287,9 +287,9 @@ Friend Class FilterForm
                 SQ_STR = VB.Left(SQ_STR, InStr(SQ_STR, "Order By") - 1)
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.OpenRecordSet(mRs, SQ_STR, mCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 Call mGlob.OpenRecordsetEx(mCn, mRs, SQ_STR)
             End If
 
@@ -304,7 +304,7 @@ Friend Class FilterForm
                 End If
                 mRs.MoveNext()
             End While
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseRecordset(mRs, False)
             Else
                 Call DatabaseHelper.CloseRecordsetEx(mRs)
@@ -430,11 +430,11 @@ subexit:
         Dim nOPened As Boolean = False
         Dim strPath As String = String.Empty
         Try
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 oConnTemp = CreateObject("ADODB.Connection")
                 oRsTemp = CreateObject("ADODB.RecordSet")
                 nStatus = NTFSAuditorCommon.mGlob.OpenConnection(oConnTemp, StartupHelpers.GObj_DataHandler.DbName("Filter"))
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strPath = StartupHelpers.GObj_DataHandler.GetTableResName("Filter")
                 nStatus = DatabaseHelper.OpenDBConnectionEx(oConnTemp, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Filter"))
             End If
@@ -446,9 +446,9 @@ subexit:
                 strFilterQuery = strFilterQuery & IIf(Len(m_strDomain) = 0, "", " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(m_strDomain))
                 strFilterQuery = strFilterQuery & IIf(Len(mStr_Host) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Host)) & " Order By Sno"
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     nOPened = NTFSAuditorCommon.mGlob.OpenRecordSet(oRsTemp, strFilterQuery, oConnTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-                ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     nOPened = mGlob.OpenRecordsetEx(oConnTemp, oRsTemp, strFilterQuery)
                 End If
 
@@ -462,13 +462,13 @@ subexit:
                     End While
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call NTFSAuditorCommon.mGlob.CloseRecordset(oRsTemp, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(oRsTemp)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(oConnTemp)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(oConnTemp)
@@ -493,33 +493,33 @@ subexit:
         Dim igId As Short
         Try
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 oConnTemp = CreateObject("ADODB.Connection")
                 oRsTemp = CreateObject("ADODB.RecordSet")
                 nStatus = NTFSAuditorCommon.mGlob.OpenConnection(oConnTemp, StartupHelpers.GObj_DataHandler.DbName("."))
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 nStatus = DatabaseHelper.OpenDBConnectionEx(oConnTemp, StartupHelpers.GObj_DataHandler.SingleSQLDbName("."))
             End If
 
             If nStatus = True Then
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     nOPened = NTFSAuditorCommon.mGlob.OpenRecordSet(oRsTemp, mDefaultQuery, oConnTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-                ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     nOPened = mGlob.OpenRecordsetEx(oConnTemp, oRsTemp, mDefaultQuery)
                 End If
 
                 If nOPened Then
                     Me.cbField.Items.Clear()
                     For igId = 0 To oRsTemp.Fields.Count - 1
-                        If ADConnectionManager.BackEndDatabase = 0 Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             ' adLongVarWChar (203) columns are left out of the field list. Kept
                             ' columns store their ADO type in ItemData for cbnAdd0_Click.
                             If oRsTemp.Fields(igId).Type <> 203 Then
                                 Me.cbField.Items.Add("[" & oRsTemp.Fields(igId).Name & "]")
                                 VB6.SetItemData(Me.cbField, Me.cbField.Items.Count - 1, oRsTemp.Fields(igId).Type)
                             End If
-                        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                             ' adLongVarChar (201) columns are left out here instead.
                             If oRsTemp.Fields(igId).Type <> 201 Then
                                 Me.cbField.Items.Add("[" & oRsTemp.Fields(igId).Name & "]")
@@ -529,13 +529,13 @@ subexit:
                     Next
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call NTFSAuditorCommon.mGlob.CloseRecordset(oRsTemp, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(oRsTemp)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(oConnTemp)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(oConnTemp)
@@ -576,11 +576,11 @@ subexit:
 
     Private Sub SaveSettings()
         Dim strPath As String = String.Empty
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call NTFSAuditorCommon.mGlob.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("Filter"))
             Call NTFSAuditorCommon.mGlob.OpenRecordSet(mRs, "Select * from tblFilter Where RLevel=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Resource) & " And STab=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Tab) & " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(m_strDomain) & _
                  IIf(Len(mStr_Host) = 0, "", " And [Host Name]=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Host)) & " Order By Sno", mCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenDBConnectionEx(mCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Filter")) Then
                 strPath = StartupHelpers.GObj_DataHandler.GetTableResName("Filter")
                 Call mGlob.OpenRecordsetEx(mCn, mRs, "Select * from [" & strPath & "tblFilter] Where RLevel=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Resource) & " And STab=" & NTFSAuditorCommon.mGlob.Quotes(mStr_Tab) & " And [Domain Name]=" & NTFSAuditorCommon.mGlob.Quotes(m_strDomain) & _
@@ -607,7 +607,7 @@ subexit:
             mRs("Conditions") = VB6.GetItemString(lbConditions, i)
             mRs.Update()
         Next
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call NTFSAuditorCommon.mGlob.CloseRecordset(mRs, False)
         Else
             Call DatabaseHelper.CloseRecordsetEx(mRs)

@@ -324,16 +324,16 @@ Friend Class FolderPermissionsForm
                           Selection.SelectedNode.Text,
                           Mid(Selection.SelectedNode.Text, InStr(Selection.SelectedNode.Text, "\") + 1))
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' Hosts are stored with a leading "\\" and compared case-insensitively. Access
                 ' uses UCase and SQL Server uses UPPER.
                 sResSQL = "Select * from tblShares Where UCase([Host Name])=" & Quotes("\\" & UCase(sParent))
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 sResSQL = "Select * from [ResourcetblShares] Where UPPER([Host Name])=" & Quotes("\\" & UCase(sParent))
             End If
             ' Shares are read from the computer only when the cache holds no rows for this host.
             ' Otherwise the cached rows are shown as they are.
-            If Not HasData(sResSQL, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("Resources"), GObj_DataHandler.SingleSQLDbName("Resources"))) Then
+            If Not HasData(sResSQL, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Resources"), GObj_DataHandler.SingleSQLDbName("Resources"))) Then
 
                 tvw.Nodes.Clear()
                 App = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
@@ -341,9 +341,9 @@ Friend Class FolderPermissionsForm
                 App.WindowHWND = Me.Handle.ToInt32
                 App.ErrorLogFileName = NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     App.IsMDB = True
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     App.IsMDB = False
                     ' The "where 1=2" filter opens empty recordsets that carry the table layout.
                     ' The component writes into them. xRSError holds ResourcetblStatus and
@@ -374,7 +374,7 @@ Friend Class FolderPermissionsForm
 
                 ' These recordsets and the connection were opened only in SQL Server mode, so they
                 ' are closed only in that mode.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                     CloseRecordsetEx(xRS)
                     CloseRecordsetEx(xRSError)
                     CloseRecordsetEx(asStatus)
@@ -389,12 +389,12 @@ Friend Class FolderPermissionsForm
             Cursor.Current = System.Windows.Forms.Cursors.Default
 
             'If app is in MS Access mode then open a MS Access connection.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Con = CreateObject("ADODB.Connection")
                 rs = CreateObject("ADODB.Recordset")
                 OpenConnection(Con, GObj_DataHandler.DbName("Resources"))
                 OpenRecordSet(rs, "Select * from tblShares where [Host Name] = " & Quotes("\\" & sParent) & " order by [Shares Name]", Con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If OpenDBConnectionEx(Con, GObj_DataHandler.SingleSQLDbName("Resources")) Then
                     NTFSAuditorCommon.mGlob.OpenRecordsetEx(Con, rs, "Select * from [" & GObj_DataHandler.GetTableResName("Resources") & "tblShares] where [Host Name] = " & Quotes("\\" & sParent) & " order by [Shares Name]")
                 End If
@@ -411,12 +411,12 @@ Friend Class FolderPermissionsForm
             Me.Enabled = True
 
             'Handle closing of the recordset/connection depending on the mode in which the app is operating i.e SQL Server / MSAccess.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ' Each backend opened its objects through different helpers, so each must close
                 ' them through the matching helpers.
                 CloseRecordset(rs, True)
                 CloseConnection(Con)
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 CloseRecordsetEx(rs)
                 CloseDBConnectionEx(Con)
             End If
