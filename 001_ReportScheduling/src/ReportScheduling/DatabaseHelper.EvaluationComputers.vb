@@ -106,7 +106,7 @@ Partial Module DatabaseHelper
     ''' collector makes; any other report ObjectTypeUnknown.
     ''' </summary>
     Public Function GetPermReportObjectTypeForID(ByVal strReportID As String) As NTFSAuditorCommon.mVariables.ObjectTypeEnum
-        Select Case Trim(CStr(strReportID))
+        Select Case Trim(strReportID)
             Case "Report211", "Report213", "Report214", "Report222", "Report224"
                 Return NTFSAuditorCommon.mVariables.ObjectTypeEnum.ObjectTypeFolders
             Case "Report212", "Report215", "Report223", "Report225"
