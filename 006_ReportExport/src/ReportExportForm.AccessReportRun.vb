@@ -10,7 +10,7 @@ Partial Friend Class ReportExportForm
     ''' to tblReportConfig, collects the data, fills the grid, then exports, prints or emails it
     ''' as the task settings ask.
     ''' </summary>
-    Private Sub CollectAndExportReport(ByVal sendMail As String, ByVal mailBody As String, ByVal mailServer As String, ByVal mailFrom As String, ByVal mailTo As String, ByVal mailCc As String, ByVal mailSubject As String, ByVal mailOption As String)
+    Private Sub CollectAndExportReport(ByVal sendMail As String, ByVal attachmentFormat As String, ByVal mailTo As String, ByVal mailFrom As String, ByVal mailSubject As String, ByVal mailBody As String, ByVal smtpServer As String, ByVal zipFlag As String)
         ' A failing statement ends the job before anything is exported or mailed.
         On Error GoTo ReportFailed
 
@@ -27,7 +27,7 @@ Partial Friend Class ReportExportForm
         selectedPrinter = ""
         reportQuery = ""
 
-        Dim mailFlag As Boolean
+        Dim zipAttachment As Boolean
 
         ' An empty printer name skips the check and leaves selectedPrinter as "". A named
         ' printer that is not installed ends the job before any database work.
@@ -326,14 +326,14 @@ Partial Friend Class ReportExportForm
                     reportFileName = Mid(sourceName, InStr(sourceName, "\") + 1)
                 End If
 
-                ' Only "Y" sets the mail flag.
-                If mailOption = "Y" Then
-                    mailFlag = True
+                ' Only "Y" zips the attachment.
+                If zipFlag = "Y" Then
+                    zipAttachment = True
                 Else
-                    mailFlag = False
+                    zipAttachment = False
                 End If
 
-                Call SendPowerMail(.Gstr_ExportPath, mailServer, mailFrom, mailSubject, mailTo, mailCc, mailBody, mailFlag, reportFileName, .GStr_Tab, reportQuery, .DbName("."), True, _scheduleName, False, Nothing)
+                Call SendPowerMail(.Gstr_ExportPath, mailTo, mailFrom, smtpServer, mailSubject, mailBody, attachmentFormat, zipAttachment, reportFileName, .GStr_Tab, reportQuery, .DbName("."), True, _scheduleName, False, Nothing)
 
             End If
 

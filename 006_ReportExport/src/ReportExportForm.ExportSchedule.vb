@@ -12,7 +12,7 @@ Partial Friend Class ReportExportForm
 	''' that matches the task and tab. With On Error Resume Next, a failing step is skipped and the
 	''' loop goes on.
 	''' </summary>
-	Private Sub ExportSchedule(ByRef taskName As String, ByRef tabName As String, ByRef exportFlag As String, ByRef exportFormat As String, ByRef printFlag As String, ByRef printerName As String, ByRef resourceType As String, ByRef reportCategory As String, ByRef reportTitle As String, ByVal emailFlag As String, ByVal mailFrom As String, ByVal mailTo As String, ByVal mailCc As String, ByVal mailSubject As String, ByVal mailBody As String, ByVal mailBcc As String, ByVal zipFlag As String)
+	Private Sub ExportSchedule(ByRef taskName As String, ByRef tabName As String, ByRef exportFlag As String, ByRef exportFormat As String, ByRef printFlag As String, ByRef printerName As String, ByRef resourceType As String, ByRef reportCategory As String, ByRef dbName As String, ByVal emailFlag As String, ByVal attachmentFormat As String, ByVal mailTo As String, ByVal mailFrom As String, ByVal mailSubject As String, ByVal mailBody As String, ByVal smtpServer As String, ByVal zipFlag As String)
 		'**************************************************************************************************
 		'   Name         : ExportSchedule
 		'   Description  : Report Export Function
@@ -153,7 +153,7 @@ Partial Friend Class ReportExportForm
                 ' Export and e-mail below run even when collection failed; only the grid fill is
                 ' skipped.
                 If collected Then
-                    Call Me.FillDGrid(.GGrid, collector.DefaultQuery, reportTitle, "", False, True)
+                    Call Me.FillDGrid(.GGrid, collector.DefaultQuery, dbName, "", False, True)
                 End If
                 If exportFlag = "Y" Then
                     If resourceType <> "Users" Then
@@ -172,7 +172,7 @@ Partial Friend Class ReportExportForm
                         fileTitle = targetName & "-" & _dataHandler.GStr_FileName
                         sourceLabel = targetName
                     End If
-                    ShowReportViewerEX(fileTitle, collector.DefaultQuery, reportTitle, .Gstr_ExportPath, exportFormat, targetName, printFlag, printerName, "", _dataHandler.GStr_FileName)
+                    ShowReportViewerEX(fileTitle, collector.DefaultQuery, dbName, .Gstr_ExportPath, exportFormat, targetName, printFlag, printerName, "", _dataHandler.GStr_FileName)
                 End If
                 If emailFlag = "Y" Then
                     If resourceType <> "Users" Then
@@ -197,7 +197,7 @@ Partial Friend Class ReportExportForm
                     Else
                         zipAttachment = False
                     End If
-                    SendPowerMail(.Gstr_ExportPath, mailTo, mailCc, mailBcc, mailSubject, mailBody, mailFrom, zipAttachment, targetName, fileTitle, collector.DefaultQuery, reportTitle, True, "", False, Nothing)
+                    SendPowerMail(.Gstr_ExportPath, mailTo, mailFrom, smtpServer, mailSubject, mailBody, attachmentFormat, zipAttachment, targetName, fileTitle, collector.DefaultQuery, dbName, True, "", False, Nothing)
                 End If
                 ' Cleared so a message from this source is not carried to the next one.
                 collectMessage = ""

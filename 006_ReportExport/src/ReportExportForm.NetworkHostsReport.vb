@@ -10,7 +10,7 @@ Partial Friend Class ReportExportForm
     Inherits System.Windows.Forms.Form
 
 #Region "Methods"
-    Private Sub RunReportExport(ByVal sendMail As String, ByVal mailServer As String, ByVal mailTo As String, ByVal mailCc As String, ByVal mailBody As String, ByVal mailFrom As String, ByVal mailSubject As String, ByVal sendPasswordFlag As String)
+    Private Sub RunReportExport(ByVal sendMail As String, ByVal attachmentFormat As String, ByVal mailTo As String, ByVal mailFrom As String, ByVal mailSubject As String, ByVal mailBody As String, ByVal smtpServer As String, ByVal zipFlag As String)
         ' Any failing statement is skipped and execution continues with the next one, so a failure
         ' here never stops the task or reaches the caller.
         On Error Resume Next
@@ -226,11 +226,11 @@ Partial Friend Class ReportExportForm
                 Else
                     displayName = Mid(sourceName, InStr(sourceName, "\") + 1)
                 End If
-                Dim sendPassword As Boolean
-                If sendPasswordFlag = "Y" Then
-                    sendPassword = True
+                Dim zipAttachment As Boolean
+                If zipFlag = "Y" Then
+                    zipAttachment = True
                 Else
-                    sendPassword = False
+                    zipAttachment = False
                 End If
                 Dim mailDbName As String
                 mailDbName = String.Empty
@@ -239,7 +239,7 @@ Partial Friend Class ReportExportForm
                 Else
                     mailDbName = .SingleSQLDbName(".")
                 End If
-                SendPowerMail(.Gstr_ExportPath, mailTo, mailCc, mailSubject, mailBody, mailFrom, mailServer, sendPassword, displayName, _
+                SendPowerMail(.Gstr_ExportPath, mailTo, mailFrom, smtpServer, mailSubject, mailBody, attachmentFormat, zipAttachment, displayName, _
                            .GStr_Tab, query, mailDbName, True, _scheduleName, False, Nothing)
             End If
             _progressControl.Increment()

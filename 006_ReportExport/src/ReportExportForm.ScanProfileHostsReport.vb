@@ -1,7 +1,7 @@
 Partial Friend Class ReportExportForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub ExecuteScheduledReport(ByVal Str_SendMail As String, ByVal FromAddress As String, ByVal Toaddress As String, ByVal Subject As String, ByVal ccAddress As String, ByVal bccAddress As String, ByVal Attachement As String, ByVal ZipReport As String, ByVal ProfileName As String, ByVal ArgProfileType As ScheduleHelpers.ProfileType2, ByVal ArgHostOption As ScheduleHelpers.HostInputOption)
+    Private Sub ExecuteScheduledReport(ByVal Str_SendMail As String, ByVal AttachmentFormat As String, ByVal Toaddress As String, ByVal FromAddress As String, ByVal Subject As String, ByVal Body As String, ByVal SmtpServer As String, ByVal ZipReport As String, ByVal ProfileName As String, ByVal ArgProfileType As ScheduleHelpers.ProfileType2, ByVal ArgHostOption As ScheduleHelpers.HostInputOption)
         ' A failing statement stops the run and the error is written to the log file, so a failed
         ' open or query skips the collect, export and mail steps.
         On Error GoTo ErrHandler
@@ -304,7 +304,7 @@ Partial Friend Class ReportExportForm
             Else
                 strDbNameMail = DataHandler.SingleSQLDbName(".")
             End If
-            Call SendPowerMail(DataHandler.Gstr_ExportPath, Toaddress, Subject, Attachement, ccAddress, bccAddress, FromAddress, blnZipReport, ReportSuffix, DataHandler.GStr_Tab, Query, strDbNameMail, True, _scheduleName, False, Nothing)
+            Call SendPowerMail(DataHandler.Gstr_ExportPath, Toaddress, FromAddress, SmtpServer, Subject, Body, AttachmentFormat, blnZipReport, ReportSuffix, DataHandler.GStr_Tab, Query, strDbNameMail, True, _scheduleName, False, Nothing)
         End If
         _progressControl.Increment()
 

@@ -16,11 +16,11 @@ Partial Friend Class ReportExportForm
         Dim gstrReportName As String
         Dim strExportPath As String
         Dim strResource As String
-        Dim gstrDomain As String
-        Dim objHostOptions As ScheduleHelpers.ProfileType2
+        Dim profileName As String
+        Dim profileType As ScheduleHelpers.ProfileType2
 
         strResource = String.Empty
-        gstrDomain = ""
+        profileName = ""
         gintldapPort = Nothing
         rsReportOptionsData = Nothing
 
@@ -106,7 +106,7 @@ Partial Friend Class ReportExportForm
                 Else
                     _printerName = ""
                 End If
-                rc = GetReportHostInputOption(IIf(BackEndDatabase = 0, NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True), "NTFSSecurityAuditor-" & My.Computer.Name), _dbRecordset("Report Name").value, _taskName, gstrDomain, objHostOptions)
+                rc = GetReportHostInputOption(IIf(BackEndDatabase = 0, NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True), "NTFSSecurityAuditor-" & My.Computer.Name), _dbRecordset("Report Name").value, _taskName, profileName, profileType)
 
                 ' rc 0 means host options exist and the report is exported directly; rc 1 means it
                 ' is regenerated first; any other value skips the row.
@@ -116,7 +116,7 @@ Partial Friend Class ReportExportForm
                     'and export/print it.
                     ExportSchedule(_taskName, _dbRecordset("Report Name").value, _dbRecordset("Export").value, _dbRecordset("Export Format").value, _dbRecordset("Print").value, _printerName, strResource, Nothing, IIf(BackEndDatabase = 0, _dataHandler.DbName(strResource), _dataHandler.SingleSQLDbName(strResource)), _dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
                 ElseIf rc = 1 Then 'report options only available
-                    PrepareStandardReportData(IIf(BackEndDatabase = 0, _dataHandler.DbName(strResource), _dataHandler.SingleSQLDbName(strResource)), strResource, _dbRecordset("Report Name").value, gstrReportName, rc, gstrDomain, objHostOptions, Nothing, _dbRecordset("Export").value, _dbRecordset("Export Format").value, _dbRecordset("Print").value, _printerName, _dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
+                    PrepareStandardReportData(IIf(BackEndDatabase = 0, _dataHandler.DbName(strResource), _dataHandler.SingleSQLDbName(strResource)), strResource, _dbRecordset("Report Name").value, gstrReportName, rc, profileName, profileType, Nothing, _dbRecordset("Export").value, _dbRecordset("Export Format").value, _dbRecordset("Print").value, _printerName, _dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
                 End If
                 ' Without this the loop never ends.
                 _dbRecordset.MoveNext()

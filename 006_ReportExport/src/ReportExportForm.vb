@@ -223,8 +223,8 @@ Partial Friend Class ReportExportForm
         Dim objReports As NTFSAuditorManager.Reports
         Dim strExportPath As String
 
-        Dim objNetCredential As ScheduleHelpers.ProfileType2
-        Dim strFromAddr As String = ""
+        Dim profileType As ScheduleHelpers.ProfileType2
+        Dim strProfileName As String = ""
         Dim strErrors As String = ""
         With _dataHandler
             strExportPath = _dbRecordset("Export Path").value & "\" & _taskName
@@ -270,11 +270,11 @@ Partial Friend Class ReportExportForm
                 End If
                 ' Only 0 and 1 start an export; any other value skips this record, but its
                 ' .ark files are still deleted.
-                iReportOpt = ScheduleHelpers.GetReportHostInputOption(IIf(ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB, mGlob.CurrentPath("ARKInfo.src", True), String.Concat("NTFSSecurityAuditor-", My.Computer.Name)), _dbRecordset("Report Name").value, _taskName, strFromAddr, objNetCredential)
+                iReportOpt = ScheduleHelpers.GetReportHostInputOption(IIf(ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB, mGlob.CurrentPath("ARKInfo.src", True), String.Concat("NTFSSecurityAuditor-", My.Computer.Name)), _dbRecordset("Report Name").value, _taskName, strProfileName, profileType)
                 If iReportOpt = 0 Then
                     Me.RunReportExport(_dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
                 ElseIf iReportOpt = 1 Then  ''Host with input options
-                    Me.ExecuteScheduledReport(_dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value, strFromAddr, objNetCredential, ScheduleHelpers.HostInputOption.HostInputOptionFromScanProfile)
+                    Me.ExecuteScheduledReport(_dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value, strProfileName, profileType, ScheduleHelpers.HostInputOption.HostInputOptionFromScanProfile)
                 End If
                 If Err.Number <> 0 Then
                     strErrors = strErrors & Err.Description & "; "
