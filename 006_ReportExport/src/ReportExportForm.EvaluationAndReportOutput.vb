@@ -303,7 +303,7 @@ ErrFailed:
             Else
                 ReportFlag = True
             End If
-            If _scheduleMode = 2 Then
+            If _reportCategory = BuiltinReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
                 If BackEndDatabase = DatabaseKind.MDB Then
                     OleConnected = OpenOLEDBConnection(oConnection, strDBName)
                 Else
@@ -317,7 +317,7 @@ ErrFailed:
                 End If
             End If
             Err.Clear()
-            If _scheduleMode = 2 Then
+            If _reportCategory = BuiltinReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
 
                 If BackEndDatabase = DatabaseKind.MDB Then
                     oAdapter = New OleDb.OleDbDataAdapter(strQuery, oConnection)
@@ -361,7 +361,7 @@ ErrFailed:
             If report.CreateReportUsingDataTable(adoDs.Tables("ResultTable")) Then
                 If report.LoadReportViewer Then
                     report.Export(strFormat, RIM, strType, True, "")
-                    If strType = "Archive" Then SaveArchiveHistory(RIM, strFormat, RIM, _archiveFolder, GetArchive_FormatDetails(strFormat), srcTable)
+                    If strType = "Archive" Then SaveArchiveHistory(RIM, strFormat, RIM, _taskType, GetArchive_FormatDetails(strFormat), srcTable)
                 End If
                 ' Printing depends only on the report being created; it runs even when the viewer
                 ' fails to load.
@@ -425,7 +425,7 @@ Ex_Proc:
             Else
                 ReportFlag = True
             End If
-            If _scheduleMode = 2 Then
+            If _reportCategory = BuiltinReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
                 If BackEndDatabase = DatabaseKind.MDB Then
                     bOpened1 = OpenConnection(oConnection, strDBName)
                 Else
@@ -442,7 +442,7 @@ Ex_Proc:
             If bOpened1 Then
 
                 Err.Clear()
-                If _scheduleMode = 2 Then
+                If _reportCategory = BuiltinReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
                     If BackEndDatabase = DatabaseKind.MDB Then
                         ' A client-side cursor is requested for both back ends before the
                         ' recordset is handed to the report viewer.
@@ -499,7 +499,7 @@ Ex_Proc:
                                 End If
                                 ' Archive history is recorded after either branch, including when
                                 ' the OLE DB connection above fails to open.
-                                SaveArchiveHistory(RIM, strFormat, RIM, _archiveFolder, GetArchive_FormatDetails(strFormat), srcTable)
+                                SaveArchiveHistory(RIM, strFormat, RIM, _taskType, GetArchive_FormatDetails(strFormat), srcTable)
 
                             Else
                                 report.Export(strFormat, RIM, strType, True, "")
@@ -593,7 +593,7 @@ Ex_Proc:
                     If report.CreateReportUsingDataTable(strDt) Then
                         If report.LoadReportViewer = True Then
                             report.Export(varDisplay, RIM, strFormat, True, "")
-                            If strFormat = "Archive" Then SaveArchiveHistory(RIM, varDisplay, RIM, _archiveFolder, GetArchive_FormatDetails(varDisplay), srcTable)
+                            If strFormat = "Archive" Then SaveArchiveHistory(RIM, varDisplay, RIM, _taskType, GetArchive_FormatDetails(varDisplay), srcTable)
                         End If
                         If strPrint = "Y" Then
                             report.PrintReportData(strPrinter, cText, RIM, strFormat, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)

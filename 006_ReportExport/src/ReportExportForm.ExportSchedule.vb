@@ -65,21 +65,21 @@ Partial Friend Class ReportExportForm
                 LblStatus.Text = "Collecting..."
                 .GStr_Resource = resourceType
                 sourceName = recordset("Src Name").Value
-                ' A name with no backslash is a domain only, and no export path is kept.
+                ' A name with no backslash is a domain only, and no host domain is kept.
                 If InStr(sourceName, "\") = 0 Then
                     .GStr_Domain = sourceName
                     .GStr_Host = ""
-                    _exportPath = ""
+                    _hostDomain = ""
                 Else
-                    ' The host is everything after the first backslash. The export path drops the
+                    ' The host is everything after the first backslash. The host domain drops the
                     ' first character and ends before that backslash, so "XDOM\PC1" gives host
-                    ' "PC1" and path "DOM".
+                    ' "PC1" and domain "DOM".
                     .GStr_Host = Mid(sourceName, InStr(sourceName, "\") + 1)
-                    _exportPath = sourceName.Substring(1).Substring(0, sourceName.IndexOf("\") - 1)
-                    ' Only "Users" reports scope by that path as the domain; other types clear the
+                    _hostDomain = sourceName.Substring(1).Substring(0, sourceName.IndexOf("\") - 1)
+                    ' Only "Users" reports scope by that host domain; other types clear the
                     ' domain so the host is used.
                     If resourceType = "Users" Then
-                        .GStr_Domain = _exportPath
+                        .GStr_Domain = _hostDomain
                     Else
                         .GStr_Domain = ""
                     End If
@@ -165,9 +165,9 @@ Partial Friend Class ReportExportForm
                     End If
                     fileTitle = ""
                     sourceLabel = ""
-                    If Not ISEmpty(_exportPath) Then
-                        sourceLabel = _exportPath
-                        fileTitle = targetName & " (" & _exportPath & ")-" & _dataHandler.GStr_FileName
+                    If Not ISEmpty(_hostDomain) Then
+                        sourceLabel = _hostDomain
+                        fileTitle = targetName & " (" & _hostDomain & ")-" & _dataHandler.GStr_FileName
                     Else
                         fileTitle = targetName & "-" & _dataHandler.GStr_FileName
                         sourceLabel = targetName
@@ -182,9 +182,9 @@ Partial Friend Class ReportExportForm
                     End If
                     fileTitle = ""
                     sourceLabel = ""
-                    If Not ISEmpty(_exportPath) Then
-                        sourceLabel = _exportPath
-                        fileTitle = targetName & " (" & _exportPath & ")-" & _dataHandler.GStr_FileName
+                    If Not ISEmpty(_hostDomain) Then
+                        sourceLabel = _hostDomain
+                        fileTitle = targetName & " (" & _hostDomain & ")-" & _dataHandler.GStr_FileName
                     Else
                         fileTitle = targetName & "-" & _dataHandler.GStr_FileName
                         sourceLabel = targetName
@@ -277,18 +277,18 @@ ErrPrint:
             .GFrm = Me
             .GGrid = Me.ReportGrid
         End With
-        ' "Standard" takes priority over the schedule mode. Modes other than 1 or 2 run nothing
+        ' "Standard" takes priority over the report category. Categories other than 1 or 2 run nothing
         ' but still log the end and close.
-        If _archiveFolder = "Standard" Then
+        If _taskType = "Standard" Then
             ExportReports()
-        ElseIf _scheduleMode = 1 Then
+        ElseIf _reportCategory = BuiltinReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS Then
             If ScheduleHelpers.BackEndDatabase = DatabaseKind.SQL Then
                 ' The timestamp is 14 characters: date as yyyymmdd, then 24-hour time as HHmmss. It is set
                 ' only for SQL Server, where it prefixes table names.
                 _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim & Format$(TimeOfDay, "HHmmss")
             End If
             ExportReports2()
-        ElseIf _scheduleMode = 2 Then
+        ElseIf _reportCategory = BuiltinReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
             If ScheduleHelpers.BackEndDatabase = DatabaseKind.SQL Then
                 _dataHandler.Gstr_TableTimeStamp = VB6.Format(Today, "yyyymmdd").Trim & Format$(TimeOfDay, "HHmmss")
             End If

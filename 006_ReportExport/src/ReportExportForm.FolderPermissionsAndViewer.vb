@@ -79,7 +79,7 @@ Partial Friend Class ReportExportForm
                     Call FillDGrid(_dataHandler.GGrid, Dataset_DataResults.Query, TempBuiltinReport, Dataset_DataResults.GetGridHeader, False, Bool_IsProceedDatabase)
                     ' After the loop, these two fields hold the database name and query of the
                     ' last non-empty path, not of every path.
-                    _emailAddress = TempBuiltinReport
+                    _lastDbName = TempBuiltinReport
                     _lastQuery = Strings_Teststr
                 End If
             Next
@@ -208,7 +208,7 @@ ErrHandler:
                         End If
                         ' Archive history is written only when the viewer loads and the export
                         ' call is made.
-                        Call SaveArchiveHistory(strReportTitle, strTimeStampFolderPath, strReportTitle, _archiveFolder, GetArchive_FormatDetails(strTimeStampFolderPath), strDomainORServerName)
+                        Call SaveArchiveHistory(strReportTitle, strTimeStampFolderPath, strReportTitle, _taskType, GetArchive_FormatDetails(strTimeStampFolderPath), strDomainORServerName)
                     End If
                     ' Printing depends only on the report being created, not on the viewer
                     ' loading. Pages are 8.5 by 11 with 0.25 margins, and ExcelFileName is

@@ -9,7 +9,7 @@ Partial Class ReportExportForm
         _activated = False
         _allowClose = True
         _isLoading = True
-        _scheduleMode = 0
+        _reportCategory = BuiltinReportCategory.BuiltinReportCategory_Unknown
 
         'Get the Task Name of Passing Var
         _taskName = vb.Command
@@ -75,14 +75,14 @@ Partial Class ReportExportForm
                         If Not OpenDBConnectionEx(_connection, "NTFSSecurityAuditor-" & My.Computer.Name) Then End
                         OpenRecordsetEx_WithLocation(_connection, _dbRecordset, "Select * from [InfotblScheduleMain] where LOWER(TaskName) = " & Quotes(LCase(_taskName)), CursorLocation.adUseClient)
                     End If
-                    _archiveFolder = CStr(_dbRecordset("TaskType").value)
+                    _taskType = CStr(_dbRecordset("TaskType").value)
 
                     _dbRecordset.Close()
-                    If _archiveFolder = "Built-in" Then
-                        LoadScheduledReportSelections(_taskName, mGlob.CurrentPath("ARKInfo.src", True), _scheduleMode, _isEmailed, _isCancelled)
+                    If _taskType = "Built-in" Then
+                        LoadScheduledReportSelections(_taskName, mGlob.CurrentPath("ARKInfo.src", True), _reportCategory, _usersListRequired, _sharesListRequired)
                     End If
 
-                    If _scheduleMode = 0 Or _scheduleMode = 1 Then
+                    If _reportCategory = BuiltinReportCategory.BuiltinReportCategory_Unknown Or _reportCategory = BuiltinReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS Then
                         If BackEndDatabase = DatabaseKind.MDB Then
                             _dbRecordset.Open("Select * From tblSchedules Where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, 2, 3)
                         Else
@@ -100,7 +100,7 @@ Partial Class ReportExportForm
                         txtFolderName.Visible = False
                         fennodexProgBar.Visible = True
                         LblStatus.Visible = True
-                    ElseIf _scheduleMode = 2 Then
+                    ElseIf _reportCategory = BuiltinReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
                         txtStatus.Text = ""
                         txtFolderName.Text = ""
                         txtStatus.Visible = True

@@ -5,7 +5,7 @@ Partial Friend Class ReportExportForm
     Inherits System.Windows.Forms.Form
 
     Private _activated As Boolean
-    Private _archiveFolder As String
+    Private _taskType As String
     Private _connection As Object
     Private _allowClose As Boolean
     Private _dbRecordset As Object
@@ -16,13 +16,13 @@ Partial Friend Class ReportExportForm
     Private _isLoading As Boolean
     Private _taskName As String
     Private _scheduleName As String
-    Private _exportPath As String
+    Private _hostDomain As String
     Private _progressControl As NTFSAuditorCommon.NTFSAUDITOR.FennodexProgressControl
     Private _isRunning As Boolean
-    Private _scheduleMode As Short
-    Private _isEmailed As Boolean
-    Private _isCancelled As Boolean
-    Private _emailAddress As String
+    Private _reportCategory As Short
+    Private _usersListRequired As Boolean
+    Private _sharesListRequired As Boolean
+    Private _lastDbName As String
     Private _lastQuery As String
     Private _exportOptions As EvalType
 
