@@ -116,8 +116,7 @@ Partial Friend Class ReportExportForm
             'Archive history based upon report category
             GetRootCategory_For_StandardReports(strReportName.ToString, strInternalReportName)
             GetCategoryForReports(strInternalReportName.ToString, strReportCategory)
-            Dim s As String = "Archive.src"
-            If OpenConnection(objAppConnection, mGlob.CurrentPath(s, True)) Then
+            If OpenConnection(objAppConnection, mGlob.CurrentPath("Archive.src", True)) Then
                 strQuery = "Select * from [tblArchiveHistory]"
                 ' An optimistic lock is needed so AddNew and Update can write, because a
                 ' read-only recordset rejects AddNew.

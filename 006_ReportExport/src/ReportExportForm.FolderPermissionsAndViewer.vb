@@ -343,7 +343,7 @@ exit_Renamed:
                 gobj_ADORecordset = CreateObject("ADODB.RecordSet")
                 If OpenConnection(gobj_ADOConnection, strDBPath) Then
                     ' 128 is adExecuteNoRecords. The CREATE TABLE returns no rows.
-                    gobj_ADOConnection.execute(rname, , 128S)
+                    gobj_ADOConnection.execute(rname, , adExecuteNoRecords)
                     ' WHERE 1=2 opens an empty recordset that carries only the schema, ready
                     ' for AddNew.
                     If OpenRecordSet(gobj_ADORecordset, "SELECT * FROM [tblPermissions] WHERE 1=2", gobj_ADOConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic, CursorLocation.adUseServer) Then
@@ -501,7 +501,7 @@ ErrHandler:
         GADORec = CreateObject("ADODB.Connection")
 
         OpenConnection(GADORec, Astr_DbName)
-        GADORec.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , 128S)
+        GADORec.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , adExecuteNoRecords)
         Call CloseConnection(GADORec)
 
         Zap = True
@@ -522,7 +522,7 @@ ErrHandler:
         Dim Adodbcon As Object = Nothing
         Try
             If OpenDBConnectionEx(Adodbcon, Astr_DbName) Then
-                Adodbcon.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , 128S)
+                Adodbcon.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , adExecuteNoRecords)
                 ZapSQLTable = True
             End If
             Call CloseDBConnectionEx(Adodbcon)

@@ -145,14 +145,14 @@ Partial Friend Class ReportExportForm
                     ' backslash name the target. The target replaces the schedule's sources and
                     ' counts for this criterion. Any other prefix reuses the lists left by the
                     ' previous criterion or by the schedule.
-                    If Microsoft.VisualBasic.Left(criteriaPrefix, CInt("1")) = "D" Then
+                    If Microsoft.VisualBasic.Left(criteriaPrefix, 1) = "D" Then
                         _copyCount = 0
                         _pageCount = 0
                         sourceName = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
                         sourceName = GetDomainControllerName(sourceName)
                         ' If no domain controller name comes back, the raw name is used as a local
                         ' source instead.
-                        If CInt(Len(Trim(sourceName))) <> 0 Then
+                        If Len(Trim(sourceName)) <> 0 Then
                             _pageCount = 1
                             _copyCount = 0
                             ReDim servers(0)
@@ -167,7 +167,7 @@ Partial Friend Class ReportExportForm
                             conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
                                         "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(localSources(0)) & ")")
                         End If
-                    ElseIf Microsoft.VisualBasic.Left(criteriaPrefix, CInt("1")) = "S" Then
+                    ElseIf Microsoft.VisualBasic.Left(criteriaPrefix, 1) = "S" Then
                         _copyCount = 0
                         _pageCount = 1
                         ReDim servers(0)

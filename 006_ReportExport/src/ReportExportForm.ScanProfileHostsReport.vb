@@ -197,7 +197,7 @@ Partial Friend Class ReportExportForm
                 ' Only the first prefix letter is tested. "D" resolves the domain to a controller
                 ' and "S" targets the named host. Each criteria row replaces the target lists and
                 ' counts built from the profile.
-                If Microsoft.VisualBasic.Left(CriteriaPrefix, CInt("1")) = "D" Then 'for all domain selected
+                If Microsoft.VisualBasic.Left(CriteriaPrefix, 1) = "D" Then 'for all domain selected
                     _copyCount = 0
                     _pageCount = 0
                     DomainName = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
@@ -220,7 +220,7 @@ Partial Friend Class ReportExportForm
                         RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainList(0)) & ")")
                     End If
 
-                ElseIf Microsoft.VisualBasic.Left(CriteriaPrefix, CInt("1")) = "S" Then ' particular domain selected
+                ElseIf Microsoft.VisualBasic.Left(CriteriaPrefix, 1) = "S" Then ' particular domain selected
 
                     _copyCount = 0
                     _pageCount = 1
