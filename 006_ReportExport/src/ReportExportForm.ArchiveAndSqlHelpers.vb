@@ -495,7 +495,7 @@ L1:
         Resume L0
     End Sub
 
-    Private Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Leave
+    Private Sub OnFormLeave(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Leave
     End Sub
 #End Region
 

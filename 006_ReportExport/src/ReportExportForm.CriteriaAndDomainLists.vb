@@ -1,7 +1,7 @@
 Partial Friend Class ReportExportForm
 	Inherits System.Windows.Forms.Form
 	Private Sub LoadReportCriteria()
-		Dim Str As Short
+		Dim reportNumber As Short
 		Dim db As Object = Nothing
 		Dim Tcd As Object = Nothing
 		Dim Tcd2 As Object = Nothing
@@ -20,7 +20,7 @@ Partial Friend Class ReportExportForm
 		If db.State Then
 			' The name must be "Report" followed by a number, which becomes the type code. For
 			' example, "Report150" gives 150.
-			Str = Replace(_dbRecordset("Report Name").value, "Report", "")
+			reportNumber = Replace(_dbRecordset("Report Name").value, "Report", "")
 			If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 				Tcd2.Open("Select * from tblCriteria2 where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), db, 0, 1)
 			Else
@@ -30,9 +30,9 @@ Partial Friend Class ReportExportForm
 				Do Until Tcd2.eof
 					' Codes below 100 copy the criterion as stored. Codes from 101 to 299 drop a
 					' leading ".." or everything up to the first backslash.
-					If Str < 100 Then
+					If reportNumber < 100 Then
 						temp = Tcd2("Criteria2").value
-					ElseIf Str > 100 And Str < 300 Then
+					ElseIf reportNumber > 100 And reportNumber < 300 Then
 						If Strings.Left(Tcd2("Criteria2").value, 2) = ".." Then
 							temp = Mid(Tcd2("Criteria2").value, 3)
 						Else

@@ -3,8 +3,8 @@ Imports NTFSAuditorCommon
 Partial Friend Class ReportExportForm
     Inherits System.Windows.Forms.Form
     Private Function GetDomainControllerName(ByRef domainName As String) As String
-        Dim DF As Object = Nothing
-        Dim Dd As Object = Nothing
+        Dim serversConnection As Object = Nothing
+        Dim controllers As Object = Nothing
         Dim hostName As String = ""
         Dim arkInfo As Object
         Dim SQLQuery As String
@@ -21,24 +21,24 @@ Partial Friend Class ReportExportForm
             End With
             arkInfo = Nothing
         End If
-        DF = CreateObject("ADODB.Connection")
-        Dd = CreateObject("ADODB.Recordset")
-        DF.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & My.Application.Info.DirectoryPath & "\" & "ArkMain.lst")
-        If DF.State Then
+        serversConnection = CreateObject("ADODB.Connection")
+        controllers = CreateObject("ADODB.Recordset")
+        serversConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & My.Application.Info.DirectoryPath & "\" & "ArkMain.lst")
+        If serversConnection.State Then
             ' Cursor type 0 and lock type 1 give a forward-only, read-only recordset, which is
             ' enough for reading one row.
-            Dd.Open("Select * from tblServers where [Domain Name]='" & Replace(domainName, "'", "''") & "' and [Server Type] = " & "'" & "DC" & "'", DF, 0, 1)
-            If Dd.State Then
+            controllers.Open("Select * from tblServers where [Domain Name]='" & Replace(domainName, "'", "''") & "' and [Server Type] = " & "'" & "DC" & "'", serversConnection, 0, 1)
+            If controllers.State Then
                 ' Only the first controller row is used. If the domain has none, an empty string
                 ' is returned.
-                If Not Dd.EOF Then
-                    hostName = Dd("Host Name").value
+                If Not controllers.EOF Then
+                    hostName = controllers("Host Name").value
                 End If
-                Dd.Close()
-                Dd = Nothing
+                controllers.Close()
+                controllers = Nothing
             End If
-            DF.Close()
-            DF = Nothing
+            serversConnection.Close()
+            serversConnection = Nothing
         End If
         Return hostName
     End Function

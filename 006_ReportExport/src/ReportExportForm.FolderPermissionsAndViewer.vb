@@ -86,7 +86,7 @@ Partial Friend Class ReportExportForm
             Dataset_DataResults = Nothing
         End If
 
-errorhandler:
+CleanUp:
         If Not IsNothing(tmpDbPath) Then
             tmpDbPath = Nothing
         End If
@@ -97,7 +97,7 @@ ErrHandler:
         Call WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Schedule", "PrepareFolderPermissionsReport", Nothing)
         ' Execution resumes at the cleanup label rather than the failing line, so a failure in
         ' any step ends the whole report run.
-        Resume errorhandler
+        Resume CleanUp
     End Sub
 
     ''' <summary>

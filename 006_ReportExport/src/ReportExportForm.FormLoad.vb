@@ -5,7 +5,7 @@ Imports NTFSAuditorManager
 Partial Class ReportExportForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub OnFormLoad2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub OnFormLoad(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         _activated = False
         _allowClose = True
         _isLoading = True
