@@ -172,7 +172,7 @@ Namespace ReportScheduling
                 ' becomes "Perm". A name with no "-" is used whole, because InStr returns 0 and
                 ' Mid then starts at 1.
                 l_strReportName = Mid(strReportName, InStr(strReportName, "-") + 1)
-                'Bug 11351- To skip servers which have Permission/Access Denied issue while generating UserGroup enumeration
+                'To skip servers which have Permission/Access Denied issue while generating UserGroup enumeration
                 If strValueSelected.Count > 0 Then
                     For Each strSrc As String In strValueSelected
                         If String.IsNullOrEmpty(strSrc) = False Then
