@@ -252,13 +252,13 @@ Err_Handler:
 
 
     ''' <summary>
-    ''' Resolves the names typed in RichTextContent through the directory. Failures are only logged.
+    ''' Resolves the names typed in txttoaddress through the directory. Failures are only logged.
     ''' </summary>
-    Private Sub ResolveDisplayNames(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonFive.Click
+    Private Sub ResolveDisplayNames(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdcheckname.Click
         Dim objActiveDirectory As Pelvera.DirectoryServices.ActiveDirectory
         Try
             objActiveDirectory = New Pelvera.DirectoryServices.ActiveDirectory("NTFS Security Auditor", "NTFSSecurityAuditor", NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
-            objActiveDirectory.GetDisplayNames(RichTextContent)
+            objActiveDirectory.GetDisplayNames(txttoaddress)
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmArchiveExport", "cmdCheckName_Click()")
         Finally
@@ -306,7 +306,7 @@ Err_Handler:
         Return strEMailAddress
     End Function
 
-    Private Sub AdditionalSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonFour.Click
+    Private Sub AdditionalSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAdditionalSettings.Click
         Dim dlgresult As System.Windows.Forms.DialogResult
         Try
             ' Outside "Create" mode, the dialog is filled straight from the stored values.
@@ -315,7 +315,7 @@ Err_Handler:
                 _mailSettingsForm.txtFromAddress.Text = strfromaddress
                 _mailSettingsForm.txtSubject.Text = strmailsubject
                 _mailSettingsForm.txtMailBody.Text = strmailbody
-                _mailSettingsForm.txtToAddress.Text = RichTextContent.Text.Trim
+                _mailSettingsForm.txtToAddress.Text = txttoaddress.Text.Trim
 
                 dlgresult = _mailSettingsForm.ShowDialog()
                 If dlgresult = System.Windows.Forms.DialogResult.OK Then
@@ -323,7 +323,7 @@ Err_Handler:
                     strmailsubject = _mailSettingsForm.txtSubject.Text
                     strfromaddress = _mailSettingsForm.txtFromAddress.Text
                     strmailserver = _mailSettingsForm.txtMailServer.Text
-                    RichTextContent.Text = _mailSettingsForm.txtToAddress.Text.Trim
+                    txttoaddress.Text = _mailSettingsForm.txtToAddress.Text.Trim
                 End If
             Else
                 ' In create mode, blank server or sender fields are first filled from previous
@@ -342,9 +342,9 @@ Err_Handler:
 
 
                 End If
-                ' The recipient list is shared with RichTextContent in both directions, trimmed
+                ' The recipient list is shared with txttoaddress in both directions, trimmed
                 ' each way.
-                _mailSettingsForm.txtToAddress.Text = RichTextContent.Text.Trim
+                _mailSettingsForm.txtToAddress.Text = txttoaddress.Text.Trim
                 dlgresult = _mailSettingsForm.ShowDialog()
                 ' Changes are kept only on OK. Cancel leaves the stored settings and the recipient
                 ' box untouched.
@@ -353,7 +353,7 @@ Err_Handler:
                     strmailsubject = _mailSettingsForm.txtSubject.Text
                     strfromaddress = _mailSettingsForm.txtFromAddress.Text
                     strmailserver = _mailSettingsForm.txtMailServer.Text
-                    RichTextContent.Text = _mailSettingsForm.txtToAddress.Text.Trim
+                    txttoaddress.Text = _mailSettingsForm.txtToAddress.Text.Trim
                 End If
             End If
         Catch ex As Exception
@@ -364,22 +364,22 @@ Err_Handler:
     ''' <summary>
     ''' Enables the same controls as EmailControls. Keep the two lists identical.
     ''' </summary>
-    Private Sub EmailEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBoxSecond.CheckStateChanged
+    Private Sub EmailEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkemail.CheckStateChanged
         Try
             Dim blnstate As Boolean
-            If CheckBoxSecond.Checked Then
+            If chkemail.Checked Then
                 blnstate = True
             Else
                 blnstate = False
             End If
 
-            LabelFourth.Enabled = blnstate
-            RichTextContent.Enabled = blnstate
-            ComboBoxSecond.Enabled = blnstate
-            LabelThird.Enabled = blnstate
-            ButtonFour.Enabled = blnstate
-            ButtonFive.Enabled = blnstate
-            CheckBoxFirst.Enabled = blnstate
+            lbltoaddress.Enabled = blnstate
+            txttoaddress.Enabled = blnstate
+            cbofileformat.Enabled = blnstate
+            lblexportformat.Enabled = blnstate
+            cmdAdditionalSettings.Enabled = blnstate
+            cmdcheckname.Enabled = blnstate
+            chkcompress.Enabled = blnstate
 
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmArchiveExport", "chkemail_CheckStateChanged")
@@ -388,13 +388,13 @@ Err_Handler:
 
     Public Sub EmailControls(ByVal blnenable As Boolean)
         Try
-            LabelFourth.Enabled = blnenable
-            RichTextContent.Enabled = blnenable
-            ComboBoxSecond.Enabled = blnenable
-            LabelThird.Enabled = blnenable
-            ButtonFour.Enabled = blnenable
-            ButtonFive.Enabled = blnenable
-            CheckBoxFirst.Enabled = blnenable
+            lbltoaddress.Enabled = blnenable
+            txttoaddress.Enabled = blnenable
+            cbofileformat.Enabled = blnenable
+            lblexportformat.Enabled = blnenable
+            cmdAdditionalSettings.Enabled = blnenable
+            cmdcheckname.Enabled = blnenable
+            chkcompress.Enabled = blnenable
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmArchiveExport", "EmailControls")
         End Try
@@ -417,9 +417,9 @@ Err_Handler:
     ''' <summary>
     ''' Clears any balloon tip still shown over the recipient box once the user returns to it.
     ''' </summary>
-    Private Sub HideToolTip(ByVal sender As Object, ByVal e As System.EventArgs) Handles RichTextContent.GotFocus
+    Private Sub HideToolTip(ByVal sender As Object, ByVal e As System.EventArgs) Handles txttoaddress.GotFocus
         If ToolTip1.Active Then
-            ToolTip1.Hide(RichTextContent)
+            ToolTip1.Hide(txttoaddress)
         End If
     End Sub
 

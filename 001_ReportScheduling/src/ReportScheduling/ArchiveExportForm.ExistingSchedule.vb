@@ -40,7 +40,7 @@ Partial Friend Class ArchiveExportForm
 			End If
 		End If
 		If _exportSettingsShown AndAlso fraExportSettings.Visible Then
-			If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And CheckBoxSecond.CheckState = CheckState.Unchecked Then
+			If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
 				MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
 				Exit Sub
 			End If

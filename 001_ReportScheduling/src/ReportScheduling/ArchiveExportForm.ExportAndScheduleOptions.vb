@@ -37,16 +37,16 @@ Partial Friend Class ArchiveExportForm
         ' After the format is copied, it goes back to Archive, so the next report starts from
         ' Archive unless a format button is checked again.
         _exportFormat = "Archive"
-        settings.EmailReport = CheckBoxSecond.CheckState = System.Windows.Forms.CheckState.Checked
-        settings.SentAddress = RichTextContent.Text.Trim
-        settings.DisplayName = RichTextContent.Text.Trim
-        ' This needs an item selected in ComboBoxSecond. With none selected, SelectedItem is
+        settings.EmailReport = chkemail.CheckState = System.Windows.Forms.CheckState.Checked
+        settings.SentAddress = txttoaddress.Text.Trim
+        settings.DisplayName = txttoaddress.Text.Trim
+        ' This needs an item selected in cbofileformat. With none selected, SelectedItem is
         ' Nothing and ToString throws.
-        settings.EmailFormat = ComboBoxSecond.SelectedItem.ToString
+        settings.EmailFormat = cbofileformat.SelectedItem.ToString
         DatabaseHelper.GetPreviousSettings(settings.SMTPServer, settings.FromAddress)
         settings.MailBody = NTFSAuditorCommon.mGlob.strmailbody
         settings.MailSubject = NTFSAuditorCommon.mGlob.strmailsubject
-        If CheckBoxFirst.Checked Then
+        If chkcompress.Checked Then
             settings.IsZip = True
         Else
             settings.IsZip = False
@@ -55,19 +55,19 @@ Partial Friend Class ArchiveExportForm
     Private Sub LoadSettingsToForm(ByRef settings As ReportExportSettings)
         ChkExport.CheckState = IIf(settings.ExportReport, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
         ChkPrint.CheckState = IIf(settings.PrintReport, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
-        CheckBoxSecond.CheckState = IIf(settings.EmailReport, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
+        chkemail.CheckState = IIf(settings.EmailReport, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
         ' Mail fields are restored only when e-mail is on. Otherwise they keep whatever the
         ' previously shown report left in them.
-        If CheckBoxSecond.CheckState = System.Windows.Forms.CheckState.Checked Then
-            RichTextContent.Text = settings.DisplayName
-            ComboBoxSecond.SelectedItem = settings.EmailFormat
-            CheckBoxFirst.CheckState = IIf(settings.IsZip, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
+        If chkemail.CheckState = System.Windows.Forms.CheckState.Checked Then
+            txttoaddress.Text = settings.DisplayName
+            cbofileformat.SelectedItem = settings.EmailFormat
+            chkcompress.CheckState = IIf(settings.IsZip, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
             _mailSettingsForm.txtMailServer.Text = settings.SMTPServer
             _mailSettingsForm.txtFromAddress.Text = settings.FromAddress
             _mailSettingsForm.txtSubject.Text = settings.MailSubject
-            ' This reads RichTextContent, which was just set from DisplayName above, so it must
+            ' This reads txttoaddress, which was just set from DisplayName above, so it must
             ' stay after that assignment.
-            _mailSettingsForm.txtToAddress.Text = RichTextContent.Text.Trim
+            _mailSettingsForm.txtToAddress.Text = txttoaddress.Text.Trim
             _mailSettingsForm.txtMailBody.Text = settings.MailBody
 
         End If
@@ -217,7 +217,7 @@ Partial Friend Class ArchiveExportForm
             AddReportNodes(TNode)
         Next TNode
     End Sub
-    Private Sub OnSelectReportClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdDomainList3.Click, cmdDomainList0.Click, cmdDomainList1.Click, ButtonThree.Click
+    Private Sub OnSelectReportClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdDomainList3.Click, cmdDomainList0.Click, cmdDomainList1.Click, cmdDomainList2.Click
         Dim objSearchInfo As NTFSAuditorCommon.SearchInfo
         Dim strReportName As String = ""
         Dim ReportId As String = ""
@@ -299,7 +299,7 @@ Partial Friend Class ArchiveExportForm
             If IsEnumUserGroups Then
                 ' Both enumeration branches use the selected node of tvwReports without a Nothing
                 ' check, so a report must be selected.
-                LoadHostNames(TextBoxFilter, ctlTree.SelectedNode.Name, "Reports-Enumeration-UserGroups")
+                LoadHostNames(txtUsersListServerName, ctlTree.SelectedNode.Name, "Reports-Enumeration-UserGroups")
             ElseIf IsEnumShares Then
                 Me.Refresh()
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor

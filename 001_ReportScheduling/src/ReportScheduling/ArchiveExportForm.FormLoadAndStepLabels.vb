@@ -50,9 +50,9 @@ Partial Friend Class ArchiveExportForm
 		' list is enabled and Control gray when it is disabled.
 		cboPrinters.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(IIf(cboPrinters.Enabled, System.Drawing.ColorTranslator.ToOle(System.Drawing.SystemColors.Window), System.Drawing.ColorTranslator.ToOle(System.Drawing.SystemColors.Control))))
 
-		EmailControls(CheckBoxSecond.CheckState = System.Windows.Forms.CheckState.Checked)
+		EmailControls(chkemail.CheckState = System.Windows.Forms.CheckState.Checked)
 		SetInitialEmailSettings()
-		DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ComboSelector, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
+		DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboSavedProfiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
 
 		_currentStepIndex = -1
 		Text = "Power Export"
@@ -126,7 +126,7 @@ Partial Friend Class ArchiveExportForm
 			_cellActionsEnabled = False
 			_compactReportMode = False
 			_actionsEnabled = False
-			TextBoxFilter.Text = ""
+			txtUsersListServerName.Text = ""
 			chkGlobalGroup.CheckState = System.Windows.Forms.CheckState.Checked
 			chkLocalGroup.CheckState = System.Windows.Forms.CheckState.Checked
 			chkUser.CheckState = System.Windows.Forms.CheckState.Checked
@@ -149,9 +149,9 @@ Partial Friend Class ArchiveExportForm
 		' Loads nothing when the task name is blank; in Create mode the box is not filled above.
 		LoadReportSettings(Trim(TxtTaskName.Text))
 		_finishPending = False
-		ComboBoxSecond.SelectedIndex = 0
+		cbofileformat.SelectedIndex = 0
 		' Runs the Next handler once at load so the wizard moves off step 0 by itself. It is
-		' called only after the saved settings are loaded and ComboBoxSecond has an index, so the
+		' called only after the saved settings are loaded and cbofileformat has an index, so the
 		' handler sees those values.
 		NextButton_Click(cmdNext, New System.EventArgs())
 		My.Forms.MainForm.MessageLabel.Text = ""
@@ -392,7 +392,7 @@ Partial Friend Class ArchiveExportForm
 	Private Sub BackButton_Click(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdBack.Click
 		' Hidden before the step changes so the tooltip does not stay over the panel being left.
 		If ToolTip1.Active Then
-			ToolTip1.Hide(RichTextContent)
+			ToolTip1.Hide(txttoaddress)
 		End If
 		' Never drops below 1, so Back cannot return to the step 0 report-type prompt.
 		If _currentStep > 1 Then

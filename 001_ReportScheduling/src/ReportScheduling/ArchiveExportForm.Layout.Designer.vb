@@ -33,16 +33,16 @@ Partial Friend Class ArchiveExportForm
         Me.cmdNext = New System.Windows.Forms.Button
         Me.ImgListTvw = New System.Windows.Forms.ImageList(Me._components)
         Me.fraServerSelForUserList = New System.Windows.Forms.Panel
-        Me.LabelSecond = New System.Windows.Forms.Label
-        Me.LabelFirst = New System.Windows.Forms.Label
-        Me.TextBoxFilter = New System.Windows.Forms.TextBox
-        Me.ButtonOne = New System.Windows.Forms.Button
-        Me.ButtonTwo = New System.Windows.Forms.Button
-        Me.ComboSelector = New System.Windows.Forms.ComboBox
-        Me.OptionPrimary = New System.Windows.Forms.RadioButton
-        Me.OptionSecondary = New System.Windows.Forms.RadioButton
+        Me.lblProfileName = New System.Windows.Forms.Label
+        Me.lblServerName = New System.Windows.Forms.Label
+        Me.txtUsersListServerName = New System.Windows.Forms.TextBox
+        Me.cmdEditProfile = New System.Windows.Forms.Button
+        Me.cmdNewProfile = New System.Windows.Forms.Button
+        Me.cboSavedProfiles = New System.Windows.Forms.ComboBox
+        Me.optSelectScanProfile = New System.Windows.Forms.RadioButton
+        Me.optSelectServer = New System.Windows.Forms.RadioButton
         Me.txtPermissionsReportTitle0 = New System.Windows.Forms.TextBox
-        Me.ButtonThree = New System.Windows.Forms.Button
+        Me.cmdDomainList2 = New System.Windows.Forms.Button
         Me.Label27 = New System.Windows.Forms.Label
         Me.fraUserListSelection = New System.Windows.Forms.Panel
         Me.ContentPanel = New System.Windows.Forms.Panel
@@ -148,14 +148,14 @@ Partial Friend Class ArchiveExportForm
         Me.Label19 = New System.Windows.Forms.Label
         Me.Label8 = New System.Windows.Forms.Label
         Me.fraExportSettings = New System.Windows.Forms.Panel
-        Me.RichTextContent = New System.Windows.Forms.RichTextBox
-        Me.ButtonFour = New System.Windows.Forms.Button
-        Me.ButtonFive = New System.Windows.Forms.Button
-        Me.CheckBoxFirst = New System.Windows.Forms.CheckBox
-        Me.ComboBoxSecond = New System.Windows.Forms.ComboBox
-        Me.LabelThird = New System.Windows.Forms.Label
-        Me.LabelFourth = New System.Windows.Forms.Label
-        Me.CheckBoxSecond = New System.Windows.Forms.CheckBox
+        Me.txttoaddress = New System.Windows.Forms.RichTextBox
+        Me.cmdAdditionalSettings = New System.Windows.Forms.Button
+        Me.cmdcheckname = New System.Windows.Forms.Button
+        Me.chkcompress = New System.Windows.Forms.CheckBox
+        Me.cbofileformat = New System.Windows.Forms.ComboBox
+        Me.lblexportformat = New System.Windows.Forms.Label
+        Me.lbltoaddress = New System.Windows.Forms.Label
+        Me.chkemail = New System.Windows.Forms.CheckBox
         Me.OptExportType5 = New System.Windows.Forms.RadioButton
         Me.OptExportType4 = New System.Windows.Forms.RadioButton
         Me.OptExportType1 = New System.Windows.Forms.RadioButton
@@ -407,16 +407,16 @@ Partial Friend Class ArchiveExportForm
         'fraServerSelForUserList
         '
         Me.fraServerSelForUserList.BackColor = System.Drawing.SystemColors.Control
-        Me.fraServerSelForUserList.Controls.Add(Me.LabelSecond)
-        Me.fraServerSelForUserList.Controls.Add(Me.LabelFirst)
-        Me.fraServerSelForUserList.Controls.Add(Me.TextBoxFilter)
-        Me.fraServerSelForUserList.Controls.Add(Me.ButtonOne)
-        Me.fraServerSelForUserList.Controls.Add(Me.ButtonTwo)
-        Me.fraServerSelForUserList.Controls.Add(Me.ComboSelector)
-        Me.fraServerSelForUserList.Controls.Add(Me.OptionPrimary)
-        Me.fraServerSelForUserList.Controls.Add(Me.OptionSecondary)
+        Me.fraServerSelForUserList.Controls.Add(Me.lblProfileName)
+        Me.fraServerSelForUserList.Controls.Add(Me.lblServerName)
+        Me.fraServerSelForUserList.Controls.Add(Me.txtUsersListServerName)
+        Me.fraServerSelForUserList.Controls.Add(Me.cmdEditProfile)
+        Me.fraServerSelForUserList.Controls.Add(Me.cmdNewProfile)
+        Me.fraServerSelForUserList.Controls.Add(Me.cboSavedProfiles)
+        Me.fraServerSelForUserList.Controls.Add(Me.optSelectScanProfile)
+        Me.fraServerSelForUserList.Controls.Add(Me.optSelectServer)
         Me.fraServerSelForUserList.Controls.Add(Me.txtPermissionsReportTitle0)
-        Me.fraServerSelForUserList.Controls.Add(Me.ButtonThree)
+        Me.fraServerSelForUserList.Controls.Add(Me.cmdDomainList2)
         Me.fraServerSelForUserList.Controls.Add(Me.Label27)
         Me.fraServerSelForUserList.Cursor = System.Windows.Forms.Cursors.Default
         Me.fraServerSelForUserList.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -427,82 +427,82 @@ Partial Friend Class ArchiveExportForm
         Me.fraServerSelForUserList.Size = New System.Drawing.Size(627, 265)
         Me.fraServerSelForUserList.TabIndex = 128
         '
-        'LabelSecond
+        'lblProfileName
         '
-        Me.LabelSecond.AutoSize = True
-        Me.LabelSecond.Location = New System.Drawing.Point(44, 132)
-        Me.LabelSecond.Name = "lblProfileName"
-        Me.LabelSecond.Size = New System.Drawing.Size(70, 14)
-        Me.LabelSecond.TabIndex = 150
-        Me.LabelSecond.Text = "Profile Name:"
+        Me.lblProfileName.AutoSize = True
+        Me.lblProfileName.Location = New System.Drawing.Point(44, 132)
+        Me.lblProfileName.Name = "lblProfileName"
+        Me.lblProfileName.Size = New System.Drawing.Size(70, 14)
+        Me.lblProfileName.TabIndex = 150
+        Me.lblProfileName.Text = "Profile Name:"
         '
-        'LabelFirst
+        'lblServerName
         '
-        Me.LabelFirst.AutoSize = True
-        Me.LabelFirst.Location = New System.Drawing.Point(41, 69)
-        Me.LabelFirst.Name = "lblServerName"
-        Me.LabelFirst.Size = New System.Drawing.Size(73, 14)
-        Me.LabelFirst.TabIndex = 149
-        Me.LabelFirst.Text = "Server Name:"
+        Me.lblServerName.AutoSize = True
+        Me.lblServerName.Location = New System.Drawing.Point(41, 69)
+        Me.lblServerName.Name = "lblServerName"
+        Me.lblServerName.Size = New System.Drawing.Size(73, 14)
+        Me.lblServerName.TabIndex = 149
+        Me.lblServerName.Text = "Server Name:"
         '
-        'TextBoxFilter
+        'txtUsersListServerName
         '
-        Me.TextBoxFilter.AcceptsReturn = True
-        Me.TextBoxFilter.BackColor = System.Drawing.SystemColors.Window
-        Me.TextBoxFilter.Location = New System.Drawing.Point(120, 68)
-        Me.TextBoxFilter.Name = "txtUsersListServerName"
-        Me.TextBoxFilter.ReadOnly = True
-        Me.TextBoxFilter.Size = New System.Drawing.Size(208, 20)
-        Me.TextBoxFilter.TabIndex = 148
+        Me.txtUsersListServerName.AcceptsReturn = True
+        Me.txtUsersListServerName.BackColor = System.Drawing.SystemColors.Window
+        Me.txtUsersListServerName.Location = New System.Drawing.Point(120, 68)
+        Me.txtUsersListServerName.Name = "txtUsersListServerName"
+        Me.txtUsersListServerName.ReadOnly = True
+        Me.txtUsersListServerName.Size = New System.Drawing.Size(208, 20)
+        Me.txtUsersListServerName.TabIndex = 148
         '
-        'ButtonOne
+        'cmdEditProfile
         '
-        Me.ButtonOne.Image = CType(resources.GetObject("cmdEditProfile.Image"), System.Drawing.Image)
-        Me.ButtonOne.Location = New System.Drawing.Point(388, 128)
-        Me.ButtonOne.Name = "cmdEditProfile"
-        Me.ButtonOne.Size = New System.Drawing.Size(31, 24)
-        Me.ButtonOne.TabIndex = 147
-        Me.ButtonOne.UseVisualStyleBackColor = True
+        Me.cmdEditProfile.Image = CType(resources.GetObject("cmdEditProfile.Image"), System.Drawing.Image)
+        Me.cmdEditProfile.Location = New System.Drawing.Point(388, 128)
+        Me.cmdEditProfile.Name = "cmdEditProfile"
+        Me.cmdEditProfile.Size = New System.Drawing.Size(31, 24)
+        Me.cmdEditProfile.TabIndex = 147
+        Me.cmdEditProfile.UseVisualStyleBackColor = True
         '
-        'ButtonTwo
+        'cmdNewProfile
         '
-        Me.ButtonTwo.Image = CType(resources.GetObject("cmdNewProfile.Image"), System.Drawing.Image)
-        Me.ButtonTwo.Location = New System.Drawing.Point(344, 128)
-        Me.ButtonTwo.Name = "cmdNewProfile"
-        Me.ButtonTwo.Size = New System.Drawing.Size(34, 24)
-        Me.ButtonTwo.TabIndex = 146
-        Me.ButtonTwo.UseVisualStyleBackColor = True
+        Me.cmdNewProfile.Image = CType(resources.GetObject("cmdNewProfile.Image"), System.Drawing.Image)
+        Me.cmdNewProfile.Location = New System.Drawing.Point(344, 128)
+        Me.cmdNewProfile.Name = "cmdNewProfile"
+        Me.cmdNewProfile.Size = New System.Drawing.Size(34, 24)
+        Me.cmdNewProfile.TabIndex = 146
+        Me.cmdNewProfile.UseVisualStyleBackColor = True
         '
-        'ComboSelector
+        'cboSavedProfiles
         '
-        Me.ComboSelector.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ComboSelector.FormattingEnabled = True
-        Me.ComboSelector.Location = New System.Drawing.Point(122, 129)
-        Me.ComboSelector.Name = "cboSavedProfiles"
-        Me.ComboSelector.Size = New System.Drawing.Size(210, 22)
-        Me.ComboSelector.TabIndex = 145
+        Me.cboSavedProfiles.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboSavedProfiles.FormattingEnabled = True
+        Me.cboSavedProfiles.Location = New System.Drawing.Point(122, 129)
+        Me.cboSavedProfiles.Name = "cboSavedProfiles"
+        Me.cboSavedProfiles.Size = New System.Drawing.Size(210, 22)
+        Me.cboSavedProfiles.TabIndex = 145
         '
-        'OptionPrimary
+        'optSelectScanProfile
         '
-        Me.OptionPrimary.AutoSize = True
-        Me.OptionPrimary.Location = New System.Drawing.Point(23, 105)
-        Me.OptionPrimary.Name = "optSelectScanProfile"
-        Me.OptionPrimary.Size = New System.Drawing.Size(125, 18)
-        Me.OptionPrimary.TabIndex = 144
-        Me.OptionPrimary.Text = "S&elect a Scan Profile"
-        Me.OptionPrimary.UseVisualStyleBackColor = True
+        Me.optSelectScanProfile.AutoSize = True
+        Me.optSelectScanProfile.Location = New System.Drawing.Point(23, 105)
+        Me.optSelectScanProfile.Name = "optSelectScanProfile"
+        Me.optSelectScanProfile.Size = New System.Drawing.Size(125, 18)
+        Me.optSelectScanProfile.TabIndex = 144
+        Me.optSelectScanProfile.Text = "S&elect a Scan Profile"
+        Me.optSelectScanProfile.UseVisualStyleBackColor = True
         '
-        'OptionSecondary
+        'optSelectServer
         '
-        Me.OptionSecondary.AutoSize = True
-        Me.OptionSecondary.Checked = True
-        Me.OptionSecondary.Location = New System.Drawing.Point(24, 42)
-        Me.OptionSecondary.Name = "optSelectServer"
-        Me.OptionSecondary.Size = New System.Drawing.Size(100, 18)
-        Me.OptionSecondary.TabIndex = 143
-        Me.OptionSecondary.TabStop = True
-        Me.OptionSecondary.Text = "&Select a Server"
-        Me.OptionSecondary.UseVisualStyleBackColor = True
+        Me.optSelectServer.AutoSize = True
+        Me.optSelectServer.Checked = True
+        Me.optSelectServer.Location = New System.Drawing.Point(24, 42)
+        Me.optSelectServer.Name = "optSelectServer"
+        Me.optSelectServer.Size = New System.Drawing.Size(100, 18)
+        Me.optSelectServer.TabIndex = 143
+        Me.optSelectServer.TabStop = True
+        Me.optSelectServer.Text = "&Select a Server"
+        Me.optSelectServer.UseVisualStyleBackColor = True
         '
         'txtPermissionsReportTitle0
         '
@@ -521,19 +521,19 @@ Partial Friend Class ArchiveExportForm
         Me.txtPermissionsReportTitle0.TabIndex = 129
         Me.txtPermissionsReportTitle0.TabStop = False
         '
-        'ButtonThree
+        'cmdDomainList2
         '
-        Me.ButtonThree.BackColor = System.Drawing.SystemColors.Control
-        Me.ButtonThree.Cursor = System.Windows.Forms.Cursors.Default
-        Me.ButtonThree.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.ButtonThree.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.ButtonThree.Location = New System.Drawing.Point(344, 66)
-        Me.ButtonThree.Name = "cmdDomainList2"
-        Me.ButtonThree.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.ButtonThree.Size = New System.Drawing.Size(93, 25)
-        Me.ButtonThree.TabIndex = 53
-        Me.ButtonThree.Text = "Select &Server..."
-        Me.ButtonThree.UseVisualStyleBackColor = False
+        Me.cmdDomainList2.BackColor = System.Drawing.SystemColors.Control
+        Me.cmdDomainList2.Cursor = System.Windows.Forms.Cursors.Default
+        Me.cmdDomainList2.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmdDomainList2.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.cmdDomainList2.Location = New System.Drawing.Point(344, 66)
+        Me.cmdDomainList2.Name = "cmdDomainList2"
+        Me.cmdDomainList2.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.cmdDomainList2.Size = New System.Drawing.Size(93, 25)
+        Me.cmdDomainList2.TabIndex = 53
+        Me.cmdDomainList2.Text = "Select &Server..."
+        Me.cmdDomainList2.UseVisualStyleBackColor = False
         '
         'Label27
         '
@@ -2047,14 +2047,14 @@ Partial Friend Class ArchiveExportForm
         'fraExportSettings
         '
         Me.fraExportSettings.BackColor = System.Drawing.SystemColors.Control
-        Me.fraExportSettings.Controls.Add(Me.RichTextContent)
-        Me.fraExportSettings.Controls.Add(Me.ButtonFour)
-        Me.fraExportSettings.Controls.Add(Me.ButtonFive)
-        Me.fraExportSettings.Controls.Add(Me.CheckBoxFirst)
-        Me.fraExportSettings.Controls.Add(Me.ComboBoxSecond)
-        Me.fraExportSettings.Controls.Add(Me.LabelThird)
-        Me.fraExportSettings.Controls.Add(Me.LabelFourth)
-        Me.fraExportSettings.Controls.Add(Me.CheckBoxSecond)
+        Me.fraExportSettings.Controls.Add(Me.txttoaddress)
+        Me.fraExportSettings.Controls.Add(Me.cmdAdditionalSettings)
+        Me.fraExportSettings.Controls.Add(Me.cmdcheckname)
+        Me.fraExportSettings.Controls.Add(Me.chkcompress)
+        Me.fraExportSettings.Controls.Add(Me.cbofileformat)
+        Me.fraExportSettings.Controls.Add(Me.lblexportformat)
+        Me.fraExportSettings.Controls.Add(Me.lbltoaddress)
+        Me.fraExportSettings.Controls.Add(Me.chkemail)
         Me.fraExportSettings.Controls.Add(Me.OptExportType5)
         Me.fraExportSettings.Controls.Add(Me.OptExportType4)
         Me.fraExportSettings.Controls.Add(Me.OptExportType1)
@@ -2079,97 +2079,97 @@ Partial Friend Class ArchiveExportForm
         Me.fraExportSettings.TabIndex = 16
         Me.fraExportSettings.Visible = False
         '
-        'RichTextContent
+        'txttoaddress
         '
-        Me.RichTextContent.Location = New System.Drawing.Point(118, 164)
-        Me.RichTextContent.Name = "txttoaddress"
-        Me.RichTextContent.Size = New System.Drawing.Size(263, 22)
-        Me.RichTextContent.TabIndex = 126
-        Me.RichTextContent.Text = ""
-        Me.RichTextContent.Visible = False
+        Me.txttoaddress.Location = New System.Drawing.Point(118, 164)
+        Me.txttoaddress.Name = "txttoaddress"
+        Me.txttoaddress.Size = New System.Drawing.Size(263, 22)
+        Me.txttoaddress.TabIndex = 126
+        Me.txttoaddress.Text = ""
+        Me.txttoaddress.Visible = False
         '
-        'ButtonFour
+        'cmdAdditionalSettings
         '
-        Me.ButtonFour.Location = New System.Drawing.Point(428, 165)
-        Me.ButtonFour.Name = "cmdAdditionalSettings"
-        Me.ButtonFour.Size = New System.Drawing.Size(145, 25)
-        Me.ButtonFour.TabIndex = 125
-        Me.ButtonFour.Text = "&Additional E-mail Settings..."
-        Me.ButtonFour.UseVisualStyleBackColor = True
-        Me.ButtonFour.Visible = False
+        Me.cmdAdditionalSettings.Location = New System.Drawing.Point(428, 165)
+        Me.cmdAdditionalSettings.Name = "cmdAdditionalSettings"
+        Me.cmdAdditionalSettings.Size = New System.Drawing.Size(145, 25)
+        Me.cmdAdditionalSettings.TabIndex = 125
+        Me.cmdAdditionalSettings.Text = "&Additional E-mail Settings..."
+        Me.cmdAdditionalSettings.UseVisualStyleBackColor = True
+        Me.cmdAdditionalSettings.Visible = False
         '
-        'ButtonFive
+        'cmdcheckname
         '
-        Me.ButtonFive.AutoSize = True
-        Me.ButtonFive.BackgroundImage = CType(resources.GetObject("cmdcheckname.BackgroundImage"), System.Drawing.Image)
-        Me.ButtonFive.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
-        Me.ButtonFive.Location = New System.Drawing.Point(390, 164)
-        Me.ButtonFive.Name = "cmdcheckname"
-        Me.ButtonFive.Size = New System.Drawing.Size(29, 28)
-        Me.ButtonFive.TabIndex = 124
-        Me.ButtonFive.TextAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.ButtonFive.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-        Me.ButtonFive.UseVisualStyleBackColor = True
-        Me.ButtonFive.Visible = False
+        Me.cmdcheckname.AutoSize = True
+        Me.cmdcheckname.BackgroundImage = CType(resources.GetObject("cmdcheckname.BackgroundImage"), System.Drawing.Image)
+        Me.cmdcheckname.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
+        Me.cmdcheckname.Location = New System.Drawing.Point(390, 164)
+        Me.cmdcheckname.Name = "cmdcheckname"
+        Me.cmdcheckname.Size = New System.Drawing.Size(29, 28)
+        Me.cmdcheckname.TabIndex = 124
+        Me.cmdcheckname.TextAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.cmdcheckname.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        Me.cmdcheckname.UseVisualStyleBackColor = True
+        Me.cmdcheckname.Visible = False
         '
-        'CheckBoxFirst
+        'chkcompress
         '
-        Me.CheckBoxFirst.AutoSize = True
-        Me.CheckBoxFirst.Checked = True
-        Me.CheckBoxFirst.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.CheckBoxFirst.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CheckBoxFirst.Location = New System.Drawing.Point(215, 201)
-        Me.CheckBoxFirst.Name = "chkcompress"
-        Me.CheckBoxFirst.Size = New System.Drawing.Size(150, 17)
-        Me.CheckBoxFirst.TabIndex = 123
-        Me.CheckBoxFirst.Text = "&Compress the attachment"
-        Me.CheckBoxFirst.UseVisualStyleBackColor = True
-        Me.CheckBoxFirst.Visible = False
+        Me.chkcompress.AutoSize = True
+        Me.chkcompress.Checked = True
+        Me.chkcompress.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.chkcompress.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chkcompress.Location = New System.Drawing.Point(215, 201)
+        Me.chkcompress.Name = "chkcompress"
+        Me.chkcompress.Size = New System.Drawing.Size(150, 17)
+        Me.chkcompress.TabIndex = 123
+        Me.chkcompress.Text = "&Compress the attachment"
+        Me.chkcompress.UseVisualStyleBackColor = True
+        Me.chkcompress.Visible = False
         '
-        'ComboBoxSecond
+        'cbofileformat
         '
-        Me.ComboBoxSecond.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ComboBoxSecond.FormattingEnabled = True
-        Me.ComboBoxSecond.Items.AddRange(New Object() {"HTML", "CSV", "PDF", "MDB", "XLS", "TIFF"})
-        Me.ComboBoxSecond.Location = New System.Drawing.Point(118, 193)
-        Me.ComboBoxSecond.Name = "cbofileformat"
-        Me.ComboBoxSecond.Size = New System.Drawing.Size(79, 22)
-        Me.ComboBoxSecond.TabIndex = 122
-        Me.ComboBoxSecond.Visible = False
+        Me.cbofileformat.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cbofileformat.FormattingEnabled = True
+        Me.cbofileformat.Items.AddRange(New Object() {"HTML", "CSV", "PDF", "MDB", "XLS", "TIFF"})
+        Me.cbofileformat.Location = New System.Drawing.Point(118, 193)
+        Me.cbofileformat.Name = "cbofileformat"
+        Me.cbofileformat.Size = New System.Drawing.Size(79, 22)
+        Me.cbofileformat.TabIndex = 122
+        Me.cbofileformat.Visible = False
         '
-        'LabelThird
+        'lblexportformat
         '
-        Me.LabelThird.AutoSize = True
-        Me.LabelThird.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.LabelThird.Location = New System.Drawing.Point(48, 198)
-        Me.LabelThird.Name = "lblexportformat"
-        Me.LabelThird.Size = New System.Drawing.Size(64, 13)
-        Me.LabelThird.TabIndex = 120
-        Me.LabelThird.Text = "File Format:"
-        Me.LabelThird.Visible = False
+        Me.lblexportformat.AutoSize = True
+        Me.lblexportformat.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblexportformat.Location = New System.Drawing.Point(48, 198)
+        Me.lblexportformat.Name = "lblexportformat"
+        Me.lblexportformat.Size = New System.Drawing.Size(64, 13)
+        Me.lblexportformat.TabIndex = 120
+        Me.lblexportformat.Text = "File Format:"
+        Me.lblexportformat.Visible = False
         '
-        'LabelFourth
+        'lbltoaddress
         '
-        Me.LabelFourth.AutoSize = True
-        Me.LabelFourth.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.LabelFourth.Location = New System.Drawing.Point(46, 168)
-        Me.LabelFourth.Name = "lbltoaddress"
-        Me.LabelFourth.Size = New System.Drawing.Size(65, 13)
-        Me.LabelFourth.TabIndex = 119
-        Me.LabelFourth.Text = "To Address:"
-        Me.LabelFourth.Visible = False
+        Me.lbltoaddress.AutoSize = True
+        Me.lbltoaddress.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lbltoaddress.Location = New System.Drawing.Point(46, 168)
+        Me.lbltoaddress.Name = "lbltoaddress"
+        Me.lbltoaddress.Size = New System.Drawing.Size(65, 13)
+        Me.lbltoaddress.TabIndex = 119
+        Me.lbltoaddress.Text = "To Address:"
+        Me.lbltoaddress.Visible = False
         '
-        'CheckBoxSecond
+        'chkemail
         '
-        Me.CheckBoxSecond.AutoSize = True
-        Me.CheckBoxSecond.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CheckBoxSecond.Location = New System.Drawing.Point(23, 144)
-        Me.CheckBoxSecond.Name = "chkemail"
-        Me.CheckBoxSecond.Size = New System.Drawing.Size(54, 17)
-        Me.CheckBoxSecond.TabIndex = 118
-        Me.CheckBoxSecond.Text = "&E-mail"
-        Me.CheckBoxSecond.UseVisualStyleBackColor = True
-        Me.CheckBoxSecond.Visible = False
+        Me.chkemail.AutoSize = True
+        Me.chkemail.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chkemail.Location = New System.Drawing.Point(23, 144)
+        Me.chkemail.Name = "chkemail"
+        Me.chkemail.Size = New System.Drawing.Size(54, 17)
+        Me.chkemail.TabIndex = 118
+        Me.chkemail.Text = "&E-mail"
+        Me.chkemail.UseVisualStyleBackColor = True
+        Me.chkemail.Visible = False
         '
         'OptExportType5
         '

@@ -229,18 +229,18 @@ Namespace ReportScheduling
                                 Call LoadProfileSettings(lTaskType, tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups", lScanFile)
 
                                 If lTaskType = 0 Then
-                                    Me.OptionSecondary.Checked = True
-                                    Call LoadHostNames(Me.TextBoxFilter, tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
+                                    Me.optSelectServer.Checked = True
+                                    Call LoadHostNames(Me.txtUsersListServerName, tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
 
                                 ElseIf lTaskType = 2 Then
 
-                                    Me.OptionPrimary.Checked = True
-                                    Call DatabaseHelper.LoadSelectedScanProfile(lScanFile, Me.ComboSelector)
+                                    Me.optSelectScanProfile.Checked = True
+                                    Call DatabaseHelper.LoadSelectedScanProfile(lScanFile, Me.cboSavedProfiles)
                                 End If
 
                             Else
 
-                                Call LoadHostNames(TextBoxFilter, tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
+                                Call LoadHostNames(txtUsersListServerName, tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
 
                             End If
 
@@ -287,18 +287,18 @@ Namespace ReportScheduling
 
                             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
-                            If OptionSecondary.Checked Then
+                            If optSelectServer.Checked Then
                                 If AnyHostMissingStatus(tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups", BackEndDbName("Enumerator")) Then
                                     Call EnumerateReportHosts(tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
                                 End If
                                 Call LoadAccountsFromHosts(lvwAccountsList, tvwReports.SelectedNode.Name, BackEndDbName("Enumerator"))
 
-                            ElseIf Me.OptionPrimary.Checked Then
+                            ElseIf Me.optSelectScanProfile.Checked Then
 
                                 ' The placeholder item skips the profile lookup, leaving
                                 ' lMachineList empty for the refresh below.
-                                If Me.ComboSelector.SelectedItem.ToString() <> "--Select a Profile--" Then
-                                    Call DatabaseHelper.GetComputerListView(Me.ComboSelector.SelectedItem.ToString(), lMachineList)
+                                If Me.cboSavedProfiles.SelectedItem.ToString() <> "--Select a Profile--" Then
+                                    Call DatabaseHelper.GetComputerListView(Me.cboSavedProfiles.SelectedItem.ToString(), lMachineList)
 
                                     Dim lListCollection As List(Of String) = New List(Of String)
                                     ' IIf evaluates both arguments, so DbName and SingleSQLDbName

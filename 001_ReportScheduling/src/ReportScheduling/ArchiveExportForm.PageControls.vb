@@ -23,23 +23,6 @@ Partial Friend Class ArchiveExportForm
     Public WithEvents tvwReports As System.Windows.Forms.TreeView
     Friend WithEvents ContentPanel As System.Windows.Forms.Panel
     Public WithEvents dgAccountList As System.Windows.Forms.DataGridView
-    Friend WithEvents OptionPrimary As System.Windows.Forms.RadioButton
-    Friend WithEvents OptionSecondary As System.Windows.Forms.RadioButton
-    Friend WithEvents ComboSelector As System.Windows.Forms.ComboBox
-    Friend WithEvents ButtonOne As System.Windows.Forms.Button
-    Friend WithEvents ButtonTwo As System.Windows.Forms.Button
-    Friend WithEvents ButtonThree As System.Windows.Forms.Button
-    Friend WithEvents TextBoxFilter As System.Windows.Forms.TextBox
-    Friend WithEvents LabelFirst As System.Windows.Forms.Label
-    Friend WithEvents LabelSecond As System.Windows.Forms.Label
-    Friend WithEvents RichTextContent As System.Windows.Forms.RichTextBox
-    Friend WithEvents ButtonFour As System.Windows.Forms.Button
-    Friend WithEvents ButtonFive As System.Windows.Forms.Button
-    Friend WithEvents CheckBoxFirst As System.Windows.Forms.CheckBox
-    Friend WithEvents ComboBoxSecond As System.Windows.Forms.ComboBox
-    Friend WithEvents LabelThird As System.Windows.Forms.Label
-    Friend WithEvents LabelFourth As System.Windows.Forms.Label
-    Friend WithEvents CheckBoxSecond As System.Windows.Forms.CheckBox
     Public WithEvents OptExportType5 As System.Windows.Forms.RadioButton
     Public WithEvents OptExportType4 As System.Windows.Forms.RadioButton
     Public WithEvents OptExportType1 As System.Windows.Forms.RadioButton
@@ -145,7 +128,7 @@ Partial Friend Class ArchiveExportForm
         If ToolTip1.Active Then
             ' The tooltip is hidden first, so a tip shown just before the click does not stay on
             ' screen.
-            ToolTip1.Hide(RichTextContent)
+            ToolTip1.Hide(txttoaddress)
         End If
 
         ' An Indeterminate state counts as not exporting.
@@ -181,7 +164,7 @@ Partial Friend Class ArchiveExportForm
         'Hide the tooltip forcefully if its visible.
         'This scenario is when user mouseover a label with a tip and immediatly clicks the checkbox
         If ToolTip1.Active Then
-            ToolTip1.Hide(RichTextContent)
+            ToolTip1.Hide(txttoaddress)
         End If
 
         ' An Indeterminate state counts as not printing.

@@ -43,36 +43,36 @@ Partial Class ArchiveExportForm
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmArchiveExport", "IsRootNode_Builtin")
         End Try
     End Function
-    Private Sub UpdateControlStates(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles OptionPrimary.CheckedChanged, OptionSecondary.CheckedChanged
+    Private Sub UpdateControlStates(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles optSelectScanProfile.CheckedChanged, optSelectServer.CheckedChanged
         Try
-            ComboSelector.Enabled = OptionPrimary.Checked
-            ButtonTwo.Enabled = OptionPrimary.Checked
-            ButtonOne.Enabled = OptionPrimary.Checked
+            cboSavedProfiles.Enabled = optSelectScanProfile.Checked
+            cmdNewProfile.Enabled = optSelectScanProfile.Checked
+            cmdEditProfile.Enabled = optSelectScanProfile.Checked
 
-            TextBoxFilter.Enabled = IIf(OptionSecondary.Checked, True, False)
-            ButtonThree.Enabled = IIf(OptionSecondary.Checked, True, False)
+            txtUsersListServerName.Enabled = IIf(optSelectServer.Checked, True, False)
+            cmdDomainList2.Enabled = IIf(optSelectServer.Checked, True, False)
 
 
-            If OptionSecondary.Checked Then
-                If Not String.IsNullOrEmpty(TextBoxFilter.Text.Trim) Then cmdNext.Enabled = True Else cmdNext.Enabled = False
-            ElseIf OptionPrimary.Checked Then
+            If optSelectServer.Checked Then
+                If Not String.IsNullOrEmpty(txtUsersListServerName.Text.Trim) Then cmdNext.Enabled = True Else cmdNext.Enabled = False
+            ElseIf optSelectScanProfile.Checked Then
                 ' If nothing is selected, SelectedItem is Nothing and cmdNext is disabled.
-                If ComboSelector.SelectedItem IsNot Nothing AndAlso ComboSelector.SelectedItem.ToString <> "--Select a Profile--" Then cmdNext.Enabled = True Else cmdNext.Enabled = False
+                If cboSavedProfiles.SelectedItem IsNot Nothing AndAlso cboSavedProfiles.SelectedItem.ToString <> "--Select a Profile--" Then cmdNext.Enabled = True Else cmdNext.Enabled = False
             End If
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmArchiveExport", "optSelectServer_CheckedChanged")
         End Try
     End Sub
-    Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ButtonTwo.Click
+    Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNewProfile.Click
         Dim ProfileName As String = String.Empty
         Dim OutputProfileName As String = String.Empty
         Try
 
-            If ComboSelector.Items.Count > 0 Then
-                If ComboSelector.SelectedIndex >= 0 Then
-                    ProfileName = Compatibility.VB6.Support.GetItemString(ComboSelector, ComboSelector.SelectedIndex)
-                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, OutputProfileName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
+            If cboSavedProfiles.Items.Count > 0 Then
+                If cboSavedProfiles.SelectedIndex >= 0 Then
+                    ProfileName = Compatibility.VB6.Support.GetItemString(cboSavedProfiles, cboSavedProfiles.SelectedIndex)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboSavedProfiles, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, OutputProfileName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
 
@@ -80,17 +80,17 @@ Partial Class ArchiveExportForm
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmArchiveExport", "cmdNewProfile_Click")
         End Try
     End Sub
-    Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ButtonOne.Click
+    Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdEditProfile.Click
         Dim ProfileName As String = String.Empty
         Dim OutputProfileName As String = String.Empty
         Try
 
-            If ComboSelector.Items.Count > 0 Then
-                If ComboSelector.SelectedIndex >= 0 Then
+            If cboSavedProfiles.Items.Count > 0 Then
+                If cboSavedProfiles.SelectedIndex >= 0 Then
                     ' Entries whose item data is -1 cannot be edited.
-                    If Compatibility.VB6.Support.GetItemData(ComboSelector, ComboSelector.SelectedIndex) <> -1 Then
-                        ProfileName = Compatibility.VB6.Support.GetItemString(ComboSelector, ComboSelector.SelectedIndex)
-                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ComboSelector, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, OutputProfileName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
+                    If Compatibility.VB6.Support.GetItemData(cboSavedProfiles, cboSavedProfiles.SelectedIndex) <> -1 Then
+                        ProfileName = Compatibility.VB6.Support.GetItemString(cboSavedProfiles, cboSavedProfiles.SelectedIndex)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboSavedProfiles, ProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, OutputProfileName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If
@@ -111,24 +111,24 @@ Partial Class ArchiveExportForm
             ' In the evaluation build, the profile's domains are checked, and the placeholder or
             ' an empty name saves nothing and returns False. The full build skips both checks.
             If GB_FullVersion = False Then
-                If ComboSelector.SelectedItem.ToString <> "--Select a Profile--" And ComboSelector.SelectedItem.ToString <> String.Empty Then
-                    If IsValidScanProfileDomainList(ComboSelector.SelectedItem.ToString) = False Then
+                If cboSavedProfiles.SelectedItem.ToString <> "--Select a Profile--" And cboSavedProfiles.SelectedItem.ToString <> String.Empty Then
+                    If IsValidScanProfileDomainList(cboSavedProfiles.SelectedItem.ToString) = False Then
                         ShowAppEvalDomainRestrictionMessage()
                         blnResult = False
                         Return False
                     End If
-                    GetComputerListView(ComboSelector.SelectedItem.ToString, ServerList)
+                    GetComputerListView(cboSavedProfiles.SelectedItem.ToString, ServerList)
                     ' With an empty server list SaveHostList is not called, so rows saved earlier
                     ' for this report stay in the table.
                     If ServerList.Count > 0 Then
-                        SaveHostList(strReportName, "Reports-Enumeration-UserGroups", ServerList, ComboSelector.SelectedItem.ToString)
+                        SaveHostList(strReportName, "Reports-Enumeration-UserGroups", ServerList, cboSavedProfiles.SelectedItem.ToString)
                     End If
                     blnResult = True
                 End If
             Else
-                GetComputerListView(ComboSelector.SelectedItem.ToString, ServerList)
+                GetComputerListView(cboSavedProfiles.SelectedItem.ToString, ServerList)
                 If ServerList.Count > 0 Then
-                    SaveHostList(strReportName, "Reports-Enumeration-UserGroups", ServerList, ComboSelector.SelectedItem.ToString)
+                    SaveHostList(strReportName, "Reports-Enumeration-UserGroups", ServerList, cboSavedProfiles.SelectedItem.ToString)
                 End If
                 blnResult = True
             End If
@@ -211,9 +211,9 @@ Partial Class ArchiveExportForm
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmArchiveExport", "HostSelChangedForObjectEnumeration_Profile")
         End Try
     End Sub
-    Private Sub UpdateNextEnabled(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ComboSelector.SelectedIndexChanged
+    Private Sub UpdateNextEnabled(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboSavedProfiles.SelectedIndexChanged
         ' This checks for Nothing first, like the check in UpdateControlStates.
-        If ComboSelector.SelectedItem IsNot Nothing AndAlso ComboSelector.SelectedItem.ToString <> "--Select a Profile--" Then cmdNext.Enabled = True Else cmdNext.Enabled = False
+        If cboSavedProfiles.SelectedItem IsNot Nothing AndAlso cboSavedProfiles.SelectedItem.ToString <> "--Select a Profile--" Then cmdNext.Enabled = True Else cmdNext.Enabled = False
     End Sub
 
     Private Sub CollectEnumerationHosts(ByVal ServerList As List(Of String))
@@ -370,8 +370,8 @@ Partial Class ArchiveExportForm
         LockWindowUpdate(0)
         Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub
-    Private Sub OnDomainTextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxFilter.TextChanged
-        If Not String.IsNullOrEmpty(TextBoxFilter.Text.Trim) Then cmdNext.Enabled = True Else cmdNext.Enabled = False
+    Private Sub OnDomainTextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtUsersListServerName.TextChanged
+        If Not String.IsNullOrEmpty(txtUsersListServerName.Text.Trim) Then cmdNext.Enabled = True Else cmdNext.Enabled = False
     End Sub
 
 End Class
