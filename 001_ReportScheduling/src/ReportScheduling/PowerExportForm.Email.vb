@@ -439,13 +439,13 @@ exitHandler:
     Private Sub OnSelectionModeChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RunDailyOption.CheckedChanged, RunWeeklyOption.CheckedChanged, RunMonthlyOption.CheckedChanged
         Try
             HourComboBox.Enabled = RunDailyOption.Checked
-            DeleteButton.Enabled = RunDailyOption.Checked
-            BrowseButton.Enabled = RunDailyOption.Checked
+            cmdNewProfile.Enabled = RunDailyOption.Checked
+            cmdEditProfile.Enabled = RunDailyOption.Checked
             ' This depends only on the enumeration mode, never on the selected option.
             AddDomainButton.Enabled = CBool(IIf(NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1, True, False))
             DayComboBox.Enabled = RunMonthlyOption.Checked
-            HelpButton.Enabled = RunMonthlyOption.Checked
-            TestButton.Enabled = RunMonthlyOption.Checked
+            cmdNewAccountProf.Enabled = RunMonthlyOption.Checked
+            cmdEditAccountProf.Enabled = RunMonthlyOption.Checked
             If RunWeeklyOption.Checked = True Then
                 ' Weekly allows Next only when AnyNodeChecked returns True for DomainsTree.
                 cmdNext.Enabled = AnyNodeChecked(DomainsTree)

@@ -255,7 +255,7 @@ Namespace ReportScheduling
 			Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(HourComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
 			Call LoadSavedAccountProfiles(DayComboBox)
 			Call LoadSavedAccountProfiles(ReportTypeComboBox)
-			Call LoadSavedShareProfiles(TimeZoneComboBox)
+			Call LoadSavedShareProfiles(cboSavedShareProfiles)
 
 			_currentStep = -1
 			Me.Text = "Power Export"

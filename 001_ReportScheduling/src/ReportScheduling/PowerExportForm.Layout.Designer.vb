@@ -19,7 +19,7 @@ Partial Friend Class PowerExportForm
         Dim DataGridViewCellStyle8 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle
         Dim DataGridViewCellStyle9 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me._components)
-        Me.CancelButton = New System.Windows.Forms.Button
+        Me.cmdSpecifyAccountName = New System.Windows.Forms.Button
         Me.cboReports = New System.Windows.Forms.ComboBox
         Me.Frame3 = New System.Windows.Forms.GroupBox
         Me.FraBottomsep = New System.Windows.Forms.GroupBox
@@ -36,13 +36,13 @@ Partial Friend Class PowerExportForm
         Me.AddDomainButton = New System.Windows.Forms.Button
         Me.DomainsTree = New System.Windows.Forms.TreeView
         Me.StatusLabel = New System.Windows.Forms.Label
-        Me.TestButton = New System.Windows.Forms.Button
-        Me.HelpButton = New System.Windows.Forms.Button
+        Me.cmdEditAccountProf = New System.Windows.Forms.Button
+        Me.cmdNewAccountProf = New System.Windows.Forms.Button
         Me.DayComboBox = New System.Windows.Forms.ComboBox
         Me.RunMonthlyOption = New System.Windows.Forms.RadioButton
         Me.PathLabel = New System.Windows.Forms.Label
-        Me.BrowseButton = New System.Windows.Forms.Button
-        Me.DeleteButton = New System.Windows.Forms.Button
+        Me.cmdEditProfile = New System.Windows.Forms.Button
+        Me.cmdNewProfile = New System.Windows.Forms.Button
         Me.HourComboBox = New System.Windows.Forms.ComboBox
         Me.RunDailyOption = New System.Windows.Forms.RadioButton
         Me.RunWeeklyOption = New System.Windows.Forms.RadioButton
@@ -53,10 +53,10 @@ Partial Friend Class PowerExportForm
         Me.DescriptionLabel = New System.Windows.Forms.Label
         Me.NoteLabel = New System.Windows.Forms.Label
         Me.WarningLabel = New System.Windows.Forms.Label
-        Me.MoveUpButton = New System.Windows.Forms.Button
+        Me.cmdReset = New System.Windows.Forms.Button
         Me.ReportTypeComboBox = New System.Windows.Forms.ComboBox
-        Me.OkButton = New System.Windows.Forms.Button
-        Me.SaveButton = New System.Windows.Forms.Button
+        Me.cmdBrowseAccounts = New System.Windows.Forms.Button
+        Me.cmdInfoHelp = New System.Windows.Forms.Button
         Me.ExportPathTextBox = New System.Windows.Forms.TextBox
         Me.cmdAddAccntToList = New System.Windows.Forms.Button
         Me.cmdRemoveAccntFromList = New System.Windows.Forms.Button
@@ -75,7 +75,7 @@ Partial Friend Class PowerExportForm
         Me.fraServerSelForShareList = New System.Windows.Forms.Panel
         Me.ClearButton = New System.Windows.Forms.Button
         Me.Label29 = New System.Windows.Forms.Label
-        Me.TimeZoneComboBox = New System.Windows.Forms.ComboBox
+        Me.cboSavedShareProfiles = New System.Windows.Forms.ComboBox
         Me.RemoveDomainButton = New System.Windows.Forms.Button
         Me.chkIncludeMembership = New System.Windows.Forms.CheckBox
         Me.chkIncludeSid = New System.Windows.Forms.CheckBox
@@ -238,18 +238,18 @@ Partial Friend Class PowerExportForm
         Me.ToolTip1.IsBalloon = True
         Me.ToolTip1.ToolTipIcon = System.Windows.Forms.ToolTipIcon.Info
         '
-        'CancelButton
+        'cmdSpecifyAccountName
         '
-        Me.CancelButton.Image = CType(resources.GetObject("cmdSpecifyAccountName.Image"), System.Drawing.Image)
-        Me.CancelButton.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.CancelButton.Location = New System.Drawing.Point(443, 23)
-        Me.CancelButton.Name = "cmdSpecifyAccountName"
-        Me.CancelButton.Size = New System.Drawing.Size(81, 21)
-        Me.CancelButton.TabIndex = 151
-        Me.CancelButton.Text = "A&dd to list"
-        Me.CancelButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-        Me.ToolTip1.SetToolTip(Me.CancelButton, "Add to List")
-        Me.CancelButton.UseVisualStyleBackColor = True
+        Me.cmdSpecifyAccountName.Image = CType(resources.GetObject("cmdSpecifyAccountName.Image"), System.Drawing.Image)
+        Me.cmdSpecifyAccountName.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.cmdSpecifyAccountName.Location = New System.Drawing.Point(443, 23)
+        Me.cmdSpecifyAccountName.Name = "cmdSpecifyAccountName"
+        Me.cmdSpecifyAccountName.Size = New System.Drawing.Size(81, 21)
+        Me.cmdSpecifyAccountName.TabIndex = 151
+        Me.cmdSpecifyAccountName.Text = "A&dd to list"
+        Me.cmdSpecifyAccountName.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+        Me.ToolTip1.SetToolTip(Me.cmdSpecifyAccountName, "Add to List")
+        Me.cmdSpecifyAccountName.UseVisualStyleBackColor = True
         '
         'cboReports
         '
@@ -441,13 +441,13 @@ Partial Friend Class PowerExportForm
         Me.fraServerSelForUserList.Controls.Add(Me.AddDomainButton)
         Me.fraServerSelForUserList.Controls.Add(Me.DomainsTree)
         Me.fraServerSelForUserList.Controls.Add(Me.StatusLabel)
-        Me.fraServerSelForUserList.Controls.Add(Me.TestButton)
-        Me.fraServerSelForUserList.Controls.Add(Me.HelpButton)
+        Me.fraServerSelForUserList.Controls.Add(Me.cmdEditAccountProf)
+        Me.fraServerSelForUserList.Controls.Add(Me.cmdNewAccountProf)
         Me.fraServerSelForUserList.Controls.Add(Me.DayComboBox)
         Me.fraServerSelForUserList.Controls.Add(Me.RunMonthlyOption)
         Me.fraServerSelForUserList.Controls.Add(Me.PathLabel)
-        Me.fraServerSelForUserList.Controls.Add(Me.BrowseButton)
-        Me.fraServerSelForUserList.Controls.Add(Me.DeleteButton)
+        Me.fraServerSelForUserList.Controls.Add(Me.cmdEditProfile)
+        Me.fraServerSelForUserList.Controls.Add(Me.cmdNewProfile)
         Me.fraServerSelForUserList.Controls.Add(Me.HourComboBox)
         Me.fraServerSelForUserList.Controls.Add(Me.RunDailyOption)
         Me.fraServerSelForUserList.Controls.Add(Me.RunWeeklyOption)
@@ -492,25 +492,25 @@ Partial Friend Class PowerExportForm
         Me.StatusLabel.TabIndex = 155
         Me.StatusLabel.Text = "Profile Name:"
         '
-        'TestButton
+        'cmdEditAccountProf
         '
-        Me.TestButton.Image = CType(resources.GetObject("cmdEditAccountProf.Image"), System.Drawing.Image)
-        Me.TestButton.Location = New System.Drawing.Point(388, 237)
-        Me.TestButton.Name = "cmdEditAccountProf"
-        Me.TestButton.Size = New System.Drawing.Size(31, 23)
-        Me.TestButton.TabIndex = 154
-        Me.HelpToolTip.SetToolTip(Me.TestButton, "Edit Profile")
-        Me.TestButton.UseVisualStyleBackColor = True
+        Me.cmdEditAccountProf.Image = CType(resources.GetObject("cmdEditAccountProf.Image"), System.Drawing.Image)
+        Me.cmdEditAccountProf.Location = New System.Drawing.Point(388, 237)
+        Me.cmdEditAccountProf.Name = "cmdEditAccountProf"
+        Me.cmdEditAccountProf.Size = New System.Drawing.Size(31, 23)
+        Me.cmdEditAccountProf.TabIndex = 154
+        Me.HelpToolTip.SetToolTip(Me.cmdEditAccountProf, "Edit Profile")
+        Me.cmdEditAccountProf.UseVisualStyleBackColor = True
         '
-        'HelpButton
+        'cmdNewAccountProf
         '
-        Me.HelpButton.Image = CType(resources.GetObject("cmdNewAccountProf.Image"), System.Drawing.Image)
-        Me.HelpButton.Location = New System.Drawing.Point(344, 237)
-        Me.HelpButton.Name = "cmdNewAccountProf"
-        Me.HelpButton.Size = New System.Drawing.Size(33, 23)
-        Me.HelpButton.TabIndex = 153
-        Me.HelpToolTip.SetToolTip(Me.HelpButton, "New Profile")
-        Me.HelpButton.UseVisualStyleBackColor = True
+        Me.cmdNewAccountProf.Image = CType(resources.GetObject("cmdNewAccountProf.Image"), System.Drawing.Image)
+        Me.cmdNewAccountProf.Location = New System.Drawing.Point(344, 237)
+        Me.cmdNewAccountProf.Name = "cmdNewAccountProf"
+        Me.cmdNewAccountProf.Size = New System.Drawing.Size(33, 23)
+        Me.cmdNewAccountProf.TabIndex = 153
+        Me.HelpToolTip.SetToolTip(Me.cmdNewAccountProf, "New Profile")
+        Me.cmdNewAccountProf.UseVisualStyleBackColor = True
         '
         'DayComboBox
         '
@@ -541,25 +541,25 @@ Partial Friend Class PowerExportForm
         Me.PathLabel.TabIndex = 150
         Me.PathLabel.Text = "Profile Name:"
         '
-        'BrowseButton
+        'cmdEditProfile
         '
-        Me.BrowseButton.Image = CType(resources.GetObject("cmdEditProfile.Image"), System.Drawing.Image)
-        Me.BrowseButton.Location = New System.Drawing.Point(388, 192)
-        Me.BrowseButton.Name = "cmdEditProfile"
-        Me.BrowseButton.Size = New System.Drawing.Size(31, 24)
-        Me.BrowseButton.TabIndex = 147
-        Me.HelpToolTip.SetToolTip(Me.BrowseButton, "Edit Profile")
-        Me.BrowseButton.UseVisualStyleBackColor = True
+        Me.cmdEditProfile.Image = CType(resources.GetObject("cmdEditProfile.Image"), System.Drawing.Image)
+        Me.cmdEditProfile.Location = New System.Drawing.Point(388, 192)
+        Me.cmdEditProfile.Name = "cmdEditProfile"
+        Me.cmdEditProfile.Size = New System.Drawing.Size(31, 24)
+        Me.cmdEditProfile.TabIndex = 147
+        Me.HelpToolTip.SetToolTip(Me.cmdEditProfile, "Edit Profile")
+        Me.cmdEditProfile.UseVisualStyleBackColor = True
         '
-        'DeleteButton
+        'cmdNewProfile
         '
-        Me.DeleteButton.Image = CType(resources.GetObject("cmdNewProfile.Image"), System.Drawing.Image)
-        Me.DeleteButton.Location = New System.Drawing.Point(344, 192)
-        Me.DeleteButton.Name = "cmdNewProfile"
-        Me.DeleteButton.Size = New System.Drawing.Size(34, 24)
-        Me.DeleteButton.TabIndex = 146
-        Me.HelpToolTip.SetToolTip(Me.DeleteButton, "New Profile")
-        Me.DeleteButton.UseVisualStyleBackColor = True
+        Me.cmdNewProfile.Image = CType(resources.GetObject("cmdNewProfile.Image"), System.Drawing.Image)
+        Me.cmdNewProfile.Location = New System.Drawing.Point(344, 192)
+        Me.cmdNewProfile.Name = "cmdNewProfile"
+        Me.cmdNewProfile.Size = New System.Drawing.Size(34, 24)
+        Me.cmdNewProfile.TabIndex = 146
+        Me.HelpToolTip.SetToolTip(Me.cmdNewProfile, "New Profile")
+        Me.cmdNewProfile.UseVisualStyleBackColor = True
         '
         'HourComboBox
         '
@@ -629,11 +629,11 @@ Partial Friend Class PowerExportForm
         Me.fraUserListSelection.Controls.Add(Me.DescriptionLabel)
         Me.fraUserListSelection.Controls.Add(Me.NoteLabel)
         Me.fraUserListSelection.Controls.Add(Me.WarningLabel)
-        Me.fraUserListSelection.Controls.Add(Me.MoveUpButton)
+        Me.fraUserListSelection.Controls.Add(Me.cmdReset)
         Me.fraUserListSelection.Controls.Add(Me.ReportTypeComboBox)
-        Me.fraUserListSelection.Controls.Add(Me.OkButton)
-        Me.fraUserListSelection.Controls.Add(Me.SaveButton)
-        Me.fraUserListSelection.Controls.Add(Me.CancelButton)
+        Me.fraUserListSelection.Controls.Add(Me.cmdBrowseAccounts)
+        Me.fraUserListSelection.Controls.Add(Me.cmdInfoHelp)
+        Me.fraUserListSelection.Controls.Add(Me.cmdSpecifyAccountName)
         Me.fraUserListSelection.Controls.Add(Me.ExportPathTextBox)
         Me.fraUserListSelection.Controls.Add(Me.cmdAddAccntToList)
         Me.fraUserListSelection.Controls.Add(Me.cmdRemoveAccntFromList)
@@ -694,14 +694,14 @@ Partial Friend Class PowerExportForm
         Me.WarningLabel.TabIndex = 169
         Me.WarningLabel.Text = "Accounts from Scan Profiles (Users/Groups):"
         '
-        'MoveUpButton
+        'cmdReset
         '
-        Me.MoveUpButton.Location = New System.Drawing.Point(525, 170)
-        Me.MoveUpButton.Name = "cmdReset"
-        Me.MoveUpButton.Size = New System.Drawing.Size(91, 23)
-        Me.MoveUpButton.TabIndex = 168
-        Me.MoveUpButton.Text = "Re&set"
-        Me.MoveUpButton.UseVisualStyleBackColor = True
+        Me.cmdReset.Location = New System.Drawing.Point(525, 170)
+        Me.cmdReset.Name = "cmdReset"
+        Me.cmdReset.Size = New System.Drawing.Size(91, 23)
+        Me.cmdReset.TabIndex = 168
+        Me.cmdReset.Text = "Re&set"
+        Me.cmdReset.UseVisualStyleBackColor = True
         '
         'ReportTypeComboBox
         '
@@ -712,30 +712,30 @@ Partial Friend Class PowerExportForm
         Me.ReportTypeComboBox.Size = New System.Drawing.Size(181, 22)
         Me.ReportTypeComboBox.TabIndex = 158
         '
-        'OkButton
+        'cmdBrowseAccounts
         '
-        Me.OkButton.Location = New System.Drawing.Point(252, 54)
-        Me.OkButton.Name = "cmdBrowseAccounts"
-        Me.OkButton.Size = New System.Drawing.Size(181, 23)
-        Me.OkButton.TabIndex = 153
-        Me.OkButton.Text = "B&rowse and Select"
-        Me.OkButton.UseVisualStyleBackColor = True
+        Me.cmdBrowseAccounts.Location = New System.Drawing.Point(252, 54)
+        Me.cmdBrowseAccounts.Name = "cmdBrowseAccounts"
+        Me.cmdBrowseAccounts.Size = New System.Drawing.Size(181, 23)
+        Me.cmdBrowseAccounts.TabIndex = 153
+        Me.cmdBrowseAccounts.Text = "B&rowse and Select"
+        Me.cmdBrowseAccounts.UseVisualStyleBackColor = True
         '
-        'SaveButton
+        'cmdInfoHelp
         '
-        Me.SaveButton.AutoSize = True
-        Me.SaveButton.BackColor = System.Drawing.SystemColors.Control
-        Me.SaveButton.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.SaveButton.FlatAppearance.BorderSize = 0
-        Me.SaveButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-        Me.SaveButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.SaveButton.Image = CType(resources.GetObject("cmdInfoHelp.Image"), System.Drawing.Image)
-        Me.SaveButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.SaveButton.Location = New System.Drawing.Point(531, 23)
-        Me.SaveButton.Name = "cmdInfoHelp"
-        Me.SaveButton.Size = New System.Drawing.Size(22, 22)
-        Me.SaveButton.TabIndex = 152
-        Me.SaveButton.UseVisualStyleBackColor = False
+        Me.cmdInfoHelp.AutoSize = True
+        Me.cmdInfoHelp.BackColor = System.Drawing.SystemColors.Control
+        Me.cmdInfoHelp.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.cmdInfoHelp.FlatAppearance.BorderSize = 0
+        Me.cmdInfoHelp.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+        Me.cmdInfoHelp.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.cmdInfoHelp.Image = CType(resources.GetObject("cmdInfoHelp.Image"), System.Drawing.Image)
+        Me.cmdInfoHelp.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.cmdInfoHelp.Location = New System.Drawing.Point(531, 23)
+        Me.cmdInfoHelp.Name = "cmdInfoHelp"
+        Me.cmdInfoHelp.Size = New System.Drawing.Size(22, 22)
+        Me.cmdInfoHelp.TabIndex = 152
+        Me.cmdInfoHelp.UseVisualStyleBackColor = False
         '
         'ExportPathTextBox
         '
@@ -950,7 +950,7 @@ Partial Friend Class PowerExportForm
         Me.fraServerSelForShareList.BackColor = System.Drawing.SystemColors.Control
         Me.fraServerSelForShareList.Controls.Add(Me.ClearButton)
         Me.fraServerSelForShareList.Controls.Add(Me.Label29)
-        Me.fraServerSelForShareList.Controls.Add(Me.TimeZoneComboBox)
+        Me.fraServerSelForShareList.Controls.Add(Me.cboSavedShareProfiles)
         Me.fraServerSelForShareList.Controls.Add(Me.RemoveDomainButton)
         Me.fraServerSelForShareList.Controls.Add(Me.chkIncludeMembership)
         Me.fraServerSelForShareList.Controls.Add(Me.chkIncludeSid)
@@ -1005,14 +1005,14 @@ Partial Friend Class PowerExportForm
         Me.Label29.TabIndex = 167
         Me.Label29.Text = "Scan Profile (Shares):"
         '
-        'TimeZoneComboBox
+        'cboSavedShareProfiles
         '
-        Me.TimeZoneComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.TimeZoneComboBox.FormattingEnabled = True
-        Me.TimeZoneComboBox.Location = New System.Drawing.Point(138, 55)
-        Me.TimeZoneComboBox.Name = "cboSavedShareProfiles"
-        Me.TimeZoneComboBox.Size = New System.Drawing.Size(238, 22)
-        Me.TimeZoneComboBox.TabIndex = 166
+        Me.cboSavedShareProfiles.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboSavedShareProfiles.FormattingEnabled = True
+        Me.cboSavedShareProfiles.Location = New System.Drawing.Point(138, 55)
+        Me.cboSavedShareProfiles.Name = "cboSavedShareProfiles"
+        Me.cboSavedShareProfiles.Size = New System.Drawing.Size(238, 22)
+        Me.cboSavedShareProfiles.TabIndex = 166
         '
         'RemoveDomainButton
         '

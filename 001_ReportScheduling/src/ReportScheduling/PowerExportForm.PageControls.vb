@@ -33,28 +33,20 @@ Partial Friend Class PowerExportForm
     Friend WithEvents RunDailyOption As System.Windows.Forms.RadioButton
     Friend WithEvents RunWeeklyOption As System.Windows.Forms.RadioButton
     Friend WithEvents HourComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents BrowseButton As System.Windows.Forms.Button
-    Friend WithEvents DeleteButton As System.Windows.Forms.Button
     Friend WithEvents PathLabel As System.Windows.Forms.Label
     Friend WithEvents ExportPathTextBox As System.Windows.Forms.TextBox
     Friend WithEvents EnabledCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents SaveButton As System.Windows.Forms.Button
-    Friend WithEvents CancelButton As Button
     Friend WithEvents StatusLabel As System.Windows.Forms.Label
-    Friend WithEvents TestButton As System.Windows.Forms.Button
-    Friend WithEvents HelpButton As System.Windows.Forms.Button
     Friend WithEvents DayComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents RunMonthlyOption As System.Windows.Forms.RadioButton
     Friend WithEvents HelpToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents TitleLabel As System.Windows.Forms.Label
     Public WithEvents chkIncludeMembership As System.Windows.Forms.CheckBox
     Public WithEvents chkIncludeSid As System.Windows.Forms.CheckBox
-    Friend WithEvents OkButton As System.Windows.Forms.Button
     Friend WithEvents DomainsTree As System.Windows.Forms.TreeView
     Friend WithEvents AddDomainButton As System.Windows.Forms.Button
     Friend WithEvents RemoveDomainButton As System.Windows.Forms.Button
     Friend WithEvents ReportTypeComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents MoveUpButton As System.Windows.Forms.Button
     Friend WithEvents MoveDownButton As System.Windows.Forms.Button
     Friend WithEvents DescriptionLabel As System.Windows.Forms.Label
     Friend WithEvents NoteLabel As System.Windows.Forms.Label
@@ -62,7 +54,6 @@ Partial Friend Class PowerExportForm
     Friend WithEvents InfoToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents ClearButton As System.Windows.Forms.Button
     Public WithEvents Label29 As System.Windows.Forms.Label
-    Friend WithEvents TimeZoneComboBox As System.Windows.Forms.ComboBox
 
     Public Property DCOption() As Integer
     Public Property SelectedDC() As Dictionary(Of String, String)

@@ -256,7 +256,7 @@ Partial Friend Class PowerExportForm
         Return bIsValidRunAsName
     End Function
 
-    Private Sub cmdBrowse_Click_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
+    Private Sub cmdBrowse_Click_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdBrowseAccounts.Click
         Dim objAccLoadDlg As New NTFSAuditorDomainScanner.frmAccLoadDlg
         Dim frmAccLoadDlg_DialogResult As DialogResult = New DialogResult
         Try

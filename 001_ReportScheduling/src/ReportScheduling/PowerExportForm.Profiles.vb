@@ -8,7 +8,7 @@ Namespace ReportScheduling
     Partial Friend Class PowerExportForm
         Inherits System.Windows.Forms.Form
 
-        Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles DeleteButton.Click
+        Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNewProfile.Click
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
@@ -28,7 +28,7 @@ Namespace ReportScheduling
             End Try
 
         End Sub
-        Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BrowseButton.Click
+        Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdEditProfile.Click
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
@@ -427,7 +427,7 @@ Namespace ReportScheduling
         ''' Adds the account typed in ExportPathTextBox to the selected list. An empty entry, or one
         ''' IsValidAccountName rejects, shows the Domain\Account message.
         ''' </summary>
-        Private Sub AddAccountClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CancelButton.Click
+        Private Sub AddAccountClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSpecifyAccountName.Click
             Dim blnRetValue As Boolean
             Dim strAccntName As String = String.Empty
             Dim strAccount As String = String.Empty
@@ -496,9 +496,9 @@ Namespace ReportScheduling
         End Sub
         Private Sub AccountNameKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles ExportPathTextBox.KeyDown
             If eventArgs.KeyValue = System.Windows.Forms.Keys.Enter Then
-                ' Pressing Enter runs the same add path as the button, with CancelButton passed as
+                ' Pressing Enter runs the same add path as the button, with cmdSpecifyAccountName passed as
                 ' the sender.
-                Call AddAccountClick(CancelButton, New System.EventArgs())
+                Call AddAccountClick(cmdSpecifyAccountName, New System.EventArgs())
             End If
         End Sub
         Private Sub TooltipMouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles ExportPathTextBox.MouseDown
@@ -513,7 +513,7 @@ Namespace ReportScheduling
             My.Settings.ReuseEnumeration = Me.EnabledCheckBox.Checked
             My.Settings.Save()
         End Sub
-        Private Sub EditAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles TestButton.Click
+        Private Sub EditAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdEditAccountProf.Click
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
@@ -536,7 +536,7 @@ Namespace ReportScheduling
             End Try
         End Sub
 
-        Private Sub CreateAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles HelpButton.Click
+        Private Sub CreateAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNewAccountProf.Click
             CreateAccountProfile(DayComboBox)
         End Sub
 

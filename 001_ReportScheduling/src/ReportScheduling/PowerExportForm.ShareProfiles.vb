@@ -39,7 +39,7 @@ Partial Friend Class PowerExportForm
         End Try
     End Sub
 
-    Private Sub ResetForm(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MoveUpButton.Click
+    Private Sub ResetForm(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdReset.Click
         Try
 
 
@@ -65,23 +65,23 @@ Partial Friend Class PowerExportForm
         End Try
     End Sub
 
-    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SaveButton.Click
+    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInfoHelp.Click
         DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, ReportTypeComboBox)
     End Sub
 
     Private Sub ShowSavedProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ClearButton.Click
-        DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, TimeZoneComboBox)
+        DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, cboSavedShareProfiles)
     End Sub
 
-    Private Sub SavedProfileChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles TimeZoneComboBox.SelectedIndexChanged
+    Private Sub SavedProfileChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboSavedShareProfiles.SelectedIndexChanged
         Dim objDomainAccounts As New List(Of ShareDomainWrapper)
         Try
 
-            If TimeZoneComboBox.Items.Count > 0 Then
+            If cboSavedShareProfiles.Items.Count > 0 Then
                 ' The placeholder text and an empty selection skip the share lookup, but the
                 ' controls below are still refreshed.
-                If TimeZoneComboBox.Text.ToString <> "--Select a Profile--" AndAlso TimeZoneComboBox.Text.ToString <> "" Then
-                    DatabaseHelper.GetSavedShareFolders(TimeZoneComboBox.Text, objDomainAccounts)
+                If cboSavedShareProfiles.Text.ToString <> "--Select a Profile--" AndAlso cboSavedShareProfiles.Text.ToString <> "" Then
+                    DatabaseHelper.GetSavedShareFolders(cboSavedShareProfiles.Text, objDomainAccounts)
                     AddSharesFromProfile(lvwFolders, objDomainAccounts)
                 End If
             End If
