@@ -62,7 +62,7 @@ Friend Class frmSelectHosts
             MessageBox.Show("Select at least one server.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
-        If optProfile.Checked And (cboProfiles.SelectedIndex < 0 OrElse CStr(cboProfiles.Text) = NTFSAuditorCommon.mVariables.NO_SCAN_PROFILE_APPLIED) Then
+        If optProfile.Checked And (cboProfiles.SelectedIndex < 0 OrElse cboProfiles.Text = NTFSAuditorCommon.mVariables.NO_SCAN_PROFILE_APPLIED) Then
             MessageBox.Show("Select a scan profile.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
