@@ -222,23 +222,23 @@ Err_Handler:
     ''' Changes to the start time, week interval, month day, day interval and minute values all
     ''' refresh the schedule summary.
     ''' </summary>
-    Private Sub OnTaskNameChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dtpStartTime.ValueChanged
+    Private Sub OnStartTimeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dtpStartTime.ValueChanged
         UpdateScheduleSummary()
     End Sub
 
-    Private Sub OnScheduleChanged2(ByVal sender As Object, ByVal e As System.EventArgs) Handles UDWeek.ValueChanged
+    Private Sub OnWeekIntervalChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UDWeek.ValueChanged
         UpdateScheduleSummary()
     End Sub
 
-    Private Sub OnRecipientsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UDMonthDay.ValueChanged
+    Private Sub OnMonthDayChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UDMonthDay.ValueChanged
         UpdateScheduleSummary()
     End Sub
 
-    Private Sub OnFormatChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UDDay.ValueChanged
+    Private Sub OnDayIntervalChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UDDay.ValueChanged
         UpdateScheduleSummary()
     End Sub
 
-    Private Sub OnOptionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UDMin.ValueChanged
+    Private Sub OnMinuteChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UDMin.ValueChanged
         UpdateScheduleSummary()
     End Sub
 

@@ -82,19 +82,19 @@ Partial Friend Class PowerExportForm
 		
 	End Function
 	
-	Private Sub HandleReportsRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles dtpStartTime.ValueChanged
+	Private Sub OnStartTimeChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles dtpStartTime.ValueChanged
 		UpdateScheduleSummary()
 	End Sub
-	Private Sub HandleSettingsRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles WeekSelector.ValueChanged
+	Private Sub OnWeekIntervalChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles WeekSelector.ValueChanged
 		UpdateScheduleSummary()
 	End Sub
-	Private Sub HandleServerRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDMonthDay.ValueChanged
+	Private Sub OnMonthDayChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDMonthDay.ValueChanged
 		UpdateScheduleSummary()
     End Sub
-	Private Sub HandleDomainRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDDay.ValueChanged
+	Private Sub OnDayIntervalChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDDay.ValueChanged
 		UpdateScheduleSummary()
 	End Sub
-	Private Sub HandleUserRefresh(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDMin.ValueChanged
+	Private Sub OnMinuteChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDMin.ValueChanged
 		UpdateScheduleSummary()
 	End Sub
 	

@@ -90,10 +90,10 @@ Partial Friend Class PowerExportForm
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this runs when the day selection changes, not on a click. It refreshes the
-    ''' schedule summary so it matches the new day.
+    ''' Runs when the day selection changes. It refreshes the schedule summary so it matches the
+    ''' new day.
     ''' </summary>
-    Private Sub OnRefreshClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboday.SelectedIndexChanged
+    Private Sub OnDayChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboday.SelectedIndexChanged
         UpdateScheduleSummary()
     End Sub
 
