@@ -272,13 +272,13 @@ err_Handler:
             strDomainName = domainNode.Name
             ' fetch the computer list from the ds
             If mobjUtil.GetComputerList(strDatabaseName, strDomainName) Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     bSucess = mobjUtil.OpenConnection(varConnection, strDatabaseName)
                 Else
                     bSucess = OpenDBConnectionEx(varConnection, strDatabaseName)
                 End If
                 If bSucess Then
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         bRecordsetSucess = mobjUtil.OpenRecordSet(varRecordset, "SELECT * FROM [tblServers] WHERE [Domain Name]=" & Quotes(strDomainName), varConnection, ScanConstants.CursorTypeEnum.adOpenForwardOnly, ScanConstants.LockTypeEnum.adLockReadOnly, ScanConstants.CursorLocationEnum.adUseServer)
                     Else
                         ' For SQL Server the table name is the resource name followed by
@@ -319,14 +319,14 @@ Exit_Init:
             domainNode.FirstNode.SelectedImageKey = "computererror"
         End If
         If Not varRecordset Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mobjUtil.CloseRecordset(varRecordset, True)
             Else
                 CloseRecordsetEx(varRecordset)
             End If
         End If
         If Not varConnection Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mobjUtil.CloseConnection(varConnection)
             Else
                 CloseDBConnectionEx(varConnection)
@@ -567,7 +567,7 @@ err_Init:
         Try
             nCount = 0
             varListOfProfiles.Clear()
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 varConnection = CreateObject("ADODB.Connection")
                 varRecordset = CreateObject("ADODB.Recordset")
                 bStatus = OpenConnection(varConnection, strDatabaseName)
@@ -575,7 +575,7 @@ err_Init:
                 bStatus = OpenDBConnectionEx(varConnection, strDatabaseName)
             End If
             If bStatus Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     bRecordsetStatus = OpenRecordSet(varRecordset, "SELECT distinct [Profile Name] FROM [tblUserSavedProfiles] ORDER BY [Profile Name]", varConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
                 Else
                     bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT distinct [Profile Name] FROM [SCPRUSERtblUserSavedProfiles] ORDER BY [Profile Name]", mGlob.CursorLocationEnum.adUseClient)
@@ -594,13 +594,13 @@ err_Init:
                         varRecordset.MoveNext()
                     Loop
 
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(varRecordset, True)
                     Else
                         CloseRecordsetEx(varRecordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -614,14 +614,14 @@ err_Init:
             GetUserSavedProfileListFromDB = bSucess
             'Release the thread level objects
             If Not varRecordset Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(varRecordset, True)
                 Else
                     CloseRecordsetEx(varRecordset)
                 End If
             End If
             If Not varConnection Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -648,13 +648,13 @@ Exit_Init:
         Try
             nCount = 0
             varListOfProfiles.Clear()
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 bStatus = OpenConnection(varConnection, strDatabaseName)
             Else
                 bStatus = OpenDBConnectionEx(varConnection, strDatabaseName)
             End If
             If bStatus Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     bRecordsetStatus = OpenRecordSet(varRecordset, "SELECT distinct [Profile Name] FROM [tblShareSavedProfileDetails] ORDER BY [Profile Name]", varConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
                 Else
                     bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT distinct [Profile Name] FROM [SCPRSHAREtblShareSavedProfileDetails] ORDER BY [Profile Name]", mGlob.CursorLocationEnum.adUseClient)
@@ -669,13 +669,13 @@ Exit_Init:
                         End If
                         varRecordset.MoveNext()
                     Loop
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(varRecordset, True)
                     Else
                         CloseRecordsetEx(varRecordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -689,14 +689,14 @@ Exit_Init:
             GetShareSavedProfileListFromDB = bSucess
             'Release the thread level objects
             If Not varRecordset Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(varRecordset, True)
                 Else
                     CloseRecordsetEx(varRecordset)
                 End If
             End If
             If Not varConnection Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -718,13 +718,13 @@ Exit_Init:
         bRecordsetStatus = False
         Dim lstAccount As List(Of String)
         Try
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 bStatus = OpenConnection(varConnection, strDatabaseName)
             Else
                 bStatus = OpenDBConnectionEx(varConnection, strDatabaseName)
             End If
             If bStatus Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     bRecordsetStatus = OpenRecordSet(varRecordset, "SELECT distinct [Account Name],[Account Type],[Host Name] FROM [tblUserSavedProfileDetails] where [Profile Name]=" & Quotes(strprofilename), varConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
                 Else
                     bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT distinct [Account Name],[Account Type],[Host Name] FROM [SCPRUSERtblUserSavedProfileDetails] where [Profile Name]=" & Quotes(strprofilename), mGlob.CursorLocationEnum.adUseClient)
@@ -743,13 +743,13 @@ Exit_Init:
                         End If
                         varRecordset.MoveNext()
                     Loop
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(varRecordset, True)
                     Else
                         CloseRecordsetEx(varRecordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -766,14 +766,14 @@ Exit_Init:
             If Not ISEmpty(mstrErrorLogFileName) Then WriteToLogFile(mstrErrorLogFileName, Err.Number, Err.Description, MODULE_NAME, "GetSavedProfileListFromDB", Nothing)
         Finally
             If Not varRecordset Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(varRecordset, True)
                 Else
                     CloseRecordsetEx(varRecordset)
                 End If
             End If
             If Not varConnection Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -869,13 +869,13 @@ err_Init:
         bStatus = False
         bRecordsetStatus = False
         bSucess = False
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             bStatus = OpenConnection(varConnection, strDatabaseName)
         Else
             bStatus = OpenDBConnectionEx(varConnection, strDatabaseName)
         End If
         If bStatus Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 bRecordsetStatus = OpenRecordSet(varRecordset, "SELECT * FROM [tblUserSavedProfiles] where [Profile Name]=" & Quotes(strProfileName), varConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             Else
                 bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT * FROM [SCPRUSERtblUserSavedProfiles] where [Profile Name]=" & Quotes(strProfileName), mGlob.CursorLocationEnum.adUseClient)
@@ -898,13 +898,13 @@ err_Init:
                     varRecordset.MoveNext()
                 Loop
                 bSucess = True
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(varRecordset, True)
                 Else
                     CloseRecordsetEx(varRecordset)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(varConnection)
             Else
                 CloseDBConnectionEx(varConnection)
@@ -913,14 +913,14 @@ err_Init:
 Exit_Init:
         GetSavedUserProfilesDetails = bSucess
         If Not varRecordset Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseRecordset(varRecordset, True)
             Else
                 CloseRecordsetEx(varRecordset)
             End If
         End If
         If Not varConnection Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(varConnection)
             Else
                 CloseDBConnectionEx(varConnection)
@@ -943,13 +943,13 @@ Err_Init:
         bStatus = False
         bRecordsetStatus = False
         bSucess = False
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             bStatus = OpenConnection(varConnection, strDatabaseName)
         Else
             bStatus = OpenDBConnectionEx(varConnection, strDatabaseName)
         End If
         If bStatus Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 bRecordsetStatus = OpenRecordSet(varRecordset, "SELECT * FROM [tblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strProfileName), varConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             Else
                 bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT * FROM [SCPRSHAREtblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strProfileName), mGlob.CursorLocationEnum.adUseClient)
@@ -958,13 +958,13 @@ Err_Init:
                 Do While Not varRecordset.EOF
                     varRecordset.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(varRecordset, True)
                 Else
                     CloseRecordsetEx(varRecordset)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(varConnection)
             Else
                 CloseDBConnectionEx(varConnection)
@@ -973,14 +973,14 @@ Err_Init:
 Exit_Init:
         GetSavedShareProfilesDetails = bSucess
         If Not varRecordset Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseRecordset(varRecordset, True)
             Else
                 CloseRecordsetEx(varRecordset)
             End If
         End If
         If Not varConnection Is Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(varConnection)
             Else
                 CloseDBConnectionEx(varConnection)
@@ -1150,7 +1150,7 @@ Err_Init:
         Try
             ' The check runs only against a SQL Server backend. With Access, or when master cannot
             ' be opened, it returns False.
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' The database name is passed as a parameter rather than concatenated into the
                 ' query.
                 strConnectionString = "Select count(*) from sys.databases where name= @DatabaseName"
@@ -1188,7 +1188,7 @@ Err_Init:
         Dim bStatus As Boolean
 
         Try
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' An empty catalog name connects to the login's default database. CREATE DATABASE
                 ' does not need any particular current database.
                 bStatus = OpenSQLConnection(objConnection, "", ErrorLogFileName)
@@ -1220,7 +1220,7 @@ Err_Init:
     Public Function CloseSQLConnection(ByRef objConnectionObject As SqlClient.SqlConnection, Optional ByVal SetNothing As Boolean = False, Optional ByVal ErrorLogFileName As String = Nothing) As Boolean
         CloseSQLConnection = False
         Try
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 If Not (objConnectionObject Is Nothing) Then
                     ' The function returns True only when it actually closed an open connection.
                     ' Otherwise it does nothing unless the backend is SQL Server (BackEndDatabase
@@ -1320,7 +1320,7 @@ Err_Init:
 
         blnStatus = False
         Try
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strConnectionString = "Select count(*) from sys.databases where name= @DatabaseName"
                 If OpenSQLConnection(objConnection, "Master", ErrorLogFileName) Then
                     varDBNameCount = New SqlClient.SqlCommand(strConnectionString, objConnection)
@@ -1412,13 +1412,13 @@ err_Handler:
         lstAccount = New List(Of ShareDomainWrapper)
         Dim objdomainshare As ShareDomainWrapper
         Try
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 bStatus = OpenConnection(varConnection, strDatabaseName)
             Else
                 bStatus = OpenDBConnectionEx(varConnection, strDatabaseName)
             End If
             If bStatus Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     bRecordsetStatus = OpenRecordSet(varRecordset, "SELECT distinct [Profile Name],[Share Path],[Domain Name] FROM [tblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strprofilename), varConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
                 Else
                     bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT distinct [Profile Name],[Share Path],[Domain Name] FROM [SCPRSHAREtblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strprofilename), mGlob.CursorLocationEnum.adUseClient)
@@ -1434,13 +1434,13 @@ err_Handler:
                         varRecordset.MoveNext()
                         lstAccount.Add(objdomainshare)
                     Loop
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(varRecordset, True)
                     Else
                         CloseRecordsetEx(varRecordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -1450,14 +1450,14 @@ err_Handler:
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetShareProfileSavedShares")
         Finally
             If Not varRecordset Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(varRecordset, True)
                 Else
                     CloseRecordsetEx(varRecordset)
                 End If
             End If
             If Not varConnection Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -1479,13 +1479,13 @@ err_Handler:
         lstAccount = New List(Of String)
 
         Try
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 bStatus = OpenConnection(varConnection, strDatabaseName)
             Else
                 bStatus = OpenDBConnectionEx(varConnection, strDatabaseName)
             End If
             If bStatus Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     bRecordsetStatus = OpenRecordSet(varRecordset, "SELECT distinct [Profile Name],[Share Path],[Domain Name] FROM [tblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strprofilename), varConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
                 Else
                     bRecordsetStatus = OpenRecordsetExWithLocation(varConnection, varRecordset, "SELECT distinct [Profile Name],[Share Path],[Domain Name] FROM [SCPRSHAREtblShareSavedProfileDetails] where [Profile Name]=" & Quotes(strprofilename), mGlob.CursorLocationEnum.adUseClient)
@@ -1499,13 +1499,13 @@ err_Handler:
                         End If
                         varRecordset.MoveNext()
                     Loop
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(varRecordset, True)
                     Else
                         CloseRecordsetEx(varRecordset)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)
@@ -1515,14 +1515,14 @@ err_Handler:
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetProfileSavedShares")
         Finally
             If Not varRecordset Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(varRecordset, True)
                 Else
                     CloseRecordsetEx(varRecordset)
                 End If
             End If
             If Not varConnection Is Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(varConnection)
                 Else
                     CloseDBConnectionEx(varConnection)

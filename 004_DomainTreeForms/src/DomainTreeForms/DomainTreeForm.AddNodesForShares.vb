@@ -30,7 +30,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
             ' BackEndDatabase 0 selects the local ARKMain.lst file opened through ADO; any other
             ' value uses the per-machine named connection. The recordset and close calls below
             ' must follow the same choice.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lConn = CreateObject("ADODB.Connection")
                 lRSet = CreateObject("ADODB.Recordset")
                 Dim sMdbpath As String = "ARKMain.lst"
@@ -39,7 +39,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
                 lOpenConn = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(lConn, "NTFSSecurityAuditor-" + My.Computer.Name)
             End If
             If lOpenConn = True Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' Single quotes are doubled so the name stays inside the SQL literal: a domain
                     ' named ab'c becomes 'ab''c'.
                     lOpenRS = NTFSAuditorCommon.mGlob.OpenRecordSet(lRSet, "Select distinct * from tblADServers where [Domain Name]='" & Replace(lDomainName, "'", "''") & "'", lConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly, NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
@@ -181,7 +181,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
                 End If
                 ' The recordset is closed only when the connection opened, using the close call
                 ' that matches the backend.
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ITYP = True
                     NTFSAuditorCommon.mGlob.CloseRecordset(lRSet, ITYP)
                 Else
@@ -189,7 +189,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
                 End If
             End If
             ' This runs whether or not the connection opened.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(lConn)
             Else
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(lConn)
@@ -198,7 +198,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
         Catch exc As Exception
             Try
                 If lOpenRS = True Then
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         ITYP = True
                         NTFSAuditorCommon.mGlob.CloseRecordset(lRSet, ITYP)
                     Else
@@ -206,7 +206,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
                     End If
                 End If
                 If lConn Is Nothing = False Then
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                         NTFSAuditorCommon.mGlob.CloseConnection(lConn)
                     Else
                         NTFSAuditorCommon.mGlob.CloseDBConnectionEx(lConn)

@@ -41,11 +41,11 @@ Partial Public Class DomainTreeForm
 
 
         'get all servers in the specified domain
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             'use MDB as source
             strSQL = "Select * from [tblServers]"
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             'use SQL as source
             strSQL = "Select * from [MainDBtblServers]"
         End If
@@ -60,17 +60,17 @@ Partial Public Class DomainTreeForm
 
         ' Single quotes are doubled so a domain name containing ' stays inside the SQL literal.
         ' The data source is the ARKMain.lst file for MDB, or the per-machine SQL name for SQL.
-        If HasData(strSQL & " where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", IIf(ADConnectionManager.BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
+        If HasData(strSQL & " where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) = False Then
             Dim Ark As Object
             ' Late-bound COM object. If it is not registered, CreateObject raises an error and the
             ' handler takes over.
             Ark = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             Ark.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Ark.IsMDB = True
 
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ' In SQL mode the discovery DLL writes through a recordset we open. The "where
                 ' 1=2" query returns no rows and only supplies an open recordset with the table's
                 ' columns.
@@ -87,7 +87,7 @@ Partial Public Class DomainTreeForm
             Call Ark.GetComputersInDomain(strDomainName, CurrentPath("ARKMain.lst", True), 0)
 
             ' The discovery connection was only opened in SQL mode, so it is only closed there.
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 Call CloseRecordsetEx(rs1new)
                 Call CloseDBConnectionEx(objConynew)
             End If
@@ -99,7 +99,7 @@ Partial Public Class DomainTreeForm
 
 
         'creates connection to file storage with retrived domain
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             conSQLConnctNew = CreateObject("ADODB.Connection")
             rsSQLConnctNew = CreateObject("ADODB.Recordset")
@@ -110,7 +110,7 @@ Partial Public Class DomainTreeForm
             ' Forward-only and read-only, because the rows are read in a single pass below.
             OpenRecordSet(rsSQLConnctNew, "Select * from tblServers where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", conSQLConnctNew, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             'if SQL as source
             If OpenDBConnectionEx(conSQLConnctNew, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
@@ -319,7 +319,7 @@ Partial Public Class DomainTreeForm
 ExitHere:
 
         'Close the connection
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             Call CloseRecordset(rsSQLConnctNew, True)
             Call CloseConnection(conSQLConnctNew)

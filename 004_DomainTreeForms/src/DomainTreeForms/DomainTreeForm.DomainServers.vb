@@ -30,9 +30,9 @@ Partial Public Class DomainTreeForm
         rsSQLConnct = Nothing
         MsgBuildReports1 = False
         blnOK = False
-        If (ADConnectionManager.BackEndDatabase = 0) Then
+        If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
             strSQL = "Select * from [tblServers]"
-        ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
             strSQL = "Select * from [MainDBtblServers]"
         End If
         LoadDomainServers = True
@@ -41,12 +41,12 @@ Partial Public Class DomainTreeForm
         strSQL = strSQL & " where [Domain Name]='" & Replace(strCompName, "'", "''") & "'"
         ' Enumeration runs only when the domain has no stored rows. Once any row exists, the
         ' stored list is reused and the domain is not enumerated again.
-        If Not mGlob.HasData(strSQL, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+        If Not mGlob.HasData(strSQL, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
             ARKInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             ARKInfo.ErrorLogFileName = mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-            If (ADConnectionManager.BackEndDatabase = 0) Then
+            If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                 ARKInfo.IsMDB = True
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ARKInfo.IsMDB = False
                 ' The condition 1=2 returns no rows but carries the table's columns. That empty
                 ' recordset is handed to the helper.
@@ -60,19 +60,19 @@ Partial Public Class DomainTreeForm
             ' stored.
             ARKInfo.GetComputersInDomain(strCompName, mGlob.CurrentPath("ARKMain.lst", True), 0)
             ' This connection serves the enumeration only. The read below opens its own.
-            If (ADConnectionManager.BackEndDatabase = 1) Then
+            If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
                 mGlob.CloseRecordsetEx(rsSQLConnct)
                 mGlob.CloseDBConnectionEx(cnSQLConnct)
             End If
             ARKInfo = Nothing
         End If
 
-        If (ADConnectionManager.BackEndDatabase = 0) Then
+        If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
             oADODBConnection = CreateObject("ADODB.Connection")
             oADODBRecordset = CreateObject("ADODB.Recordset")
             mGlob.OpenConnection(oADODBConnection, mGlob.CurrentPath("ARKMain.lst", True))
             mGlob.OpenRecordSet(oADODBRecordset, "Select * from tblServers where [Domain Name]='" & Replace(strCompName, "'", "''") & "'", oADODBConnection, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
-        ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
             If mGlob.OpenDBConnectionEx(oADODBConnection, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                 mGlob.OpenRecordsetEx(oADODBConnection, oADODBRecordset, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(strCompName, "'", "''") & "'")
             End If
@@ -197,7 +197,7 @@ Partial Public Class DomainTreeForm
 out:
         mGlob.CloseRecordsetEx(rsSQLConnct)
         mGlob.CloseDBConnectionEx(cnSQLConnct)
-        If (ADConnectionManager.BackEndDatabase = 0) Then
+        If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
             mGlob.CloseRecordset(oADODBRecordset, True)
             mGlob.CloseConnection(oADODBConnection)
         Else

@@ -29,7 +29,7 @@ Partial Public Class DomainTreeForm
 		LockWindowUpdate(Me.Handle.ToInt32)
 		' The value 0 selects the ADODB path. Other values use the Ex helpers, which also need the
 		' table-name prefix kept in stDB.
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			connection = CreateObject("ADODB.Connection")
 			isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, _dataHandler.DbName("TempScheduleInfo"))
 		Else
@@ -39,7 +39,7 @@ Partial Public Class DomainTreeForm
         If isConnected Then
             ' stDB stays empty on the ADODB path, so the table name is used bare.
             lShortcut_Renamed = "Select * from [" & stDB & "tblSchedules] where [STab] = " & Quotes(scheduleTab)
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				scheduleRecords = CreateObject("ADODB.Recordset")
 				isOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(scheduleRecords, lShortcut_Renamed, connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic, NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
 			Else
@@ -68,13 +68,13 @@ Partial Public Class DomainTreeForm
                         scheduleRecords.MoveNext()
                     Loop
                 End If
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(scheduleRecords, True)
                 Else
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(scheduleRecords)
                 End If
             End If
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)
@@ -107,7 +107,7 @@ Partial Public Class DomainTreeForm
         Dim stDB As String = String.Empty
 		System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 		LockWindowUpdate(Me.Handle.ToInt32)
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			connection = CreateObject("ADODB.Connection")
 			isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, _dataHandler.DbName("TempScheduleInfo"))
 		Else
@@ -116,7 +116,7 @@ Partial Public Class DomainTreeForm
 		End If
         If isConnected Then
             lShortcut_Renamed = "Select * from [" & stDB & "tblSchedules] where [STab] = " & Quotes(scheduleTab)
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				scheduleRecords = CreateObject("ADODB.Recordset")
 				isOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(scheduleRecords, lShortcut_Renamed, connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic, NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
 			Else
@@ -134,7 +134,7 @@ Partial Public Class DomainTreeForm
                                 SelectDomainNode(scheduleRecords("Src Name").value, True)
                             Else
                                 UpdateScheduleStatusInActive(scheduleRecords("Src Name").value)
-                                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                     hostRecords = CreateObject("ADODB.Recordset")
                                     hostsOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(hostRecords, "Select [Domain Name], [Host Name] from tblDomainSummaryHostsList where [Domain Name] = " & Quotes(scheduleRecords("Src Name").value), connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly, NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
                                 Else
@@ -157,7 +157,7 @@ Partial Public Class DomainTreeForm
                                         ToggleNodeCheck(tvwEnterprise, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwEnterprise.Nodes.Find(hostKey, True)(0), System.Windows.Forms.MouseButtons.None, 0, 0, 0))
                                         hostRecords.MoveNext()
                                     Loop
-                                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                                         NTFSAuditorCommon.mGlob.CloseRecordset(hostRecords, True)
                                     Else
                                         NTFSAuditorCommon.mGlob.CloseRecordsetEx(hostRecords)
@@ -174,13 +174,13 @@ Partial Public Class DomainTreeForm
                         Loop
                     End If
                 End If
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(scheduleRecords, True)
                 Else
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(scheduleRecords)
                 End If
             End If
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(connection)

@@ -28,7 +28,7 @@ Partial Public Class DomainTreeForm
 
 		' BackEndDatabase 0 uses DbName with ADODB objects created here. Any other value uses the
 		' Ex helpers and a table resource name.
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			strConnection = _dataHandler.DbName("Reports")
 		Else
 			strConnection = _dataHandler.SingleSQLDbName("Reports")
@@ -40,7 +40,7 @@ Partial Public Class DomainTreeForm
 		strTableName = "[" & strResourceName & "tblReportHostInputSettings]"
 		sSQL = " WHERE [Report Name] = " & DomainScanFunctions.Quotes(strReportName)
 		
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			cnADO = CreateObject("ADODB.Connection")
 			DBConnected = NTFSAuditorCommon.mGlob.OpenConnection(cnADO, strConnection)
 		Else
@@ -50,7 +50,7 @@ Partial Public Class DomainTreeForm
 		GetPermissionReportHostInputOption = 0
 		
 		If DBConnected Then
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				rsRecords = CreateObject("ADODB.Recordset")
 				blnRecResults = NTFSAuditorCommon.mGlob.OpenRecordSet(rsRecords, "SELECT [Host Input Option], [Profile Name], [Profile Type] FROM " & strTableName & sSQL, cnADO, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly, NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
 			Else
@@ -66,14 +66,14 @@ Partial Public Class DomainTreeForm
 					strProfileName = rsRecords("Profile Name").Value
 					ProfileType = rsRecords("Profile Type").Value
 				End If
-				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 					NTFSAuditorCommon.mGlob.CloseRecordset(rsRecords, True)
 				Else
 					NTFSAuditorCommon.mGlob.CloseRecordsetEx(rsRecords)
 				End If
 			End If
 			
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				NTFSAuditorCommon.mGlob.CloseConnection(cnADO)
 			Else
 				NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnADO)
@@ -84,13 +84,13 @@ Partial Public Class DomainTreeForm
 ' above.
 Exit_Renamed: 
 		
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			NTFSAuditorCommon.mGlob.CloseRecordset(rsRecords, True)
 		Else
 			NTFSAuditorCommon.mGlob.CloseRecordsetEx(rsRecords)
 		End If
 		
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			NTFSAuditorCommon.mGlob.CloseConnection(cnADO)
 		Else
 			NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnADO)
@@ -123,7 +123,7 @@ ErrTrap:
 		Dim strTableName As String
 		Dim strResourceName As String = String.Empty
 		blnRecResults = False
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			If blnFromSchedule = True Then
 				strTableName = "tblDomainScanOption"
 				strConnection = _dataHandler.DbName("TempScheduleInfo")
@@ -148,7 +148,7 @@ ErrTrap:
 		' domain may supply the option.
 		If Not DomainScanFunctions.ISEmpty(strTaskName) Then sSQL = sSQL & " And [TaskName] = " & DomainScanFunctions.Quotes(strTaskName)
 		If Not DomainScanFunctions.ISEmpty(strReport) Then sSQL = sSQL & " And [Report Name] = " & DomainScanFunctions.Quotes(strReport)
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			cnADO = CreateObject("ADODB.Connection")
 			DBConnected = NTFSAuditorCommon.mGlob.OpenConnection(cnADO, strConnection)
 			If DBConnected Then
@@ -171,14 +171,14 @@ ErrTrap:
 				If Not rsRecords.EOF Then
 					GetDomainScanOption = rsRecords("Scan Option").Value
 				End If
-				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 					NTFSAuditorCommon.mGlob.CloseRecordset(rsRecords, True)
 				Else
 					NTFSAuditorCommon.mGlob.CloseRecordsetEx(rsRecords)
 				End If
 			End If
 			
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 				NTFSAuditorCommon.mGlob.CloseConnection(cnADO)
 			Else
 				NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnADO)
@@ -187,13 +187,13 @@ ErrTrap:
 		
 Exit_Renamed: 
 		
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			NTFSAuditorCommon.mGlob.CloseRecordset(rsRecords, True)
 		Else
 			NTFSAuditorCommon.mGlob.CloseRecordsetEx(rsRecords)
 		End If
 		
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			NTFSAuditorCommon.mGlob.CloseConnection(cnADO)
 		Else
 			NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cnADO)

@@ -533,7 +533,7 @@ ErrorHandler:
         ProductVersion = strProductVersionNumber
 
         'Just checking for the ProfileTable
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ' Including the Hidden, ReadOnly and System attributes lets Dir find the file even
             ' when those attributes are set.
             If Len(Dir(mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), FileAttribute.Hidden Or _
@@ -551,7 +551,7 @@ ErrorHandler:
             ' IIf evaluates both arguments, so CurrentPath is called on the SQL backend as well.
             ' For SQL Server the target is a per-machine database named NTFSSecurityAuditor-
             ' followed by the computer name.
-            blnResult = CreateSavedProfilesDatabase(IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name))
+            blnResult = CreateSavedProfilesDatabase(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name))
             If blnResult = False Then
                 strErrMsg = ERROR_MSG_UNABLE_TO_CREATE_DB
                 Err.Raise(ScanProfileErrorConstants.spErrorDatabaseCreationFailed, _
@@ -561,7 +561,7 @@ ErrorHandler:
             blnResult = True
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If Len(Dir(mGlob.CurrentPath("Hosts.lst"), FileAttribute.Hidden Or _
                 FileAttribute.ReadOnly Or FileAttribute.System)) = 0 Then
                 blnServerTblAvailable = False
@@ -578,7 +578,7 @@ ErrorHandler:
             ' this point the profile step may already have created that database, so
             ' CreateHostListDatabase takes its "database exists" branch and only adds the missing
             ' tables.
-            blnResult = CreateHostListDatabase(IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath("Hosts.lst"), "NTFSSecurityAuditor-" & My.Computer.Name))
+            blnResult = CreateHostListDatabase(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst"), "NTFSSecurityAuditor-" & My.Computer.Name))
             If blnResult = False Then
                 strErrMsg = ERROR_MSG_UNABLE_TO_CREATE_DB
                 Err.Raise(ScanProfileErrorConstants.spErrorDatabaseCreationFailed, _
@@ -631,7 +631,7 @@ ErrorHandler:
         blnValidArguments = IsValidProfileArguments(profileType, varComputerList)
 
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSavedProfilesDBPath = mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME)
         Else
             strSavedProfilesDBPath = "NTFSSecurityAuditor-" & My.Computer.Name
@@ -714,7 +714,7 @@ ErrorHandler:
         ' here.
         blnValidArguments = IsValidProfileArguments(profileType, intOSVersionMask, varSelectedDomainList)
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSavedProfilesDBPath = mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME)
         Else
             strSavedProfilesDBPath = "NTFSSecurityAuditor-" & My.Computer.Name
@@ -1137,7 +1137,7 @@ ErrorHandler:
         blnResult = False
         intOSVersionMask = 0
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strDBPath = mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME)
             blnResult2 = mGlob.OpenConnection(conn, strDBPath)
         Else
@@ -1146,7 +1146,7 @@ ErrorHandler:
         End If
 
         If blnResult2 = True Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' DISTINCT collapses the per-domain rows that SaveOSTypeProfile writes. Those rows
                 ' all carry the same mask, so only the first row is read.
                 blnResult3 = mGlob.OpenRecordSet(rs, "SELECT DISTINCT([OS Type Mask]) " & _
@@ -1169,7 +1169,7 @@ ErrorHandler:
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs)
                 Else
                     mGlob.CloseRecordsetEx(rs)
@@ -1177,7 +1177,7 @@ ErrorHandler:
 
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1190,7 +1190,7 @@ ErrorHandler_Exit:
         ' The exit path closes whatever is still set. This covers the case where the error handler
         ' resumed here before the normal close ran.
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -1198,7 +1198,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1231,7 +1231,7 @@ ErrorHandler:
         blnResult = False
         strDataSourceName = Nothing
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strDBPath = mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME)
             blnResult2 = mGlob.OpenConnection(conn, strDBPath)
         Else
@@ -1240,7 +1240,7 @@ ErrorHandler:
         End If
 
         If blnResult2 = True Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 blnResult3 = mGlob.OpenRecordSet(rs, "SELECT [Data Source] " & _
                         "FROM [tblSavedProfileDetails] WHERE [Profile Name]=" & SqlLiteral(strProfileName), _
                         conn, mGlob.CursorTypeEnum.adOpenForwardOnly, _
@@ -1258,14 +1258,14 @@ ErrorHandler:
                     blnResult = True
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs)
                 Else
                     mGlob.CloseRecordsetEx(rs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1276,7 +1276,7 @@ ErrorHandler:
 ErrorHandler_Exit:
         GetProfileDataSourceName = blnResult
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -1284,7 +1284,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1335,7 +1335,7 @@ ErrorHandler:
             varComputerList = Nothing
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strDBPath = mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME)
             ProfileTblNme = "[tblSavedProfileDetails]"
         Else
@@ -1368,7 +1368,7 @@ ErrorHandler:
             End If
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             blnResult = mGlob.OpenConnection(conn, strDBPath)
         Else
             blnResult = mGlob.OpenDBConnectionEx(conn, strDBPath)
@@ -1376,7 +1376,7 @@ ErrorHandler:
 
         If blnResult = True Then
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 blnResult3 = mGlob.OpenRecordSet(rs, strSQL, conn, mGlob.CursorTypeEnum.adOpenForwardOnly, _
                             mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             Else
@@ -1419,14 +1419,14 @@ ErrorHandler:
                 End If
 
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs)
                 Else
                     mGlob.CloseRecordsetEx(rs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1438,7 +1438,7 @@ ErrorHandler_Exit:
         GetProfileSelectedComputerList = blnResult2
 
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -1446,7 +1446,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1692,7 +1692,7 @@ ErrorHandler:
         End If
 
         ' The profile must already exist, or the check above raises before the database is read.
-        blnResult = GetProfileTypeFromDB(IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), strProfileName, profileType)
+        blnResult = GetProfileTypeFromDB(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), strProfileName, profileType)
 
         GetProfileType = blnResult
     End Function
@@ -1710,14 +1710,14 @@ ErrorHandler:
         blnResult = False
         profileType = ScanProfileTypeEnum.spTypeUnknown
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             blnResult2 = mGlob.OpenConnection(conn, strDBPath)
         Else
             blnResult2 = mGlob.OpenDBConnectionEx(conn, strDBPath)
         End If
 
         If blnResult2 = True Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 blnResult3 = mGlob.OpenRecordSet(rs, "SELECT [Profile Type] FROM [tblSavedProfiles] WHERE [Profile Name]=" & SqlLiteral(strProfileName), _
                                 conn, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockPessimistic, _
                                 mGlob.CursorLocationEnum.adUseClient)
@@ -1732,14 +1732,14 @@ ErrorHandler:
                     blnResult = True
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs)
                 Else
                     mGlob.CloseRecordsetEx(rs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1750,7 +1750,7 @@ ErrorHandler_Exit:
         GetProfileTypeFromDB = blnResult
 
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -1758,7 +1758,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1788,7 +1788,7 @@ ErrorHandler:
             If IsNothing(strProfileName) = False Then
                 ' Deleting a missing profile raises "not found" instead of returning False.
                 If ScanProfileExists(strProfileName) = True Then
-                    blnResult = DeleteProfileFromDB(IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), strProfileName)
+                    blnResult = DeleteProfileFromDB(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), strProfileName)
                 Else
                     strErrMsg = "The profile " & DomainScanFunctions.Quotes(strProfileName) & " was not found."
                     Err.Raise(ScanProfileErrorConstants.spErrorProfileNotFound, _
@@ -1823,7 +1823,7 @@ ErrorHandler:
         Dim ProfileTblNme As String = String.Empty
         Dim ProfileDetTblNme As String = String.Empty
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             blnResult2 = mGlob.OpenConnection(conn, strDBPath)
             ProfileTblNme = "[tblSavedProfiles]"
             ProfileDetTblNme = "[tblSavedProfileDetails]"
@@ -1839,7 +1839,7 @@ ErrorHandler:
             conn.Execute("DELETE FROM " & ProfileTblNme & " WHERE [Profile Name]=" & SqlLiteral(strProfileName), , 128)
             conn.Execute("DELETE FROM " & ProfileDetTblNme & " WHERE [Profile Name]=" & SqlLiteral(strProfileName), , 128)
             blnResult = True
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1849,7 +1849,7 @@ ErrorHandler:
 ErrorHandler_Exit:
         DeleteProfileFromDB = blnResult
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1883,7 +1883,7 @@ ErrorHandler:
         Dim blnResult2 As Boolean = False
         blnSaved = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             blnResult = mGlob.OpenConnection(conn, strDBPath)
 
             If blnResult = True Then
@@ -1919,14 +1919,14 @@ ErrorHandler:
 
                 blnSaved = True
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs)
                 Else
                     mGlob.CloseRecordsetEx(rs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1937,7 +1937,7 @@ ErrorHandler_Exit:
         SaveProfileInDB = blnSaved
 
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -1945,7 +1945,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -1982,7 +1982,7 @@ ErrorHandler:
         If (profileType <> ScanProfileTypeEnum.spTypeImportedComputerList) And _
             (profileType <> ScanProfileTypeEnum.spTypeImportedIPAddressList) Then
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' Try to open the main DB/table
                 If mGlob.OpenConnection(conn, strDBPath) = True Then
                     ' This is the Access form of DELETE. The SQL Server branch below omits the
@@ -2022,7 +2022,7 @@ ErrorHandler:
 ErrorHandler_Exit:
         SaveProfileDetailsInDB = blnResult
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2056,7 +2056,7 @@ ErrorHandler:
 
         strCriteria = "[Profile Name]=" & SqlLiteral(strProfileName)
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ProfileTblNme = "[tblSavedProfiles]"
         Else
             ProfileTblNme = "[SCPRCOMPtblSavedProfiles]"
@@ -2085,7 +2085,7 @@ ErrorHandler:
         objAuditData.ErrorLogFileName = ErrorLogFileName
         objAuditData.ProfileObject = Me
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             TblNme = "[tblSavedProfileDetails]"
         Else
             TblNme = "[SCPRCOMPtblSavedProfileDetails]"
@@ -2094,7 +2094,7 @@ ErrorHandler:
         ' The type is concatenated as its numeric value, so it must match the number stored in
         ' [Profile Type].
         intRecordCount = objAuditData.GetRecordCount(TblNme, _
-                            IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), _
+                            IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), _
                             "[Profile Name] = " & SqlLiteral(strProfileName) & " AND [Profile Type] = " & profileType & " AND [Domain Name] = " & SqlLiteral(strDomainName))
 
         If intRecordCount > 0 Then
@@ -2133,7 +2133,7 @@ ErrorHandler:
         If IsObjInitialized() = True Then
 
             If IsNothing(Trim(strProfileName)) = False Then
-                blnResult = ProfileExistsInDB(IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), _
+                blnResult = ProfileExistsInDB(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), _
                             strProfileName)
             Else
                 strErrMsg = ERROR_MSG_INVALID_PROFILE_NAME
@@ -2162,7 +2162,7 @@ ErrorHandler:
 
         blnResult = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ' On the Access backend this builds the file only when it does not exist yet. If the
             ' file is already present, the function returns False.
             If Len(Dir(strDBPath, FileAttribute.ReadOnly Or _
@@ -2224,7 +2224,7 @@ ErrorHandler_Exit:
         CreateSavedProfilesDatabase = blnResult
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2259,7 +2259,7 @@ ErrorHandler:
 
         blnResult = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If Len(Dir(strDBPath, FileAttribute.ReadOnly Or _
             FileAttribute.Hidden)) = 0 Then
 
@@ -2312,7 +2312,7 @@ ErrorHandler_Exit:
         CreateHostListDatabase = blnResult
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2528,7 +2528,7 @@ ErrorHandler:
         Dim blnResult3 As Boolean = False
         blnResult = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             blnResult2 = mGlob.OpenConnection(conn, strDBPath)
             If blnResult2 = True Then
                 blnResult3 = mGlob.OpenRecordSet(rs, "SELECT * FROM [tblSavedProfileDetails]", conn, mGlob.CursorTypeEnum.adOpenForwardOnly, _
@@ -2569,7 +2569,7 @@ ErrorHandler:
 
                 blnResult = True
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs)
                 Else
                     mGlob.CloseRecordsetEx(rs)
@@ -2577,7 +2577,7 @@ ErrorHandler:
 
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2589,7 +2589,7 @@ ErrorHandler_Exit:
         SaveOSTypeProfile = blnResult
 
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -2597,7 +2597,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2643,7 +2643,7 @@ ErrorHandler:
         If IsNothing(varComputerList) = False Then
             ' Nothing skips the whole save and returns False.
             intIndex = UBound(varComputerList)
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 blnResult2 = mGlob.OpenConnection(conn, strDBPath)
                 If blnResult2 = True Then
                     ' The empty WHERE 1=2 recordset is used only to append rows.
@@ -2683,7 +2683,7 @@ ErrorHandler:
                         End If
                     Next
 
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         mGlob.CloseRecordset(rs)
                     Else
                         mGlob.CloseRecordsetEx(rs)
@@ -2691,7 +2691,7 @@ ErrorHandler:
 
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseConnection(conn)
                 Else
                     mGlob.CloseDBConnectionEx(conn)
@@ -2703,7 +2703,7 @@ ErrorHandler_Exit:
         SaveSelectedComputerList = blnResult
 
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -2711,7 +2711,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2739,7 +2739,7 @@ ErrorHandler:
         blnResult = False
 
         If IsObjInitialized() = True Then
-            blnResult = GetSavedProfileListFromDB(IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), varListOfProfiles)
+            blnResult = GetSavedProfileListFromDB(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name), varListOfProfiles)
         Else
             strErrMsg = ERROR_MSG_NOT_INITIALIZED
             Err.Raise(ScanProfileErrorConstants.spErrorObjectNotInitialized, _
@@ -2767,14 +2767,14 @@ ErrorHandler:
 
         blnResult = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             blnResult2 = mGlob.OpenConnection(conn, strDBPath)
         Else
             blnResult2 = mGlob.OpenDBConnectionEx(conn, strDBPath)
         End If
 
         If blnResult2 = True Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' Obsolete profiles are hidden from the list. Names are returned in alphabetical
                 ' order.
                 blnResult3 = mGlob.OpenRecordSet(rs, "SELECT [Profile Name] FROM [tblSavedProfiles] WHERE " & _
@@ -2803,14 +2803,14 @@ ErrorHandler:
                     rs.MoveNext()
                 Loop
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs)
                 Else
                     mGlob.CloseRecordsetEx(rs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2821,7 +2821,7 @@ ErrorHandler_Exit:
         GetSavedProfileListFromDB = blnResult
 
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -2829,7 +2829,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2872,7 +2872,7 @@ ErrorHandler:
             varDomainList = Nothing
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSQL = "SELECT DISTINCT([Domain Name]) " & _
          "FROM [tblSavedProfileDetails] WHERE [Profile Name] = " & SqlLiteral(strProfileName)
         Else
@@ -2880,7 +2880,7 @@ ErrorHandler:
     "FROM [SCPRCOMPtblSavedProfileDetails] WHERE [Profile Name] = " & SqlLiteral(strProfileName)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             dbPath = mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME)
 
@@ -2926,14 +2926,14 @@ ErrorHandler:
                     blnResult = True
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     mGlob.CloseRecordset(rs)
                 Else
                     mGlob.CloseRecordsetEx(rs)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -2945,7 +2945,7 @@ ErrorHandler_Exit:
         GetProfileSelectedDomainList = blnResult
 
         If rs IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseRecordset(rs)
             Else
                 mGlob.CloseRecordsetEx(rs)
@@ -2953,7 +2953,7 @@ ErrorHandler_Exit:
         End If
 
         If conn IsNot Nothing Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
             Else
                 mGlob.CloseDBConnectionEx(conn)
@@ -3116,7 +3116,7 @@ ErrorHandler:
                 ElseIf importDataSource = ScanConstants.ImportDataSourceEnum.ImportDataFromDatabase Then
                     'Get Profile Details from Database
 
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         ProfileTblNme = "[tblSavedProfileDetails]"
                     Else
                         ProfileTblNme = "[SCPRCOMPtblSavedProfileDetails]"
@@ -3134,7 +3134,7 @@ ErrorHandler:
                 ElseIf importDataSource = ScanConstants.ImportDataSourceEnum.ImportDataFromDatabase Then
                     'Get Profile Details from Database
 
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         ProfileTblNme = "[tblSavedProfileDetails]"
                     Else
                         ProfileTblNme = "[SCPRCOMPtblSavedProfileDetails]"
@@ -3196,7 +3196,7 @@ ErrorHandler:
                 "ScanProfile", strErrMsg)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSavedProfilesDBPath = mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME)
         Else
             strSavedProfilesDBPath = "NTFSSecurityAuditor-" & My.Computer.Name
@@ -3257,7 +3257,7 @@ ErrorHandler:
 
         If varHostInfo IsNot Nothing Then
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' Try to open the main DB/table
                 blnResult2 = mGlob.OpenConnection(conn, strDBPath)
                 ProfileDetTblNme = "[tblSavedProfileDetails]"
@@ -3271,7 +3271,7 @@ ErrorHandler:
                 ' replaces the list rather than merging with it.
                 conn.Execute("DELETE FROM " & ProfileDetTblNme & "  WHERE [Profile Name] = " & SqlLiteral(strProfileName), , CShort(128))
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' This opens an empty recordset to receive AddNew rows.
                     blnResult3 = mGlob.OpenRecordSet(rs, "SELECT * FROM " & ProfileDetTblNme & " WHERE 1=2", _
                                     conn, mGlob.CursorTypeEnum.adOpenForwardOnly, _
@@ -3322,13 +3322,13 @@ ErrorHandler:
         End If
 
 ErrorHandler_Exit:
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseRecordset(rs)
         Else
             mGlob.CloseRecordsetEx(rs)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseConnection(conn)
         Else
             mGlob.CloseDBConnectionEx(conn)
@@ -3361,7 +3361,7 @@ ErrorHandler:
         blnResult2 = False
         Dim blnResult3 As Boolean = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             blnResult2 = mGlob.OpenConnection(conn, strDBPath)
         Else
             blnResult2 = mGlob.OpenDBConnectionEx(conn, strDBPath)
@@ -3376,7 +3376,7 @@ ErrorHandler:
             ' The target registry is emptied first, so the result reflects only this profile.
             varDetails.RemoveAll()
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 blnResult3 = mGlob.OpenRecordSet(rs, strSQL, conn, mGlob.CursorTypeEnum.adOpenForwardOnly, _
                                 mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             Else
@@ -3411,13 +3411,13 @@ ErrorHandler:
 
 
 ErrorHandler_Exit:
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseRecordset(rs)
         Else
             mGlob.CloseRecordsetEx(rs)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseConnection(conn)
         Else
             mGlob.CloseDBConnectionEx(conn)
@@ -3449,7 +3449,7 @@ ErrorHandler:
         blnResult2 = False
         Dim blnResult3 As Boolean = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             blnResult2 = mGlob.OpenConnection(conn, strDBPath)
         Else
             blnResult2 = mGlob.OpenDBConnectionEx(conn, strDBPath)
@@ -3463,7 +3463,7 @@ ErrorHandler:
             ' The registry is emptied first, and every row is then added with status 0.
             varDetails.RemoveAll()
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 blnResult3 = mGlob.OpenRecordSet(rs, strSQL, conn, mGlob.CursorTypeEnum.adOpenForwardOnly, _
                                 mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             Else
@@ -3489,13 +3489,13 @@ ErrorHandler:
 
 
 ErrorHandler_Exit:
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseRecordset(rs)
         Else
             mGlob.CloseRecordsetEx(rs)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mGlob.CloseConnection(conn)
         Else
             mGlob.CloseDBConnectionEx(conn)
@@ -3655,9 +3655,9 @@ ErrorHandler:
         Dim strDBPath As String
 
         ' IIf evaluates both branches, so CurrentPath runs even when the SQL backend is selected.
-        strDBPath = IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name)
+        strDBPath = IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(SAVED_PROFILES_DATABASE_PATH_AND_NAME), "NTFSSecurityAuditor-" & My.Computer.Name)
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ' The attribute mask makes Dir also find the file when it is hidden, read-only or
             ' system.
             If Len(Dir(strDBPath, FileAttribute.Hidden Or _

@@ -1438,7 +1438,7 @@ AddRootTreeNodeErrorHandler:
 
             If bl = True Then
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     L_DoWork = mGlob.OpenRecordSet(oRst, "Select * from tblADServers where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", cn, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseServer)
                 Else
                     L_DoWork = NTFSAuditorCommon.mGlob.OpenRecordsetEx(cn, oRst, "Select * from [MainDBtblADServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'")
@@ -1490,7 +1490,7 @@ AddRootTreeNodeErrorHandler:
 
             End If
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(cn)
             Else
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
@@ -1556,7 +1556,7 @@ AddRootTreeNodeErrorHandler:
 
             If bl = True Then
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' Single quotes in the domain are doubled for the SQL literal, so A'B becomes
                     ' 'A''B'.
                     L_DoWork = mGlob.OpenRecordSet(oRst, "Select * from tblADServers where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", cn, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseServer)
@@ -1657,7 +1657,7 @@ AddRootTreeNodeErrorHandler:
 
             End If
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(cn)
             Else
                 NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
@@ -1705,7 +1705,7 @@ AddRootTreeNodeErrorHandler:
         Else
             mystrDomainName = myStr_DomainName
         End If
-        If objCOComputerListView.GetComputerListForUserProfile(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), mystrDomainName) Then
+        If objCOComputerListView.GetComputerListForUserProfile(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("Hosts.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name), mystrDomainName) Then
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase() = 0 Then
                 myL_DoWork = objCOComputerListView.OpenConnection(myDatabase, mGlob.CurrentPath("Hosts.lst", True))
             Else
@@ -1715,7 +1715,7 @@ AddRootTreeNodeErrorHandler:
 
 
             If myL_DoWork = True Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     myL_DoWork = objCOComputerListView.OpenRecordSet(myRst, "SELECT [Host Name] FROM [tblServers] WHERE [Domain Name]=" & DomainScanFunctions.Quotes(mystrDomainName), myDatabase, ScanConstants.CursorTypeEnum.adOpenForwardOnly, ScanConstants.LockTypeEnum.adLockReadOnly, ScanConstants.CursorLocationEnum.adUseServer)
                 Else
                     myL_DoWork = mGlob.OpenRecordsetEx(myDatabase, myRst, "SELECT [Host Name] FROM [SCPRCOMPtblServers] WHERE [Domain Name]=" & DomainScanFunctions.Quotes(mystrDomainName))

@@ -41,10 +41,10 @@ Partial Public Class frmAccLoadDlg
 
         ' Backend 0 is the Access file ARKMain.lst. Backend 1 is the SQL Server database named
         ' "NTFSSecurityAuditor-" plus this machine's name.
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSelect = "Select * from [tblServers]"
         Else
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strSelect = "Select * from [MainDBtblServers]"
             End If
         End If
@@ -55,16 +55,16 @@ Partial Public Class frmAccLoadDlg
 
         ' Doubling single quotes keeps a domain name such as O'Neil a valid SQL literal. The
         ' helper runs only when no row for this domain exists yet.
-        If Not HasData(strSelect & " where [Domain Name]='" & Replace(strDomain, "'", "''") & "'", IIf(ADConnectionManager.BackEndDatabase = 0, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
+        If Not HasData(strSelect & " where [Domain Name]='" & Replace(strDomain, "'", "''") & "'", IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)) Then
             Dim objArkInfo As Object
 
             objArkInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             objArkInfo.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objArkInfo.IsMDB = True
             Else
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     objArkInfo.IsMDB = False
                     ' "where 1=2" returns no rows but carries the table's columns. The helper gets
                     ' that empty recordset.
@@ -81,7 +81,7 @@ Partial Public Class frmAccLoadDlg
 
             ' Only the SQL path opened this connection and recordset, so only that path closes
             ' them.
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 Call CloseRecordsetEx(objRecordSet)
                 Call CloseDBConnectionEx(objDBConnection)
                 objRecordSet = Nothing
@@ -91,7 +91,7 @@ Partial Public Class frmAccLoadDlg
             objArkInfo = Nothing
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objServerConnection = CreateObject("ADODB.Connection")
             objServerRecordSet = CreateObject("ADODB.Recordset")
 
@@ -99,7 +99,7 @@ Partial Public Class frmAccLoadDlg
             ' The cursor is forward-only and read-only, because the rows are read once in order.
             Call OpenRecordSet(objServerRecordSet, "Select * from tblServers where [Domain Name]='" & Replace(strDomain, "'", "''") & "'", objServerConnection, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockReadOnly, CursorLocationEnum.adUseClient)
         Else
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 If OpenDBConnectionEx(objServerConnection, "NTFSSecurityAuditor-" & My.Computer.Name) Then
                     Call OpenRecordsetEx(objServerConnection, objServerRecordSet, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(strDomain, "'", "''") & "'")
                 End If
@@ -228,7 +228,7 @@ Partial Public Class frmAccLoadDlg
 ' is in use.
 CleanUp:
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call CloseRecordset(objServerRecordSet, True)
             Call CloseConnection(objServerConnection)
         Else

@@ -98,7 +98,7 @@ Partial Public Class frmAccLoadDlg
                             ' Backend 0 stores results in the local ENUMERATION file; any other
                             ' backend uses a database named after this machine, e.g.
                             ' "NTFSSecurityAuditor-AUDIT01" on a machine called AUDIT01.
-                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), False)
+                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), False)
                         Else
                             Dim Domain As String
                             Domain = String.Empty
@@ -109,7 +109,7 @@ Partial Public Class frmAccLoadDlg
                             ServerName = computername
                             ReferenceTreeNode = aNode
                             ISScanProfile = False
-                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), False)
+                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), False)
                         End If
                     Else
                         If aNode.Parent.Tag = WK_KEY Then
@@ -122,7 +122,7 @@ Partial Public Class frmAccLoadDlg
                             ServerName = computername
                             ReferenceTreeNode = aNode
                             ISScanProfile = False
-                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), False)
+                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), False)
                         End If
                     End If
                 End If
@@ -157,7 +157,7 @@ Partial Public Class frmAccLoadDlg
                             ReferenceTreeNode = aNode
                             ISScanProfile = True
 
-                            AddDCAllAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                            AddDCAllAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
                         Else
                             Dim Domain As String
                             Domain = String.Empty
@@ -168,7 +168,7 @@ Partial Public Class frmAccLoadDlg
                             ServerName = computername
                             ReferenceTreeNode = aNode
                             ISScanProfile = True
-                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
                         End If
                     Else
                         If aNode.Parent.Tag = WK_KEY Then
@@ -181,7 +181,7 @@ Partial Public Class frmAccLoadDlg
                             ServerName = computername
                             ReferenceTreeNode = aNode
                             ISScanProfile = True
-                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
                         Else
                             Dim Domain As String
                             Domain = String.Empty
@@ -192,7 +192,7 @@ Partial Public Class frmAccLoadDlg
                             ServerName = computername
                             ReferenceTreeNode = aNode
                             ISScanProfile = True
-                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
+                            AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), True)
                         End If
                     End If
 
@@ -388,9 +388,9 @@ JUMPTOSKIP:
             If processName = "AddItems" Then
                 AddAllItems()
             ElseIf processName = "AddAllDCAccounts" Then
-                AddDCAllAccountsListToListView(ReferenceTreeNode, ServerName, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), ISScanProfile)
+                AddDCAllAccountsListToListView(ReferenceTreeNode, ServerName, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), ISScanProfile)
             ElseIf processName = "AddAllWKAccounts" Then
-                AddAllWksAccountsListToListView(ReferenceTreeNode, ServerName, IIf(ADConnectionManager.BackEndDatabase = 0, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), ISScanProfile)
+                AddAllWksAccountsListToListView(ReferenceTreeNode, ServerName, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), ISScanProfile)
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err().Number, Err().Description, MODULE_NAME, "objStatusUpdater_ProcessStart")
