@@ -5,8 +5,8 @@ Imports System.Security.Principal
 Imports NTFSAuditorCommon
 Imports NTFSAuditorCommon.mGlob
 
-Imports opends = HfayH.modGlobal
-Imports HfayH
+Imports opends = DataComGlobals.modGlobal
+Imports DataComGlobals
 
 Partial Public Class BuiltinReports
 

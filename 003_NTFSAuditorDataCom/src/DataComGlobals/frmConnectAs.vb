@@ -1,7 +1,7 @@
 Imports NTFSAuditorDataCom
 Imports NTFSSecurityAuditorCommon
 Imports NTFSSecurityAuditorDataCom.NTFSSecurityAuditorDataCom
-Namespace Global.HfayH
+Namespace Global.DataComGlobals
 Friend Class frmConnectAs
 
     Inherits System.Windows.Forms.Form

@@ -2,7 +2,7 @@ Option Strict On
 Imports NTFSAuditorDataCom
 Imports NTFSSecurityAuditorCommon.NTFSSecurityAuditorCommon
 
-Namespace Global.HfayH
+Namespace Global.DataComGlobals
 ''' <summary>
 ''' Shared constants, enums and settings codes used across the auditor projects. Several values are
 ''' written to or compared against stored data, so changing a value breaks matching with existing

@@ -1,5 +1,5 @@
 Imports NTFSAuditorDataCom
-Namespace Global.HfayH
+Namespace Global.DataComGlobals
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Friend Class frmConnectAs
 #Region "Windows Form Designer generated code "

@@ -1,5 +1,5 @@
 Imports NTFSAuditorDataCom
-Namespace Global.HfayH
+Namespace Global.DataComGlobals
 ''' <summary>
 ''' Drives frmProgressDlg during data collection. Every member does nothing when no dialog has been
 ''' assigned, or when gblnValidControl is False.
