@@ -317,7 +317,7 @@ Partial Public Class BuiltinReports
     ''' Case-insensitive containment test; a Nothing argument is logged by the Catch and yields
     ''' False.
     ''' </summary>
-#If False Then ' repeat: fuller IsFormattedPath in BuiltInReports.4.vb
+#If False Then ' repeat: fuller IsFormattedPath in BuiltinReports.DirectoryMembership.vb
     Private Function IsFormattedPath(ByRef strName As String, ByRef strtrusteeName As String) As Boolean
         Dim blnResult As Boolean = False
         Dim strUpperName As String = String.Empty
@@ -469,7 +469,7 @@ Partial Public Class BuiltinReports
     ''' returns True at the first match, with groupnames holding the "-&gt;" chain down to it. Local
     ''' groups are skipped.
     ''' </summary>
-#If False Then ' repeat: fuller FilterOnlyGroupsFromGivenGroup in BuiltinReports.25.vb
+#If False Then ' repeat: fuller FilterOnlyGroupsFromGivenGroup in BuiltinReports.DomainGroupMembership.vb
     Private Function FilterOnlyGroupsFromGivenGroup(ByVal strPath As String, ByVal StrSamAccount As String, ByRef groupnames As String, ByRef arrgroups As List(Of String)) As Boolean
         Dim intGroupType As Integer
         Dim blnResult As Boolean = False

@@ -26,7 +26,7 @@ Partial Public Class BuiltinReports
     ''' inherited or set directly, then hands the lists to a report writer. Keys are the SID string
     ''' plus a suffix, and values are decoded rights strings.
     ''' </summary>
-#If False Then ' repeat: fuller SeperatePrincipalsFromAceListUsingDictionary in BuiltinReports.13.vb
+#If False Then ' repeat: fuller SeperatePrincipalsFromAceListUsingDictionary in BuiltinReports.PrincipalSplit.vb
     Private Sub SeperatePrincipalsFromAceListUsingDictionary(ByRef AssignedDomainController As String, ByRef _
     AssignedDomainName As String, ByRef strDirectoryShareFolder As String, _
     ByRef strShareDaclTypeAllowed As String, ByRef strShareDaclTypeDenied As String)

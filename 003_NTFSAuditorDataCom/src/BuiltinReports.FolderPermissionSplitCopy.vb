@@ -34,7 +34,7 @@ Partial Public Class BuiltinReports
     ''' build the folder rows. AllowUserBasicSB, AllowUserSpecialSB, ServerName and Replace are not
     ''' written in this sub; they are passed on ByRef to the assigner.
     ''' </summary>
-#If False Then ' repeat: fuller SeperateBasicandSpecialPermFromAceListForFolder in BuiltinReports.27.vb
+#If False Then ' repeat: fuller SeperateBasicandSpecialPermFromAceListForFolder in BuiltinReports.FolderAuditSplit.vb
     Private Sub SeperateBasicandSpecialPermFromAceListForFolder(ByRef AllowUserBasicSB As String, ByRef AllowUserSpecialSB As String, _
                                                                  ByRef FolderPath As String, ByRef ServerName As String, _
                                                                  ByRef Replace As String)
