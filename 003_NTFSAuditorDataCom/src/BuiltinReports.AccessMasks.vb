@@ -371,7 +371,6 @@ Partial Public Class BuiltinReports
         Dim FilePermissionRights As String = String.Empty
         Dim sbFilePermissionRights As New StringBuilder()
         Dim strSeperator As String = "#"
-        'Added for CR ID : 20088
         Dim iAccessmask As Long
         Try
             ' Interpreting Full Control
@@ -458,7 +457,6 @@ Partial Public Class BuiltinReports
 
             End If
 
-            'Start Added for CR ID : 20088
             If String.IsNullOrEmpty(sbFilePermissionRights.ToString()) Then
                 ' This runs only when no label was added. 268435456 is 0x10000000, a bit outside
                 ' every right tested above, so a mask holding only this bit builds nothing. Only
@@ -469,7 +467,6 @@ Partial Public Class BuiltinReports
                     sbFilePermissionRights.Append("Full Control").Append(strSeperator)
                 End If
             End If
-            'End Added for CR ID : 20088
 
             FilePermissionRights = sbFilePermissionRights.ToString()
         Catch ex As Exception
@@ -494,7 +491,6 @@ Partial Public Class BuiltinReports
     ''' <returns>
     ''' </returns>
     ''' <remarks>
-    ''' Bug ID : 15590
     ''' srtMembership is used to accumulate the actual membership of nested 
     ''' groups.
     ''' srtMembership is of the form sourceGroup->Member|Member 
@@ -510,7 +506,6 @@ Partial Public Class BuiltinReports
         Try
 
 
-                ' Bug ID : 15590
                 ' To remove the domain/DC name from the path
                 TranslateAccountSidwithouttype(Sourcepath, AssignedServerName, SrcName)
                 ' The checks below use only the names produced here, while the guest test still
@@ -518,12 +513,10 @@ Partial Public Class BuiltinReports
                 ' before any check, so the string grows even when the result is False.
                 TranslateAccountSidwithouttype(destpath, AssignedServerName, DestName)
 
-                'Bug ID : 15590
                 ' Intermediary Source Groups begin with ->
                 ' Unless it is an ACE level access it contains a membershipString
                 membershipString += DestName
 
-                ' Bug ID : 12506
                 ' Modified  a condition check if the given trustee is guest account
                 ' If the trustee is guest account we need to simply check the name instead of the SID
                 ' Because the SID for local guest account is identical to that of SID for guest account.
@@ -577,7 +570,6 @@ Partial Public Class BuiltinReports
     ''' gives True. A Nothing list throws, is logged and gives False.
     ''' </summary>
     Private Function IsEmptyList(ByVal strList As String()) As Boolean
-        ' Bug ID : 15590
         ' Checks if the list of source "groups" contains any item
         Dim bReturn As Boolean
         Dim Membership As List(Of String) = New List(Of String)()
@@ -604,7 +596,6 @@ Partial Public Class BuiltinReports
     ''' </summary>
     Private Function IsFullControl(ByRef strList As String()) As Boolean
         Dim bReturn As Boolean
-        ' Bug ID : 15590
         ' Checks if the list of special permissions contains all 
         ' the 13 permissions.
         Dim pType As List(Of String) = New List(Of String)()
@@ -689,7 +680,6 @@ Partial Public Class BuiltinReports
                     GetUserPathInDomainController(userpath, strConstructpath)
 
                     If Not strConstructpath = "" Then
-                        ' Bug ID : 19086
                         ' Get the token for the Administator group as well as
                         ' a token for the user.
                         GetGroupTokenFrompath(strGrppath, strGrpToken)
@@ -803,7 +793,6 @@ Partial Public Class BuiltinReports
             Else
                 Localgroups = New DirectoryEntry(strGroupPath & GroupPath)
             End If
-            'Bug ID : 15590
             ' Returns the result if the intermediary group is contains the lowest level user
             If Localgroups.SchemaClassName = "Group" Then
                 strBuiltUpPath = strGroupPath & userpath
@@ -814,7 +803,6 @@ Partial Public Class BuiltinReports
                     bGetMembershipForLocalGroups = True
                     Return bGetMembershipForLocalGroups
                 Else
-                    ' Bug ID : 17903
                     ' Code changes for performance enhancement 
                     ' If the code has traverised through the nested members 
                     ' from the search scope scan and has found a member
@@ -872,7 +860,6 @@ Partial Public Class BuiltinReports
                 End If
                 If Localgroups.SchemaClassName = "Group" Then
                     strUserPath = strGroupPath & userpath
-                    ' Bug ID : 12506
                     ' Added the condition check if the user being checked
                     ' is a local machine  user.
                     ' If the user is local machine user we will need to 
@@ -894,7 +881,6 @@ Partial Public Class BuiltinReports
                         bGetMembershipForLocalGroups = True
                         Return bGetMembershipForLocalGroups
                     Else
-                        ' Bug ID : 17903
                         ' Code changes for performance enhancement 
                         ' If the code has traverised through the nested members 
                         ' from the search scope scan and has found a member

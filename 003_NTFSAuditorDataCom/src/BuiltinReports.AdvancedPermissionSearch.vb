@@ -86,8 +86,7 @@ Partial Public Class BuiltinReports
                                                                          PresentAdvacedPermissions, _
                                                                          ExtraAdvacedPermissions)
 
-                                'Inherited Direct Subfolders Memeber categorisation bug WBSM-120 fix.
-                                'WBSM-230 fix.
+                                'Inherited Direct Subfolders Memeber categorisation.
                                 If (thisIsInheritedItem Or thisIsNotInheritedItem) Then
                                     ' A row is written here even when no advanced right matched,
                                     ' as long as basic inherited rights are present, so the
@@ -130,7 +129,6 @@ Partial Public Class BuiltinReports
 
                     'this is here because of the return Code . we first store the Advanced Inherted ones. 
                     'If we get a permission MIsmatch, then the basic inherited one gets stored.
-                    'WBSM-120 request
                     If (thisIsInheritedItem Or thisIsNotInheritedItem) _
                          AndAlso PresentBaseInheritedPermissions.Count > 0 _
                          AndAlso AdvancedmatchFound = False Then
@@ -748,7 +746,7 @@ Partial Public Class BuiltinReports
 
 #End Region
 
-#Region "Calls the SearchAllitems for Dict Based Searches WBSM-182 Fix"
+#Region "Calls the SearchAllitems for Dict Based Searches"
     ''' <summary>
     ''' Runs the per-item search in three passes, reading only the keys of the three outer
     ''' dictionaries as item SIDs. Each key is searched against its own pair of holding
