@@ -496,7 +496,7 @@ Partial Public Class BuiltinReports
     ''' srtMembership is of the form sourceGroup->Member|Member 
     ''' </remarks>
     Private Function CheckNestedGroupMemberShip(ByVal Sourcepath As String, ByVal destpath As String, ByRef membershipString As String) As Boolean
-        ' isMember stays False wherever no check runs: when fsTfN is True, for a local source
+        ' isMember stays False wherever no check runs: when blnCollectionCancelled is True, for a local source
         ' against a domain group, in the guest cases skipped below, and after any exception.
         Dim isMember As Boolean = False
         Dim SrcName As String
@@ -522,7 +522,7 @@ Partial Public Class BuiltinReports
                 ' Because the SID for local guest account is identical to that of SID for guest account.
                 ' For more information about tge same refer following link 
                 ' http://support.microsoft.com/kb/871179 
-                If Not fsTfN Then
+                If Not blnCollectionCancelled Then
                     If Not IsGuestAccount(Sourcepath) Then
                         ' On the domain controller itself, every source, local or not, is checked
                         ' through the DC groups. Local groups are tried only on a member server.
@@ -709,12 +709,12 @@ Partial Public Class BuiltinReports
                         ' which we will be taken care of in the
                         ' CheckNestedGroupmember function.
                         If GrpType <> 2 Then
-                            ' With yASZeZ True the entry binds as the current process identity.
-                            ' Otherwise OnDZoZ and LfNrPZ are passed as user name and password.
-                            If yASZeZ Then
+                            ' With blnHasRights True the entry binds as the current process identity.
+                            ' Otherwise strDomainUserName and strDomainPassword are passed as user name and password.
+                            If blnHasRights Then
                                 ldapDirectryentry = New DirectoryEntry(strGrppath)
                             Else
-                                ldapDirectryentry = New DirectoryEntry(strGrppath, OnDZoZ, LfNrPZ)
+                                ldapDirectryentry = New DirectoryEntry(strGrppath, strDomainUserName, strDomainPassword)
                             End If
 
                             ' ADSI IsMember takes the member's path and returns a Boolean, which
@@ -844,8 +844,8 @@ Partial Public Class BuiltinReports
         strserverName = String.Empty
 
         Try
-            ' When fsTfN is True nothing is bound and the result is False.
-            If Not fsTfN Then
+            ' When blnCollectionCancelled is True nothing is bound and the result is False.
+            If Not blnCollectionCancelled Then
                 strserverName = GroupPath
                 ' GroupPath is ByRef, so the caller's variable also loses the prefix, e.g.
                 ' "BUILTIN/Administrators" becomes "Administrators". Replace is case-sensitive, so

@@ -18,7 +18,7 @@ Partial Public Class BuiltinReports
 
 #Region " Private Functions "
     ''' <summary>
-    ''' Walks every account in bh, resolves it to a SID and an account type, and then searches the
+    ''' Walks every account in dctSelectedAccounts, resolves it to a SID and an account type, and then searches the
     ''' folder's audit dictionaries for that SID. Which dictionaries are searched depends on whether
     ''' the account is a user, a group or alias, or a well-known SID.
     ''' </summary>
@@ -56,10 +56,10 @@ Partial Public Class BuiltinReports
             Dim lstAccountInfo As List(Of String)
             Dim ischildobjectType As String
             Dim ObjectAccountSID As SecurityIdentifier
-            ' The keys of bh are compared below with the resolved account name, so each key must
+            ' The keys of dctSelectedAccounts are compared below with the resolved account name, so each key must
             ' be the account name exactly as GetNameAndSID returns it, compared without regard to
             ' case.
-            For Each strAccountSID In bh.Keys
+            For Each strAccountSID In dctSelectedAccounts.Keys
                 strObjectSID = String.Empty
                 strAccountName = String.Empty
                 strAccountType = String.Empty
@@ -67,7 +67,7 @@ Partial Public Class BuiltinReports
                 lstAccountInfo = New List(Of String)
                 ischildobjectType = String.Empty
                 ischildobjectType = strAccountSID
-                Call bh.TryGetValue(strAccountSID, lstAccountInfo)
+                Call dctSelectedAccounts.TryGetValue(strAccountSID, lstAccountInfo)
                 If IsInteractive <> "Y" Then
                     If lstAccountInfo.Count > 0 Then
                         If Not String.IsNullOrEmpty(lstAccountInfo.Item(0).ToString) Then
@@ -94,7 +94,7 @@ Partial Public Class BuiltinReports
                 If Not String.IsNullOrEmpty(strObjectSID) Then
                     ' The SecurityIdentifier constructor throws on a string that is not a valid
                     ' SID. That exception goes to the outer Catch and ends the loop, so the
-                    ' remaining accounts in bh are not processed for this folder.
+                    ' remaining accounts in dctSelectedAccounts are not processed for this folder.
                     ObjectAccountSID = New SecurityIdentifier(strObjectSID)
                     Call TranslateAccountSid(ObjectAccountSID, strServerName, strAccountName, strAccountType)
                     ' The account resolved to a SID but its name could not be translated. The
@@ -110,7 +110,7 @@ Partial Public Class BuiltinReports
                 End If
 
 
-                ' Only an account whose resolved name equals its bh key goes on to the search.
+                ' Only an account whose resolved name equals its dctSelectedAccounts key goes on to the search.
                 ' When resolution fails, strAccountName stays empty, so the account is skipped
                 ' after the failure has been logged.
                 If String.Equals(ischildobjectType, strAccountName, StringComparison.InvariantCultureIgnoreCase) Then

@@ -248,7 +248,7 @@ Partial Public Class BuiltinReports
         Try
             ' Set once before the loop, so every share in this call writes to the same two tables.
             Me.strMainTableName = strTableName1
-            Me.MtFKiZ = strTableName2
+            Me.strSecurityTableName = strTableName2
 
             'Perform the code for all the share/disks.
             For intLoopCount = 0 To varShareFoldersList.GetUpperBound(0) - 1
@@ -298,7 +298,7 @@ Partial Public Class BuiltinReports
 
             ' The top folder of the current share is the root passed to InsertFileFinder and
             ' StoreFolderPermissions below.
-            Me.ax = strFolderPath
+            Me.strReportRootFolder = strFolderPath
             Me.strShareFolder = strFolderPath
 
             ' A share on the same domain as the previous share (compared without regard to case)
@@ -313,8 +313,8 @@ Partial Public Class BuiltinReports
             ' Credentials are cleared for every share. They are refilled only when
             ' IncludeMembership is set, so with it off the fields stay empty.
             Me.AssignedDomainName = strDomainName
-            Me.OnDZoZ = String.Empty
-            Me.LfNrPZ = String.Empty
+            Me.strDomainUserName = String.Empty
+            Me.strDomainPassword = String.Empty
 
             If Me.IncludeMembership = True AndAlso Not (String.IsNullOrEmpty(strDomainName)) AndAlso blnSameDomain = False Then
                 ' The report component is created per share only when membership is included and
@@ -332,8 +332,8 @@ Partial Public Class BuiltinReports
                     End If
                 End If
                 Me.AssignedDomainName = strDomainName
-                Me.OnDZoZ = String.Empty
-                Me.LfNrPZ = String.Empty
+                Me.strDomainUserName = String.Empty
+                Me.strDomainPassword = String.Empty
                 ' The domain controller is looked up through the report component and written into
                 ' AssignedDomainController.
                 objReportsBI.GetDCName(strDomainName, strServerName, Me.AssignedDomainController)
@@ -353,18 +353,18 @@ Partial Public Class BuiltinReports
             ' rights and nothing is stored.
             If Me.IncludeMembership = True Then
                 If Not (String.IsNullOrEmpty(Me.AssignedDomainName)) Then
-                    NTFSAuditorCommon.ADConnectionManager.GetUserNamePasswordForDomain(Me.AssignedDomainName, Me.OnDZoZ, Me.LfNrPZ)
+                    NTFSAuditorCommon.ADConnectionManager.GetUserNamePasswordForDomain(Me.AssignedDomainName, Me.strDomainUserName, Me.strDomainPassword)
                 End If
                 intStatus = modGlobal.ConMGRConnectionStatus.ConMGRConnectionStatusNotConnected
                 blnIsFirstTime = True
                 If (Me.IsInteractive = "Y") Then
-                    If (Not HasRights()) And String.IsNullOrEmpty(Me.OnDZoZ) And String.IsNullOrEmpty(Me.LfNrPZ) Then
+                    If (Not HasRights()) And String.IsNullOrEmpty(Me.strDomainUserName) And String.IsNullOrEmpty(Me.strDomainPassword) Then
 
-                        varConnectionStatus = Me.xW9ZbZ.GetConnectionStatus(Me.AssignedDomainName)
+                        varConnectionStatus = Me.objConnMgr.GetConnectionStatus(Me.AssignedDomainName)
                         objConnAs = Nothing
-                        If (Me.xW9ZbZ.GetConnectionObject(Me.AssignedDomainName, objConnAs)) Then
-                            Me.OnDZoZ = objConnAs.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyUserName)
-                            Me.LfNrPZ = objConnAs.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyPassword)
+                        If (Me.objConnMgr.GetConnectionObject(Me.AssignedDomainName, objConnAs)) Then
+                            Me.strDomainUserName = objConnAs.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyUserName)
+                            Me.strDomainPassword = objConnAs.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyPassword)
                             objConnAs = Nothing
                         End If
 
@@ -372,14 +372,14 @@ Partial Public Class BuiltinReports
                         ' attempted. The credentials taken from the connection object above are
                         ' kept.
                         If Not (varConnectionStatus = modGlobal.ConMGRProperty.ConMGRPropertyLoginCanceled) Then
-                            Me.bStHM = ConnectToComputer(Me.xW9ZbZ, Me.AssignedDomainName, Me.AssignedDomainController, "root\cimv2", Me.OnDZoZ, Me.LfNrPZ, objWMIObjects, blnIsFirstTime, Me.MainWindowHandle, intStatus, blnIsConnected, objError)
+                            Me.blnWmiConnected = ConnectToComputer(Me.objConnMgr, Me.AssignedDomainName, Me.AssignedDomainController, "root\cimv2", Me.strDomainUserName, Me.strDomainPassword, objWMIObjects, blnIsFirstTime, Me.MainWindowHandle, intStatus, blnIsConnected, objError)
                             If (blnIsConnected = True) Then
                                 ' After a successful connection, the user name and password are
                                 ' read again from the connection object. The values used later
                                 ' then match the connection that succeeded.
-                                If (Me.xW9ZbZ.GetConnectionObject(Me.AssignedDomainName, objConnAsInfo)) Then
-                                    Me.OnDZoZ = objConnAsInfo.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyUserName)
-                                    Me.LfNrPZ = objConnAsInfo.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyPassword)
+                                If (Me.objConnMgr.GetConnectionObject(Me.AssignedDomainName, objConnAsInfo)) Then
+                                    Me.strDomainUserName = objConnAsInfo.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyUserName)
+                                    Me.strDomainPassword = objConnAsInfo.GetInfo(modGlobal.ConMGRProperty.ConMGRPropertyPassword)
                                     objConnAsInfo = Nothing
                                 End If
                             End If
@@ -388,35 +388,35 @@ Partial Public Class BuiltinReports
                     Else
                         ' With rights present or credentials already stored, no connection is
                         ' attempted and the flag is set directly.
-                        Me.bStHM = True
+                        Me.blnWmiConnected = True
                     End If
                 Else
                     'if Current user has admin rights then no need to
                     '   specify user name/ password
-                    Me.yASZeZ = HasRights()
+                    Me.blnHasRights = HasRights()
                 End If
             End If
             'Insert folder name and path for traversing later
-            SetReportsRichTextInfo(Me.ax, Me.ax, "")
-            GetFileObjectPermission(strServerName, Me.ax, blnHideIdenticalPermissons)
+            SetReportsRichTextInfo(Me.strReportRootFolder, Me.strReportRootFolder, "")
+            GetFileObjectPermission(strServerName, Me.strReportRootFolder, blnHideIdenticalPermissons)
 
             ' Zero means a full traversal of folders and their files. Any other value limits the
             ' walk to the folders LoadFoldersList returns for that depth.
             If lngSubFolderLevels = 0 Then
                 'This call is to enumerate both folders & its files
-                TraverseDirectoryWithFile(Me.ax, strServerName, blnHideIdenticalPermissons)
+                TraverseDirectoryWithFile(Me.strReportRootFolder, strServerName, blnHideIdenticalPermissons)
             Else
                 'Get the list of folders which are at lngSubFolderLevels depth from the top folder.
                 TraverseSubFolders(strFolderPath, lngSubFolderLevels, colFolderList)
                 'Loop through the collection object to get the folder list to be searched.
                 For Each strFolder In colFolderList
                     'Inserts the folders name in SQL table for later traversing
-                    SetReportsRichTextInfo(Me.ax, Path.GetFileName(strFolder), "")
+                    SetReportsRichTextInfo(Me.strReportRootFolder, Path.GetFileName(strFolder), "")
 
                     ' The top folder was already stored before the branch. String.Equals is
-                    ' ordinal and case-sensitive, so a listed path that differs from Me.ax only in
+                    ' ordinal and case-sensitive, so a listed path that differs from Me.strReportRootFolder only in
                     ' case is stored a second time.
-                    If Not String.Equals(Me.ax, strFolder) Then
+                    If Not String.Equals(Me.strReportRootFolder, strFolder) Then
                         GetFileObjectPermission(strServerName, strFolder, blnHideIdenticalPermissons)
                     End If
                 Next

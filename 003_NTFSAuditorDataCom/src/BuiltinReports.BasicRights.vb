@@ -544,7 +544,7 @@ Partial Public Class BuiltinReports
         Try
             Cursor.Current = Cursors.Arrow
             strMainTableName = strTableName1
-            MtFKiZ = strTableName2
+            strSecurityTableName = strTableName2
             For intShareLoop As Integer = 0 To varShareFoldersList.GetUpperBound(0) - 1
                 ' Checked once per share, so an abort takes effect only after the current share's
                 ' walk returns.
@@ -562,7 +562,7 @@ Partial Public Class BuiltinReports
                 End If
                 ''Control with local lists is required as different servers have
                 ''different principals. When server is different from the previous lists need to be built again
-                bh = GetAccountsToSearch(ReportName)
+                dctSelectedAccounts = GetAccountsToSearch(ReportName)
                 ' CStr, CBool and CLng throw on entries that cannot convert. Like any other error
                 ' this ends the loop in the Catch, and the remaining shares are skipped.
                 SearchSubFolderPermissions(strCurrentServerName, CStr(varShareFoldersList(intShareLoop)), CBool(varEnumShareFolderslevel(intShareLoop)), CLng(varSubFolderlevelList(intShareLoop)), blnHideIdenticalPermissons, CStr(varShareDomainList(intShareLoop)))
@@ -635,7 +635,7 @@ Partial Public Class BuiltinReports
                 ' search store, then the matching permission rows, only when the row insert reports success.
                 If SaveSearchTodb(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strAceSource, strFileObjectType, "") Then
                     If strFileObjectType = TYPE_FILE Then
-                        dt(strShareFolderName, strTempFileName, strFileObject, strServerName, strAceSource)
+                        SeperateBasicandSpecialPermFromFileAccessRules(strShareFolderName, strTempFileName, strFileObject, strServerName, strAceSource)
                     Else
                         SeperatePrincipalsFromAceListUsingDictionary_FILE(strShareFolderName, strTempFileName, strFileObject, strServerName, strAceSource)
                     End If

@@ -279,7 +279,7 @@ Partial Public Class BuiltinReports
         Try
             strAbsoluteFolderPath = strFolderPath
             strShareFolder = strFolderPath
-            ax = strFolderPath
+            strReportRootFolder = strFolderPath
             'Get Absolute path folder permission on the folder
             SetReportsRichTextInfo(strAbsoluteFolderPath, strAbsoluteFolderPath, "")
 

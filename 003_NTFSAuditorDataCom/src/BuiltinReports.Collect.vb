@@ -67,23 +67,23 @@ Partial Public Class BuiltinReports
     ''' </summary>
     Private Sub BeginShare(ByVal strSharePath As String, ByVal strDomainName As String)
         strShareFolder = strSharePath
-        ax = strSharePath
+        strReportRootFolder = strSharePath
         strShareFolderPath = strSharePath
-        MtFKiZ = strFolderSecTableName
+        strSecurityTableName = strFolderSecTableName
         AssignedDomainName = strDomainName
         interactiveMode = IsInteractive
         ' Not interactive (the schedule runner): the domain's stored credentials and the current user's rights, as GetSubFoldersAndfiles takes them.
         If IsInteractive <> "Y" Then
-            ADConnectionManager.GetUserNamePasswordForDomain(strDomainName, OnDZoZ, LfNrPZ)
-            yASZeZ = HasRights()
+            ADConnectionManager.GetUserNamePasswordForDomain(strDomainName, strDomainUserName, strDomainPassword)
+            blnHasRights = HasRights()
         End If
         rtReportCurrentFolderName = PermissionReportFolderTexboxORG
         rtReportSubFolderName = PermissionReportFolderProcessingTexboxORG
         tbReportCurrentFolderName = PermissionReportFolderTexboxORG_PowerExport
         tbReportSubFolderName = PermissionReportFolderProcessingTexboxORG_PowerExport
         strReportDate = Now.ToString("dd MMM, yyyy hh:mm:ss tt")
-        bh = GetSelectedAccounts()
-        dctDictionaryAccounts = bh
+        dctSelectedAccounts = GetSelectedAccounts()
+        dctDictionaryAccounts = dctSelectedAccounts
     End Sub
 
     ''' <summary>The advanced rights each basic permission of the security dialog stands for.</summary>

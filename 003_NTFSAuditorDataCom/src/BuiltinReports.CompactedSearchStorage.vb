@@ -112,7 +112,7 @@ Partial Public Class BuiltinReports
 
 						' The condition 1=2 matches no rows, so the recordset opens empty and
 						' serves only as the column layout for AddNew.
-						StrSql = "SELECT * FROM  " & MtFKiZ & " Where 1=2"
+						StrSql = "SELECT * FROM  " & strSecurityTableName & " Where 1=2"
 						bIsPRSOpen = mGlob.OpenRecordSet(mRS, StrSql, mPRS, modGlobal.CursorTypeEnum.adOpenForwardOnly, modGlobal.LockTypeEnum.adLockOptimistic, modGlobal.CursorLocationEnum.adUseServer)
 
 						If bIsPRSOpen = True Then
@@ -192,14 +192,14 @@ Partial Public Class BuiltinReports
 						strNISPerms = sbNI_AddionalPerms.ToString()
 					End If
 
-					CreateFolderSearchBulkInsertQuery(MtFKiZ, strServerName, strSharedFolderName, strSharedFileFolderName, strFolderPath, strCurrentUser, sbBase_NI_Perms.ToString(), sbBase_NI_AddionalPerms.ToString(), CurrentSID, AccessControlType, Inherited, InheritanceAppliesTo, lstReports, strNIPerms, InheritanceType, strNISPerms, InheritedOnly)
+					CreateFolderSearchBulkInsertQuery(strSecurityTableName, strServerName, strSharedFolderName, strSharedFileFolderName, strFolderPath, strCurrentUser, sbBase_NI_Perms.ToString(), sbBase_NI_AddionalPerms.ToString(), CurrentSID, AccessControlType, Inherited, InheritanceAppliesTo, lstReports, strNIPerms, InheritanceType, strNISPerms, InheritedOnly)
 
 					Dim strReport As String = String.Empty
 					' StoreData fills lstReports; the names are joined with ";", e.g. "A" and "B"
 					' give "A;B", and the registry is updated only when at least one was added.
 					If lstReports.Count > 0 Then
 						strReport = String.Join(";", lstReports.ToArray)
-						InsertSearchBulkFolderSecuritySQL(MtFKiZ, strReport)
+						InsertSearchBulkFolderSecuritySQL(strSecurityTableName, strReport)
 					End If
 
 

@@ -10,8 +10,8 @@ Partial Public Class BuiltinReports
 
 #Region "Classwide Variable Declaration"
 
-    Private ar As String
-    Private MtFKiZ As String
+    Private strErrorDatabase As String
+    Private strSecurityTableName As String
 
     'Default Parameters 
 
@@ -134,12 +134,12 @@ Partial Public Class BuiltinReports
                 strAccname = Trim(strAccname.Replace("BUILTIN", ""))
             End If
 
-            ' When yASZeZ is True, the bind uses the process's own identity. Otherwise it uses the
+            ' When blnHasRights is True, the bind uses the process's own identity. Otherwise it uses the
             ' credentials stored by ShowConnectAsDialog.
-            If (yASZeZ) Then
+            If (blnHasRights) Then
                 objDomainEntry = New DirectoryEntry(strLDAP & AssignedDomainController)
             Else
-                objDomainEntry = New DirectoryEntry(strLDAP & AssignedDomainController, OnDZoZ, LfNrPZ)
+                objDomainEntry = New DirectoryEntry(strLDAP & AssignedDomainController, strDomainUserName, strDomainPassword)
             End If
 
             With objDomainEntry
@@ -208,10 +208,10 @@ Partial Public Class BuiltinReports
         Try
             strAccname = strUser
 
-            If (yASZeZ) Then
+            If (blnHasRights) Then
                 objDomainEntry = New DirectoryEntry(strLDAP & AssignedDomainController)
             Else
-                objDomainEntry = New DirectoryEntry(strLDAP & AssignedDomainController, OnDZoZ, LfNrPZ)
+                objDomainEntry = New DirectoryEntry(strLDAP & AssignedDomainController, strDomainUserName, strDomainPassword)
             End If
 
             With objDomainEntry
@@ -296,7 +296,7 @@ Partial Public Class BuiltinReports
             ' This compares against the exact text GetErrorInfo sets for code 1223. Changing
             ' either string stops cancellations from being recorded.
             If strConnectResult = "The operation was cancelled by the user" Then
-                ErrorTracking.ErrorInfo.SetErrorInfo(ar, strServerName, _
+                ErrorTracking.ErrorInfo.SetErrorInfo(strErrorDatabase, strServerName, _
                                                      "Builtin-Folder Permissions", "Operation Cancelled", _
                                                      -1, "The operation was cancelled by the user.", _
                                                      "Built-in Reports", "Getenvironment Info")
@@ -400,8 +400,8 @@ Partial Public Class BuiltinReports
                 ShowConnectAsDialog = True
                 EntredUsername = strUsername
                 EnteredPassword = strPassword
-                OnDZoZ = strUsername
-                LfNrPZ = strPassword
+                strDomainUserName = strUsername
+                strDomainPassword = strPassword
                 ' Because EXPECT_CONFIRMATION is set, CredUI waits for this call before saving. It
                 ' runs only after the bind has succeeded.
                 CredentialManager.CredUI.ConfirmCredentials(strServer, True)
@@ -490,7 +490,7 @@ Partial Public Class BuiltinReports
                     ' way.
                     StoreBasicFolderProperties(MainTable, strFolderPath, strShareName, strFolderName, strPath, tDomainName, "", strAccess)
 
-                    StoreFolderSecuritywithDataBase(MtFKiZ, strFolderPath, strShareName, strFolderName, strPath, strAccess, strUsername, temptype, strGroupSID, strCaclErrMessage)
+                    StoreFolderSecuritywithDataBase(strSecurityTableName, strFolderPath, strShareName, strFolderName, strPath, strAccess, strUsername, temptype, strGroupSID, strCaclErrMessage)
 
 
                 End If
@@ -591,7 +591,7 @@ Partial Public Class BuiltinReports
                     ' The result is ignored here, and the inherited row below is written either
                     ' way.
                     StoreFileProperties(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)
-                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
+                    StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
                 End If
             End If
 

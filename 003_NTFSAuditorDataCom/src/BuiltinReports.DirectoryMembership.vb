@@ -7,14 +7,14 @@ Imports System.Text
 Partial Public Class BuiltinReports
 
     '========================================================
-    Private OnDZoZ As String
-    Private LfNrPZ As String
+    Private strDomainUserName As String
+    Private strDomainPassword As String
     ''' <summary>
     ''' When True, the membership walks below do nothing and return False.
     ''' </summary>
-    Private fsTfN As Boolean
-    Private xW9ZbZ As NTFSAuditorCommon.ConnectionManager
-    Private yASZeZ As Boolean
+    Private blnCollectionCancelled As Boolean
+    Private objConnMgr As NTFSAuditorCommon.ConnectionManager
+    Private blnHasRights As Boolean
 
     'This function gets the group memberships which have domain controller added to them 
     ' First it binds to the group and then checks membership with the passed user.
@@ -39,14 +39,14 @@ Partial Public Class BuiltinReports
 
             ' The walk runs when any one of these three holds. Otherwise only a log entry is
             ' written and False is returned.
-            If Not xW9ZbZ Is Nothing OrElse Me.IsInteractive <> "N" OrElse yASZeZ Then
+            If Not objConnMgr Is Nothing OrElse Me.IsInteractive <> "N" OrElse blnHasRights Then
 
                 'THis function checks if this user is member of this group name. 
                 'It first binds to the Domain controller and then gets the group memebers.
 
                 GetGroupPathInDomainController(GroupPath1, tempgroup)
 
-                If fsTfN = False Then
+                If blnCollectionCancelled = False Then
                     If Not String.IsNullOrEmpty(tempgroup) Then
                         GetUserPathInDomainController(userpath, domaincontroller)
                         'Calculate the groups Primary RID token 
@@ -73,10 +73,10 @@ Partial Public Class BuiltinReports
                             ' A 0, which comes back when the type cannot be read, goes on to them.
                             If Not grouptype = 2 Then
 
-                                If yASZeZ = True Then
+                                If blnHasRights = True Then
                                     DirEntry = New DirectoryEntry(tempgroup)
                                 Else
-                                    DirEntry = New DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
+                                    DirEntry = New DirectoryEntry(tempgroup, strDomainUserName, strDomainPassword)
                                 End If
 
                                 sID = DirEntry.Invoke("ismember", New Object() {domaincontroller})
@@ -127,11 +127,11 @@ Partial Public Class BuiltinReports
             tempstring = ADser.Guid.ToString
             flag = True
             ' Every later bind in this class reads this flag. When True it binds with the
-            ' process's own credentials; when False it passes OnDZoZ and LfNrPZ.
-            yASZeZ = True
+            ' process's own credentials; when False it passes strDomainUserName and strDomainPassword.
+            blnHasRights = True
         Catch ex As Exception
             flag = False
-            yASZeZ = False
+            blnHasRights = False
         Finally
             ADser = Nothing
         End Try
@@ -150,10 +150,10 @@ Partial Public Class BuiltinReports
         Dim lngCount As Integer
         Try
             'Now get the group tokens for parent group sid and the users primary group Sid
-            If yASZeZ = True Then
+            If blnHasRights = True Then
                 ADSGroup = New DirectoryEntry(path)
             Else
-                ADSGroup = New DirectoryEntry(path, OnDZoZ, LfNrPZ)
+                ADSGroup = New DirectoryEntry(path, strDomainUserName, strDomainPassword)
             End If
             ' The token is reset only after the entry is created. When the read fails it stays 0,
             ' which callers treat as unknown.
@@ -191,10 +191,10 @@ Partial Public Class BuiltinReports
             lngGroupToken = 0
             ' An empty path leaves the token at 0 without binding or logging.
             If userpath <> "" Then
-                If yASZeZ = True Then
+                If blnHasRights = True Then
                     ADSUser = New DirectoryEntry(userpath)
                 Else
-                    ADSUser = New DirectoryEntry(userpath, OnDZoZ, LfNrPZ)
+                    ADSUser = New DirectoryEntry(userpath, strDomainUserName, strDomainPassword)
                 End If
                 If Not ADSUser Is Nothing Then
                     Dim AttrToFetch() As String = New String() {"primarygroupid"}
@@ -251,10 +251,10 @@ Partial Public Class BuiltinReports
             If Not (tempgroupid = 0 And tempuserid = 0) Then
                 If tempgroupid = tempuserid Then
                     GMember = True
-                    If yASZeZ = True Then
+                    If blnHasRights = True Then
                         DCServer = New DirectoryEntry(tempgroup)
                     Else
-                        DCServer = New DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
+                        DCServer = New DirectoryEntry(tempgroup, strDomainUserName, strDomainPassword)
                     End If
                     ' allmembers is overwritten with the group's name here and at the later bind,
                     ' not appended to as in the local group walks.
@@ -268,18 +268,18 @@ Partial Public Class BuiltinReports
             If Not IsFormattedPathForLDAP(tempgroup, "LDAP://") Then
                 tempgroup = "LDAP://" & tempgroup
             End If
-            If yASZeZ = True Then
+            If blnHasRights = True Then
                 DirEntry = New DirectoryEntry(tempgroup)
             Else
-                DirEntry = New DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
+                DirEntry = New DirectoryEntry(tempgroup, strDomainUserName, strDomainPassword)
             End If
 
             allmembers = DirEntry.Name
             ' even though we looped through all the members. Check if the user passed is membe of the group.
-            If yASZeZ = True Then
+            If blnHasRights = True Then
                 MemberEntry = New DirectoryEntry(tempgroup)
             Else
-                MemberEntry = New DirectoryEntry(tempgroup, OnDZoZ, LfNrPZ)
+                MemberEntry = New DirectoryEntry(tempgroup, strDomainUserName, strDomainPassword)
             End If
 
             sID = MemberEntry.Invoke("ismember", New Object() {tempuser})
@@ -338,10 +338,10 @@ Partial Public Class BuiltinReports
         Dim lngCount As Integer
         Try
             'Now get the group tokens for parent group sid and the users primary group Sid
-            If yASZeZ = True Then
+            If blnHasRights = True Then
                 ADSGroup = New DirectoryEntry(path)
             Else
-                ADSGroup = New DirectoryEntry(path, OnDZoZ, LfNrPZ)
+                ADSGroup = New DirectoryEntry(path, strDomainUserName, strDomainPassword)
             End If
             ' 0 here means the type could not be read. Callers compare only against 2.
             lngGroupToken = 0
@@ -385,7 +385,7 @@ Partial Public Class BuiltinReports
         ' With Resume Next, a failing bind or "members" call skips its statement. AllMemberrs then
         ' stays Nothing and False is returned. A failing member statement does not end the loop.
         On Error Resume Next
-        If Not fsTfN = True Then
+        If Not blnCollectionCancelled = True Then
             ' A name not already in server/name form for AssignedServerName is reduced by
             ' GetGroupName and placed under that server.
             If Not IsFormattedPath(value, AssignedServerName) Then
@@ -470,7 +470,7 @@ Partial Public Class BuiltinReports
 
         GMember = False : s_group = "" : imPGU = "WinNT://" : tempuserImpo = ""
         On Error Resume Next
-        If Not fsTfN = True Then
+        If Not blnCollectionCancelled = True Then
             If Not IsFormattedPath(value, AssignedServerName) Then
                 DCServer = New DirectoryEntry(imPGU & AssignedServerName & "/" & value)
             Else

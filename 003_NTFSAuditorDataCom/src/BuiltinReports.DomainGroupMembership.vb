@@ -119,7 +119,7 @@ Partial Public Class BuiltinReports
         Dim DirEntry As DirectoryEntry
         Try
             'Path should be DC path
-            If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso yASZeZ = False Then
+            If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso blnHasRights = False Then
                 mGlob.WriteToLog(5, "Unable to access domain controller with current credentials", "Built-in Reports", "GetUserMembershipForUserFromDC")
             Else
                 ' When blnPermisForDc is True, nothing is queried and the list comes back empty.
@@ -130,10 +130,10 @@ Partial Public Class BuiltinReports
                         If Not (intTokenType = 2) Then
                             ' Current credentials bind as the running account. Otherwise the
                             ' stored DC user name and password are used.
-                            If yASZeZ = True Then
+                            If blnHasRights = True Then
                                 DirEntry = New DirectoryEntry(path)
                             Else
-                                DirEntry = New DirectoryEntry(path, OnDZoZ, LfNrPZ)
+                                DirEntry = New DirectoryEntry(path, strDomainUserName, strDomainPassword)
                             End If
                             str_Properties = New String() {"samaccountname", "memberof"}
                             ' Only samaccountname and memberof are loaded for each result, which
@@ -143,13 +143,13 @@ Partial Public Class BuiltinReports
                             For Each objSearchresult As SearchResult In objSearchResults
                                 For Each objMemberOf As String In objSearchresult.Properties("memberof")
                                     Dim objGroupDirEntry As New DirectoryEntry
-                                    If yASZeZ = True Then
+                                    If blnHasRights = True Then
                                         ' memberof values are bare DNs. Putting the assigned
                                         ' domain controller in front makes each one a bindable
                                         ' LDAP path.
                                         objGroupDirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf)
                                     Else
-                                        objGroupDirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf, OnDZoZ, LfNrPZ)
+                                        objGroupDirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf, strDomainUserName, strDomainPassword)
                                     End If
                                     ' CheckBinding forces the bind by reading Name. On success the
                                     ' entry's name is stored, for example "CN=Sales" for
@@ -218,7 +218,7 @@ Partial Public Class BuiltinReports
         Dim DirEntry As DirectoryEntry
         Try
             'Path should be DC path
-            If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso yASZeZ = False Then
+            If DCConnectionManager Is Nothing AndAlso IsInteractive = "N" AndAlso blnHasRights = False Then
                 mGlob.WriteToLog(5, "Unable to access domain controller with current credentials", "Built-in Reports", "GetUsersMemberShipFromDcgroups")
             Else
                 If blnPermisForDc = False Then
@@ -226,10 +226,10 @@ Partial Public Class BuiltinReports
                     If Not String.IsNullOrEmpty(path) Then
                         GetGroupTokenFrompath(path, user_sid)
                         If Not (intTokenType = 2) Then
-                            If yASZeZ = True Then
+                            If blnHasRights = True Then
                                 DirEntry = New DirectoryEntry(path)
                             Else
-                                DirEntry = New DirectoryEntry(path, OnDZoZ, LfNrPZ)
+                                DirEntry = New DirectoryEntry(path, strDomainUserName, strDomainPassword)
                             End If
                             str_Properties = New String() {"samaccountname", "memberof"}
                             objSearch = New DirectorySearcher(DirEntry, "(objectclass=*)", str_Properties)
@@ -237,10 +237,10 @@ Partial Public Class BuiltinReports
                             For Each objSearchresult As SearchResult In objSearchResults
                                 For Each objMemberOf As String In objSearchresult.Properties("memberof")
                                     Dim objGroupDirEntry As New DirectoryEntry
-                                    If yASZeZ = True Then
+                                    If blnHasRights = True Then
                                         DirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf)
                                     Else
-                                        DirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf, OnDZoZ, LfNrPZ)
+                                        DirEntry = New DirectoryEntry("LDAP://" & AssignedDomainController & "/" & objMemberOf, strDomainUserName, strDomainPassword)
                                     End If
                                     ' Reading Name binds here without CheckBinding, so a failed
                                     ' bind throws out of both loops, and the groups gathered so
@@ -296,10 +296,10 @@ Partial Public Class BuiltinReports
             End If
 
             If Not blnPermisForDc Then
-                If yASZeZ = True Then
+                If blnHasRights = True Then
                     objDirEntry = New DirectoryEntry(strDomainGroupPath)
                 Else
-                    objDirEntry = New DirectoryEntry(strDomainGroupPath, OnDZoZ, LfNrPZ)
+                    objDirEntry = New DirectoryEntry(strDomainGroupPath, strDomainUserName, strDomainPassword)
                 End If
 
                 ' The DirectoryEntry is built from the group path with the same credential choice

@@ -16,7 +16,7 @@ Partial Public Class BuiltinReports
     ''' -----------------------------------------------------------------------------
     ''' Project		:   NTFSAuditor
     ''' Class		:   BuiltinReports
-    ''' Procedure	:   dt
+    ''' Procedure	:   SeperateBasicandSpecialPermFromFileAccessRules
     ''' Description	:   Separates ACE list for file from basic permission and
     '''                 special permissions
     ''' Inputs		:	[byRef]                     reportData		 As String
@@ -28,7 +28,7 @@ Partial Public Class BuiltinReports
     ''' Errors		:   None
     ''' Date		:   1/16/2010
     ''' -----------------------------------------------------------------------------
-    Private Sub dt(ByRef reportData As String, ByRef reportRows As String, ByRef filePath As String, ByRef reportOption As String, ByRef reportFilter As String)
+    Private Sub SeperateBasicandSpecialPermFromFileAccessRules(ByRef reportData As String, ByRef reportRows As String, ByRef filePath As String, ByRef reportOption As String, ByRef reportFilter As String)
         ' There are nine dictionaries: a names map plus a basic and a special permission map for
         ' each of groups, users and well-known SIDs. Names maps are keyed by the SID string alone.
         ' Permission maps are keyed by the SID string plus one of the four suffixes.
@@ -451,10 +451,10 @@ Partial Public Class BuiltinReports
                     End If
                 End If
             Next
-            ' bh is never assigned in this method, so it must be set before dt runs. A non-empty
-            ' bh sends the results to DictPostProcessing, otherwise they go to SearchAllItemsPermissionFromDictionary. Both receive the same nine
+            ' dctSelectedAccounts is never assigned in this method, so it must be set before SeperateBasicandSpecialPermFromFileAccessRules runs. A non-empty
+            ' dctSelectedAccounts sends the results to DictPostProcessing, otherwise they go to SearchAllItemsPermissionFromDictionary. Both receive the same nine
             ' dictionaries, the ByRef report strings and TYPE_FILE.
-            If bh.Count > 0 Then
+            If dctSelectedAccounts.Count > 0 Then
                 DictPostProcessing(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
             Else
                 SearchAllItemsPermissionFromDictionary(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)

@@ -292,7 +292,7 @@ Partial Public Class BuiltinReports
 
     ''' <summary>
     ''' For each share this resolves the server, clears cached server and domain values if the
-    ''' server changed, reloads bh, then searches. The four arrays are read in parallel by index J.
+    ''' server changed, reloads dctSelectedAccounts, then searches. The four arrays are read in parallel by index J.
     ''' </summary>
     Public Sub SearchShareFileAuditPermissions(ByVal varShareFoldersList() As Object, ByVal varEnumShareFolderslevel() As Object, ByVal varSubFolderlevelList() As Object, ByVal strTableName1 As String, _
                        ByVal strTableName2 As String, ByVal blnHideIdenticalPermissons As Boolean, ByVal varShareDomainList() As Object)
@@ -301,7 +301,7 @@ Partial Public Class BuiltinReports
         Try
 
             strMainTableName = strTableName1
-            MtFKiZ = strTableName2
+            strSecurityTableName = strTableName2
             ' The loop stops at GetUpperBound(0) - 1, so the last element of varShareFoldersList
             ' is never processed. The other three arrays need elements up to the same index.
             For J = 0 To varShareFoldersList.GetUpperBound(0) - 1
@@ -313,10 +313,10 @@ Partial Public Class BuiltinReports
                     AssignedDomainController = String.Empty
                     AssignedServerName = String.Empty
                     AssignedDomainName = String.Empty
-                    OnDZoZ = String.Empty
-                    LfNrPZ = String.Empty
+                    strDomainUserName = String.Empty
+                    strDomainPassword = String.Empty
                 End If
-                bh = GetAccountsToSearch(ReportName) ''Insert table data into disctionary
+                dctSelectedAccounts = GetAccountsToSearch(ReportName) ''Insert table data into disctionary
 
                 ' CBool and CLng throw on values that cannot convert, and the Try around the loop
                 ' then stops all remaining shares. Errors inside SearchFileAuditPermissions are
@@ -341,21 +341,21 @@ Partial Public Class BuiltinReports
         Dim objUncPath2 As Object = Nothing
         Dim strDomainName As String = String.Empty
         Try
-            ax = strShareFolderPAth
+            strReportRootFolder = strShareFolderPAth
             strShareFolder = strShareFolderPAth
-            SetReportsRichTextInfo(ax, ax, "")
-            GetSharefolderPermissions(strServerName, ax, blnHideIdenticalPermissons)
+            SetReportsRichTextInfo(strReportRootFolder, strReportRootFolder, "")
+            GetSharefolderPermissions(strServerName, strReportRootFolder, blnHideIdenticalPermissons)
             ' Only 0 takes this path. Any other value, negative included, collects folders with
             ' TraverseSubFolders instead.
             If varSubFolderlevel = 0 Then
-                ProcessDirectoryWithFileForAudit(ax, strServerName, blnHideIdenticalPermissons, blnIsEnumFolderslevel)
+                ProcessDirectoryWithFileForAudit(strReportRootFolder, strServerName, blnHideIdenticalPermissons, blnIsEnumFolderslevel)
             Else
                 TraverseSubFolders(strShareFolderPAth, varSubFolderlevel, allfolders)
                 For Each folder As String In allfolders
-                    SetReportsRichTextInfo(ax, IO.Path.GetFileName(folder), "")
+                    SetReportsRichTextInfo(strReportRootFolder, IO.Path.GetFileName(folder), "")
                     ' The root was already reported above, so if TraverseSubFolders returned it, it is skipped
                     ' to avoid a duplicate row.
-                    If Not String.Equals(ax, folder) Then
+                    If Not String.Equals(strReportRootFolder, folder) Then
                         GetSharefolderPermissions(strServerName, folder, blnHideIdenticalPermissons)
                     End If
                 Next

@@ -636,10 +636,10 @@ Partial Public Class BuiltinReports
                 End If
             Next
 
-            ' A non-empty bh (the accounts the search names) selects SeperateBasicandSpecialPermFromAce2;
+            ' A non-empty dctSelectedAccounts (the accounts the search names) selects SeperateBasicandSpecialPermFromAce2;
             ' otherwise SeperateBasicandSpecialPermFromAce is used. This check runs only after all
             ' rules are sorted.
-            If bh.Count > 0 Then
+            If dctSelectedAccounts.Count > 0 Then
                 ' Both routines get the same nine dictionaries in the same order, followed by the
                 ' outputs, path, filters and TYPE_FILE. The argument order must match their
                 ' signatures, because a mismatch among the same-typed dictionaries would still

@@ -9,12 +9,12 @@ Imports System.Threading
 Imports Microsoft.VisualBasic.Compatibility
 Partial Public Class BuiltinReports
 
-    Private ax As String
+    Private strReportRootFolder As String
 
 #Region "Class member declarations"
 
 
-    Private bh As Dictionary(Of String, List(Of String))
+    Private dctSelectedAccounts As Dictionary(Of String, List(Of String))
 #End Region
 
 
@@ -107,19 +107,19 @@ Partial Public Class BuiltinReports
                 If IsEmptyList(arrPermissionSplitVariable) = True Then
                     ' A blank permission marks the account as having no access on this item. This
                     ' record is written in addition to any written below.
-                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "", "", "", pUserGroupName)
                 End If
 
                 ' When every right is present, one "Full control" record replaces the per-right
                 ' records.
                 If IsFullControl(arrPermissionSplitVariable) = True Then
-                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "Full control", "", "", pUserGroupName)
                 Else
                     For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                         If arrPermissionSplitVariable(intCounter) <> "" Then
-                            StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                            StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                             strAccountName, arrPermissionSplitVariable(intCounter), "", "", pUserGroupName)
                         End If
                     Next
@@ -130,17 +130,17 @@ Partial Public Class BuiltinReports
                 If IsEmptyList(arrPermissionSplitVariable) = True Then
                     ' Only the SQL Server overload receives listOfDeletedAccount, and the
                     ' deleted-account entry below is built from that list.
-                    CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    CreateFileSecBulkInsertQuery(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "", "", "", pUserGroupName, listOfDeletedAccount)
                 End If
 
                 If IsFullControl(arrPermissionSplitVariable) = True Then
-                    CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                    CreateFileSecBulkInsertQuery(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                     strAccountName, "Full control", "", "", pUserGroupName, listOfDeletedAccount)
                 Else
                     For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                         If arrPermissionSplitVariable(intCounter) <> "" Then
-                            CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                            CreateFileSecBulkInsertQuery(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                             strAccountName, arrPermissionSplitVariable(intCounter), "", "", pUserGroupName, listOfDeletedAccount)
 
                         End If
@@ -158,7 +158,7 @@ Partial Public Class BuiltinReports
                 End If
                 ' This call is made even when the list is empty, and then an empty string is
                 ' passed. The group method below skips the call in that case.
-                InsertBulkFileSecurity(MtFKiZ, strDeletedAccounts)
+                InsertBulkFileSecurity(strSecurityTableName, strDeletedAccounts)
             End If
         Catch ex As Exception
             ' Inside a Catch block, Err is filled from the caught exception, so Err.Number and
@@ -241,17 +241,17 @@ Partial Public Class BuiltinReports
 
                     'If the effective permission is contains "No Permission" record add it
                     If IsEmptyList(arrPermissionSplitVariable) = True Then
-                        StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                        StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "", "", "", "Explicitly assigned group")
                     End If
 
                     If IsFullControl(arrPermissionSplitVariable) = True Then
-                        StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                        StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "Full control", "", "", "Explicitly assigned group")
                     Else
                         For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                             If arrPermissionSplitVariable(intCounter) <> "" Then
-                                StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                                StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                                 strAccountName, arrPermissionSplitVariable(intCounter), "", "", "Explicitly assigned group")
                             End If
                         Next
@@ -263,17 +263,17 @@ Partial Public Class BuiltinReports
 
                     'If the effective permission is contains "No Permission" record add it
                     If IsEmptyList(arrPermissionSplitVariable) = True Then
-                        CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                        CreateFileSecBulkInsertQuery(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "", "", "", "Explicitly assigned group", listOfDeletedAccount)
                     End If
 
                     If IsFullControl(arrPermissionSplitVariable) = True Then
-                        CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                        CreateFileSecBulkInsertQuery(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                         strAccountName, "Full control", "", "", "Explicitly assigned group", listOfDeletedAccount)
                     Else
                         For intCounter = 0 To arrPermissionSplitVariable.Length - 1
                             If arrPermissionSplitVariable(intCounter) <> "" Then
-                                CreateFileSecBulkInsertQuery(MtFKiZ, AssignedServerName, pServerName, pFolderPath, pShareName, _
+                                CreateFileSecBulkInsertQuery(strSecurityTableName, AssignedServerName, pServerName, pFolderPath, pShareName, _
                                 strAccountName, arrPermissionSplitVariable(intCounter), "", "", "Explicitly assigned group", listOfDeletedAccount)
                             End If
                         Next
@@ -292,7 +292,7 @@ Partial Public Class BuiltinReports
                 If listOfDeletedAccount.Count > 0 Then
 
                     strDeletedAccounts = String.Join(";", listOfDeletedAccount.ToArray)
-                    InsertBulkFileSecurity(MtFKiZ, strDeletedAccounts)
+                    InsertBulkFileSecurity(strSecurityTableName, strDeletedAccounts)
                 End If
 
             End If
@@ -345,14 +345,14 @@ Partial Public Class BuiltinReports
     End Sub
 
     ''' <summary>
-    ''' Returns FolderUNCPath unchanged when it equals ax under an ordinal, case-sensitive
+    ''' Returns FolderUNCPath unchanged when it equals strReportRootFolder under an ordinal, case-sensitive
     ''' comparison. Otherwise Path.GetDirectoryName drops the last segment and "\\" is put in front
     ''' again; for example, the name "srv\share\docs" becomes "\\srv\share".
     ''' </summary>
     Private Sub GetSharePathFromUNCPathForStoring(ByVal FolderUNCPath As String, ByRef sharePath As String)
         Dim warningAccessedFolderPath As String = String.Empty
         Try
-            If Not String.Equals(ax, FolderUNCPath) Then
+            If Not String.Equals(strReportRootFolder, FolderUNCPath) Then
 
                 warningAccessedFolderPath = GetShareFolderNameFromUNCPath(FolderUNCPath)
                 warningAccessedFolderPath = System.IO.Path.GetDirectoryName(warningAccessedFolderPath)
@@ -672,7 +672,7 @@ Partial Public Class BuiltinReports
             Next
 
 
-            ' Only Report225 adds the accounts named in bh and uses FILLUP_Custom. Every other
+            ' Only Report225 adds the accounts named in dctSelectedAccounts and uses FILLUP_Custom. Every other
             ' report works from the access rules alone.
             If ReportId <> "Report225" Then
 
@@ -681,14 +681,14 @@ Partial Public Class BuiltinReports
             Else
                 Dim strSid As String
 
-                For Each strSid In bh.Keys
+                For Each strSid In dctSelectedAccounts.Keys
                     Dim strAccountSid As String = String.Empty
                     Dim strTranslatedAccount As String = String.Empty
                     Dim strTranslatedType As String = String.Empty
                     Dim itemlist As New List(Of String)
                     Dim strAccount As String = String.Empty
                     strAccount = strSid
-                    bh.TryGetValue(strSid, itemlist)
+                    dctSelectedAccounts.TryGetValue(strSid, itemlist)
                     ' The server held as the first list item is tried first, and pLookupServerName
                     ' is used when that returns no SID.
                     If IsInteractive <> "Y" Then

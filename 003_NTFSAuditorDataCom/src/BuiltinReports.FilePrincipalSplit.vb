@@ -538,12 +538,12 @@ Partial Public Class BuiltinReports
                 Next
 
                 'Process the Dictionaries
-                If bh.Count > 0 Then
-                    ' bh holds the accounts the search names (SearchShareFilePermissions sets it).
+                If dctSelectedAccounts.Count > 0 Then
+                    ' dctSelectedAccounts holds the accounts the search names (SearchShareFilePermissions sets it).
                     ' When it holds any entries, DictPostProcessing handles the
                     ' results; otherwise SearchAllItemsPermissionFromDictionary does. Both receive
                     ' the same nine dictionaries plus TYPE_FOLDER (this split serves the folders
-                    ' of a search with files; dt serves its files).
+                    ' of a search with files; SeperateBasicandSpecialPermFromFileAccessRules serves its files).
                     DictPostProcessing(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
                           GroupSIDDictionary, GroupAllowDictionary, GroupAllowDictionaryNI, _
                           WLSSIDDictionary, WLSUserAllowDictionary, WLSUserAllowDictionaryNI, _

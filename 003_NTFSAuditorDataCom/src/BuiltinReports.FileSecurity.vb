@@ -100,7 +100,7 @@ Partial Public Class BuiltinReports
                     ' User Name and Security columns, "Yes" in Inherited, an empty Apply To, and
                     ' the object type ("File" or "Folder") in Account Type; access type, SID and
                     ' membership are left empty.
-                    AddFileSecurityDataToAdoRecordSet(MtFKiZ, StrServerName, shareFolder, shareFolderType, strFileObject, sInheritedFromAur, sAppliesToParentAur, sInheritedAur, AppliesTo, sidType, "", "", "")
+                    AddFileSecurityDataToAdoRecordSet(strSecurityTableName, StrServerName, shareFolder, shareFolderType, strFileObject, sInheritedFromAur, sAppliesToParentAur, sInheritedAur, AppliesTo, sidType, "", "", "")
                 End If
             End If
 
@@ -137,10 +137,10 @@ Partial Public Class BuiltinReports
         On Error Resume Next
         Dim filePaths() As String
         Dim subdirectoryEntries() As String
-        ' Any text in Tboj4Z sets fsTfN. Nothing in this code clears it again, so once it is set
+        ' Any text in txtCancelSignal sets blnCollectionCancelled. Nothing in this code clears it again, so once it is set
         ' every remaining file, folder and recursion level is skipped.
-        If Not (Me.Tboj4Z Is Nothing) AndAlso Not (Me.Tboj4Z.Text.Trim() = System.String.Empty) Then
-            fsTfN = True
+        If Not (Me.txtCancelSignal Is Nothing) AndAlso Not (Me.txtCancelSignal.Text.Trim() = System.String.Empty) Then
+            blnCollectionCancelled = True
             Return
         End If
 
@@ -151,12 +151,12 @@ Partial Public Class BuiltinReports
 
         If Not (filePaths Is Nothing) Then
             For Each fileName In filePaths
-                If Not (Me.Tboj4Z Is Nothing) AndAlso Not (Me.Tboj4Z.Text.Trim() = System.String.Empty) Then
-                    fsTfN = True
+                If Not (Me.txtCancelSignal Is Nothing) AndAlso Not (Me.txtCancelSignal.Text.Trim() = System.String.Empty) Then
+                    blnCollectionCancelled = True
                 End If
                 If Not (fileName = System.String.Empty) Then
-                    If Not (fsTfN) Then
-                        SetReportsRichTextInfo(ax, IO.Path.GetFileName(fileName), "")
+                    If Not (blnCollectionCancelled) Then
+                        SetReportsRichTextInfo(strReportRootFolder, IO.Path.GetFileName(fileName), "")
                         GetFileObjectPermission(StrServerName, fileName, lbhidesamperm)
                     End If
                 End If
@@ -169,15 +169,15 @@ Partial Public Class BuiltinReports
         If Not (subdirectoryEntries Is Nothing) Then
 
             For Each subdirectory In subdirectoryEntries
-                If Not (Me.Tboj4Z Is Nothing) Then
-                    If Not (Me.Tboj4Z.Text = System.String.Empty) Then
-                        fsTfN = True
+                If Not (Me.txtCancelSignal Is Nothing) Then
+                    If Not (Me.txtCancelSignal.Text = System.String.Empty) Then
+                        blnCollectionCancelled = True
                     End If
                 End If
                 If Not (subdirectory = System.String.Empty) Then
 
-                    If Not (fsTfN) Then
-                        SetReportsRichTextInfo(ax, IO.Path.GetFileName(subdirectory), "")
+                    If Not (blnCollectionCancelled) Then
+                        SetReportsRichTextInfo(strReportRootFolder, IO.Path.GetFileName(subdirectory), "")
                         GetFileObjectPermission(StrServerName, subdirectory, lbhidesamperm)
                         ' Recursion depth follows folder depth, and each level repeats the stop
                         ' check before doing any work.
@@ -568,7 +568,7 @@ Partial Public Class BuiltinReports
                 If Not (createPermission) Then
                     ' The SID column gets the raw SID string of the rule's identity, which stays
                     ' valid even when the name could not be resolved.
-                    AddFileSecurityDataToAdoRecordSet(MtFKiZ, AssignedServerName, shareFolder, shareFolderType, strFileobject, ObjAceName, strPermission, bInheritedAur, strAccessType, objAceSID, bAccessTypeAur, tempAcl.IdentityReference.ToString(), strGroupMemberCollection.ToString())
+                    AddFileSecurityDataToAdoRecordSet(strSecurityTableName, AssignedServerName, shareFolder, shareFolderType, strFileobject, ObjAceName, strPermission, bInheritedAur, strAccessType, objAceSID, bAccessTypeAur, tempAcl.IdentityReference.ToString(), strGroupMemberCollection.ToString())
                 Else
                     If (createPermission) Then
                         ' With createPermission set, gstrPermCollection holds several permission
@@ -577,7 +577,7 @@ Partial Public Class BuiltinReports
                         Dim strMultiPerm() As String = Split(gstrPermCollection, "#")
                         For Each mine As String In strMultiPerm
                             If Not (mine = System.String.Empty) Then
-                                AddFileSecurityDataToAdoRecordSet(MtFKiZ, AssignedServerName, shareFolder, shareFolderType, strFileobject, ObjAceName, mine, bInheritedAur, strAccessType, objAceSID, bAccessTypeAur, tempAcl.IdentityReference.ToString(), strGroupMemberCollection.ToString())
+                                AddFileSecurityDataToAdoRecordSet(strSecurityTableName, AssignedServerName, shareFolder, shareFolderType, strFileobject, ObjAceName, mine, bInheritedAur, strAccessType, objAceSID, bAccessTypeAur, tempAcl.IdentityReference.ToString(), strGroupMemberCollection.ToString())
                             End If
                         Next
                     End If

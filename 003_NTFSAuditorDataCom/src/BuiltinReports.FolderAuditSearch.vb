@@ -303,7 +303,7 @@ Partial Public Class BuiltinReports
 
             ' The table names are kept in fields for the helpers that build report rows.
             strMainTableName = strTableName1
-            MtFKiZ = strTableName2
+            strSecurityTableName = strTableName2
             Dim i As Integer = 0
             ' The index runs from 0 to GetUpperBound(0) - 1. For an array with upper bound 3,
             ' indexes 0, 1 and 2 are visited.
@@ -330,7 +330,7 @@ Partial Public Class BuiltinReports
 
                     End If
 
-                    bh = GetAccountsToSearch(ReportName)
+                    dctSelectedAccounts = GetAccountsToSearch(ReportName)
                     ' The server name comes from this folder's UNC path, not from
                     ' AssignedServerName.
                     SearchSubFolderAuditPermissions(strCurrentServerName, varShareFoldersList(i), varEnumShareFolderslevel(i), varSubFolderlevelList(i), blnHideIdenticalPermissons, varShareDomainList(i))
@@ -367,8 +367,8 @@ Partial Public Class BuiltinReports
             ' Stored in a field because the helpers called below read the start path from it.
             m_strStartFolderPath = strFolderPath
             strShareFolder = strFolderPath
-            ' The row writers tell the share root from its subfolders by ax, as in the other searches.
-            ax = strFolderPath
+            ' The row writers tell the share root from its subfolders by strReportRootFolder, as in the other searches.
+            strReportRootFolder = strFolderPath
 
             SetReportsRichTextInfo(strFolderPath, m_strStartFolderPath, "")
 

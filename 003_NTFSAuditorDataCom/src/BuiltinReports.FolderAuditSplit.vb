@@ -106,7 +106,7 @@ Partial Public Class BuiltinReports
                 TempFldrPermString = InterpretAccesMaskEffectiveRightsSearch(objAr.FileSystemRights)
 
                 FldrBasePermTypeString = FldrbasicPermString
-                ' From here FldrPermString holds the "#"-list of rights (as the permission split dt
+                ' From here FldrPermString holds the "#"-list of rights (as the permission split SeperateBasicandSpecialPermFromFileAccessRules
                 ' keeps), which goes into the second dictionary of each pair. FldrbasicPermString goes into
                 ' the first.
                 FldrPermString = TempFldrPermString
@@ -732,14 +732,14 @@ Partial Public Class BuiltinReports
                 End If
             Next
 
-            ' Any entry in bh (the accounts the search names) sends the collected data to
+            ' Any entry in dctSelectedAccounts (the accounts the search names) sends the collected data to
             ' CallUnApplicableAuditRecord. An empty record applies it through
             ' ApplyUnapplicableAuditPermission instead. Both routines take the same fifteen
             ' arguments in the same order: the user name, base and permission dictionaries,
             ' then the group set of three, then the well-known set of three, then the report
             ' fields and TYPE_FOLDER. Swapping any set of three would file its entries under
             ' the wrong account type.
-            If bh.Count > 0 Then
+            If dctSelectedAccounts.Count > 0 Then
                 SearchForSpecificUsersPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
             Else
                 ApplyUnapplicableAuditPermission(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)

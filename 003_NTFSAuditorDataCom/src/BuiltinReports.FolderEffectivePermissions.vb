@@ -282,7 +282,7 @@ Partial Public Class BuiltinReports
             If Not ReportId = "Report224" Then
                 GetUsersEffectivePermissionFromDictionary(users, userPermissions, groups, groupPermissions, wellKnownSids, wellKnownPermissions, reportName, reportCaption, folderPath, domainName, optionValue)
             Else
-                For Each sidKey As String In bh.Keys
+                For Each sidKey As String In dctSelectedAccounts.Keys
                     Dim UserAccountName, strGroupSid, translatedacctname, TranslatedAcctType, strDNAcctType As String
                     Dim temp As List(Of String)
                     Dim groupsid As SecurityIdentifier
@@ -293,8 +293,8 @@ Partial Public Class BuiltinReports
                     temp = New List(Of String)
                     strGroupSid = String.Empty
                     strGroupSid = sidKey
-                    ' The key comes from bh.Keys, so this lookup always finds a list.
-                    bh.TryGetValue(sidKey, temp)
+                    ' The key comes from dctSelectedAccounts.Keys, so this lookup always finds a list.
+                    dctSelectedAccounts.TryGetValue(sidKey, temp)
                     If Not IsInteractive = "Y" Then
 
                         ' An empty list leaves UserAccountName empty, which leads to the log entry
@@ -335,7 +335,7 @@ Partial Public Class BuiltinReports
 
                     End If
 
-                    ' An account is added only when the name returned for the SID equals the bh
+                    ' An account is added only when the name returned for the SID equals the dctSelectedAccounts
                     ' key, ignoring case. If the lookup failed, translatedacctname stays empty and
                     ' nothing is added.
                     If (String.Compare(strGroupSid, translatedacctname, True) = 0) Then
@@ -572,17 +572,17 @@ Partial Public Class BuiltinReports
                 ' When IsEmptyList is true, a row with an empty right is written first. The rows below may
                 ' still follow it.
                 If IsEmptyList(rightsArray) Then
-                    Call StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText)
+                    Call StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText)
                 End If
                 ' When IsFullControl is true, a single "Full control" row stands in for all the
                 ' individual rights.
                 If IsFullControl(rightsArray) Then
-                    Call StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText)
+                    Call StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText)
                 Else
                     For accessIndex = 0 To rightsArray.Length - 1
 
                         If Not rightsArray(accessIndex) = "" Then
-                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(accessIndex), "", "", sourceText)
+                            StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(accessIndex), "", "", sourceText)
                         End If
                     Next
                 End If
@@ -591,14 +591,14 @@ Partial Public Class BuiltinReports
                 If IsEmptyList(rightsArray) Then
                     ' CreateFolderBulkInsertQuery also receives permissionList, and that list is joined and sent after all
                     ' rows are written.
-                    Call CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText, permissionList)
+                    Call CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText, permissionList)
                 End If
                 If IsFullControl(rightsArray) Then
-                    CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText, permissionList)
+                    CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText, permissionList)
                 Else
                     For sqlIndex = 0 To rightsArray.Length - 1
                         If Not String.IsNullOrEmpty(rightsArray(sqlIndex)) Then
-                            CreateFolderBulkInsertQuery(MtFKiZ, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(sqlIndex), "", "", sourceText, permissionList)
+                            CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(sqlIndex), "", "", sourceText, permissionList)
                         End If
                     Next
                 End If
@@ -610,7 +610,7 @@ Partial Public Class BuiltinReports
                 End If
                 ' InsertBulkFolderSecuritySQL is called even when no rights were collected, and then receives an empty
                 ' string.
-                InsertBulkFolderSecuritySQL(MtFKiZ, joinedPermissions)
+                InsertBulkFolderSecuritySQL(strSecurityTableName, joinedPermissions)
             End If
 
         Catch ex As Exception

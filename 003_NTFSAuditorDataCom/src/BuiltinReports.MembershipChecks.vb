@@ -338,10 +338,10 @@ Partial Public Class BuiltinReports
     End Function
 
     ''' <summary>
-    ''' Cancelling only sets fsTfN; no work is stopped here.
+    ''' Cancelling only sets blnCollectionCancelled; no work is stopped here.
     ''' </summary>
     Private Sub objProcessingDlg_onReportCollectionCanceled() Handles objProcessingDlg.onReportCollectionCanceled
-        fsTfN = True
+        blnCollectionCancelled = True
     End Sub
 
     ''' <summary>
@@ -389,12 +389,12 @@ Partial Public Class BuiltinReports
                         ' For group type 2 the directory query is skipped and the result stays
                         ' False.
                         If Not GroupType = 2 Then
-                            ' When yASZeZ is False, the entry is bound with OnDZoZ and LfNrPZ as
+                            ' When blnHasRights is False, the entry is bound with strDomainUserName and strDomainPassword as
                             ' user name and password.
-                            If yASZeZ Then
+                            If blnHasRights Then
                                 objEntry = New DirectoryEntry(AdminPath)
                             Else
-                                objEntry = New DirectoryEntry(AdminPath, OnDZoZ, LfNrPZ)
+                                objEntry = New DirectoryEntry(AdminPath, strDomainUserName, strDomainPassword)
                             End If
                             ' ismember is called late bound; a result that cannot be compared to
                             ' True throws, is logged and leaves False.

@@ -527,10 +527,10 @@ Partial Public Class BuiltinReports
                 End If
             Next rule
 
-            ' bh holds the accounts the search names (SearchSharedFolderPermissions sets
+            ' dctSelectedAccounts holds the accounts the search names (SearchSharedFolderPermissions sets
             ' it). If it holds any entry, all nine tables go to DictPostProcessing; otherwise they go to SearchAllItemsPermissionFromDictionary, with
             ' the same arguments.
-            If bh.Count > 0 Then
+            If dctSelectedAccounts.Count > 0 Then
                 DictPostProcessing(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
             Else
                 SearchAllItemsPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)

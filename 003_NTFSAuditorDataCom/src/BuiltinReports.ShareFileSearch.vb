@@ -188,7 +188,7 @@ Partial Public Class BuiltinReports
                     Dim strFileNames As String = String.Empty
                     If AllFileNames.Count > 0 Then
                         strFileNames = String.Join(";", AllFileNames.ToArray())
-                        Me.InsertSearchBulkFolderSecuritySQL(Me.MtFKiZ, strFileNames)
+                        Me.InsertSearchBulkFolderSecuritySQL(Me.strSecurityTableName, strFileNames)
                     End If
                 End If
             End If
@@ -278,7 +278,7 @@ Partial Public Class BuiltinReports
         Dim intIndex As Integer
         Try
             strMainTableName = strTableName1
-            MtFKiZ = strTableName2
+            strSecurityTableName = strTableName2
             ' The same index is read from the level, sub folder level and domain arrays, so they
             ' must be at least as long as the share list.
             For intIndex = 0 To (varShareFoldersList.GetUpperBound(0) - 1)
@@ -290,11 +290,11 @@ Partial Public Class BuiltinReports
                     Me.AssignedDomainController = String.Empty
                     Me.AssignedServerName = String.Empty
                     Me.AssignedDomainName = String.Empty
-                    OnDZoZ = String.Empty
-                    LfNrPZ = String.Empty
+                    strDomainUserName = String.Empty
+                    strDomainPassword = String.Empty
                 End If
                 ' Accounts are read again for every share, replacing the previous dictionary.
-                bh = GetAccountsToSearch(Me.ReportName)
+                dctSelectedAccounts = GetAccountsToSearch(Me.ReportName)
                 'Call method by passing server name, share path, sub folder level and domain name
                 'for getting the ACE details on the share and its files and folders
                 SearchSubFilePermissions(strServerName, varShareFoldersList(intIndex), varEnumShareFolderslevel(intIndex), varSubFolderlevelList(intIndex), blnHideIdenticalPermissons, varShareDomainList(intIndex))
@@ -376,7 +376,7 @@ Partial Public Class BuiltinReports
                 If SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
                     '' check whether the current traversed item is a file , if so add it to list of file permissions
                     If strObjectType = TYPE_FILE Then
-                        Call dt(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
+                        Call SeperateBasicandSpecialPermFromFileAccessRules(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
                     Else
                         '' check whether the current traversed item is a folder , if so add it to list of folder permissions 
                         Call SeperatePrincipalsFromAceListUsingDictionary_FILE(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
@@ -423,22 +423,22 @@ Partial Public Class BuiltinReports
         Dim strConnection As String = String.Empty
         Try
             '' Change the share folder to Global variable
-            ax = strShareFolder
+            strReportRootFolder = strShareFolder
             Me.strShareFolder = strShareFolder
-            SetReportsRichTextInfo(ax, ax, "")
+            SetReportsRichTextInfo(strReportRootFolder, strReportRootFolder, "")
             ' The share root is always processed first, whatever the sub folder level.
-            GetFileListedPermission(strHostName, ax, blnHideIdenticalPermissions)
+            GetFileListedPermission(strHostName, strReportRootFolder, blnHideIdenticalPermissions)
             ' A level of 0 hands the whole tree to ProcessDirectoryWithFile; any other level walks
             ' only the folders that TraverseSubFolders returns.
             If lngSubFolderLevel = 0 Then
-                ProcessDirectoryWithFile(ax, strHostName, blnHideIdenticalPermissions, blnEnumShareFolder)
+                ProcessDirectoryWithFile(strReportRootFolder, strHostName, blnHideIdenticalPermissions, blnEnumShareFolder)
             Else
                 TraverseSubFolders(strShareFolder, lngSubFolderLevel, lstSubFolders)
                 For Each strSubFolder As String In lstSubFolders
                     ' SetReportsRichTextInfo is called for every listed folder, including one equal to the share root.
-                    SetReportsRichTextInfo(ax, System.IO.Path.GetFileName(strSubFolder), "")
+                    SetReportsRichTextInfo(strReportRootFolder, System.IO.Path.GetFileName(strSubFolder), "")
                     'Call method to get the Permissions for the sub folder
-                    If Not String.Equals(ax, strSubFolder) Then
+                    If Not String.Equals(strReportRootFolder, strSubFolder) Then
                         GetFileListedPermission(strHostName, strSubFolder, blnHideIdenticalPermissions)
                     End If
                 Next

@@ -8,10 +8,10 @@ Imports NTFSAuditorConnect
 
 Partial Public Class BuiltinReports
 
-    Private Tboj4Z As TextBox
+    Private txtCancelSignal As TextBox
 
     Private be As Object()
-    Private bStHM As Boolean
+    Private blnWmiConnected As Boolean
 
     ''' <summary>
     ''' Permission strings are keyed by SID plus a suffix: "$Allow", "$AllowNI", "$Deny" or
@@ -176,16 +176,16 @@ Partial Public Class BuiltinReports
         Try
             Cursor.Current = Cursors.Arrow
             Dim intIndex As Integer
-            ' MtFKiZ names the table that InsertDataIntoTable2 writes to for every folder of every
+            ' strSecurityTableName names the table that InsertDataIntoTable2 writes to for every folder of every
             ' share in this run.
             strMainTableName = strTableName1
-            MtFKiZ = strTableName2
+            strSecurityTableName = strTableName2
 
 
-            ' The input arrays are parallel by index. fsTfN is checked before each share, so a
+            ' The input arrays are parallel by index. blnCollectionCancelled is checked before each share, so a
             ' stop request halts the remaining shares.
             For intIndex = 0 To varShareFoldersList.GetUpperBound(0) - 1
-                If Not fsTfN Then
+                If Not blnCollectionCancelled Then
                     strServerName = GetServerNameFromUNCPath(varShareFoldersList(intIndex))
                     GetListedSubFolderPermissions(strServerName, varShareFoldersList(intIndex), varEnumShareFolderslevel(intIndex), CLng(varSubFolderlevelList(intIndex)), blnHideIdenticalPermissons, CStr(varShareDomainList(intIndex)))
                 Else
@@ -219,9 +219,9 @@ Partial Public Class BuiltinReports
         Dim objConnectInfo As Object = Nothing
         Try
 
-            ' ax keeps the current share's root path. TraverseDirectory passes it to
+            ' strReportRootFolder keeps the current share's root path. TraverseDirectory passes it to
             ' StructureForFolderPermissions for every subfolder.
-            ax = strRootFolderPath
+            strReportRootFolder = strRootFolderPath
             strShareFolder = strRootFolderPath
 
             ' The match is tested before AssignedDomainName is overwritten. When this share is in
@@ -233,10 +233,10 @@ Partial Public Class BuiltinReports
                 End If
             End If
             AssignedDomainName = StrDomainName
-            ' OnDZoZ and LfNrPZ are cleared for every share, so values filled for a previous
+            ' strDomainUserName and strDomainPassword are cleared for every share, so values filled for a previous
             ' domain are never reused for this one.
-            OnDZoZ = String.Empty
-            LfNrPZ = String.Empty
+            strDomainUserName = String.Empty
+            strDomainPassword = String.Empty
 
             ' The domain controller lookup runs only when membership is wanted, a domain is given
             ' and the domain differs from the previous one. Every other case jumps straight to the
@@ -253,8 +253,8 @@ Partial Public Class BuiltinReports
 
                 ' checking login credentials
                 AssignedDomainName = StrDomainName
-                OnDZoZ = String.Empty
-                LfNrPZ = String.Empty
+                strDomainUserName = String.Empty
+                strDomainPassword = String.Empty
                 oTrustee.GetDCName(StrDomainName, strServerName, AssignedDomainController)
                 oTrustee = Nothing
                 ' Any double-backslash pair is removed from the controller name. For example
@@ -280,41 +280,41 @@ DoTraversalWithoutAdditionalInfo:
                     ' checking connection
                     If Not String.IsNullOrEmpty(AssignedDomainName) Then
 
-                        ' Stored values for the domain, if any, are loaded into OnDZoZ and LfNrPZ.
-                        ADConnectionManager.GetUserNamePasswordForDomain(AssignedDomainName, OnDZoZ, LfNrPZ)
+                        ' Stored values for the domain, if any, are loaded into strDomainUserName and strDomainPassword.
+                        ADConnectionManager.GetUserNamePasswordForDomain(AssignedDomainName, strDomainUserName, strDomainPassword)
                     End If
                     ' The connection manager is queried only when the current account lacks rights
                     ' and no stored values were found for the domain. HasRights() is always
                     ' evaluated here because the operator is And, not AndAlso.
-                    If Not HasRights() And String.IsNullOrEmpty(OnDZoZ) And String.IsNullOrEmpty(LfNrPZ) Then
-                        strReturnStatus = xW9ZbZ.GetConnectionStatus(AssignedDomainName)
+                    If Not HasRights() And String.IsNullOrEmpty(strDomainUserName) And String.IsNullOrEmpty(strDomainPassword) Then
+                        strReturnStatus = objConnMgr.GetConnectionStatus(AssignedDomainName)
 
                         objcmobj = Nothing
 
 
-                        If xW9ZbZ.GetConnectionObject(AssignedDomainName, objcmobj) = True Then
+                        If objConnMgr.GetConnectionObject(AssignedDomainName, objcmobj) = True Then
 
-                            Me.OnDZoZ = objcmobj.GetInfo(ConMGRProperty.ConMGRPropertyUserName)
-                            Me.LfNrPZ = objcmobj.GetInfo(ConMGRProperty.ConMGRPropertyPassword)
+                            Me.strDomainUserName = objcmobj.GetInfo(ConMGRProperty.ConMGRPropertyUserName)
+                            Me.strDomainPassword = objcmobj.GetInfo(ConMGRProperty.ConMGRPropertyPassword)
 
                             objcmobj = Nothing
                         End If
 
-                        ' No connection is attempted if the login was cancelled. OnDZoZ and LfNrPZ
+                        ' No connection is attempted if the login was cancelled. strDomainUserName and strDomainPassword
                         ' then keep whatever GetConnectionObject gave them.
                         If Not strReturnStatus = ConMGRProperty.ConMGRPropertyLoginCanceled Then
 
 
-                            bStHM = ConnectToComputer(xW9ZbZ, AssignedDomainName, AssignedDomainController, "root\cimv2", OnDZoZ, LfNrPZ, objConnect2, blnUsingStoredCredentials, MainWindowHandle, Objected, lngErr, objConnectInfo)
+                            blnWmiConnected = ConnectToComputer(objConnMgr, AssignedDomainName, AssignedDomainController, "root\cimv2", strDomainUserName, strDomainPassword, objConnect2, blnUsingStoredCredentials, MainWindowHandle, Objected, lngErr, objConnectInfo)
 
-                            ' When ConnectToComputer sets lngErr, OnDZoZ and LfNrPZ are read again
+                            ' When ConnectToComputer sets lngErr, strDomainUserName and strDomainPassword are read again
                             ' from the connection object held for the domain.
                             If lngErr Then
 
-                                If xW9ZbZ.GetConnectionObject(AssignedDomainName, objConnect) Then
+                                If objConnMgr.GetConnectionObject(AssignedDomainName, objConnect) Then
 
-                                    Me.OnDZoZ = objConnect.GetInfo(ConMGRProperty.ConMGRPropertyUserName)
-                                    Me.LfNrPZ = objConnect.GetInfo(ConMGRProperty.ConMGRPropertyPassword)
+                                    Me.strDomainUserName = objConnect.GetInfo(ConMGRProperty.ConMGRPropertyUserName)
+                                    Me.strDomainPassword = objConnect.GetInfo(ConMGRProperty.ConMGRPropertyPassword)
 
                                     objConnect = Nothing
                                 End If
@@ -323,16 +323,16 @@ DoTraversalWithoutAdditionalInfo:
 
                         End If
                     Else
-                        ' Rights or stored values already exist, so bStHM is set without
+                        ' Rights or stored values already exist, so blnWmiConnected is set without
                         ' connecting.
-                        bStHM = True
+                        blnWmiConnected = True
 
                     End If
 
                 Else
                     ' In a non-interactive run there is no prompt. Only the HasRights() result is
                     ' recorded.
-                    yASZeZ = HasRights()
+                    blnHasRights = HasRights()
 
 
                 End If
@@ -342,19 +342,19 @@ DoTraversalWithoutAdditionalInfo:
             End If
             ' The root folder is always written first. The per-level loop below skips it so it is
             ' not written twice.
-            SetReportsRichTextInfo(ax, ax, "")
-            ReadAndWriteSubFolderSecurity(strServerName, ax, lbhidesamperm, StrDomainName)
+            SetReportsRichTextInfo(strReportRootFolder, strReportRootFolder, "")
+            ReadAndWriteSubFolderSecurity(strServerName, strReportRootFolder, lbhidesamperm, StrDomainName)
             ' A level of zero walks the whole tree, or only the first level if blnTraverseTree is
             ' False. Any other level writes only the folders FindSubFolderLevel collects.
             If lngLevel = 0 Then
-                TraverseDirectory(blnTraverseTree, ax, strServerName, lbhidesamperm)
+                TraverseDirectory(blnTraverseTree, strReportRootFolder, strServerName, lbhidesamperm)
             Else
                 Call TraverseSubFolders(strRootFolderPath, lngLevel, strSubFolders)
                 Dim path As String
 
                 For Each path In strSubFolders
-                    SetReportsRichTextInfo(ax, System.IO.Path.GetFileName(path), "")
-                    If Not String.Equals(path, ax) Then
+                    SetReportsRichTextInfo(strReportRootFolder, System.IO.Path.GetFileName(path), "")
+                    If Not String.Equals(path, strReportRootFolder) Then
                         ReadAndWriteSubFolderSecurity(strServerName, path, lbhidesamperm, StrDomainName)
                     End If
                 Next path
@@ -441,7 +441,7 @@ DoTraversalWithoutAdditionalInfo:
                     strPermissionDetails = SAME_AS_PARENT
                     strInheritance = YES
                     StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", strPermissionDetails)
-                    StoreBasicFolderSecurity(MtFKiZ, StrServerName, strShareFolder, strFolderName, path, _
+                    StoreBasicFolderSecurity(strSecurityTableName, StrServerName, strShareFolder, strFolderName, path, _
                                            strPermissionDetails, strAppliesTo, strInheritance, strAccessMask, strAccntType, "", "", "")
 
                 End If
@@ -478,11 +478,11 @@ DoTraversalWithoutAdditionalInfo:
 
         ' Only directories are listed, so files are never written by this walk.
         Dim fileEntries As String() = NetworkHost.GetDirectories(targetDirectory)
-        ' Any non-empty text in Tboj4Z sets fsTfN. This ends this walk and the share loop in
+        ' Any non-empty text in txtCancelSignal sets blnCollectionCancelled. This ends this walk and the share loop in
         ' GetSharesPermissionsForFolders. It is checked once per directory, before its children.
-        If Not Tboj4Z Is Nothing Then
-            If Not String.IsNullOrEmpty(Tboj4Z.Text.Trim) Then
-                fsTfN = True
+        If Not txtCancelSignal Is Nothing Then
+            If Not String.IsNullOrEmpty(txtCancelSignal.Text.Trim) Then
+                blnCollectionCancelled = True
                 Exit Sub
             End If
         End If
@@ -490,10 +490,10 @@ DoTraversalWithoutAdditionalInfo:
             ' Process the list of subdirectories found in the directory.
             For Each fileName In fileEntries
                 If Not String.IsNullOrEmpty(fileName) Then
-                    If Not fsTfN Then
+                    If Not blnCollectionCancelled Then
                         ' Depth first: each folder is written before its own subfolders are
                         ' visited.
-                        SetReportsRichTextInfo(ax, Path.GetFileName(fileName), String.Empty)
+                        SetReportsRichTextInfo(strReportRootFolder, Path.GetFileName(fileName), String.Empty)
                         ReadAndWriteSubFolderSecurity(StrServerName, fileName, lbhidesamperm, Me.AssignedDomainName)
                         If blnEnumSubFolder Then
                             ' Recurse into subdirectories of this directory.
@@ -599,7 +599,7 @@ DoTraversalWithoutAdditionalInfo:
                 End If
                 If Not blnAdvancePermissions Then
 
-                    StoreBasicFolderSecurity(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
+                    StoreBasicFolderSecurity(strSecurityTableName, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
                             strAccssRights, strInheritance, strAppliesTo, strCnt, strAllowDeny, aclToRule.IdentityReference.ToString, AceWithMembershipInfo.ToString)
                 Else
                     If blnAdvancePermissions Then
@@ -612,7 +612,7 @@ DoTraversalWithoutAdditionalInfo:
 
                         For Each Item In pArray
                             If Not String.IsNullOrEmpty(Item) Then
-                                StoreBasicFolderSecurity(MtFKiZ, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
+                                StoreBasicFolderSecurity(strSecurityTableName, AssignedServerName, strShare, strFolderName, path, strUserOnlyName, _
                                     Item, strInheritance, strAppliesTo, strCnt, strAllowDeny, aclToRule.IdentityReference.ToString, AceWithMembershipInfo.ToString)
                             End If
                         Next

@@ -219,15 +219,15 @@ Partial Public Class BuiltinReports
             specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
             ' An account with no permissions still gets one row, with blank permission text.
             If IsEmptyList(specificpermission) = True Then
-                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
+                StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
             End If
             ' Full control is stored as a single row instead of one row per permission.
             If IsFullControl(specificpermission) = True Then
-                StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
+                StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
             Else
                 For i As Integer = 0 To specificpermission.Length - 1
                     If specificpermission(i) <> "" Then
-                        StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
+                        StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
                     End If
                 Next
             End If
@@ -294,14 +294,14 @@ Partial Public Class BuiltinReports
                 finalEffectivePermissionsNonInrit = RemoveRepeatedPermissionsFromString(finalEffectivePermissionsNonInrit)
                 specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
                 If IsEmptyList(specificpermission) = True Then
-                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
+                    StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
                 End If
                 If IsFullControl(specificpermission) = True Then
-                    StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
+                    StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
                 Else
                     For i As Integer = 0 To specificpermission.Length - 1
                         If specificpermission(i) <> "" Then
-                            StoreFolderSecuritywithDataBase(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
+                            StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
                         End If
                     Next
                 End If
@@ -459,15 +459,15 @@ Partial Public Class BuiltinReports
             End Select
             specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
             If IsEmptyList(specificpermission) = True Then
-                StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
+                StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", success)
             End If
             ' Full control is stored as a single row instead of one row per permission.
             If IsFullControl(specificpermission) = True Then
-                StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
+                StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", success)
             Else
                 For i As Integer = 0 To specificpermission.Length - 1
                     If specificpermission(i) <> "" Then
-                        StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
+                        StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", success)
                     End If
                 Next
             End If
@@ -524,14 +524,14 @@ Partial Public Class BuiltinReports
                 specificpermission = Split(finalEffectivePermissionsNonInrit, "#")
                 ' A group with no permissions still gets one row, with blank permission text.
                 If IsEmptyList(specificpermission) = True Then
-                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
+                    StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "", "", "", "Explicitly assigned group")
                 End If
                 If IsFullControl(specificpermission) = True Then
-                    StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
+                    StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, "Full control", "", "", "Explicitly assigned group")
                 Else
                     For i As Integer = 0 To specificpermission.Length - 1
                         If specificpermission(i) <> "" Then
-                            StoreFileDirUserGroupEffectivePermissions(MtFKiZ, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
+                            StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, AssignedServerName, ReportName, ReportDate, CurrentReportID, User, specificpermission(i), "", "", "Explicitly assigned group")
                         End If
                     Next
                 End If

@@ -76,29 +76,29 @@ Partial Public Class BuiltinReports
                     ' This check is independent of IsFullControl below, so a trustee can get both
                     ' a row with an empty permission and a "Full control" row.
                     If IsFullControlForLocalGroupOrUser(strsummaaryarray) = True Then
-                        StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "", "", "", "Explicitly assigned group")
+                        StoreEffectivePermissionAccess(strSecurityTableName, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "", "", "", "Explicitly assigned group")
                     End If
                     ' Full control is stored as one "Full control" row instead of one row per
                     ' permission.
                     If IsFullControl(strsummaaryarray) = True Then
-                        StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "Full control", "", "", "Explicitly assigned group")
+                        StoreEffectivePermissionAccess(strSecurityTableName, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "Full control", "", "", "Explicitly assigned group")
                     Else
                         For ik As Integer = 0 To strsummaaryarray.Length - 1
                             If (String.IsNullOrEmpty(strsummaaryarray(ik)) <> True) Then
-                                StoreEffectivePermissionAccess(MtFKiZ, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, strsummaaryarray(ik), "", "", "Explicitly assigned group")
+                                StoreEffectivePermissionAccess(strSecurityTableName, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, strsummaaryarray(ik), "", "", "Explicitly assigned group")
                             End If
                         Next
                     End If
                 ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                     If IsFullControlForLocalGroupOrUser(strsummaaryarray) = True Then
-                        StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "", "", "", "Explicitly assigned group", mygroups)
+                        StoreEffectivePermissionSQL(strSecurityTableName, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "", "", "", "Explicitly assigned group", mygroups)
                     End If
                     If IsFullControl(strsummaaryarray) = True Then
-                        StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "Full control", "", "", "Explicitly assigned group", mygroups)
+                        StoreEffectivePermissionSQL(strSecurityTableName, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, "Full control", "", "", "Explicitly assigned group", mygroups)
                     Else
                         For ik As Integer = 0 To strsummaaryarray.Length - 1
                             If (String.IsNullOrEmpty(strsummaaryarray(ik)) <> True) Then
-                                StoreEffectivePermissionSQL(MtFKiZ, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, strsummaaryarray(ik), "", "", "Explicitly assigned group", mygroups)
+                                StoreEffectivePermissionSQL(strSecurityTableName, AssignedServerName, strtenantid, strauditid, straducode, strDomainOrMachineName, strsummaaryarray(ik), "", "", "Explicitly assigned group", mygroups)
                             End If
                         Next
                     End If
@@ -110,7 +110,7 @@ Partial Public Class BuiltinReports
                 Dim strgroups As String = String.Empty
                 If (mygroups.Count > 0) Then
                     strgroups = String.Join(";", mygroups.ToArray)
-                    StoreMemberGroups(MtFKiZ, strgroups)
+                    StoreMemberGroups(strSecurityTableName, strgroups)
                 End If
 
             End If
@@ -488,13 +488,13 @@ Partial Public Class BuiltinReports
                 mGlob.WriteToLog(0, "Looping detected in path:" & Space(1) & groupnames & Space(1) & "while traversing group membership for" & Space(1) & StrSamAccount, "Built-in Reports", "FilterOnlyGroupsFromGivenGroup")
                 Return blnResult
             End If
-            ' When fsTfN is True no search is made and the result is False.
-            If fsTfN = False Then
-                ' Without yASZeZ, OnDZoZ and LfNrPZ are passed as user name and password.
-                If (yASZeZ = True) Then
+            ' When blnCollectionCancelled is True no search is made and the result is False.
+            If blnCollectionCancelled = False Then
+                ' Without blnHasRights, strDomainUserName and strDomainPassword are passed as user name and password.
+                If (blnHasRights = True) Then
                     de = New DirectoryEntry(strPath)
                 Else
-                    de = New DirectoryEntry(strPath, OnDZoZ, LfNrPZ)
+                    de = New DirectoryEntry(strPath, strDomainUserName, strDomainPassword)
                 End If
                 sch = New DirectorySearcher(de, "(&(objectClass=group))")
                 sch.CacheResults = False

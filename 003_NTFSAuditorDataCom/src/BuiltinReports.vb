@@ -269,7 +269,7 @@ Partial Public Class BuiltinReports
         Set(ByVal value As Object)
             objConnectionManager = value
             ' the halves read the connection manager under these names
-            xW9ZbZ = value
+            objConnMgr = value
             ConManager = value
             DCConnectionManager = value
         End Set

@@ -43,7 +43,7 @@ Partial Public Class BuiltinReports
             If dbConnection = True Then
 
                 Dim strTableName As String
-                strTableName = MtFKiZ
+                strTableName = strSecurityTableName
                 ' Brackets are stripped so the name can be wrapped in exactly one pair below. A
                 ' stored name of "[T]" would otherwise become "[[T]]".
                 strTableName = strTableName.Replace("[", "").Trim
@@ -133,7 +133,7 @@ Partial Public Class BuiltinReports
 
             ' Each key is an account name. The first entry of its list is passed to GetAccountSid
             ' as the place to resolve the name.
-            For Each strKey As String In bh.Keys
+            For Each strKey As String In dctSelectedAccounts.Keys
 
                 Dim strSid As String = String.Empty
                 Dim strAccountName As String = String.Empty
@@ -141,7 +141,7 @@ Partial Public Class BuiltinReports
                 Dim MemberList As New List(Of String)
                 Dim strAccountKey As String = String.Empty
                 strAccountKey = strKey
-                bh.TryGetValue(strKey, MemberList)
+                dctSelectedAccounts.TryGetValue(strKey, MemberList)
 
                 If IsInteractive <> "Y" Then
                     ' The first list entry is tried first, and the server name is the fallback. If
