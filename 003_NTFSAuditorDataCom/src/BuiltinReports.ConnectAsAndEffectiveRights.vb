@@ -434,7 +434,7 @@ Partial Public Class BuiltinReports
     ' Purpose: Returns Folder Object Effective permission (i.e Account name and SID)
     ' Input  : (1) Folder object for which the permission is to be retrieved (2) Folderpath 
     ' Output : 1. Retrieves Effective permission on a folder object and writes to respective tables
-    Private Sub GetFolderObjectEffectivePermission(ByVal strFolderPath As String, ByVal strPath As String, ByVal ISPIR As Boolean)
+    Private Sub GetFolderObjectEffectivePermission(ByVal strFolderPath As String, ByVal strPath As String, ByVal blnHideSamePermissions As Boolean)
 
         Dim diacl As System.Security.AccessControl.DirectorySecurity = Nothing
         Dim colRules As System.Security.AccessControl.AuthorizationRuleCollection = Nothing
@@ -478,9 +478,9 @@ Partial Public Class BuiltinReports
                     SeperateUserAndGroupsFromAceListUsingDictionary(strShareName, strFolderName, strPath, strFolderPath, tDomainName)
                 End If
             Else
-                ' For a root path with ISPIR False, one row is written with "Same as parent" as
+                ' For a root path with blnHideSamePermissions False, one row is written with "Same as parent" as
                 ' account and access and "Yes" as type.
-                If (Not ISPIR) Then
+                If (Not blnHideSamePermissions) Then
 
                     strUsername = SAME_AS_PARENT
                     strAccess = SAME_AS_PARENT
@@ -525,7 +525,7 @@ Partial Public Class BuiltinReports
     ' Purpose: Returns Folder Object Effective permission (i.e Account name and SID)
     ' Input  : (1) Folder object for which the permission is to be retrieved (2) Folderpath 
     ' Output : 1. Retrieves Effective permission on a folder object and writes to respective tables
-    Private Sub GetFileObjectEffectivePermission(ByVal strFilePath As String, ByVal strPath As String, ByVal ISPIR As Boolean)
+    Private Sub GetFileObjectEffectivePermission(ByVal strFilePath As String, ByVal strPath As String, ByVal blnHideSamePermissions As Boolean)
         Dim diacl As System.Security.AccessControl.FileSecurity = Nothing
         Dim colRules As System.Security.AccessControl.AuthorizationRuleCollection = Nothing
         Dim strGroupSID As String = String.Empty
@@ -582,9 +582,9 @@ Partial Public Class BuiltinReports
                     End If
                 End If
             Else
-                ' For a root path with ISPIR False, one "Same as parent" row is written with type
+                ' For a root path with blnHideSamePermissions False, one "Same as parent" row is written with type
                 ' "Yes".
-                If Not ISPIR Then
+                If Not blnHideSamePermissions Then
                     strUsername = SAME_AS_PARENT
                     strAccess = SAME_AS_PARENT
                     temptype = YES

@@ -375,13 +375,13 @@ Partial Public Class BuiltinReports
         Dim sID As Object
         Dim GMember As Boolean
         Dim s_group As String
-        Dim imPGU As String
+        Dim strWinNTPrefix As String
         Dim dirEntry As DirectoryEntry
         Dim s_memberClass As String
         Dim s_Newuse As String
         Dim tempuserImpo, TempServer As String
 
-        GMember = False : s_group = "" : imPGU = "WinNT://" : TempServer = "" : tempuserImpo = ""
+        GMember = False : s_group = "" : strWinNTPrefix = "WinNT://" : TempServer = "" : tempuserImpo = ""
         ' With Resume Next, a failing bind or "members" call skips its statement. AllMemberrs then
         ' stays Nothing and False is returned. A failing member statement does not end the loop.
         On Error Resume Next
@@ -390,9 +390,9 @@ Partial Public Class BuiltinReports
             ' GetGroupName and placed under that server.
             If Not IsFormattedPath(value, AssignedServerName) Then
                 GetGroupName(value, TempServer)
-                DCServer = New DirectoryEntry(imPGU & AssignedServerName & "/" & TempServer)
+                DCServer = New DirectoryEntry(strWinNTPrefix & AssignedServerName & "/" & TempServer)
             Else
-                DCServer = New DirectoryEntry(imPGU & value)
+                DCServer = New DirectoryEntry(strWinNTPrefix & value)
             End If
             Dim AllMemberrs As Object = DCServer.Invoke("members")
             If Not AllMemberrs Is Nothing Then
@@ -410,7 +410,7 @@ Partial Public Class BuiltinReports
                         allmembers = allmembers & "->" & dirEntry.Name
                         If IsLocalGroup(s_Newuse) = True Then
                             userpath = Trim(userpath.Replace("WinNT://", ""))
-                            s_group = imPGU & userpath
+                            s_group = strWinNTPrefix & userpath
                             s_group = s_group.Replace("\", "/")
                             sID = dirEntry.Invoke("ismember", New Object() {s_group})
                             If sID = True Then
@@ -462,19 +462,19 @@ Partial Public Class BuiltinReports
         Dim sID As Object
         Dim GMember As Boolean
         Dim s_group As String
-        Dim imPGU As String
+        Dim strWinNTPrefix As String
         Dim dirEntry As DirectoryEntry
         Dim s_memberClass As String
         Dim s_Newuse As String
         Dim tempuserImpo As String
 
-        GMember = False : s_group = "" : imPGU = "WinNT://" : tempuserImpo = ""
+        GMember = False : s_group = "" : strWinNTPrefix = "WinNT://" : tempuserImpo = ""
         On Error Resume Next
         If Not blnCollectionCancelled = True Then
             If Not IsFormattedPath(value, AssignedServerName) Then
-                DCServer = New DirectoryEntry(imPGU & AssignedServerName & "/" & value)
+                DCServer = New DirectoryEntry(strWinNTPrefix & AssignedServerName & "/" & value)
             Else
-                DCServer = New DirectoryEntry(imPGU & value)
+                DCServer = New DirectoryEntry(strWinNTPrefix & value)
             End If
             Dim AllMemberrs As Object = DCServer.Invoke("members")
             If Not AllMemberrs Is Nothing Then
@@ -487,7 +487,7 @@ Partial Public Class BuiltinReports
                         s_Newuse = Trim(s_Newuse.Replace("WinNT://", ""))
                         If IsLocalGroup(s_Newuse) = True Then
                             userpath = Trim(userpath.Replace("WinNT://", ""))
-                            s_group = imPGU & userpath
+                            s_group = strWinNTPrefix & userpath
                             s_group = s_group.Replace("\", "/")
                             ' A user held by the assigned server is checked through
                             ' CheckLocalMemberShip instead of ismember.

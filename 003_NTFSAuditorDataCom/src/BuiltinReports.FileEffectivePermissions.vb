@@ -70,15 +70,15 @@ Partial Public Class BuiltinReports
                             Else
                                 'If the account is not "explicitly" assigned and if the account is already added to the dictionary
                                 'get its rights and then append the new rights to in
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctAliasGroupPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW, sTef)
+                                dctAliasGroupPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW, strExistingRights)
                                 ' The newest rule's rights go in front. If "A" is stored and this
                                 ' rule yields "B", the entry becomes "BA".
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctAliasGroupPermissions(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW) = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         Else
                             ' Explicit rules are kept under a separate suffix so they never merge
@@ -86,13 +86,13 @@ Partial Public Class BuiltinReports
                             If Not dctAliasGroupPermissions.ContainsKey(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI") Then
                                 dctAliasGroupPermissions.Add(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", strFileSystemRights)
                             Else
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctAliasGroupPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctAliasGroupPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctAliasGroupPermissions(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI") = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         End If
                     ElseIf strAccountType = "User" Then
@@ -105,25 +105,25 @@ Partial Public Class BuiltinReports
                             Else
                                 'If the account is not "explicitly" assigned and if the account is already added to the dictionary
                                 'get its rights and then append the new rights to in
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctUserPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW, sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctUserPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW, strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctUserPermissions(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW) = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         Else
                             If Not dctUserPermissions.ContainsKey(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI") Then
                                 dctUserPermissions.Add(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", strFileSystemRights)
                             Else
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctUserPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctUserPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctUserPermissions(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI") = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         End If
                     ElseIf strAccountType = "Well Known Sid" Then
@@ -136,25 +136,25 @@ Partial Public Class BuiltinReports
                             Else
                                 'If the account is not "explicitly" assigned and if the account is already added to the dictionary
                                 'get its rights and then append the new rights to in
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctWellknownSidPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW, sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctWellknownSidPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW, strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctWellknownSidPermissions(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.ALLOW) = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         Else
                             If Not dctWellknownSidPermissions.ContainsKey(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI") Then
                                 dctWellknownSidPermissions.Add(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", strFileSystemRights)
                             Else
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctWellknownSidPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctWellknownSidPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI", strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctWellknownSidPermissions(objFileSystemAccessRule.IdentityReference.Value & "$AllowNI") = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         End If
                     End If
@@ -171,25 +171,25 @@ Partial Public Class BuiltinReports
                             Else
                                 'If the account is not "explicitly" assigned and if the account is already added to the dictionary
                                 'get its rights and then append the new rights to in
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctAliasGroupPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY, sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctAliasGroupPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY, strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctAliasGroupPermissions(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY) = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         Else
                             If Not dctAliasGroupPermissions.ContainsKey(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI") Then
                                 dctAliasGroupPermissions.Add(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", strFileSystemRights)
                             Else
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctAliasGroupPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctAliasGroupPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctAliasGroupPermissions(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI") = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         End If
                     ElseIf strAccountType = "User" Then
@@ -202,25 +202,25 @@ Partial Public Class BuiltinReports
                             Else
                                 'If the account is not "explicitly" assigned and if the account is already added to the dictionary
                                 'get its rights and then append the new rights to in
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctUserPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY, sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctUserPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY, strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctUserPermissions(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY) = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         Else
                             If Not dctUserPermissions.ContainsKey(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI") Then
                                 dctUserPermissions.Add(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", strFileSystemRights)
                             Else
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctUserPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctUserPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctUserPermissions(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI") = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         End If
                     ElseIf strAccountType = "Well Known Sid" Then
@@ -233,25 +233,25 @@ Partial Public Class BuiltinReports
                             Else
                                 'If the account is not "explicitly" assigned and if the account is already added to the dictionary
                                 'get its rights and then append the new rights to in
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctWellknownSidPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY, sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctWellknownSidPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY, strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctWellknownSidPermissions(objFileSystemAccessRule.IdentityReference.Value & BuiltinReports.DENY) = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         Else
                             If Not dctWellknownSidPermissions.ContainsKey(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI") Then
                                 dctWellknownSidPermissions.Add(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", strFileSystemRights)
                             Else
-                                Dim sTef As String = String.Empty
+                                Dim strExistingRights As String = String.Empty
                                 Dim stringResult As New StringBuilder
-                                dctWellknownSidPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", sTef)
-                                stringResult.Append(strFileSystemRights).Append(sTef)
+                                dctWellknownSidPermissions.TryGetValue(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI", strExistingRights)
+                                stringResult.Append(strFileSystemRights).Append(strExistingRights)
                                 dctWellknownSidPermissions(objFileSystemAccessRule.IdentityReference.Value & "$DenyNI") = stringResult.ToString
                                 stringResult = Nothing
-                                sTef = Nothing
+                                strExistingRights = Nothing
                             End If
                         End If
 
