@@ -5,7 +5,6 @@ Imports System.Security.Principal
 Imports NTFSAuditorCommon
 Imports NTFSAuditorCommon.mGlob
 
-Imports opends = DataComGlobals.modGlobal
 Imports DataComGlobals
 
 Partial Public Class BuiltinReports
