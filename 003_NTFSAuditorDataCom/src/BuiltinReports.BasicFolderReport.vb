@@ -21,7 +21,7 @@ Partial Public Class BuiltinReports
         Try
             ' BackEndDatabase 0 writes to the local report file ARKBR.ark through ADO. Any other
             ' value sends the row to SQL Server.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 GetSharePathFromUNCPathForStoring(strFolderPath, strLocalPath)
                 If mGlob.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
                     ' The condition 1=2 returns no rows. The recordset is opened only for its
@@ -128,7 +128,7 @@ Partial Public Class BuiltinReports
         Try
             ' Same back-end switch as StoreBasicFolderProperties: 0 writes to the local report
             ' file, anything else goes to SQL Server.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 GetSharePathFromUNCPathForStoring(strFolderPath, strLocalPath)
                 If mGlob.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
                     ' The recordset is opened empty, as in StoreBasicFolderProperties, so AddNew

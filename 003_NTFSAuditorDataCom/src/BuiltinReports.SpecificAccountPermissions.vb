@@ -23,7 +23,7 @@ Partial Public Class BuiltinReports
         Dim serverList As List(Of String)
         Dim serverListEx As List(Of String)
         Try
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 If ReportId = "Report255" Then
                     dbPath = CurrentPath("PowerSearch.dat")
                 Else
@@ -47,7 +47,7 @@ Partial Public Class BuiltinReports
                     mGlob.CloseRecordset(rs, True)
                 End If
                 mGlob.CloseConnection(conn)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.SQL Then
                 If ReportId = "Report255" Then
                     dbPath = "NTFSSecurityAuditor-" & My.Computer.Name
                 Else

@@ -24,7 +24,7 @@ Namespace NTFSSecurityAuditorSupport
 
         Private _dcName As String = ""
 
-        ''' <summary>Names the domain controller later calls ask (BuiltinReportsPart3).</summary>
+        ''' <summary>Names the domain controller later calls ask (BuiltinReports.AceComparisonAndPaths).</summary>
         Public Sub Conn(ByVal dcName As String)
             _dcName = dcName
         End Sub
