@@ -30,32 +30,32 @@ Partial Public Class DataHandler
                 ' general tables below are created for it.
                 If strFileName = "Power Search" Then
                     If Not ObjectExists(objRs, strTableRes & "tblSelectedAuditTypes") Then
-                        objRs.Execute("Create Table [" & strTableRes & "tblSelectedAuditTypes]    ([TaskName] nvarchar(255), [Name] nvarchar(255))", , 128S)
+                        objRs.Execute("Create Table [" & strTableRes & "tblSelectedAuditTypes]    ([TaskName] nvarchar(255), [Name] nvarchar(255))", , adExecuteNoRecords)
                     End If
                     If Not ObjectExists(objRs, strTableRes & "tblAuditSelectedPermissions") Then
-                        objRs.Execute("Create Table [" & strTableRes & "tblAuditSelectedPermissions]    ([TaskName] nvarchar(255), [Name] nvarchar(255),[Type] nvarchar(5))", , 128S)
+                        objRs.Execute("Create Table [" & strTableRes & "tblAuditSelectedPermissions]    ([TaskName] nvarchar(255), [Name] nvarchar(255),[Type] nvarchar(5))", , adExecuteNoRecords)
                     End If
                     ' Brackets are required because these names contain hyphens, spaces and
                     ' slashes.
                     If Not ObjectExists(objRs, strTableRes & "tblFolders-AuditPowerSearch-Property") Then
-                        objRs.Execute("Create Table [" & strTableRes & "tblFolders-AuditPowerSearch-Property] ([TaskName] nvarchar(255),[Host Name] nvarchar(255), [Share Name] nvarchar(255), [Folder/File Name] nvarchar(255), [Folder/File Path] nvarchar(255), [Owner] nvarchar(255))", , 128S)
+                        objRs.Execute("Create Table [" & strTableRes & "tblFolders-AuditPowerSearch-Property] ([TaskName] nvarchar(255),[Host Name] nvarchar(255), [Share Name] nvarchar(255), [Folder/File Name] nvarchar(255), [Folder/File Path] nvarchar(255), [Owner] nvarchar(255))", , adExecuteNoRecords)
                     End If
 
                     If Not ObjectExists(objRs, strTableRes & "tblFolders-AuditPowerSearch-Security") Then
-                        objRs.Execute("Create Table [" & strTableRes & "tblFolders-AuditPowerSearch-Security]([TaskName] nvarchar(255),[Host Name] nvarchar(255), [SecShareName] nvarchar(255),[SecFolder/FileName] nvarchar(255), [SecFolder/FilePath] nvarchar(255),[User/Group Name] nvarchar(255),[Access Control Type] nvarchar(25) ,[Permissions] nvarchar(max),[Additional Permissions] nvarchar(max),[Special Permissions] nvarchar(max),[Special Extra Permissions] nvarchar(max), [Inherited] nvarchar(6),[SID] nvarchar(255),[Object Type] nvarchar(10))", , 128S)
+                        objRs.Execute("Create Table [" & strTableRes & "tblFolders-AuditPowerSearch-Security]([TaskName] nvarchar(255),[Host Name] nvarchar(255), [SecShareName] nvarchar(255),[SecFolder/FileName] nvarchar(255), [SecFolder/FilePath] nvarchar(255),[User/Group Name] nvarchar(255),[Access Control Type] nvarchar(25) ,[Permissions] nvarchar(max),[Additional Permissions] nvarchar(max),[Special Permissions] nvarchar(max),[Special Extra Permissions] nvarchar(max), [Inherited] nvarchar(6),[SID] nvarchar(255),[Object Type] nvarchar(10))", , adExecuteNoRecords)
                     End If
 
                     ' The columns are added only when the table already exists; a missing
                     ' tblSearchReports is not created here.
                     If ObjectExists(objRs, strTableRes & "tblSearchReports") Then
                         If Not CanReadColumns(pszCS, "[" & strTableRes & "tblSearchReports]", "[ReportType]") Then
-                            objRs.execute("alter table [" & strTableRes & "tblSearchReports] Add [ReportType] nvarchar(10)", , 128S)
+                            objRs.execute("alter table [" & strTableRes & "tblSearchReports] Add [ReportType] nvarchar(10)", , adExecuteNoRecords)
                         End If
                     End If
 
                     If ObjectExists(objRs, strTableRes & "tblSearchReports") Then
                         If Not CanReadColumns(pszCS, "[" & strTableRes & "tblSearchReports]", "[IsBasic]") Then
-                            objRs.execute("alter table [" & strTableRes & "tblSearchReports] Add [IsBasic] nvarchar(10)", , 128S)
+                            objRs.execute("alter table [" & strTableRes & "tblSearchReports] Add [IsBasic] nvarchar(10)", , adExecuteNoRecords)
                         End If
                     End If
                     objRs.Close()
@@ -68,7 +68,7 @@ Partial Public Class DataHandler
                 If strFileName = "DomainList" Or strFileName = "ServerList" Then
                     If ObjectExists(objRs, strTableRes & "tblServers") Then
                         If Not CanReadColumns(pszCS, "[" & strTableRes & "tblServers]", "[Server Type]") Then
-                            objRs.execute("alter table [" & strTableRes & "tblServers] Add [Server Type] nvarchar(15)", , 128S)
+                            objRs.execute("alter table [" & strTableRes & "tblServers] Add [Server Type] nvarchar(15)", , adExecuteNoRecords)
                         End If
                     End If
 
@@ -88,36 +88,36 @@ Partial Public Class DataHandler
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tbltCustomList") Then
-                    objRs.execute("Create table [" & strTableRes & "tbltCustomList] (TaskName nvarchar(255), ReportID nvarchar(50), [NodeText] nvarchar (255), [NodeTag] nvarchar(50))", , 128S)
+                    objRs.execute("Create table [" & strTableRes & "tbltCustomList] (TaskName nvarchar(255), ReportID nvarchar(50), [NodeText] nvarchar (255), [NodeTag] nvarchar(50))", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblHostsListForObjectEnum") Then
-                    objRs.execute("Create Table [" & strTableRes & "tblHostsListForObjectEnum]     ([TaskName] nvarchar(255), [Host Name] nvarchar(255), [Report Name] nvarchar(50), [Enum Object Type] nvarchar(40),[HostOption] Integer,[ProfileName] nvarchar(255))", , 128S)
+                    objRs.execute("Create Table [" & strTableRes & "tblHostsListForObjectEnum]     ([TaskName] nvarchar(255), [Host Name] nvarchar(255), [Report Name] nvarchar(50), [Enum Object Type] nvarchar(40),[HostOption] Integer,[ProfileName] nvarchar(255))", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblSharedFoldersList") Then
-                    objRs.execute("Create Table [" & strTableRes & "tblSharedFoldersList] ([TaskName] nvarchar(255), ReportID nvarchar(50), ServerName nvarchar(255),  [Folder Path] nvarchar(255), [Folder Level] Integer, [Include subFolders] Bit,[DomainName] nvarchar(255))", , 128S)
+                    objRs.execute("Create Table [" & strTableRes & "tblSharedFoldersList] ([TaskName] nvarchar(255), ReportID nvarchar(50), ServerName nvarchar(255),  [Folder Path] nvarchar(255), [Folder Level] Integer, [Include subFolders] Bit,[DomainName] nvarchar(255))", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblAccountsList") Then
-                    objRs.execute("Create Table [" & strTableRes & "tblAccountsList]        ([TaskName] nvarchar(255), ReportID nvarchar(50), ServerName nvarchar(255),  [Account Name] nvarchar(255))", , 128S)
+                    objRs.execute("Create Table [" & strTableRes & "tblAccountsList]        ([TaskName] nvarchar(255), ReportID nvarchar(50), ServerName nvarchar(255),  [Account Name] nvarchar(255))", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblFolderPermReportLevelOptions") Then
-                    objRs.execute("Create Table [" & strTableRes & "tblFolderPermReportLevelOptions] ([TaskName] nvarchar(255), ReportID nvarchar(50), [Hide Identical Permissions] nvarchar(3),[Include Membership] nvarchar(3),[Include SID] nvarchar(3))", , 128S)
+                    objRs.execute("Create Table [" & strTableRes & "tblFolderPermReportLevelOptions] ([TaskName] nvarchar(255), ReportID nvarchar(50), [Hide Identical Permissions] nvarchar(3),[Include Membership] nvarchar(3),[Include SID] nvarchar(3))", , adExecuteNoRecords)
                 End If
 
                 If ObjectExists(objRs, strTableRes & "tblScheduleMain") Then
                     ' The column check comes first so that a second run does not try to add a
                     ' column that already exists.
                     If Not CanReadColumns(pszCS, "[" & strTableRes & "tblScheduleMain]", "[TaskType]") Then
-                        objRs.execute("alter table [" & strTableRes & "tblScheduleMain] Add [TaskType] nvarchar(50)", , 128S)
+                        objRs.execute("alter table [" & strTableRes & "tblScheduleMain] Add [TaskType] nvarchar(50)", , adExecuteNoRecords)
                     End If
                 End If
 
                 If ObjectExists(objRs, strTableRes & "tblSchedules") Then
                     If Not CanReadColumns(pszCS, "[" & strTableRes & "tblSchedules]", "[Option]") Then
-                        objRs.execute("alter table [" & strTableRes & "tblSchedules] Add [Option] nvarchar(50)", , 128S)
+                        objRs.execute("alter table [" & strTableRes & "tblSchedules] Add [Option] nvarchar(50)", , adExecuteNoRecords)
                     End If
                 End If
 
@@ -128,17 +128,17 @@ Partial Public Class DataHandler
                 bIsNewScheduleTableExists = False
                 If Not ObjectExists(objRs, strTableRes & "tblDomainSummaryHostsList") Then
                     bIsNewScheduleTableExists = True
-                    objRs.execute("Create table [" & strTableRes & "tblDomainSummaryHostsList] ([TaskName] nvarchar(255), [Report Name] nvarchar(80), [Domain Name] nvarchar(255), [Host Name] nvarchar(255))", , 128S)
+                    objRs.execute("Create table [" & strTableRes & "tblDomainSummaryHostsList] ([TaskName] nvarchar(255), [Report Name] nvarchar(80), [Domain Name] nvarchar(255), [Host Name] nvarchar(255))", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblDomainScanOption") Then
                     bIsNewScheduleTableExists = True
-                    objRs.execute("Create table [" & strTableRes & "tblDomainScanOption] ([TaskName] nvarchar(255), [Report Name] nvarchar(80), [Domain Name] nvarchar(255), [Scan Option] Integer)", , 128S)
+                    objRs.execute("Create table [" & strTableRes & "tblDomainScanOption] ([TaskName] nvarchar(255), [Report Name] nvarchar(80), [Domain Name] nvarchar(255), [Scan Option] Integer)", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblScheduledReports") Then
                     bIsNewScheduleTableExists = True
-                    objRs.execute("Create Table [" & strTableRes & "tblScheduledReports]  ([TaskName] nvarchar(255), [Report Name] nvarchar(55), [Export] nvarchar(1), [Export Path] nvarchar(255), [Export Format] nvarchar(25), [Print] nvarchar(1), [Printer] nvarchar(255), [File Name] nvarchar(255), [Report Title] nvarchar(255),[Email] nvarchar(6),[Email Format] nvarchar(6),[To Address] nvarchar(max),[From Address] nvarchar(max),[Mail Subject] nvarchar(255),[Mail Body] nvarchar(max),[SMTP Server] nvarchar(50),[Is Zip] nvarchar(6),[Display Name] nvarchar(max))", , 128S)
+                    objRs.execute("Create Table [" & strTableRes & "tblScheduledReports]  ([TaskName] nvarchar(255), [Report Name] nvarchar(55), [Export] nvarchar(1), [Export Path] nvarchar(255), [Export Format] nvarchar(25), [Print] nvarchar(1), [Printer] nvarchar(255), [File Name] nvarchar(255), [Report Title] nvarchar(255),[Email] nvarchar(6),[Email Format] nvarchar(6),[To Address] nvarchar(max),[From Address] nvarchar(max),[Mail Subject] nvarchar(255),[Mail Body] nvarchar(max),[SMTP Server] nvarchar(50),[Is Zip] nvarchar(6),[Display Name] nvarchar(max))", , adExecuteNoRecords)
                 End If
 
                 ' Migration runs only on the call that creates one of these tables. Later calls
@@ -157,8 +157,8 @@ Partial Public Class DataHandler
                     ' wording. The WHERE clause matches only the old text, so rows that already
                     ' have the new text are left alone.
                     If ObjectExists(objRs, strTableRes & "tblCriteria1") Then
-                        objRs.execute("Update [" & strTableRes & "tblcriteria1] set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128S)
-                        objRs.execute("update [" & strTableRes & "tblcriteria1] set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128S)
+                        objRs.execute("Update [" & strTableRes & "tblcriteria1] set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , adExecuteNoRecords)
+                        objRs.execute("update [" & strTableRes & "tblcriteria1] set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , adExecuteNoRecords)
                     End If
                 Else
                     ' On databases that already had the new tables, their name columns are widened
@@ -173,29 +173,29 @@ Partial Public Class DataHandler
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblTipSetting") Then
-                    objRs.execute("Create Table [" & strTableRes & "tblTipSetting]       ([ShowTips] nvarchar(1))", , 128S)
+                    objRs.execute("Create Table [" & strTableRes & "tblTipSetting]       ([ShowTips] nvarchar(1))", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblCustomPropertySettings") Then
-                    objRs.execute("Create Table [" & strTableRes & "tblCustomPropertySettings] ([Property Name] nvarchar(50), [Property Value] nvarchar(50))", , 128S)
+                    objRs.execute("Create Table [" & strTableRes & "tblCustomPropertySettings] ([Property Name] nvarchar(50), [Property Value] nvarchar(50))", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblCriteria1") Then
-                    objRs.execute("Create table [" & strTableRes & "tblCriteria1] (TaskName nvarchar(255), ReportID nvarchar(50), [Criteria1] nvarchar (255))", , 128S)
+                    objRs.execute("Create table [" & strTableRes & "tblCriteria1] (TaskName nvarchar(255), ReportID nvarchar(50), [Criteria1] nvarchar (255))", , adExecuteNoRecords)
                 End If
                 If Not ObjectExists(objRs, strTableRes & "tblCriteria2") Then
-                    objRs.execute("Create table [" & strTableRes & "tblCriteria2] (TaskName nvarchar(255), ReportID nvarchar(50), [Criteria2] nvarchar (255))", , 128S)
+                    objRs.execute("Create table [" & strTableRes & "tblCriteria2] (TaskName nvarchar(255), ReportID nvarchar(50), [Criteria2] nvarchar (255))", , adExecuteNoRecords)
                 End If
 
                 If Not ObjectExists(objRs, strTableRes & "tblReportHostInputSettings") Then
-                    objRs.execute("Create table [" & strTableRes & "tblReportHostInputSettings] ([Domain Name] nvarchar(255), [TaskName] nvarchar(255), [Report Name] nvarchar(55), [Host Input Option] Integer, [Profile Name] nvarchar(150), [Profile Type] Integer)", , 128S)
+                    objRs.execute("Create table [" & strTableRes & "tblReportHostInputSettings] ([Domain Name] nvarchar(255), [TaskName] nvarchar(255), [Report Name] nvarchar(55), [Host Input Option] Integer, [Profile Name] nvarchar(150), [Profile Type] Integer)", , adExecuteNoRecords)
                 End If
 
                 ' When the table exists, the column is added whenever CanReadColumns
                 ' reports it unreadable.
                 If ObjectExists(objRs, strTableRes & "tblSchedules") Then
                     If Not CanReadColumns(pszCS, "[" & strTableRes & "tblSchedules]", "[Host Input Option]") Then
-                        objRs.execute("ALTER TABLE [" & strTableRes & "tblSchedules] ADD [Host Input Option] Integer", , 128S)
+                        objRs.execute("ALTER TABLE [" & strTableRes & "tblSchedules] ADD [Host Input Option] Integer", , adExecuteNoRecords)
                     End If
                 End If
 

@@ -21,7 +21,7 @@ Partial Public Class DataHandler
         ' EOF and BOF are both true only when the recordset has no rows.
         If rs.EOF And rs.bof Then
             ' 128 is adExecuteNoRecords, so the insert returns no recordset.
-            DBObject.execute("insert into [tblTipSetting] values ('Y')", , 128S)
+            DBObject.execute("insert into [tblTipSetting] values ('Y')", , adExecuteNoRecords)
         End If
         rs.Close()
 
@@ -33,25 +33,25 @@ Partial Public Class DataHandler
             OpenRecordsetEx(DBObject, rs, "Select * from tblCustomPropertySettings")
         End If
         If rs.EOF And rs.bof Then
-            DBObject.execute("insert into tblCustomPropertySettings values ('ShowActionPane','Y')", , 128S)
+            DBObject.execute("insert into tblCustomPropertySettings values ('ShowActionPane','Y')", , adExecuteNoRecords)
         End If
 
         ' The recordset is not reopened after each insert, so every test reflects the table as
         ' first opened: all five defaults are added together, or none.
         If rs.EOF And rs.bof Then
-            DBObject.execute("insert into tblCustomPropertySettings values ('AutoHideMode','Y')", , 128S)
+            DBObject.execute("insert into tblCustomPropertySettings values ('AutoHideMode','Y')", , adExecuteNoRecords)
         End If
 
         If rs.EOF And rs.bof Then
-            DBObject.execute("insert into tblCustomPropertySettings values ('ActionPaneAlertMSG','Y')", , 128S)
+            DBObject.execute("insert into tblCustomPropertySettings values ('ActionPaneAlertMSG','Y')", , adExecuteNoRecords)
         End If
 
         If rs.EOF And rs.bof Then
-            DBObject.execute("insert into tblCustomPropertySettings values ('ShowConfigPane','Y')", , 128S)
+            DBObject.execute("insert into tblCustomPropertySettings values ('ShowConfigPane','Y')", , adExecuteNoRecords)
         End If
 
         If rs.EOF And rs.bof Then
-            DBObject.execute("insert into tblCustomPropertySettings values ('Startup','Y')", , 128S)
+            DBObject.execute("insert into tblCustomPropertySettings values ('Startup','Y')", , adExecuteNoRecords)
         End If
         rs.Close()
         rs = Nothing

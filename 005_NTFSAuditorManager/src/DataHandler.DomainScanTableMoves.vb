@@ -37,7 +37,7 @@ Partial Public Class DataHandler
                 s_innerSQL = s_SQLQuery & ") Values(" & DatabaseHelpers.Quotes((objTable("Domain Name").Value)) & ", " & lngCount & ", " & DatabaseHelpers.Quotes("Domains-Summary") & ")"
                 ' 128 is the ADO adExecuteNoRecords option, so no recordset is built for an
                 ' insert.
-                rs1.execute(s_innerSQL, , CShort(128))
+                rs1.execute(s_innerSQL, , mGlob.adExecuteNoRecords)
                 objTable.MoveNext()
             End While
             objTable.Close()
@@ -66,7 +66,7 @@ Partial Public Class DataHandler
 
                 ' An empty query means the row was dropped on purpose.
                 If Len(s_Sub_sqlQuery) > 0 Then
-                    rs1.execute(s_Sub_sqlQuery, , CShort(128))
+                    rs1.execute(s_Sub_sqlQuery, , mGlob.adExecuteNoRecords)
                 End If
 
                 objTable.MoveNext()
@@ -79,7 +79,7 @@ Partial Public Class DataHandler
                 'check if this task present in tblScheduleMain
                 If DatabaseHelpers.HasData("Select [TaskName] from [" & taskTable & "tblScheduleMain] where [TaskName] = " & DatabaseHelpers.Quotes(objTable("TaskName").Value), external_conn) Then
                     s_innerSQL = s_SQLQuery & ", [TaskName]) Values(" & DatabaseHelpers.Quotes(objTable("Domain Name").Value) & ", " & DatabaseHelpers.Quotes(objTable("Option Number").Value) & ", " & DatabaseHelpers.Quotes("Domains-Summary") & ", " & DatabaseHelpers.Quotes(objTable("TaskName").Value) & ")"
-                    rs1.execute(s_innerSQL, , CShort(128))
+                    rs1.execute(s_innerSQL, , mGlob.adExecuteNoRecords)
                 End If
                 objTable.MoveNext()
             End While
@@ -114,7 +114,7 @@ ErrorHandler:
                 If objTable.State Then
                     While Not objTable.EOF
                         s_innerSQL = s_SQLQuery & ") Values(" & DatabaseHelpers.Quotes(objTable("Domain Name").Value) & ", " & DatabaseHelpers.Quotes(objTable("Host Name").Value) & ", " & DatabaseHelpers.Quotes("Domains-Summary") & ")"
-                        rs1.execute(s_innerSQL, , CShort(128))
+                        rs1.execute(s_innerSQL, , mGlob.adExecuteNoRecords)
                         objTable.MoveNext()
                     End While
                     objTable.Close()
@@ -129,7 +129,7 @@ ErrorHandler:
                         ' Rows whose task no longer exists in tblScheduleMain are skipped.
                         If DatabaseHelpers.HasData("Select [TaskName] from [" & taskTable & "tblScheduleMain] where [TaskName] = " & DatabaseHelpers.Quotes((objTable("TaskName").Value)), external_conn) = True Then
                             s_innerSQL = s_SQLQuery & ") Values(" & DatabaseHelpers.Quotes((objTable("Domain Name").Value)) & ", " & DatabaseHelpers.Quotes((objTable("Host Name").Value)) & ", " & DatabaseHelpers.Quotes("Domains-Summary") & ", " & DatabaseHelpers.Quotes((objTable("TaskName").Value)) & ")"
-                            rs1.execute(s_innerSQL, , CShort(128))
+                            rs1.execute(s_innerSQL, , mGlob.adExecuteNoRecords)
                         End If
                         objTable.MoveNext()
                     End While

@@ -44,7 +44,7 @@ Partial Public Class DataHandler
             For Each stCreate As String In New String() {"Create Table [" & stTableName & "tblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber bigint, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", "Create Table [" & stTableName & "tblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", "Create Table [" & stTableName & "tblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)"}
                 ' Each Create Table is tried on its own, so one failing does not skip the others.
                 Try
-                    ObjSqlConnection.Execute(stCreate, , 128)
+                    ObjSqlConnection.Execute(stCreate, , adExecuteNoRecords)
                 Catch oCreate As Exception
                     WriteToLog(Err.Number, Err.Description, MODULE_NAME, "MakeDefaultSQLTablesWithRes")
                 End Try
@@ -68,7 +68,7 @@ Partial Public Class DataHandler
         ' EOF and BOF both true means the table has no rows, so the default row is added only to
         ' an empty table.
         If oDBCommand.EOF And oDBCommand.bof Then
-            oDBConnection.execute("insert into [" & stTableName & "tblTipSetting] values ('Y')", , 128)
+            oDBConnection.execute("insert into [" & stTableName & "tblTipSetting] values ('Y')", , adExecuteNoRecords)
         End If
         oDBCommand.Close()
 
@@ -83,19 +83,19 @@ Partial Public Class DataHandler
         ' The recordset is never moved, so all five checks give the same result: either all five
         ' default rows are inserted or none are.
         If oDBCommand.EOF And oDBCommand.bof Then
-            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('ShowActionPane','Y')", , 128)
+            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('ShowActionPane','Y')", , adExecuteNoRecords)
         End If
         If oDBCommand.EOF And oDBCommand.bof Then
-            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('AutoHideMode','Y')", , 128)
+            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('AutoHideMode','Y')", , adExecuteNoRecords)
         End If
         If oDBCommand.EOF And oDBCommand.bof Then
-            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('ActionPaneAlertMSG','Y')", , 128)
+            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('ActionPaneAlertMSG','Y')", , adExecuteNoRecords)
         End If
         If oDBCommand.EOF And oDBCommand.bof Then
-            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('ShowConfigPane','Y')", , 128)
+            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('ShowConfigPane','Y')", , adExecuteNoRecords)
         End If
         If oDBCommand.EOF And oDBCommand.bof Then
-            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('Startup','Y')", , 128)
+            oDBConnection.execute("insert into [" & stTableName & "tblCustomPropertySettings] values ('Startup','Y')", , adExecuteNoRecords)
         End If
 
         oDBCommand.Close()

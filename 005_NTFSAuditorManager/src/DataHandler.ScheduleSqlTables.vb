@@ -19,7 +19,7 @@ Partial Public Class DataHandler
                         If CanReadColumns(sDB, "tblServers", "[Server Type]") = False Then
                             ' 128 is ADO's adExecuteNoRecords, so no recordset is built for DDL
                             ' statements.
-                            ObjConnection.execute("alter table tblServers Add [Server Type] nvarchar(15)", , 128)
+                            ObjConnection.execute("alter table tblServers Add [Server Type] nvarchar(15)", , adExecuteNoRecords)
                         End If
                     End If
                     If TableExists2(sDB, "tblDomains") = True Then
@@ -37,29 +37,29 @@ Partial Public Class DataHandler
                 End If
 
                 If TableExists2(sDB, "tbltCustomList") = False Then
-                    ObjConnection.execute("Create table tbltCustomList (TaskName nvarchar(255), ReportID nvarchar(50), [NodeText] nvarchar (255), [NodeTag] nvarchar(50))", , 128)
+                    ObjConnection.execute("Create table tbltCustomList (TaskName nvarchar(255), ReportID nvarchar(50), [NodeText] nvarchar (255), [NodeTag] nvarchar(50))", , adExecuteNoRecords)
                 End If
                 If TableExists2(sDB, "tblHostsListForObjectEnum") = False Then
-                    ObjConnection.execute("Create Table [tblHostsListForObjectEnum]     ([TaskName] nvarchar(255), [Host Name] nvarchar(255), [Report Name] nvarchar(50), [Enum Object Type] nvarchar(40),[HostOption] Integer,[ProfileName] nvarchar(255))", , 128)
+                    ObjConnection.execute("Create Table [tblHostsListForObjectEnum]     ([TaskName] nvarchar(255), [Host Name] nvarchar(255), [Report Name] nvarchar(50), [Enum Object Type] nvarchar(40),[HostOption] Integer,[ProfileName] nvarchar(255))", , adExecuteNoRecords)
                 End If
                 If TableExists2(sDB, "tblSharedFoldersList") = False Then
-                    ObjConnection.execute("Create Table [tblSharedFoldersList] ([TaskName] nvarchar(255), ReportID nvarchar(50), ServerName nvarchar(255),  [Folder Path] nvarchar(255), [Folder Level] Integer, [Include subFolders] Bit,[DomainName] nvarchar(255))", , 128)
+                    ObjConnection.execute("Create Table [tblSharedFoldersList] ([TaskName] nvarchar(255), ReportID nvarchar(50), ServerName nvarchar(255),  [Folder Path] nvarchar(255), [Folder Level] Integer, [Include subFolders] Bit,[DomainName] nvarchar(255))", , adExecuteNoRecords)
                 End If
                 If TableExists2(sDB, "tblAccountsList") = False Then
-                    ObjConnection.execute("Create Table [tblAccountsList]        ([TaskName] nvarchar(255), ReportID nvarchar(50), ServerName nvarchar(255),  [Account Name] nvarchar(255))", , 128)
+                    ObjConnection.execute("Create Table [tblAccountsList]        ([TaskName] nvarchar(255), ReportID nvarchar(50), ServerName nvarchar(255),  [Account Name] nvarchar(255))", , adExecuteNoRecords)
                 End If
                 If TableExists2(sDB, "tblFolderPermReportLevelOptions") = False Then
-                    ObjConnection.execute("Create Table [tblFolderPermReportLevelOptions] ([TaskName] nvarchar(255), ReportID nvarchar(50), [Hide Identical Permissions] nvarchar(3),[Include Membership] nvarchar(3),[Include SID] nvarchar(3))", , 128)
+                    ObjConnection.execute("Create Table [tblFolderPermReportLevelOptions] ([TaskName] nvarchar(255), ReportID nvarchar(50), [Hide Identical Permissions] nvarchar(3),[Include Membership] nvarchar(3),[Include SID] nvarchar(3))", , adExecuteNoRecords)
                 End If
 
                 If TableExists2(sDB, "tblScheduleMain") = True Then
                     If CanReadColumns(sDB, "tblScheduleMain", "[TaskType]") = False Then
-                        ObjConnection.execute("alter table tblScheduleMain Add [TaskType] nvarchar(50)", , 128)
+                        ObjConnection.execute("alter table tblScheduleMain Add [TaskType] nvarchar(50)", , adExecuteNoRecords)
                     End If
                 End If
                 If TableExists2(sDB, "tblSchedules") = True Then
                     If CanReadColumns(sDB, "tblSchedules", "[Option]") = False Then
-                        ObjConnection.execute("alter table tblSchedules Add [Option] nvarchar(50)", , 128)
+                        ObjConnection.execute("alter table tblSchedules Add [Option] nvarchar(50)", , adExecuteNoRecords)
                     End If
                 End If
 
@@ -69,17 +69,17 @@ Partial Public Class DataHandler
                 Dim bCreate As Boolean = False
                 If TableExists2(sDB, "tblDomainSummaryHostsList") = False Then
                     bCreate = True
-                    ObjConnection.execute("Create table tblDomainSummaryHostsList ([TaskName] nvarchar(255), [Report Name] nvarchar(80), [Domain Name] nvarchar(255), [Host Name] nvarchar(255))", , 128)
+                    ObjConnection.execute("Create table tblDomainSummaryHostsList ([TaskName] nvarchar(255), [Report Name] nvarchar(80), [Domain Name] nvarchar(255), [Host Name] nvarchar(255))", , adExecuteNoRecords)
                 End If
 
                 If TableExists2(sDB, "tblDomainScanOption") = False Then
                     bCreate = True
-                    ObjConnection.execute("Create table tblDomainScanOption ([TaskName] nvarchar(255), [Report Name] nvarchar(80), [Domain Name] nvarchar(255), [Scan Option] Integer)", , 128)
+                    ObjConnection.execute("Create table tblDomainScanOption ([TaskName] nvarchar(255), [Report Name] nvarchar(80), [Domain Name] nvarchar(255), [Scan Option] Integer)", , adExecuteNoRecords)
                 End If
 
                 If TableExists2(sDB, "tblScheduledReports") = False Then
                     bCreate = True
-                    ObjConnection.execute("Create Table [tblScheduledReports]  ([TaskName] nvarchar(255), [Report Name] nvarchar(55), [Export] nvarchar(1), [Export Path] nvarchar(255), [Export Format] nvarchar(25), [Print] nvarchar(1), [Printer] nvarchar(255), [File Name] nvarchar(255), [Report Title] nvarchar(255),[Email] nvarchar(6),[Email Format] nvarchar(6),[To Address] nvarchar(max),[From Address] nvarchar(max),[Mail Subject] nvarchar(255),[Mail Body] nvarchar(max),[SMTP Server] nvarchar(50),[Is Zip] nvarchar(6),[Display Name] nvarchar(max))", , 128)
+                    ObjConnection.execute("Create Table [tblScheduledReports]  ([TaskName] nvarchar(255), [Report Name] nvarchar(55), [Export] nvarchar(1), [Export Path] nvarchar(255), [Export Format] nvarchar(25), [Print] nvarchar(1), [Printer] nvarchar(255), [File Name] nvarchar(255), [Report Title] nvarchar(255),[Email] nvarchar(6),[Email Format] nvarchar(6),[To Address] nvarchar(max),[From Address] nvarchar(max),[Mail Subject] nvarchar(255),[Mail Body] nvarchar(max),[SMTP Server] nvarchar(50),[Is Zip] nvarchar(6),[Display Name] nvarchar(max))", , adExecuteNoRecords)
                 End If
                 If bCreate = True Then
                     ' The target tables must exist before these moves, which is why the creates
@@ -91,8 +91,8 @@ Partial Public Class DataHandler
                     ' Existing criteria rows are switched from the "ex:" wording to the "e.g."
                     ' wording. This runs in the same one-time branch as the data move.
                     If TableExists2(sDB, "tblCriteria1") = True Then
-                        ObjConnection.execute("Update tblcriteria1 set criteria1 = " & DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128)
-                        ObjConnection.execute("update tblcriteria1 set criteria1 = " & DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128)
+                        ObjConnection.execute("Update tblcriteria1 set criteria1 = " & DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , adExecuteNoRecords)
+                        ObjConnection.execute("update tblcriteria1 set criteria1 = " & DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , adExecuteNoRecords)
                     End If
                 Else
                     ' Tables created by an earlier version may have narrower Domain Name and Host
@@ -107,18 +107,18 @@ Partial Public Class DataHandler
                 End If
 
 
-                If TableExists2(sDB, "tblRegKeyHistory") = False Then ObjConnection.execute("Create Table [tblRegKeyHistory] ([SNo] Integer, [Key Root] Integer, [Key Name] nvarchar(max))", , 128)
-                If TableExists2(sDB, "tblTipSetting") = False Then ObjConnection.execute("Create Table [tblTipSetting]       ([ShowTips] nvarchar(1))", , 128)
-                If TableExists2(sDB, "tblCustomPropertySettings") = False Then ObjConnection.execute("Create Table [tblCustomPropertySettings] ([Property Name] nvarchar(50), [Property Value] nvarchar(50))", , 128)
+                If TableExists2(sDB, "tblRegKeyHistory") = False Then ObjConnection.execute("Create Table [tblRegKeyHistory] ([SNo] Integer, [Key Root] Integer, [Key Name] nvarchar(max))", , adExecuteNoRecords)
+                If TableExists2(sDB, "tblTipSetting") = False Then ObjConnection.execute("Create Table [tblTipSetting]       ([ShowTips] nvarchar(1))", , adExecuteNoRecords)
+                If TableExists2(sDB, "tblCustomPropertySettings") = False Then ObjConnection.execute("Create Table [tblCustomPropertySettings] ([Property Name] nvarchar(50), [Property Value] nvarchar(50))", , adExecuteNoRecords)
 
-                If TableExists2(sDB, "tblUsefulKeys") = False Then ObjConnection.execute("create table [tblUsefulKeys] ([Key Name] nvarchar(255))", , 128)
-                If TableExists2(sDB, "tblCriteria1") = False Then ObjConnection.execute("Create table tblCriteria1 (TaskName nvarchar(255), ReportID nvarchar(50), [Criteria1] nvarchar (255))", , 128)
-                If TableExists2(sDB, "tblCriteria2") = False Then ObjConnection.execute("Create table tblCriteria2 (TaskName nvarchar(255), ReportID nvarchar(50), [Criteria2] nvarchar (255))", , 128)
-                If TableExists2(sDB, "tblReportHostInputSettings") = False Then ObjConnection.execute("Create table [tblReportHostInputSettings] ([Domain Name] nvarchar(255), [TaskName] nvarchar(255), [Report Name] nvarchar(55), [Host Input Option] Integer, [Profile Name] nvarchar(150), [Profile Type] Integer)", , 128)
+                If TableExists2(sDB, "tblUsefulKeys") = False Then ObjConnection.execute("create table [tblUsefulKeys] ([Key Name] nvarchar(255))", , adExecuteNoRecords)
+                If TableExists2(sDB, "tblCriteria1") = False Then ObjConnection.execute("Create table tblCriteria1 (TaskName nvarchar(255), ReportID nvarchar(50), [Criteria1] nvarchar (255))", , adExecuteNoRecords)
+                If TableExists2(sDB, "tblCriteria2") = False Then ObjConnection.execute("Create table tblCriteria2 (TaskName nvarchar(255), ReportID nvarchar(50), [Criteria2] nvarchar (255))", , adExecuteNoRecords)
+                If TableExists2(sDB, "tblReportHostInputSettings") = False Then ObjConnection.execute("Create table [tblReportHostInputSettings] ([Domain Name] nvarchar(255), [TaskName] nvarchar(255), [Report Name] nvarchar(55), [Host Input Option] Integer, [Profile Name] nvarchar(150), [Profile Type] Integer)", , adExecuteNoRecords)
                 ' Schedules without this column get it added. Any failure here, or in any earlier
                 ' step, jumps to the Catch and skips all later steps.
                 If CanReadColumns(sDB, "tblSchedules", "[Host Input Option]") = False Then
-                    ObjConnection.execute("ALTER TABLE tblSchedules ADD [Host Input Option] Integer", , 128)
+                    ObjConnection.execute("ALTER TABLE tblSchedules ADD [Host Input Option] Integer", , adExecuteNoRecords)
                 End If
                 If TableExists2(sDB, "tblFilter") = True Then
                     ObjConnection.execute("ALTER TABLE [tblFilter] ALTER COLUMN [Host Name] nvarchar(255)")
@@ -152,13 +152,13 @@ Partial Public Class DataHandler
                 ' Any ] in the prefix is doubled so the whole name stays inside one bracketed
                 ' identifier. For example, "Run]1" becomes [Run]]1tblError]. ObjectExists receives
                 ' the unescaped name.
-                ObjSqlConnection.Execute("Create Table [" & Replace(TimeStampName, "]", "]]") & "tblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber bigint, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , 128)
+                ObjSqlConnection.Execute("Create Table [" & Replace(TimeStampName, "]", "]]") & "tblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber bigint, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , adExecuteNoRecords)
             End If
             If ObjectExists(ObjSqlConnection, TimeStampName & "tblStatus") = False Then
-                ObjSqlConnection.Execute("Create Table [" & Replace(TimeStampName, "]", "]]") & "tblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", , 128)
+                ObjSqlConnection.Execute("Create Table [" & Replace(TimeStampName, "]", "]]") & "tblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", , adExecuteNoRecords)
             End If
             If ObjectExists(ObjSqlConnection, TimeStampName & "tblComparison") = False Then
-                ObjSqlConnection.Execute("Create Table [" & Replace(TimeStampName, "]", "]]") & "tblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , 128)
+                ObjSqlConnection.Execute("Create Table [" & Replace(TimeStampName, "]", "]]") & "tblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , adExecuteNoRecords)
             End If
         Catch ex As Exception
             ' The error is logged and swallowed. A failed create also skips the tables after it,

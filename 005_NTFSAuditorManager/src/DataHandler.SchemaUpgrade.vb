@@ -91,7 +91,7 @@ ERRORHANDLER:
             If eR = True Then
 
                 ' Option 128 is adExecuteNoRecords: the statement returns no recordset.
-                rst.execute("Create Table [tblSelectedAuditTypes]    ([TaskName] Text(255), [Name] Text(25))", , 128)
+                rst.execute("Create Table [tblSelectedAuditTypes]    ([TaskName] Text(255), [Name] Text(25))", , adExecuteNoRecords)
 
             End If
 
@@ -99,7 +99,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblAuditSelectedPermissions]    ([TaskName] Text(255), [Name] Text(255),[Type] Text(5))", , 128)
+                rst.execute("Create Table [tblAuditSelectedPermissions]    ([TaskName] Text(255), [Name] Text(255),[Type] Text(5))", , adExecuteNoRecords)
 
             End If
 
@@ -107,7 +107,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblFolders-AuditPowerSearch-Property] ([TaskName] text(255),[Host Name] TEXT(255), [Share Name] Text(255), [Folder/File Name] TEXT(255), [Folder/File Path] Text(255), [Owner] Text(255))", , 128)
+                rst.execute("Create Table [tblFolders-AuditPowerSearch-Property] ([TaskName] text(255),[Host Name] TEXT(255), [Share Name] Text(255), [Folder/File Name] TEXT(255), [Folder/File Path] Text(255), [Owner] Text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -115,7 +115,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblFolders-AuditPowerSearch-Security]([TaskName] text(255),[Host Name] TEXT(255), [SecShareName] Text(255),[SecFolder/FileName] TEXT(255), [SecFolder/FilePath] Text(255),[User/Group Name] TEXT(255), [Permissions] memo,[Additional Permissions] memo, [Access Control Type] Text(25),[Inherited] Text(6),[SID] Text(255),[Object Type] Text(10))", , 128)
+                rst.execute("Create Table [tblFolders-AuditPowerSearch-Security]([TaskName] text(255),[Host Name] TEXT(255), [SecShareName] Text(255),[SecFolder/FileName] TEXT(255), [SecFolder/FilePath] Text(255),[User/Group Name] TEXT(255), [Permissions] memo,[Additional Permissions] memo, [Access Control Type] Text(25),[Inherited] Text(6),[SID] Text(255),[Object Type] Text(10))", , adExecuteNoRecords)
 
             End If
 
@@ -128,13 +128,13 @@ ERRORHANDLER:
                 eR = Not ColumnExists(currDBpath, "tblSearchReports", "[ReportType]")
 
                 If eR = True Then
-                    rst.execute("alter table tblSearchReports Add [ReportType] text(10)", , 128)
+                    rst.execute("alter table tblSearchReports Add [ReportType] text(10)", , adExecuteNoRecords)
                 End If
 
                 eR = Not ColumnExists(currDBpath, "tblSearchReports", "[IsBasic]")
 
                 If eR = True Then
-                    rst.execute("alter table tblSearchReports Add [IsBasic] text(10)", , 128)
+                    rst.execute("alter table tblSearchReports Add [IsBasic] text(10)", , adExecuteNoRecords)
                 End If
 
             End If
@@ -152,13 +152,13 @@ ERRORHANDLER:
                 eR = Not ColumnExists(currDBpath, "tblServers", "[Server Type]")
 
                 If eR = True Then
-                    rst.execute("alter table tblServers Add [Server Type] Text(15)", , 128)
+                    rst.execute("alter table tblServers Add [Server Type] Text(15)", , adExecuteNoRecords)
                 End If
 
 
                 eR = Not ColumnExists(currDBpath, "tblServers", "[Server Type]")
                 If eR = True Then
-                    rst.execute("alter table tblServers Add [Server Type] Text(15)", , 128)
+                    rst.execute("alter table tblServers Add [Server Type] Text(15)", , adExecuteNoRecords)
                 End If
 
             End If
@@ -187,7 +187,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create table tbltCustomList (TaskName Text(255), ReportID Text(50), [NodeText] Text (255), [NodeTag] Text(50))", , 128)
+                rst.execute("Create table tbltCustomList (TaskName Text(255), ReportID Text(50), [NodeText] Text (255), [NodeTag] Text(50))", , adExecuteNoRecords)
 
             End If
 
@@ -195,7 +195,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblHostsListForObjectEnum]     ([TaskName] Text(255), [Host Name] Text(255), [Report Name] Text(50), [Enum Object Type] Text(40),[HostOption] Number,[ProfileName] text(255))", , 128)
+                rst.execute("Create Table [tblHostsListForObjectEnum]     ([TaskName] Text(255), [Host Name] Text(255), [Report Name] Text(50), [Enum Object Type] Text(40),[HostOption] Number,[ProfileName] text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -203,7 +203,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblSharedFoldersList] ([TaskName] Text(255), ReportID Text(50), ServerName TEXT(255),  [Folder Path] TEXT(255), [Folder Level] Integer, [Include subFolders] YesNo,[DomainName] text(255))", , 128)
+                rst.execute("Create Table [tblSharedFoldersList] ([TaskName] Text(255), ReportID Text(50), ServerName TEXT(255),  [Folder Path] TEXT(255), [Folder Level] Integer, [Include subFolders] YesNo,[DomainName] text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -211,7 +211,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblAccountsList]        ([TaskName] Text(255), ReportID Text(50), ServerName TEXT(255),  [Account Name] TEXT(255))", , 128)
+                rst.execute("Create Table [tblAccountsList]        ([TaskName] Text(255), ReportID Text(50), ServerName TEXT(255),  [Account Name] TEXT(255))", , adExecuteNoRecords)
 
             End If
 
@@ -220,7 +220,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblFolderPermReportLevelOptions] ([TaskName] Text(255), ReportID Text(50), [Hide Identical Permissions] Text(3),[Include Membership] Text(3),[Include SID] Text(3))", , 128)
+                rst.execute("Create Table [tblFolderPermReportLevelOptions] ([TaskName] Text(255), ReportID Text(50), [Hide Identical Permissions] Text(3),[Include Membership] Text(3),[Include SID] Text(3))", , adExecuteNoRecords)
 
             End If
 
@@ -233,7 +233,7 @@ ERRORHANDLER:
                 eR = Not ColumnExists(currDBpath, "tblScheduleMain", "[TaskType]")
 
                 If eR = True Then
-                    rst.execute("alter table tblScheduleMain Add [TaskType] Text(50)", , 128)
+                    rst.execute("alter table tblScheduleMain Add [TaskType] Text(50)", , adExecuteNoRecords)
                 End If
 
 
@@ -249,7 +249,7 @@ ERRORHANDLER:
                 eR = Not ColumnExists(currDBpath, "tblSchedules", "[Option]")
 
                 If eR = True Then
-                    rst.execute("alter table tblSchedules Add [Option] Text(50)", , 128)
+                    rst.execute("alter table tblSchedules Add [Option] Text(50)", , adExecuteNoRecords)
                 End If
 
             End If
@@ -266,7 +266,7 @@ ERRORHANDLER:
                 Stc = True
 
 
-                rst.execute("Create table tblDomainSummaryHostsList ([TaskName] Text(255), [Report Name] Text(80), [Domain Name] Text(255), [Host Name] Text(255))", , 128)
+                rst.execute("Create table tblDomainSummaryHostsList ([TaskName] Text(255), [Report Name] Text(80), [Domain Name] Text(255), [Host Name] Text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -278,7 +278,7 @@ ERRORHANDLER:
 
                 Stc = True
 
-                rst.execute("Create table tblDomainScanOption ([TaskName] Text(255), [Report Name] Text(80), [Domain Name] Text(255), [Scan Option] Integer)", , 128)
+                rst.execute("Create table tblDomainScanOption ([TaskName] Text(255), [Report Name] Text(80), [Domain Name] Text(255), [Scan Option] Integer)", , adExecuteNoRecords)
 
             End If
 
@@ -288,7 +288,7 @@ ERRORHANDLER:
 
                 Stc = True
 
-                rst.execute("Create Table [tblScheduledReports]  ([TaskName] Text(255), [Report Name] Text(55), [Export] Text(1), [Export Path] Text(255), [Export Format] Text(25), [Print] Text(1), [Printer] Text(255), [File Name] Text(255), [Report Title] Text(255),[Email] text(6),[Email Format] text(6),[To Address] memo,[From Address] memo,[Mail Subject] Text(255),[Mail Body] memo,[SMTP Server] text(50),[Is Zip] text(6),[Display Name] memo)", , 128)
+                rst.execute("Create Table [tblScheduledReports]  ([TaskName] Text(255), [Report Name] Text(55), [Export] Text(1), [Export Path] Text(255), [Export Format] Text(25), [Print] Text(1), [Printer] Text(255), [File Name] Text(255), [Report Title] Text(255),[Email] text(6),[Email Format] text(6),[To Address] memo,[From Address] memo,[Mail Subject] Text(255),[Mail Body] memo,[SMTP Server] text(50),[Is Zip] text(6),[Display Name] memo)", , adExecuteNoRecords)
 
             End If
 
@@ -307,8 +307,8 @@ ERRORHANDLER:
                 ' Only labels stored with the exact "ex:" wording are changed to the "e.g."
                 ' wording; any other text in criteria1 is left as it is.
                 If TableExists(currDBpath, "tblCriteria1") Then
-                    rst.execute("Update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , 128)
-                    rst.execute("update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , 128)
+                    rst.execute("Update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , adExecuteNoRecords)
+                    rst.execute("update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , adExecuteNoRecords)
                 End If
 
             Else
@@ -340,7 +340,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblRegKeyHistory] ([SNo] Number, [Key Root] Number, [Key Name] Memo)", , 128)
+                rst.execute("Create Table [tblRegKeyHistory] ([SNo] Number, [Key Root] Number, [Key Name] Memo)", , adExecuteNoRecords)
 
 
             End If
@@ -349,7 +349,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblTipSetting]       ([ShowTips] Text(1))", , 128)
+                rst.execute("Create Table [tblTipSetting]       ([ShowTips] Text(1))", , adExecuteNoRecords)
 
             End If
 
@@ -357,7 +357,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblCustomPropertySettings] ([Property Name] Text(50), [Property Value] Text(50))", , 128)
+                rst.execute("Create Table [tblCustomPropertySettings] ([Property Name] Text(50), [Property Value] Text(50))", , adExecuteNoRecords)
 
             End If
 
@@ -365,7 +365,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("create table [tblUsefulKeys] ([Key Name] Text(255))", , 128)
+                rst.execute("create table [tblUsefulKeys] ([Key Name] Text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -373,7 +373,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create table tblCriteria1 (TaskName Text(255), ReportID Text(50), [Criteria1] Text (255))", , 128)
+                rst.execute("Create table tblCriteria1 (TaskName Text(255), ReportID Text(50), [Criteria1] Text (255))", , adExecuteNoRecords)
 
             End If
 
@@ -381,7 +381,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create table tblCriteria2 (TaskName Text(255), ReportID Text(50), [Criteria2] Text (255))", , 128)
+                rst.execute("Create table tblCriteria2 (TaskName Text(255), ReportID Text(50), [Criteria2] Text (255))", , adExecuteNoRecords)
 
             End If
 
@@ -389,7 +389,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create table [tblReportHostInputSettings] ([Domain Name] Text(255), [TaskName] Text(255), [Report Name] Text(55), [Host Input Option] Number, [Profile Name] Text(150), [Profile Type] Number)", , 128)
+                rst.execute("Create table [tblReportHostInputSettings] ([Domain Name] Text(255), [TaskName] Text(255), [Report Name] Text(55), [Host Input Option] Number, [Profile Name] Text(150), [Profile Type] Number)", , adExecuteNoRecords)
 
             End If
 
@@ -398,7 +398,7 @@ ERRORHANDLER:
             eR = Not ColumnExists(currDBpath, "tblSchedules", "[Host Input Option]")
 
             If eR = True Then
-                rst.execute("ALTER TABLE tblSchedules ADD [Host Input Option] Number", , 128)
+                rst.execute("ALTER TABLE tblSchedules ADD [Host Input Option] Number", , adExecuteNoRecords)
             End If
 
             eR = TableExists(currDBpath, "tblFilter")

@@ -170,7 +170,7 @@ Partial Public Class DataHandler
                 mcoDo.execute("Update [" & TablePref & "tblSchedules] set [Option] = " & Quotes("Selected") & " where [Option] is not null", ,
                              128S)
                 'For Backwards Compatibility
-                mcoDo.execute("Update [" & TablePref & "tblSchedules] Set [Rlevel] = " & Quotes("Reports") & " Where [Option] is not null", , 128S)
+                mcoDo.execute("Update [" & TablePref & "tblSchedules] Set [Rlevel] = " & Quotes("Reports") & " Where [Option] is not null", , adExecuteNoRecords)
                 ' Touches only rows with a null Option, which none of the earlier updates change.
                 ' The & here is Jet/Access string concatenation, so a Src Name of CORP becomes
                 ' DCORP.

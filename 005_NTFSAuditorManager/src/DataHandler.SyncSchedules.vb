@@ -88,7 +88,7 @@ Partial Public Class DataHandler
                     If Not ISEmpty(TaskDomainName) Then
                         ' Swaps Src Name and STab, for example Src "A" with STab "B" becomes Src
                         ' "B" with STab "A".
-                        Call DBConnect.execute("Update tblSchedules Set [Src Name] = " & Quotes(TaskDomainName) & ", [STab] = " & Quotes(DomainName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & "And [STab] = " & Quotes(TaskDomainName), , 128)
+                        Call DBConnect.execute("Update tblSchedules Set [Src Name] = " & Quotes(TaskDomainName) & ", [STab] = " & Quotes(DomainName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & "And [STab] = " & Quotes(TaskDomainName), , adExecuteNoRecords)
                     Else
                         DomainFull = False
                         ARep = New Reports
@@ -97,7 +97,7 @@ Partial Public Class DataHandler
                         DomainFull = ARep.IsOnlyDomainReport(DomainName)
 
                         If DomainFull Then
-                            Call DBConnect.execute("Update tblSchedules Set [Src Name] = " & Quotes(RLevelName) & ", [STab] = " & Quotes(DomainName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & " And [RLevel] = " & Quotes(RLevelName), , 128)
+                            Call DBConnect.execute("Update tblSchedules Set [Src Name] = " & Quotes(RLevelName) & ", [STab] = " & Quotes(DomainName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & " And [RLevel] = " & Quotes(RLevelName), , adExecuteNoRecords)
                         Else
                             If Not HasData("Select * from tblServers where [Domain name]=" & Quotes(RLevelName), DbName("ServerList")) Then Call LoadDomainComputers(RLevelName)
                             domList = CreateObject("ADODB.Connection")
@@ -125,11 +125,11 @@ Partial Public Class DataHandler
                 Loop
                 Call domRS.Close()
             End If
-            Call DBConnect.execute("Update tblSchedules set [Option] = " & Quotes("Selected") & " where [Option] is not null", , 128)
-            Call DBConnect.execute("Update tblSchedules Set [Rlevel] = " & Quotes("Reports") & " Where [Option] is not null", , 128)
+            Call DBConnect.execute("Update tblSchedules set [Option] = " & Quotes("Selected") & " where [Option] is not null", , adExecuteNoRecords)
+            Call DBConnect.execute("Update tblSchedules Set [Rlevel] = " & Quotes("Reports") & " Where [Option] is not null", , adExecuteNoRecords)
             ' This only touches rows with a NULL Option, so the two updates above do not affect
             ' it.
-            Call DBConnect.execute("Update tblSchedules Set [Src Name] = 'D' & [Src Name] Where [Option] is null and [RLevel] <> 'Domains'", , 128)
+            Call DBConnect.execute("Update tblSchedules Set [Src Name] = 'D' & [Src Name] Where [Option] is null and [RLevel] <> 'Domains'", , adExecuteNoRecords)
             Call DBConnect.Close()
         End If
 CleanUp:

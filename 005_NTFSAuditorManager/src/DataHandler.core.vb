@@ -132,7 +132,7 @@ ErrLine:
             While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = strSubSQL & ") Values(" & Quotes(rds("Domain Name").Value) & ", " & lngCnt & ", " & Quotes("Domains-Summary") & ")"
                 ' 128 is the ADO adExecuteNoRecords option: the insert returns no recordset.
-                conADO.execute(strSQL, , CShort(128))
+                conADO.execute(strSQL, , adExecuteNoRecords)
                 rds.MoveNext()
             End While
             rds.Close()
@@ -156,7 +156,7 @@ ErrLine:
                     ' Domains without a host list are still moved, just without a task name.
                     strSQL = strSubSQL & ") Values(" & Quotes(rds("Domain Name").Value) & ", " & lngCnt & ", " & Quotes("Domains-Summary") & ")"
                 End If
-                If Len(strSQL) > 0 Then conADO.execute(strSQL, , CShort(128))
+                If Len(strSQL) > 0 Then conADO.execute(strSQL, , adExecuteNoRecords)
                 rds.MoveNext()
             End While
             rds.Close()
@@ -165,7 +165,7 @@ ErrLine:
             rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] <> " & Quotes("summary"), conADO, 0, 1)
             While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = "Select [TaskName] from tblScheduleMain where [TaskName] = " & Quotes(rds("TaskName").Value)
-                If HasData(strSQL, strFile) Then strSQL = strSubSQL & ", [TaskName]) Values(" & Quotes(rds("Domain Name").Value) & ", " & Quotes(rds("Option Number").Value) & ", " & Quotes("Domains-Summary") & ", " & Quotes(rds("TaskName").Value) & ")" : conADO.execute(strSQL, , CShort(128))
+                If HasData(strSQL, strFile) Then strSQL = strSubSQL & ", [TaskName]) Values(" & Quotes(rds("Domain Name").Value) & ", " & Quotes(rds("Option Number").Value) & ", " & Quotes("Domains-Summary") & ", " & Quotes(rds("TaskName").Value) & ")" : conADO.execute(strSQL, , adExecuteNoRecords)
                 rds.MoveNext()
             End While
             conADO.Close()
@@ -200,7 +200,7 @@ ErrLine:
             If rds.State Then
                 While Not rds.EOF
                     strSQL = strSubSQL & ") Values(" & Quotes(rds("Domain Name").Value) & ", " & Quotes(rds("Host Name").Value) & ", " & Quotes("Domains-Summary") & ")"
-                    conADO.execute(strSQL, , CShort(128))
+                    conADO.execute(strSQL, , adExecuteNoRecords)
                     rds.MoveNext()
                 End While
                 rds.Close()
@@ -213,7 +213,7 @@ ErrLine:
                     strSQL = "Select [TaskName] from tblScheduleMain where [TaskName] = " & Quotes(rds("TaskName").Value)
                     If HasData(strSQL, strFile) Then
                         strSQL = strSubSQL & ") Values(" & Quotes(rds("Domain Name").Value) & ", " & Quotes(rds("Host Name").Value) & ", " & Quotes("Domains-Summary") & ", " & Quotes(rds("TaskName").Value) & ")"
-                        conADO.execute(strSQL, , CShort(128))
+                        conADO.execute(strSQL, , adExecuteNoRecords)
                     End If
                     rds.MoveNext()
                 End While

@@ -279,14 +279,14 @@ ErrHandler:
             If DatabaseHelpers.OpenConnection(DB, strConnectionName) Then
                 ' Single quotes are doubled to keep the values inside their SQL literals. 128 is
                 ' ADO's adExecuteNoRecords, so no recordset is built for the insert.
-                DB.Execute("insert into tblstatus ([Folder Path], [ReportName], [ReportStatus],[CurrentWindowHandle],[ReportDate])  values('" & Replace(strFolder, "'", "''") & "','" & Replace(strReportName, "'", "''") & "','" & Replace(sStatus, "'", "''") & "','" & Replace(strCurrentWindowHandle, "'", "''") & "'," & DatabaseHelpers.Quotes(dtReportDate) & ")", , 128S)
+                DB.Execute("insert into tblstatus ([Folder Path], [ReportName], [ReportStatus],[CurrentWindowHandle],[ReportDate])  values('" & Replace(strFolder, "'", "''") & "','" & Replace(strReportName, "'", "''") & "','" & Replace(sStatus, "'", "''") & "','" & Replace(strCurrentWindowHandle, "'", "''") & "'," & DatabaseHelpers.Quotes(dtReportDate) & ")", , mGlob.adExecuteNoRecords)
                 DatabaseHelpers.CloseConnection(DB)
             End If
 
 
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then       'SQL SERVER DATABASE
             If mGlob.OpenDBConnectionEx(DB, strConnectionName) Then
-                DB.Execute("insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblstatus] ([Folder Path], [ReportName], [ReportStatus],[CurrentWindowHandle],[ReportDate])  values('" & Replace(strFolder, "'", "''") & "','" & Replace(strReportName, "'", "''") & "','" & Replace(sStatus, "'", "''") & "','" & Replace(strCurrentWindowHandle, "'", "''") & "'," & DatabaseHelpers.Quotes(dtReportDate) & ")", , 128S)
+                DB.Execute("insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblstatus] ([Folder Path], [ReportName], [ReportStatus],[CurrentWindowHandle],[ReportDate])  values('" & Replace(strFolder, "'", "''") & "','" & Replace(strReportName, "'", "''") & "','" & Replace(sStatus, "'", "''") & "','" & Replace(strCurrentWindowHandle, "'", "''") & "'," & DatabaseHelpers.Quotes(dtReportDate) & ")", , mGlob.adExecuteNoRecords)
                 mGlob.CloseDBConnectionEx(DB)
             End If
         End If

@@ -43,7 +43,7 @@ Partial Public Class Reports
 
                 tmpsql = "insert into tblstatus ([Src], [ReportName], [ReportStatus],[ReportDate]) values('" & Replace(Convert.ToString(Src), "'", "''") & "','" & Replace(tmppath1, "'", "''") & "','D','" & Replace(Date_Renamed, "'", "''") & "')"
                 ' 128 is the ADO adExecuteNoRecords option, so the insert builds no recordset.
-                dbCon2.Execute(tmpsql, , 128S)
+                dbCon2.Execute(tmpsql, , mGlob.adExecuteNoRecords)
 
                 dbCon2.Close()
                 dbCon2 = Nothing
@@ -54,7 +54,7 @@ Partial Public Class Reports
                     ' On SQL Server the status table name takes the Gstr_TableTimeStamp prefix;
                     ' the Access branch writes to a plain tblstatus.
                     tmpsql = "insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblstatus] ([Src], [ReportName], [ReportStatus],[ReportDate]) values('" & Replace(Convert.ToString(Src), "'", "''") & "','" & Replace(tmppath1, "'", "''") & "','D','" & Replace(Date_Renamed, "'", "''") & "')"
-                    dbCon2.Execute(tmpsql, , 128S)
+                    dbCon2.Execute(tmpsql, , mGlob.adExecuteNoRecords)
 
                     Call mGlob.CloseDBConnectionEx(dbCon2)
 

@@ -113,7 +113,7 @@ Partial Public Class DomainTreeForm
         End If
         If isConnected Then
             ' 128 is ADO's adExecuteNoRecords, so the delete builds no recordset.
-            Conn.Execute(strSQL, , 128)
+            Conn.Execute(strSQL, , adExecuteNoRecords)
             If isOpen Then
                 Rs.AddNew()
                 Rs("Domain Name") = strDomainName

@@ -130,7 +130,7 @@ ErrHandler1:
             optScanOption1.Checked = True
         End If
         ' The add strip is shown only when EnumerationMode is 1 and the tree option is selected.
-        If ADConnectionManager.EnumerationMode = 1 And optScanOption0.Checked = True Then
+        If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And optScanOption0.Checked = True Then
             addstrip.Visible = True
         Else
             addstrip.Visible = False
@@ -172,7 +172,7 @@ ErrHandler1:
         End If
         ' Runs for the button being unchecked as well, so the strip follows optScanOption0 either
         ' way.
-        If ADConnectionManager.EnumerationMode = 1 And optScanOption0.Checked Then
+        If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And optScanOption0.Checked Then
             addstrip.Visible = True
         Else
             addstrip.Visible = False

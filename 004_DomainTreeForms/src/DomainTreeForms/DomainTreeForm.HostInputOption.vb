@@ -73,7 +73,7 @@ Partial Public Class DomainTreeForm
             ' Option 128 is ADO's adExecuteNoRecords, so the delete runs without building a result
             ' set. The old row is removed before the insert below, so each report keeps at most
             ' one settings row.
-            cnTemp.Execute(strSQL, , 128S)
+            cnTemp.Execute(strSQL, , adExecuteNoRecords)
 
             If blnOpen Then
 
@@ -211,7 +211,7 @@ ResumeHandler:
 
             ' The delete runs before the empty recordset opens, so only the one new row remains
             ' for this report name.
-            cnTemp.Execute(strSQL, , 128S)
+            cnTemp.Execute(strSQL, , adExecuteNoRecords)
 
             If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 rsData = CreateObject("ADODB.Recordset")

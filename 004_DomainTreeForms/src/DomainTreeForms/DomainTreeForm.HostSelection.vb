@@ -121,7 +121,7 @@ Partial Public Class DomainTreeForm
 
                 ' Each node replaces its own schedule row, so reapplying a profile leaves one row
                 ' per STab.
-                objCN.Execute("Delete from [" & TempTableName & "tblSchedules] where [STab] = " & Quotes(strNodeName), , 128S)
+                objCN.Execute("Delete from [" & TempTableName & "tblSchedules] where [STab] = " & Quotes(strNodeName), , adExecuteNoRecords)
 
                 SetReportHostInputOption(strNodeName, Nothing, True, hostlistoption, ComputerDomain, optProfileType)
 

@@ -172,10 +172,10 @@ Partial Public Class DomainTreeForm
         ATTreeView.ImageList = Me.img16by16
         ' Mode 0 fills from PopulateDomainTree and mode 1 from the connection manager. Any other
         ' mode leaves the tree as cleared or as it was.
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
 
             PopulateDomainTree(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
 
             NTFSAuditorCommon.ADConnectionManager.GetADDomainsEXWithSeperator(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)

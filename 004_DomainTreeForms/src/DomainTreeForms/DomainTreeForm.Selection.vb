@@ -355,7 +355,7 @@ Partial Public Class DomainTreeForm
 			cmdDelete.Parameters.Append(cmdDelete.CreateParameter("DomainName", 202, 1, Math.Max(1, Len(strDomainName)), If(strDomainName, String.Empty)))
 			' The domain's old host rows are deleted whenever the connection opened, even when the
 			' recordset did not open and no new rows follow.
-			cmdDelete.Execute(, , 128)
+			cmdDelete.Execute(, , adExecuteNoRecords)
 			cmdDelete = Nothing
 			
 			If blnOpenRs = True Then

@@ -391,7 +391,7 @@ Partial Public Class DomainTreeForm
 				NodeName = childNodes.Nodes(scani).Name
 				'Before updating the report host input options for the child nodes
 				'we will delete all the child nodes availble in the table.
-				mcn.Execute("Delete from tblSchedules where [STab] = " & DomainScanFunctions.Quotes(NodeName), , 128S)
+				mcn.Execute("Delete from tblSchedules where [STab] = " & DomainScanFunctions.Quotes(NodeName), , adExecuteNoRecords)
 				Call SetReportHostInputOption(NodeName, Nothing, True, ReportHostOption, ScrName, ScanProfileType)
 				
 				' The WHERE 1=2 filter returns no rows, so the recordset is opened only to get the

@@ -1836,8 +1836,8 @@ ErrorHandler:
         If blnResult2 = True Then
             ' Option 128 is ADO adExecuteNoRecords, so no recordset is built for the DELETE. The
             ' header row goes first and the detail rows second.
-            conn.Execute("DELETE FROM " & ProfileTblNme & " WHERE [Profile Name]=" & SqlLiteral(strProfileName), , 128)
-            conn.Execute("DELETE FROM " & ProfileDetTblNme & " WHERE [Profile Name]=" & SqlLiteral(strProfileName), , 128)
+            conn.Execute("DELETE FROM " & ProfileTblNme & " WHERE [Profile Name]=" & SqlLiteral(strProfileName), , mGlob.adExecuteNoRecords)
+            conn.Execute("DELETE FROM " & ProfileDetTblNme & " WHERE [Profile Name]=" & SqlLiteral(strProfileName), , mGlob.adExecuteNoRecords)
             blnResult = True
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.CloseConnection(conn)
@@ -3269,7 +3269,7 @@ ErrorHandler:
             If blnResult2 = True Then
                 ' Existing details are removed before the new list is written, so a re-import
                 ' replaces the list rather than merging with it.
-                conn.Execute("DELETE FROM " & ProfileDetTblNme & "  WHERE [Profile Name] = " & SqlLiteral(strProfileName), , CShort(128))
+                conn.Execute("DELETE FROM " & ProfileDetTblNme & "  WHERE [Profile Name] = " & SqlLiteral(strProfileName), , mGlob.adExecuteNoRecords)
 
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' This opens an empty recordset to receive AddNew rows.

@@ -194,7 +194,7 @@ LoadErrHandler:
 
                     ' EnumerationMode 0 loads from the hosts list or database named below. Any
                     ' other value goes through LoadComputersToTreeForAD.
-                    If ADConnectionManager.EnumerationMode = 0 Then
+                    If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
 
                         Dim nBackEndDatabase As Boolean
 
@@ -759,7 +759,7 @@ CheckExit:
     ''' </summary>
     Public Overrides Sub Load()
 
-        If ADConnectionManager.EnumerationMode = 1 And optServers.Checked = True Then
+        If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And optServers.Checked = True Then
             tspAdd.Visible = True
         Else
             tspAdd.Visible = False
@@ -954,7 +954,7 @@ CheckExit:
 
         Me.tvwEnterprise.Enabled = optServers.Checked
 
-        If ADConnectionManager.EnumerationMode = 1 And optServers.Checked = True Then
+        If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And optServers.Checked = True Then
             tspAdd.Visible = True
         Else
             tspAdd.Visible = False
@@ -1213,9 +1213,9 @@ CheckExit:
             End If
 
         End If
-        If ADConnectionManager.EnumerationMode = 0 Then
+        If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
             AddDomainNodes(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
-        ElseIf ADConnectionManager.EnumerationMode = 1 Then
+        ElseIf ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
             NTFSAuditorCommon.ADConnectionManager.GetADDomainsEX(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
         End If
         If ABWithRoot Then
@@ -1352,9 +1352,9 @@ AddRootTreeNodeErrorHandler:
         ATTreeView.Refresh()
         DomainScanFunctions.LockWindowUpdate(ATTreeView.FindForm.Handle.ToInt32())
         at = True
-        If ADConnectionManager.EnumerationMode = 0 Then
+        If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
             GetComputersInDomainex(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
-        ElseIf ADConnectionManager.EnumerationMode = 1 Then
+        ElseIf ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
             Dim sDomain As String = String.Empty
             Dim blnLocalBinding As Boolean = False
             Dim sTemp As String
@@ -1841,7 +1841,7 @@ ByMeErrorHandler:
     ''' </summary>
     Private Sub cmdNewDirectoryContext_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNewContext.Click
         Try
-            If ADConnectionManager.EnumerationMode = 1 Then
+            If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 Dim rc As Boolean = ADConnectionManager.EnumerateDomainsInForest()
                 If rc = True Then
                     FillTreeWithDomainsEX(Me.tvwEnterprise, False, False, "unchecked", False)
@@ -1857,7 +1857,7 @@ ByMeErrorHandler:
 
     Private Sub tsbAdd_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
         Try
-            If ADConnectionManager.EnumerationMode = 1 Then
+            If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 Dim a As Boolean = False
                 ADConnectionManager.GetBindingOptions(String.Empty, a, Nothing)
                 FillTreeWithDomainsEX(Me.tvwEnterprise, False, False, "unchecked", False)
@@ -1897,9 +1897,9 @@ ByMeErrorHandler:
             End If
 
         End If
-        If ADConnectionManager.EnumerationMode = 0 Then
+        If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
             AddDomainNodes(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
-        ElseIf ADConnectionManager.EnumerationMode = 1 Then
+        ElseIf ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
             NTFSAuditorCommon.ADConnectionManager.GetADDomainsEX(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)
         End If
         If ABWithRoot Then
@@ -1921,7 +1921,7 @@ ByMeErrorHandler:
     ''' </summary>
     Private Sub tspAdd_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tspAdd.Click
         Try
-            If ADConnectionManager.EnumerationMode = 1 Then
+            If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 Dim a As Boolean = False
                 ADConnectionManager.GetBindingOptions(String.Empty, a, Nothing)
                 FillTreeWithDomainsEX(Me.tvwEnterprise, False, False, "unchecked", False)

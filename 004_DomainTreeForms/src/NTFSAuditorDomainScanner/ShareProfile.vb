@@ -269,11 +269,11 @@ Public Class ShareProfile
                             ' 128 is the ADO option for commands that return no records, which
                             ' fits DDL. Column names match the SQL Server branch; only the table
                             ' prefixes and the types differ.
-                            oConnection.execute(("Create Table [tblAllAccounts] ([DomainName] Text(255),[ServerName] Text(255), [Account Name] Text(255), [Account Type] Text(25),[Account SID] Text(255))"), , 128S)
-                            oConnection.execute(("Create Table [tblShares]      ([DomainName] Text(255), [ServerName] Text(255), [Share Name] Text(255), [Share Path] Text(255))"), , 128S)
-                            oConnection.execute(("Create Table [tblError]  (Src Text(255), ReportName Text(255), ErrorNumber Long, ErrorItemName Text(255), ErrorMessage Memo)"), , 128S)
-                            oConnection.execute(("Create Table [tblStatus] (Src Text(255), ReportName Text(255), ReportStatus Text(2),[ReportDate] Text(100))"), , 128S)
-                            oConnection.execute(("Create Table [tblComparison] (Category Text(255), Property Text(255), Value1 Memo, Value2 Memo, Value3 Memo, Value4 Memo, Value5 Memo, Value6 Memo, Sno Integer)"), , 128S)
+                            oConnection.execute(("Create Table [tblAllAccounts] ([DomainName] Text(255),[ServerName] Text(255), [Account Name] Text(255), [Account Type] Text(25),[Account SID] Text(255))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [tblShares]      ([DomainName] Text(255), [ServerName] Text(255), [Share Name] Text(255), [Share Path] Text(255))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [tblError]  (Src Text(255), ReportName Text(255), ErrorNumber Long, ErrorItemName Text(255), ErrorMessage Memo)"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [tblStatus] (Src Text(255), ReportName Text(255), ReportStatus Text(2),[ReportDate] Text(100))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [tblComparison] (Category Text(255), Property Text(255), Value1 Memo, Value2 Memo, Value3 Memo, Value4 Memo, Value5 Memo, Value6 Memo, Sno Integer)"), , mGlob.adExecuteNoRecords)
                             CreateEnumerationDatabase = True
                         End If
                         mGlob.CloseConnection(oConnection)
@@ -283,11 +283,11 @@ Public Class ShareProfile
                 If Not DomainScanFunctions.CheckSQLExistence(strDBPath, mstrErrorLogFileName) Then
                     If DomainScanFunctions.CreateSQLDatabase(strDBPath, mstrErrorLogFileName) Then
                         If mGlob.OpenDBConnectionEx(oConnection, strDBPath) Then
-                            oConnection.execute(("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))"), , 128S)
-                            oConnection.execute(("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))"), , 128S)
-                            oConnection.execute(("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))"), , 128S)
-                            oConnection.execute(("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))"), , 128S)
-                            oConnection.execute(("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)"), , 128S)
+                            oConnection.execute(("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)"), , mGlob.adExecuteNoRecords)
                             CreateEnumerationDatabase = True
                             mGlob.CloseDBConnectionEx(oConnection)
 
@@ -298,11 +298,11 @@ Public Class ShareProfile
                         ' Only the first table is probed; the five tables are always created
                         ' together, so its presence stands for the whole set.
                         If Not DomainScanFunctions.ResourceTableExistsSQL(oConnection, "EnumerationtblAllAccounts", mstrErrorLogFileName) Then
-                            oConnection.execute(("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))"), , 128S)
-                            oConnection.execute(("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))"), , 128S)
-                            oConnection.execute(("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))"), , 128S)
-                            oConnection.execute(("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))"), , 128S)
-                            oConnection.execute(("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)"), , 128S)
+                            oConnection.execute(("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))"), , mGlob.adExecuteNoRecords)
+                            oConnection.execute(("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)"), , mGlob.adExecuteNoRecords)
                             mGlob.CloseDBConnectionEx(oConnection)
                         End If
                         CreateEnumerationDatabase = True

@@ -41,7 +41,7 @@ Public Class UserProfile
 #Region "Constructor"
     Public Sub New()
         objAuditSettings = New UserProfileInfo()
-        iEnumerationMode = 0
+        iEnumerationMode = mGlob.ServerEnumeration.BrowserService
         intSelectionMode = 0
         strDomainName = String.Empty
         strHostName = String.Empty

@@ -172,7 +172,7 @@ Partial Public Class frmAccLoadDlg
     End Sub
 
     Private Sub ShowBindingOptions(ByVal sender As Object, ByVal e As System.EventArgs)
-        If (ADConnectionManager.EnumerationMode = 1) Then
+        If (ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory) Then
             Dim strProfile As String = ""
             Dim blnProfileSelected As Boolean = False
             ADConnectionManager.GetBindingOptions(strProfile, blnProfileSelected, Nothing)
@@ -261,7 +261,7 @@ Partial Public Class frmAccLoadDlg
     Private Sub OnServerOptionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
             tvwUserListServers.Nodes.Clear()
-            If (ADConnectionManager.EnumerationMode = 1) Then
+            If (ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory) Then
                 tsAdd.Visible = True
             Else
                 tsAdd.Visible = False
@@ -273,7 +273,7 @@ Partial Public Class frmAccLoadDlg
     End Sub
 
     Private Sub OnLoadComputersClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsAdd.Click
-        If (ADConnectionManager.EnumerationMode = 1) Then
+        If (ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory) Then
             Dim strProfile As String = ""
             Dim blnProfileSelected As Boolean = False
             ADConnectionManager.GetBindingOptions(strProfile, blnProfileSelected, Nothing)

@@ -939,9 +939,9 @@ ErrHandler:
 
         If blnOpenConnection Then
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                adoCon.Execute("DELETE FROM [tblShareSavedProfileDetails] WHERE [Profile Name] = " & DomainScanFunctions.Quotes(strProfileName), , CShort(128))
+                adoCon.Execute("DELETE FROM [tblShareSavedProfileDetails] WHERE [Profile Name] = " & DomainScanFunctions.Quotes(strProfileName), , mGlob.adExecuteNoRecords)
             Else
-                adoCon.Execute("DELETE FROM [SCPRSHAREtblShareSavedProfileDetails] WHERE [Profile Name] = " & DomainScanFunctions.Quotes(strProfileName), , CShort(128))
+                adoCon.Execute("DELETE FROM [SCPRSHAREtblShareSavedProfileDetails] WHERE [Profile Name] = " & DomainScanFunctions.Quotes(strProfileName), , mGlob.adExecuteNoRecords)
             End If
         End If
         If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then

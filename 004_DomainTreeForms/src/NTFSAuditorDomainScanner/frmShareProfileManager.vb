@@ -246,7 +246,7 @@ Public Class frmShareProfileManager
             ' Every row with this profile name is removed. The name goes through Quotes before it
             ' is placed in the SQL text. 128 is ADO's adExecuteNoRecords option, so no recordset
             ' is built.
-            cnObjADO.Execute("DELETE FROM " & sTableName & " WHERE [Profile Name] = " & DomainTreeForms.DomainScanFunctions.Quotes(strProfileName), , 128S)
+            cnObjADO.Execute("DELETE FROM " & sTableName & " WHERE [Profile Name] = " & DomainTreeForms.DomainScanFunctions.Quotes(strProfileName), , NTFSAuditorCommon.mGlob.adExecuteNoRecords)
 
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(cnObjADO)

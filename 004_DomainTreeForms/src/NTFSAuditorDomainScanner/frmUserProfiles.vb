@@ -332,9 +332,9 @@ Public Class frmUserProfiles
 
         If blnIsOpenConnection Then
             'Delete Profile settings from TblUserSavedProfiles
-            objDAO.Execute("DELETE FROM " & strDeleteProfileDetailsQuery & " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(profileName), , CShort(128))
+            objDAO.Execute("DELETE FROM " & strDeleteProfileDetailsQuery & " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(profileName), , mGlob.adExecuteNoRecords)
 
-            objDAO.Execute("DELETE FROM " & strDeleteProfilesQuery & " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(profileName), , CShort(128))
+            objDAO.Execute("DELETE FROM " & strDeleteProfilesQuery & " WHERE [Profile Name] = " & DomainScanFunctions.Quotes(profileName), , mGlob.adExecuteNoRecords)
 
             'Close connection
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
