@@ -86,8 +86,8 @@ Partial Friend Class ReportExportForm
                 If rsSchedule("Option").value = "All" Then
 
                     'Initilise vals
-                    _pageCount = 0
-                    _copyCount = 0
+                    _serverCount = 0
+                    _domainCount = 0
 
                     onlyDomainReport = reportManager.IsOnlyDomainReport(_dbRecordset("Report Name").value)
 
@@ -105,11 +105,11 @@ Partial Friend Class ReportExportForm
                     rsDomains.Requery()
 
                     While Not rsDomains.EOF
-                        ' Here _copyCount is the domain count, and each domain goes in at
+                        ' _domainCount counts the domains, and each domain goes in at
                         ' count - 1. For example, the third domain is stored at index 2.
-                        _copyCount = _copyCount + 1
-                        ReDim Preserve domainList(_copyCount - 1)
-                        domainList(_copyCount - 1) = rsDomains("Domain Name").value
+                        _domainCount = _domainCount + 1
+                        ReDim Preserve domainList(_domainCount - 1)
+                        domainList(_domainCount - 1) = rsDomains("Domain Name").value
                         'Insert the order of columns in tblReportConfig
 
                         conn.Execute("Insert into tblReportConfig (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsDomains("Domain Name").value) & ")")
@@ -124,8 +124,8 @@ Partial Friend Class ReportExportForm
                     If rsSchedule("Option").value = "Selected" Then
 
                         'Initilise vals
-                        _pageCount = 0
-                        _copyCount = 0
+                        _serverCount = 0
+                        _domainCount = 0
 
                         While Not rsSchedule.EOF
                             ' A Src Name holding a backslash is a server. For example,
@@ -133,18 +133,18 @@ Partial Friend Class ReportExportForm
                             ' tblReportConfig.
                             If InStr(Nvl(rsSchedule("Src Name").value, ""), "\") <> 0 Then
 
-                                _pageCount = _pageCount + 1
-                                ReDim Preserve serverList(_pageCount - 1)
+                                _serverCount = _serverCount + 1
+                                ReDim Preserve serverList(_serverCount - 1)
                                 serverName = Mid(rsSchedule("Src Name").value, InStr(rsSchedule("Src Name").value, "\") + 1)
-                                serverList(_pageCount - 1) = "\\" & serverName
+                                serverList(_serverCount - 1) = "\\" & serverName
                                 'Insert the order of columns in tblReportConfig
                                 conn.Execute("Insert into tblReportConfig (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(serverName) & ")")
 
                             Else
 
-                                _copyCount = _copyCount + 1
-                                ReDim Preserve domainList(_copyCount - 1)
-                                domainList(_copyCount - 1) = rsSchedule("Src Name").value
+                                _domainCount = _domainCount + 1
+                                ReDim Preserve domainList(_domainCount - 1)
+                                domainList(_domainCount - 1) = rsSchedule("Src Name").value
                                 ' sourceName keeps the last domain seen, and it later names
                                 ' the exported and mailed file.
                                 sourceName = rsSchedule("Src Name").value
@@ -159,13 +159,13 @@ Partial Friend Class ReportExportForm
                     Else
 
                         'Initilise vals
-                        _pageCount = 1
-                        _copyCount = 0
+                        _serverCount = 1
+                        _domainCount = 0
 
-                        ReDim serverList(_pageCount - 1)
-                        ReDim domainList(_copyCount)
+                        ReDim serverList(_serverCount - 1)
+                        ReDim domainList(_domainCount)
                         ' Src Name is used as it stands, without splitting at a backslash.
-                        serverList(_pageCount - 1) = "\\" & rsSchedule("Src Name").value
+                        serverList(_serverCount - 1) = "\\" & rsSchedule("Src Name").value
                         conn.Execute("Insert into tblReportConfig (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsSchedule("Src Name").value) & ")")
 
                     End If
@@ -215,8 +215,8 @@ Partial Friend Class ReportExportForm
                     If Strings.Left(criteriaPrefix, "1") = "D" Then
 
                         'Initilise variables
-                        _copyCount = 0
-                        _pageCount = 0
+                        _domainCount = 0
+                        _serverCount = 0
 
                         ' The name lies between the 2-character prefix and the first
                         ' backslash. For example, in "DSCORP\X" the backslash is at 7, so
@@ -230,8 +230,8 @@ Partial Friend Class ReportExportForm
                         If Len(Trim(sourceName)) <> 0 Then
 
                             'Initilise variables
-                            _pageCount = 1
-                            _copyCount = 0
+                            _serverCount = 1
+                            _domainCount = 0
 
                             ReDim serverList(0)
 
@@ -241,10 +241,10 @@ Partial Friend Class ReportExportForm
                         Else
 
                             'Initilise variables
-                            _copyCount = 1
-                            _pageCount = 0
+                            _domainCount = 1
+                            _serverCount = 0
 
-                            ReDim domainList(_copyCount)
+                            ReDim domainList(_domainCount)
                             domainList(0) = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
 
                             conn.Execute("Insert into tblReportConfig (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(domainList(0)) & ")")
@@ -254,8 +254,8 @@ Partial Friend Class ReportExportForm
                     ElseIf Strings.Left(criteriaPrefix, "1") = "S" Then
 
                         'Initilise variables
-                        _copyCount = 0
-                        _pageCount = 1
+                        _domainCount = 0
+                        _serverCount = 1
 
                         ReDim serverList(0)
 

@@ -6,28 +6,28 @@ Imports System.Runtime.InteropServices
 Partial Friend Class ReportExportForm
 	Inherits System.Windows.Forms.Form
 
-	Private Sub CollectReport(ByRef collector As Object, ByRef hasOption As Boolean, ByRef copies As Object, ByRef pages As Object, Optional ByRef optionValue As Object = Nothing)
+	Private Sub CollectReport(ByRef collector As Object, ByRef hasOption As Boolean, ByRef domains As Object, ByRef servers As Object, Optional ByRef optionValue As Object = Nothing)
 		' Nothing is collected when neither count is above zero, even when an option value is
 		' supplied.
-		If _pageCount > 0 And _copyCount > 0 Then
+		If _serverCount > 0 And _domainCount > 0 Then
 			If Not hasOption Then
-				collector.Collect(_dbRecordset("Report Name").value, 0, False, copies, pages)
+				collector.Collect(_dbRecordset("Report Name").value, 0, False, domains, servers)
 			Else
-				collector.Collect(_dbRecordset("Report Name").value, 0, False, copies, pages, optionValue)
+				collector.Collect(_dbRecordset("Report Name").value, 0, False, domains, servers, optionValue)
 			End If
-		ElseIf _copyCount > 0 Then
+		ElseIf _domainCount > 0 Then
 			If Not hasOption Then
-				collector.Collect(_dbRecordset("Report Name").value, 0, False, copies)
+				collector.Collect(_dbRecordset("Report Name").value, 0, False, domains)
 			Else
-				' The empty argument slot keeps optionValue in sixth position, so pages is omitted
+				' The empty argument slot keeps optionValue in sixth position, so servers is omitted
 				' rather than passed.
-				collector.Collect(_dbRecordset("Report Name").value, 0, False, copies, , optionValue)
+				collector.Collect(_dbRecordset("Report Name").value, 0, False, domains, , optionValue)
 			End If
-		ElseIf _pageCount > 0 Then
+		ElseIf _serverCount > 0 Then
 			If Not hasOption Then
-				collector.Collect(_dbRecordset("Report Name").value, 0, False, , pages)
+				collector.Collect(_dbRecordset("Report Name").value, 0, False, , servers)
 			Else
-				collector.Collect(_dbRecordset("Report Name").value, 0, False, , pages, optionValue)
+				collector.Collect(_dbRecordset("Report Name").value, 0, False, , servers, optionValue)
 			End If
 		End If
 	End Sub

@@ -87,25 +87,25 @@ Partial Friend Class ReportExportForm
                 LblStatus.Text = "Collecting report settings..."
                 Refresh()
                 .GStr_Tab = "Reports-" & _dbRecordset("Report Name").value
-                _pageCount = 0
-                _copyCount = 0
+                _serverCount = 0
+                _domainCount = 0
                 Do While Not rsSchedule.EOF
                     ' A "Src Name" containing a backslash is a server. Only the text after the
                     ' first backslash is kept, so "DOM\FS01" becomes "\\FS01" and "FS01" is
                     ' stored. Nvl keeps a null name on the local branch.
                     If InStr(Nvl(rsSchedule("Src Name").value, ""), "\") <> 0 Then
-                        ' _pageCount counts servers and _copyCount counts local sources. Each one
+                        ' _serverCount counts servers and _domainCount counts local sources. Each one
                         ' is also the length of its array.
-                        _pageCount = _pageCount + 1
-                        ReDim Preserve servers(_pageCount - 1)
+                        _serverCount = _serverCount + 1
+                        ReDim Preserve servers(_serverCount - 1)
                         serverName = Mid(rsSchedule("Src Name").value, InStr(rsSchedule("Src Name").value, "\") + 1)
-                        servers(_pageCount - 1) = "\\" & serverName
+                        servers(_serverCount - 1) = "\\" & serverName
                         conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
                                       "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(serverName) & ")")
                     Else
-                        _copyCount = _copyCount + 1
-                        ReDim Preserve localSources(_copyCount - 1)
-                        localSources(_copyCount - 1) = rsSchedule("Src Name").value
+                        _domainCount = _domainCount + 1
+                        ReDim Preserve localSources(_domainCount - 1)
+                        localSources(_domainCount - 1) = rsSchedule("Src Name").value
                         ' Only local sources set sourceName, so a schedule with only servers
                         ' leaves it empty for export and mail.
                         sourceName = rsSchedule("Src Name").value
@@ -146,30 +146,30 @@ Partial Friend Class ReportExportForm
                     ' counts for this criterion. Any other prefix reuses the lists left by the
                     ' previous criterion or by the schedule.
                     If Microsoft.VisualBasic.Left(criteriaPrefix, 1) = "D" Then
-                        _copyCount = 0
-                        _pageCount = 0
+                        _domainCount = 0
+                        _serverCount = 0
                         sourceName = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
                         sourceName = GetDomainControllerName(sourceName)
                         ' If no domain controller name comes back, the raw name is used as a local
                         ' source instead.
                         If Len(Trim(sourceName)) <> 0 Then
-                            _pageCount = 1
-                            _copyCount = 0
+                            _serverCount = 1
+                            _domainCount = 0
                             ReDim servers(0)
                             servers(0) = "\\" & sourceName
                             conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
                                     "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(sourceName) & ")")
                         Else
-                            _copyCount = 1
-                            _pageCount = 0
-                            ReDim localSources(_copyCount)
+                            _domainCount = 1
+                            _serverCount = 0
+                            ReDim localSources(_domainCount)
                             localSources(0) = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
                             conn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) " & _
                                         "values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(localSources(0)) & ")")
                         End If
                     ElseIf Microsoft.VisualBasic.Left(criteriaPrefix, 1) = "S" Then
-                        _copyCount = 0
-                        _pageCount = 1
+                        _domainCount = 0
+                        _serverCount = 1
                         ReDim servers(0)
                         servers(0) = "\\" & Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
                         sourceName = Mid(servers(0), 3)

@@ -96,9 +96,9 @@ Partial Friend Class ReportExportForm
             Me.Refresh()
             DataHandler.GStr_Tab = "Reports-" & _dbRecordset("Report Name").value
 
-            _pageCount = 0
+            _serverCount = 0
 
-            _copyCount = 0
+            _domainCount = 0
             Call EnsureProfileComputerLists(IIf(BackEndDatabase = 0, _dataHandler.DbName("Reports"), _dataHandler.SingleSQLDbName("Reports")), _dbRecordset("Report Name").value, ArgHostOption, ProfileName, ArgProfileType)
             HasHostConfig = False
             HasDomainConfig = False
@@ -129,24 +129,24 @@ Partial Friend Class ReportExportForm
                         If IsSingleDomainLimit = False Then
 
                             ' Host reports add one "\\host" entry per profile row, counted by
-                            ' _pageCount. Domain-only reports add each domain once, counted by
-                            ' _copyCount. Rows (A,d1),(B,d1),(C,d2) give three computers or two
+                            ' _serverCount. Domain-only reports add each domain once, counted by
+                            ' _domainCount. Rows (A,d1),(B,d1),(C,d2) give three computers or two
                             ' domains.
                             If Not IsOnlyDomainReport(_dbRecordset("Report Name").value) Then
-                                _pageCount = _pageCount + 1
+                                _serverCount = _serverCount + 1
                                 ' ReDim Preserve grows the array by one and keeps earlier entries,
                                 ' so the new entry goes at index count - 1.
-                                ReDim Preserve ComputerList(_pageCount - 1)
-                                ComputerList(_pageCount - 1) = "\\" & rsProfile("Host Name").Value
+                                ReDim Preserve ComputerList(_serverCount - 1)
+                                ComputerList(_serverCount - 1) = "\\" & rsProfile("Host Name").Value
                                 RSconn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsProfile("Host Name").Value) & ")")
                             Else
                                 ' List.Contains compares strings exactly and case-sensitively, so
                                 ' "CORP" and "corp" are kept as separate domains.
                                 If Not CheckedDomainArray.Contains(rsProfile("Domain Name").Value) Then
                                     CheckedDomainArray.Add(rsProfile("Domain Name").Value)
-                                    _copyCount = _copyCount + 1
-                                    ReDim Preserve DomainList(_copyCount - 1)
-                                    DomainList(_copyCount - 1) = rsProfile("Domain Name").Value
+                                    _domainCount = _domainCount + 1
+                                    ReDim Preserve DomainList(_domainCount - 1)
+                                    DomainList(_domainCount - 1) = rsProfile("Domain Name").Value
                                     RSconn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsProfile("Domain Name").Value) & ")")
                                 End If
                             End If
@@ -198,32 +198,32 @@ Partial Friend Class ReportExportForm
                 ' and "S" targets the named host. Each criteria row replaces the target lists and
                 ' counts built from the profile.
                 If Microsoft.VisualBasic.Left(CriteriaPrefix, 1) = "D" Then 'for all domain selected
-                    _copyCount = 0
-                    _pageCount = 0
+                    _domainCount = 0
+                    _serverCount = 0
                     DomainName = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
                     DomainName = GetDomainControllerName(DomainName)
 
                     ' If a controller name is found, the report runs against that controller as a
                     ' single computer. Otherwise the bare domain name is used as a domain target.
                     If Len(Trim(DomainName)) <> 0 Then
-                        _pageCount = 1
-                        _copyCount = 0
+                        _serverCount = 1
+                        _domainCount = 0
                         ReDim ComputerList(0)
                         ComputerList(0) = "\\" & DomainName
                         RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainName) & ")")
 
                     Else
-                        _copyCount = 1
-                        _pageCount = 0
-                        ReDim DomainList(_copyCount)
+                        _domainCount = 1
+                        _serverCount = 0
+                        ReDim DomainList(_domainCount)
                         DomainList(0) = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
                         RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainList(0)) & ")")
                     End If
 
                 ElseIf Microsoft.VisualBasic.Left(CriteriaPrefix, 1) = "S" Then ' particular domain selected
 
-                    _copyCount = 0
-                    _pageCount = 1
+                    _domainCount = 0
+                    _serverCount = 1
                     ReDim ComputerList(0)
                     ComputerList(0) = "\\" & Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
                     ' Starting at character 3 drops the leading "\\" again, so the config row and

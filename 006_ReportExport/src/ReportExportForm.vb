@@ -11,8 +11,8 @@ Partial Friend Class ReportExportForm
     Private _dbRecordset As Object
     Private _printerName As String
     Private _evalMessage As String
-    Private _pageCount As Short
-    Private _copyCount As Short
+    Private _serverCount As Short
+    Private _domainCount As Short
     Private _isLoading As Boolean
     Private _taskName As String
     Private _scheduleName As String
