@@ -274,8 +274,8 @@ ErrFailed:
             dTable = Nothing
         End Try
     End Sub
-    Private Function ShowReportFromQuery(ByVal RIM As String, ByVal strQuery As String, _
-               ByVal strDBName As String, ByVal strFormat As String, ByVal strType As String, _
+    Private Function ShowReportFromQuery(ByVal reportTitle As String, ByVal strQuery As String, _
+               ByVal strDBName As String, ByVal exportPath As String, ByVal exportFormat As String, _
                ByVal srcTable As String, ByVal strPrint As String, ByVal strPrinter As String, _
                Optional ByVal strDisplay As String = "") As Boolean
         Dim oConnection As OleDb.OleDbConnection = Nothing
@@ -346,27 +346,27 @@ ErrFailed:
                 End If
             End If
             report = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", "NTFSSecurityAuditor", Application.StartupPath, ApplicationPath("NTFSSecurityAuditorErrorLog.Log"), ReportFlag, "", 10, False, False, True, False)
-            If strType <> "Archive" Then
+            If exportFormat <> "Archive" Then
                 ' The header keeps the original report name; only the name used for export and
                 ' printing is cleaned below.
-                report.AddReportHeader("Report Name", RIM)
+                report.AddReportHeader("Report Name", reportTitle)
                 If Not ISEmpty(srcTable) Then report.AddReportHeader("Source", srcTable)
             End If
             ' ":", "/" and "=" become "-" in the name used for output. For example "Owner=Admin:
             ' C:/Data" becomes "Owner-Admin- C--Data".
-            RIM = RIM.Replace(":", "-")
-            RIM = RIM.Replace("/", "-")
-            RIM = RIM.Replace("=", "-")
+            reportTitle = reportTitle.Replace(":", "-")
+            reportTitle = reportTitle.Replace("/", "-")
+            reportTitle = reportTitle.Replace("=", "-")
 
             If report.CreateReportUsingDataTable(adoDs.Tables("ResultTable")) Then
                 If report.LoadReportViewer Then
-                    report.Export(strFormat, RIM, strType, True, "")
-                    If strType = "Archive" Then SaveArchiveHistory(RIM, strFormat, RIM, _taskType, GetArchive_FormatDetails(strFormat), srcTable)
+                    report.Export(exportPath, reportTitle, exportFormat, True, "")
+                    If exportFormat = "Archive" Then SaveArchiveHistory(reportTitle, exportPath, reportTitle, _taskType, GetArchive_FormatDetails(exportPath), srcTable)
                 End If
                 ' Printing depends only on the report being created; it runs even when the viewer
                 ' fails to load.
                 If strPrint = "Y" Then
-                    report.PrintReportData(strPrinter, cText, RIM, strType, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)
+                    report.PrintReportData(strPrinter, cText, reportTitle, exportFormat, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)
                 End If
             End If
 
@@ -400,8 +400,8 @@ ErrFailed:
 Ex_Proc:
     End Function
 
-    Private Function ShowReportFromRecordset(ByVal RIM As String, ByVal strQuery As String, _
-                  ByVal strDBName As String, ByVal strFormat As String, ByVal strType As String, _
+    Private Function ShowReportFromRecordset(ByVal reportTitle As String, ByVal strQuery As String, _
+                  ByVal strDBName As String, ByVal exportPath As String, ByVal exportFormat As String, _
                   ByVal srcTable As String, ByVal strPrint As String, ByVal strPrinter As String, _
                   Optional ByVal strDisplay As String = "") As Boolean
         Dim oConnection As Object = Nothing
@@ -466,21 +466,21 @@ Ex_Proc:
                 End If
                 If bOpened Then
                     report = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", "NTFSSecurityAuditor", Application.StartupPath, ApplicationPath("NTFSSecurityAuditorErrorLog.Log"), ReportFlag, "", 10, False, False, True, False)
-                    If strType <> "Archive" Then
-                        report.AddReportHeader("Report Name", RIM)
+                    If exportFormat <> "Archive" Then
+                        report.AddReportHeader("Report Name", reportTitle)
                         If Not ISEmpty(srcTable) Then report.AddReportHeader("Source", srcTable)
                     End If
-                    RIM = RIM.Replace(":", "-")
-                    RIM = RIM.Replace("/", "-")
-                    RIM = RIM.Replace("=", "-")
+                    reportTitle = reportTitle.Replace(":", "-")
+                    reportTitle = reportTitle.Replace("/", "-")
+                    reportTitle = reportTitle.Replace("=", "-")
                     If report.CreateReportUsingRecordSet(PreviousRecordsetEx_ADODB) Then
                         If report.LoadReportViewer = True Then
-                            If strType = "Archive" Then
+                            If exportFormat = "Archive" Then
                                 ' The name is compared after character replacement; these names
                                 ' contain none of the replaced characters, so they still match.
-                                If RIM = "List of effective permissions for users and groups on folders" Or _
-                                        RIM = "List of effective permissions for users and groups on files" Or _
-                                        RIM = "List of effective permissions for specific users and groups on folders" Or RIM = "List of effective permissions for users and groups on files" Then
+                                If reportTitle = "List of effective permissions for users and groups on folders" Or _
+                                        reportTitle = "List of effective permissions for users and groups on files" Or _
+                                        reportTitle = "List of effective permissions for specific users and groups on folders" Or reportTitle = "List of effective permissions for users and groups on files" Then
                                     ' For these reports the query is run again through OLE DB into
                                     ' a DataTable and written with the CSV export, whatever the
                                     ' back-end type.
@@ -488,25 +488,25 @@ Ex_Proc:
                                         l_DataAdapter = New OleDb.OleDbDataAdapter(strQuery, Connection_Open_OleDB)
                                         l_Dateset = New DataSet
                                         l_DataAdapter.Fill(l_Dateset, "ResultTable")
-                                        ExportasCSVUsingdatatable(RIM, strFormat, l_Dateset.Tables("ResultTable"))
+                                        ExportasCSVUsingdatatable(reportTitle, exportPath, l_Dateset.Tables("ResultTable"))
                                         CloseOLEDBConnection(Connection_Open_OleDB)
                                     End If
 
                                 Else
                                     ' Every other archived report is exported by the viewer with
                                     ' the type forced to "CSV".
-                                    report.Export(strFormat, RIM, "CSV", True, "")
+                                    report.Export(exportPath, reportTitle, "CSV", True, "")
                                 End If
                                 ' Archive history is recorded after either branch, including when
                                 ' the OLE DB connection above fails to open.
-                                SaveArchiveHistory(RIM, strFormat, RIM, _taskType, GetArchive_FormatDetails(strFormat), srcTable)
+                                SaveArchiveHistory(reportTitle, exportPath, reportTitle, _taskType, GetArchive_FormatDetails(exportPath), srcTable)
 
                             Else
-                                report.Export(strFormat, RIM, strType, True, "")
+                                report.Export(exportPath, reportTitle, exportFormat, True, "")
                             End If
                         End If
                         If strPrint = "Y" Then
-                            report.PrintReportData(strPrinter, cText, RIM, strType, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)
+                            report.PrintReportData(strPrinter, cText, reportTitle, exportFormat, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)
                         End If
                     End If
                 End If
@@ -556,11 +556,9 @@ Ex_Proc:
     End Function
 
     ''' <summary>
-    ''' Parameter roles differ from the other two routines: strFormat is checked against "Archive"
-    ''' and passed as the export type, varDisplay is passed first to Export, and strType is not
-    ''' read.
+    ''' As the other two routines, but with the data already in a DataTable; strType is not read.
     ''' </summary>
-    Private Function ShowReportFromDataTable(ByVal RIM As String, ByVal strDt As System.Data.DataTable, ByVal varDisplay As String, ByVal strFormat As String, ByVal srcTable As String, ByVal strPrint As String, ByVal strPrinter As String, Optional ByVal strType As String = "") As Boolean
+    Private Function ShowReportFromDataTable(ByVal reportTitle As String, ByVal strDt As System.Data.DataTable, ByVal exportPath As String, ByVal exportFormat As String, ByVal srcTable As String, ByVal strPrint As String, ByVal strPrinter As String, Optional ByVal strType As String = "") As Boolean
         Dim Ret As Boolean = False
         Dim report As Pelvera.ReportViewer.Manager.Main = Nothing
         Dim bOpened As Boolean = False
@@ -583,20 +581,20 @@ Ex_Proc:
                 If bOpened Then
                     report = New Pelvera.ReportViewer.Manager.Main("NTFS Security Auditor", "2.0", "NTFSSecurityAuditor", Application.StartupPath, ApplicationPath("NTFSSecurityAuditorErrorLog.Log"), ReportFlag, "", 10, False, False, True, False)
                     ' Headers are added only when the output is not an archive.
-                    If strFormat <> "Archive" Then
-                        report.AddReportHeader("Report Name", RIM)
+                    If exportFormat <> "Archive" Then
+                        report.AddReportHeader("Report Name", reportTitle)
                         If Not ISEmpty(srcTable) Then report.AddReportHeader("Source", srcTable)
                     End If
-                    RIM = RIM.Replace(":", "-")
-                    RIM = RIM.Replace("/", "-")
-                    RIM = RIM.Replace("=", "-")
+                    reportTitle = reportTitle.Replace(":", "-")
+                    reportTitle = reportTitle.Replace("/", "-")
+                    reportTitle = reportTitle.Replace("=", "-")
                     If report.CreateReportUsingDataTable(strDt) Then
                         If report.LoadReportViewer = True Then
-                            report.Export(varDisplay, RIM, strFormat, True, "")
-                            If strFormat = "Archive" Then SaveArchiveHistory(RIM, varDisplay, RIM, _taskType, GetArchive_FormatDetails(varDisplay), srcTable)
+                            report.Export(exportPath, reportTitle, exportFormat, True, "")
+                            If exportFormat = "Archive" Then SaveArchiveHistory(reportTitle, exportPath, reportTitle, _taskType, GetArchive_FormatDetails(exportPath), srcTable)
                         End If
                         If strPrint = "Y" Then
-                            report.PrintReportData(strPrinter, cText, RIM, strFormat, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)
+                            report.PrintReportData(strPrinter, cText, reportTitle, exportFormat, True, False, 8.5D, 11D, "", 0.25D, 0.25D, 0.25D, 0.25D)
                         End If
                     End If
                 End If
