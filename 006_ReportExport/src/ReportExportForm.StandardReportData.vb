@@ -6,7 +6,7 @@ Partial Friend Class ReportExportForm
     ''' to Err_Fill, is logged and resumes at Exit_Fill, so the progress bar still gets its closing
     ''' step. Most parameters are passed on unchanged to the collect and export routines.
     ''' </summary>
-    Private Sub PrepareStandardReportData(ByRef strTables As String, ByRef gstr_DsnNameReport As String, ByRef lstr_ReportName As String, ByRef lstr_ScanFilter As String, ByRef iProfileID As Short, ByRef lstr_ProfileName As String, ByRef objProfileType As ScheduleHelpers.ProfileType2, ByRef lstr_ReportFrom As String, ByRef lstr_SchedulerType As String, ByRef lstr_SchedulerEvery As String, ByRef lstr_SchedulerFrom As String, ByRef lstr_PrinterName As String, ByVal lstr_MailEnabled As String, ByVal lstr_MailActivity As String, ByVal lstr_MailFrom As String, ByVal lstr_MailEvery As String, ByVal lstr_MailPostDeleteRule As String, ByVal lstr_MailPreDeleteRule As String, ByVal lstr_MailPrinterName As String, ByVal lstr_MailAttach As String)
+    Private Sub PrepareStandardReportData(ByRef strTables As String, ByRef lstr_ReportResource As String, ByRef lstr_ReportName As String, ByRef lstr_TabName As String, ByRef iHostInputOption As Short, ByRef lstr_ProfileName As String, ByRef objProfileType As ScheduleHelpers.ProfileType2, ByRef lstr_ReportFrom As String, ByRef lstr_ExportFlag As String, ByRef lstr_ExportFormat As String, ByRef lstr_PrintFlag As String, ByRef lstr_PrinterName As String, ByVal lstr_MailEnabled As String, ByVal lstr_AttachmentFormat As String, ByVal lstr_MailTo As String, ByVal lstr_MailFrom As String, ByVal lstr_MailSubject As String, ByVal lstr_MailBody As String, ByVal lstr_SmtpServer As String, ByVal lstr_ZipFlag As String)
         On Error GoTo Err_Fill
         Dim lobj_Domain As Object
         Dim lobj_Host As Object
@@ -26,19 +26,19 @@ Partial Friend Class ReportExportForm
         If BackEndDatabase = 0 Then
             ' The schedule tables are checked or created before any domain is handled, so the
             ' computer list table exists when it is queried below.
-            _dataHandler.CheckDb(gstr_DsnNameReport)
+            _dataHandler.CheckDb(lstr_ReportResource)
         Else 'Backend is MS SQL Server
-            _dataHandler.CheckScheduleSQLDB(gstr_DsnNameReport, _dataHandler.Gstr_TableTimeStamp)
+            _dataHandler.CheckScheduleSQLDB(lstr_ReportResource, _dataHandler.Gstr_TableTimeStamp)
         End If
         ' First of two progress steps. The second one at Exit_Fill runs on both the normal path
         ' and the error path.
         _progressControl.Increment()
         'Select the Computers of Entire Domain(s) Captured in the Current Profile
-        If GetDomainListForScanProfile(lstr_ProfileName, lobj_Domain, lobj_Host, lstr_ScanFilter) = True Then
+        If GetDomainListForScanProfile(lstr_ProfileName, lobj_Domain, lobj_Host, lstr_TabName) = True Then
             If Not IsNothing(lobj_Domain) Then
                 ' Worked out once for the whole profile. When it is True, one report is built per
                 ' domain. Otherwise one report is built per computer listed for that domain.
-                lbool_DomainResourceFlag = IsDomainResourceName(gstr_DsnNameReport)
+                lbool_DomainResourceFlag = IsDomainResourceName(lstr_ReportResource)
                 For llng_Domain = 0 To UBound(lobj_Domain)
                     ' Reset for every domain. Nothing in this loop sets it to True, so each domain
                     ' goes to one of the two report branches below.
@@ -67,24 +67,24 @@ Partial Friend Class ReportExportForm
                         If Lbool_LoopFlag = False Then
                             If lbool_DomainResourceFlag Then
                                 'Fill the Report Grid with Specific Domain Data from Existing Audit Results
-                                Call CollectAndExportReport(strTables, _taskName, gstr_DsnNameReport, lstr_ReportName, _
+                                Call CollectAndExportReport(strTables, _taskName, lstr_ReportResource, lstr_ReportName, _
                                                     CStr(lobj_Domain(llng_Domain)), 2S, lstr_ProfileName, objProfileType, _
-                                                    lstr_SchedulerType, lstr_SchedulerEvery, lstr_SchedulerFrom, lstr_PrinterName, lstr_MailEnabled, lstr_MailActivity, lstr_MailFrom, lstr_MailEvery, lstr_MailPostDeleteRule, lstr_MailPreDeleteRule, lstr_MailPrinterName, _
-                                                    lstr_MailAttach)
+                                                    lstr_ExportFlag, lstr_ExportFormat, lstr_PrintFlag, lstr_PrinterName, lstr_MailEnabled, lstr_AttachmentFormat, lstr_MailTo, lstr_MailFrom, lstr_MailSubject, lstr_MailBody, lstr_SmtpServer, _
+                                                    lstr_ZipFlag)
                             Else
                                 'Populate the Report Grid with Audit Resulted Data
-                                Call CollectAndExportDatabaseReport(strTables, _taskName, gstr_DsnNameReport, lstr_ReportName, _
+                                Call CollectAndExportDatabaseReport(strTables, _taskName, lstr_ReportResource, lstr_ReportName, _
                                             CStr(lobj_Domain(llng_Domain)), lstr_ProfileName, objProfileType, _
-                                            lstr_SchedulerType, lstr_SchedulerEvery, _
-                                            lstr_SchedulerFrom, lstr_PrinterName, lstr_MailEnabled, lstr_MailActivity, lstr_MailFrom, lstr_MailEvery, _
-                                lstr_MailPostDeleteRule, lstr_MailPreDeleteRule, lstr_MailPrinterName, _
-                                            lstr_MailAttach)
+                                            lstr_ExportFlag, lstr_ExportFormat, _
+                                            lstr_PrintFlag, lstr_PrinterName, lstr_MailEnabled, lstr_AttachmentFormat, lstr_MailTo, lstr_MailFrom, _
+                                lstr_MailSubject, lstr_MailBody, lstr_SmtpServer, _
+                                            lstr_ZipFlag)
                             End If
                         Else
                             WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), 0, "This evaluation version of NTFS Security Auditor generates reports for a single domain only. This version generates reports only for the " & Quotes(lstr_ReferenceDomain) & " domain (based on the domain you had selected during the first run of the application", "Schedule", "Standard Report Power export", lobj_Domain(llng_Domain))
                         End If
                     Else
-                        WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), 0, "No computers were found in the " & Quotes(lobj_Domain(llng_Domain)) & " domain for " & Quotes(lstr_ProfileName) & " profile.", "Schedule", "PrepareStandardReportData", lstr_ScanFilter)
+                        WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), 0, "No computers were found in the " & Quotes(lobj_Domain(llng_Domain)) & " domain for " & Quotes(lstr_ProfileName) & " profile.", "Schedule", "PrepareStandardReportData", lstr_TabName)
                     End If
                 Next llng_Domain
             End If
@@ -113,21 +113,21 @@ Err_Fill:
     ''' </summary>
     Private Sub CollectAndExportReport(ByRef strTables As String, ByRef lstr_TaskName As String, ByRef lstr_ReportResource As String, ByRef lstr_ReportName As String, ByRef lstr_Domain As String, _
        ByRef lsint_ReportOption As Short, ByRef lstr_ProfileName As String, ByRef objProfileType As ScheduleHelpers.ProfileType2, _
-       ByRef lstr_SchedulerType As String, ByRef lstr_SchedulerEvery As String, ByRef lstr_SchedulerFrom As String, ByRef lstr_PrinterName As String, _
-       ByVal lstr_MailEnabled As String, ByVal lstr_MailActivity As String, ByVal lstr_MailFrom As String, ByVal lstr_MailEvery As String, _
-       ByVal lstr_MailPostDeleteRule As String, ByVal lstr_MailPreDeleteRule As String, ByVal lstr_MailPrinterName As String, _
-       ByVal lstr_MailAttach As String)
+       ByRef lstr_ExportFlag As String, ByRef lstr_ExportFormat As String, ByRef lstr_PrintFlag As String, ByRef lstr_PrinterName As String, _
+       ByVal lstr_MailEnabled As String, ByVal lstr_AttachmentFormat As String, ByVal lstr_MailTo As String, ByVal lstr_MailFrom As String, _
+       ByVal lstr_MailSubject As String, ByVal lstr_MailBody As String, ByVal lstr_SmtpServer As String, _
+       ByVal lstr_ZipFlag As String)
         On Error Resume Next
         Dim lbool_FillFlag As Boolean
         Dim lbool_PrinterFlag As Boolean
         Dim lobj_ReportClass As Object
         Dim lobj_Printer As Object
         Dim lstr_Host As String
-        Dim lstr_ScanProfileName As String
+        Dim lstr_ReportTitle As String
         Dim lstr_Domain_display As String
         Dim lstr_Components As String = ""
-        Dim lbool_AttachFlag As Boolean
-        lstr_ScanProfileName = String.Empty
+        Dim lbool_ZipFlag As Boolean
+        lstr_ReportTitle = String.Empty
         'Check whether Printer is Selected to Export to or not ?
         If lstr_PrinterName <> "" Then
             ' If a printer is named but not installed, the whole report is skipped, including the
@@ -200,14 +200,14 @@ Err_Fill:
 
         ' Only an exact "Y" exports. The file name is the display name, a dash and the report
         ' name, for example "SRV01-Shares".
-        If lstr_SchedulerType = "Y" Then
+        If lstr_ExportFlag = "Y" Then
             If InStr(lstr_Host, "\") = 0 Then
                 lstr_Domain_display = lstr_Host
             Else
                 lstr_Domain_display = Mid(lstr_Host, InStr(lstr_Host, "\") + 1)
             End If
-            lstr_ScanProfileName = lstr_Domain_display & "-" & lstr_ReportName
-            Call ShowReportFromQuery(lstr_ScanProfileName, lobj_ReportClass.DefaultQuery, strTables, _dataHandler.Gstr_ExportPath, lstr_SchedulerEvery, lstr_Domain_display, lstr_SchedulerFrom, lstr_PrinterName, "")
+            lstr_ReportTitle = lstr_Domain_display & "-" & lstr_ReportName
+            Call ShowReportFromQuery(lstr_ReportTitle, lobj_ReportClass.DefaultQuery, strTables, _dataHandler.Gstr_ExportPath, lstr_ExportFormat, lstr_Domain_display, lstr_PrintFlag, lstr_PrinterName, "")
         End If
         'Send the Report through mail
         If lstr_MailEnabled = "Y" Then
@@ -218,13 +218,13 @@ Err_Fill:
             Else
                 lstr_Domain_display = Mid(lstr_Host, InStr(lstr_Host, "\") + 1)
             End If
-            lstr_ScanProfileName = lstr_Domain_display & "-" & lstr_ReportName
-            If lstr_MailAttach = "Y" Then
-                lbool_AttachFlag = True
+            lstr_ReportTitle = lstr_Domain_display & "-" & lstr_ReportName
+            If lstr_ZipFlag = "Y" Then
+                lbool_ZipFlag = True
             Else
-                lbool_AttachFlag = False
+                lbool_ZipFlag = False
             End If
-            SendPowerMail(_dataHandler.Gstr_ExportPath, lstr_MailFrom, lstr_MailEvery, lstr_MailPrinterName, lstr_MailPostDeleteRule, lstr_MailPreDeleteRule, lstr_MailActivity, lbool_AttachFlag, lstr_Domain_display, lstr_ScanProfileName, lobj_ReportClass.DefaultQuery, strTables, False, "", False, Nothing)
+            SendPowerMail(_dataHandler.Gstr_ExportPath, lstr_MailTo, lstr_MailFrom, lstr_SmtpServer, lstr_MailSubject, lstr_MailBody, lstr_AttachmentFormat, lbool_ZipFlag, lstr_Domain_display, lstr_ReportTitle, lobj_ReportClass.DefaultQuery, strTables, False, "", False, Nothing)
         End If
 
         lstr_Components = Nothing
@@ -238,10 +238,10 @@ Err_Fill:
     ''' </summary>
     Private Sub CollectAndExportDatabaseReport(ByRef strTables As String, ByRef lstr_TaskName As String, ByRef lstr_ReportResource As String, ByRef lstr_ReportName As String, ByRef lstr_Domain As String, _
        ByRef lstr_ProfileName As String, ByRef objProfileType As ScheduleHelpers.ProfileType2, _
-       ByRef lstr_SchedulerType As String, ByRef lstr_SchedulerEvery As String, ByRef lstr_SchedulerFrom As String, ByRef lstr_PrinterName As String, _
-       ByVal lstr_MailEnabled As String, ByVal lstr_MailActivity As String, ByVal lstr_MailFrom As String, ByVal lstr_MailEvery As String, _
-       ByVal lstr_MailPostDeleteRule As String, ByVal lstr_MailPreDeleteRule As String, ByVal lstr_MailPrinterName As String, _
-       ByVal lstr_MailAttach As String)
+       ByRef lstr_ExportFlag As String, ByRef lstr_ExportFormat As String, ByRef lstr_PrintFlag As String, ByRef lstr_PrinterName As String, _
+       ByVal lstr_MailEnabled As String, ByVal lstr_AttachmentFormat As String, ByVal lstr_MailTo As String, ByVal lstr_MailFrom As String, _
+       ByVal lstr_MailSubject As String, ByVal lstr_MailBody As String, ByVal lstr_SmtpServer As String, _
+       ByVal lstr_ZipFlag As String)
         On Error Resume Next
         Dim lbool_FillFlag As Boolean
         Dim lbool_PrinterFlag As Boolean
@@ -252,13 +252,13 @@ Err_Fill:
         Dim lobj_Printer As Object
         Dim lbool_RecordsetFlag As Boolean
         Dim lstr_Host As String
-        Dim lstr_ScanProfileName As String
+        Dim lstr_ReportTitle As String
         Dim lstr_Host_display As String
         Dim lstr_Components As String = String.Empty
-        Dim lbool_AttachFlag As Boolean
+        Dim lbool_ZipFlag As Boolean
         lobj_Connection = Nothing
         lobj_Recordset = Nothing
-        lstr_ScanProfileName = String.Empty
+        lstr_ReportTitle = String.Empty
         lbool_ConnectionFlag = False
         lbool_RecordsetFlag = False
         'Check whether Printer is Selected to Export to or not ?
@@ -335,43 +335,43 @@ Err_Fill:
                         'Fill the Report Collected from Scanning
                         FillDGrid(ReportGrid, lobj_ReportClass.DefaultQuery, strTables, "", False, True)
                     End If
-                    If lstr_SchedulerType = "Y" Then
+                    If lstr_ExportFlag = "Y" Then
                         If InStr(lstr_Host, "\") = 0 Then
                             lstr_Host_display = lstr_Host
                         Else
                             lstr_Host_display = Mid(lstr_Host, InStr(lstr_Host, "\") + 1)
                         End If
-                        lstr_ScanProfileName = ""
+                        lstr_ReportTitle = ""
                         If _dataHandler.GStr_Domain <> "" Then
                             ' The file name uses the full host value. The display name, with the
                             ' text after the backslash, is passed separately.
-                            lstr_ScanProfileName = lstr_Host & "(" & lstr_Domain & ")" & "-" & lstr_ReportName
+                            lstr_ReportTitle = lstr_Host & "(" & lstr_Domain & ")" & "-" & lstr_ReportName
                         Else
-                            lstr_ScanProfileName = lstr_Host & "-" & lstr_ReportName
+                            lstr_ReportTitle = lstr_Host & "-" & lstr_ReportName
                         End If
-                        Call ShowReportFromQuery(lstr_ScanProfileName, lobj_ReportClass.DefaultQuery, strTables, _dataHandler.Gstr_ExportPath, lstr_SchedulerEvery, lstr_Host_display, lstr_SchedulerFrom, lstr_PrinterName, "")
+                        Call ShowReportFromQuery(lstr_ReportTitle, lobj_ReportClass.DefaultQuery, strTables, _dataHandler.Gstr_ExportPath, lstr_ExportFormat, lstr_Host_display, lstr_PrintFlag, lstr_PrinterName, "")
                     End If
                     'Send the Report through mail
                     If lstr_MailEnabled = "Y" Then
-                        LblStatus.Text = "Emailing.." & Space(1) & lstr_ScanProfileName
+                        LblStatus.Text = "Emailing.." & Space(1) & lstr_ReportTitle
                         If InStr(lstr_Host, "\") = 0 Then
                             lstr_Host_display = lstr_Host
                         Else
                             lstr_Host_display = Mid(lstr_Host, InStr(lstr_Host, "\") + 1)
                         End If
-                        lstr_ScanProfileName = ""
+                        lstr_ReportTitle = ""
                         If _dataHandler.GStr_Domain <> "" Then
-                            lstr_ScanProfileName = lstr_Host & "(" & lstr_Domain & ")" & "-" & lstr_ReportName
+                            lstr_ReportTitle = lstr_Host & "(" & lstr_Domain & ")" & "-" & lstr_ReportName
                         Else
-                            lstr_ScanProfileName = lstr_Host & "-" & lstr_ReportName
+                            lstr_ReportTitle = lstr_Host & "-" & lstr_ReportName
                         End If
-                        If lstr_MailAttach = "Y" Then
-                            lbool_AttachFlag = True
+                        If lstr_ZipFlag = "Y" Then
+                            lbool_ZipFlag = True
                         Else
-                            lbool_AttachFlag = False
+                            lbool_ZipFlag = False
                         End If
                         ' The mail receives the full host value rather than the display name.
-                        SendPowerMail(_dataHandler.Gstr_ExportPath, lstr_MailFrom, lstr_MailEvery, lstr_MailPrinterName, lstr_MailPostDeleteRule, lstr_MailPreDeleteRule, lstr_MailActivity, lbool_AttachFlag, lstr_Host, lstr_ScanProfileName, lobj_ReportClass.DefaultQuery, strTables, False, "", False, Nothing)
+                        SendPowerMail(_dataHandler.Gstr_ExportPath, lstr_MailTo, lstr_MailFrom, lstr_SmtpServer, lstr_MailSubject, lstr_MailBody, lstr_AttachmentFormat, lbool_ZipFlag, lstr_Host, lstr_ReportTitle, lobj_ReportClass.DefaultQuery, strTables, False, "", False, Nothing)
                     End If
                     lstr_Components = Nothing
                     ' Without this MoveNext the loop would never reach EOF.
