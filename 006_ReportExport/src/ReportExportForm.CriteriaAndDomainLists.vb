@@ -2,60 +2,60 @@ Partial Friend Class ReportExportForm
 	Inherits System.Windows.Forms.Form
 	Private Sub LoadReportCriteria()
 		Dim reportNumber As Short
-		Dim db As Object = Nothing
-		Dim Tcd As Object = Nothing
-		Dim Tcd2 As Object = Nothing
+		Dim infoConnection As Object = Nothing
+		Dim reportsConnection As Object = Nothing
+		Dim criteriaRecordset As Object = Nothing
 		Dim temp As String = String.Empty
 		If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
-			db = CreateObject("ADODB.Connection")
-			Tcd = CreateObject("ADODB.Connection")
-			Tcd2 = CreateObject("ADODB.Recordset")
-			db.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True))
-			Tcd.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
+			infoConnection = CreateObject("ADODB.Connection")
+			reportsConnection = CreateObject("ADODB.Connection")
+			criteriaRecordset = CreateObject("ADODB.Recordset")
+			infoConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True))
+			reportsConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
 		Else
-			If ScheduleHelpers.OpenDBConnectionEx(db, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
-				ScheduleHelpers.OpenDBConnectionEx(Tcd, _dataHandler.SingleSQLDbName("Reports"))
+			If ScheduleHelpers.OpenDBConnectionEx(infoConnection, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
+				ScheduleHelpers.OpenDBConnectionEx(reportsConnection, _dataHandler.SingleSQLDbName("Reports"))
 			End If
 		End If
-		If db.State Then
+		If infoConnection.State Then
 			' The name must be "Report" followed by a number, which becomes the type code. For
 			' example, "Report150" gives 150.
 			reportNumber = Replace(_dbRecordset("Report Name").value, "Report", "")
 			If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
-				Tcd2.Open("Select * from tblCriteria2 where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), db, 0, 1)
+				criteriaRecordset.Open("Select * from tblCriteria2 where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), infoConnection, 0, 1)
 			Else
-				ScheduleHelpers.OpenRecordsetEx(db, Tcd2, "Select * from [InfotblCriteria2] where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value))
+				ScheduleHelpers.OpenRecordsetEx(infoConnection, criteriaRecordset, "Select * from [InfotblCriteria2] where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value))
 			End If
-			If Tcd2.State Then
-				Do Until Tcd2.eof
+			If criteriaRecordset.State Then
+				Do Until criteriaRecordset.eof
 					' Codes below 100 copy the criterion as stored. Codes from 101 to 299 drop a
 					' leading ".." or everything up to the first backslash.
 					If reportNumber < 100 Then
-						temp = Tcd2("Criteria2").value
+						temp = criteriaRecordset("Criteria2").value
 					ElseIf reportNumber > 100 And reportNumber < 300 Then
-						If Strings.Left(Tcd2("Criteria2").value, 2) = ".." Then
-							temp = Mid(Tcd2("Criteria2").value, 3)
+						If Strings.Left(criteriaRecordset("Criteria2").value, 2) = ".." Then
+							temp = Mid(criteriaRecordset("Criteria2").value, 3)
 						Else
 							' InStr returns 0 when there is no backslash, so Mid starts at 1 and
 							' keeps the whole value. For example, "C:\Data\X" gives "Data\X".
-							temp = Mid(Tcd2("Criteria2").value, InStr(Tcd2("Criteria2").value, "\") + 1)
+							temp = Mid(criteriaRecordset("Criteria2").value, InStr(criteriaRecordset("Criteria2").value, "\") + 1)
 						End If
 					End If
 					' Rows go into the report config table whose name is prefixed by
 					' Gstr_TableTimeStamp.
-					Tcd.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail) values (" & ScheduleHelpers.Quotes(_taskName) & "," & ScheduleHelpers.Quotes(Tcd2("ReportID").value) & "," & ScheduleHelpers.Quotes(temp) & ")")
-					Tcd2.movenext()
+					reportsConnection.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail) values (" & ScheduleHelpers.Quotes(_taskName) & "," & ScheduleHelpers.Quotes(criteriaRecordset("ReportID").value) & "," & ScheduleHelpers.Quotes(temp) & ")")
+					criteriaRecordset.movenext()
 				Loop
-				Tcd2.Close()
+				criteriaRecordset.Close()
 			End If
-			db.Close()
+			infoConnection.Close()
 		End If
-		If Tcd IsNot Nothing Then
-			Tcd.Close()
+		If reportsConnection IsNot Nothing Then
+			reportsConnection.Close()
 		End If
-		db = Nothing
-		Tcd2 = Nothing
-		Tcd = Nothing
+		infoConnection = Nothing
+		criteriaRecordset = Nothing
+		reportsConnection = Nothing
 	End Sub
 	Private Sub AutoSizeGridColumns(ByRef grid As Object)
 		Dim widths() As Double

@@ -51,58 +51,58 @@ Partial Friend Class ReportExportForm
         ' Any runtime error is written to the error log and then jumps to the cleanup block. Rows
         ' inserted before the error stay in the target.
         On Error GoTo ErrLine
-        Dim DD As Object = Nothing
+        Dim infoConnection As Object = Nothing
         Dim targetConnection As Object = Nothing
-        Dim DD0 As Object = Nothing
-        Dim DDB As String = String.Empty
+        Dim hostsRecordset As Object = Nothing
+        Dim targetTable As String = String.Empty
         If ISEmpty(domainName) = False And ISEmpty(reportName) = False Then
             If BackEndDatabase = 0 Then
-                DD = CreateObject("ADODB.Connection")
+                infoConnection = CreateObject("ADODB.Connection")
                 targetConnection = CreateObject("ADODB.Connection")
-                DD0 = CreateObject("ADODB.Recordset")
-                DD.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
+                hostsRecordset = CreateObject("ADODB.Recordset")
+                infoConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
 
                 targetConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName(reportName))
-                DDB = "tblDomainSummaryHostsList"
+                targetTable = "tblDomainSummaryHostsList"
             Else
-                If OpenDBConnectionEx(DD, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
+                If OpenDBConnectionEx(infoConnection, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
                     OpenDBConnectionEx(targetConnection, _dataHandler.SingleSQLDbName(reportName))
-                    DDB = "[" & _dataHandler.Gstr_TableTimeStamp & "tblDomainSummaryHostsList" & "]"
+                    targetTable = "[" & _dataHandler.Gstr_TableTimeStamp & "tblDomainSummaryHostsList" & "]"
                 End If
             End If
-            If DD.State Then
+            If infoConnection.State Then
                 If BackEndDatabase = 0 Then
                     ' Both sides are lowercased, so task and domain names match regardless of
                     ' case.
-                    DD0.Open("Select * from tblDomainSummaryHostsList where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)), DD, 0, 1)
+                    hostsRecordset.Open("Select * from tblDomainSummaryHostsList where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)), infoConnection, 0, 1)
                 Else
-                    OpenRecordsetEx(DD, DD0, "Select * from " & "[Infot" & "blDomainSummaryHostsList" & "]" & " where LOWER(TaskName) = " & LCase(Quotes(_taskName)) & " and LOWER([Domain Name]) = " & Quotes(LCase(domainName)))
+                    OpenRecordsetEx(infoConnection, hostsRecordset, "Select * from " & "[Infot" & "blDomainSummaryHostsList" & "]" & " where LOWER(TaskName) = " & LCase(Quotes(_taskName)) & " and LOWER([Domain Name]) = " & Quotes(LCase(domainName)))
                 End If
-                If DD0.State Then
+                If hostsRecordset.State Then
                     If targetConnection.State Then
-                        Do While Not DD0.EOF
+                        Do While Not hostsRecordset.EOF
                             ' The target table is neither cleared nor checked first, so each call
                             ' appends one row per source row.
-                            targetConnection.Execute("Insert into " & DDB & "([Domain Name],[Host Name]) values (" & Quotes(DD0("Domain Name").value) & "," & Quotes(DD0("Host Name").value) & ")")
-                            DD0.MoveNext()
+                            targetConnection.Execute("Insert into " & targetTable & "([Domain Name],[Host Name]) values (" & Quotes(hostsRecordset("Domain Name").value) & "," & Quotes(hostsRecordset("Host Name").value) & ")")
+                            hostsRecordset.MoveNext()
                         Loop
                     End If
-                    DD0.Close()
+                    hostsRecordset.Close()
                 End If
-                DD.Close()
+                infoConnection.Close()
             End If
         End If
 ' Both the normal path and the error path end here. Each object is closed only if it is still
 ' open, because the main path may already have closed it.
-Continue_Renamed:
-        If Not DD0 Is Nothing Then
-            If DD0.State Then
-                DD0.Close()
+CleanUp:
+        If Not hostsRecordset Is Nothing Then
+            If hostsRecordset.State Then
+                hostsRecordset.Close()
             End If
         End If
-        If Not DD Is Nothing Then
-            If DD.State Then
-                DD.Close()
+        If Not infoConnection Is Nothing Then
+            If infoConnection.State Then
+                infoConnection.Close()
             End If
         End If
         If Not targetConnection Is Nothing Then
@@ -110,14 +110,14 @@ Continue_Renamed:
                 targetConnection.Close()
             End If
         End If
-        DD = Nothing
-        DD0 = Nothing
+        infoConnection = Nothing
+        hostsRecordset = Nothing
         targetConnection = Nothing
         Exit Sub
 ErrLine:
         WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "ReportExportForm", "SaveDomainSummaryHosts", "")
         ' Resume clears the error state before the cleanup runs.
-        Resume Continue_Renamed
+        Resume CleanUp
     End Sub
     ''' <summary>
     ''' Returns 0 when the connection does not open or no matching row exists, because scanOption
@@ -157,27 +157,27 @@ ErrLine:
     ''' output is written only when the caller passes a non-Nothing object for it.
     ''' </summary>
     Private Sub LoadScheduledReportSelections(ByRef taskName As String, ByRef reportName As String, Optional ByRef reportCategory As Object = Nothing, Optional ByRef usersListRequired As Object = Nothing, Optional ByRef sharesListRequired As Object = Nothing)
-        Dim DB As Object = Nothing
+        Dim infoConnection As Object = Nothing
         Dim reportsManager As NTFSAuditorManager.Reports
-        Dim Drs As Object = Nothing
+        Dim reportRecordset As Object = Nothing
         Try
             If BackEndDatabase = 0 Then
-                DB = CreateObject("ADODB.Connection")
-                DB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
+                infoConnection = CreateObject("ADODB.Connection")
+                infoConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
             Else
-                OpenDBConnectionEx(DB, "NTFSSecurityAuditor-" & My.Computer.Name)
+                OpenDBConnectionEx(infoConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
-            If DB.State Then
+            If infoConnection.State Then
                 If BackEndDatabase = 0 Then
-                    Drs = CreateObject("ADODB.Recordset")
-                    Drs.Open("Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]", DB, 0, 1)
+                    reportRecordset = CreateObject("ADODB.Recordset")
+                    reportRecordset.Open("Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]", infoConnection, 0, 1)
                 Else
-                    OpenRecordsetEx(DB, Drs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from " & "[Infot" & "blScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]")
+                    OpenRecordsetEx(infoConnection, reportRecordset, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from " & "[Infot" & "blScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]")
                 End If
 
-                If Drs.State Then
+                If reportRecordset.State Then
 
-                    If Not Drs.EOF Then
+                    If Not reportRecordset.EOF Then
                         reportsManager = New NTFSAuditorManager.Reports
 
 
@@ -186,19 +186,19 @@ ErrLine:
                         ADConnectionManager.SQLServerUserName = SQLServerUserName
                         ADConnectionManager.SQLServerUserPassword = SQLServerUserPassword
                         ADConnectionManager.CurrentAuthMode = CurrentAuthMode
-                        Dim Ari As BuiltinReportCategory
+                        Dim category As BuiltinReportCategory
 
-                        Ari = BuiltinReportCategory.BuiltinReportCategory_Unknown
+                        category = BuiltinReportCategory.BuiltinReportCategory_Unknown
 
-                        Ari = reportsManager.GetReportCategoryIDForReport(Drs("Report Name").Value)
+                        category = reportsManager.GetReportCategoryIDForReport(reportRecordset("Report Name").Value)
 
                         If Not IsNothing(reportCategory) Then
-                            reportCategory = Ari
+                            reportCategory = category
                         End If
 
                         ' Unknown reports and domain user resource reports never need a users or
                         ' shares selection, so both flags are forced to False.
-                        If (Ari = BuiltinReportCategory.BuiltinReportCategory_Unknown) Or (Ari = BuiltinReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS) Then
+                        If (category = BuiltinReportCategory.BuiltinReportCategory_Unknown) Or (category = BuiltinReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS) Then
 
                             If Not IsNothing(usersListRequired) Then
                                 usersListRequired = False
@@ -213,20 +213,20 @@ ErrLine:
                                 ' The flag is set to False first, so it stays False if the lookup
                                 ' throws and control moves to Catch.
                                 usersListRequired = False
-                                usersListRequired = reportsManager.IsUsersListSelectionRequired(Drs("Report Name").Value)
+                                usersListRequired = reportsManager.IsUsersListSelectionRequired(reportRecordset("Report Name").Value)
                             End If
                             If Not IsNothing(sharesListRequired) Then
                                 sharesListRequired = False
-                                sharesListRequired = reportsManager.IsSharesListSelectionRequired(Drs("Report Name").Value)
+                                sharesListRequired = reportsManager.IsSharesListSelectionRequired(reportRecordset("Report Name").Value)
                             End If
 
                         End If
                         reportsManager = Nothing
                     End If
 
-                    Drs.Close()
+                    reportRecordset.Close()
                 End If
-                DB.Close()
+                infoConnection.Close()
             End If
 
         Catch ex As Exception
@@ -235,16 +235,16 @@ ErrLine:
             WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Mglob", "GetScheduledReportUserAndShareListSelectionProperties", "")
         Finally
             ' Finally closes anything the Try block left open, including after an exception.
-            If Not Drs Is Nothing Then
-                If Drs.State Then
-                    Drs.Close()
+            If Not reportRecordset Is Nothing Then
+                If reportRecordset.State Then
+                    reportRecordset.Close()
                 End If
-                Drs = Nothing
+                reportRecordset = Nothing
             End If
-            If DB.State Then
-                DB.Close()
+            If infoConnection.State Then
+                infoConnection.Close()
             End If
-            DB = Nothing
+            infoConnection = Nothing
             reportsManager = Nothing
         End Try
 

@@ -14,10 +14,10 @@ Partial Friend Class ReportExportForm
     ''' </summary>
     Private Sub PrepareFolderPermissionsReport(ByVal Callingmodule As String, ByVal Astr_FormNameStr As String, ByVal astr_Domain As String, ByVal astrSubFldIncluded As String)
         On Error GoTo ErrHandler
-        Dim Strings_Teststr As String
+        Dim reportQuery As String
         Dim Integer_Looper As Integer
-        Dim Dataset_DataResults As NTFSAuditorManager.Reports
-        Dim TempBuiltinReport As String
+        Dim permissionsReport As NTFSAuditorManager.Reports
+        Dim reportsDbName As String
         Dim Bool_IsProceedDatabase As Boolean
         Dim IncludeMembership, IncludeSID, blnPermitted As Boolean
         Dim tmpDbPath() As Object = Nothing
@@ -35,14 +35,14 @@ Partial Friend Class ReportExportForm
             Else
                 _dataHandler.CheckScheduleSQLDB("Reports", _dataHandler.Gstr_TableTimeStamp)
             End If
-            Dataset_DataResults = New NTFSAuditorManager.Reports
-            Dataset_DataResults.GObj_DataHandler = _dataHandler
+            permissionsReport = New NTFSAuditorManager.Reports
+            permissionsReport.GObj_DataHandler = _dataHandler
             'Assuming that dgr is filled with permissions data
             _dataHandler.GStr_Tab = "Reports-" & Callingmodule
             ' Handles are passed as Int32 so Reports can post progress text into these boxes.
             ' Reading Handle creates the window if it does not exist yet.
-            Dataset_DataResults.PermissionsReportStatusWindowHandle = txtStatus.Handle.ToInt32
-            Dataset_DataResults.PermissionsReportFolderNameWindowHandle = txtFolderName.Handle.ToInt32
+            permissionsReport.PermissionsReportStatusWindowHandle = txtStatus.Handle.ToInt32
+            permissionsReport.PermissionsReportFolderNameWindowHandle = txtFolderName.Handle.ToInt32
             NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = ScheduleHelpers.BackEndDatabase
             NTFSAuditorCommon.ADConnectionManager.SQLServerName = ScheduleHelpers.SQLServerName
             NTFSAuditorCommon.ADConnectionManager.SQLServerUserName = ScheduleHelpers.SQLServerUserName
@@ -51,18 +51,18 @@ Partial Friend Class ReportExportForm
             ' Only these eight report IDs get the status text boxes and the membership and SID
             ' flags. Other reports run with the object's own settings.
             If (Callingmodule = "Report214") Or (Callingmodule = "Report215") Or (Callingmodule = "Report224") Or (Callingmodule = "Report225") Or (Callingmodule = "Report211") Or (Callingmodule = "Report212") Or (Callingmodule = "Report222") Or (Callingmodule = "Report223") Then
-                Dataset_DataResults.ConnectionMGRObject = Nothing
-                Dataset_DataResults.PermissionReportFolderTexbox_PowerExport = txtStatus
-                Dataset_DataResults.PermissionReportFolderProcessingTexbox_PowerExport = txtFolderName
-                Dataset_DataResults.IncludeMembership = IncludeMembership
-                Dataset_DataResults.IncludeSID = IncludeSID
+                permissionsReport.ConnectionMGRObject = Nothing
+                permissionsReport.PermissionReportFolderTexbox_PowerExport = txtStatus
+                permissionsReport.PermissionReportFolderProcessingTexbox_PowerExport = txtFolderName
+                permissionsReport.IncludeMembership = IncludeMembership
+                permissionsReport.IncludeSID = IncludeSID
             End If
-            Dataset_DataResults.Collect(Callingmodule, 0, False, Nothing, Nothing, Nothing, tmpDbPath, Nothing, Nothing, False)
+            permissionsReport.Collect(Callingmodule, 0, False, Nothing, Nothing, Nothing, tmpDbPath, Nothing, Nothing, False)
 
             If ScheduleHelpers.BackEndDatabase = 0 Then
-                TempBuiltinReport = _dataHandler.DbName("Reports")
+                reportsDbName = _dataHandler.DbName("Reports")
             Else
-                TempBuiltinReport = _dataHandler.SingleSQLDbName("Reports")
+                reportsDbName = _dataHandler.SingleSQLDbName("Reports")
             End If
 
             ' tmpDbPath must be an array by this point. UBound on Nothing raises, and control
@@ -74,23 +74,23 @@ Partial Friend Class ReportExportForm
                 ' Blank or whitespace-only entries in tmpDbPath are skipped, so nothing is
                 ' queried or filled for them.
                 If (Not ISEmpty(Trim(tmpDbPath(Integer_Looper)))) Then
-                    Dataset_DataResults.PutUNCFolderPathName(tmpDbPath(Integer_Looper))
-                    Strings_Teststr = Dataset_DataResults.Query
-                    Call FillDGrid(_dataHandler.GGrid, Dataset_DataResults.Query, TempBuiltinReport, Dataset_DataResults.GetGridHeader, False, Bool_IsProceedDatabase)
+                    permissionsReport.PutUNCFolderPathName(tmpDbPath(Integer_Looper))
+                    reportQuery = permissionsReport.Query
+                    Call FillDGrid(_dataHandler.GGrid, permissionsReport.Query, reportsDbName, permissionsReport.GetGridHeader, False, Bool_IsProceedDatabase)
                     ' After the loop, these two fields hold the database name and query of the
                     ' last non-empty path, not of every path.
-                    _lastDbName = TempBuiltinReport
-                    _lastQuery = Strings_Teststr
+                    _lastDbName = reportsDbName
+                    _lastQuery = reportQuery
                 End If
             Next
-            Dataset_DataResults = Nothing
+            permissionsReport = Nothing
         End If
 
 CleanUp:
         If Not IsNothing(tmpDbPath) Then
             tmpDbPath = Nothing
         End If
-        Dataset_DataResults = Nothing
+        permissionsReport = Nothing
         Exit Sub
 
 ErrHandler:
@@ -143,7 +143,7 @@ ErrHandler:
             ' An empty query exits before any connection is opened. The GoTo still runs the
             ' Finally block.
             If ISEmpty(StrQuery) Then
-                GoTo exit_Renamed
+                GoTo ExitFunction
             End If
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
             If GB_FullVersion = True Then
@@ -224,7 +224,7 @@ ErrHandler:
                     CloseSQLConnection(gobj_SQLDbConn, False)
                 End If
             End If
-            GoTo exit_Renamed
+            GoTo ExitFunction
         Catch Ex As Exception
             Call WriteToLogFile(NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), Err.Number, Err.Description, "Schedule", "ShowReportViewerEx", "")
             boolResult = False
@@ -243,7 +243,7 @@ ErrHandler:
                 End If
             End If
         End Try
-exit_Renamed:
+ExitFunction:
     End Function
 
     ''' <summary>
