@@ -211,7 +211,7 @@ ErrFailed:
         End Try
     End Sub
 
-    Private Sub SaveExportSettings(ByVal RIM As String, ByVal strReportCriteria As String, _
+    Private Sub SaveExportSettings(ByVal serverReportName As String, ByVal exportPath As String, _
                           ByVal strReportRowCriteria As String, ByVal strReportDataType As String, _
                           ByVal strReportName As String, ByVal strScanDetails As String)
         'Purpose:To write the torn archive settings file 
@@ -244,11 +244,11 @@ ErrFailed:
             ' If _taskName is Nothing this throws; the error is logged and the settings file is
             ' not rewritten.
             drow(0) = _taskName.ToString
-            drow(1) = RIM.ToString
-            drow(2) = strReportCriteria.ToString
+            drow(1) = serverReportName.ToString
+            drow(2) = exportPath.ToString
             ' The primary category must be looked up first, because the sub-category below is
             ' derived from it.
-            GetRootCategory_For_StandardReports(RIM.ToString, PrimaryCategory)
+            GetRootCategory_For_StandardReports(serverReportName.ToString, PrimaryCategory)
             drow(3) = PrimaryCategory.ToString
             GetCategoryForReports(PrimaryCategory.ToString, SubCategory)
             drow(4) = SubCategory.ToString
@@ -410,7 +410,7 @@ Ex_Proc:
         Dim report As Pelvera.ReportViewer.Manager.Main = Nothing
         Dim bOpened As Boolean = False
         Dim cText As String = ""
-        Dim PreviousRecordsetEx_ADODB As Object = Nothing
+        Dim recordset As Object = Nothing
         Dim l_Dateset As DataSet = Nothing
         Dim l_DataAdapter As OleDb.OleDbDataAdapter = Nothing
         Dim Connection_Open_OleDB As OleDb.OleDbConnection = Nothing
@@ -446,21 +446,21 @@ Ex_Proc:
                     If BackEndDatabase = DatabaseKind.MDB Then
                         ' A client-side cursor is requested for both back ends before the
                         ' recordset is handed to the report viewer.
-                        bOpened = OpenRecordSet(PreviousRecordsetEx_ADODB, strQuery, oConnection, _
+                        bOpened = OpenRecordSet(recordset, strQuery, oConnection, _
                            CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient)
 
                     Else
-                        bOpened = OpenRecordsetEx_WithLocation(oConnection, PreviousRecordsetEx_ADODB, strQuery, CursorLocation.adUseClient)
+                        bOpened = OpenRecordsetEx_WithLocation(oConnection, recordset, strQuery, CursorLocation.adUseClient)
 
 
                     End If
 
                 Else
                     If BackEndDatabase = DatabaseKind.MDB Then
-                        bOpened = OpenRecordSet(PreviousRecordsetEx_ADODB, strQuery, oConnection, _
+                        bOpened = OpenRecordSet(recordset, strQuery, oConnection, _
                            CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient)
                     Else
-                        bOpened = OpenRecordsetEx_WithLocation(oConnection, PreviousRecordsetEx_ADODB, strQuery, CursorLocation.adUseClient)
+                        bOpened = OpenRecordsetEx_WithLocation(oConnection, recordset, strQuery, CursorLocation.adUseClient)
                     End If
 
                 End If
@@ -473,7 +473,7 @@ Ex_Proc:
                     reportTitle = reportTitle.Replace(":", "-")
                     reportTitle = reportTitle.Replace("/", "-")
                     reportTitle = reportTitle.Replace("=", "-")
-                    If report.CreateReportUsingRecordSet(PreviousRecordsetEx_ADODB) Then
+                    If report.CreateReportUsingRecordSet(recordset) Then
                         If report.LoadReportViewer = True Then
                             If exportFormat = "Archive" Then
                                 ' The name is compared after character replacement; these names
@@ -514,9 +514,9 @@ Ex_Proc:
                 ' The recordset is closed with the routine that matches the back end it was opened
                 ' with.
                 If BackEndDatabase = DatabaseKind.MDB Then
-                    CloseRecordset(PreviousRecordsetEx_ADODB, True)
+                    CloseRecordset(recordset, True)
                 Else
-                    CloseRecordsetEx(PreviousRecordsetEx_ADODB)
+                    CloseRecordsetEx(recordset)
                 End If
             End If
 
@@ -536,12 +536,12 @@ Ex_Proc:
             report = Nothing
             ' The Finally block closes the recordset and connection again when they are still set,
             ' covering exits caused by an exception.
-            If Not PreviousRecordsetEx_ADODB = Nothing Then
+            If Not recordset = Nothing Then
                 If BackEndDatabase = DatabaseKind.MDB Then
 
-                    CloseRecordset(PreviousRecordsetEx_ADODB, True)
+                    CloseRecordset(recordset, True)
                 Else
-                    CloseRecordsetEx(PreviousRecordsetEx_ADODB)
+                    CloseRecordsetEx(recordset)
                 End If
             End If
             If oConnection IsNot Nothing Then

@@ -497,19 +497,19 @@ ErrHandler:
     ''' </summary>
     Public Function Zap(ByVal Astr_TableName As String, ByVal Astr_DbName As String, Optional ByVal astrCondition As String = "") As Boolean
         On Error GoTo ErrHandler
-        Dim GADORec As Object
-        GADORec = CreateObject("ADODB.Connection")
+        Dim connection As Object
+        connection = CreateObject("ADODB.Connection")
 
-        OpenConnection(GADORec, Astr_DbName)
-        GADORec.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , adExecuteNoRecords)
-        Call CloseConnection(GADORec)
+        OpenConnection(connection, Astr_DbName)
+        connection.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , adExecuteNoRecords)
+        Call CloseConnection(connection)
 
         Zap = True
         Exit Function
 
 ErrHandler:
-        If Not IsNothing(GADORec) Then
-            Call CloseConnection(GADORec)
+        If Not IsNothing(connection) Then
+            Call CloseConnection(connection)
         End If
         Zap = False
     End Function

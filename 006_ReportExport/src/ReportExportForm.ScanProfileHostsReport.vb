@@ -9,8 +9,8 @@ Partial Friend Class ReportExportForm
         Dim CriteriaFlag As Short
         Dim PrinterExists As Boolean = False
         Dim rsCriteria As Object = Nothing
-        Dim RSconn As Object = Nothing
-        Dim ObjRecordSet As Object
+        Dim reportsConnection As Object = Nothing
+        Dim reportManager As Object
         Dim rsTemp As Object = Nothing
         Dim varPrinter As Object
         Dim QuestionText As String
@@ -60,15 +60,15 @@ Partial Friend Class ReportExportForm
         DataHandler.GStr_Resource = ("Reports") 'the database type is not known yet, so the Reports resource is used for both MS Access and SQL
         If BackEndDatabase = 0 Then
             DataHandler.CheckDb(".")
-            RSconn = CreateObject("ADODB.Connection")
-            RSconn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
+            reportsConnection = CreateObject("ADODB.Connection")
+            reportsConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
         Else
             DataHandler.CheckScheduleSQLDB(".", _dataHandler.Gstr_TableTimeStamp)
-            Call OpenDBConnectionEx(RSconn, _dataHandler.SingleSQLDbName("Reports"))
+            Call OpenDBConnectionEx(reportsConnection, _dataHandler.SingleSQLDbName("Reports"))
         End If
         ' This clears earlier target rows for this task, so the inserts below hold only this run's
         ' hosts or domains. It must run before CreateReportConfig and the inserts.
-        RSconn.Execute("Delete from [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] where TaskName = " & Quotes(_taskName))
+        reportsConnection.Execute("Delete from [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] where TaskName = " & Quotes(_taskName))
 
         CreateReportConfig()
 
@@ -81,8 +81,8 @@ Partial Friend Class ReportExportForm
         Else
             Call OpenRecordsetEx_WithLocation(_connection, rsTemp, "Select * from [InfotblSchedules] Where LOWER(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), ScheduleHelpers.CursorLocation.adUseClient)
         End If
-        ObjRecordSet = New NTFSAuditorManager.Reports()
-        ObjRecordSet.gobj_DataHandler = _dataHandler
+        reportManager = New NTFSAuditorManager.Reports()
+        reportManager.gobj_DataHandler = _dataHandler
         NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = BackEndDatabase
         NTFSAuditorCommon.ADConnectionManager.SQLServerName = SQLServerName
         NTFSAuditorCommon.ADConnectionManager.SQLServerUserName = SQLServerUserName
@@ -138,7 +138,7 @@ Partial Friend Class ReportExportForm
                                 ' so the new entry goes at index count - 1.
                                 ReDim Preserve ComputerList(_serverCount - 1)
                                 ComputerList(_serverCount - 1) = "\\" & rsProfile("Host Name").Value
-                                RSconn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsProfile("Host Name").Value) & ")")
+                                reportsConnection.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsProfile("Host Name").Value) & ")")
                             Else
                                 ' List.Contains compares strings exactly and case-sensitively, so
                                 ' "CORP" and "corp" are kept as separate domains.
@@ -147,7 +147,7 @@ Partial Friend Class ReportExportForm
                                     _domainCount = _domainCount + 1
                                     ReDim Preserve DomainList(_domainCount - 1)
                                     DomainList(_domainCount - 1) = rsProfile("Domain Name").Value
-                                    RSconn.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsProfile("Domain Name").Value) & ")")
+                                    reportsConnection.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(rsProfile("Domain Name").Value) & ")")
                                 End If
                             End If
 
@@ -168,7 +168,7 @@ Partial Friend Class ReportExportForm
         DataHandler.GStr_Tab = "Reports-" & _dbRecordset("Report Name").value
         LblStatus.Text = "Collecting report..."
         Me.Refresh()
-        IsCriteriaRequired = ObjRecordSet.IsCriteriaRequiredToCollect(_dbRecordset("Report Name").value)
+        IsCriteriaRequired = reportManager.IsCriteriaRequiredToCollect(_dbRecordset("Report Name").value)
         If IsCriteriaRequired = True Then
             CriteriaFlag = 0
 
@@ -210,14 +210,14 @@ Partial Friend Class ReportExportForm
                         _domainCount = 0
                         ReDim ComputerList(0)
                         ComputerList(0) = "\\" & DomainName
-                        RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainName) & ")")
+                        reportsConnection.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainName) & ")")
 
                     Else
                         _domainCount = 1
                         _serverCount = 0
                         ReDim DomainList(_domainCount)
                         DomainList(0) = Mid(rsCriteria("Criteria2").value, 3, InStr(rsCriteria("Criteria2").value, "\") - 3)
-                        RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainList(0)) & ")")
+                        reportsConnection.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainList(0)) & ")")
                     End If
 
                 ElseIf Microsoft.VisualBasic.Left(CriteriaPrefix, 1) = "S" Then ' particular domain selected
@@ -229,11 +229,11 @@ Partial Friend Class ReportExportForm
                     ' Starting at character 3 drops the leading "\\" again, so the config row and
                     ' the report suffix hold the plain name.
                     DomainName = Mid(CStr(ComputerList(0)), 3)
-                    RSconn.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainName) & ")")
+                    reportsConnection.Execute("Insert into[" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] (TaskName,ReportID,Detail1) values(" & Quotes(_taskName) & "," & Quotes(_dbRecordset("Report Name").value) & "," & Quotes(DomainName) & ")")
                 End If
 
                 ' Collection runs once per criteria row, using the lists as that row left them.
-                Call CollectReport(ObjRecordSet, True, DomainList, ComputerList, CriteriaItem)
+                Call CollectReport(reportManager, True, DomainList, ComputerList, CriteriaItem)
 
                 rsCriteria.MoveNext()
             End While
@@ -243,10 +243,10 @@ Partial Friend Class ReportExportForm
             rsCriteria = Nothing
         Else
 
-            Call CollectReport(ObjRecordSet, False, DomainList, ComputerList, Nothing)
+            Call CollectReport(reportManager, False, DomainList, ComputerList, Nothing)
         End If
-        RSconn.Close()
-        RSconn = Nothing
+        reportsConnection.Close()
+        reportsConnection = Nothing
         ' Progress moves once after collection and once after delivery.
         _progressControl.Increment()
 
@@ -254,11 +254,11 @@ Partial Friend Class ReportExportForm
 
         Me.Refresh()
 
-        Query = ObjRecordSet.Query
-        _scheduleName = ObjRecordSet.GetGridHeader
-        FillDGrid(DataHandler.GGrid, Query, IIf(BackEndDatabase = 0, DataHandler.DbName("."), DataHandler.SingleSQLDbName(".")), ObjRecordSet.GetGridHeader, False, True)
+        Query = reportManager.Query
+        _scheduleName = reportManager.GetGridHeader
+        FillDGrid(DataHandler.GGrid, Query, IIf(BackEndDatabase = 0, DataHandler.DbName("."), DataHandler.SingleSQLDbName(".")), reportManager.GetGridHeader, False, True)
 
-        DataHandler.GStr_Tab = ObjRecordSet.GetReportName(_dbRecordset("Report Name").value)
+        DataHandler.GStr_Tab = reportManager.GetReportName(_dbRecordset("Report Name").value)
 
         ' This is the only call here that receives the Print value and printer name, so they take
         ' effect only when Export is "Y".
@@ -311,7 +311,7 @@ Partial Friend Class ReportExportForm
         Me.Refresh()
 
         QuestionText = ""
-        ObjRecordSet = Nothing
+        reportManager = Nothing
 
         ' rsTemp stays open through the whole run and is closed only here.
         rsTemp.Close()
