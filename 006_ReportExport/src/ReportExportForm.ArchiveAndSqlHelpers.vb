@@ -343,7 +343,7 @@ Partial Friend Class ReportExportForm
 
         Try
             ' If sql database
-            If (BackEndDatabase = 1) Then
+            If (BackEndDatabase = DatabaseKind.SQL) Then
                 If OpenDBConnectionEx(objConn, strDatabase) Then
                     strQuery = "Select name from sys.objects where name like " & Quotes(_dataHandler.Gstr_TableTimeStamp & "%")
                     If OpenRecordsetEx(objConn, objRst, strQuery) = True Then
@@ -374,7 +374,7 @@ Partial Friend Class ReportExportForm
 
         Try
             ' If sql database
-            If (BackEndDatabase = 1) Then
+            If (BackEndDatabase = DatabaseKind.SQL) Then
                 If OpenDBConnectionEx(objConn, strDatabase) Then
                     strQuery = "Select name from sys.objects where name like " & Quotes(_dataHandler.Gstr_TableTimeStamp & "%")
                     If OpenRecordsetEx(objConn, objRst, strQuery) = True Then
@@ -420,7 +420,7 @@ Partial Friend Class ReportExportForm
             ' With BackEndDatabase 0, the local ADO database is used and strResName is
             ' cleared, so the table name has no prefix. Otherwise strResName is prepended
             ' inside the brackets, so "X_" gives "[X_tblFolderPermReportLevelOptions]".
-            If (ADConnectionManager.BackEndDatabase = 0) Then
+            If (ADConnectionManager.BackEndDatabase = DatabaseKind.MDB) Then
                 objConn = CreateObject("ADODB.Connection")
                 bReturn = OpenConnection(objConn, strDBFullPath)
                 strResName = ""
@@ -438,7 +438,7 @@ Partial Friend Class ReportExportForm
                     End If
                 End If
                 strSQL = strSQL & strCriteria
-                If (ADConnectionManager.BackEndDatabase = 0) Then
+                If (ADConnectionManager.BackEndDatabase = DatabaseKind.MDB) Then
                     objRst = CreateObject("ADODB.Recordset")
                     blnResult = OpenRecordSet(objRst, strSQL, objConn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseServer)
                 Else
@@ -456,14 +456,14 @@ Partial Friend Class ReportExportForm
                         blnIncludeSid = IIf(objRst("Include SID").Value = "Y", True, False)
                     End If
 
-                    If (ADConnectionManager.BackEndDatabase = 0) Then
+                    If (ADConnectionManager.BackEndDatabase = DatabaseKind.MDB) Then
                         Call CloseRecordset(objRst, True)
                     Else
                         CloseRecordsetEx(objRst)
                     End If
                 End If
 
-                If (ADConnectionManager.BackEndDatabase = 0) Then
+                If (ADConnectionManager.BackEndDatabase = DatabaseKind.MDB) Then
                     Call CloseConnection(objConn)
                 Else
                     CloseDBConnectionEx(objConn)
@@ -474,14 +474,14 @@ Partial Friend Class ReportExportForm
 ' here even for objects already closed above, so they must tolerate a second call.
 L0:
         If Not objRst Is Nothing Then
-            If (ADConnectionManager.BackEndDatabase = 0) Then
+            If (ADConnectionManager.BackEndDatabase = DatabaseKind.MDB) Then
                 Call CloseRecordset(objRst, True)
             Else
                 CloseRecordsetEx(objRst)
             End If
         End If
         If Not objConn Is Nothing Then
-            If (ADConnectionManager.BackEndDatabase = 0) Then
+            If (ADConnectionManager.BackEndDatabase = DatabaseKind.MDB) Then
                 Call CloseConnection(objConn)
             Else
                 CloseDBConnectionEx(objConn)

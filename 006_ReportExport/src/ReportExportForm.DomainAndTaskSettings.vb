@@ -56,7 +56,7 @@ Partial Friend Class ReportExportForm
         Dim hostsRecordset As Object = Nothing
         Dim targetTable As String = String.Empty
         If ISEmpty(domainName) = False And ISEmpty(reportName) = False Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 infoConnection = CreateObject("ADODB.Connection")
                 targetConnection = CreateObject("ADODB.Connection")
                 hostsRecordset = CreateObject("ADODB.Recordset")
@@ -71,7 +71,7 @@ Partial Friend Class ReportExportForm
                 End If
             End If
             If infoConnection.State Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     ' Both sides are lowercased, so task and domain names match regardless of
                     ' case.
                     hostsRecordset.Open("Select * from tblDomainSummaryHostsList where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)), infoConnection, 0, 1)
@@ -127,14 +127,14 @@ ErrLine:
         Dim scanConnection As Object = Nothing
         Dim scanRecordset As Object = Nothing
         Dim scanOption As Short
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = DatabaseKind.MDB Then
             scanConnection = CreateObject("ADODB.Connection")
             scanConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
         Else
             OpenDBConnectionEx(scanConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
         End If
         If scanConnection.State Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 scanRecordset = CreateObject("ADODB.Recordset")
                 scanRecordset.Open("Select * from tblDomainScanOption Where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)) & " and lcase([Report Name]) = " & Quotes(reportName), scanConnection, 0, 1)
             Else
@@ -161,14 +161,14 @@ ErrLine:
         Dim reportsManager As NTFSAuditorManager.Reports
         Dim reportRecordset As Object = Nothing
         Try
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 infoConnection = CreateObject("ADODB.Connection")
                 infoConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentPath("ARKInfo.src", True))
             Else
                 OpenDBConnectionEx(infoConnection, "NTFSSecurityAuditor-" & My.Computer.Name)
             End If
             If infoConnection.State Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     reportRecordset = CreateObject("ADODB.Recordset")
                     reportRecordset.Open("Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]", infoConnection, 0, 1)
                 Else

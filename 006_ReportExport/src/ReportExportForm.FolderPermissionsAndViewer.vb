@@ -30,7 +30,7 @@ Partial Friend Class ReportExportForm
         If PrepareSharedFoldersList(Callingmodule, Astr_FormNameStr, astr_Domain, tmpDbPath, astrSubFldIncluded) Then
             ' BackEndDatabase 0 selects Access. Any other value selects SQL Server, both here
             ' and for the database name below.
-            If ScheduleHelpers.BackEndDatabase = 0 Then
+            If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
                 _dataHandler.CheckDb("Reports")
             Else
                 _dataHandler.CheckScheduleSQLDB("Reports", _dataHandler.Gstr_TableTimeStamp)
@@ -59,7 +59,7 @@ Partial Friend Class ReportExportForm
             End If
             permissionsReport.Collect(Callingmodule, 0, False, Nothing, Nothing, Nothing, tmpDbPath, Nothing, Nothing, False)
 
-            If ScheduleHelpers.BackEndDatabase = 0 Then
+            If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
                 reportsDbName = _dataHandler.DbName("Reports")
             Else
                 reportsDbName = _dataHandler.SingleSQLDbName("Reports")
@@ -151,14 +151,14 @@ ErrHandler:
             Else
                 boolreportviewer = True
             End If
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 boolIsConnected = OpenOLEDBConnection(OLEDBDbConn, strDBFullPath)
             Else
                 boolIsConnected = OpenSQLConnection(gobj_SQLDbConn, strDBFullPath)
             End If
 
             If boolIsConnected Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     DataAdapter_1 = New OleDb.OleDbDataAdapter(StrQuery, OLEDBDbConn)
                     DataSet_1 = New System.Data.DataSet
                     DataAdapter_1.Fill(DataSet_1, "ResultTable") ' Execute the given Query
@@ -218,7 +218,7 @@ ErrHandler:
                     End If
                     boolResult = True
                 End If
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     CloseOLEDBConnection(OLEDBDbConn)
                 Else
                     CloseSQLConnection(gobj_SQLDbConn, False)
@@ -233,7 +233,7 @@ ErrHandler:
             ' set to Nothing are skipped by these checks.
             ShowReportViewerEX = boolResult
             gobj_MainObjcManager = Nothing
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 If Not OLEDBDbConn Is Nothing Then
                     CloseOLEDBConnection(OLEDBDbConn)
                 End If

@@ -50,7 +50,7 @@ Partial Friend Class ReportExportForm
             .GStr_Resource = "Reports"
             ' A value of 0 means the Jet database file. Any other value means SQL Server, where
             ' table names carry the Gstr_TableTimeStamp prefix.
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 .CheckDb(".")
                 conn = CreateObject("ADODB.Connection")
                 conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
@@ -63,7 +63,7 @@ Partial Friend Class ReportExportForm
             conn.Execute("Delete from [" & _dataHandler.Gstr_TableTimeStamp & "tblReportConfig] where TaskName = " & Quotes(_taskName))
             CreateReportConfig()
             LoadReportCriteria()
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 rsSchedule = CreateObject("ADODB.RecordSet")
                 ' 3 is adUseClient. The Open arguments 2 and 3 are adOpenDynamic and
                 ' adLockOptimistic.
@@ -120,7 +120,7 @@ Partial Friend Class ReportExportForm
             Refresh()
             criteriaRequired = report.IsCriteriaRequiredToCollect(_dbRecordset("Report Name").value)
             If criteriaRequired Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     rsCriteria = CreateObject("ADODB.Recordset")
                     rsCriteria.Open("Select Criteria2 from [tblCriteria2] where TaskName =" & Quotes(_taskName) _
                     & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
@@ -198,7 +198,7 @@ Partial Friend Class ReportExportForm
             query = report.Query
             ' The grid header also serves as the title passed to export and mail.
             _scheduleName = report.GetGridHeader
-            FillDGrid(.GGrid, query, IIf(BackEndDatabase = 0, .DbName("."), .SingleSQLDbName(".")), report.GetGridHeader(), False, True)
+            FillDGrid(.GGrid, query, IIf(BackEndDatabase = DatabaseKind.MDB, .DbName("."), .SingleSQLDbName(".")), report.GetGridHeader(), False, True)
             .GStr_Tab = report.GetReportName(_dbRecordset("Report Name").value)
 
             If _dbRecordset("Export").value = "Y" Then
@@ -210,7 +210,7 @@ Partial Friend Class ReportExportForm
                     displayName = Mid(sourceName, InStr(sourceName, "\") + 1)
                 End If
                 reportDbName = String.Empty
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     reportDbName = .DbName(".")
                 Else
                     reportDbName = .SingleSQLDbName(".")
@@ -234,7 +234,7 @@ Partial Friend Class ReportExportForm
                 End If
                 Dim mailDbName As String
                 mailDbName = String.Empty
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     mailDbName = .DbName(".")
                 Else
                     mailDbName = .SingleSQLDbName(".")

@@ -26,7 +26,7 @@ Partial Friend Class ReportExportForm
 		blnADOConnectReports = False
 		blnReportDest = False
 		
-		If BackEndDatabase = 0 Then
+		If BackEndDatabase = DatabaseKind.MDB Then
 			blnADOConnect = OpenConnection(ADOConnect, CurrentPath("ARKInfo.src", True))
             blnADOConnectReports = OpenConnection(ADOConnectReports, _dataHandler.DbName("Reports"))
             ' Rows match on the task name and on this report's "Report Name" value, which is
@@ -69,13 +69,13 @@ Partial Friend Class ReportExportForm
 							
                             rs.MoveNext()
                         End While
-                        If BackEndDatabase = 0 Then
+                        If BackEndDatabase = DatabaseKind.MDB Then
                             CloseRecordset(rsReports, True)
                         Else
                             CloseRecordsetEx(rsReports)
                         End If
 					End If
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = DatabaseKind.MDB Then
                         CloseRecordset(rs, True)
                     Else
                         CloseRecordsetEx(rs)
@@ -83,14 +83,14 @@ Partial Friend Class ReportExportForm
 					
 				End If
 				
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     CloseConnection(ADOConnectReports)
                 Else
                     CloseDBConnectionEx(ADOConnectReports)
                 End If
 			End If
 			
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseConnection(ADOConnect)
             Else
                 CloseDBConnectionEx(ADOConnect)
@@ -101,7 +101,7 @@ Partial Friend Class ReportExportForm
         ' These closes run whether or not the nested branches were entered, so objects opened
         ' before a later step failed are still released.
         If Not rs Is Nothing Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseRecordset(rs, True)
             Else
                 CloseRecordsetEx(rs)
@@ -109,7 +109,7 @@ Partial Friend Class ReportExportForm
         End If
 		
         If Not rsReports Is Nothing Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseRecordset(rsReports, True)
             Else
                 CloseRecordsetEx(rsReports)
@@ -117,7 +117,7 @@ Partial Friend Class ReportExportForm
         End If
 
         If Not ADOConnect Is Nothing Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseConnection(ADOConnect)
             Else
                 CloseDBConnectionEx(ADOConnect)
@@ -125,7 +125,7 @@ Partial Friend Class ReportExportForm
         End If
 
         If Not ADOConnectReports Is Nothing Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseConnection(ADOConnectReports)
             Else
                 CloseDBConnectionEx(ADOConnectReports)
@@ -154,7 +154,7 @@ Partial Friend Class ReportExportForm
         blnADOConnectReports = False
         blnReportDest = False
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = DatabaseKind.MDB Then
             blnADOConnect = OpenConnection(ADOConnect, CurrentPath("ARKInfo.src", True))
             blnADOConnectReports = OpenConnection(ADOConnectReports, _dataHandler.DbName("Reports"))
             blnReportsource = OpenRecordSet(rs, "SELECT * FROM [tblFolderPermReportLevelOptions] WHERE TaskName = " & Quotes(_taskName) & " AND ReportID = " & Quotes(_dbRecordset("Report Name").value), ADOConnect, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient)
@@ -190,13 +190,13 @@ Partial Friend Class ReportExportForm
 
                             rs.MoveNext()
                         End While
-                        If BackEndDatabase = 0 Then
+                        If BackEndDatabase = DatabaseKind.MDB Then
                             CloseRecordset(rsReports, True)
                         Else
                             CloseRecordsetEx(rsReports)
                         End If
                     End If
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = DatabaseKind.MDB Then
                         CloseRecordset(rs, True)
                     Else
                         CloseRecordsetEx(rs)
@@ -204,14 +204,14 @@ Partial Friend Class ReportExportForm
 
                 End If
 
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     CloseConnection(ADOConnectReports)
                 Else
                     CloseDBConnectionEx(ADOConnectReports)
                 End If
             End If
 
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseConnection(ADOConnect)
             Else
                 CloseDBConnectionEx(ADOConnect)
@@ -220,7 +220,7 @@ Partial Friend Class ReportExportForm
         End If
 
         If Not rsReports Is Nothing Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseRecordset(rsReports, True)
             Else
                 CloseRecordsetEx(rsReports)
@@ -228,7 +228,7 @@ Partial Friend Class ReportExportForm
         End If
 
         If Not rs Is Nothing Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseRecordset(rs, True)
             Else
                 CloseRecordsetEx(rs)
@@ -236,7 +236,7 @@ Partial Friend Class ReportExportForm
         End If
 
         If Not ADOConnect Is Nothing Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseConnection(ADOConnect)
             Else
                 CloseDBConnectionEx(ADOConnect)
@@ -244,7 +244,7 @@ Partial Friend Class ReportExportForm
         End If
 
         If Not ADOConnectReports Is Nothing Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 CloseConnection(ADOConnectReports)
             Else
                 CloseDBConnectionEx(ADOConnectReports)
@@ -267,7 +267,7 @@ Partial Friend Class ReportExportForm
 		rs = Nothing
 		
 		Try
-			If BackEndDatabase = 0 Then
+			If BackEndDatabase = DatabaseKind.MDB Then
 				ADOConnect = CreateObject("ADODB.Connection")
 				ADOConnect.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBPath)
 			Else
@@ -282,7 +282,7 @@ Partial Friend Class ReportExportForm
 			' returned.
 			If ADOConnect.State Then
 				
-				If BackEndDatabase = 0 Then
+				If BackEndDatabase = DatabaseKind.MDB Then
 					
 					rs = CreateObject("ADODB.Recordset")
 					' Value 3 is a client-side cursor, so RecordCount is known before the rows are

@@ -89,7 +89,7 @@ Partial Friend Class ReportExportForm
 			NTFSAuditorCommon.ADConnectionManager.SQLServerUserName = ScheduleHelpers.SQLServerUserName
 			NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword = ScheduleHelpers.SQLServerUserPassword
 			NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = ScheduleHelpers.CurrentAuthMode
-			If ScheduleHelpers.BackEndDatabase = 0 Then
+			If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 				.CheckDb("Reports")
 			Else
 				.CheckScheduleSQLDB("Reports", .Gstr_TableTimeStamp)
@@ -109,7 +109,7 @@ Partial Friend Class ReportExportForm
 			_progressControl.Increment()
 			txtStatus.Text = "Collecting report..."
 			Refresh()
-			Call PrepareFolderPermissionsReport(_dbRecordset("Report Name").Value, _taskName, IIf(ScheduleHelpers.BackEndDatabase = 0, .DbName("Reports"), .SingleSQLDbName("Reports")), .Gstr_TableTimeStamp)
+			Call PrepareFolderPermissionsReport(_dbRecordset("Report Name").Value, _taskName, IIf(ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB, .DbName("Reports"), .SingleSQLDbName("Reports")), .Gstr_TableTimeStamp)
 			_progressControl.Increment()
 			txtStatus.Text = "Exporting report..."
 			Refresh()
@@ -166,7 +166,7 @@ Partial Friend Class ReportExportForm
 		Dim strSqlServerTablePrefix As String = String.Empty
 
 		Try
-		If ScheduleHelpers.BackEndDatabase = 0 Then
+		If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
 			objInfoConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True))
 			objReportsConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
 		Else

@@ -58,7 +58,7 @@ Partial Friend Class ReportExportForm
         ' Columns are cleared so FillDGrid below builds the grid from this report's header alone.
         DataHandler.GFrm.ReportGrid.ColumnCount = 0
         DataHandler.GStr_Resource = ("Reports") 'the database type is not known yet, so the Reports resource is used for both MS Access and SQL
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = DatabaseKind.MDB Then
             DataHandler.CheckDb(".")
             reportsConnection = CreateObject("ADODB.Connection")
             reportsConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
@@ -74,7 +74,7 @@ Partial Friend Class ReportExportForm
 
         LoadReportCriteria()
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = DatabaseKind.MDB Then
             rsTemp = CreateObject("ADODB.RecordSet")
             rsTemp.CursorLocation = 3 'adUseClient
             rsTemp.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
@@ -99,10 +99,10 @@ Partial Friend Class ReportExportForm
             _serverCount = 0
 
             _domainCount = 0
-            Call EnsureProfileComputerLists(IIf(BackEndDatabase = 0, _dataHandler.DbName("Reports"), _dataHandler.SingleSQLDbName("Reports")), _dbRecordset("Report Name").value, ArgHostOption, ProfileName, ArgProfileType)
+            Call EnsureProfileComputerLists(IIf(BackEndDatabase = DatabaseKind.MDB, _dataHandler.DbName("Reports"), _dataHandler.SingleSQLDbName("Reports")), _dbRecordset("Report Name").value, ArgHostOption, ProfileName, ArgProfileType)
             HasHostConfig = False
             HasDomainConfig = False
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 RstProfileList = CreateObject("ADODB.Connection")
                 rsProfile = CreateObject("ADODB.Recordset")
                 HasHostConfig = OpenConnection(RstProfileList, _dataHandler.DbName("Reports"))
@@ -113,7 +113,7 @@ Partial Friend Class ReportExportForm
             ' HasHostConfig holds whether the connection opened and HasDomainConfig whether the
             ' profile query opened. Rows are read only when both are True.
             If HasHostConfig = True Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = DatabaseKind.MDB Then
                     HasDomainConfig = OpenRecordSet(rsProfile, "SELECT * FROM [tblProfileComputerList] WHERE [Profile Name] = " & Quotes(ProfileName), RstProfileList, ScheduleHelpers.CursorType.adOpenForwardOnly, ScheduleHelpers.LockType.adLockReadOnly, ScheduleHelpers.CursorLocation.adUseServer)
                 Else
                     HasDomainConfig = OpenRecordsetEx(RstProfileList, rsProfile, "SELECT * FROM [" & _dataHandler.Gstr_TableTimeStamp & "tblProfileComputerList] WHERE [Profile Name] = " & Quotes(ProfileName))
@@ -173,7 +173,7 @@ Partial Friend Class ReportExportForm
             CriteriaFlag = 0
 
             'collect the type of target computer criteria and the value by which the report will be generated
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 rsCriteria = CreateObject("ADODB.Recordset")
                 rsCriteria.Open("Select Criteria2 from tblCriteria2 where TaskName =" & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
             Else
@@ -256,7 +256,7 @@ Partial Friend Class ReportExportForm
 
         Query = reportManager.Query
         _scheduleName = reportManager.GetGridHeader
-        FillDGrid(DataHandler.GGrid, Query, IIf(BackEndDatabase = 0, DataHandler.DbName("."), DataHandler.SingleSQLDbName(".")), reportManager.GetGridHeader, False, True)
+        FillDGrid(DataHandler.GGrid, Query, IIf(BackEndDatabase = DatabaseKind.MDB, DataHandler.DbName("."), DataHandler.SingleSQLDbName(".")), reportManager.GetGridHeader, False, True)
 
         DataHandler.GStr_Tab = reportManager.GetReportName(_dbRecordset("Report Name").value)
 
@@ -272,7 +272,7 @@ Partial Friend Class ReportExportForm
             End If
 
             Dim strDbNameExport As String = String.Empty
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 strDbNameExport = DataHandler.DbName(".")
             Else
                 strDbNameExport = DataHandler.SingleSQLDbName(".")
@@ -299,7 +299,7 @@ Partial Friend Class ReportExportForm
             End If
 
             Dim strDbNameMail As String = String.Empty
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = DatabaseKind.MDB Then
                 strDbNameMail = DataHandler.DbName(".")
             Else
                 strDbNameMail = DataHandler.SingleSQLDbName(".")

@@ -23,7 +23,7 @@ Partial Friend Class ReportExportForm
         lstr_TempStaticProfileTable = String.Empty
 
         'Make a fresh try to Cheeck and Create of Schedule DB Table
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = DatabaseKind.MDB Then
             ' The schedule tables are checked or created before any domain is handled, so the
             ' computer list table exists when it is queried below.
             _dataHandler.CheckDb(lstr_ReportResource)
@@ -47,7 +47,7 @@ Partial Friend Class ReportExportForm
                     ' without saving the list again.
                     lbool_DomainFlag = True
                     'Copy the List of Scanned Computers into Profile Computer List Table
-                    If BackEndDatabase = 1 Then
+                    If BackEndDatabase = DatabaseKind.SQL Then
                         ' SQL Server tables carry the timestamp prefix and need brackets around
                         ' the whole name. Access uses the plain table name.
                         lstr_TempStaticProfileTable = "[" & _dataHandler.Gstr_TableTimeStamp & "tblProfileComputerList]"
@@ -288,7 +288,7 @@ Err_Fill:
         NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword = SQLServerUserPassword
         NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = CurrentAuthMode
         'Read the Computers of the Domain from Profile Computer List Table
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = DatabaseKind.MDB Then
             lobj_Connection = CreateObject("ADODB.Connection")
             lobj_Recordset = CreateObject("ADODB.Recordset")
             lbool_ConnectionFlag = OpenConnection(lobj_Connection, strTables)

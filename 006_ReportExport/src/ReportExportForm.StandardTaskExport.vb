@@ -66,7 +66,7 @@ Partial Friend Class ReportExportForm
                 ' adapts to the user's database modificaiton. for example, if the user decided to 
                 ' work in a the access database mode but when creting a task if he chooses to work with
                 'sql server this condition is important
-                If BackEndDatabase = 1 Then 'SQLSERVER Database
+                If BackEndDatabase = DatabaseKind.SQL Then 'SQLSERVER Database
                     If strResource = "Domains" Then
                         ' Only set for SQL Server; Domains tables get the "STDDOMREP" prefix
                         ' before the date and time stamp.
@@ -106,7 +106,7 @@ Partial Friend Class ReportExportForm
                 Else
                     _printerName = ""
                 End If
-                rc = GetReportHostInputOption(IIf(BackEndDatabase = 0, NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True), "NTFSSecurityAuditor-" & My.Computer.Name), _dbRecordset("Report Name").value, _taskName, profileName, profileType)
+                rc = GetReportHostInputOption(IIf(BackEndDatabase = DatabaseKind.MDB, NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True), "NTFSSecurityAuditor-" & My.Computer.Name), _dbRecordset("Report Name").value, _taskName, profileName, profileType)
 
                 ' rc 0 means host options exist and the report is exported directly; rc 1 means it
                 ' is regenerated first; any other value skips the row.
@@ -114,9 +114,9 @@ Partial Friend Class ReportExportForm
 
                     'The report is not generated but host list is available,now genarate the report
                     'and export/print it.
-                    ExportSchedule(_taskName, _dbRecordset("Report Name").value, _dbRecordset("Export").value, _dbRecordset("Export Format").value, _dbRecordset("Print").value, _printerName, strResource, Nothing, IIf(BackEndDatabase = 0, _dataHandler.DbName(strResource), _dataHandler.SingleSQLDbName(strResource)), _dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
+                    ExportSchedule(_taskName, _dbRecordset("Report Name").value, _dbRecordset("Export").value, _dbRecordset("Export Format").value, _dbRecordset("Print").value, _printerName, strResource, Nothing, IIf(BackEndDatabase = DatabaseKind.MDB, _dataHandler.DbName(strResource), _dataHandler.SingleSQLDbName(strResource)), _dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
                 ElseIf rc = 1 Then 'report options only available
-                    PrepareStandardReportData(IIf(BackEndDatabase = 0, _dataHandler.DbName(strResource), _dataHandler.SingleSQLDbName(strResource)), strResource, _dbRecordset("Report Name").value, gstrReportName, rc, profileName, profileType, Nothing, _dbRecordset("Export").value, _dbRecordset("Export Format").value, _dbRecordset("Print").value, _printerName, _dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
+                    PrepareStandardReportData(IIf(BackEndDatabase = DatabaseKind.MDB, _dataHandler.DbName(strResource), _dataHandler.SingleSQLDbName(strResource)), strResource, _dbRecordset("Report Name").value, gstrReportName, rc, profileName, profileType, Nothing, _dbRecordset("Export").value, _dbRecordset("Export Format").value, _dbRecordset("Print").value, _printerName, _dbRecordset("Email").value, _dbRecordset("Email Format").value, _dbRecordset("To Address").value, _dbRecordset("From Address").value, _dbRecordset("Mail Subject").value, _dbRecordset("Mail Body").value, _dbRecordset("SMTP Server").value, _dbRecordset("Is Zip").value)
                 End If
                 ' Without this the loop never ends.
                 _dbRecordset.MoveNext()
