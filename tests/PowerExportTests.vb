@@ -207,7 +207,7 @@ Public Class PowerExportTests
         FillDeliveryAndSchedule(wizard, taskName, Sub()
                                                       wizard.cboScheduleTask.SelectedIndex = 2
                                                       wizard.OptThe.Checked = True
-                                                      wizard.WeekComboBox.SelectedIndex = 1
+                                                      wizard.cboWeek.SelectedIndex = 1
                                                       wizard.cboday.SelectedIndex = 4
                                                       WhenShown("frmMonths", Sub(f)
                                                                                  CType(f, frmMonths).lstMonths.SetItemChecked(1, False)

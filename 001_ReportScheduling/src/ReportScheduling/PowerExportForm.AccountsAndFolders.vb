@@ -292,7 +292,7 @@ errHandler:
         lblHideIdenticalPerm.Enabled = lvwFolders.Items.Count > 0
         chkIncludeMembership.Enabled = lvwFolders.Items.Count > 0
         chkIncludeSid.Enabled = lvwFolders.Items.Count > 0
-        RemoveDomainButton.Enabled = lvwFolders.Items.Count > 0
+        cmdRemove.Enabled = lvwFolders.Items.Count > 0
     End Sub
 
     Private Sub UncheckAllFolders()

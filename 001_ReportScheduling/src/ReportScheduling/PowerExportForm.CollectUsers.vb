@@ -421,7 +421,7 @@ Partial Friend Class PowerExportForm
         End Try
     End Sub
 
-    Private Sub OnRemoveFolderClick(ByVal e As Object, ByVal sender As System.EventArgs) Handles RemoveDomainButton.Click
+    Private Sub OnRemoveFolderClick(ByVal e As Object, ByVal sender As System.EventArgs) Handles cmdRemove.Click
         RemoveListItem(lvwFolders)
         ' Next is only usable while at least one folder remains.
         cmdNext.Enabled = lvwFolders.Items.Count > 0
@@ -459,7 +459,7 @@ Partial Friend Class PowerExportForm
                     lvFolder.Items(lvFolder.Items.Count - 1).Selected = True
                 End If
             End If
-            RemoveDomainButton.Enabled = lvwFolders.Items.Count > 0
+            cmdRemove.Enabled = lvwFolders.Items.Count > 0
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "RemoveListItem")
             ' After a failure, the last row is selected if any rows are left.
@@ -479,7 +479,7 @@ Partial Friend Class PowerExportForm
                     lvFolder.Items.Remove(lvItem)
                 Next lvItem
             End If
-            RemoveDomainButton.Enabled = lvwFolders.Items.Count > 0
+            cmdRemove.Enabled = lvwFolders.Items.Count > 0
 
             Exit Sub
 
@@ -488,17 +488,17 @@ Partial Friend Class PowerExportForm
         End Try
     End Sub
 
-    Private Sub OnSavedProfileSelected(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles ReportTypeComboBox.SelectedIndexChanged
+    Private Sub OnSavedProfileSelected(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cboSavedUserProfiiles.SelectedIndexChanged
         Dim dctUserAccounts As New Dictionary(Of String, List(Of String))
 
         Try
 
 
             ' The placeholder entry and an empty box load nothing.
-            If Me.ReportTypeComboBox.Items.Count > 0 AndAlso (Me.ReportTypeComboBox.Text.ToString <> "--Select a Profile--" And Me.ReportTypeComboBox.Text.ToString <> "") Then
+            If Me.cboSavedUserProfiiles.Items.Count > 0 AndAlso (Me.cboSavedUserProfiiles.Text.ToString <> "--Select a Profile--" And Me.cboSavedUserProfiiles.Text.ToString <> "") Then
                 ' Fills dctUserAccounts with the accounts saved under the chosen profile name.
                 ' AddAccountsFromProfile then puts them in the accounts list.
-                DatabaseHelper.GetSavedUserAccounts(Me.ReportTypeComboBox.Text, dctUserAccounts)
+                DatabaseHelper.GetSavedUserAccounts(Me.cboSavedUserProfiiles.Text, dctUserAccounts)
                 AddAccountsFromProfile(lvwSelectedAccounts, dctUserAccounts)
             End If
             ' Runs even when nothing was loaded, so the Remove button always reflects the current
@@ -510,7 +510,7 @@ Partial Friend Class PowerExportForm
     End Sub
 
     Private Sub OnCreateProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs)
-        DatabaseHelper.CreateAccountProfile(ReportTypeComboBox)
+        DatabaseHelper.CreateAccountProfile(cboSavedUserProfiiles)
     End Sub
 
 

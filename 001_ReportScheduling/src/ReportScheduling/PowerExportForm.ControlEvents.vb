@@ -66,7 +66,7 @@ Partial Friend Class PowerExportForm
 
     Private Sub OnExportCheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ChkExport.CheckStateChanged
         If ToolTip1.Active Then
-            ToolTip1.Hide(NotesTextBox)
+            ToolTip1.Hide(txttoaddress)
         End If
 
         Dim bChecked As Boolean = ChkExport.CheckState = CheckState.Checked
@@ -94,7 +94,7 @@ Partial Friend Class PowerExportForm
             Exit Sub
         End If
         If ToolTip1.Active Then
-            ToolTip1.Hide(NotesTextBox)
+            ToolTip1.Hide(txttoaddress)
         End If
 
 
@@ -142,7 +142,7 @@ Partial Friend Class PowerExportForm
 
         Dim GroupAccounts As List(Of String)
         ' This branch needs a report node selected in tvwReports, since its name is read directly.
-        If RunWeeklyOption.Checked Then
+        If optSelectServer.Checked Then
             ' Get the group accounts
             LoadHostNamesForEnumeration(Me.tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
 
@@ -152,12 +152,12 @@ Partial Friend Class PowerExportForm
             LoadAccountTypeFilter(Me.lvwAccountsList, Me.tvwReports.SelectedNode.Name, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
 
-        ElseIf Me.RunDailyOption.Checked Then
+        ElseIf Me.optSelectScanProfile.Checked Then
 
             ' The placeholder entry means no profile is chosen, and the lists are left untouched.
-            If Me.HourComboBox.SelectedItem.ToString <> "--Select a Profile--" Then
+            If Me.cboSavedProfiles.SelectedItem.ToString <> "--Select a Profile--" Then
 
-                DatabaseHelper.GetComputerListView(Me.HourComboBox.SelectedItem.ToString, Profiles)
+                DatabaseHelper.GetComputerListView(Me.cboSavedProfiles.SelectedItem.ToString, Profiles)
 
                 GroupAccounts = New List(Of String)
                 Me.HostSelectionChangedForObjectEnum(Profiles, "Reports-Enumeration-UserGroups", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), GroupAccounts, StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))
@@ -318,20 +318,20 @@ Partial Friend Class PowerExportForm
         SCInfo.ExportPath = txtExportPath.Text.Trim
         SCInfo.ExportFormat = _exportFormat
         SCInfo.PrinterName = VB6.GetItemString(cboPrinters, cboPrinters.SelectedIndex)
-        SCInfo.EmailReport = SelectAllCheckBox.CheckState = CheckState.Checked
+        SCInfo.EmailReport = chkemail.CheckState = CheckState.Checked
         ' The recipient and the display name both come from the same box.
-        SCInfo.SentAddress = NotesTextBox.Text.Trim
-        SCInfo.DisplayName = NotesTextBox.Text.Trim
+        SCInfo.SentAddress = txttoaddress.Text.Trim
+        SCInfo.DisplayName = txttoaddress.Text.Trim
 
         ' An e-mail format must be selected, since SelectedItem is read without a check.
-        SCInfo.EmailFormat = Me.ReportComboBox.SelectedItem.ToString
+        SCInfo.EmailFormat = Me.cbofileformat.SelectedItem.ToString
 
         ' The SMTP server and sender address are filled from the previously stored mail settings,
         ' not from the controls on this form.
         DatabaseHelper.GetPreviousSettings(SCInfo.SMTPServer, SCInfo.FromAddress)
         SCInfo.MailBody = NTFSAuditorCommon.mGlob.strmailbody
         SCInfo.MailSubject = NTFSAuditorCommon.mGlob.strmailsubject
-        If Me.IncludeEmailCheckBox.Checked = True Then
+        If Me.chkcompress.Checked = True Then
             SCInfo.IsZip = True
         Else
             SCInfo.IsZip = False
@@ -346,19 +346,19 @@ Partial Friend Class PowerExportForm
         ' dependent controls.
         ChkExport.CheckState = IIf(SCInfo.ExportReport = True, CheckState.Checked, CheckState.Unchecked)
         ChkPrint.CheckState = IIf(SCInfo.PrintReport = True, CheckState.Checked, CheckState.Unchecked)
-        SelectAllCheckBox.CheckState = IIf(SCInfo.EmailReport = True, CheckState.Checked, CheckState.Unchecked)
+        chkemail.CheckState = IIf(SCInfo.EmailReport = True, CheckState.Checked, CheckState.Unchecked)
         ' Mail fields are restored only when e-mailing is on, and _additionalMailSettings must
         ' then exist.
-        If SelectAllCheckBox.CheckState = CheckState.Checked Then
+        If chkemail.CheckState = CheckState.Checked Then
 
-            NotesTextBox.Text = SCInfo.DisplayName
-            ReportComboBox.SelectedItem = SCInfo.EmailFormat
-            IncludeEmailCheckBox.CheckState = IIf(SCInfo.IsZip = True, CheckState.Checked, CheckState.Unchecked)
+            txttoaddress.Text = SCInfo.DisplayName
+            cbofileformat.SelectedItem = SCInfo.EmailFormat
+            chkcompress.CheckState = IIf(SCInfo.IsZip = True, CheckState.Checked, CheckState.Unchecked)
 
             _additionalMailSettings.txtMailServer.Text = SCInfo.SMTPServer
             _additionalMailSettings.txtFromAddress.Text = SCInfo.FromAddress
             _additionalMailSettings.txtSubject.Text = SCInfo.MailSubject
-            _additionalMailSettings.txtToAddress.Text = NotesTextBox.Text.Trim
+            _additionalMailSettings.txtToAddress.Text = txttoaddress.Text.Trim
             _additionalMailSettings.txtMailBody.Text = SCInfo.MailBody
         End If
         txtExportPath.Text = SCInfo.ExportPath

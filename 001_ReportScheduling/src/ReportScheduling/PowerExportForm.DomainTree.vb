@@ -8,14 +8,14 @@ Partial Friend Class PowerExportForm
     'Other declarations
 
 #Region "event handelling"
-    Private Sub HandleTreeKeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles DomainsTree.KeyPress
+    Private Sub HandleTreeKeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles tvwUserListServers.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
         If KeyAscii = System.Windows.Forms.Keys.Return Or KeyAscii = System.Windows.Forms.Keys.Space Then
             KeyAscii = 0
             ' The one-shot skip flag is cleared first, so the simulated click below is never
             ' swallowed.
             _isInitialized2 = False
-            HandleTreeNodeClick(DomainsTree, New System.Windows.Forms.TreeNodeMouseClickEventArgs(DomainsTree.SelectedNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+            HandleTreeNodeClick(tvwUserListServers, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwUserListServers.SelectedNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
         End If
         ' Keys.Return and Keys.Space equal the character codes 13 and 32, so comparing the key
         ' character works. Writing back Chr(0) and marking the event handled stops the tree from
@@ -26,7 +26,7 @@ Partial Friend Class PowerExportForm
         End If
     End Sub
 
-    Private Sub TrackRightButtonState(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles DomainsTree.MouseDown
+    Private Sub TrackRightButtonState(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles tvwUserListServers.MouseDown
         ' MouseButtons values are bit flags, so integer division maps Left (&H100000) to 1 and
         ' Right (&H200000) to 2, and a left-and-right press gives 3. Modifier keys map the same
         ' way: Shift to 1, Control to 2, Alt to 4.
@@ -39,7 +39,7 @@ Partial Friend Class PowerExportForm
         _isEditMode = (Button = 2)
     End Sub
 
-    Private Sub HandleTreeNodeClick(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles DomainsTree.NodeMouseClick
+    Private Sub HandleTreeNodeClick(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwUserListServers.NodeMouseClick
         Dim selectedNode As TreeNode
         selectedNode = eventArgs.Node
         ' From here on a runtime error moves on to the next statement instead of leaving the tree
@@ -54,19 +54,19 @@ Partial Friend Class PowerExportForm
         Err.Clear()
         ' The Next button is recomputed only in weekly mode. In other modes its state is left as
         ' it is.
-        If RunWeeklyOption.Checked Then
-            cmdNext.Enabled = AnyNodeChecked(DomainsTree)
+        If optSelectServer.Checked Then
+            cmdNext.Enabled = AnyNodeChecked(tvwUserListServers)
         End If
     End Sub
 
-    Private Sub LoadDomainsIntoTree(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddDomainButton.Click
+    Private Sub LoadDomainsIntoTree(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAddDomain.Click
         ' Only the Computer enumeration mode fills the tree. In other modes the button does
         ' nothing.
         If ADConnectionManager.EnumerationMode = 1 Then 'Computer
             Dim strDomainPath As String = ""
             Dim blnIsFQDN As Boolean = False
             ADConnectionManager.GetBindingOptions(strDomainPath, blnIsFQDN, Nothing)
-            DatabaseHelper.FillTreeWithDomains(DomainsTree, False, False, "computers", True)
+            DatabaseHelper.FillTreeWithDomains(tvwUserListServers, False, False, "computers", True)
         End If
     End Sub
 #End Region
@@ -153,10 +153,10 @@ Partial Friend Class PowerExportForm
         Try
             Dim strKey As String
             For Each strKey In SelectedDC.Keys
-                CheckServerNode(strKey, DomainsTree)
+                CheckServerNode(strKey, tvwUserListServers)
             Next
             For Each strKey In SelectedWk.Keys
-                CheckServerNode(strKey, DomainsTree)
+                CheckServerNode(strKey, tvwUserListServers)
             Next
 
         Catch ex As Exception
@@ -173,7 +173,7 @@ Partial Friend Class PowerExportForm
         ' Only top-level nodes are searched, following NextNode from the first root, and the first
         ' match wins. The tree must have at least one root, since Nodes.Item(0) throws on an empty
         ' collection.
-        currentNode = DomainsTree.Nodes.Item(0)
+        currentNode = tvwUserListServers.Nodes.Item(0)
         continueSearch = True
         While continueSearch And Not currentNode Is Nothing
             If currentNode.Text = nodeName Then
@@ -183,7 +183,7 @@ Partial Friend Class PowerExportForm
                     currentNode.Checked = False
                     ' After unchecking, a simulated click recomputes the Next button as if the
                     ' user had clicked.
-                    HandleTreeNodeClick(DomainsTree, New System.Windows.Forms.TreeNodeMouseClickEventArgs(currentNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
+                    HandleTreeNodeClick(tvwUserListServers, New System.Windows.Forms.TreeNodeMouseClickEventArgs(currentNode, Windows.Forms.MouseButtons.None, 0, 0, 0))
                 End If
                 continueSearch = False
             End If

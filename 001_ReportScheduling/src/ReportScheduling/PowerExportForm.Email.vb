@@ -85,7 +85,7 @@ Partial Friend Class PowerExportForm
 	Private Sub OnStartTimeChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles dtpStartTime.ValueChanged
 		UpdateScheduleSummary()
 	End Sub
-	Private Sub OnWeekIntervalChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles WeekSelector.ValueChanged
+	Private Sub OnWeekIntervalChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDWeek.ValueChanged
 		UpdateScheduleSummary()
 	End Sub
 	Private Sub OnMonthDayChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UDMonthDay.ValueChanged
@@ -106,14 +106,14 @@ Partial Friend Class PowerExportForm
     End Sub
 
     ''' <summary>
-    ''' Despite the handler's name, this runs on RemoveButton.Click and resolves the entries in
-    ''' NotesTextBox through the directory.
+    ''' Runs on cmdcheckname.Click and resolves the entries in
+    ''' txttoaddress through the directory.
     ''' </summary>
-    Private Sub ResolveDisplayNames(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RemoveButton.Click
+    Private Sub ResolveDisplayNames(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdcheckname.Click
         Dim ADobject As Pelvera.DirectoryServices.ActiveDirectory = Nothing
         Try
             ADobject = New Pelvera.DirectoryServices.ActiveDirectory("NTFS Security Auditor", String.Empty, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True))
-            ADobject.GetDisplayNames(NotesTextBox)
+            ADobject.GetDisplayNames(txttoaddress)
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "cmdCheckName_Click()")
         Finally
@@ -149,7 +149,7 @@ Partial Friend Class PowerExportForm
         Return EmailAddressList
     End Function
 
-    Private Sub OnAdditionalSettingsClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddButton.Click
+    Private Sub OnAdditionalSettingsClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdAdditionalSettings.Click
         Try
             Dim ret As System.Windows.Forms.DialogResult = Nothing
             ' In any mode except "Create", the dialog is loaded from this form's stored fields.
@@ -158,7 +158,7 @@ Partial Friend Class PowerExportForm
                 _additionalMailSettings.txtFromAddress.Text = strfromaddress
                 _additionalMailSettings.txtSubject.Text = strmailsubject
                 _additionalMailSettings.txtMailBody.Text = strmailbody
-                _additionalMailSettings.txtToAddress.Text = NotesTextBox.Text.Trim
+                _additionalMailSettings.txtToAddress.Text = txttoaddress.Text.Trim
 
                 ret = _additionalMailSettings.ShowDialog()
                 ' The same dialog instance is shown again on every click. Cancel leaves the stored
@@ -168,7 +168,7 @@ Partial Friend Class PowerExportForm
                     strmailsubject = _additionalMailSettings.txtSubject.Text
                     strfromaddress = _additionalMailSettings.txtFromAddress.Text
                     strmailserver = _additionalMailSettings.txtMailServer.Text
-                    NotesTextBox.Text = _additionalMailSettings.txtToAddress.Text.Trim
+                    txttoaddress.Text = _additionalMailSettings.txtToAddress.Text.Trim
                 End If
             Else
                 '::Loading THE FROM ADDRESS ON MODE CREATE
@@ -186,14 +186,14 @@ Partial Friend Class PowerExportForm
                     _additionalMailSettings.txtFromAddress.Text = strfromaddress
                     _additionalMailSettings.txtMailServer.Text = strmailserver
                 End If
-                _additionalMailSettings.txtToAddress.Text = NotesTextBox.Text.Trim
+                _additionalMailSettings.txtToAddress.Text = txttoaddress.Text.Trim
                 ret = _additionalMailSettings.ShowDialog()
                 If (ret = Windows.Forms.DialogResult.OK) Then
                     strmailbody = _additionalMailSettings.txtMailBody.Text
                     strmailsubject = _additionalMailSettings.txtSubject.Text
                     strfromaddress = _additionalMailSettings.txtFromAddress.Text
                     strmailserver = _additionalMailSettings.txtMailServer.Text
-                    NotesTextBox.Text = _additionalMailSettings.txtToAddress.Text.Trim
+                    txttoaddress.Text = _additionalMailSettings.txtToAddress.Text.Trim
                 End If
             End If
         Catch ex As Exception
@@ -204,34 +204,34 @@ Partial Friend Class PowerExportForm
     ''' <summary>
     ''' This enables the same control set as EmailControls, so the two lists must stay identical.
     ''' </summary>
-    Private Sub OnEmailCheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SelectAllCheckBox.CheckStateChanged
+    Private Sub OnEmailCheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkemail.CheckStateChanged
         Try
             Dim boolenable As Boolean
-            If SelectAllCheckBox.Checked = True Then
+            If chkemail.Checked = True Then
                 boolenable = True
             Else
                 boolenable = False
             End If
-            ExportLabel.Enabled = boolenable
-            NotesTextBox.Enabled = boolenable
-            ReportComboBox.Enabled = boolenable
-            ReportLabel.Enabled = boolenable
-            AddButton.Enabled = boolenable
-            RemoveButton.Enabled = boolenable
-            IncludeEmailCheckBox.Enabled = boolenable
+            lbltoaddress.Enabled = boolenable
+            txttoaddress.Enabled = boolenable
+            cbofileformat.Enabled = boolenable
+            lblexportformat.Enabled = boolenable
+            cmdAdditionalSettings.Enabled = boolenable
+            cmdcheckname.Enabled = boolenable
+            chkcompress.Enabled = boolenable
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "chkemail_CheckStateChanged")
         End Try
     End Sub
     Public Sub EmailControls(ByVal blnenable As Boolean)
         Try
-            ExportLabel.Enabled = blnenable
-            NotesTextBox.Enabled = blnenable
-            ReportComboBox.Enabled = blnenable
-            ReportLabel.Enabled = blnenable
-            AddButton.Enabled = blnenable
-            RemoveButton.Enabled = blnenable
-            IncludeEmailCheckBox.Enabled = blnenable
+            lbltoaddress.Enabled = blnenable
+            txttoaddress.Enabled = blnenable
+            cbofileformat.Enabled = blnenable
+            lblexportformat.Enabled = blnenable
+            cmdAdditionalSettings.Enabled = blnenable
+            cmdcheckname.Enabled = blnenable
+            chkcompress.Enabled = blnenable
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "EmailControls")
         End Try
@@ -253,9 +253,9 @@ Partial Friend Class PowerExportForm
     ''' <summary>
     ''' Hides any validation tip left on the recipients box once the user returns to it.
     ''' </summary>
-    Private Sub HideEmailToolTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles NotesTextBox.GotFocus
+    Private Sub HideEmailToolTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txttoaddress.GotFocus
         If ToolTip1.Active = True Then
-            ToolTip1.Hide(NotesTextBox)
+            ToolTip1.Hide(txttoaddress)
         End If
     End Sub
     Private Function TryGetFromAddressBox(ByVal Obj As System.Windows.Forms.TextBox, ByRef fromaddress As String) As Boolean
@@ -436,30 +436,30 @@ exitHandler:
     ''' old and the new option, so it runs twice per switch, and the second run reflects the final
     ''' state.
     ''' </summary>
-    Private Sub OnSelectionModeChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RunDailyOption.CheckedChanged, RunWeeklyOption.CheckedChanged, RunMonthlyOption.CheckedChanged
+    Private Sub OnSelectionModeChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles optSelectScanProfile.CheckedChanged, optSelectServer.CheckedChanged, optProfUserGroup.CheckedChanged
         Try
-            HourComboBox.Enabled = RunDailyOption.Checked
-            cmdNewProfile.Enabled = RunDailyOption.Checked
-            cmdEditProfile.Enabled = RunDailyOption.Checked
+            cboSavedProfiles.Enabled = optSelectScanProfile.Checked
+            cmdNewProfile.Enabled = optSelectScanProfile.Checked
+            cmdEditProfile.Enabled = optSelectScanProfile.Checked
             ' This depends only on the enumeration mode, never on the selected option.
-            AddDomainButton.Enabled = CBool(IIf(NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1, True, False))
-            DayComboBox.Enabled = RunMonthlyOption.Checked
-            cmdNewAccountProf.Enabled = RunMonthlyOption.Checked
-            cmdEditAccountProf.Enabled = RunMonthlyOption.Checked
-            If RunWeeklyOption.Checked = True Then
-                ' Weekly allows Next only when AnyNodeChecked returns True for DomainsTree.
-                cmdNext.Enabled = AnyNodeChecked(DomainsTree)
-            ElseIf RunDailyOption.Checked = True Then
+            cmdAddDomain.Enabled = CBool(IIf(NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1, True, False))
+            cboSavedAccProfile.Enabled = optProfUserGroup.Checked
+            cmdNewAccountProf.Enabled = optProfUserGroup.Checked
+            cmdEditAccountProf.Enabled = optProfUserGroup.Checked
+            If optSelectServer.Checked = True Then
+                ' Weekly allows Next only when AnyNodeChecked returns True for tvwUserListServers.
+                cmdNext.Enabled = AnyNodeChecked(tvwUserListServers)
+            ElseIf optSelectScanProfile.Checked = True Then
                 ' The placeholder entry means no profile has been chosen. The combo must have a
                 ' selected item; otherwise ToString throws, the catch logs it, and cmdNext keeps
                 ' its previous state.
-                If (HourComboBox.SelectedItem.ToString() <> "--Select a Profile--") Then
+                If (cboSavedProfiles.SelectedItem.ToString() <> "--Select a Profile--") Then
                     cmdNext.Enabled = True
                 Else
                     cmdNext.Enabled = False
                 End If
-            ElseIf RunMonthlyOption.Checked = True Then
-                If (DayComboBox.SelectedItem.ToString() <> "--Select a Profile--") Then
+            ElseIf optProfUserGroup.Checked = True Then
+                If (cboSavedAccProfile.SelectedItem.ToString() <> "--Select a Profile--") Then
                     cmdNext.Enabled = True
                 Else
                     cmdNext.Enabled = False

@@ -339,7 +339,7 @@ Partial Friend Class PowerExportForm
                 Loop
                 ' The reuse setting is persisted only when the host query opened. A failed
                 ' connection leaves the saved setting unchanged.
-                My.Settings.ReuseEnumeration = EnabledCheckBox.Checked
+                My.Settings.ReuseEnumeration = chkUsethisEnum.Checked
                 My.Settings.Save()
                 If ADConnectionManager.BackEndDatabase = 0 Then
                     Call CloseRecordset(RsReportsSRs, True)

@@ -124,7 +124,7 @@ Namespace ReportScheduling
 				End If
 				Call UpdateFolderControlsEnabled()
 				' Remove and Next stay enabled only while at least one shared folder is listed.
-				RemoveDomainButton.Enabled = lvwFolders.Items.Count > 0
+				cmdRemove.Enabled = lvwFolders.Items.Count > 0
 				System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 				cmdNext.Enabled = lvwFolders.Items.Count > 0
 			Else
@@ -249,12 +249,12 @@ Namespace ReportScheduling
 			' The ColorTranslator round trip picks the Window colour when the combo is enabled and
 			' the Control colour when it is not.
 			Me.cboPrinters.BackColor = System.Drawing.ColorTranslator.FromOle(IIf(Me.cboPrinters.Enabled, System.Drawing.ColorTranslator.ToOle(System.Drawing.SystemColors.Window), System.Drawing.ColorTranslator.ToOle(System.Drawing.SystemColors.Control)))
-			Call EmailControls(SelectAllCheckBox.CheckState = System.Windows.Forms.CheckState.Checked)
+			Call EmailControls(chkemail.CheckState = System.Windows.Forms.CheckState.Checked)
 			Call SetInitialEmailSettings()
 
-			Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(HourComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
-			Call LoadSavedAccountProfiles(DayComboBox)
-			Call LoadSavedAccountProfiles(ReportTypeComboBox)
+			Call DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboSavedProfiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
+			Call LoadSavedAccountProfiles(cboSavedAccProfile)
+			Call LoadSavedAccountProfiles(cboSavedUserProfiiles)
 			Call LoadSavedShareProfiles(cboSavedShareProfiles)
 
 			_currentStep = -1
@@ -264,10 +264,10 @@ Namespace ReportScheduling
 			' this banner tells the user so.
 			If NTFSAuditorCommon.mGlob.GB_FullVersion = False Then
 				str_WarningMsg = "Note: This evaluation version exports / prints / e-mails only the first 10 records."
-				Me.TitleLabel.Visible = True
-				TitleLabel.Text = str_WarningMsg
+				Me.lblEvalInfo.Visible = True
+				lblEvalInfo.Text = str_WarningMsg
 			Else
-				Me.TitleLabel.Visible = False
+				Me.lblEvalInfo.Visible = False
 			End If
 
 			'Load the Grid
@@ -349,11 +349,11 @@ Namespace ReportScheduling
 				Me.chkLocalGroup.CheckState = System.Windows.Forms.CheckState.Checked
 				Me.chkUser.CheckState = System.Windows.Forms.CheckState.Checked
 
-				Me.EnabledCheckBox.Checked = My.Settings.ReuseEnumeration
+				Me.chkUsethisEnum.Checked = My.Settings.ReuseEnumeration
 				Call InitializeAccountColumns()
 				Call InitializeFolderColumns(Me.lvwFolders)
 
-				Call FillTreeWithDomains(Me.DomainsTree, False, False, "computers", False)
+				Call FillTreeWithDomains(Me.tvwUserListServers, False, False, "computers", False)
 			Else
 				tvwReports.HideSelection = True
 				cboReportCategory.Visible = False
@@ -369,9 +369,9 @@ Namespace ReportScheduling
 			Call LoadTaskSettings(Trim(Me.TxtTaskName.Text))
 			_closeConfirmed = False
 
-			' ReportComboBox must hold at least one item here, or setting SelectedIndex to 0
+			' cbofileformat must hold at least one item here, or setting SelectedIndex to 0
 			' throws.
-			Me.ReportComboBox.SelectedIndex = 0
+			Me.cbofileformat.SelectedIndex = 0
 
 			' The wizard is moved onto its first real step by calling the Next handler directly
 			' once everything above is loaded.

@@ -6,12 +6,12 @@ Partial Friend Class PowerExportForm
     ''' Runs when a domain node is expanded. Computers are loaded only while the first child still
     ''' has the "torch" image key, so a node is filled on its first expansion.
     ''' </summary>
-    Private Sub TreeViewAfterSelect(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles DomainsTree.AfterExpand
+    Private Sub TreeViewAfterSelect(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles tvwUserListServers.AfterExpand
         Dim CurrentNode As System.Windows.Forms.TreeNode
         CurrentNode = eventArgs.Node
         If CurrentNode.FirstNode.ImageKey = "torch" Then
             My.Forms.MainForm.MessageLabel.Text = "Searching servers in '" & CurrentNode.Text & "' domain..."
-            DatabaseHelper.FillTreeWithComputers(DomainsTree, CurrentNode, False, "greencomputer", "", True)
+            DatabaseHelper.FillTreeWithComputers(tvwUserListServers, CurrentNode, False, "greencomputer", "", True)
             ' Pumps pending messages before the status text is cleared, which also lets other UI
             ' events run at this point.
             System.Windows.Forms.Application.DoEvents()
@@ -20,11 +20,11 @@ Partial Friend Class PowerExportForm
         Call SelectExistingInputs()
         ' The Next button is enabled or disabled here only for the weekly option, and only when
         ' some node at any depth is checked.
-        If RunWeeklyOption.Checked = True Then
-            cmdNext.Enabled = AnyNodeChecked(DomainsTree)
+        If optSelectServer.Checked = True Then
+            cmdNext.Enabled = AnyNodeChecked(tvwUserListServers)
         End If
     End Sub
-    Private Sub ResetKeyHandled(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles DomainsTree.KeyDown
+    Private Sub ResetKeyHandled(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles tvwUserListServers.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = CInt(eventArgs.KeyData) \ &H10000
         _isInitialized2 = False
@@ -205,7 +205,7 @@ ErrHandler:
             CheckedTag = DatabaseHelper.OpenDBConnectionEx(loConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
-        Call GetSelectedServers(DomainsTree)
+        Call GetSelectedServers(tvwUserListServers)
         Dim key As String
         Dim SWk As String
         ' On Access strTableResName stays empty, so the table name is used bare. On SQL Server it

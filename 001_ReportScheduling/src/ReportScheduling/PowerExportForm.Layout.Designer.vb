@@ -33,31 +33,31 @@ Partial Friend Class PowerExportForm
         Me.cmdNext = New System.Windows.Forms.Button
         Me.ImgListTvw = New System.Windows.Forms.ImageList(Me._components)
         Me.fraServerSelForUserList = New System.Windows.Forms.Panel
-        Me.AddDomainButton = New System.Windows.Forms.Button
-        Me.DomainsTree = New System.Windows.Forms.TreeView
-        Me.StatusLabel = New System.Windows.Forms.Label
+        Me.cmdAddDomain = New System.Windows.Forms.Button
+        Me.tvwUserListServers = New System.Windows.Forms.TreeView
+        Me.AccountProfileNameLabel = New System.Windows.Forms.Label
         Me.cmdEditAccountProf = New System.Windows.Forms.Button
         Me.cmdNewAccountProf = New System.Windows.Forms.Button
-        Me.DayComboBox = New System.Windows.Forms.ComboBox
-        Me.RunMonthlyOption = New System.Windows.Forms.RadioButton
-        Me.PathLabel = New System.Windows.Forms.Label
+        Me.cboSavedAccProfile = New System.Windows.Forms.ComboBox
+        Me.optProfUserGroup = New System.Windows.Forms.RadioButton
+        Me.lblProfileName = New System.Windows.Forms.Label
         Me.cmdEditProfile = New System.Windows.Forms.Button
         Me.cmdNewProfile = New System.Windows.Forms.Button
-        Me.HourComboBox = New System.Windows.Forms.ComboBox
-        Me.RunDailyOption = New System.Windows.Forms.RadioButton
-        Me.RunWeeklyOption = New System.Windows.Forms.RadioButton
+        Me.cboSavedProfiles = New System.Windows.Forms.ComboBox
+        Me.optSelectScanProfile = New System.Windows.Forms.RadioButton
+        Me.optSelectServer = New System.Windows.Forms.RadioButton
         Me.txtPermissionsReportTitle0 = New System.Windows.Forms.TextBox
         Me.Label27 = New System.Windows.Forms.Label
         Me.fraUserListSelection = New System.Windows.Forms.Panel
-        Me.MoveDownButton = New System.Windows.Forms.Button
-        Me.DescriptionLabel = New System.Windows.Forms.Label
-        Me.NoteLabel = New System.Windows.Forms.Label
-        Me.WarningLabel = New System.Windows.Forms.Label
+        Me.cmdInfotip = New System.Windows.Forms.Button
+        Me.DomainAccountsLabel = New System.Windows.Forms.Label
+        Me.AccountNameLabel = New System.Windows.Forms.Label
+        Me.lblSpecifyAccountName = New System.Windows.Forms.Label
         Me.cmdReset = New System.Windows.Forms.Button
-        Me.ReportTypeComboBox = New System.Windows.Forms.ComboBox
+        Me.cboSavedUserProfiiles = New System.Windows.Forms.ComboBox
         Me.cmdBrowseAccounts = New System.Windows.Forms.Button
         Me.cmdInfoHelp = New System.Windows.Forms.Button
-        Me.ExportPathTextBox = New System.Windows.Forms.TextBox
+        Me.txtSpecifyAccountName = New System.Windows.Forms.TextBox
         Me.cmdAddAccntToList = New System.Windows.Forms.Button
         Me.cmdRemoveAccntFromList = New System.Windows.Forms.Button
         Me.txtPermissionsReportTitle1 = New System.Windows.Forms.TextBox
@@ -65,7 +65,7 @@ Partial Friend Class PowerExportForm
         Me.lvwAccountsList = New System.Windows.Forms.ListView
         Me.Label26 = New System.Windows.Forms.Label
         Me.Label23 = New System.Windows.Forms.Label
-        Me.EnabledCheckBox = New System.Windows.Forms.CheckBox
+        Me.chkUsethisEnum = New System.Windows.Forms.CheckBox
         Me.Frame12 = New System.Windows.Forms.GroupBox
         Me.chkGlobalGroup = New System.Windows.Forms.CheckBox
         Me.chkLocalGroup = New System.Windows.Forms.CheckBox
@@ -73,10 +73,10 @@ Partial Friend Class PowerExportForm
         Me.cmdShowAccounts = New System.Windows.Forms.Button
         Me.Label24 = New System.Windows.Forms.Label
         Me.fraServerSelForShareList = New System.Windows.Forms.Panel
-        Me.ClearButton = New System.Windows.Forms.Button
+        Me.cmdShareProfileInfo = New System.Windows.Forms.Button
         Me.Label29 = New System.Windows.Forms.Label
         Me.cboSavedShareProfiles = New System.Windows.Forms.ComboBox
-        Me.RemoveDomainButton = New System.Windows.Forms.Button
+        Me.cmdRemove = New System.Windows.Forms.Button
         Me.chkIncludeMembership = New System.Windows.Forms.CheckBox
         Me.chkIncludeSid = New System.Windows.Forms.CheckBox
         Me.cmdImportFolderUNCPathFromFile = New System.Windows.Forms.Button
@@ -114,7 +114,7 @@ Partial Friend Class PowerExportForm
         Me.lblEvery = New System.Windows.Forms.Label
         Me.lblDays = New System.Windows.Forms.Label
         Me.FrmScheduleInfo1 = New System.Windows.Forms.GroupBox
-        Me.WeekSelector = New System.Windows.Forms.NumericUpDown
+        Me.UDWeek = New System.Windows.Forms.NumericUpDown
         Me.chkday1 = New System.Windows.Forms.CheckBox
         Me.chkday2 = New System.Windows.Forms.CheckBox
         Me.chkday3 = New System.Windows.Forms.CheckBox
@@ -133,7 +133,7 @@ Partial Friend Class PowerExportForm
         Me.cmdMonths = New System.Windows.Forms.Button
         Me.OptDay = New System.Windows.Forms.RadioButton
         Me.OptThe = New System.Windows.Forms.RadioButton
-        Me.WeekComboBox = New System.Windows.Forms.ComboBox
+        Me.cboWeek = New System.Windows.Forms.ComboBox
         Me.cboday = New System.Windows.Forms.ComboBox
         Me.Label5 = New System.Windows.Forms.Label
         Me.Label7 = New System.Windows.Forms.Label
@@ -149,13 +149,13 @@ Partial Friend Class PowerExportForm
         Me.fraDomainReport = New System.Windows.Forms.Panel
         Me.tvwDomainReports = New System.Windows.Forms.TreeView
         Me.grdDomains = New System.Windows.Forms.DataGridView
-        Me.DomainNameColumn = New System.Windows.Forms.DataGridViewTextBoxColumn
-        Me.DomainStatusColumn = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.DomainGridColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.DomainGridColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn
         Me.cmdDomainList0 = New System.Windows.Forms.Button
         Me.fraServerReport = New System.Windows.Forms.Panel
         Me.grdServers = New System.Windows.Forms.DataGridView
-        Me.ServerStatusColumn = New System.Windows.Forms.DataGridViewTextBoxColumn
-        Me.ServerPathColumn = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.ServerGridColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.ServerGridColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn
         Me.tvwServerReports = New System.Windows.Forms.TreeView
         Me.cmdDomainList1 = New System.Windows.Forms.Button
         Me.fraCriteria = New System.Windows.Forms.Panel
@@ -165,15 +165,15 @@ Partial Friend Class PowerExportForm
         Me.Label19 = New System.Windows.Forms.Label
         Me.Label8 = New System.Windows.Forms.Label
         Me.fraExportSettings = New System.Windows.Forms.Panel
-        Me.TitleLabel = New System.Windows.Forms.Label
-        Me.NotesTextBox = New System.Windows.Forms.RichTextBox
-        Me.AddButton = New System.Windows.Forms.Button
-        Me.RemoveButton = New System.Windows.Forms.Button
-        Me.IncludeEmailCheckBox = New System.Windows.Forms.CheckBox
-        Me.ReportComboBox = New System.Windows.Forms.ComboBox
-        Me.ReportLabel = New System.Windows.Forms.Label
-        Me.ExportLabel = New System.Windows.Forms.Label
-        Me.SelectAllCheckBox = New System.Windows.Forms.CheckBox
+        Me.lblEvalInfo = New System.Windows.Forms.Label
+        Me.txttoaddress = New System.Windows.Forms.RichTextBox
+        Me.cmdAdditionalSettings = New System.Windows.Forms.Button
+        Me.cmdcheckname = New System.Windows.Forms.Button
+        Me.chkcompress = New System.Windows.Forms.CheckBox
+        Me.cbofileformat = New System.Windows.Forms.ComboBox
+        Me.lblexportformat = New System.Windows.Forms.Label
+        Me.lbltoaddress = New System.Windows.Forms.Label
+        Me.chkemail = New System.Windows.Forms.CheckBox
         Me.OptExportType5 = New System.Windows.Forms.RadioButton
         Me.OptExportType4 = New System.Windows.Forms.RadioButton
         Me.OptExportType1 = New System.Windows.Forms.RadioButton
@@ -190,8 +190,8 @@ Partial Friend Class PowerExportForm
         Me.lblExportType = New System.Windows.Forms.Label
         Me.fraSummary = New System.Windows.Forms.Panel
         Me.grdSummary = New System.Windows.Forms.DataGridView
-        Me.SummaryReportNameColumn = New System.Windows.Forms.DataGridViewTextBoxColumn
-        Me.SummaryExportColumn = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.SummaryGridColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.SummaryGridColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn
         Me.txtSchedule = New System.Windows.Forms.TextBox
         Me.lblCaption = New System.Windows.Forms.Label
         Me.Label17 = New System.Windows.Forms.Label
@@ -215,7 +215,7 @@ Partial Friend Class PowerExportForm
         Me.FrmScheduleInfo0.SuspendLayout()
         CType(Me.UDDay, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.FrmScheduleInfo1.SuspendLayout()
-        CType(Me.WeekSelector, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.UDWeek, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.FrmScheduleInfo4.SuspendLayout()
         CType(Me.UDMin, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.FrmScheduleInfo2.SuspendLayout()
@@ -438,19 +438,19 @@ Partial Friend Class PowerExportForm
         'fraServerSelForUserList
         '
         Me.fraServerSelForUserList.BackColor = System.Drawing.SystemColors.Control
-        Me.fraServerSelForUserList.Controls.Add(Me.AddDomainButton)
-        Me.fraServerSelForUserList.Controls.Add(Me.DomainsTree)
-        Me.fraServerSelForUserList.Controls.Add(Me.StatusLabel)
+        Me.fraServerSelForUserList.Controls.Add(Me.cmdAddDomain)
+        Me.fraServerSelForUserList.Controls.Add(Me.tvwUserListServers)
+        Me.fraServerSelForUserList.Controls.Add(Me.AccountProfileNameLabel)
         Me.fraServerSelForUserList.Controls.Add(Me.cmdEditAccountProf)
         Me.fraServerSelForUserList.Controls.Add(Me.cmdNewAccountProf)
-        Me.fraServerSelForUserList.Controls.Add(Me.DayComboBox)
-        Me.fraServerSelForUserList.Controls.Add(Me.RunMonthlyOption)
-        Me.fraServerSelForUserList.Controls.Add(Me.PathLabel)
+        Me.fraServerSelForUserList.Controls.Add(Me.cboSavedAccProfile)
+        Me.fraServerSelForUserList.Controls.Add(Me.optProfUserGroup)
+        Me.fraServerSelForUserList.Controls.Add(Me.lblProfileName)
         Me.fraServerSelForUserList.Controls.Add(Me.cmdEditProfile)
         Me.fraServerSelForUserList.Controls.Add(Me.cmdNewProfile)
-        Me.fraServerSelForUserList.Controls.Add(Me.HourComboBox)
-        Me.fraServerSelForUserList.Controls.Add(Me.RunDailyOption)
-        Me.fraServerSelForUserList.Controls.Add(Me.RunWeeklyOption)
+        Me.fraServerSelForUserList.Controls.Add(Me.cboSavedProfiles)
+        Me.fraServerSelForUserList.Controls.Add(Me.optSelectScanProfile)
+        Me.fraServerSelForUserList.Controls.Add(Me.optSelectServer)
         Me.fraServerSelForUserList.Controls.Add(Me.txtPermissionsReportTitle0)
         Me.fraServerSelForUserList.Controls.Add(Me.Label27)
         Me.fraServerSelForUserList.Cursor = System.Windows.Forms.Cursors.Default
@@ -462,35 +462,35 @@ Partial Friend Class PowerExportForm
         Me.fraServerSelForUserList.Size = New System.Drawing.Size(627, 265)
         Me.fraServerSelForUserList.TabIndex = 128
         '
-        'AddDomainButton
+        'cmdAddDomain
         '
-        Me.AddDomainButton.Image = CType(resources.GetObject("cmdAddDomain.Image"), System.Drawing.Image)
-        Me.AddDomainButton.ImageAlign = System.Drawing.ContentAlignment.TopCenter
-        Me.AddDomainButton.Location = New System.Drawing.Point(335, 43)
-        Me.AddDomainButton.Name = "cmdAddDomain"
-        Me.AddDomainButton.Size = New System.Drawing.Size(103, 25)
-        Me.AddDomainButton.TabIndex = 157
-        Me.AddDomainButton.Text = "Add Domains"
-        Me.AddDomainButton.TextAlign = System.Drawing.ContentAlignment.TopCenter
-        Me.AddDomainButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-        Me.AddDomainButton.UseVisualStyleBackColor = True
+        Me.cmdAddDomain.Image = CType(resources.GetObject("cmdAddDomain.Image"), System.Drawing.Image)
+        Me.cmdAddDomain.ImageAlign = System.Drawing.ContentAlignment.TopCenter
+        Me.cmdAddDomain.Location = New System.Drawing.Point(335, 43)
+        Me.cmdAddDomain.Name = "cmdAddDomain"
+        Me.cmdAddDomain.Size = New System.Drawing.Size(103, 25)
+        Me.cmdAddDomain.TabIndex = 157
+        Me.cmdAddDomain.Text = "Add Domains"
+        Me.cmdAddDomain.TextAlign = System.Drawing.ContentAlignment.TopCenter
+        Me.cmdAddDomain.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+        Me.cmdAddDomain.UseVisualStyleBackColor = True
         '
-        'DomainsTree
+        'tvwUserListServers
         '
-        Me.DomainsTree.CheckBoxes = True
-        Me.DomainsTree.Location = New System.Drawing.Point(47, 43)
-        Me.DomainsTree.Name = "tvwUserListServers"
-        Me.DomainsTree.Size = New System.Drawing.Size(282, 115)
-        Me.DomainsTree.TabIndex = 156
+        Me.tvwUserListServers.CheckBoxes = True
+        Me.tvwUserListServers.Location = New System.Drawing.Point(47, 43)
+        Me.tvwUserListServers.Name = "tvwUserListServers"
+        Me.tvwUserListServers.Size = New System.Drawing.Size(282, 115)
+        Me.tvwUserListServers.TabIndex = 156
         '
-        'StatusLabel
+        'AccountProfileNameLabel
         '
-        Me.StatusLabel.AutoSize = True
-        Me.StatusLabel.Location = New System.Drawing.Point(44, 240)
-        Me.StatusLabel.Name = "Label20"
-        Me.StatusLabel.Size = New System.Drawing.Size(70, 14)
-        Me.StatusLabel.TabIndex = 155
-        Me.StatusLabel.Text = "Profile Name:"
+        Me.AccountProfileNameLabel.AutoSize = True
+        Me.AccountProfileNameLabel.Location = New System.Drawing.Point(44, 240)
+        Me.AccountProfileNameLabel.Name = "Label20"
+        Me.AccountProfileNameLabel.Size = New System.Drawing.Size(70, 14)
+        Me.AccountProfileNameLabel.TabIndex = 155
+        Me.AccountProfileNameLabel.Text = "Profile Name:"
         '
         'cmdEditAccountProf
         '
@@ -512,34 +512,34 @@ Partial Friend Class PowerExportForm
         Me.HelpToolTip.SetToolTip(Me.cmdNewAccountProf, "New Profile")
         Me.cmdNewAccountProf.UseVisualStyleBackColor = True
         '
-        'DayComboBox
+        'cboSavedAccProfile
         '
-        Me.DayComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.DayComboBox.FormattingEnabled = True
-        Me.DayComboBox.Location = New System.Drawing.Point(122, 237)
-        Me.DayComboBox.Name = "cboSavedAccProfile"
-        Me.DayComboBox.Size = New System.Drawing.Size(213, 22)
-        Me.DayComboBox.TabIndex = 152
+        Me.cboSavedAccProfile.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboSavedAccProfile.FormattingEnabled = True
+        Me.cboSavedAccProfile.Location = New System.Drawing.Point(122, 237)
+        Me.cboSavedAccProfile.Name = "cboSavedAccProfile"
+        Me.cboSavedAccProfile.Size = New System.Drawing.Size(213, 22)
+        Me.cboSavedAccProfile.TabIndex = 152
         '
-        'RunMonthlyOption
+        'optProfUserGroup
         '
-        Me.RunMonthlyOption.AutoSize = True
-        Me.RunMonthlyOption.Location = New System.Drawing.Point(24, 216)
-        Me.RunMonthlyOption.Name = "optProfUserGroup"
-        Me.RunMonthlyOption.Size = New System.Drawing.Size(210, 18)
-        Me.RunMonthlyOption.TabIndex = 151
-        Me.RunMonthlyOption.TabStop = True
-        Me.RunMonthlyOption.Text = "Select a Scan Profile (Users / Groups)"
-        Me.RunMonthlyOption.UseVisualStyleBackColor = True
+        Me.optProfUserGroup.AutoSize = True
+        Me.optProfUserGroup.Location = New System.Drawing.Point(24, 216)
+        Me.optProfUserGroup.Name = "optProfUserGroup"
+        Me.optProfUserGroup.Size = New System.Drawing.Size(210, 18)
+        Me.optProfUserGroup.TabIndex = 151
+        Me.optProfUserGroup.TabStop = True
+        Me.optProfUserGroup.Text = "Select a Scan Profile (Users / Groups)"
+        Me.optProfUserGroup.UseVisualStyleBackColor = True
         '
-        'PathLabel
+        'lblProfileName
         '
-        Me.PathLabel.AutoSize = True
-        Me.PathLabel.Location = New System.Drawing.Point(44, 196)
-        Me.PathLabel.Name = "lblProfileName"
-        Me.PathLabel.Size = New System.Drawing.Size(70, 14)
-        Me.PathLabel.TabIndex = 150
-        Me.PathLabel.Text = "Profile Name:"
+        Me.lblProfileName.AutoSize = True
+        Me.lblProfileName.Location = New System.Drawing.Point(44, 196)
+        Me.lblProfileName.Name = "lblProfileName"
+        Me.lblProfileName.Size = New System.Drawing.Size(70, 14)
+        Me.lblProfileName.TabIndex = 150
+        Me.lblProfileName.Text = "Profile Name:"
         '
         'cmdEditProfile
         '
@@ -561,36 +561,36 @@ Partial Friend Class PowerExportForm
         Me.HelpToolTip.SetToolTip(Me.cmdNewProfile, "New Profile")
         Me.cmdNewProfile.UseVisualStyleBackColor = True
         '
-        'HourComboBox
+        'cboSavedProfiles
         '
-        Me.HourComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.HourComboBox.FormattingEnabled = True
-        Me.HourComboBox.Location = New System.Drawing.Point(122, 193)
-        Me.HourComboBox.Name = "cboSavedProfiles"
-        Me.HourComboBox.Size = New System.Drawing.Size(210, 22)
-        Me.HourComboBox.TabIndex = 145
+        Me.cboSavedProfiles.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboSavedProfiles.FormattingEnabled = True
+        Me.cboSavedProfiles.Location = New System.Drawing.Point(122, 193)
+        Me.cboSavedProfiles.Name = "cboSavedProfiles"
+        Me.cboSavedProfiles.Size = New System.Drawing.Size(210, 22)
+        Me.cboSavedProfiles.TabIndex = 145
         '
-        'RunDailyOption
+        'optSelectScanProfile
         '
-        Me.RunDailyOption.AutoSize = True
-        Me.RunDailyOption.Location = New System.Drawing.Point(23, 169)
-        Me.RunDailyOption.Name = "optSelectScanProfile"
-        Me.RunDailyOption.Size = New System.Drawing.Size(188, 18)
-        Me.RunDailyOption.TabIndex = 144
-        Me.RunDailyOption.Text = "S&elect a Scan Profile (Computers)"
-        Me.RunDailyOption.UseVisualStyleBackColor = True
+        Me.optSelectScanProfile.AutoSize = True
+        Me.optSelectScanProfile.Location = New System.Drawing.Point(23, 169)
+        Me.optSelectScanProfile.Name = "optSelectScanProfile"
+        Me.optSelectScanProfile.Size = New System.Drawing.Size(188, 18)
+        Me.optSelectScanProfile.TabIndex = 144
+        Me.optSelectScanProfile.Text = "S&elect a Scan Profile (Computers)"
+        Me.optSelectScanProfile.UseVisualStyleBackColor = True
         '
-        'RunWeeklyOption
+        'optSelectServer
         '
-        Me.RunWeeklyOption.AutoSize = True
-        Me.RunWeeklyOption.Checked = True
-        Me.RunWeeklyOption.Location = New System.Drawing.Point(24, 23)
-        Me.RunWeeklyOption.Name = "optSelectServer"
-        Me.RunWeeklyOption.Size = New System.Drawing.Size(100, 18)
-        Me.RunWeeklyOption.TabIndex = 143
-        Me.RunWeeklyOption.TabStop = True
-        Me.RunWeeklyOption.Text = "&Select a Server"
-        Me.RunWeeklyOption.UseVisualStyleBackColor = True
+        Me.optSelectServer.AutoSize = True
+        Me.optSelectServer.Checked = True
+        Me.optSelectServer.Location = New System.Drawing.Point(24, 23)
+        Me.optSelectServer.Name = "optSelectServer"
+        Me.optSelectServer.Size = New System.Drawing.Size(100, 18)
+        Me.optSelectServer.TabIndex = 143
+        Me.optSelectServer.TabStop = True
+        Me.optSelectServer.Text = "&Select a Server"
+        Me.optSelectServer.UseVisualStyleBackColor = True
         '
         'txtPermissionsReportTitle0
         '
@@ -625,16 +625,16 @@ Partial Friend Class PowerExportForm
         'fraUserListSelection
         '
         Me.fraUserListSelection.BackColor = System.Drawing.SystemColors.Control
-        Me.fraUserListSelection.Controls.Add(Me.MoveDownButton)
-        Me.fraUserListSelection.Controls.Add(Me.DescriptionLabel)
-        Me.fraUserListSelection.Controls.Add(Me.NoteLabel)
-        Me.fraUserListSelection.Controls.Add(Me.WarningLabel)
+        Me.fraUserListSelection.Controls.Add(Me.cmdInfotip)
+        Me.fraUserListSelection.Controls.Add(Me.DomainAccountsLabel)
+        Me.fraUserListSelection.Controls.Add(Me.AccountNameLabel)
+        Me.fraUserListSelection.Controls.Add(Me.lblSpecifyAccountName)
         Me.fraUserListSelection.Controls.Add(Me.cmdReset)
-        Me.fraUserListSelection.Controls.Add(Me.ReportTypeComboBox)
+        Me.fraUserListSelection.Controls.Add(Me.cboSavedUserProfiiles)
         Me.fraUserListSelection.Controls.Add(Me.cmdBrowseAccounts)
         Me.fraUserListSelection.Controls.Add(Me.cmdInfoHelp)
         Me.fraUserListSelection.Controls.Add(Me.cmdSpecifyAccountName)
-        Me.fraUserListSelection.Controls.Add(Me.ExportPathTextBox)
+        Me.fraUserListSelection.Controls.Add(Me.txtSpecifyAccountName)
         Me.fraUserListSelection.Controls.Add(Me.cmdAddAccntToList)
         Me.fraUserListSelection.Controls.Add(Me.cmdRemoveAccntFromList)
         Me.fraUserListSelection.Controls.Add(Me.txtPermissionsReportTitle1)
@@ -651,48 +651,48 @@ Partial Friend Class PowerExportForm
         Me.fraUserListSelection.Size = New System.Drawing.Size(627, 265)
         Me.fraUserListSelection.TabIndex = 131
         '
-        'MoveDownButton
+        'cmdInfotip
         '
-        Me.MoveDownButton.AutoSize = True
-        Me.MoveDownButton.BackColor = System.Drawing.SystemColors.Control
-        Me.MoveDownButton.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.MoveDownButton.FlatAppearance.BorderSize = 0
-        Me.MoveDownButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-        Me.MoveDownButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.MoveDownButton.Image = CType(resources.GetObject("cmdInfotip.Image"), System.Drawing.Image)
-        Me.MoveDownButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.MoveDownButton.Location = New System.Drawing.Point(439, 84)
-        Me.MoveDownButton.Name = "cmdInfotip"
-        Me.MoveDownButton.Size = New System.Drawing.Size(22, 22)
-        Me.MoveDownButton.TabIndex = 172
-        Me.MoveDownButton.UseVisualStyleBackColor = False
+        Me.cmdInfotip.AutoSize = True
+        Me.cmdInfotip.BackColor = System.Drawing.SystemColors.Control
+        Me.cmdInfotip.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.cmdInfotip.FlatAppearance.BorderSize = 0
+        Me.cmdInfotip.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+        Me.cmdInfotip.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.cmdInfotip.Image = CType(resources.GetObject("cmdInfotip.Image"), System.Drawing.Image)
+        Me.cmdInfotip.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.cmdInfotip.Location = New System.Drawing.Point(439, 84)
+        Me.cmdInfotip.Name = "cmdInfotip"
+        Me.cmdInfotip.Size = New System.Drawing.Size(22, 22)
+        Me.cmdInfotip.TabIndex = 172
+        Me.cmdInfotip.UseVisualStyleBackColor = False
         '
-        'DescriptionLabel
+        'DomainAccountsLabel
         '
-        Me.DescriptionLabel.AutoSize = True
-        Me.DescriptionLabel.Location = New System.Drawing.Point(92, 58)
-        Me.DescriptionLabel.Name = "Label22"
-        Me.DescriptionLabel.Size = New System.Drawing.Size(154, 14)
-        Me.DescriptionLabel.TabIndex = 171
-        Me.DescriptionLabel.Text = "Accounts from domain\server:"
+        Me.DomainAccountsLabel.AutoSize = True
+        Me.DomainAccountsLabel.Location = New System.Drawing.Point(92, 58)
+        Me.DomainAccountsLabel.Name = "Label22"
+        Me.DomainAccountsLabel.Size = New System.Drawing.Size(154, 14)
+        Me.DomainAccountsLabel.TabIndex = 171
+        Me.DomainAccountsLabel.Text = "Accounts from domain\server:"
         '
-        'NoteLabel
+        'AccountNameLabel
         '
-        Me.NoteLabel.AutoSize = True
-        Me.NoteLabel.Location = New System.Drawing.Point(125, 25)
-        Me.NoteLabel.Name = "Label28"
-        Me.NoteLabel.Size = New System.Drawing.Size(109, 14)
-        Me.NoteLabel.TabIndex = 170
-        Me.NoteLabel.Text = "Enter account name :"
+        Me.AccountNameLabel.AutoSize = True
+        Me.AccountNameLabel.Location = New System.Drawing.Point(125, 25)
+        Me.AccountNameLabel.Name = "Label28"
+        Me.AccountNameLabel.Size = New System.Drawing.Size(109, 14)
+        Me.AccountNameLabel.TabIndex = 170
+        Me.AccountNameLabel.Text = "Enter account name :"
         '
-        'WarningLabel
+        'lblSpecifyAccountName
         '
-        Me.WarningLabel.AutoSize = True
-        Me.WarningLabel.Location = New System.Drawing.Point(21, 88)
-        Me.WarningLabel.Name = "lblSpecifyAccountName"
-        Me.WarningLabel.Size = New System.Drawing.Size(228, 14)
-        Me.WarningLabel.TabIndex = 169
-        Me.WarningLabel.Text = "Accounts from Scan Profiles (Users/Groups):"
+        Me.lblSpecifyAccountName.AutoSize = True
+        Me.lblSpecifyAccountName.Location = New System.Drawing.Point(21, 88)
+        Me.lblSpecifyAccountName.Name = "lblSpecifyAccountName"
+        Me.lblSpecifyAccountName.Size = New System.Drawing.Size(228, 14)
+        Me.lblSpecifyAccountName.TabIndex = 169
+        Me.lblSpecifyAccountName.Text = "Accounts from Scan Profiles (Users/Groups):"
         '
         'cmdReset
         '
@@ -703,14 +703,14 @@ Partial Friend Class PowerExportForm
         Me.cmdReset.Text = "Re&set"
         Me.cmdReset.UseVisualStyleBackColor = True
         '
-        'ReportTypeComboBox
+        'cboSavedUserProfiiles
         '
-        Me.ReportTypeComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ReportTypeComboBox.FormattingEnabled = True
-        Me.ReportTypeComboBox.Location = New System.Drawing.Point(252, 83)
-        Me.ReportTypeComboBox.Name = "cboSavedUserProfiiles"
-        Me.ReportTypeComboBox.Size = New System.Drawing.Size(181, 22)
-        Me.ReportTypeComboBox.TabIndex = 158
+        Me.cboSavedUserProfiiles.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboSavedUserProfiiles.FormattingEnabled = True
+        Me.cboSavedUserProfiiles.Location = New System.Drawing.Point(252, 83)
+        Me.cboSavedUserProfiiles.Name = "cboSavedUserProfiiles"
+        Me.cboSavedUserProfiiles.Size = New System.Drawing.Size(181, 22)
+        Me.cboSavedUserProfiiles.TabIndex = 158
         '
         'cmdBrowseAccounts
         '
@@ -737,12 +737,12 @@ Partial Friend Class PowerExportForm
         Me.cmdInfoHelp.TabIndex = 152
         Me.cmdInfoHelp.UseVisualStyleBackColor = False
         '
-        'ExportPathTextBox
+        'txtSpecifyAccountName
         '
-        Me.ExportPathTextBox.Location = New System.Drawing.Point(252, 23)
-        Me.ExportPathTextBox.Name = "txtSpecifyAccountName"
-        Me.ExportPathTextBox.Size = New System.Drawing.Size(181, 20)
-        Me.ExportPathTextBox.TabIndex = 150
+        Me.txtSpecifyAccountName.Location = New System.Drawing.Point(252, 23)
+        Me.txtSpecifyAccountName.Name = "txtSpecifyAccountName"
+        Me.txtSpecifyAccountName.Size = New System.Drawing.Size(181, 20)
+        Me.txtSpecifyAccountName.TabIndex = 150
         '
         'cmdAddAccntToList
         '
@@ -842,16 +842,16 @@ Partial Friend Class PowerExportForm
         Me.Label23.TabIndex = 135
         Me.Label23.Text = "Selected Accounts"
         '
-        'EnabledCheckBox
+        'chkUsethisEnum
         '
-        Me.EnabledCheckBox.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.EnabledCheckBox.Location = New System.Drawing.Point(-1, 7)
-        Me.EnabledCheckBox.Name = "chkUsethisEnum"
-        Me.EnabledCheckBox.Size = New System.Drawing.Size(10, 14)
-        Me.EnabledCheckBox.TabIndex = 149
-        Me.EnabledCheckBox.Text = "&Use this enumeration for future use"
-        Me.EnabledCheckBox.UseVisualStyleBackColor = False
-        Me.EnabledCheckBox.Visible = False
+        Me.chkUsethisEnum.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chkUsethisEnum.Location = New System.Drawing.Point(-1, 7)
+        Me.chkUsethisEnum.Name = "chkUsethisEnum"
+        Me.chkUsethisEnum.Size = New System.Drawing.Size(10, 14)
+        Me.chkUsethisEnum.TabIndex = 149
+        Me.chkUsethisEnum.Text = "&Use this enumeration for future use"
+        Me.chkUsethisEnum.UseVisualStyleBackColor = False
+        Me.chkUsethisEnum.Visible = False
         '
         'Frame12
         '
@@ -860,7 +860,7 @@ Partial Friend Class PowerExportForm
         Me.Frame12.Controls.Add(Me.chkLocalGroup)
         Me.Frame12.Controls.Add(Me.chkUser)
         Me.Frame12.Controls.Add(Me.cmdShowAccounts)
-        Me.Frame12.Controls.Add(Me.EnabledCheckBox)
+        Me.Frame12.Controls.Add(Me.chkUsethisEnum)
         Me.Frame12.Controls.Add(Me.Label24)
         Me.Frame12.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.Frame12.ForeColor = System.Drawing.SystemColors.ControlText
@@ -948,10 +948,10 @@ Partial Friend Class PowerExportForm
         'fraServerSelForShareList
         '
         Me.fraServerSelForShareList.BackColor = System.Drawing.SystemColors.Control
-        Me.fraServerSelForShareList.Controls.Add(Me.ClearButton)
+        Me.fraServerSelForShareList.Controls.Add(Me.cmdShareProfileInfo)
         Me.fraServerSelForShareList.Controls.Add(Me.Label29)
         Me.fraServerSelForShareList.Controls.Add(Me.cboSavedShareProfiles)
-        Me.fraServerSelForShareList.Controls.Add(Me.RemoveDomainButton)
+        Me.fraServerSelForShareList.Controls.Add(Me.cmdRemove)
         Me.fraServerSelForShareList.Controls.Add(Me.chkIncludeMembership)
         Me.fraServerSelForShareList.Controls.Add(Me.chkIncludeSid)
         Me.fraServerSelForShareList.Controls.Add(Me.cmdImportFolderUNCPathFromFile)
@@ -975,21 +975,21 @@ Partial Friend Class PowerExportForm
         Me.fraServerSelForShareList.Size = New System.Drawing.Size(627, 265)
         Me.fraServerSelForShareList.TabIndex = 136
         '
-        'ClearButton
+        'cmdShareProfileInfo
         '
-        Me.ClearButton.AutoSize = True
-        Me.ClearButton.BackColor = System.Drawing.SystemColors.Control
-        Me.ClearButton.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.ClearButton.FlatAppearance.BorderSize = 0
-        Me.ClearButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-        Me.ClearButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.ClearButton.Image = CType(resources.GetObject("cmdShareProfileInfo.Image"), System.Drawing.Image)
-        Me.ClearButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.ClearButton.Location = New System.Drawing.Point(383, 57)
-        Me.ClearButton.Name = "cmdShareProfileInfo"
-        Me.ClearButton.Size = New System.Drawing.Size(22, 22)
-        Me.ClearButton.TabIndex = 168
-        Me.ClearButton.UseVisualStyleBackColor = False
+        Me.cmdShareProfileInfo.AutoSize = True
+        Me.cmdShareProfileInfo.BackColor = System.Drawing.SystemColors.Control
+        Me.cmdShareProfileInfo.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.cmdShareProfileInfo.FlatAppearance.BorderSize = 0
+        Me.cmdShareProfileInfo.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+        Me.cmdShareProfileInfo.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.cmdShareProfileInfo.Image = CType(resources.GetObject("cmdShareProfileInfo.Image"), System.Drawing.Image)
+        Me.cmdShareProfileInfo.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.cmdShareProfileInfo.Location = New System.Drawing.Point(383, 57)
+        Me.cmdShareProfileInfo.Name = "cmdShareProfileInfo"
+        Me.cmdShareProfileInfo.Size = New System.Drawing.Size(22, 22)
+        Me.cmdShareProfileInfo.TabIndex = 168
+        Me.cmdShareProfileInfo.UseVisualStyleBackColor = False
         '
         'Label29
         '
@@ -1014,14 +1014,14 @@ Partial Friend Class PowerExportForm
         Me.cboSavedShareProfiles.Size = New System.Drawing.Size(238, 22)
         Me.cboSavedShareProfiles.TabIndex = 166
         '
-        'RemoveDomainButton
+        'cmdRemove
         '
-        Me.RemoveDomainButton.Location = New System.Drawing.Point(532, 144)
-        Me.RemoveDomainButton.Name = "cmdRemove"
-        Me.RemoveDomainButton.Size = New System.Drawing.Size(75, 23)
-        Me.RemoveDomainButton.TabIndex = 143
-        Me.RemoveDomainButton.Text = "Re&move"
-        Me.RemoveDomainButton.UseVisualStyleBackColor = True
+        Me.cmdRemove.Location = New System.Drawing.Point(532, 144)
+        Me.cmdRemove.Name = "cmdRemove"
+        Me.cmdRemove.Size = New System.Drawing.Size(75, 23)
+        Me.cmdRemove.TabIndex = 143
+        Me.cmdRemove.Text = "Re&move"
+        Me.cmdRemove.UseVisualStyleBackColor = True
         '
         'chkIncludeMembership
         '
@@ -1542,7 +1542,7 @@ Partial Friend Class PowerExportForm
         'FrmScheduleInfo1
         '
         Me.FrmScheduleInfo1.BackColor = System.Drawing.SystemColors.Control
-        Me.FrmScheduleInfo1.Controls.Add(Me.WeekSelector)
+        Me.FrmScheduleInfo1.Controls.Add(Me.UDWeek)
         Me.FrmScheduleInfo1.Controls.Add(Me.chkday1)
         Me.FrmScheduleInfo1.Controls.Add(Me.chkday2)
         Me.FrmScheduleInfo1.Controls.Add(Me.chkday3)
@@ -1563,17 +1563,17 @@ Partial Friend Class PowerExportForm
         Me.FrmScheduleInfo1.Text = "Schedule Task Weekly"
         Me.FrmScheduleInfo1.Visible = False
         '
-        'WeekSelector
+        'UDWeek
         '
-        Me.WeekSelector.Cursor = System.Windows.Forms.Cursors.Default
-        Me.WeekSelector.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.WeekSelector.Location = New System.Drawing.Point(50, 16)
-        Me.WeekSelector.Maximum = New Decimal(New Integer() {32767, 0, 0, 0})
-        Me.WeekSelector.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
-        Me.WeekSelector.Name = "UDWeek"
-        Me.WeekSelector.Size = New System.Drawing.Size(64, 21)
-        Me.WeekSelector.TabIndex = 36
-        Me.WeekSelector.Value = New Decimal(New Integer() {1, 0, 0, 0})
+        Me.UDWeek.Cursor = System.Windows.Forms.Cursors.Default
+        Me.UDWeek.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UDWeek.Location = New System.Drawing.Point(50, 16)
+        Me.UDWeek.Maximum = New Decimal(New Integer() {32767, 0, 0, 0})
+        Me.UDWeek.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
+        Me.UDWeek.Name = "UDWeek"
+        Me.UDWeek.Size = New System.Drawing.Size(64, 21)
+        Me.UDWeek.TabIndex = 36
+        Me.UDWeek.Value = New Decimal(New Integer() {1, 0, 0, 0})
         '
         'chkday1
         '
@@ -1767,7 +1767,7 @@ Partial Friend Class PowerExportForm
         Me.FrmScheduleInfo2.Controls.Add(Me.cmdMonths)
         Me.FrmScheduleInfo2.Controls.Add(Me.OptDay)
         Me.FrmScheduleInfo2.Controls.Add(Me.OptThe)
-        Me.FrmScheduleInfo2.Controls.Add(Me.WeekComboBox)
+        Me.FrmScheduleInfo2.Controls.Add(Me.cboWeek)
         Me.FrmScheduleInfo2.Controls.Add(Me.cboday)
         Me.FrmScheduleInfo2.Controls.Add(Me.Label5)
         Me.FrmScheduleInfo2.Controls.Add(Me.Label7)
@@ -1839,19 +1839,19 @@ Partial Friend Class PowerExportForm
         Me.OptThe.Text = "Th&e"
         Me.OptThe.UseVisualStyleBackColor = False
         '
-        'WeekComboBox
+        'cboWeek
         '
-        Me.WeekComboBox.BackColor = System.Drawing.SystemColors.Window
-        Me.WeekComboBox.Cursor = System.Windows.Forms.Cursors.Default
-        Me.WeekComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.WeekComboBox.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.WeekComboBox.ForeColor = System.Drawing.SystemColors.WindowText
-        Me.WeekComboBox.Items.AddRange(New Object() {"First", "Second", "Third", "Fourth", "last"})
-        Me.WeekComboBox.Location = New System.Drawing.Point(62, 44)
-        Me.WeekComboBox.Name = "cboWeek"
-        Me.WeekComboBox.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.WeekComboBox.Size = New System.Drawing.Size(77, 21)
-        Me.WeekComboBox.TabIndex = 49
+        Me.cboWeek.BackColor = System.Drawing.SystemColors.Window
+        Me.cboWeek.Cursor = System.Windows.Forms.Cursors.Default
+        Me.cboWeek.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboWeek.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cboWeek.ForeColor = System.Drawing.SystemColors.WindowText
+        Me.cboWeek.Items.AddRange(New Object() {"First", "Second", "Third", "Fourth", "last"})
+        Me.cboWeek.Location = New System.Drawing.Point(62, 44)
+        Me.cboWeek.Name = "cboWeek"
+        Me.cboWeek.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.cboWeek.Size = New System.Drawing.Size(77, 21)
+        Me.cboWeek.TabIndex = 49
         '
         'cboday
         '
@@ -2056,7 +2056,7 @@ Partial Friend Class PowerExportForm
         Me.grdDomains.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.grdDomains.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
         Me.grdDomains.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
-        Me.grdDomains.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DomainNameColumn, Me.DomainStatusColumn})
+        Me.grdDomains.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DomainGridColumn1, Me.DomainGridColumn2})
         DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle2.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle2.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -2076,17 +2076,17 @@ Partial Friend Class PowerExportForm
         Me.grdDomains.Size = New System.Drawing.Size(235, 223)
         Me.grdDomains.TabIndex = 6
         '
-        'DomainNameColumn
+        'DomainGridColumn1
         '
-        Me.DomainNameColumn.HeaderText = "Column1"
-        Me.DomainNameColumn.Name = "Column1"
-        Me.DomainNameColumn.ReadOnly = True
+        Me.DomainGridColumn1.HeaderText = "Column1"
+        Me.DomainGridColumn1.Name = "Column1"
+        Me.DomainGridColumn1.ReadOnly = True
         '
-        'DomainStatusColumn
+        'DomainGridColumn2
         '
-        Me.DomainStatusColumn.HeaderText = "Column2"
-        Me.DomainStatusColumn.Name = "Column2"
-        Me.DomainStatusColumn.ReadOnly = True
+        Me.DomainGridColumn2.HeaderText = "Column2"
+        Me.DomainGridColumn2.Name = "Column2"
+        Me.DomainGridColumn2.ReadOnly = True
         '
         'cmdDomainList0
         '
@@ -2125,7 +2125,7 @@ Partial Friend Class PowerExportForm
         Me.grdServers.AlternatingRowsDefaultCellStyle = DataGridViewCellStyle4
         Me.grdServers.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.grdServers.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
-        Me.grdServers.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ServerStatusColumn, Me.ServerPathColumn})
+        Me.grdServers.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ServerGridColumn1, Me.ServerGridColumn2})
         DataGridViewCellStyle5.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle5.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle5.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -2145,17 +2145,17 @@ Partial Friend Class PowerExportForm
         Me.grdServers.Size = New System.Drawing.Size(235, 219)
         Me.grdServers.TabIndex = 10
         '
-        'ServerStatusColumn
+        'ServerGridColumn1
         '
-        Me.ServerStatusColumn.HeaderText = "Column1"
-        Me.ServerStatusColumn.Name = "DataGridViewTextBoxColumn1"
-        Me.ServerStatusColumn.ReadOnly = True
+        Me.ServerGridColumn1.HeaderText = "Column1"
+        Me.ServerGridColumn1.Name = "DataGridViewTextBoxColumn1"
+        Me.ServerGridColumn1.ReadOnly = True
         '
-        'ServerPathColumn
+        'ServerGridColumn2
         '
-        Me.ServerPathColumn.HeaderText = "Column2"
-        Me.ServerPathColumn.Name = "DataGridViewTextBoxColumn2"
-        Me.ServerPathColumn.ReadOnly = True
+        Me.ServerGridColumn2.HeaderText = "Column2"
+        Me.ServerGridColumn2.Name = "DataGridViewTextBoxColumn2"
+        Me.ServerGridColumn2.ReadOnly = True
         '
         'tvwServerReports
         '
@@ -2271,15 +2271,15 @@ Partial Friend Class PowerExportForm
         'fraExportSettings
         '
         Me.fraExportSettings.BackColor = System.Drawing.SystemColors.Control
-        Me.fraExportSettings.Controls.Add(Me.TitleLabel)
-        Me.fraExportSettings.Controls.Add(Me.NotesTextBox)
-        Me.fraExportSettings.Controls.Add(Me.AddButton)
-        Me.fraExportSettings.Controls.Add(Me.RemoveButton)
-        Me.fraExportSettings.Controls.Add(Me.IncludeEmailCheckBox)
-        Me.fraExportSettings.Controls.Add(Me.ReportComboBox)
-        Me.fraExportSettings.Controls.Add(Me.ReportLabel)
-        Me.fraExportSettings.Controls.Add(Me.ExportLabel)
-        Me.fraExportSettings.Controls.Add(Me.SelectAllCheckBox)
+        Me.fraExportSettings.Controls.Add(Me.lblEvalInfo)
+        Me.fraExportSettings.Controls.Add(Me.txttoaddress)
+        Me.fraExportSettings.Controls.Add(Me.cmdAdditionalSettings)
+        Me.fraExportSettings.Controls.Add(Me.cmdcheckname)
+        Me.fraExportSettings.Controls.Add(Me.chkcompress)
+        Me.fraExportSettings.Controls.Add(Me.cbofileformat)
+        Me.fraExportSettings.Controls.Add(Me.lblexportformat)
+        Me.fraExportSettings.Controls.Add(Me.lbltoaddress)
+        Me.fraExportSettings.Controls.Add(Me.chkemail)
         Me.fraExportSettings.Controls.Add(Me.OptExportType5)
         Me.fraExportSettings.Controls.Add(Me.OptExportType4)
         Me.fraExportSettings.Controls.Add(Me.OptExportType1)
@@ -2303,97 +2303,97 @@ Partial Friend Class PowerExportForm
         Me.fraExportSettings.Size = New System.Drawing.Size(627, 265)
         Me.fraExportSettings.TabIndex = 16
         '
-        'TitleLabel
+        'lblEvalInfo
         '
-        Me.TitleLabel.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.TitleLabel.Location = New System.Drawing.Point(21, 226)
-        Me.TitleLabel.Name = "lblEvalInfo"
-        Me.TitleLabel.Size = New System.Drawing.Size(603, 29)
-        Me.TitleLabel.TabIndex = 127
+        Me.lblEvalInfo.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblEvalInfo.Location = New System.Drawing.Point(21, 226)
+        Me.lblEvalInfo.Name = "lblEvalInfo"
+        Me.lblEvalInfo.Size = New System.Drawing.Size(603, 29)
+        Me.lblEvalInfo.TabIndex = 127
         '
-        'NotesTextBox
+        'txttoaddress
         '
-        Me.NotesTextBox.Location = New System.Drawing.Point(118, 164)
-        Me.NotesTextBox.Name = "txttoaddress"
-        Me.NotesTextBox.Size = New System.Drawing.Size(263, 22)
-        Me.NotesTextBox.TabIndex = 126
-        Me.NotesTextBox.Text = ""
+        Me.txttoaddress.Location = New System.Drawing.Point(118, 164)
+        Me.txttoaddress.Name = "txttoaddress"
+        Me.txttoaddress.Size = New System.Drawing.Size(263, 22)
+        Me.txttoaddress.TabIndex = 126
+        Me.txttoaddress.Text = ""
         '
-        'AddButton
+        'cmdAdditionalSettings
         '
-        Me.AddButton.Location = New System.Drawing.Point(428, 165)
-        Me.AddButton.Name = "cmdAdditionalSettings"
-        Me.AddButton.Size = New System.Drawing.Size(145, 25)
-        Me.AddButton.TabIndex = 125
-        Me.AddButton.Text = "&Additional E-mail Settings..."
-        Me.AddButton.UseVisualStyleBackColor = True
+        Me.cmdAdditionalSettings.Location = New System.Drawing.Point(428, 165)
+        Me.cmdAdditionalSettings.Name = "cmdAdditionalSettings"
+        Me.cmdAdditionalSettings.Size = New System.Drawing.Size(145, 25)
+        Me.cmdAdditionalSettings.TabIndex = 125
+        Me.cmdAdditionalSettings.Text = "&Additional E-mail Settings..."
+        Me.cmdAdditionalSettings.UseVisualStyleBackColor = True
         '
-        'RemoveButton
+        'cmdcheckname
         '
-        Me.RemoveButton.AutoSize = True
-        Me.RemoveButton.BackgroundImage = CType(resources.GetObject("cmdcheckname.BackgroundImage"), System.Drawing.Image)
-        Me.RemoveButton.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
-        Me.RemoveButton.Location = New System.Drawing.Point(390, 164)
-        Me.RemoveButton.Name = "cmdcheckname"
-        Me.RemoveButton.Size = New System.Drawing.Size(29, 28)
-        Me.RemoveButton.TabIndex = 124
-        Me.RemoveButton.TextAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.RemoveButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-        Me.RemoveButton.UseVisualStyleBackColor = True
+        Me.cmdcheckname.AutoSize = True
+        Me.cmdcheckname.BackgroundImage = CType(resources.GetObject("cmdcheckname.BackgroundImage"), System.Drawing.Image)
+        Me.cmdcheckname.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
+        Me.cmdcheckname.Location = New System.Drawing.Point(390, 164)
+        Me.cmdcheckname.Name = "cmdcheckname"
+        Me.cmdcheckname.Size = New System.Drawing.Size(29, 28)
+        Me.cmdcheckname.TabIndex = 124
+        Me.cmdcheckname.TextAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.cmdcheckname.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        Me.cmdcheckname.UseVisualStyleBackColor = True
         '
-        'IncludeEmailCheckBox
+        'chkcompress
         '
-        Me.IncludeEmailCheckBox.AutoSize = True
-        Me.IncludeEmailCheckBox.Checked = True
-        Me.IncludeEmailCheckBox.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.IncludeEmailCheckBox.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.IncludeEmailCheckBox.Location = New System.Drawing.Point(215, 201)
-        Me.IncludeEmailCheckBox.Name = "chkcompress"
-        Me.IncludeEmailCheckBox.Size = New System.Drawing.Size(150, 17)
-        Me.IncludeEmailCheckBox.TabIndex = 123
-        Me.IncludeEmailCheckBox.Text = "&Compress the attachment"
-        Me.IncludeEmailCheckBox.UseVisualStyleBackColor = True
+        Me.chkcompress.AutoSize = True
+        Me.chkcompress.Checked = True
+        Me.chkcompress.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.chkcompress.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chkcompress.Location = New System.Drawing.Point(215, 201)
+        Me.chkcompress.Name = "chkcompress"
+        Me.chkcompress.Size = New System.Drawing.Size(150, 17)
+        Me.chkcompress.TabIndex = 123
+        Me.chkcompress.Text = "&Compress the attachment"
+        Me.chkcompress.UseVisualStyleBackColor = True
         '
-        'ReportComboBox
+        'cbofileformat
         '
-        Me.ReportComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ReportComboBox.FormattingEnabled = True
-        Me.ReportComboBox.Items.AddRange(New Object() {"HTML", "CSV", "PDF", "MDB", "XLS", "TIFF"})
-        Me.ReportComboBox.Location = New System.Drawing.Point(118, 193)
-        Me.ReportComboBox.Name = "cbofileformat"
-        Me.ReportComboBox.Size = New System.Drawing.Size(79, 22)
-        Me.ReportComboBox.TabIndex = 122
+        Me.cbofileformat.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cbofileformat.FormattingEnabled = True
+        Me.cbofileformat.Items.AddRange(New Object() {"HTML", "CSV", "PDF", "MDB", "XLS", "TIFF"})
+        Me.cbofileformat.Location = New System.Drawing.Point(118, 193)
+        Me.cbofileformat.Name = "cbofileformat"
+        Me.cbofileformat.Size = New System.Drawing.Size(79, 22)
+        Me.cbofileformat.TabIndex = 122
         '
-        'ReportLabel
+        'lblexportformat
         '
-        Me.ReportLabel.AutoSize = True
-        Me.ReportLabel.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.ReportLabel.Location = New System.Drawing.Point(48, 198)
-        Me.ReportLabel.Name = "lblexportformat"
-        Me.ReportLabel.Size = New System.Drawing.Size(64, 13)
-        Me.ReportLabel.TabIndex = 120
-        Me.ReportLabel.Text = "File Format:"
+        Me.lblexportformat.AutoSize = True
+        Me.lblexportformat.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblexportformat.Location = New System.Drawing.Point(48, 198)
+        Me.lblexportformat.Name = "lblexportformat"
+        Me.lblexportformat.Size = New System.Drawing.Size(64, 13)
+        Me.lblexportformat.TabIndex = 120
+        Me.lblexportformat.Text = "File Format:"
         '
-        'ExportLabel
+        'lbltoaddress
         '
-        Me.ExportLabel.AutoSize = True
-        Me.ExportLabel.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.ExportLabel.Location = New System.Drawing.Point(46, 168)
-        Me.ExportLabel.Name = "lbltoaddress"
-        Me.ExportLabel.Size = New System.Drawing.Size(65, 13)
-        Me.ExportLabel.TabIndex = 119
-        Me.ExportLabel.Text = "To Address:"
+        Me.lbltoaddress.AutoSize = True
+        Me.lbltoaddress.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lbltoaddress.Location = New System.Drawing.Point(46, 168)
+        Me.lbltoaddress.Name = "lbltoaddress"
+        Me.lbltoaddress.Size = New System.Drawing.Size(65, 13)
+        Me.lbltoaddress.TabIndex = 119
+        Me.lbltoaddress.Text = "To Address:"
         '
-        'SelectAllCheckBox
+        'chkemail
         '
-        Me.SelectAllCheckBox.AutoSize = True
-        Me.SelectAllCheckBox.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.SelectAllCheckBox.Location = New System.Drawing.Point(23, 144)
-        Me.SelectAllCheckBox.Name = "chkemail"
-        Me.SelectAllCheckBox.Size = New System.Drawing.Size(54, 17)
-        Me.SelectAllCheckBox.TabIndex = 118
-        Me.SelectAllCheckBox.Text = "&E-mail"
-        Me.SelectAllCheckBox.UseVisualStyleBackColor = True
+        Me.chkemail.AutoSize = True
+        Me.chkemail.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chkemail.Location = New System.Drawing.Point(23, 144)
+        Me.chkemail.Name = "chkemail"
+        Me.chkemail.Size = New System.Drawing.Size(54, 17)
+        Me.chkemail.TabIndex = 118
+        Me.chkemail.Text = "&E-mail"
+        Me.chkemail.UseVisualStyleBackColor = True
         '
         'OptExportType5
         '
@@ -2639,7 +2639,7 @@ Partial Friend Class PowerExportForm
         Me.grdSummary.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.grdSummary.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
         Me.grdSummary.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.grdSummary.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.SummaryReportNameColumn, Me.SummaryExportColumn})
+        Me.grdSummary.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.SummaryGridColumn1, Me.SummaryGridColumn2})
         DataGridViewCellStyle8.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle8.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle8.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -2659,17 +2659,17 @@ Partial Friend Class PowerExportForm
         Me.grdSummary.Size = New System.Drawing.Size(583, 175)
         Me.grdSummary.TabIndex = 72
         '
-        'SummaryReportNameColumn
+        'SummaryGridColumn1
         '
-        Me.SummaryReportNameColumn.HeaderText = "Column1"
-        Me.SummaryReportNameColumn.Name = "DataGridViewTextBoxColumn3"
-        Me.SummaryReportNameColumn.ReadOnly = True
+        Me.SummaryGridColumn1.HeaderText = "Column1"
+        Me.SummaryGridColumn1.Name = "DataGridViewTextBoxColumn3"
+        Me.SummaryGridColumn1.ReadOnly = True
         '
-        'SummaryExportColumn
+        'SummaryGridColumn2
         '
-        Me.SummaryExportColumn.HeaderText = "Column2"
-        Me.SummaryExportColumn.Name = "DataGridViewTextBoxColumn4"
-        Me.SummaryExportColumn.ReadOnly = True
+        Me.SummaryGridColumn2.HeaderText = "Column2"
+        Me.SummaryGridColumn2.Name = "DataGridViewTextBoxColumn4"
+        Me.SummaryGridColumn2.ReadOnly = True
         '
         'txtSchedule
         '
@@ -2866,7 +2866,7 @@ Partial Friend Class PowerExportForm
         CType(Me.UDDay, System.ComponentModel.ISupportInitialize).EndInit()
         Me.FrmScheduleInfo1.ResumeLayout(False)
         Me.FrmScheduleInfo1.PerformLayout()
-        CType(Me.WeekSelector, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.UDWeek, System.ComponentModel.ISupportInitialize).EndInit()
         Me.FrmScheduleInfo4.ResumeLayout(False)
         Me.FrmScheduleInfo4.PerformLayout()
         CType(Me.UDMin, System.ComponentModel.ISupportInitialize).EndInit()

@@ -629,8 +629,8 @@ ErrorHandler:
                     UpdateScheduleSummary()
                     cboday.Enabled = False
                     cboday.BackColor = System.Drawing.SystemColors.Control
-                    WeekComboBox.Enabled = False
-                    WeekComboBox.BackColor = System.Drawing.SystemColors.Control
+                    cboWeek.Enabled = False
+                    cboWeek.BackColor = System.Drawing.SystemColors.Control
 
                     UDMonthDay.Enabled = True
                 End If

@@ -95,14 +95,14 @@ Partial Friend Class PowerExportForm
             ' The export panel appears on step 4, 5 or 6 depending on the report mix, so the
             ' e-mail checks cover steps 3 to 6.
             If _currentStep2 >= 3 And _currentStep2 <= 6 Then
-                If SelectAllCheckBox.CheckState = CheckState.Checked Then
-                    If NotesTextBox.Text = "" Then
-                        DatabaseHelper.ShowTip(ToolTip1, "Enter a value for To address.", NotesTextBox, "E-mail Feature", ToolTipIcon.Info)
-                        DatabaseHelper.ShowTip(ToolTip1, "Enter a value for To address.", NotesTextBox, "E-mail Feature", ToolTipIcon.Info)
+                If chkemail.CheckState = CheckState.Checked Then
+                    If txttoaddress.Text = "" Then
+                        DatabaseHelper.ShowTip(ToolTip1, "Enter a value for To address.", txttoaddress, "E-mail Feature", ToolTipIcon.Info)
+                        DatabaseHelper.ShowTip(ToolTip1, "Enter a value for To address.", txttoaddress, "E-mail Feature", ToolTipIcon.Info)
                         Exit Sub
                     Else
                         strMailIds = String.Empty
-                        If TryGetFromAddressText(NotesTextBox, strMailIds) = False Then Exit Sub
+                        If TryGetFromAddressText(txttoaddress, strMailIds) = False Then Exit Sub
                     End If
 
                     ' In Create mode, when the form fields and the cached DatabaseHelper values
@@ -125,7 +125,7 @@ Partial Friend Class PowerExportForm
                     ' counter back one, so the increment below (applied while under _totalSteps)
                     ' leaves the wizard on the same step.
                     If _additionalMailSettings.txtMailServer.Text = "" Or _additionalMailSettings.txtFromAddress.Text = "" Then
-                        _additionalMailSettings.txtToAddress.Text = NotesTextBox.Text.Trim
+                        _additionalMailSettings.txtToAddress.Text = txttoaddress.Text.Trim
                         dlgResult = System.Windows.Forms.DialogResult.None
                         dlgResult = _additionalMailSettings.ShowDialog
                         If dlgResult = Windows.Forms.DialogResult.OK Then

@@ -163,21 +163,21 @@ Partial Friend Class PowerExportForm
             If istandard Then
                 If IsDomainreport And IsServerreport Then
                     If _currentStep2 >= 4 Then
-                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And SelectAllCheckBox.CheckState = CheckState.Unchecked Then
+                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
                             MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                             bVal = False
                         End If
                     End If
                 ElseIf IsDomainreport Or IsServerreport Then
                     If _currentStep2 >= 3 Then
-                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And SelectAllCheckBox.CheckState = CheckState.Unchecked Then
+                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
                             MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                             bVal = False
                         End If
                     End If
                 Else
                     If _currentStep2 >= 3 Then
-                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And SelectAllCheckBox.CheckState = CheckState.Unchecked Then
+                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
                             MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                             bVal = False
                         End If
@@ -187,14 +187,14 @@ Partial Friend Class PowerExportForm
                 If IsPermission Then
                     If Not IsPermUserSel Then
                         If _currentStep2 >= 3 Then
-                            If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And SelectAllCheckBox.CheckState = CheckState.Unchecked Then
+                            If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
                                 MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                                 bVal = False
                             End If
                         End If
                     Else
                         If _currentStep2 >= 4 Then
-                            If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And SelectAllCheckBox.CheckState = CheckState.Unchecked Then
+                            If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
                                 MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                                 bVal = False
                             End If
@@ -202,21 +202,21 @@ Partial Friend Class PowerExportForm
                     End If
                 ElseIf IsDomainreport Then
                     If _currentStep2 >= 4 Then
-                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And SelectAllCheckBox.CheckState = CheckState.Unchecked Then
+                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
                             MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                             bVal = False
                         End If
                     End If
                 ElseIf IsServerreport Then
                     If _currentStep2 >= 4 Then
-                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And SelectAllCheckBox.CheckState = CheckState.Unchecked Then
+                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
                             MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                             bVal = False
                         End If
                     End If
                 Else
                     If _currentStep2 >= 4 Then
-                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And SelectAllCheckBox.CheckState = CheckState.Unchecked Then
+                        If ChkExport.CheckState = CheckState.Unchecked And ChkPrint.CheckState = CheckState.Unchecked And chkemail.CheckState = CheckState.Unchecked Then
                             MsgBox("Please select Export or Print or E-mail", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
                             bVal = False
                         End If
@@ -279,7 +279,7 @@ Partial Friend Class PowerExportForm
     End Sub
 
     ''' <summary>
-    ''' Rebuilds SelectedDC and SelectedWk from the checked nodes of DomainsTree. Clearing first
+    ''' Rebuilds SelectedDC and SelectedWk from the checked nodes of tvwUserListServers. Clearing first
     ''' keeps servers that were unchecked since the last call out of them.
     ''' </summary>
     Public Sub GetSelectedServers(ByRef trvServers As TreeView)
@@ -291,7 +291,7 @@ Partial Friend Class PowerExportForm
             SelectedDC.Clear()
             SelectedWk.Clear()
 
-            For Each CurrentNode In DomainsTree.Nodes
+            For Each CurrentNode In tvwUserListServers.Nodes
                 If CurrentNode.Checked Then
                     ' SearchSubNodes checks this node again, so the same server can be offered
                     ' twice. The ContainsKey guards keep each name to one entry.

@@ -12,13 +12,13 @@ Namespace ReportScheduling
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
-                If HourComboBox.Items.Count > 0 Then
-                    If HourComboBox.SelectedIndex >= 0 Then
-                        strProfileName = GetItemString(HourComboBox, HourComboBox.SelectedIndex)
+                If cboSavedProfiles.Items.Count > 0 Then
+                    If cboSavedProfiles.SelectedIndex >= 0 Then
+                        strProfileName = GetItemString(cboSavedProfiles, cboSavedProfiles.SelectedIndex)
                         ' Unlike the edit path, this does not check the item data. Any selected
                         ' entry, including one whose item data is -1, can be the starting point
                         ' for a new profile.
-                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strReportName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboSavedProfiles, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, strReportName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             Catch excp As Exception
@@ -32,13 +32,13 @@ Namespace ReportScheduling
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
-                If HourComboBox.Items.Count > 0 Then
+                If cboSavedProfiles.Items.Count > 0 Then
 
-                    If HourComboBox.SelectedIndex >= 0 Then
+                    If cboSavedProfiles.SelectedIndex >= 0 Then
                         ' Entries whose item data is -1 cannot be edited.
-                        If GetItemData(HourComboBox, HourComboBox.SelectedIndex) <> -1 Then
-                            strProfileName = GetItemString(HourComboBox, HourComboBox.SelectedIndex)
-                            DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(HourComboBox, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strReportName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
+                        If GetItemData(cboSavedProfiles, cboSavedProfiles.SelectedIndex) <> -1 Then
+                            strProfileName = GetItemString(cboSavedProfiles, cboSavedProfiles.SelectedIndex)
+                            DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboSavedProfiles, strProfileName, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, strReportName, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                         End If
                     End If
                 End If
@@ -65,26 +65,26 @@ Namespace ReportScheduling
                 If GB_FullVersion = False Then
                     ' In the evaluation build, the placeholder entry or an empty name returns
                     ' False without showing a message.
-                    If HourComboBox.SelectedItem.ToString() <> "--Select a Profile--" And HourComboBox.SelectedItem.ToString() <> String.Empty Then
-                        If IsValidScanProfileDomainList(HourComboBox.SelectedItem.ToString()) = False Then
+                    If cboSavedProfiles.SelectedItem.ToString() <> "--Select a Profile--" And cboSavedProfiles.SelectedItem.ToString() <> String.Empty Then
+                        If IsValidScanProfileDomainList(cboSavedProfiles.SelectedItem.ToString()) = False Then
                             ShowAppEvalDomainRestrictionMessage()
                             blnRetValue = False
                             Exit Function
                         Else
-                            GetComputerListView(HourComboBox.SelectedItem.ToString(), lstServerNames)
+                            GetComputerListView(cboSavedProfiles.SelectedItem.ToString(), lstServerNames)
                             ' The host list is only saved when the profile yields at least one
                             ' server. With an empty list the delete in SaveHostsForObjectEnum
                             ' never runs, so rows stored earlier for this report stay in place.
                             If lstServerNames.Count > 0 Then
-                                Call SaveHostsForObjectEnum(strReportName, "Reports-Enumeration-UserGroups", lstServerNames, HourComboBox.SelectedItem.ToString())
+                                Call SaveHostsForObjectEnum(strReportName, "Reports-Enumeration-UserGroups", lstServerNames, cboSavedProfiles.SelectedItem.ToString())
                             End If
                             blnRetValue = True
                         End If
                     End If
                 Else
-                    GetComputerListView(HourComboBox.SelectedItem.ToString(), lstServerNames)
+                    GetComputerListView(cboSavedProfiles.SelectedItem.ToString(), lstServerNames)
                     If lstServerNames.Count > 0 Then
-                        Call SaveHostsForObjectEnum(strReportName, "Reports-Enumeration-UserGroups", lstServerNames, HourComboBox.SelectedItem.ToString())
+                        Call SaveHostsForObjectEnum(strReportName, "Reports-Enumeration-UserGroups", lstServerNames, cboSavedProfiles.SelectedItem.ToString())
                     End If
                     blnRetValue = True
                 End If
@@ -198,13 +198,13 @@ Namespace ReportScheduling
                 WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "HostSelChangedForObjectEnumeration_Profile")
             End Try
         End Sub
-        Private Sub UpdateNextButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles HourComboBox.SelectedIndexChanged
-            ' This only runs while RunDailyOption is checked; otherwise cmdNext keeps its current
+        Private Sub UpdateNextButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboSavedProfiles.SelectedIndexChanged
+            ' This only runs while optSelectScanProfile is checked; otherwise cmdNext keeps its current
             ' state.
-            If RunDailyOption.Checked = True Then
-                If HourComboBox.Items.Count > 0 Then
+            If optSelectScanProfile.Checked = True Then
+                If cboSavedProfiles.Items.Count > 0 Then
                     ' Next stays disabled while the placeholder entry is selected.
-                    If HourComboBox.SelectedItem.ToString() <> "--Select a Profile--" Then
+                    If cboSavedProfiles.SelectedItem.ToString() <> "--Select a Profile--" Then
                         cmdNext.Enabled = True
                     Else
                         cmdNext.Enabled = False
@@ -420,18 +420,18 @@ Namespace ReportScheduling
         End Sub
 
         Private Sub ReuseEnumerationChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-            If RunWeeklyOption.Checked Then
+            If optSelectServer.Checked Then
             End If
         End Sub
         ''' <summary>
-        ''' Adds the account typed in ExportPathTextBox to the selected list. An empty entry, or one
+        ''' Adds the account typed in txtSpecifyAccountName to the selected list. An empty entry, or one
         ''' IsValidAccountName rejects, shows the Domain\Account message.
         ''' </summary>
         Private Sub AddAccountClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSpecifyAccountName.Click
             Dim blnRetValue As Boolean
             Dim strAccntName As String = String.Empty
             Dim strAccount As String = String.Empty
-            strAccntName = Trim(ExportPathTextBox.Text)
+            strAccntName = Trim(txtSpecifyAccountName.Text)
             If String.IsNullOrEmpty(strAccntName) = False Then
                 blnRetValue = IsValidAccountName(strAccntName)
             End If
@@ -440,7 +440,7 @@ Namespace ReportScheduling
                     ' The item key is the lower-cased name, while the displayed text keeps the
                     ' original case.
                     lvwSelectedAccounts.Items.Add(LCase(strAccntName), strAccntName, "")
-                    ExportPathTextBox.Text = String.Empty
+                    txtSpecifyAccountName.Text = String.Empty
                 Else
                     MessageBox.Show(Quotes(strAccntName) & " already exists in the list.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
@@ -455,14 +455,14 @@ Namespace ReportScheduling
             Else
                 cmdRemoveAccntFromList.Enabled = False
             End If
-            If ExportPathTextBox.Enabled Then
-                ExportPathTextBox.Focus()
+            If txtSpecifyAccountName.Enabled Then
+                txtSpecifyAccountName.Focus()
             End If
             UpdateRemoveButtonState()
             ' Set last, so Next is enabled exactly when at least one account is in the list.
             cmdNext.Enabled = lvwSelectedAccounts.Items.Count > 0
         End Sub
-        Private Sub ShowAccountTooltip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MoveDownButton.Click
+        Private Sub ShowAccountTooltip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInfotip.Click
             Dim ToolString As String
             ToolString = "Enter user or group account names for which you" & vbCrLf & _
                          "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & _
@@ -470,8 +470,8 @@ Namespace ReportScheduling
                          "For Builtin account, BUILTIN\Administrators" & vbCrLf & _
                          "For domain account, <Domain Name>\<account Name>" & vbCrLf & _
                          "For Local account, <Server Name>\<Account name>"
-            ShowTooltip(ToolString, ExportPathTextBox, "Specify User/Group Accounts", ToolTipIcon.Info)
-            ShowTooltip(ToolString, ExportPathTextBox, "Specify User/Group Accounts", ToolTipIcon.Info)
+            ShowTooltip(ToolString, txtSpecifyAccountName, "Specify User/Group Accounts", ToolTipIcon.Info)
+            ShowTooltip(ToolString, txtSpecifyAccountName, "Specify User/Group Accounts", ToolTipIcon.Info)
         End Sub
         Private Sub ShowTooltip(ByVal ToolString As String, ByRef CurrentControl As System.Windows.Forms.IWin32Window, _
                              Optional ByVal ToolTipTitleString As String = "", _
@@ -494,36 +494,36 @@ Namespace ReportScheduling
             ' tooltip text registered on ToolTip1.
             ToolTip1.RemoveAll()
         End Sub
-        Private Sub AccountNameKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles ExportPathTextBox.KeyDown
+        Private Sub AccountNameKeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtSpecifyAccountName.KeyDown
             If eventArgs.KeyValue = System.Windows.Forms.Keys.Enter Then
                 ' Pressing Enter runs the same add path as the button, with cmdSpecifyAccountName passed as
                 ' the sender.
                 Call AddAccountClick(cmdSpecifyAccountName, New System.EventArgs())
             End If
         End Sub
-        Private Sub TooltipMouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles ExportPathTextBox.MouseDown
+        Private Sub TooltipMouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles txtSpecifyAccountName.MouseDown
             ' A click in the account box dismisses the help balloon anchored to it.
             ToolTip1.RemoveAll()
         End Sub
         Private Sub SaveAccountsAndSettings(ByVal strProfileName As String, ByVal strReportName As String, ByVal strCreatedDate As String, ByVal strAdminName As String)
             ' The accounts are saved first, then the reuse option is stored.
             SaveAccountsListForScanProfilePowerExport(lvwSelectedAccounts, strProfileName, strReportName, strCreatedDate, strAdminName)
-            ' EnabledCheckBox's state is stored as the ReuseEnumeration user setting. Save writes
+            ' chkUsethisEnum's state is stored as the ReuseEnumeration user setting. Save writes
             ' it out so it is kept for the next session.
-            My.Settings.ReuseEnumeration = Me.EnabledCheckBox.Checked
+            My.Settings.ReuseEnumeration = Me.chkUsethisEnum.Checked
             My.Settings.Save()
         End Sub
         Private Sub EditAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdEditAccountProf.Click
             Dim strProfileName As String = String.Empty
             Dim strReportName As String = String.Empty
             Try
-                If DayComboBox.Items.Count > 0 Then
+                If cboSavedAccProfile.Items.Count > 0 Then
 
-                    If DayComboBox.SelectedIndex >= 0 Then
+                    If cboSavedAccProfile.SelectedIndex >= 0 Then
                         ' As with scan profiles, entries whose item data is -1 are not passed to
                         ' EditAccountProfile.
-                        If GetItemData(DayComboBox, DayComboBox.SelectedIndex) <> -1 Then
-                            strProfileName = GetItemString(DayComboBox, DayComboBox.SelectedIndex)
+                        If GetItemData(cboSavedAccProfile, cboSavedAccProfile.SelectedIndex) <> -1 Then
+                            strProfileName = GetItemString(cboSavedAccProfile, cboSavedAccProfile.SelectedIndex)
                             EditAccountProfile(strProfileName)
                         End If
                     End If
@@ -537,15 +537,15 @@ Namespace ReportScheduling
         End Sub
 
         Private Sub CreateAccountProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNewAccountProf.Click
-            CreateAccountProfile(DayComboBox)
+            CreateAccountProfile(cboSavedAccProfile)
         End Sub
 
-        Private Sub UpdateAccountNextButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles DayComboBox.SelectedIndexChanged
-            ' This mirrors the scan-profile handler but depends on RunMonthlyOption and
-            ' DayComboBox.
-            If RunMonthlyOption.Checked = True Then
-                If DayComboBox.Items.Count > 0 Then
-                    If DayComboBox.SelectedItem.ToString() <> "--Select a Profile--" Then
+        Private Sub UpdateAccountNextButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboSavedAccProfile.SelectedIndexChanged
+            ' This mirrors the scan-profile handler but depends on optProfUserGroup and
+            ' cboSavedAccProfile.
+            If optProfUserGroup.Checked = True Then
+                If cboSavedAccProfile.Items.Count > 0 Then
+                    If cboSavedAccProfile.SelectedItem.ToString() <> "--Select a Profile--" Then
                         cmdNext.Enabled = True
                     Else
                         cmdNext.Enabled = False

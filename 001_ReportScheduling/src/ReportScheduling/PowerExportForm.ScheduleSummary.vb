@@ -70,10 +70,10 @@ Partial Friend Class PowerExportForm
                     ' Drops the trailing ", " left by the last selected day.
                     strTemp1 = VB.Left(strTemp1, Len(strTemp1) - 2)
                     lblSelected.Text = lblSelected.Text & " every " & strTemp1 & " of every "
-                    If WeekSelector.Value = 1 Then
+                    If UDWeek.Value = 1 Then
                         lblSelected.Text = lblSelected.Text & "week"
                     Else
-                        lblSelected.Text = lblSelected.Text & WeekSelector.Value & " weeks"
+                        lblSelected.Text = lblSelected.Text & UDWeek.Value & " weeks"
                     End If
                 End If
             Case "Monthly"
@@ -81,7 +81,7 @@ Partial Friend Class PowerExportForm
                 If OptDay.Checked = True Then
                     lblSelected.Text = lblSelected.Text & "day " & UDMonthDay.Value
                 ElseIf OptThe.Checked Then
-                    lblSelected.Text = lblSelected.Text & "the " & LCase(WeekComboBox.Text) & " " & VB.Left(cboday.Text, 3)
+                    lblSelected.Text = lblSelected.Text & "the " & LCase(cboWeek.Text) & " " & VB.Left(cboday.Text, 3)
                 End If
                 strTemp1 = "every month"
                 ' Selected months are stored pipe-separated. Exactly 12 entries (UBound 11) reads

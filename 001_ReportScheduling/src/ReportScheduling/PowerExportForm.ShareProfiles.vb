@@ -22,12 +22,12 @@ Partial Friend Class PowerExportForm
         SelItem = String.Empty
         SelItemText = String.Empty
         Try
-            If ReportTypeComboBox.Items.Count > 0 Then
-                If ReportTypeComboBox.SelectedIndex >= 0 Then
+            If cboSavedUserProfiiles.Items.Count > 0 Then
+                If cboSavedUserProfiiles.SelectedIndex >= 0 Then
                     ' Items whose ItemData is -1 are never passed to EditAccountProfile, so such
                     ' an entry cannot be opened as a profile.
-                    If CInt(VB6.GetItemData(ReportTypeComboBox, ReportTypeComboBox.SelectedIndex)) <> -1 Then
-                        SelItem = VB6.GetItemString(ReportTypeComboBox, ReportTypeComboBox.SelectedIndex)
+                    If CInt(VB6.GetItemData(cboSavedUserProfiiles, cboSavedUserProfiiles.SelectedIndex)) <> -1 Then
+                        SelItem = VB6.GetItemString(cboSavedUserProfiiles, cboSavedUserProfiiles.SelectedIndex)
                         DatabaseHelper.EditAccountProfile(SelItem)
                     End If
                 End If
@@ -46,7 +46,7 @@ Partial Friend Class PowerExportForm
             If lvwSelectedAccounts.Items.Count > 0 Then
                 lvwSelectedAccounts.Items.Clear()
             End If
-            ReportTypeComboBox.Text = "--Select a Profile--"
+            cboSavedUserProfiiles.Text = "--Select a Profile--"
 
             ' Stored accounts are reloaded only for an existing task of the permissions report
             ' category. A task in Create mode is left with an empty account list.
@@ -66,11 +66,11 @@ Partial Friend Class PowerExportForm
     End Sub
 
     Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInfoHelp.Click
-        DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, ReportTypeComboBox)
+        DatabaseHelper.ShowTipForUserProfile(InfoToolTip, cboSavedUserProfiiles, cboSavedUserProfiiles)
     End Sub
 
-    Private Sub ShowSavedProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ClearButton.Click
-        DatabaseHelper.ShowTipForUserProfile(InfoToolTip, ReportTypeComboBox, cboSavedShareProfiles)
+    Private Sub ShowSavedProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdShareProfileInfo.Click
+        DatabaseHelper.ShowTipForUserProfile(InfoToolTip, cboSavedUserProfiiles, cboSavedShareProfiles)
     End Sub
 
     Private Sub SavedProfileChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboSavedShareProfiles.SelectedIndexChanged

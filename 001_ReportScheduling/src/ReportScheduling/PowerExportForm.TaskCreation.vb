@@ -9,7 +9,7 @@ Namespace ReportScheduling
 ''' Schedule page of the Power Export wizard: default schedule, validation and saving of the
 ''' task. Its sibling ArchiveExportForm holds the same procedures as LoadDefaultSchedule,
 ''' ValidateTaskInput and SaveSchedule; these are those, on this form's controls
-''' (WeekSelector is the designer's "UDWeek") and its _advancedTaskInfo.
+''' and its _advancedTaskInfo.
 ''' </summary>
 Partial Friend Class PowerExportForm
     ''' <summary>
@@ -23,7 +23,7 @@ Partial Friend Class PowerExportForm
         dtpStartTime.Value = o.m_strStartTime
         cboScheduleTask.SelectedIndex = 0
         UDDay.Value = 1
-        WeekSelector.Value = 1
+        UDWeek.Value = 1
         chkday0.CheckState = System.Windows.Forms.CheckState.Checked
         chkday1.CheckState = System.Windows.Forms.CheckState.Unchecked
         chkday2.CheckState = System.Windows.Forms.CheckState.Unchecked
@@ -34,7 +34,7 @@ Partial Friend Class PowerExportForm
         OptDay.Checked = True
         OnScheduleDayChecked(OptDay, New System.EventArgs())
         UDMonthDay.Value = 1
-        WeekComboBox.SelectedIndex = 0
+        cboWeek.SelectedIndex = 0
         cboday.SelectedIndex = 0
         DtpOnce.Value = Now
         UDMin.Value = 10
@@ -85,7 +85,7 @@ On Error Resume Next
                 ' "Abc | Def | " becomes "ABC | DEF".
                 sWeekDay = UCase(VB.Left(sWeekDay, Len(sWeekDay) - 3))
                 _advancedTaskInfo.m_lScheduleType = 1
-                _advancedTaskInfo.m_varvnInterval = WeekSelector.Value
+                _advancedTaskInfo.m_varvnInterval = UDWeek.Value
                 _advancedTaskInfo.m_varvmsMax = sWeekDay
             Case "Monthly"
                 If OptDay.Checked Then
@@ -95,7 +95,7 @@ On Error Resume Next
                     _advancedTaskInfo.m_varvnInterval = UDMonthDay.Value
                 Else
                     _advancedTaskInfo.m_lScheduleType = 3
-                    _advancedTaskInfo.m_lRunWeek = WeekComboBox.SelectedIndex
+                    _advancedTaskInfo.m_lRunWeek = cboWeek.SelectedIndex
                     _advancedTaskInfo.m_lWeekDays = cboday.SelectedIndex
                 End If
             Case "Once"

@@ -45,7 +45,7 @@ Partial Friend Class PowerExportForm
 				Case "Daily"
 					UDDay.Value = taskInfo.m_varvnInterval
 				Case "Weekly"
-					WeekSelector.Value = taskInfo.m_varvnInterval
+					UDWeek.Value = taskInfo.m_varvnInterval
 					' A box is checked when its caption, uppercased and without the access-key
 					' ampersand, appears anywhere in the day string. For example, "&Mon" is looked
 					' up as "MON".
@@ -67,7 +67,7 @@ Partial Friend Class PowerExportForm
 						OptThe.Checked = True
 						Call OnMonthlyOptionChanged(OptThe, New System.EventArgs())
 						' The stored week number and weekday are used directly as list indexes.
-						WeekComboBox.SelectedIndex = taskInfo.m_lRunWeek
+						cboWeek.SelectedIndex = taskInfo.m_lRunWeek
 						cboday.SelectedIndex = taskInfo.m_lWeekDays
 					End If
 				Case "Once"
@@ -251,7 +251,7 @@ Partial Friend Class PowerExportForm
 			Case "Daily"
 				UDDay.Enabled = blnTemp
 			Case "Weekly"
-				WeekSelector.Enabled = blnTemp
+				UDWeek.Enabled = blnTemp
 				chkday0.Enabled = blnTemp
 				chkday1.Enabled = blnTemp
 				chkday2.Enabled = blnTemp
@@ -265,10 +265,10 @@ Partial Friend Class PowerExportForm
 				OptDay.Enabled = blnTemp
 				OptThe.Enabled = blnTemp
 				UDMonthDay.Enabled = blnTemp
-				WeekComboBox.Enabled = blnTemp
+				cboWeek.Enabled = blnTemp
 				' This copies the colour set on cboScheduleTask above, so that line must run
 				' first.
-				WeekComboBox.BackColor = cboScheduleTask.BackColor
+				cboWeek.BackColor = cboScheduleTask.BackColor
 				cboday.Enabled = blnTemp
 				cboday.BackColor = cboScheduleTask.BackColor
 				cmdMonths.Enabled = blnTemp

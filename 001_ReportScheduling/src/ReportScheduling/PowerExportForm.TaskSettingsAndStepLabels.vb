@@ -326,9 +326,9 @@ Partial Friend Class PowerExportForm
     End Sub
 
     Private Sub OnBackClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdBack.Click
-        ' The tooltip is tied to NotesTextBox and would otherwise stay visible over the new page.
+        ' The tooltip is tied to txttoaddress and would otherwise stay visible over the new page.
         If ToolTip1.Active Then
-            ToolTip1.Hide(NotesTextBox)
+            ToolTip1.Hide(txttoaddress)
         End If
 
         ' The step never drops below 1. Back on step 1 still redraws that page.

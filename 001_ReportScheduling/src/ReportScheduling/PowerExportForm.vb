@@ -22,12 +22,12 @@ Partial Friend Class PowerExportForm
     ''' and it is not WithEvents, so no Handles clause can target it.
     ''' </summary>
     Public ToolTip1 As System.Windows.Forms.ToolTip
-    Friend WithEvents Column1 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents Column2 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn3 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn4 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DomainGridColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DomainGridColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ServerGridColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ServerGridColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents SummaryGridColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents SummaryGridColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents chkcompress As System.Windows.Forms.CheckBox
     Friend WithEvents cbofileformat As System.Windows.Forms.ComboBox
     Friend WithEvents lblexportformat As System.Windows.Forms.Label
@@ -46,7 +46,7 @@ Partial Friend Class PowerExportForm
     Friend WithEvents chkUsethisEnum As System.Windows.Forms.CheckBox
     Friend WithEvents cmdInfoHelp As System.Windows.Forms.Button
     Friend WithEvents cmdSpecifyAccountName As System.Windows.Forms.Button
-    Friend WithEvents Label20 As System.Windows.Forms.Label
+    Friend WithEvents AccountProfileNameLabel As System.Windows.Forms.Label
     Friend WithEvents cmdEditAccountProf As System.Windows.Forms.Button
     Friend WithEvents cmdNewAccountProf As System.Windows.Forms.Button
     Friend WithEvents cboSavedAccProfile As System.Windows.Forms.ComboBox
@@ -60,8 +60,8 @@ Partial Friend Class PowerExportForm
     Friend WithEvents cboSavedUserProfiiles As System.Windows.Forms.ComboBox
     Friend WithEvents cmdReset As System.Windows.Forms.Button
     Friend WithEvents cmdInfotip As System.Windows.Forms.Button
-    Friend WithEvents Label22 As System.Windows.Forms.Label
-    Friend WithEvents Label28 As System.Windows.Forms.Label
+    Friend WithEvents DomainAccountsLabel As System.Windows.Forms.Label
+    Friend WithEvents AccountNameLabel As System.Windows.Forms.Label
     Friend WithEvents lblSpecifyAccountName As System.Windows.Forms.Label
     Friend WithEvents info As System.Windows.Forms.ToolTip
     Friend WithEvents cmdShareProfileInfo As System.Windows.Forms.Button
