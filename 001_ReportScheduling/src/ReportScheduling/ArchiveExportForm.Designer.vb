@@ -58,7 +58,7 @@ Partial Class ArchiveExportForm
 	Public WithEvents cmdMonths As System.Windows.Forms.Button
 	Public WithEvents OptDay As System.Windows.Forms.RadioButton
 	Public WithEvents OptThe As System.Windows.Forms.RadioButton
-	Public WithEvents WeekComboBox As System.Windows.Forms.ComboBox
+	Public WithEvents cboWeek As System.Windows.Forms.ComboBox
 	Public WithEvents cboday As System.Windows.Forms.ComboBox
 	Public WithEvents Label5 As System.Windows.Forms.Label
 	Public WithEvents Label7 As System.Windows.Forms.Label

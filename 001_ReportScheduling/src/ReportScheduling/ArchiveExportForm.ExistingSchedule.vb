@@ -142,7 +142,7 @@ Partial Friend Class ArchiveExportForm
 						OptThe.Checked = True
 						Call OnDayCheckedChanged(OptThe, New System.EventArgs())
 						' The stored week number and weekday are used directly as list indexes.
-						WeekComboBox.SelectedIndex = taskInfo.m_lRunWeek
+						cboWeek.SelectedIndex = taskInfo.m_lRunWeek
 						cboday.SelectedIndex = taskInfo.m_lWeekDays
 					End If
 				Case "Once"

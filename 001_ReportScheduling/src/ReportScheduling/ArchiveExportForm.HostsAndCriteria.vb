@@ -371,8 +371,8 @@ e_Err:
             UDMonthDay.Enabled = False
             cboday.Enabled = True
             cboday.BackColor = System.Drawing.SystemColors.Window
-            WeekComboBox.Enabled = True
-            WeekComboBox.BackColor = System.Drawing.SystemColors.Window
+            cboWeek.Enabled = True
+            cboWeek.BackColor = System.Drawing.SystemColors.Window
         End If
     End Sub
 

@@ -116,7 +116,7 @@ Partial Friend Class ArchiveExportForm
         Me.cmdMonths = New System.Windows.Forms.Button
         Me.OptDay = New System.Windows.Forms.RadioButton
         Me.OptThe = New System.Windows.Forms.RadioButton
-        Me.WeekComboBox = New System.Windows.Forms.ComboBox
+        Me.cboWeek = New System.Windows.Forms.ComboBox
         Me.cboday = New System.Windows.Forms.ComboBox
         Me.Label5 = New System.Windows.Forms.Label
         Me.Label7 = New System.Windows.Forms.Label
@@ -132,13 +132,13 @@ Partial Friend Class ArchiveExportForm
         Me.fraDomainReport = New System.Windows.Forms.Panel
         Me.tvwDomainReports = New System.Windows.Forms.TreeView
         Me.grdDomains = New System.Windows.Forms.DataGridView
-        Me.ColumnFirst = New System.Windows.Forms.DataGridViewTextBoxColumn
-        Me.ColumnSecond = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.DomainGridColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.DomainGridColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn
         Me.cmdDomainList0 = New System.Windows.Forms.Button
         Me.fraServerReport = New System.Windows.Forms.Panel
         Me.grdServers = New System.Windows.Forms.DataGridView
-        Me.ColumnThird = New System.Windows.Forms.DataGridViewTextBoxColumn
-        Me.ColumnFourth = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.ServerGridColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.ServerGridColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn
         Me.tvwServerReports = New System.Windows.Forms.TreeView
         Me.cmdDomainList1 = New System.Windows.Forms.Button
         Me.fraCriteria = New System.Windows.Forms.Panel
@@ -172,8 +172,8 @@ Partial Friend Class ArchiveExportForm
         Me.lblExportType = New System.Windows.Forms.Label
         Me.fraSummary = New System.Windows.Forms.Panel
         Me.grdSummary = New System.Windows.Forms.DataGridView
-        Me.ColumnFifth = New System.Windows.Forms.DataGridViewTextBoxColumn
-        Me.ColumnSixth = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.SummaryGridColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn
+        Me.SummaryGridColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn
         Me.txtSchedule = New System.Windows.Forms.TextBox
         Me.lblCaption = New System.Windows.Forms.Label
         Me.Label17 = New System.Windows.Forms.Label
@@ -1543,7 +1543,7 @@ Partial Friend Class ArchiveExportForm
         Me.FrmScheduleInfo2.Controls.Add(Me.cmdMonths)
         Me.FrmScheduleInfo2.Controls.Add(Me.OptDay)
         Me.FrmScheduleInfo2.Controls.Add(Me.OptThe)
-        Me.FrmScheduleInfo2.Controls.Add(Me.WeekComboBox)
+        Me.FrmScheduleInfo2.Controls.Add(Me.cboWeek)
         Me.FrmScheduleInfo2.Controls.Add(Me.cboday)
         Me.FrmScheduleInfo2.Controls.Add(Me.Label5)
         Me.FrmScheduleInfo2.Controls.Add(Me.Label7)
@@ -1615,19 +1615,19 @@ Partial Friend Class ArchiveExportForm
         Me.OptThe.Text = "Th&e"
         Me.OptThe.UseVisualStyleBackColor = False
         '
-        'WeekComboBox
+        'cboWeek
         '
-        Me.WeekComboBox.BackColor = System.Drawing.SystemColors.Window
-        Me.WeekComboBox.Cursor = System.Windows.Forms.Cursors.Default
-        Me.WeekComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.WeekComboBox.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.WeekComboBox.ForeColor = System.Drawing.SystemColors.WindowText
-        Me.WeekComboBox.Items.AddRange(New Object() {"First", "Second", "Third", "Fourth", "last"})
-        Me.WeekComboBox.Location = New System.Drawing.Point(62, 44)
-        Me.WeekComboBox.Name = "cboWeek"
-        Me.WeekComboBox.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.WeekComboBox.Size = New System.Drawing.Size(77, 21)
-        Me.WeekComboBox.TabIndex = 49
+        Me.cboWeek.BackColor = System.Drawing.SystemColors.Window
+        Me.cboWeek.Cursor = System.Windows.Forms.Cursors.Default
+        Me.cboWeek.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboWeek.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cboWeek.ForeColor = System.Drawing.SystemColors.WindowText
+        Me.cboWeek.Items.AddRange(New Object() {"First", "Second", "Third", "Fourth", "last"})
+        Me.cboWeek.Location = New System.Drawing.Point(62, 44)
+        Me.cboWeek.Name = "cboWeek"
+        Me.cboWeek.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.cboWeek.Size = New System.Drawing.Size(77, 21)
+        Me.cboWeek.TabIndex = 49
         '
         'cboday
         '
@@ -1832,7 +1832,7 @@ Partial Friend Class ArchiveExportForm
         Me.grdDomains.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.grdDomains.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
         Me.grdDomains.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
-        Me.grdDomains.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ColumnFirst, Me.ColumnSecond})
+        Me.grdDomains.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DomainGridColumn1, Me.DomainGridColumn2})
         DataGridViewCellStyle3.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle3.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle3.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -1852,17 +1852,17 @@ Partial Friend Class ArchiveExportForm
         Me.grdDomains.Size = New System.Drawing.Size(235, 223)
         Me.grdDomains.TabIndex = 6
         '
-        'ColumnFirst
+        'DomainGridColumn1
         '
-        Me.ColumnFirst.HeaderText = "Column1"
-        Me.ColumnFirst.Name = "Column1"
-        Me.ColumnFirst.ReadOnly = True
+        Me.DomainGridColumn1.HeaderText = "Column1"
+        Me.DomainGridColumn1.Name = "Column1"
+        Me.DomainGridColumn1.ReadOnly = True
         '
-        'ColumnSecond
+        'DomainGridColumn2
         '
-        Me.ColumnSecond.HeaderText = "Column2"
-        Me.ColumnSecond.Name = "Column2"
-        Me.ColumnSecond.ReadOnly = True
+        Me.DomainGridColumn2.HeaderText = "Column2"
+        Me.DomainGridColumn2.Name = "Column2"
+        Me.DomainGridColumn2.ReadOnly = True
         '
         'cmdDomainList0
         '
@@ -1901,7 +1901,7 @@ Partial Friend Class ArchiveExportForm
         Me.grdServers.AlternatingRowsDefaultCellStyle = DataGridViewCellStyle5
         Me.grdServers.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.grdServers.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
-        Me.grdServers.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ColumnThird, Me.ColumnFourth})
+        Me.grdServers.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ServerGridColumn1, Me.ServerGridColumn2})
         DataGridViewCellStyle6.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle6.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle6.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -1921,17 +1921,17 @@ Partial Friend Class ArchiveExportForm
         Me.grdServers.Size = New System.Drawing.Size(235, 219)
         Me.grdServers.TabIndex = 10
         '
-        'ColumnThird
+        'ServerGridColumn1
         '
-        Me.ColumnThird.HeaderText = "Column1"
-        Me.ColumnThird.Name = "DataGridViewTextBoxColumn1"
-        Me.ColumnThird.ReadOnly = True
+        Me.ServerGridColumn1.HeaderText = "Column1"
+        Me.ServerGridColumn1.Name = "DataGridViewTextBoxColumn1"
+        Me.ServerGridColumn1.ReadOnly = True
         '
-        'ColumnFourth
+        'ServerGridColumn2
         '
-        Me.ColumnFourth.HeaderText = "Column2"
-        Me.ColumnFourth.Name = "DataGridViewTextBoxColumn2"
-        Me.ColumnFourth.ReadOnly = True
+        Me.ServerGridColumn2.HeaderText = "Column2"
+        Me.ServerGridColumn2.Name = "DataGridViewTextBoxColumn2"
+        Me.ServerGridColumn2.ReadOnly = True
         '
         'tvwServerReports
         '
@@ -2427,7 +2427,7 @@ Partial Friend Class ArchiveExportForm
         Me.grdSummary.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.grdSummary.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
         Me.grdSummary.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.grdSummary.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ColumnFifth, Me.ColumnSixth})
+        Me.grdSummary.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.SummaryGridColumn1, Me.SummaryGridColumn2})
         DataGridViewCellStyle9.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle9.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle9.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -2447,17 +2447,17 @@ Partial Friend Class ArchiveExportForm
         Me.grdSummary.Size = New System.Drawing.Size(583, 175)
         Me.grdSummary.TabIndex = 72
         '
-        'ColumnFifth
+        'SummaryGridColumn1
         '
-        Me.ColumnFifth.HeaderText = "Column1"
-        Me.ColumnFifth.Name = "DataGridViewTextBoxColumn3"
-        Me.ColumnFifth.ReadOnly = True
+        Me.SummaryGridColumn1.HeaderText = "Column1"
+        Me.SummaryGridColumn1.Name = "DataGridViewTextBoxColumn3"
+        Me.SummaryGridColumn1.ReadOnly = True
         '
-        'ColumnSixth
+        'SummaryGridColumn2
         '
-        Me.ColumnSixth.HeaderText = "Column2"
-        Me.ColumnSixth.Name = "DataGridViewTextBoxColumn4"
-        Me.ColumnSixth.ReadOnly = True
+        Me.SummaryGridColumn2.HeaderText = "Column2"
+        Me.SummaryGridColumn2.Name = "DataGridViewTextBoxColumn4"
+        Me.SummaryGridColumn2.ReadOnly = True
         '
         'txtSchedule
         '

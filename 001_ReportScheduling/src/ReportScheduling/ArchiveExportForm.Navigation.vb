@@ -465,8 +465,8 @@ ErrorHandler:
                 '
                 cboday.Enabled = False
                 cboday.BackColor = SystemColors.Control
-                WeekComboBox.Enabled = False
-                WeekComboBox.BackColor = SystemColors.Control
+                cboWeek.Enabled = False
+                cboWeek.BackColor = SystemColors.Control
                 UDMonthDay.Enabled = True
                 '
             End If

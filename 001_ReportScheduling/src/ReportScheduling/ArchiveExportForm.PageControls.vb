@@ -12,14 +12,8 @@ Partial Friend Class ArchiveExportForm
     Public WithEvents DtpOnce As System.Windows.Forms.DateTimePicker
     Public WithEvents dtpStartTime As System.Windows.Forms.DateTimePicker
     Public WithEvents grdDomains As System.Windows.Forms.DataGridView
-    Friend WithEvents ColumnFirst As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents ColumnSecond As System.Windows.Forms.DataGridViewTextBoxColumn
     Public WithEvents grdServers As System.Windows.Forms.DataGridView
-    Friend WithEvents ColumnThird As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents ColumnFourth As System.Windows.Forms.DataGridViewTextBoxColumn
     Public WithEvents grdSummary As System.Windows.Forms.DataGridView
-    Friend WithEvents ColumnFifth As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents ColumnSixth As System.Windows.Forms.DataGridViewTextBoxColumn
     Public WithEvents tvwReports As System.Windows.Forms.TreeView
     Friend WithEvents ContentPanel As System.Windows.Forms.Panel
     Public WithEvents dgAccountList As System.Windows.Forms.DataGridView
@@ -70,7 +64,7 @@ Partial Friend Class ArchiveExportForm
     Private Sub OnRefreshTriggered(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboday.SelectedIndexChanged
         UpdateScheduleSummary()
     End Sub
-    Private Sub OnRefreshHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WeekComboBox.SelectedIndexChanged
+    Private Sub OnRefreshHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboWeek.SelectedIndexChanged
         UpdateScheduleSummary()
     End Sub
     Private Sub OnReportCategoryChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboReportCategory.SelectedIndexChanged

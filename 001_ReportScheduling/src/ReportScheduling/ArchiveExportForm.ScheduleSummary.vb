@@ -122,7 +122,7 @@ Partial Friend Class ArchiveExportForm
           If OptDay.Checked Then
             lblSelected.Text = lblSelected.Text & "day " & UDMonthDay.Value
           ElseIf OptThe.Checked Then
-            lblSelected.Text = lblSelected.Text & "the " & LCase(WeekComboBox.Text) & " " & VB.Left(cboday.Text, 3)
+            lblSelected.Text = lblSelected.Text & "the " & LCase(cboWeek.Text) & " " & VB.Left(cboday.Text, 3)
           End If
 
           SubscriptionInformation = "every month"

@@ -28,7 +28,7 @@ Partial Friend Class ArchiveExportForm
         ' and no CheckedChanged fires.
         OnMonthlyCheckedChanged(OptDay, New System.EventArgs())
         UDMonthDay.Value = 1
-        WeekComboBox.SelectedIndex = 0
+        cboWeek.SelectedIndex = 0
         cboday.SelectedIndex = 0
         DtpOnce.Value = Now
         UDMin.Value = 10
@@ -84,7 +84,7 @@ On Error Resume Next
                     _scheduleInfo.m_varvnInterval = UDMonthDay.Value
                 Else
                     _scheduleInfo.m_lScheduleType = 3
-                    _scheduleInfo.m_lRunWeek = WeekComboBox.SelectedIndex
+                    _scheduleInfo.m_lRunWeek = cboWeek.SelectedIndex
                     _scheduleInfo.m_lWeekDays = cboday.SelectedIndex
                 End If
             Case "Once"

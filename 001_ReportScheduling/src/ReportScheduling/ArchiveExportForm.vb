@@ -18,12 +18,12 @@ Partial Friend Class ArchiveExportForm
     Public WithEvents cmdClose As System.Windows.Forms.Button
     Public WithEvents cmdBack As System.Windows.Forms.Button
     Public WithEvents cmdNext As System.Windows.Forms.Button
-    Friend WithEvents Column1 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents Column2 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn3 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn4 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DomainGridColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DomainGridColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ServerGridColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ServerGridColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents SummaryGridColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents SummaryGridColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents optSelectScanProfile As System.Windows.Forms.RadioButton
     Friend WithEvents optSelectServer As System.Windows.Forms.RadioButton
