@@ -188,7 +188,7 @@ Public Class frmStartupWizard
     ''' </summary>
     Private Sub frmConfigurationSettings_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         DatabaseHelper.SetStartupWizardVisibleSetting(Me.ShowAtStartupCheckBox.Checked)
-        MainForm.ColumnsMenuItem.Checked = False
+        MainForm.ConfigurationWizardToolStripMenuItem.Checked = False
     End Sub 'frmConfigurationSettings_FormClosed
 #End Region
 
@@ -202,7 +202,7 @@ Public Class frmStartupWizard
         Dim strSQLUserName As String = String.Empty
 
         Try
-            MainForm.ColumnsMenuItem.Checked = True
+            MainForm.ConfigurationWizardToolStripMenuItem.Checked = True
 
             If ShowWizard = True Then
                 ' Both branches leave the box unchecked. A change of state here raises

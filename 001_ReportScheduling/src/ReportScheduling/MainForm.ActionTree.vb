@@ -210,11 +210,11 @@ Partial Friend Class MainForm
     End Sub
 
     Private Sub RunActionShortcut(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        OnSearchDialogClick(SortMenuItem, New EventArgs)
+        OnSearchDialogClick(SavedSearchesToolStripMenuItem, New EventArgs)
     End Sub
 
     Private Sub RunStandardAction(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        OnNewSearchClick(SearchMenuItem, New EventArgs)
+        OnNewSearchClick(NewSearchToolStripMenuItem, New EventArgs)
     End Sub
 
     Private Sub SyncMenuChecked(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CMenuForActionPane.Opening
@@ -514,7 +514,7 @@ Partial Friend Class MainForm
         ApplyTreeAction(TvwActionStandard, "Color")
     End Sub
 
-    Private Sub ShowArchiveExportDialog(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ArchivePermissionsMenuItem.Click, ReportsMenuItem.Click, ArchiveUserGroupsMenuItem.Click, PreviewMenuItem.Click
+    Private Sub ShowArchiveExportDialog(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ArchivePermissionsMenuItem.Click, ArchiveResourcesMenuItem.Click, ArchiveUserGroupsMenuItem.Click, ArchiveDomainsMenuItem.Click
         Refresh()
         Dim GobjTaskProfile As New ScheduledTask
         GobjTaskProfile.Mode = "Create"
@@ -569,7 +569,7 @@ Partial Friend Class MainForm
             mGlob.WriteToLog(Err.Number, Err.Description, "ARKHiveStandardReportsMenuItem1", "ARKHiveStandardReportsMenuItem1_Click")
         End Try
     End Sub
-    Private Sub ShowArchiveComparisonWizard(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FilterMenuItem.Click
+    Private Sub ShowArchiveComparisonWizard(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CompareToolStripMenuItem.Click
         Dim frmArkhiveComparisionwizard As frmArchiveComparisonwizard = Nothing
         frmArkhiveComparisionwizard = New frmArchiveComparisonwizard
 
@@ -581,7 +581,7 @@ Partial Friend Class MainForm
 
     End Sub
 
-    Private Sub ShowHistoryWindow(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CustomizeMenuItem.Click
+    Private Sub ShowHistoryWindow(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HistoryToolStripMenuItem.Click
 
         ' A new window is created on each click, so several history windows can be open at once.
         Dim frmbackante As New frmHistoryWindow
@@ -597,7 +597,7 @@ Partial Friend Class MainForm
 
     End Sub
 
-    Private Sub ShowConfigurationSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitMenuItem.Click
+    Private Sub ShowConfigurationSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConfigurationSettingsToolStripMenuItem.Click
         NTFSAUDITOR.frmConfigurationSettings.ShowDialog()
         NTFSAUDITOR.frmConfigurationSettings = Nothing
     End Sub

@@ -5,33 +5,14 @@ Namespace ReportScheduling
 Partial Friend Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents ReportsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents PrintMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents PreviewMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ReportsSeparator1 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents ToolsSeparator1 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents RefreshMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents FilterMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents CustomizeMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ExitMenuItem As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents EmailToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents FileSeparator As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents HelpSeparator As System.Windows.Forms.ToolStripSeparator
     Public WithEvents ScanProfileManager As System.Windows.Forms.ToolStripDropDownButton
     Public WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents SaveMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents OpenMenuItem As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents iml16by16BMPbackup As System.Windows.Forms.ImageList
     Public WithEvents PowerSearch As System.Windows.Forms.ToolStripDropDownButton
-    Friend WithEvents SearchMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents SortMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolbarRefreshButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents StartupWizardMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ColumnsMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents CloseAllMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ViewMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents CloseMenuItem As System.Windows.Forms.ToolStripMenuItem
 
     Private _actionBusy As Boolean = False
 

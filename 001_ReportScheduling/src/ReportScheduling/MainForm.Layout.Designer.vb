@@ -33,9 +33,9 @@ Partial Class MainForm
 		Me.tblBuiltinResource = New System.Windows.Forms.ToolStripMenuItem
 		Me._TbrMain_Button10 = New System.Windows.Forms.ToolStripSeparator
 		Me.PowerSearch = New System.Windows.Forms.ToolStripDropDownButton
-		Me.SearchMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.ViewMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.SortMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.NewSearchToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.AuditingSACLToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.SavedSearchesToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
 		Me.ToolStripSeparator5 = New System.Windows.Forms.ToolStripSeparator
 		Me.powerexport = New System.Windows.Forms.ToolStripDropDownButton
 		Me.builtinreports = New System.Windows.Forms.ToolStripMenuItem
@@ -48,24 +48,24 @@ Partial Class MainForm
 		Me.scheduledtasks = New System.Windows.Forms.ToolStripMenuItem
 		Me._TbrMain_Button12 = New System.Windows.Forms.ToolStripSeparator
 		Me._TbrMain_Button14 = New System.Windows.Forms.ToolStripSeparator
-		Me.ReportsSeparator1 = New System.Windows.Forms.ToolStripSeparator
+		Me.ScanProfileManagerSeparator = New System.Windows.Forms.ToolStripSeparator
 		Me.ScanProfileManager = New System.Windows.Forms.ToolStripDropDownButton
 		Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem
 		Me.ToolStripMenuItem3 = New System.Windows.Forms.ToolStripMenuItem
-		Me.CloseAllMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.SharesToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
 		Me.ToolStripSeparator3 = New System.Windows.Forms.ToolStripSeparator
-		Me.ToolbarRefreshButton = New System.Windows.Forms.ToolStripButton
+		Me.CollectUsers = New System.Windows.Forms.ToolStripButton
 		Me.ARKHIVE = New System.Windows.Forms.ToolStripDropDownButton
 		Me.ArchiveBuiltinReportsMenuItem = New System.Windows.Forms.ToolStripMenuItem
 		Me.ArchivePermissionsMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.ReportsMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.ArchiveResourcesMenuItem = New System.Windows.Forms.ToolStripMenuItem
 		Me.ArchiveUserGroupsMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.PreviewMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.ArchiveDomainsMenuItem = New System.Windows.Forms.ToolStripMenuItem
 		Me.ArchiveStandardReportsMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.ToolsSeparator1 = New System.Windows.Forms.ToolStripSeparator
-		Me.RefreshMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.FilterMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.CustomizeMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.ArchiveMenuSeparator = New System.Windows.Forms.ToolStripSeparator
+		Me.ArchiveSchedulesToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.CompareToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.HistoryToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
 		Me.ScanProfileManager111 = New System.Windows.Forms.ToolStripButton
 		Me.ToolStripSeparator4 = New System.Windows.Forms.ToolStripSeparator
 		Me.tools = New System.Windows.Forms.ToolStripDropDownButton
@@ -115,14 +115,14 @@ Partial Class MainForm
 		Me.MnuToolExport = New System.Windows.Forms.ToolStripMenuItem
 		Me.MnuToolSep3 = New System.Windows.Forms.ToolStripSeparator
 		Me.EmailToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.FileSeparator = New System.Windows.Forms.ToolStripSeparator
+		Me.MnuToolSep4 = New System.Windows.Forms.ToolStripSeparator
 		Me.MnuToolScanProfiles = New System.Windows.Forms.ToolStripMenuItem
-		Me.SaveMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.OpenMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.CloseMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.HelpSeparator = New System.Windows.Forms.ToolStripSeparator
-		Me.ExitMenuItem = New System.Windows.Forms.ToolStripMenuItem
-		Me.ColumnsMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.ComputersToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.UsersAndGroupsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.SharesToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem
+		Me.MnuToolSep5 = New System.Windows.Forms.ToolStripSeparator
+		Me.ConfigurationSettingsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+		Me.ConfigurationWizardToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
 		Me.MnuView = New System.Windows.Forms.ToolStripMenuItem
 		Me.MnuViewTree = New System.Windows.Forms.ToolStripMenuItem
 		Me.mnuActionPane = New System.Windows.Forms.ToolStripMenuItem
@@ -355,7 +355,7 @@ Partial Class MainForm
 		'
 		Me.TbrMain.CanOverflow = False
 		Me.TbrMain.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-		Me.TbrMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.newreports, Me._TbrMain_Button8, Me.builtin, Me._TbrMain_Button10, Me.PowerSearch, Me.ToolStripSeparator5, Me.powerexport, Me._TbrMain_Button12, Me._TbrMain_Button14, Me.ReportsSeparator1, Me.ScanProfileManager, Me.ToolStripSeparator3, Me.ToolbarRefreshButton, Me.ARKHIVE, Me.ScanProfileManager111, Me.ToolStripSeparator4, Me.tools, Me._TbrMain_Button16, Me.print, Me._TbrMain_Button18, Me.HelpButton})
+		Me.TbrMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.newreports, Me._TbrMain_Button8, Me.builtin, Me._TbrMain_Button10, Me.PowerSearch, Me.ToolStripSeparator5, Me.powerexport, Me._TbrMain_Button12, Me._TbrMain_Button14, Me.ScanProfileManagerSeparator, Me.ScanProfileManager, Me.ToolStripSeparator3, Me.CollectUsers, Me.ARKHIVE, Me.ScanProfileManager111, Me.ToolStripSeparator4, Me.tools, Me._TbrMain_Button16, Me.print, Me._TbrMain_Button18, Me.HelpButton})
 		Me.TbrMain.Location = New System.Drawing.Point(0, 24)
 		Me.TbrMain.Name = "TbrMain"
 		Me.TbrMain.Size = New System.Drawing.Size(747, 63)
@@ -431,7 +431,7 @@ Partial Class MainForm
 		'PowerSearch
 		'
 		Me.PowerSearch.BackColor = System.Drawing.Color.Transparent
-		Me.PowerSearch.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.SearchMenuItem, Me.ViewMenuItem, Me.SortMenuItem})
+		Me.PowerSearch.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.NewSearchToolStripMenuItem, Me.AuditingSACLToolStripMenuItem, Me.SavedSearchesToolStripMenuItem})
 		Me.PowerSearch.Image = CType(resources.GetObject("PowerSearch.Image"), System.Drawing.Image)
 		Me.PowerSearch.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
 		Me.PowerSearch.ImageTransparentColor = System.Drawing.Color.Transparent
@@ -441,28 +441,28 @@ Partial Class MainForm
 		Me.PowerSearch.Text = "Power Search"
 		Me.PowerSearch.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
 		'
-		'SearchMenuItem
+		'NewSearchToolStripMenuItem
 		'
-		Me.SearchMenuItem.Name = "NewSearchToolStripMenuItem"
-		Me.SearchMenuItem.Size = New System.Drawing.Size(189, 22)
-		Me.SearchMenuItem.Tag = "Power Search"
-		Me.SearchMenuItem.Text = "Permissions (DACL)..."
-		Me.SearchMenuItem.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+		Me.NewSearchToolStripMenuItem.Name = "NewSearchToolStripMenuItem"
+		Me.NewSearchToolStripMenuItem.Size = New System.Drawing.Size(189, 22)
+		Me.NewSearchToolStripMenuItem.Tag = "Power Search"
+		Me.NewSearchToolStripMenuItem.Text = "Permissions (DACL)..."
+		Me.NewSearchToolStripMenuItem.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
 		'
-		'ViewMenuItem
+		'AuditingSACLToolStripMenuItem
 		'
-		Me.ViewMenuItem.Name = "AuditingSACLToolStripMenuItem"
-		Me.ViewMenuItem.Size = New System.Drawing.Size(189, 22)
-		Me.ViewMenuItem.Tag = "Power Search"
-		Me.ViewMenuItem.Text = "Auditing (SACL)..."
-		Me.ViewMenuItem.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+		Me.AuditingSACLToolStripMenuItem.Name = "AuditingSACLToolStripMenuItem"
+		Me.AuditingSACLToolStripMenuItem.Size = New System.Drawing.Size(189, 22)
+		Me.AuditingSACLToolStripMenuItem.Tag = "Power Search"
+		Me.AuditingSACLToolStripMenuItem.Text = "Auditing (SACL)..."
+		Me.AuditingSACLToolStripMenuItem.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
 		'
-		'SortMenuItem
+		'SavedSearchesToolStripMenuItem
 		'
-		Me.SortMenuItem.Name = "SavedSearchesToolStripMenuItem"
-		Me.SortMenuItem.Size = New System.Drawing.Size(189, 22)
-		Me.SortMenuItem.Text = "Saved Search..."
-		Me.SortMenuItem.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+		Me.SavedSearchesToolStripMenuItem.Name = "SavedSearchesToolStripMenuItem"
+		Me.SavedSearchesToolStripMenuItem.Size = New System.Drawing.Size(189, 22)
+		Me.SavedSearchesToolStripMenuItem.Text = "Saved Search..."
+		Me.SavedSearchesToolStripMenuItem.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
 		'
 		'ToolStripSeparator5
 		'
@@ -560,15 +560,15 @@ Partial Class MainForm
 		Me._TbrMain_Button14.Size = New System.Drawing.Size(10, 50)
 		Me._TbrMain_Button14.Visible = False
 		'
-		'ReportsSeparator1
+		'ScanProfileManagerSeparator
 		'
-		Me.ReportsSeparator1.AutoSize = False
-		Me.ReportsSeparator1.Name = "ToolStripSeparator6"
-		Me.ReportsSeparator1.Size = New System.Drawing.Size(6, 63)
+		Me.ScanProfileManagerSeparator.AutoSize = False
+		Me.ScanProfileManagerSeparator.Name = "ToolStripSeparator6"
+		Me.ScanProfileManagerSeparator.Size = New System.Drawing.Size(6, 63)
 		'
 		'ScanProfileManager
 		'
-		Me.ScanProfileManager.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem1, Me.ToolStripMenuItem3, Me.CloseAllMenuItem})
+		Me.ScanProfileManager.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem1, Me.ToolStripMenuItem3, Me.SharesToolStripMenuItem})
 		Me.ScanProfileManager.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
 		Me.ScanProfileManager.ImageTransparentColor = System.Drawing.Color.Transparent
 		Me.ScanProfileManager.Name = "ScanProfileManager"
@@ -595,13 +595,13 @@ Partial Class MainForm
 		Me.ToolStripMenuItem3.Size = New System.Drawing.Size(195, 22)
 		Me.ToolStripMenuItem3.Text = "Users and Groups"
 		'
-		'CloseAllMenuItem
+		'SharesToolStripMenuItem
 		'
-		Me.CloseAllMenuItem.Image = CType(resources.GetObject("SharesToolStripMenuItem.Image"), System.Drawing.Image)
-		Me.CloseAllMenuItem.Name = "SharesToolStripMenuItem"
-		Me.CloseAllMenuItem.ShortcutKeys = System.Windows.Forms.Keys.F11
-		Me.CloseAllMenuItem.Size = New System.Drawing.Size(195, 22)
-		Me.CloseAllMenuItem.Text = "Shares"
+		Me.SharesToolStripMenuItem.Image = CType(resources.GetObject("SharesToolStripMenuItem.Image"), System.Drawing.Image)
+		Me.SharesToolStripMenuItem.Name = "SharesToolStripMenuItem"
+		Me.SharesToolStripMenuItem.ShortcutKeys = System.Windows.Forms.Keys.F11
+		Me.SharesToolStripMenuItem.Size = New System.Drawing.Size(195, 22)
+		Me.SharesToolStripMenuItem.Text = "Shares"
 		'
 		'ToolStripSeparator3
 		'
@@ -609,20 +609,20 @@ Partial Class MainForm
 		Me.ToolStripSeparator3.Name = "ToolStripSeparator3"
 		Me.ToolStripSeparator3.Size = New System.Drawing.Size(3, 53)
 		'
-		'ToolbarRefreshButton
+		'CollectUsers
 		'
-		Me.ToolbarRefreshButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
-		Me.ToolbarRefreshButton.Image = CType(resources.GetObject("CollectUsers.Image"), System.Drawing.Image)
-		Me.ToolbarRefreshButton.ImageTransparentColor = System.Drawing.Color.Magenta
-		Me.ToolbarRefreshButton.Name = "CollectUsers"
-		Me.ToolbarRefreshButton.Size = New System.Drawing.Size(73, 60)
-		Me.ToolbarRefreshButton.Text = "Collect Users"
-		Me.ToolbarRefreshButton.Visible = False
+		Me.CollectUsers.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
+		Me.CollectUsers.Image = CType(resources.GetObject("CollectUsers.Image"), System.Drawing.Image)
+		Me.CollectUsers.ImageTransparentColor = System.Drawing.Color.Magenta
+		Me.CollectUsers.Name = "CollectUsers"
+		Me.CollectUsers.Size = New System.Drawing.Size(73, 60)
+		Me.CollectUsers.Text = "Collect Users"
+		Me.CollectUsers.Visible = False
 		'
 		'ARKHIVE
 		'
 		Me.ARKHIVE.AutoSize = False
-		Me.ARKHIVE.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ArchiveBuiltinReportsMenuItem, Me.ArchiveStandardReportsMenuItem, Me.ToolsSeparator1, Me.RefreshMenuItem, Me.FilterMenuItem, Me.CustomizeMenuItem})
+		Me.ARKHIVE.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ArchiveBuiltinReportsMenuItem, Me.ArchiveStandardReportsMenuItem, Me.ArchiveMenuSeparator, Me.ArchiveSchedulesToolStripMenuItem, Me.CompareToolStripMenuItem, Me.HistoryToolStripMenuItem})
 		Me.ARKHIVE.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
 		Me.ARKHIVE.ImageTransparentColor = System.Drawing.Color.Transparent
 		Me.ARKHIVE.Name = "ARKHIVE"
@@ -634,7 +634,7 @@ Partial Class MainForm
 		'
 		'ArchiveBuiltinReportsMenuItem
 		'
-		Me.ArchiveBuiltinReportsMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ArchivePermissionsMenuItem, Me.ReportsMenuItem, Me.ArchiveUserGroupsMenuItem, Me.PreviewMenuItem})
+		Me.ArchiveBuiltinReportsMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ArchivePermissionsMenuItem, Me.ArchiveResourcesMenuItem, Me.ArchiveUserGroupsMenuItem, Me.ArchiveDomainsMenuItem})
 		Me.ArchiveBuiltinReportsMenuItem.Image = CType(resources.GetObject("ARKHiveBuiltinreportsMenuItem1.Image"), System.Drawing.Image)
 		Me.ArchiveBuiltinReportsMenuItem.ImageTransparentColor = System.Drawing.Color.Transparent
 		Me.ArchiveBuiltinReportsMenuItem.Name = "ARKHiveBuiltinreportsMenuItem1"
@@ -651,13 +651,13 @@ Partial Class MainForm
 		Me.ArchivePermissionsMenuItem.Tag = "arkhivebuiltinpermissionreports"
 		Me.ArchivePermissionsMenuItem.Text = "Permissions"
 		'
-		'ReportsMenuItem
+		'ArchiveResourcesMenuItem
 		'
-		Me.ReportsMenuItem.Image = CType(resources.GetObject("ARKHIVEResourcesMenuItem2.Image"), System.Drawing.Image)
-		Me.ReportsMenuItem.Name = "ARKHIVEResourcesMenuItem2"
-		Me.ReportsMenuItem.Size = New System.Drawing.Size(192, 22)
-		Me.ReportsMenuItem.Tag = "arkhivebuiltinresourcereports"
-		Me.ReportsMenuItem.Text = "Shares and Resources"
+		Me.ArchiveResourcesMenuItem.Image = CType(resources.GetObject("ARKHIVEResourcesMenuItem2.Image"), System.Drawing.Image)
+		Me.ArchiveResourcesMenuItem.Name = "ARKHIVEResourcesMenuItem2"
+		Me.ArchiveResourcesMenuItem.Size = New System.Drawing.Size(192, 22)
+		Me.ArchiveResourcesMenuItem.Tag = "arkhivebuiltinresourcereports"
+		Me.ArchiveResourcesMenuItem.Text = "Shares and Resources"
 		'
 		'ArchiveUserGroupsMenuItem
 		'
@@ -668,15 +668,15 @@ Partial Class MainForm
 		Me.ArchiveUserGroupsMenuItem.Text = "User and Groups"
 		Me.ArchiveUserGroupsMenuItem.Visible = False
 		'
-		'PreviewMenuItem
+		'ArchiveDomainsMenuItem
 		'
-		Me.PreviewMenuItem.Image = CType(resources.GetObject("ARKHIVEDomainsMenuItem4.Image"), System.Drawing.Image)
-		Me.PreviewMenuItem.ImageTransparentColor = System.Drawing.Color.Transparent
-		Me.PreviewMenuItem.Name = "ARKHIVEDomainsMenuItem4"
-		Me.PreviewMenuItem.Size = New System.Drawing.Size(192, 22)
-		Me.PreviewMenuItem.Tag = "arkhivebuiltindomainreports"
-		Me.PreviewMenuItem.Text = "Domains"
-		Me.PreviewMenuItem.Visible = False
+		Me.ArchiveDomainsMenuItem.Image = CType(resources.GetObject("ARKHIVEDomainsMenuItem4.Image"), System.Drawing.Image)
+		Me.ArchiveDomainsMenuItem.ImageTransparentColor = System.Drawing.Color.Transparent
+		Me.ArchiveDomainsMenuItem.Name = "ARKHIVEDomainsMenuItem4"
+		Me.ArchiveDomainsMenuItem.Size = New System.Drawing.Size(192, 22)
+		Me.ArchiveDomainsMenuItem.Tag = "arkhivebuiltindomainreports"
+		Me.ArchiveDomainsMenuItem.Text = "Domains"
+		Me.ArchiveDomainsMenuItem.Visible = False
 		'
 		'ArchiveStandardReportsMenuItem
 		'
@@ -687,33 +687,33 @@ Partial Class MainForm
 		Me.ArchiveStandardReportsMenuItem.Tag = "arkhivestandardreports"
 		Me.ArchiveStandardReportsMenuItem.Text = "Standard Reports"
 		'
-		'ToolsSeparator1
+		'ArchiveMenuSeparator
 		'
-		Me.ToolsSeparator1.Name = "ToolStripSeparator7"
-		Me.ToolsSeparator1.Size = New System.Drawing.Size(200, 6)
+		Me.ArchiveMenuSeparator.Name = "ToolStripSeparator7"
+		Me.ArchiveMenuSeparator.Size = New System.Drawing.Size(200, 6)
 		'
-		'RefreshMenuItem
+		'ArchiveSchedulesToolStripMenuItem
 		'
-		Me.RefreshMenuItem.Image = CType(resources.GetObject("ArchiveSchedulesToolStripMenuItem.Image"), System.Drawing.Image)
-		Me.RefreshMenuItem.Name = "ArchiveSchedulesToolStripMenuItem"
-		Me.RefreshMenuItem.Size = New System.Drawing.Size(203, 22)
-		Me.RefreshMenuItem.Tag = "scheduledtasks"
-		Me.RefreshMenuItem.Text = "Archive Scheduled Tasks"
+		Me.ArchiveSchedulesToolStripMenuItem.Image = CType(resources.GetObject("ArchiveSchedulesToolStripMenuItem.Image"), System.Drawing.Image)
+		Me.ArchiveSchedulesToolStripMenuItem.Name = "ArchiveSchedulesToolStripMenuItem"
+		Me.ArchiveSchedulesToolStripMenuItem.Size = New System.Drawing.Size(203, 22)
+		Me.ArchiveSchedulesToolStripMenuItem.Tag = "scheduledtasks"
+		Me.ArchiveSchedulesToolStripMenuItem.Text = "Archive Scheduled Tasks"
 		'
-		'FilterMenuItem
+		'CompareToolStripMenuItem
 		'
-		Me.FilterMenuItem.Image = CType(resources.GetObject("CompareToolStripMenuItem.Image"), System.Drawing.Image)
-		Me.FilterMenuItem.Name = "CompareToolStripMenuItem"
-		Me.FilterMenuItem.Size = New System.Drawing.Size(203, 22)
-		Me.FilterMenuItem.Text = "Compare"
+		Me.CompareToolStripMenuItem.Image = CType(resources.GetObject("CompareToolStripMenuItem.Image"), System.Drawing.Image)
+		Me.CompareToolStripMenuItem.Name = "CompareToolStripMenuItem"
+		Me.CompareToolStripMenuItem.Size = New System.Drawing.Size(203, 22)
+		Me.CompareToolStripMenuItem.Text = "Compare"
 		'
-		'CustomizeMenuItem
+		'HistoryToolStripMenuItem
 		'
-		Me.CustomizeMenuItem.Image = CType(resources.GetObject("HistoryToolStripMenuItem.Image"), System.Drawing.Image)
-		Me.CustomizeMenuItem.Name = "HistoryToolStripMenuItem"
-		Me.CustomizeMenuItem.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.H), System.Windows.Forms.Keys)
-		Me.CustomizeMenuItem.Size = New System.Drawing.Size(203, 22)
-		Me.CustomizeMenuItem.Text = "History"
+		Me.HistoryToolStripMenuItem.Image = CType(resources.GetObject("HistoryToolStripMenuItem.Image"), System.Drawing.Image)
+		Me.HistoryToolStripMenuItem.Name = "HistoryToolStripMenuItem"
+		Me.HistoryToolStripMenuItem.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.H), System.Windows.Forms.Keys)
+		Me.HistoryToolStripMenuItem.Size = New System.Drawing.Size(203, 22)
+		Me.HistoryToolStripMenuItem.Text = "History"
 		'
 		'ScanProfileManager111
 		'
@@ -1242,7 +1242,7 @@ Partial Class MainForm
 		'
 		'MnuToolS
 		'
-		Me.MnuToolS.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MnuToolCustomize, Me.MnuToolSep1, Me.MnuToolFilter, Me.MnuToolSep2, Me.MnuToolExport, Me.MnuToolSep3, Me.EmailToolStripMenuItem, Me.FileSeparator, Me.MnuToolScanProfiles, Me.HelpSeparator, Me.ExitMenuItem, Me.ColumnsMenuItem})
+		Me.MnuToolS.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MnuToolCustomize, Me.MnuToolSep1, Me.MnuToolFilter, Me.MnuToolSep2, Me.MnuToolExport, Me.MnuToolSep3, Me.EmailToolStripMenuItem, Me.MnuToolSep4, Me.MnuToolScanProfiles, Me.MnuToolSep5, Me.ConfigurationSettingsToolStripMenuItem, Me.ConfigurationWizardToolStripMenuItem})
 		Me.MnuToolS.MergeAction = System.Windows.Forms.MergeAction.Remove
 		Me.MnuToolS.Name = "MnuToolS"
 		Me.MnuToolS.ShortcutKeys = System.Windows.Forms.Keys.F2
@@ -1297,61 +1297,61 @@ Partial Class MainForm
 		Me.EmailToolStripMenuItem.Text = "&E-mail"
 		Me.EmailToolStripMenuItem.Visible = False
 		'
-		'FileSeparator
+		'MnuToolSep4
 		'
-		Me.FileSeparator.Name = "ToolStripSeparator8"
-		Me.FileSeparator.Size = New System.Drawing.Size(189, 6)
+		Me.MnuToolSep4.Name = "ToolStripSeparator8"
+		Me.MnuToolSep4.Size = New System.Drawing.Size(189, 6)
 		'
 		'MnuToolScanProfiles
 		'
-		Me.MnuToolScanProfiles.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.SaveMenuItem, Me.OpenMenuItem, Me.CloseMenuItem})
+		Me.MnuToolScanProfiles.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ComputersToolStripMenuItem, Me.UsersAndGroupsToolStripMenuItem, Me.SharesToolStripMenuItem1})
 		Me.MnuToolScanProfiles.Image = CType(resources.GetObject("MnuToolScanProfiles.Image"), System.Drawing.Image)
 		Me.MnuToolScanProfiles.Name = "MnuToolScanProfiles"
 		Me.MnuToolScanProfiles.Size = New System.Drawing.Size(192, 22)
 		Me.MnuToolScanProfiles.Text = "Scan &Profiles Manager"
 		'
-		'SaveMenuItem
+		'ComputersToolStripMenuItem
 		'
-		Me.SaveMenuItem.Image = CType(resources.GetObject("ToolStripMenuItem2.Image"), System.Drawing.Image)
-		Me.SaveMenuItem.ImageTransparentColor = System.Drawing.Color.Transparent
-		Me.SaveMenuItem.Name = "ToolStripMenuItem2"
-		Me.SaveMenuItem.ShortcutKeys = System.Windows.Forms.Keys.F9
-		Me.SaveMenuItem.Size = New System.Drawing.Size(195, 22)
-		Me.SaveMenuItem.Text = "Computers"
+		Me.ComputersToolStripMenuItem.Image = CType(resources.GetObject("ToolStripMenuItem2.Image"), System.Drawing.Image)
+		Me.ComputersToolStripMenuItem.ImageTransparentColor = System.Drawing.Color.Transparent
+		Me.ComputersToolStripMenuItem.Name = "ToolStripMenuItem2"
+		Me.ComputersToolStripMenuItem.ShortcutKeys = System.Windows.Forms.Keys.F9
+		Me.ComputersToolStripMenuItem.Size = New System.Drawing.Size(195, 22)
+		Me.ComputersToolStripMenuItem.Text = "Computers"
 		'
-		'OpenMenuItem
+		'UsersAndGroupsToolStripMenuItem
 		'
-		Me.OpenMenuItem.Image = CType(resources.GetObject("ToolStripMenuItem4.Image"), System.Drawing.Image)
-		Me.OpenMenuItem.Name = "ToolStripMenuItem4"
-		Me.OpenMenuItem.ShortcutKeys = System.Windows.Forms.Keys.F10
-		Me.OpenMenuItem.Size = New System.Drawing.Size(195, 22)
-		Me.OpenMenuItem.Text = "Users and Groups"
+		Me.UsersAndGroupsToolStripMenuItem.Image = CType(resources.GetObject("ToolStripMenuItem4.Image"), System.Drawing.Image)
+		Me.UsersAndGroupsToolStripMenuItem.Name = "ToolStripMenuItem4"
+		Me.UsersAndGroupsToolStripMenuItem.ShortcutKeys = System.Windows.Forms.Keys.F10
+		Me.UsersAndGroupsToolStripMenuItem.Size = New System.Drawing.Size(195, 22)
+		Me.UsersAndGroupsToolStripMenuItem.Text = "Users and Groups"
 		'
-		'CloseMenuItem
+		'SharesToolStripMenuItem1
 		'
-		Me.CloseMenuItem.Image = CType(resources.GetObject("SharesToolStripMenuItem1.Image"), System.Drawing.Image)
-		Me.CloseMenuItem.Name = "SharesToolStripMenuItem1"
-		Me.CloseMenuItem.ShortcutKeys = System.Windows.Forms.Keys.F11
-		Me.CloseMenuItem.Size = New System.Drawing.Size(195, 22)
-		Me.CloseMenuItem.Text = "Shares"
+		Me.SharesToolStripMenuItem1.Image = CType(resources.GetObject("SharesToolStripMenuItem1.Image"), System.Drawing.Image)
+		Me.SharesToolStripMenuItem1.Name = "SharesToolStripMenuItem1"
+		Me.SharesToolStripMenuItem1.ShortcutKeys = System.Windows.Forms.Keys.F11
+		Me.SharesToolStripMenuItem1.Size = New System.Drawing.Size(195, 22)
+		Me.SharesToolStripMenuItem1.Text = "Shares"
 		'
-		'HelpSeparator
+		'MnuToolSep5
 		'
-		Me.HelpSeparator.Name = "ToolStripSeparator9"
-		Me.HelpSeparator.Size = New System.Drawing.Size(189, 6)
+		Me.MnuToolSep5.Name = "ToolStripSeparator9"
+		Me.MnuToolSep5.Size = New System.Drawing.Size(189, 6)
 		'
-		'ExitMenuItem
+		'ConfigurationSettingsToolStripMenuItem
 		'
-		Me.ExitMenuItem.Image = CType(resources.GetObject("ConfigurationSettingsToolStripMenuItem.Image"), System.Drawing.Image)
-		Me.ExitMenuItem.Name = "ConfigurationSettingsToolStripMenuItem"
-		Me.ExitMenuItem.Size = New System.Drawing.Size(192, 22)
-		Me.ExitMenuItem.Text = "Configuration Settings"
+		Me.ConfigurationSettingsToolStripMenuItem.Image = CType(resources.GetObject("ConfigurationSettingsToolStripMenuItem.Image"), System.Drawing.Image)
+		Me.ConfigurationSettingsToolStripMenuItem.Name = "ConfigurationSettingsToolStripMenuItem"
+		Me.ConfigurationSettingsToolStripMenuItem.Size = New System.Drawing.Size(192, 22)
+		Me.ConfigurationSettingsToolStripMenuItem.Text = "Configuration Settings"
 		'
-		'ColumnsMenuItem
+		'ConfigurationWizardToolStripMenuItem
 		'
-		Me.ColumnsMenuItem.Name = "ConfigurationWizardToolStripMenuItem"
-		Me.ColumnsMenuItem.Size = New System.Drawing.Size(192, 22)
-		Me.ColumnsMenuItem.Text = "Configuration Wizard"
+		Me.ConfigurationWizardToolStripMenuItem.Name = "ConfigurationWizardToolStripMenuItem"
+		Me.ConfigurationWizardToolStripMenuItem.Size = New System.Drawing.Size(192, 22)
+		Me.ConfigurationWizardToolStripMenuItem.Text = "Configuration Wizard"
 		'
 		'MnuView
 		'

@@ -156,7 +156,7 @@ Partial Friend Class MainForm
     ''' One handler serves many items. The action is picked by each item's Tag, not by the sender,
     ''' and a Tag not listed does nothing.
     ''' </summary>
-    Private Sub OnToolStripMenuItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles builtinreports.Click, standardreports.Click, scheduledtasks.Click, customize.Click, filter.Click, preview.Click, export.Click, exportplus.Click, printplus.Click, schedule.Click, compare.Click, customreport.Click, favorites.Click, print.Click, RefreshMenuItem.Click
+    Private Sub OnToolStripMenuItemClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles builtinreports.Click, standardreports.Click, scheduledtasks.Click, customize.Click, filter.Click, preview.Click, export.Click, exportplus.Click, printplus.Click, schedule.Click, compare.Click, customreport.Click, favorites.Click, print.Click, ArchiveSchedulesToolStripMenuItem.Click
         Dim oButton As ToolStripItem
         oButton = CType(sender, ToolStripItem)
         Select Case oButton.Tag

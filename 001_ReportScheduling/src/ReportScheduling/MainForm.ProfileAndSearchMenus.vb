@@ -10,7 +10,7 @@ Namespace ReportScheduling
 Partial Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub OnScanProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SaveMenuItem.Click
+    Private Sub OnScanProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComputersToolStripMenuItem.Click
         ' Exit Sub below keeps the normal path from falling into the error handler.
         On Error GoTo L0
         DatabaseHelper.InvokeScanProfileMgr(DatabaseHelper.DialogStyle.ScanProfile)
@@ -19,7 +19,7 @@ L0:
         mGlob.WriteToLog(Err.Number, Err.Description, "mdiARK", "MnuToolScanProfiles_Click")
     End Sub
 
-    Private Sub OnUserProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles OpenMenuItem.Click
+    Private Sub OnUserProfilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UsersAndGroupsToolStripMenuItem.Click
         Try
 
             Dim mObjprofile As New NTFSAuditorDomainScanner.UserProfile
@@ -50,7 +50,7 @@ L0:
     Private Sub OnFirstPlaceholderClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles scheduledtasks.Click
     End Sub
 
-    Private Sub OnNewSearchClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SearchMenuItem.Click
+    Private Sub OnNewSearchClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NewSearchToolStripMenuItem.Click
         Dim objPowerSearchWizard As NTFSAUDITOR.frmPowerSearchWizard = Nothing
         Dim objPowerSearchReports As NTFSAUDITOR.frmPowerSearchReports = Nothing
         Dim bRSelectionInfo As NTFSAUDITOR.BuiltinReportSelectionInfo = Nothing
@@ -109,7 +109,7 @@ L0:
         End Try
     End Sub
 
-    Private Sub OnSearchDialogClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SortMenuItem.Click
+    Private Sub OnSearchDialogClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SavedSearchesToolStripMenuItem.Click
         Dim result As DialogResult = Nothing
         Dim bRSelectionInfo As New NTFSAUDITOR.BuiltinReportSelectionInfo
         Dim AuditInfoSelection As New AuditInfoSelection
@@ -198,7 +198,7 @@ L0:
 
     End Sub
 
-    Private Sub OnConfigurationWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ColumnsMenuItem.Click
+    Private Sub OnConfigurationWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConfigurationWizardToolStripMenuItem.Click
         Try
             Dim objClsconfig As New NTFSAUDITOR.frmStartupWizard(True)
             objClsconfig.ShowDialog()
@@ -217,7 +217,7 @@ L0:
     ''' <summary>
     ''' One handler serves both menu items, so they always open the same manager.
     ''' </summary>
-    Private Sub OnShareProfileManagerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CloseAllMenuItem.Click, CloseMenuItem.Click
+    Private Sub OnShareProfileManagerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SharesToolStripMenuItem.Click, SharesToolStripMenuItem1.Click
         Try
 
             Dim mObjShareProfile As New NTFSAuditorDomainScanner.ShareProfile
@@ -229,7 +229,7 @@ L0:
         End Try
     End Sub
 
-    Private Sub OnAuditingSaclClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewMenuItem.Click
+    Private Sub OnAuditingSaclClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AuditingSACLToolStripMenuItem.Click
         Dim objPowerSearchWizard As NTFSAUDITOR.frmPowerSearchWizard = Nothing
         Dim objPowerSearchReports As NTFSAUDITOR.frmPowerSearchReports = Nothing
         Dim bRSelectionInfo As NTFSAUDITOR.BuiltinReportSelectionInfo = Nothing

@@ -138,19 +138,19 @@ Partial Friend Class MainForm
     Friend WithEvents ArchiveBuiltinReportsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ArchiveStandardReportsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ArchivePermissionsMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ARKHIVEResourcesMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ArchiveResourcesMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ArchiveUserGroupsMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ARKHIVEDomainsMenuItem4 As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ArchiveDomainsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ScanProfileManagerSeparator As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ArchiveMenuSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ArchiveSchedulesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents CompareToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents HistoryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ConfigurationSettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents ToolStripSeparator9 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem4 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MnuToolSep4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MnuToolSep5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ComputersToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UsersAndGroupsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents NewSearchToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents SavedSearchesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents CollectUsers As System.Windows.Forms.ToolStripButton
