@@ -41,8 +41,8 @@ Partial Class ReportHostsForm
 		Me.lblCaption = New System.Windows.Forms.Label
 		Me.Label1 = New System.Windows.Forms.Label
 		Me.flxHosts = New System.Windows.Forms.DataGridView
-		Me.DomainColumnProperty = New System.Windows.Forms.DataGridViewTextBoxColumn
-		Me.ServerColumnProperty = New System.Windows.Forms.DataGridViewTextBoxColumn
+		Me.HostsGridColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn
+		Me.HostsGridColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn
 		Me.chkIncludeMembership = New System.Windows.Forms.CheckBox
 		Me.chkIncludeSid = New System.Windows.Forms.CheckBox
 		CType(Me.flxHosts, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -141,7 +141,7 @@ Partial Class ReportHostsForm
 		Me.flxHosts.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
 		Me.flxHosts.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
 		Me.flxHosts.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
-		Me.flxHosts.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DomainColumnProperty, Me.ServerColumnProperty})
+		Me.flxHosts.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.HostsGridColumn1, Me.HostsGridColumn2})
 		DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
 		DataGridViewCellStyle2.BackColor = System.Drawing.SystemColors.Window
 		DataGridViewCellStyle2.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -161,17 +161,17 @@ Partial Class ReportHostsForm
 		Me.flxHosts.Size = New System.Drawing.Size(346, 283)
 		Me.flxHosts.TabIndex = 3
 		'
-		'DomainColumnProperty
+		'HostsGridColumn1
 		'
-		Me.DomainColumnProperty.HeaderText = "Column1"
-		Me.DomainColumnProperty.Name = "DataGridViewTextBoxColumn3"
-		Me.DomainColumnProperty.ReadOnly = True
+		Me.HostsGridColumn1.HeaderText = "Column1"
+		Me.HostsGridColumn1.Name = "DataGridViewTextBoxColumn3"
+		Me.HostsGridColumn1.ReadOnly = True
 		'
-		'ServerColumnProperty
+		'HostsGridColumn2
 		'
-		Me.ServerColumnProperty.HeaderText = "Column2"
-		Me.ServerColumnProperty.Name = "DataGridViewTextBoxColumn4"
-		Me.ServerColumnProperty.ReadOnly = True
+		Me.HostsGridColumn2.HeaderText = "Column2"
+		Me.HostsGridColumn2.Name = "DataGridViewTextBoxColumn4"
+		Me.HostsGridColumn2.ReadOnly = True
 		'
 		'chkIncludeMembership
 		'
@@ -233,8 +233,8 @@ Partial Class ReportHostsForm
 
 	End Sub
     Public WithEvents flxHosts As System.Windows.Forms.DataGridView
-    Friend WithEvents DomainColumnProperty As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents ServerColumnProperty As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents HostsGridColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents HostsGridColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
     Public WithEvents chkIncludeMembership As System.Windows.Forms.CheckBox
     Public WithEvents chkIncludeSid As System.Windows.Forms.CheckBox
 #End Region
