@@ -44,9 +44,9 @@ Partial Friend Class MyApplication
             ' Server (1).
             Select Case StartupHelpers.FindDatabase(Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml"), useWindowsAuth, ADConnectionManager.SQLServerName, ADConnectionManager.SQLServerUserName)
                 Case "MDB"
-                    ADConnectionManager.BackEndDatabase = 0
+                    ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
                 Case Else
-                    ADConnectionManager.BackEndDatabase = 1
+                    ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
             End Select
             ' SQL Server authentication (mode 1) takes the password stored for the user's profile;
             ' Windows authentication (mode 0) needs no password.
@@ -58,7 +58,7 @@ Partial Friend Class MyApplication
             End If
             ' With SQL Server authentication, an empty server name, user name or password sends
             ' the user back through first-time setup.
-            If ADConnectionManager.BackEndDatabase = 1 AndAlso Not useWindowsAuth AndAlso (String.IsNullOrEmpty(ADConnectionManager.SQLServerName) Or String.IsNullOrEmpty(ADConnectionManager.SQLServerUserName) Or String.IsNullOrEmpty(ADConnectionManager.SQLServerUserPassword)) Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL AndAlso Not useWindowsAuth AndAlso (String.IsNullOrEmpty(ADConnectionManager.SQLServerName) Or String.IsNullOrEmpty(ADConnectionManager.SQLServerUserName) Or String.IsNullOrEmpty(ADConnectionManager.SQLServerUserPassword)) Then
                 NTFSAuditorCommon.mGlob.IsFirstTimeLoad = True
             End If
             StartupHelpers.FindEnumMode(Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml"), ADConnectionManager.EnumerationMode)

@@ -391,7 +391,7 @@ Partial Friend Class ArchiveExportForm
             ' before the list item, while SelectedItems(0) still refers to that account.
             If (lvwSelectedAccounts.SelectedItems.Count > 0) Then
                 'Remove the account from Tbl_AccountsList table
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Zap("tblAccountsList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & _
                         " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems.Item(0).Text))
                 Else

@@ -121,9 +121,9 @@ Partial Friend Class ArchiveExportForm
 
                     ' The table check depends on the back-end value: 0 and 1 each run their own
                     ' check, and any other value runs neither.
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-                    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
                     End If
 
@@ -372,7 +372,7 @@ Partial Friend Class ArchiveExportForm
 
         ' Every stored row for this report is deleted first, so afterwards the table holds only
         ' the items checked now.
-        If ADConnectionManager.BackEndDatabase = 0 Then NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", ConnStr, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName)) Else DatabaseHelper.ZapSQLTable("[" & BackEndTablePrefix("TempScheduleInfo") & "tblSharedFoldersList]", ConnStr, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName))
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", ConnStr, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName)) Else DatabaseHelper.ZapSQLTable("[" & BackEndTablePrefix("TempScheduleInfo") & "tblSharedFoldersList]", ConnStr, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName))
 
         If OpenBackEndDb(ObjADOCon, ConnStr) = True Then
             ObjADORs = CreateObject("ADODB.Recordset")

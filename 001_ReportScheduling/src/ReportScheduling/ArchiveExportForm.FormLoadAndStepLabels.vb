@@ -20,10 +20,10 @@ Partial Friend Class ArchiveExportForm
 
 		' 0 checks the schedule tables in the local database and 1 checks them in SQL Server; any
 		' other value checks nothing.
-		If ADConnectionManager.BackEndDatabase = 0 Then
+		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 			StartupHelpers.GObj_DataHandler.CheckDb("TempScheduleInfo")
 			StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-		ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+		ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 			StartupHelpers.GObj_DataHandler.CheckSQLDBTables("TempScheduleInfo")
 			StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
 		End If

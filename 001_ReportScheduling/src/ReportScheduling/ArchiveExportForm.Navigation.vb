@@ -75,7 +75,7 @@ Namespace ReportScheduling
                         MsgBox(NTFSAuditorCommon.mGlob.Quotes(Trim(TxtTaskName.Text)) & " has been updated.", MsgBoxStyle.Information, "NTFS Security Auditor")
                     End If
                     ' The schedule runner finds the task's back end in Schedules.XML, as Power Export writes it.
-                    DatabaseHelper.CheckandCreateTaskSettings(NTFSAuditorCommon.mGlob.CurrentPath("Schedules.XML", True), Trim(TxtTaskName.Text), IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, "MDB", "SQL"))
+                    DatabaseHelper.CheckandCreateTaskSettings(NTFSAuditorCommon.mGlob.CurrentPath("Schedules.XML", True), Trim(TxtTaskName.Text), IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, "MDB", "SQL"))
                 End If
                 DatabaseHelper.LockWindowUpdate(0)
                 _finishPending = True
@@ -251,7 +251,7 @@ Namespace ReportScheduling
                 objCmd.Parameters.Append(objCmd.CreateParameter("TaskName", 202, 1, Math.Max(1, Len(strTaskName)), strTaskName))
                 objCmd.Parameters.Append(objCmd.CreateParameter("TaskType", 202, 1, Len(strTaskType), strTaskType))
                 ' 128 is adExecuteNoRecords, since the insert returns no rows.
-                objCmd.Execute(, , 128)
+                objCmd.Execute(, , adExecuteNoRecords)
                 objCmd = Nothing
                 NTFSAuditorCommon.mGlob.CloseConnection(objConn)
             End If

@@ -128,7 +128,7 @@ Namespace ReportScheduling
 
                     End If
                     ' The schedule runner finds the task's back end in Schedules.XML, as Power Export writes it.
-                    DatabaseHelper.CheckandCreateTaskSettings(NTFSAuditorCommon.mGlob.CurrentPath("Schedules.XML", True), Trim(TxtTaskName.Text), IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, "MDB", "SQL"))
+                    DatabaseHelper.CheckandCreateTaskSettings(NTFSAuditorCommon.mGlob.CurrentPath("Schedules.XML", True), Trim(TxtTaskName.Text), IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, "MDB", "SQL"))
 
                 End If
 

@@ -153,7 +153,7 @@ Partial Class ArchiveExportForm
             ' Earlier rows for this report and tab are deleted first, so saving again replaces the
             ' host list instead of adding duplicates. 128 is the ADO option for a command that
             ' returns no records.
-            objDB.Execute("Delete from [" & strTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " and [Enum Object Type] = " & Quotes(strTabName), , 128)
+            objDB.Execute("Delete from [" & strTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " and [Enum Object Type] = " & Quotes(strTabName), , adExecuteNoRecords)
             objRS = CreateObject("ADODB.Recordset")
             ' The 1=2 condition matches no rows. The recordset is opened only to get an updatable,
             ' empty set for AddNew.
@@ -293,7 +293,7 @@ Partial Class ArchiveExportForm
         ' Each server adds one "?" placeholder (on SQL Server a named "@p<n>"). OLE DB parameters are
         ' positional, so serverParams must be added in this same order.
         For Each strServer In Servernames
-            strList = strList + If(ADConnectionManager.BackEndDatabase = 0, "?", "@p" & serverParams.Count) + ","
+            strList = strList + If(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, "?", "@p" & serverParams.Count) + ","
             serverParams.Add("\\" + strServer)
         Next
         If ISEmpty(strList) = False Then
@@ -310,7 +310,7 @@ Partial Class ArchiveExportForm
         ' The grid is unbound first, so if the connection fails it shows nothing rather than the
         ' previous results.
         objgrdview.DataSource = Nothing
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             ' On SQL Server the Enumerator database is read through SqlClient, as Power Export does.
             Dim sqlConn As SqlClient.SqlConnection = Nothing
             If DatabaseHelper.OpenSQLConnection(sqlConn, strDBName) Then

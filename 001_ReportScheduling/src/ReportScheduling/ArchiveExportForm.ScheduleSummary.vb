@@ -351,35 +351,35 @@ Partial Friend Class ArchiveExportForm
       ' recordset is returned.
       If DatabaseHelper.ISEmpty(strTaskName) = False Then
         ' Delete unchecked reports in report info table
-        objDBConnection.Execute("Delete from [" & strTable & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from [" & strTable & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & strTabIds & ")", , adExecuteNoRecords)
 
-        objDBConnection.Execute("Delete from [" & strTable & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from [" & strTable & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & strTabIds & ")", , adExecuteNoRecords)
 
       Else
         ' Delete unchecked reports in report info table
-        objDBConnection.Execute("Delete from [" & strTable & "tblScheduledReports] where [Report Name] not in (" & strTabIds & ")", , CShort(128))
-        objDBConnection.Execute("Delete from [" & strTable & "tblSchedules] where [STab] not in (" & strTabIds & ")", , CShort(128))
+        objDBConnection.Execute("Delete from [" & strTable & "tblScheduledReports] where [Report Name] not in (" & strTabIds & ")", , adExecuteNoRecords)
+        objDBConnection.Execute("Delete from [" & strTable & "tblSchedules] where [STab] not in (" & strTabIds & ")", , adExecuteNoRecords)
       End If
       ' Standard reports clear the domain scan tables. All other reports clear the criteria
       ' tables, which are matched on ReportID instead of Report Name.
       If p_blnStdReport Then
         'Domain scan built-in reports delete queries
         If DatabaseHelper.ISEmpty(strTaskName) = False Then
-          objDBConnection.Execute("Delete from [" & strTable & "tblDomainScanOption] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from [" & strTable & "tblDomainSummaryHostsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblDomainScanOption] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , adExecuteNoRecords)
+          objDBConnection.Execute("Delete from [" & strTable & "tblDomainSummaryHostsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & strTabIds & ")", , adExecuteNoRecords)
         Else
-          objDBConnection.Execute("Delete from [" & strTable & "tblDomainScanOption] where [Report Name] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from [" & strTable & "tblDomainSummaryHostsList] where [Report Name] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblDomainScanOption] where [Report Name] not in (" & strTabIds & ")", , adExecuteNoRecords)
+          objDBConnection.Execute("Delete from [" & strTable & "tblDomainSummaryHostsList] where [Report Name] not in (" & strTabIds & ")", , adExecuteNoRecords)
         End If
       Else
 
         'Delete scan options for unchecked report
         If DatabaseHelper.ISEmpty(strTaskName) = False Then
-          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria1] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria2] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria1] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , adExecuteNoRecords)
+          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria2] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & strTabIds & ")", , adExecuteNoRecords)
         Else
-          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria1] where [ReportID] not in (" & strTabIds & ")", , CShort(128))
-          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria2] where [ReportID] not in (" & strTabIds & ")", , CShort(128))
+          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria1] where [ReportID] not in (" & strTabIds & ")", , adExecuteNoRecords)
+          objDBConnection.Execute("Delete from [" & strTable & "tblCriteria2] where [ReportID] not in (" & strTabIds & ")", , adExecuteNoRecords)
         End If
       End If
       'Close open database connection

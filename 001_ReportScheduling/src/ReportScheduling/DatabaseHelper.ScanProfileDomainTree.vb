@@ -204,9 +204,9 @@ Partial Module DatabaseHelper
         Processing = True
         Dim domainName As String
         Dim bLocalBinding As Boolean
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
             EnumerateComputersForUSERS(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             domainName = String.Empty
             ' The domain node's text wins only with a root and a non-null node; otherwise
             ' AStr_DomainName is used.

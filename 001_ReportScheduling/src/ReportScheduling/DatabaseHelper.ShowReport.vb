@@ -257,7 +257,7 @@ Namespace ReportScheduling
                 ' In enumeration mode 1, a first-time whole-domain scan (ScanConfiguration 0)
                 ' saves the domain's computer list before collecting. It then passes
                 ' ScanConfiguration 1 to Collect. This only happens after a confirmed dialog.
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                     If ScanConfiguration = 0 Then
                         If ocn.GStr_Tab <> "Domains-Trust" Then
                             If Not ocn.GFrm.IsCancelled Then
@@ -291,7 +291,7 @@ Namespace ReportScheduling
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                         TableName = MAIN_DB
                     End If
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
                         ' Doubling single quotes keeps a domain name containing an apostrophe
                         ' inside the SQL string literal.

@@ -108,17 +108,17 @@ Partial Module DatabaseHelper
                 ' intEnumMode starts at 0, and any nonzero mode read from the file is stored as 1,
                 ' so EnumerationMode is only ever 0 or 1 here.
                 If intEnumMode = 0 Then
-                    ADConnectionManager.EnumerationMode = 0
+                    ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService
                 Else
-                    ADConnectionManager.EnumerationMode = 1
+                    ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory
                 End If
                 '---start: set Flag values
-                If ADConnectionManager.EnumerationMode = 0 Then
+                If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     ' The form may not exist yet, and the buttons are only synced when it does.
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
                         NTFSAUDITOR.frmConfigurationSettings.NetBrowserRadio.Checked = True
                     End If
-                ElseIf ADConnectionManager.EnumerationMode = 1 Then
+                ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
                         NTFSAUDITOR.frmConfigurationSettings.AdRadio.Checked = True
                     End If
@@ -127,16 +127,16 @@ Partial Module DatabaseHelper
                 ShowEnumerationSettings("enumeration")
             Else
                 If intEnumMode = 0 Then
-                    ADConnectionManager.EnumerationMode = 0
+                    ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService
                 Else
-                    ADConnectionManager.EnumerationMode = 1
+                    ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory
                 End If
                 '---start: set Flag values
-                If ADConnectionManager.EnumerationMode = 0 Then
+                If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
                         NTFSAUDITOR.frmConfigurationSettings.NetBrowserRadio.Checked = True
                     End If
-                ElseIf ADConnectionManager.EnumerationMode = 1 Then
+                ElseIf ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                     If NTFSAUDITOR.frmConfigurationSettings IsNot Nothing Then
                         NTFSAUDITOR.frmConfigurationSettings.AdRadio.Checked = True
                     End If

@@ -160,7 +160,7 @@ PROC_ERR:
             'open the database first
             If bSucceed Then
                 ' EnumerationMode 0 reads tblDomains; any other value reads tblADDomains.
-                If ADConnectionManager.EnumerationMode = 0 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                     bMDBSucceed = DatabaseHelper.OpenRecordSet(objADOR, "Select * from [tblDomains]", objADOC, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
                 Else
                     bMDBSucceed = DatabaseHelper.OpenRecordSet(objADOR, "Select * from [tblADDomains]", objADOC, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
@@ -173,7 +173,7 @@ PROC_ERR:
 
             'open the database first
             If bSucceed Then
-                If ADConnectionManager.EnumerationMode = 0 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                     bMDBSucceed = mGlob.OpenRecordsetEx(objADOC, objADOR, "Select * from [" & lcl_sAppName & "tblDomains]")
                 Else
                     bMDBSucceed = mGlob.OpenRecordsetEx(objADOC, objADOR, "Select * from [" & lcl_sAppName & "tblADDomains]")

@@ -56,7 +56,7 @@ Partial Friend Class DomainTreeForm
 
         ' The add strip shows only for enumeration mode 1 with the network option. The same rule
         ' is repeated in OnScanOptionChanged and both must stay in step.
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 And optScanOption0.Checked = True Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And optScanOption0.Checked = True Then
             addstrip.Visible = True
         Else
             addstrip.Visible = False
@@ -356,7 +356,7 @@ Partial Friend Class DomainTreeForm
             End If
             UpdateScanOptionButtons()
         End If
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 And optScanOption0.Checked = True Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And optScanOption0.Checked = True Then
             addstrip.Visible = True
         Else
             addstrip.Visible = False

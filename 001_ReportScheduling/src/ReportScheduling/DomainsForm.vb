@@ -252,7 +252,7 @@ Friend Class DomainsForm
 
         ' Mode 1 is the only mode that cmdAddDomain_Click acts on. For other modes the strip is
         ' hidden.
-        If (ADConnectionManager.EnumerationMode = 1) Then
+        If (ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory) Then
             'Case 0 'Via ADS
             AddDomainButton.Visible = True
             TreeStripPanel.Visible = True
@@ -624,7 +624,7 @@ ErrHand:
         Try
             ' This matches the Load check, so the button does nothing except show a message
             ' outside mode 1.
-            If ADConnectionManager.EnumerationMode = 1 Then
+            If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 Dim strComputerName As String = ""
                 Dim blnWithCancelOption As Boolean = False
                 Call ADConnectionManager.GetBindingOptions(strComputerName, blnWithCancelOption, Nothing)

@@ -356,7 +356,7 @@ ErrHandler:
             optScanOption1.Checked = True
         End If
         ' The add toolbar appears only in enumeration mode 1 with the network option selected.
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 And optScanOption0.Checked = True Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory And optScanOption0.Checked = True Then
             addstrip.Visible = True
         Else
             addstrip.Visible = False

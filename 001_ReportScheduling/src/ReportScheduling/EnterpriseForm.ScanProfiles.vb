@@ -318,7 +318,7 @@ ErrHandler:
         Dim xColl As New Collection
         Dim x As Windows.Forms.TreeNode
         ' Active Directory mode lists a domain's computers under "Domain Controllers" / "Servers/Workstations".
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             Call CopySelectedServersToTree(y, EnterpriseOption)
             Exit Sub
         End If

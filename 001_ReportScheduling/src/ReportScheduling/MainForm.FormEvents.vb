@@ -167,9 +167,9 @@ Partial Friend Class MainForm
 
             'This code is added to enable the display mode for the discovery component
             If strADMode = "B" Then
-                ADConnectionManager.EnumerationMode = 0
+                ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService
             ElseIf strADMode = "A" Then
-                ADConnectionManager.EnumerationMode = 1
+                ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory
             End If
 
             If Me.mnuActionPane.Checked Then

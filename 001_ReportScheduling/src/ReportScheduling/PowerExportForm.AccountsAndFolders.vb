@@ -98,9 +98,9 @@ Partial Friend Class PowerExportForm
             If lvwSelectedAccounts.SelectedItems.Count > 0 Then
                 ' Only the values 0 and 1 delete from the database. Any other value still removes
                 ' the list item.
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Zap("tblAccountsList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems(0).Text))
-                ElseIf BackEndDatabase = 1 Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     ZapSQLTable("[" & StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo") & "tblAccountsList]", StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems(0).Text))
                 End If
                 ' After removal the last row is selected, so repeated clicks keep removing from
@@ -400,23 +400,23 @@ errHandler:
         Dim iRecordsetLoaded As Boolean = False
         Dim sTableResName As String = String.Empty
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             vtempConnection = CreateObject("ADODB.Connection")
             bRecordsetLoaded = OpenConnection(vtempConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf BackEndDatabase = 1 Then
+        ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
             bRecordsetLoaded = OpenDBConnectionEx(vtempConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             sTableResName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
 
         Dim iEnumerator As New NTFSAuditorManager.Enumerator
         If bRecordsetLoaded Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 vtempRecordset = CreateObject("ADODB.Recordset")
                 ' CursorLocation 3 is ADO's adUseClient; a client cursor gives a real RecordCount,
                 ' which sizes tempArray below. A server-side forward-only cursor can report -1.
                 vtempRecordset.CursorLocation = 3
                 iRecordsetLoaded = OpenRecordSet(vtempRecordset, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), vtempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 iRecordsetLoaded = OpenRecordsetEx_WithLocation(vtempConnection, vtempRecordset, "Select * from [" & sTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
             End If
             If iRecordsetLoaded Then
@@ -427,9 +427,9 @@ errHandler:
                     StartupHelpers.GObj_DataHandler.GStr_Resource = "Reports"
                     StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-Shares"
                     iEnumerator.GObj_DataHandler = StartupHelpers.GObj_DataHandler
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-                    ElseIf BackEndDatabase = 1 Then
+                    ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
                     End If
                     ReDim tempArray(vtempRecordset.recordcount - 1)
@@ -471,13 +471,13 @@ errHandler:
 
                 End While
 
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(vtempRecordset, True)
                 Else
                     CloseRecordsetEx(vtempRecordset)
                 End If
             End If
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(vtempConnection)
             Else
                 CloseDBConnectionEx(vtempConnection)
@@ -510,19 +510,19 @@ errHandler:
         If Not ISEmpty(sFolderNames) Then
 
 
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 iConnection = CreateObject("ADODB.Connection")
                 bOpenSuccess = OpenConnection(iConnection, databaseName)
-            ElseIf BackEndDatabase = 1 Then
+            ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 bOpenSuccess = OpenDBConnectionEx(iConnection, databaseName)
             End If
             If bOpenSuccess Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     iRecordset = CreateObject("ADODB.Recordset")
                     ' sFolderNames is placed after IN as it is, so it must already be a complete
                     ' parenthesized list.
                     bRecordsetLoaded = OpenRecordSet(iRecordset, "Select * from [tblShares] where [ServerName] in " & sFolderNames, iConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-                ElseIf BackEndDatabase = 1 Then
+                ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     bRecordsetLoaded = OpenRecordsetEx(iConnection, iRecordset, "Select * from [" & tablePrefix & "tblShares] where [ServerName] in " & sFolderNames)
                 End If
                 If bRecordsetLoaded Then
@@ -534,13 +534,13 @@ errHandler:
                         AddFolderListItem(lvwFolders, LCase(iRecordset("Share Path").Value), folders, iRecordset("DomainName").value)
                         iRecordset.MoveNext()
                     End While
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(iRecordset, True)
                     Else
                         CloseRecordsetEx(iRecordset)
                     End If
                 End If
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(iConnection)
                 Else
                     CloseDBConnectionEx(iConnection)

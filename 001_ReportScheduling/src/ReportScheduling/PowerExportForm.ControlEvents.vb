@@ -149,7 +149,7 @@ Partial Friend Class PowerExportForm
 
             ' Backend 0 uses DbName for the enumerator database, every other backend uses
             ' SingleSQLDbName. The same choice is repeated below.
-            LoadAccountTypeFilter(Me.lvwAccountsList, Me.tvwReports.SelectedNode.Name, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+            LoadAccountTypeFilter(Me.lvwAccountsList, Me.tvwReports.SelectedNode.Name, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
 
         ElseIf Me.optSelectScanProfile.Checked Then
@@ -160,7 +160,7 @@ Partial Friend Class PowerExportForm
                 DatabaseHelper.GetComputerListView(Me.cboSavedProfiles.SelectedItem.ToString, Profiles)
 
                 GroupAccounts = New List(Of String)
-                Me.HostSelectionChangedForObjectEnum(Profiles, "Reports-Enumeration-UserGroups", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), GroupAccounts, StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))
+                Me.HostSelectionChangedForObjectEnum(Profiles, "Reports-Enumeration-UserGroups", CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), GroupAccounts, StartupHelpers.GObj_DataHandler.GetTableResName("Enumerator"))
                 ' The selected accounts are replaced only when group accounts were found.
                 ' Otherwise the earlier selection remains.
                 If GroupAccounts.Count > 0 Then
@@ -168,7 +168,7 @@ Partial Friend Class PowerExportForm
                     Me.InitializeHostList(GroupAccounts)
                 End If
 
-                Me.BuildAccountTypeFilter(Me.lvwAccountsList, Profiles, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                Me.BuildAccountTypeFilter(Me.lvwAccountsList, Profiles, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
             End If
 
@@ -474,10 +474,10 @@ Partial Friend Class PowerExportForm
             ' Backend 0 opens an ADODB connection and leaves the table name empty. Backend 1 opens
             ' the SQL connection and resolves its table name. Any other backend value leaves
             ' DBOpen False.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Dbs = CreateObject("ADODB.Connection")
                 DBOpen = NTFSAuditorCommon.mGlob.OpenConnection(Dbs, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
 
                 DBOpen = DatabaseHelper.OpenDBConnectionEx(Dbs, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
@@ -534,7 +534,7 @@ Partial Friend Class PowerExportForm
             Criteria2 = Nothing
             CustomGroups = Nothing
             ' The close call must match the kind of connection opened above for the same backend.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(Dbs)
             Else
                 DatabaseHelper.CloseDBConnectionEx(Dbs)

@@ -62,7 +62,7 @@ Partial Friend Class PowerExportForm
     Private Sub LoadDomainsIntoTree(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAddDomain.Click
         ' Only the Computer enumeration mode fills the tree. In other modes the button does
         ' nothing.
-        If ADConnectionManager.EnumerationMode = 1 Then 'Computer
+        If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then 'Computer
             Dim strDomainPath As String = ""
             Dim blnIsFQDN As Boolean = False
             ADConnectionManager.GetBindingOptions(strDomainPath, blnIsFQDN, Nothing)

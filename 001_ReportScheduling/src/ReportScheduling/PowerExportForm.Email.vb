@@ -20,11 +20,11 @@ Partial Friend Class PowerExportForm
 		
 		' Only 0 (Access) and 1 (SQL Server) are handled. Any other value leaves connectionOpened
 		' False and the function returns an empty string.
-		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 			'Access
 			connection = CreateObject("ADODB.Connection")
 			connectionOpened = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+		ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 			'sql server
 			connectionOpened = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
 			' SQL Server table names take this prefix, which is placed inside the brackets in
@@ -33,11 +33,11 @@ Partial Friend Class PowerExportForm
 		End If
 		
 		If connectionOpened = True Then
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 				'Access
 				recordset = CreateObject("ADODB.Recordset")
 				recordsetOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(recordset, "Select * from [tblScheduledReports]", connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-			ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+			ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 				'sqlserver
 				recordsetOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(connection, recordset, "Select * from [" & tableresname & "tblScheduledReports]")
 			End If
@@ -63,7 +63,7 @@ Partial Friend Class PowerExportForm
 				Loop 
 				' The recordset is closed only when it opened, and the connection only when it
 				' opened. Each is closed with the call that matches the backend that opened it.
-				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+				If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 					'Access
 					NTFSAuditorCommon.mGlob.CloseRecordset(recordset, True)
 				Else
@@ -71,7 +71,7 @@ Partial Friend Class PowerExportForm
 					DatabaseHelper.CloseRecordsetEx(recordset)
 				End If
 			End If
-			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+			If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 				'Access
 				NTFSAuditorCommon.mGlob.CloseConnection(connection)
 			Else
@@ -442,7 +442,7 @@ exitHandler:
             cmdNewProfile.Enabled = optSelectScanProfile.Checked
             cmdEditProfile.Enabled = optSelectScanProfile.Checked
             ' This depends only on the enumeration mode, never on the selected option.
-            cmdAddDomain.Enabled = CBool(IIf(NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1, True, False))
+            cmdAddDomain.Enabled = CBool(IIf(NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory, True, False))
             cboSavedAccProfile.Enabled = optProfUserGroup.Checked
             cmdNewAccountProf.Enabled = optProfUserGroup.Checked
             cmdEditAccountProf.Enabled = optProfUserGroup.Checked

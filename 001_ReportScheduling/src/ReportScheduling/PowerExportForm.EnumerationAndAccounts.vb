@@ -17,10 +17,10 @@ Partial Friend Class PowerExportForm
         System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
         Dim strTableName As String = String.Empty
         ExecuteSRs = True
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ConnTempScheduleInfo = CreateObject("ADODB.Connection")
             blnOpenObj1 = OpenConnection(ConnTempScheduleInfo, GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnOpenObj1 = OpenDBConnectionEx(ConnTempScheduleInfo, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -32,7 +32,7 @@ Partial Friend Class PowerExportForm
             ' ADO State is nonzero only while the recordset is open. The count is read only in
             ' that case.
             If RsReportsSRs.state Then If RsReportsSRs("FldCount").Value = 0 Then ExecuteSRs = False
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(ConnTempScheduleInfo)
             Else
                 CloseDBConnectionEx(ConnTempScheduleInfo)
@@ -56,21 +56,21 @@ Partial Friend Class PowerExportForm
         ' Takes the text after the first hyphen, so "Reports-Enumeration-UserGroups" gives
         ' "Enumeration-UserGroups". With no hyphen, InStr returns 0 and the whole string is kept.
         Dim strExportGroup As String = Mid(strGUI, InStr(strGUI, "-") + 1)
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ConnTempScheduleInfo = CreateObject("ADODB.Connection")
             blnOpenObj = OpenConnection(ConnTempScheduleInfo, GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnOpenObj = OpenDBConnectionEx(ConnTempScheduleInfo, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
         If blnOpenObj Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 RsReportsSRs = CreateObject("ADODB.Recordset")
                 blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 ' On Access the status table is read unprefixed. The caller's strDatabase prefix
                 ' applies only on SQL Server.
                 strDatabase = String.Empty
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnTableFound = mGlob.OpenRecordsetEx(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI))
             End If
             If blnTableFound Then
@@ -89,13 +89,13 @@ Partial Friend Class PowerExportForm
                     End If
                     RsReportsSRs.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(RsReportsSRs, True)
                 Else
                     CloseRecordsetEx(RsReportsSRs)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(ConnTempScheduleInfo)
             Else
                 CloseDBConnectionEx(ConnTempScheduleInfo)
@@ -116,23 +116,23 @@ Partial Friend Class PowerExportForm
         Dim ServerListArray() As String = Nothing
         Dim GObj_Enumerator As NTFSAuditorManager.Enumerator
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ConnTempScheduleInfo = CreateObject("ADODB.Connection")
             blnOpenObj = OpenConnection(ConnTempScheduleInfo, GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnOpenObj = OpenDBConnectionEx(ConnTempScheduleInfo, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableName = GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
         GObj_Enumerator = New NTFSAuditorManager.Enumerator
         If blnOpenObj Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 RsReportsSRs = CreateObject("ADODB.Recordset")
                 ' 3 is adUseClient. A client-side cursor lets RecordCount return the real row
                 ' count, which the array size below depends on. A forward-only server cursor can
                 ' report -1 instead.
                 RsReportsSRs.CursorLocation = 3
                 blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnTableFound = OpenRecordsetEx_WithLocation(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
             End If
             If blnTableFound Then
@@ -143,9 +143,9 @@ Partial Friend Class PowerExportForm
                     GObj_DataHandler.GStr_Resource = "Reports"
                     GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
                     GObj_Enumerator.GObj_DataHandler = GObj_DataHandler
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         GObj_DataHandler.CheckDb("Enumerator")
-                    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         GObj_DataHandler.CheckSQLDBTables("Enumerator")
                     End If
                     ' The array is sized from the row count, so for 4 host rows it gets indexes 0
@@ -161,13 +161,13 @@ Partial Friend Class PowerExportForm
                     intArrayCount = intArrayCount + 1
                     RsReportsSRs.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(RsReportsSRs, True)
                 Else
                     CloseRecordsetEx(RsReportsSRs)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(ConnTempScheduleInfo)
             Else
                 CloseDBConnectionEx(ConnTempScheduleInfo)
@@ -207,20 +207,20 @@ Partial Friend Class PowerExportForm
         ' Removes the trailing comma, so "'User'," becomes "'User'". This is skipped when nothing
         ' is checked, since Left with length -1 would throw.
         If Not ISEmpty(strFilter) Then strFilter = Strings.Left(strFilter, Len(strFilter) - 1)
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ConnTempScheduleInfo = CreateObject("ADODB.Connection")
             blnOpenObj = OpenConnection(ConnTempScheduleInfo, GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnOpenObj = OpenDBConnectionEx(ConnTempScheduleInfo, GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTable = GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
         If blnOpenObj Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 RsReportsSRs = CreateObject("ADODB.Recordset")
                 ' The object type is fixed here. Only host rows queued for user and group
                 ' enumeration are read.
                 blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnTableFound = mGlob.OpenRecordsetEx(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-UserGroups"))
             End If
             If blnTableFound Then
@@ -231,13 +231,13 @@ Partial Friend Class PowerExportForm
                     End If
                     RsReportsSRs.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(RsReportsSRs, True)
                 Else
                     CloseRecordsetEx(RsReportsSRs)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(ConnTempScheduleInfo)
             Else
                 CloseDBConnectionEx(ConnTempScheduleInfo)
@@ -257,17 +257,17 @@ Partial Friend Class PowerExportForm
         blnTableFound = False
 
         Try
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ConnTempScheduleInfo = CreateObject("ADODB.Connection")
                 blnOpenObj = OpenConnection(ConnTempScheduleInfo, strDbName)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnOpenObj = OpenDBConnectionEx(ConnTempScheduleInfo, strDbName)
             End If
             If blnOpenObj Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     RsReportsSRs = CreateObject("ADODB.Recordset")
                     blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblAccountsList] where [ReportID] = " & Quotes(strReportID), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-                ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     blnTableFound = mGlob.OpenRecordsetEx(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblAccountsList] where [ReportID] = " & Quotes(strReportID))
                 End If
                 If blnTableFound Then
@@ -281,13 +281,13 @@ Partial Friend Class PowerExportForm
                         End If
                         RsReportsSRs.MoveNext()
                     Loop
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         Call CloseRecordset(RsReportsSRs, True)
                     Else
                         CloseRecordsetEx(RsReportsSRs)
                     End If
                 End If
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseConnection(ConnTempScheduleInfo)
                 Else
                     CloseDBConnectionEx(ConnTempScheduleInfo)
@@ -315,19 +315,19 @@ Partial Friend Class PowerExportForm
         blnOpenObj = False
         blnTableFound = False
         Dim strHostName As String = Nothing
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ConnTempScheduleInfo = CreateObject("ADODB.Connection")
             blnOpenObj = OpenConnection(ConnTempScheduleInfo, strDbName)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnOpenObj = OpenDBConnectionEx(ConnTempScheduleInfo, strDbName)
         End If
         If blnOpenObj Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 RsReportsSRs = CreateObject("ADODB.Recordset")
                 ' No object-type filter is applied here. Every host row for the report gets the
                 ' selected accounts, and a host queued under two types is passed twice.
                 blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnTableFound = mGlob.OpenRecordsetEx(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportID))
             End If
             If blnTableFound Then
@@ -341,13 +341,13 @@ Partial Friend Class PowerExportForm
                 ' connection leaves the saved setting unchanged.
                 My.Settings.ReuseEnumeration = chkUsethisEnum.Checked
                 My.Settings.Save()
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(RsReportsSRs, True)
                 Else
                     CloseRecordsetEx(RsReportsSRs)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(ConnTempScheduleInfo)
             Else
                 CloseDBConnectionEx(ConnTempScheduleInfo)

@@ -332,7 +332,7 @@ Namespace ReportScheduling
 						Me.tvwReports.Enabled = False
 
 
-						Call GetFolderPermBuiltinReportLevelOptions(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), Nothing, bl_HideIdenticalPermissions, GObj_DataHandler.GetTableResName("TempScheduleInfo"), bl_IncludeMembership, bl_IncludeSid, gTaskSettings.TaskName)
+						Call GetFolderPermBuiltinReportLevelOptions(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")), Nothing, bl_HideIdenticalPermissions, GObj_DataHandler.GetTableResName("TempScheduleInfo"), bl_IncludeMembership, bl_IncludeSid, gTaskSettings.TaskName)
 
 						Me.chkHideIdenticalPermissions.CheckState = IIf(bl_HideIdenticalPermissions, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)
 						Me.chkIncludeMembership.CheckState = IIf(bl_IncludeMembership, System.Windows.Forms.CheckState.Checked, System.Windows.Forms.CheckState.Unchecked)

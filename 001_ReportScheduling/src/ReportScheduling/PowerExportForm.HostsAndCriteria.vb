@@ -21,10 +21,10 @@ Partial Friend Class PowerExportForm
         RS = Nothing
         IsConnected = False
         RowsInserted = False
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             DBConn = CreateObject("ADODB.Connection")
             IsConnected = NTFSAuditorCommon.mGlob.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             TablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -33,10 +33,10 @@ Partial Friend Class PowerExportForm
         ' A BackEndDatabase value other than 0 or 1 leaves IsConnected False, so nothing is loaded
         ' or closed.
         If IsConnected Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 RS = CreateObject("ADODB.Recordset")
                 RowsInserted = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, "Select * from tblScheduledReports", DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 RowsInserted = mGlob.OpenRecordsetEx(DBConn, RS, "Select * from [" & TablePrefix & "tblScheduledReports]")
             End If
 
@@ -56,14 +56,14 @@ Partial Friend Class PowerExportForm
                     End If
                     RS.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)
@@ -266,7 +266,7 @@ Partial Friend Class PowerExportForm
         DatabaseHelper.LockWindowUpdate(grdHosts.Handle.ToInt32())
         SetGridColumns(grdHosts, True)
         InternalTabName = DatabaseHelper.GetInternalTabNameFromDisplayTabName(TabName)
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             DBConn = CreateObject("ADODB.Connection")
             SQLQuery = "Select * from tblSchedules where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(InternalTabName)
             IsConnected = NTFSAuditorCommon.mGlob.OpenConnection(DBConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
@@ -274,7 +274,7 @@ Partial Friend Class PowerExportForm
                 RS = CreateObject("ADODB.Recordset")
                 IsOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, SQLQuery, DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             TablePrefix = String.Empty
             TablePrefix = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
@@ -306,13 +306,13 @@ Partial Friend Class PowerExportForm
                     End If
                     RS.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)
@@ -383,7 +383,7 @@ ErrorHandler:
         DatabaseHelper.LockWindowUpdate(grdHosts.Handle.ToInt32())
         Dim SQLQuery, HostName As String
         SetGridColumns(grdHosts, False)
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             DBConn = CreateObject("ADODB.Connection")
             ' TabName is used as given here, with no display-to-internal conversion.
             SQLQuery = "Select * from tblSchedules where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(TabName)
@@ -392,7 +392,7 @@ ErrorHandler:
                 RS = CreateObject("ADODB.Recordset")
                 IsOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(RS, SQLQuery, DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             IsConnected = DatabaseHelper.OpenDBConnectionEx(DBConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             SQLQuery = "Select * from [" & StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo") & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(TabName)
             If IsConnected Then
@@ -412,13 +412,13 @@ ErrorHandler:
                     grdHosts.Rows(grdHosts.RowCount - 1).Cells(0).Value = HostName
                     RS.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(RS, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(RS)
                 End If
             End If
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(DBConn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(DBConn)

@@ -98,9 +98,9 @@ Namespace ReportScheduling
 
                     strBackEndDatabase = String.Empty
                     ' BackEndDatabase 0 is the MDB back end and 1 is SQL.
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         strBackEndDatabase = "MDB"
-                    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         strBackEndDatabase = "SQL"
                     End If
 
@@ -327,10 +327,10 @@ Namespace ReportScheduling
             Dim strCategory As String
 
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ado = CreateObject(ADODB_CONNECTION)
                 ret = OpenConnection(ado, GObj_DataHandler.DbName("Schedule"))
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 ret = OpenDBConnectionEx(ado, GObj_DataHandler.SingleSQLDbName("Schedule"))
                 strTableResName = GObj_DataHandler.GetTableResName("Schedule")
             End If
@@ -351,9 +351,9 @@ Namespace ReportScheduling
                 cmd.Parameters.Append(cmd.CreateParameter("TaskName", AD_VAR_WCHAR, AD_PARAM_INPUT, Math.Max(1, Len(strTaskName)), strTaskName))
                 cmd.Parameters.Append(cmd.CreateParameter("Category", AD_VAR_WCHAR, AD_PARAM_INPUT, Math.Max(1, Len(strCategory)), strCategory))
                 ' 128 is the ADO option for executing without returning records.
-                cmd.Execute(, , 128S)
+                cmd.Execute(, , adExecuteNoRecords)
                 cmd = Nothing
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(ado)
                 Else
                     CloseDBConnectionEx(ado)
@@ -365,7 +365,7 @@ ExitProc:
 
             ' Reached both on normal exit and through Resume ExitProc after an error, so the
             ' connection is closed on both paths.
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 CloseConnection(ado)
             Else
                 CloseDBConnectionEx(ado)

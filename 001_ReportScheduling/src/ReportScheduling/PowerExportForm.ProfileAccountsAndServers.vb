@@ -93,7 +93,7 @@ Partial Friend Class PowerExportForm
                 ' Deleting before the insert stops repeated saves from stacking rows for the same
                 ' report and type. 128 is the ADO adExecuteNoRecords option, because no rows are
                 ' returned.
-                objTempConnection.Execute("Delete from [" & strHstTbl & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & " and [Enum Object Type] = " & Quotes(strEnumObject), , 128S)
+                objTempConnection.Execute("Delete from [" & strHstTbl & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & " and [Enum Object Type] = " & Quotes(strEnumObject), , adExecuteNoRecords)
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objTempRecordset = CreateObject("ADODB.Recordset")
@@ -132,14 +132,14 @@ Partial Friend Class PowerExportForm
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerExport", "AddAccountProfileToDBUserEnumeration")
             If blnRecExist AndAlso objTempRecordset IsNot Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseRecordset(objTempRecordset)
                 Else
                     CloseRecordsetEx(objTempRecordset)
                 End If
             End If
             If blnConnected AndAlso objTempConnection IsNot Nothing Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     CloseConnection(objTempConnection)
                 Else
                     CloseDBConnectionEx(objTempConnection)

@@ -117,7 +117,7 @@ Namespace ReportScheduling
                 ' are inserted, so saving again replaces the host list instead of adding duplicate
                 ' rows. If this call throws, the exception reaches the caller, which logs it and
                 ' returns False.
-                cnnHosts.Execute("Delete from [" & strDBName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strHostName) & " and [Enum Object Type] = " & Quotes(u_HostOption), , CShort(128))
+                cnnHosts.Execute("Delete from [" & strDBName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strHostName) & " and [Enum Object Type] = " & Quotes(u_HostOption), , adExecuteNoRecords)
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     rsHosts = CreateObject("ADODB.Recordset")
                     ' The "where 1=2" filter returns no rows. It only opens an updatable recordset

@@ -104,7 +104,7 @@ Partial Friend Class PowerExportForm
             lblInfo.Text = "Step " & CStr(_currentStep2) & " of " & CStr(_totalSteps)
         End If
         Dim intShift As Short = IIf(_currentStep2 = 1, 0S, 6 - _totalSteps)
-        Dim strDbName As String = IIf(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
+        Dim strDbName As String = IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("TempScheduleInfo"), GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
         _folderValidationRequired = False
         If _currentStep2 + intShift = 6 And cmdNext.Text <> "&Finish" Then
             SaveSharedFolders(lvwFolders, tvwReports.SelectedNode.Name, Trim(TxtTaskName.Text), _sharedFolders, strDbName, GObj_DataHandler.GetTableResName("TempScheduleInfo"))

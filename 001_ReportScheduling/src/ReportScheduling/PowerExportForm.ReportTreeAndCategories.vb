@@ -39,20 +39,20 @@ Partial Friend Class PowerExportForm
         ' Backend 0 opens a connection by database name and uses bare table names. Backend 1 uses
         ' the Ex helpers and prefixes table names with strDBPath. For any other value no
         ' connection opens and nothing is loaded.
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objTempConnection = CreateObject("ADODB.Connection")
             blnTempConnectionOpen = NTFSAuditorCommon.mGlob.OpenConnection(objTempConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnTempConnectionOpen = DatabaseHelper.OpenDBConnectionEx(objTempConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strDBPath = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
 
         strsql = "Select * from [" & strDBPath & "tblSharedFoldersList] where " & "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strREportID)
         If blnTempConnectionOpen Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objTempRecordSet = CreateObject("ADODB.Recordset")
                 blnTempRecordSetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objTempRecordSet, strsql, objTempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnTempRecordSetOpen = mGlob.OpenRecordsetEx(objTempConnection, objTempRecordSet, strsql)
             End If
 
@@ -140,7 +140,7 @@ Partial Friend Class PowerExportForm
 
                 ' Each recordset and connection is closed with the helper that matches the backend
                 ' that opened it.
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call NTFSAuditorCommon.mGlob.CloseRecordset(objTempRecordSet, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objTempRecordSet)
@@ -148,7 +148,7 @@ Partial Friend Class PowerExportForm
 
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(objTempConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objTempConnection)
@@ -457,10 +457,10 @@ Partial Friend Class PowerExportForm
         ' The text is cleared first, so a report with no host rows leaves it empty.
         objListViewItems.Text = String.Empty
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objTempConnection = CreateObject("ADODB.Connection")
             blnTempConnectionOpen = NTFSAuditorCommon.mGlob.OpenConnection(objTempConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             blnTempConnectionOpen = DatabaseHelper.OpenDBConnectionEx(objTempConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strDBPath = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -468,10 +468,10 @@ Partial Friend Class PowerExportForm
         strsql = "Select * from [" & strDBPath & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & _
         " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strObjectType)
         If blnTempConnectionOpen Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objTempRecordSet = CreateObject("ADODB.Recordset")
                 blnTempRecordSetOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objTempRecordSet, strsql, objTempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnTempRecordSetOpen = mGlob.OpenRecordsetEx(objTempConnection, objTempRecordSet, strsql)
             End If
 
@@ -493,7 +493,7 @@ Partial Friend Class PowerExportForm
                     objTempRecordSet.MoveNext()
                 Loop
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call NTFSAuditorCommon.mGlob.CloseRecordset(objTempRecordSet, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(objTempRecordSet)
@@ -501,7 +501,7 @@ Partial Friend Class PowerExportForm
 
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(objTempConnection)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(objTempConnection)

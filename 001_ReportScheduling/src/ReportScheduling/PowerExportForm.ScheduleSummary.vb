@@ -314,11 +314,11 @@ Partial Friend Class PowerExportForm
         ' Backend 0 opens an ADODB connection with no table prefix, and backend 1 uses the SQL
         ' helper plus a resource prefix. Any other value leaves IsInsertIntoTable False, so
         ' nothing is deleted.
-        If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0) Then
+        If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
             objDbCommand = CreateObject("ADODB.Connection")
 
             IsInsertIntoTable = NTFSAuditorCommon.mGlob.OpenConnection(objDbCommand, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-        ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1)) Then
+        ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL)) Then
             IsInsertIntoTable = DatabaseHelper.OpenDBConnectionEx(objDbCommand, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableRes = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -329,11 +329,11 @@ Partial Friend Class PowerExportForm
             ' filtering applies across every task in the table.
             If Not DatabaseHelper.ISEmpty(strTaskName) Then
                 ' 128 is the ADO adExecuteNoRecords option, since these deletes return no rows.
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , 128S)
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , 128S)
+                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , adExecuteNoRecords)
             Else
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [Report Name] not in (" & StrReportID & ")", , 128S)
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [STab] not in (" & StrReportID & ")", , 128S)
+                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [STab] not in (" & StrReportID & ")", , adExecuteNoRecords)
             End If
 
 
@@ -342,25 +342,25 @@ Partial Friend Class PowerExportForm
             If isStandardReport = True Then
 
                 If Not DatabaseHelper.ISEmpty(strTaskName) Then
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 Else
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [Report Name] not in (" & StrReportID & ")", , 128S)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [Report Name] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 End If
             Else
                 If Not DatabaseHelper.ISEmpty(strTaskName) Then
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 Else
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [ReportID] not in (" & StrReportID & ")", , 128S)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [ReportID] not in (" & StrReportID & ")", , 128S)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 End If
 
             End If
 
             ' The connection is closed with the helper that matches how it was opened.
-            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0) Then
+            If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                 NTFSAuditorCommon.mGlob.CloseConnection(objDbCommand)
             Else
                 DatabaseHelper.CloseDBConnectionEx(objDbCommand)

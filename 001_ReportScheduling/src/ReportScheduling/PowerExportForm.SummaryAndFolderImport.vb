@@ -55,10 +55,10 @@ Partial Friend Class PowerExportForm
 
         ' BackEndDatabase 0 uses the ADODB path and 1 uses the SQL path. Any other value opens
         ' nothing and yields an empty string.
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mCn = CreateObject("ADODB.Connection")
             mblnCNOpened = (NTFSAuditorCommon.mGlob.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")))
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             'Since a function is already available for sql, we can take advantage of that and avoid redundant code.
             mblnCNOpened = DatabaseHelper.OpenDBConnectionEx(mCn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             ' On the SQL backend this is a prefix placed inside the table-name brackets of the
@@ -67,11 +67,11 @@ Partial Friend Class PowerExportForm
         End If
 
         If mblnCNOpened = True Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mRs = CreateObject("ADODB.Recordset")
                 'code done to get hosts queried for that report
                 mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(mRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName), mCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(mCn, mRs, "Select * from [" & strQuery & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName))
 
             End If
@@ -86,7 +86,7 @@ Partial Friend Class PowerExportForm
                     mstrQueryOutput = mstrQueryOutput & NTFSAuditorCommon.mGlob.Quotes("\\" & mstrUNCPath) & ","
                     mRs.MoveNext()
                 Loop
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(mRs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(mRs)
@@ -95,7 +95,7 @@ Partial Friend Class PowerExportForm
 
             End If
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(mCn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(mCn)
@@ -253,13 +253,13 @@ Partial Friend Class PowerExportForm
         ' in the table.
         If mobjListView Is Nothing Then Exit Sub
         If mobjListView.Items.Count = 0 Then Exit Sub
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             mCn = CreateObject("ADODB.Connection")
             'code done to delete required entries from the table
             NTFSAuditorCommon.mGlob.Zap("tblSharedFoldersList", mDbPathName, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(mstrReportID))
             mblnCNOpened = NTFSAuditorCommon.mGlob.OpenConnection(mCn, mDbPathName)
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             DatabaseHelper.ZapSQLTable("[" & strSearchTableResName & "tblSharedFoldersList]", mDbPathName, "[ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(mstrReportID))
             mblnCNOpened = DatabaseHelper.OpenDBConnectionEx(mCn, mDbPathName)
@@ -267,12 +267,12 @@ Partial Friend Class PowerExportForm
         End If
 
         If mblnCNOpened = True Then
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mRs = CreateObject("ADODB.Recordset")
                 ' The 1=2 filter opens an empty recordset that only carries the table's columns
                 ' for AddNew.
                 mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordSet(mRs, "Select * from [tblSharedFoldersList] where 1=2", mCn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 mblnRSOpened = NTFSAuditorCommon.mGlob.OpenRecordsetEx(mCn, mRs, "Select * from [" & strSearchTableResName & "tblSharedFoldersList] where 1=2")
 
             End If
@@ -298,7 +298,7 @@ Partial Friend Class PowerExportForm
                     mRs("DomainName").Value = mstrDomainName
                     mRs.Update()
                 Next
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(mRs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(mRs)
@@ -306,7 +306,7 @@ Partial Friend Class PowerExportForm
                 End If
 
             End If
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(mCn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(mCn)

@@ -30,13 +30,13 @@ Partial Friend Class PowerExportForm
         _deliveryOptions.Initialize()
         If Len(Trim(strTaskName)) = 0 Then Exit Sub
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             pObjConn = CreateObject("ADODB.Connection")
             'Open Database connection 
             statwatus = NTFSAuditorCommon.mGlob.OpenConnection(pObjConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             statwatus = DatabaseHelper.OpenDBConnectionEx(pObjConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             ' For the single SQL database the table name gets this prefix inside the brackets. For
             ' backend 0 it stays empty, so the plain table name is used.
@@ -45,11 +45,11 @@ Partial Friend Class PowerExportForm
 
 
         If statwatus = True Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 pObjRS = CreateObject("ADODB.Recordset")
                 'Open the recordset containing the values
                 bStat = NTFSAuditorCommon.mGlob.OpenRecordSet(pObjRS, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body], [SMTP Server], [Is Zip], [Display Name] from tblscheduledreports Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName), CObj(pObjConn), NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 bStat = mGlob.OpenRecordsetEx(pObjConn, pObjRS, "select Distinct [Export], [Export Path], [Export Format], [Print], [Printer], [Email], [Email Format], [To Address], [From Address],[Mail Subject], [Mail Body], [SMTP Server], [Is Zip], [Display Name] from [" & strTable & "tblscheduledreports] Where [TaskName] =  " & NTFSAuditorCommon.mGlob.Quotes(strTaskName))
             End If
 
@@ -86,7 +86,7 @@ Partial Friend Class PowerExportForm
                 End If
                 ' The recordset is closed only when it opened, but the connection below is closed
                 ' on every path past the empty-name check.
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call NTFSAuditorCommon.mGlob.CloseRecordset(pObjRS, True)
                 Else
                     Call DatabaseHelper.CloseRecordsetEx(pObjRS)
@@ -94,7 +94,7 @@ Partial Friend Class PowerExportForm
             End If
 
         End If
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call NTFSAuditorCommon.mGlob.CloseConnection(pObjConn)
         Else
             Call DatabaseHelper.CloseDBConnectionEx(pObjConn)
@@ -126,7 +126,7 @@ Partial Friend Class PowerExportForm
         strfield = "[STab]"
 
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             pObjConn = CreateObject("ADODB.Connection")
             'Open Database connection 
@@ -134,7 +134,7 @@ Partial Friend Class PowerExportForm
             ' For backend 0 this object is replaced by the result of Execute inside the loop.
             pObjRS = CreateObject("ADODB.Recordset")
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             bStat = DatabaseHelper.OpenDBConnectionEx(pObjConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTable = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
@@ -157,7 +157,7 @@ Partial Friend Class PowerExportForm
                     pObjRS.Close()
                 End If
             Next ind
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call NTFSAuditorCommon.mGlob.CloseConnection(pObjConn)
             Else
                 Call DatabaseHelper.CloseDBConnectionEx(pObjConn)

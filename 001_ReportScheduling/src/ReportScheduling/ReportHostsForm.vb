@@ -161,12 +161,12 @@ ErrHandler:
             strSQLStatement = "Select [Src Name]" & ",[RLevel]" & ", [STab]" & " from [" & strTableName & "tblSchedules] where TaskName=" & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             To2 = CreateObject("ADODB.Connection")
             CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
 
@@ -174,10 +174,10 @@ ErrHandler:
 
         If CntConnectionID Then
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 rsFillGroupDetail = CreateObject("ADODB.Recordset")
                 blnOpenRecordSet = NTFSAuditorCommon.mGlob.OpenRecordSet(rsFillGroupDetail, strSQLStatement, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnOpenRecordSet = mGlob.OpenRecordsetEx(To2, rsFillGroupDetail, strSQLStatement)
             End If
 
@@ -242,7 +242,7 @@ ErrHandler:
                                         strSQLDomains = "Select * from [" & strTableName & "tblDomainSummaryHostsList] where [Domain Name] = " & NTFSAuditorCommon.mGlob.Quotes(strDomainName) & " and [TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(strTaskName)
                                     End If
 
-                                    If ADConnectionManager.BackEndDatabase = 0 Then
+                                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                         Rst = CreateObject("ADODB.Recordset")
                                         ' Host rows are read once front to back, so a forward-only
                                         ' read-only cursor is enough.
@@ -265,7 +265,7 @@ ErrHandler:
                                             Rst.MoveNext()
                                         Loop
 
-                                        If ADConnectionManager.BackEndDatabase = 0 Then
+                                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                             NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                                         Else
                                             DatabaseHelper.CloseRecordsetEx(Rst)
@@ -291,7 +291,7 @@ ErrHandler:
                     rsFillGroupDetail.MoveNext()
                 Loop
 
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(rsFillGroupDetail, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(rsFillGroupDetail)
@@ -300,7 +300,7 @@ ErrHandler:
             End If 'blnOpenrecordset
 
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
@@ -337,21 +337,21 @@ ErrHandler:
 CloseObjects:
         On Error Resume Next
         If blnOpenRecordSetDomain Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
             Else
                 DatabaseHelper.CloseRecordsetEx(Rst)
             End If
         End If
         If blnOpenRecordSet Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseRecordset(rsFillGroupDetail, True)
             Else
                 DatabaseHelper.CloseRecordsetEx(rsFillGroupDetail)
             End If
         End If
         If CntConnectionID Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
@@ -410,13 +410,13 @@ CloseObjects:
         ' Scheduled dialogs read the TempScheduleInfo store, others the Schedule store. Only the
         ' BackEndDatabase 1 branch sets strTableName; with 0 it stays empty and the queries use
         ' bare table names.
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If gblnIsForSchdule = True Then
                 dbPath = StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")
             Else
                 dbPath = StartupHelpers.GObj_DataHandler.DbName("Schedule")
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If gblnIsForSchdule = True Then
                 dbPath = StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo")
                 strTableName = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
@@ -567,20 +567,20 @@ CloseObjects:
             strSQLAccount = "Select [Account Name] from [" & strTableName & "tblAccountsList] where [ReportID] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             To2 = CreateObject("ADODB.Connection")
             CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
         End If
 
         If CntConnectionID Then
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Rst = CreateObject("ADODB.Recordset")
                 blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLAccount, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(To2, Rst, strSQLAccount)
             End If
 
@@ -592,14 +592,14 @@ CloseObjects:
 
                     Rst.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(Rst)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)
@@ -644,19 +644,19 @@ CloseObjects:
         End If
 
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             To2 = CreateObject("ADODB.Connection")
             CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
         End If
 
         If CntConnectionID Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Rst = CreateObject("ADODB.Recordset")
                 blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLFolders, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(To2, Rst, strSQLFolders)
             End If
 
@@ -689,14 +689,14 @@ CloseObjects:
 
                     Rst.MoveNext()
                 Loop
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseRecordset(Rst, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(Rst)
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(To2)
             Else
                 DatabaseHelper.CloseDBConnectionEx(To2)

@@ -121,9 +121,9 @@ Partial Friend Class ResourcesForm
         SetDataHandler(Me, ComponentName)
         ' A value of 0 checks the local database and 1 checks the SQL tables. Any other value
         ' skips both checks.
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb(".")
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables(".")
         End If
         Dim bmReSources As System.Drawing.Bitmap = MainForm.ImgToolBar.Images.Item("resources")

@@ -46,19 +46,19 @@ Friend Class ScheduleForm
 
     ' Back end 0 opens the schedule database by name. Back end 1 opens the single SQL database and
     ' prefixes each table with GetTableResName("Schedule").
-    If ADConnectionManager.BackEndDatabase = 0 Then
+    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       con = CreateObject("ADODB.Connection")
       bResult = NTFSAuditorCommon.mGlob.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
-    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
       bResult = DatabaseHelper.OpenDBConnectionEx(con, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule"))
       strTabName = StartupHelpers.GObj_DataHandler.GetTableResName("Schedule")
     End If
 
     If bResult Then
-      If ADConnectionManager.BackEndDatabase = 0 Then
+      If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
         rs = CreateObject("ADODB.Recordset")
         bResult2 = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select distinct [Export Path] from tblScheduledReports Where TaskName = " & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName), con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-      ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+      ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
         bResult2 = mGlob.OpenRecordsetEx(con, rs, "Select distinct [Export Path] from [" & strTabName & "tblScheduledReports] Where TaskName = " & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
       End If
 
@@ -68,14 +68,14 @@ Friend Class ScheduleForm
           ' ignored. Nothing is returned when no row is found or opening fails.
           strExportPath = CStr(rs("Export Path").value)
         End If
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
           Call NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
         Else
           Call DatabaseHelper.CloseRecordsetEx(rs)
         End If
       End If
 
-      If ADConnectionManager.BackEndDatabase = 0 Then
+      If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
         Call NTFSAuditorCommon.mGlob.CloseConnection(con)
       Else
         Call DatabaseHelper.CloseDBConnectionEx(con)
@@ -140,19 +140,19 @@ Friend Class ScheduleForm
     ' then the extra flags that category needs.
     If Not tvwEnterprise.Nodes.Find(strTaskname, True)(0).Tag = "S" Then 'It's a built In report...so get info about schedule properties
 
-      Call DatabaseHelper.GetScheduledReportUserAndShareListSelectionProperties(strTaskname, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"), m_reportType)
+      Call DatabaseHelper.GetScheduledReportUserAndShareListSelectionProperties(strTaskname, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"), m_reportType)
       If m_reportType = PowerExportForm.ReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS Then
 
-        mhasCustomData = IsCustomDataAvailable(strTaskname, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"))
+        mhasCustomData = IsCustomDataAvailable(strTaskname, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"))
 
       ElseIf m_reportType = PowerExportForm.ReportCategory.BuiltinReportCategory_PERMISSIONS_REPORTS Then
-        Call DatabaseHelper.GetScheduledReportUserAndShareListSelectionProperties(strTaskname, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"), , m_bHasReportWhichRequiresUsersSelection, m_bHasReportWhichRequiresHostSelection)
+        Call DatabaseHelper.GetScheduledReportUserAndShareListSelectionProperties(strTaskname, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"), , m_bHasReportWhichRequiresUsersSelection, m_bHasReportWhichRequiresHostSelection)
       End If
     End If
 
     ' The format is read into mCurrTaskSettings before Initialize. The Archive test below relies
     ' on Initialize leaving TaskExportFormat as read.
-    Call GetTaskExportFormat(strTaskname, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), mCurrTaskSettings.TaskExportFormat, StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"))
+    Call GetTaskExportFormat(strTaskname, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), mCurrTaskSettings.TaskExportFormat, StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"))
 
     With mCurrTaskSettings
 			.Initialize()
@@ -352,7 +352,7 @@ LoadErr:
     strTaskType = CStr(IIf(tvwEnterprise.SelectedNode.Tag = "S", "Standard", "Built-in"))
 
     If strTaskType <> "Standard" Then
-      Call DatabaseHelper.GetScheduledReportUserAndShareListSelectionProperties(tvwEnterprise.SelectedNode.Text, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"), m_reportType, m_bHasReportWhichRequiresUsersSelection, m_bHasReportWhichRequiresHostSelection)
+      Call DatabaseHelper.GetScheduledReportUserAndShareListSelectionProperties(tvwEnterprise.SelectedNode.Text, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Schedule"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")), StartupHelpers.GObj_DataHandler.GetTableResName("Schedule"), m_reportType, m_bHasReportWhichRequiresUsersSelection, m_bHasReportWhichRequiresHostSelection)
     Else
       ' Reset for standard tasks so the category and selection flags of a previously viewed
       ' built-in task do not shape this grid's columns or link cursors.
@@ -382,12 +382,12 @@ LoadErr:
 
     nColOffset = 0
 
-    If ADConnectionManager.BackEndDatabase = 0 Then
+    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       con = CreateObject("ADODB.Connection")
       rs = CreateObject("ADODB.Recordset")
       Call NTFSAuditorCommon.mGlob.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
       Call NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer],[Email],[To Address] from [tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(tvwEnterprise.SelectedNode.Text) & " order by [Report Name]", con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
       If DatabaseHelper.OpenDBConnectionEx(con, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")) = True Then
         strTabName = StartupHelpers.GObj_DataHandler.GetTableResName("Schedule")
         Call mGlob.OpenRecordsetEx(con, rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer],[Email],[To Address] from [" & strTabName & "tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(tvwEnterprise.SelectedNode.Text) & " order by [Report Name]")
@@ -477,10 +477,10 @@ LoadErr:
     Me.Cursor = System.Windows.Forms.Cursors.Default
     oReport = Nothing
 
-    If ADConnectionManager.BackEndDatabase = 0 Then
+    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       Call NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
       Call NTFSAuditorCommon.mGlob.CloseConnection(con)
-    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
       Call DatabaseHelper.CloseRecordsetEx(rs)
       Call DatabaseHelper.CloseDBConnectionEx(con)
     End If
@@ -533,12 +533,12 @@ LoadErr:
       Exit Sub
     End If
 
-    If ADConnectionManager.BackEndDatabase = 0 Then
+    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       conTemp = CreateObject("ADODB.Connection")
       rsTemp = CreateObject("ADODB.Recordset")
       Call NTFSAuditorCommon.mGlob.OpenConnection(conTemp, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
       Call NTFSAuditorCommon.mGlob.OpenRecordSet(rsTemp, "Select * From tblScheduleMain", conTemp, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
       If DatabaseHelper.OpenDBConnectionEx(conTemp, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")) = True Then
         strTabName = StartupHelpers.GObj_DataHandler.GetTableResName("Schedule")
         Call mGlob.OpenRecordsetEx(conTemp, rsTemp, "Select * From [" & strTabName & "tblScheduleMain]")
@@ -614,10 +614,10 @@ LoadErr:
 
     m_oSchedule = Nothing
     SchDT = Nothing
-    If ADConnectionManager.BackEndDatabase = 0 Then
+    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       Call NTFSAuditorCommon.mGlob.CloseRecordset(rsTemp, True)
       Call NTFSAuditorCommon.mGlob.CloseConnection(conTemp)
-    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
       Call DatabaseHelper.CloseRecordsetEx(rsTemp)
       Call DatabaseHelper.CloseDBConnectionEx(conTemp)
     End If
@@ -654,12 +654,12 @@ LoadErr:
 		lParentNode = tvwEnterprise.Nodes.Add("", "Scheduled Tasks", "tasks") 'INSERTS PARENT NODE
 
 		'get tasks from tblSchedule, Part of SQL Server implementation
-		If ADConnectionManager.BackEndDatabase = 0 Then
+		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 			con = CreateObject("ADODB.Connection")
 			dtrJobs = CreateObject("ADODB.Recordset")
 			Call NTFSAuditorCommon.mGlob.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))
 			Call NTFSAuditorCommon.mGlob.OpenRecordSet(dtrJobs, "Select * From tblScheduleMain", con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
-		ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+		ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
 			If DatabaseHelper.OpenDBConnectionEx(con, StartupHelpers.GObj_DataHandler.SingleSQLDbName("Schedule")) = True Then
 				rsTblScheduleMain = StartupHelpers.GObj_DataHandler.GetTableResName("Schedule")
@@ -680,14 +680,14 @@ LoadErr:
 			' and left out of the tree. Loading this form therefore deletes database entries for
 			' jobs removed outside the tool, without asking.
 			If Err.Number <> 0 Then 'means job is missing from 'Scheduled Tasks' Folder
-				If ADConnectionManager.BackEndDatabase = 0 Then
+				If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 					Call NTFSAuditorCommon.mGlob.Zap("tblScheduleMain", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName")))
 
 					Call NTFSAuditorCommon.mGlob.Zap("tblScheduleReports", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName")))
 
 					Call NTFSAuditorCommon.mGlob.Zap("tblSchedules", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName").Value))
 
-				ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+				ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 					Call DatabaseHelper.ZapSQLTable("[InfotblScheduleMain]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName")))
 					Call DatabaseHelper.ZapSQLTable("[InfotblScheduleReports]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName")))
 					Call DatabaseHelper.ZapSQLTable("[InfotblSchedules]", "NTFSSecurityAuditor-" & My.Computer.Name, "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(dtrJobs("TaskName").Value))
@@ -742,7 +742,7 @@ LoadErr:
       End If
 
       clsSch = Nothing
-      If ADConnectionManager.BackEndDatabase = 0 Then
+      If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
         Call NTFSAuditorCommon.mGlob.Zap("tblScheduleMain", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
         Call NTFSAuditorCommon.mGlob.Zap("tblSchedules", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
@@ -933,7 +933,7 @@ EndGetParentNode:
     bResult = False
     bResult2 = False
 
-    If ADConnectionManager.BackEndDatabase = 0 Then
+    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       con = CreateObject("ADODB.Connection")
       bResult = NTFSAuditorCommon.mGlob.OpenConnection(con, p_strADOConnectionString)
     Else
@@ -943,7 +943,7 @@ EndGetParentNode:
 
     If bResult = True Then
 
-      If ADConnectionManager.BackEndDatabase = 0 Then
+      If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
         rs = CreateObject("ADODB.Recordset")
         bResult2 = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName) & " order by [Report Name]", con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
@@ -966,7 +966,7 @@ EndGetParentNode:
           Call rs.MoveNext()
         Loop
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
           Call NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
         Else
           Call DatabaseHelper.CloseRecordsetEx(rs)
@@ -975,7 +975,7 @@ EndGetParentNode:
         IsCustomDataAvailable = BHasDomUsrResReports
       End If
 
-      If ADConnectionManager.BackEndDatabase = 0 Then
+      If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
         Call NTFSAuditorCommon.mGlob.CloseConnection(con)
       Else
         Call DatabaseHelper.CloseDBConnectionEx(con)
@@ -994,7 +994,7 @@ EndGetParentNode:
     bResult = False
     bResult2 = False
 
-    If ADConnectionManager.BackEndDatabase = 0 Then
+    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       con = CreateObject("ADODB.Connection")
       bResult = NTFSAuditorCommon.mGlob.OpenConnection(con, p_strADOConnectionString)
     Else
@@ -1006,7 +1006,7 @@ EndGetParentNode:
     If bResult = True Then
 
 
-      If ADConnectionManager.BackEndDatabase = 0 Then
+      If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
         rs = CreateObject("ADODB.Recordset")
 
         bResult2 = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select [Export Format] from [tblScheduledReports] where taskname=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName), con, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
@@ -1021,7 +1021,7 @@ EndGetParentNode:
         ' the connection or query cannot be opened.
         p_strExportTaskFormat = CStr(rs("Export Format").value)
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
           Call NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
 
         Else
@@ -1031,7 +1031,7 @@ EndGetParentNode:
 
       End If
 
-      If ADConnectionManager.BackEndDatabase = 0 Then
+      If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
         Call NTFSAuditorCommon.mGlob.CloseConnection(con)
       Else
         Call DatabaseHelper.CloseDBConnectionEx(con)

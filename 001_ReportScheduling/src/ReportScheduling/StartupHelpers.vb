@@ -351,7 +351,7 @@ PROC_ERR:
 		
 		' BackEndDatabase is 0 for Access and 1 for SQL Server, as InitializeForAppChanges sets
 		' it.
-		If ADConnectionManager.BackEndDatabase = 1 Then
+		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 			' IIf passes True for Windows authentication and False for SQL Server authentication.
 			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				dataHandle.CheckSQLDBTables("DomainList")
@@ -394,7 +394,7 @@ PROC_ERR:
 		Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
 		Zap("tblADServers", CurrentPath("ARKMain.lst", True), "")
 		
-		If ADConnectionManager.BackEndDatabase = 1 Then
+		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				
 				frmSplash.Lbldbcheck.Text = "Creating SQL databases..."
@@ -413,10 +413,10 @@ PROC_ERR:
 		objJob = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
 		
 		objJob.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-		If ADConnectionManager.BackEndDatabase = 0 Then
+		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 			objJob.IsMDB = True
 			objJob.GetDomainList(CurrentPath("ARKMain.lst", True))
-		ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+		ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				objJob.IsMDB = False
                 GObj_DataHandler.CheckSQLDBTables("DomainList")
@@ -431,7 +431,7 @@ PROC_ERR:
 			End If
 		End If
 		
-		If ADConnectionManager.BackEndDatabase = 1 Then
+		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 			CloseRecordsetEx(mstSQLRS)
 			CloseDBConnectionEx(mstSQLCN)
 		End If
@@ -461,7 +461,7 @@ PROC_ERR:
 		GObj_DataHandler.CheckDb("Enumerator") ' Create Enumerator DB
 		GObj_DataHandler.CheckDb("Power Search") ' Create Query DB
 		GObj_DataHandler.CheckDb("Archive") ' Archive history (Archive.src): kept when it exists
-		If ADConnectionManager.BackEndDatabase = 1 Then
+		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
 				' Each SQL table name is bracketed, since the names are passed as text into the
 				' statement.
@@ -796,9 +796,9 @@ PROC_ERR:
         ' including the empty string returned for a missing or unreadable file.
         Select Case strBackEndDatabaseType
             Case "MDB"
-                ADConnectionManager.BackEndDatabase = 0
+                ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
             Case Else
-                ADConnectionManager.BackEndDatabase = 1
+                ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
         End Select
         
         ' Unless the Windows flag is True, SQL Server authentication is used, and the password is
@@ -810,7 +810,7 @@ PROC_ERR:
             ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication
         End If
         
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If blnIsWindows = False Then
                 ' With SQL Server authentication, an empty server name, user name or password also
                 ' raises IsFirstTimeLoad, even though the settings file exists.
@@ -831,7 +831,7 @@ PROC_ERR:
         Zap("tblADServers", CurrentPath("ARKMain.lst", True), "")
 
 
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
                 GObj_DataHandler.CheckSQLDBTables("DomainList") ' Create DomainList DB
                 GObj_DataHandler.CheckSQLDBTables("Filter") ' Create Filter DB
@@ -845,10 +845,10 @@ PROC_ERR:
         objJob = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
 
         objJob.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objJob.IsMDB = True
             objJob.GetDomainList(CurrentPath("ARKMain.lst", True))
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
                 objJob.IsMDB = False
                 GObj_DataHandler.CheckSQLDBTables("DomainList")
@@ -860,7 +860,7 @@ PROC_ERR:
             End If
         End If
 
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             CloseRecordsetEx(mstSQLRS)
             CloseDBConnectionEx(mstSQLCN)
         End If
@@ -886,7 +886,7 @@ PROC_ERR:
         GObj_DataHandler.CheckDb("Power Search") ' Create Query DB
 
 
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
                 Call ZapSQLTable("[" & "MainDBtblDomains" & "]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
                 Call ZapSQLTable("[" & "MainDBtblServers" & "]", "NTFSSecurityAuditor-" & My.Computer.Name, "")
