@@ -105,27 +105,27 @@ Public Class ConfigArchiveTests
     Private Function CompareByDate(ByVal exportFolder As String, ByVal ParamArray compared As Integer()) As String
         Dim offered As String = ""
         Dim wizard As New frmArchiveComparisonwizard
-        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+        WhenShown(Function(f) f Is wizard AndAlso wizard.trvRefNameSelByArchives.Nodes.Count > 0,
                   Sub(w)
-                      offered = wizard.ExportPathTextBox.Text
-                      wizard.NextButton.PerformClick() ' "Next >>"
+                      offered = wizard.txtExportpath.Text
+                      wizard.cmdNext.PerformClick() ' "Next >>"
                       ' The archive clicked in the reference tree (its NodeMouseClick handler's call).
-                      wizard.SourceTreeView.SelectedNode = ArchiveNode(wizard.SourceTreeView)
-                      wizard.LoadArchiveTimeDetailsByGroup(wizard.FilesListView, unique)
-                      wizard.FilesListView.Items(0).Checked = True
-                      wizard.NextButton.PerformClick()
-                      wizard.TargetTreeView.SelectedNode = ArchiveNode(wizard.TargetTreeView)
-                      wizard.LoadArchiveTimeDetailsByGroup(wizard.ExcludedListView, unique)
+                      wizard.trvRefNameSelByArchives.SelectedNode = ArchiveNode(wizard.trvRefNameSelByArchives)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.lstRefArchiveNameSelectionByArchives, unique)
+                      wizard.lstRefArchiveNameSelectionByArchives.Items(0).Checked = True
+                      wizard.cmdNext.PerformClick()
+                      wizard.trvArchiveNameCompSelByArchives.SelectedNode = ArchiveNode(wizard.trvArchiveNameCompSelByArchives)
+                      wizard.LoadArchiveTimeDetailsByGroup(wizard.lstvArchiveNameCompSelByArchives, unique)
                       For Each item As Integer In compared
-                          wizard.ExcludedListView.Items(item).Checked = True
+                          wizard.lstvArchiveNameCompSelByArchives.Items(item).Checked = True
                       Next
-                      wizard.NextButton.PerformClick()
+                      wizard.cmdNext.PerformClick()
                       If exportFolder IsNot Nothing Then
-                          wizard.ExportResultsRadio.Checked = True
-                          wizard.ExportPathTextBox.Text = exportFolder
+                          wizard.optExportresults.Checked = True
+                          wizard.txtExportpath.Text = exportFolder
                       End If
-                      wizard.NextButton.PerformClick()
-                      wizard.FinishButton.PerformClick() ' "Finish"
+                      wizard.cmdNext.PerformClick()
+                      wizard.cmdFinish.PerformClick() ' "Finish"
                   End Sub)
         wizard.ShowDialog()
         Return offered
@@ -168,11 +168,11 @@ Public Class ConfigArchiveTests
         MakeArchive("2026-12-15 00.11.00", "Read")
         Dim shown As New List(Of String), stepAfter As String = ""
         Dim wizard As New frmArchiveComparisonwizard
-        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+        WhenShown(Function(f) f Is wizard AndAlso wizard.trvRefNameSelByArchives.Nodes.Count > 0,
                   Sub(w)
-                      wizard.NextButton.PerformClick()
+                      wizard.cmdNext.PerformClick()
                       CloseMessageBox(shown)
-                      wizard.NextButton.PerformClick() ' Next with no archive ticked
+                      wizard.cmdNext.PerformClick() ' Next with no archive ticked
                       stepAfter = wizard.StatusLabel.Text
                       wizard.Close()
                   End Sub)
@@ -187,14 +187,14 @@ Public Class ConfigArchiveTests
         MakeArchive("2026-12-15 00.11.00", "Read")
         Dim shown As New List(Of String), stepAfter As String = ""
         Dim wizard As New frmArchiveComparisonwizard
-        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+        WhenShown(Function(f) f Is wizard AndAlso wizard.trvRefNameSelByArchives.Nodes.Count > 0,
                   Sub(w)
                       wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
-                      wizard.NextButton.PerformClick()
-                      wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Domains-Shares").Checked = True
-                      wizard.NextButton.PerformClick()
+                      wizard.cmdNext.PerformClick()
+                      wizard.trvRepSelByreports.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Domains-Shares").Checked = True
+                      wizard.cmdNext.PerformClick()
                       CloseMessageBox(shown)
-                      wizard.NextButton.PerformClick()
+                      wizard.cmdNext.PerformClick()
                       stepAfter = wizard.StatusLabel.Text
                       wizard.Close()
                   End Sub)
@@ -399,30 +399,30 @@ Public Class ConfigArchiveTests
                         node.TreeView.SelectedNode = node
                         GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
                     End Sub
-        WhenShown(Function(f) f Is wizard AndAlso wizard.SourceTreeView.Nodes.Count > 0,
+        WhenShown(Function(f) f Is wizard AndAlso wizard.trvRefNameSelByArchives.Nodes.Count > 0,
                   Sub(w)
                       wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
-                      wizard.NextButton.PerformClick()
-                      wizard.ArchiveComboBox.SelectedItem = category
-                      wizard.ArchiveTreeView.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = report).Checked = True
-                      wizard.NextButton.PerformClick()
+                      wizard.cmdNext.PerformClick()
+                      wizard.CboRepSelByreports.SelectedItem = category
+                      wizard.trvRepSelByreports.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = report).Checked = True
+                      wizard.cmdNext.PerformClick()
                       ' A click on the report's reference and compared cells.
                       For Each column In If(category = "Server reports", {"Refserver", "Compserver"}, {"Refdomain", "Compdomain"})
                           pick(GetType(frmServerSelection), item)
                           GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(wizard.DifferencesGrid, {New DataGridViewCellEventArgs(wizard.DifferencesGrid.Columns(column).Index, 0)})
                       Next
-                      wizard.NextButton.PerformClick()
-                      click(wizard.LeftTreeView.Nodes(0).Nodes(0)) ' the reference domain or server
+                      wizard.cmdNext.PerformClick()
+                      click(wizard.trvRefServerTimeSelByreports.Nodes(0).Nodes(0)) ' the reference domain or server
                       pick(GetType(frmTimePeriodSelectionByreports), referencePeriod)
-                      wizard.AddReferenceTimeButton.PerformClick() ' "Select time period"
-                      wizard.NextButton.PerformClick()
-                      click(wizard.RightTreeView.Nodes(0).Nodes(0))
+                      wizard.cmdAddRefServerTimeByreports.PerformClick() ' "Select time period"
+                      wizard.cmdNext.PerformClick()
+                      click(wizard.trvCompTimeSelection.Nodes(0).Nodes(0))
                       pick(GetType(frmTimePeriodSelectionByreports), comparedPeriod)
-                      wizard.AddComparedTimeButton.PerformClick() ' "Add" compared time periods
-                      wizard.NextButton.PerformClick()
-                      wizard.NextButton.PerformClick()
+                      wizard.cmdAddComparedTimeByreports.PerformClick() ' "Add" compared time periods
+                      wizard.cmdNext.PerformClick()
+                      wizard.cmdNext.PerformClick()
                       summary = wizard.DetailsTextBox.Text
-                      wizard.FinishButton.PerformClick() ' "Finish"
+                      wizard.cmdFinish.PerformClick() ' "Finish"
                   End Sub)
         wizard.ShowDialog()
 

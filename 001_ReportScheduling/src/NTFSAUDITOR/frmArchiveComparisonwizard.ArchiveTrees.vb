@@ -13,7 +13,7 @@ Partial Public Class frmArchiveComparisonwizard
     Private Function ValidateComparedArchives() As Boolean
         Dim bRV As Boolean = False
         Try
-            If ExcludedListView.CheckedItems.Count <= 0 Then
+            If lstvArchiveNameCompSelByArchives.CheckedItems.Count <= 0 Then
                 bRV = False
                 MessageBox.Show("Please select atleast one compared archive for comparison", "Archive Comparison", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
@@ -26,11 +26,11 @@ Partial Public Class frmArchiveComparisonwizard
         Return bRV
     End Function
 
-    Private Sub OnNextClick(ByVal sender As Object, ByVal e As EventArgs) Handles NextButton.Click
+    Private Sub OnNextClick(ByVal sender As Object, ByVal e As EventArgs) Handles cmdNext.Click
         TogglePanelForSteps(DatabaseHelper.SelectedCategory)
     End Sub
 
-    Private Sub OnBackClick(ByVal sender As Object, ByVal e As EventArgs) Handles BackButton.Click
+    Private Sub OnBackClick(ByVal sender As Object, ByVal e As EventArgs) Handles cmdBack.Click
         TogglePanelForStepsBackWard(DatabaseHelper.SelectedCategory)
     End Sub
 
@@ -42,7 +42,7 @@ Partial Public Class frmArchiveComparisonwizard
         LoadItemWithProgress("Start")
     End Sub
 
-    Private Sub OnCloseRequested(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click
+    Private Sub OnCloseRequested(ByVal sender As Object, ByVal e As EventArgs) Handles cmdClose.Click
         GetCloseConfirmation()
     End Sub
 
@@ -231,11 +231,11 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub OnArchiveNodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles SourceTreeView.NodeMouseClick
+    Private Sub OnArchiveNodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles trvRefNameSelByArchives.NodeMouseClick
         Try
             ' Only archive name nodes load dates. A click on the root does nothing.
             If e.Node.Name <> "ArchiveNamesRootNode" Then
-                LoadArchiveTimeDetailsByGroup(FilesListView, e.Node.Text)
+                LoadArchiveTimeDetailsByGroup(lstRefArchiveNameSelectionByArchives, e.Node.Text)
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "trvRefNameSelByArchives.NodeMouseClick")
@@ -266,7 +266,7 @@ Partial Public Class frmArchiveComparisonwizard
             DisplayArea.Items.Clear()
             ' The report tree is cleared with the date list, so reports from a previously chosen
             ' archive never stay visible.
-            HistoryTreeView.Nodes.Clear()
+            trvReportlistRefSeleByArchives.Nodes.Clear()
             If Not String.IsNullOrEmpty(KeyName) Then
                 objConnection = CreateObject("ADODB.Connection")
                 objRs = CreateObject("ADODB.RecordSet")
@@ -289,7 +289,7 @@ Partial Public Class frmArchiveComparisonwizard
                 Call NTFSAuditorCommon.mGlob.CloseConnection(objConnection)
             End If
             ' The prompt is added even when KeyName is empty or the database could not be opened.
-            HistoryTreeView.Nodes.Add("Please select an item for viewing the list of reports")
+            trvReportlistRefSeleByArchives.Nodes.Add("Please select an item for viewing the list of reports")
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "LoadArchiveTimeDetailsByGroup")
         Finally

@@ -18,12 +18,12 @@ Partial Public Class frmArchiveComparisonwizard
         Dim Catlist As New List(Of String)
         Dim tempcutreports As New List(Of String)
         Try
-            For Each trnode As TreeNode In RightTreeView.Nodes
+            For Each trnode As TreeNode In trvCompTimeSelection.Nodes
                 'Finding Comptimeperiodreport Node
                 If trnode.Name = "Comptimeperiodreport" & trnode.Text Then
                     'Foreach domain node finds whether the time period is there or not
 
-                    For Each subnode As TreeNode In RightTreeView.Nodes("Comptimeperiodreport" & trnode.Text).Nodes
+                    For Each subnode As TreeNode In trvCompTimeSelection.Nodes("Comptimeperiodreport" & trnode.Text).Nodes
                         tempcutreports = New List(Of String)
                         Dim compdomainnode As String = String.Empty
                         ' Exported time periods are looked up per server and category, e.g. server
@@ -83,11 +83,11 @@ Partial Public Class frmArchiveComparisonwizard
 
     Public Sub ApplyItemsToApplicableList(ByVal itemstoapply As List(Of String), ByVal itemstoignore As List(Of String))
         Try
-            For Each trnode As TreeNode In RightTreeView.Nodes
+            For Each trnode As TreeNode In trvCompTimeSelection.Nodes
                 'Finding Comptimeperiodreport Node
                 If trnode.Name = "Comptimeperiodreport" & trnode.Text Then
                     'Foreach domain node applies the time period unless it is in itemstoignore
-                    For Each subnode As TreeNode In RightTreeView.Nodes("Comptimeperiodreport" & trnode.Text).Nodes
+                    For Each subnode As TreeNode In trvCompTimeSelection.Nodes("Comptimeperiodreport" & trnode.Text).Nodes
                         ' Servers reported as lacking data get none of the chosen time periods,
                         ' not just the missing ones.
                         If Not ISItemPresent_InList(subnode.Text & "-" & trnode.Text, itemstoignore) Then
@@ -115,7 +115,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub CollapseComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HideReportsToolStripButton.Click
+    Private Sub CollapseComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TlbutHide.Click
         Try
             ' The status strip takes the place of the collapsed comparison panel.
             ' ShowComparisonPanel reverses both steps.
@@ -127,7 +127,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
 
-    Private Sub ShowComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowReportsToolStripButton.Click
+    Private Sub ShowComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolstripShow.Click
         Try
             RightSplitContainer.Panel2Collapsed = False
             StatusToolStrip.Visible = False
@@ -136,7 +136,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub ShowCompReportsStrip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripButton.Click
+    Private Sub ShowCompReportsStrip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HideCompReportsButton.Click
         Try
             ' Collapsing the report panel shows this strip so the panel can be opened again from
             ' it. HideCompReportsStrip reverses both steps.
@@ -147,7 +147,7 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub HideCompReportsStrip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StepButton.Click
+    Private Sub HideCompReportsStrip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowCompReportsButton.Click
         Try
             OuterSplitContainer.Panel2Collapsed = False
             ToolStripShowCompReports.Visible = False
@@ -158,8 +158,8 @@ Partial Public Class frmArchiveComparisonwizard
 
     Private Sub OnClearAllCheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            If SelectAllComparedCheckBox.Checked Then
-                SetItemsChecked(ExcludedListView, True, False)
+            If ChkSelallCompSelByArchives.Checked Then
+                SetItemsChecked(lstvArchiveNameCompSelByArchives, True, False)
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "chkClearAll_CheckedChanged")

@@ -123,7 +123,7 @@ Partial Public Class frmArchiveComparisonwizard
         End If
         ' The tree is cleared and rebuilt after every click, including header clicks and cancelled
         ' dialogs. Without the clear, AddNodes would add a second node for each report name.
-        ArchiveDetailsTreeView.Nodes.Clear()
+        trvSerSettingsByreports.Nodes.Clear()
         UpdateTreeview()
         UpdateTreeview_Domains()
     End Sub
@@ -232,7 +232,7 @@ Partial Public Class frmArchiveComparisonwizard
 
             End If
         End If
-        ArchiveDetailsTreeView.Nodes.Clear()
+        trvSerSettingsByreports.Nodes.Clear()
         UpdateTreeview()
         UpdateTreeview_Domains()
     End Sub
@@ -241,7 +241,7 @@ Partial Public Class frmArchiveComparisonwizard
         Try
             ' Both handlers call this function and UpdateTreeview_Domains. Only the one matching
             ' the combo selection fills the tree.
-            If (ArchiveComboBox.SelectedItem = "Server reports") Then
+            If (CboRepSelByreports.SelectedItem = "Server reports") Then
                 Me.ArchiveSplitContainer.Panel2Collapsed = False
                 Dim row As DataGridViewRow
                 For Each row In DifferencesGrid.Rows
@@ -258,12 +258,12 @@ Partial Public Class frmArchiveComparisonwizard
 
                     Next
 
-                    AddNodes(Me.ArchiveDetailsTreeView, row.Cells("Refserver").Value, compservers, row.Cells("ReportName").Value)
+                    AddNodes(Me.trvSerSettingsByreports, row.Cells("Refserver").Value, compservers, row.Cells("ReportName").Value)
 
                 Next
-                Me.ArchiveDetailsTreeView.ExpandAll()
+                Me.trvSerSettingsByreports.ExpandAll()
                 ' With no rows there is no node 0. The exception is absorbed by the Catch below.
-                Me.ArchiveDetailsTreeView.SelectedNode = Me.ArchiveDetailsTreeView.Nodes(0)
+                Me.trvSerSettingsByreports.SelectedNode = Me.trvSerSettingsByreports.Nodes(0)
             End If
         Catch ex As Exception
 
@@ -272,7 +272,7 @@ Partial Public Class frmArchiveComparisonwizard
 
     Public Function UpdateTreeview_Domains() As Boolean
         Try
-            If (ArchiveComboBox.SelectedItem = "Domain reports") Then
+            If (CboRepSelByreports.SelectedItem = "Domain reports") Then
                 Me.ArchiveSplitContainer.Panel2Collapsed = False
                 Dim row As DataGridViewRow
                 For Each row In DifferencesGrid.Rows
@@ -289,11 +289,11 @@ Partial Public Class frmArchiveComparisonwizard
 
                     Next
 
-                    AddNodes(Me.ArchiveDetailsTreeView, row.Cells("Refdomain").Value, compdomains, row.Cells("ReportName").Value)
+                    AddNodes(Me.trvSerSettingsByreports, row.Cells("Refdomain").Value, compdomains, row.Cells("ReportName").Value)
 
                 Next
-                Me.ArchiveDetailsTreeView.ExpandAll()
-                Me.ArchiveDetailsTreeView.SelectedNode = Me.ArchiveDetailsTreeView.Nodes(0)
+                Me.trvSerSettingsByreports.ExpandAll()
+                Me.trvSerSettingsByreports.SelectedNode = Me.trvSerSettingsByreports.Nodes(0)
             End If
         Catch ex As Exception
 
@@ -390,7 +390,7 @@ Partial Public Class frmArchiveComparisonwizard
             Dim tmpservers As New Dictionary(Of String, String)
             Dim existitem As String = String.Empty
             ' Any combo selection other than "Domain reports" takes the server path.
-            If (ArchiveComboBox.SelectedItem = "Domain reports") Then
+            If (CboRepSelByreports.SelectedItem = "Domain reports") Then
                 GetDomians_ForSelectedReport(Me.DifferencesGrid.Rows(i).Cells("ReportName").Value, tmplist)
                 ' Only the first chosen item is applied, because a report has a single reference.
                 existitem = itemlist.Item(0).ToString()

@@ -6,77 +6,41 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents TitleLabel As Label
     Friend WithEvents StatusLabel As Label
     Friend WithEvents LogoPictureBox As PictureBox
-    Friend WithEvents CancelButton As Button
-    Friend WithEvents FinishButton As Button
-    Friend WithEvents NextButton As Button
-    Friend WithEvents BackButton As Button
     Friend WithEvents WizardPagePanel As Panel
     Friend WithEvents FirstOptionRadio As RadioButton
     Friend WithEvents SecondOptionRadio As RadioButton
-    Friend WithEvents OptionsPanel As Panel
     Friend WithEvents MainSplitContainer As SplitContainer
-    Friend WithEvents SourceTreeView As TreeView
-    Friend WithEvents SourceTreePanel As Panel
     Friend WithEvents SourceLabel As Label
     Friend WithEvents TargetLabel As Label
     Friend WithEvents ComparisonSplitContainer As SplitContainer
     Friend WithEvents TargetPanel As Panel
-    Friend WithEvents TargetTreeView As TreeView
-    Friend WithEvents ShowResultsRadio As RadioButton
-    Friend WithEvents ExportResultsRadio As RadioButton
     Friend WithEvents OptionsGroupBox As GroupBox
-    Friend WithEvents ExportBrowseButton As Button
-    Friend WithEvents ExportPathTextBox As TextBox
-    Friend WithEvents ExportFormatValueLabel As Label
-    Friend WithEvents ExportFormatLabel As Label
-    Friend WithEvents ExportPathLabel As Label
     Friend WithEvents SummaryPanel As Panel
     Friend WithEvents DetailsTextBox As RichTextBox
     Friend WithEvents DetailsLabel As Label
     Friend WithEvents SummaryLabel As Label
     Friend WithEvents TreeImageList As ImageList
-    Friend WithEvents ButtonPanel As Panel
     Friend WithEvents DetailsSplitContainer As SplitContainer
     Friend WithEvents ArchiveLabel As Label
-    Friend WithEvents ArchiveComboBox As ComboBox
-    Friend WithEvents ArchiveTreeView As TreeView
-    Friend WithEvents ArchiveTreePanel As Panel
     Friend WithEvents ArchiveSplitContainer As SplitContainer
-    Friend WithEvents ArchiveDetailsTreeView As TreeView
     Friend WithEvents MainToolStrip As ToolStrip
-    Friend WithEvents CollapseToolStripButton As ToolStripButton
     Friend WithEvents DifferencesGrid As DataGridView
     Friend WithEvents DifferenceTextColumn As DataGridViewTextBoxColumn
-    Friend WithEvents GridPanel As Panel
     Friend WithEvents GridSplitContainer As SplitContainer
-    Friend WithEvents LeftTreeView As TreeView
-    Friend WithEvents RemoveReferenceTimeButton As Button
-    Friend WithEvents AddReferenceTimeButton As Button
-    Friend WithEvents ToolbarPanel As Panel
     Friend WithEvents ListSplitContainer As SplitContainer
-    Friend WithEvents AddComparedTimeButton As Button
-    Friend WithEvents RemoveComparedTimeButton As Button
-    Friend WithEvents RightTreeView As TreeView
     Friend WithEvents RightSplitContainer As SplitContainer
-    Friend WithEvents FilesListView As ListView
     Friend WithEvents NameColumnHeader As ColumnHeader
-    Friend WithEvents HistoryTreeView As TreeView
     Friend WithEvents SecondaryToolStrip As ToolStrip
     Friend WithEvents ToolStripStatusLabel As ToolStripLabel
-    Friend WithEvents HideReportsToolStripButton As ToolStripButton
     Friend WithEvents StatusToolStrip As ToolStrip
     Friend WithEvents FirstToolStripSeparator As ToolStripSeparator
-    Friend WithEvents ShowReportsToolStripButton As ToolStripButton
     Friend WithEvents SecondToolStripSeparator As ToolStripSeparator
     Friend WithEvents OuterSplitContainer As SplitContainer
-    Friend WithEvents SelectAllComparedCheckBox As CheckBox
-    Friend WithEvents ExcludedListView As ListView
     Friend WithEvents SizeColumnHeader As ColumnHeader
     Friend WithEvents NavigationToolStrip As ToolStrip
-    Friend WithEvents ResultTreeView As TreeView
-    Friend WithEvents FooterToolStrip As ToolStrip
-    Friend WithEvents HelpToolStripButton As ToolStripButton
-    Friend WithEvents ExitToolStripButton As ToolStripButton
+    Friend WithEvents CompReportsToolStrip As ToolStrip
+    Friend WithEvents CompReportsTitleButton As ToolStripButton
+    Friend WithEvents HideCompReportsButton As ToolStripButton
     Friend WithEvents FooterPanel As Panel
 End Class
 End Namespace

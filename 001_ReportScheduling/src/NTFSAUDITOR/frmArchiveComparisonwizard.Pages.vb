@@ -6,10 +6,10 @@ Namespace NTFSAUDITOR
 Partial Public Class frmArchiveComparisonwizard
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents StepButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ShowCompReportsButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents FirstSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents SecondSeparator As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents ComparedArchiveGroup As System.Windows.Forms.GroupBox
+    Friend WithEvents WizardButtonsGroup As System.Windows.Forms.GroupBox
     Public WithEvents ToolStripShowCompReports As System.Windows.Forms.ToolStrip
     Friend WithEvents SecondArchiveGroup As System.Windows.Forms.GroupBox
 
@@ -115,10 +115,10 @@ Partial Public Class frmArchiveComparisonwizard
             'initializing the screen for first selection
             ReportScheduling.DatabaseHelper.SelectedCategory = "By Date"
             WizardPagePanel.BringToFront()
-            OptionsPanel.SendToBack()
-            BackButton.Enabled = False
-            Me.NextButton.Enabled = True
-            FinishButton.Enabled = False
+            pnlRefSelByArchives.SendToBack()
+            cmdBack.Enabled = False
+            Me.cmdNext.Enabled = True
+            cmdFinish.Enabled = False
 
             SetStepDetails(_currentStep, True)
 
@@ -127,13 +127,13 @@ Partial Public Class frmArchiveComparisonwizard
 
 
             'Setting export path
-            ExportPathTextBox.Text = mGlob.CurrentPath("Export", True)
+            txtExportpath.Text = mGlob.CurrentPath("Export", True)
 
 
             ' Setting SelectedIndex on an empty combo box would throw, so the first archive is
             ' preselected only when one exists.
-            If ArchiveComboBox.Items.Count > 0 Then
-                ArchiveComboBox.SelectedIndex = 0
+            If CboRepSelByreports.Items.Count > 0 Then
+                CboRepSelByreports.SelectedIndex = 0
             End If
 
 
@@ -142,10 +142,10 @@ Partial Public Class frmArchiveComparisonwizard
             ToolStripShowCompReports.Visible = False
 
             'initializing the trees
-            InitializeArchiveNamesTree(SourceTreeView)
-            InitializeArchiveNamesTree(TargetTreeView)
+            InitializeArchiveNamesTree(trvRefNameSelByArchives)
+            InitializeArchiveNamesTree(trvArchiveNameCompSelByArchives)
 
-            InitializeReportsTree(ArchiveTreeView)
+            InitializeReportsTree(trvRepSelByreports)
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "IntializeWizard")
         End Try
@@ -233,7 +233,7 @@ Partial Public Class frmArchiveComparisonwizard
                 ElseIf _currentStep = 3 Then
 
                     'Validating the selected archives
-                    If Me.IsReferenceSelected(ExcludedListView) = False Then
+                    If Me.IsReferenceSelected(lstvArchiveNameCompSelByArchives) = False Then
 
                         If Me.ValidateComparedArchives() = True Then
 
@@ -248,7 +248,7 @@ Partial Public Class frmArchiveComparisonwizard
 
 
                             ' _comparedArchives is rebuilt from the current checks in
-                            ' ExcludedListView, so unchecking an archive takes effect on the next
+                            ' lstvArchiveNameCompSelByArchives, so unchecking an archive takes effect on the next
                             ' Next press.
                             Me.GetComparedArchives(_comparedArchives)
 
@@ -305,7 +305,7 @@ Partial Public Class frmArchiveComparisonwizard
                                 ' Only checked rows whose ImageKey matches a missing folder turn
                                 ' yellow. The colour is cleared by IsReferenceSelected on the next
                                 ' attempt.
-                                MarkInvalidPath(ListofInvalidarchives, ExcludedListView)
+                                MarkInvalidPath(ListofInvalidarchives, lstvArchiveNameCompSelByArchives)
 
                                 MessageBox.Show("The archive(s) marked as yellow are not valid path.Please uncheck the items to proceed comparison.", "Archive comparison", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                 DecreaseStepByDate()
@@ -334,7 +334,7 @@ Partial Public Class frmArchiveComparisonwizard
                     ' Only the first checked item is used as the reference. This needs at least
                     ' one checked item, which step 2 required. With none, Item(0) throws and the
                     ' catch only logs.
-                    ReferenceArchivePath = FilesListView.CheckedItems.Item(0).ImageKey
+                    ReferenceArchivePath = lstRefArchiveNameSelectionByArchives.CheckedItems.Item(0).ImageKey
 
 
                     'get compared selection
@@ -356,9 +356,9 @@ Partial Public Class frmArchiveComparisonwizard
                     'byreports
                     GetReportselectionForwardByreports()
 
-                    ' Cancel stays enabled only while at least one node in ArchiveTreeView is
+                    ' Cancel stays enabled only while at least one node in trvRepSelByreports is
                     ' checked.
-                    Me.NextButton.Enabled = Me.HasCheckedNodes(ArchiveTreeView)
+                    Me.cmdNext.Enabled = Me.HasCheckedNodes(trvRepSelByreports)
 
                     ''Increase STEP
                     IncreaseStepByReports()
@@ -370,7 +370,7 @@ Partial Public Class frmArchiveComparisonwizard
                     '' If the control is @ 2nd step then it proceeds with the reference path selection
 
                     'to get the tick entries of report
-                    Me.LoadSelectedreportsinTreeview(ArchiveTreeView, ReportNames)
+                    Me.LoadSelectedreportsinTreeview(trvRepSelByreports, ReportNames)
 
                     'Getting the reference server and its time periods
                     GetServerSelection_Forward_Byreports()
@@ -454,8 +454,8 @@ Partial Public Class frmArchiveComparisonwizard
                     IncreaseStepByReports()
 
                     ' The chosen time periods' archives, as step 4 of "By Date" takes its own
-                    ReferenceArchiveForReports = ArchivesOfTimePeriods(LeftTreeView, "").FirstOrDefault()
-                    CompareArchiveForReports = ArchivesOfTimePeriods(RightTreeView, "")
+                    ReferenceArchiveForReports = ArchivesOfTimePeriods(trvRefServerTimeSelByreports, "").FirstOrDefault()
+                    CompareArchiveForReports = ArchivesOfTimePeriods(trvCompTimeSelection, "")
 
                     'writing to summary
                     WriteSummaryPanel_Byreprots()
@@ -638,9 +638,9 @@ Partial Public Class frmArchiveComparisonwizard
                     'list back the search panel and its heading
                     WizardPagePanel.BringToFront()
 
-                    BackButton.Enabled = False
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = False
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep + 1
@@ -651,9 +651,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     WizardPagePanel.BringToFront()
 
-                    BackButton.Enabled = False
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = False
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
 
                     ''Setting the backward param
@@ -663,11 +663,11 @@ Partial Public Class frmArchiveComparisonwizard
 
                 ElseIf _currentStep = 3 Then
 
-                    OptionsPanel.BringToFront()
+                    pnlRefSelByArchives.BringToFront()
 
-                    BackButton.Enabled = True
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = True
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep - 1
@@ -683,12 +683,12 @@ Partial Public Class frmArchiveComparisonwizard
 
                     SetStepDetails(_currentStep, False)
 
-                    BackButton.Enabled = True
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = True
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                 ElseIf _currentStep = 5 Then
-                    Me.SourceTreePanel.BringToFront()
+                    Me.pnlExportSettings.BringToFront()
 
 
                     ''Setting the backward param
@@ -696,9 +696,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     SetStepDetails(_currentStep, False)
 
-                    BackButton.Enabled = True
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = True
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                 End If
 
@@ -709,9 +709,9 @@ Partial Public Class frmArchiveComparisonwizard
 
                     'list back the search panel and its heading
                     WizardPagePanel.BringToFront()
-                    BackButton.Enabled = False
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = False
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep + 1
@@ -721,9 +721,9 @@ Partial Public Class frmArchiveComparisonwizard
                 ElseIf _currentStep = 2 Then
 
                     WizardPagePanel.BringToFront()
-                    BackButton.Enabled = False
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = False
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep - 1
@@ -733,10 +733,10 @@ Partial Public Class frmArchiveComparisonwizard
 
                 ElseIf _currentStep = 3 Then
 
-                    ButtonPanel.BringToFront()
-                    BackButton.Enabled = True
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    PnlRepSelByReports.BringToFront()
+                    cmdBack.Enabled = True
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                     ''Setting the backward param
                     _currentStep = _currentStep - 1
@@ -745,29 +745,29 @@ Partial Public Class frmArchiveComparisonwizard
 
                 ElseIf _currentStep = 4 Then
 
-                    ArchiveTreePanel.BringToFront()
+                    PnlServerSelByreports.BringToFront()
 
                     ''Setting the backward param
                     _currentStep = _currentStep - 1
 
                     SetStepDetails(_currentStep, False)
 
-                    BackButton.Enabled = True
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = True
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                 ElseIf _currentStep = 5 Then
 
-                    GridPanel.BringToFront()
+                    pnlRefServerTimeSelByreports.BringToFront()
 
                     ''Setting the backward param
                     _currentStep = _currentStep - 1
 
                     SetStepDetails(_currentStep, False)
 
-                    BackButton.Enabled = True
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = True
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
 
                 ElseIf _currentStep = 6 Then
@@ -780,11 +780,11 @@ Partial Public Class frmArchiveComparisonwizard
 
                     ' Leaving the later steps sends the summary page (SummaryPanel) behind, so it cannot cover
                     ' the panel being shown.
-                    Me.ToolbarPanel.BringToFront()
+                    Me.pnlCompTimeSelection.BringToFront()
                     SummaryPanel.SendToBack()
-                    BackButton.Enabled = True
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = True
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                 ElseIf _currentStep = 7 Then
 
@@ -794,11 +794,11 @@ Partial Public Class frmArchiveComparisonwizard
                     SetStepDetails(_currentStep, False)
 
 
-                    SourceTreePanel.BringToFront()
+                    pnlExportSettings.BringToFront()
                     SummaryPanel.SendToBack()
-                    BackButton.Enabled = True
-                    Me.NextButton.Enabled = True
-                    FinishButton.Enabled = False
+                    cmdBack.Enabled = True
+                    Me.cmdNext.Enabled = True
+                    cmdFinish.Enabled = False
 
                 End If
 
@@ -827,10 +827,10 @@ Partial Public Class frmArchiveComparisonwizard
             RefreportsList.Clear() '' Clearing the previous availble values
 
             '' Grabbing the first element always
-            strReferenceArcPath = FilesListView.CheckedItems.Item(0).ImageKey
+            strReferenceArcPath = lstRefArchiveNameSelectionByArchives.CheckedItems.Item(0).ImageKey
             ' TempReferenceArchive is kept so that step 3 can refuse the reference archive as a
             ' compared archive.
-            TempReferenceArchive = FilesListView.CheckedItems.Item(0).ImageKey
+            TempReferenceArchive = lstRefArchiveNameSelectionByArchives.CheckedItems.Item(0).ImageKey
 
 
             ' A missing folder leaves the list empty, so the result is False, the same as a folder
@@ -964,7 +964,7 @@ Partial Public Class frmArchiveComparisonwizard
             ' The caller's list is emptied, so a previous selection never mixes with the current
             ' one.
             Arcolllst.Clear()
-            DisplayItems = ExcludedListView.CheckedItems
+            DisplayItems = lstvArchiveNameCompSelByArchives.CheckedItems
 
             ' ImageKey carries the archive folder path. Duplicates are dropped, and the list keeps
             ' the order of the checked items.
@@ -993,8 +993,8 @@ Partial Public Class frmArchiveComparisonwizard
 
 
             ' At least one checked reference archive is required, because later steps read
-            ' FilesListView.CheckedItems.Item(0).
-            If FilesListView.CheckedItems.Count <= 0 Then
+            ' lstRefArchiveNameSelectionByArchives.CheckedItems.Item(0).
+            If lstRefArchiveNameSelectionByArchives.CheckedItems.Count <= 0 Then
                 blnIsReferenceOk = False
                 MessageBox.Show("Please select a reference archive for comparison", "Archive Comparison", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else

@@ -72,7 +72,7 @@ Partial Public Class frmArchiveComparisonwizard
             DBConn = VB.CreateObject("ADODB.Connection")
             RecordSet = VB.CreateObject("ADODB.RecordSet")
             If NTFSAuditorCommon.mGlob.OpenConnection(DBConn, mGlob.CurrentPath("Archive.src", True)) Then
-                sSQL = "Select distinct  [ReportName] from [tblArchiveHistory] where [ReportCategory]=" & NTFSAuditorCommon.mGlob.Quotes(Me.ArchiveComboBox.SelectedItem.ToString)
+                sSQL = "Select distinct  [ReportName] from [tblArchiveHistory] where [ReportCategory]=" & NTFSAuditorCommon.mGlob.Quotes(Me.CboRepSelByreports.SelectedItem.ToString)
                 If NTFSAuditorCommon.mGlob.OpenRecordSet(RecordSet, sSQL, DBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) Then
                     Do While Not RecordSet.eof
                         ' ReportRootItems collects the full report names and ReportNames their
@@ -115,7 +115,7 @@ Partial Public Class frmArchiveComparisonwizard
             objClsTable.ReadXml(mGlob.CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True))
             ' The category is placed between single quotes in the row filter, unlike the SQL path,
             ' which builds its literal with Quotes.
-            Dim r As DataRow() = objClsTable.Tables(0).Select("[ReportCategory]='" & Me.ArchiveComboBox.SelectedItem.ToString & "'")
+            Dim r As DataRow() = objClsTable.Tables(0).Select("[ReportCategory]='" & Me.CboRepSelByreports.SelectedItem.ToString & "'")
             For Each mydatarcd In r
                 Dim strArchiveNameID As String = String.Empty
                 ' Reads the name by column position 3 of the first table, so the column order in
@@ -201,27 +201,27 @@ Partial Public Class frmArchiveComparisonwizard
     ''' Changing the category rebuilds the tree and drops every grid row and column, so columns for
     ''' the other category do not linger.
     ''' </summary>
-    Private Sub ResetReportGrid(sender As Object, e As EventArgs) Handles ArchiveComboBox.SelectedValueChanged
-        InitializeReportsTree(ArchiveTreeView)
+    Private Sub ResetReportGrid(sender As Object, e As EventArgs) Handles CboRepSelByreports.SelectedValueChanged
+        InitializeReportsTree(trvRepSelByreports)
         DifferencesGrid.Rows.Clear()
         DifferencesGrid.Columns.Clear()
     End Sub
 
-    Private Sub OnTreeViewChanged(sender As Object, e As TreeViewEventArgs) Handles ArchiveTreeView.AfterCheck
+    Private Sub OnTreeViewChanged(sender As Object, e As TreeViewEventArgs) Handles trvRepSelByreports.AfterCheck
         ' Enabled while any root node or any of its direct children is checked.
-        NextButton.Enabled = HasCheckedNodes(ArchiveTreeView)
+        cmdNext.Enabled = HasCheckedNodes(trvRepSelByreports)
     End Sub
 #Region "checkchildnodes based on checkedState"
 
-    Private Sub OnTreeNodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles ArchiveTreeView.NodeMouseClick
+    Private Sub OnTreeNodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles trvRepSelByreports.NodeMouseClick
         ' Only root nodes, named "ArchiveNamesSubNodes" plus their text, pass their check state
         ' down to their reports. Report nodes are left as clicked.
         If e.Node.Name = "ArchiveNamesSubNodes" & e.Node.Text Then
             IsUserInput = True
             If e.Node.Checked Then
-                CheckChildNodes_ReportSelection(ArchiveTreeView, True, e.Node)
+                CheckChildNodes_ReportSelection(trvRepSelByreports, True, e.Node)
             ElseIf e.Node.Checked = False Then
-                CheckChildNodes_ReportSelection(ArchiveTreeView, False, e.Node)
+                CheckChildNodes_ReportSelection(trvRepSelByreports, False, e.Node)
             End If
         End If
     End Sub
@@ -271,7 +271,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Function
 #End Region
 
-    Private Sub CollapseRightPanel(sender As Object, e As EventArgs) Handles CollapseToolStripButton.Click
+    Private Sub CollapseRightPanel(sender As Object, e As EventArgs) Handles CloseToolStripButton.Click
         ArchiveSplitContainer.Panel2Collapsed = True
     End Sub
     Public Sub LoadSelectedreportsinTreeview(ByVal trvReference As TreeView, ByRef selectedreports As List(Of String))
@@ -323,7 +323,7 @@ Partial Public Class frmArchiveComparisonwizard
                 ' Runs after the additions, so the grid ends up holding exactly the checked
                 ' reports while rows that stay keep their reference and compared values.
                 RemoveUnwnatedReports_GridView(itemlist)
-                If Me.ArchiveComboBox.SelectedItem = "Domain reports" Then
+                If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
                     If Not DifferencesGrid.Columns.Contains("Refdomain") Then
                         ' The reference column is inserted at 1 before the compared column goes to
                         ' 2, which keeps ReportName at 0 and the reference column in front of the
@@ -333,7 +333,7 @@ Partial Public Class frmArchiveComparisonwizard
                     If Not DifferencesGrid.Columns.Contains("Compdomain") Then
                         InsertTextColumn("Compared domain(s)", "Compdomain", 2)
                     End If
-                ElseIf Me.ArchiveComboBox.SelectedItem = "Server reports" Then
+                ElseIf Me.CboRepSelByreports.SelectedItem = "Server reports" Then
                     If Not DifferencesGrid.Columns.Contains("Refserver") Then
                         InsertTextColumn("Reference Server", "Refserver", 1)
                     End If
@@ -387,7 +387,7 @@ Partial Public Class frmArchiveComparisonwizard
             ' Any category other than "Domain reports" is checked against the server columns. A
             ' grid with no rows returns True.
             For itmCount = 0 To DifferencesGrid.Rows.Count - 1
-                If Me.ArchiveComboBox.SelectedItem = "Domain reports" Then
+                If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
                     If Me.DifferencesGrid.Rows(itmCount).Cells("Refdomain").Value = "Add" & vbNewLine Then
                         bool_input = False
                         Exit For
@@ -416,7 +416,7 @@ Partial Public Class frmArchiveComparisonwizard
         ' Runs after the columns exist, and the ReportName column is widened on every refill.
         DifferencesGrid.Columns("ReportName").Width = 200
         For Each dgrow As DataGridViewRow In DifferencesGrid.Rows
-            If Me.ArchiveComboBox.SelectedItem = "Domain reports" Then
+            If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
                 ' New cells hold Nothing, and with late binding Nothing compares equal to "", so
                 ' fresh cells get the placeholder too.
                 If dgrow.Cells("Refdomain").Value = "" Then
@@ -427,7 +427,7 @@ Partial Public Class frmArchiveComparisonwizard
 
                     dgrow.Cells("Compdomain").Value = "Add" & vbNewLine
                 End If
-            ElseIf Me.ArchiveComboBox.SelectedItem = "Server reports" Then
+            ElseIf Me.CboRepSelByreports.SelectedItem = "Server reports" Then
                 If dgrow.Cells("Refserver").Value = "" Then
 
                     dgrow.Cells("Refserver").Value = "Add" & vbNewLine

@@ -67,12 +67,12 @@ Partial Public Class frmArchiveComparisonwizard
 #End Region
 
 
-    Private Sub ArchiveTreeNodeClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles TargetTreeView.NodeMouseClick
+    Private Sub ArchiveTreeNodeClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles trvArchiveNameCompSelByArchives.NodeMouseClick
         Dim objSender As New Object
 
         ' The root node is not an archive group, so there is nothing to load for it.
         If (e.Node.Name <> "ArchiveNamesRootNode") Then
-            LoadArchiveTimeDetailsByGroup(ExcludedListView, e.Node.Text)
+            LoadArchiveTimeDetailsByGroup(lstvArchiveNameCompSelByArchives, e.Node.Text)
         End If
 
         ' Re-applies the select-all checkbox state to the list just loaded for this group.
@@ -92,9 +92,9 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
 
-    Private Sub OnResultOptionChecked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowResultsRadio.CheckedChanged, ExportResultsRadio.CheckedChanged
+    Private Sub OnResultOptionChecked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optShowresults.CheckedChanged, optExportresults.CheckedChanged
 
-        If ShowResultsRadio.Checked = True Then
+        If optShowresults.Checked = True Then
             SetExportOptionsEnabled(False)
         Else
             SetExportOptionsEnabled(True)
@@ -124,9 +124,9 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub OnBrowseExportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportBrowseButton.Click
-        ' ExportPathTextBox holds the export folder that RunComparison passes as Exportpath.
-        BrowseFolderToTextBox(ExportPathTextBox)
+    Private Sub OnBrowseExportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdExportBrowse.Click
+        ' txtExportpath holds the export folder that RunComparison passes as Exportpath.
+        BrowseFolderToTextBox(txtExportpath)
     End Sub
 
 
@@ -169,10 +169,10 @@ Partial Public Class frmArchiveComparisonwizard
         Try
 
             WizardPagePanel.SendToBack()
-            OptionsPanel.BringToFront()
-            BackButton.Enabled = True
-            NextButton.Enabled = True
-            FinishButton.Enabled = False
+            pnlRefSelByArchives.BringToFront()
+            cmdBack.Enabled = True
+            cmdNext.Enabled = True
+            cmdFinish.Enabled = False
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetReferenceselectionForwardByarchives")
         End Try
@@ -183,11 +183,11 @@ Partial Public Class frmArchiveComparisonwizard
         Try
 
             WizardPagePanel.SendToBack()
-            OptionsPanel.SendToBack()
+            pnlRefSelByArchives.SendToBack()
             TargetPanel.BringToFront()
-            BackButton.Enabled = True
-            NextButton.Enabled = True
-            FinishButton.Enabled = False
+            cmdBack.Enabled = True
+            cmdNext.Enabled = True
+            cmdFinish.Enabled = False
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetComparedSelectionForwardByarchives")
         End Try
@@ -198,12 +198,12 @@ Partial Public Class frmArchiveComparisonwizard
         Try
 
             WizardPagePanel.SendToBack()
-            OptionsPanel.SendToBack()
+            pnlRefSelByArchives.SendToBack()
             TargetPanel.SendToBack()
-            SourceTreePanel.BringToFront()
-            BackButton.Enabled = True
-            NextButton.Enabled = True
-            FinishButton.Enabled = False
+            pnlExportSettings.BringToFront()
+            cmdBack.Enabled = True
+            cmdNext.Enabled = True
+            cmdFinish.Enabled = False
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetExporSettingsForwardByarchives")
         End Try
@@ -213,14 +213,14 @@ Partial Public Class frmArchiveComparisonwizard
         Try
 
             WizardPagePanel.SendToBack()
-            OptionsPanel.SendToBack()
+            pnlRefSelByArchives.SendToBack()
             TargetPanel.SendToBack()
-            SourceTreePanel.SendToBack()
+            pnlExportSettings.SendToBack()
             SummaryPanel.BringToFront()
-            BackButton.Enabled = True
+            cmdBack.Enabled = True
             ' On the summary page Cancel is disabled and Next becomes the run button.
-            NextButton.Enabled = False
-            FinishButton.Enabled = True
+            cmdNext.Enabled = False
+            cmdFinish.Enabled = True
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "GetSummaryPanelForwardByarchives")
         End Try
@@ -231,71 +231,71 @@ Partial Public Class frmArchiveComparisonwizard
     Public Sub GetReportselectionForwardByreports()
 
         WizardPagePanel.SendToBack()
-        ButtonPanel.BringToFront()
-        BackButton.Enabled = True
-        NextButton.Enabled = False
-        FinishButton.Enabled = False
+        PnlRepSelByReports.BringToFront()
+        cmdBack.Enabled = True
+        cmdNext.Enabled = False
+        cmdFinish.Enabled = False
     End Sub
 
     Public Sub GetServerSelection_Forward_Byreports()
 
         WizardPagePanel.SendToBack()
-        ButtonPanel.SendToBack()
-        ArchiveTreePanel.BringToFront()
+        PnlRepSelByReports.SendToBack()
+        PnlServerSelByreports.BringToFront()
         ' The details pane is forced open in case an earlier step collapsed it.
         ArchiveSplitContainer.Panel2Collapsed = False
 
 
         ' The tree is cleared before reloading so revisiting this step does not duplicate nodes.
-        ArchiveDetailsTreeView.Nodes.Clear()
+        trvSerSettingsByreports.Nodes.Clear()
         UpdateTreeview()
         UpdateTreeview_Domains()
 
-        BackButton.Enabled = True
-        NextButton.Enabled = True
-        FinishButton.Enabled = False
+        cmdBack.Enabled = True
+        cmdNext.Enabled = True
+        cmdFinish.Enabled = False
     End Sub
 
     Public Sub GetExporSettings_Forward_Byreports()
 
         WizardPagePanel.SendToBack()
-        SourceTreePanel.BringToFront()
-        BackButton.Enabled = True
-        NextButton.Enabled = True
-        FinishButton.Enabled = False
+        pnlExportSettings.BringToFront()
+        cmdBack.Enabled = True
+        cmdNext.Enabled = True
+        cmdFinish.Enabled = False
     End Sub
 
     Public Sub GetReferenceServer_TimePeriods_byreports()
         WizardPagePanel.SendToBack()
-        ButtonPanel.SendToBack()
-        ArchiveTreePanel.SendToBack()
-        GridPanel.BringToFront()
+        PnlRepSelByReports.SendToBack()
+        PnlServerSelByreports.SendToBack()
+        pnlRefServerTimeSelByreports.BringToFront()
 
-        BackButton.Enabled = True
-        NextButton.Enabled = True
-        FinishButton.Enabled = True
+        cmdBack.Enabled = True
+        cmdNext.Enabled = True
+        cmdFinish.Enabled = True
     End Sub
 
     Public Sub GetComparedServer_TimePeriods_byreports()
         WizardPagePanel.SendToBack()
-        ButtonPanel.SendToBack()
-        ArchiveTreePanel.SendToBack()
-        GridPanel.SendToBack()
-        ToolbarPanel.BringToFront()
+        PnlRepSelByReports.SendToBack()
+        PnlServerSelByreports.SendToBack()
+        pnlRefServerTimeSelByreports.SendToBack()
+        pnlCompTimeSelection.BringToFront()
 
-        BackButton.Enabled = True
-        NextButton.Enabled = True
-        FinishButton.Enabled = True
+        cmdBack.Enabled = True
+        cmdNext.Enabled = True
+        cmdFinish.Enabled = True
     End Sub
 
     Public Sub GetSummaryPanel_Forward_Byreports()
 
         WizardPagePanel.SendToBack()
-        SourceTreePanel.SendToBack()
+        pnlExportSettings.SendToBack()
         SummaryPanel.BringToFront()
-        BackButton.Enabled = True
-        NextButton.Enabled = False
-        FinishButton.Enabled = True
+        cmdBack.Enabled = True
+        cmdNext.Enabled = False
+        cmdFinish.Enabled = True
     End Sub
 
 
@@ -365,10 +365,10 @@ Partial Public Class frmArchiveComparisonwizard
     End Function
 
     ''' <summary>
-    ''' FinishButton runs the comparison, which is why the panel methods enable Next only on the
+    ''' cmdFinish runs the comparison, which is why the panel methods enable Next only on the
     ''' summary and time-period pages.
     ''' </summary>
-    Private Sub RunComparison(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FinishButton.Click
+    Private Sub RunComparison(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFinish.Click
 
 
         Dim intnitiate_Scan As New ComparisonInputs
@@ -378,19 +378,19 @@ Partial Public Class frmArchiveComparisonwizard
             intnitiate_Scan.ReferenceArchive = ReferenceArchivePath
             intnitiate_Scan.CompareArchive = CompareArchiveList
             intnitiate_Scan.Absolutereports = AbsoluteReportList
-            intnitiate_Scan.Exportpath = ExportPathTextBox.Text
+            intnitiate_Scan.Exportpath = txtExportpath.Text
 
 
         ElseIf DatabaseHelper.SelectedCategory = "By reports" Then
             ' One comparison per chosen report: the archive of its reference server's time period
             ' against those of its compared time periods; the report's file is "server-report".
-            For Each reportnode As TreeNode In LeftTreeView.Nodes
+            For Each reportnode As TreeNode In trvRefServerTimeSelByreports.Nodes
                 Dim intnitiate_Scan_Per_Files As New ComparisonInputs
 
-                intnitiate_Scan_Per_Files.ReferenceArchive = ArchivesOfTimePeriods(LeftTreeView, reportnode.Text).FirstOrDefault()
-                intnitiate_Scan_Per_Files.CompareArchive = ArchivesOfTimePeriods(RightTreeView, reportnode.Text)
+                intnitiate_Scan_Per_Files.ReferenceArchive = ArchivesOfTimePeriods(trvRefServerTimeSelByreports, reportnode.Text).FirstOrDefault()
+                intnitiate_Scan_Per_Files.CompareArchive = ArchivesOfTimePeriods(trvCompTimeSelection, reportnode.Text)
                 intnitiate_Scan_Per_Files.Absolutereports = New List(Of String) From {reportnode.Nodes(0).Text & "-" & reportnode.Text}
-                intnitiate_Scan_Per_Files.Exportpath = ExportPathTextBox.Text
+                intnitiate_Scan_Per_Files.Exportpath = txtExportpath.Text
                 intnitiate_Scans.Add(intnitiate_Scan_Per_Files)
 
             Next
@@ -401,14 +401,14 @@ Partial Public Class frmArchiveComparisonwizard
         ' The content option exports to the chosen folder. The name option opens the result window
         ' instead.
         If DatabaseHelper.SelectedCategory = "By Date" Then
-            If ExportResultsRadio.Checked Then
+            If optExportresults.Checked Then
                 StartExporting(intnitiate_Scan)
             Else
                 StartProcedure(intnitiate_Scan)
             End If
 
         Else
-            If ExportResultsRadio.Checked Then
+            If optExportresults.Checked Then
                 StartExporting_ForReports(intnitiate_Scans)
             Else
                 StartProcedure_ForReports(intnitiate_Scans)
@@ -536,7 +536,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
 
-    Private Sub OnCompareItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs) Handles ExcludedListView.ItemChecked
+    Private Sub OnCompareItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs) Handles lstvArchiveNameCompSelByArchives.ItemChecked
 
         Dim reportlist As New List(Of String)
         Dim grouplist As New List(Of String)
@@ -554,26 +554,26 @@ Partial Public Class frmArchiveComparisonwizard
 
             ' With no archive group selected, the tree is rooted under a fixed caption instead of
             ' the group name.
-            If TargetTreeView.SelectedNode IsNot Nothing Then
-                LoadCategoryTree(grouplist, reportlist, TargetTreeView.SelectedNode.Text, ResultTreeView)
+            If trvArchiveNameCompSelByArchives.SelectedNode IsNot Nothing Then
+                LoadCategoryTree(grouplist, reportlist, trvArchiveNameCompSelByArchives.SelectedNode.Text, trvReportListCompSelByArchives)
             Else
-                LoadCategoryTree(grouplist, reportlist, "Archive reports", ResultTreeView)
+                LoadCategoryTree(grouplist, reportlist, "Archive reports", trvReportListCompSelByArchives)
             End If
 
-            ResultTreeView.ExpandAll()
+            trvReportListCompSelByArchives.ExpandAll()
         End If
 
     End Sub
 
-    Private Sub OnSelectAllCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelectAllComparedCheckBox.CheckedChanged
+    Private Sub OnSelectAllCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChkSelallCompSelByArchives.CheckedChanged
         Try
             ' Checking the box checks every unchecked non-reference item. Clearing it unchecks
             ' every checked one. Each change raises ItemChecked and rebuilds the report tree once
             ' per item.
-            If (SelectAllComparedCheckBox.Checked) Then
-                SetCheckedExceptReference(TempReferenceArchive, ExcludedListView, False, True)
+            If (ChkSelallCompSelByArchives.Checked) Then
+                SetCheckedExceptReference(TempReferenceArchive, lstvArchiveNameCompSelByArchives, False, True)
             Else
-                SetCheckedExceptReference(TempReferenceArchive, ExcludedListView, True, False)
+                SetCheckedExceptReference(TempReferenceArchive, lstvArchiveNameCompSelByArchives, True, False)
             End If
 
         Catch ex As Exception
@@ -750,7 +750,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
 
-    Private Sub OnArchiveItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs) Handles FilesListView.ItemChecked
+    Private Sub OnArchiveItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs) Handles lstRefArchiveNameSelectionByArchives.ItemChecked
         Dim loadfiles As New List(Of String)
         Dim loadgroup As New List(Of String)
         Try
@@ -762,19 +762,19 @@ Partial Public Class frmArchiveComparisonwizard
                 ' Archives containing any of these four categories use the category tree layout.
                 ' Others are grouped by category name.
                 If loadgroup.Contains("Permission") Or loadgroup.Contains("Domains") Or loadgroup.Contains("Shares and Resources") Or loadgroup.Contains("User and Groups") Then
-                    ' SourceTreeView must have a selected node. Otherwise the exception is logged
+                    ' trvRefNameSelByArchives must have a selected node. Otherwise the exception is logged
                     ' and the tree is not rebuilt.
-                    LoadCategoryTree(loadgroup, loadfiles, Me.SourceTreeView.SelectedNode.Text, HistoryTreeView)
+                    LoadCategoryTree(loadgroup, loadfiles, Me.trvRefNameSelByArchives.SelectedNode.Text, trvReportlistRefSeleByArchives)
 
                 Else
-                    LoadTreeviewItemsByCategory(loadgroup, loadfiles, Me.SourceTreeView.SelectedNode.Text, HistoryTreeView)
+                    LoadTreeviewItemsByCategory(loadgroup, loadfiles, Me.trvRefNameSelByArchives.SelectedNode.Text, trvReportlistRefSeleByArchives)
                 End If
 
 
-                UncheckOtherItems(FilesListView, e.Item)
+                UncheckOtherItems(lstRefArchiveNameSelectionByArchives, e.Item)
             End If
 
-            HistoryTreeView.ExpandAll()
+            trvReportlistRefSeleByArchives.ExpandAll()
 
         Catch ex As Exception
             NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "lstRefArchiveNameSelectionByArchives")
@@ -782,7 +782,7 @@ Partial Public Class frmArchiveComparisonwizard
     End Sub
 
     Private Sub OnReferenceItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs)
-        ' Same rule as for ExcludedListView, but the reference is identified by
+        ' Same rule as for lstvArchiveNameCompSelByArchives, but the reference is identified by
         ' ReferenceArchiveKey.
         If e.Item.Checked And e.Item.ImageKey = ReferenceArchiveKey Then
             e.Item.Checked = False

@@ -25,7 +25,7 @@ Partial Public Class frmArchiveComparisonwizard
 
                 ' Domain reports take their domains from the archive history database; any other
                 ' selection takes servers from the export settings XML.
-                If ArchiveComboBox.SelectedItem = "Domain reports" Then
+                If CboRepSelByreports.SelectedItem = "Domain reports" Then
                     GetDomians_ForSelectedReport(DifferencesGrid.Rows(i).Cells("ReportName").Value, objlist)
                     For Each ObjServerlistdata In itemlist
                         If ISItemPresent_InList(ObjServerlistdata, objlist) = False Then
@@ -106,7 +106,7 @@ Partial Public Class frmArchiveComparisonwizard
                 Dim ObjServerlistdata As String = String.Empty
 
 
-                If ArchiveComboBox.SelectedItem = "Domain reports" Then
+                If CboRepSelByreports.SelectedItem = "Domain reports" Then
                     ' The cell is reset before appending, so applying again does not pile up
                     ' earlier values. Each applicable item is followed by a newline: choosing A, B
                     ' and C for a report that has A and C gives "A", newline, "C", newline.
@@ -324,20 +324,20 @@ Partial Public Class frmArchiveComparisonwizard
                 ' Roots for reports no longer in ReportNames are removed before the grid rows are
                 ' loaded again.
                 CleanupReports_ForRefTimePeriodSelction(ReportNames)
-                If ArchiveComboBox.SelectedItem = "Domain reports" Then
+                If CboRepSelByreports.SelectedItem = "Domain reports" Then
                     For Each row As DataGridViewRow In DifferencesGrid.Rows
                         LoadItemsReferenceServerByreports(row.Cells("ReportName").Value.ToString(), row.Cells("Refdomain").Value.ToString())
                     Next
                     ' At least one grid row means at least one root node exists here, so Nodes(0)
                     ' is the first report.
-                    LeftTreeView.SelectedNode = LeftTreeView.Nodes(0)
-                    LeftTreeView.ExpandAll()
-                ElseIf ArchiveComboBox.SelectedItem = "Server reports" Then
+                    trvRefServerTimeSelByreports.SelectedNode = trvRefServerTimeSelByreports.Nodes(0)
+                    trvRefServerTimeSelByreports.ExpandAll()
+                ElseIf CboRepSelByreports.SelectedItem = "Server reports" Then
                     For Each row As DataGridViewRow In DifferencesGrid.Rows
                         LoadItemsReferenceServerByreports(row.Cells("ReportName").Value.ToString(), row.Cells("RefServer").Value.ToString())
                     Next
-                    LeftTreeView.SelectedNode = LeftTreeView.Nodes(0)
-                    LeftTreeView.ExpandAll()
+                    trvRefServerTimeSelByreports.SelectedNode = trvRefServerTimeSelByreports.Nodes(0)
+                    trvRefServerTimeSelByreports.ExpandAll()
                 End If
 
             End If
@@ -350,11 +350,11 @@ Partial Public Class frmArchiveComparisonwizard
     Public Sub CleanupReports_ForRefTimePeriodSelction(ByVal itemlist As List(Of String))
 
         Try
-            If LeftTreeView.Nodes.Count > 0 Then
+            If trvRefServerTimeSelByreports.Nodes.Count > 0 Then
                 ' Walks backwards because Remove shifts the later nodes down; going forward would
                 ' skip the node after each removed one.
-                For i As Integer = LeftTreeView.Nodes.Count - 1 To 0 Step -1
-                    Dim reportnode As TreeNode = LeftTreeView.Nodes(i)
+                For i As Integer = trvRefServerTimeSelByreports.Nodes.Count - 1 To 0 Step -1
+                    Dim reportnode As TreeNode = trvRefServerTimeSelByreports.Nodes(i)
                     If Not ISItemPresent_InList(reportnode.Text, itemlist) Then
                         reportnode.Remove()
                     End If
@@ -367,9 +367,9 @@ Partial Public Class frmArchiveComparisonwizard
     Public Sub CleanupReports_ForCompTimePeriodSelction(ByVal itemlist As List(Of String))
 
         Try
-            If RightTreeView.Nodes.Count > 0 Then
-                For i As Integer = RightTreeView.Nodes.Count - 1 To 0 Step -1
-                    Dim reportnode As TreeNode = RightTreeView.Nodes(i)
+            If trvCompTimeSelection.Nodes.Count > 0 Then
+                For i As Integer = trvCompTimeSelection.Nodes.Count - 1 To 0 Step -1
+                    Dim reportnode As TreeNode = trvCompTimeSelection.Nodes(i)
                     If Not ISItemPresent_InList(reportnode.Text, itemlist) Then
                         reportnode.Remove()
                     End If
@@ -385,15 +385,15 @@ Partial Public Class frmArchiveComparisonwizard
     ''' </summary>
     Public Sub LoadItemsReferenceServerByreports(ByVal reportname As String, ByVal servername As String)
         Try
-            If LeftTreeView.Nodes.ContainsKey("Reftimeperiodreport" & reportname) = False Then
-                LeftTreeView.Nodes.Add("Reftimeperiodreport" & reportname, reportname)
+            If trvRefServerTimeSelByreports.Nodes.ContainsKey("Reftimeperiodreport" & reportname) = False Then
+                trvRefServerTimeSelByreports.Nodes.Add("Reftimeperiodreport" & reportname, reportname)
             End If
-            If LeftTreeView.Nodes("Reftimeperiodreport" & reportname).Nodes.ContainsKey("Reftimeperiodserver" & servername) = False Then
+            If trvRefServerTimeSelByreports.Nodes("Reftimeperiodreport" & reportname).Nodes.ContainsKey("Reftimeperiodserver" & servername) = False Then
                 ' A reference report holds a single server, so a different server replaces the
                 ' whole subtree. When the same server is loaded again, its children are kept,
                 ' including a chosen time period.
-                LeftTreeView.Nodes("Reftimeperiodreport" & reportname).Nodes.Clear()
-                LeftTreeView.Nodes("Reftimeperiodreport" & reportname).Nodes.Add("Reftimeperiodserver" & servername, servername.Trim())
+                trvRefServerTimeSelByreports.Nodes("Reftimeperiodreport" & reportname).Nodes.Clear()
+                trvRefServerTimeSelByreports.Nodes("Reftimeperiodreport" & reportname).Nodes.Add("Reftimeperiodserver" & servername, servername.Trim())
             End If
 
         Catch ex As Exception
@@ -408,16 +408,16 @@ Partial Public Class frmArchiveComparisonwizard
     Public Sub LoadItems_ComapredServer_byreports(ByVal reportname As String, ByVal serverlist As List(Of String))
         Dim serverlistTotraverse As String = String.Empty
         Try
-            If RightTreeView.Nodes.ContainsKey("Comptimeperiodreport" & reportname) = False Then
-                RightTreeView.Nodes.Add("Comptimeperiodreport" & reportname, reportname)
+            If trvCompTimeSelection.Nodes.ContainsKey("Comptimeperiodreport" & reportname) = False Then
+                trvCompTimeSelection.Nodes.Add("Comptimeperiodreport" & reportname, reportname)
             End If
 
 
             ' The compared side keeps several servers per report and only adds the missing ones;
             ' nothing here removes a server that was deselected.
             For Each serverlistTotraverse In serverlist
-                If RightTreeView.Nodes("Comptimeperiodreport" & reportname).Nodes.ContainsKey("Comptimeperiodserver" & serverlistTotraverse) = False Then
-                    RightTreeView.Nodes("Comptimeperiodreport" & reportname).Nodes.Add("Comptimeperiodserver" & serverlistTotraverse, serverlistTotraverse.Trim())
+                If trvCompTimeSelection.Nodes("Comptimeperiodreport" & reportname).Nodes.ContainsKey("Comptimeperiodserver" & serverlistTotraverse) = False Then
+                    trvCompTimeSelection.Nodes("Comptimeperiodreport" & reportname).Nodes.Add("Comptimeperiodserver" & serverlistTotraverse, serverlistTotraverse.Trim())
                 End If
             Next
         Catch ex As Exception
@@ -433,57 +433,57 @@ Partial Public Class frmArchiveComparisonwizard
         End Try
     End Sub
 
-    Private Sub OnReportTreeAfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles LeftTreeView.AfterSelect
+    Private Sub OnReportTreeAfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles trvRefServerTimeSelByreports.AfterSelect
         Try
             ' Node kinds are told apart by Name, which is a fixed prefix followed by the node's
             ' Text; these prefixes must match the ones used when the nodes are added.
             If e.Node.Name = "Reftimeperiodreport" & e.Node.Text Then
-                RemoveReferenceTimeButton.Enabled = False
-                AddReferenceTimeButton.Enabled = False
+                cmdRemoveRefServerTimeByreports.Enabled = False
+                cmdAddRefServerTimeByreports.Enabled = False
 
             ElseIf e.Node.Name = "RefTimePeriodSelected" & e.Node.Text Then
                 ' A chosen reference period enables only Export; a server node enables
-                ' AddReferenceTimeButton, which opens the time-period selection.
-                AddReferenceTimeButton.Enabled = False
-                RemoveReferenceTimeButton.Enabled = True
+                ' cmdAddRefServerTimeByreports, which opens the time-period selection.
+                cmdAddRefServerTimeByreports.Enabled = False
+                cmdRemoveRefServerTimeByreports.Enabled = True
             ElseIf e.Node.Name = "Reftimeperiodserver" & e.Node.Text Then
-                RemoveReferenceTimeButton.Enabled = False
-                AddReferenceTimeButton.Enabled = True
+                cmdRemoveRefServerTimeByreports.Enabled = False
+                cmdAddRefServerTimeByreports.Enabled = True
             End If
         Catch exp As Exception
 
         End Try
 
     End Sub
-    Private Sub OnReportTreeNodeMouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles LeftTreeView.NodeMouseClick
+    Private Sub OnReportTreeNodeMouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles trvRefServerTimeSelByreports.NodeMouseClick
         Try
             If e.Node.Name = "Reftimeperiodreport" & e.Node.Text Then
-                RemoveReferenceTimeButton.Enabled = False
-                AddReferenceTimeButton.Enabled = False
+                cmdRemoveRefServerTimeByreports.Enabled = False
+                cmdAddRefServerTimeByreports.Enabled = False
 
             ElseIf e.Node.Name = "RefTimePeriodSelected" & e.Node.Text Then
-                AddReferenceTimeButton.Enabled = False
-                RemoveReferenceTimeButton.Enabled = True
+                cmdAddRefServerTimeByreports.Enabled = False
+                cmdRemoveRefServerTimeByreports.Enabled = True
             Else
-                ' Every other node below report level enables AddReferenceTimeButton on a click.
-                RemoveReferenceTimeButton.Enabled = False
-                AddReferenceTimeButton.Enabled = True
+                ' Every other node below report level enables cmdAddRefServerTimeByreports on a click.
+                cmdRemoveRefServerTimeByreports.Enabled = False
+                cmdAddRefServerTimeByreports.Enabled = True
             End If
 
         Catch exp As Exception
         End Try
     End Sub
 
-    Private Sub OnSelectTimePeriodClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddReferenceTimeButton.Click
+    Private Sub OnSelectTimePeriodClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAddRefServerTimeByreports.Click
         Try
-            If ArchiveComboBox.SelectedItem = "Domain reports" Then
+            If CboRepSelByreports.SelectedItem = "Domain reports" Then
                 objtimeperiodselection.TimePeriodList.Items.Clear()
                 Dim objlist As New List(Of String)
                 Dim objlisttag As New Dictionary(Of String, String)
                 ' Time periods are looked up by server, then "-", then report; for server DC1
                 ' under report Perms the key is "DC1-Perms". A server node must be selected; on a
                 ' report node Parent is Nothing and the handler ends in the Catch.
-                objlisttag = GetExportedTimeperiodsUsingDictionary(LeftTreeView.SelectedNode.Text & "-" & LeftTreeView.SelectedNode.Parent.Text, objlist)
+                objlisttag = GetExportedTimeperiodsUsingDictionary(trvRefServerTimeSelByreports.SelectedNode.Text & "-" & trvRefServerTimeSelByreports.SelectedNode.Parent.Text, objlist)
                 Dim ObjSingleServer As String = String.Empty
                 For Each ObjSingleServer In objlist
                     objtimeperiodselection.TimePeriodList.Items.Add(ObjSingleServer)
@@ -492,8 +492,8 @@ Partial Public Class frmArchiveComparisonwizard
                 objtimeperiodselection.SelectAllButton.Visible = False
                 objtimeperiodselection.ClearAllButton.Visible = False
                 objtimeperiodselection.IsReferenceTimePeriod = True
-                objtimeperiodselection.Text = LeftTreeView.SelectedNode.Parent.Text
-                objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & LeftTreeView.SelectedNode.Text
+                objtimeperiodselection.Text = trvRefServerTimeSelByreports.SelectedNode.Parent.Text
+                objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & trvRefServerTimeSelByreports.SelectedNode.Text
                 objtimeperiodselection.ShowDialog()
                 If objtimeperiodselection.DialogResult = Windows.Forms.DialogResult.OK Then
                     Dim ObjVal As String = String.Empty
@@ -501,12 +501,12 @@ Partial Public Class frmArchiveComparisonwizard
                     ' CheckedItems(0) throws and nothing is added. A period missing from the
                     ' dictionary leaves the node's Tag as Nothing.
                     objlisttag.TryGetValue(objtimeperiodselection.TimePeriodList.CheckedItems(0).ToString, ObjVal)
-                    AddTimePeriodtoDomainReferenceTest(LeftTreeView.SelectedNode, objtimeperiodselection.TimePeriodList.CheckedItems(0).ToString, ObjVal)
+                    AddTimePeriodtoDomainReferenceTest(trvRefServerTimeSelByreports.SelectedNode, objtimeperiodselection.TimePeriodList.CheckedItems(0).ToString, ObjVal)
                 End If
-            ElseIf ArchiveComboBox.SelectedItem = "Server reports" Then
+            ElseIf CboRepSelByreports.SelectedItem = "Server reports" Then
                 objtimeperiodselection.TimePeriodList.Items.Clear()
                 Dim objlist As New List(Of String)
-                objlist = GetExportedTimeperiods(LeftTreeView.SelectedNode.Text & "-" & LeftTreeView.SelectedNode.Parent.Text)
+                objlist = GetExportedTimeperiods(trvRefServerTimeSelByreports.SelectedNode.Text & "-" & trvRefServerTimeSelByreports.SelectedNode.Parent.Text)
                 Dim ObjSingleServer As String = String.Empty
                 For Each ObjSingleServer In objlist
                     objtimeperiodselection.TimePeriodList.Items.Add(ObjSingleServer)
@@ -515,11 +515,11 @@ Partial Public Class frmArchiveComparisonwizard
                 objtimeperiodselection.SelectAllButton.Visible = False
                 objtimeperiodselection.ClearAllButton.Visible = False
                 objtimeperiodselection.IsReferenceTimePeriod = True
-                objtimeperiodselection.Text = LeftTreeView.SelectedNode.Parent.Text
-                objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & LeftTreeView.SelectedNode.Text
+                objtimeperiodselection.Text = trvRefServerTimeSelByreports.SelectedNode.Parent.Text
+                objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & trvRefServerTimeSelByreports.SelectedNode.Text
                 objtimeperiodselection.ShowDialog()
                 If objtimeperiodselection.DialogResult = Windows.Forms.DialogResult.OK Then
-                    AddTimePeriodtoDomain_Reference(LeftTreeView.SelectedNode, objtimeperiodselection.TimePeriodList.CheckedItems(0).ToString)
+                    AddTimePeriodtoDomain_Reference(trvRefServerTimeSelByreports.SelectedNode, objtimeperiodselection.TimePeriodList.CheckedItems(0).ToString)
                 End If
             End If
         Catch ex As Exception

@@ -133,9 +133,9 @@ Partial Public Class frmArchiveComparisonwizard
     ''' Remove also drops every child of the selected node, so removing a server drops its chosen
     ''' time periods.
     ''' </summary>
-    Private Sub OnRemoveRefServerTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RemoveReferenceTimeButton.Click
+    Private Sub OnRemoveRefServerTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdRemoveRefServerTimeByreports.Click
         Try
-            Me.LeftTreeView.SelectedNode.Remove()
+            Me.trvRefServerTimeSelByreports.SelectedNode.Remove()
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "cmdRemoveRefServerTimeByreports.Click")
         End Try
@@ -149,7 +149,7 @@ Partial Public Class frmArchiveComparisonwizard
         Try
 
             Dim holdingdomain As List(Of String) = New List(Of String)
-            For Each node As TreeNode In Me.LeftTreeView.Nodes
+            For Each node As TreeNode In Me.trvRefServerTimeSelByreports.Nodes
                 ' Report-level nodes are recognised by a name of "Reftimeperiodreport" plus their
                 ' own text. Their children are the server or domain nodes.
                 If node.Name = "Reftimeperiodreport" & node.Text Then
@@ -169,7 +169,7 @@ Partial Public Class frmArchiveComparisonwizard
             Next
             If holdingdomain.Count > 0 Then
                 DisplayNotApplicableReports(holdingdomain)
-                For Each node As TreeNode In Me.LeftTreeView.Nodes
+                For Each node As TreeNode In Me.trvRefServerTimeSelByreports.Nodes
                     If node.Name = "Reftimeperiodreport" & node.Text Then
                         For Each subnode As TreeNode In node.Nodes
                             ' Skipping is decided per report, so all servers of a listed report
@@ -181,7 +181,7 @@ Partial Public Class frmArchiveComparisonwizard
                     End If
                 Next
             Else
-                For Each node As TreeNode In Me.LeftTreeView.Nodes
+                For Each node As TreeNode In Me.trvRefServerTimeSelByreports.Nodes
                     If node.Name = "Reftimeperiodreport" & node.Text Then
                         For Each subnode As TreeNode In node.Nodes
                             AddTimePeriodtoDomain_Reference(subnode, itemtoapply)
@@ -207,7 +207,7 @@ Partial Public Class frmArchiveComparisonwizard
                 ' Clears earlier compared entries first so a reload does not add the same reports
                 ' twice.
                 CleanupReports_ForCompTimePeriodSelction(ReportNames)
-                If Me.ArchiveComboBox.SelectedItem = "Domain reports" Then
+                If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
 
                     For Each domainrow As DataGridViewRow In DifferencesGrid.Rows
                         Dim comparedportlist As List(Of String) = New List(Of String)
@@ -230,8 +230,8 @@ Partial Public Class frmArchiveComparisonwizard
                     Next
                     ' Needs at least one root node after loading, otherwise the indexer throws and
                     ' the error is logged.
-                    Me.RightTreeView.SelectedNode = Me.RightTreeView.Nodes(0)
-                    Me.RightTreeView.ExpandAll()
+                    Me.trvCompTimeSelection.SelectedNode = Me.trvCompTimeSelection.Nodes(0)
+                    Me.trvCompTimeSelection.ExpandAll()
                 Else
                     For Each domainrow As DataGridViewRow In DifferencesGrid.Rows
                         Dim comparedportlist As List(Of String) = New List(Of String)
@@ -250,8 +250,8 @@ Partial Public Class frmArchiveComparisonwizard
                         End If
                         LoadItems_ComapredServer_byreports(domainrow.Cells("ReportName").Value.ToString(), comparedportlist)
                     Next
-                    Me.RightTreeView.SelectedNode = Me.RightTreeView.Nodes(0)
-                    Me.RightTreeView.ExpandAll()
+                    Me.trvCompTimeSelection.SelectedNode = Me.trvCompTimeSelection.Nodes(0)
+                    Me.trvCompTimeSelection.ExpandAll()
                 End If
             End If
         Catch ex As Exception
@@ -261,41 +261,41 @@ Partial Public Class frmArchiveComparisonwizard
 
 
     ''' <summary>
-    ''' RemoveComparedTimeButton removes compared nodes and AddComparedTimeButton adds time periods (see their Click
+    ''' cmdRemove removes compared nodes and cmdAddComparedTimeByreports adds time periods (see their Click
     ''' handlers). Report nodes allow neither action, selected time period nodes allow remove only,
     ''' and server nodes allow add only.
     ''' </summary>
-    Private Sub OnCompTimeSelectionAfterSelect(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles RightTreeView.AfterSelect
+    Private Sub OnCompTimeSelectionAfterSelect(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles trvCompTimeSelection.AfterSelect
 
         Try
             If eventArgs.Node.Name = "Comptimeperiodreport" & eventArgs.Node.Text Then
-                Me.RemoveComparedTimeButton.Enabled = False
-                Me.AddComparedTimeButton.Enabled = False
+                Me.cmdRemove.Enabled = False
+                Me.cmdAddComparedTimeByreports.Enabled = False
             ElseIf eventArgs.Node.Name = "CompTimePeriodSelected" & eventArgs.Node.Text Then
-                Me.AddComparedTimeButton.Enabled = False
-                Me.RemoveComparedTimeButton.Enabled = True
+                Me.cmdAddComparedTimeByreports.Enabled = False
+                Me.cmdRemove.Enabled = True
             ElseIf eventArgs.Node.Name = "Comptimeperiodserver" & eventArgs.Node.Text Then
-                Me.RemoveComparedTimeButton.Enabled = False
-                Me.AddComparedTimeButton.Enabled = True
+                Me.cmdRemove.Enabled = False
+                Me.cmdAddComparedTimeByreports.Enabled = True
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "trvCompTimeSelection.AfterSelect")
         End Try
     End Sub
 
-    Private Sub OnCompTimeSelectionNodeMouseClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles RightTreeView.NodeMouseClick
+    Private Sub OnCompTimeSelectionNodeMouseClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles trvCompTimeSelection.NodeMouseClick
         Try
             ' A selected time period node enables remove only. Any other node except a report node
             ' enables add and disables remove.
             If eventArgs.Node.Name = "Comptimeperiodreport" & eventArgs.Node.Text Then
-                Me.RemoveComparedTimeButton.Enabled = False
-                Me.AddComparedTimeButton.Enabled = False
+                Me.cmdRemove.Enabled = False
+                Me.cmdAddComparedTimeByreports.Enabled = False
             ElseIf eventArgs.Node.Name = "CompTimePeriodSelected" & eventArgs.Node.Text Then
-                Me.AddComparedTimeButton.Enabled = False
-                Me.RemoveComparedTimeButton.Enabled = True
+                Me.cmdAddComparedTimeByreports.Enabled = False
+                Me.cmdRemove.Enabled = True
             Else
-                Me.RemoveComparedTimeButton.Enabled = False
-                Me.AddComparedTimeButton.Enabled = True
+                Me.cmdRemove.Enabled = False
+                Me.cmdAddComparedTimeByreports.Enabled = True
             End If
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, MODULE_NAME, "trvCompTimeSelection.NodeMouseClick")
@@ -306,14 +306,14 @@ Partial Public Class frmArchiveComparisonwizard
     ''' The selected node must be a server or domain node under a report node. Its text and its
     ''' parent's text form the archive key, for example "FS01-Permissions".
     ''' </summary>
-    Private Sub OnAddComparedTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddComparedTimeButton.Click
+    Private Sub OnAddComparedTimeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdAddComparedTimeByreports.Click
         Try
-            If Me.ArchiveComboBox.SelectedItem = "Domain reports" Then
+            If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
                 ' The selection dialog is reused, so its old items are cleared before the dates
                 ' for this key are listed.
                 Me.objtimeperiodselection.TimePeriodList.Items.Clear()
                 Dim compreportlist As List(Of String) = New List(Of String)
-                compreportlist = GetExportedTimeperiods(Me.RightTreeView.SelectedNode.Text & "-" & Me.RightTreeView.SelectedNode.Parent.Text)
+                compreportlist = GetExportedTimeperiods(Me.trvCompTimeSelection.SelectedNode.Text & "-" & Me.trvCompTimeSelection.SelectedNode.Parent.Text)
                 For Each item As String In compreportlist
                     Me.objtimeperiodselection.TimePeriodList.Items.Add(item)
                 Next
@@ -322,8 +322,8 @@ Partial Public Class frmArchiveComparisonwizard
                 ' Compared mode allows multiple checks, and an ApplyToserver event raised by the
                 ' dialog takes the multi-item branch.
                 Me.objtimeperiodselection.IsReferenceTimePeriod = False
-                Me.objtimeperiodselection.Text = Me.RightTreeView.SelectedNode.Parent.Text
-                Me.objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & Me.RightTreeView.SelectedNode.Text
+                Me.objtimeperiodselection.Text = Me.trvCompTimeSelection.SelectedNode.Parent.Text
+                Me.objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & Me.trvCompTimeSelection.SelectedNode.Text
                 Me.objtimeperiodselection.ShowDialog()
                 If Me.objtimeperiodselection.DialogResult = Windows.Forms.DialogResult.OK Then
                     Dim comparedtimeselect As List(Of String) = New List(Of String)
@@ -333,20 +333,20 @@ Partial Public Class frmArchiveComparisonwizard
                             comparedtimeselect.Add(item)
                         End If
                     Next
-                    AddTimePeriodtoDomainCompared(Me.RightTreeView.SelectedNode, comparedtimeselect)
+                    AddTimePeriodtoDomainCompared(Me.trvCompTimeSelection.SelectedNode, comparedtimeselect)
                 End If
-            ElseIf Me.ArchiveComboBox.SelectedItem = "Server reports" Then
+            ElseIf Me.CboRepSelByreports.SelectedItem = "Server reports" Then
                 Me.objtimeperiodselection.TimePeriodList.Items.Clear()
                 Dim compreportlist As List(Of String) = New List(Of String)
-                compreportlist = GetExportedTimeperiods(Me.RightTreeView.SelectedNode.Text & "-" & Me.RightTreeView.SelectedNode.Parent.Text)
+                compreportlist = GetExportedTimeperiods(Me.trvCompTimeSelection.SelectedNode.Text & "-" & Me.trvCompTimeSelection.SelectedNode.Parent.Text)
                 For Each item As String In compreportlist
                     Me.objtimeperiodselection.TimePeriodList.Items.Add(item)
                 Next
                 Me.objtimeperiodselection.SelectAllButton.Visible = True
                 Me.objtimeperiodselection.ClearAllButton.Visible = True
                 Me.objtimeperiodselection.IsReferenceTimePeriod = False
-                Me.objtimeperiodselection.Text = Me.RightTreeView.SelectedNode.Parent.Text
-                Me.objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & Me.RightTreeView.SelectedNode.Text
+                Me.objtimeperiodselection.Text = Me.trvCompTimeSelection.SelectedNode.Parent.Text
+                Me.objtimeperiodselection.SelectionLabel.Text = "Select time periods for" & Space(1) & Me.trvCompTimeSelection.SelectedNode.Text
                 Me.objtimeperiodselection.ShowDialog()
                 If Me.objtimeperiodselection.DialogResult = Windows.Forms.DialogResult.OK Then
                     Dim comparedtimeselect As List(Of String) = New List(Of String)
@@ -355,7 +355,7 @@ Partial Public Class frmArchiveComparisonwizard
                             comparedtimeselect.Add(item)
                         End If
                     Next
-                    AddTimePeriodtoDomainCompared(Me.RightTreeView.SelectedNode, comparedtimeselect)
+                    AddTimePeriodtoDomainCompared(Me.trvCompTimeSelection.SelectedNode, comparedtimeselect)
                 End If
             End If
         Catch ex As Exception
@@ -372,11 +372,11 @@ Partial Public Class frmArchiveComparisonwizard
     Public Function IsTimeSelectedForAllReference() As Boolean
         Dim result As Boolean = False
         Try
-            For Each node As TreeNode In Me.LeftTreeView.Nodes
+            For Each node As TreeNode In Me.trvRefServerTimeSelByreports.Nodes
                 If node.Name = "Reftimeperiodreport" & node.Text Then
                     ' The report node is looked up again by its key, which is the same
                     ' "Reftimeperiodreport" & Text name matched above.
-                    For Each serverNode As TreeNode In Me.LeftTreeView.Nodes("Reftimeperiodreport" & node.Text).Nodes
+                    For Each serverNode As TreeNode In Me.trvRefServerTimeSelByreports.Nodes("Reftimeperiodreport" & node.Text).Nodes
                         If serverNode.Nodes.Count > 0 Then
                             result = True
                         Else
@@ -401,9 +401,9 @@ Partial Public Class frmArchiveComparisonwizard
     Public Function IsTimeSelectedForAllCompared() As Boolean
         Dim result As Boolean = False
         Try
-            For Each node As TreeNode In Me.RightTreeView.Nodes
+            For Each node As TreeNode In Me.trvCompTimeSelection.Nodes
                 If node.Name = "Comptimeperiodreport" & node.Text Then
-                    For Each serverNode As TreeNode In Me.RightTreeView.Nodes("Comptimeperiodreport" & node.Text).Nodes
+                    For Each serverNode As TreeNode In Me.trvCompTimeSelection.Nodes("Comptimeperiodreport" & node.Text).Nodes
                         If serverNode.Nodes.Count > 0 Then
                             result = True
                         Else
@@ -420,9 +420,9 @@ Partial Public Class frmArchiveComparisonwizard
         Return result
     End Function
 
-    Private Sub OnRemoveComparedNodeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RemoveComparedTimeButton.Click
+    Private Sub OnRemoveComparedNodeClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdRemove.Click
         ' Removes the selected compared node together with all of its children.
-        Me.RightTreeView.SelectedNode.Remove()
+        Me.trvCompTimeSelection.SelectedNode.Remove()
     End Sub
 #End Region
 

@@ -14,10 +14,10 @@ Partial Class frmArchiveComparisonwizard
         Me.LogoPictureBox = New System.Windows.Forms.PictureBox()
         Me.TitleLabel = New System.Windows.Forms.Label()
         Me.StatusLabel = New System.Windows.Forms.Label()
-        Me.CancelButton = New System.Windows.Forms.Button()
-        Me.FinishButton = New System.Windows.Forms.Button()
-        Me.NextButton = New System.Windows.Forms.Button()
-        Me.BackButton = New System.Windows.Forms.Button()
+        Me.cmdClose = New System.Windows.Forms.Button()
+        Me.cmdFinish = New System.Windows.Forms.Button()
+        Me.cmdNext = New System.Windows.Forms.Button()
+        Me.cmdBack = New System.Windows.Forms.Button()
         Me.WizardPagePanel = New System.Windows.Forms.Panel()
         Me.SummaryLabel = New System.Windows.Forms.Label()
         Me.DetailsLabel = New System.Windows.Forms.Label()
@@ -25,77 +25,77 @@ Partial Class frmArchiveComparisonwizard
         Me.SourceLabel = New System.Windows.Forms.Label()
         Me.FirstOptionRadio = New System.Windows.Forms.RadioButton()
         Me.SecondOptionRadio = New System.Windows.Forms.RadioButton()
-        Me.OptionsPanel = New System.Windows.Forms.Panel()
+        Me.pnlRefSelByArchives = New System.Windows.Forms.Panel()
         Me.MainSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.SourceTreeView = New System.Windows.Forms.TreeView()
+        Me.trvRefNameSelByArchives = New System.Windows.Forms.TreeView()
         Me.TreeImageList = New System.Windows.Forms.ImageList(Me._components)
         Me.RightSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.FilesListView = New System.Windows.Forms.ListView()
+        Me.lstRefArchiveNameSelectionByArchives = New System.Windows.Forms.ListView()
         Me.NameColumnHeader = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
-        Me.HistoryTreeView = New System.Windows.Forms.TreeView()
+        Me.trvReportlistRefSeleByArchives = New System.Windows.Forms.TreeView()
         Me.SecondaryToolStrip = New System.Windows.Forms.ToolStrip()
         Me.ToolStripStatusLabel = New System.Windows.Forms.ToolStripLabel()
-        Me.HideReportsToolStripButton = New System.Windows.Forms.ToolStripButton()
+        Me.TlbutHide = New System.Windows.Forms.ToolStripButton()
         Me.StatusToolStrip = New System.Windows.Forms.ToolStrip()
         Me.FirstToolStripSeparator = New System.Windows.Forms.ToolStripSeparator()
-        Me.ShowReportsToolStripButton = New System.Windows.Forms.ToolStripButton()
+        Me.toolstripShow = New System.Windows.Forms.ToolStripButton()
         Me.SecondToolStripSeparator = New System.Windows.Forms.ToolStripSeparator()
-        Me.SourceTreePanel = New System.Windows.Forms.Panel()
+        Me.pnlExportSettings = New System.Windows.Forms.Panel()
         Me.OptionsGroupBox = New System.Windows.Forms.GroupBox()
-        Me.ExportBrowseButton = New System.Windows.Forms.Button()
-        Me.ExportPathTextBox = New System.Windows.Forms.TextBox()
-        Me.ExportFormatValueLabel = New System.Windows.Forms.Label()
-        Me.ExportFormatLabel = New System.Windows.Forms.Label()
-        Me.ExportPathLabel = New System.Windows.Forms.Label()
-        Me.ExportResultsRadio = New System.Windows.Forms.RadioButton()
-        Me.ShowResultsRadio = New System.Windows.Forms.RadioButton()
+        Me.cmdExportBrowse = New System.Windows.Forms.Button()
+        Me.txtExportpath = New System.Windows.Forms.TextBox()
+        Me.lblformat = New System.Windows.Forms.Label()
+        Me.lblExportFormat = New System.Windows.Forms.Label()
+        Me.lblExportPath = New System.Windows.Forms.Label()
+        Me.optExportresults = New System.Windows.Forms.RadioButton()
+        Me.optShowresults = New System.Windows.Forms.RadioButton()
         Me.TargetPanel = New System.Windows.Forms.Panel()
         Me.ComparisonSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.TargetTreeView = New System.Windows.Forms.TreeView()
+        Me.trvArchiveNameCompSelByArchives = New System.Windows.Forms.TreeView()
         Me.OuterSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.SelectAllComparedCheckBox = New System.Windows.Forms.CheckBox()
-        Me.ExcludedListView = New System.Windows.Forms.ListView()
+        Me.ChkSelallCompSelByArchives = New System.Windows.Forms.CheckBox()
+        Me.lstvArchiveNameCompSelByArchives = New System.Windows.Forms.ListView()
         Me.SizeColumnHeader = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
         Me.NavigationToolStrip = New System.Windows.Forms.ToolStrip()
-        Me.ResultTreeView = New System.Windows.Forms.TreeView()
-        Me.FooterToolStrip = New System.Windows.Forms.ToolStrip()
-        Me.HelpToolStripButton = New System.Windows.Forms.ToolStripButton()
-        Me.ExitToolStripButton = New System.Windows.Forms.ToolStripButton()
+        Me.trvReportListCompSelByArchives = New System.Windows.Forms.TreeView()
+        Me.CompReportsToolStrip = New System.Windows.Forms.ToolStrip()
+        Me.CompReportsTitleButton = New System.Windows.Forms.ToolStripButton()
+        Me.HideCompReportsButton = New System.Windows.Forms.ToolStripButton()
         Me.ToolStripShowCompReports = New System.Windows.Forms.ToolStrip()
         Me.FirstSeparator = New System.Windows.Forms.ToolStripSeparator()
-        Me.StepButton = New System.Windows.Forms.ToolStripButton()
+        Me.ShowCompReportsButton = New System.Windows.Forms.ToolStripButton()
         Me.SecondSeparator = New System.Windows.Forms.ToolStripSeparator()
         Me.SummaryPanel = New System.Windows.Forms.Panel()
         Me.DetailsTextBox = New System.Windows.Forms.RichTextBox()
-        Me.ButtonPanel = New System.Windows.Forms.Panel()
+        Me.PnlRepSelByReports = New System.Windows.Forms.Panel()
         Me.DetailsSplitContainer = New System.Windows.Forms.SplitContainer()
         Me.ArchiveLabel = New System.Windows.Forms.Label()
-        Me.ArchiveComboBox = New System.Windows.Forms.ComboBox()
-        Me.ArchiveTreeView = New System.Windows.Forms.TreeView()
-        Me.ArchiveTreePanel = New System.Windows.Forms.Panel()
+        Me.CboRepSelByreports = New System.Windows.Forms.ComboBox()
+        Me.trvRepSelByreports = New System.Windows.Forms.TreeView()
+        Me.PnlServerSelByreports = New System.Windows.Forms.Panel()
         Me.ArchiveSplitContainer = New System.Windows.Forms.SplitContainer()
         Me.FooterPanel = New System.Windows.Forms.Panel()
         Me.DifferencesGrid = New System.Windows.Forms.DataGridView()
         Me.DifferenceTextColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.ArchiveDetailsTreeView = New System.Windows.Forms.TreeView()
+        Me.trvSerSettingsByreports = New System.Windows.Forms.TreeView()
         Me.MainToolStrip = New System.Windows.Forms.ToolStrip()
-        Me.CollapseToolStripButton = New System.Windows.Forms.ToolStripButton()
-        Me.GridPanel = New System.Windows.Forms.Panel()
+        Me.CloseToolStripButton = New System.Windows.Forms.ToolStripButton()
+        Me.pnlRefServerTimeSelByreports = New System.Windows.Forms.Panel()
         Me.GridSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.LeftTreeView = New System.Windows.Forms.TreeView()
-        Me.RemoveReferenceTimeButton = New System.Windows.Forms.Button()
-        Me.AddReferenceTimeButton = New System.Windows.Forms.Button()
-        Me.ToolbarPanel = New System.Windows.Forms.Panel()
+        Me.trvRefServerTimeSelByreports = New System.Windows.Forms.TreeView()
+        Me.cmdRemoveRefServerTimeByreports = New System.Windows.Forms.Button()
+        Me.cmdAddRefServerTimeByreports = New System.Windows.Forms.Button()
+        Me.pnlCompTimeSelection = New System.Windows.Forms.Panel()
         Me.ListSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.RightTreeView = New System.Windows.Forms.TreeView()
-        Me.AddComparedTimeButton = New System.Windows.Forms.Button()
-        Me.RemoveComparedTimeButton = New System.Windows.Forms.Button()
-        Me.ComparedArchiveGroup = New System.Windows.Forms.GroupBox()
+        Me.trvCompTimeSelection = New System.Windows.Forms.TreeView()
+        Me.cmdAddComparedTimeByreports = New System.Windows.Forms.Button()
+        Me.cmdRemove = New System.Windows.Forms.Button()
+        Me.WizardButtonsGroup = New System.Windows.Forms.GroupBox()
         Me.GroupBox2 = New System.Windows.Forms.GroupBox()
         Me.TopPanel.SuspendLayout()
         CType(Me.LogoPictureBox, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.WizardPagePanel.SuspendLayout()
-        Me.OptionsPanel.SuspendLayout()
+        Me.pnlRefSelByArchives.SuspendLayout()
         Me.MainSplitContainer.Panel1.SuspendLayout()
         Me.MainSplitContainer.Panel2.SuspendLayout()
         Me.MainSplitContainer.SuspendLayout()
@@ -104,7 +104,7 @@ Partial Class frmArchiveComparisonwizard
         Me.RightSplitContainer.SuspendLayout()
         Me.SecondaryToolStrip.SuspendLayout()
         Me.StatusToolStrip.SuspendLayout()
-        Me.SourceTreePanel.SuspendLayout()
+        Me.pnlExportSettings.SuspendLayout()
         Me.OptionsGroupBox.SuspendLayout()
         Me.TargetPanel.SuspendLayout()
         Me.ComparisonSplitContainer.Panel1.SuspendLayout()
@@ -113,29 +113,29 @@ Partial Class frmArchiveComparisonwizard
         Me.OuterSplitContainer.Panel1.SuspendLayout()
         Me.OuterSplitContainer.Panel2.SuspendLayout()
         Me.OuterSplitContainer.SuspendLayout()
-        Me.FooterToolStrip.SuspendLayout()
+        Me.CompReportsToolStrip.SuspendLayout()
         Me.ToolStripShowCompReports.SuspendLayout()
         Me.SummaryPanel.SuspendLayout()
-        Me.ButtonPanel.SuspendLayout()
+        Me.PnlRepSelByReports.SuspendLayout()
         Me.DetailsSplitContainer.Panel1.SuspendLayout()
         Me.DetailsSplitContainer.Panel2.SuspendLayout()
         Me.DetailsSplitContainer.SuspendLayout()
-        Me.ArchiveTreePanel.SuspendLayout()
+        Me.PnlServerSelByreports.SuspendLayout()
         Me.ArchiveSplitContainer.Panel1.SuspendLayout()
         Me.ArchiveSplitContainer.Panel2.SuspendLayout()
         Me.ArchiveSplitContainer.SuspendLayout()
         Me.FooterPanel.SuspendLayout()
         CType(Me.DifferencesGrid, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.MainToolStrip.SuspendLayout()
-        Me.GridPanel.SuspendLayout()
+        Me.pnlRefServerTimeSelByreports.SuspendLayout()
         Me.GridSplitContainer.Panel1.SuspendLayout()
         Me.GridSplitContainer.Panel2.SuspendLayout()
         Me.GridSplitContainer.SuspendLayout()
-        Me.ToolbarPanel.SuspendLayout()
+        Me.pnlCompTimeSelection.SuspendLayout()
         Me.ListSplitContainer.Panel1.SuspendLayout()
         Me.ListSplitContainer.Panel2.SuspendLayout()
         Me.ListSplitContainer.SuspendLayout()
-        Me.ComparedArchiveGroup.SuspendLayout()
+        Me.WizardButtonsGroup.SuspendLayout()
         Me.SuspendLayout()
         '
         'TopPanel
@@ -182,45 +182,45 @@ Partial Class frmArchiveComparisonwizard
         Me.StatusLabel.TabIndex = 1
         Me.StatusLabel.Text = "Step"
         '
-        'CancelButton
+        'cmdClose
         '
-        Me.CancelButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CancelButton.Location = New System.Drawing.Point(631, 9)
-        Me.CancelButton.Name = "cmdClose"
-        Me.CancelButton.Size = New System.Drawing.Size(73, 25)
-        Me.CancelButton.TabIndex = 8
-        Me.CancelButton.Text = "&Cancel"
-        Me.CancelButton.UseVisualStyleBackColor = True
+        Me.cmdClose.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmdClose.Location = New System.Drawing.Point(631, 9)
+        Me.cmdClose.Name = "cmdClose"
+        Me.cmdClose.Size = New System.Drawing.Size(73, 25)
+        Me.cmdClose.TabIndex = 8
+        Me.cmdClose.Text = "&Cancel"
+        Me.cmdClose.UseVisualStyleBackColor = True
         '
-        'FinishButton
+        'cmdFinish
         '
-        Me.FinishButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.FinishButton.Location = New System.Drawing.Point(552, 9)
-        Me.FinishButton.Name = "cmdFinish"
-        Me.FinishButton.Size = New System.Drawing.Size(73, 25)
-        Me.FinishButton.TabIndex = 7
-        Me.FinishButton.Text = "&Finish"
-        Me.FinishButton.UseVisualStyleBackColor = True
+        Me.cmdFinish.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmdFinish.Location = New System.Drawing.Point(552, 9)
+        Me.cmdFinish.Name = "cmdFinish"
+        Me.cmdFinish.Size = New System.Drawing.Size(73, 25)
+        Me.cmdFinish.TabIndex = 7
+        Me.cmdFinish.Text = "&Finish"
+        Me.cmdFinish.UseVisualStyleBackColor = True
         '
-        'NextButton
+        'cmdNext
         '
-        Me.NextButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.NextButton.Location = New System.Drawing.Point(473, 9)
-        Me.NextButton.Name = "cmdNext"
-        Me.NextButton.Size = New System.Drawing.Size(73, 25)
-        Me.NextButton.TabIndex = 6
-        Me.NextButton.Text = "&Next >>"
-        Me.NextButton.UseVisualStyleBackColor = True
+        Me.cmdNext.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmdNext.Location = New System.Drawing.Point(473, 9)
+        Me.cmdNext.Name = "cmdNext"
+        Me.cmdNext.Size = New System.Drawing.Size(73, 25)
+        Me.cmdNext.TabIndex = 6
+        Me.cmdNext.Text = "&Next >>"
+        Me.cmdNext.UseVisualStyleBackColor = True
         '
-        'BackButton
+        'cmdBack
         '
-        Me.BackButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.BackButton.Location = New System.Drawing.Point(392, 9)
-        Me.BackButton.Name = "cmdBack"
-        Me.BackButton.Size = New System.Drawing.Size(65, 25)
-        Me.BackButton.TabIndex = 5
-        Me.BackButton.Text = "<< &Back"
-        Me.BackButton.UseVisualStyleBackColor = True
+        Me.cmdBack.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmdBack.Location = New System.Drawing.Point(392, 9)
+        Me.cmdBack.Name = "cmdBack"
+        Me.cmdBack.Size = New System.Drawing.Size(65, 25)
+        Me.cmdBack.TabIndex = 5
+        Me.cmdBack.Text = "<< &Back"
+        Me.cmdBack.UseVisualStyleBackColor = True
         '
         'WizardPagePanel
         '
@@ -296,17 +296,17 @@ Partial Class frmArchiveComparisonwizard
         Me.SecondOptionRadio.Text = "Compare archives"
         Me.SecondOptionRadio.UseVisualStyleBackColor = True
         '
-        'OptionsPanel
+        'pnlRefSelByArchives
         '
-        Me.OptionsPanel.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.pnlRefSelByArchives.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
-        Me.OptionsPanel.BackColor = System.Drawing.SystemColors.ButtonFace
-        Me.OptionsPanel.Controls.Add(Me.MainSplitContainer)
-        Me.OptionsPanel.Location = New System.Drawing.Point(0, 71)
-        Me.OptionsPanel.Name = "pnlRefSelByArchives"
-        Me.OptionsPanel.Size = New System.Drawing.Size(709, 326)
-        Me.OptionsPanel.TabIndex = 4
+        Me.pnlRefSelByArchives.BackColor = System.Drawing.SystemColors.ButtonFace
+        Me.pnlRefSelByArchives.Controls.Add(Me.MainSplitContainer)
+        Me.pnlRefSelByArchives.Location = New System.Drawing.Point(0, 71)
+        Me.pnlRefSelByArchives.Name = "pnlRefSelByArchives"
+        Me.pnlRefSelByArchives.Size = New System.Drawing.Size(709, 326)
+        Me.pnlRefSelByArchives.TabIndex = 4
         '
         'MainSplitContainer
         '
@@ -316,7 +316,7 @@ Partial Class frmArchiveComparisonwizard
         '
         'MainSplitContainer.Panel1
         '
-        Me.MainSplitContainer.Panel1.Controls.Add(Me.SourceTreeView)
+        Me.MainSplitContainer.Panel1.Controls.Add(Me.trvRefNameSelByArchives)
         '
         'MainSplitContainer.Panel2
         '
@@ -326,20 +326,20 @@ Partial Class frmArchiveComparisonwizard
         Me.MainSplitContainer.SplitterDistance = 204
         Me.MainSplitContainer.TabIndex = 0
         '
-        'SourceTreeView
+        'trvRefNameSelByArchives
         '
-        Me.SourceTreeView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.SourceTreeView.FullRowSelect = True
-        Me.SourceTreeView.HideSelection = False
-        Me.SourceTreeView.ImageKey = "subnode"
-        Me.SourceTreeView.ImageList = Me.TreeImageList
-        Me.SourceTreeView.Indent = 21
-        Me.SourceTreeView.ItemHeight = 19
-        Me.SourceTreeView.Location = New System.Drawing.Point(0, 0)
-        Me.SourceTreeView.Name = "trvRefNameSelByArchives"
-        Me.SourceTreeView.SelectedImageKey = "subnode"
-        Me.SourceTreeView.Size = New System.Drawing.Size(204, 326)
-        Me.SourceTreeView.TabIndex = 9
+        Me.trvRefNameSelByArchives.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trvRefNameSelByArchives.FullRowSelect = True
+        Me.trvRefNameSelByArchives.HideSelection = False
+        Me.trvRefNameSelByArchives.ImageKey = "subnode"
+        Me.trvRefNameSelByArchives.ImageList = Me.TreeImageList
+        Me.trvRefNameSelByArchives.Indent = 21
+        Me.trvRefNameSelByArchives.ItemHeight = 19
+        Me.trvRefNameSelByArchives.Location = New System.Drawing.Point(0, 0)
+        Me.trvRefNameSelByArchives.Name = "trvRefNameSelByArchives"
+        Me.trvRefNameSelByArchives.SelectedImageKey = "subnode"
+        Me.trvRefNameSelByArchives.Size = New System.Drawing.Size(204, 326)
+        Me.trvRefNameSelByArchives.TabIndex = 9
         '
         'TreeImageList
         '
@@ -359,49 +359,49 @@ Partial Class frmArchiveComparisonwizard
         '
         'RightSplitContainer.Panel1
         '
-        Me.RightSplitContainer.Panel1.Controls.Add(Me.FilesListView)
+        Me.RightSplitContainer.Panel1.Controls.Add(Me.lstRefArchiveNameSelectionByArchives)
         '
         'RightSplitContainer.Panel2
         '
-        Me.RightSplitContainer.Panel2.Controls.Add(Me.HistoryTreeView)
+        Me.RightSplitContainer.Panel2.Controls.Add(Me.trvReportlistRefSeleByArchives)
         Me.RightSplitContainer.Panel2.Controls.Add(Me.SecondaryToolStrip)
         Me.RightSplitContainer.Size = New System.Drawing.Size(477, 326)
         Me.RightSplitContainer.SplitterDistance = 198
         Me.RightSplitContainer.TabIndex = 6
         '
-        'FilesListView
+        'lstRefArchiveNameSelectionByArchives
         '
-        Me.FilesListView.CheckBoxes = True
-        Me.FilesListView.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.NameColumnHeader})
-        Me.FilesListView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.FilesListView.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.FilesListView.FullRowSelect = True
-        Me.FilesListView.HideSelection = False
-        Me.FilesListView.Location = New System.Drawing.Point(0, 0)
-        Me.FilesListView.Name = "lstRefArchiveNameSelectionByArchives"
-        Me.FilesListView.Size = New System.Drawing.Size(198, 326)
-        Me.FilesListView.TabIndex = 10
-        Me.FilesListView.UseCompatibleStateImageBehavior = False
-        Me.FilesListView.View = System.Windows.Forms.View.Details
+        Me.lstRefArchiveNameSelectionByArchives.CheckBoxes = True
+        Me.lstRefArchiveNameSelectionByArchives.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.NameColumnHeader})
+        Me.lstRefArchiveNameSelectionByArchives.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.lstRefArchiveNameSelectionByArchives.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lstRefArchiveNameSelectionByArchives.FullRowSelect = True
+        Me.lstRefArchiveNameSelectionByArchives.HideSelection = False
+        Me.lstRefArchiveNameSelectionByArchives.Location = New System.Drawing.Point(0, 0)
+        Me.lstRefArchiveNameSelectionByArchives.Name = "lstRefArchiveNameSelectionByArchives"
+        Me.lstRefArchiveNameSelectionByArchives.Size = New System.Drawing.Size(198, 326)
+        Me.lstRefArchiveNameSelectionByArchives.TabIndex = 10
+        Me.lstRefArchiveNameSelectionByArchives.UseCompatibleStateImageBehavior = False
+        Me.lstRefArchiveNameSelectionByArchives.View = System.Windows.Forms.View.Details
         '
         'NameColumnHeader
         '
         Me.NameColumnHeader.Text = "Exported details"
         Me.NameColumnHeader.Width = 465
         '
-        'HistoryTreeView
+        'trvReportlistRefSeleByArchives
         '
-        Me.HistoryTreeView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.HistoryTreeView.Location = New System.Drawing.Point(0, 25)
-        Me.HistoryTreeView.Name = "trvReportlistRefSeleByArchives"
-        Me.HistoryTreeView.Size = New System.Drawing.Size(275, 301)
-        Me.HistoryTreeView.TabIndex = 11
+        Me.trvReportlistRefSeleByArchives.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trvReportlistRefSeleByArchives.Location = New System.Drawing.Point(0, 25)
+        Me.trvReportlistRefSeleByArchives.Name = "trvReportlistRefSeleByArchives"
+        Me.trvReportlistRefSeleByArchives.Size = New System.Drawing.Size(275, 301)
+        Me.trvReportlistRefSeleByArchives.TabIndex = 11
         '
         'SecondaryToolStrip
         '
         Me.SecondaryToolStrip.BackColor = System.Drawing.SystemColors.GradientInactiveCaption
         Me.SecondaryToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel, Me.HideReportsToolStripButton})
+        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel, Me.TlbutHide})
         Me.SecondaryToolStrip.Location = New System.Drawing.Point(0, 0)
         Me.SecondaryToolStrip.Name = "ToolStripReports"
         Me.SecondaryToolStrip.RenderMode = System.Windows.Forms.ToolStripRenderMode.System
@@ -416,16 +416,16 @@ Partial Class frmArchiveComparisonwizard
         Me.ToolStripStatusLabel.Size = New System.Drawing.Size(89, 22)
         Me.ToolStripStatusLabel.Text = "List of reports "
         '
-        'HideReportsToolStripButton
+        'TlbutHide
         '
-        Me.HideReportsToolStripButton.Alignment = System.Windows.Forms.ToolStripItemAlignment.Right
-        Me.HideReportsToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.HideReportsToolStripButton.Image = CType(resources.GetObject("TlbutHide.Image"), System.Drawing.Image)
-        Me.HideReportsToolStripButton.ImageTransparentColor = System.Drawing.SystemColors.ControlLightLight
-        Me.HideReportsToolStripButton.Name = "TlbutHide"
-        Me.HideReportsToolStripButton.Size = New System.Drawing.Size(23, 22)
-        Me.HideReportsToolStripButton.Text = "ToolStripButton3"
-        Me.HideReportsToolStripButton.ToolTipText = "Hide "
+        Me.TlbutHide.Alignment = System.Windows.Forms.ToolStripItemAlignment.Right
+        Me.TlbutHide.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.TlbutHide.Image = CType(resources.GetObject("TlbutHide.Image"), System.Drawing.Image)
+        Me.TlbutHide.ImageTransparentColor = System.Drawing.SystemColors.ControlLightLight
+        Me.TlbutHide.Name = "TlbutHide"
+        Me.TlbutHide.Size = New System.Drawing.Size(23, 22)
+        Me.TlbutHide.Text = "ToolStripButton3"
+        Me.TlbutHide.ToolTipText = "Hide "
         '
         'StatusToolStrip
         '
@@ -433,7 +433,7 @@ Partial Class frmArchiveComparisonwizard
         Me.StatusToolStrip.CanOverflow = False
         Me.StatusToolStrip.Dock = System.Windows.Forms.DockStyle.Right
         Me.StatusToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.StatusToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FirstToolStripSeparator, Me.ShowReportsToolStripButton, Me.SecondToolStripSeparator})
+        Me.StatusToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FirstToolStripSeparator, Me.toolstripShow, Me.SecondToolStripSeparator})
         Me.StatusToolStrip.LayoutStyle = System.Windows.Forms.ToolStripLayoutStyle.VerticalStackWithOverflow
         Me.StatusToolStrip.Location = New System.Drawing.Point(477, 0)
         Me.StatusToolStrip.Name = "toolstripShowReport"
@@ -448,15 +448,15 @@ Partial Class frmArchiveComparisonwizard
         Me.FirstToolStripSeparator.Size = New System.Drawing.Size(22, 6)
         Me.FirstToolStripSeparator.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
         '
-        'ShowReportsToolStripButton
+        'toolstripShow
         '
-        Me.ShowReportsToolStripButton.BackgroundImageLayout = System.Windows.Forms.ImageLayout.None
-        Me.ShowReportsToolStripButton.ImageTransparentColor = System.Drawing.Color.LightGray
-        Me.ShowReportsToolStripButton.Name = "toolstripShow"
-        Me.ShowReportsToolStripButton.Size = New System.Drawing.Size(22, 70)
-        Me.ShowReportsToolStripButton.Text = "Show report"
-        Me.ShowReportsToolStripButton.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
-        Me.ShowReportsToolStripButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        Me.toolstripShow.BackgroundImageLayout = System.Windows.Forms.ImageLayout.None
+        Me.toolstripShow.ImageTransparentColor = System.Drawing.Color.LightGray
+        Me.toolstripShow.Name = "toolstripShow"
+        Me.toolstripShow.Size = New System.Drawing.Size(22, 70)
+        Me.toolstripShow.Text = "Show report"
+        Me.toolstripShow.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
+        Me.toolstripShow.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
         '
         'SecondToolStripSeparator
         '
@@ -464,102 +464,102 @@ Partial Class frmArchiveComparisonwizard
         Me.SecondToolStripSeparator.Size = New System.Drawing.Size(22, 6)
         Me.SecondToolStripSeparator.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
         '
-        'SourceTreePanel
+        'pnlExportSettings
         '
-        Me.SourceTreePanel.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.pnlExportSettings.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
-        Me.SourceTreePanel.Controls.Add(Me.OptionsGroupBox)
-        Me.SourceTreePanel.Controls.Add(Me.ExportResultsRadio)
-        Me.SourceTreePanel.Controls.Add(Me.ShowResultsRadio)
-        Me.SourceTreePanel.Location = New System.Drawing.Point(1, 70)
-        Me.SourceTreePanel.Name = "pnlExportSettings"
-        Me.SourceTreePanel.Size = New System.Drawing.Size(711, 327)
-        Me.SourceTreePanel.TabIndex = 5
+        Me.pnlExportSettings.Controls.Add(Me.OptionsGroupBox)
+        Me.pnlExportSettings.Controls.Add(Me.optExportresults)
+        Me.pnlExportSettings.Controls.Add(Me.optShowresults)
+        Me.pnlExportSettings.Location = New System.Drawing.Point(1, 70)
+        Me.pnlExportSettings.Name = "pnlExportSettings"
+        Me.pnlExportSettings.Size = New System.Drawing.Size(711, 327)
+        Me.pnlExportSettings.TabIndex = 5
         '
         'OptionsGroupBox
         '
-        Me.OptionsGroupBox.Controls.Add(Me.ExportBrowseButton)
-        Me.OptionsGroupBox.Controls.Add(Me.ExportPathTextBox)
-        Me.OptionsGroupBox.Controls.Add(Me.ExportFormatValueLabel)
-        Me.OptionsGroupBox.Controls.Add(Me.ExportFormatLabel)
-        Me.OptionsGroupBox.Controls.Add(Me.ExportPathLabel)
+        Me.OptionsGroupBox.Controls.Add(Me.cmdExportBrowse)
+        Me.OptionsGroupBox.Controls.Add(Me.txtExportpath)
+        Me.OptionsGroupBox.Controls.Add(Me.lblformat)
+        Me.OptionsGroupBox.Controls.Add(Me.lblExportFormat)
+        Me.OptionsGroupBox.Controls.Add(Me.lblExportPath)
         Me.OptionsGroupBox.Location = New System.Drawing.Point(74, 89)
         Me.OptionsGroupBox.Name = "gbExport"
         Me.OptionsGroupBox.Size = New System.Drawing.Size(414, 96)
         Me.OptionsGroupBox.TabIndex = 2
         Me.OptionsGroupBox.TabStop = False
         '
-        'ExportBrowseButton
+        'cmdExportBrowse
         '
-        Me.ExportBrowseButton.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.ExportBrowseButton.Location = New System.Drawing.Point(350, 14)
-        Me.ExportBrowseButton.Name = "cmdExportBrowse"
-        Me.ExportBrowseButton.Size = New System.Drawing.Size(32, 21)
-        Me.ExportBrowseButton.TabIndex = 18
-        Me.ExportBrowseButton.Text = "..."
-        Me.ExportBrowseButton.TextAlign = System.Drawing.ContentAlignment.TopCenter
-        Me.ExportBrowseButton.TextImageRelation = System.Windows.Forms.TextImageRelation.TextAboveImage
-        Me.ExportBrowseButton.UseCompatibleTextRendering = True
-        Me.ExportBrowseButton.UseVisualStyleBackColor = True
+        Me.cmdExportBrowse.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmdExportBrowse.Location = New System.Drawing.Point(350, 14)
+        Me.cmdExportBrowse.Name = "cmdExportBrowse"
+        Me.cmdExportBrowse.Size = New System.Drawing.Size(32, 21)
+        Me.cmdExportBrowse.TabIndex = 18
+        Me.cmdExportBrowse.Text = "..."
+        Me.cmdExportBrowse.TextAlign = System.Drawing.ContentAlignment.TopCenter
+        Me.cmdExportBrowse.TextImageRelation = System.Windows.Forms.TextImageRelation.TextAboveImage
+        Me.cmdExportBrowse.UseCompatibleTextRendering = True
+        Me.cmdExportBrowse.UseVisualStyleBackColor = True
         '
-        'ExportPathTextBox
+        'txtExportpath
         '
-        Me.ExportPathTextBox.Location = New System.Drawing.Point(90, 15)
-        Me.ExportPathTextBox.Name = "txtExportpath"
-        Me.ExportPathTextBox.Size = New System.Drawing.Size(254, 20)
-        Me.ExportPathTextBox.TabIndex = 17
+        Me.txtExportpath.Location = New System.Drawing.Point(90, 15)
+        Me.txtExportpath.Name = "txtExportpath"
+        Me.txtExportpath.Size = New System.Drawing.Size(254, 20)
+        Me.txtExportpath.TabIndex = 17
         '
-        'ExportFormatValueLabel
+        'lblformat
         '
-        Me.ExportFormatValueLabel.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.ExportFormatValueLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.ExportFormatValueLabel.Location = New System.Drawing.Point(94, 52)
-        Me.ExportFormatValueLabel.Name = "lblformat"
-        Me.ExportFormatValueLabel.Size = New System.Drawing.Size(91, 15)
-        Me.ExportFormatValueLabel.TabIndex = 2
-        Me.ExportFormatValueLabel.Text = "HTML"
+        Me.lblformat.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.lblformat.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblformat.Location = New System.Drawing.Point(94, 52)
+        Me.lblformat.Name = "lblformat"
+        Me.lblformat.Size = New System.Drawing.Size(91, 15)
+        Me.lblformat.TabIndex = 2
+        Me.lblformat.Text = "HTML"
         '
-        'ExportFormatLabel
+        'lblExportFormat
         '
-        Me.ExportFormatLabel.AutoSize = True
-        Me.ExportFormatLabel.Location = New System.Drawing.Point(6, 54)
-        Me.ExportFormatLabel.Name = "lblExportFormat"
-        Me.ExportFormatLabel.Size = New System.Drawing.Size(69, 13)
-        Me.ExportFormatLabel.TabIndex = 1
-        Me.ExportFormatLabel.Text = "Export format"
+        Me.lblExportFormat.AutoSize = True
+        Me.lblExportFormat.Location = New System.Drawing.Point(6, 54)
+        Me.lblExportFormat.Name = "lblExportFormat"
+        Me.lblExportFormat.Size = New System.Drawing.Size(69, 13)
+        Me.lblExportFormat.TabIndex = 1
+        Me.lblExportFormat.Text = "Export format"
         '
-        'ExportPathLabel
+        'lblExportPath
         '
-        Me.ExportPathLabel.AutoSize = True
-        Me.ExportPathLabel.Location = New System.Drawing.Point(6, 18)
-        Me.ExportPathLabel.Name = "lblExportPath"
-        Me.ExportPathLabel.Size = New System.Drawing.Size(61, 13)
-        Me.ExportPathLabel.TabIndex = 0
-        Me.ExportPathLabel.Text = "Export path"
+        Me.lblExportPath.AutoSize = True
+        Me.lblExportPath.Location = New System.Drawing.Point(6, 18)
+        Me.lblExportPath.Name = "lblExportPath"
+        Me.lblExportPath.Size = New System.Drawing.Size(61, 13)
+        Me.lblExportPath.TabIndex = 0
+        Me.lblExportPath.Text = "Export path"
         '
-        'ExportResultsRadio
+        'optExportresults
         '
-        Me.ExportResultsRadio.AutoSize = True
-        Me.ExportResultsRadio.Location = New System.Drawing.Point(63, 66)
-        Me.ExportResultsRadio.Name = "optExportresults"
-        Me.ExportResultsRadio.Size = New System.Drawing.Size(138, 17)
-        Me.ExportResultsRadio.TabIndex = 16
-        Me.ExportResultsRadio.TabStop = True
-        Me.ExportResultsRadio.Text = "&Export compared results"
-        Me.ExportResultsRadio.UseVisualStyleBackColor = True
+        Me.optExportresults.AutoSize = True
+        Me.optExportresults.Location = New System.Drawing.Point(63, 66)
+        Me.optExportresults.Name = "optExportresults"
+        Me.optExportresults.Size = New System.Drawing.Size(138, 17)
+        Me.optExportresults.TabIndex = 16
+        Me.optExportresults.TabStop = True
+        Me.optExportresults.Text = "&Export compared results"
+        Me.optExportresults.UseVisualStyleBackColor = True
         '
-        'ShowResultsRadio
+        'optShowresults
         '
-        Me.ShowResultsRadio.AutoSize = True
-        Me.ShowResultsRadio.Checked = True
-        Me.ShowResultsRadio.Location = New System.Drawing.Point(63, 25)
-        Me.ShowResultsRadio.Name = "optShowresults"
-        Me.ShowResultsRadio.Size = New System.Drawing.Size(135, 17)
-        Me.ShowResultsRadio.TabIndex = 15
-        Me.ShowResultsRadio.TabStop = True
-        Me.ShowResultsRadio.Text = "&Show compared results"
-        Me.ShowResultsRadio.UseVisualStyleBackColor = True
+        Me.optShowresults.AutoSize = True
+        Me.optShowresults.Checked = True
+        Me.optShowresults.Location = New System.Drawing.Point(63, 25)
+        Me.optShowresults.Name = "optShowresults"
+        Me.optShowresults.Size = New System.Drawing.Size(135, 17)
+        Me.optShowresults.TabIndex = 15
+        Me.optShowresults.TabStop = True
+        Me.optShowresults.Text = "&Show compared results"
+        Me.optShowresults.UseVisualStyleBackColor = True
         '
         'TargetPanel
         '
@@ -580,7 +580,7 @@ Partial Class frmArchiveComparisonwizard
         '
         'ComparisonSplitContainer.Panel1
         '
-        Me.ComparisonSplitContainer.Panel1.Controls.Add(Me.TargetTreeView)
+        Me.ComparisonSplitContainer.Panel1.Controls.Add(Me.trvArchiveNameCompSelByArchives)
         '
         'ComparisonSplitContainer.Panel2
         '
@@ -590,21 +590,21 @@ Partial Class frmArchiveComparisonwizard
         Me.ComparisonSplitContainer.SplitterDistance = 187
         Me.ComparisonSplitContainer.TabIndex = 0
         '
-        'TargetTreeView
+        'trvArchiveNameCompSelByArchives
         '
-        Me.TargetTreeView.BackColor = System.Drawing.SystemColors.Window
-        Me.TargetTreeView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.TargetTreeView.FullRowSelect = True
-        Me.TargetTreeView.HideSelection = False
-        Me.TargetTreeView.ImageKey = "subnode"
-        Me.TargetTreeView.ImageList = Me.TreeImageList
-        Me.TargetTreeView.Indent = 21
-        Me.TargetTreeView.ItemHeight = 19
-        Me.TargetTreeView.Location = New System.Drawing.Point(0, 0)
-        Me.TargetTreeView.Name = "trvArchiveNameCompSelByArchives"
-        Me.TargetTreeView.SelectedImageKey = "subnode"
-        Me.TargetTreeView.Size = New System.Drawing.Size(187, 326)
-        Me.TargetTreeView.TabIndex = 12
+        Me.trvArchiveNameCompSelByArchives.BackColor = System.Drawing.SystemColors.Window
+        Me.trvArchiveNameCompSelByArchives.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trvArchiveNameCompSelByArchives.FullRowSelect = True
+        Me.trvArchiveNameCompSelByArchives.HideSelection = False
+        Me.trvArchiveNameCompSelByArchives.ImageKey = "subnode"
+        Me.trvArchiveNameCompSelByArchives.ImageList = Me.TreeImageList
+        Me.trvArchiveNameCompSelByArchives.Indent = 21
+        Me.trvArchiveNameCompSelByArchives.ItemHeight = 19
+        Me.trvArchiveNameCompSelByArchives.Location = New System.Drawing.Point(0, 0)
+        Me.trvArchiveNameCompSelByArchives.Name = "trvArchiveNameCompSelByArchives"
+        Me.trvArchiveNameCompSelByArchives.SelectedImageKey = "subnode"
+        Me.trvArchiveNameCompSelByArchives.Size = New System.Drawing.Size(187, 326)
+        Me.trvArchiveNameCompSelByArchives.TabIndex = 12
         '
         'OuterSplitContainer
         '
@@ -614,41 +614,41 @@ Partial Class frmArchiveComparisonwizard
         '
         'OuterSplitContainer.Panel1
         '
-        Me.OuterSplitContainer.Panel1.Controls.Add(Me.SelectAllComparedCheckBox)
-        Me.OuterSplitContainer.Panel1.Controls.Add(Me.ExcludedListView)
+        Me.OuterSplitContainer.Panel1.Controls.Add(Me.ChkSelallCompSelByArchives)
+        Me.OuterSplitContainer.Panel1.Controls.Add(Me.lstvArchiveNameCompSelByArchives)
         Me.OuterSplitContainer.Panel1.Controls.Add(Me.NavigationToolStrip)
         '
         'OuterSplitContainer.Panel2
         '
-        Me.OuterSplitContainer.Panel2.Controls.Add(Me.ResultTreeView)
-        Me.OuterSplitContainer.Panel2.Controls.Add(Me.FooterToolStrip)
+        Me.OuterSplitContainer.Panel2.Controls.Add(Me.trvReportListCompSelByArchives)
+        Me.OuterSplitContainer.Panel2.Controls.Add(Me.CompReportsToolStrip)
         Me.OuterSplitContainer.Size = New System.Drawing.Size(490, 326)
         Me.OuterSplitContainer.SplitterDistance = 210
         Me.OuterSplitContainer.TabIndex = 2
         '
-        'SelectAllComparedCheckBox
+        'ChkSelallCompSelByArchives
         '
-        Me.SelectAllComparedCheckBox.AutoSize = True
-        Me.SelectAllComparedCheckBox.Location = New System.Drawing.Point(3, 306)
-        Me.SelectAllComparedCheckBox.Name = "ChkSelallCompSelByArchives"
-        Me.SelectAllComparedCheckBox.Size = New System.Drawing.Size(69, 17)
-        Me.SelectAllComparedCheckBox.TabIndex = 14
-        Me.SelectAllComparedCheckBox.Text = "Select all"
-        Me.SelectAllComparedCheckBox.UseVisualStyleBackColor = True
+        Me.ChkSelallCompSelByArchives.AutoSize = True
+        Me.ChkSelallCompSelByArchives.Location = New System.Drawing.Point(3, 306)
+        Me.ChkSelallCompSelByArchives.Name = "ChkSelallCompSelByArchives"
+        Me.ChkSelallCompSelByArchives.Size = New System.Drawing.Size(69, 17)
+        Me.ChkSelallCompSelByArchives.TabIndex = 14
+        Me.ChkSelallCompSelByArchives.Text = "Select all"
+        Me.ChkSelallCompSelByArchives.UseVisualStyleBackColor = True
         '
-        'ExcludedListView
+        'lstvArchiveNameCompSelByArchives
         '
-        Me.ExcludedListView.CheckBoxes = True
-        Me.ExcludedListView.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.SizeColumnHeader})
-        Me.ExcludedListView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.ExcludedListView.FullRowSelect = True
-        Me.ExcludedListView.HideSelection = False
-        Me.ExcludedListView.Location = New System.Drawing.Point(0, 0)
-        Me.ExcludedListView.Name = "lstvArchiveNameCompSelByArchives"
-        Me.ExcludedListView.Size = New System.Drawing.Size(210, 301)
-        Me.ExcludedListView.TabIndex = 13
-        Me.ExcludedListView.UseCompatibleStateImageBehavior = False
-        Me.ExcludedListView.View = System.Windows.Forms.View.Details
+        Me.lstvArchiveNameCompSelByArchives.CheckBoxes = True
+        Me.lstvArchiveNameCompSelByArchives.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.SizeColumnHeader})
+        Me.lstvArchiveNameCompSelByArchives.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.lstvArchiveNameCompSelByArchives.FullRowSelect = True
+        Me.lstvArchiveNameCompSelByArchives.HideSelection = False
+        Me.lstvArchiveNameCompSelByArchives.Location = New System.Drawing.Point(0, 0)
+        Me.lstvArchiveNameCompSelByArchives.Name = "lstvArchiveNameCompSelByArchives"
+        Me.lstvArchiveNameCompSelByArchives.Size = New System.Drawing.Size(210, 301)
+        Me.lstvArchiveNameCompSelByArchives.TabIndex = 13
+        Me.lstvArchiveNameCompSelByArchives.UseCompatibleStateImageBehavior = False
+        Me.lstvArchiveNameCompSelByArchives.View = System.Windows.Forms.View.Details
         '
         'SizeColumnHeader
         '
@@ -666,53 +666,53 @@ Partial Class frmArchiveComparisonwizard
         Me.NavigationToolStrip.TabIndex = 5
         Me.NavigationToolStrip.Text = "ToolStrip3"
         '
-        'ResultTreeView
+        'trvReportListCompSelByArchives
         '
-        Me.ResultTreeView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.ResultTreeView.FullRowSelect = True
-        Me.ResultTreeView.HideSelection = False
-        Me.ResultTreeView.Location = New System.Drawing.Point(0, 25)
-        Me.ResultTreeView.Name = "trvReportListCompSelByArchives"
-        Me.ResultTreeView.Size = New System.Drawing.Size(276, 301)
-        Me.ResultTreeView.TabIndex = 15
+        Me.trvReportListCompSelByArchives.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trvReportListCompSelByArchives.FullRowSelect = True
+        Me.trvReportListCompSelByArchives.HideSelection = False
+        Me.trvReportListCompSelByArchives.Location = New System.Drawing.Point(0, 25)
+        Me.trvReportListCompSelByArchives.Name = "trvReportListCompSelByArchives"
+        Me.trvReportListCompSelByArchives.Size = New System.Drawing.Size(276, 301)
+        Me.trvReportListCompSelByArchives.TabIndex = 15
         '
-        'FooterToolStrip
+        'CompReportsToolStrip
         '
-        Me.FooterToolStrip.BackColor = System.Drawing.SystemColors.GradientInactiveCaption
-        Me.FooterToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.FooterToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.HelpToolStripButton, Me.ExitToolStripButton})
-        Me.FooterToolStrip.Location = New System.Drawing.Point(0, 0)
-        Me.FooterToolStrip.Name = "ToolStrip2"
-        Me.FooterToolStrip.RenderMode = System.Windows.Forms.ToolStripRenderMode.System
-        Me.FooterToolStrip.Size = New System.Drawing.Size(276, 25)
-        Me.FooterToolStrip.TabIndex = 0
-        Me.FooterToolStrip.Text = "ToolStrip2"
+        Me.CompReportsToolStrip.BackColor = System.Drawing.SystemColors.GradientInactiveCaption
+        Me.CompReportsToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
+        Me.CompReportsToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CompReportsTitleButton, Me.HideCompReportsButton})
+        Me.CompReportsToolStrip.Location = New System.Drawing.Point(0, 0)
+        Me.CompReportsToolStrip.Name = "ToolStrip2"
+        Me.CompReportsToolStrip.RenderMode = System.Windows.Forms.ToolStripRenderMode.System
+        Me.CompReportsToolStrip.Size = New System.Drawing.Size(276, 25)
+        Me.CompReportsToolStrip.TabIndex = 0
+        Me.CompReportsToolStrip.Text = "ToolStrip2"
         '
-        'HelpToolStripButton
+        'CompReportsTitleButton
         '
-        Me.HelpToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
-        Me.HelpToolStripButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
-        Me.HelpToolStripButton.Image = CType(resources.GetObject("ToolStripButton1.Image"), System.Drawing.Image)
-        Me.HelpToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.HelpToolStripButton.Name = "ToolStripButton1"
-        Me.HelpToolStripButton.Size = New System.Drawing.Size(90, 22)
-        Me.HelpToolStripButton.Text = "List of reports"
+        Me.CompReportsTitleButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
+        Me.CompReportsTitleButton.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
+        Me.CompReportsTitleButton.Image = CType(resources.GetObject("ToolStripButton1.Image"), System.Drawing.Image)
+        Me.CompReportsTitleButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.CompReportsTitleButton.Name = "ToolStripButton1"
+        Me.CompReportsTitleButton.Size = New System.Drawing.Size(90, 22)
+        Me.CompReportsTitleButton.Text = "List of reports"
         '
-        'ExitToolStripButton
+        'HideCompReportsButton
         '
-        Me.ExitToolStripButton.Alignment = System.Windows.Forms.ToolStripItemAlignment.Right
-        Me.ExitToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.ExitToolStripButton.Image = CType(resources.GetObject("ToolStripButton2.Image"), System.Drawing.Image)
-        Me.ExitToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.ExitToolStripButton.Name = "ToolStripButton2"
-        Me.ExitToolStripButton.Size = New System.Drawing.Size(23, 22)
-        Me.ExitToolStripButton.Text = "ToolStripButton2"
+        Me.HideCompReportsButton.Alignment = System.Windows.Forms.ToolStripItemAlignment.Right
+        Me.HideCompReportsButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.HideCompReportsButton.Image = CType(resources.GetObject("ToolStripButton2.Image"), System.Drawing.Image)
+        Me.HideCompReportsButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.HideCompReportsButton.Name = "ToolStripButton2"
+        Me.HideCompReportsButton.Size = New System.Drawing.Size(23, 22)
+        Me.HideCompReportsButton.Text = "ToolStripButton2"
         '
         'ToolStripShowCompReports
         '
         Me.ToolStripShowCompReports.Dock = System.Windows.Forms.DockStyle.Right
         Me.ToolStripShowCompReports.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.ToolStripShowCompReports.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FirstSeparator, Me.StepButton, Me.SecondSeparator})
+        Me.ToolStripShowCompReports.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FirstSeparator, Me.ShowCompReportsButton, Me.SecondSeparator})
         Me.ToolStripShowCompReports.Location = New System.Drawing.Point(490, 0)
         Me.ToolStripShowCompReports.Name = "ToolStripShowCompReports"
         Me.ToolStripShowCompReports.Size = New System.Drawing.Size(24, 326)
@@ -724,15 +724,15 @@ Partial Class frmArchiveComparisonwizard
         Me.FirstSeparator.Name = "ToolStripSeparator4"
         Me.FirstSeparator.Size = New System.Drawing.Size(21, 6)
         '
-        'StepButton
+        'ShowCompReportsButton
         '
-        Me.StepButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
-        Me.StepButton.Image = CType(resources.GetObject("ToolStripButton3.Image"), System.Drawing.Image)
-        Me.StepButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.StepButton.Name = "ToolStripButton3"
-        Me.StepButton.Size = New System.Drawing.Size(21, 78)
-        Me.StepButton.Text = "Show Reports"
-        Me.StepButton.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
+        Me.ShowCompReportsButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
+        Me.ShowCompReportsButton.Image = CType(resources.GetObject("ToolStripButton3.Image"), System.Drawing.Image)
+        Me.ShowCompReportsButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.ShowCompReportsButton.Name = "ToolStripButton3"
+        Me.ShowCompReportsButton.Size = New System.Drawing.Size(21, 78)
+        Me.ShowCompReportsButton.Text = "Show Reports"
+        Me.ShowCompReportsButton.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
         '
         'SecondSeparator
         '
@@ -762,16 +762,16 @@ Partial Class frmArchiveComparisonwizard
         Me.DetailsTextBox.TabIndex = 0
         Me.DetailsTextBox.Text = resources.GetString("SummaryRichTextBox.Text")
         '
-        'ButtonPanel
+        'PnlRepSelByReports
         '
-        Me.ButtonPanel.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.PnlRepSelByReports.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
-        Me.ButtonPanel.Controls.Add(Me.DetailsSplitContainer)
-        Me.ButtonPanel.Location = New System.Drawing.Point(1, 70)
-        Me.ButtonPanel.Name = "PnlRepSelByReports"
-        Me.ButtonPanel.Size = New System.Drawing.Size(711, 327)
-        Me.ButtonPanel.TabIndex = 15
+        Me.PnlRepSelByReports.Controls.Add(Me.DetailsSplitContainer)
+        Me.PnlRepSelByReports.Location = New System.Drawing.Point(1, 70)
+        Me.PnlRepSelByReports.Name = "PnlRepSelByReports"
+        Me.PnlRepSelByReports.Size = New System.Drawing.Size(711, 327)
+        Me.PnlRepSelByReports.TabIndex = 15
         '
         'DetailsSplitContainer
         '
@@ -785,11 +785,11 @@ Partial Class frmArchiveComparisonwizard
         'DetailsSplitContainer.Panel1
         '
         Me.DetailsSplitContainer.Panel1.Controls.Add(Me.ArchiveLabel)
-        Me.DetailsSplitContainer.Panel1.Controls.Add(Me.ArchiveComboBox)
+        Me.DetailsSplitContainer.Panel1.Controls.Add(Me.CboRepSelByreports)
         '
         'DetailsSplitContainer.Panel2
         '
-        Me.DetailsSplitContainer.Panel2.Controls.Add(Me.ArchiveTreeView)
+        Me.DetailsSplitContainer.Panel2.Controls.Add(Me.trvRepSelByreports)
         Me.DetailsSplitContainer.Size = New System.Drawing.Size(711, 327)
         Me.DetailsSplitContainer.SplitterDistance = 28
         Me.DetailsSplitContainer.TabIndex = 2
@@ -805,35 +805,35 @@ Partial Class frmArchiveComparisonwizard
         Me.ArchiveLabel.TabIndex = 0
         Me.ArchiveLabel.Text = "Select a category:"
         '
-        'ArchiveComboBox
+        'CboRepSelByreports
         '
-        Me.ArchiveComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ArchiveComboBox.FormattingEnabled = True
-        Me.ArchiveComboBox.Items.AddRange(New Object() {"Domain reports", "Server reports", "Builtin-reports"})
-        Me.ArchiveComboBox.Location = New System.Drawing.Point(232, 2)
-        Me.ArchiveComboBox.Name = "CboRepSelByreports"
-        Me.ArchiveComboBox.Size = New System.Drawing.Size(155, 21)
-        Me.ArchiveComboBox.TabIndex = 1
+        Me.CboRepSelByreports.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.CboRepSelByreports.FormattingEnabled = True
+        Me.CboRepSelByreports.Items.AddRange(New Object() {"Domain reports", "Server reports", "Builtin-reports"})
+        Me.CboRepSelByreports.Location = New System.Drawing.Point(232, 2)
+        Me.CboRepSelByreports.Name = "CboRepSelByreports"
+        Me.CboRepSelByreports.Size = New System.Drawing.Size(155, 21)
+        Me.CboRepSelByreports.TabIndex = 1
         '
-        'ArchiveTreeView
+        'trvRepSelByreports
         '
-        Me.ArchiveTreeView.CheckBoxes = True
-        Me.ArchiveTreeView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.ArchiveTreeView.Location = New System.Drawing.Point(0, 0)
-        Me.ArchiveTreeView.Name = "trvRepSelByreports"
-        Me.ArchiveTreeView.Size = New System.Drawing.Size(707, 291)
-        Me.ArchiveTreeView.TabIndex = 0
+        Me.trvRepSelByreports.CheckBoxes = True
+        Me.trvRepSelByreports.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trvRepSelByreports.Location = New System.Drawing.Point(0, 0)
+        Me.trvRepSelByreports.Name = "trvRepSelByreports"
+        Me.trvRepSelByreports.Size = New System.Drawing.Size(707, 291)
+        Me.trvRepSelByreports.TabIndex = 0
         '
-        'ArchiveTreePanel
+        'PnlServerSelByreports
         '
-        Me.ArchiveTreePanel.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.PnlServerSelByreports.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
-        Me.ArchiveTreePanel.Controls.Add(Me.ArchiveSplitContainer)
-        Me.ArchiveTreePanel.Location = New System.Drawing.Point(1, 70)
-        Me.ArchiveTreePanel.Name = "PnlServerSelByreports"
-        Me.ArchiveTreePanel.Size = New System.Drawing.Size(711, 327)
-        Me.ArchiveTreePanel.TabIndex = 16
+        Me.PnlServerSelByreports.Controls.Add(Me.ArchiveSplitContainer)
+        Me.PnlServerSelByreports.Location = New System.Drawing.Point(1, 70)
+        Me.PnlServerSelByreports.Name = "PnlServerSelByreports"
+        Me.PnlServerSelByreports.Size = New System.Drawing.Size(711, 327)
+        Me.PnlServerSelByreports.TabIndex = 16
         '
         'ArchiveSplitContainer
         '
@@ -849,7 +849,7 @@ Partial Class frmArchiveComparisonwizard
         '
         'ArchiveSplitContainer.Panel2
         '
-        Me.ArchiveSplitContainer.Panel2.Controls.Add(Me.ArchiveDetailsTreeView)
+        Me.ArchiveSplitContainer.Panel2.Controls.Add(Me.trvSerSettingsByreports)
         Me.ArchiveSplitContainer.Panel2.Controls.Add(Me.MainToolStrip)
         Me.ArchiveSplitContainer.Size = New System.Drawing.Size(711, 327)
         Me.ArchiveSplitContainer.SplitterDistance = 191
@@ -898,18 +898,18 @@ Partial Class frmArchiveComparisonwizard
         Me.DifferenceTextColumn.Name = "ReportName"
         Me.DifferenceTextColumn.ReadOnly = True
         '
-        'ArchiveDetailsTreeView
+        'trvSerSettingsByreports
         '
-        Me.ArchiveDetailsTreeView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.ArchiveDetailsTreeView.Location = New System.Drawing.Point(0, 25)
-        Me.ArchiveDetailsTreeView.Name = "trvSerSettingsByreports"
-        Me.ArchiveDetailsTreeView.Size = New System.Drawing.Size(707, 103)
-        Me.ArchiveDetailsTreeView.TabIndex = 2
+        Me.trvSerSettingsByreports.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trvSerSettingsByreports.Location = New System.Drawing.Point(0, 25)
+        Me.trvSerSettingsByreports.Name = "trvSerSettingsByreports"
+        Me.trvSerSettingsByreports.Size = New System.Drawing.Size(707, 103)
+        Me.trvSerSettingsByreports.TabIndex = 2
         '
         'MainToolStrip
         '
         Me.MainToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CollapseToolStripButton})
+        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CloseToolStripButton})
         Me.MainToolStrip.Location = New System.Drawing.Point(0, 0)
         Me.MainToolStrip.Name = "ToolStrip4"
         Me.MainToolStrip.RightToLeft = System.Windows.Forms.RightToLeft.Yes
@@ -917,25 +917,25 @@ Partial Class frmArchiveComparisonwizard
         Me.MainToolStrip.TabIndex = 1
         Me.MainToolStrip.Text = "ToolStrip4"
         '
-        'CollapseToolStripButton
+        'CloseToolStripButton
         '
-        Me.CollapseToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.CollapseToolStripButton.Image = CType(resources.GetObject("CloseToolStripButton.Image"), System.Drawing.Image)
-        Me.CollapseToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.CollapseToolStripButton.Name = "CloseToolStripButton"
-        Me.CollapseToolStripButton.Size = New System.Drawing.Size(23, 22)
-        Me.CollapseToolStripButton.Text = "ToolStripButton1"
+        Me.CloseToolStripButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.CloseToolStripButton.Image = CType(resources.GetObject("CloseToolStripButton.Image"), System.Drawing.Image)
+        Me.CloseToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.CloseToolStripButton.Name = "CloseToolStripButton"
+        Me.CloseToolStripButton.Size = New System.Drawing.Size(23, 22)
+        Me.CloseToolStripButton.Text = "ToolStripButton1"
         '
-        'GridPanel
+        'pnlRefServerTimeSelByreports
         '
-        Me.GridPanel.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.pnlRefServerTimeSelByreports.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
-        Me.GridPanel.Controls.Add(Me.GridSplitContainer)
-        Me.GridPanel.Location = New System.Drawing.Point(0, 70)
-        Me.GridPanel.Name = "pnlRefServerTimeSelByreports"
-        Me.GridPanel.Size = New System.Drawing.Size(711, 327)
-        Me.GridPanel.TabIndex = 17
+        Me.pnlRefServerTimeSelByreports.Controls.Add(Me.GridSplitContainer)
+        Me.pnlRefServerTimeSelByreports.Location = New System.Drawing.Point(0, 70)
+        Me.pnlRefServerTimeSelByreports.Name = "pnlRefServerTimeSelByreports"
+        Me.pnlRefServerTimeSelByreports.Size = New System.Drawing.Size(711, 327)
+        Me.pnlRefServerTimeSelByreports.TabIndex = 17
         '
         'GridSplitContainer
         '
@@ -946,54 +946,54 @@ Partial Class frmArchiveComparisonwizard
         '
         'GridSplitContainer.Panel1
         '
-        Me.GridSplitContainer.Panel1.Controls.Add(Me.LeftTreeView)
+        Me.GridSplitContainer.Panel1.Controls.Add(Me.trvRefServerTimeSelByreports)
         '
         'GridSplitContainer.Panel2
         '
-        Me.GridSplitContainer.Panel2.Controls.Add(Me.RemoveReferenceTimeButton)
-        Me.GridSplitContainer.Panel2.Controls.Add(Me.AddReferenceTimeButton)
+        Me.GridSplitContainer.Panel2.Controls.Add(Me.cmdRemoveRefServerTimeByreports)
+        Me.GridSplitContainer.Panel2.Controls.Add(Me.cmdAddRefServerTimeByreports)
         Me.GridSplitContainer.Size = New System.Drawing.Size(711, 327)
         Me.GridSplitContainer.SplitterDistance = 284
         Me.GridSplitContainer.TabIndex = 0
         '
-        'LeftTreeView
+        'trvRefServerTimeSelByreports
         '
-        Me.LeftTreeView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.LeftTreeView.FullRowSelect = True
-        Me.LeftTreeView.HideSelection = False
-        Me.LeftTreeView.Location = New System.Drawing.Point(0, 0)
-        Me.LeftTreeView.Name = "trvRefServerTimeSelByreports"
-        Me.LeftTreeView.Size = New System.Drawing.Size(711, 284)
-        Me.LeftTreeView.TabIndex = 0
+        Me.trvRefServerTimeSelByreports.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trvRefServerTimeSelByreports.FullRowSelect = True
+        Me.trvRefServerTimeSelByreports.HideSelection = False
+        Me.trvRefServerTimeSelByreports.Location = New System.Drawing.Point(0, 0)
+        Me.trvRefServerTimeSelByreports.Name = "trvRefServerTimeSelByreports"
+        Me.trvRefServerTimeSelByreports.Size = New System.Drawing.Size(711, 284)
+        Me.trvRefServerTimeSelByreports.TabIndex = 0
         '
-        'RemoveReferenceTimeButton
+        'cmdRemoveRefServerTimeByreports
         '
-        Me.RemoveReferenceTimeButton.Location = New System.Drawing.Point(546, 2)
-        Me.RemoveReferenceTimeButton.Name = "cmdRemoveRefServerTimeByreports"
-        Me.RemoveReferenceTimeButton.Size = New System.Drawing.Size(85, 23)
-        Me.RemoveReferenceTimeButton.TabIndex = 1
-        Me.RemoveReferenceTimeButton.Text = "&Remove"
-        Me.RemoveReferenceTimeButton.UseVisualStyleBackColor = True
+        Me.cmdRemoveRefServerTimeByreports.Location = New System.Drawing.Point(546, 2)
+        Me.cmdRemoveRefServerTimeByreports.Name = "cmdRemoveRefServerTimeByreports"
+        Me.cmdRemoveRefServerTimeByreports.Size = New System.Drawing.Size(85, 23)
+        Me.cmdRemoveRefServerTimeByreports.TabIndex = 1
+        Me.cmdRemoveRefServerTimeByreports.Text = "&Remove"
+        Me.cmdRemoveRefServerTimeByreports.UseVisualStyleBackColor = True
         '
-        'AddReferenceTimeButton
+        'cmdAddRefServerTimeByreports
         '
-        Me.AddReferenceTimeButton.Location = New System.Drawing.Point(392, 3)
-        Me.AddReferenceTimeButton.Name = "cmdAddRefServerTimeByreports"
-        Me.AddReferenceTimeButton.Size = New System.Drawing.Size(142, 23)
-        Me.AddReferenceTimeButton.TabIndex = 0
-        Me.AddReferenceTimeButton.Text = "&Select archive time period"
-        Me.AddReferenceTimeButton.UseVisualStyleBackColor = True
+        Me.cmdAddRefServerTimeByreports.Location = New System.Drawing.Point(392, 3)
+        Me.cmdAddRefServerTimeByreports.Name = "cmdAddRefServerTimeByreports"
+        Me.cmdAddRefServerTimeByreports.Size = New System.Drawing.Size(142, 23)
+        Me.cmdAddRefServerTimeByreports.TabIndex = 0
+        Me.cmdAddRefServerTimeByreports.Text = "&Select archive time period"
+        Me.cmdAddRefServerTimeByreports.UseVisualStyleBackColor = True
         '
-        'ToolbarPanel
+        'pnlCompTimeSelection
         '
-        Me.ToolbarPanel.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.pnlCompTimeSelection.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
-        Me.ToolbarPanel.Controls.Add(Me.ListSplitContainer)
-        Me.ToolbarPanel.Location = New System.Drawing.Point(0, 71)
-        Me.ToolbarPanel.Name = "pnlCompTimeSelection"
-        Me.ToolbarPanel.Size = New System.Drawing.Size(711, 326)
-        Me.ToolbarPanel.TabIndex = 18
+        Me.pnlCompTimeSelection.Controls.Add(Me.ListSplitContainer)
+        Me.pnlCompTimeSelection.Location = New System.Drawing.Point(0, 71)
+        Me.pnlCompTimeSelection.Name = "pnlCompTimeSelection"
+        Me.pnlCompTimeSelection.Size = New System.Drawing.Size(711, 326)
+        Me.pnlCompTimeSelection.TabIndex = 18
         '
         'ListSplitContainer
         '
@@ -1004,56 +1004,56 @@ Partial Class frmArchiveComparisonwizard
         '
         'ListSplitContainer.Panel1
         '
-        Me.ListSplitContainer.Panel1.Controls.Add(Me.RightTreeView)
+        Me.ListSplitContainer.Panel1.Controls.Add(Me.trvCompTimeSelection)
         '
         'ListSplitContainer.Panel2
         '
-        Me.ListSplitContainer.Panel2.Controls.Add(Me.AddComparedTimeButton)
-        Me.ListSplitContainer.Panel2.Controls.Add(Me.RemoveComparedTimeButton)
+        Me.ListSplitContainer.Panel2.Controls.Add(Me.cmdAddComparedTimeByreports)
+        Me.ListSplitContainer.Panel2.Controls.Add(Me.cmdRemove)
         Me.ListSplitContainer.Size = New System.Drawing.Size(711, 326)
         Me.ListSplitContainer.SplitterDistance = 292
         Me.ListSplitContainer.TabIndex = 2
         '
-        'RightTreeView
+        'trvCompTimeSelection
         '
-        Me.RightTreeView.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.RightTreeView.Location = New System.Drawing.Point(0, 0)
-        Me.RightTreeView.Name = "trvCompTimeSelection"
-        Me.RightTreeView.Size = New System.Drawing.Size(711, 292)
-        Me.RightTreeView.TabIndex = 0
+        Me.trvCompTimeSelection.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trvCompTimeSelection.Location = New System.Drawing.Point(0, 0)
+        Me.trvCompTimeSelection.Name = "trvCompTimeSelection"
+        Me.trvCompTimeSelection.Size = New System.Drawing.Size(711, 292)
+        Me.trvCompTimeSelection.TabIndex = 0
         '
-        'AddComparedTimeButton
+        'cmdAddComparedTimeByreports
         '
-        Me.AddComparedTimeButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.AddComparedTimeButton.Location = New System.Drawing.Point(489, 7)
-        Me.AddComparedTimeButton.Name = "cmdAddComparedTimeByreports"
-        Me.AddComparedTimeButton.Size = New System.Drawing.Size(130, 23)
-        Me.AddComparedTimeButton.TabIndex = 0
-        Me.AddComparedTimeButton.Text = "&Select time period(s)"
-        Me.AddComparedTimeButton.UseVisualStyleBackColor = True
+        Me.cmdAddComparedTimeByreports.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdAddComparedTimeByreports.Location = New System.Drawing.Point(489, 7)
+        Me.cmdAddComparedTimeByreports.Name = "cmdAddComparedTimeByreports"
+        Me.cmdAddComparedTimeByreports.Size = New System.Drawing.Size(130, 23)
+        Me.cmdAddComparedTimeByreports.TabIndex = 0
+        Me.cmdAddComparedTimeByreports.Text = "&Select time period(s)"
+        Me.cmdAddComparedTimeByreports.UseVisualStyleBackColor = True
         '
-        'RemoveComparedTimeButton
+        'cmdRemove
         '
-        Me.RemoveComparedTimeButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.RemoveComparedTimeButton.Location = New System.Drawing.Point(629, 7)
-        Me.RemoveComparedTimeButton.Name = "cmdRemove"
-        Me.RemoveComparedTimeButton.Size = New System.Drawing.Size(75, 23)
-        Me.RemoveComparedTimeButton.TabIndex = 1
-        Me.RemoveComparedTimeButton.Text = "&Remove"
-        Me.RemoveComparedTimeButton.UseVisualStyleBackColor = True
+        Me.cmdRemove.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdRemove.Location = New System.Drawing.Point(629, 7)
+        Me.cmdRemove.Name = "cmdRemove"
+        Me.cmdRemove.Size = New System.Drawing.Size(75, 23)
+        Me.cmdRemove.TabIndex = 1
+        Me.cmdRemove.Text = "&Remove"
+        Me.cmdRemove.UseVisualStyleBackColor = True
         '
-        'ComparedArchiveGroup
+        'WizardButtonsGroup
         '
-        Me.ComparedArchiveGroup.Controls.Add(Me.BackButton)
-        Me.ComparedArchiveGroup.Controls.Add(Me.NextButton)
-        Me.ComparedArchiveGroup.Controls.Add(Me.FinishButton)
-        Me.ComparedArchiveGroup.Controls.Add(Me.CancelButton)
-        Me.ComparedArchiveGroup.Dock = System.Windows.Forms.DockStyle.Bottom
-        Me.ComparedArchiveGroup.Location = New System.Drawing.Point(0, 394)
-        Me.ComparedArchiveGroup.Name = "GroupBox1"
-        Me.ComparedArchiveGroup.Size = New System.Drawing.Size(710, 36)
-        Me.ComparedArchiveGroup.TabIndex = 19
-        Me.ComparedArchiveGroup.TabStop = False
+        Me.WizardButtonsGroup.Controls.Add(Me.cmdBack)
+        Me.WizardButtonsGroup.Controls.Add(Me.cmdNext)
+        Me.WizardButtonsGroup.Controls.Add(Me.cmdFinish)
+        Me.WizardButtonsGroup.Controls.Add(Me.cmdClose)
+        Me.WizardButtonsGroup.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.WizardButtonsGroup.Location = New System.Drawing.Point(0, 394)
+        Me.WizardButtonsGroup.Name = "GroupBox1"
+        Me.WizardButtonsGroup.Size = New System.Drawing.Size(710, 36)
+        Me.WizardButtonsGroup.TabIndex = 19
+        Me.WizardButtonsGroup.TabStop = False
         '
         'GroupBox2
         '
@@ -1068,18 +1068,18 @@ Partial Class frmArchiveComparisonwizard
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(710, 430)
-        Me.Controls.Add(Me.ArchiveTreePanel)
-        Me.Controls.Add(Me.OptionsPanel)
-        Me.Controls.Add(Me.SourceTreePanel)
+        Me.Controls.Add(Me.PnlServerSelByreports)
+        Me.Controls.Add(Me.pnlRefSelByArchives)
+        Me.Controls.Add(Me.pnlExportSettings)
         Me.Controls.Add(Me.TargetPanel)
         Me.Controls.Add(Me.WizardPagePanel)
         Me.Controls.Add(Me.GroupBox2)
-        Me.Controls.Add(Me.ToolbarPanel)
-        Me.Controls.Add(Me.ComparedArchiveGroup)
+        Me.Controls.Add(Me.pnlCompTimeSelection)
+        Me.Controls.Add(Me.WizardButtonsGroup)
         Me.Controls.Add(Me.SummaryPanel)
-        Me.Controls.Add(Me.ButtonPanel)
+        Me.Controls.Add(Me.PnlRepSelByReports)
         Me.Controls.Add(Me.TopPanel)
-        Me.Controls.Add(Me.GridPanel)
+        Me.Controls.Add(Me.pnlRefServerTimeSelByreports)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximizeBox = False
@@ -1094,7 +1094,7 @@ Partial Class frmArchiveComparisonwizard
         CType(Me.LogoPictureBox, System.ComponentModel.ISupportInitialize).EndInit()
         Me.WizardPagePanel.ResumeLayout(False)
         Me.WizardPagePanel.PerformLayout()
-        Me.OptionsPanel.ResumeLayout(False)
+        Me.pnlRefSelByArchives.ResumeLayout(False)
         Me.MainSplitContainer.Panel1.ResumeLayout(False)
         Me.MainSplitContainer.Panel2.ResumeLayout(False)
         Me.MainSplitContainer.ResumeLayout(False)
@@ -1106,8 +1106,8 @@ Partial Class frmArchiveComparisonwizard
         Me.SecondaryToolStrip.PerformLayout()
         Me.StatusToolStrip.ResumeLayout(False)
         Me.StatusToolStrip.PerformLayout()
-        Me.SourceTreePanel.ResumeLayout(False)
-        Me.SourceTreePanel.PerformLayout()
+        Me.pnlExportSettings.ResumeLayout(False)
+        Me.pnlExportSettings.PerformLayout()
         Me.OptionsGroupBox.ResumeLayout(False)
         Me.OptionsGroupBox.PerformLayout()
         Me.TargetPanel.ResumeLayout(False)
@@ -1120,17 +1120,17 @@ Partial Class frmArchiveComparisonwizard
         Me.OuterSplitContainer.Panel2.ResumeLayout(False)
         Me.OuterSplitContainer.Panel2.PerformLayout()
         Me.OuterSplitContainer.ResumeLayout(False)
-        Me.FooterToolStrip.ResumeLayout(False)
-        Me.FooterToolStrip.PerformLayout()
+        Me.CompReportsToolStrip.ResumeLayout(False)
+        Me.CompReportsToolStrip.PerformLayout()
         Me.ToolStripShowCompReports.ResumeLayout(False)
         Me.ToolStripShowCompReports.PerformLayout()
         Me.SummaryPanel.ResumeLayout(False)
-        Me.ButtonPanel.ResumeLayout(False)
+        Me.PnlRepSelByReports.ResumeLayout(False)
         Me.DetailsSplitContainer.Panel1.ResumeLayout(False)
         Me.DetailsSplitContainer.Panel1.PerformLayout()
         Me.DetailsSplitContainer.Panel2.ResumeLayout(False)
         Me.DetailsSplitContainer.ResumeLayout(False)
-        Me.ArchiveTreePanel.ResumeLayout(False)
+        Me.PnlServerSelByreports.ResumeLayout(False)
         Me.ArchiveSplitContainer.Panel1.ResumeLayout(False)
         Me.ArchiveSplitContainer.Panel2.ResumeLayout(False)
         Me.ArchiveSplitContainer.Panel2.PerformLayout()
@@ -1139,15 +1139,15 @@ Partial Class frmArchiveComparisonwizard
         CType(Me.DifferencesGrid, System.ComponentModel.ISupportInitialize).EndInit()
         Me.MainToolStrip.ResumeLayout(False)
         Me.MainToolStrip.PerformLayout()
-        Me.GridPanel.ResumeLayout(False)
+        Me.pnlRefServerTimeSelByreports.ResumeLayout(False)
         Me.GridSplitContainer.Panel1.ResumeLayout(False)
         Me.GridSplitContainer.Panel2.ResumeLayout(False)
         Me.GridSplitContainer.ResumeLayout(False)
-        Me.ToolbarPanel.ResumeLayout(False)
+        Me.pnlCompTimeSelection.ResumeLayout(False)
         Me.ListSplitContainer.Panel1.ResumeLayout(False)
         Me.ListSplitContainer.Panel2.ResumeLayout(False)
         Me.ListSplitContainer.ResumeLayout(False)
-        Me.ComparedArchiveGroup.ResumeLayout(False)
+        Me.WizardButtonsGroup.ResumeLayout(False)
         Me.ResumeLayout(False)
 
     End Sub
