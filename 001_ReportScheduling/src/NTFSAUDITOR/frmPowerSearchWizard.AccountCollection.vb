@@ -295,10 +295,10 @@ Partial Public Class frmPowerSearchWizard
 
     Public Sub IntializeReportInfo(ByVal ReportName As String, ByVal ReportDescription As String)
         Try
-            Me.ReportNameTextBox.Text = ReportName
+            Me.txtReportName.Text = ReportName
             ' The report name cannot be edited on this page.
-            Me.ReportNameTextBox.ReadOnly = True
-            Me.ReportDescriptionTextBox.Text = ReportDescription
+            Me.txtReportName.ReadOnly = True
+            Me.txtReportDecription.Text = ReportDescription
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "IntializeReportInfo")
         End Try

@@ -22,25 +22,25 @@ Partial Public Class frmPowerSearchWizard
         Next
     End Sub
 
-    Private Sub HandleTreeViewAction(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles AdvancedPermissionsTreeView.AfterCheck
+    Private Sub HandleTreeViewAction(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles trvAdvancedPermissions.AfterCheck
 
     End Sub
 
     ' Toggles the check state of the selected node and its related nodes when a key is pressed
-    Private Sub HandleTreeKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles AdvancedPermissionsTreeView.KeyDown
+    Private Sub HandleTreeKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles trvAdvancedPermissions.KeyDown
 
         Dim mKeyCode As Short = e.KeyCode
         Dim mk As System.Windows.Forms.TreeNode
         Dim ShiftState As Short = e.KeyData \ &H10000
 
         _isDomainMode = False
-        If AdvancedPermissionsTreeView.SelectedNode IsNot Nothing Then
-            If Not AdvancedPermissionsTreeView.SelectedNode.ImageKey = "Report" Then
+        If trvAdvancedPermissions.SelectedNode IsNot Nothing Then
+            If Not trvAdvancedPermissions.SelectedNode.ImageKey = "Report" Then
                 _isDomainMode = DatabaseHelper.IgnoreKeyboardInputForNodeSelection(mKeyCode)
 
                 If Not _isDomainMode Then
                     mKeyCode = 0
-                    mk = AdvancedPermissionsTreeView.SelectedNode
+                    mk = trvAdvancedPermissions.SelectedNode
                     ' The node is flipped here only so SetParentNode and SetChildNodes see the
                     ' state it is about to take. The flip further down undoes it, so this handler
                     ' changes parents and children while leaving the node's own Checked value as
@@ -60,7 +60,7 @@ Partial Public Class frmPowerSearchWizard
         End If
     End Sub
 
-    Private Sub HandleTreeNodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles AdvancedPermissionsTreeView.NodeMouseClick
+    Private Sub HandleTreeNodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles trvAdvancedPermissions.NodeMouseClick
         Dim m As System.Windows.Forms.TreeNode = e.Node
 
         ' A flag left by the key handler consumes exactly one click, and propagation is skipped
@@ -78,8 +78,8 @@ Partial Public Class frmPowerSearchWizard
                 End If
             End If
         Else
-            AdvancedPermissionsTreeView.Focus()
-            AdvancedPermissionsTreeView.SelectedNode = m
+            trvAdvancedPermissions.Focus()
+            trvAdvancedPermissions.SelectedNode = m
         End If
 
     End Sub
@@ -305,31 +305,31 @@ Partial Public Class frmPowerSearchWizard
     End Sub
 
     ''' <summary>
-    ''' Returns the checkbox captions, not stored names. For DACL, AllowCheckBox pairs with Allow
-    ''' and DenyCheckBox with Deny. For SACL, FailureCheckBox pairs with Failure,
-    ''' SuccessCheckBox with Success and SuccessAndFailureCheckBox with Both Success and Failure,
+    ''' Returns the checkbox captions, not stored names. For DACL, chkAllow pairs with Allow
+    ''' and chkDeny with Deny. For SACL, chkFailure pairs with Failure,
+    ''' chkSuccess with Success and chkAll with Both Success and Failure,
     ''' matching InitializeSelectedAceType. Any other ACEOption gives an empty list.
     ''' </summary>
     Public Function GetSelectedAceType() As List(Of String)
         Dim lstSelectedAceType As New List(Of String)
         Try
             If ACEOption = "DACL" Then
-                If AllowCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(AllowCheckBox.Text)
+                If chkAllow.Checked = True Then
+                    lstSelectedAceType.Add(chkAllow.Text)
                 End If
-                If DenyCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(DenyCheckBox.Text)
+                If chkDeny.Checked = True Then
+                    lstSelectedAceType.Add(chkDeny.Text)
                 End If
 
             ElseIf ACEOption = "SACL" Then
-                If FailureCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(FailureCheckBox.Text)
+                If chkFailure.Checked = True Then
+                    lstSelectedAceType.Add(chkFailure.Text)
                 End If
-                If SuccessCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(SuccessCheckBox.Text)
+                If chkSuccess.Checked = True Then
+                    lstSelectedAceType.Add(chkSuccess.Text)
                 End If
-                If SuccessAndFailureCheckBox.Checked = True Then
-                    lstSelectedAceType.Add(SuccessAndFailureCheckBox.Text)
+                If chkAll.Checked = True Then
+                    lstSelectedAceType.Add(chkAll.Text)
                 End If
             End If
         Catch ex As Exception
@@ -477,17 +477,17 @@ Partial Public Class frmPowerSearchWizard
             For Each SelectedAceName As String In strAceName
                 If ACEOption = "DACL" Then
                     If SelectedAceName = "Allow" Then
-                        AllowCheckBox.Checked = True
+                        chkAllow.Checked = True
                     ElseIf SelectedAceName = "Deny" Then
-                        DenyCheckBox.Checked = True
+                        chkDeny.Checked = True
                     End If
                 ElseIf ACEOption = "SACL" Then
                     If SelectedAceName = "Success" Then
-                        SuccessCheckBox.Checked = True
+                        chkSuccess.Checked = True
                     ElseIf SelectedAceName = "Failure" Then
-                        FailureCheckBox.Checked = True
+                        chkFailure.Checked = True
                     ElseIf SelectedAceName = "Both Success and Failure" Then
-                        SuccessAndFailureCheckBox.Checked = True
+                        chkAll.Checked = True
                     End If
                 End If
             Next

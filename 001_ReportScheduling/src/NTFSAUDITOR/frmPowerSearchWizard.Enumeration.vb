@@ -152,25 +152,25 @@ Partial Public Class frmPowerSearchWizard
                 .CommonPermissions = CommonPermissions
                 .AdvancedPermissions = AdvancedPermissions
                 .SearchReportName = strReportName
-                .IncludeFiles = IIf(ShowAllCheckBox.CheckState = CheckState.Checked, True, False)
-                .ExactPermissions = IIf(ExactPermissionsCheckBox.CheckState = CheckState.Checked, True, False)
+                .IncludeFiles = IIf(chkFiles.CheckState = CheckState.Checked, True, False)
+                .ExactPermissions = IIf(chkExactPerms.CheckState = CheckState.Checked, True, False)
                 .HideIdenticalPermissions = IIf(chkHideIdenticalPermissions.CheckState = CheckState.Checked, True, False)
                 .IsDialogCancelled = False
                 .SelectedAccounts = ObjUserSIDAccountCollection
                 .IsAuditReport = False
 
-                If BasicPermissionsRadio.Checked = True Then
+                If optBasicPermission.Checked = True Then
                     .IsBasic = True
                 Else
                     .IsBasic = False
                 End If
 
                 ' If none of the three radios is checked, InheritanceMode keeps its earlier value.
-                If NoAccessRadio.Checked Then
+                If optShowBoth.Checked Then
                     .InheritanceMode = 0
-                ElseIf ExecuteAccessRadio.Checked = True Then
+                ElseIf optShowInherited.Checked = True Then
                     .InheritanceMode = 1
-                ElseIf WriteAccessRadio.Checked = True Then
+                ElseIf optShowExplicit.Checked = True Then
                     .InheritanceMode = 2
                 End If
 
@@ -203,27 +203,27 @@ Partial Public Class frmPowerSearchWizard
             _auditInfoSelection.Permissions = AdvancedPermissions
             _auditInfoSelection.UserList = ObjUserSIDAccountCollection
             _auditInfoSelection.ReportName = strReportName
-            _auditInfoSelection.IsSuccess = SuccessCheckBox.Checked
-            _auditInfoSelection.IsFailure = FailureCheckBox.Checked
-            _auditInfoSelection.IsAll = SuccessAndFailureCheckBox.Checked
+            _auditInfoSelection.IsSuccess = chkSuccess.Checked
+            _auditInfoSelection.IsFailure = chkFailure.Checked
+            _auditInfoSelection.IsAll = chkAll.Checked
             _auditInfoSelection.ReportID = _reportKey
 
             _reportSelection.ReportKey = _reportKey
             _reportSelection.IsAuditReport = True
-            _reportSelection.ExactPermissions = IIf(IncludeSubfoldersCheckBox.CheckState = CheckState.Checked, True, False)
+            _reportSelection.ExactPermissions = IIf(chkShowExactSACL.CheckState = CheckState.Checked, True, False)
 
             ' If none of the scope radios is checked, the audit InheritanceMode keeps its earlier
             ' value.
-            If ScopeDomainRadio.Checked = True Then
+            If optSaclShowBoth.Checked = True Then
                 _auditInfoSelection.InheritanceMode = 0
-            ElseIf ScopeAccountRadio.Checked = True Then
+            ElseIf optSaclInherit.Checked = True Then
                 _auditInfoSelection.InheritanceMode = 1
-            ElseIf ScopeFolderRadio.Checked = True Then
+            ElseIf optSaclExplicit.Checked = True Then
                 _auditInfoSelection.InheritanceMode = 2
             End If
 
-            _auditInfoSelection.IsExactPermissions = IncludeSubfoldersCheckBox.Checked
-            _auditInfoSelection.IncludeFiles = ShowAllCheckBox.Checked
+            _auditInfoSelection.IsExactPermissions = chkShowExactSACL.Checked
+            _auditInfoSelection.IncludeFiles = chkFiles.Checked
         End If
 
         ' Reached only when no error was raised.

@@ -96,9 +96,9 @@ Partial Public Class frmPowerSearchWizard
         cmdEditFolderSettings.Enabled = lvwFolders.Items.Count > 0
         chkSelectAllFolders.Enabled = lvwFolders.Items.Count > 0
         chkHideIdenticalPermissions.Enabled = lvwFolders.Items.Count > 0
-        ShowAllCheckBox.Enabled = lvwFolders.Items.Count > 0
+        chkFiles.Enabled = lvwFolders.Items.Count > 0
         cmdCancel.Enabled = (lvwFolders.Items.Count > 0) Or DatabaseHelper.IsAnySharedFolderSelectedInListview(lvwFolders)
-        ReportButton.Enabled = lvwFolders.Items.Count > 0
+        cmdRemove.Enabled = lvwFolders.Items.Count > 0
     End Sub
 
     Private Sub AddFolderItem(ByRef lvwCtlName As ListView, ByRef strFolderPath As String, ByRef colSharedFolders As Collection, ByVal strImageKey As String)
@@ -472,11 +472,11 @@ Partial Public Class frmPowerSearchWizard
             If Me.ACEOption = "DACL" Then
                 InnerPanel.Visible = True
                 InnerPanel.BringToFront()
-                AdvancedPermissionsTreeView.ExpandAll()
+                trvAdvancedPermissions.ExpandAll()
             ElseIf Me.ACEOption = "SACL" Then
-                FooterPanel.Visible = True
-                FooterPanel.BringToFront()
-                AuditPermissionsTreeView.ExpandAll()
+                pnlSACL.Visible = True
+                pnlSACL.BringToFront()
+                trvAuditPermissions.ExpandAll()
             End If
         ElseIf _currentPage = 3 Then
             pnlAccountsSelection.Visible = True

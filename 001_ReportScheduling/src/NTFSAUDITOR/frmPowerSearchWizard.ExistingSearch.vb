@@ -27,27 +27,27 @@ Namespace NTFSAUDITOR
                 If ACEOption = "DACL" Then
                     'Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Common & Basic)
                     For Each strItemToSelect As String In commonPermissions
-                        SelectPermissions(BasicPermissionsTreeView, strItemToSelect, "F1")
+                        SelectPermissions(trvBasicPermissions, strItemToSelect, "F1")
                     Next
                     For Each strItemToSelect As String In basicPermissions
-                        SelectPermissions(BasicPermissionsTreeView, strItemToSelect, "b")
+                        SelectPermissions(trvBasicPermissions, strItemToSelect, "b")
                     Next
                     For Each strItemToSelect As String In advancedPermissions
                         ' Advanced permissions are looked up in a different tree from common and
                         ' basic ones; the Tag prefix ("F1", "b" or "a") keeps same-named nodes of
                         ' another kind from being checked.
-                        SelectPermissions(AdvancedPermissionsTreeView, strItemToSelect, "a")
+                        SelectPermissions(trvAdvancedPermissions, strItemToSelect, "a")
                     Next
-                    If basicPermissions.Count > 0 Then BasicPermissionsRadio.Checked = True
-                    ' Set after BasicPermissionsRadio, so when both lists have entries the full-access
+                    If basicPermissions.Count > 0 Then optBasicPermission.Checked = True
+                    ' Set after optBasicPermission, so when both lists have entries the full-access
                     ' choice is applied last.
-                    If advancedPermissions.Count > 0 Then SpecialPermissionsRadio.Checked = True
+                    If advancedPermissions.Count > 0 Then optAdvPermission.Checked = True
                 ElseIf ACEOption = "SACL" Then
                     'Multiple group permission selections are lost while creating new search from top ten icon in 5.4 (Common & Basic)
                     For Each strItemToSelect As String In advancedPermissions
                         ' For SACL only advanced selections are restored; for any other ACEOption
                         ' value nothing is selected.
-                        SelectPermissions(AuditPermissionsTreeView, strItemToSelect, "a")
+                        SelectPermissions(trvAuditPermissions, strItemToSelect, "a")
                     Next
                 End If
             Catch ex As Exception
@@ -134,25 +134,25 @@ Namespace NTFSAUDITOR
                 If ACEOption = "DACL" Then
                     ' Report type values other than 0, 1 or 2 leave the radios as they are.
                     If intReportType = 0 Then
-                        NoAccessRadio.Checked = True
+                        optShowBoth.Checked = True
                     ElseIf intReportType = 1 Then
-                        ExecuteAccessRadio.Checked = True
+                        optShowInherited.Checked = True
                     ElseIf intReportType = 2 Then
-                        WriteAccessRadio.Checked = True
+                        optShowExplicit.Checked = True
                     End If
                     ' Anything but "Y", including an empty flag, restores the full-access choice.
                     If strBasicPermissionsFlag = "Y" Then
-                        BasicPermissionsRadio.Checked = True
+                        optBasicPermission.Checked = True
                     Else
-                        SpecialPermissionsRadio.Checked = True
+                        optAdvPermission.Checked = True
                     End If
                 ElseIf ACEOption = "SACL" Then
                     If intReportType = 0 Then
-                        ScopeDomainRadio.Checked = True
+                        optSaclShowBoth.Checked = True
                     ElseIf intReportType = 1 Then
-                        ScopeAccountRadio.Checked = True
+                        optSaclInherit.Checked = True
                     ElseIf intReportType = 2 Then
-                        ScopeFolderRadio.Checked = True
+                        optSaclExplicit.Checked = True
                     End If
                 End If
                 ' Accounts are restored only for searches that do not include shares.
@@ -171,12 +171,12 @@ Namespace NTFSAUDITOR
                 ' Search fails to display the results for the report created based on 5.3.X search
                 GetSearchPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")), strReportName, blnHideIdenticalPermissions:=blnHideIdenticalPermissions, blnIncludeFiles:=blnIncludeFiles, blnExactpermissions:=blnExactPermissions)
                 chkHideIdenticalPermissions.Checked = blnHideIdenticalPermissions
-                ShowAllCheckBox.Checked = blnIncludeFiles
+                chkFiles.Checked = blnIncludeFiles
                 ' One stored flag drives a different checkbox depending on the ACE type.
                 If ACEOption = "DACL" Then
-                    ExactPermissionsCheckBox.Checked = blnExactPermissions
+                    chkExactPerms.Checked = blnExactPermissions
                 Else
-                    IncludeSubfoldersCheckBox.Checked = blnExactPermissions
+                    chkShowExactSACL.Checked = blnExactPermissions
                 End If
 
                 If _sharedFolders Is Nothing Then _sharedFolders = New Collection()

@@ -46,11 +46,11 @@ Partial Class frmPowerSearchWizard
 		Me.cmdCancel = New System.Windows.Forms.Button
 		Me.Sep2 = New System.Windows.Forms.TableLayoutPanel
 		Me.pnlFolders = New System.Windows.Forms.Panel
-		Me.ResetButton = New System.Windows.Forms.Button
+		Me.cmdShareProfileInfo = New System.Windows.Forms.Button
 		Me.Label2 = New System.Windows.Forms.Label
-		Me.SortComboBox = New System.Windows.Forms.ComboBox
-		Me.ReportButton = New System.Windows.Forms.Button
-		Me.ShowAllCheckBox = New System.Windows.Forms.CheckBox
+		Me.cboSavedShareProfiles = New System.Windows.Forms.ComboBox
+		Me.cmdRemove = New System.Windows.Forms.Button
+		Me.chkFiles = New System.Windows.Forms.CheckBox
 		Me.AddServer = New System.Windows.Forms.Button
 		Me.cmdImportFolderUNCPathFromFile = New System.Windows.Forms.Button
 		Me.chkHideIdenticalPermissions = New System.Windows.Forms.CheckBox
@@ -63,22 +63,22 @@ Partial Class frmPowerSearchWizard
 		Me.FolderToolTip = New System.Windows.Forms.ToolTip(Me._components)
 		Me.PathToolTip = New System.Windows.Forms.ToolTip(Me._components)
 		Me.InnerPanel = New System.Windows.Forms.Panel
-		Me.ExactPermissionsCheckBox = New System.Windows.Forms.CheckBox
+		Me.chkExactPerms = New System.Windows.Forms.CheckBox
 		Me.ContentPanel = New System.Windows.Forms.Panel
 		Me.OptionsGroupBox = New System.Windows.Forms.GroupBox
-		Me.WriteAccessRadio = New System.Windows.Forms.RadioButton
-		Me.ExecuteAccessRadio = New System.Windows.Forms.RadioButton
-		Me.NoAccessRadio = New System.Windows.Forms.RadioButton
-		Me.AllowCheckBox = New System.Windows.Forms.CheckBox
-		Me.DenyCheckBox = New System.Windows.Forms.CheckBox
+		Me.optShowExplicit = New System.Windows.Forms.RadioButton
+		Me.optShowInherited = New System.Windows.Forms.RadioButton
+		Me.optShowBoth = New System.Windows.Forms.RadioButton
+		Me.chkAllow = New System.Windows.Forms.CheckBox
+		Me.chkDeny = New System.Windows.Forms.CheckBox
 		Me.PermissionsGroupBox = New System.Windows.Forms.GroupBox
-		Me.BasicPermissionsTreeView = New System.Windows.Forms.TreeView
-		Me.AdvancedPermissionsTreeView = New System.Windows.Forms.TreeView
-		Me.SpecialPermissionsRadio = New System.Windows.Forms.RadioButton
-		Me.BasicPermissionsRadio = New System.Windows.Forms.RadioButton
+		Me.trvBasicPermissions = New System.Windows.Forms.TreeView
+		Me.trvAdvancedPermissions = New System.Windows.Forms.TreeView
+		Me.optAdvPermission = New System.Windows.Forms.RadioButton
+		Me.optBasicPermission = New System.Windows.Forms.RadioButton
 		Me.SecondaryPanel = New System.Windows.Forms.Panel
-		Me.ReportDescriptionTextBox = New System.Windows.Forms.TextBox
-		Me.ReportNameTextBox = New System.Windows.Forms.TextBox
+		Me.txtReportDecription = New System.Windows.Forms.TextBox
+		Me.txtReportName = New System.Windows.Forms.TextBox
 		Me.DescriptionLabel = New System.Windows.Forms.Label
 		Me.StatusLabel = New System.Windows.Forms.Label
 		Me.ButtonLayoutPanel = New System.Windows.Forms.TableLayoutPanel
@@ -87,13 +87,13 @@ Partial Class frmPowerSearchWizard
 		Me.TitleLabel = New System.Windows.Forms.Label
 		Me.SubtitleLabel = New System.Windows.Forms.Label
 		Me.NoteLabel = New System.Windows.Forms.Label
-		Me.ExportButton = New System.Windows.Forms.Button
+		Me.cmdReset = New System.Windows.Forms.Button
 		Me.SearchButton = New System.Windows.Forms.Button
 		Me.AccountComboBox = New System.Windows.Forms.ComboBox
-		Me.MoveDownButton = New System.Windows.Forms.Button
-		Me.MoveUpButton = New System.Windows.Forms.Button
-		Me.AddAccountButton = New System.Windows.Forms.Button
-		Me.ClearAccountsButton = New System.Windows.Forms.Button
+		Me.cmdRemoveAccounts = New System.Windows.Forms.Button
+		Me.cmdLoadLocalAccounts = New System.Windows.Forms.Button
+		Me.cmdUserAcctInfo = New System.Windows.Forms.Button
+		Me.cmdAdUserAccounts = New System.Windows.Forms.Button
 		Me.AccountNameTextBox = New System.Windows.Forms.TextBox
 		Me.lvwSelectedAccounts = New System.Windows.Forms.ListView
 		Me.ListView3 = New System.Windows.Forms.ListView
@@ -101,18 +101,18 @@ Partial Class frmPowerSearchWizard
 		Me.PreviewPictureRight = New System.Windows.Forms.PictureBox
 		Me.PreviewPictureLeft = New System.Windows.Forms.PictureBox
 		Me.HintToolTip = New System.Windows.Forms.ToolTip(Me._components)
-		Me.FooterPanel = New System.Windows.Forms.Panel
-		Me.IncludeSubfoldersCheckBox = New System.Windows.Forms.CheckBox
+		Me.pnlSACL = New System.Windows.Forms.Panel
+		Me.chkShowExactSACL = New System.Windows.Forms.CheckBox
 		Me.HeaderPanel = New System.Windows.Forms.Panel
-		Me.ScopeGroupBox = New System.Windows.Forms.GroupBox
-		Me.SuccessAndFailureCheckBox = New System.Windows.Forms.CheckBox
-		Me.ScopeFolderRadio = New System.Windows.Forms.RadioButton
-		Me.ScopeAccountRadio = New System.Windows.Forms.RadioButton
-		Me.ScopeDomainRadio = New System.Windows.Forms.RadioButton
-		Me.SuccessCheckBox = New System.Windows.Forms.CheckBox
-		Me.FailureCheckBox = New System.Windows.Forms.CheckBox
-		Me.InheritanceGroupBox = New System.Windows.Forms.GroupBox
-		Me.AuditPermissionsTreeView = New System.Windows.Forms.TreeView
+		Me.grpAuditType = New System.Windows.Forms.GroupBox
+		Me.chkAll = New System.Windows.Forms.CheckBox
+		Me.optSaclExplicit = New System.Windows.Forms.RadioButton
+		Me.optSaclInherit = New System.Windows.Forms.RadioButton
+		Me.optSaclShowBoth = New System.Windows.Forms.RadioButton
+		Me.chkSuccess = New System.Windows.Forms.CheckBox
+		Me.chkFailure = New System.Windows.Forms.CheckBox
+		Me.grpPermissions = New System.Windows.Forms.GroupBox
+		Me.trvAuditPermissions = New System.Windows.Forms.TreeView
 		Me.pnlFolders.SuspendLayout()
 		Me.InnerPanel.SuspendLayout()
 		Me.ContentPanel.SuspendLayout()
@@ -122,10 +122,10 @@ Partial Class frmPowerSearchWizard
 		Me.pnlAccountsSelection.SuspendLayout()
 		CType(Me.PreviewPictureRight, System.ComponentModel.ISupportInitialize).BeginInit()
 		CType(Me.PreviewPictureLeft, System.ComponentModel.ISupportInitialize).BeginInit()
-		Me.FooterPanel.SuspendLayout()
+		Me.pnlSACL.SuspendLayout()
 		Me.HeaderPanel.SuspendLayout()
-		Me.ScopeGroupBox.SuspendLayout()
-		Me.InheritanceGroupBox.SuspendLayout()
+		Me.grpAuditType.SuspendLayout()
+		Me.grpPermissions.SuspendLayout()
 		Me.SuspendLayout()
 		'
 		'PreviewLabel
@@ -205,11 +205,11 @@ Partial Class frmPowerSearchWizard
 		'pnlFolders
 		'
 		Me.pnlFolders.BackColor = System.Drawing.SystemColors.Control
-		Me.pnlFolders.Controls.Add(Me.ResetButton)
+		Me.pnlFolders.Controls.Add(Me.cmdShareProfileInfo)
 		Me.pnlFolders.Controls.Add(Me.Label2)
-		Me.pnlFolders.Controls.Add(Me.SortComboBox)
-		Me.pnlFolders.Controls.Add(Me.ReportButton)
-		Me.pnlFolders.Controls.Add(Me.ShowAllCheckBox)
+		Me.pnlFolders.Controls.Add(Me.cboSavedShareProfiles)
+		Me.pnlFolders.Controls.Add(Me.cmdRemove)
+		Me.pnlFolders.Controls.Add(Me.chkFiles)
 		Me.pnlFolders.Controls.Add(Me.AddServer)
 		Me.pnlFolders.Controls.Add(Me.cmdImportFolderUNCPathFromFile)
 		Me.pnlFolders.Controls.Add(Me.chkHideIdenticalPermissions)
@@ -229,21 +229,21 @@ Partial Class frmPowerSearchWizard
 		Me.pnlFolders.TabIndex = 87
 		Me.pnlFolders.Text = "Domains/Servers: "
 		'
-		'ResetButton
+		'cmdShareProfileInfo
 		'
-		Me.ResetButton.AutoSize = True
-		Me.ResetButton.BackColor = System.Drawing.SystemColors.Control
-		Me.ResetButton.Cursor = System.Windows.Forms.Cursors.Hand
-		Me.ResetButton.FlatAppearance.BorderSize = 0
-		Me.ResetButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-		Me.ResetButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-		Me.ResetButton.Image = CType(Nodes.GetObject("cmdShareProfileInfo.Image"), System.Drawing.Image)
-		Me.ResetButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-		Me.ResetButton.Location = New System.Drawing.Point(430, 34)
-		Me.ResetButton.Name = "cmdShareProfileInfo"
-		Me.ResetButton.Size = New System.Drawing.Size(22, 22)
-		Me.ResetButton.TabIndex = 168
-		Me.ResetButton.UseVisualStyleBackColor = False
+		Me.cmdShareProfileInfo.AutoSize = True
+		Me.cmdShareProfileInfo.BackColor = System.Drawing.SystemColors.Control
+		Me.cmdShareProfileInfo.Cursor = System.Windows.Forms.Cursors.Hand
+		Me.cmdShareProfileInfo.FlatAppearance.BorderSize = 0
+		Me.cmdShareProfileInfo.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+		Me.cmdShareProfileInfo.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+		Me.cmdShareProfileInfo.Image = CType(Nodes.GetObject("cmdShareProfileInfo.Image"), System.Drawing.Image)
+		Me.cmdShareProfileInfo.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+		Me.cmdShareProfileInfo.Location = New System.Drawing.Point(430, 34)
+		Me.cmdShareProfileInfo.Name = "cmdShareProfileInfo"
+		Me.cmdShareProfileInfo.Size = New System.Drawing.Size(22, 22)
+		Me.cmdShareProfileInfo.TabIndex = 168
+		Me.cmdShareProfileInfo.UseVisualStyleBackColor = False
 		'
 		'Label2
 		'
@@ -259,33 +259,33 @@ Partial Class frmPowerSearchWizard
 		Me.Label2.TabIndex = 167
 		Me.Label2.Text = "Scan Profile (Shares):"
 		'
-		'SortComboBox
+		'cboSavedShareProfiles
 		'
-		Me.SortComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-		Me.SortComboBox.FormattingEnabled = True
-		Me.SortComboBox.Location = New System.Drawing.Point(140, 34)
-		Me.SortComboBox.Name = "cboSavedShareProfiles"
-		Me.SortComboBox.Size = New System.Drawing.Size(281, 22)
-		Me.SortComboBox.TabIndex = 166
+		Me.cboSavedShareProfiles.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+		Me.cboSavedShareProfiles.FormattingEnabled = True
+		Me.cboSavedShareProfiles.Location = New System.Drawing.Point(140, 34)
+		Me.cboSavedShareProfiles.Name = "cboSavedShareProfiles"
+		Me.cboSavedShareProfiles.Size = New System.Drawing.Size(281, 22)
+		Me.cboSavedShareProfiles.TabIndex = 166
 		'
-		'ReportButton
+		'cmdRemove
 		'
-		Me.ReportButton.Location = New System.Drawing.Point(604, 138)
-		Me.ReportButton.Name = "cmdRemove"
-		Me.ReportButton.Size = New System.Drawing.Size(64, 23)
-		Me.ReportButton.TabIndex = 77
-		Me.ReportButton.Text = "Re&move"
-		Me.ReportButton.UseVisualStyleBackColor = True
+		Me.cmdRemove.Location = New System.Drawing.Point(604, 138)
+		Me.cmdRemove.Name = "cmdRemove"
+		Me.cmdRemove.Size = New System.Drawing.Size(64, 23)
+		Me.cmdRemove.TabIndex = 77
+		Me.cmdRemove.Text = "Re&move"
+		Me.cmdRemove.UseVisualStyleBackColor = True
 		'
-		'ShowAllCheckBox
+		'chkFiles
 		'
-		Me.ShowAllCheckBox.AutoSize = True
-		Me.ShowAllCheckBox.Location = New System.Drawing.Point(13, 345)
-		Me.ShowAllCheckBox.Name = "chkFiles"
-		Me.ShowAllCheckBox.Size = New System.Drawing.Size(191, 18)
-		Me.ShowAllCheckBox.TabIndex = 76
-		Me.ShowAllCheckBox.Text = "Include files &present inside folders"
-		Me.ShowAllCheckBox.UseVisualStyleBackColor = True
+		Me.chkFiles.AutoSize = True
+		Me.chkFiles.Location = New System.Drawing.Point(13, 345)
+		Me.chkFiles.Name = "chkFiles"
+		Me.chkFiles.Size = New System.Drawing.Size(191, 18)
+		Me.chkFiles.TabIndex = 76
+		Me.chkFiles.Text = "Include files &present inside folders"
+		Me.chkFiles.UseVisualStyleBackColor = True
 		'
 		'AddServer
 		'
@@ -414,7 +414,7 @@ Partial Class frmPowerSearchWizard
 		'
 		'InnerPanel
 		'
-		Me.InnerPanel.Controls.Add(Me.ExactPermissionsCheckBox)
+		Me.InnerPanel.Controls.Add(Me.chkExactPerms)
 		Me.InnerPanel.Controls.Add(Me.ContentPanel)
 		Me.InnerPanel.Location = New System.Drawing.Point(0, 87)
 		Me.InnerPanel.Name = "pnlPermissions"
@@ -422,15 +422,15 @@ Partial Class frmPowerSearchWizard
 		Me.InnerPanel.TabIndex = 163
 		Me.InnerPanel.Tag = "permissions"
 		'
-		'ExactPermissionsCheckBox
+		'chkExactPerms
 		'
-		Me.ExactPermissionsCheckBox.AutoSize = True
-		Me.ExactPermissionsCheckBox.Location = New System.Drawing.Point(23, 347)
-		Me.ExactPermissionsCheckBox.Name = "chkExactPerms"
-		Me.ExactPermissionsCheckBox.Size = New System.Drawing.Size(347, 17)
-		Me.ExactPermissionsCheckBox.TabIndex = 3
-		Me.ExactPermissionsCheckBox.Text = "Show exact match (folders/files that have exactly these permissions)"
-		Me.ExactPermissionsCheckBox.UseVisualStyleBackColor = True
+		Me.chkExactPerms.AutoSize = True
+		Me.chkExactPerms.Location = New System.Drawing.Point(23, 347)
+		Me.chkExactPerms.Name = "chkExactPerms"
+		Me.chkExactPerms.Size = New System.Drawing.Size(347, 17)
+		Me.chkExactPerms.TabIndex = 3
+		Me.chkExactPerms.Text = "Show exact match (folders/files that have exactly these permissions)"
+		Me.chkExactPerms.UseVisualStyleBackColor = True
 		'
 		'ContentPanel
 		'
@@ -443,11 +443,11 @@ Partial Class frmPowerSearchWizard
 		'
 		'OptionsGroupBox
 		'
-		Me.OptionsGroupBox.Controls.Add(Me.WriteAccessRadio)
-		Me.OptionsGroupBox.Controls.Add(Me.ExecuteAccessRadio)
-		Me.OptionsGroupBox.Controls.Add(Me.NoAccessRadio)
-		Me.OptionsGroupBox.Controls.Add(Me.AllowCheckBox)
-		Me.OptionsGroupBox.Controls.Add(Me.DenyCheckBox)
+		Me.OptionsGroupBox.Controls.Add(Me.optShowExplicit)
+		Me.OptionsGroupBox.Controls.Add(Me.optShowInherited)
+		Me.OptionsGroupBox.Controls.Add(Me.optShowBoth)
+		Me.OptionsGroupBox.Controls.Add(Me.chkAllow)
+		Me.OptionsGroupBox.Controls.Add(Me.chkDeny)
 		Me.OptionsGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.OptionsGroupBox.Location = New System.Drawing.Point(8, 4)
 		Me.OptionsGroupBox.Name = "GroupBox3"
@@ -456,65 +456,65 @@ Partial Class frmPowerSearchWizard
 		Me.OptionsGroupBox.TabStop = False
 		Me.OptionsGroupBox.Text = "ACE Type"
 		'
-		'WriteAccessRadio
+		'optShowExplicit
 		'
-		Me.WriteAccessRadio.AutoSize = True
-		Me.WriteAccessRadio.Location = New System.Drawing.Point(377, 42)
-		Me.WriteAccessRadio.Name = "optShowExplicit"
-		Me.WriteAccessRadio.Size = New System.Drawing.Size(109, 17)
-		Me.WriteAccessRadio.TabIndex = 10
-		Me.WriteAccessRadio.TabStop = True
-		Me.WriteAccessRadio.Text = "Show explicit only"
-		Me.WriteAccessRadio.UseVisualStyleBackColor = True
+		Me.optShowExplicit.AutoSize = True
+		Me.optShowExplicit.Location = New System.Drawing.Point(377, 42)
+		Me.optShowExplicit.Name = "optShowExplicit"
+		Me.optShowExplicit.Size = New System.Drawing.Size(109, 17)
+		Me.optShowExplicit.TabIndex = 10
+		Me.optShowExplicit.TabStop = True
+		Me.optShowExplicit.Text = "Show explicit only"
+		Me.optShowExplicit.UseVisualStyleBackColor = True
 		'
-		'ExecuteAccessRadio
+		'optShowInherited
 		'
-		Me.ExecuteAccessRadio.AutoSize = True
-		Me.ExecuteAccessRadio.Location = New System.Drawing.Point(252, 42)
-		Me.ExecuteAccessRadio.Name = "optShowInherited"
-		Me.ExecuteAccessRadio.Size = New System.Drawing.Size(117, 17)
-		Me.ExecuteAccessRadio.TabIndex = 9
-		Me.ExecuteAccessRadio.TabStop = True
-		Me.ExecuteAccessRadio.Text = "Show inherited only"
-		Me.ExecuteAccessRadio.UseVisualStyleBackColor = True
+		Me.optShowInherited.AutoSize = True
+		Me.optShowInherited.Location = New System.Drawing.Point(252, 42)
+		Me.optShowInherited.Name = "optShowInherited"
+		Me.optShowInherited.Size = New System.Drawing.Size(117, 17)
+		Me.optShowInherited.TabIndex = 9
+		Me.optShowInherited.TabStop = True
+		Me.optShowInherited.Text = "Show inherited only"
+		Me.optShowInherited.UseVisualStyleBackColor = True
 		'
-		'NoAccessRadio
+		'optShowBoth
 		'
-		Me.NoAccessRadio.AutoSize = True
-		Me.NoAccessRadio.Location = New System.Drawing.Point(15, 42)
-		Me.NoAccessRadio.Name = "optShowBoth"
-		Me.NoAccessRadio.Size = New System.Drawing.Size(227, 17)
-		Me.NoAccessRadio.TabIndex = 8
-		Me.NoAccessRadio.TabStop = True
-		Me.NoAccessRadio.Text = "Show both inherited and explicitly assigned"
-		Me.NoAccessRadio.UseVisualStyleBackColor = True
+		Me.optShowBoth.AutoSize = True
+		Me.optShowBoth.Location = New System.Drawing.Point(15, 42)
+		Me.optShowBoth.Name = "optShowBoth"
+		Me.optShowBoth.Size = New System.Drawing.Size(227, 17)
+		Me.optShowBoth.TabIndex = 8
+		Me.optShowBoth.TabStop = True
+		Me.optShowBoth.Text = "Show both inherited and explicitly assigned"
+		Me.optShowBoth.UseVisualStyleBackColor = True
 		'
-		'AllowCheckBox
+		'chkAllow
 		'
-		Me.AllowCheckBox.AutoSize = True
-		Me.AllowCheckBox.Location = New System.Drawing.Point(15, 17)
-		Me.AllowCheckBox.Name = "chkAllow"
-		Me.AllowCheckBox.Size = New System.Drawing.Size(51, 17)
-		Me.AllowCheckBox.TabIndex = 4
-		Me.AllowCheckBox.Text = "Allow"
-		Me.AllowCheckBox.UseVisualStyleBackColor = True
+		Me.chkAllow.AutoSize = True
+		Me.chkAllow.Location = New System.Drawing.Point(15, 17)
+		Me.chkAllow.Name = "chkAllow"
+		Me.chkAllow.Size = New System.Drawing.Size(51, 17)
+		Me.chkAllow.TabIndex = 4
+		Me.chkAllow.Text = "Allow"
+		Me.chkAllow.UseVisualStyleBackColor = True
 		'
-		'DenyCheckBox
+		'chkDeny
 		'
-		Me.DenyCheckBox.AutoSize = True
-		Me.DenyCheckBox.Location = New System.Drawing.Point(87, 17)
-		Me.DenyCheckBox.Name = "chkDeny"
-		Me.DenyCheckBox.Size = New System.Drawing.Size(51, 17)
-		Me.DenyCheckBox.TabIndex = 5
-		Me.DenyCheckBox.Text = "Deny"
-		Me.DenyCheckBox.UseVisualStyleBackColor = True
+		Me.chkDeny.AutoSize = True
+		Me.chkDeny.Location = New System.Drawing.Point(87, 17)
+		Me.chkDeny.Name = "chkDeny"
+		Me.chkDeny.Size = New System.Drawing.Size(51, 17)
+		Me.chkDeny.TabIndex = 5
+		Me.chkDeny.Text = "Deny"
+		Me.chkDeny.UseVisualStyleBackColor = True
 		'
 		'PermissionsGroupBox
 		'
-		Me.PermissionsGroupBox.Controls.Add(Me.BasicPermissionsTreeView)
-		Me.PermissionsGroupBox.Controls.Add(Me.AdvancedPermissionsTreeView)
-		Me.PermissionsGroupBox.Controls.Add(Me.SpecialPermissionsRadio)
-		Me.PermissionsGroupBox.Controls.Add(Me.BasicPermissionsRadio)
+		Me.PermissionsGroupBox.Controls.Add(Me.trvBasicPermissions)
+		Me.PermissionsGroupBox.Controls.Add(Me.trvAdvancedPermissions)
+		Me.PermissionsGroupBox.Controls.Add(Me.optAdvPermission)
+		Me.PermissionsGroupBox.Controls.Add(Me.optBasicPermission)
 		Me.PermissionsGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.PermissionsGroupBox.Location = New System.Drawing.Point(9, 79)
 		Me.PermissionsGroupBox.Name = "GroupBox1"
@@ -523,11 +523,11 @@ Partial Class frmPowerSearchWizard
 		Me.PermissionsGroupBox.TabStop = False
 		Me.PermissionsGroupBox.Text = "Permissions"
 		'
-		'BasicPermissionsTreeView
+		'trvBasicPermissions
 		'
-		Me.BasicPermissionsTreeView.CheckBoxes = True
-		Me.BasicPermissionsTreeView.Location = New System.Drawing.Point(19, 40)
-		Me.BasicPermissionsTreeView.Name = "trvBasicPermissions"
+		Me.trvBasicPermissions.CheckBoxes = True
+		Me.trvBasicPermissions.Location = New System.Drawing.Point(19, 40)
+		Me.trvBasicPermissions.Name = "trvBasicPermissions"
 		TreeNode1.Name = "Node0"
 		TreeNode1.Tag = "F1"
 		TreeNode1.Text = "Full Control"
@@ -546,15 +546,15 @@ Partial Class frmPowerSearchWizard
 		TreeNode6.Name = "Node8"
 		TreeNode6.Tag = "b7"
 		TreeNode6.Text = "Write"
-		Me.BasicPermissionsTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode1, TreeNode2, TreeNode3, TreeNode4, TreeNode5, TreeNode6})
-		Me.BasicPermissionsTreeView.Size = New System.Drawing.Size(249, 200)
-		Me.BasicPermissionsTreeView.TabIndex = 15
+		Me.trvBasicPermissions.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode1, TreeNode2, TreeNode3, TreeNode4, TreeNode5, TreeNode6})
+		Me.trvBasicPermissions.Size = New System.Drawing.Size(249, 200)
+		Me.trvBasicPermissions.TabIndex = 15
 		'
-		'AdvancedPermissionsTreeView
+		'trvAdvancedPermissions
 		'
-		Me.AdvancedPermissionsTreeView.CheckBoxes = True
-		Me.AdvancedPermissionsTreeView.Location = New System.Drawing.Point(309, 40)
-		Me.AdvancedPermissionsTreeView.Name = "trvAdvancedPermissions"
+		Me.trvAdvancedPermissions.CheckBoxes = True
+		Me.trvAdvancedPermissions.Location = New System.Drawing.Point(309, 40)
+		Me.trvAdvancedPermissions.Name = "trvAdvancedPermissions"
 		TreeNode7.Name = "Node11"
 		TreeNode7.Tag = "a2"
 		TreeNode7.Text = "Traverse Folder / Execute File"
@@ -594,36 +594,36 @@ Partial Class frmPowerSearchWizard
 		TreeNode19.Name = "Node23"
 		TreeNode19.Tag = "a14"
 		TreeNode19.Text = "Take Ownership"
-		Me.AdvancedPermissionsTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode7, TreeNode8, TreeNode9, TreeNode10, TreeNode11, TreeNode12, TreeNode13, TreeNode14, TreeNode15, TreeNode16, TreeNode17, TreeNode18, TreeNode19})
-		Me.AdvancedPermissionsTreeView.Size = New System.Drawing.Size(292, 200)
-		Me.AdvancedPermissionsTreeView.TabIndex = 15
+		Me.trvAdvancedPermissions.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode7, TreeNode8, TreeNode9, TreeNode10, TreeNode11, TreeNode12, TreeNode13, TreeNode14, TreeNode15, TreeNode16, TreeNode17, TreeNode18, TreeNode19})
+		Me.trvAdvancedPermissions.Size = New System.Drawing.Size(292, 200)
+		Me.trvAdvancedPermissions.TabIndex = 15
 		'
-		'SpecialPermissionsRadio
+		'optAdvPermission
 		'
-		Me.SpecialPermissionsRadio.AutoSize = True
-		Me.SpecialPermissionsRadio.Location = New System.Drawing.Point(291, 17)
-		Me.SpecialPermissionsRadio.Name = "optAdvPermission"
-		Me.SpecialPermissionsRadio.Size = New System.Drawing.Size(118, 17)
-		Me.SpecialPermissionsRadio.TabIndex = 19
-		Me.SpecialPermissionsRadio.TabStop = True
-		Me.SpecialPermissionsRadio.Text = "Special Permissions"
-		Me.SpecialPermissionsRadio.UseVisualStyleBackColor = True
+		Me.optAdvPermission.AutoSize = True
+		Me.optAdvPermission.Location = New System.Drawing.Point(291, 17)
+		Me.optAdvPermission.Name = "optAdvPermission"
+		Me.optAdvPermission.Size = New System.Drawing.Size(118, 17)
+		Me.optAdvPermission.TabIndex = 19
+		Me.optAdvPermission.TabStop = True
+		Me.optAdvPermission.Text = "Special Permissions"
+		Me.optAdvPermission.UseVisualStyleBackColor = True
 		'
-		'BasicPermissionsRadio
+		'optBasicPermission
 		'
-		Me.BasicPermissionsRadio.AutoSize = True
-		Me.BasicPermissionsRadio.Location = New System.Drawing.Point(4, 17)
-		Me.BasicPermissionsRadio.Name = "optBasicPermission"
-		Me.BasicPermissionsRadio.Size = New System.Drawing.Size(109, 17)
-		Me.BasicPermissionsRadio.TabIndex = 18
-		Me.BasicPermissionsRadio.TabStop = True
-		Me.BasicPermissionsRadio.Text = "Basic Permissions"
-		Me.BasicPermissionsRadio.UseVisualStyleBackColor = True
+		Me.optBasicPermission.AutoSize = True
+		Me.optBasicPermission.Location = New System.Drawing.Point(4, 17)
+		Me.optBasicPermission.Name = "optBasicPermission"
+		Me.optBasicPermission.Size = New System.Drawing.Size(109, 17)
+		Me.optBasicPermission.TabIndex = 18
+		Me.optBasicPermission.TabStop = True
+		Me.optBasicPermission.Text = "Basic Permissions"
+		Me.optBasicPermission.UseVisualStyleBackColor = True
 		'
 		'SecondaryPanel
 		'
-		Me.SecondaryPanel.Controls.Add(Me.ReportDescriptionTextBox)
-		Me.SecondaryPanel.Controls.Add(Me.ReportNameTextBox)
+		Me.SecondaryPanel.Controls.Add(Me.txtReportDecription)
+		Me.SecondaryPanel.Controls.Add(Me.txtReportName)
 		Me.SecondaryPanel.Controls.Add(Me.DescriptionLabel)
 		Me.SecondaryPanel.Controls.Add(Me.StatusLabel)
 		Me.SecondaryPanel.Location = New System.Drawing.Point(0, 87)
@@ -631,19 +631,19 @@ Partial Class frmPowerSearchWizard
 		Me.SecondaryPanel.Size = New System.Drawing.Size(674, 371)
 		Me.SecondaryPanel.TabIndex = 15
 		'
-		'ReportDescriptionTextBox
+		'txtReportDecription
 		'
-		Me.ReportDescriptionTextBox.Location = New System.Drawing.Point(152, 64)
-		Me.ReportDescriptionTextBox.Name = "txtReportDecription"
-		Me.ReportDescriptionTextBox.Size = New System.Drawing.Size(371, 20)
-		Me.ReportDescriptionTextBox.TabIndex = 3
+		Me.txtReportDecription.Location = New System.Drawing.Point(152, 64)
+		Me.txtReportDecription.Name = "txtReportDecription"
+		Me.txtReportDecription.Size = New System.Drawing.Size(371, 20)
+		Me.txtReportDecription.TabIndex = 3
 		'
-		'ReportNameTextBox
+		'txtReportName
 		'
-		Me.ReportNameTextBox.Location = New System.Drawing.Point(152, 30)
-		Me.ReportNameTextBox.Name = "txtReportName"
-		Me.ReportNameTextBox.Size = New System.Drawing.Size(241, 20)
-		Me.ReportNameTextBox.TabIndex = 2
+		Me.txtReportName.Location = New System.Drawing.Point(152, 30)
+		Me.txtReportName.Name = "txtReportName"
+		Me.txtReportName.Size = New System.Drawing.Size(241, 20)
+		Me.txtReportName.TabIndex = 2
 		'
 		'DescriptionLabel
 		'
@@ -685,13 +685,13 @@ Partial Class frmPowerSearchWizard
 		Me.pnlAccountsSelection.Controls.Add(Me.TitleLabel)
 		Me.pnlAccountsSelection.Controls.Add(Me.SubtitleLabel)
 		Me.pnlAccountsSelection.Controls.Add(Me.NoteLabel)
-		Me.pnlAccountsSelection.Controls.Add(Me.ExportButton)
+		Me.pnlAccountsSelection.Controls.Add(Me.cmdReset)
 		Me.pnlAccountsSelection.Controls.Add(Me.SearchButton)
 		Me.pnlAccountsSelection.Controls.Add(Me.AccountComboBox)
-		Me.pnlAccountsSelection.Controls.Add(Me.MoveDownButton)
-		Me.pnlAccountsSelection.Controls.Add(Me.MoveUpButton)
-		Me.pnlAccountsSelection.Controls.Add(Me.AddAccountButton)
-		Me.pnlAccountsSelection.Controls.Add(Me.ClearAccountsButton)
+		Me.pnlAccountsSelection.Controls.Add(Me.cmdRemoveAccounts)
+		Me.pnlAccountsSelection.Controls.Add(Me.cmdLoadLocalAccounts)
+		Me.pnlAccountsSelection.Controls.Add(Me.cmdUserAcctInfo)
+		Me.pnlAccountsSelection.Controls.Add(Me.cmdAdUserAccounts)
 		Me.pnlAccountsSelection.Controls.Add(Me.AccountNameTextBox)
 		Me.pnlAccountsSelection.Controls.Add(Me.lvwSelectedAccounts)
 		Me.pnlAccountsSelection.Controls.Add(Me.ListView3)
@@ -749,14 +749,14 @@ Partial Class frmPowerSearchWizard
 		Me.NoteLabel.TabIndex = 168
 		Me.NoteLabel.Text = "Accounts from Scan Profiles (Users/Groups):"
 		'
-		'ExportButton
+		'cmdReset
 		'
-		Me.ExportButton.Location = New System.Drawing.Point(573, 144)
-		Me.ExportButton.Name = "cmdReset"
-		Me.ExportButton.Size = New System.Drawing.Size(92, 23)
-		Me.ExportButton.TabIndex = 167
-		Me.ExportButton.Text = "Re&set"
-		Me.ExportButton.UseVisualStyleBackColor = True
+		Me.cmdReset.Location = New System.Drawing.Point(573, 144)
+		Me.cmdReset.Name = "cmdReset"
+		Me.cmdReset.Size = New System.Drawing.Size(92, 23)
+		Me.cmdReset.TabIndex = 167
+		Me.cmdReset.Text = "Re&set"
+		Me.cmdReset.UseVisualStyleBackColor = True
 		'
 		'SearchButton
 		'
@@ -776,52 +776,52 @@ Partial Class frmPowerSearchWizard
 		Me.AccountComboBox.Size = New System.Drawing.Size(214, 22)
 		Me.AccountComboBox.TabIndex = 158
 		'
-		'MoveDownButton
+		'cmdRemoveAccounts
 		'
-		Me.MoveDownButton.Location = New System.Drawing.Point(573, 115)
-		Me.MoveDownButton.Name = "cmdRemoveAccounts"
-		Me.MoveDownButton.Size = New System.Drawing.Size(92, 23)
-		Me.MoveDownButton.TabIndex = 164
-		Me.MoveDownButton.Text = " Rem&ove"
-		Me.MoveDownButton.UseVisualStyleBackColor = True
+		Me.cmdRemoveAccounts.Location = New System.Drawing.Point(573, 115)
+		Me.cmdRemoveAccounts.Name = "cmdRemoveAccounts"
+		Me.cmdRemoveAccounts.Size = New System.Drawing.Size(92, 23)
+		Me.cmdRemoveAccounts.TabIndex = 164
+		Me.cmdRemoveAccounts.Text = " Rem&ove"
+		Me.cmdRemoveAccounts.UseVisualStyleBackColor = True
 		'
-		'MoveUpButton
+		'cmdLoadLocalAccounts
 		'
-		Me.MoveUpButton.Location = New System.Drawing.Point(661, 309)
-		Me.MoveUpButton.Name = "cmdLoadLocalAccounts"
-		Me.MoveUpButton.Size = New System.Drawing.Size(10, 23)
-		Me.MoveUpButton.TabIndex = 163
-		Me.MoveUpButton.Text = " &Local Accounts..."
-		Me.MoveUpButton.UseVisualStyleBackColor = True
-		Me.MoveUpButton.Visible = False
+		Me.cmdLoadLocalAccounts.Location = New System.Drawing.Point(661, 309)
+		Me.cmdLoadLocalAccounts.Name = "cmdLoadLocalAccounts"
+		Me.cmdLoadLocalAccounts.Size = New System.Drawing.Size(10, 23)
+		Me.cmdLoadLocalAccounts.TabIndex = 163
+		Me.cmdLoadLocalAccounts.Text = " &Local Accounts..."
+		Me.cmdLoadLocalAccounts.UseVisualStyleBackColor = True
+		Me.cmdLoadLocalAccounts.Visible = False
 		'
-		'AddAccountButton
+		'cmdUserAcctInfo
 		'
-		Me.AddAccountButton.AutoSize = True
-		Me.AddAccountButton.BackColor = System.Drawing.SystemColors.Control
-		Me.AddAccountButton.Cursor = System.Windows.Forms.Cursors.Hand
-		Me.AddAccountButton.FlatAppearance.BorderSize = 0
-		Me.AddAccountButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-		Me.AddAccountButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-		Me.AddAccountButton.Image = CType(Nodes.GetObject("cmdUserAcctInfo.Image"), System.Drawing.Image)
-		Me.AddAccountButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-		Me.AddAccountButton.Location = New System.Drawing.Point(579, 7)
-		Me.AddAccountButton.Name = "cmdUserAcctInfo"
-		Me.AddAccountButton.Size = New System.Drawing.Size(22, 22)
-		Me.AddAccountButton.TabIndex = 152
-		Me.AddAccountButton.UseVisualStyleBackColor = False
+		Me.cmdUserAcctInfo.AutoSize = True
+		Me.cmdUserAcctInfo.BackColor = System.Drawing.SystemColors.Control
+		Me.cmdUserAcctInfo.Cursor = System.Windows.Forms.Cursors.Hand
+		Me.cmdUserAcctInfo.FlatAppearance.BorderSize = 0
+		Me.cmdUserAcctInfo.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+		Me.cmdUserAcctInfo.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+		Me.cmdUserAcctInfo.Image = CType(Nodes.GetObject("cmdUserAcctInfo.Image"), System.Drawing.Image)
+		Me.cmdUserAcctInfo.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+		Me.cmdUserAcctInfo.Location = New System.Drawing.Point(579, 7)
+		Me.cmdUserAcctInfo.Name = "cmdUserAcctInfo"
+		Me.cmdUserAcctInfo.Size = New System.Drawing.Size(22, 22)
+		Me.cmdUserAcctInfo.TabIndex = 152
+		Me.cmdUserAcctInfo.UseVisualStyleBackColor = False
 		'
-		'ClearAccountsButton
+		'cmdAdUserAccounts
 		'
-		Me.ClearAccountsButton.Image = CType(Nodes.GetObject("cmdAdUserAccounts.Image"), System.Drawing.Image)
-		Me.ClearAccountsButton.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-		Me.ClearAccountsButton.Location = New System.Drawing.Point(480, 4)
-		Me.ClearAccountsButton.Name = "cmdAdUserAccounts"
-		Me.ClearAccountsButton.Size = New System.Drawing.Size(93, 23)
-		Me.ClearAccountsButton.TabIndex = 151
-		Me.ClearAccountsButton.Text = "A&dd to list"
-		Me.ClearAccountsButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-		Me.ClearAccountsButton.UseVisualStyleBackColor = True
+		Me.cmdAdUserAccounts.Image = CType(Nodes.GetObject("cmdAdUserAccounts.Image"), System.Drawing.Image)
+		Me.cmdAdUserAccounts.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+		Me.cmdAdUserAccounts.Location = New System.Drawing.Point(480, 4)
+		Me.cmdAdUserAccounts.Name = "cmdAdUserAccounts"
+		Me.cmdAdUserAccounts.Size = New System.Drawing.Size(93, 23)
+		Me.cmdAdUserAccounts.TabIndex = 151
+		Me.cmdAdUserAccounts.Text = "A&dd to list"
+		Me.cmdAdUserAccounts.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+		Me.cmdAdUserAccounts.UseVisualStyleBackColor = True
 		'
 		'AccountNameTextBox
 		'
@@ -890,130 +890,130 @@ Partial Class frmPowerSearchWizard
 		Me.PreviewPictureLeft.TabIndex = 12
 		Me.PreviewPictureLeft.TabStop = False
 		'
-		'FooterPanel
+		'pnlSACL
 		'
-		Me.FooterPanel.Controls.Add(Me.IncludeSubfoldersCheckBox)
-		Me.FooterPanel.Controls.Add(Me.HeaderPanel)
-		Me.FooterPanel.Location = New System.Drawing.Point(0, 87)
-		Me.FooterPanel.Name = "pnlSACL"
-		Me.FooterPanel.Size = New System.Drawing.Size(674, 371)
-		Me.FooterPanel.TabIndex = 166
-		Me.FooterPanel.Tag = "permissions"
+		Me.pnlSACL.Controls.Add(Me.chkShowExactSACL)
+		Me.pnlSACL.Controls.Add(Me.HeaderPanel)
+		Me.pnlSACL.Location = New System.Drawing.Point(0, 87)
+		Me.pnlSACL.Name = "pnlSACL"
+		Me.pnlSACL.Size = New System.Drawing.Size(674, 371)
+		Me.pnlSACL.TabIndex = 166
+		Me.pnlSACL.Tag = "permissions"
 		'
-		'IncludeSubfoldersCheckBox
+		'chkShowExactSACL
 		'
-		Me.IncludeSubfoldersCheckBox.AutoSize = True
-		Me.IncludeSubfoldersCheckBox.Location = New System.Drawing.Point(23, 347)
-		Me.IncludeSubfoldersCheckBox.Name = "chkShowExactSACL"
-		Me.IncludeSubfoldersCheckBox.Size = New System.Drawing.Size(347, 17)
-		Me.IncludeSubfoldersCheckBox.TabIndex = 3
-		Me.IncludeSubfoldersCheckBox.Text = "Show exact match (folders/files that have exactly these permissions)"
-		Me.IncludeSubfoldersCheckBox.UseVisualStyleBackColor = True
+		Me.chkShowExactSACL.AutoSize = True
+		Me.chkShowExactSACL.Location = New System.Drawing.Point(23, 347)
+		Me.chkShowExactSACL.Name = "chkShowExactSACL"
+		Me.chkShowExactSACL.Size = New System.Drawing.Size(347, 17)
+		Me.chkShowExactSACL.TabIndex = 3
+		Me.chkShowExactSACL.Text = "Show exact match (folders/files that have exactly these permissions)"
+		Me.chkShowExactSACL.UseVisualStyleBackColor = True
 		'
 		'HeaderPanel
 		'
-		Me.HeaderPanel.Controls.Add(Me.ScopeGroupBox)
-		Me.HeaderPanel.Controls.Add(Me.InheritanceGroupBox)
+		Me.HeaderPanel.Controls.Add(Me.grpAuditType)
+		Me.HeaderPanel.Controls.Add(Me.grpPermissions)
 		Me.HeaderPanel.Location = New System.Drawing.Point(8, 13)
 		Me.HeaderPanel.Name = "Panel2"
 		Me.HeaderPanel.Size = New System.Drawing.Size(657, 328)
 		Me.HeaderPanel.TabIndex = 166
 		'
-		'ScopeGroupBox
+		'grpAuditType
 		'
-		Me.ScopeGroupBox.Controls.Add(Me.SuccessAndFailureCheckBox)
-		Me.ScopeGroupBox.Controls.Add(Me.ScopeFolderRadio)
-		Me.ScopeGroupBox.Controls.Add(Me.ScopeAccountRadio)
-		Me.ScopeGroupBox.Controls.Add(Me.ScopeDomainRadio)
-		Me.ScopeGroupBox.Controls.Add(Me.SuccessCheckBox)
-		Me.ScopeGroupBox.Controls.Add(Me.FailureCheckBox)
-		Me.ScopeGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
-		Me.ScopeGroupBox.Location = New System.Drawing.Point(8, 4)
-		Me.ScopeGroupBox.Name = "grpAuditType"
-		Me.ScopeGroupBox.Size = New System.Drawing.Size(614, 67)
-		Me.ScopeGroupBox.TabIndex = 22
-		Me.ScopeGroupBox.TabStop = False
-		Me.ScopeGroupBox.Text = "Audit Type"
+		Me.grpAuditType.Controls.Add(Me.chkAll)
+		Me.grpAuditType.Controls.Add(Me.optSaclExplicit)
+		Me.grpAuditType.Controls.Add(Me.optSaclInherit)
+		Me.grpAuditType.Controls.Add(Me.optSaclShowBoth)
+		Me.grpAuditType.Controls.Add(Me.chkSuccess)
+		Me.grpAuditType.Controls.Add(Me.chkFailure)
+		Me.grpAuditType.ForeColor = System.Drawing.SystemColors.ControlText
+		Me.grpAuditType.Location = New System.Drawing.Point(8, 4)
+		Me.grpAuditType.Name = "grpAuditType"
+		Me.grpAuditType.Size = New System.Drawing.Size(614, 67)
+		Me.grpAuditType.TabIndex = 22
+		Me.grpAuditType.TabStop = False
+		Me.grpAuditType.Text = "Audit Type"
 		'
-		'SuccessAndFailureCheckBox
+		'chkAll
 		'
-		Me.SuccessAndFailureCheckBox.AutoSize = True
-		Me.SuccessAndFailureCheckBox.Location = New System.Drawing.Point(150, 17)
-		Me.SuccessAndFailureCheckBox.Name = "chkAll"
-		Me.SuccessAndFailureCheckBox.Size = New System.Drawing.Size(147, 17)
-		Me.SuccessAndFailureCheckBox.TabIndex = 11
-		Me.SuccessAndFailureCheckBox.Text = "Both Success and Failure"
-		Me.SuccessAndFailureCheckBox.UseVisualStyleBackColor = True
+		Me.chkAll.AutoSize = True
+		Me.chkAll.Location = New System.Drawing.Point(150, 17)
+		Me.chkAll.Name = "chkAll"
+		Me.chkAll.Size = New System.Drawing.Size(147, 17)
+		Me.chkAll.TabIndex = 11
+		Me.chkAll.Text = "Both Success and Failure"
+		Me.chkAll.UseVisualStyleBackColor = True
 		'
-		'ScopeFolderRadio
+		'optSaclExplicit
 		'
-		Me.ScopeFolderRadio.AutoSize = True
-		Me.ScopeFolderRadio.Location = New System.Drawing.Point(377, 42)
-		Me.ScopeFolderRadio.Name = "optSaclExplicit"
-		Me.ScopeFolderRadio.Size = New System.Drawing.Size(109, 17)
-		Me.ScopeFolderRadio.TabIndex = 10
-		Me.ScopeFolderRadio.TabStop = True
-		Me.ScopeFolderRadio.Text = "Show explicit only"
-		Me.ScopeFolderRadio.UseVisualStyleBackColor = True
+		Me.optSaclExplicit.AutoSize = True
+		Me.optSaclExplicit.Location = New System.Drawing.Point(377, 42)
+		Me.optSaclExplicit.Name = "optSaclExplicit"
+		Me.optSaclExplicit.Size = New System.Drawing.Size(109, 17)
+		Me.optSaclExplicit.TabIndex = 10
+		Me.optSaclExplicit.TabStop = True
+		Me.optSaclExplicit.Text = "Show explicit only"
+		Me.optSaclExplicit.UseVisualStyleBackColor = True
 		'
-		'ScopeAccountRadio
+		'optSaclInherit
 		'
-		Me.ScopeAccountRadio.AutoSize = True
-		Me.ScopeAccountRadio.Location = New System.Drawing.Point(252, 42)
-		Me.ScopeAccountRadio.Name = "optSaclInherit"
-		Me.ScopeAccountRadio.Size = New System.Drawing.Size(117, 17)
-		Me.ScopeAccountRadio.TabIndex = 9
-		Me.ScopeAccountRadio.TabStop = True
-		Me.ScopeAccountRadio.Text = "Show inherited only"
-		Me.ScopeAccountRadio.UseVisualStyleBackColor = True
+		Me.optSaclInherit.AutoSize = True
+		Me.optSaclInherit.Location = New System.Drawing.Point(252, 42)
+		Me.optSaclInherit.Name = "optSaclInherit"
+		Me.optSaclInherit.Size = New System.Drawing.Size(117, 17)
+		Me.optSaclInherit.TabIndex = 9
+		Me.optSaclInherit.TabStop = True
+		Me.optSaclInherit.Text = "Show inherited only"
+		Me.optSaclInherit.UseVisualStyleBackColor = True
 		'
-		'ScopeDomainRadio
+		'optSaclShowBoth
 		'
-		Me.ScopeDomainRadio.AutoSize = True
-		Me.ScopeDomainRadio.Location = New System.Drawing.Point(15, 42)
-		Me.ScopeDomainRadio.Name = "optSaclShowBoth"
-		Me.ScopeDomainRadio.Size = New System.Drawing.Size(227, 17)
-		Me.ScopeDomainRadio.TabIndex = 8
-		Me.ScopeDomainRadio.TabStop = True
-		Me.ScopeDomainRadio.Text = "Show both inherited and explicitly assigned"
-		Me.ScopeDomainRadio.UseVisualStyleBackColor = True
+		Me.optSaclShowBoth.AutoSize = True
+		Me.optSaclShowBoth.Location = New System.Drawing.Point(15, 42)
+		Me.optSaclShowBoth.Name = "optSaclShowBoth"
+		Me.optSaclShowBoth.Size = New System.Drawing.Size(227, 17)
+		Me.optSaclShowBoth.TabIndex = 8
+		Me.optSaclShowBoth.TabStop = True
+		Me.optSaclShowBoth.Text = "Show both inherited and explicitly assigned"
+		Me.optSaclShowBoth.UseVisualStyleBackColor = True
 		'
-		'SuccessCheckBox
+		'chkSuccess
 		'
-		Me.SuccessCheckBox.AutoSize = True
-		Me.SuccessCheckBox.Location = New System.Drawing.Point(15, 17)
-		Me.SuccessCheckBox.Name = "chkSuccess"
-		Me.SuccessCheckBox.Size = New System.Drawing.Size(67, 17)
-		Me.SuccessCheckBox.TabIndex = 4
-		Me.SuccessCheckBox.Text = "Success"
-		Me.SuccessCheckBox.UseVisualStyleBackColor = True
+		Me.chkSuccess.AutoSize = True
+		Me.chkSuccess.Location = New System.Drawing.Point(15, 17)
+		Me.chkSuccess.Name = "chkSuccess"
+		Me.chkSuccess.Size = New System.Drawing.Size(67, 17)
+		Me.chkSuccess.TabIndex = 4
+		Me.chkSuccess.Text = "Success"
+		Me.chkSuccess.UseVisualStyleBackColor = True
 		'
-		'FailureCheckBox
+		'chkFailure
 		'
-		Me.FailureCheckBox.AutoSize = True
-		Me.FailureCheckBox.Location = New System.Drawing.Point(87, 17)
-		Me.FailureCheckBox.Name = "chkFailure"
-		Me.FailureCheckBox.Size = New System.Drawing.Size(57, 17)
-		Me.FailureCheckBox.TabIndex = 5
-		Me.FailureCheckBox.Text = "Failure"
-		Me.FailureCheckBox.UseVisualStyleBackColor = True
+		Me.chkFailure.AutoSize = True
+		Me.chkFailure.Location = New System.Drawing.Point(87, 17)
+		Me.chkFailure.Name = "chkFailure"
+		Me.chkFailure.Size = New System.Drawing.Size(57, 17)
+		Me.chkFailure.TabIndex = 5
+		Me.chkFailure.Text = "Failure"
+		Me.chkFailure.UseVisualStyleBackColor = True
 		'
-		'InheritanceGroupBox
+		'grpPermissions
 		'
-		Me.InheritanceGroupBox.Controls.Add(Me.AuditPermissionsTreeView)
-		Me.InheritanceGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
-		Me.InheritanceGroupBox.Location = New System.Drawing.Point(9, 79)
-		Me.InheritanceGroupBox.Name = "grpPermissions"
-		Me.InheritanceGroupBox.Size = New System.Drawing.Size(614, 236)
-		Me.InheritanceGroupBox.TabIndex = 21
-		Me.InheritanceGroupBox.TabStop = False
-		Me.InheritanceGroupBox.Text = "Permissions"
+		Me.grpPermissions.Controls.Add(Me.trvAuditPermissions)
+		Me.grpPermissions.ForeColor = System.Drawing.SystemColors.ControlText
+		Me.grpPermissions.Location = New System.Drawing.Point(9, 79)
+		Me.grpPermissions.Name = "grpPermissions"
+		Me.grpPermissions.Size = New System.Drawing.Size(614, 236)
+		Me.grpPermissions.TabIndex = 21
+		Me.grpPermissions.TabStop = False
+		Me.grpPermissions.Text = "Permissions"
 		'
-		'AuditPermissionsTreeView
+		'trvAuditPermissions
 		'
-		Me.AuditPermissionsTreeView.CheckBoxes = True
-		Me.AuditPermissionsTreeView.Location = New System.Drawing.Point(6, 18)
-		Me.AuditPermissionsTreeView.Name = "trvAuditPermissions"
+		Me.trvAuditPermissions.CheckBoxes = True
+		Me.trvAuditPermissions.Location = New System.Drawing.Point(6, 18)
+		Me.trvAuditPermissions.Name = "trvAuditPermissions"
 		TreeNode20.Name = "FullControl"
 		TreeNode20.Tag = "a1"
 		TreeNode20.Text = "Full Control"
@@ -1056,9 +1056,9 @@ Partial Class frmPowerSearchWizard
 		TreeNode33.Name = "Node23"
 		TreeNode33.Tag = "a14"
 		TreeNode33.Text = "Take Ownership"
-		Me.AuditPermissionsTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode20, TreeNode21, TreeNode22, TreeNode23, TreeNode24, TreeNode25, TreeNode26, TreeNode27, TreeNode28, TreeNode29, TreeNode30, TreeNode31, TreeNode32, TreeNode33})
-		Me.AuditPermissionsTreeView.Size = New System.Drawing.Size(377, 207)
-		Me.AuditPermissionsTreeView.TabIndex = 15
+		Me.trvAuditPermissions.Nodes.AddRange(New System.Windows.Forms.TreeNode() {TreeNode20, TreeNode21, TreeNode22, TreeNode23, TreeNode24, TreeNode25, TreeNode26, TreeNode27, TreeNode28, TreeNode29, TreeNode30, TreeNode31, TreeNode32, TreeNode33})
+		Me.trvAuditPermissions.Size = New System.Drawing.Size(377, 207)
+		Me.trvAuditPermissions.TabIndex = 15
 		'
 		'frmPowerSearchWizard
 		'
@@ -1066,7 +1066,7 @@ Partial Class frmPowerSearchWizard
 		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
 		Me.ClientSize = New System.Drawing.Size(677, 500)
 		Me.Controls.Add(Me.pnlFolders)
-		Me.Controls.Add(Me.FooterPanel)
+		Me.Controls.Add(Me.pnlSACL)
 		Me.Controls.Add(Me.InnerPanel)
 		Me.Controls.Add(Me.SecondaryPanel)
 		Me.Controls.Add(Me.pnlAccountsSelection)
@@ -1102,12 +1102,12 @@ Partial Class frmPowerSearchWizard
 		Me.pnlAccountsSelection.PerformLayout()
 		CType(Me.PreviewPictureRight, System.ComponentModel.ISupportInitialize).EndInit()
 		CType(Me.PreviewPictureLeft, System.ComponentModel.ISupportInitialize).EndInit()
-		Me.FooterPanel.ResumeLayout(False)
-		Me.FooterPanel.PerformLayout()
+		Me.pnlSACL.ResumeLayout(False)
+		Me.pnlSACL.PerformLayout()
 		Me.HeaderPanel.ResumeLayout(False)
-		Me.ScopeGroupBox.ResumeLayout(False)
-		Me.ScopeGroupBox.PerformLayout()
-		Me.InheritanceGroupBox.ResumeLayout(False)
+		Me.grpAuditType.ResumeLayout(False)
+		Me.grpAuditType.PerformLayout()
+		Me.grpPermissions.ResumeLayout(False)
 		Me.ResumeLayout(False)
 
 	End Sub

@@ -259,13 +259,13 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
             ' The key must be set before UpdateStepBanner, which parses the digits after "Report"
             ' into a Short. Both values fall in the 221-299 range that the banner text checks for.
             If ACEOption = "DACL" Then
-                FooterPanel.SendToBack()
+                pnlSACL.SendToBack()
                 ContentPanel.BringToFront()
                 _reportKey = "Report255"
                 Me.Text = "Power Search Wizard"
             ElseIf ACEOption = "SACL" Then
                 ContentPanel.SendToBack()
-                FooterPanel.BringToFront()
+                pnlSACL.BringToFront()
                 _reportKey = "Report256"
                 Me.Text = "Power Search Wizard"
             End If
@@ -321,18 +321,18 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
             pnlFolders.BringToFront()
             ' These radio defaults apply to new and loaded searches alike. LoadExistingSearch runs
             ' afterwards, so a loaded search can override them.
-            BasicPermissionsRadio.Checked = True
-            NoAccessRadio.Checked = True
-            ScopeDomainRadio.Checked = True
+            optBasicPermission.Checked = True
+            optShowBoth.Checked = True
+            optSaclShowBoth.Checked = True
 
             ' The checkbox defaults are set only for a new search, since a loaded search supplies
             ' its own values.
             If IsSearchLoaded = False Then
 
-                AllowCheckBox.Checked = True
-                DenyCheckBox.Checked = True
-                FailureCheckBox.Checked = True
-                SuccessCheckBox.Checked = True
+                chkAllow.Checked = True
+                chkDeny.Checked = True
+                chkFailure.Checked = True
+                chkSuccess.Checked = True
 
             End If
 
@@ -341,7 +341,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 LoadExistingSearch(SearchReportName)
             End If
             ' The report button stays disabled until at least one folder is in the list.
-            ReportButton.Enabled = Me.lvwFolders.Items.Count > 0
+            cmdRemove.Enabled = Me.lvwFolders.Items.Count > 0
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "frmPowerSearch_Load")
@@ -672,18 +672,18 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
         On Error GoTo cmdCancel_Click_Error
         Dim strSelectedAT As Object = Nothing
         Me.FolderToolTip.RemoveAll()
-        ' On page 2, a DACL search with BasicPermissionsRadio or SpecialPermissionsRadio selected needs
-        ' AllowCheckBox or DenyCheckBox ticked; other radio choices skip this check. A SACL
+        ' On page 2, a DACL search with optBasicPermission or optAdvPermission selected needs
+        ' chkAllow or chkDeny ticked; other radio choices skip this check. A SACL
         ' search needs at least one of the three audit checkboxes.
         If _currentPage = 2 Then
             If Me.ACEOption = "DACL" Then
-                If Me.BasicPermissionsRadio.Checked = True Then
-                    If Not (Me.AllowCheckBox.Checked Or Me.DenyCheckBox.Checked) Then
+                If Me.optBasicPermission.Checked = True Then
+                    If Not (Me.chkAllow.Checked Or Me.chkDeny.Checked) Then
                         MessageBox.Show("Select atleast one ACE type to search", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
-                ElseIf (Me.SpecialPermissionsRadio.Checked = True) Then
-                    If Not (Me.AllowCheckBox.Checked Or Me.DenyCheckBox.Checked) Then
+                ElseIf (Me.optAdvPermission.Checked = True) Then
+                    If Not (Me.chkAllow.Checked Or Me.chkDeny.Checked) Then
                         MessageBox.Show("Select atleast one ACE type to search", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
@@ -691,7 +691,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
 
             Else
 
-                If Not (Me.SuccessCheckBox.Checked Or Me.FailureCheckBox.Checked Or Me.SuccessAndFailureCheckBox.Checked) Then
+                If Not (Me.chkSuccess.Checked Or Me.chkFailure.Checked Or Me.chkAll.Checked) Then
                     MessageBox.Show("Select atleast one audit type to search", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
                 End If
@@ -704,13 +704,13 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
         ' not match an existing search.
         If _currentPage = 4 Then
             If IsSearchLoaded Then
-                If String.IsNullOrEmpty(Me.ReportNameTextBox.Text.Trim()) Then
+                If String.IsNullOrEmpty(Me.txtReportName.Text.Trim()) Then
                     MessageBox.Show("Enter a name for the report", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
                 End If
             Else
-                If (Not String.IsNullOrEmpty(Me.ReportNameTextBox.Text.Trim())) Then
-                    If (Not IsValidSearchReport(Me.ReportNameTextBox.Text.Trim())) Then
+                If (Not String.IsNullOrEmpty(Me.txtReportName.Text.Trim())) Then
+                    If (Not IsValidSearchReport(Me.txtReportName.Text.Trim())) Then
                         MessageBox.Show("Search already exists.", "NTFS Security Auditor", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Sub
                     End If
@@ -873,7 +873,7 @@ cmdAddFolder_Click_Error:
                 If Me.cmdCancel.Text = "&Finish" Then
 
                     Dim strSearchName As String
-                    strSearchName = Me.ReportNameTextBox.Text.Trim()
+                    strSearchName = Me.txtReportName.Text.Trim()
                     ' An empty name gets through only for a new search, because OnNextClick
                     ' rejects an empty name on page 4 when editing. In that case the placeholder
                     ' name is passed to SaveSearch.
@@ -915,18 +915,18 @@ cmdAddFolder_Click_Error:
                 End If
             Else
                 If _currentPage = 2 Then
-                    ' Page 2 shows InnerPanel for DACL and FooterPanel for SACL, matching the
+                    ' Page 2 shows InnerPanel for DACL and pnlSACL for SACL, matching the
                     ' panel order set on load.
                     If Me.ACEOption = "DACL" Then
                         Me.InnerPanel.Visible = True
                         'Bringing the ACE frame on top
                         InnerPanel.BringToFront()
-                        AdvancedPermissionsTreeView.ExpandAll()
+                        trvAdvancedPermissions.ExpandAll()
                     ElseIf Me.ACEOption = "SACL" Then
-                        FooterPanel.Visible = True
+                        pnlSACL.Visible = True
                         'Bringing the Audit Frame to the Top
-                        FooterPanel.BringToFront()
-                        AuditPermissionsTreeView.ExpandAll()
+                        pnlSACL.BringToFront()
+                        trvAuditPermissions.ExpandAll()
                     End If
                 Else
                     If _currentPage = 3 Then

@@ -7,19 +7,19 @@ Partial Public Class frmPowerSearchWizard
 
 
     ''' <summary>
-    ''' "DACL" shows ContentPanel and selects Report255, "SACL" shows FooterPanel and selects
+    ''' "DACL" shows ContentPanel and selects Report255, "SACL" shows pnlSACL and selects
     ''' Report256. Any other value leaves both the panels and _reportKey as they were.
     ''' </summary>
     Private Sub HandleAceOptionChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
         Try
 
             If ACEOption = "DACL" Then
-                FooterPanel.SendToBack()
+                pnlSACL.SendToBack()
                 ContentPanel.BringToFront()
                 _reportKey = "Report255"
             ElseIf ACEOption = "SACL" Then
                 ContentPanel.SendToBack()
-                FooterPanel.BringToFront()
+                pnlSACL.BringToFront()
                 _reportKey = "Report256"
             End If
         Catch ex As System.Exception
@@ -123,7 +123,7 @@ Partial Public Class frmPowerSearchWizard
     ''' <summary>
     ''' cmdCancel stays enabled only while folders remain.
     ''' </summary>
-    Private Sub HandleRemoveClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ReportButton.Click
+    Private Sub HandleRemoveClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdRemove.Click
         RemoveListItem(lvwFolders)
         cmdCancel.Enabled = lvwFolders.Items.Count > 0
     End Sub
@@ -166,7 +166,7 @@ Partial Public Class frmPowerSearchWizard
                     lvFolder.Items(lvFolder.Items.Count - 1).Selected = True
                 End If
             End If
-            ReportButton.Enabled = lvwFolders.Items.Count > 0
+            cmdRemove.Enabled = lvwFolders.Items.Count > 0
         Catch ex As System.Exception
 
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "RemoveListItem")
@@ -182,7 +182,7 @@ Partial Public Class frmPowerSearchWizard
     ''' <summary>
     ''' Clears only the collected accounts; lvwFolders and _sharedFolders are left as they are.
     ''' </summary>
-    Private Sub HandleResetClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ExportButton.Click
+    Private Sub HandleResetClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdReset.Click
         Try
             If lvwSelectedAccounts.Items.Count > 0 Then
                 lvwSelectedAccounts.Items.Clear()
@@ -203,8 +203,8 @@ Partial Public Class frmPowerSearchWizard
     ''' <summary>
     ''' Differs from ShowProfileTip only in the third argument.
     ''' </summary>
-    Private Sub ShowTargetProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ResetButton.Click
-        DatabaseHelper.ShowTipForUserProfile(HintToolTip, AccountComboBox, SortComboBox)
+    Private Sub ShowTargetProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdShareProfileInfo.Click
+        DatabaseHelper.ShowTipForUserProfile(HintToolTip, AccountComboBox, cboSavedShareProfiles)
     End Sub
     ''' <summary>
     ''' _sharedFolders is created on the first share, so an empty list leaves it Nothing.
@@ -228,15 +228,15 @@ Partial Public Class frmPowerSearchWizard
     ''' lvwFolders is not cleared first, so shares from each chosen profile are added to those
     ''' already listed.
     ''' </summary>
-    Private Sub HandleSavedProfileChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SortComboBox.SelectedIndexChanged
+    Private Sub HandleSavedProfileChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboSavedShareProfiles.SelectedIndexChanged
         Dim dctUserAccounts As New List(Of ShareDomainWrapper)
         Try
 
-            If SortComboBox.Items.Count > 0 Then
+            If cboSavedShareProfiles.Items.Count > 0 Then
                 ' The placeholder or empty text loads nothing, but button states are still
                 ' refreshed.
-                If SortComboBox.Text.ToString <> "--Select a Profile--" AndAlso SortComboBox.Text.ToString <> "" Then
-                    DatabaseHelper.GetSavedShareFolders(SortComboBox.Text, dctUserAccounts)
+                If cboSavedShareProfiles.Text.ToString <> "--Select a Profile--" AndAlso cboSavedShareProfiles.Text.ToString <> "" Then
+                    DatabaseHelper.GetSavedShareFolders(cboSavedShareProfiles.Text, dctUserAccounts)
                     AddSharesFromProfile(lvwFolders, dctUserAccounts)
                 End If
 
@@ -252,7 +252,7 @@ Partial Public Class frmPowerSearchWizard
     ''' filled.
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
-        DatabaseHelper.LoadSavedShareProfiles(SortComboBox)
+        DatabaseHelper.LoadSavedShareProfiles(cboSavedShareProfiles)
         MyBase.OnLoad(e)
     End Sub
 End Class

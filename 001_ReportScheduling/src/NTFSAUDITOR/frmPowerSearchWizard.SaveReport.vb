@@ -170,10 +170,10 @@ L1:
             ' Any ACEOption other than "DACL" or "SACL" leaves all three lists empty.
             If ACEOption = "DACL" Then
 
-                ' Under DACL, SpecialPermissionsRadio reads AdvancedPermissionsTreeView and BasicPermissionsRadio reads
-                ' BasicPermissionsTreeView. The two checks are independent of each other.
-                If SpecialPermissionsRadio.Checked = True Then
-                    For Each ChildNodeItem As TreeNode In AdvancedPermissionsTreeView.Nodes
+                ' Under DACL, optAdvPermission reads trvAdvancedPermissions and optBasicPermission reads
+                ' trvBasicPermissions. The two checks are independent of each other.
+                If optAdvPermission.Checked = True Then
+                    For Each ChildNodeItem As TreeNode In trvAdvancedPermissions.Nodes
                         If (ChildNodeItem.Checked = True) Then
                             ' A checked top-level node is added here and again inside
                             ' SearchSubNodes. The Contains checks keep it to one entry.
@@ -183,8 +183,8 @@ L1:
                     Next
                 End If
 
-                If BasicPermissionsRadio.Checked = True Then
-                    For Each ChildNodeItem As TreeNode In BasicPermissionsTreeView.Nodes
+                If optBasicPermission.Checked = True Then
+                    For Each ChildNodeItem As TreeNode In trvBasicPermissions.Nodes
                         If (ChildNodeItem.Checked = True) Then
                             AddSelecetedPermisisonstoList(ChildNodeItem)
                         End If
@@ -194,7 +194,7 @@ L1:
 
             ElseIf ACEOption = "SACL" Then
 
-                For Each ChildNodeItem As TreeNode In AuditPermissionsTreeView.Nodes
+                For Each ChildNodeItem As TreeNode In trvAuditPermissions.Nodes
                     If (ChildNodeItem.Checked = True) Then
                         AddSelecetedPermisisonstoList(ChildNodeItem)
                     End If

@@ -17,20 +17,20 @@ Partial Public Class frmPowerSearchWizard
     Public Sub SaveSearch(ByVal blnPrepareOnly As Boolean, ByVal strSearchName As String)
         Try
             Cursor.Current = Cursors.WaitCursor
-            PrepareFolderPermissionsReport(strSearchName, lvwFolders, AdvancedPermissionsTreeView, strSearchName)
+            PrepareFolderPermissionsReport(strSearchName, lvwFolders, trvAdvancedPermissions, strSearchName)
             If blnPrepareOnly Then Exit Sub
 
             ' Type "Y" = all security principals (no accounts chosen); the inheritance mode and the
             ' basic flag come from the same radios PrepareFolderPermissionsReport reads.
             Dim intInheritance As Integer = 0
             If ACEOption = "DACL" Then
-                If ExecuteAccessRadio.Checked Then intInheritance = 1 Else If WriteAccessRadio.Checked Then intInheritance = 2
+                If optShowInherited.Checked Then intInheritance = 1 Else If optShowExplicit.Checked Then intInheritance = 2
             Else
-                If ScopeAccountRadio.Checked Then intInheritance = 1 Else If ScopeFolderRadio.Checked Then intInheritance = 2
+                If optSaclInherit.Checked Then intInheritance = 1 Else If optSaclExplicit.Checked Then intInheritance = 2
             End If
             Dim strProfile As String = String.Empty
             If AccountComboBox.SelectedItem IsNot Nothing AndAlso AccountComboBox.SelectedItem.ToString() <> "--Select a Profile--" Then strProfile = AccountComboBox.SelectedItem.ToString()
-            SaveReportDetails(strSearchName, ReportDescriptionTextBox.Text.Trim(), IIf(lvwSelectedAccounts.Items.Count = 0, "Y", "N"), intInheritance, strProfile, IsUser, IsLocalGroup, IsGlobalGroup, ACEOption, IIf(BasicPermissionsRadio.Checked, "Y", "N"))
+            SaveReportDetails(strSearchName, txtReportDecription.Text.Trim(), IIf(lvwSelectedAccounts.Items.Count = 0, "Y", "N"), intInheritance, strProfile, IsUser, IsLocalGroup, IsGlobalGroup, ACEOption, IIf(optBasicPermission.Checked, "Y", "N"))
 
             ' Accounts (server of each in its Tag, as LoadAccountsIntoList puts it back).
             Dim rows As New List(Of Object())
@@ -59,9 +59,9 @@ Partial Public Class frmPowerSearchWizard
             ReplaceSearchRows(strSearchName, "tblSharedFoldersList", New String() {"TaskName", "ServerName", "Folder Path", "Include subFolders", "Folder Level", "ReportID", "DomainName"}, rows)
 
             ' Report-level options (one flag shows exact permissions for DACL, subfolders for SACL).
-            Dim blnExact As Boolean = IIf(ACEOption = "DACL", ExactPermissionsCheckBox.Checked, IncludeSubfoldersCheckBox.Checked)
+            Dim blnExact As Boolean = IIf(ACEOption = "DACL", chkExactPerms.Checked, chkShowExactSACL.Checked)
             rows = New List(Of Object())
-            rows.Add(New Object() {strSearchName, _reportKey, IIf(chkHideIdenticalPermissions.Checked, "Y", "N"), IIf(ShowAllCheckBox.Checked, "Y", "N"), IIf(blnExact, "Y", "N")})
+            rows.Add(New Object() {strSearchName, _reportKey, IIf(chkHideIdenticalPermissions.Checked, "Y", "N"), IIf(chkFiles.Checked, "Y", "N"), IIf(blnExact, "Y", "N")})
             ReplaceSearchRows(strSearchName, "tblFolderPermReportLevelOptions", New String() {"TaskName", "ReportID", "Hide Identical Permissions", "Include Files", "Show Exact Permissions"}, rows)
 
             ' ACE types (DACL) or audit types (SACL), and the selected permissions.

@@ -10,7 +10,7 @@ Partial Public Class frmPowerSearchWizard
     ''' Removes every selected account and then reselects the last remaining one. This way the next
     ''' click on Remove has a target without the user picking again.
     ''' </summary>
-    Private Sub RemoveSelectedAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MoveDownButton.Click
+    Private Sub RemoveSelectedAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdRemoveAccounts.Click
         Try
             Dim objListItem As ListViewItem
             If lvwSelectedAccounts.Items.Count > 0 Then
@@ -31,7 +31,7 @@ Partial Public Class frmPowerSearchWizard
     ''' Adds the trimmed account name when it passes validation and is not already listed. It
     ''' reports an empty, invalid or repeated name in a message box.
     ''' </summary>
-    Private Sub AddAccount(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ClearAccountsButton.Click
+    Private Sub AddAccount(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdAdUserAccounts.Click
         Dim blnUserNameOk As Boolean
         Dim strGroupName As String
         Dim strMessage As String = String.Empty
@@ -83,7 +83,7 @@ Partial Public Class frmPowerSearchWizard
         End Try
     End Sub
 
-    Private Sub ShowAccountHelp(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AddAccountButton.Click
+    Private Sub ShowAccountHelp(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdUserAcctInfo.Click
         ' Lines are split with vbCrLf so the tip shows the three account formats on separate lines
         ' under the text box.
         ShowToolTip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", AccountNameTextBox, "Specify User/Group Accounts", ToolTipIcon.Info)
@@ -118,22 +118,22 @@ Partial Public Class frmPowerSearchWizard
     ''' Handles both radio buttons. It fires for the one being unchecked as well as the one being
     ''' checked, and ends in the same state either way.
     ''' </summary>
-    Private Sub UpdateAdvancedPermissions(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SpecialPermissionsRadio.CheckedChanged, BasicPermissionsRadio.CheckedChanged
+    Private Sub UpdateAdvancedPermissions(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles optAdvPermission.CheckedChanged, optBasicPermission.CheckedChanged
         Try
             ' The trees are switched only when ACEOption is "DACL". Otherwise they keep their
             ' current enabled state.
             If ACEOption = "DACL" Then
-                ' Read access enables BasicPermissionsTreeView and full access enables AdvancedPermissionsTreeView. With
+                ' Read access enables trvBasicPermissions and full access enables trvAdvancedPermissions. With
                 ' only one radio checked, one tree is enabled and the other disabled.
-                BasicPermissionsTreeView.Enabled = CBool(IIf(BasicPermissionsRadio.Checked, True, False))
-                AdvancedPermissionsTreeView.Enabled = CBool(IIf(SpecialPermissionsRadio.Checked, True, False))
+                trvBasicPermissions.Enabled = CBool(IIf(optBasicPermission.Checked, True, False))
+                trvAdvancedPermissions.Enabled = CBool(IIf(optAdvPermission.Checked, True, False))
             End If
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "optAdvPermission_CheckedChanged")
         End Try
     End Sub
 
-    Private Sub HandleBasicPermissionAfterCheck(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles BasicPermissionsTreeView.AfterCheck
+    Private Sub HandleBasicPermissionAfterCheck(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles trvBasicPermissions.AfterCheck
         Try
 
         Catch ex As Exception

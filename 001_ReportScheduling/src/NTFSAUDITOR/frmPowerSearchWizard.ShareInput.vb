@@ -214,7 +214,7 @@ Partial Public Class frmPowerSearchWizard
             End If
         End If
         cmdCancel.Enabled = (lvwFolders.Items.Count > 0) Or (DatabaseHelper.IsAnySharedFolderSelectedInListview(lvwFolders))
-        ReportButton.Enabled = (lvwFolders.Items.Count > 0)
+        cmdRemove.Enabled = (lvwFolders.Items.Count > 0)
         UpdateButtonStates()
 
     End Sub

@@ -32,60 +32,28 @@ Partial Public Class frmPowerSearchWizard
     Friend WithEvents AddServerButton As System.Windows.Forms.Button
     Friend WithEvents FolderToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents PathToolTip As System.Windows.Forms.ToolTip
-    Friend WithEvents ShowAllCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents InnerPanel As System.Windows.Forms.Panel
     Friend WithEvents OptionsGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents AllowCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents DenyCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents ExactPermissionsCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents SecondaryPanel As System.Windows.Forms.Panel
-    Friend WithEvents ReportDescriptionTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents ReportNameTextBox As System.Windows.Forms.TextBox
     Friend WithEvents DescriptionLabel As System.Windows.Forms.Label
     Friend WithEvents StatusLabel As System.Windows.Forms.Label
     Friend WithEvents ButtonLayoutPanel As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents AdvancedPermissionsTreeView As System.Windows.Forms.TreeView
     Public WithEvents pnlAccountsSelection As System.Windows.Forms.Panel
     Friend WithEvents AccountComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents AddAccountButton As System.Windows.Forms.Button
-    Friend WithEvents ClearAccountsButton As System.Windows.Forms.Button
     Friend WithEvents AccountNameTextBox As System.Windows.Forms.TextBox
     Public WithEvents lvwSelectedAccounts As System.Windows.Forms.ListView
     Public WithEvents ListView3 As System.Windows.Forms.ListView
     Public WithEvents Label4 As System.Windows.Forms.Label
-    Friend WithEvents MoveUpButton As System.Windows.Forms.Button
-    Friend WithEvents MoveDownButton As System.Windows.Forms.Button
     Friend WithEvents SearchButton As System.Windows.Forms.Button
-    Friend WithEvents BasicPermissionsTreeView As System.Windows.Forms.TreeView
-    Friend WithEvents SpecialPermissionsRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents BasicPermissionsRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents WriteAccessRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents ExecuteAccessRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents NoAccessRadio As System.Windows.Forms.RadioButton
     Friend WithEvents PermissionsGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents ReportButton As System.Windows.Forms.Button
-    Friend WithEvents ExportButton As System.Windows.Forms.Button
     Friend WithEvents ImportButton As System.Windows.Forms.Button
     Friend WithEvents TitleLabel As System.Windows.Forms.Label
     Friend WithEvents SubtitleLabel As System.Windows.Forms.Label
     Friend WithEvents NoteLabel As System.Windows.Forms.Label
     Friend WithEvents HintToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents ContentPanel As System.Windows.Forms.Panel
-    Friend WithEvents ResetButton As System.Windows.Forms.Button
     Public WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents SortComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents FooterPanel As System.Windows.Forms.Panel
-    Friend WithEvents IncludeSubfoldersCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents HeaderPanel As System.Windows.Forms.Panel
-    Friend WithEvents ScopeGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents ScopeFolderRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents ScopeAccountRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents ScopeDomainRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents SuccessCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents FailureCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents InheritanceGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents AuditPermissionsTreeView As System.Windows.Forms.TreeView
-    Friend WithEvents SuccessAndFailureCheckBox As System.Windows.Forms.CheckBox
 #End Region
 
     ''' <summary>
