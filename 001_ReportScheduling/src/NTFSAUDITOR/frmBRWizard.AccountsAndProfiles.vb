@@ -169,7 +169,7 @@ Partial Public Class frmBRWizard
         End If
 
     End Sub
-    Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SecondaryButton.Click
+    Private Sub EditProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles editprofile.Click
         Dim strScanProfile As String = String.Empty
         Dim strNewScanProfile As String = String.Empty
 
@@ -192,7 +192,7 @@ Partial Public Class frmBRWizard
             Call NTFSAuditorCommon.mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizard", "Editprofile_Click")
         End Try
     End Sub
-    Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles AuxButton.Click
+    Private Sub NewProfileClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles newprofile.Click
         Dim strScanProfile As String
         Dim strNewScanProfile As String
         strScanProfile = String.Empty

@@ -94,7 +94,7 @@ Partial Public Class frmBRWizard
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizard", "GetSelectedServerinSubNodes")
         End Try
     End Sub
-    Private Sub ShowComputerProfileTip(ByVal sender As Object, ByVal e As EventArgs) Handles ExtraButton.Click
+    Private Sub ShowComputerProfileTip(ByVal sender As Object, ByVal e As EventArgs) Handles cmdInfo.Click
         ReportScheduling.DatabaseHelper.ShowTipForComputerProfile(StatusToolTip, ProfileCombo, ProfileCombo)
     End Sub
 End Class

@@ -19,9 +19,9 @@ Partial Class frmBRWizard
         Me.cmdOK = New System.Windows.Forms.Button()
         Me.cmdCancel = New System.Windows.Forms.Button()
         Me.fraServer = New System.Windows.Forms.Panel()
-        Me.EnumerationButton = New System.Windows.Forms.Button()
-        Me.AuxButton = New System.Windows.Forms.Button()
-        Me.SecondaryButton = New System.Windows.Forms.Button()
+        Me.tsAdDomain = New System.Windows.Forms.Button()
+        Me.newprofile = New System.Windows.Forms.Button()
+        Me.editprofile = New System.Windows.Forms.Button()
         Me.ProfileCombo = New System.Windows.Forms.ComboBox()
         Me.optDomServers0 = New System.Windows.Forms.RadioButton()
         Me.optDomServers2 = New System.Windows.Forms.RadioButton()
@@ -59,7 +59,7 @@ Partial Class frmBRWizard
         Me.fraReportSelection = New System.Windows.Forms.Panel()
         Me.tvwBuiltinReports = New System.Windows.Forms.TreeView()
         Me.HelpToolTip = New System.Windows.Forms.ToolTip(Me._components)
-        Me.ExtraButton = New System.Windows.Forms.Button()
+        Me.cmdInfo = New System.Windows.Forms.Button()
         Me.StatusToolTip = New System.Windows.Forms.ToolTip(Me._components)
         CType(Me.HeaderPicture, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.FooterPicture, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -183,10 +183,10 @@ Partial Class frmBRWizard
         'fraServer
         '
         Me.fraServer.BackColor = System.Drawing.SystemColors.Control
-        Me.fraServer.Controls.Add(Me.ExtraButton)
-        Me.fraServer.Controls.Add(Me.EnumerationButton)
-        Me.fraServer.Controls.Add(Me.AuxButton)
-        Me.fraServer.Controls.Add(Me.SecondaryButton)
+        Me.fraServer.Controls.Add(Me.cmdInfo)
+        Me.fraServer.Controls.Add(Me.tsAdDomain)
+        Me.fraServer.Controls.Add(Me.newprofile)
+        Me.fraServer.Controls.Add(Me.editprofile)
         Me.fraServer.Controls.Add(Me.ProfileCombo)
         Me.fraServer.Controls.Add(Me.optDomServers0)
         Me.fraServer.Controls.Add(Me.optDomServers2)
@@ -202,41 +202,41 @@ Partial Class frmBRWizard
         Me.fraServer.TabIndex = 16
         Me.fraServer.Text = "Domains/Servers: "
         '
-        'EnumerationButton
+        'tsAdDomain
         '
-        Me.EnumerationButton.Image = CType(resources.GetObject("tsAdDomain.Image"), System.Drawing.Image)
-        Me.EnumerationButton.ImageAlign = System.Drawing.ContentAlignment.TopLeft
-        Me.EnumerationButton.Location = New System.Drawing.Point(152, 42)
-        Me.EnumerationButton.Name = "tsAdDomain"
-        Me.EnumerationButton.Size = New System.Drawing.Size(102, 23)
-        Me.EnumerationButton.TabIndex = 104
-        Me.EnumerationButton.Text = "Add Domains"
-        Me.EnumerationButton.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.EnumerationButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-        Me.EnumerationButton.UseVisualStyleBackColor = True
-        Me.EnumerationButton.Visible = False
+        Me.tsAdDomain.Image = CType(resources.GetObject("tsAdDomain.Image"), System.Drawing.Image)
+        Me.tsAdDomain.ImageAlign = System.Drawing.ContentAlignment.TopLeft
+        Me.tsAdDomain.Location = New System.Drawing.Point(152, 42)
+        Me.tsAdDomain.Name = "tsAdDomain"
+        Me.tsAdDomain.Size = New System.Drawing.Size(102, 23)
+        Me.tsAdDomain.TabIndex = 104
+        Me.tsAdDomain.Text = "Add Domains"
+        Me.tsAdDomain.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.tsAdDomain.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+        Me.tsAdDomain.UseVisualStyleBackColor = True
+        Me.tsAdDomain.Visible = False
         '
-        'AuxButton
+        'newprofile
         '
-        Me.AuxButton.Image = CType(resources.GetObject("newprofile.Image"), System.Drawing.Image)
-        Me.AuxButton.Location = New System.Drawing.Point(419, 149)
-        Me.AuxButton.Name = "newprofile"
-        Me.AuxButton.Size = New System.Drawing.Size(30, 22)
-        Me.AuxButton.TabIndex = 24
-        Me.HelpToolTip.SetToolTip(Me.AuxButton, "New Profile")
-        Me.AuxButton.UseVisualStyleBackColor = True
-        Me.AuxButton.Visible = False
+        Me.newprofile.Image = CType(resources.GetObject("newprofile.Image"), System.Drawing.Image)
+        Me.newprofile.Location = New System.Drawing.Point(419, 149)
+        Me.newprofile.Name = "newprofile"
+        Me.newprofile.Size = New System.Drawing.Size(30, 22)
+        Me.newprofile.TabIndex = 24
+        Me.HelpToolTip.SetToolTip(Me.newprofile, "New Profile")
+        Me.newprofile.UseVisualStyleBackColor = True
+        Me.newprofile.Visible = False
         '
-        'SecondaryButton
+        'editprofile
         '
-        Me.SecondaryButton.Image = CType(resources.GetObject("editprofile.Image"), System.Drawing.Image)
-        Me.SecondaryButton.Location = New System.Drawing.Point(455, 149)
-        Me.SecondaryButton.Name = "editprofile"
-        Me.SecondaryButton.Size = New System.Drawing.Size(30, 22)
-        Me.SecondaryButton.TabIndex = 23
-        Me.HelpToolTip.SetToolTip(Me.SecondaryButton, "Edit Profile")
-        Me.SecondaryButton.UseVisualStyleBackColor = True
-        Me.SecondaryButton.Visible = False
+        Me.editprofile.Image = CType(resources.GetObject("editprofile.Image"), System.Drawing.Image)
+        Me.editprofile.Location = New System.Drawing.Point(455, 149)
+        Me.editprofile.Name = "editprofile"
+        Me.editprofile.Size = New System.Drawing.Size(30, 22)
+        Me.editprofile.TabIndex = 23
+        Me.HelpToolTip.SetToolTip(Me.editprofile, "Edit Profile")
+        Me.editprofile.UseVisualStyleBackColor = True
+        Me.editprofile.Visible = False
         '
         'ProfileCombo
         '
@@ -758,16 +758,16 @@ Partial Class frmBRWizard
         Me.tvwBuiltinReports.Size = New System.Drawing.Size(589, 249)
         Me.tvwBuiltinReports.TabIndex = 21
         '
-        'ExtraButton
+        'cmdInfo
         '
-        Me.ExtraButton.BackColor = System.Drawing.Color.Transparent
-        Me.ExtraButton.Image = CType(resources.GetObject("cmdInfo.Image"), System.Drawing.Image)
-        Me.ExtraButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.ExtraButton.Location = New System.Drawing.Point(315, 235)
-        Me.ExtraButton.Name = "cmdInfo"
-        Me.ExtraButton.Size = New System.Drawing.Size(27, 23)
-        Me.ExtraButton.TabIndex = 106
-        Me.ExtraButton.UseVisualStyleBackColor = False
+        Me.cmdInfo.BackColor = System.Drawing.Color.Transparent
+        Me.cmdInfo.Image = CType(resources.GetObject("cmdInfo.Image"), System.Drawing.Image)
+        Me.cmdInfo.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.cmdInfo.Location = New System.Drawing.Point(315, 235)
+        Me.cmdInfo.Name = "cmdInfo"
+        Me.cmdInfo.Size = New System.Drawing.Size(27, 23)
+        Me.cmdInfo.TabIndex = 106
+        Me.cmdInfo.UseVisualStyleBackColor = False
         '
         'frmBRWizard
         '

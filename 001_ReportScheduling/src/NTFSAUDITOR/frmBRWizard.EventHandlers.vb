@@ -411,8 +411,8 @@ Partial Public Class frmBRWizard
             ' TabIndex 17 enables the server tree and TabIndex 18 enables the profile controls.
             tvwDomServers.Enabled = (index = 17)
             ProfileCombo.Enabled = (index = 18)
-            AuxButton.Enabled = (index = 18)
-            SecondaryButton.Enabled = (index = 18)
+            newprofile.Enabled = (index = 18)
+            editprofile.Enabled = (index = 18)
             cmdCancel.Enabled = True
             If index = 17 Then
                 'restore saved values
@@ -433,14 +433,14 @@ Partial Public Class frmBRWizard
         ' This runs on every change, checked or not. The enumeration button shows only in mode 1
         ' and is enabled only with optDomServers1.
         If ADConnectionManager.EnumerationMode = 1 Then
-            Me.EnumerationButton.Visible = True
+            Me.tsAdDomain.Visible = True
             If optDomServers1.Checked Then
-                EnumerationButton.Enabled = True
+                tsAdDomain.Enabled = True
             Else
-                EnumerationButton.Enabled = False
+                tsAdDomain.Enabled = False
             End If
         Else
-            Me.EnumerationButton.Visible = False
+            Me.tsAdDomain.Visible = False
         End If
     End Sub
 

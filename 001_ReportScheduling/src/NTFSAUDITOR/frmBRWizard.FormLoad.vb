@@ -57,11 +57,7 @@ Partial Public Class frmBRWizard
     Public WithEvents tvwBuiltinReports As System.Windows.Forms.TreeView
     Public WithEvents lblInfo As System.Windows.Forms.Label
     Friend WithEvents ProfileCombo As System.Windows.Forms.ComboBox
-    Friend WithEvents SecondaryButton As System.Windows.Forms.Button
-    Friend WithEvents AuxButton As System.Windows.Forms.Button
     Friend WithEvents HelpToolTip As System.Windows.Forms.ToolTip
-    Friend WithEvents EnumerationButton As System.Windows.Forms.Button
-    Friend WithEvents ExtraButton As System.Windows.Forms.Button
     Friend WithEvents StatusToolTip As System.Windows.Forms.ToolTip
 #End Region
 
@@ -197,14 +193,14 @@ Partial Public Class frmBRWizard
         ' optDomServers0 was checked earlier in this method, so in enumeration mode 1 the button
         ' normally starts visible but disabled.
         If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
-            EnumerationButton.Visible = True
+            tsAdDomain.Visible = True
             If optDomServers1.Checked = True Then
-                EnumerationButton.Enabled = True
+                tsAdDomain.Enabled = True
             Else
-                EnumerationButton.Enabled = False
+                tsAdDomain.Enabled = False
             End If
         Else
-            EnumerationButton.Visible = False
+            tsAdDomain.Visible = False
         End If
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub

@@ -300,7 +300,7 @@ Partial Public Class frmBRWizard
     Private Sub OnUnusedClick(ByVal e As Object, ByVal o As System.EventArgs)
 
     End Sub
-    Private Sub AddDomainClick(ByVal e As Object, ByVal o As System.EventArgs) Handles EnumerationButton.Click
+    Private Sub AddDomainClick(ByVal e As Object, ByVal o As System.EventArgs) Handles tsAdDomain.Click
         Try
             NTFSAuditorCommon.ADConnectionManager.GetBindingOptions("", False, Nothing)
             Call ReportScheduling.DatabaseHelper.FillTreeWithDomainsEX(tvwDomServers, False, False, "unchecked", False)
