@@ -191,7 +191,7 @@ ErrHandler:
         Loop
     End Sub
 
-    Private Sub OnLoadDomainAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportButton.Click
+    Private Sub OnLoadDomainAccountsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBrowse.Click
         Dim frmUserDomainLoad As New NTFSAuditorDomainScanner.frmAccLoadDlg
 
         Dim result As DialogResult

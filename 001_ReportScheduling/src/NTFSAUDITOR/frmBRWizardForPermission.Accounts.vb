@@ -78,8 +78,8 @@ Partial Public Class frmBRWizardForPermission
 
         tvwUserListServers.Enabled = LocalRadioButton.Checked
         ServerComboBox.Enabled = AllUsersRadioButton.Checked
-        ValidateButton.Enabled = AllUsersRadioButton.Checked
-        RefreshButton.Enabled = AllUsersRadioButton.Checked
+        cmdNewProfile.Enabled = AllUsersRadioButton.Checked
+        cmdEditProfile.Enabled = AllUsersRadioButton.Checked
 
         ReportComboBox.Enabled = DomainRadioButton.Checked
         PreviousButton.Enabled = DomainRadioButton.Checked
@@ -102,7 +102,7 @@ Partial Public Class frmBRWizardForPermission
 
     End Sub
 
-    Private Sub NewProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles ValidateButton.Click
+    Private Sub NewProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdNewProfile.Click
         Dim szProfile As String = String.Empty
         Dim xProfileType As String = String.Empty
         Try
@@ -119,7 +119,7 @@ Partial Public Class frmBRWizardForPermission
         End Try
     End Sub
 
-    Private Sub EditProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles RefreshButton.Click
+    Private Sub EditProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdEditProfile.Click
         Dim sProfile As String = String.Empty
         Dim xProfileType As String = String.Empty
         Try
@@ -324,7 +324,7 @@ Partial Public Class frmBRWizardForPermission
     ''' <summary>
     ''' Adds the typed account to the selected list after a format check and a duplicate check.
     ''' </summary>
-    Private Sub AddAccountClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RemoveButton.Click
+    Private Sub AddAccountClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSpecifyAccountName.Click
         Dim bValidName As Boolean
         Dim sAddAccount As String
         Dim sTemp As String = String.Empty
@@ -391,7 +391,7 @@ Partial Public Class frmBRWizardForPermission
     Private Sub AccountTextKeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles SearchTextBox.KeyDown
         If eventArgs.KeyValue = Keys.Enter Then
             ' Enter runs the same path as the add button.
-            AddAccountClick(RemoveButton, New System.EventArgs())
+            AddAccountClick(cmdSpecifyAccountName, New System.EventArgs())
         End If
     End Sub
 

@@ -25,8 +25,8 @@ Me.BrowseButton2 = New System.Windows.Forms.Button
 Me.InstructionLabel = New System.Windows.Forms.Label
 Me.PreviousButton = New System.Windows.Forms.Button
 Me.DomainRadioButton = New System.Windows.Forms.RadioButton
-Me.RefreshButton = New System.Windows.Forms.Button
-Me.ValidateButton = New System.Windows.Forms.Button
+Me.cmdEditProfile = New System.Windows.Forms.Button
+Me.cmdNewProfile = New System.Windows.Forms.Button
 Me.AllUsersRadioButton = New System.Windows.Forms.RadioButton
 Me.LocalRadioButton = New System.Windows.Forms.RadioButton
 Me.tvwUserListServers = New System.Windows.Forms.TreeView
@@ -44,9 +44,9 @@ Me.HelpButton = New System.Windows.Forms.Button
 Me.TipLabel = New System.Windows.Forms.Label
 Me.StatusLabel = New System.Windows.Forms.Label
 Me.AccountProfileComboBox = New System.Windows.Forms.ComboBox
-Me.ExportButton = New System.Windows.Forms.Button
+Me.cmdBrowse = New System.Windows.Forms.Button
 Me.ResetButton = New System.Windows.Forms.Button
-Me.RemoveButton = New System.Windows.Forms.Button
+Me.cmdSpecifyAccountName = New System.Windows.Forms.Button
 Me.SearchTextBox = New System.Windows.Forms.TextBox
 Me.StatusLabel2 = New System.Windows.Forms.Label
 Me.cmdRemoveAccntFromList = New System.Windows.Forms.Button
@@ -198,8 +198,8 @@ Me.frUserListServerSelection.Controls.Add(Me.BrowseButton2)
 Me.frUserListServerSelection.Controls.Add(Me.InstructionLabel)
 Me.frUserListServerSelection.Controls.Add(Me.PreviousButton)
 Me.frUserListServerSelection.Controls.Add(Me.DomainRadioButton)
-Me.frUserListServerSelection.Controls.Add(Me.RefreshButton)
-Me.frUserListServerSelection.Controls.Add(Me.ValidateButton)
+Me.frUserListServerSelection.Controls.Add(Me.cmdEditProfile)
+Me.frUserListServerSelection.Controls.Add(Me.cmdNewProfile)
 Me.frUserListServerSelection.Controls.Add(Me.AllUsersRadioButton)
 Me.frUserListServerSelection.Controls.Add(Me.LocalRadioButton)
 Me.frUserListServerSelection.Controls.Add(Me.tvwUserListServers)
@@ -298,27 +298,27 @@ Me.DomainRadioButton.Text = "Select a Scan Profile (Users / Groups)"
 Me.DomainRadioButton.UseVisualStyleBackColor = True
 Me.DomainRadioButton.Visible = False
 '
-'RefreshButton
+'cmdEditProfile
 '
-Me.RefreshButton.Image = CType(resources.GetObject("cmdEditProfile.Image"), System.Drawing.Image)
-Me.RefreshButton.Location = New System.Drawing.Point(667, 244)
-Me.RefreshButton.Name = "cmdEditProfile"
-Me.RefreshButton.Size = New System.Drawing.Size(10, 10)
-Me.RefreshButton.TabIndex = 90
-Me.HintToolTip.SetToolTip(Me.RefreshButton, "Edit Profile")
-Me.RefreshButton.UseVisualStyleBackColor = True
-Me.RefreshButton.Visible = False
+Me.cmdEditProfile.Image = CType(resources.GetObject("cmdEditProfile.Image"), System.Drawing.Image)
+Me.cmdEditProfile.Location = New System.Drawing.Point(667, 244)
+Me.cmdEditProfile.Name = "cmdEditProfile"
+Me.cmdEditProfile.Size = New System.Drawing.Size(10, 10)
+Me.cmdEditProfile.TabIndex = 90
+Me.HintToolTip.SetToolTip(Me.cmdEditProfile, "Edit Profile")
+Me.cmdEditProfile.UseVisualStyleBackColor = True
+Me.cmdEditProfile.Visible = False
 '
-'ValidateButton
+'cmdNewProfile
 '
-Me.ValidateButton.Image = CType(resources.GetObject("cmdNewProfile.Image"), System.Drawing.Image)
-Me.ValidateButton.Location = New System.Drawing.Point(664, 176)
-Me.ValidateButton.Name = "cmdNewProfile"
-Me.ValidateButton.Size = New System.Drawing.Size(10, 10)
-Me.ValidateButton.TabIndex = 89
-Me.HintToolTip.SetToolTip(Me.ValidateButton, "New Profile")
-Me.ValidateButton.UseVisualStyleBackColor = True
-Me.ValidateButton.Visible = False
+Me.cmdNewProfile.Image = CType(resources.GetObject("cmdNewProfile.Image"), System.Drawing.Image)
+Me.cmdNewProfile.Location = New System.Drawing.Point(664, 176)
+Me.cmdNewProfile.Name = "cmdNewProfile"
+Me.cmdNewProfile.Size = New System.Drawing.Size(10, 10)
+Me.cmdNewProfile.TabIndex = 89
+Me.HintToolTip.SetToolTip(Me.cmdNewProfile, "New Profile")
+Me.cmdNewProfile.UseVisualStyleBackColor = True
+Me.cmdNewProfile.Visible = False
 '
 'AllUsersRadioButton
 '
@@ -518,9 +518,9 @@ Me.frSelectAccounts.Controls.Add(Me.HelpButton)
 Me.frSelectAccounts.Controls.Add(Me.TipLabel)
 Me.frSelectAccounts.Controls.Add(Me.StatusLabel)
 Me.frSelectAccounts.Controls.Add(Me.AccountProfileComboBox)
-Me.frSelectAccounts.Controls.Add(Me.ExportButton)
+Me.frSelectAccounts.Controls.Add(Me.cmdBrowse)
 Me.frSelectAccounts.Controls.Add(Me.ResetButton)
-Me.frSelectAccounts.Controls.Add(Me.RemoveButton)
+Me.frSelectAccounts.Controls.Add(Me.cmdSpecifyAccountName)
 Me.frSelectAccounts.Controls.Add(Me.SearchTextBox)
 Me.frSelectAccounts.Controls.Add(Me.StatusLabel2)
 Me.frSelectAccounts.Controls.Add(Me.cmdRemoveAccntFromList)
@@ -588,14 +588,14 @@ Me.AccountProfileComboBox.Name = "cboSavedUserProfiiles"
 Me.AccountProfileComboBox.Size = New System.Drawing.Size(199, 22)
 Me.AccountProfileComboBox.TabIndex = 158
 '
-'ExportButton
+'cmdBrowse
 '
-Me.ExportButton.Location = New System.Drawing.Point(250, 43)
-Me.ExportButton.Name = "cmdBrowse"
-Me.ExportButton.Size = New System.Drawing.Size(199, 23)
-Me.ExportButton.TabIndex = 92
-Me.ExportButton.Text = "B&rowse and Select"
-Me.ExportButton.UseVisualStyleBackColor = True
+Me.cmdBrowse.Location = New System.Drawing.Point(250, 43)
+Me.cmdBrowse.Name = "cmdBrowse"
+Me.cmdBrowse.Size = New System.Drawing.Size(199, 23)
+Me.cmdBrowse.TabIndex = 92
+Me.cmdBrowse.Text = "B&rowse and Select"
+Me.cmdBrowse.UseVisualStyleBackColor = True
 '
 'ResetButton
 '
@@ -613,17 +613,17 @@ Me.ResetButton.Size = New System.Drawing.Size(22, 22)
 Me.ResetButton.TabIndex = 91
 Me.ResetButton.UseVisualStyleBackColor = False
 '
-'RemoveButton
+'cmdSpecifyAccountName
 '
-Me.RemoveButton.Image = CType(resources.GetObject("cmdSpecifyAccountName.Image"), System.Drawing.Image)
-Me.RemoveButton.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-Me.RemoveButton.Location = New System.Drawing.Point(465, 9)
-Me.RemoveButton.Name = "cmdSpecifyAccountName"
-Me.RemoveButton.Size = New System.Drawing.Size(86, 23)
-Me.RemoveButton.TabIndex = 90
-Me.RemoveButton.Text = "A&dd to list"
-Me.RemoveButton.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-Me.RemoveButton.UseVisualStyleBackColor = True
+Me.cmdSpecifyAccountName.Image = CType(resources.GetObject("cmdSpecifyAccountName.Image"), System.Drawing.Image)
+Me.cmdSpecifyAccountName.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+Me.cmdSpecifyAccountName.Location = New System.Drawing.Point(465, 9)
+Me.cmdSpecifyAccountName.Name = "cmdSpecifyAccountName"
+Me.cmdSpecifyAccountName.Size = New System.Drawing.Size(86, 23)
+Me.cmdSpecifyAccountName.TabIndex = 90
+Me.cmdSpecifyAccountName.Text = "A&dd to list"
+Me.cmdSpecifyAccountName.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+Me.cmdSpecifyAccountName.UseVisualStyleBackColor = True
 '
 'SearchTextBox
 '

@@ -46,11 +46,11 @@ Partial Class frmBRWizardForPermission
     Public WithEvents lvwAccountsList As System.Windows.Forms.ListView
     Friend WithEvents AllUsersRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents LocalRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents RefreshButton As System.Windows.Forms.Button
-    Friend WithEvents ValidateButton As System.Windows.Forms.Button
+    Friend WithEvents cmdEditProfile As System.Windows.Forms.Button
+    Friend WithEvents cmdNewProfile As System.Windows.Forms.Button
     Friend WithEvents ServerComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents ResetButton As System.Windows.Forms.Button
-    Friend WithEvents RemoveButton As System.Windows.Forms.Button
+    Friend WithEvents cmdSpecifyAccountName As System.Windows.Forms.Button
     Friend WithEvents SearchTextBox As System.Windows.Forms.TextBox
     Friend WithEvents StatusLabel2 As System.Windows.Forms.Label
     Friend WithEvents ShowHiddenCheckBox As System.Windows.Forms.CheckBox
@@ -66,7 +66,7 @@ Partial Class frmBRWizardForPermission
     Friend WithEvents RefreshToolStripButton As System.Windows.Forms.ToolStripButton
     Public WithEvents chkIncludeSID As System.Windows.Forms.CheckBox
     Public WithEvents chkIncludeMembership As System.Windows.Forms.CheckBox
-    Friend WithEvents ExportButton As System.Windows.Forms.Button
+    Friend WithEvents cmdBrowse As System.Windows.Forms.Button
     Public WithEvents img16by16 As System.Windows.Forms.ImageList
     Friend WithEvents DetailLabel As System.Windows.Forms.Label
     Friend WithEvents DomainComboBox As System.Windows.Forms.ComboBox
