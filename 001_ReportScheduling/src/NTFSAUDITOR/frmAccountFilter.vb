@@ -81,9 +81,9 @@ Public Class frmAccountFilter
             ObjEnum.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32
             ' BackEndDatabase 0 is the OLE DB store and 1 is SQL Server, as the adapters below
             ' show. Any other value skips the table check.
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
@@ -142,7 +142,7 @@ Public Class frmAccountFilter
             If SelectedDC.Keys.Count > 0 Then
                 ' IIf evaluates both arguments, so DbName and SingleSQLDbName are both called
                 ' whichever backend is active.
-                LoadDCAllAccountsListToListView(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                LoadDCAllAccountsListToListView(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
             End If
 
             For Each Key As String In SelServerNames.Keys
@@ -158,7 +158,7 @@ Public Class frmAccountFilter
             End If
 
             If SelServerNames.Keys.Count > 0 Then
-                LoadAllAccountsListToListView(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                LoadAllAccountsListToListView(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
             End If
 
             SetNoItemCaption()
@@ -178,9 +178,9 @@ Public Class frmAccountFilter
         On Error Resume Next
         Dim strSelQry As String = String.Empty
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSelQry = "Select [Account Name],[Account Type],[ServerName] as [Server Name] from [tblDCAllAccounts] where [ServerName] in  (" & strServerName & ")"
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strSelQry = "Select [Account Name],[Account Type],[ServerName] as [Server Name] " & _
                         " from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] in  (" & strServerName & ")"
         End If
@@ -202,7 +202,7 @@ Public Class frmAccountFilter
             objgrdview.DataSource = Nothing
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
@@ -219,7 +219,7 @@ Public Class frmAccountFilter
 
             End If
             DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             ' The query names its table with a three-part [db].dbo name, so the connection needs
             ' no database name.
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
@@ -265,10 +265,10 @@ Public Class frmAccountFilter
                     strSrvFolders = strSrvFolders.Remove(strSrvFolders.Length - 1, 1)
                 End If
 
-                LoadDCAllAccountsFiltered(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), strFindText)
+                LoadDCAllAccountsFiltered(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), strFindText)
 
                 If SelServerNames.Keys.Count > 0 Then
-                    LoadAllAccountsListFiltered(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), strFindText)
+                    LoadAllAccountsListFiltered(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))), strFindText)
                 End If
             Else
 
@@ -280,7 +280,7 @@ Public Class frmAccountFilter
                     strSrvNames = strSrvNames.Remove(strSrvNames.Length - 1, 1)
                 End If
                 AccountsGrid.DataSource = Nothing
-                LoadDCAllAccountsListToListView(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                LoadDCAllAccountsListToListView(AccountsGrid, strSrvNames, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
                 For Each strKey In SelServerNames.Keys
                     strSrvFolders &= NTFSAuditorCommon.mGlob.Quotes("\\" & strKey) & ","
@@ -289,7 +289,7 @@ Public Class frmAccountFilter
                     strSrvFolders = strSrvFolders.Remove(strSrvFolders.Length - 1, 1)
                 End If
                 If SelServerNames.Keys.Count > 0 Then
-                    LoadAllAccountsListToListView(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                    LoadAllAccountsListToListView(AccountsGrid, strSrvFolders, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
                 End If
 
             End If
@@ -315,10 +315,10 @@ Public Class frmAccountFilter
         strDCUserName = String.Empty
         strDCUserName = "%" & strUserName & "%"
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSelQry = "Select [Account Name],[Account Type],[ServerName] as [Server Name] from [tblDCAllAccounts] where [ServerName] in (" & strServerName & ") and [Account Name] like ?"
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strSelQry = "Select [Account Name],[Account Type],[ServerName] as [Server Name] from [" & strDBName & "].dbo.[EnumerationtblDCAllAccounts] where [ServerName] in  (" & strServerName & ") and [Account Name] like @AccountName"
         End If
 
@@ -337,7 +337,7 @@ Public Class frmAccountFilter
         ' rows.
         objgrdview.DataSource = Nothing
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
@@ -353,7 +353,7 @@ Public Class frmAccountFilter
 
             End If
             DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)
                 ' SqlClient binds by name, so this must match @AccountName in the query text.
@@ -381,11 +381,11 @@ Public Class frmAccountFilter
             AccountsGrid.DataSource = Nothing
 
             For Each strKey In SelectedDC.Keys
-                LoadDCAllAccountsListToListView(AccountsGrid, NTFSAuditorCommon.mGlob.Quotes("\\" & strKey), CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                LoadDCAllAccountsListToListView(AccountsGrid, NTFSAuditorCommon.mGlob.Quotes("\\" & strKey), CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
             Next
 
             For Each strKey In SelServerNames.Keys
-                LoadAllAccountsListToListView(AccountsGrid, NTFSAuditorCommon.mGlob.Quotes("\\" & strKey), CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                LoadAllAccountsListToListView(AccountsGrid, NTFSAuditorCommon.mGlob.Quotes("\\" & strKey), CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
             Next
 
             SetNoItemCaption()
@@ -406,7 +406,7 @@ Public Class frmAccountFilter
             If Not String.IsNullOrEmpty(strTargetDC) Then
 
                 CollectAllPrincipalAccounts(strTargetDC)
-                LoadAllAccountsListToListView(AccountsGrid, strTargetDC, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
+                LoadAllAccountsListToListView(AccountsGrid, strTargetDC, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
             End If
         Catch ex As Exception
@@ -424,11 +424,11 @@ Public Class frmAccountFilter
         On Error Resume Next
         Dim strSelQry As String = String.Empty
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             strSelQry = "Select [Account Name],[Account Type],[ServerName] as [Server Name] " & _
                                     " from [tblAllAccounts] where [ServerName] in (" & ServerName & ")"
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             strSelQry = "Select [Account Name],[Account Type],[ServerName] as [Server Name] " & _
                                     " from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] in (" & ServerName & ")"
@@ -452,7 +452,7 @@ Public Class frmAccountFilter
             objgrdview.DataSource = Nothing
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
@@ -465,7 +465,7 @@ Public Class frmAccountFilter
 
             End If
             DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)
                 dset = New Data.DataSet
@@ -491,10 +491,10 @@ Public Class frmAccountFilter
         strDCUserName = String.Empty
         strDCUserName = "%" & strUserName & "%"
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSelQry = "Select [Account Name],[Account Type],[ServerName] as [Server Name] from [tblAllAccounts] where [ServerName] in  (" & ServerName & ") and [Account Name] like ?"
 
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strSelQry = "Select [Account Name],[Account Type],[ServerName] as [Server Name] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] in  (" & ServerName & ") and [Account Name] like @AccountName"
 
         End If
@@ -517,7 +517,7 @@ Public Class frmAccountFilter
             objgrdview.DataSource = Nothing
         End If
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(myConn, strDBName) Then
 
                 adptr = New OleDb.OleDbDataAdapter(strSelQry, myConn)
@@ -531,7 +531,7 @@ Public Class frmAccountFilter
 
             End If
             DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(myConn)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenSQLConnection(sqlconn, "") Then
                 adptrSQL = New SqlClient.SqlDataAdapter(strSelQry, sqlconn)
                 adptrSQL.SelectCommand.Parameters.AddWithValue("@AccountName", strDCUserName)
@@ -577,9 +577,9 @@ Public Class frmAccountFilter
 
             varShortPathArray(intIndex) = strTempPath
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 

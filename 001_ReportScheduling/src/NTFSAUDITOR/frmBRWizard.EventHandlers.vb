@@ -432,7 +432,7 @@ Partial Public Class frmBRWizard
 
         ' This runs on every change, checked or not. The enumeration button shows only in mode 1
         ' and is enabled only with optDomServers1.
-        If ADConnectionManager.EnumerationMode = 1 Then
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             Me.tsAdDomain.Visible = True
             If optDomServers1.Checked Then
                 tsAdDomain.Enabled = True

@@ -109,9 +109,9 @@ Partial Public Class frmBRWizard
         _isAccountSelected = False
 
         optDomServers0.Checked = True
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb("Reports")
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Reports")
         End If
 
@@ -159,9 +159,9 @@ Partial Public Class frmBRWizard
         cmdOK.Enabled = False
         cmdCancel.Enabled = False
 
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
         End If
 
@@ -192,7 +192,7 @@ Partial Public Class frmBRWizard
         End If
         ' optDomServers0 was checked earlier in this method, so in enumeration mode 1 the button
         ' normally starts visible but disabled.
-        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+        If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
             tsAdDomain.Visible = True
             If optDomServers1.Checked = True Then
                 tsAdDomain.Enabled = True

@@ -115,7 +115,7 @@ Partial Public Class frmBRWizard
                 If Node.Checked AndAlso Node.ImageKey <> "domainerror" Then
                     ' For these two reports a checked domain adds nothing at this level.
                     If _reportSelection.ReportKey = "Report1" Or _reportSelection.ReportKey = "Report4" Then 'Report1 & 4 are Domain based reports
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                         'Domain counter is incremented by 1
                         _checkedServerCount = _checkedServerCount + 1
 
@@ -135,7 +135,7 @@ Partial Public Class frmBRWizard
                         domServerUserName(_checkedServerCount - 1) = domUser
                         domServerPassword(_checkedServerCount - 1) = domPassword
 
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                         'Following code is excuted If Logged On is all in domain
                         DomainMachines = New Dictionary(Of String, String)
                         NTFSAuditorCommon.ADConnectionManager.ShowStatusForAllDomains(Node.Text, DomainMachines)
@@ -208,7 +208,7 @@ Partial Public Class frmBRWizard
             ' The working tables get the scope: in the all-in-domain login mode reports 2, 3, 5,
             ' 6 and 7 use the domain-server list and the others the server list; in browser mode
             ' the ticked domains and servers.
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then 'AllInDomain based Login
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then 'AllInDomain based Login
 
                 If _reportSelection.ReportKey = "Report2" Or _reportSelection.ReportKey = "Report3" Or _reportSelection.ReportKey = "Report5" Or _reportSelection.ReportKey = "Report6" Or _reportSelection.ReportKey = "Report7" Then
                     ADTableZap(GArrDomainServerName)
@@ -229,7 +229,7 @@ Partial Public Class frmBRWizard
             Node = tvwDomServers.Nodes.Item(0)
             Do While Not Node Is Nothing
                 If Not _includeDomainServers Then
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                         'Domain Counter will be incremented by 1
                         _checkedServerCount = _checkedServerCount + 1
 
@@ -244,7 +244,7 @@ Partial Public Class frmBRWizard
                         domServerUserName(_checkedServerCount - 1) = domainUser
                         domServerPassword(_checkedServerCount - 1) = domainPass
 
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
 
                         AllDomainMachines = New Dictionary(Of String, String)
                         'storing all the servers in a dictonary
@@ -270,7 +270,7 @@ Partial Public Class frmBRWizard
 
                     End If
 
-                ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                     'Domain Counter will be incremented by 1
                     _checkedServerCount = _checkedServerCount + 1
                     ReDim Preserve GArrDomainName(_checkedServerCount)
@@ -284,7 +284,7 @@ Partial Public Class frmBRWizard
                     domServerUserName(_checkedServerCount - 1) = acctDomUser
                     domServerPassword(_checkedServerCount - 1) = acctDomPass
 
-                ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ' Reports 1 and 4 need only the domain name here, so no credential lookup is
                     ' made.
                     If _reportSelection.ReportKey = "Report1" Or _reportSelection.ReportKey = "Report4" Then
@@ -299,21 +299,21 @@ Partial Public Class frmBRWizard
             Loop
 
             ' In mode 0, tables are prepared only for lists that received at least one entry.
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                 If _checkedServerCount > 0 Then
                     ADTableZap(GArrDomainName)
                 End If
                 If _checkedNodeTotal > 0 Then
                     ADTableZap(GArrServerName)
                 End If
-            ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 And Not (_reportSelection.ReportKey = "Report1" Or _reportSelection.ReportKey = "Report4") Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And Not (_reportSelection.ReportKey = "Report1" Or _reportSelection.ReportKey = "Report4") Then
                     If _reportSelection.ReportKey = "Report2" Or _reportSelection.ReportKey = "Report3" Or _reportSelection.ReportKey = "Report5" Or _reportSelection.ReportKey = "Report6" Or _reportSelection.ReportKey = "Report7" Then
                         ADTableZap(GArrDomainServerName)
                     Else
                         ADTableZap(GArrServerName)
                     End If
-                ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 And (_reportSelection.ReportKey = "Report1" Or _reportSelection.ReportKey = "Report4") Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And (_reportSelection.ReportKey = "Report1" Or _reportSelection.ReportKey = "Report4") Then
                     ADTableZap(GArrDomainName)
                 End If
             End If

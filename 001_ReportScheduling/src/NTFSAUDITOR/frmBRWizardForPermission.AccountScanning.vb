@@ -251,10 +251,10 @@ ErrHandler:
                     ' on every pass, and only the one matching BackEndDatabase is used.
                     ' Controllers load before workstations, so an account name already listed from
                     ' a controller is not added again from a workstation.
-                    AddDCAllAccountsListToListView(Key, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
+                    AddDCAllAccountsListToListView(Key, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
                 Next
                 For Each Key As String In SelectedWk.Keys
-                    AddAllWksAccountsListToListView(Key, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
+                    AddAllWksAccountsListToListView(Key, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
                 Next
 
             End If
@@ -326,7 +326,7 @@ ErrHandler:
                             "[EnumerationtblDCAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName)
 
         End Select
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             FD = CreateObject("ADODB.Connection")
             RS = CreateObject("ADODB.Recordset")
             If NTFSAuditorCommon.mGlob.OpenConnection(FD, strDBName) = True Then
@@ -357,7 +357,7 @@ ErrHandler:
             End If
             ' This runs whether or not the connection or recordset opened.
             NTFSAuditorCommon.mGlob.CloseConnection(FD)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenDBConnectionEx(FD, strDBName) = True Then
                 If mGlob.OpenRecordsetEx(FD, RS, strSQL) = True Then
 
@@ -424,7 +424,7 @@ ErrHandler:
                           "[EnumerationtblAllAccounts] where [ServerName]= " & NTFSAuditorCommon.mGlob.Quotes("\\" & ServerName)
         End Select
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
             FD = CreateObject("ADODB.Connection")
             RS = CreateObject("ADODB.Recordset")
@@ -444,7 +444,7 @@ ErrHandler:
                 End If
             End If
             NTFSAuditorCommon.mGlob.CloseConnection(FD)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenDBConnectionEx(FD, strDBName) = True Then
                 If mGlob.OpenRecordsetEx(FD, RS, strSQL) = True Then
                     While Not RS.EOF

@@ -13,7 +13,7 @@ Partial Public Class frmBRWizardForPermission
     Public Sub LoadAllAccountsListToListView(ByRef objgrdview As DataGridView, ByRef strServerName As String, ByRef strFilter As String, ByRef strDBName As String)
         On Error Resume Next
         Dim strQuery As String = String.Empty
-        If (ADConnectionManager.BackEndDatabase = 0) Then
+        If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
             If (DatabaseHelper.ISEmpty(strFilter)) Then
                 ' Server names are stored with a leading "\\", so "SRV01" is matched as '\\SRV01'.
                 ' Only the filtered queries are ordered by account name.
@@ -21,7 +21,7 @@ Partial Public Class frmBRWizardForPermission
             Else
                 strQuery = "Select [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strServerName) & " And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
-        ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
             If (DatabaseHelper.ISEmpty(strFilter)) Then
                 ' In SQL Server the table is qualified with strDBName and the connection below is
                 ' opened with an empty database argument. In Access, strDBName is passed to the
@@ -44,7 +44,7 @@ Partial Public Class frmBRWizardForPermission
         'The execute statement was assigned to a dataset, which was used to bind a datagrid control so
         'that all database records will be shown ot the user.
 
-        If (ADConnectionManager.BackEndDatabase = 0) Then
+        If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
             If (DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnAccess, strDBName)) Then
                 moDataDap = New OleDb.OleDbDataAdapter(strQuery, cnAccess)
                 'Instantiate the Dataset object 
@@ -54,7 +54,7 @@ Partial Public Class frmBRWizardForPermission
             End If
             ' Called whether or not the open succeeded.
             DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnAccess)
-        ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
             If DatabaseHelper.OpenSQLConnection(cnSQL, "") Then
                 mosqlDataDap = New SqlClient.SqlDataAdapter(strQuery, cnSQL)
                 'Instantiate the Dataset object 
@@ -172,7 +172,7 @@ Partial Public Class frmBRWizardForPermission
                     If (Not String.IsNullOrEmpty(ServerName)) Then
                         ' The status table is "tblStatus" in the Access store and "BRtblStatus" in
                         ' SQL Server.
-                        If ADConnectionManager.BackEndDatabase = 0 Then
+                        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             strTblAll = ""
                         Else
                             strTblAll = "BR"
@@ -222,9 +222,9 @@ Partial Public Class frmBRWizardForPermission
                 i = i + 1
             Next
             ' The Enumerator tables are checked only when at least one server name was given.
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
         End If
@@ -266,7 +266,7 @@ Partial Public Class frmBRWizardForPermission
             strServers = Microsoft.VisualBasic.Left$(strServers, Len(strServers) - 1)
         End If
 
-        If (ADConnectionManager.BackEndDatabase = 0) Then
+        If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
             If (DatabaseHelper.ISEmpty(strFilter)) Then
                 ' Distinct removes only rows that are equal in all three columns, so an account
                 ' found on two servers still appears once per server.
@@ -275,7 +275,7 @@ Partial Public Class frmBRWizardForPermission
                 strQuery = "Select distinct [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] in (" & strServers & ")  And " & "[Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
 
-        ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
             If (DatabaseHelper.ISEmpty(strFilter)) Then
                 strQuery = "Select distinct [Account Name],[Account Type],[ServerName] from [" & strDBName & "].dbo.[EnumerationtblAllAccounts] where [ServerName] in ( " & strServers & ")"
             Else
@@ -294,7 +294,7 @@ Partial Public Class frmBRWizardForPermission
         'The execute statement was assigned to a dataset, which was used to bind a datagrid control so
         'that all database records will be shown ot the user.
 
-        If (ADConnectionManager.BackEndDatabase = 0) Then
+        If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
 
             If (DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnAccess, strDBName)) Then
                 moDataDap = New OleDb.OleDbDataAdapter(strQuery, cnAccess)
@@ -305,7 +305,7 @@ Partial Public Class frmBRWizardForPermission
             End If
             DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnAccess)
 
-        ElseIf (ADConnectionManager.BackEndDatabase = 1) Then
+        ElseIf (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) Then
 
             If DatabaseHelper.OpenSQLConnection(cnSQL, "") Then
                 mosqlDataDap = New SqlClient.SqlDataAdapter(strQuery, cnSQL)

@@ -228,7 +228,7 @@ Partial Public Class frmBRWizardForPermission
 
                         Cursor.Current = Cursors.WaitCursor
                         'Enumerate 'User and group' data from the Server
-                        If NeedsEnumeration(Me.tvwSelected.Nodes("dc"), "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
+                        If NeedsEnumeration(Me.tvwSelected.Nodes("dc"), "Reports-Enumeration-UserGroups", IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
                             If Me.tvwSelected.Nodes("dc").FirstNode IsNot Nothing Then
                                 PrepareUserGroupEnumeration()
                             End If
@@ -248,7 +248,7 @@ Partial Public Class frmBRWizardForPermission
                     Else
                         Cursor.Current = Cursors.WaitCursor
 
-                        If NeedsEnumeration(Me.tvwSelected.Nodes("shares"), "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
+                        If NeedsEnumeration(Me.tvwSelected.Nodes("shares"), "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
                             EnumerateSharedFolders()
                         End If
 
@@ -307,7 +307,7 @@ Partial Public Class frmBRWizardForPermission
                     If intAccessRightOption > 220 Then
                         Cursor.Current = Cursors.WaitCursor
 
-                        If NeedsEnumeration(Me.tvwSelected.Nodes("shares"), "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
+                        If NeedsEnumeration(Me.tvwSelected.Nodes("shares"), "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then
                             EnumerateSharedFolders()
                         End If
 
@@ -460,10 +460,10 @@ ErrGoToHandler:
                 End If
                 ' BackEndDatabase 0 reads tblStatus and 1 reads BRtblStatus. Any other value
                 ' leaves the query empty.
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' Src is stored with a leading "\\", e.g. "\\SRV1".
                     m_strsql = "Select * from tblStatus where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strSelectedNode) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strShareFolder)
-                ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     m_strsql = "Select * from [BRtblStatus] where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strSelectedNode) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strShareFolder)
                 End If
 
@@ -512,9 +512,9 @@ ErrGoToHandler:
                 intCount = intCount + 1
             End While
             ' Makes sure the Enumerator database or its SQL tables exist for the active back end.
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
         End If
@@ -593,9 +593,9 @@ ErrGoToHandler:
                 lstDomainUserNameandPassword.Add(objServerNameDomainUsernamePassword)
             Next
             ' The Enumerator store must exist before CollectFolderWithDictionary runs.
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 

@@ -137,20 +137,20 @@ ErrorHandler:
                         ' BackEndDatabase 0 writes to the local "Reports" database, and 1 writes
                         ' to the SQL Server database named after this computer. Any other value
                         ' saves nothing.
-                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             DatabaseHelper.SaveAccountsListForScanProfile(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, StartupHelpers.GObj_DataHandler.DbName("Reports"))
-                        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                             DatabaseHelper.SaveAccountsListForScanProfileSQL(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, "NTFSSecurityAuditor-" & My.Computer.Name)
                         End If
                     End If
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         SaveSharedFolderList(lvwFolders, _selectedReport.ReportKey, _selectedItems, StartupHelpers.GObj_DataHandler.DbName("Reports"))
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         SaveSharedFolders(lvwFolders, _selectedReport.ReportKey, _selectedItems, "NTFSSecurityAuditor-" & My.Computer.Name)
                     End If
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         DatabaseHelper.SaveFolderPermBuiltinReportLevelOptions(StartupHelpers.GObj_DataHandler.DbName("Reports"), _selectedReport.ReportKey, chkHideIdenticalPermissions.CheckState = CheckState.Checked, StartupHelpers.GObj_DataHandler.GetTableResName("Reports"), chkIncludeMembership.CheckState = CheckState.Checked, chkIncludeSID.CheckState = CheckState.Checked)
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         DatabaseHelper.SaveFolderPermBuiltinReportLevelOptionsSQL("NTFSSecurityAuditor-" & My.Computer.Name, _selectedReport.ReportKey, chkHideIdenticalPermissions.CheckState = CheckState.Checked, StartupHelpers.GObj_DataHandler.GetTableResName("Reports"), chkIncludeMembership.CheckState = CheckState.Checked, chkIncludeSID.CheckState = CheckState.Checked)
                     End If
                     ' Folder selection is accepted only after the folders and options have been
@@ -215,9 +215,9 @@ ErrorHandler:
                             ' as present. When the file is missing, the local database or the SQL
                             ' tables are created.
                             If Len(Dir(dbPath, FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System)) = 0 Then
-                                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                     StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-                                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                                     StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
                                 End If
                             End If

@@ -262,7 +262,7 @@ Public Class frmBuiltinReport
         Dim strScanProfileName As String = String.Empty
         Dim strReportFolderPathName As String
         Dim objReports As New NTFSAuditorManager.Reports
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             GObj_DataHandler.Gstr_TableTimeStamp = "BR"
         End If
         objReports.GObj_DataHandler = GObj_DataHandler
@@ -347,9 +347,9 @@ Public Class frmBuiltinReport
             ' window at a time.
             Call DatabaseHelper.LockWindowUpdate(intPtr.ToInt32())
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 strDB = GObj_DataHandler.DbName("Reports")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strDB = GObj_DataHandler.SingleSQLDbName("Reports")
             End If
 
@@ -364,9 +364,9 @@ Public Class frmBuiltinReport
                 If Not DatabaseHelper.ISEmpty(Trim(BRSelectionInfoObject.SharedFolderList(i))) Then
                     objReports.PutUNCFolderPathName(BRSelectionInfoObject.SharedFolderList(i))
                     strSql = objReports.Query
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         Call DatabaseHelper.FillDGrid(GObj_DataHandler.GGrid, strSql, strDB, objReports.GetGridHeader(), , blnIsFirstFolder)
-                    ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                    ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                         Call DatabaseHelper.FillDGridSQL(GObj_DataHandler.GGrid, strSql, strDB, objReports.GetGridHeader(), , blnIsFirstFolder)
                     End If
 
@@ -411,10 +411,10 @@ Public Class frmBuiltinReport
                 End If
             End If
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' gblnSortColumn2 also decides in Grd1_CellPainting whether column 1 is merged.
                 Call DatabaseHelper.FillDGrid(GObj_DataHandler.GGrid, objReports.Query, GObj_DataHandler.DbName("Reports"), objReports.GetGridHeader(), gblnSortColumn2, True)
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 Call DatabaseHelper.FillDGridSQL(GObj_DataHandler.GGrid, objReports.Query, GObj_DataHandler.SingleSQLDbName("Reports"), objReports.GetGridHeader(), gblnSortColumn2, True)
             End If
 
@@ -451,14 +451,14 @@ Public Class frmBuiltinReport
                 Dim blnFolderLevelPermReportReportLevelInputs As Boolean = False
                 strScanProfileName = ""
                 Dim strSharedFolderStatusInput As String = String.Empty
-                DatabaseHelper.GetFolderPermReportLevelOptions(CStr(IIf(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("Reports"), GObj_DataHandler.SingleSQLDbName("Reports"))), BRSelectionInfoObject.ReportKey, blnFolderLevelPermReportReportLevelInputs, GObj_DataHandler.GetTableResName("Reports"))
+                DatabaseHelper.GetFolderPermReportLevelOptions(CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Reports"), GObj_DataHandler.SingleSQLDbName("Reports"))), BRSelectionInfoObject.ReportKey, blnFolderLevelPermReportReportLevelInputs, GObj_DataHandler.GetTableResName("Reports"))
 
-                DatabaseHelper.GetFolderOptionsForSharedFolder(BRSelectionInfoObject.SharedFolderList(0), CStr(IIf(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("Reports"), GObj_DataHandler.SingleSQLDbName("Reports"))), BRSelectionInfoObject.ReportKey, blnOptionstoEnumerate, lngMaxRecord, GObj_DataHandler.GetTableResName("Reports"))
+                DatabaseHelper.GetFolderOptionsForSharedFolder(BRSelectionInfoObject.SharedFolderList(0), CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Reports"), GObj_DataHandler.SingleSQLDbName("Reports"))), BRSelectionInfoObject.ReportKey, blnOptionstoEnumerate, lngMaxRecord, GObj_DataHandler.GetTableResName("Reports"))
                 ' Worked example: "\\srv\share|True|50|False". Folder, enumerate flag, max record
                 ' count and the report-level flag are joined in that order with "|". Booleans
                 ' become "True" or "False".
                 strSharedFolderStatusInput = BRSelectionInfoObject.SharedFolderList(0) & "|" & blnOptionstoEnumerate & "|" & lngMaxRecord & "|" & blnFolderLevelPermReportReportLevelInputs
-                DatabaseHelper.GetBuiltinReportStatus(strSharedFolderStatusInput, BRSelectionInfoObject.ReportKey, CStr(IIf(ADConnectionManager.BackEndDatabase = 0, GObj_DataHandler.DbName("Reports"), GObj_DataHandler.SingleSQLDbName("Reports"))), strScanProfileName, GObj_DataHandler.GetTableResName("Reports"), mstrReportDate)
+                DatabaseHelper.GetBuiltinReportStatus(strSharedFolderStatusInput, BRSelectionInfoObject.ReportKey, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, GObj_DataHandler.DbName("Reports"), GObj_DataHandler.SingleSQLDbName("Reports"))), strScanProfileName, GObj_DataHandler.GetTableResName("Reports"), mstrReportDate)
             End If
 
             'Ref. 512 End
@@ -742,7 +742,7 @@ L2:
                 If NTFSAuditorCommon.mGlob.OpenConnection(objSource, strDBName) Then
 
                     ' 128 is adExecuteNoRecords, so the CREATE TABLE returns no recordset.
-                    objSource.execute(SQL, , 128S)
+                    objSource.execute(SQL, , adExecuteNoRecords)
 
                     ' WHERE 1=2 opens an empty recordset that carries the table's schema, so
                     ' AddNew can add rows without reading any.

@@ -147,10 +147,10 @@ Public Class frmConfigurationSettings_org
                         If AccessDatabaseRadioButton.Checked Then
                             ' BackEndDatabase 0 is Access and 1 is SQL Server throughout this
                             ' form. InitializeSQLDB branches on the same values.
-                            ADConnectionManager.BackEndDatabase = 0
+                            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
                         ElseIf SqlDatabaseRadioButton.Checked Then
-                            ADConnectionManager.BackEndDatabase = 1
-                            If ADConnectionManager.BackEndDatabase = 1 Then
+                            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+                            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                                 ' CurrentAuthMode 0 is Windows authentication. ValidateSQLSettings
                                 ' stores 1 for SQL authentication, and any non-zero value selects
                                 ' it here.
@@ -312,9 +312,9 @@ Public Class frmConfigurationSettings_org
                 ' Mode 0 is the browser service and 1 is Active Directory. Setting Checked raises
                 ' optAD_CheckedChanged, so opening this node writes the mode back through
                 ' SetEnumerationSetting. Any other mode value checks neither radio.
-                If ADConnectionManager.EnumerationMode = 0 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                     BrowserServiceRadioButton.Checked = True
-                ElseIf ADConnectionManager.EnumerationMode = 1 Then
+                ElseIf ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ActiveDirectoryRadioButton.Checked = True
                 End If
                 MakeButtonChanges(False)
@@ -322,7 +322,7 @@ Public Class frmConfigurationSettings_org
             ElseIf e.Node.Tag = CONNECTION_NODE Then
                 ' The domain grid is shown only for Active Directory enumeration (mode 1).
                 ' Otherwise the empty panel covers it with an explanation.
-                If ADConnectionManager.EnumerationMode = 1 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ConnectionManagerPanel.BringToFront()
                 Else
                     EmptyPanel.BringToFront()
@@ -339,7 +339,7 @@ Public Class frmConfigurationSettings_org
                 ' SelectedNode already points at the SQL node inside AfterSelect. Setting these
                 ' radios here therefore passes the node test in optMDBDatabase_CheckedChanged and
                 ' optSQLAuth_CheckedChanged.
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseRadioButton.Checked = True
                     If ADConnectionManager.CurrentAuthMode = 0 Then
                         WindowsAuthRadioButton.Checked = True
@@ -353,7 +353,7 @@ Public Class frmConfigurationSettings_org
                 MakeButtonChanges(True)
             ElseIf e.Node.Tag = FOREST_NODE Then
                 ForestPanel.BringToFront()
-                If ADConnectionManager.EnumerationMode = 1 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ForestPanel.BringToFront()
                 Else
                     EmptyPanel.BringToFront()
@@ -582,7 +582,7 @@ Public Class frmConfigurationSettings_org
         statusupdater.OnProcessStatusUpdate("Creating databases.....")
         objdata = New NTFSAuditorManager.DataHandler()
 
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             objdata.CheckSQLDBTables("DomainList")
             objdata.CheckSQLDBTables("DomainList")
             objdata.CheckSQLDBTables("Filter")
@@ -590,7 +590,7 @@ Public Class frmConfigurationSettings_org
             ' EvalSettings is checked only for SQL Server.
             objdata.CheckSQLDBTables("EvalSettings")
             statusupdater.OnProcessStatusUpdate("Finishing database creation.....")
-        ElseIf ADConnectionManager.BackEndDatabase = 0 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ' GStr_Path is assigned only for Access, before any CheckDb call.
             objdata.GStr_Path = mGlob.CurrentPath("", True)
             objdata.CheckDb("DomainList")
@@ -782,10 +782,10 @@ Public Class frmConfigurationSettings_org
 
         Try
             If BrowserServiceRadioButton.Checked Then
-                ADConnectionManager.EnumerationMode = 0
+                ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
                 EnumerationString = "Browser Service"
             ElseIf ActiveDirectoryRadioButton.Checked Then
-                ADConnectionManager.EnumerationMode = 1
+                ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
                 EnumerationString = "Active Directory"
             End If
             DatabaseHelper.SetEnumerationSetting()
@@ -1024,7 +1024,7 @@ Public Class frmConfigurationSettings_org
                                         ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(SqlServerUsername)
                                         ADConnectionManager.CurrentAuthMode = 1
 
-                                        ADConnectionManager.BackEndDatabase = 1
+                                        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                         SourceDBExists = True
 
                                         Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -1059,7 +1059,7 @@ Public Class frmConfigurationSettings_org
                                 ' start the SQLDB step.
                                 ADConnectionManager.SQLServerName = SqlServerName
                                 ADConnectionManager.CurrentAuthMode = 0
-                                ADConnectionManager.BackEndDatabase = 1
+                                ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
 
                                 SourceDBExists = True
                                 Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -1090,7 +1090,7 @@ Public Class frmConfigurationSettings_org
                     ' Access needs no server check. The SQL fields are still written to the
                     ' settings file as they stand.
                     DatabaseHelper.CheckandCreateDatabaseSettings(SQLFilePath, "MDB", IsWindows, SqlServerName, SqlServerUsername, ADConnectionManager.EnumerationMode)
-                    ADConnectionManager.BackEndDatabase = 0
+                    ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
                     Me.DialogResult = Windows.Forms.DialogResult.OK
                     SourceDBExists = True
                     Me.Close()
@@ -1175,7 +1175,7 @@ Public Class frmConfigurationSettings_org
                             ' The saved authentication choice is restored only when SQL Server is
                             ' already the stored back end. Switching from a saved Access setting
                             ' leaves the radios as they are.
-                            If ADConnectionManager.BackEndDatabase = 1 Then
+                            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                                 If ADConnectionManager.CurrentAuthMode <> 0 Then
                                     SqlAuthRadioButton.Checked = True
                                     SqlUserNameComboBox.Text = ADConnectionManager.SQLServerUserName

@@ -671,7 +671,7 @@ L2:
                 If OpenConnection(cnInsight, strCurrentMDBName) Then
                     ' 128 is ADO's adExecuteNoRecords, which runs the DDL without building a
                     ' recordset.
-                    cnInsight.execute(strsql, , 128S)
+                    cnInsight.execute(strsql, , adExecuteNoRecords)
                     ' The false condition "1=2" opens an empty recordset used only to append rows.
                     If OpenRecordSet(rsInsight, "SELECT * FROM [tblPermissions] WHERE 1=2", cnInsight, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then
                         For intRecordNo = 0 To (objGrid.RowCount - 1) Step 1

@@ -223,7 +223,7 @@ Partial Public Class frmPowerSearchWizard
             ' Errors are only logged. The caller cannot tell a failure from an empty result.
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "LoadSelectedProfileForObjectEnum")
             If bret = True Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     If Not lobjdhrs Is Nothing Then Call NTFSAuditorCommon.mGlob.CloseRecordset(lobjdhrs, True)
                     Call NTFSAuditorCommon.mGlob.CloseConnection(lobjdhconn)
                 Else
@@ -362,7 +362,7 @@ Partial Public Class frmPowerSearchWizard
         Catch ex As Exception
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "IsValidSearchReport")
             If dummyCon = True Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     Call NTFSAuditorCommon.mGlob.CloseConnection(robjCon)
                 Else
                     Call DatabaseHelper.CloseDBConnectionEx(robjCon)

@@ -38,7 +38,7 @@ Partial Public Class frmPowerSearchWizard
         End If
         ' BackEndDatabase 0 reads tblAllAccounts through OLE DB, 1 reads EnumerationtblAllAccounts
         ' on SQL Server; any other value leaves strSQL empty and no query runs.
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If NTFSAuditorCommon.mGlob.ISEmpty(strFilter) = True Then
                 strSQL = "Select distinct [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] in ( " & ServersList & ")"
             Else
@@ -46,7 +46,7 @@ Partial Public Class frmPowerSearchWizard
                 ' quoted, comma-separated list of account types.
                 strSQL = "Select distinct [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] in (" & ServersList & ")  And [Account Type] in (" & strFilter & ") order by [Account Name]"
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If NTFSAuditorCommon.mGlob.ISEmpty(strFilter) = True Then
 
                 ' The database name is bracketed with "]" doubled, so a]b becomes [a]]b].
@@ -61,7 +61,7 @@ Partial Public Class frmPowerSearchWizard
         ' Cleared before loading so a failed open shows an empty grid rather than the previous
         ' rows.
         objgrdview.DataSource = Nothing
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             'get the list of accounts from the table tblAllAccounts
             If DomainTreeForms.DomainScanFunctions.OpenOLEDBConnection(cnObjcommon, strDBName) = True Then
                 adp_rs = New OleDb.OleDbDataAdapter(strSQL, cnObjcommon)
@@ -70,7 +70,7 @@ Partial Public Class frmPowerSearchWizard
                 objgrdview.DataSource = ds.Tables("ResultTable")
             End If
             DomainTreeForms.DomainScanFunctions.CloseOLEDBConnection(cnObjcommon)
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             ' No database is named here because the query qualifies the table as [db].dbo.[table].
             If NTFSAuditorCommon.mGlob.OpenSQLConnection(sqlcnObjcommon, "") = True Then
                 sadp_rs = New SqlClient.SqlDataAdapter(strSQL, sqlcnObjcommon)
@@ -253,21 +253,21 @@ Partial Public Class frmPowerSearchWizard
         Dim strHostName As String
         Dim strResName As String = String.Empty
         Try
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 cn = CreateObject("ADODB.Connection")
                 bConnOpen = OpenConnection(cn, GObj_DataHandler.DbName("Power Search"))
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 bConnOpen = NTFSAuditorCommon.mGlob.OpenDBConnectionEx(cn, GObj_DataHandler.SingleSQLDbName("Power Search"))
                 ' On SQL Server the table names carry this resource prefix.
                 strResName = GObj_DataHandler.GetTableResName("Power Search")
             End If
             If bConnOpen Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     objRs = CreateObject("ADODB.Recordset")
 
                     bRecordsetOpen = OpenRecordSet(objRs, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & Quotes(strTaskName), cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
 
-                ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     bRecordsetOpen = mGlob.OpenRecordsetEx(cn, objRs, "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(strTaskName))
                 End If
 
@@ -284,14 +284,14 @@ Partial Public Class frmPowerSearchWizard
                     End While
                     bRecordsetOpen = False
 
-                    If ADConnectionManager.BackEndDatabase = 0 Then
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         CloseRecordset(objRs, True)
                     Else
                         NTFSAuditorCommon.mGlob.CloseRecordsetEx(objRs)
                     End If
                 End If
                 bConnOpen = False
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(cn)
                 Else
                     NTFSAuditorCommon.mGlob.CloseDBConnectionEx(cn)
@@ -308,14 +308,14 @@ Partial Public Class frmPowerSearchWizard
             WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "PrepareSelectedServersListForShareEnum")
             strServerName = String.Empty
             If bRecordsetOpen Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseRecordset(objRs, True)
                 Else
                     DatabaseHelper.CloseRecordsetEx(objRs)
                 End If
             End If
             If bConnOpen Then
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     CloseConnection(cn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(cn)
@@ -348,7 +348,7 @@ Partial Public Class frmPowerSearchWizard
 
         blnHideIdenticalPermissions = False
         If NTFSAuditorCommon.mGlob.ISEmpty(strReportID) = False Or NTFSAuditorCommon.mGlob.ISEmpty(strTaskName) = False Then
-            If ADConnectionManager.BackEndDatabase = 0 Then 'MDB
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then 'MDB
                 cn = CreateObject("ADODB.Connection")
                 bCN_IsOpen = OpenConnection(cn, strDBFullPath)
                 ' The MDB tables have no resource prefix.
@@ -375,7 +375,7 @@ Partial Public Class frmPowerSearchWizard
                 ' With both values set the query ends: WHERE [ReportID] = ... AND [TaskName] = ...
                 strSql += strcriteria
 
-                If ADConnectionManager.BackEndDatabase = 0 Then 'MDB
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then 'MDB
                     rs = CreateObject("ADODB.Recordset")
                     bRS_IsOpen = OpenRecordSet(rs, strSql, cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 Else 'SQL
@@ -388,14 +388,14 @@ Partial Public Class frmPowerSearchWizard
                         ' anything else leaves False.
                         blnHideIdenticalPermissions = IIf(rs("Hide Identical Permissions").Value = "Y", True, False)
                     End If
-                    If ADConnectionManager.BackEndDatabase = 0 Then 'MDB
+                    If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then 'MDB
                         NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
                     Else 'SQL
                         DatabaseHelper.CloseRecordsetEx(rs)
                     End If
                 End If
 
-                If ADConnectionManager.BackEndDatabase = 0 Then 'MDB
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then 'MDB
                     NTFSAuditorCommon.mGlob.CloseConnection(cn)
                 Else 'SQL
                     DatabaseHelper.CloseDBConnectionEx(cn)
@@ -407,7 +407,7 @@ Partial Public Class frmPowerSearchWizard
 ' close calls run on either path.
 Exit_Sub:
         If IsNothing(rs) = False Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseRecordset(rs, True)
             Else
                 DatabaseHelper.CloseRecordsetEx(rs)
@@ -415,7 +415,7 @@ Exit_Sub:
         End If
 
         If IsNothing(cn) = False Then
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 NTFSAuditorCommon.mGlob.CloseConnection(cn)
             Else
                 DatabaseHelper.CloseDBConnectionEx(cn)

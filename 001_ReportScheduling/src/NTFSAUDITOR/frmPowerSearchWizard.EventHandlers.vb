@@ -47,19 +47,19 @@ Partial Public Class frmPowerSearchWizard
         If Not DatabaseHelper.ISEmpty(strServerNameEx) Then
             ' BackEndDatabase 0 uses an ADODB connection and recordset. 1 uses the Ex helpers and
             ' prefixes the table name with strDBName. Any other value opens nothing.
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objConn = CreateObject("ADODB.Connection")
                 blnOpen = NTFSAuditorCommon.mGlob.OpenConnection(objConn, strComputer)
-            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnOpen = DatabaseHelper.OpenDBConnectionEx(objConn, strComputer)
             End If
 
             If blnOpen Then
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     objRst = CreateObject("ADODB.Recordset")
                     blnState = NTFSAuditorCommon.mGlob.OpenRecordSet(objRst, "Select * from [tblShares] where [ServerName] in " & strServerNameEx, objConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
-                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     blnState = NTFSAuditorCommon.mGlob.OpenRecordsetEx(objConn, objRst, "Select * from [" & strDBName & "tblShares] where [ServerName] in " & strServerNameEx)
                 End If
 
@@ -71,14 +71,14 @@ Partial Public Class frmPowerSearchWizard
                         Call AddFolderItem(lvwFolders, objRst("Share Path").Value, p_sobjSharedFolders, objRst("DomainName").value)
                         objRst.MoveNext()
                     Loop
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         NTFSAuditorCommon.mGlob.CloseRecordset(objRst, True)
                     Else
                         DatabaseHelper.CloseRecordsetEx(objRst)
                     End If
                 End If
 
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseConnection(objConn)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(objConn)

@@ -165,11 +165,11 @@ Namespace NTFSAUDITOR
                     SelectedUserEnumMode = GetPrincipalSelectionInputs(strReportName)
                     ' IIf evaluates both arguments, so both name lookups run whatever the backend
                     ' is.
-                    LoadAccountsIntoList(lvwSelectedAccounts, strReportName, IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")))
+                    LoadAccountsIntoList(lvwSelectedAccounts, strReportName, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")))
                 End If
                 chkHideIdenticalPermissions.CheckState = CheckState.Checked
                 ' Search fails to display the results for the report created based on 5.3.X search
-                GetSearchPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")), strReportName, blnHideIdenticalPermissions:=blnHideIdenticalPermissions, blnIncludeFiles:=blnIncludeFiles, blnExactpermissions:=blnExactPermissions)
+                GetSearchPermReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")), strReportName, blnHideIdenticalPermissions:=blnHideIdenticalPermissions, blnIncludeFiles:=blnIncludeFiles, blnExactpermissions:=blnExactPermissions)
                 chkHideIdenticalPermissions.Checked = blnHideIdenticalPermissions
                 chkFiles.Checked = blnIncludeFiles
                 ' One stored flag drives a different checkbox depending on the ACE type.
@@ -180,7 +180,7 @@ Namespace NTFSAUDITOR
                 End If
 
                 If _sharedFolders Is Nothing Then _sharedFolders = New Collection()
-                If HasMissingHostStatus(strReportName, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then LoadEnumeratedHosts(strReportName)
+                If HasMissingHostStatus(strReportName, "Reports-Enumeration-Shares", IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))) Then LoadEnumeratedHosts(strReportName)
 
                 ' The folder list is loaded only on the first call for this form, so a later call
                 ' keeps the earlier list.
@@ -231,7 +231,7 @@ Namespace NTFSAUDITOR
             ' found.
             blnHideIdenticalPermissions = False
             blnIncludeFiles = False
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 vAdoCn = CreateObject("ADODB.Connection")
                 vAdoRs = CreateObject("ADODB.Recordset")
                 If NTFSAuditorCommon.mGlob.OpenConnection(vAdoCn, strDBFullPath) Then
@@ -246,7 +246,7 @@ Namespace NTFSAUDITOR
                     End If
                     NTFSAuditorCommon.mGlob.CloseConnection(vAdoCn)
                 End If
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 If DatabaseHelper.OpenDBConnectionEx(vAdoCn, strDBFullPath) Then
                     ' Backend 1 reads a table name with the PowerSearch prefix; the columns read
                     ' are the same.
@@ -264,7 +264,7 @@ Namespace NTFSAUDITOR
             End If
 ' Reached after normal completion too, so the cleanup must cope with objects already closed.
 L0:
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 If Not vAdoRs Is Nothing Then
                     ' The State check keeps an already closed recordset from being closed twice.
                     If vAdoRs.State Then vAdoRs.Close()
@@ -274,7 +274,7 @@ L0:
                 End If
                 vAdoCn = Nothing
                 vAdoRs = Nothing
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 DatabaseHelper.CloseRecordsetEx(vAdoRs)
                 DatabaseHelper.CloseDBConnectionEx(vAdoCn)
                 objCommand = Nothing

@@ -273,17 +273,17 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
 
             ' BackEndDatabase 0 takes the CheckDb path and 1 takes the SQL table path; any other
             ' value skips the table checks.
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
             _reportSelection.ReportKey = _reportKey
 
-            If ADConnectionManager.BackEndDatabase = 0 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Power Search")
-            ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+            ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Power Search")
             End If
 
@@ -298,7 +298,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
             Me.chkHideIdenticalPermissions.CheckState = System.Windows.Forms.CheckState.Checked
             ' IIf evaluates both branches, so DbName and SingleSQLDbName are both called whatever
             ' the backend is. Only the chosen name is passed on.
-            GetFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")), strReportOption, blnIncurInheritedPermissions, StartupHelpers.GObj_DataHandler.GetTableResName("Power Search"), "")
+            GetFolderPermBuiltinReportLevelOptions(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search")), strReportOption, blnIncurInheritedPermissions, StartupHelpers.GObj_DataHandler.GetTableResName("Power Search"), "")
 
             ' Colons in the time are replaced with dots, so a time of 14:05:09 becomes 14.05.09
             ' after the date. The time text itself follows the current culture's format.

@@ -48,13 +48,13 @@ Partial Public Class frmPowerSearchWizard
                     ' Deleting first makes a re-save replace this task's rows for the category
                     ' instead of duplicating them. It also removes rows written by the other
                     ' methods here under the same task and category.
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , adExecuteNoRecords)
                     rs = CreateObject("ADODB.Recordset")
                     ' The 1=2 filter matches no rows. The recordset only supplies the table's
                     ' columns for AddNew.
                     boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , adExecuteNoRecords)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -128,11 +128,11 @@ Partial Public Class frmPowerSearchWizard
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' Host rows already stored for this task and category are removed, so this one
                     ' row replaces them.
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName1) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName1) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , adExecuteNoRecords)
                     rs = CreateObject("ADODB.Recordset")
                     boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 Else
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName1) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName1) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , adExecuteNoRecords)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -191,11 +191,11 @@ Partial Public Class frmPowerSearchWizard
             If blnFileOpenStatus = True Then
                 strReportName = strTaskName
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , adExecuteNoRecords)
                     rs = CreateObject("ADODB.Recordset")
                     boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
+                    cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , adExecuteNoRecords)
                     boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
                 End If
 
@@ -350,11 +350,11 @@ Partial Public Class frmPowerSearchWizard
         If blnFileOpenStatus = True Then
             strReportName = strReportID
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
+                cn.Execute("Delete from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , adExecuteNoRecords)
                 rs = CreateObject("ADODB.Recordset")
                 boolRecordsetStatus = NTFSAuditorCommon.mGlob.OpenRecordSet(rs, "Select * from tblHostsListForObjectEnum where 1=2", cn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , 128S)
+                cn.Execute("Delete from [PowerSearchtblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(strReportCategory), , adExecuteNoRecords)
                 boolRecordsetStatus = mGlob.OpenRecordsetEx(cn, rs, "Select * from [PowerSearchtblHostsListForObjectEnum] where 1=2")
             End If
 

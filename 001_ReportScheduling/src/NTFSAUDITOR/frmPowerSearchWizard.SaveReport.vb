@@ -32,7 +32,7 @@ Partial Public Class frmPowerSearchWizard
         Try
             ' A BackEndDatabase of 0 uses the Access table tblSearchReports. Any other value uses
             ' the SQL Server table with the PowerSearch prefix.
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' The old row for this task is deleted before the new one is written, so saving
                 ' again replaces the task instead of adding a duplicate. If the insert below
                 ' fails, the task is left with no row.
@@ -45,7 +45,7 @@ Partial Public Class frmPowerSearchWizard
             End If
             If blnDBOpen = True Then
                 'Critical Function:Add the basic reports selection details in tblSearchReports
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     objRecordSet = CreateObject("ADODB.Recordset")
                     ' The "where 1=2" filter returns no rows. It opens an empty recordset with the
                     ' table's columns, used only to add a new row.
@@ -71,13 +71,13 @@ Partial Public Class frmPowerSearchWizard
                         objRecordSet("IsBasic") = strIsBasic
                         objRecordSet.Update()
                     End If
-                    If BackEndDatabase = 0 Then
+                    If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         Call CloseRecordset(objRecordSet, True) ':Close the recordset
                     Else
                         Call CloseRecordsetEx(objRecordSet)
                     End If
                 End If
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseConnection(objConnection) ':Close the database
                 Else
                     Call CloseDBConnectionEx(objConnection)
@@ -87,14 +87,14 @@ Partial Public Class frmPowerSearchWizard
             ' Errors are only logged. The caller gets no sign that the save failed.
             Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "SaveReportDetails")
             If objRecordSet IsNot Nothing Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(objRecordSet, True)
                 Else
                     Call CloseRecordsetEx(objRecordSet)
                 End If
             End If
             If objConnection IsNot Nothing Then
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseConnection(objConnection)
                 Else
                     Call CloseDBConnectionEx(objConnection)
@@ -271,7 +271,7 @@ L1:
 
         ' Access is used when BackEndDatabase is 0, otherwise SQL Server. Existing rows for the
         ' task are deleted before the list is written again.
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call Zap("tblAccountsList", strDBName, "[TaskName] = " & Quotes(strTaskName))
             objConnection = CreateObject("ADODB.Connection")
             blnDBOpen = OpenConnection(objConnection, strDBName)
@@ -280,7 +280,7 @@ L1:
             blnDBOpen = OpenDBConnectionEx(objConnection, strDBName)
         End If
         If blnDBOpen = True Then
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objRecordSet = CreateObject("ADODB.Recordset")
                 blnRecordSetOpen = OpenRecordSet(objRecordSet, "Select * from [tblAccountsList] where 1=2", objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
             Else
@@ -305,25 +305,25 @@ L1:
                 Catch ex As Exception
                     Call WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmPowerSearchWizard", "SaveAccountsListForSearch")
                 End Try
-                If BackEndDatabase = 0 Then
+                If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Call CloseRecordset(objRecordSet, True) ':Close the recordset
                 Else
                     Call CloseRecordsetEx(objRecordSet)
                 End If
             End If
-            If BackEndDatabase = 0 Then
+            If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Call CloseConnection(objConnection) ':Close the database
             Else
                 Call CloseDBConnectionEx(objConnection)
             End If
         End If
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call CloseRecordset(objRecordSet, True) ':Close the recordset
         Else
             Call CloseRecordsetEx(objRecordSet)
         End If
 
-        If BackEndDatabase = 0 Then
+        If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call CloseConnection(objConnection) ':Close the database
         Else
             Call CloseDBConnectionEx(objConnection)

@@ -213,7 +213,7 @@ Public Class frmSearchMain
         End If
   
         ' Backend 0 uses the local database name, any other value uses the SQL database name.
-        GetSearchPermReportLevelOptions(CStr(IIf(ADConnectionManager.BackEndDatabase = 0, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))), Strtaskname, blnHideIdenticalPermissions, blnIncludeFiles, blnExactpermissions)
+        GetSearchPermReportLevelOptions(CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))), Strtaskname, blnHideIdenticalPermissions, blnIncludeFiles, blnExactpermissions)
         DatabaseHelper.GetSavedShareFolderList(strBasic, Strtaskname, WhereClauseDictionary, PSearchpermissionselectioninfo)
         DatabaseHelper.GetSelectedAceList(strTableName, Strtaskname, lstStrcollection)
         DatabaseHelper.GetSelectedBasicPermissions(Strtaskname, lstBasicpermcollection)
@@ -325,7 +325,7 @@ L1:
         objrecordset = Nothing
         blnHideIdenticalPermissions = False
 
-        If ADConnectionManager.BackEndDatabase = 0 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objADODBConnection = CreateObject("ADODB.Connection")
             objrecordset = CreateObject("ADODB.Recordset")
 
@@ -340,7 +340,7 @@ L1:
                 End If
                 NTFSAuditorCommon.mGlob.CloseConnection(objADODBConnection)
             End If
-        ElseIf ADConnectionManager.BackEndDatabase = 1 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             If DatabaseHelper.OpenDBConnectionEx(objADODBConnection, strDBFullPath) Then
                 ' SQL tables carry a "PowerSearch" prefix on the local table name.
                 If OpenRecordsetEx(objADODBConnection, objrecordset, "SELECT * FROM [PowerSearchtblFolderPermReportLevelOptions] WHERE [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)) Then
@@ -418,7 +418,7 @@ L1:
                 ' For example, "tblStatus" becomes "[PowerSearchtblStatus]". Only the SQL path
                 ' uses this form. The local file uses the plain name.
                 strtable = "[" & "PowerSearch" & tablename & "]"
-                If ADConnectionManager.BackEndDatabase = 0 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.Zap(tablename, CurrentPath("PowerSearch.dat", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(SearchName))
                 Else
                     ' The SQL database is named per machine, for example "NTFSSecurityAuditor-"

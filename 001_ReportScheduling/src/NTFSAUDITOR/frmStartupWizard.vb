@@ -131,13 +131,13 @@ Public Class frmStartupWizard
 
             If MdbDatabaseRadioButton.Checked Then
                 'MDB OPTION
-                ADConnectionManager.BackEndDatabase = 0
+                ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
             ElseIf SqlDatabaseRadioButton.Checked Then
 
                 'SQL OPTION
-                ADConnectionManager.BackEndDatabase = 1
+                ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                 ' This test always holds, because the line above has just set the value to 1.
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     If ADConnectionManager.CurrentAuthMode <> 0 Then
                         'SQL AUTH
                         SqlAuthRadioButton.Checked = True
@@ -214,7 +214,7 @@ Public Class frmStartupWizard
 
             End If
             ' Binding status is shown only in Active Directory mode.
-            If ADConnectionManager.EnumerationMode = 1 Then
+            If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 ADConnectionManager.ShowStatusForExistingBindings()
             End If
 
@@ -247,7 +247,7 @@ Public Class frmStartupWizard
             Me.FinishButton.Enabled = False
             Me.CancelButton.Enabled = True
 
-            If ADConnectionManager.EnumerationMode = 1 Then
+            If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 m_uiMaxSteps = 4
             Else
                 m_uiMaxSteps = 4
@@ -304,16 +304,16 @@ Public Class frmStartupWizard
                 Me.EnumerationPanel.BringToFront()
                 Me.HeaderLabel.Text = "Computer Enumeration"
                 Me.HeaderDescriptionLabel.Text = "Select an option for enumerating computers in your domain. In order to automatically enumerate computers in your network, the application may be configured to use either the Computer Browser Service (uses Windows Network APIs) or your Active Directory (queries your AD for Computer Accounts)."
-                If ADConnectionManager.EnumerationMode = 0 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                     Me.NetBrowserRadioButton.Checked = True
-                ElseIf ADConnectionManager.EnumerationMode = 1 Then
+                ElseIf ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     Me.ActiveDirectoryRadioButton.Checked = True
                 End If
                 DatabaseHelper.InitializeEnumSettings()
             ElseIf e.Node.Tag = CONNECTION_NODE Then
                 ' The credentials panel is shown only in Active Directory mode. Otherwise the
                 ' empty panel explains why.
-                If ADConnectionManager.EnumerationMode = 1 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     Me.ConnectionManagerPanel.BringToFront()
                 Else
                     Me.EmptyPanel.BringToFront()
@@ -327,7 +327,7 @@ Public Class frmStartupWizard
                 Me.HeaderDescriptionLabel.Text = "Select an option for storing the application data either in MS Access or SQL server. If you choose SQL server, enter a SQL server running SQL Server 2005 / 2008 (Enterprise / Standard / Express) edition and the user credential having sufficient privileges to connect, create and delete database in the specified SQL server."
                 ' Restores the saved back end and auth mode. With SQL authentication, the profile
                 ' list is reloaded to select the saved user.
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseRadioButton.Checked = True
                     If ADConnectionManager.CurrentAuthMode = 0 Then
                         WindowsAuthRadioButton.Checked = True
@@ -340,7 +340,7 @@ Public Class frmStartupWizard
                 End If
 
             ElseIf e.Node.Tag = FOREST_NODE Then
-                If ADConnectionManager.EnumerationMode = 1 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 Else
                     Me.EmptyPanel.BringToFront()
                     Me.EmptyDetailsLabel.Text = "This option is applicable for enumerating computers in a domain using Active Directory Services."
@@ -445,14 +445,14 @@ Public Class frmStartupWizard
     Public Sub InitializeSQLDB()
         statusupdater.OnProcessStatusUpdate("Creating databases.....")
         Dim prepareDB As New DataHandler
-        If ADConnectionManager.BackEndDatabase = 1 Then
+        If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             prepareDB.CheckSQLDBTables("DomainList")
             prepareDB.CheckSQLDBTables("DomainList")
             prepareDB.CheckSQLDBTables("Filter")
             prepareDB.CheckSQLDBTables("TempScheduleInfo")
             prepareDB.CheckSQLDBTables("EvalSettings")
             statusupdater.OnProcessStatusUpdate("Finishing database creation.....")
-        ElseIf ADConnectionManager.BackEndDatabase = 0 Then
+        ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ' The MS Access path must be set before CheckDb runs, because CheckDb works against
             ' GStr_Path.
             prepareDB.GStr_Path = mGlob.CurrentPath("", True)
@@ -595,7 +595,7 @@ Public Class frmStartupWizard
             If NetBrowserRadioButton.Checked = True Then
                 ' EnumerationMode 0 is the browser service and 1 is Active Directory. The same
                 ' codes are read in Load, ToggleFrames and the settings tree.
-                ADConnectionManager.EnumerationMode = 0
+                ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
                 strMode = "Browser Service"
                 m_uiMaxSteps = 4
                 bIsADSelected = False
@@ -607,7 +607,7 @@ Public Class frmStartupWizard
                     Me.NextButton.Enabled = True
                 End If
             ElseIf ActiveDirectoryRadioButton.Checked = True Then
-                ADConnectionManager.EnumerationMode = 1
+                ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
                 strMode = "Active Directory"
                 bIsADSelected = True
                 m_uiMaxSteps = 4
@@ -769,7 +769,7 @@ Public Class frmStartupWizard
                                         ADConnectionManager.SQLServerUserName = strUserName
                                         ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strUserName)
                                         ADConnectionManager.CurrentAuthMode = 1
-                                        ADConnectionManager.BackEndDatabase = 1
+                                        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                         bIscreateDb = True
                                     End If
                                 Else
@@ -788,7 +788,7 @@ Public Class frmStartupWizard
                                 DatabaseHelper.CheckandCreateDatabaseSettings(strSQLFile, "SQL", bIsNTAuth, strSqlserverName, strUserName, ADConnectionManager.EnumerationMode)
                                 ADConnectionManager.SQLServerName = strSqlserverName
                                 ADConnectionManager.CurrentAuthMode = 0 'windows auth
-                                ADConnectionManager.BackEndDatabase = 1
+                                ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                 bIscreateDb = True
                             End If
                         End If
@@ -809,7 +809,7 @@ Public Class frmStartupWizard
                         bIsNTAuth = False
                     End If
                     DatabaseHelper.CheckandCreateDatabaseSettings(strSQLFile, "MDB", bIsNTAuth, strSqlserverName, strUserName, ADConnectionManager.EnumerationMode)
-                    ADConnectionManager.BackEndDatabase = 0
+                    ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
                     bIscreateDb = True
                 End If
             End If
@@ -894,7 +894,7 @@ Public Class frmStartupWizard
 
             ElseIf SqlDatabaseRadioButton.Checked Then
                 'sql option
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     If ADConnectionManager.CurrentAuthMode <> 0 Then
                         'sql auth
                         SqlAuthRadioButton.Checked = True
@@ -1062,7 +1062,7 @@ Public Class frmStartupWizard
                     ' bCreateDatabases is set only by CreatePreliminarySQLDatabases. Going Back to
                     ' step 2 and Next again therefore starts database creation once per form
                     ' instance, not on every pass.
-                    If (ADConnectionManager.BackEndDatabase = 1) AndAlso (bCreateDatabases) = False Then
+                    If (ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL) AndAlso (bCreateDatabases) = False Then
                         CreatePreliminarySQLDatabases()
                     End If
                     Me.EnumerationPanel.BringToFront()
@@ -1071,10 +1071,10 @@ Public Class frmStartupWizard
                     ' Setting these radio buttons raises optAD_CheckedChanged when the value
                     ' changes. That handler calls ToggleFrames again, so at step 3
                     ' ValidateSQLSettings and its server check can run a second time.
-                    If ADConnectionManager.EnumerationMode = 0 Then
+                    If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                         Me.NetBrowserRadioButton.Checked = True
                         bIsADSelected = False
-                    ElseIf ADConnectionManager.EnumerationMode = 1 Then
+                    ElseIf ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                         Me.ActiveDirectoryRadioButton.Checked = True
                         bIsADSelected = True
                     End If
@@ -1093,7 +1093,7 @@ Public Class frmStartupWizard
                 Me.SqlPanel.BringToFront()
                 Me.HeaderLabel.Text = "Step " & m_uiCurrentStep - 1 & " of " & m_uiMaxSteps - 1 & Space(1) & ":" & Space(1) & "Database Settings"
                 Me.HeaderDescriptionLabel.Text = "Select an option for storing the application data either in MS Access or SQL server. If you choose SQL server, enter a SQL server running SQL Server 2005 / 2008 (Enterprise / Standard / Express) edition and the user credential having sufficient privileges to connect, create and delete database in the specified SQL server."
-                If ADConnectionManager.BackEndDatabase = 1 Then
+                If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseRadioButton.Checked = True
                     If ADConnectionManager.CurrentAuthMode = 0 Then
                         WindowsAuthRadioButton.Checked = True
@@ -1106,7 +1106,7 @@ Public Class frmStartupWizard
                 End If
 
             ElseIf bIsADSelected = True AndAlso m_uiCurrentStep = 41 Then
-                If ADConnectionManager.EnumerationMode = 1 Then
+                If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 Else
                     Me.EmptyPanel.BringToFront()
                     Me.EmptyDetailsLabel.Text = "This option is applicable for enumerating computers in a domain using Active Directory Services."
@@ -1183,7 +1183,7 @@ Public Class frmStartupWizard
         Dim strPassword As String = String.Empty
         Dim strSQLFilePath As String = String.Empty
         Try
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strSqlserverName = Me.SqlServerNameTextBox.Text.Trim()
                 strUserName = Me.SqlUserNameComboBox.Text.Trim()
                 strPassword = Me.SqlPasswordTextBox.Text.Trim()
@@ -1199,7 +1199,7 @@ Public Class frmStartupWizard
                 ADConnectionManager.SQLServerName = strSqlserverName
                 ADConnectionManager.SQLServerUserName = strUserName
                 ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strUserName)
-                ADConnectionManager.BackEndDatabase = 1
+                ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                 ' This is the same process name handled in statusupdater_ProcessStart, so database
                 ' creation runs again on Finish.
                 statusupdater.StartProcess(Me, "SQLDB", Nothing) ' -- CREATING SQL SERVER DATABASE
@@ -1237,7 +1237,7 @@ Public Class frmStartupWizard
         Dim strSQLFilePath As String = String.Empty
         Dim bIsNTAuth As Boolean = False
         Try
-            If ADConnectionManager.BackEndDatabase = 1 Then
+            If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strSqlserverName = Me.SqlServerNameTextBox.Text.Trim()
                 strUserName = Me.SqlUserNameComboBox.Text.Trim()
                 strPassword = Me.SqlPasswordTextBox.Text.Trim()
@@ -1253,7 +1253,7 @@ Public Class frmStartupWizard
                 ADConnectionManager.SQLServerName = strSqlserverName
                 ADConnectionManager.SQLServerUserName = strUserName
                 ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strUserName)
-                ADConnectionManager.BackEndDatabase = 1
+                ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                 ' "SQLDB" is the process name matched in statusupdater_ProcessStart, which runs
                 ' InitializeSQLDB.
                 statusupdater.StartProcess(Me, "SQLDB", Nothing) ' -- CREATING SQL SERVER DATABASE

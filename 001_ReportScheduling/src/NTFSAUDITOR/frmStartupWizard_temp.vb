@@ -101,10 +101,10 @@ Public Class frmStartupWizard_temp
 
 
             If MdbDatabaseOption.Checked = True Then
-                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0
+                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
             ElseIf SqlDatabaseOption.Checked = True Then
-                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     ' Restores the stored authentication choice. A nonzero CurrentAuthMode means
                     ' SQL authentication.
                     If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode <> 0 Then 'SQL related
@@ -171,7 +171,7 @@ Public Class frmStartupWizard_temp
 
             ' EnumerationMode 1 is Active Directory and 0 is the browser service, as
             ' optAD_CheckedChanged sets them.
-            If (NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1) Then
+            If (NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory) Then
                 NTFSAuditorCommon.ADConnectionManager.ShowStatusForExistingBindings()
             End If
 
@@ -203,7 +203,7 @@ Public Class frmStartupWizard_temp
             SubPanel.Panel1Collapsed = False
 
 
-            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+            If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 m_TotalSteps = 3
             Else
                 m_TotalSteps = 3
@@ -265,9 +265,9 @@ Public Class frmStartupWizard_temp
                 pnlEnumeration.BringToFront()
                 HeaderLabel.Text = "Computer Enumeration"
                 HeaderDescriptionLabel.Text = "Select an option for enumerating computers in your domain. In order to automatically enumerate computers in your network, the application may be configured to use either the Computer Browser Service (uses Windows Network APIs) or your Active Directory (queries your AD for Computer Accounts)."
-                If (NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0) Then
+                If (NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService) Then
                     BrowserOption.Checked = True
-                ElseIf (NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1) Then
+                ElseIf (NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory) Then
                     AdOption.Checked = True
                 End If
                 DatabaseHelper.InitializeEnumSettings()
@@ -275,7 +275,7 @@ Public Class frmStartupWizard_temp
 
                 ' The credentials grid applies only to Active Directory enumeration. Other modes
                 ' show an explanation on the empty panel instead.
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ConnectionManagerPanel.BringToFront()
                 Else
                     EmptyPanel.BringToFront()
@@ -287,7 +287,7 @@ Public Class frmStartupWizard_temp
                 SqlPanel.BringToFront()
                 HeaderLabel.Text = "Database Settings"
                 HeaderDescriptionLabel.Text = "Select an option for storing the application data either in MS Access or SQL server. If you choose SQL server, enter a SQL server running SQL Server 2005 / 2008 (Enterprise / Standard / Express) edition and the user credential having sufficient privileges to connect, create and delete database in the specified SQL server."
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseOption.Checked = True
                     If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0 Then
                         WindowsAuthOption.Checked = True
@@ -302,7 +302,7 @@ Public Class frmStartupWizard_temp
             ElseIf e.Node.Tag = FOREST_NODE Then
 
                 ForestPanel.BringToFront()
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ForestPanel.BringToFront()
                 Else
                     EmptyPanel.BringToFront()
@@ -397,7 +397,7 @@ Public Class frmStartupWizard_temp
     Public Sub InitializeSQLDB()
         statusupdater.OnProcessStatusUpdate("Creating databases.....")
         Dim dhObj As DataHandler = New NTFSAuditorManager.DataHandler
-        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+        If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             dhObj.CheckSQLDBTables("DomainList")
             dhObj.CheckSQLDBTables("DomainList")
@@ -405,7 +405,7 @@ Public Class frmStartupWizard_temp
             dhObj.CheckSQLDBTables("TempScheduleInfo")
             dhObj.CheckSQLDBTables("EvalSettings")
             statusupdater.OnProcessStatusUpdate("Finishing database creation.....")
-        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0 Then
+        ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             ' The path is assigned before the CheckDb calls, which run on this same object.
             dhObj.GStr_Path = mGlob.CurrentPath("", True)
             dhObj.CheckDb("DomainList")
@@ -542,7 +542,7 @@ Public Class frmStartupWizard_temp
         Try
 
             If BrowserOption.Checked = True Then
-                NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0
+                NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
                 stat = "Browser Service"
                 m_TotalSteps = 3
                 m_bDomainCredentials = False
@@ -554,7 +554,7 @@ Public Class frmStartupWizard_temp
                     NextButton.Enabled = True
                 End If
             ElseIf AdOption.Checked = True Then
-                NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1
+                NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
                 stat = "Active Directory"
                 m_bDomainCredentials = True
                 m_TotalSteps = 3
@@ -715,7 +715,7 @@ Public Class frmStartupWizard_temp
                                         ' Windows authentication. The other methods treat any
                                         ' nonzero value as SQL authentication.
                                         NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1
-                                        NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1
+                                        NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                         bValidate = True
                                     End If
                                 Else
@@ -732,7 +732,7 @@ Public Class frmStartupWizard_temp
                                 DatabaseHelper.CheckandCreateDatabaseSettings(strFilePath, "SQL", bIsWindowsAuth, strSQLServerName, strSQLUserName, NTFSAuditorCommon.ADConnectionManager.EnumerationMode)
                                 NTFSAuditorCommon.ADConnectionManager.SQLServerName = strSQLServerName
                                 NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0
-                                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1
+                                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                 bValidate = True
                             End If
                         End If
@@ -752,7 +752,7 @@ Public Class frmStartupWizard_temp
                     ' Access needs no server check. The SQL fields are still passed, exactly as
                     ' entered.
                     DatabaseHelper.CheckandCreateDatabaseSettings(strFilePath, "MDB", bIsWindowsAuth, strSQLServerName, strSQLUserName, NTFSAuditorCommon.ADConnectionManager.EnumerationMode)
-                    NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 0
+                    NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
                     bValidate = True
                 End If
             End If
@@ -821,7 +821,7 @@ Public Class frmStartupWizard_temp
             End If
             If MdbDatabaseOption.Checked = True Then
             ElseIf SqlDatabaseOption.Checked = True Then
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode <> 0 Then 'SQL related
                         SqlAuthOption.Checked = True
                         SqlUserNameBox.Text = NTFSAuditorCommon.ADConnectionManager.SQLServerUserName
@@ -997,13 +997,13 @@ Public Class frmStartupWizard_temp
                 If ValidateSQLSettings() Then
                     ' Databases are created at most once per wizard session. Going Back and then
                     ' Next re-validates the page but does not create the databases again.
-                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 AndAlso (Not mbDBCreated) Then
+                    If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL AndAlso (Not mbDBCreated) Then
                         CreatePreliminarySQLDatabases()
                     End If
                     pnlEnumeration.BringToFront()
                     HeaderLabel.Text = "Step " + (m_CurrentStep - 1).ToString() + " of " + (m_TotalSteps - 1).ToString() + Space(1) + ":" + Space(1) + "Computer Enumeration"
                     HeaderDescriptionLabel.Text = "Select an option for enumerating computers in your domain. In order to automatically enumerate computers in your network, the application may be configured to use either the Computer Browser Service (uses Windows Network APIs) or your Active Directory (queries your AD for Computer Accounts)."
-                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 0 Then 'BROWSER SERVICE
+                    If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then 'BROWSER SERVICE
                         BrowserOption.Checked = True
                         m_bDomainCredentials = False
                         m_TotalSteps = 3
@@ -1014,7 +1014,7 @@ Public Class frmStartupWizard_temp
                             FinishButton.Enabled = False
                             NextButton.Enabled = True
                         End If
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then 'ACTIVE DIRECTORY
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then 'ACTIVE DIRECTORY
                         AdOption.Checked = True
                         m_bDomainCredentials = True
                         m_TotalSteps = 3
@@ -1033,7 +1033,7 @@ Public Class frmStartupWizard_temp
                     Exit Sub
                 End If
             ElseIf m_bDomainCredentials = True AndAlso m_CurrentStep = 3 Then
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ConnectionManagerPanel.BringToFront()
                 Else
                     EmptyPanel.BringToFront()
@@ -1048,7 +1048,7 @@ Public Class frmStartupWizard_temp
                 RootPanel.Panel1Collapsed = False
                 HeaderLabel.Text = "Step " + (m_CurrentStep - 1).ToString() + " of " + (m_TotalSteps - 1).ToString() + Space(1) + ":" + Space(1) + "Database Settings"
                 HeaderDescriptionLabel.Text = "Select an option for storing the application data either in MS Access or SQL server. If you choose SQL server, enter a SQL server running SQL Server 2005 / 2008 (Enterprise / Standard / Express) edition and the user credential having sufficient privileges to connect, create and delete database in the specified SQL server."
-                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseOption.Checked = True
                     If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0 Then
                         WindowsAuthOption.Checked = True
@@ -1061,7 +1061,7 @@ Public Class frmStartupWizard_temp
                 End If
             ElseIf m_bDomainCredentials = True AndAlso m_CurrentStep = 41 Then
                 ForestPanel.BringToFront()
-                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = 1 Then
+                If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ForestPanel.BringToFront()
                 Else
                     EmptyPanel.BringToFront()
@@ -1130,7 +1130,7 @@ Public Class frmStartupWizard_temp
         Dim strFilePath As String = String.Empty
         Try
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strSQLServerName = SqlServerNameBox.Text.Trim()
                 strSQLUserName = SqlUserNameBox.Text.Trim()
                 strSQLUserPassword = SqlPasswordBox.Text.Trim()
@@ -1149,7 +1149,7 @@ Public Class frmStartupWizard_temp
                 NTFSAuditorCommon.ADConnectionManager.SQLServerName = strSQLServerName
                 NTFSAuditorCommon.ADConnectionManager.SQLServerUserName = strSQLUserName
                 NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strSQLUserName)
-                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1
+                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                 statusupdater.StartProcess(Me, "SQLDB", Nothing)
             End If
 
@@ -1199,7 +1199,7 @@ Public Class frmStartupWizard_temp
         Dim strFilePath As String = String.Empty
         Try
 
-            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1 Then
+            If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strSQLServerName = SqlServerNameBox.Text.Trim()
                 strSQLUserName = SqlUserNameBox.Text.Trim()
                 strSQLUserPassword = SqlPasswordBox.Text.Trim()
@@ -1216,7 +1216,7 @@ Public Class frmStartupWizard_temp
                 NTFSAuditorCommon.ADConnectionManager.SQLServerName = strSQLServerName
                 NTFSAuditorCommon.ADConnectionManager.SQLServerUserName = strSQLUserName
                 NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strSQLUserName)
-                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = 1
+                NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                 statusupdater.StartProcess(Me, "SQLDB", Nothing)
                 ' This is set only after every earlier step succeeded. If an exception is logged
                 ' before this line, the flag stays False and the next arrival at step 3 tries
