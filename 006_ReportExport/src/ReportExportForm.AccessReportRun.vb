@@ -62,11 +62,10 @@ Partial Friend Class ReportExportForm
             LoadReportCriteria()
 
             rsSchedule = CreateObject("ADODB.RecordSet")
-            ' 3 is adUseClient. Opening with 2, 3 gives adOpenDynamic with adLockOptimistic.
-            rsSchedule.CursorLocation = 3
+            rsSchedule.CursorLocation = CursorLocation.adUseClient
 
             ' TaskName is matched without regard to case because both sides are lowercased.
-            rsSchedule.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+            rsSchedule.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, CursorType.adOpenDynamic, LockType.adLockOptimistic)
 
             reportManager = New Reports
             reportManager.gobj_DataHandler = _dataHandler
@@ -100,8 +99,8 @@ Partial Friend Class ReportExportForm
                     rsDomains = CreateObject("ADODB.Recordset")
 
                     'To set the cursor on the client side
-                    rsDomains.CursorLocation = 3
-                    rsDomains.Open("Select * from tblDomains", conn, 2, 3)
+                    rsDomains.CursorLocation = CursorLocation.adUseClient
+                    rsDomains.Open("Select * from tblDomains", conn, CursorType.adOpenDynamic, LockType.adLockOptimistic)
                     rsDomains.Requery()
 
                     While Not rsDomains.EOF
@@ -187,7 +186,7 @@ Partial Friend Class ReportExportForm
                 criteriaIndex = 0
 
                 rsCriteria = CreateObject("ADODB.Recordset")
-                rsCriteria.Open("Select Criteria2 from tblCriteria2 where TaskName =" & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+                rsCriteria.Open("Select Criteria2 from tblCriteria2 where TaskName =" & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, CursorType.adOpenDynamic, LockType.adLockOptimistic)
 
                 While Not rsCriteria.EOF
 

@@ -22,7 +22,7 @@ Partial Friend Class ReportExportForm
 			' example, "Report150" gives 150.
 			reportNumber = Replace(_dbRecordset("Report Name").value, "Report", "")
 			If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
-				criteriaRecordset.Open("Select * from tblCriteria2 where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), infoConnection, 0, 1)
+				criteriaRecordset.Open("Select * from tblCriteria2 where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), infoConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
 			Else
 				ScheduleHelpers.OpenRecordsetEx(infoConnection, criteriaRecordset, "Select * from [InfotblCriteria2] where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value))
 			End If
@@ -146,7 +146,7 @@ L0:
 			conn = CreateObject("ADODB.Connection")
 			rs = CreateObject("ADODB.Recordset")
 			conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & dbPath)
-			rs.Open(query, conn, 0, 1)
+			rs.Open(query, conn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
 		Else
 			If ScheduleHelpers.OpenDBConnectionEx(conn, dbPath) = True Then
 				ScheduleHelpers.OpenRecordsetEx(conn, rs, query)

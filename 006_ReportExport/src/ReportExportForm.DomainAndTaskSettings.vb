@@ -27,7 +27,7 @@ Partial Friend Class ReportExportForm
         If serversConnection.State Then
             ' Cursor type 0 and lock type 1 give a forward-only, read-only recordset, which is
             ' enough for reading one row.
-            controllers.Open("Select * from tblServers where [Domain Name]='" & Replace(domainName, "'", "''") & "' and [Server Type] = " & "'" & "DC" & "'", serversConnection, 0, 1)
+            controllers.Open("Select * from tblServers where [Domain Name]='" & Replace(domainName, "'", "''") & "' and [Server Type] = " & "'" & "DC" & "'", serversConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
             If controllers.State Then
                 ' Only the first controller row is used. If the domain has none, an empty string
                 ' is returned.
@@ -74,7 +74,7 @@ Partial Friend Class ReportExportForm
                 If BackEndDatabase = DatabaseKind.MDB Then
                     ' Both sides are lowercased, so task and domain names match regardless of
                     ' case.
-                    hostsRecordset.Open("Select * from tblDomainSummaryHostsList where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)), infoConnection, 0, 1)
+                    hostsRecordset.Open("Select * from tblDomainSummaryHostsList where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)), infoConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
                 Else
                     OpenRecordsetEx(infoConnection, hostsRecordset, "Select * from " & "[Infot" & "blDomainSummaryHostsList" & "]" & " where LOWER(TaskName) = " & LCase(Quotes(_taskName)) & " and LOWER([Domain Name]) = " & Quotes(LCase(domainName)))
                 End If
@@ -136,7 +136,7 @@ ErrLine:
         If scanConnection.State Then
             If BackEndDatabase = DatabaseKind.MDB Then
                 scanRecordset = CreateObject("ADODB.Recordset")
-                scanRecordset.Open("Select * from tblDomainScanOption Where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)) & " and lcase([Report Name]) = " & Quotes(reportName), scanConnection, 0, 1)
+                scanRecordset.Open("Select * from tblDomainScanOption Where lcase(TaskName) = " & LCase(Quotes(_taskName)) & " and lcase([Domain Name]) = " & Quotes(LCase(domainName)) & " and lcase([Report Name]) = " & Quotes(reportName), scanConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
             Else
                 OpenRecordsetEx(scanConnection, scanRecordset, "Select * from " & "[Infot" & "blDomainScanOption]" & " Where LOWER(TaskName) = " & LCase(Quotes(_taskName)) & " and LOWER([Domain Name]) = " & Quotes(LCase(domainName)) & " and LOWER([Report Name]) = " & Quotes(reportName))
             End If
@@ -170,7 +170,7 @@ ErrLine:
             If infoConnection.State Then
                 If BackEndDatabase = DatabaseKind.MDB Then
                     reportRecordset = CreateObject("ADODB.Recordset")
-                    reportRecordset.Open("Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]", infoConnection, 0, 1)
+                    reportRecordset.Open("Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from [tblScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]", infoConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
                 Else
                     OpenRecordsetEx(infoConnection, reportRecordset, "Select [TaskName], [Report Name], [Export], [Export Path], [Export Format], [Print], [Printer] from " & "[Infot" & "blScheduledReports]" & " where taskname=" & Quotes(taskName) & " order by [Report Name]")
                 End If

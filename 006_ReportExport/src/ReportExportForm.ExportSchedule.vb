@@ -50,11 +50,10 @@ Partial Friend Class ReportExportForm
             .GFrm.ReportGrid.ColumnCount = 0
             If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
                 recordset = CreateObject("ADODB.RecordSet")
-                ' 3 is adUseClient. The Open call uses 0 (forward-only) and 1 (read-only).
-                recordset.CursorLocation = 3
+                recordset.CursorLocation = CursorLocation.adUseClient
                 ' The task name is matched case-insensitively by lowercasing both sides; the tab
                 ' name must match exactly.
-                recordset.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(taskName)) & " And  [STab]=" & Quotes(tabName), _connection, 0, 1)
+                recordset.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(taskName)) & " And  [STab]=" & Quotes(tabName), _connection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
             Else
                 OpenRecordsetEx_WithLocation(_connection, recordset, "Select * from [InfotblSchedules] Where LOWER(TaskName)=" & Quotes(LCase(taskName)) & " And  [STab]=" & Quotes(tabName), CursorLocation.adUseClient)
             End If
@@ -261,9 +260,9 @@ ErrPrint:
 		Call HideCaret(txtStatus.Handle.ToInt32)
 		Call HideCaret(txtFolderName.Handle.ToInt32)
 		If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
-			_dbRecordset.Open("Select * From tblScheduledReports Where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, 0, 1)
+			_dbRecordset.Open("Select * From tblScheduledReports Where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
 		Else
-			_dbRecordset.Open("Select * From [InfotblScheduledReports] Where LOWER(TaskName) = " & Quotes(LCase(_taskName)), _connection, 0, 1)
+			_dbRecordset.Open("Select * From [InfotblScheduledReports] Where LOWER(TaskName) = " & Quotes(LCase(_taskName)), _connection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
 		End If
         _dataHandler = New NTFSAuditorManager.DataHandler
         NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = ScheduleHelpers.BackEndDatabase

@@ -69,8 +69,8 @@ Partial Class ReportExportForm
                         _connection = CreateObject("ADODB.Connection")
                         _dbRecordset = CreateObject("ADODB.Recordset")
                         _connection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & mGlob.CurrentPath("ARKInfo.src", True))
-                        _dbRecordset.CursorLocation = 3 ''3=adUseClient
-                        _dbRecordset.Open("Select * from tblScheduleMain where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, 2, 3) '2=adOpenDynamic, 3=adLockOptimistic
+                        _dbRecordset.CursorLocation = CursorLocation.adUseClient
+                        _dbRecordset.Open("Select * from tblScheduleMain where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, CursorType.adOpenDynamic, LockType.adLockOptimistic)
                     Else
                         If Not OpenDBConnectionEx(_connection, "NTFSSecurityAuditor-" & My.Computer.Name) Then End
                         OpenRecordsetEx_WithLocation(_connection, _dbRecordset, "Select * from [InfotblScheduleMain] where LOWER(TaskName) = " & Quotes(LCase(_taskName)), CursorLocation.adUseClient)
@@ -84,7 +84,7 @@ Partial Class ReportExportForm
 
                     If _reportCategory = BuiltinReportCategory.BuiltinReportCategory_Unknown Or _reportCategory = BuiltinReportCategory.BuiltinReportCategory_DOMAIN_USER_RESOURCE_REPORTS Then
                         If BackEndDatabase = DatabaseKind.MDB Then
-                            _dbRecordset.Open("Select * From tblSchedules Where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, 2, 3)
+                            _dbRecordset.Open("Select * From tblSchedules Where lcase(TaskName) = " & Quotes(LCase(_taskName)), _connection, CursorType.adOpenDynamic, LockType.adLockOptimistic)
                         Else
                             OpenRecordsetEx_WithLocation(_connection, _dbRecordset, "Select * From [InfotblSchedules] Where LOWER(TaskName) = " & Quotes(LCase(_taskName)), CursorLocation.adUseClient)
                         End If
@@ -167,8 +167,8 @@ Partial Class ReportExportForm
             rs = CreateObject("ADODB.Recordset")
             Grd.Parent.Refresh()
             conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & AStr_DbFullPath)
-            rs.CursorLocation = 3 ''3=adUseClient
-            rs.Open(AStr_Query, conn, 2, 3) '2=adOpenDynamic, 3=adLockOptimistic
+            rs.CursorLocation = CursorLocation.adUseClient
+            rs.Open(AStr_Query, conn, CursorType.adOpenDynamic, LockType.adLockOptimistic)
         Else
             If Not OpenDBConnectionEx(conn, AStr_DbFullPath) Then Exit Sub
             OpenRecordsetEx_WithLocation(conn, rs, AStr_Query, CursorLocation.adUseClient)
@@ -243,7 +243,7 @@ Err_Handler:
 
         If conn.State Then
             If BackEndDatabase = DatabaseKind.MDB Then
-                rs.Open("Select * from tblCriteria1 where TaskName = " & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), conn, 0, 1)
+                rs.Open("Select * from tblCriteria1 where TaskName = " & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), conn, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
             Else
                 OpenRecordsetEx(conn, rs, "Select * from [InfotblCriteria1] where TaskName = " & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value))
             End If

@@ -65,11 +65,9 @@ Partial Friend Class ReportExportForm
             LoadReportCriteria()
             If BackEndDatabase = DatabaseKind.MDB Then
                 rsSchedule = CreateObject("ADODB.RecordSet")
-                ' 3 is adUseClient. The Open arguments 2 and 3 are adOpenDynamic and
-                ' adLockOptimistic.
-                rsSchedule.CursorLocation = 3
+                rsSchedule.CursorLocation = CursorLocation.adUseClient
                 rsSchedule.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(_taskName)) & _
-                            " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+                            " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, CursorType.adOpenDynamic, LockType.adLockOptimistic)
             Else
                 OpenRecordsetEx_WithLocation(_connection, rsSchedule, "Select * from [InfotblSchedules] Where LOWER(TaskName)=" & Quotes(LCase(_taskName)) & _
                             " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), CursorLocation.adUseClient)
@@ -123,7 +121,7 @@ Partial Friend Class ReportExportForm
                 If BackEndDatabase = DatabaseKind.MDB Then
                     rsCriteria = CreateObject("ADODB.Recordset")
                     rsCriteria.Open("Select Criteria2 from [tblCriteria2] where TaskName =" & Quotes(_taskName) _
-                    & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+                    & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, CursorType.adOpenDynamic, LockType.adLockOptimistic)
                 Else
                     OpenRecordsetEx_WithLocation(_connection, rsCriteria, "Select Criteria2 from [InfotblCriteria2] where TaskName =" & Quotes(_taskName) _
                         & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), CursorLocation.adUseClient)

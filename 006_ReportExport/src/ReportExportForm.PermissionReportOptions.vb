@@ -285,11 +285,10 @@ Partial Friend Class ReportExportForm
 				If BackEndDatabase = DatabaseKind.MDB Then
 					
 					rs = CreateObject("ADODB.Recordset")
-					' Value 3 is a client-side cursor, so RecordCount is known before the rows are
+					' A client-side cursor, so RecordCount is known before the rows are
 					' read and can size the array.
-					rs.CursorLocation = 3
-					' The arguments 0 and 1 give a forward-only, read-only cursor.
-					rs.Open("Select [Folder Path] from [tblSharedFoldersList] where [ReportID] = " & Quotes(Report_ID) & " And [TaskName] = " & Quotes(Task_Name), ADOConnect, 0, 1)
+					rs.CursorLocation = CursorLocation.adUseClient
+					rs.Open("Select [Folder Path] from [tblSharedFoldersList] where [ReportID] = " & Quotes(Report_ID) & " And [TaskName] = " & Quotes(Task_Name), ADOConnect, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
 					
 				Else
 					

@@ -180,7 +180,7 @@ Partial Friend Class ReportExportForm
 		If objInfoConnection.State And objReportsConnection.State Then
 			' 0 and 1 open a forward-only, read-only cursor, which is enough for the single pass
 			' below.
-			objAccountsRecordset.Open("Select * from [" & strSqlServerTablePrefix & "tblAccountsList] where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), objInfoConnection, 0, 1)
+			objAccountsRecordset.Open("Select * from [" & strSqlServerTablePrefix & "tblAccountsList] where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), objInfoConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
 			If objAccountsRecordset.State Then
 				Do While Not objAccountsRecordset.EOF
 					objReportsConnection.Execute("Insert into [" & _dataHandler.Gstr_TableTimeStamp & "tblAccountsList] ([TaskName],[ReportID],[ServerName],[Account Name]) values (" & ScheduleHelpers.Quotes(_taskName) & "," & ScheduleHelpers.Quotes(objAccountsRecordset("ReportID").value) & "," & ScheduleHelpers.Quotes(objAccountsRecordset("ServerName").value) & "," & ScheduleHelpers.Quotes(objAccountsRecordset("Account Name").value) & ")")

@@ -76,8 +76,8 @@ Partial Friend Class ReportExportForm
 
         If BackEndDatabase = DatabaseKind.MDB Then
             rsTemp = CreateObject("ADODB.RecordSet")
-            rsTemp.CursorLocation = 3 'adUseClient
-            rsTemp.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+            rsTemp.CursorLocation = CursorLocation.adUseClient
+            rsTemp.Open("Select * from tblSchedules Where lcase(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), _connection, CursorType.adOpenDynamic, LockType.adLockOptimistic)
         Else
             Call OpenRecordsetEx_WithLocation(_connection, rsTemp, "Select * from [InfotblSchedules] Where LOWER(TaskName)=" & Quotes(LCase(_taskName)) & " And  [STab]=" & Quotes(_dbRecordset("Report Name").value), ScheduleHelpers.CursorLocation.adUseClient)
         End If
@@ -175,7 +175,7 @@ Partial Friend Class ReportExportForm
             'collect the type of target computer criteria and the value by which the report will be generated
             If BackEndDatabase = DatabaseKind.MDB Then
                 rsCriteria = CreateObject("ADODB.Recordset")
-                rsCriteria.Open("Select Criteria2 from tblCriteria2 where TaskName =" & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, 2, 3)
+                rsCriteria.Open("Select Criteria2 from tblCriteria2 where TaskName =" & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), _connection, CursorType.adOpenDynamic, LockType.adLockOptimistic)
             Else
                 Call OpenRecordsetEx_WithLocation(_connection, rsCriteria, "Select Criteria2 from [InfotblCriteria2] where TaskName =" & Quotes(_taskName) & " and ReportID = " & Quotes(_dbRecordset("Report Name").value), ScheduleHelpers.CursorLocation.adUseClient)
             End If
