@@ -753,21 +753,21 @@ Partial Public Class BuiltinReports
     ''' dictionaries. One Try covers all passes, so an exception in one pass skips the passes after
     ''' it.
     ''' </summary>
-    Private Sub SearchAllItemsPermissionFromDictionary(ByRef HoldingPermissions As Dictionary(Of String, String), _
-                                                    ByRef HoldingAllowNotInherited As Dictionary(Of String, String), _
-                                                    ByRef HoldingAllowInheritedAllFolders As Dictionary(Of String, String), _
-                                                    ByRef HoldingAdvancedPermissions As Dictionary(Of String, String), _
-                                                    ByRef HoldingDenyNotInherited As Dictionary(Of String, String), _
-                                                    ByRef HoldingDenyInheritedAllFolders As Dictionary(Of String, String), _
-                                                    ByRef HoldingActualSelectedPermission As Dictionary(Of String, String), _
-                                                    ByRef HoldingActualSubSelectedPermission As Dictionary(Of String, String), _
-                                                    ByRef HoldingActualConfigurationPermission As Dictionary(Of String, String), _
-                                                    ByRef Strtype As String, _
-                                                    ByRef NamesuggessionID As String, _
-                                                    ByVal strItemLoggedUser As String, _
-                                                    ByVal TableName As String, _
-                                                    ByVal SearchType As String, _
-                                                    ByVal SearchValue As String _
+    Private Sub SearchAllItemsPermissionFromDictionary(ByRef UsersDictionary As Dictionary(Of String, String), _
+                                                    ByRef UserBasicPermDictionary As Dictionary(Of String, String), _
+                                                    ByRef UserAdvancedPermDictionary As Dictionary(Of String, String), _
+                                                    ByRef GroupsDictionary As Dictionary(Of String, String), _
+                                                    ByRef GroupBasicPermDictionary As Dictionary(Of String, String), _
+                                                    ByRef GroupAdvancedPermDictionary As Dictionary(Of String, String), _
+                                                    ByRef WellknownDictionary As Dictionary(Of String, String), _
+                                                    ByRef WellknownPermDictionary As Dictionary(Of String, String), _
+                                                    ByRef WellknownAdvPermDictionary As Dictionary(Of String, String), _
+                                                    ByRef ShareName As String, _
+                                                    ByRef ItemName As String, _
+                                                    ByVal ItemPath As String, _
+                                                    ByVal ServerName As String, _
+                                                    ByVal OwnerName As String, _
+                                                    ByVal ItemObjectType As String _
                                    )
 
 
@@ -782,41 +782,41 @@ Partial Public Class BuiltinReports
 
         Try
 
-            ' First pass: the keys of HoldingPermissions are searched against the allow holding
+            ' First pass: the keys of UsersDictionary are searched against the user permission
             ' dictionaries.
-            For Each ItemSID As String In HoldingPermissions.Keys
+            For Each ItemSID As String In UsersDictionary.Keys
 
                 If Not String.IsNullOrEmpty(ItemSID) Then
-                    Dim ItemFolderPath As String = String.Empty
-                    'OK Let's grab the Private Value of the Folder Path.
-                    Me.TranslateAccountSidwithouttype(ItemSID, TableName, ItemFolderPath)
+                    Dim ItemAccountName As String = String.Empty
+                    'OK Let's grab the account name of the SID.
+                    Me.TranslateAccountSidwithouttype(ItemSID, ServerName, ItemAccountName)
 
-                    ' Items whose folder path cannot be found are skipped without logging.
-                    If Not String.IsNullOrEmpty(ItemFolderPath) Then
+                    ' Items whose account name cannot be found are skipped without logging.
+                    If Not String.IsNullOrEmpty(ItemAccountName) Then
                         ' When any basic, common (Full Control) or advanced right was chosen, only
                         ' those rights are searched. With none chosen, all of the principal's permissions are
                         ' searched, and IsBasic is passed on.
                         If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Or Me.CommonPermissions.Count > 0 Then
-                            Me.SearchAllItemsForPrincipalPermissions(HoldingAllowNotInherited, HoldingAllowInheritedAllFolders, _
+                            Me.SearchAllItemsForPrincipalPermissions(UserBasicPermDictionary, UserAdvancedPermDictionary, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _
-                                                                     ItemFolderPath, _
-                                                                     strItemLoggedUser, _
-                                                                     Strtype, _
-                                                                     NamesuggessionID, _
-                                                                     TableName, _
-                                                                     SearchValue)
+                                                                     ItemAccountName, _
+                                                                     ItemPath, _
+                                                                     ShareName, _
+                                                                     ItemName, _
+                                                                     ServerName, _
+                                                                     ItemObjectType)
                         Else
                             'Begin Basic Permissions
-                            Me.SearchAllItemsForAllPrincipalPermissions(HoldingAllowNotInherited, HoldingAllowInheritedAllFolders, _
+                            Me.SearchAllItemsForAllPrincipalPermissions(UserBasicPermDictionary, UserAdvancedPermDictionary, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _
-                                                                     ItemFolderPath, _
-                                                                     strItemLoggedUser, _
-                                                                     Strtype, _
-                                                                     NamesuggessionID, _
-                                                                     TableName, _
-                                                                     SearchValue, _
+                                                                     ItemAccountName, _
+                                                                     ItemPath, _
+                                                                     ShareName, _
+                                                                     ItemName, _
+                                                                     ServerName, _
+                                                                     ItemObjectType, _
                                                                      Me.IsBasic)
                         End If
                     End If
@@ -825,37 +825,37 @@ Partial Public Class BuiltinReports
 
             Next
 
-            ' Second pass: the keys of HoldingAdvancedPermissions are searched against the deny
-            ' holding dictionaries.
-            For Each ItemSID As String In HoldingAdvancedPermissions.Keys
-                Dim ItemFolderPath As String = String.Empty
+            ' Second pass: the keys of GroupsDictionary are searched against the group
+            ' permission dictionaries.
+            For Each ItemSID As String In GroupsDictionary.Keys
+                Dim ItemAccountName As String = String.Empty
 
                 If Not String.IsNullOrEmpty(ItemSID) Then
-                    'OK Let's grab the Private Value of the Folder Path.
-                    Me.TranslateAccountSidwithouttype(ItemSID, TableName, ItemFolderPath)
+                    'OK Let's grab the account name of the SID.
+                    Me.TranslateAccountSidwithouttype(ItemSID, ServerName, ItemAccountName)
 
-                    If Not String.IsNullOrEmpty(ItemFolderPath) Then
+                    If Not String.IsNullOrEmpty(ItemAccountName) Then
                         If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Or Me.CommonPermissions.Count > 0 Then
-                            Me.SearchAllItemsForPrincipalPermissions(HoldingDenyNotInherited, HoldingDenyInheritedAllFolders, _
+                            Me.SearchAllItemsForPrincipalPermissions(GroupBasicPermDictionary, GroupAdvancedPermDictionary, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _
-                                                                     ItemFolderPath, _
-                                                                     strItemLoggedUser, _
-                                                                     Strtype, _
-                                                                     NamesuggessionID, _
-                                                                     TableName, _
-                                                                     SearchValue)
+                                                                     ItemAccountName, _
+                                                                     ItemPath, _
+                                                                     ShareName, _
+                                                                     ItemName, _
+                                                                     ServerName, _
+                                                                     ItemObjectType)
                         Else
                             'Begin Basic Permissions
-                            Me.SearchAllItemsForAllPrincipalPermissions(HoldingDenyNotInherited, HoldingDenyInheritedAllFolders, _
+                            Me.SearchAllItemsForAllPrincipalPermissions(GroupBasicPermDictionary, GroupAdvancedPermDictionary, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _
-                                                                     ItemFolderPath, _
-                                                                     strItemLoggedUser, _
-                                                                     Strtype, _
-                                                                     NamesuggessionID, _
-                                                                     TableName, _
-                                                                     SearchValue, _
+                                                                     ItemAccountName, _
+                                                                     ItemPath, _
+                                                                     ShareName, _
+                                                                     ItemName, _
+                                                                     ServerName, _
+                                                                     ItemObjectType, _
                                                                      Me.IsBasic)
                         End If
                     End If
@@ -864,37 +864,37 @@ Partial Public Class BuiltinReports
 
             Next
 
-            ' Third pass: the keys of HoldingActualSelectedPermission are searched against the
-            ' sub-selected and configuration dictionaries.
-            For Each ItemSID As String In HoldingActualSelectedPermission.Keys
-                Dim ItemFolderPath As String = String.Empty
+            ' Third pass: the keys of WellknownDictionary are searched against the
+            ' well-known SID permission dictionaries.
+            For Each ItemSID As String In WellknownDictionary.Keys
+                Dim ItemAccountName As String = String.Empty
 
                 If Not String.IsNullOrEmpty(ItemSID) Then
-                    'OK Let's grab the Private Value of the Folder Path.
-                    Me.TranslateAccountSidwithouttype(ItemSID, TableName, ItemFolderPath)
+                    'OK Let's grab the account name of the SID.
+                    Me.TranslateAccountSidwithouttype(ItemSID, ServerName, ItemAccountName)
 
-                    If Not String.IsNullOrEmpty(ItemFolderPath) Then
+                    If Not String.IsNullOrEmpty(ItemAccountName) Then
                         If Me.BasicPermissions.Count > 0 Or Me.AdvancedPermissions.Count > 0 Or Me.CommonPermissions.Count > 0 Then
-                            Me.SearchAllItemsForPrincipalPermissions(HoldingActualSubSelectedPermission, HoldingActualConfigurationPermission, _
+                            Me.SearchAllItemsForPrincipalPermissions(WellknownPermDictionary, WellknownAdvPermDictionary, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _
-                                                                     ItemFolderPath, _
-                                                                     strItemLoggedUser, _
-                                                                     Strtype, _
-                                                                     NamesuggessionID, _
-                                                                     TableName, _
-                                                                     SearchValue)
+                                                                     ItemAccountName, _
+                                                                     ItemPath, _
+                                                                     ShareName, _
+                                                                     ItemName, _
+                                                                     ServerName, _
+                                                                     ItemObjectType)
                         Else
                             'Begin Basic Permissions
-                            Me.SearchAllItemsForAllPrincipalPermissions(HoldingActualSubSelectedPermission, HoldingActualConfigurationPermission, _
+                            Me.SearchAllItemsForAllPrincipalPermissions(WellknownPermDictionary, WellknownAdvPermDictionary, _
                                                                      Me.SelectedAceTypes, _
                                                                      ItemSID, _
-                                                                     ItemFolderPath, _
-                                                                     strItemLoggedUser, _
-                                                                     Strtype, _
-                                                                     NamesuggessionID, _
-                                                                     TableName, _
-                                                                     SearchValue, _
+                                                                     ItemAccountName, _
+                                                                     ItemPath, _
+                                                                     ShareName, _
+                                                                     ItemName, _
+                                                                     ServerName, _
+                                                                     ItemObjectType, _
                                                                      Me.IsBasic)
                         End If
                     End If

@@ -167,7 +167,7 @@ Partial Public Class BuiltinReports
                                                             ByRef ExistingAdvancedPermsDict As Dictionary(Of String, String), _
                                                             ByVal Acetypes As List(Of String), ByVal SearchObjectSID As String, _
                                                             ByVal strUserName As String, ByVal strFolderpath As String, _
-                                                            ByVal PrincipalobjectType As String, ByVal strFoldername As String, _
+                                                            ByVal PrincipalobjectType As String, ByVal strShareName As String, _
                                                             ByVal strShareFolderName As String, ByVal strServerName As String, _
                                                             ByVal ItemObjectType As String, ByVal IsBasic As Boolean) As Boolean
         Dim result As Boolean
@@ -229,8 +229,8 @@ Partial Public Class BuiltinReports
                             ' For each ACE type, advanced rows are written before the full-control
                             ' search runs. The extra-permission lists are passed as declared; this
                             ' method adds nothing to them.
-                            SearchForAllAdvancedPermissions(AllowInheritedPerms, AllowNotInheritedPerms, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALLOW_ONLY, strFoldername, strShareFolderName, strServerName, ItemObjectType, AllowInheritedExtraPerms, AllowNotInheritedExtraPerms, IsBasic)
-                            SearchAllItemsForAllFullControlPermissions(ExistingBasicPermDict, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALLOW_ONLY, strFoldername, strShareFolderName, strServerName, ItemObjectType, IsBasic)
+                            SearchForAllAdvancedPermissions(AllowInheritedPerms, AllowNotInheritedPerms, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALLOW_ONLY, strShareName, strShareFolderName, strServerName, ItemObjectType, AllowInheritedExtraPerms, AllowNotInheritedExtraPerms, IsBasic)
+                            SearchAllItemsForAllFullControlPermissions(ExistingBasicPermDict, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALLOW_ONLY, strShareName, strShareFolderName, strServerName, ItemObjectType, IsBasic)
                         Case DENY_ONLY
                             If ExistingBasicPermDict.ContainsKey(SearchObjectSID & DENY) = True Then
                                 ExistingBasicPermDict.TryGetValue(SearchObjectSID & DENY, strPermissionString)
@@ -263,8 +263,8 @@ Partial Public Class BuiltinReports
                                     End If
                                 End If
                             End If
-                            SearchForAllAdvancedPermissions(DenyInheritedPerms, DenyNotInheritedPerms, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, DENY_ONLY, strFoldername, strShareFolderName, strServerName, ItemObjectType, DenyInheritedExtraPerms, DenyNotInheritedExtraPerms, IsBasic)
-                            SearchAllItemsForAllFullControlPermissions(ExistingBasicPermDict, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, DENY_ONLY, strFoldername, strShareFolderName, strServerName, ItemObjectType, IsBasic)
+                            SearchForAllAdvancedPermissions(DenyInheritedPerms, DenyNotInheritedPerms, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, DENY_ONLY, strShareName, strShareFolderName, strServerName, ItemObjectType, DenyInheritedExtraPerms, DenyNotInheritedExtraPerms, IsBasic)
+                            SearchAllItemsForAllFullControlPermissions(ExistingBasicPermDict, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, DENY_ONLY, strShareName, strShareFolderName, strServerName, ItemObjectType, IsBasic)
                     End Select
                 Else
                     mGlob.WriteToLog(Err.Number, "Unable to translate SID", "Built-in Reports", "SearchEntriesForPrincipalPermissions")

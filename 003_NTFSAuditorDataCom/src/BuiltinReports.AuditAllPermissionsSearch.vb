@@ -100,7 +100,7 @@ Partial Public Class BuiltinReports
 
 
     ' Function to Search all the permissions present in Given Folder for a Particular Principal 
-    Public Function SearchAuditEntriesForPrincipalAllPermissions(ByRef ExistingBasicPermDict As Dictionary(Of String, String), ByRef ExistingAdvancedPermsDict As Dictionary(Of String, String), ByVal IsSuccess As Boolean, ByVal IsFailure As Boolean, ByVal SearchObjectSID As String, ByVal strUserName As String, ByVal strFolderpath As String, ByVal PrincipalobjectType As String, ByVal strFoldername As String, ByVal strShareFolderName As String, ByVal strServerName As String, ByVal ItemObjectType As String, ByVal IsAll As Boolean) As Boolean
+    Public Function SearchAuditEntriesForPrincipalAllPermissions(ByRef ExistingBasicPermDict As Dictionary(Of String, String), ByRef ExistingAdvancedPermsDict As Dictionary(Of String, String), ByVal IsSuccess As Boolean, ByVal IsFailure As Boolean, ByVal SearchObjectSID As String, ByVal strUserName As String, ByVal strFolderpath As String, ByVal PrincipalobjectType As String, ByVal strShareName As String, ByVal strShareFolderName As String, ByVal strServerName As String, ByVal ItemObjectType As String, ByVal IsAll As Boolean) As Boolean
         Try
             'Function varibels
             Dim largestPermission As String = String.Empty
@@ -193,7 +193,7 @@ Partial Public Class BuiltinReports
                     End If
                     ' Inherited and directly set lists for success are sent together. SUCCESS
                     ' selects the matching Select Case branch there.
-                    SearchForAuditAdvancedAllPermissions(ListOfBasicPermissionsInherited, ListOfBasicPermissionsNotInherited, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, SUCCESS, strFoldername, strShareFolderName, strServerName, ItemObjectType, ListOfBasicPermissionsInherited1, ListOfBasicPermissionsNotInherited1)
+                    SearchForAuditAdvancedAllPermissions(ListOfBasicPermissionsInherited, ListOfBasicPermissionsNotInherited, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, SUCCESS, strShareName, strShareFolderName, strServerName, ItemObjectType, ListOfBasicPermissionsInherited1, ListOfBasicPermissionsNotInherited1)
                 End If
                 ' Uses lists separate from the success pass, so success rights never appear on
                 ' failure rows.
@@ -245,7 +245,7 @@ Partial Public Class BuiltinReports
                             End If
                         End If
                     End If
-                    SearchForAuditAdvancedAllPermissions(ListOfBasicPermissionsInheritedSearched, ListOfBasicPermissionsNotInheritedSearched, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, FAILURE, strFoldername, strShareFolderName, strServerName, ItemObjectType, ListOfBasicPermissionsInheritedSearched1, ListOfBasicPermissionsNotInheritedSearched1)
+                    SearchForAuditAdvancedAllPermissions(ListOfBasicPermissionsInheritedSearched, ListOfBasicPermissionsNotInheritedSearched, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, FAILURE, strShareName, strShareFolderName, strServerName, ItemObjectType, ListOfBasicPermissionsInheritedSearched1, ListOfBasicPermissionsNotInheritedSearched1)
                 End If
 
                 If IsAll Then
@@ -300,7 +300,7 @@ Partial Public Class BuiltinReports
                             End If
                         End If
                     End If
-                    SearchForAuditAdvancedAllPermissions(ListOfBasicPermissionsInheritedSearched, ListOfBasicPermissionsNotInheritedSearched, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALL, strFoldername, strShareFolderName, strServerName, ItemObjectType, ListOfBasicPermissionsInheritedSearched1, ListOfBasicPermissionsNotInheritedSearched1)
+                    SearchForAuditAdvancedAllPermissions(ListOfBasicPermissionsInheritedSearched, ListOfBasicPermissionsNotInheritedSearched, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALL, strShareName, strShareFolderName, strServerName, ItemObjectType, ListOfBasicPermissionsInheritedSearched1, ListOfBasicPermissionsNotInheritedSearched1)
                 End If
             Else
                 std.WriteToLog(Err.Number, "Unable to translate SID", "Built-in Reports", "SearchEntriesForPrincipalPermissions")

@@ -26,7 +26,7 @@ Partial Public Class BuiltinReports
                                                                  ByVal strUserName As String, _
                                                                  ByVal strFolderpath As String, _
                                                                  ByVal PrincipalobjectType As String, _
-                                                                 ByVal strFoldername As String, _
+                                                                 ByVal strShareName As String, _
                                                                  ByVal strShareFolderName As String, _
                                                                  ByVal strServerName As String, _
                                                                  ByVal ItemObjectType As String) As Boolean
@@ -93,7 +93,7 @@ Partial Public Class BuiltinReports
                                                           ExistingAdvancedPermsDict, _
                                                           strUserName, _
                                                           strFolderpath, _
-                                                          SearchObjectSID, SUCCESS, strFoldername, strShareFolderName, strServerName, ItemObjectType, PresentExtraPermissions, PresentNotInheritedExtraPermissions)
+                                                          SearchObjectSID, SUCCESS, strShareName, strShareFolderName, strServerName, ItemObjectType, PresentExtraPermissions, PresentNotInheritedExtraPermissions)
 
                 End If
                 If IsFailure Then
@@ -132,7 +132,7 @@ Partial Public Class BuiltinReports
                                                             PresentBaseNotInheritedExtraPermisions, ExistingAdvancedPermsDict, _
                                                             strUserName, strFolderpath, _
                                                             SearchObjectSID, FAILURE, _
-                                                            strFoldername, _
+                                                            strShareName, _
                                                             strShareFolderName, strServerName, ItemObjectType, FailureExtraPermissions, FailureNotInheritedExtraPermissions)
 
                 End If

@@ -32,11 +32,11 @@ Partial Public Class BuiltinReports
                         ByRef ExistingfolderADVSuccessDict As Dictionary(Of String, String), _
                         ByRef ExistingfolderADVFailureDict As Dictionary(Of String, String), _
                         ByRef ExistingFolderADVAllDict As Dictionary(Of String, String), _
-                        ByRef strFoldername As String, _
+                        ByRef strShareName As String, _
                         ByRef strShareFolderName As String, _
                         ByVal strFolderpath As String, _
                         ByVal strServerName As String, _
-                        ByVal AceSID As String, _
+                        ByVal strOwnerName As String, _
                         ByVal ItemObjectType As String)
         Dim strPrincipalName As String = String.Empty
         Dim strPrincipalType As String = String.Empty
@@ -123,25 +123,25 @@ Partial Public Class BuiltinReports
                                 ' compares advanced entries is used. Otherwise the basic-only
                                 ' search runs.
                                 If AdvancedPermissions.Count > 0 Then
-                                    Call SearchAuditEntriesForPrincipalPermissions(ExistingFolderBasicFailureDict, ExistingFolderBasicSuccessNoSubDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strFoldername, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
+                                    Call SearchAuditEntriesForPrincipalPermissions(ExistingFolderBasicFailureDict, ExistingFolderBasicSuccessNoSubDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
                                 Else
-                                    Call SearchAuditEntriesForPrincipalAllPermissions(ExistingFolderBasicFailureDict, ExistingFolderBasicSuccessNoSubDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strFoldername, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
+                                    Call SearchAuditEntriesForPrincipalAllPermissions(ExistingFolderBasicFailureDict, ExistingFolderBasicSuccessNoSubDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
                                 End If
                             End If
                         Case "Group", "Alias"
                             If ExistingFolderBasicFailureNoSubDict.ContainsKey(strObjectSID) Then
                                 If AdvancedPermissions.Count > 0 Then
-                                    Call SearchAuditEntriesForPrincipalPermissions(ExistingfolderBasicAllDict, ExistingfolderBasicAllNoSubDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strFoldername, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
+                                    Call SearchAuditEntriesForPrincipalPermissions(ExistingfolderBasicAllDict, ExistingfolderBasicAllNoSubDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
                                 Else
-                                    Call SearchAuditEntriesForPrincipalAllPermissions(ExistingfolderBasicAllDict, ExistingfolderBasicAllNoSubDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strFoldername, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
+                                    Call SearchAuditEntriesForPrincipalAllPermissions(ExistingfolderBasicAllDict, ExistingfolderBasicAllNoSubDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
                                 End If
                             End If
                         Case "Well Known Sid"
                             If ExistingfolderADVSuccessDict.ContainsKey(strObjectSID) Then
                                 If AdvancedPermissions.Count > 0 Then
-                                    Call SearchAuditEntriesForPrincipalPermissions(ExistingfolderADVFailureDict, ExistingFolderADVAllDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strFoldername, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
+                                    Call SearchAuditEntriesForPrincipalPermissions(ExistingfolderADVFailureDict, ExistingFolderADVAllDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
                                 Else
-                                    Call SearchAuditEntriesForPrincipalAllPermissions(ExistingfolderADVFailureDict, ExistingFolderADVAllDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strFoldername, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
+                                    Call SearchAuditEntriesForPrincipalAllPermissions(ExistingfolderADVFailureDict, ExistingFolderADVAllDict, AuditReportInfoSelection.IsSuccess, AuditReportInfoSelection.IsFailure, strObjectSID, strAccountName, strFolderpath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, AuditReportInfoSelection.IsAll)
                                 End If
                             End If
                     End Select
@@ -177,7 +177,7 @@ Partial Public Class BuiltinReports
                               ByVal strUserName As String, _
                               ByVal strFolderpath As String, _
                               ByVal PrincipalobjectType As String, _
-                              ByVal strFoldername As String, _
+                              ByVal strShareName As String, _
                               ByVal strShareFolderName As String, _
                               ByVal strServerName As String, _
                               ByVal ItemObjectType As String, _
@@ -261,7 +261,7 @@ Partial Public Class BuiltinReports
                         End If
                     End If
 
-                    Call SearchForAuditAdvancedPermissions(PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, SUCCESS, strFoldername, strShareFolderName, strServerName, ItemObjectType, HoldingBaseInheritedRemovedPermisions, HoldingBaseNotInheritedRemovedPermisions)
+                    Call SearchForAuditAdvancedPermissions(PresentBaseInheritedPermissions, PresentBaseNotInheritedPermissions, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, SUCCESS, strShareName, strShareFolderName, strServerName, ItemObjectType, HoldingBaseInheritedRemovedPermisions, HoldingBaseNotInheritedRemovedPermisions)
 
                 End If
 
@@ -314,7 +314,7 @@ Partial Public Class BuiltinReports
                             End If
                         End If
                     End If
-                    Call SearchForAuditAdvancedPermissions(PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedPExtraPermisions, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, FAILURE, strFoldername, strShareFolderName, strServerName, ItemObjectType, HoldingBaseInheritedExtraPermisions, HoldingBaseNotInheritedExtraPermisions)
+                    Call SearchForAuditAdvancedPermissions(PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedPExtraPermisions, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, FAILURE, strShareName, strShareFolderName, strServerName, ItemObjectType, HoldingBaseInheritedExtraPermisions, HoldingBaseNotInheritedExtraPermisions)
                 End If
 
 
@@ -370,7 +370,7 @@ Partial Public Class BuiltinReports
                         End If
                     End If
 
-                    Call SearchForAuditAdvancedPermissions(PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedPExtraPermisions, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALL, strFoldername, strShareFolderName, strServerName, ItemObjectType, HoldingBaseInheritedExtraPermisions, HoldingBaseNotInheritedExtraPermisions)
+                    Call SearchForAuditAdvancedPermissions(PresentBaseInheritedExtraPermisions, PresentBaseNotInheritedPExtraPermisions, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALL, strShareName, strShareFolderName, strServerName, ItemObjectType, HoldingBaseInheritedExtraPermisions, HoldingBaseNotInheritedExtraPermisions)
                 End If
 
             Else

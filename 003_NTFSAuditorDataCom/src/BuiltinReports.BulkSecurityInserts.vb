@@ -329,13 +329,13 @@ Partial Public Class BuiltinReports
         Dim strTypeExplicitInheritedPermission As String = String.Empty
         Dim strADType As String = String.Empty
         Dim strADName As String = String.Empty
-        Dim strFilePermissionRemarks As String = String.Empty
+        Dim strOwnerName As String = String.Empty
         Dim fileSecurity As FileSecurity = Nothing
         Try
             objredirectorySecurity = NetworkHost.GetDirectorySecurity(strFolder)
             folderaccessRules = objredirectorySecurity.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            Call GetOwnerName(objredirectorySecurity, strServerName, strFilePermissionRemarks)
+            Call GetOwnerName(objredirectorySecurity, strServerName, strOwnerName)
             strSharename = GetShareFolderNameFromUNCPath(strShareFolder)
             strSharename = Path.GetFileName(strSharename)
 
@@ -364,14 +364,14 @@ Partial Public Class BuiltinReports
                                     strSharename, _
                                     strAbsoluteFolderName, _
                                     strFolder, _
-                                    strFilePermissionRemarks, _
+                                    strOwnerName, _
                                     "", "") Then
                     'Get only one SID Propogate to all
                     SeperatePrincipalsFromAceListUsingDictionary(strSharename, _
                                             strAbsoluteFolderName, _
                                             strFolder, _
                                             strServerName, _
-                                            strFilePermissionRemarks)
+                                            strOwnerName)
                 End If
 
             Else
@@ -385,7 +385,7 @@ Partial Public Class BuiltinReports
                                             strSharename, _
                                             strAbsoluteFolderName, _
                                             strFolder, _
-                                            strFilePermissionRemarks, _
+                                            strOwnerName, _
                                             "", strADDomain)
 
                     StoreSearchBasicPermission(strADDomain, _

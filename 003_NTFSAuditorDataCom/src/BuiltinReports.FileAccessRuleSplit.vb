@@ -19,16 +19,16 @@ Partial Public Class BuiltinReports
     ''' Procedure	:   SeperateBasicandSpecialPermFromFileAccessRules
     ''' Description	:   Separates ACE list for file from basic permission and
     '''                 special permissions
-    ''' Inputs		:	[byRef]                     reportData		 As String
-    '''                 [byRef]                     reportRows	 As String
-    '''                 [ByRef]                     filePath 	 As String
-    '''                 [ByRef]                     reportOption	 As String
-    '''                 [ByRef]                     reportFilter      As String
+    ''' Inputs		:	[byRef]                     strShareName		 As String
+    '''                 [byRef]                     strFileName	 As String
+    '''                 [ByRef]                     strFilePath 	 As String
+    '''                 [ByRef]                     strServerName	 As String
+    '''                 [ByRef]                     strOwnerName      As String
     ''' Returns		:   Void
     ''' Errors		:   None
     ''' Date		:   1/16/2010
     ''' -----------------------------------------------------------------------------
-    Private Sub SeperateBasicandSpecialPermFromFileAccessRules(ByRef reportData As String, ByRef reportRows As String, ByRef filePath As String, ByRef reportOption As String, ByRef reportFilter As String)
+    Private Sub SeperateBasicandSpecialPermFromFileAccessRules(ByRef strShareName As String, ByRef strFileName As String, ByRef strFilePath As String, ByRef strServerName As String, ByRef strOwnerName As String)
         ' There are nine dictionaries: a names map plus a basic and a special permission map for
         ' each of groups, users and well-known SIDs. Names maps are keyed by the SID string alone.
         ' Permission maps are keyed by the SID string plus one of the four suffixes.
@@ -57,9 +57,9 @@ Partial Public Class BuiltinReports
         Try
             ' AssignedServerName is set before the access list is read, so it changes even when
             ' GetAccessControl then fails.
-            serverName = GetServerNameFromUNCPath(filePath)
+            serverName = GetServerNameFromUNCPath(strFilePath)
             Me.AssignedServerName = serverName
-            securitySettings = NetworkHost.GetFileSecurity(filePath)
+            securitySettings = NetworkHost.GetFileSecurity(strFilePath)
             ' Both explicit and inherited rules are returned, with identities as
             ' SecurityIdentifier. The DirectCast below depends on that type, and every dictionary
             ' key is built from the SID string, not from an account name.
@@ -455,9 +455,9 @@ Partial Public Class BuiltinReports
             ' dctSelectedAccounts sends the results to DictPostProcessing, otherwise they go to SearchAllItemsPermissionFromDictionary. Both receive the same nine
             ' dictionaries, the ByRef report strings and TYPE_FILE.
             If dctSelectedAccounts.Count > 0 Then
-                DictPostProcessing(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
+                DictPostProcessing(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, strShareName, strFileName, strFilePath, strServerName, strOwnerName, TYPE_FILE)
             Else
-                SearchAllItemsPermissionFromDictionary(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, reportData, reportRows, filePath, reportOption, reportFilter, TYPE_FILE)
+                SearchAllItemsPermissionFromDictionary(userNames, userBasicPermissions, userSpecialPermissions, groupNames, groupBasicPermissions, groupSpecialPermissions, wellKnownSidNames, wellKnownBasicPermissions, wellKnownSpecialPermissions, strShareName, strFileName, strFilePath, strServerName, strOwnerName, TYPE_FILE)
             End If
         Catch ex As Exception
             ' Any failure ends here, including a missing file or an unreadable security descriptor

@@ -393,7 +393,7 @@ Partial Public Class BuiltinReports
         Dim strFoldersDeniedInheritedAccessRight As String = String.Empty
         Dim strFoldersAllowInheritedAccessRight As String = String.Empty
         Dim strFolderType As String = String.Empty
-        Dim strDomainName As String = String.Empty
+        Dim strOwnerName As String = String.Empty
         Try
             ' Reading the Audit section needs the caller to hold SeSecurityPrivilege. Without it
             ' the call throws and only a log entry is written for this path.
@@ -401,7 +401,7 @@ Partial Public Class BuiltinReports
             ' True, True returns both explicit and inherited rules, with identities as SIDs rather
             ' than account names.
             objFileAccesscontrol = FSsecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
-            GetFileOwnerName(FSsecurity, strServerName, strDomainName)
+            GetFileOwnerName(FSsecurity, strServerName, strOwnerName)
             CheckResourceType(strShareFolderPAth, strFolderType)
             strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareName = IO.Path.GetFileName(strShareName)
@@ -427,12 +427,12 @@ Partial Public Class BuiltinReports
 
             If Not IsEqualACEForAudit(strShareFolderPAth) Then
 
-                If SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "") Then
+                If SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strOwnerName, strFolderType, "") Then
                     If strFolderType = TYPE_FILE Then
-                        SeperateBasicandSpecialPermFromAceFileListForFile(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
+                        SeperateBasicandSpecialPermFromAceFileListForFile(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strOwnerName)
                     Else
                         'call this subroutine to get inherited extra permissions of subfolders
-                        SeperateBasicandSpecialPermFromAceListForFolder(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strDomainName)
+                        SeperateBasicandSpecialPermFromAceListForFolder(strShareName, strShareFolderName, strShareFolderPAth, strServerName, strOwnerName)
                     End If
                 End If
 
@@ -444,7 +444,7 @@ Partial Public Class BuiltinReports
                     strFoldersAllowInheritedAccessRight = SAME_AS_PARENT
                     strFoldersNOTInheritedAccessRight = SAME_AS_PARENT
                     strInheritedFrom = YES
-                    SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strDomainName, strFolderType, "")
+                    SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strShareFolderPAth, strOwnerName, strFolderType, "")
                     StoreSearchBasicPermission(strFoldersNOTInheritedAccessRight, strShareName, strShareFolderName, strShareFolderPAth, strServerName, strFoldersAllowInheritedAccessRight, "", "", strInheritedFrom, strFolderType)
                 End If
 

@@ -13,11 +13,11 @@ Partial Public Class BuiltinReports
     ''' <summary>
     ''' Reads the audit rules of one file and sorts each rule by account kind, audited outcome and
     ''' inheritance into dictionaries. It then hands all of them to a report routine.
-    ''' NTFSPermissions and NTFSSpecialPermissions are never assigned here; they are only passed
+    ''' strShareName and strFileName are never assigned here; they are only passed
     ''' ByRef to that routine. On any exception the error is logged and the report routine is not
     ''' called. The two outputs are then left as the caller passed them.
     ''' </summary>
-    Private Sub SeperateBasicandSpecialPermFromAceFileListForFile(ByRef NTFSPermissions As String, ByRef NTFSSpecialPermissions As String, ByRef strFilePath As String, ByRef strFilterAccounts As String, ByRef strFilterPermissions As String)
+    Private Sub SeperateBasicandSpecialPermFromAceFileListForFile(ByRef strShareName As String, ByRef strFileName As String, ByRef strFilePath As String, ByRef strServerName As String, ByRef strOwnerName As String)
 
         Dim fs As FileSecurity = Nothing
         Dim Auths As AuthorizationRuleCollection = Nothing
@@ -644,9 +644,9 @@ Partial Public Class BuiltinReports
                 ' outputs, path, filters and TYPE_FILE. The argument order must match their
                 ' signatures, because a mismatch among the same-typed dictionaries would still
                 ' compile.
-                SearchForSpecificUsersPermissionFromDictionary(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
+                SearchForSpecificUsersPermissionFromDictionary(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, strShareName, strFileName, strFilePath, strServerName, strOwnerName, TYPE_FILE)
             Else
-                ApplyUnapplicableAuditPermission(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, NTFSPermissions, NTFSSpecialPermissions, strFilePath, strFilterAccounts, strFilterPermissions, TYPE_FILE)
+                ApplyUnapplicableAuditPermission(dicUsers, dicInheritedAllUsers, dicSpecialPermissions, dicGroups, dicInheritedGroups, dicsplPermGroup, dicWellknownSIDUsers, dicInheritedAllWinKnownSIDS, dicSplUsers, strShareName, strFileName, strFilePath, strServerName, strOwnerName, TYPE_FILE)
             End If
 
         Catch ex As Exception

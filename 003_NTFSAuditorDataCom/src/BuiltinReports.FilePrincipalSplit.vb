@@ -11,7 +11,7 @@ Partial Public Class BuiltinReports
     ''' <summary>
     ''' This function separate the Users and Groups from the Principal Colleciton and stores in to the relevant Dictionaries
     ''' </summary>
-    Private Sub SeperatePrincipalsFromAceListUsingDictionary_FILE(ByRef strUserDomain As String, ByRef strAttribute As String, ByRef strBaseFolder As String, ByRef pReportType As String, ByRef FilterXML As String)
+    Private Sub SeperatePrincipalsFromAceListUsingDictionary_FILE(ByRef strShareName As String, ByRef strFolderName As String, ByRef strFolderPath As String, ByRef strServerName As String, ByRef strOwnerName As String)
 
         ' The access list is read once per call. Each rule is filed under its SID into one of six
         ' result dictionaries, and each SID into one of three lists.
@@ -53,13 +53,13 @@ Partial Public Class BuiltinReports
         Try
 
             Try
-                assignedServer = GetServerNameFromUNCPath(strBaseFolder)
+                assignedServer = GetServerNameFromUNCPath(strFolderPath)
                 ' This is set before GetAccessControl runs, so it holds this path's server even
                 ' when reading the access list throws.
                 AssignedServerName = assignedServer
 
                 'Get the Permission and Owner Information on the File
-                fileSecurity = NetworkHost.GetFileSecurity(strBaseFolder)
+                fileSecurity = NetworkHost.GetFileSecurity(strFolderPath)
                 ' With both flags True, explicit and inherited rules come back together. Asking
                 ' for SecurityIdentifier keeps each IdentityReference as a SID string of the form
                 ' "S-1-5-...", so no name lookup happens here. Every key below is therefore a SID
@@ -547,13 +547,13 @@ Partial Public Class BuiltinReports
                     DictPostProcessing(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
                           GroupSIDDictionary, GroupAllowDictionary, GroupAllowDictionaryNI, _
                           WLSSIDDictionary, WLSUserAllowDictionary, WLSUserAllowDictionaryNI, _
-                          strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FOLDER)
+                          strShareName, strFolderName, strFolderPath, strServerName, strOwnerName, TYPE_FOLDER)
                 Else
 
                     SearchAllItemsPermissionFromDictionary(UserSIDDictionary, UserAllowDictionary, UserAllowDictionaryNI, _
                           GroupSIDDictionary, GroupAllowDictionary, GroupAllowDictionaryNI, _
                           WLSSIDDictionary, WLSUserAllowDictionary, WLSUserAllowDictionaryNI, _
-                          strUserDomain, strAttribute, strBaseFolder, pReportType, FilterXML, TYPE_FOLDER)
+                          strShareName, strFolderName, strFolderPath, strServerName, strOwnerName, TYPE_FOLDER)
 
                 End If
             Catch ex As Exception

@@ -428,7 +428,7 @@ Partial Public Class BuiltinReports
         Dim strACLFlags As String = String.Empty
         Dim strAccessType As String = String.Empty
         Dim ChildFolderObjectType As String = String.Empty
-        Dim ExisitingNTFSServerName As String = String.Empty
+        Dim strOwnerName As String = String.Empty
         Dim fSec As FileSecurity = Nothing
 
         Try
@@ -440,7 +440,7 @@ Partial Public Class BuiltinReports
             ' Both explicit and inherited rules are returned, with identities as SIDs rather than
             ' account names.
             AP = objSecurity.GetAuditRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
-            GetOwnerName(objSecurity, strServerName, ExisitingNTFSServerName)
+            GetOwnerName(objSecurity, strServerName, strOwnerName)
             ' The share name always comes from the root path, not from the folder being checked.
             strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareName = System.IO.Path.GetFileName(strShareName)
@@ -461,8 +461,8 @@ Partial Public Class BuiltinReports
             End If
 
             If IsEqualACEForAudit(strFolderpath) = False Then
-                If SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", "") = True Then
-                    SeperateBasicandSpecialPermFromAceListForFolder(strShareName, strShareFolderName, strFolderpath, strServerName, ExisitingNTFSServerName)
+                If SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, strOwnerName, "", "") = True Then
+                    SeperateBasicandSpecialPermFromAceListForFolder(strShareName, strShareFolderName, strFolderpath, strServerName, strOwnerName)
                 End If
             Else
                 ' When identical permissions are not hidden, the row says "Same as parent" in
@@ -471,7 +471,7 @@ Partial Public Class BuiltinReports
                     ChildFolderObjectType = SAME_AS_PARENT
                     strIdentity = SAME_AS_PARENT
                     strACLFlags = YES
-                    SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, ExisitingNTFSServerName, "", strIdentity)
+                    SaveSearchTodb(MainTable, strServerName, strShareName, strShareFolderName, strFolderpath, strOwnerName, "", strIdentity)
                     StoreSearchBasicPermission(strIdentity, strShareName, strShareFolderName, strFolderpath, strServerName, ChildFolderObjectType, "", "", strACLFlags, TYPE_FOLDER)
 
                 End If

@@ -17,12 +17,12 @@ Partial Public Class BuiltinReports
 #Region " Functions "
 
     ' Function Name     : SeperateBasicandSpecialPermFromAceListForFolder
-    ' Input(s)          : ByRef ReportName, ByRef ReportDescription, ByRef FolderPath, ByRef OwnerSID, ByRef TaskName
+    ' Input(s)          : ByRef strShareName, ByRef strFolderName, ByRef strFolderPath, ByRef strServerName, ByRef strOwnerName
     ' Output            : None
     ' Functionality     : Get the Folder Audit Rules
     '                           Seperate them by account type and audit type
     '                           Keep inherited and not inherited rules apart
-    Private Sub SeperateBasicandSpecialPermFromAceListForFolder(ByRef ReportName As String, ByRef ReportDescription As String, ByRef FolderPath As String, ByRef OwnerSID As String, ByRef TaskName As String)
+    Private Sub SeperateBasicandSpecialPermFromAceListForFolder(ByRef strShareName As String, ByRef strFolderName As String, ByRef strFolderPath As String, ByRef strServerName As String, ByRef strOwnerName As String)
 
         Dim objDirSec As DirectorySecurity = Nothing
 
@@ -77,14 +77,14 @@ Partial Public Class BuiltinReports
         Try
 
             'set default values
-            FldrserverName = GetServerNameFromUNCPath(FolderPath)
+            FldrserverName = GetServerNameFromUNCPath(strFolderPath)
             ' This is set before the audit section is read, so the server name is recorded
             ' even when that read fails.
             AssignedServerName = FldrserverName
             ' Asking only for the Audit section reads the folder's SACL. Windows allows this
             ' only when the process holds the security-log privilege (SeSecurityPrivilege);
             ' otherwise the call throws, and the Catch below handles it.
-            objDirSec = NetworkHost.GetDirectorySecurity(FolderPath, AccessControlSections.Audit)
+            objDirSec = NetworkHost.GetDirectorySecurity(strFolderPath, AccessControlSections.Audit)
 
             'Get Folder Audit Rules including Inherited
             objACL = objDirSec.GetAuditRules(True, True, GetType(SecurityIdentifier))
@@ -740,9 +740,9 @@ Partial Public Class BuiltinReports
             ' fields and TYPE_FOLDER. Swapping any set of three would file its entries under
             ' the wrong account type.
             If dctSelectedAccounts.Count > 0 Then
-                SearchForSpecificUsersPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
+                SearchForSpecificUsersPermissionFromDictionary(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, strShareName, strFolderName, strFolderPath, strServerName, strOwnerName, TYPE_FOLDER)
             Else
-                ApplyUnapplicableAuditPermission(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, ReportName, ReportDescription, FolderPath, OwnerSID, TaskName, TYPE_FOLDER)
+                ApplyUnapplicableAuditPermission(FldrUserDict, fldrserverfilebase, fldrserverpermissionFile, FldrGroupDict, fldrSpecialbasedict, fldrSpecialPermissionDict, FldrWellKnownSidDict, fldrinheritedPermissionsdict, FolderTempInheritedPermission, strShareName, strFolderName, strFolderPath, strServerName, strOwnerName, TYPE_FOLDER)
             End If
         Catch ex As Exception
             ' Inside a Catch, Err describes the exception that was caught. The failure is

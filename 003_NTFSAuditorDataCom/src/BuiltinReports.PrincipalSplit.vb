@@ -24,9 +24,9 @@ Partial Public Class BuiltinReports
 
 
     ' Purpose   : Separate the ACEs of a folder into dictionaries by principal type
-    ' Inputs    : ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath
+    ' Inputs    : strShareName, strFolderName, strFolderPath, strHostName, strOwnerName
     ' Outputs   : none
-    Private Sub SeperatePrincipalsFromAceListUsingDictionary(ByRef ParentFolderPath As String, ByRef strParentLogonServer As String, ByRef FolderPath As String, ByRef strLogonServer As String, ByRef strCompleteFolderPath As String)
+    Private Sub SeperatePrincipalsFromAceListUsingDictionary(ByRef strShareName As String, ByRef strFolderName As String, ByRef strFolderPath As String, ByRef strHostName As String, ByRef strOwnerName As String)
         Dim acl As DirectorySecurity = Nothing
         Dim rules As AuthorizationRuleCollection = Nothing
 
@@ -61,14 +61,14 @@ Partial Public Class BuiltinReports
         Try
 
 
-            strServerName = GetServerNameFromUNCPath(FolderPath)
+            strServerName = GetServerNameFromUNCPath(strFolderPath)
 
             ' AssignedServerName is set before the ACL is read, so it holds this folder's server
             ' even when reading the ACL then fails.
             AssignedServerName = strServerName
 
             ' Retrieve the ACL.
-            acl = NetworkHost.GetDirectorySecurity(FolderPath)
+            acl = NetworkHost.GetDirectorySecurity(strFolderPath)
 
             ' Get the ACL as a set of access rules.
             ' List the access rules.
@@ -531,9 +531,9 @@ Partial Public Class BuiltinReports
             ' it). If it holds any entry, all nine tables go to DictPostProcessing; otherwise they go to SearchAllItemsPermissionFromDictionary, with
             ' the same arguments.
             If dctSelectedAccounts.Count > 0 Then
-                DictPostProcessing(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
+                DictPostProcessing(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, strShareName, strFolderName, strFolderPath, strHostName, strOwnerName, TYPE_FOLDER)
             Else
-                SearchAllItemsPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, ParentFolderPath, strParentLogonServer, FolderPath, strLogonServer, strCompleteFolderPath, TYPE_FOLDER)
+                SearchAllItemsPermissionFromDictionary(dic_IdentitiesUSER, dic_PermissionsUSER, dic_CumulativePermissionsUSER, dic_IdentitiesGROUP, dic_PermissionsGROUP, dic_CumulativePermissionsGROUP, dic_IdentitiesWKS, dic_PermissionsWKS, dic_CumulativePermissionsWKS, strShareName, strFolderName, strFolderPath, strHostName, strOwnerName, TYPE_FOLDER)
             End If
 
 

@@ -123,7 +123,7 @@ Partial Public Class BuiltinReports
     ''' Resolves each account of the account dictionary to its SID and searches the permission entries
     ''' of the matching user, group or well known SID in the existing dictionaries
     ''' </summary>
-    Private Sub DictPostProcessing(ByRef UsersDictionary As Dictionary(Of String, String), ByRef UserBasicPermDictionary As Dictionary(Of String, String), ByRef UserAdvancedPermDictionary As Dictionary(Of String, String), ByRef GroupsDictionary As Dictionary(Of String, String), ByRef GroupBasicPermDictionary As Dictionary(Of String, String), ByRef GroupAdvancedPermDictionary As Dictionary(Of String, String), ByRef WellknownDictionary As Dictionary(Of String, String), ByRef wellknownPermDictionary As Dictionary(Of String, String), ByRef WellknownAdvPermDictionary As Dictionary(Of String, String), ByRef SearchFoldername As String, ByRef strShareName As String, ByVal SearchFolderpath As String, ByVal strServerName As String, ByVal DomainName As String, ByVal ItemObjectType As String)
+    Private Sub DictPostProcessing(ByRef UsersDictionary As Dictionary(Of String, String), ByRef UserBasicPermDictionary As Dictionary(Of String, String), ByRef UserAdvancedPermDictionary As Dictionary(Of String, String), ByRef GroupsDictionary As Dictionary(Of String, String), ByRef GroupBasicPermDictionary As Dictionary(Of String, String), ByRef GroupAdvancedPermDictionary As Dictionary(Of String, String), ByRef WellknownDictionary As Dictionary(Of String, String), ByRef wellknownPermDictionary As Dictionary(Of String, String), ByRef WellknownAdvPermDictionary As Dictionary(Of String, String), ByRef strShareName As String, ByRef strShareFolderName As String, ByVal strFolderPath As String, ByVal strServerName As String, ByVal strOwnerName As String, ByVal ItemObjectType As String)
         Dim groupBasicPerm As String = String.Empty
         Dim strGroupName As String = String.Empty
         Dim strDomain As String = String.Empty
@@ -181,18 +181,18 @@ Partial Public Class BuiltinReports
                                 ' are searched. With no selection, all permissions of the principal
                                 ' are reported.
                                 If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Or CommonPermissions.Count > 0 Then
-                                    SearchEntriesForPrincipalPermissions(UserBasicPermDictionary, UserAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType)
+                                    SearchEntriesForPrincipalPermissions(UserBasicPermDictionary, UserAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, strFolderPath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType)
                                 Else
-                                    SearchEntriesForAllPrincipalPermissions(UserBasicPermDictionary, UserAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType, IsBasic)
+                                    SearchEntriesForAllPrincipalPermissions(UserBasicPermDictionary, UserAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, strFolderPath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, IsBasic)
                                 End If
                             End If
                         ' Alias accounts are looked up in the group dictionaries.
                         Case "Group", "Alias"
                             If GroupsDictionary.ContainsKey(strSid) Then
                                 If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Or CommonPermissions.Count > 0 Then
-                                    SearchEntriesForPrincipalPermissions(GroupBasicPermDictionary, GroupAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType)
+                                    SearchEntriesForPrincipalPermissions(GroupBasicPermDictionary, GroupAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, strFolderPath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType)
                                 Else
-                                    SearchEntriesForAllPrincipalPermissions(GroupBasicPermDictionary, GroupAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType, IsBasic)
+                                    SearchEntriesForAllPrincipalPermissions(GroupBasicPermDictionary, GroupAdvancedPermDictionary, SelectedAceTypes, strSid, strAccountName, strFolderPath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, IsBasic)
                                 End If
                             End If
                         Case "Well Known Sid"
@@ -200,9 +200,9 @@ Partial Public Class BuiltinReports
                             ' SID is a key of WellknownDictionary.
                             If WellknownDictionary.ContainsKey(strSid) Then
                                 If BasicPermissions.Count > 0 Or AdvancedPermissions.Count > 0 Or CommonPermissions.Count > 0 Then
-                                    SearchEntriesForPrincipalPermissions(wellknownPermDictionary, WellknownAdvPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType)
+                                    SearchEntriesForPrincipalPermissions(wellknownPermDictionary, WellknownAdvPermDictionary, SelectedAceTypes, strSid, strAccountName, strFolderPath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType)
                                 Else
-                                    SearchEntriesForAllPrincipalPermissions(wellknownPermDictionary, WellknownAdvPermDictionary, SelectedAceTypes, strSid, strAccountName, SearchFolderpath, strAccountType, SearchFoldername, strShareName, strServerName, ItemObjectType, IsBasic)
+                                    SearchEntriesForAllPrincipalPermissions(wellknownPermDictionary, WellknownAdvPermDictionary, SelectedAceTypes, strSid, strAccountName, strFolderPath, strAccountType, strShareName, strShareFolderName, strServerName, ItemObjectType, IsBasic)
                                 End If
                             End If
                     End Select
@@ -226,7 +226,7 @@ Partial Public Class BuiltinReports
     ''' Searches the allow and deny entries of the given SID in the existing basic permission dictionary
     ''' and stores the matching basic and advanced permissions
     ''' </summary>
-    Public Function SearchEntriesForPrincipalPermissions(ByRef ExistingBasicPermDict As Dictionary(Of String, String), ByRef ExistingAdvancedPermsDict As Dictionary(Of String, String), ByVal Acetypes As List(Of String), ByVal SearchObjectSID As String, ByVal strUserName As String, ByVal strFolderpath As String, ByVal PrincipalobjectType As String, ByVal strFoldername As String, ByVal strShareFolderName As String, ByVal strServerName As String, ByVal ItemObjectType As String) As Boolean
+    Public Function SearchEntriesForPrincipalPermissions(ByRef ExistingBasicPermDict As Dictionary(Of String, String), ByRef ExistingAdvancedPermsDict As Dictionary(Of String, String), ByVal Acetypes As List(Of String), ByVal SearchObjectSID As String, ByVal strUserName As String, ByVal strFolderpath As String, ByVal PrincipalobjectType As String, ByVal strShareName As String, ByVal strShareFolderName As String, ByVal strServerName As String, ByVal ItemObjectType As String) As Boolean
         ' There are eight result lists: allow or deny, times inherited or non-inherited (NI),
         ' times basic or advanced. They are declared outside the loop, so they hold their values
         ' across all ace types and each keeps only one copy of a permission.
@@ -311,11 +311,11 @@ Partial Public Class BuiltinReports
 
                             ' This runs after both allow lookups, even if both found nothing, so
                             ' the inherited and non-inherited lists are passed together.
-                            SearchForAdvancedPermissions(AllowBasicList, AllowNIBasicList, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALLOW_ONLY, strFoldername, strShareFolderName, strServerName, ItemObjectType, AllowAdvancedList, AllowNIAdvancedList)
+                            SearchForAdvancedPermissions(AllowBasicList, AllowNIBasicList, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALLOW_ONLY, strShareName, strShareFolderName, strServerName, ItemObjectType, AllowAdvancedList, AllowNIAdvancedList)
                             ' The full control search reads the whole basic and advanced
                             ' dictionaries for this SID. It does not depend on the lists built
                             ' above.
-                            SearchAllItemsForFullControlPermissions(ExistingBasicPermDict, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALLOW_ONLY, strFoldername, strShareFolderName, strServerName, ItemObjectType)
+                            SearchAllItemsForFullControlPermissions(ExistingBasicPermDict, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, ALLOW_ONLY, strShareName, strShareFolderName, strServerName, ItemObjectType)
 
                         Case DENY_ONLY
 
@@ -373,8 +373,8 @@ Partial Public Class BuiltinReports
 
                             ' As with allow, both deny lookups are finished before the stored rows
                             ' are produced.
-                            SearchForAdvancedPermissions(DenyBasicList, DenyNIBasicList, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, DENY_ONLY, strFoldername, strShareFolderName, strServerName, ItemObjectType, DenyAdvancedList, DenyNIAdvancedList)
-                            SearchAllItemsForFullControlPermissions(ExistingBasicPermDict, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, DENY_ONLY, strFoldername, strShareFolderName, strServerName, ItemObjectType)
+                            SearchForAdvancedPermissions(DenyBasicList, DenyNIBasicList, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, DENY_ONLY, strShareName, strShareFolderName, strServerName, ItemObjectType, DenyAdvancedList, DenyNIAdvancedList)
+                            SearchAllItemsForFullControlPermissions(ExistingBasicPermDict, ExistingAdvancedPermsDict, strUserName, strFolderpath, SearchObjectSID, DENY_ONLY, strShareName, strShareFolderName, strServerName, ItemObjectType)
 
                     End Select
 
