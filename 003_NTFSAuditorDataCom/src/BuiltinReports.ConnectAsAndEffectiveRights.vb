@@ -434,7 +434,7 @@ Partial Public Class BuiltinReports
     ' Purpose: Returns Folder Object Effective permission (i.e Account name and SID)
     ' Input  : (1) Folder object for which the permission is to be retrieved (2) Folderpath 
     ' Output : 1. Retrieves Effective permission on a folder object and writes to respective tables
-    Private Sub GetFolderObjectEffectivePermission(ByVal strFolderPath As String, ByVal strPath As String, ByVal blnHideSamePermissions As Boolean)
+    Private Sub GetFolderObjectEffectivePermission(ByVal strServerName As String, ByVal strPath As String, ByVal blnHideSamePermissions As Boolean)
 
         Dim diacl As System.Security.AccessControl.DirectorySecurity = Nothing
         Dim colRules As System.Security.AccessControl.AuthorizationRuleCollection = Nothing
@@ -446,14 +446,14 @@ Partial Public Class BuiltinReports
         Dim strCaclErrMessage As String = String.Empty
         Dim strFolderName As String = String.Empty
         Dim temptype As String = String.Empty
-        Dim tDomainName As String = String.Empty
+        Dim strOwnerName As String = String.Empty
 
         Try
             ' GetAccessControl throws on a denied or missing path. The Catch logs it, and no row
             ' is written for this folder.
             diacl = NetworkHost.GetDirectorySecurity(strPath)
             colRules = diacl.GetAccessRules(True, True, GetType(SecurityIdentifier))
-            GetOwnerName(diacl, strFolderPath, tDomainName)
+            GetOwnerName(diacl, strServerName, strOwnerName)
             strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
             strShareName = Path.GetFileName(strShareName)
 
@@ -474,8 +474,8 @@ Partial Public Class BuiltinReports
             ' Non-root folders get explicit rows only when CheckSSARIfFolderStatusDataExists
             ' returns True.
             If (Not IsEqualACE(strPath)) Then
-                If (StoreBasicFolderProperties(MainTable, strFolderPath, strShareName, strFolderName, strPath, tDomainName, "", "")) Then
-                    SeperateUserAndGroupsFromAceListUsingDictionary(strShareName, strFolderName, strPath, strFolderPath, tDomainName)
+                If (StoreBasicFolderProperties(MainTable, strServerName, strShareName, strFolderName, strPath, strOwnerName, "", "")) Then
+                    SeperateUserAndGroupsFromAceListUsingDictionary(strShareName, strFolderName, strPath, strServerName, strOwnerName)
                 End If
             Else
                 ' For a root path with blnHideSamePermissions False, one row is written with "Same as parent" as
@@ -488,9 +488,9 @@ Partial Public Class BuiltinReports
 
                     ' The result is ignored here, and the inherited row below is written either
                     ' way.
-                    StoreBasicFolderProperties(MainTable, strFolderPath, strShareName, strFolderName, strPath, tDomainName, "", strAccess)
+                    StoreBasicFolderProperties(MainTable, strServerName, strShareName, strFolderName, strPath, strOwnerName, "", strAccess)
 
-                    StoreFolderSecuritywithDataBase(strSecurityTableName, strFolderPath, strShareName, strFolderName, strPath, strAccess, strUsername, temptype, strGroupSID, strCaclErrMessage)
+                    StoreFolderSecuritywithDataBase(strSecurityTableName, strServerName, strShareName, strFolderName, strPath, strAccess, strUsername, temptype, strGroupSID, strCaclErrMessage)
 
 
                 End If
@@ -525,18 +525,18 @@ Partial Public Class BuiltinReports
     ' Purpose: Returns Folder Object Effective permission (i.e Account name and SID)
     ' Input  : (1) Folder object for which the permission is to be retrieved (2) Folderpath 
     ' Output : 1. Retrieves Effective permission on a folder object and writes to respective tables
-    Private Sub GetFileObjectEffectivePermission(ByVal strFilePath As String, ByVal strPath As String, ByVal blnHideSamePermissions As Boolean)
+    Private Sub GetFileObjectEffectivePermission(ByVal strServerName As String, ByVal strPath As String, ByVal blnHideSamePermissions As Boolean)
         Dim diacl As System.Security.AccessControl.FileSecurity = Nothing
         Dim colRules As System.Security.AccessControl.AuthorizationRuleCollection = Nothing
         Dim strGroupSID As String = String.Empty
         Dim strUsername As String = String.Empty
         Dim strAccess As String = String.Empty
         Dim temptype As String = String.Empty
-        Dim tDomainName As String = String.Empty
+        Dim strOwnerName As String = String.Empty
         Dim tFiletype As String = String.Empty
 
         Dim tPath As String = String.Empty
-        Dim tServerNameParentfolder As String = String.Empty
+        Dim strShareName As String = String.Empty
         Dim tfileName As String = String.Empty
         Dim tFolderPath As String = String.Empty
         Try
@@ -545,11 +545,11 @@ Partial Public Class BuiltinReports
             diacl = NetworkHost.GetFileSecurity(strPath)
             colRules = diacl.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            GetFileOwnerName(diacl, strFilePath, tDomainName)
+            GetFileOwnerName(diacl, strServerName, strOwnerName)
 
             CheckResourceType(strPath, tFiletype)
-            tServerNameParentfolder = GetShareFolderNameFromUNCPath(strShareFolder)
-            tServerNameParentfolder = Path.GetFileName(tServerNameParentfolder)
+            strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
+            strShareName = Path.GetFileName(strShareName)
 
             ' When tFiletype matches neither constant, tPath and tfileName stay empty.
             If tFiletype = TYPE_FILE Then
@@ -574,11 +574,11 @@ Partial Public Class BuiltinReports
             ' tFiletype then picks the file or folder writer.
             If Not IsEqualACE_File(strPath) Then
 
-                If (StoreFileProperties(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)) Then
+                If (StoreFileProperties(MainTable, strServerName, strShareName, tfileName, tFiletype, strPath, strOwnerName)) Then
                     If tFiletype = TYPE_FILE Then
-                        SeperateUserAndGroupsFromAceListUsingDictionaryFile(tServerNameParentfolder, tfileName, strPath, strFilePath)
+                        SeperateUserAndGroupsFromAceListUsingDictionaryFile(strShareName, tfileName, strPath, strServerName)
                     Else
-                        SeperateUserAndGroupsFromAceListUsingDictionary_FolderFile(tServerNameParentfolder, tfileName, strPath, strFilePath)
+                        SeperateUserAndGroupsFromAceListUsingDictionary_FolderFile(strShareName, tfileName, strPath, strServerName)
                     End If
                 End If
             Else
@@ -590,8 +590,8 @@ Partial Public Class BuiltinReports
                     temptype = YES
                     ' The result is ignored here, and the inherited row below is written either
                     ' way.
-                    StoreFileProperties(MainTable, strFilePath, tServerNameParentfolder, tfileName, tFiletype, strPath, tDomainName)
-                    StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, strFilePath, tServerNameParentfolder, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
+                    StoreFileProperties(MainTable, strServerName, strShareName, tfileName, tFiletype, strPath, strOwnerName)
+                    StoreFileDirUserGroupEffectivePermissions(strSecurityTableName, strServerName, strShareName, tfileName, strPath, strAccess, strUsername, temptype, strGroupSID, tFiletype)
                 End If
             End If
 

@@ -19,8 +19,8 @@ Partial Public Class BuiltinReports
     ''' inherited allows, $AllowNI for explicit allows, $Deny for inherited denies, $DenyNI for
     ''' explicit denies. Errors are logged and swallowed, so the caller gets no signal of failure.
     ''' </summary>
-    Private Sub SeperateUserAndGroupsFromAceListUsingDictionaryFile(ByRef pstrAccountListForInformation As String, ByRef pstrAccountListForDenying As String, _
-                                                     ByRef pstrFolderPath As String, ByVal pstrForignAccountHostName As String)
+    Private Sub SeperateUserAndGroupsFromAceListUsingDictionaryFile(ByRef pstrShareName As String, ByRef pstrFileName As String, _
+                                                     ByRef pstrFilePath As String, ByVal pstrServerName As String)
         Dim acl As FileSecurity = Nothing
         Dim rules As AuthorizationRuleCollection = Nothing
         Dim objFileSystemAccessRule As FileSystemAccessRule
@@ -38,9 +38,9 @@ Partial Public Class BuiltinReports
         Dim dctWellknownSids As New Dictionary(Of String, String)
         Try
             ' Set before the loop so AssignedServerName holds this path's host for the whole scan.
-            strForignAccountHostName = GetServerNameFromUNCPath(pstrFolderPath)
+            strForignAccountHostName = GetServerNameFromUNCPath(pstrFilePath)
             AssignedServerName = strForignAccountHostName
-            acl = NetworkHost.GetFileSecurity(pstrFolderPath)
+            acl = NetworkHost.GetFileSecurity(pstrFilePath)
             ' Asks for explicit and inherited rules with identities as SecurityIdentifier. The
             ' cast on the next line relies on that; any other type, such as NTAccount, would make
             ' the CType fail.
@@ -261,7 +261,7 @@ Partial Public Class BuiltinReports
             ' Every report except Report225 gets per-user effective rights worked out from this
             ' path's rules only.
             If Not ReportId = "Report225" Then
-                Call GetUsersEffectivePermissionFromDictionary_File(dctUsers, dctUserPermissions, dctAliasGroups, dctAliasGroupPermissions, dctWellknownSids, dctWellknownSidPermissions, pstrAccountListForInformation, pstrAccountListForDenying, pstrFolderPath)
+                Call GetUsersEffectivePermissionFromDictionary_File(dctUsers, dctUserPermissions, dctAliasGroups, dctAliasGroupPermissions, dctWellknownSids, dctWellknownSidPermissions, pstrShareName, pstrFileName, pstrFilePath)
             Else
                 'this is specifically for user effective permission report. no need to specify the name of each group/alias by which the user gain permission. as dictionary uses the user name as the key
                 'there is no way we can find the group using which the user gain permission.
@@ -282,7 +282,7 @@ Partial Public Class BuiltinReports
                                 strAceName = GetAccountSid(key, lstTeempIsAliasGroupFromDirectory(0).ToString)
                             End If
                             If String.IsNullOrEmpty(strAceName) Then
-                                strAceName = GetAccountSid(key, pstrForignAccountHostName)
+                                strAceName = GetAccountSid(key, pstrServerName)
                             End If
                         End If
                     Else
@@ -291,25 +291,25 @@ Partial Public Class BuiltinReports
                                 strAceName = GetAccountSid(key, lstTeempIsAliasGroupFromDirectory(0).ToString)
                             End If
                             If String.IsNullOrEmpty(strAceName) Then
-                                strAceName = GetAccountSid(key, pstrForignAccountHostName)
+                                strAceName = GetAccountSid(key, pstrServerName)
                             End If
                         End If
                     End If
                     If Not String.IsNullOrEmpty(strAceName) Then
                         ' New SecurityIdentifier throws on text that is not a SID string. The
                         ' outer Catch then ends the loop for every remaining account.
-                        TranslateAccountSid(New SecurityIdentifier(strAceName), pstrForignAccountHostName, strResolvedAccountName, strTaccountType)
+                        TranslateAccountSid(New SecurityIdentifier(strAceName), pstrServerName, strResolvedAccountName, strTaccountType)
                         ' An unresolved account is logged but not skipped. It is still left out
                         ' below, because its name will not match.
                         If String.Equals(strResolvedAccountName, BuiltinReports.UNKNOWN_ACCOUNT, System.StringComparison.InvariantCultureIgnoreCase) Then
                             Dim lngError As Integer
                             lngError = Err.Number
-                            WriteToLog(lngError, "Unable to translate the account" & Space(1) & strUserClickedOn & Space(1) & "on" & Space(1) & pstrForignAccountHostName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionaryFile")
+                            WriteToLog(lngError, "Unable to translate the account" & Space(1) & strUserClickedOn & Space(1) & "on" & Space(1) & pstrServerName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionaryFile")
                         End If
                     Else
                         Dim lngError As Integer
                         lngError = Err.Number
-                        WriteToLog(lngError, "Unable to translate the account" & Space(1) & strUserClickedOn & Space(1) & "on" & Space(1) & pstrForignAccountHostName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionaryFile")
+                        WriteToLog(lngError, "Unable to translate the account" & Space(1) & strUserClickedOn & Space(1) & "on" & Space(1) & pstrServerName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionaryFile")
                     End If
                     ' The account is only added when its SID resolves back to the same name,
                     ' compared case-insensitively. A lookup that lands on a different account is
@@ -339,7 +339,7 @@ Partial Public Class BuiltinReports
 
                     End If
                 Next
-                GetUsersEffectivePermissionFromDictionary_File(dctUsers, dctUserPermissions, dctAliasGroups, dctAliasGroupPermissions, dctWellknownSids, dctWellknownSidPermissions, pstrAccountListForInformation, pstrAccountListForDenying, pstrFolderPath)
+                GetUsersEffectivePermissionFromDictionary_File(dctUsers, dctUserPermissions, dctAliasGroups, dctAliasGroupPermissions, dctWellknownSids, dctWellknownSidPermissions, pstrShareName, pstrFileName, pstrFilePath)
             End If
         Catch ex As Exception
             ' Swallowed here, so any rows stored before the failure stay, and the rest of this
@@ -356,7 +356,7 @@ Partial Public Class BuiltinReports
     Private Sub GetUsersEffectivePermissionFromDictionary_File(ByRef dctUsers As Dictionary(Of String, String), ByRef dctUserPermissions As Dictionary(Of String, String), _
                                        ByRef dctAliasGroups As Dictionary(Of String, String), ByRef dctAliasGroupPermissions As Dictionary(Of String, String), _
                                        ByRef dctWellknownSids As Dictionary(Of String, String), ByRef dctWellknownSidPermissions As Dictionary(Of String, String), _
-                                       ByRef pstrAccountListForInformation As String, ByRef pstrAccountListForDenying As String, ByVal pstrForignDirName As String)
+                                       ByRef pstrShareName As String, ByRef pstrFileName As String, ByVal pstrFilePath As String)
         Dim strTdeleg As String = String.Empty
         Dim strTname As String = String.Empty
         Dim strTtemp As String = String.Empty
@@ -420,7 +420,7 @@ Partial Public Class BuiltinReports
                     Next
                     ' Always appended last, even when the user has no explicit rule.
                     colGroups.Append("Explicitly assigned")
-                    StoreEffectivePermissionForUser_File(dctUserPermissions, strUser, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName, colGroups.ToString)
+                    StoreEffectivePermissionForUser_File(dctUserPermissions, strUser, pstrShareName, pstrFileName, pstrFilePath, colGroups.ToString)
                     ' Clearing here keeps each user's source list to that user's own groups.
                     lstGroups.Clear()
                     colGroups.Length = 0
@@ -428,8 +428,8 @@ Partial Public Class BuiltinReports
             End If
             ' Group and well-known rows are stored after every user row, each from its own
             ' dictionary pair.
-            StoreEffectivePermission_File(dctAliasGroupPermissions, dctAliasGroups, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName)
-            StoreEffectivePermission_File(dctWellknownSidPermissions, dctWellknownSids, pstrAccountListForInformation, pstrAccountListForDenying, pstrForignDirName)
+            StoreEffectivePermission_File(dctAliasGroupPermissions, dctAliasGroups, pstrShareName, pstrFileName, pstrFilePath)
+            StoreEffectivePermission_File(dctWellknownSidPermissions, dctWellknownSids, pstrShareName, pstrFileName, pstrFilePath)
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, "Built-in Reports", "GetUsersEffectivePermissionFromDictionary_File")
         Finally

@@ -20,7 +20,7 @@ Partial Public Class BuiltinReports
     ''' example, an inherited allow for S-1-5-11 is stored under "S-1-5-11$Allow". Any failure is
     ''' logged and the whole folder is dropped; nothing is thrown to the caller.
     ''' </summary>
-    Private Sub SeperateUserAndGroupsFromAceListUsingDictionary(ByRef reportName As String, ByRef reportCaption As String, ByRef folderPath As String, ByRef domainName As String, ByRef optionValue As String)
+    Private Sub SeperateUserAndGroupsFromAceListUsingDictionary(ByRef shareName As String, ByRef folderName As String, ByRef folderPath As String, ByRef hostName As String, ByRef ownerName As String)
         Dim groupPermissions As Dictionary(Of String, String)
         Dim rules As AuthorizationRuleCollection
         Dim security As DirectorySecurity = Nothing
@@ -280,7 +280,7 @@ Partial Public Class BuiltinReports
             Next
 
             If Not ReportId = "Report224" Then
-                GetUsersEffectivePermissionFromDictionary(users, userPermissions, groups, groupPermissions, wellKnownSids, wellKnownPermissions, reportName, reportCaption, folderPath, domainName, optionValue)
+                GetUsersEffectivePermissionFromDictionary(users, userPermissions, groups, groupPermissions, wellKnownSids, wellKnownPermissions, shareName, folderName, folderPath, hostName, ownerName)
             Else
                 For Each sidKey As String In dctSelectedAccounts.Keys
                     Dim UserAccountName, strGroupSid, translatedacctname, TranslatedAcctType, strDNAcctType As String
@@ -304,7 +304,7 @@ Partial Public Class BuiltinReports
                                 UserAccountName = GetAccountSid(sidKey, temp(0).ToString)
                             End If
                             If String.IsNullOrEmpty(UserAccountName) Then
-                                UserAccountName = GetAccountSid(sidKey, domainName)
+                                UserAccountName = GetAccountSid(sidKey, hostName)
                             End If
                         End If
                     Else
@@ -313,7 +313,7 @@ Partial Public Class BuiltinReports
                                 UserAccountName = GetAccountSid(sidKey, temp(0).ToString)
                             End If
                             If String.IsNullOrEmpty(UserAccountName) Then
-                                UserAccountName = GetAccountSid(sidKey, domainName)
+                                UserAccountName = GetAccountSid(sidKey, hostName)
                             End If
                         End If
                     End If
@@ -323,15 +323,15 @@ Partial Public Class BuiltinReports
                         ' this constructor throws, the outer Catch ends the whole loop, and GetUsersEffectivePermissionFromDictionary is
                         ' never reached.
                         groupsid = New SecurityIdentifier(UserAccountName)
-                        TranslateAccountSid(groupsid, domainName, translatedacctname, TranslatedAcctType)
+                        TranslateAccountSid(groupsid, hostName, translatedacctname, TranslatedAcctType)
                         If (String.Equals(translatedacctname, UNKNOWN_ACCOUNT, StringComparison.InvariantCultureIgnoreCase)) Then
                             Dim ErrorVal As Integer = Err.Number
-                            mGlob.WriteToLog(ErrorVal, "Unable to translate the account" & Space(1) & strGroupSid & Space(1) & "on" & Space(1) & domainName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionary")
+                            mGlob.WriteToLog(ErrorVal, "Unable to translate the account" & Space(1) & strGroupSid & Space(1) & "on" & Space(1) & hostName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionary")
                         End If
 
                     Else
                         Dim ErrorVal As Integer = Err.Number
-                        mGlob.WriteToLog(ErrorVal, "Unable to translate the account" & Space(1) & strGroupSid & Space(1) & "on" & Space(1) & domainName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionary")
+                        mGlob.WriteToLog(ErrorVal, "Unable to translate the account" & Space(1) & strGroupSid & Space(1) & "on" & Space(1) & hostName, "Built-in Reports", "SeperateUserAndGroupsFromAceListUsingDictionary")
 
                     End If
 
@@ -364,7 +364,7 @@ Partial Public Class BuiltinReports
                     End If
 
                 Next
-                GetUsersEffectivePermissionFromDictionary(users, userPermissions, groups, groupPermissions, wellKnownSids, wellKnownPermissions, reportName, reportCaption, folderPath, domainName, optionValue)
+                GetUsersEffectivePermissionFromDictionary(users, userPermissions, groups, groupPermissions, wellKnownSids, wellKnownPermissions, shareName, folderName, folderPath, hostName, ownerName)
             End If
 
         Catch ex As Exception
@@ -397,8 +397,8 @@ Partial Public Class BuiltinReports
     Private Sub GetUsersEffectivePermissionFromDictionary(ByRef users As Dictionary(Of String, String), ByRef userPermissions As Dictionary(Of String, String),
                                    ByRef groups As Dictionary(Of String, String), ByRef groupPermissions As Dictionary(Of String, String),
                                    ByRef wellKnownSids As Dictionary(Of String, String), ByRef wellKnownPermissions As Dictionary(Of String, String),
-                                   ByRef reportName As String, ByRef reportCaption As String,
-                                   ByVal folderPath As String, ByVal domainName As String, ByVal optionValue As String)
+                                   ByRef shareName As String, ByRef folderName As String,
+                                   ByVal folderPath As String, ByVal hostName As String, ByVal ownerName As String)
         Dim nameText, typeText As String
 
         Dim sidText As String = String.Empty
@@ -474,7 +474,7 @@ Partial Public Class BuiltinReports
                     ' folder.
                     description.Append("Explicitly assigned")
 
-                    StoreEffectivePermissionForUser(userPermissions, userSid, reportName, reportCaption, folderPath, description.ToString)
+                    StoreEffectivePermissionForUser(userPermissions, userSid, shareName, folderName, folderPath, description.ToString)
                     ' Both are reset per user; otherwise sources from earlier users would carry
                     ' into later descriptions.
                     inheritedFrom.Clear()
@@ -483,8 +483,8 @@ Partial Public Class BuiltinReports
             End If
 
             ' These calls run even when there are no users.
-            StoreGroupEffectivePermissions(groupPermissions, groups, reportName, reportCaption, folderPath)
-            StoreGroupEffectivePermissions(wellKnownPermissions, wellKnownSids, reportName, reportCaption, folderPath)
+            StoreGroupEffectivePermissions(groupPermissions, groups, shareName, folderName, folderPath)
+            StoreGroupEffectivePermissions(wellKnownPermissions, wellKnownSids, shareName, folderName, folderPath)
 
         Catch ex As Exception
             ' An exception for one user skips the remaining users and both group and well-known
@@ -502,7 +502,7 @@ Partial Public Class BuiltinReports
     ''' Works out one account's rights from its four buckets and writes one row per right. With SQL
     ''' Server as the backend, the collected list is also sent through InsertBulkFolderSecuritySQL.
     ''' </summary>
-    Private Sub StoreEffectivePermissionForUser(ByVal permissions As Dictionary(Of String, String), ByRef accountSid As String, ByRef reportName As String, ByRef reportCaption As String, ByRef folderPath As String, ByRef sourceText As String)
+    Private Sub StoreEffectivePermissionForUser(ByVal permissions As Dictionary(Of String, String), ByRef accountSid As String, ByRef shareName As String, ByRef folderName As String, ByRef folderPath As String, ByRef sourceText As String)
         Dim permissionList As List(Of String)
         Dim rightsArray() As String
         Dim allowInherited As String = String.Empty
@@ -572,17 +572,17 @@ Partial Public Class BuiltinReports
                 ' When IsEmptyList is true, a row with an empty right is written first. The rows below may
                 ' still follow it.
                 If IsEmptyList(rightsArray) Then
-                    Call StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText)
+                    Call StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, shareName, folderName, folderPath, accountName, "", "", "", sourceText)
                 End If
                 ' When IsFullControl is true, a single "Full control" row stands in for all the
                 ' individual rights.
                 If IsFullControl(rightsArray) Then
-                    Call StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText)
+                    Call StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, shareName, folderName, folderPath, accountName, "Full control", "", "", sourceText)
                 Else
                     For accessIndex = 0 To rightsArray.Length - 1
 
                         If Not rightsArray(accessIndex) = "" Then
-                            StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(accessIndex), "", "", sourceText)
+                            StoreFolderSecuritywithDataBase(strSecurityTableName, AssignedServerName, shareName, folderName, folderPath, accountName, rightsArray(accessIndex), "", "", sourceText)
                         End If
                     Next
                 End If
@@ -591,14 +591,14 @@ Partial Public Class BuiltinReports
                 If IsEmptyList(rightsArray) Then
                     ' CreateFolderBulkInsertQuery also receives permissionList, and that list is joined and sent after all
                     ' rows are written.
-                    Call CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, "", "", "", sourceText, permissionList)
+                    Call CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, shareName, folderName, folderPath, accountName, "", "", "", sourceText, permissionList)
                 End If
                 If IsFullControl(rightsArray) Then
-                    CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, "Full control", "", "", sourceText, permissionList)
+                    CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, shareName, folderName, folderPath, accountName, "Full control", "", "", sourceText, permissionList)
                 Else
                     For sqlIndex = 0 To rightsArray.Length - 1
                         If Not String.IsNullOrEmpty(rightsArray(sqlIndex)) Then
-                            CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, reportName, reportCaption, folderPath, accountName, rightsArray(sqlIndex), "", "", sourceText, permissionList)
+                            CreateFolderBulkInsertQuery(strSecurityTableName, AssignedServerName, shareName, folderName, folderPath, accountName, rightsArray(sqlIndex), "", "", sourceText, permissionList)
                         End If
                     Next
                 End If
