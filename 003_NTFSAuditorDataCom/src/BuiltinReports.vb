@@ -7,7 +7,6 @@ Imports System.Security.Principal
 Imports System.Runtime.InteropServices
 
 Imports NTFSAuditorCommon.mGlob
-Imports NTFSAuditorDataCom.Core
 
 Partial Public Class BuiltinReports
 
