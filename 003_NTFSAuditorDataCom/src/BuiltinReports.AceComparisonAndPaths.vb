@@ -304,7 +304,7 @@ Partial Public Class BuiltinReports
         adorecset = CreateObject("ADODB.Recordset")
 
         If mGlob.OpenConnection(adoconn, CurrentPath("ARKBR.ark")) = True Then
-            adorecset.CursorLocation = 3 '3 is adUseclient const
+            adorecset.CursorLocation = adUseClient
             If mGlob.OpenRecordSet(adorecset, "Select * from tblServers1 where [Domain Name]='" & Replace(strDomainName, "'", "''") & "' and [Server Type] = 'DC'", adoconn, adOpenDynamic, adLockPessimistic, adUseServer) = True Then
                 ' With no DC row, the function logs the domain and returns an empty string.
                 If Not adorecset.EOF Then

@@ -282,14 +282,14 @@ Partial Public Class BuiltinReports
 
 
         Try
-            MyNetResource.dwType = 0
-            MyNetResource.dwScope = 2  ' Context Connect 
-            MyNetResource.dwDisplayType = 2
-            MyNetResource.dwUsage = 1
+            MyNetResource.dwType = Connectivity.NETRESOURCEType.RESOURCETYPE_ANY
+            MyNetResource.dwScope = Connectivity.NETRESOURCEScope.RESOURCE_GLOBALNET
+            MyNetResource.dwDisplayType = Connectivity.NETRESOURCEDisplayType.RESOURCEDISPLAYTYPE_SERVER
+            MyNetResource.dwUsage = Connectivity.NETRESOURCEUsage.RESOURCEUSAGE_CONNECTABLE
             ' This connects to the server's c$ administrative share. Any dialog raised by
             ' WNetAddConnection3 is parented to lngParentHandle.
             MyNetResource.lpRemoteName = "\\" & strServerName & "\" & "c$"
-            dwResult = Connectivity.WNetAddConnection3(lngParentHandle, MyNetResource, "", "", 9)
+            dwResult = Connectivity.WNetAddConnection3(lngParentHandle, MyNetResource, "", "", Connectivity.CONNECT_INTERACTIVE Or Connectivity.CONNECT_UPDATE_PROFILE)
 
             ' Error Code
             GetErrorInfo(dwResult, strConnectResult)
@@ -331,11 +331,11 @@ Partial Public Class BuiltinReports
 
                 'Noop
 
-            ElseIf ErrCode = 1223 Then
+            ElseIf ErrCode = Connectivity.ERROR_CANCELLED Then
                 ErrMessage = "The operation was cancelled by the user"
-            ElseIf ErrCode = 1203 Then
+            ElseIf ErrCode = Connectivity.ERROR_NO_NET_OR_BAD_PATH Then
                 ErrMessage = "Network Error"
-            ElseIf ErrCode = -2147024896 Then
+            ElseIf ErrCode = modGlobal.ERROR_ACCESS_DENIED Then
                 ErrMessage = "Access is denied"
             Else
                 ErrMessage = " Net Connection Failed"

@@ -81,7 +81,7 @@ Friend Module ConnectionHelper
         Dim objResource As New Connectivity.NETRESOURCE
         Dim lngResult As Integer
         Try
-            objResource.dwType = 0
+            objResource.dwType = Connectivity.NETRESOURCEType.RESOURCETYPE_ANY
             objResource.lpRemoteName = "\\" & strServerName.TrimStart("\"c) & "\IPC$"
             lngResult = Connectivity.WNetAddConnection2(objResource, Nothing, Nothing, 0)
             If lngResult <> 0 And strIsInteractive = "Y" Then
