@@ -229,17 +229,17 @@ Partial Public Class BuiltinReports
     '''     Get the Owner name or translated SID to account name from the passed DirectorySecurity object
     ''' </summary>
     ''' <param name="objSecurity">DirectorySecurity object</param>
-    ''' <param name="strFPPath">Folder path</param>
+    ''' <param name="strServerName">Server that translates the owner SID</param>
     ''' <param name="strAccountName">Owner account name to be sent back to the calling function</param>
     ''' <remarks></remarks>
-    Private Sub GetOwnerName(ByVal objSecurity As DirectorySecurity, ByVal strFPPath As String, ByRef strAccountName As String)
+    Private Sub GetOwnerName(ByVal objSecurity As DirectorySecurity, ByVal strServerName As String, ByRef strAccountName As String)
         Dim objSID As System.Security.Principal.SecurityIdentifier
         Dim strtempAcctName As String = String.Empty
         Try
             ' The owner is read as a SID and translated through GetNameFromSID, so an owner whose
             ' account no longer resolves still has a SID to work from.
             objSID = objSecurity.GetOwner(GetType(Security.Principal.SecurityIdentifier))
-            TranslateAccountSid(objSID, strFPPath, strAccountName, strtempAcctName)
+            TranslateAccountSid(objSID, strServerName, strAccountName, strtempAcctName)
             ' An empty translation becomes UNKNOWN_ACCOUNT so the report never shows a blank
             ' owner. If an exception occurs first, strAccountName keeps whatever value the caller
             ' passed in.
@@ -258,15 +258,15 @@ Partial Public Class BuiltinReports
     '''     Get the Owner name or translated SID to account name from the passed FileSecurity object
     ''' </summary>
     ''' <param name="objFileSecurity">FileSecurity object</param>
-    ''' <param name="strFPPath">File name</param>
+    ''' <param name="strServerName">Server that translates the owner SID</param>
     ''' <param name="strAccountName">Owner account name to be sent back to the calling function</param>
     ''' <remarks></remarks>
-    Private Sub GetFileOwnerName(ByVal objFileSecurity As FileSecurity, ByVal strFPPath As String, ByRef strAccountName As String)
+    Private Sub GetFileOwnerName(ByVal objFileSecurity As FileSecurity, ByVal strServerName As String, ByRef strAccountName As String)
         Dim objNTAccnt As System.Security.Principal.SecurityIdentifier
         Dim strtempAcctName As String = String.Empty
         Try
             objNTAccnt = objFileSecurity.GetOwner(GetType(Security.Principal.SecurityIdentifier))
-            TranslateAccountSid(objNTAccnt, strFPPath, strAccountName, strtempAcctName)
+            TranslateAccountSid(objNTAccnt, strServerName, strAccountName, strtempAcctName)
             ' Same rule as for folders: an empty translated name becomes UNKNOWN_ACCOUNT. An
             ' exception leaves the caller's value unchanged.
             If String.IsNullOrEmpty(strAccountName) Then

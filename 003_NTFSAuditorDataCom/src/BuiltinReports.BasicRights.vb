@@ -592,14 +592,14 @@ Partial Public Class BuiltinReports
         Dim strFolderSpecificPermissionToReport As String = String.Empty
         Dim strFileObjectType As String = String.Empty
         Dim strTypeOfEntity As String = String.Empty
-        Dim strAceSource As String = String.Empty
+        Dim strOwnerName As String = String.Empty
 
         Try
             objFS = NetworkHost.GetFileSecurity(strFileObject)
             ReportCollection = objFS.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
 
-            GetFileOwnerName(objFS, strServerName, strAceSource)
+            GetFileOwnerName(objFS, strServerName, strOwnerName)
             CheckResourceType(strFileObject, strFileObjectType)
             strShareFolderName = GetShareFolderNameFromUNCPath(strShareFolder)
             ' Path.GetFileName keeps the last segment, for example "a\b\Docs" gives "Docs".
@@ -633,11 +633,11 @@ Partial Public Class BuiltinReports
             If Not IsEqualACE_File(strFileObject) Then
                 ' The search's own writers (as GetFileListedPermission): the property row in the
                 ' search store, then the matching permission rows, only when the row insert reports success.
-                If SaveSearchTodb(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strAceSource, strFileObjectType, "") Then
+                If SaveSearchTodb(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strOwnerName, strFileObjectType, "") Then
                     If strFileObjectType = TYPE_FILE Then
-                        SeperateBasicandSpecialPermFromFileAccessRules(strShareFolderName, strTempFileName, strFileObject, strServerName, strAceSource)
+                        SeperateBasicandSpecialPermFromFileAccessRules(strShareFolderName, strTempFileName, strFileObject, strServerName, strOwnerName)
                     Else
-                        SeperatePrincipalsFromAceListUsingDictionary_FILE(strShareFolderName, strTempFileName, strFileObject, strServerName, strAceSource)
+                        SeperatePrincipalsFromAceListUsingDictionary_FILE(strShareFolderName, strTempFileName, strFileObject, strServerName, strOwnerName)
                     End If
                 End If
             Else
@@ -647,7 +647,7 @@ Partial Public Class BuiltinReports
                     strFolderSpecificPermissionToReport = YES
                     ' The insert result is ignored here, so the "Same as parent" row is written even
                     ' if no property row was added.
-                    SaveSearchTodb(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strAceSource, strFileObjectType, "")
+                    SaveSearchTodb(MainTable, strServerName, strShareFolderName, strTempFileName, strFileObject, strOwnerName, strFileObjectType, "")
                     StoreSearchBasicPermission(strInheritance, strShareFolderName, strTempFileName, strFileObject, strServerName, strInheritThisObjectFolderOnly, "", "", strFolderSpecificPermissionToReport, strFileObjectType)
                 End If
             End If

@@ -321,7 +321,7 @@ Partial Public Class BuiltinReports
         Dim strPermission As String = String.Empty
         Dim strSpecialPermission As String = String.Empty
         '' Variable to store the account name
-        Dim strAccountName As String = String.Empty
+        Dim strOwnerName As String = String.Empty
         Dim strInherited As String = String.Empty
         Dim strACEType As String = String.Empty
         '' this variable holds file name or folder name only of the fully qualified path
@@ -337,8 +337,8 @@ Partial Public Class BuiltinReports
             objFileSecurity = NetworkHost.GetFileSecurity(strFilePath)
             '' get the access rules from the method call, we now have all the users access on this given file
             objRules = objFileSecurity.GetAccessRules(True, True, GetType(SecurityIdentifier))
-            '' GET THE USER ACCOUNT NAME WHICH IS GROUP OR USER NAME
-            Call GetFileOwnerName(objFileSecurity, strHostName, strAccountName)
+            '' GET THE OWNER'S ACCOUNT NAME, A USER OR A GROUP
+            Call GetFileOwnerName(objFileSecurity, strHostName, strOwnerName)
             Call CheckResourceType(strFilePath, strObjectType)
             'Get Share Folder Name
             strShareName = GetShareFolderNameFromUNCPath(strShareFolder)
@@ -373,13 +373,13 @@ Partial Public Class BuiltinReports
             End If
             '' ONLY ADD THE CURRENT ACE TO OUR LIST IF THE CURRENT ACE IS DIFFERENT FROM PARENT ACE
             If IsEqualACE_File(strFilePath) = False Then
-                If SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "") Then
+                If SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strOwnerName, strObjectType, "") Then
                     '' check whether the current traversed item is a file , if so add it to list of file permissions
                     If strObjectType = TYPE_FILE Then
-                        Call SeperateBasicandSpecialPermFromFileAccessRules(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
+                        Call SeperateBasicandSpecialPermFromFileAccessRules(strShareName, strFileFolderName, strFilePath, strHostName, strOwnerName)
                     Else
                         '' check whether the current traversed item is a folder , if so add it to list of folder permissions 
-                        Call SeperatePrincipalsFromAceListUsingDictionary_FILE(strShareName, strFileFolderName, strFilePath, strHostName, strAccountName)
+                        Call SeperatePrincipalsFromAceListUsingDictionary_FILE(strShareName, strFileFolderName, strFilePath, strHostName, strOwnerName)
                     End If
                 End If
             Else
@@ -388,7 +388,7 @@ Partial Public Class BuiltinReports
                     strParentPermission = SAME_AS_PARENT
                     strInherited = YES
                     ' The result of SaveSearchTodb is not checked here, so StoreSearchBasicPermission runs whether or not SaveSearchTodb succeeds.
-                    SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strAccountName, strObjectType, "")
+                    SaveSearchTodb(MainTable, strHostName, strShareName, strFileFolderName, strFilePath, strOwnerName, strObjectType, "")
                     StoreSearchBasicPermission(strParentPermission, strShareName, strFileFolderName, strFilePath, strHostName, strPermission, "", "", strInherited, strObjectType)
                 End If
             End If

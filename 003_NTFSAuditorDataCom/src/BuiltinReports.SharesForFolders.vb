@@ -393,7 +393,7 @@ DoTraversalWithoutAdditionalInfo:
         Dim strAccessMask As String = String.Empty
         Dim strAppliesTo As String = String.Empty
         strAccntType = String.Empty
-        Dim myAccount As String = String.Empty
+        Dim strOwnerName As String = String.Empty
 
 
         Try
@@ -403,7 +403,7 @@ DoTraversalWithoutAdditionalInfo:
             ' account names.
             dacls = dinfo.GetAccessRules(True, True, GetType(SecurityIdentifier))
 
-            Call GetOwnerName(dinfo, StrServerName, myAccount)
+            Call GetOwnerName(dinfo, StrServerName, strOwnerName)
             strShareFolder = GetShareFolderNameFromUNCPath(Me.strShareFolder)
             strShareFolder = System.IO.Path.GetFileName(strShareFolder)
 
@@ -430,8 +430,8 @@ DoTraversalWithoutAdditionalInfo:
             ' only if that insert succeeds.
             If Not IsEqualACE(path) Then
 
-                If StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", "") Then
-                    ProcessUserAndGroupsFromAceList(strShareFolder, strFolderName, path, StrServerName, myAccount)
+                If StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, strOwnerName, "", "") Then
+                    ProcessUserAndGroupsFromAceList(strShareFolder, strFolderName, path, StrServerName, strOwnerName)
                 End If
             Else
                 ' When shareroot(path) is True and identical permissions are not hidden, a single
@@ -440,7 +440,7 @@ DoTraversalWithoutAdditionalInfo:
                     strAppliesTo = SAME_AS_PARENT
                     strPermissionDetails = SAME_AS_PARENT
                     strInheritance = YES
-                    StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, myAccount, "", strPermissionDetails)
+                    StoreBasicFolderProperties(MainTable, StrServerName, strShareFolder, strFolderName, path, strOwnerName, "", strPermissionDetails)
                     StoreBasicFolderSecurity(strSecurityTableName, StrServerName, strShareFolder, strFolderName, path, _
                                            strPermissionDetails, strAppliesTo, strInheritance, strAccessMask, strAccntType, "", "", "")
 
@@ -518,7 +518,7 @@ DoTraversalWithoutAdditionalInfo:
                                                ByRef strFolderName As String, _
                                                 ByRef path As String, _
                                                ByRef StrServerName As String, _
-                                               ByRef myAccount As String)
+                                               ByRef strOwnerName As String)
         Dim strFullName As String = String.Empty
         Dim strUserOnlyName As String = String.Empty
         Dim strServerOnly As String = String.Empty
