@@ -115,7 +115,7 @@ Partial Public Class BuiltinReports
     End Function
 
     Public Function HasRights() As Boolean
-        Dim ADser As DirectoryEntry
+        Dim dcEntry As DirectoryEntry
         Dim tempstring As String
         Dim flag As Boolean
         flag = False : tempstring = ""
@@ -123,8 +123,8 @@ Partial Public Class BuiltinReports
 
             ' Creating a DirectoryEntry does not contact the server. Reading Guid forces the bind,
             ' so a failure throws here and the rights count as missing.
-            ADser = New DirectoryEntry("LDAP://" & AssignedDomainController)
-            tempstring = ADser.Guid.ToString
+            dcEntry = New DirectoryEntry("LDAP://" & AssignedDomainController)
+            tempstring = dcEntry.Guid.ToString
             flag = True
             ' Every later bind in this class reads this flag. When True it binds with the
             ' process's own credentials; when False it passes strDomainUserName and strDomainPassword.
@@ -133,7 +133,7 @@ Partial Public Class BuiltinReports
             flag = False
             blnHasRights = False
         Finally
-            ADser = Nothing
+            dcEntry = Nothing
         End Try
 
         Return flag

@@ -181,7 +181,7 @@ Partial Public Class BuiltinReports
         Dim iptr As IntPtr
         Dim groupinfo As LOCALGROUP_MEMBERS_INFO_3 = New LOCALGROUP_MEMBERS_INFO_3
         Dim entriesread As Integer
-        Dim GRBYREF As IntPtr
+        Dim resumeHandle As IntPtr
         Dim totalentries As Integer
         Dim result As Integer
         Dim itr As Integer
@@ -189,7 +189,7 @@ Partial Public Class BuiltinReports
         Dim Isuser As Boolean = False
         Try
             result = NetGroupGetUsers(ServerName, GroupName, 0, _
-            bufptr, -1, entriesread, totalentries, GRBYREF)
+            bufptr, -1, entriesread, totalentries, resumeHandle)
             ' Result 5 triggers one retry with the same arguments, but only when both the session
             ' check and the registry access check on the server pass; otherwise the method returns
             ' False.
@@ -198,7 +198,7 @@ Partial Public Class BuiltinReports
                     If New CredentialManager.CredUI().IsRegistryAccessAllowed(ServerName, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
                         itr = 0
                         result = NetGroupGetUsers(ServerName, GroupName, 0, _
-                        bufptr, -1, entriesread, totalentries, GRBYREF)
+                        bufptr, -1, entriesread, totalentries, resumeHandle)
                         If result = 0 Then
                             ' Entries sit back to back in the buffer, so each step advances by the
                             ' marshalled size of LOCALGROUP_MEMBERS_INFO_3.
@@ -225,7 +225,7 @@ Partial Public Class BuiltinReports
                 totalitr = 0
                 If bufptr <> IntPtr.Zero Then NetApiBufferFree(bufptr)
                 result = NetGroupGetUsers(ServerName, GroupName, 0, _
-                bufptr, -1, entriesread, totalentries, GRBYREF)
+                bufptr, -1, entriesread, totalentries, resumeHandle)
                 If result = 0 Then
                     For i As Integer = 0 To entriesread - 1 Step 1
                         iptr = New System.IntPtr(bufptr.ToInt64 + totalitr)

@@ -89,11 +89,11 @@ Partial Public Class BuiltinReports
         Dim cbSid As Integer = 0
         Dim cchDomainName As Integer = 0
         Dim peUse As Integer = 0
-        Dim szDomainName As IntPtr
+        Dim pSidBuffer As IntPtr
         Dim pSID As IntPtr
         Dim pEmptySid As IntPtr
         Dim _StrSID As String = String.Empty
-        Dim sBulid As New StringBuilder
+        Dim sbDomainName As New StringBuilder
         Dim strSid As String = String.Empty
         Try
 
@@ -101,21 +101,20 @@ Partial Public Class BuiltinReports
             ' second call use whatever sizes it leaves in cbSid and cchDomainName, so these steps
             ' must stay in this order.
             status = LookupAccountName(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
-            szDomainName = Marshal.AllocHGlobal(cbSid)
-            sBulid.EnsureCapacity(cchDomainName)
-            ' szDomainName is the buffer this call fills and ConvertSidToStringSid then reads as a
+            pSidBuffer = Marshal.AllocHGlobal(cbSid)
+            sbDomainName.EnsureCapacity(cchDomainName)
+            ' pSidBuffer is the buffer this call fills and ConvertSidToStringSid then reads as a
             ' SID. Only a True status leads to the string conversion; otherwise strSid stays
             ' empty.
-            status = LookupAccountName(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
+            status = LookupAccountName(systemname, username, pSidBuffer, cbSid, cchDomainName, cchDomainName, peUse)
             If status = True Then
-                status = ConvertSidToStringSid(szDomainName, pSID)
+                status = ConvertSidToStringSid(pSidBuffer, pSID)
                 If status Then
-                    Dim stringStringadress As String = Marshal.PtrToStringAuto(pSID)
-                    strSid = stringStringadress
+                    strSid = Marshal.PtrToStringAuto(pSID)
                     Marshal.FreeHGlobal(pSID)
                 End If
             End If
-            Marshal.FreeHGlobal(szDomainName)
+            Marshal.FreeHGlobal(pSidBuffer)
             ' A SID found on the first attempt skips the retry, and Exit Try still reaches the
             ' Return below.
             If strSid <> "" Then
@@ -131,18 +130,17 @@ Partial Public Class BuiltinReports
                     status = New CredentialManager.CredUI().IsRegistryAccessAllowed(systemname, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
                     If status = True Then
                         status = LookupAccountName(systemname, username, pEmptySid, cbSid, Nothing, cchDomainName, peUse)
-                        szDomainName = Marshal.AllocHGlobal(cbSid)
-                        sBulid.EnsureCapacity(cchDomainName)
-                        status = LookupAccountName(systemname, username, szDomainName, cbSid, cchDomainName, cchDomainName, peUse)
+                        pSidBuffer = Marshal.AllocHGlobal(cbSid)
+                        sbDomainName.EnsureCapacity(cchDomainName)
+                        status = LookupAccountName(systemname, username, pSidBuffer, cbSid, cchDomainName, cchDomainName, peUse)
                         If status = True Then
-                            status = ConvertSidToStringSid(szDomainName, pSID)
+                            status = ConvertSidToStringSid(pSidBuffer, pSID)
                             If status Then
-                                Dim stringStringadress As String = Marshal.PtrToStringAuto(pSID)
-                                strSid = stringStringadress
+                                strSid = Marshal.PtrToStringAuto(pSID)
                                 Marshal.FreeHGlobal(pSID)
                             End If
                         End If
-                        Marshal.FreeHGlobal(szDomainName)
+                        Marshal.FreeHGlobal(pSidBuffer)
                     End If
                 End If
             End If
