@@ -28,13 +28,13 @@ Partial Public Class DomainTreeForm
         End If
 
         Dim strSQL As String = String.Empty
-        Dim objConynew As Object = Nothing
-        Dim rs1new As Object = Nothing
+        Dim conDiscovery As Object = Nothing
+        Dim rsDiscovery As Object = Nothing
 
-        Dim nodAddControler As System.Windows.Forms.TreeNode
+        Dim nodHost As System.Windows.Forms.TreeNode
 
-        Dim rsSQLConnctNew As Object
-        Dim conSQLConnctNew As Object
+        Dim rsDomainServers As Object
+        Dim conServerCache As Object
 
         Dim blnLoadFromSQL As Boolean = False
         Dim blnIsServerAD As Boolean = False
@@ -77,10 +77,10 @@ Partial Public Class DomainTreeForm
                 Ark.IsMDB = False
 
                 'create SQL connection
-                If GetSQLRecordSet(objConynew, rs1new, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") = False Then Exit Function
+                If GetSQLRecordSet(conDiscovery, rsDiscovery, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") = False Then Exit Function
 
                 'pas SQL con object to the dll
-                Ark.rsSQLConnct = rs1new
+                Ark.rsSQLConnct = rsDiscovery
             End If
 
             'get servers in the domain and file them
@@ -88,8 +88,8 @@ Partial Public Class DomainTreeForm
 
             ' The discovery connection was only opened in SQL mode, so it is only closed there.
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                Call CloseRecordsetEx(rs1new)
-                Call CloseDBConnectionEx(objConynew)
+                Call CloseRecordsetEx(rsDiscovery)
+                Call CloseDBConnectionEx(conDiscovery)
             End If
 
 
@@ -101,20 +101,20 @@ Partial Public Class DomainTreeForm
         'creates connection to file storage with retrived domain
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
-            conSQLConnctNew = CreateObject("ADODB.Connection")
-            rsSQLConnctNew = CreateObject("ADODB.Recordset")
+            conServerCache = CreateObject("ADODB.Connection")
+            rsDomainServers = CreateObject("ADODB.Recordset")
 
             'if MDB as source
-            OpenConnection(conSQLConnctNew, CurrentPath("ARKMain.lst", True))
+            OpenConnection(conServerCache, CurrentPath("ARKMain.lst", True))
 
             ' Forward-only and read-only, because the rows are read in a single pass below.
-            OpenRecordSet(rsSQLConnctNew, "Select * from tblServers where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", conSQLConnctNew, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
+            OpenRecordSet(rsDomainServers, "Select * from tblServers where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'", conServerCache, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
 
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
             'if SQL as source
-            If OpenDBConnectionEx(conSQLConnctNew, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
-                OpenRecordsetEx(conSQLConnctNew, rsSQLConnctNew, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'")
+            If OpenDBConnectionEx(conServerCache, "NTFSSecurityAuditor-" & My.Computer.Name) = True Then
+                OpenRecordsetEx(conServerCache, rsDomainServers, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'")
             End If
         End If
 
@@ -124,7 +124,7 @@ Partial Public Class DomainTreeForm
         If (blnForceLoad = True) And Not (tndNode Is Nothing) Then
 
             'fills from storage info to a tree view obejct
-            If rsSQLConnctNew.EOF Then
+            If rsDomainServers.EOF Then
                 'empty
                 tndNode.FirstNode.Text = "No Servers/Workstations found"
                 ' Requires tndNode to already have a first child (the placeholder), which is
@@ -136,10 +136,10 @@ Partial Public Class DomainTreeForm
                 'remove last item
                 tndNode.Nodes(0).Remove()
                 'fill
-                Do While Not rsSQLConnctNew.EOF
+                Do While Not rsDomainServers.EOF
                     ' The match on "DC" is exact and case-sensitive. Any other type, including an
                     ' empty one, goes under Servers/Workstations.
-                    strServerType = rsSQLConnctNew("Server Type").value.ToString
+                    strServerType = rsDomainServers("Server Type").value.ToString
                     'determines if it's a DC or WS
                     If strServerType = "DC" Then 'all other type of servers as WS servers
 
@@ -155,36 +155,36 @@ Partial Public Class DomainTreeForm
                             End If
 
                             'adding if not exists in collection
-                            If Not tndNode.Nodes("DC").Nodes.ContainsKey("D" & tndNode.Text & "\" & rsSQLConnctNew("Host Name").value) Then
+                            If Not tndNode.Nodes("DC").Nodes.ContainsKey("D" & tndNode.Text & "\" & rsDomainServers("Host Name").value) Then
                                 ' The key is "D" & domain & "\" & host. For example, domain
                                 ' EXAMPLE and host SRV01 give DEXAMPLE\SRV01. The ContainsKey
                                 ' check above keeps repeated rows, or a reload, from adding the
                                 ' same host twice. strStatus is used as both the image key and the
                                 ' selected image key.
-                                nodAddControler = tndNode.Nodes("DC").Nodes.Add("D" & tndNode.Text & "\" & rsSQLConnctNew("Host Name").value, rsSQLConnctNew("Host Name").value, strStatus, strStatus)
+                                nodHost = tndNode.Nodes("DC").Nodes.Add("D" & tndNode.Text & "\" & rsDomainServers("Host Name").value, rsDomainServers("Host Name").value, strStatus, strStatus)
 
                                 'determines if the item is checked in the listview object
-                                nodAddControler.Checked = (strStatus = "checked")
+                                nodHost.Checked = (strStatus = "checked")
 
-                                nodAddControler.Tag = "server"
+                                nodHost.Tag = "server"
 
                                 ' The #SHARE# child gives the host node an expand arrow before its
                                 ' shares are known. It is added only once.
-                                If nodAddControler.Nodes.ContainsKey("#SHARE#") Then
+                                If nodHost.Nodes.ContainsKey("#SHARE#") Then
                                 Else
-                                    nodAddControler.Nodes.Add("#SHARE#", "Searching for shares").Tag = "#SHARE#"
-                                    nodAddControler.Nodes("#SHARE#").ImageKey = "#SHARE#"
+                                    nodHost.Nodes.Add("#SHARE#", "Searching for shares").Tag = "#SHARE#"
+                                    nodHost.Nodes("#SHARE#").ImageKey = "#SHARE#"
                                 End If
 
                                 'do we load the icons or not
                                 If blnLoadIcons = True Then
                                     ' Only the selected image changes. The unselected image stays
                                     ' strStatus.
-                                    nodAddControler.SelectedImageKey = "greencomputersel"
+                                    nodHost.SelectedImageKey = "greencomputersel"
                                 End If
                             End If
                         Else
-                            tvTreeViewP.Nodes.Add("D" & strDomainName & "\" & rsSQLConnctNew("Host Name").value, rsSQLConnctNew("Host Name").value, strStatus, strStatus).Tag = "server"
+                            tvTreeViewP.Nodes.Add("D" & strDomainName & "\" & rsDomainServers("Host Name").value, rsDomainServers("Host Name").value, strStatus, strStatus).Tag = "server"
                         End If
                     Else
                         'if other then DC
@@ -198,30 +198,30 @@ Partial Public Class DomainTreeForm
                             End If
 
                             'adds the node, fill with text from recordset entry
-                            If Not tndNode.Nodes("WKC").Nodes.ContainsKey("D" & tndNode.Text & "\" & rsSQLConnctNew("Host Name").value) Then
-                                nodAddControler = tndNode.Nodes("WKC").Nodes.Add("D" & tndNode.Text & "\" & rsSQLConnctNew("Host Name").value, rsSQLConnctNew("Host Name").value, strStatus, strStatus)
+                            If Not tndNode.Nodes("WKC").Nodes.ContainsKey("D" & tndNode.Text & "\" & rsDomainServers("Host Name").value) Then
+                                nodHost = tndNode.Nodes("WKC").Nodes.Add("D" & tndNode.Text & "\" & rsDomainServers("Host Name").value, rsDomainServers("Host Name").value, strStatus, strStatus)
                                 'determines if the item is checked in the listview object
-                                nodAddControler.Checked = (strStatus = "checked")
+                                nodHost.Checked = (strStatus = "checked")
 
-                                nodAddControler.Tag = "server"
+                                nodHost.Tag = "server"
 
-                                If nodAddControler.Nodes.ContainsKey("#SHARE#") Then
+                                If nodHost.Nodes.ContainsKey("#SHARE#") Then
                                 Else
-                                    nodAddControler.Nodes.Add("#SHARE#", "Searching for shares").Tag = "#SHARE#"
-                                    nodAddControler.Nodes("#SHARE#").ImageKey = "#SHARE#"
+                                    nodHost.Nodes.Add("#SHARE#", "Searching for shares").Tag = "#SHARE#"
+                                    nodHost.Nodes("#SHARE#").ImageKey = "#SHARE#"
                                 End If
 
                                 'do we load the icons or not
                                 If blnLoadIcons = True Then
-                                    nodAddControler.SelectedImageKey = "greencomputersel"
+                                    nodHost.SelectedImageKey = "greencomputersel"
                                 End If
                             End If
                         Else
-                            tvTreeViewP.Nodes.Add("D" & strDomainName & "\" & rsSQLConnctNew("Host Name").value, rsSQLConnctNew("Host Name").value, strStatus, strStatus).Tag = "server"
+                            tvTreeViewP.Nodes.Add("D" & strDomainName & "\" & rsDomainServers("Host Name").value, rsDomainServers("Host Name").value, strStatus, strStatus).Tag = "server"
                         End If
                     End If
 
-                    rsSQLConnctNew.MoveNext()
+                    rsDomainServers.MoveNext()
                 Loop
             End If
         Else
@@ -231,13 +231,13 @@ Partial Public Class DomainTreeForm
 
 
             'fills from storage info to a tree view obejct
-            If rsSQLConnctNew.EOF Then
+            If rsDomainServers.EOF Then
                 'empty
                 tvTreeViewP.Nodes.Add("", "No Servers/Workstations found", "domainerror")
             Else
                 'fill
-                Do While Not rsSQLConnctNew.EOF
-                    strServerType = rsSQLConnctNew("Server Type").value.ToString
+                Do While Not rsDomainServers.EOF
+                    strServerType = rsDomainServers("Server Type").value.ToString
                     'determines if it's a DC or WS
                     If strServerType = "DC" Then 'all other type of servers as WS servers
 
@@ -251,28 +251,28 @@ Partial Public Class DomainTreeForm
                             End If
 
                             'adding if not exists in collection
-                            If Not tndNode.Nodes("DC").Nodes.ContainsKey("D" & tndNode.Text & "\" & rsSQLConnctNew("Host Name").value) Then
-                                nodAddControler = tndNode.Nodes("DC").Nodes.Add("D" & tndNode.Text & "\" & rsSQLConnctNew("Host Name").value, rsSQLConnctNew("Host Name").value, strStatus, strStatus)
-                                nodAddControler.Tag = "server"
+                            If Not tndNode.Nodes("DC").Nodes.ContainsKey("D" & tndNode.Text & "\" & rsDomainServers("Host Name").value) Then
+                                nodHost = tndNode.Nodes("DC").Nodes.Add("D" & tndNode.Text & "\" & rsDomainServers("Host Name").value, rsDomainServers("Host Name").value, strStatus, strStatus)
+                                nodHost.Tag = "server"
 
                                 'determines if the item is checked in the listview object
-                                nodAddControler.Checked = (strStatus = "checked")
+                                nodHost.Checked = (strStatus = "checked")
 
-                                If nodAddControler.Nodes.ContainsKey("#SHARE#") Then
+                                If nodHost.Nodes.ContainsKey("#SHARE#") Then
                                 Else
-                                    nodAddControler.Nodes.Add("#SHARE#", "Searching for shares").Tag = "#SHARE#"
-                                    nodAddControler.Nodes("#SHARE#").ImageKey = "#SHARE#"
+                                    nodHost.Nodes.Add("#SHARE#", "Searching for shares").Tag = "#SHARE#"
+                                    nodHost.Nodes("#SHARE#").ImageKey = "#SHARE#"
                                 End If
 
                                 'do we load the icons or not
                                 If blnLoadIcons = True Then
-                                    nodAddControler.SelectedImageKey = "greencomputersel"
+                                    nodHost.SelectedImageKey = "greencomputersel"
                                 End If
                             End If
                         Else
                             ' With no parent node, hosts go at the top level without DC/WKC
                             ' grouping. The key uses strDomainName.
-                            tvTreeViewP.Nodes.Add("D" & strDomainName & "\" & rsSQLConnctNew("Host Name").value, rsSQLConnctNew("Host Name").value, strStatus, strStatus).Tag = "server"
+                            tvTreeViewP.Nodes.Add("D" & strDomainName & "\" & rsDomainServers("Host Name").value, rsDomainServers("Host Name").value, strStatus, strStatus).Tag = "server"
                         End If
                     Else
                         'if other then DC
@@ -286,30 +286,30 @@ Partial Public Class DomainTreeForm
                             End If
 
                             'adds the node, fill with text from recordset entry
-                            If Not tndNode.Nodes("WKC").Nodes.ContainsKey("D" & tndNode.Text & "\" & rsSQLConnctNew("Host Name").value) Then
-                                nodAddControler = tndNode.Nodes("WKC").Nodes.Add("D" & tndNode.Text & "\" & rsSQLConnctNew("Host Name").value, rsSQLConnctNew("Host Name").value, strStatus, strStatus)
+                            If Not tndNode.Nodes("WKC").Nodes.ContainsKey("D" & tndNode.Text & "\" & rsDomainServers("Host Name").value) Then
+                                nodHost = tndNode.Nodes("WKC").Nodes.Add("D" & tndNode.Text & "\" & rsDomainServers("Host Name").value, rsDomainServers("Host Name").value, strStatus, strStatus)
 
-                                nodAddControler.Tag = "server"
+                                nodHost.Tag = "server"
 
                                 'determines if the item is checked in the listview object
-                                nodAddControler.Checked = (strStatus = "checked")
+                                nodHost.Checked = (strStatus = "checked")
 
-                                If nodAddControler.Nodes.ContainsKey("#SHARE#") Then
+                                If nodHost.Nodes.ContainsKey("#SHARE#") Then
                                 Else
-                                    nodAddControler.Nodes.Add("#SHARE#", "Searching for shares").Tag = "#SHARE#"
-                                    nodAddControler.Nodes("#SHARE#").ImageKey = "#SHARE#"
+                                    nodHost.Nodes.Add("#SHARE#", "Searching for shares").Tag = "#SHARE#"
+                                    nodHost.Nodes("#SHARE#").ImageKey = "#SHARE#"
                                 End If
 
                                 'do we load the icons or not
                                 If blnLoadIcons = True Then
-                                    nodAddControler.SelectedImageKey = "greencomputersel"
+                                    nodHost.SelectedImageKey = "greencomputersel"
                                 End If
                             End If
                         Else
-                            tvTreeViewP.Nodes.Add("D" & strDomainName & "\" & rsSQLConnctNew("Host Name").value, rsSQLConnctNew("Host Name").value, strStatus, strStatus).Tag = "server"
+                            tvTreeViewP.Nodes.Add("D" & strDomainName & "\" & rsDomainServers("Host Name").value, rsDomainServers("Host Name").value, strStatus, strStatus).Tag = "server"
                         End If
                     End If
-                    rsSQLConnctNew.MoveNext()
+                    rsDomainServers.MoveNext()
                 Loop
             End If
 
@@ -321,16 +321,16 @@ ExitHere:
         'Close the connection
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
-            Call CloseRecordset(rsSQLConnctNew, True)
-            Call CloseConnection(conSQLConnctNew)
+            Call CloseRecordset(rsDomainServers, True)
+            Call CloseConnection(conServerCache)
 
         Else
 
-            Call CloseRecordsetEx(rsSQLConnctNew)
-            Call CloseDBConnectionEx(conSQLConnctNew)
+            Call CloseRecordsetEx(rsDomainServers)
+            Call CloseDBConnectionEx(conServerCache)
 
-            Call CloseRecordsetEx(rs1new)
-            Call CloseDBConnectionEx(objConynew)
+            Call CloseRecordsetEx(rsDiscovery)
+            Call CloseDBConnectionEx(conDiscovery)
 
         End If
 
