@@ -285,13 +285,13 @@ ErrorRoutine:
         If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If OpenConnection(objConnection, strDatabaseName) Then
                 objConnection.Execute("Delete from " & strTableName & _
-                               IIf(Len(strCondition) > 0, " WHERE " & strCondition, ""), , 128S)
+                               IIf(Len(strCondition) > 0, " WHERE " & strCondition, ""), , adExecuteNoRecords)
                 blnReturn = True
             End If
         Else
             If OpenDBConnectionEx(objConnection, strDatabaseName) Then
                 objConnection.Execute("Delete from " & strTableName & _
-                 IIf(Len(strCondition) > 0, " WHERE " & strCondition, ""), , 128S)
+                 IIf(Len(strCondition) > 0, " WHERE " & strCondition, ""), , adExecuteNoRecords)
                 blnReturn = True
             End If
         End If

@@ -37,15 +37,14 @@ Partial Public Class DomainTreeForm
             TempReportName = ReportName
             If Not gobjReportInfo.IsSearchReport Then
                 ' Removes earlier rows for this report, or this search task, and object type
-                ' before inserting, so saving twice does not duplicate hosts. 128 is the ADO
-                ' adExecuteNoRecords option.
+                ' before inserting, so saving twice does not duplicate hosts.
                 objCN.Execute("Delete from [" & TempTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(TempReportName) & _
-                        " and [Enum Object Type] = " & Quotes(hostName), , 128S)
+                        " and [Enum Object Type] = " & Quotes(hostName), , adExecuteNoRecords)
             Else
                 ' Search reports are keyed by TaskName from gobjReportInfo rather than by the
                 ' ReportName argument.
                 objCN.Execute("Delete from [" & TempTableName & "tblHostsListForObjectEnum] where [TaskName] = " & Quotes(gobjReportInfo.TempReportName) & _
-                       " and [Enum Object Type] = " & Quotes(hostName), , 128S)
+                       " and [Enum Object Type] = " & Quotes(hostName), , adExecuteNoRecords)
             End If
 
             If (ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB) Then

@@ -51,10 +51,9 @@ Partial Public Class DomainTreeForm
                 reportName = reportTree.Nodes(reportIndex).name
 
                 ' Deleting first makes a re-save replace the report's earlier rows for this object
-                ' type instead of adding to them. 128 is ADO's adExecuteNoRecords, since the
-                ' delete returns no rows.
+                ' type instead of adding to them.
                 connection.Execute("Delete from [" & tablePrefix & "tblHostsListForObjectEnum] where [Report Name] = " & _
-                            DomainScanFunctions.Quotes((reportName)) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes(enumObjectType), , 128S)
+                            DomainScanFunctions.Quotes((reportName)) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes(enumObjectType), , adExecuteNoRecords)
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
@@ -160,7 +159,7 @@ Partial Public Class DomainTreeForm
                 reportName = reportTree.Nodes(reportIndex).name
 
                 connection.Execute("Delete from [" & tablePrefix & "tblHostsListForObjectEnum] where [Report Name] = " & _
-                            DomainScanFunctions.Quotes((reportName)) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes((enumObjectType)), , 128S)
+                            DomainScanFunctions.Quotes((reportName)) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes((enumObjectType)), , adExecuteNoRecords)
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
@@ -346,12 +345,12 @@ ErrDesc:
             reportName = strReportName
             If gobjReportInfo.IsSearchReport = False Then
                 connection.Execute("Delete from [" & tablePrefix & "tblHostsListForObjectEnum] where [Report Name] = " & _
-                DomainScanFunctions.Quotes((reportName)) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes(enumObjectType), , 128S)
+                DomainScanFunctions.Quotes((reportName)) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes(enumObjectType), , adExecuteNoRecords)
             Else
                 ' Search reports are replaced by task name, so earlier rows for the same task are
                 ' removed whatever report name they carry.
                 connection.Execute("Delete from [" & tablePrefix & "tblHostsListForObjectEnum] where [TaskName] = " & _
-                DomainScanFunctions.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes(enumObjectType), , 128S)
+                DomainScanFunctions.Quotes(gobjReportInfo.TempReportName) & " and [Enum Object Type] = " & DomainScanFunctions.Quotes(enumObjectType), , adExecuteNoRecords)
             End If
 
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then

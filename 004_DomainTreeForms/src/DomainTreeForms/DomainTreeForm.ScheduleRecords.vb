@@ -52,10 +52,9 @@ Partial Public Class DomainTreeForm
                 canSaveReport = True
                 If tabName = "Domains-Trust" Then canSaveReport = isDomainSelectionValid
                 If canSaveReport Then
-                    ' 128 is ADO's adExecuteNoRecords, so the delete returns no rowset. Deleting
-                    ' first stops a repeated save from adding a second set of rows for the tab.
+                    ' Deleting first stops a repeated save from adding a second set of rows for the tab.
                     connection.Execute("Delete from [" & tablePrefix & "tblSchedules] where [STab] = " _
-                    & DomainScanFunctions.Quotes(tabName), , 128S)
+                    & DomainScanFunctions.Quotes(tabName), , adExecuteNoRecords)
                 End If
                 ' Called for every tab, including a "Domains-Trust" tab whose rows are left alone.
                 SaveReportHostInputOption(tabName, Nothing, True, hostInputOption, profileName, profileType)
@@ -152,7 +151,7 @@ Partial Public Class DomainTreeForm
                 tabName = reportTree.Nodes(reportIndex).Name
                 ' No domain-selection check here, so every tab's existing rows are deleted.
                 connection.Execute("Delete from [" & tablePrefix & "tblSchedules] where [STab] = " _
-                & DomainScanFunctions.Quotes(tabName), , 128S)
+                & DomainScanFunctions.Quotes(tabName), , adExecuteNoRecords)
                 SaveReportHostInputOption(tabName, Nothing, True, hostInputOption, profileName, profileType)
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
