@@ -97,7 +97,7 @@ Partial Public Class DataHandler
                         ' rerun with the same prefix skips what exists and adds the rest. Tables
                         ' are created one at a time, so any made before a failure stay in place.
                         If ObjectExists(objADOConn, strTimeStampedName & "tblDomainSummary") = False Then
-                            ' 128S is the ADO adExecuteNoRecords option, which tells Execute that
+                            ' adExecuteNoRecords tells Execute that
                             ' the command returns no rows. The brackets are needed because the
                             ' prefix is part of the identifier and some names contain hyphens.
                             objADOConn.Execute("Create Table   [" & strTimeStampedName & "tblDomainSummary] ([Domain Name] nvarchar(255), [Host Name] nvarchar(255), [Attribute] nvarchar(255))", , mGlob.adExecuteNoRecords)

@@ -66,9 +66,8 @@ Partial Public Class DataHandler
                 ' Now to the historical ones
                 OpenRecordsetEx(cn, rsRecs, "Select [TaskName], [STab] from [" & sTable & "tblSchedules] where [Option] is null group by [STab], [TaskName] order by [TaskName]")
                 If rsRecs.State Then
-                    ' Cursor type 0 is forward-only and lock type 2 is pessimistic in ADO.
                     If rsNew Is Nothing Then rsNew = CreateObject("ADODB.Recordset")
-                    rsNew.Open("Select * from " & sNewTableName & " where 1=2", cn, 0, 2)
+                    rsNew.Open("Select * from " & sNewTableName & " where 1=2", cn, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockPessimistic)
                     If rsNew.State Then
                         Do While Not rsRecs.EOF
                             rsNew.AddNew()

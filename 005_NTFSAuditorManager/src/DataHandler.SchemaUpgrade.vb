@@ -30,7 +30,7 @@ Partial Public Class DataHandler
         ' Type]") so names with spaces parse. Mode 3 and lock 2 are adOpenStatic and
         ' adLockPessimistic; no rows are read, because only the success or failure of the query
         ' matters.
-        Rst.Open("Select " & FieldName & " from " & TableName, conn, 3, 2)
+        Rst.Open("Select " & FieldName & " from " & TableName, conn, DatabaseHelpers.AdoCursorType.adOpenStatic, DatabaseHelpers.AdoLockType.adLockPessimistic)
 
         Rst.Close()
         conn.Close()

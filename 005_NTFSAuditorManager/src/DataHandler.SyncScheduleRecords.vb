@@ -32,8 +32,7 @@ Partial Public Class DataHandler
                 mcoDo.execute("Delete from [" & TablePref & "tblSchedules] where [Option] = " & Quotes("Single"))
                 'Open the existing tblSchedules -> 
                 mcoTemp = CreateObject("ADODB.Recordset")
-                ' 3 is adUseClient.
-                mcoTemp.CursorLocation = 3
+                mcoTemp.CursorLocation = CursorLocationEnum.adUseClient
                 OpenRecordsetExWithLocation(mcoDo, mco, "Select * from [" & TablePref & "tblSchedules] where [Option] = " & Quotes("All"), CursorLocationEnum.adUseClient)
 
                 If mco.State Then
@@ -102,7 +101,7 @@ Partial Public Class DataHandler
                             mcoDo.execute("Update [" & TablePref & "tblSchedules] Set [Src Name] = " & Quotes(STab) _
                                          & ", [STab] = " & Quotes(SourceName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(SourceName) _
                                          & "And [STab] = " & Quotes(STab),
-                                         , 128S)
+                                         , adExecuteNoRecords)
 
                         Else
 
@@ -115,7 +114,7 @@ Partial Public Class DataHandler
                                 mcoDo.execute("Update [" & TablePref & "tblSchedules] Set [Src Name] = " & Quotes(rLevel) _
                                          & ", [STab] = " & Quotes(SourceName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(SourceName) _
                                          & " And [RLevel] = " & Quotes(rLevel),
-                                         , 128S)
+                                         , adExecuteNoRecords)
 
                             Else
                                 If Not HasData("Select * from [" & TablePref & "tblServers] where [Domain name]=" & Quotes(rLevel), IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("ServerList"), SQLDbName("ServerList"))) Then LoadDomainComputers(rLevel)
@@ -168,14 +167,14 @@ Partial Public Class DataHandler
 
                 ' Update All other fields to Selected For Backwards Compatibility
                 mcoDo.execute("Update [" & TablePref & "tblSchedules] set [Option] = " & Quotes("Selected") & " where [Option] is not null", ,
-                             128S)
+                             adExecuteNoRecords)
                 'For Backwards Compatibility
                 mcoDo.execute("Update [" & TablePref & "tblSchedules] Set [Rlevel] = " & Quotes("Reports") & " Where [Option] is not null", , adExecuteNoRecords)
                 ' Touches only rows with a null Option, which none of the earlier updates change.
                 ' The & here is Jet/Access string concatenation, so a Src Name of CORP becomes
                 ' DCORP.
                 mcoDo.execute("Update [" & TablePref & "tblSchedules] Set [Src Name] = 'D' & [Src Name] Where [Option] is null and [RLevel] <> 'Domains'", ,
-                              128S)
+                              adExecuteNoRecords)
                 mcoDo.Close()
             End If
         Catch ex As Exception

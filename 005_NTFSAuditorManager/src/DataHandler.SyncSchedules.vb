@@ -40,11 +40,11 @@ Partial Public Class DataHandler
             ' Rows tagged "Single" are removed outright before anything is expanded.
             DBConnect.execute("Delete from [tblSchedules] where [Option] = " & Quotes("Single"))
             domRS = CreateObject("ADODB.Recordset")
-            domRS.CursorLocation = 3
+            domRS.CursorLocation = DatabaseHelpers.AdoCursorLocation.adUseClient
 
             saCmd = CreateObject("ADODB.Recordset")
-            saCmd.CursorLocation = 3
-            Call domRS.Open("Select * from tblSchedules where [Option] = " & Quotes("All"), DBConnect, 0, 1)
+            saCmd.CursorLocation = DatabaseHelpers.AdoCursorLocation.adUseClient
+            Call domRS.Open("Select * from tblSchedules where [Option] = " & Quotes("All"), DBConnect, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             If domRS.State Then
                 If Not domRS.EOF Then
                     ' The domain list is fetched only when at least one "All" task exists.
@@ -57,7 +57,7 @@ Partial Public Class DataHandler
                     TaskName = domRS("TaskName").Value
                     ' Reopened for each task because it is closed after each pass over the
                     ' domains.
-                    Call saCmd.Open("Select * from tblDomains", res, 0, 1)
+                    Call saCmd.Open("Select * from tblDomains", res, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
                     If saCmd.State Then
                         Do While Not saCmd.EOF
                             ' RLevel carries the domain name, and STab is left empty, so the
@@ -75,7 +75,7 @@ Partial Public Class DataHandler
             End If
             ' A NULL Option does not match "<>", so rows without an Option are left to the final
             ' updates.
-            Call domRS.Open("Select * from tblSchedules where [Option] <> " & Quotes("All"), DBConnect, 0, 1)
+            Call domRS.Open("Select * from tblSchedules where [Option] <> " & Quotes("All"), DBConnect, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             If domRS.State Then
                 Do While Not domRS.EOF
                     RLevelName = vbNullString
@@ -104,7 +104,7 @@ Partial Public Class DataHandler
                             Call domList.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & DbName("ServerList"))
                             If domList.State Then
                                 domRes = CreateObject("ADODB.Recordset")
-                                Call domRes.Open("Select * from tblServers where [Domain Name]= " & Quotes(RLevelName), domList, 0, 1)
+                                Call domRes.Open("Select * from tblServers where [Domain Name]= " & Quotes(RLevelName), domList, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
                                 If domRes.State Then
                                     Do While Not domRes.EOF
                                         ' Domain "CORP" with host "SRV1" gives Src Name

@@ -123,12 +123,10 @@ ErrLine:
         ' A nonzero State means the connection opened. Otherwise nothing is migrated.
         If conADO.State Then
             rds = CreateObject("ADODB.Recordset")
-            ' 3 is adUseClient. The Open arguments 0 and 1 give a forward-only, read-only
-            ' recordset.
-            rds.CursorLocation = 3
+            rds.CursorLocation = DatabaseHelpers.AdoCursorLocation.adUseClient
             lngCnt = 0
             ' Option 0 rows are always copied, and never with a task name.
-            rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] = " & Quotes("summary") & " And [Option Number] = " & lngCnt, conADO, 0, 1)
+            rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] = " & Quotes("summary") & " And [Option Number] = " & lngCnt, conADO, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = strSubSQL & ") Values(" & Quotes(rds("Domain Name").Value) & ", " & lngCnt & ", " & Quotes("Domains-Summary") & ")"
                 ' 128 is the ADO adExecuteNoRecords option: the insert returns no recordset.
@@ -141,7 +139,7 @@ ErrLine:
             strSQL = "Select [TaskName] from tblScheduleMain where [TaskName] = " & Quotes("summary") & " And [TaskType] = " & Quotes("Standard")
             hasTask = HasData(strSQL, strFile)
             lngCnt = 1
-            rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] = " & Quotes("summary") & " And [Option Number] = " & lngCnt, conADO, 0, 1)
+            rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] = " & Quotes("summary") & " And [Option Number] = " & lngCnt, conADO, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = "Select [TaskName] from tblDomSummaryHostsList  where [TaskName] = " & Quotes("summary") & " and [Domain Name] = " & Quotes(rds("Domain Name").Value)
                 blnExists = HasData(strSQL, strFile)
@@ -162,7 +160,7 @@ ErrLine:
             rds.Close()
             ' Rows of other tasks are copied only if their task still exists in tblScheduleMain.
             ' Their option number is taken from the source row.
-            rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] <> " & Quotes("summary"), conADO, 0, 1)
+            rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] <> " & Quotes("summary"), conADO, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = "Select [TaskName] from tblScheduleMain where [TaskName] = " & Quotes(rds("TaskName").Value)
                 If HasData(strSQL, strFile) Then strSQL = strSubSQL & ", [TaskName]) Values(" & Quotes(rds("Domain Name").Value) & ", " & Quotes(rds("Option Number").Value) & ", " & Quotes("Domains-Summary") & ", " & Quotes(rds("TaskName").Value) & ")" : conADO.execute(strSQL, , adExecuteNoRecords)
@@ -196,7 +194,7 @@ ErrLine:
         conADO.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strFile)
         If conADO.State Then
             rds = CreateObject("ADODB.Recordset")
-            rds.Open("Select [TaskName], [Domain Name], [Host Name] from " & strSourceTable & " where [TaskName] is null", conADO, 0, 1)
+            rds.Open("Select [TaskName], [Domain Name], [Host Name] from " & strSourceTable & " where [TaskName] is null", conADO, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             If rds.State Then
                 While Not rds.EOF
                     strSQL = strSubSQL & ") Values(" & Quotes(rds("Domain Name").Value) & ", " & Quotes(rds("Host Name").Value) & ", " & Quotes("Domains-Summary") & ")"
@@ -205,7 +203,7 @@ ErrLine:
                 End While
                 rds.Close()
             End If
-            rds.Open("Select [TaskName], [Domain Name], [Host Name] from " & strSourceTable & " where [TaskName] is not null order by [TaskName]", conADO, 0, 1)
+            rds.Open("Select [TaskName], [Domain Name], [Host Name] from " & strSourceTable & " where [TaskName] is not null order by [TaskName]", conADO, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             If rds.State Then
                 ' Appended once, so every insert in this loop also fills the TaskName column.
                 strSubSQL = strSubSQL & ", [TaskName]"

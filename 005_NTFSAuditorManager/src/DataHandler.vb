@@ -25,7 +25,7 @@ Partial Public Class DataHandler
             rsData = CreateObject("ADODB.Recordset")
 
             ' Forward-only, read-only cursor; rows lacking File Name or Report Title are skipped.
-            rsData.Open("Select * from " & sSTab & " where [File Name] is not null and [Report Title] is not null", cnData, 0, 1)
+            rsData.Open("Select * from " & sSTab & " where [File Name] is not null and [Report Title] is not null", cnData, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             If rsData.State Then
 
                 'open new table for data insert
@@ -33,7 +33,7 @@ Partial Public Class DataHandler
 
                 ' The 1=2 filter returns no rows, giving an empty updatable recordset used only
                 ' for AddNew.
-                rsData1.Open("Select * from " & sRTab & " where 1=2", cnData, 0, 2)
+                rsData1.Open("Select * from " & sRTab & " where 1=2", cnData, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockPessimistic)
                 If rsData1.State Then
 
                     Do While Not rsData.EOF
@@ -74,11 +74,11 @@ Partial Public Class DataHandler
             End If
 
             '*** move NTFS schedules to table
-            rsData.Open("Select [TaskName], [STab] from tblSchedules where [Option] is null group by [STab], [TaskName] order by [TaskName]", cnData, 0, 1)
+            rsData.Open("Select [TaskName], [STab] from tblSchedules where [Option] is null group by [STab], [TaskName] order by [TaskName]", cnData, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             ' The group by collapses repeated TaskName/STab pairs, so each pair gets one row.
             If rsData.State Then
                 'open new table for data insert
-                rsData1.Open("Select * from " & sRTab & " where 1=2", cnData, 0, 2)
+                rsData1.Open("Select * from " & sRTab & " where 1=2", cnData, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockPessimistic)
                 If rsData1.State Then
 
                     Do While Not rsData.EOF
