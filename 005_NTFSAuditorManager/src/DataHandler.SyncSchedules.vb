@@ -12,14 +12,14 @@ Partial Public Class DataHandler
     ''' </summary>
     Private Sub SyncSchedules(ByRef aFileName As String)
         On Error GoTo ErrHandler
-        Dim domRS As Object
-        Dim res As Object
+        Dim rsSchedules As Object
+        Dim cnDomainList As Object
         Dim DomainFull As Boolean
-        Dim saCmd As Object
+        Dim rsDomains As Object
         Dim ARep As Reports
         Dim DBConnect As Object
-        Dim domList As Object
-        Dim domRes As Object
+        Dim cnServerList As Object
+        Dim rsServers As Object
         Dim TaskName As String
         Dim TaskDomainName As String
         Dim DomainName As String
@@ -28,8 +28,8 @@ Partial Public Class DataHandler
         DBConnect = CreateObject("ADODB.Connection")
         Call DBConnect.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & aFileName)
 
-        res = CreateObject("ADODB.Connection")
-        Call res.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & DbName("DomainList"))
+        cnDomainList = CreateObject("ADODB.Connection")
+        Call cnDomainList.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & DbName("DomainList"))
 
         ' Clearing the stored servers means the first domain-level task per domain reloads that
         ' domain's computers.
@@ -39,52 +39,52 @@ Partial Public Class DataHandler
         If DBConnect.State Then
             ' Rows tagged "Single" are removed outright before anything is expanded.
             DBConnect.execute("Delete from [tblSchedules] where [Option] = " & Quotes("Single"))
-            domRS = CreateObject("ADODB.Recordset")
-            domRS.CursorLocation = DatabaseHelpers.AdoCursorLocation.adUseClient
+            rsSchedules = CreateObject("ADODB.Recordset")
+            rsSchedules.CursorLocation = DatabaseHelpers.AdoCursorLocation.adUseClient
 
-            saCmd = CreateObject("ADODB.Recordset")
-            saCmd.CursorLocation = DatabaseHelpers.AdoCursorLocation.adUseClient
-            Call domRS.Open("Select * from tblSchedules where [Option] = " & Quotes("All"), DBConnect, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
-            If domRS.State Then
-                If Not domRS.EOF Then
+            rsDomains = CreateObject("ADODB.Recordset")
+            rsDomains.CursorLocation = DatabaseHelpers.AdoCursorLocation.adUseClient
+            Call rsSchedules.Open("Select * from tblSchedules where [Option] = " & Quotes("All"), DBConnect, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
+            If rsSchedules.State Then
+                If Not rsSchedules.EOF Then
                     ' The domain list is fetched only when at least one "All" task exists.
                     If Not HasData("Select * from tblDomains", DbName("DomainList")) Then Call EnsureDomainList(True)
                 End If
-                Do While Not domRS.EOF
+                Do While Not rsSchedules.EOF
                     RLevelName = vbNullString
                     TaskDomainName = vbNullString
-                    DomainName = domRS("Src Name").Value
-                    TaskName = domRS("TaskName").Value
+                    DomainName = rsSchedules("Src Name").Value
+                    TaskName = rsSchedules("TaskName").Value
                     ' Reopened for each task because it is closed after each pass over the
                     ' domains.
-                    Call saCmd.Open("Select * from tblDomains", res, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
-                    If saCmd.State Then
-                        Do While Not saCmd.EOF
+                    Call rsDomains.Open("Select * from tblDomains", cnDomainList, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
+                    If rsDomains.State Then
+                        Do While Not rsDomains.EOF
                             ' RLevel carries the domain name, and STab is left empty, so the
                             ' second pass treats these new rows as domain tasks.
-                            Call DBConnect.execute("Insert into tblSchedules ([TaskName],[Src Name],[RLevel],[Option]) Values (" & Quotes(TaskName) & "," & Quotes(DomainName) & "," & Quotes(saCmd("Domain Name").Value) & "," & Quotes("Selected") & ")")
-                            Call saCmd.MoveNext()
+                            Call DBConnect.execute("Insert into tblSchedules ([TaskName],[Src Name],[RLevel],[Option]) Values (" & Quotes(TaskName) & "," & Quotes(DomainName) & "," & Quotes(rsDomains("Domain Name").Value) & "," & Quotes("Selected") & ")")
+                            Call rsDomains.MoveNext()
                         Loop
-                        Call saCmd.Close()
+                        Call rsDomains.Close()
                     End If
                     Call DBConnect.execute("Delete from tblSchedules where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & " And [Option] = " & Quotes("All"))
-                    Call domRS.MoveNext()
+                    Call rsSchedules.MoveNext()
                 Loop
-                Call domRS.Close()
-                Call res.Close()
+                Call rsSchedules.Close()
+                Call cnDomainList.Close()
             End If
             ' A NULL Option does not match "<>", so rows without an Option are left to the final
             ' updates.
-            Call domRS.Open("Select * from tblSchedules where [Option] <> " & Quotes("All"), DBConnect, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
-            If domRS.State Then
-                Do While Not domRS.EOF
+            Call rsSchedules.Open("Select * from tblSchedules where [Option] <> " & Quotes("All"), DBConnect, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
+            If rsSchedules.State Then
+                Do While Not rsSchedules.EOF
                     RLevelName = vbNullString
                     TaskDomainName = vbNullString
-                    DomainName = domRS("Src Name").Value
-                    TaskName = domRS("TaskName").Value
-                    TaskDomainName = Nvl(CObj(domRS("STab").Value), "")
+                    DomainName = rsSchedules("Src Name").Value
+                    TaskName = rsSchedules("TaskName").Value
+                    TaskDomainName = Nvl(CObj(rsSchedules("STab").Value), "")
                     ' With no STab, RLevel holds the domain name that the task targets.
-                    If ISEmpty(TaskDomainName) Then RLevelName = domRS("RLevel").Value
+                    If ISEmpty(TaskDomainName) Then RLevelName = rsSchedules("RLevel").Value
                     If Not ISEmpty(TaskDomainName) Then
                         ' Swaps Src Name and STab, for example Src "A" with STab "B" becomes Src
                         ' "B" with STab "A".
@@ -100,30 +100,30 @@ Partial Public Class DataHandler
                             Call DBConnect.execute("Update tblSchedules Set [Src Name] = " & Quotes(RLevelName) & ", [STab] = " & Quotes(DomainName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & " And [RLevel] = " & Quotes(RLevelName), , adExecuteNoRecords)
                         Else
                             If Not HasData("Select * from tblServers where [Domain name]=" & Quotes(RLevelName), DbName("ServerList")) Then Call LoadDomainComputers(RLevelName)
-                            domList = CreateObject("ADODB.Connection")
-                            Call domList.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & DbName("ServerList"))
-                            If domList.State Then
-                                domRes = CreateObject("ADODB.Recordset")
-                                Call domRes.Open("Select * from tblServers where [Domain Name]= " & Quotes(RLevelName), domList, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
-                                If domRes.State Then
-                                    Do While Not domRes.EOF
+                            cnServerList = CreateObject("ADODB.Connection")
+                            Call cnServerList.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & DbName("ServerList"))
+                            If cnServerList.State Then
+                                rsServers = CreateObject("ADODB.Recordset")
+                                Call rsServers.Open("Select * from tblServers where [Domain Name]= " & Quotes(RLevelName), cnServerList, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
+                                If rsServers.State Then
+                                    Do While Not rsServers.EOF
                                         ' Domain "CORP" with host "SRV1" gives Src Name
                                         ' "DCORP\SRV1".
-                                        Call DBConnect.execute("Insert into tblSchedules ([TaskName],[Src Name],[RLevel],[STab],[Option]) Values (" & Quotes(TaskName) & "," & Quotes("D" & domRes("Domain Name").Value & "\" & domRes("Host Name").Value) & "," & Quotes("Reports") & "," & Quotes(DomainName) & "," & Quotes("Selected") & ")")
-                                        Call domRes.MoveNext()
+                                        Call DBConnect.execute("Insert into tblSchedules ([TaskName],[Src Name],[RLevel],[STab],[Option]) Values (" & Quotes(TaskName) & "," & Quotes("D" & rsServers("Domain Name").Value & "\" & rsServers("Host Name").Value) & "," & Quotes("Reports") & "," & Quotes(DomainName) & "," & Quotes("Selected") & ")")
+                                        Call rsServers.MoveNext()
                                     Loop
-                                    Call domRes.Close()
+                                    Call rsServers.Close()
                                 End If
                                 ' The domain row is deleted only after its server rows exist, and
                                 ' only if the server database opened.
                                 Call DBConnect.execute("Delete from tblSchedules where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(DomainName) & " And [RLevel] = " & Quotes(RLevelName))
-                                Call domList.Close()
+                                Call cnServerList.Close()
                             End If
                         End If
                     End If
-                    Call domRS.MoveNext()
+                    Call rsSchedules.MoveNext()
                 Loop
-                Call domRS.Close()
+                Call rsSchedules.Close()
             End If
             Call DBConnect.execute("Update tblSchedules set [Option] = " & Quotes("Selected") & " where [Option] is not null", , adExecuteNoRecords)
             Call DBConnect.execute("Update tblSchedules Set [Rlevel] = " & Quotes("Reports") & " Where [Option] is not null", , adExecuteNoRecords)
@@ -133,10 +133,10 @@ Partial Public Class DataHandler
             Call DBConnect.Close()
         End If
 CleanUp:
-        domRS = Nothing
-        domRes = Nothing
+        rsSchedules = Nothing
+        rsServers = Nothing
         DBConnect = Nothing
-        domList = Nothing
+        cnServerList = Nothing
         Exit Sub
 ErrHandler:
         ' Any error shows its text and skips every remaining step.
@@ -146,8 +146,8 @@ ErrHandler:
 
     Private Sub LoadDomainComputers(ByRef DomainName As String)
         Dim ARKinfoLocal As Object
-        Dim rsSQLConnct As Object = Nothing
-        Dim SQLMDB As Object = Nothing
+        Dim conServers As Object = Nothing
+        Dim rsServers As Object = Nothing
 
         ARKinfoLocal = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
         ARKinfoLocal.ErrorLogFileName = CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
@@ -157,12 +157,12 @@ ErrHandler:
             ARKinfoLocal.IsMDB = False
             ' "1=2" returns no rows, only the table's columns; if that fails, no computers are
             ' loaded.
-            If Not GetSQLRecordSet(rsSQLConnct, SQLMDB, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") Then Exit Sub
-            ARKinfoLocal.rsSQLConnct = SQLMDB
+            If Not GetSQLRecordSet(conServers, rsServers, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [MainDBtblServers] where 1=2") Then Exit Sub
+            ARKinfoLocal.rsSQLConnct = rsServers
         End If
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-            Call CloseRecordsetEx(SQLMDB)
-            Call CloseDBConnectionEx(rsSQLConnct)
+            Call CloseRecordsetEx(rsServers)
+            Call CloseDBConnectionEx(conServers)
         End If
 
         ' Writes the domain's computers into the ServerList database.
