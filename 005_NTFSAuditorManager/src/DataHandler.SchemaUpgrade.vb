@@ -27,9 +27,8 @@ Partial Public Class DataHandler
 
         conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentDatabasePath)
         ' FieldName goes straight into the SQL, so callers pass it bracketed (e.g. "[Server
-        ' Type]") so names with spaces parse. Mode 3 and lock 2 are adOpenStatic and
-        ' adLockPessimistic; no rows are read, because only the success or failure of the query
-        ' matters.
+        ' Type]") so names with spaces parse. No rows are read, because only the success or
+        ' failure of the query matters.
         Rst.Open("Select " & FieldName & " from " & TableName, conn, DatabaseHelpers.AdoCursorType.adOpenStatic, DatabaseHelpers.AdoLockType.adLockPessimistic)
 
         Rst.Close()
@@ -69,14 +68,12 @@ ERRORHANDLER:
     ''' </summary>
     Private Sub UpgradeDatabaseSchema(ByRef currDBpath As String, ByRef TaskName As String)
 
-        Dim Stc As Boolean
-        Dim rst As Object
+        Dim blnOldLayout As Boolean
+        Dim conn As Object
         Dim eR As Boolean
-        ' Despite its name, rst is an ADODB.Connection; every DDL and UPDATE statement below runs
-        ' through it.
-        rst = CreateObject("ADODB.Connection")
+        conn = CreateObject("ADODB.Connection")
 
-        rst.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & currDBpath)
+        conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & currDBpath)
 
         Try
 
@@ -91,7 +88,7 @@ ERRORHANDLER:
             If eR = True Then
 
                 ' Option 128 is adExecuteNoRecords: the statement returns no recordset.
-                rst.execute("Create Table [tblSelectedAuditTypes]    ([TaskName] Text(255), [Name] Text(25))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblSelectedAuditTypes]    ([TaskName] Text(255), [Name] Text(25))", , adExecuteNoRecords)
 
             End If
 
@@ -99,7 +96,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblAuditSelectedPermissions]    ([TaskName] Text(255), [Name] Text(255),[Type] Text(5))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblAuditSelectedPermissions]    ([TaskName] Text(255), [Name] Text(255),[Type] Text(5))", , adExecuteNoRecords)
 
             End If
 
@@ -107,7 +104,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblFolders-AuditPowerSearch-Property] ([TaskName] text(255),[Host Name] TEXT(255), [Share Name] Text(255), [Folder/File Name] TEXT(255), [Folder/File Path] Text(255), [Owner] Text(255))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblFolders-AuditPowerSearch-Property] ([TaskName] text(255),[Host Name] TEXT(255), [Share Name] Text(255), [Folder/File Name] TEXT(255), [Folder/File Path] Text(255), [Owner] Text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -115,7 +112,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblFolders-AuditPowerSearch-Security]([TaskName] text(255),[Host Name] TEXT(255), [SecShareName] Text(255),[SecFolder/FileName] TEXT(255), [SecFolder/FilePath] Text(255),[User/Group Name] TEXT(255), [Permissions] memo,[Additional Permissions] memo, [Access Control Type] Text(25),[Inherited] Text(6),[SID] Text(255),[Object Type] Text(10))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblFolders-AuditPowerSearch-Security]([TaskName] text(255),[Host Name] TEXT(255), [SecShareName] Text(255),[SecFolder/FileName] TEXT(255), [SecFolder/FilePath] Text(255),[User/Group Name] TEXT(255), [Permissions] memo,[Additional Permissions] memo, [Access Control Type] Text(25),[Inherited] Text(6),[SID] Text(255),[Object Type] Text(10))", , adExecuteNoRecords)
 
             End If
 
@@ -128,19 +125,19 @@ ERRORHANDLER:
                 eR = Not ColumnExists(currDBpath, "tblSearchReports", "[ReportType]")
 
                 If eR = True Then
-                    rst.execute("alter table tblSearchReports Add [ReportType] text(10)", , adExecuteNoRecords)
+                    conn.execute("alter table tblSearchReports Add [ReportType] text(10)", , adExecuteNoRecords)
                 End If
 
                 eR = Not ColumnExists(currDBpath, "tblSearchReports", "[IsBasic]")
 
                 If eR = True Then
-                    rst.execute("alter table tblSearchReports Add [IsBasic] text(10)", , adExecuteNoRecords)
+                    conn.execute("alter table tblSearchReports Add [IsBasic] text(10)", , adExecuteNoRecords)
                 End If
 
             End If
 
-            rst.Close()
-            rst = Nothing
+            conn.Close()
+            conn = Nothing
 
         ElseIf TaskName = "DomainList" Or TaskName = "ServerList" Then
 
@@ -152,13 +149,13 @@ ERRORHANDLER:
                 eR = Not ColumnExists(currDBpath, "tblServers", "[Server Type]")
 
                 If eR = True Then
-                    rst.execute("alter table tblServers Add [Server Type] Text(15)", , adExecuteNoRecords)
+                    conn.execute("alter table tblServers Add [Server Type] Text(15)", , adExecuteNoRecords)
                 End If
 
 
                 eR = Not ColumnExists(currDBpath, "tblServers", "[Server Type]")
                 If eR = True Then
-                    rst.execute("alter table tblServers Add [Server Type] Text(15)", , adExecuteNoRecords)
+                    conn.execute("alter table tblServers Add [Server Type] Text(15)", , adExecuteNoRecords)
                 End If
 
             End If
@@ -168,18 +165,18 @@ ERRORHANDLER:
             If eR = True Then
                 ' Widening to Text(255) has no existence guard, because repeating it on a column
                 ' that is already 255 wide leaves it unchanged.
-                rst.execute("ALTER TABLE [tblDomains] ALTER COLUMN [Domain Name] Text(255)")
+                conn.execute("ALTER TABLE [tblDomains] ALTER COLUMN [Domain Name] Text(255)")
             End If
 
             eR = TableExists(currDBpath, "tblServers")
 
             If eR = True Then
-                rst.execute("ALTER TABLE [tblServers] ALTER COLUMN [Domain Name] Text(255)")
-                rst.execute("ALTER TABLE [tblServers] ALTER COLUMN [Host Name] Text(255)")
+                conn.execute("ALTER TABLE [tblServers] ALTER COLUMN [Domain Name] Text(255)")
+                conn.execute("ALTER TABLE [tblServers] ALTER COLUMN [Host Name] Text(255)")
             End If
 
-            rst.Close()
-            rst = Nothing
+            conn.Close()
+            conn = Nothing
 
         Else
 
@@ -187,7 +184,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create table tbltCustomList (TaskName Text(255), ReportID Text(50), [NodeText] Text (255), [NodeTag] Text(50))", , adExecuteNoRecords)
+                conn.execute("Create table tbltCustomList (TaskName Text(255), ReportID Text(50), [NodeText] Text (255), [NodeTag] Text(50))", , adExecuteNoRecords)
 
             End If
 
@@ -195,7 +192,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblHostsListForObjectEnum]     ([TaskName] Text(255), [Host Name] Text(255), [Report Name] Text(50), [Enum Object Type] Text(40),[HostOption] Number,[ProfileName] text(255))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblHostsListForObjectEnum]     ([TaskName] Text(255), [Host Name] Text(255), [Report Name] Text(50), [Enum Object Type] Text(40),[HostOption] Number,[ProfileName] text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -203,7 +200,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblSharedFoldersList] ([TaskName] Text(255), ReportID Text(50), ServerName TEXT(255),  [Folder Path] TEXT(255), [Folder Level] Integer, [Include subFolders] YesNo,[DomainName] text(255))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblSharedFoldersList] ([TaskName] Text(255), ReportID Text(50), ServerName TEXT(255),  [Folder Path] TEXT(255), [Folder Level] Integer, [Include subFolders] YesNo,[DomainName] text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -211,7 +208,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblAccountsList]        ([TaskName] Text(255), ReportID Text(50), ServerName TEXT(255),  [Account Name] TEXT(255))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblAccountsList]        ([TaskName] Text(255), ReportID Text(50), ServerName TEXT(255),  [Account Name] TEXT(255))", , adExecuteNoRecords)
 
             End If
 
@@ -220,7 +217,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblFolderPermReportLevelOptions] ([TaskName] Text(255), ReportID Text(50), [Hide Identical Permissions] Text(3),[Include Membership] Text(3),[Include SID] Text(3))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblFolderPermReportLevelOptions] ([TaskName] Text(255), ReportID Text(50), [Hide Identical Permissions] Text(3),[Include Membership] Text(3),[Include SID] Text(3))", , adExecuteNoRecords)
 
             End If
 
@@ -233,7 +230,7 @@ ERRORHANDLER:
                 eR = Not ColumnExists(currDBpath, "tblScheduleMain", "[TaskType]")
 
                 If eR = True Then
-                    rst.execute("alter table tblScheduleMain Add [TaskType] Text(50)", , adExecuteNoRecords)
+                    conn.execute("alter table tblScheduleMain Add [TaskType] Text(50)", , adExecuteNoRecords)
                 End If
 
 
@@ -249,24 +246,24 @@ ERRORHANDLER:
                 eR = Not ColumnExists(currDBpath, "tblSchedules", "[Option]")
 
                 If eR = True Then
-                    rst.execute("alter table tblSchedules Add [Option] Text(50)", , adExecuteNoRecords)
+                    conn.execute("alter table tblSchedules Add [Option] Text(50)", , adExecuteNoRecords)
                 End If
 
             End If
 
-            ' Stc becomes True when any of the three new tables below has to be created. That
+            ' blnOldLayout becomes True when any of the three new tables below has to be created. That
             ' marks a database in the older layout, so the data move runs only on the first
             ' upgrade; on later runs all three tables exist.
-            Stc = False
+            blnOldLayout = False
 
             eR = Not TableExists(currDBpath, "tblDomainSummaryHostsList")
 
             If eR = True Then
 
-                Stc = True
+                blnOldLayout = True
 
 
-                rst.execute("Create table tblDomainSummaryHostsList ([TaskName] Text(255), [Report Name] Text(80), [Domain Name] Text(255), [Host Name] Text(255))", , adExecuteNoRecords)
+                conn.execute("Create table tblDomainSummaryHostsList ([TaskName] Text(255), [Report Name] Text(80), [Domain Name] Text(255), [Host Name] Text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -276,9 +273,9 @@ ERRORHANDLER:
             If eR = True Then
 
 
-                Stc = True
+                blnOldLayout = True
 
-                rst.execute("Create table tblDomainScanOption ([TaskName] Text(255), [Report Name] Text(80), [Domain Name] Text(255), [Scan Option] Integer)", , adExecuteNoRecords)
+                conn.execute("Create table tblDomainScanOption ([TaskName] Text(255), [Report Name] Text(80), [Domain Name] Text(255), [Scan Option] Integer)", , adExecuteNoRecords)
 
             End If
 
@@ -286,15 +283,15 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                Stc = True
+                blnOldLayout = True
 
-                rst.execute("Create Table [tblScheduledReports]  ([TaskName] Text(255), [Report Name] Text(55), [Export] Text(1), [Export Path] Text(255), [Export Format] Text(25), [Print] Text(1), [Printer] Text(255), [File Name] Text(255), [Report Title] Text(255),[Email] text(6),[Email Format] text(6),[To Address] memo,[From Address] memo,[Mail Subject] Text(255),[Mail Body] memo,[SMTP Server] text(50),[Is Zip] text(6),[Display Name] memo)", , adExecuteNoRecords)
+                conn.execute("Create Table [tblScheduledReports]  ([TaskName] Text(255), [Report Name] Text(55), [Export] Text(1), [Export Path] Text(255), [Export Format] Text(25), [Print] Text(1), [Printer] Text(255), [File Name] Text(255), [Report Title] Text(255),[Email] text(6),[Email Format] text(6),[To Address] memo,[From Address] memo,[Mail Subject] Text(255),[Mail Body] memo,[SMTP Server] text(50),[Is Zip] text(6),[Display Name] memo)", , adExecuteNoRecords)
 
             End If
 
             ' The target tables must already exist here, so this block has to stay after the three
             ' CREATE TABLE steps above.
-            If Stc = True Then
+            If blnOldLayout = True Then
 
                 ' Each call names the older source table and the new target table, e.g.
                 ' tblDomScanOption into tblDomainScanOption.
@@ -307,8 +304,8 @@ ERRORHANDLER:
                 ' Only labels stored with the exact "ex:" wording are changed to the "e.g."
                 ' wording; any other text in criteria1 is left as it is.
                 If TableExists(currDBpath, "tblCriteria1") Then
-                    rst.execute("Update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , adExecuteNoRecords)
-                    rst.execute("update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , adExecuteNoRecords)
+                    conn.execute("Update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (e.g. Windows 2000 Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("OS type (ex: Windows 2000 Server)"), , adExecuteNoRecords)
+                    conn.execute("update tblcriteria1 set criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (e.g. Domain Controller, Member Server)") & " where criteria1 = " & App.SystemReport.DatabaseHelpers.Quotes("Server type (ex: Domain Controller, Member Server)"), , adExecuteNoRecords)
                 End If
 
             Else
@@ -319,8 +316,8 @@ ERRORHANDLER:
 
                 If eR = True Then
 
-                    rst.execute("ALTER TABLE [tblDomainSummaryHostsList] ALTER COLUMN [Domain Name] Text(255)")
-                    rst.execute("ALTER TABLE [tblDomainSummaryHostsList] ALTER COLUMN [Host Name] Text(255)")
+                    conn.execute("ALTER TABLE [tblDomainSummaryHostsList] ALTER COLUMN [Domain Name] Text(255)")
+                    conn.execute("ALTER TABLE [tblDomainSummaryHostsList] ALTER COLUMN [Host Name] Text(255)")
 
                 End If
 
@@ -330,7 +327,7 @@ ERRORHANDLER:
                 If eR = True Then
 
 
-                    rst.execute("ALTER TABLE [tblDomainScanOption] ALTER COLUMN [Domain Name] Text(255)")
+                    conn.execute("ALTER TABLE [tblDomainScanOption] ALTER COLUMN [Domain Name] Text(255)")
 
                 End If
 
@@ -340,7 +337,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblRegKeyHistory] ([SNo] Number, [Key Root] Number, [Key Name] Memo)", , adExecuteNoRecords)
+                conn.execute("Create Table [tblRegKeyHistory] ([SNo] Number, [Key Root] Number, [Key Name] Memo)", , adExecuteNoRecords)
 
 
             End If
@@ -349,7 +346,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblTipSetting]       ([ShowTips] Text(1))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblTipSetting]       ([ShowTips] Text(1))", , adExecuteNoRecords)
 
             End If
 
@@ -357,7 +354,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create Table [tblCustomPropertySettings] ([Property Name] Text(50), [Property Value] Text(50))", , adExecuteNoRecords)
+                conn.execute("Create Table [tblCustomPropertySettings] ([Property Name] Text(50), [Property Value] Text(50))", , adExecuteNoRecords)
 
             End If
 
@@ -365,7 +362,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("create table [tblUsefulKeys] ([Key Name] Text(255))", , adExecuteNoRecords)
+                conn.execute("create table [tblUsefulKeys] ([Key Name] Text(255))", , adExecuteNoRecords)
 
             End If
 
@@ -373,7 +370,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create table tblCriteria1 (TaskName Text(255), ReportID Text(50), [Criteria1] Text (255))", , adExecuteNoRecords)
+                conn.execute("Create table tblCriteria1 (TaskName Text(255), ReportID Text(50), [Criteria1] Text (255))", , adExecuteNoRecords)
 
             End If
 
@@ -381,7 +378,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create table tblCriteria2 (TaskName Text(255), ReportID Text(50), [Criteria2] Text (255))", , adExecuteNoRecords)
+                conn.execute("Create table tblCriteria2 (TaskName Text(255), ReportID Text(50), [Criteria2] Text (255))", , adExecuteNoRecords)
 
             End If
 
@@ -389,7 +386,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                rst.execute("Create table [tblReportHostInputSettings] ([Domain Name] Text(255), [TaskName] Text(255), [Report Name] Text(55), [Host Input Option] Number, [Profile Name] Text(150), [Profile Type] Number)", , adExecuteNoRecords)
+                conn.execute("Create table [tblReportHostInputSettings] ([Domain Name] Text(255), [TaskName] Text(255), [Report Name] Text(55), [Host Input Option] Number, [Profile Name] Text(150), [Profile Type] Number)", , adExecuteNoRecords)
 
             End If
 
@@ -398,32 +395,32 @@ ERRORHANDLER:
             eR = Not ColumnExists(currDBpath, "tblSchedules", "[Host Input Option]")
 
             If eR = True Then
-                rst.execute("ALTER TABLE tblSchedules ADD [Host Input Option] Number", , adExecuteNoRecords)
+                conn.execute("ALTER TABLE tblSchedules ADD [Host Input Option] Number", , adExecuteNoRecords)
             End If
 
             eR = TableExists(currDBpath, "tblFilter")
 
             If eR = True Then
-                rst.execute("ALTER TABLE [tblFilter] ALTER COLUMN [Host Name] Text(255)")
+                conn.execute("ALTER TABLE [tblFilter] ALTER COLUMN [Host Name] Text(255)")
             End If
 
             eR = TableExists(currDBpath, "tblCustomView")
 
             If eR = True Then
-                rst.execute("ALTER TABLE [tblCustomView] ALTER COLUMN [Host Name] Text(255)")
+                conn.execute("ALTER TABLE [tblCustomView] ALTER COLUMN [Host Name] Text(255)")
             End If
 
 
-            rst.Close()
-            rst = Nothing
+            conn.Close()
+            conn = Nothing
 
 
         End If
 
         Finally
-            If Not rst Is Nothing Then
-                If rst.State <> 0 Then rst.Close()
-                rst = Nothing
+            If Not conn Is Nothing Then
+                If conn.State <> 0 Then conn.Close()
+                conn = Nothing
             End If
         End Try
 
