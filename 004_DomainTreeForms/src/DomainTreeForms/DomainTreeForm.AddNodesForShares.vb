@@ -16,7 +16,6 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
         Dim lOpenRS As Boolean
         Dim lOpenConn As Boolean
         Dim lDomainName As String = String.Empty
-        Dim ITYP As Boolean
         lOpenConn = False
         lOpenRS = False
         Try
@@ -182,8 +181,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
                 ' The recordset is closed only when the connection opened, using the close call
                 ' that matches the backend.
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    ITYP = True
-                    NTFSAuditorCommon.mGlob.CloseRecordset(lRSet, ITYP)
+                    NTFSAuditorCommon.mGlob.CloseRecordset(lRSet, True)
                 Else
                     NTFSAuditorCommon.mGlob.CloseRecordsetEx(lRSet)
                 End If
@@ -199,8 +197,7 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
             Try
                 If lOpenRS = True Then
                     If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        ITYP = True
-                        NTFSAuditorCommon.mGlob.CloseRecordset(lRSet, ITYP)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(lRSet, True)
                     Else
                         NTFSAuditorCommon.mGlob.CloseRecordsetEx(lRSet)
                     End If
