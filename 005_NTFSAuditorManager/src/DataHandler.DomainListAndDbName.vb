@@ -29,20 +29,20 @@ Partial Public Class DataHandler
         ' Any failing step is skipped by Resume Next and execution carries on, so no error ever
         ' reaches the caller.
         On Error GoTo DL_Error
-        Dim rsSQLConnct As Object
-        Dim conSQLConnct As Object
+        Dim rsDomains As Object
+        Dim conDomains As Object
         Dim lngDLResult As Boolean
-        Dim DomainList As Object
+        Dim ARKInfo As Object
         Dim isAuditingDomain As Boolean
-        Dim TempStr As String
-        Dim strServers As String
+        Dim strQuery As String
+        Dim strTablePrefix As String
 
-        TempStr = String.Empty
-        conSQLConnct = Nothing
-        rsSQLConnct = Nothing
+        strQuery = String.Empty
+        conDomains = Nothing
+        rsDomains = Nothing
         lngDLResult = False
         isAuditingDomain = False
-        strServers = CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, String.Empty, "MainDB"))
+        strTablePrefix = CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, String.Empty, "MainDB"))
 
         ' Clearing both tables leaves tblDomains empty, so the HasData check below always triggers
         ' a rebuild.
@@ -53,42 +53,42 @@ Partial Public Class DataHandler
             Else
                 ' SQL table names take this prefix; in the Mdb case it stays empty and the plain
                 ' table names are used.
-                strServers = "MainDB"
+                strTablePrefix = "MainDB"
 
 
-                DatabaseHelpers.ZapSQLTable("[" & strServers & "tblDomains]", SingleSQLDbName("DomainList"), "")
+                DatabaseHelpers.ZapSQLTable("[" & strTablePrefix & "tblDomains]", SingleSQLDbName("DomainList"), "")
 
 
-                DatabaseHelpers.ZapSQLTable("[" & strServers & "tblServers]", SingleSQLDbName("DomainList"), "")
+                DatabaseHelpers.ZapSQLTable("[" & strTablePrefix & "tblServers]", SingleSQLDbName("DomainList"), "")
             End If
         End If
 
-        TempStr = "Select * from [" & strServers & "tblDomains]"
+        strQuery = "Select * from [" & strTablePrefix & "tblDomains]"
         ' The list is built only when tblDomains holds no rows, so an existing list is kept unless
         ' ForceReset cleared it.
-        If Not DatabaseHelpers.HasData(TempStr, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("DomainList"), SingleSQLDbName("DomainList")))) Then
-            DomainList = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
+        If Not DatabaseHelpers.HasData(strQuery, CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DbName("DomainList"), SingleSQLDbName("DomainList")))) Then
+            ARKInfo = CreateObject("NTFSSecurityAuditorSupport.ARKInfo")
             '--------------- ARKInfo Constructor -----------------
-            DomainList.ErrorLogFileName = mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
+            ARKInfo.ErrorLogFileName = mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True)
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                DomainList.IsMDB = True
+                ARKInfo.IsMDB = True
             Else
-                DomainList.IsMDB = False
+                ARKInfo.IsMDB = False
                 ' The condition 1=2 returns no rows, which gives ARKInfo an empty recordset with
                 ' the table's columns to add to. If it cannot be opened, nothing is built.
-                If Not mGlob.GetSQLRecordSet(conSQLConnct, rsSQLConnct, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & strServers & "tblDomains] where 1=2") Then
+                If Not mGlob.GetSQLRecordSet(conDomains, rsDomains, "NTFSSecurityAuditor-" & My.Computer.Name, "Select * from [" & strTablePrefix & "tblDomains] where 1=2") Then
                     Exit Sub
                 End If
-                DomainList.rsSQLConnct = rsSQLConnct
+                ARKInfo.rsSQLConnct = rsDomains
             End If
-            DomainList.GetDomainList(DbName("DomainList"))
+            ARKInfo.GetDomainList(DbName("DomainList"))
             ' The connection and recordset are closed only here because only the SQL branch opened
             ' them.
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                mGlob.CloseRecordsetEx(rsSQLConnct)
-                mGlob.CloseDBConnectionEx(conSQLConnct)
+                mGlob.CloseRecordsetEx(rsDomains)
+                mGlob.CloseDBConnectionEx(conDomains)
             End If
-            DomainList = Nothing
+            ARKInfo = Nothing
         End If
 
         Exit Sub
@@ -101,23 +101,23 @@ DL_Error:
     ''' </summary>
     Public Function DbName(Optional ByVal AStr_Resource As String = ".") As String
 
-        Dim Asaved As Boolean
-        Dim lstart As Boolean
-        Asaved = (AStr_Resource = ".")
-        If Asaved Then
+        Dim blnCurrentResource As Boolean
+        Dim blnMatched As Boolean
+        blnCurrentResource = (AStr_Resource = ".")
+        If blnCurrentResource Then
             AStr_Resource = GStr_Resource
         End If
         Select Case AStr_Resource
             Case "Filter", "CustomView", _
                  "CustomReport", _
                  "Favorites", "Schedule"
-                ' lstart is Boolean, so 1 is read as True.
-                lstart = 1
+                ' blnMatched is Boolean, so 1 is read as True.
+                blnMatched = 1
             Case Else
-                lstart = 0
+                blnMatched = 0
         End Select
 
-        If lstart Then
+        If blnMatched Then
             DbName = GStr_Path & "ARKInfo.src"
             Exit Function
         End If
@@ -127,12 +127,12 @@ DL_Error:
             ' DomainList and ServerList share ArkMain.lst, which is why tblDomains and tblServers
             ' are cleared in the same file.
             Case "DomainList", "ServerList"
-                lstart = 1
+                blnMatched = 1
             Case Else
-                lstart = 0
+                blnMatched = 0
         End Select
 
-        If lstart Then
+        If blnMatched Then
             DbName = GStr_Path & "ArkMain.lst"
             Exit Function
         End If
@@ -141,13 +141,13 @@ DL_Error:
                 DbName = GStr_Path & "ArkDom.ark"
                 Exit Function
             Case "Resources", "Shares and Resources"
-                lstart = 1
+                blnMatched = 1
             Case Else
-                lstart = 0
+                blnMatched = 0
         End Select
 
 
-        If lstart Then
+        If blnMatched Then
             DbName = GStr_Path & "ARKResource.ark"
             Exit Function
         End If
