@@ -22,17 +22,17 @@ Partial Public Class Reports
         Dim i As Short
         Dim rptObj As Object
         Dim ReportName As String
-        Dim Gconntemp As Object
-        Dim GrsShareProp As Object
-        Dim GrsShareSecurity As Object
+        Dim conShares As Object
+        Dim rsShareProp As Object
+        Dim rsShareSecurity As Object
         Dim m_ReportsArr() As String = Nothing
         Dim SharesArr() As Object
         Dim strTmpShareName() As Object = Nothing
 
         SharesArr = Nothing
-        Gconntemp = Nothing
-        GrsShareProp = Nothing
-        GrsShareSecurity = Nothing
+        conShares = Nothing
+        rsShareProp = Nothing
+        rsShareSecurity = Nothing
 
         Dim objDataHandler As DataHandler = _dataHandler
         objDataHandler.GGrid.ColumnCount = 0
@@ -66,19 +66,19 @@ Partial Public Class Reports
 
                 ' Where 1=2 returns no rows, so the recordset holds only the table's columns. If
                 ' it cannot be opened, the whole report is abandoned.
-                If Not mGlob.GetSQLRecordSet(Gconntemp, GrsShareProp, _
+                If Not mGlob.GetSQLRecordSet(conShares, rsShareProp, _
                     "NTFSSecurityAuditor-" & My.Computer.Name, _
                     "Select * from [" & _dataHandler.Gstr_TableTimeStamp & "tblShare] Where 1=2") Then Exit Sub
-                .rsShareProp = GrsShareProp
+                .rsShareProp = rsShareProp
 
                 ' The share security recordset is opened only for Report17, because only its
                 ' second pass gathers security data.
                 If ToolName = "Report17" Then
-                    If Not mGlob.GetSQLRecordSet(Gconntemp, GrsShareSecurity, _
+                    If Not mGlob.GetSQLRecordSet(conShares, rsShareSecurity, _
                         "NTFSSecurityAuditor-" & My.Computer.Name, _
                         "Select * from [" & _dataHandler.Gstr_TableTimeStamp & "tblShareSecurity] Where 1=2") Then Exit Sub
 
-                    .rsShareSecurity = GrsShareSecurity
+                    .rsShareSecurity = rsShareSecurity
                 End If
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 .IsMDB = True
@@ -215,9 +215,9 @@ Partial Public Class Reports
         ' Recordsets and the connection are opened only for SQL Server, so only that back end
         ' closes them.
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-            mGlob.CloseRecordsetEx(GrsShareProp)
-            mGlob.CloseRecordsetEx(GrsShareSecurity)
-            mGlob.CloseDBConnectionEx(Gconntemp)
+            mGlob.CloseRecordsetEx(rsShareProp)
+            mGlob.CloseRecordsetEx(rsShareSecurity)
+            mGlob.CloseDBConnectionEx(conShares)
         End If
 
     End Sub
