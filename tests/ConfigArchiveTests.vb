@@ -189,7 +189,7 @@ Public Class ConfigArchiveTests
         Dim wizard As New frmArchiveComparisonwizard
         WhenShown(Function(f) f Is wizard AndAlso wizard.trvRefNameSelByArchives.Nodes.Count > 0,
                   Sub(w)
-                      wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
+                      wizard.optByreport.Checked = True ' "Compare by reports"
                       wizard.cmdNext.PerformClick()
                       wizard.trvRepSelByreports.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Domains-Shares").Checked = True
                       wizard.cmdNext.PerformClick()
@@ -401,7 +401,7 @@ Public Class ConfigArchiveTests
                     End Sub
         WhenShown(Function(f) f Is wizard AndAlso wizard.trvRefNameSelByArchives.Nodes.Count > 0,
                   Sub(w)
-                      wizard.FirstOptionRadio.Checked = True ' "Compare by reports"
+                      wizard.optByreport.Checked = True ' "Compare by reports"
                       wizard.cmdNext.PerformClick()
                       wizard.CboRepSelByreports.SelectedItem = category
                       wizard.trvRepSelByreports.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = report).Checked = True
@@ -409,7 +409,7 @@ Public Class ConfigArchiveTests
                       ' A click on the report's reference and compared cells.
                       For Each column In If(category = "Server reports", {"Refserver", "Compserver"}, {"Refdomain", "Compdomain"})
                           pick(GetType(frmServerSelection), item)
-                          GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(wizard.DifferencesGrid, {New DataGridViewCellEventArgs(wizard.DifferencesGrid.Columns(column).Index, 0)})
+                          GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(wizard.dgServerSelByreports, {New DataGridViewCellEventArgs(wizard.dgServerSelByreports.Columns(column).Index, 0)})
                       Next
                       wizard.cmdNext.PerformClick()
                       click(wizard.trvRefServerTimeSelByreports.Nodes(0).Nodes(0)) ' the reference domain or server

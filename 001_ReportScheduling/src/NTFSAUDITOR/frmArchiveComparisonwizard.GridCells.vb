@@ -16,41 +16,41 @@ Partial Public Class frmArchiveComparisonwizard
 
 #Region "Vista Style Checkbox in datagrid modifications"
 
-    Private Sub HandleCellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DifferencesGrid.CellClick
+    Private Sub HandleCellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgServerSelByreports.CellClick
 
         If e.RowIndex >= 0 Then
-            If (DifferencesGrid.Columns(e.ColumnIndex).Name = "Refserver") Then
+            If (dgServerSelByreports.Columns(e.ColumnIndex).Name = "Refserver") Then
                 Dim refservers As New Dictionary(Of String, String)
-                GetServersForSelectedReport(DifferencesGrid.Rows(e.RowIndex).Cells("ReportName").Value, refservers)
+                GetServersForSelectedReport(dgServerSelByreports.Rows(e.RowIndex).Cells("ReportName").Value, refservers)
                 objProgressDlg.IsReference = True
                 objProgressDlg.AddNodesFromdictionary(refservers)
                 objProgressDlg.SelectAllButton.Visible = False
                 objProgressDlg.ClearAllButton.Visible = False
                 objProgressDlg.Text = "Select reference server"
                 ' A cell that still reads "Add" has no earlier choice, so nothing is pre-checked.
-                If Not DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = "Add" Then
-                    CheckPreviousItemsReference(DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value, objProgressDlg)
+                If Not dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = "Add" Then
+                    CheckPreviousItemsReference(dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value, objProgressDlg)
                 End If
                 objProgressDlg.ShowDialog()
                 If objProgressDlg.DialogResult = Windows.Forms.DialogResult.OK Then
                     ' The reference value keeps a trailing vbCrLf like the compared lists do.
                     ' AddNodes trims it before showing it in the tree.
-                    DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = objProgressDlg.ServerListBox.CheckedItems.Item(0).ToString() & vbCrLf
-                    DifferencesGrid.CommitEdit(DataGridViewDataErrorContexts.Commit)
+                    dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = objProgressDlg.ServerListBox.CheckedItems.Item(0).ToString() & vbCrLf
+                    dgServerSelByreports.CommitEdit(DataGridViewDataErrorContexts.Commit)
                 End If
-            ElseIf (DifferencesGrid.Columns(e.ColumnIndex).Name = "Compserver") Then
+            ElseIf (dgServerSelByreports.Columns(e.ColumnIndex).Name = "Compserver") Then
 
                 Dim compservers As New Dictionary(Of String, String)
-                GetServersForSelectedReport(DifferencesGrid.Rows(e.RowIndex).Cells("ReportName").Value, compservers)
+                GetServersForSelectedReport(dgServerSelByreports.Rows(e.RowIndex).Cells("ReportName").Value, compservers)
                 objProgressDlg.IsReference = False
                 objProgressDlg.AddNodesFromdictionary(compservers)
                 objProgressDlg.SelectAllButton.Visible = True
                 objProgressDlg.ClearAllButton.Visible = True
                 objProgressDlg.Text = "Select compared server(s)"
-                If Not DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = "Add" Then
+                If Not dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = "Add" Then
                     Dim tmplist As List(Of String) = New List(Of String)
                     Dim tmpista As String = String.Empty
-                    tmpista = DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+                    tmpista = dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
                     ' The stored lists end with vbCrLf, so Split leaves a trailing empty entry
                     ' that is skipped here. For example, "SRV1" & vbCrLf & "SRV2" & vbCrLf splits
                     ' into "SRV1", "SRV2", "" and pre-checks two items.
@@ -68,40 +68,40 @@ Partial Public Class frmArchiveComparisonwizard
                     Dim tmpstr As StringBuilder = New StringBuilder()
                     ' The cell is emptied first so that the new selection replaces the old list
                     ' instead of being added to it.
-                    DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = ""
+                    dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = ""
                     For Each item As String In objProgressDlg.ServerListBox.CheckedItems
-                        DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value & item & vbCrLf
+                        dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value & item & vbCrLf
                     Next
                 End If
-            ElseIf (DifferencesGrid.Columns(e.ColumnIndex).Name = "Refdomain") Then
+            ElseIf (dgServerSelByreports.Columns(e.ColumnIndex).Name = "Refdomain") Then
                 Dim domainlist As List(Of String) = New List(Of String)
-                GetDomians_ForSelectedReport(DifferencesGrid.Rows(e.RowIndex).Cells("ReportName").Value, domainlist)
+                GetDomians_ForSelectedReport(dgServerSelByreports.Rows(e.RowIndex).Cells("ReportName").Value, domainlist)
                 objProgressDlg.IsReference = True
                 objProgressDlg.AddNodes(domainlist)
                 objProgressDlg.SelectAllButton.Visible = False
                 objProgressDlg.ClearAllButton.Visible = False
                 objProgressDlg.Text = "Select reference domain"
-                If Not DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = "" Then
-                    CheckPreviousItemsReference(DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value, objProgressDlg)
+                If Not dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = "" Then
+                    CheckPreviousItemsReference(dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value, objProgressDlg)
                 End If
                 objProgressDlg.ShowDialog()
                 If objProgressDlg.DialogResult = Windows.Forms.DialogResult.OK Then
-                    DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = objProgressDlg.ServerListBox.CheckedItems.Item(0).ToString() & vbCrLf
-                    DifferencesGrid.CommitEdit(DataGridViewDataErrorContexts.Commit)
+                    dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = objProgressDlg.ServerListBox.CheckedItems.Item(0).ToString() & vbCrLf
+                    dgServerSelByreports.CommitEdit(DataGridViewDataErrorContexts.Commit)
                 End If
-            ElseIf (DifferencesGrid.Columns(e.ColumnIndex).Name = "Compdomain") Then
+            ElseIf (dgServerSelByreports.Columns(e.ColumnIndex).Name = "Compdomain") Then
 
                 Dim domainlist As List(Of String) = New List(Of String)
-                GetDomians_ForSelectedReport(DifferencesGrid.Rows(e.RowIndex).Cells("ReportName").Value, domainlist)
+                GetDomians_ForSelectedReport(dgServerSelByreports.Rows(e.RowIndex).Cells("ReportName").Value, domainlist)
                 objProgressDlg.IsReference = False
                 objProgressDlg.AddNodes(domainlist)
                 objProgressDlg.SelectAllButton.Visible = True
                 objProgressDlg.ClearAllButton.Visible = True
                 objProgressDlg.Text = "Select compared domain(s)"
-                If Not DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = "Add" Then
+                If Not dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = "Add" Then
                     Dim tmplist As List(Of String) = New List(Of String)
                     Dim tmpista As String = String.Empty
-                    tmpista = DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+                    tmpista = dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
                     Dim tmpitems() As String = Split(tmpista, vbCrLf)
                     Dim i As Integer
                     For i = 0 To tmpitems.Length - 1
@@ -114,9 +114,9 @@ Partial Public Class frmArchiveComparisonwizard
                 objProgressDlg.ShowDialog()
                 If objProgressDlg.DialogResult = Windows.Forms.DialogResult.OK Then
                     Dim tmpstr As StringBuilder = New StringBuilder()
-                    DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = ""
+                    dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = ""
                     For Each item As String In objProgressDlg.ServerListBox.CheckedItems
-                        DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value & item & vbCrLf
+                        dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex).Value & item & vbCrLf
                     Next
                 End If
             End If
@@ -133,39 +133,39 @@ Partial Public Class frmArchiveComparisonwizard
     ''' (ColumnIndex - 1), so every button column must stay directly right of the value column it
     ''' fills.
     ''' </summary>
-    Private Sub HandleAddCellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DifferencesGrid.CellContentClick
+    Private Sub HandleAddCellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgServerSelByreports.CellContentClick
 
         If e.RowIndex >= 0 Then
 
-            If (DifferencesGrid.Columns(e.ColumnIndex).Name = "Add reference Server") Then
+            If (dgServerSelByreports.Columns(e.ColumnIndex).Name = "Add reference Server") Then
                 Dim refservers As New Dictionary(Of String, String)
-                GetServersForSelectedReport(DifferencesGrid.Rows(e.RowIndex).Cells("ReportName").Value, refservers)
+                GetServersForSelectedReport(dgServerSelByreports.Rows(e.RowIndex).Cells("ReportName").Value, refservers)
                 objProgressDlg.IsReference = True
                 objProgressDlg.AddNodesFromdictionary(refservers)
                 objProgressDlg.SelectAllButton.Visible = False
                 objProgressDlg.ClearAllButton.Visible = False
                 objProgressDlg.Text = "Select reference server"
-                If Not DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "" Then
-                    CheckPreviousItemsReference(DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value, objProgressDlg)
+                If Not dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "" Then
+                    CheckPreviousItemsReference(dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value, objProgressDlg)
                 End If
                 objProgressDlg.ShowDialog()
                 If objProgressDlg.DialogResult = Windows.Forms.DialogResult.OK Then
-                    DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = objProgressDlg.ServerListBox.CheckedItems.Item(0).ToString() & vbCrLf
-                    DifferencesGrid.CommitEdit(DataGridViewDataErrorContexts.Commit)
+                    dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = objProgressDlg.ServerListBox.CheckedItems.Item(0).ToString() & vbCrLf
+                    dgServerSelByreports.CommitEdit(DataGridViewDataErrorContexts.Commit)
                 End If
-            ElseIf (DifferencesGrid.Columns(e.ColumnIndex).Name = "Add compared Servers") Then
+            ElseIf (dgServerSelByreports.Columns(e.ColumnIndex).Name = "Add compared Servers") Then
 
                 Dim compservers As New Dictionary(Of String, String)
-                GetServersForSelectedReport(DifferencesGrid.Rows(e.RowIndex).Cells("ReportName").Value, compservers)
+                GetServersForSelectedReport(dgServerSelByreports.Rows(e.RowIndex).Cells("ReportName").Value, compservers)
                 objProgressDlg.IsReference = False
                 objProgressDlg.AddNodesFromdictionary(compservers)
                 objProgressDlg.SelectAllButton.Visible = True
                 objProgressDlg.ClearAllButton.Visible = True
                 objProgressDlg.Text = "Select compared server(s)"
-                If Not DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "" Then
+                If Not dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "" Then
                     Dim tmplist As List(Of String) = New List(Of String)
                     Dim tmpista As String = String.Empty
-                    tmpista = DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value
+                    tmpista = dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value
                     Dim tmpitems() As String = Split(tmpista, vbCrLf)
                     Dim i As Integer
                     For i = 0 To tmpitems.Length - 1
@@ -178,40 +178,40 @@ Partial Public Class frmArchiveComparisonwizard
                 objProgressDlg.ShowDialog()
                 If objProgressDlg.DialogResult = Windows.Forms.DialogResult.OK Then
                     Dim tmpstr As StringBuilder = New StringBuilder()
-                    DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = ""
+                    dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = ""
                     For Each item As String In objProgressDlg.ServerListBox.CheckedItems
-                        DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value & item & vbCrLf
+                        dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value & item & vbCrLf
                     Next
                 End If
-            ElseIf (DifferencesGrid.Columns(e.ColumnIndex).Name = "Add reference domain") Then
+            ElseIf (dgServerSelByreports.Columns(e.ColumnIndex).Name = "Add reference domain") Then
                 Dim domainlist As List(Of String) = New List(Of String)
-                GetDomians_ForSelectedReport(DifferencesGrid.Rows(e.RowIndex).Cells("ReportName").Value, domainlist)
+                GetDomians_ForSelectedReport(dgServerSelByreports.Rows(e.RowIndex).Cells("ReportName").Value, domainlist)
                 objProgressDlg.IsReference = True
                 objProgressDlg.AddNodes(domainlist)
                 objProgressDlg.SelectAllButton.Visible = False
                 objProgressDlg.ClearAllButton.Visible = False
                 objProgressDlg.Text = "Select reference domain"
-                If Not DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "" Then
-                    CheckPreviousItemsReference(DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value, objProgressDlg)
+                If Not dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "" Then
+                    CheckPreviousItemsReference(dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value, objProgressDlg)
                 End If
                 objProgressDlg.ShowDialog()
                 If objProgressDlg.DialogResult = Windows.Forms.DialogResult.OK Then
-                    DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = objProgressDlg.ServerListBox.CheckedItems.Item(0).ToString() & vbCrLf
-                    DifferencesGrid.CommitEdit(DataGridViewDataErrorContexts.Commit)
+                    dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = objProgressDlg.ServerListBox.CheckedItems.Item(0).ToString() & vbCrLf
+                    dgServerSelByreports.CommitEdit(DataGridViewDataErrorContexts.Commit)
                 End If
-            ElseIf (DifferencesGrid.Columns(e.ColumnIndex).Name = "Add compared domain(s)") Then
+            ElseIf (dgServerSelByreports.Columns(e.ColumnIndex).Name = "Add compared domain(s)") Then
 
                 Dim domainlist As List(Of String) = New List(Of String)
-                GetDomians_ForSelectedReport(DifferencesGrid.Rows(e.RowIndex).Cells("ReportName").Value, domainlist)
+                GetDomians_ForSelectedReport(dgServerSelByreports.Rows(e.RowIndex).Cells("ReportName").Value, domainlist)
                 objProgressDlg.IsReference = False
                 objProgressDlg.AddNodes(domainlist)
                 objProgressDlg.SelectAllButton.Visible = True
                 objProgressDlg.ClearAllButton.Visible = True
                 objProgressDlg.Text = "Select compared domain(s)"
-                If Not DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "" Then
+                If Not dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "" Then
                     Dim tmplist As List(Of String) = New List(Of String)
                     Dim tmpista As String = String.Empty
-                    tmpista = DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value
+                    tmpista = dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value
                     Dim tmpitems() As String = Split(tmpista, vbCrLf)
                     Dim i As Integer
                     For i = 0 To tmpitems.Length - 1
@@ -224,9 +224,9 @@ Partial Public Class frmArchiveComparisonwizard
                 objProgressDlg.ShowDialog()
                 If objProgressDlg.DialogResult = Windows.Forms.DialogResult.OK Then
                     Dim tmpstr As StringBuilder = New StringBuilder()
-                    DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = ""
+                    dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = ""
                     For Each item As String In objProgressDlg.ServerListBox.CheckedItems
-                        DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = DifferencesGrid.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value & item & vbCrLf
+                        dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = dgServerSelByreports.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value & item & vbCrLf
                     Next
                 End If
 
@@ -244,7 +244,7 @@ Partial Public Class frmArchiveComparisonwizard
             If (CboRepSelByreports.SelectedItem = "Server reports") Then
                 Me.ArchiveSplitContainer.Panel2Collapsed = False
                 Dim row As DataGridViewRow
-                For Each row In DifferencesGrid.Rows
+                For Each row In dgServerSelByreports.Rows
 
                     Dim compservers As List(Of String) = New List(Of String)
                     Dim tmpitems() As String = Split(row.Cells("Compserver").Value, vbCrLf)
@@ -275,7 +275,7 @@ Partial Public Class frmArchiveComparisonwizard
             If (CboRepSelByreports.SelectedItem = "Domain reports") Then
                 Me.ArchiveSplitContainer.Panel2Collapsed = False
                 Dim row As DataGridViewRow
-                For Each row In DifferencesGrid.Rows
+                For Each row In dgServerSelByreports.Rows
 
                     Dim compdomains As List(Of String) = New List(Of String)
                     Dim tmpitems() As String = Split(row.Cells("Compdomain").Value, vbCrLf)
@@ -385,13 +385,13 @@ Partial Public Class frmArchiveComparisonwizard
         Dim affectedrows As Integer = 0
         Dim i As Integer
         ' Every row is processed, starting from row 0.
-        For i = affectedrows To DifferencesGrid.Rows.Count - 1
+        For i = affectedrows To dgServerSelByreports.Rows.Count - 1
             Dim tmplist As New List(Of String)
             Dim tmpservers As New Dictionary(Of String, String)
             Dim existitem As String = String.Empty
             ' Any combo selection other than "Domain reports" takes the server path.
             If (CboRepSelByreports.SelectedItem = "Domain reports") Then
-                GetDomians_ForSelectedReport(Me.DifferencesGrid.Rows(i).Cells("ReportName").Value, tmplist)
+                GetDomians_ForSelectedReport(Me.dgServerSelByreports.Rows(i).Cells("ReportName").Value, tmplist)
                 ' Only the first chosen item is applied, because a report has a single reference.
                 existitem = itemlist.Item(0).ToString()
                 For Each item As String In tmplist
@@ -401,7 +401,7 @@ Partial Public Class frmArchiveComparisonwizard
                     ' The match ignores case, so "srv1" matches "SRV1". The cell then gets the
                     ' chosen text as typed, not the report's own casing.
                     If String.Equals(existitem, tmp1) Then
-                        DifferencesGrid.Rows(i).Cells("Refdomain").Value = itemlist.Item(0).ToString()
+                        dgServerSelByreports.Rows(i).Cells("Refdomain").Value = itemlist.Item(0).ToString()
                         Exit For
                     Else
                         ' Entries seen before a match are collected, and the loop stops at the
@@ -417,14 +417,14 @@ Partial Public Class frmArchiveComparisonwizard
                 ' not 3. A report with no entries is never listed.
                 If UnapplicableServers.Count > 0 And tmplist.Count > 0 Then
                     If UnapplicableServers.Count = tmplist.Count Then
-                        If Not ReportsWithUnapplicableServers.Contains(DifferencesGrid.Rows(i).Cells("ReportName").Value) Then
-                            ReportsWithUnapplicableServers.Add(DifferencesGrid.Rows(i).Cells("ReportName").Value)
+                        If Not ReportsWithUnapplicableServers.Contains(dgServerSelByreports.Rows(i).Cells("ReportName").Value) Then
+                            ReportsWithUnapplicableServers.Add(dgServerSelByreports.Rows(i).Cells("ReportName").Value)
                         End If
                     End If
                 End If
                 UnapplicableServers.Clear()
             Else
-                GetServersForSelectedReport(Me.DifferencesGrid.Rows(i).Cells("ReportName").Value, tmpservers)
+                GetServersForSelectedReport(Me.dgServerSelByreports.Rows(i).Cells("ReportName").Value, tmpservers)
                 existitem = itemlist.Item(0).ToString()
                 ' The match is made on the dictionary values, not the keys, so the values must
                 ' hold the names offered in the dialog.
@@ -433,7 +433,7 @@ Partial Public Class frmArchiveComparisonwizard
                     existitem = existitem.ToUpper()
                     tmp1 = item.ToUpper()
                     If String.Equals(existitem, tmp1) Then
-                        Me.DifferencesGrid.Rows(i).Cells("Refserver").Value = itemlist.Item(0).ToString()
+                        Me.dgServerSelByreports.Rows(i).Cells("Refserver").Value = itemlist.Item(0).ToString()
                         Exit For
                     Else
                         If Not UnapplicableServers.Contains(item) Then
@@ -443,8 +443,8 @@ Partial Public Class frmArchiveComparisonwizard
                 Next
                 If UnapplicableServers.Count > 0 And tmpservers.Count > 0 Then
                     If UnapplicableServers.Count = tmpservers.Count Then
-                        If Not ReportsWithUnapplicableServers.Contains(DifferencesGrid.Rows(i).Cells("ReportName").Value) Then
-                            ReportsWithUnapplicableServers.Add(DifferencesGrid.Rows(i).Cells("ReportName").Value)
+                        If Not ReportsWithUnapplicableServers.Contains(dgServerSelByreports.Rows(i).Cells("ReportName").Value) Then
+                            ReportsWithUnapplicableServers.Add(dgServerSelByreports.Rows(i).Cells("ReportName").Value)
                         End If
                     End If
                 End If

@@ -7,31 +7,28 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents StatusLabel As Label
     Friend WithEvents LogoPictureBox As PictureBox
     Friend WithEvents WizardPagePanel As Panel
-    Friend WithEvents FirstOptionRadio As RadioButton
-    Friend WithEvents SecondOptionRadio As RadioButton
     Friend WithEvents MainSplitContainer As SplitContainer
-    Friend WithEvents SourceLabel As Label
-    Friend WithEvents TargetLabel As Label
+    Friend WithEvents ByDateCaptionLabel As Label
+    Friend WithEvents ByReportCaptionLabel As Label
     Friend WithEvents ComparisonSplitContainer As SplitContainer
     Friend WithEvents TargetPanel As Panel
     Friend WithEvents OptionsGroupBox As GroupBox
     Friend WithEvents SummaryPanel As Panel
     Friend WithEvents DetailsTextBox As RichTextBox
-    Friend WithEvents DetailsLabel As Label
-    Friend WithEvents SummaryLabel As Label
+    Friend WithEvents ByDateDescriptionLabel As Label
+    Friend WithEvents ByReportDescriptionLabel As Label
     Friend WithEvents TreeImageList As ImageList
     Friend WithEvents DetailsSplitContainer As SplitContainer
     Friend WithEvents ArchiveLabel As Label
     Friend WithEvents ArchiveSplitContainer As SplitContainer
     Friend WithEvents MainToolStrip As ToolStrip
-    Friend WithEvents DifferencesGrid As DataGridView
-    Friend WithEvents DifferenceTextColumn As DataGridViewTextBoxColumn
+    Friend WithEvents ReportNameColumn As DataGridViewTextBoxColumn
     Friend WithEvents GridSplitContainer As SplitContainer
     Friend WithEvents ListSplitContainer As SplitContainer
     Friend WithEvents RightSplitContainer As SplitContainer
     Friend WithEvents NameColumnHeader As ColumnHeader
     Friend WithEvents SecondaryToolStrip As ToolStrip
-    Friend WithEvents ToolStripStatusLabel As ToolStripLabel
+    Friend WithEvents ReportsTitleLabel As ToolStripLabel
     Friend WithEvents StatusToolStrip As ToolStrip
     Friend WithEvents FirstToolStripSeparator As ToolStripSeparator
     Friend WithEvents SecondToolStripSeparator As ToolStripSeparator
@@ -41,6 +38,6 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents CompReportsToolStrip As ToolStrip
     Friend WithEvents CompReportsTitleButton As ToolStripButton
     Friend WithEvents HideCompReportsButton As ToolStripButton
-    Friend WithEvents FooterPanel As Panel
+    Friend WithEvents ServerGridPanel As Panel
 End Class
 End Namespace

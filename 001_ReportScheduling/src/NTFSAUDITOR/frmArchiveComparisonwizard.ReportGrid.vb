@@ -203,8 +203,8 @@ Partial Public Class frmArchiveComparisonwizard
     ''' </summary>
     Private Sub ResetReportGrid(sender As Object, e As EventArgs) Handles CboRepSelByreports.SelectedValueChanged
         InitializeReportsTree(trvRepSelByreports)
-        DifferencesGrid.Rows.Clear()
-        DifferencesGrid.Columns.Clear()
+        dgServerSelByreports.Rows.Clear()
+        dgServerSelByreports.Columns.Clear()
     End Sub
 
     Private Sub OnTreeViewChanged(sender As Object, e As TreeViewEventArgs) Handles trvRepSelByreports.AfterCheck
@@ -292,7 +292,7 @@ Partial Public Class frmArchiveComparisonwizard
                     End If
                 Next
             Next
-            AddItemsToGridView(selectedreports, DifferencesGrid)
+            AddItemsToGridView(selectedreports, dgServerSelByreports)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "LoadSelectedreportsinGridView")
         End Try
@@ -304,8 +304,8 @@ Partial Public Class frmArchiveComparisonwizard
         Try
 
             ' Added once. The later inserts at 1 and 2 depend on this column being at 0.
-            If Not DifferencesGrid.Columns.Contains("ReportName") Then
-                DifferencesGrid.Columns.Add("ReportName", "Report Name")
+            If Not dgServerSelByreports.Columns.Contains("ReportName") Then
+                dgServerSelByreports.Columns.Add("ReportName", "Report Name")
             End If
 
             ' With no checked reports nothing is added, and every row is removed.
@@ -316,7 +316,7 @@ Partial Public Class frmArchiveComparisonwizard
                     ' A report already in the grid is not added again, so values the user typed
                     ' into it are kept.
                     If Not isItemPresentInGridView(itmValue) Then
-                        DifferencesGrid.Rows.Add(rowOk)
+                        dgServerSelByreports.Rows.Add(rowOk)
                     End If
                     rowOk = Nothing
                 Next
@@ -324,20 +324,20 @@ Partial Public Class frmArchiveComparisonwizard
                 ' reports while rows that stay keep their reference and compared values.
                 RemoveUnwnatedReports_GridView(itemlist)
                 If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
-                    If Not DifferencesGrid.Columns.Contains("Refdomain") Then
+                    If Not dgServerSelByreports.Columns.Contains("Refdomain") Then
                         ' The reference column is inserted at 1 before the compared column goes to
                         ' 2, which keeps ReportName at 0 and the reference column in front of the
                         ' compared one.
                         InsertTextColumn("Reference domain", "Refdomain", 1)
                     End If
-                    If Not DifferencesGrid.Columns.Contains("Compdomain") Then
+                    If Not dgServerSelByreports.Columns.Contains("Compdomain") Then
                         InsertTextColumn("Compared domain(s)", "Compdomain", 2)
                     End If
                 ElseIf Me.CboRepSelByreports.SelectedItem = "Server reports" Then
-                    If Not DifferencesGrid.Columns.Contains("Refserver") Then
+                    If Not dgServerSelByreports.Columns.Contains("Refserver") Then
                         InsertTextColumn("Reference Server", "Refserver", 1)
                     End If
-                    If Not DifferencesGrid.Columns.Contains("Compserver") Then
+                    If Not dgServerSelByreports.Columns.Contains("Compserver") Then
                         InsertTextColumn("Compared Servers", "Compserver", 2)
                     End If
                 End If
@@ -358,7 +358,7 @@ Partial Public Class frmArchiveComparisonwizard
         Dim bFound As Boolean = False
         Try
             Dim dgRow As DataGridViewRow
-            For Each dgRow In DifferencesGrid.Rows
+            For Each dgRow In dgServerSelByreports.Rows
                 If dgRow.Cells("ReportName").Value = item Then
                     bFound = True
                     Exit For
@@ -373,10 +373,10 @@ Partial Public Class frmArchiveComparisonwizard
         Dim dgrow As DataGridViewRow
         ' Walks from the last row down because removing a row shifts the indices of the rows after
         ' it.
-        For rowIndex As Integer = DifferencesGrid.Rows.Count - 1 To 0 Step -1
-            dgrow = DifferencesGrid.Rows(rowIndex)
+        For rowIndex As Integer = dgServerSelByreports.Rows.Count - 1 To 0 Step -1
+            dgrow = dgServerSelByreports.Rows(rowIndex)
             If Not ISItemPresent_InList(dgrow.Cells("ReportName").Value, itemlist) Then
-                DifferencesGrid.Rows.Remove(dgrow)
+                dgServerSelByreports.Rows.Remove(dgrow)
             End If
         Next
     End Function
@@ -386,22 +386,22 @@ Partial Public Class frmArchiveComparisonwizard
         Try
             ' Any category other than "Domain reports" is checked against the server columns. A
             ' grid with no rows returns True.
-            For itmCount = 0 To DifferencesGrid.Rows.Count - 1
+            For itmCount = 0 To dgServerSelByreports.Rows.Count - 1
                 If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
-                    If Me.DifferencesGrid.Rows(itmCount).Cells("Refdomain").Value = "Add" & vbNewLine Then
+                    If Me.dgServerSelByreports.Rows(itmCount).Cells("Refdomain").Value = "Add" & vbNewLine Then
                         bool_input = False
                         Exit For
                     End If
-                    If Me.DifferencesGrid.Rows(itmCount).Cells("Compdomain").Value = "Add" & vbNewLine Then
+                    If Me.dgServerSelByreports.Rows(itmCount).Cells("Compdomain").Value = "Add" & vbNewLine Then
                         bool_input = False
                         Exit For
                     End If
                 Else
-                    If Me.DifferencesGrid.Rows(itmCount).Cells("Refserver").Value = "Add" & vbNewLine Then
+                    If Me.dgServerSelByreports.Rows(itmCount).Cells("Refserver").Value = "Add" & vbNewLine Then
                         bool_input = False
                         Exit For
                     End If
-                    If Me.DifferencesGrid.Rows(itmCount).Cells("Compserver").Value = "Add" & vbNewLine Then
+                    If Me.dgServerSelByreports.Rows(itmCount).Cells("Compserver").Value = "Add" & vbNewLine Then
                         bool_input = False
                         Exit For
                     End If
@@ -414,8 +414,8 @@ Partial Public Class frmArchiveComparisonwizard
     End Function
     Private Sub FillEmptyCellsWithAdd()
         ' Runs after the columns exist, and the ReportName column is widened on every refill.
-        DifferencesGrid.Columns("ReportName").Width = 200
-        For Each dgrow As DataGridViewRow In DifferencesGrid.Rows
+        dgServerSelByreports.Columns("ReportName").Width = 200
+        For Each dgrow As DataGridViewRow In dgServerSelByreports.Rows
             If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
                 ' New cells hold Nothing, and with late binding Nothing compares equal to "", so
                 ' fresh cells get the placeholder too.
@@ -446,8 +446,8 @@ Partial Public Class frmArchiveComparisonwizard
             .Name = ColumnName
         End With
         ' Callers check for duplicate names before calling this.
-        If Not DifferencesGrid.Columns.Contains(FolderspathColumn) Then
-            DifferencesGrid.Columns.Insert(Index, FolderspathColumn)
+        If Not dgServerSelByreports.Columns.Contains(FolderspathColumn) Then
+            dgServerSelByreports.Columns.Insert(Index, FolderspathColumn)
         End If
     End Sub
     Private Sub AddLinkColumn(ByVal HdrText As String, ByVal linktext As String)
@@ -463,7 +463,7 @@ Partial Public Class frmArchiveComparisonwizard
             .Text = linktext
             .Name = HdrText
         End With
-        DifferencesGrid.Columns.Add(ReportColumn)
+        dgServerSelByreports.Columns.Add(ReportColumn)
     End Sub
 End Class
 End Namespace

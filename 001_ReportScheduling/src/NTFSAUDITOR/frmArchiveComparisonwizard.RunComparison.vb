@@ -79,11 +79,11 @@ Partial Public Class frmArchiveComparisonwizard
         OnSelectAllCheckedChanged(objSender, New EventArgs)
     End Sub
 
-    Private Sub OnCategoryCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles FirstOptionRadio.CheckedChanged, SecondOptionRadio.CheckedChanged
-        ' Both radios are handled here, so one switch runs this twice. Reading SecondOptionRadio
+    Private Sub OnCategoryCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optByreport.CheckedChanged, optByDate.CheckedChanged
+        ' Both radios are handled here, so one switch runs this twice. Reading optByDate
         ' keeps the result the same either way. These strings must match the ones tested in
         ' RunComparison exactly.
-        If Me.SecondOptionRadio.Checked Then
+        If Me.optByDate.Checked Then
             DatabaseHelper.SelectedCategory = "By Date"
         Else
             DatabaseHelper.SelectedCategory = "By reports"

@@ -16,7 +16,7 @@ Partial Public Class frmArchiveComparisonwizard
         objvaldialog.ReportListView.Items.Clear()
 
         Try
-            For i = 0 To DifferencesGrid.Rows.Count - 1
+            For i = 0 To dgServerSelByreports.Rows.Count - 1
 
                 Dim objlist As New List(Of String)
                 Dim objServerdictionary As Dictionary(Of String, String) = New Dictionary(Of String, String)
@@ -26,7 +26,7 @@ Partial Public Class frmArchiveComparisonwizard
                 ' Domain reports take their domains from the archive history database; any other
                 ' selection takes servers from the export settings XML.
                 If CboRepSelByreports.SelectedItem = "Domain reports" Then
-                    GetDomians_ForSelectedReport(DifferencesGrid.Rows(i).Cells("ReportName").Value, objlist)
+                    GetDomians_ForSelectedReport(dgServerSelByreports.Rows(i).Cells("ReportName").Value, objlist)
                     For Each ObjServerlistdata In itemlist
                         If ISItemPresent_InList(ObjServerlistdata, objlist) = False Then
                             If UnapplicableServers.Contains(ObjServerlistdata) = False Then
@@ -35,12 +35,12 @@ Partial Public Class frmArchiveComparisonwizard
                         End If
                     Next
                     If UnapplicableServers.Count > 0 Then
-                        If ReportsWithUnapplicableServers.Contains(DifferencesGrid.Rows(i).Cells("ReportName").Value) = False Then
-                            ReportsWithUnapplicableServers.Add(DifferencesGrid.Rows(i).Cells("ReportName").Value)
+                        If ReportsWithUnapplicableServers.Contains(dgServerSelByreports.Rows(i).Cells("ReportName").Value) = False Then
+                            ReportsWithUnapplicableServers.Add(dgServerSelByreports.Rows(i).Cells("ReportName").Value)
                         End If
                     End If
                     If UnapplicableServers.Count > 0 Then
-                        AddItemsAsGroup(DifferencesGrid.Rows(i).Cells("ReportName").Value, UnapplicableServers, objvaldialog)
+                        AddItemsAsGroup(dgServerSelByreports.Rows(i).Cells("ReportName").Value, UnapplicableServers, objvaldialog)
                     End If
                     ' Both lists are emptied after each row, so each report's group in the dialog
                     ' holds only the items that report lacks, and a later report does not carry
@@ -48,7 +48,7 @@ Partial Public Class frmArchiveComparisonwizard
                     UnapplicableServers.Clear()
                     ReportsWithUnapplicableServers.Clear()
                 Else
-                    GetServersForSelectedReport(DifferencesGrid.Rows(i).Cells("ReportName").Value, objServerdictionary)
+                    GetServersForSelectedReport(dgServerSelByreports.Rows(i).Cells("ReportName").Value, objServerdictionary)
                     For Each ObjServerlistdata In itemlist
                         If IsitemPresent_InDictionary(ObjServerlistdata, objServerdictionary) = False Then
                             If UnapplicableServers.Contains(ObjServerlistdata) = False Then
@@ -58,12 +58,12 @@ Partial Public Class frmArchiveComparisonwizard
 
                     Next
                     If UnapplicableServers.Count > 0 Then
-                        If ReportsWithUnapplicableServers.Contains(DifferencesGrid.Rows(i).Cells("ReportName").Value) = False Then
-                            ReportsWithUnapplicableServers.Add(DifferencesGrid.Rows(i).Cells("ReportName").Value)
+                        If ReportsWithUnapplicableServers.Contains(dgServerSelByreports.Rows(i).Cells("ReportName").Value) = False Then
+                            ReportsWithUnapplicableServers.Add(dgServerSelByreports.Rows(i).Cells("ReportName").Value)
                         End If
                     End If
                     If UnapplicableServers.Count > 0 Then
-                        AddItemsAsGroup(DifferencesGrid.Rows(i).Cells("ReportName").Value, UnapplicableServers, objvaldialog)
+                        AddItemsAsGroup(dgServerSelByreports.Rows(i).Cells("ReportName").Value, UnapplicableServers, objvaldialog)
                     End If
                     UnapplicableServers.Clear()
                     ReportsWithUnapplicableServers.Clear()
@@ -99,7 +99,7 @@ Partial Public Class frmArchiveComparisonwizard
     Public Sub ApplyServers(ByVal itemlist As List(Of String))
         ApplicableServersByReport.Clear()
         Try
-            For i = 0 To DifferencesGrid.Rows.Count - 1
+            For i = 0 To dgServerSelByreports.Rows.Count - 1
 
                 Dim objlist As New List(Of String)
                 Dim objServerdictionary As Dictionary(Of String, String) = New Dictionary(Of String, String)
@@ -110,19 +110,19 @@ Partial Public Class frmArchiveComparisonwizard
                     ' The cell is reset before appending, so applying again does not pile up
                     ' earlier values. Each applicable item is followed by a newline: choosing A, B
                     ' and C for a report that has A and C gives "A", newline, "C", newline.
-                    DifferencesGrid.Rows(i).Cells("Compdomain").Value = ""
-                    GetDomians_ForSelectedReport(DifferencesGrid.Rows(i).Cells("ReportName").Value, objlist)
+                    dgServerSelByreports.Rows(i).Cells("Compdomain").Value = ""
+                    GetDomians_ForSelectedReport(dgServerSelByreports.Rows(i).Cells("ReportName").Value, objlist)
                     For Each ObjServerlistdata In itemlist
                         If ISItemPresent_InList(ObjServerlistdata, objlist) = True Then
-                            DifferencesGrid.Rows(i).Cells("Compdomain").Value = DifferencesGrid.Rows(i).Cells("Compdomain").Value & ObjServerlistdata & vbNewLine
+                            dgServerSelByreports.Rows(i).Cells("Compdomain").Value = dgServerSelByreports.Rows(i).Cells("Compdomain").Value & ObjServerlistdata & vbNewLine
                         End If
                     Next
                 Else
-                    DifferencesGrid.Rows(i).Cells("Compserver").Value = ""
-                    GetServersForSelectedReport(DifferencesGrid.Rows(i).Cells("ReportName").Value, objServerdictionary)
+                    dgServerSelByreports.Rows(i).Cells("Compserver").Value = ""
+                    GetServersForSelectedReport(dgServerSelByreports.Rows(i).Cells("ReportName").Value, objServerdictionary)
                     For Each ObjServerlistdata In itemlist
                         If IsitemPresent_InDictionary(ObjServerlistdata, objServerdictionary) = True Then
-                            DifferencesGrid.Rows(i).Cells("Compserver").Value = DifferencesGrid.Rows(i).Cells("Compserver").Value & ObjServerlistdata & vbNewLine
+                            dgServerSelByreports.Rows(i).Cells("Compserver").Value = dgServerSelByreports.Rows(i).Cells("Compserver").Value & ObjServerlistdata & vbNewLine
                         End If
                     Next
                 End If
@@ -320,12 +320,12 @@ Partial Public Class frmArchiveComparisonwizard
     Public Sub LoadReports_For_RefTimePeriodSelection()
 
         Try
-            If DifferencesGrid.RowCount > 0 Then
+            If dgServerSelByreports.RowCount > 0 Then
                 ' Roots for reports no longer in ReportNames are removed before the grid rows are
                 ' loaded again.
                 CleanupReports_ForRefTimePeriodSelction(ReportNames)
                 If CboRepSelByreports.SelectedItem = "Domain reports" Then
-                    For Each row As DataGridViewRow In DifferencesGrid.Rows
+                    For Each row As DataGridViewRow In dgServerSelByreports.Rows
                         LoadItemsReferenceServerByreports(row.Cells("ReportName").Value.ToString(), row.Cells("Refdomain").Value.ToString())
                     Next
                     ' At least one grid row means at least one root node exists here, so Nodes(0)
@@ -333,7 +333,7 @@ Partial Public Class frmArchiveComparisonwizard
                     trvRefServerTimeSelByreports.SelectedNode = trvRefServerTimeSelByreports.Nodes(0)
                     trvRefServerTimeSelByreports.ExpandAll()
                 ElseIf CboRepSelByreports.SelectedItem = "Server reports" Then
-                    For Each row As DataGridViewRow In DifferencesGrid.Rows
+                    For Each row As DataGridViewRow In dgServerSelByreports.Rows
                         LoadItemsReferenceServerByreports(row.Cells("ReportName").Value.ToString(), row.Cells("RefServer").Value.ToString())
                     Next
                     trvRefServerTimeSelByreports.SelectedNode = trvRefServerTimeSelByreports.Nodes(0)

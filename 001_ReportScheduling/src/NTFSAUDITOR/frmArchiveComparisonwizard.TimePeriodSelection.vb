@@ -203,13 +203,13 @@ Partial Public Class frmArchiveComparisonwizard
     Public Sub LoadReportsForComparedTimePeriodSelection()
         Try
 
-            If DifferencesGrid.RowCount > 0 Then
+            If dgServerSelByreports.RowCount > 0 Then
                 ' Clears earlier compared entries first so a reload does not add the same reports
                 ' twice.
                 CleanupReports_ForCompTimePeriodSelction(ReportNames)
                 If Me.CboRepSelByreports.SelectedItem = "Domain reports" Then
 
-                    For Each domainrow As DataGridViewRow In DifferencesGrid.Rows
+                    For Each domainrow As DataGridViewRow In dgServerSelByreports.Rows
                         Dim comparedportlist As List(Of String) = New List(Of String)
                         Dim dataheader As String = String.Empty
                         dataheader = domainrow.Cells("Compdomain").Value.ToString()
@@ -233,7 +233,7 @@ Partial Public Class frmArchiveComparisonwizard
                     Me.trvCompTimeSelection.SelectedNode = Me.trvCompTimeSelection.Nodes(0)
                     Me.trvCompTimeSelection.ExpandAll()
                 Else
-                    For Each domainrow As DataGridViewRow In DifferencesGrid.Rows
+                    For Each domainrow As DataGridViewRow In dgServerSelByreports.Rows
                         Dim comparedportlist As List(Of String) = New List(Of String)
                         Dim dataheader As String = String.Empty
                         dataheader = domainrow.Cells("CompServer").Value.ToString()

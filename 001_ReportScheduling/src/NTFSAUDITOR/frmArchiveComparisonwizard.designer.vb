@@ -19,12 +19,12 @@ Partial Class frmArchiveComparisonwizard
         Me.cmdNext = New System.Windows.Forms.Button()
         Me.cmdBack = New System.Windows.Forms.Button()
         Me.WizardPagePanel = New System.Windows.Forms.Panel()
-        Me.SummaryLabel = New System.Windows.Forms.Label()
-        Me.DetailsLabel = New System.Windows.Forms.Label()
-        Me.TargetLabel = New System.Windows.Forms.Label()
-        Me.SourceLabel = New System.Windows.Forms.Label()
-        Me.FirstOptionRadio = New System.Windows.Forms.RadioButton()
-        Me.SecondOptionRadio = New System.Windows.Forms.RadioButton()
+        Me.ByReportDescriptionLabel = New System.Windows.Forms.Label()
+        Me.ByDateDescriptionLabel = New System.Windows.Forms.Label()
+        Me.ByReportCaptionLabel = New System.Windows.Forms.Label()
+        Me.ByDateCaptionLabel = New System.Windows.Forms.Label()
+        Me.optByreport = New System.Windows.Forms.RadioButton()
+        Me.optByDate = New System.Windows.Forms.RadioButton()
         Me.pnlRefSelByArchives = New System.Windows.Forms.Panel()
         Me.MainSplitContainer = New System.Windows.Forms.SplitContainer()
         Me.trvRefNameSelByArchives = New System.Windows.Forms.TreeView()
@@ -34,7 +34,7 @@ Partial Class frmArchiveComparisonwizard
         Me.NameColumnHeader = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
         Me.trvReportlistRefSeleByArchives = New System.Windows.Forms.TreeView()
         Me.SecondaryToolStrip = New System.Windows.Forms.ToolStrip()
-        Me.ToolStripStatusLabel = New System.Windows.Forms.ToolStripLabel()
+        Me.ReportsTitleLabel = New System.Windows.Forms.ToolStripLabel()
         Me.TlbutHide = New System.Windows.Forms.ToolStripButton()
         Me.StatusToolStrip = New System.Windows.Forms.ToolStrip()
         Me.FirstToolStripSeparator = New System.Windows.Forms.ToolStripSeparator()
@@ -74,9 +74,9 @@ Partial Class frmArchiveComparisonwizard
         Me.trvRepSelByreports = New System.Windows.Forms.TreeView()
         Me.PnlServerSelByreports = New System.Windows.Forms.Panel()
         Me.ArchiveSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.FooterPanel = New System.Windows.Forms.Panel()
-        Me.DifferencesGrid = New System.Windows.Forms.DataGridView()
-        Me.DifferenceTextColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.ServerGridPanel = New System.Windows.Forms.Panel()
+        Me.dgServerSelByreports = New System.Windows.Forms.DataGridView()
+        Me.ReportNameColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.trvSerSettingsByreports = New System.Windows.Forms.TreeView()
         Me.MainToolStrip = New System.Windows.Forms.ToolStrip()
         Me.CloseToolStripButton = New System.Windows.Forms.ToolStripButton()
@@ -124,8 +124,8 @@ Partial Class frmArchiveComparisonwizard
         Me.ArchiveSplitContainer.Panel1.SuspendLayout()
         Me.ArchiveSplitContainer.Panel2.SuspendLayout()
         Me.ArchiveSplitContainer.SuspendLayout()
-        Me.FooterPanel.SuspendLayout()
-        CType(Me.DifferencesGrid, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.ServerGridPanel.SuspendLayout()
+        CType(Me.dgServerSelByreports, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.MainToolStrip.SuspendLayout()
         Me.pnlRefServerTimeSelByreports.SuspendLayout()
         Me.GridSplitContainer.Panel1.SuspendLayout()
@@ -227,74 +227,74 @@ Partial Class frmArchiveComparisonwizard
         Me.WizardPagePanel.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
-        Me.WizardPagePanel.Controls.Add(Me.SummaryLabel)
-        Me.WizardPagePanel.Controls.Add(Me.DetailsLabel)
-        Me.WizardPagePanel.Controls.Add(Me.TargetLabel)
-        Me.WizardPagePanel.Controls.Add(Me.SourceLabel)
-        Me.WizardPagePanel.Controls.Add(Me.FirstOptionRadio)
-        Me.WizardPagePanel.Controls.Add(Me.SecondOptionRadio)
+        Me.WizardPagePanel.Controls.Add(Me.ByReportDescriptionLabel)
+        Me.WizardPagePanel.Controls.Add(Me.ByDateDescriptionLabel)
+        Me.WizardPagePanel.Controls.Add(Me.ByReportCaptionLabel)
+        Me.WizardPagePanel.Controls.Add(Me.ByDateCaptionLabel)
+        Me.WizardPagePanel.Controls.Add(Me.optByreport)
+        Me.WizardPagePanel.Controls.Add(Me.optByDate)
         Me.WizardPagePanel.Location = New System.Drawing.Point(1, 71)
         Me.WizardPagePanel.Name = "pnlCategorySelection"
         Me.WizardPagePanel.Size = New System.Drawing.Size(711, 326)
         Me.WizardPagePanel.TabIndex = 0
         Me.WizardPagePanel.TabStop = True
         '
-        'SummaryLabel
+        'ByReportDescriptionLabel
         '
-        Me.SummaryLabel.Location = New System.Drawing.Point(102, 147)
-        Me.SummaryLabel.Name = "Label4"
-        Me.SummaryLabel.Size = New System.Drawing.Size(399, 38)
-        Me.SummaryLabel.TabIndex = 0
-        Me.SummaryLabel.Text = "Compares the  reports of  one Machine/Domain  against any other Machine/Domain pr" & _
+        Me.ByReportDescriptionLabel.Location = New System.Drawing.Point(102, 147)
+        Me.ByReportDescriptionLabel.Name = "Label4"
+        Me.ByReportDescriptionLabel.Size = New System.Drawing.Size(399, 38)
+        Me.ByReportDescriptionLabel.TabIndex = 0
+        Me.ByReportDescriptionLabel.Text = "Compares the  reports of  one Machine/Domain  against any other Machine/Domain pr" & _
             "esent in different archives."
         '
-        'DetailsLabel
+        'ByDateDescriptionLabel
         '
-        Me.DetailsLabel.Location = New System.Drawing.Point(92, 65)
-        Me.DetailsLabel.Name = "Label3"
-        Me.DetailsLabel.Size = New System.Drawing.Size(433, 34)
-        Me.DetailsLabel.TabIndex = 0
-        Me.DetailsLabel.Text = "Compares all the reports present inside reference archive with other compared arc" & _
+        Me.ByDateDescriptionLabel.Location = New System.Drawing.Point(92, 65)
+        Me.ByDateDescriptionLabel.Name = "Label3"
+        Me.ByDateDescriptionLabel.Size = New System.Drawing.Size(433, 34)
+        Me.ByDateDescriptionLabel.TabIndex = 0
+        Me.ByDateDescriptionLabel.Text = "Compares all the reports present inside reference archive with other compared arc" & _
             "hives."
         '
-        'TargetLabel
+        'ByReportCaptionLabel
         '
-        Me.TargetLabel.Location = New System.Drawing.Point(95, 128)
-        Me.TargetLabel.Name = "Label2"
-        Me.TargetLabel.Size = New System.Drawing.Size(67, 15)
-        Me.TargetLabel.TabIndex = 0
-        Me.TargetLabel.Text = "Description:"
+        Me.ByReportCaptionLabel.Location = New System.Drawing.Point(95, 128)
+        Me.ByReportCaptionLabel.Name = "Label2"
+        Me.ByReportCaptionLabel.Size = New System.Drawing.Size(67, 15)
+        Me.ByReportCaptionLabel.TabIndex = 0
+        Me.ByReportCaptionLabel.Text = "Description:"
         '
-        'SourceLabel
+        'ByDateCaptionLabel
         '
-        Me.SourceLabel.Location = New System.Drawing.Point(92, 45)
-        Me.SourceLabel.Name = "Label1"
-        Me.SourceLabel.Size = New System.Drawing.Size(65, 20)
-        Me.SourceLabel.TabIndex = 0
-        Me.SourceLabel.Text = "Description:"
+        Me.ByDateCaptionLabel.Location = New System.Drawing.Point(92, 45)
+        Me.ByDateCaptionLabel.Name = "Label1"
+        Me.ByDateCaptionLabel.Size = New System.Drawing.Size(65, 20)
+        Me.ByDateCaptionLabel.TabIndex = 0
+        Me.ByDateCaptionLabel.Text = "Description:"
         '
-        'FirstOptionRadio
+        'optByreport
         '
-        Me.FirstOptionRadio.AutoSize = True
-        Me.FirstOptionRadio.Location = New System.Drawing.Point(74, 107)
-        Me.FirstOptionRadio.Name = "optByreport"
-        Me.FirstOptionRadio.Size = New System.Drawing.Size(119, 17)
-        Me.FirstOptionRadio.TabIndex = 4
-        Me.FirstOptionRadio.TabStop = True
-        Me.FirstOptionRadio.Text = "Compare by  reports"
-        Me.FirstOptionRadio.UseVisualStyleBackColor = True
+        Me.optByreport.AutoSize = True
+        Me.optByreport.Location = New System.Drawing.Point(74, 107)
+        Me.optByreport.Name = "optByreport"
+        Me.optByreport.Size = New System.Drawing.Size(119, 17)
+        Me.optByreport.TabIndex = 4
+        Me.optByreport.TabStop = True
+        Me.optByreport.Text = "Compare by  reports"
+        Me.optByreport.UseVisualStyleBackColor = True
         '
-        'SecondOptionRadio
+        'optByDate
         '
-        Me.SecondOptionRadio.AutoSize = True
-        Me.SecondOptionRadio.Checked = True
-        Me.SecondOptionRadio.Location = New System.Drawing.Point(74, 25)
-        Me.SecondOptionRadio.Name = "optByDate"
-        Me.SecondOptionRadio.Size = New System.Drawing.Size(110, 17)
-        Me.SecondOptionRadio.TabIndex = 3
-        Me.SecondOptionRadio.TabStop = True
-        Me.SecondOptionRadio.Text = "Compare archives"
-        Me.SecondOptionRadio.UseVisualStyleBackColor = True
+        Me.optByDate.AutoSize = True
+        Me.optByDate.Checked = True
+        Me.optByDate.Location = New System.Drawing.Point(74, 25)
+        Me.optByDate.Name = "optByDate"
+        Me.optByDate.Size = New System.Drawing.Size(110, 17)
+        Me.optByDate.TabIndex = 3
+        Me.optByDate.TabStop = True
+        Me.optByDate.Text = "Compare archives"
+        Me.optByDate.UseVisualStyleBackColor = True
         '
         'pnlRefSelByArchives
         '
@@ -401,7 +401,7 @@ Partial Class frmArchiveComparisonwizard
         '
         Me.SecondaryToolStrip.BackColor = System.Drawing.SystemColors.GradientInactiveCaption
         Me.SecondaryToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel, Me.TlbutHide})
+        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ReportsTitleLabel, Me.TlbutHide})
         Me.SecondaryToolStrip.Location = New System.Drawing.Point(0, 0)
         Me.SecondaryToolStrip.Name = "ToolStripReports"
         Me.SecondaryToolStrip.RenderMode = System.Windows.Forms.ToolStripRenderMode.System
@@ -409,12 +409,12 @@ Partial Class frmArchiveComparisonwizard
         Me.SecondaryToolStrip.TabIndex = 1
         Me.SecondaryToolStrip.Text = "ToolStrip1"
         '
-        'ToolStripStatusLabel
+        'ReportsTitleLabel
         '
-        Me.ToolStripStatusLabel.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
-        Me.ToolStripStatusLabel.Name = "ToolStripLabel1"
-        Me.ToolStripStatusLabel.Size = New System.Drawing.Size(89, 22)
-        Me.ToolStripStatusLabel.Text = "List of reports "
+        Me.ReportsTitleLabel.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
+        Me.ReportsTitleLabel.Name = "ToolStripLabel1"
+        Me.ReportsTitleLabel.Size = New System.Drawing.Size(89, 22)
+        Me.ReportsTitleLabel.Text = "List of reports "
         '
         'TlbutHide
         '
@@ -845,7 +845,7 @@ Partial Class frmArchiveComparisonwizard
         '
         'ArchiveSplitContainer.Panel1
         '
-        Me.ArchiveSplitContainer.Panel1.Controls.Add(Me.FooterPanel)
+        Me.ArchiveSplitContainer.Panel1.Controls.Add(Me.ServerGridPanel)
         '
         'ArchiveSplitContainer.Panel2
         '
@@ -855,23 +855,23 @@ Partial Class frmArchiveComparisonwizard
         Me.ArchiveSplitContainer.SplitterDistance = 191
         Me.ArchiveSplitContainer.TabIndex = 5
         '
-        'FooterPanel
+        'ServerGridPanel
         '
-        Me.FooterPanel.Controls.Add(Me.DifferencesGrid)
-        Me.FooterPanel.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.FooterPanel.Location = New System.Drawing.Point(0, 0)
-        Me.FooterPanel.Name = "Panel2"
-        Me.FooterPanel.Size = New System.Drawing.Size(707, 187)
-        Me.FooterPanel.TabIndex = 2
+        Me.ServerGridPanel.Controls.Add(Me.dgServerSelByreports)
+        Me.ServerGridPanel.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ServerGridPanel.Location = New System.Drawing.Point(0, 0)
+        Me.ServerGridPanel.Name = "Panel2"
+        Me.ServerGridPanel.Size = New System.Drawing.Size(707, 187)
+        Me.ServerGridPanel.TabIndex = 2
         '
-        'DifferencesGrid
+        'dgServerSelByreports
         '
-        Me.DifferencesGrid.AllowUserToAddRows = False
-        Me.DifferencesGrid.AllowUserToDeleteRows = False
-        Me.DifferencesGrid.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
-        Me.DifferencesGrid.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.DisplayedCells
-        Me.DifferencesGrid.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
-        Me.DifferencesGrid.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DifferenceTextColumn})
+        Me.dgServerSelByreports.AllowUserToAddRows = False
+        Me.dgServerSelByreports.AllowUserToDeleteRows = False
+        Me.dgServerSelByreports.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
+        Me.dgServerSelByreports.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.DisplayedCells
+        Me.dgServerSelByreports.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
+        Me.dgServerSelByreports.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ReportNameColumn})
         DataGridViewCellStyle1.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle1.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle1.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -879,24 +879,24 @@ Partial Class frmArchiveComparisonwizard
         DataGridViewCellStyle1.SelectionBackColor = System.Drawing.SystemColors.Highlight
         DataGridViewCellStyle1.SelectionForeColor = System.Drawing.SystemColors.HighlightText
         DataGridViewCellStyle1.WrapMode = System.Windows.Forms.DataGridViewTriState.[True]
-        Me.DifferencesGrid.DefaultCellStyle = DataGridViewCellStyle1
-        Me.DifferencesGrid.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.DifferencesGrid.EditMode = System.Windows.Forms.DataGridViewEditMode.EditProgrammatically
-        Me.DifferencesGrid.Location = New System.Drawing.Point(0, 0)
-        Me.DifferencesGrid.MinimumSize = New System.Drawing.Size(100, 0)
-        Me.DifferencesGrid.MultiSelect = False
-        Me.DifferencesGrid.Name = "dgServerSelByreports"
-        Me.DifferencesGrid.ReadOnly = True
-        Me.DifferencesGrid.RowHeadersVisible = False
-        Me.DifferencesGrid.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
-        Me.DifferencesGrid.Size = New System.Drawing.Size(707, 187)
-        Me.DifferencesGrid.TabIndex = 0
+        Me.dgServerSelByreports.DefaultCellStyle = DataGridViewCellStyle1
+        Me.dgServerSelByreports.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.dgServerSelByreports.EditMode = System.Windows.Forms.DataGridViewEditMode.EditProgrammatically
+        Me.dgServerSelByreports.Location = New System.Drawing.Point(0, 0)
+        Me.dgServerSelByreports.MinimumSize = New System.Drawing.Size(100, 0)
+        Me.dgServerSelByreports.MultiSelect = False
+        Me.dgServerSelByreports.Name = "dgServerSelByreports"
+        Me.dgServerSelByreports.ReadOnly = True
+        Me.dgServerSelByreports.RowHeadersVisible = False
+        Me.dgServerSelByreports.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
+        Me.dgServerSelByreports.Size = New System.Drawing.Size(707, 187)
+        Me.dgServerSelByreports.TabIndex = 0
         '
-        'DifferenceTextColumn
+        'ReportNameColumn
         '
-        Me.DifferenceTextColumn.HeaderText = "Report Name"
-        Me.DifferenceTextColumn.Name = "ReportName"
-        Me.DifferenceTextColumn.ReadOnly = True
+        Me.ReportNameColumn.HeaderText = "Report Name"
+        Me.ReportNameColumn.Name = "ReportName"
+        Me.ReportNameColumn.ReadOnly = True
         '
         'trvSerSettingsByreports
         '
@@ -1135,8 +1135,8 @@ Partial Class frmArchiveComparisonwizard
         Me.ArchiveSplitContainer.Panel2.ResumeLayout(False)
         Me.ArchiveSplitContainer.Panel2.PerformLayout()
         Me.ArchiveSplitContainer.ResumeLayout(False)
-        Me.FooterPanel.ResumeLayout(False)
-        CType(Me.DifferencesGrid, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ServerGridPanel.ResumeLayout(False)
+        CType(Me.dgServerSelByreports, System.ComponentModel.ISupportInitialize).EndInit()
         Me.MainToolStrip.ResumeLayout(False)
         Me.MainToolStrip.PerformLayout()
         Me.pnlRefServerTimeSelByreports.ResumeLayout(False)
