@@ -39,7 +39,7 @@ Partial Class frmPowerSearchWizard
 		Dim TreeNode31 As System.Windows.Forms.TreeNode = New System.Windows.Forms.TreeNode("Read Permissions")
 		Dim TreeNode32 As System.Windows.Forms.TreeNode = New System.Windows.Forms.TreeNode("Change Permissions")
 		Dim TreeNode33 As System.Windows.Forms.TreeNode = New System.Windows.Forms.TreeNode("Take Ownership")
-		Me.PreviewLabel = New System.Windows.Forms.Label
+		Me.lblDescription = New System.Windows.Forms.Label
 		Me.lblBanner = New System.Windows.Forms.Label
 		Me.cmdClose = New System.Windows.Forms.Button
 		Me.cmdOK = New System.Windows.Forms.Button
@@ -80,15 +80,15 @@ Partial Class frmPowerSearchWizard
 		Me.txtReportDecription = New System.Windows.Forms.TextBox
 		Me.txtReportName = New System.Windows.Forms.TextBox
 		Me.DescriptionLabel = New System.Windows.Forms.Label
-		Me.StatusLabel = New System.Windows.Forms.Label
+		Me.SearchNameLabel = New System.Windows.Forms.Label
 		Me.ButtonLayoutPanel = New System.Windows.Forms.TableLayoutPanel
 		Me.pnlAccountsSelection = New System.Windows.Forms.Panel
-		Me.ImportButton = New System.Windows.Forms.Button
+		Me.ProfileTipButton = New System.Windows.Forms.Button
 		Me.TitleLabel = New System.Windows.Forms.Label
 		Me.SubtitleLabel = New System.Windows.Forms.Label
 		Me.NoteLabel = New System.Windows.Forms.Label
 		Me.cmdReset = New System.Windows.Forms.Button
-		Me.SearchButton = New System.Windows.Forms.Button
+		Me.cmdBrowse = New System.Windows.Forms.Button
 		Me.AccountComboBox = New System.Windows.Forms.ComboBox
 		Me.cmdRemoveAccounts = New System.Windows.Forms.Button
 		Me.cmdLoadLocalAccounts = New System.Windows.Forms.Button
@@ -128,15 +128,15 @@ Partial Class frmPowerSearchWizard
 		Me.grpPermissions.SuspendLayout()
 		Me.SuspendLayout()
 		'
-		'PreviewLabel
+		'lblDescription
 		'
-		Me.PreviewLabel.BackColor = System.Drawing.Color.White
-		Me.PreviewLabel.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-		Me.PreviewLabel.Location = New System.Drawing.Point(20, 18)
-		Me.PreviewLabel.Name = "lblDescription"
-		Me.PreviewLabel.Size = New System.Drawing.Size(612, 57)
-		Me.PreviewLabel.TabIndex = 15
-		Me.PreviewLabel.Text = "Label2"
+		Me.lblDescription.BackColor = System.Drawing.Color.White
+		Me.lblDescription.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+		Me.lblDescription.Location = New System.Drawing.Point(20, 18)
+		Me.lblDescription.Name = "lblDescription"
+		Me.lblDescription.Size = New System.Drawing.Size(612, 57)
+		Me.lblDescription.TabIndex = 15
+		Me.lblDescription.Text = "Label2"
 		'
 		'lblBanner
 		'
@@ -625,7 +625,7 @@ Partial Class frmPowerSearchWizard
 		Me.SecondaryPanel.Controls.Add(Me.txtReportDecription)
 		Me.SecondaryPanel.Controls.Add(Me.txtReportName)
 		Me.SecondaryPanel.Controls.Add(Me.DescriptionLabel)
-		Me.SecondaryPanel.Controls.Add(Me.StatusLabel)
+		Me.SecondaryPanel.Controls.Add(Me.SearchNameLabel)
 		Me.SecondaryPanel.Location = New System.Drawing.Point(0, 87)
 		Me.SecondaryPanel.Name = "pnlReportName"
 		Me.SecondaryPanel.Size = New System.Drawing.Size(674, 371)
@@ -655,15 +655,15 @@ Partial Class frmPowerSearchWizard
 		Me.DescriptionLabel.Text = "Search Description:"
 		Me.DescriptionLabel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
 		'
-		'StatusLabel
+		'SearchNameLabel
 		'
-		Me.StatusLabel.AutoSize = True
-		Me.StatusLabel.Location = New System.Drawing.Point(41, 33)
-		Me.StatusLabel.Name = "Label11"
-		Me.StatusLabel.Size = New System.Drawing.Size(75, 13)
-		Me.StatusLabel.TabIndex = 0
-		Me.StatusLabel.Text = "Search Name:"
-		Me.StatusLabel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+		Me.SearchNameLabel.AutoSize = True
+		Me.SearchNameLabel.Location = New System.Drawing.Point(41, 33)
+		Me.SearchNameLabel.Name = "Label11"
+		Me.SearchNameLabel.Size = New System.Drawing.Size(75, 13)
+		Me.SearchNameLabel.TabIndex = 0
+		Me.SearchNameLabel.Text = "Search Name:"
+		Me.SearchNameLabel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
 		'
 		'ButtonLayoutPanel
 		'
@@ -681,12 +681,12 @@ Partial Class frmPowerSearchWizard
 		'pnlAccountsSelection
 		'
 		Me.pnlAccountsSelection.BackColor = System.Drawing.SystemColors.Control
-		Me.pnlAccountsSelection.Controls.Add(Me.ImportButton)
+		Me.pnlAccountsSelection.Controls.Add(Me.ProfileTipButton)
 		Me.pnlAccountsSelection.Controls.Add(Me.TitleLabel)
 		Me.pnlAccountsSelection.Controls.Add(Me.SubtitleLabel)
 		Me.pnlAccountsSelection.Controls.Add(Me.NoteLabel)
 		Me.pnlAccountsSelection.Controls.Add(Me.cmdReset)
-		Me.pnlAccountsSelection.Controls.Add(Me.SearchButton)
+		Me.pnlAccountsSelection.Controls.Add(Me.cmdBrowse)
 		Me.pnlAccountsSelection.Controls.Add(Me.AccountComboBox)
 		Me.pnlAccountsSelection.Controls.Add(Me.cmdRemoveAccounts)
 		Me.pnlAccountsSelection.Controls.Add(Me.cmdLoadLocalAccounts)
@@ -706,21 +706,21 @@ Partial Class frmPowerSearchWizard
 		Me.pnlAccountsSelection.TabIndex = 165
 		Me.pnlAccountsSelection.Tag = "usersel"
 		'
-		'ImportButton
+		'ProfileTipButton
 		'
-		Me.ImportButton.AutoSize = True
-		Me.ImportButton.BackColor = System.Drawing.SystemColors.Control
-		Me.ImportButton.Cursor = System.Windows.Forms.Cursors.Hand
-		Me.ImportButton.FlatAppearance.BorderSize = 0
-		Me.ImportButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-		Me.ImportButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-		Me.ImportButton.Image = CType(Nodes.GetObject("Button1.Image"), System.Drawing.Image)
-		Me.ImportButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-		Me.ImportButton.Location = New System.Drawing.Point(480, 66)
-		Me.ImportButton.Name = "Button1"
-		Me.ImportButton.Size = New System.Drawing.Size(22, 22)
-		Me.ImportButton.TabIndex = 171
-		Me.ImportButton.UseVisualStyleBackColor = False
+		Me.ProfileTipButton.AutoSize = True
+		Me.ProfileTipButton.BackColor = System.Drawing.SystemColors.Control
+		Me.ProfileTipButton.Cursor = System.Windows.Forms.Cursors.Hand
+		Me.ProfileTipButton.FlatAppearance.BorderSize = 0
+		Me.ProfileTipButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+		Me.ProfileTipButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+		Me.ProfileTipButton.Image = CType(Nodes.GetObject("Button1.Image"), System.Drawing.Image)
+		Me.ProfileTipButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+		Me.ProfileTipButton.Location = New System.Drawing.Point(480, 66)
+		Me.ProfileTipButton.Name = "Button1"
+		Me.ProfileTipButton.Size = New System.Drawing.Size(22, 22)
+		Me.ProfileTipButton.TabIndex = 171
+		Me.ProfileTipButton.UseVisualStyleBackColor = False
 		'
 		'TitleLabel
 		'
@@ -758,14 +758,14 @@ Partial Class frmPowerSearchWizard
 		Me.cmdReset.Text = "Re&set"
 		Me.cmdReset.UseVisualStyleBackColor = True
 		'
-		'SearchButton
+		'cmdBrowse
 		'
-		Me.SearchButton.Location = New System.Drawing.Point(255, 36)
-		Me.SearchButton.Name = "cmdBrowse"
-		Me.SearchButton.Size = New System.Drawing.Size(214, 22)
-		Me.SearchButton.TabIndex = 165
-		Me.SearchButton.Text = "B&rowse and Select"
-		Me.SearchButton.UseVisualStyleBackColor = True
+		Me.cmdBrowse.Location = New System.Drawing.Point(255, 36)
+		Me.cmdBrowse.Name = "cmdBrowse"
+		Me.cmdBrowse.Size = New System.Drawing.Size(214, 22)
+		Me.cmdBrowse.TabIndex = 165
+		Me.cmdBrowse.Text = "B&rowse and Select"
+		Me.cmdBrowse.UseVisualStyleBackColor = True
 		'
 		'AccountComboBox
 		'
@@ -1077,7 +1077,7 @@ Partial Class frmPowerSearchWizard
 		Me.Controls.Add(Me.cmdCancel)
 		Me.Controls.Add(Me.Sep2)
 		Me.Controls.Add(Me.PreviewPictureRight)
-		Me.Controls.Add(Me.PreviewLabel)
+		Me.Controls.Add(Me.lblDescription)
 		Me.Controls.Add(Me.PreviewPictureLeft)
 		Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
 		Me.MaximizeBox = False

@@ -365,10 +365,10 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
             If intReportId > 200 And intReportId < 300 Then
                 If intReportId > 220 Then
                     lblBanner.Text = "Step 3 of 4: Select User/Group Account(s) (Optional)"
-                    PreviewLabel.Text = " This step is optional. Use this step to select specific user and/or group accounts for which you would like to view the permissions on files/folders."
+                    lblDescription.Text = " This step is optional. Use this step to select specific user and/or group accounts for which you would like to view the permissions on files/folders."
                 Else
                     lblBanner.Text = "Step 2 of 7: Select Shared Folder(s)"
-                    PreviewLabel.Text = FolderEntryHint
+                    lblDescription.Text = FolderEntryHint
                 End If
             End If
         Else
@@ -376,7 +376,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 1 of 4: Select Shared Folder(s) / Files"
-                        PreviewLabel.Text = FolderEntryHint
+                        lblDescription.Text = FolderEntryHint
                     End If
                 End If
             Else
@@ -389,12 +389,12 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                             If Me.ACEOption = "DACL" Then
 
                                 lblBanner.Text = "Step 2 of 4: Select Access Control Entry Type and Permissions"
-                                PreviewLabel.Text = "Select ACE type and permissions to search in the Access Control List of the selected share(s) / folder(s) / file(s)."
+                                lblDescription.Text = "Select ACE type and permissions to search in the Access Control List of the selected share(s) / folder(s) / file(s)."
 
                             Else
 
                                 lblBanner.Text = "Step 2 of 4: Select Audit Type and Permissions"
-                                PreviewLabel.Text = "Select Audit type and permissions to search in the Audit Control List of the selected share(s) / folder(s) / file(s)."
+                                lblDescription.Text = "Select Audit type and permissions to search in the Audit Control List of the selected share(s) / folder(s) / file(s)."
 
                             End If
                         End If
@@ -405,7 +405,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                         If intReportId > 200 And intReportId < 300 Then
                             If intReportId > 220 Then
                                 lblBanner.Text = "Step 4 of 4: Save Search"
-                                PreviewLabel.Text = "Enter a name and description for the search."
+                                lblDescription.Text = "Enter a name and description for the search."
                             End If
                         End If
                     Else
@@ -413,7 +413,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                             If intReportId > 200 And intReportId < 300 Then
                                 If intReportId > 220 Then
                                     lblBanner.Text = "Step 7 of 7: Summary"
-                                    PreviewLabel.Text = "Shows the details of the inputs selected for the report. Navigate through the tabs for changing the inputs."
+                                    lblDescription.Text = "Shows the details of the inputs selected for the report. Navigate through the tabs for changing the inputs."
                                 End If
                             End If
                         End If
@@ -434,16 +434,16 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
 
             Case 11
                 lblBanner.Text = "Step 1 of 7: Select Report"
-                PreviewLabel.Text = "This window shows the list of Built-in reports available for the selected Built-in report category. Select any Report to proceed."
+                lblDescription.Text = "This window shows the list of Built-in reports available for the selected Built-in report category. Select any Report to proceed."
 
             Case 51
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 1 of 7 : Select a server to view users and groups"
-                        PreviewLabel.Text = "Select a server or a Scan Profile (Computers) or a Scan Profile (Users/Groups) to retrieve available users and groups from."
+                        lblDescription.Text = "Select a server or a Scan Profile (Computers) or a Scan Profile (Users/Groups) to retrieve available users and groups from."
                     Else
                         lblBanner.Text = "Step 1 of 7: Select server(s) for Shared Folders-list"
-                        PreviewLabel.Text = FolderEntryHint
+                        lblDescription.Text = FolderEntryHint
                     End If
                 End If
 
@@ -451,10 +451,10 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 3 of 4: Select User/Group Account(s)"
-                        PreviewLabel.Text = "Select the user and/or group accounts for which you would like to view the permissions on files/folders."
+                        lblDescription.Text = "Select the user and/or group accounts for which you would like to view the permissions on files/folders."
                     Else
                         lblBanner.Text = "Step 2 of 7: Select Shared Folder(s)"
-                        PreviewLabel.Text = FolderEntryHint
+                        lblDescription.Text = FolderEntryHint
                     End If
                 End If
 
@@ -462,7 +462,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 1 of 4: Select Shared Folder(s) / Files"
-                        PreviewLabel.Text = FolderEntryHint
+                        lblDescription.Text = FolderEntryHint
                     End If
                 End If
 
@@ -470,7 +470,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 4 of 7: Select Shared Folder(s)"
-                        PreviewLabel.Text = "Select the list of shared folders, for which you want the report to be generated, from the enumerated list using the checkboxes. You may also type the UNC path of a folder that is not in the list, such as a folder that is not shared, and then click Add, to add it to the list."
+                        lblDescription.Text = "Select the list of shared folders, for which you want the report to be generated, from the enumerated list using the checkboxes. You may also type the UNC path of a folder that is not in the list, such as a folder that is not shared, and then click Add, to add it to the list."
                     End If
                 End If
 
@@ -478,7 +478,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 2 of 4: Select Access Control Type and Permissions"
-                        PreviewLabel.Text = "Select the access control type and permissions to search in ACE of the selected folder(s). "
+                        lblDescription.Text = "Select the access control type and permissions to search in ACE of the selected folder(s). "
                     End If
                 End If
 
@@ -486,7 +486,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 4 of 4: Select Permissions"
-                        PreviewLabel.Text = "Select the list of permissions, for which you want to search ACE list and reports to be generated. Click Advanced Permissions, to select advanced permissions for searching."
+                        lblDescription.Text = "Select the list of permissions, for which you want to search ACE list and reports to be generated. Click Advanced Permissions, to select advanced permissions for searching."
                     End If
                 End If
 
@@ -494,7 +494,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 4 of 4: Save Search"
-                        PreviewLabel.Text = "Enter a name and description for the search."
+                        lblDescription.Text = "Enter a name and description for the search."
                     End If
                 End If
 
@@ -502,7 +502,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                 If intReportId > 200 And intReportId < 300 Then
                     If intReportId > 220 Then
                         lblBanner.Text = "Step 7 of 7: Summary"
-                        PreviewLabel.Text = "Shows the details of the inputs selected for the report. Navigate through the tabs for changing the inputs."
+                        lblDescription.Text = "Shows the details of the inputs selected for the report. Navigate through the tabs for changing the inputs."
                     End If
                 End If
 
@@ -521,21 +521,21 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
         End If
 
         lblBanner.Text = ""
-        PreviewLabel.Text = ""
+        lblDescription.Text = ""
 
         If _currentPage = 1 Then
             lblBanner.Text = ":  Select Report"
-            PreviewLabel.Text = "This window shows the list of Built-in reports available for the selected Built-in report category. Select any Report to proceed."
+            lblDescription.Text = "This window shows the list of Built-in reports available for the selected Built-in report category. Select any Report to proceed."
         Else
             If _currentPage = 2 Then
                 If intReportId > 200 And intReportId < 300 Then
 
                     If intReportId > 220 Then
                         lblBanner.Text = ":  Select a server  to view users and groups"
-                        PreviewLabel.Text = "Select a server, to retrieve available users and groups from."
+                        lblDescription.Text = "Select a server, to retrieve available users and groups from."
                     Else
                         lblBanner.Text = ":  Select server(s) for Shared Folders-list"
-                        PreviewLabel.Text = "Select a server, to retrieve available Shared Folders-list from."
+                        lblDescription.Text = "Select a server, to retrieve available Shared Folders-list from."
                     End If
                 End If
             Else
@@ -544,10 +544,10 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
 
                         If intReportId > 220 Then
                             lblBanner.Text = ":  Select User/Group Account(s)"
-                            PreviewLabel.Text = "Select the user and/or group accounts for which you would like to view the permissions on files/folders."
+                            lblDescription.Text = "Select the user and/or group accounts for which you would like to view the permissions on files/folders."
                         Else
                             lblBanner.Text = ": Select Shared Folder(s)"
-                            PreviewLabel.Text = "Select the list of shared folders, for which you want the report to be generated, from the enumerated list using the checkboxes. You may also type the UNC path of a folder that is not in the list, such as a folder that is not shared, and then click Add, to add it to the list."
+                            lblDescription.Text = "Select the list of shared folders, for which you want the report to be generated, from the enumerated list using the checkboxes. You may also type the UNC path of a folder that is not in the list, such as a folder that is not shared, and then click Add, to add it to the list."
                         End If
                     End If
                 Else
@@ -556,7 +556,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                         If intReportId > 200 And intReportId < 300 Then
                             If intReportId > 220 Then
                                 lblBanner.Text = ":  Select server(s) for Shared Folders-list"
-                                PreviewLabel.Text = "Select one or more servers to retrieve available shares."
+                                lblDescription.Text = "Select one or more servers to retrieve available shares."
                             End If
                         End If
                     Else
@@ -564,7 +564,7 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
                             If intReportId > 200 And intReportId < 300 Then
                                 If intReportId > 220 Then
                                     lblBanner.Text = ":  Select Shared Folder(s)"
-                                    PreviewLabel.Text = "Select the list of shared folders, for which you want the report to be generated, from the enumerated list using the checkboxes. You may also type the UNC path of a folder that is not in the list, such as a folder that is not shared, and then click Add, to add it to the list."
+                                    lblDescription.Text = "Select the list of shared folders, for which you want the report to be generated, from the enumerated list using the checkboxes. You may also type the UNC path of a folder that is not in the list, such as a folder that is not shared, and then click Add, to add it to the list."
                                 End If
                             End If
                         End If

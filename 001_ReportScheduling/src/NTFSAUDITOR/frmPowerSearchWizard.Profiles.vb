@@ -197,7 +197,7 @@ Partial Public Class frmPowerSearchWizard
     End Sub
 
 
-    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ImportButton.Click
+    Private Sub ShowProfileTip(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ProfileTipButton.Click
         DatabaseHelper.ShowTipForUserProfile(HintToolTip, AccountComboBox, AccountComboBox)
     End Sub
     ''' <summary>

@@ -94,7 +94,7 @@ Partial Public Class frmPowerSearchWizard
     ''' Opens the account picker modally. Accounts are collected from its server tree only when the
     ''' dialog returns OK.
     ''' </summary>
-    Private Sub BrowseAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SearchButton.Click
+    Private Sub BrowseAccounts(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdBrowse.Click
         Dim frmAccount As New NTFSAuditorDomainScanner.frmAccLoadDlg()
 
         Dim ret As DialogResult

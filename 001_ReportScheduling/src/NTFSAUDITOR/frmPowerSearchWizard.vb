@@ -9,7 +9,6 @@ Partial Public Class frmPowerSearchWizard
     ''' </summary>
     Friend WithEvents PreviewPictureLeft As System.Windows.Forms.PictureBox
     Friend WithEvents PreviewPictureRight As System.Windows.Forms.PictureBox
-    Friend WithEvents PreviewLabel As System.Windows.Forms.Label
     ''' <summary>
     ''' Public fields can be read and replaced from outside this assembly, unlike the Friend fields.
     ''' A caller that assigns a new control to one moves this form's Handles clauses for that field
@@ -36,7 +35,7 @@ Partial Public Class frmPowerSearchWizard
     Friend WithEvents OptionsGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents SecondaryPanel As System.Windows.Forms.Panel
     Friend WithEvents DescriptionLabel As System.Windows.Forms.Label
-    Friend WithEvents StatusLabel As System.Windows.Forms.Label
+    Friend WithEvents SearchNameLabel As System.Windows.Forms.Label
     Friend WithEvents ButtonLayoutPanel As System.Windows.Forms.TableLayoutPanel
     Public WithEvents pnlAccountsSelection As System.Windows.Forms.Panel
     Friend WithEvents AccountComboBox As System.Windows.Forms.ComboBox
@@ -44,9 +43,8 @@ Partial Public Class frmPowerSearchWizard
     Public WithEvents lvwSelectedAccounts As System.Windows.Forms.ListView
     Public WithEvents ListView3 As System.Windows.Forms.ListView
     Public WithEvents Label4 As System.Windows.Forms.Label
-    Friend WithEvents SearchButton As System.Windows.Forms.Button
     Friend WithEvents PermissionsGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents ImportButton As System.Windows.Forms.Button
+    Friend WithEvents ProfileTipButton As System.Windows.Forms.Button
     Friend WithEvents TitleLabel As System.Windows.Forms.Label
     Friend WithEvents SubtitleLabel As System.Windows.Forms.Label
     Friend WithEvents NoteLabel As System.Windows.Forms.Label
