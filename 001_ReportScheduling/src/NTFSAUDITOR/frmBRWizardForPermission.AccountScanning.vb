@@ -215,7 +215,7 @@ ErrHandler:
         Try
             ' Servers are gathered only when the local option is selected; the account buttons are
             ' refreshed either way.
-            If LocalRadioButton.Checked Then
+            If optSelectServer.Checked Then
                 GetSelectedServers(tvwUserListServers)
             End If
             UpdateSelectedAccountButtons()

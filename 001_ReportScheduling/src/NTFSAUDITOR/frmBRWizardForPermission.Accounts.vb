@@ -67,24 +67,24 @@ Partial Public Class frmBRWizardForPermission
         End If
     End Sub
 
-    Private Sub OnNoOpEvent(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles AllUsersRadioButton.CheckedChanged
+    Private Sub OnNoOpEvent(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles optProfComputer.CheckedChanged
 
     End Sub
     ''' <summary>
     ''' Each radio button enables its own controls. Local enables the server tree, AllUsers the
     ''' profile combo and its buttons, and Domain the account profile combo and its buttons.
     ''' </summary>
-    Private Sub UpdateControlStates(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles AllUsersRadioButton.CheckedChanged, LocalRadioButton.CheckedChanged, DomainRadioButton.CheckedChanged
+    Private Sub UpdateControlStates(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles optProfComputer.CheckedChanged, optSelectServer.CheckedChanged, optProfUserGroup.CheckedChanged
 
-        tvwUserListServers.Enabled = LocalRadioButton.Checked
-        ServerComboBox.Enabled = AllUsersRadioButton.Checked
-        cmdNewProfile.Enabled = AllUsersRadioButton.Checked
-        cmdEditProfile.Enabled = AllUsersRadioButton.Checked
+        tvwUserListServers.Enabled = optSelectServer.Checked
+        cboSavedProfiles.Enabled = optProfComputer.Checked
+        cmdNewProfile.Enabled = optProfComputer.Checked
+        cmdEditProfile.Enabled = optProfComputer.Checked
 
-        ReportComboBox.Enabled = DomainRadioButton.Checked
-        PreviousButton.Enabled = DomainRadioButton.Checked
-        SkipButton.Enabled = DomainRadioButton.Checked
-        If (LocalRadioButton.Checked = True) Then
+        cboSavedAccProfile.Enabled = optProfUserGroup.Checked
+        cmdNewAccountProf.Enabled = optProfUserGroup.Checked
+        cmdEditAccountProf.Enabled = optProfUserGroup.Checked
+        If (optSelectServer.Checked = True) Then
             If tvwUserListServers.SelectedNode IsNot Nothing Then
                 cmdCancel.Enabled = HasCheckedNode(tvwUserListServers)
             End If
@@ -94,10 +94,10 @@ Partial Public Class frmBRWizardForPermission
         UpdateProfileButtonState(eventSender, eventArgs)
         UpdateAccountProfileButtonState(eventSender, eventArgs)
         ' The refresh button is enabled only in cluster mode with Local checked.
-        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory And LocalRadioButton.Checked = True Then
-            RefreshToolStripButton.Enabled = True
+        If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory And optSelectServer.Checked = True Then
+            tsbAddDomain.Enabled = True
         Else
-            RefreshToolStripButton.Enabled = False
+            tsbAddDomain.Enabled = False
         End If
 
     End Sub
@@ -107,10 +107,10 @@ Partial Public Class frmBRWizardForPermission
         Dim xProfileType As String = String.Empty
         Try
 
-            If (ServerComboBox.Items.Count > 0) Then
-                If (ServerComboBox.SelectedIndex >= 0) Then
-                    szProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ServerComboBox, ServerComboBox.SelectedIndex)
-                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, szProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, xProfileType, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
+            If (cboSavedProfiles.Items.Count > 0) Then
+                If (cboSavedProfiles.SelectedIndex >= 0) Then
+                    szProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(cboSavedProfiles, cboSavedProfiles.SelectedIndex)
+                    DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboSavedProfiles, szProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionCreateNew, xProfileType, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                 End If
             End If
 
@@ -123,13 +123,13 @@ Partial Public Class frmBRWizardForPermission
         Dim sProfile As String = String.Empty
         Dim xProfileType As String = String.Empty
         Try
-            If ServerComboBox.Items.Count > 0 Then
-                If ServerComboBox.SelectedIndex >= 0 Then
+            If cboSavedProfiles.Items.Count > 0 Then
+                If cboSavedProfiles.SelectedIndex >= 0 Then
                     ' Entries whose item data is -1 are not opened for editing. Creating a new
                     ' profile has no such check.
-                    If Microsoft.VisualBasic.Compatibility.VB6.GetItemData(ServerComboBox, ServerComboBox.SelectedIndex) <> -1 Then
-                        sProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ServerComboBox, ServerComboBox.SelectedIndex)
-                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(ServerComboBox, sProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, xProfileType, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
+                    If Microsoft.VisualBasic.Compatibility.VB6.GetItemData(cboSavedProfiles, cboSavedProfiles.SelectedIndex) <> -1 Then
+                        sProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(cboSavedProfiles, cboSavedProfiles.SelectedIndex)
+                        DomainTreeForms.DomainScanFunctions.InvokeScanProfileDialog(cboSavedProfiles, sProfile, NTFSAuditorCommon.mVariables.ScanProfileCreationDispositionEnum.spDispositionEditExisting, xProfileType, NTFSAuditorCommon.mGlob.CurrentPathNew("", True), NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), 1)
                     End If
                 End If
             End If
@@ -137,13 +137,13 @@ Partial Public Class frmBRWizardForPermission
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizardForPermission", "Editprofile_Click")
         End Try
     End Sub
-    Private Sub UpdateProfileButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ServerComboBox.SelectedIndexChanged
+    Private Sub UpdateProfileButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboSavedProfiles.SelectedIndexChanged
 
-        If (AllUsersRadioButton.Checked = True) Then
-            If (ServerComboBox.Items.Count > 0) Then
+        If (optProfComputer.Checked = True) Then
+            If (cboSavedProfiles.Items.Count > 0) Then
                 ' The "--Select a Profile--" entry and a blank entry both count as no selection.
                 ' And evaluates both comparisons.
-                If ServerComboBox.SelectedItem IsNot Nothing AndAlso (ServerComboBox.SelectedItem.ToString() <> "--Select a Profile--" And ServerComboBox.SelectedItem.ToString() <> "") Then
+                If cboSavedProfiles.SelectedItem IsNot Nothing AndAlso (cboSavedProfiles.SelectedItem.ToString() <> "--Select a Profile--" And cboSavedProfiles.SelectedItem.ToString() <> "") Then
                     cmdCancel.Enabled = True
                 Else
                     cmdCancel.Enabled = False
@@ -399,18 +399,18 @@ Partial Public Class frmBRWizardForPermission
         HelpToolTip.RemoveAll()
     End Sub
 
-    Private Sub CreateProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles PreviousButton.Click
+    Private Sub CreateProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdNewAccountProf.Click
         Try
-            DatabaseHelper.CreateAccountProfile(ReportComboBox)
+            DatabaseHelper.CreateAccountProfile(cboSavedAccProfile)
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizardForPermission", "cmdCreateAccountProf_Click")
         End Try
     End Sub
 
-    Private Sub UpdateAccountProfileButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ReportComboBox.SelectedIndexChanged
-        If (DomainRadioButton.Checked = True) Then
-            If (ReportComboBox.Items.Count > 0) Then
-                If ReportComboBox.SelectedItem.ToString() <> "--Select a Profile--" And ReportComboBox.SelectedItem.ToString() <> "" Then
+    Private Sub UpdateAccountProfileButtonState(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboSavedAccProfile.SelectedIndexChanged
+        If (optProfUserGroup.Checked = True) Then
+            If (cboSavedAccProfile.Items.Count > 0) Then
+                If cboSavedAccProfile.SelectedItem.ToString() <> "--Select a Profile--" And cboSavedAccProfile.SelectedItem.ToString() <> "" Then
                     cmdCancel.Enabled = True
                 Else
                     cmdCancel.Enabled = False
@@ -419,17 +419,17 @@ Partial Public Class frmBRWizardForPermission
         End If
     End Sub
 
-    Private Sub EditAccountProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles SkipButton.Click
+    Private Sub EditAccountProfileClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdEditAccountProf.Click
         Dim szProfile As String
         Dim ProfileType As String
         ProfileType = String.Empty
         szProfile = String.Empty
         Try
-            If ReportComboBox.Items.Count > 0 Then
-                If ReportComboBox.SelectedIndex >= 0 Then
+            If cboSavedAccProfile.Items.Count > 0 Then
+                If cboSavedAccProfile.SelectedIndex >= 0 Then
                     ' As with server profiles, entries whose item data is -1 are skipped.
-                    If Microsoft.VisualBasic.Compatibility.VB6.GetItemData(ReportComboBox, ReportComboBox.SelectedIndex) <> -1 Then
-                        szProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(ReportComboBox, ReportComboBox.SelectedIndex)
+                    If Microsoft.VisualBasic.Compatibility.VB6.GetItemData(cboSavedAccProfile, cboSavedAccProfile.SelectedIndex) <> -1 Then
+                        szProfile = Microsoft.VisualBasic.Compatibility.VB6.GetItemString(cboSavedAccProfile, cboSavedAccProfile.SelectedIndex)
                         DatabaseHelper.EditAccountProfile(szProfile)
                     End If
                 End If
@@ -556,7 +556,7 @@ Partial Public Class frmBRWizardForPermission
     Private Sub OnPlaceholderPaint(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.PaintEventArgs) Handles frUserListServerSelection.Paint
 
     End Sub
-    Private Sub AddDomainsFromForestClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BrowseButton2.Click
+    Private Sub AddDomainsFromForestClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdAddDomain.Click
         Try
             If (ADConnectionManager.EnumerateDomainsInForest()) Then
                 DatabaseHelper.FillTreeWithDomains(tvwUserListServers, False, False, "computers", False)
@@ -566,7 +566,7 @@ Partial Public Class frmBRWizardForPermission
             mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmBRWizardForPermission", "cmdAddDomain_Click")
         End Try
     End Sub
-    Private Sub AddDomainsClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RefreshToolStripButton.Click
+    Private Sub AddDomainsClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tsbAddDomain.Click
         Try
             Dim sDomainNames As String = ""
 

@@ -20,39 +20,39 @@ Me.frUserListServerSelection = New System.Windows.Forms.Panel
 Me.DetailLabel = New System.Windows.Forms.Label
 Me.DomainComboBox = New System.Windows.Forms.ComboBox
 Me.ActionToolStrip = New System.Windows.Forms.ToolStrip
-Me.RefreshToolStripButton = New System.Windows.Forms.ToolStripButton
-Me.BrowseButton2 = New System.Windows.Forms.Button
+Me.tsbAddDomain = New System.Windows.Forms.ToolStripButton
+Me.cmdAddDomain = New System.Windows.Forms.Button
 Me.InstructionLabel = New System.Windows.Forms.Label
-Me.PreviousButton = New System.Windows.Forms.Button
-Me.DomainRadioButton = New System.Windows.Forms.RadioButton
+Me.cmdNewAccountProf = New System.Windows.Forms.Button
+Me.optProfUserGroup = New System.Windows.Forms.RadioButton
 Me.cmdEditProfile = New System.Windows.Forms.Button
 Me.cmdNewProfile = New System.Windows.Forms.Button
-Me.AllUsersRadioButton = New System.Windows.Forms.RadioButton
-Me.LocalRadioButton = New System.Windows.Forms.RadioButton
+Me.optProfComputer = New System.Windows.Forms.RadioButton
+Me.optSelectServer = New System.Windows.Forms.RadioButton
 Me.tvwUserListServers = New System.Windows.Forms.TreeView
 Me.img16by16 = New System.Windows.Forms.ImageList(Me._components)
 Me.tvwSelected = New System.Windows.Forms.TreeView
 Me.lblUserSelection = New System.Windows.Forms.Label
-Me.ReportComboBox = New System.Windows.Forms.ComboBox
-Me.ServerComboBox = New System.Windows.Forms.ComboBox
+Me.cboSavedAccProfile = New System.Windows.Forms.ComboBox
+Me.cboSavedProfiles = New System.Windows.Forms.ComboBox
 Me.frShareListServerSelection = New System.Windows.Forms.Panel
 Me.tvwSharedFolderListServers = New System.Windows.Forms.TreeView
 Me.lblShareSelection = New System.Windows.Forms.Label
 Me.frSelectAccounts = New System.Windows.Forms.Panel
 Me.ClearSelectionButton = New System.Windows.Forms.Button
-Me.HelpButton = New System.Windows.Forms.Button
+Me.cmdReset = New System.Windows.Forms.Button
 Me.TipLabel = New System.Windows.Forms.Label
 Me.StatusLabel = New System.Windows.Forms.Label
 Me.AccountProfileComboBox = New System.Windows.Forms.ComboBox
 Me.cmdBrowse = New System.Windows.Forms.Button
-Me.ResetButton = New System.Windows.Forms.Button
+Me.cmdInfoHelp = New System.Windows.Forms.Button
 Me.cmdSpecifyAccountName = New System.Windows.Forms.Button
 Me.SearchTextBox = New System.Windows.Forms.TextBox
 Me.StatusLabel2 = New System.Windows.Forms.Label
 Me.cmdRemoveAccntFromList = New System.Windows.Forms.Button
 Me.lvwSelectedAccounts = New System.Windows.Forms.ListView
 Me.Label6 = New System.Windows.Forms.Label
-Me.ShowHiddenCheckBox = New System.Windows.Forms.CheckBox
+Me.chkUsethisEnum = New System.Windows.Forms.CheckBox
 Me.lvwAccountsList = New System.Windows.Forms.ListView
 Me.cmdAddAccntToList = New System.Windows.Forms.Button
 Me.Frame12 = New System.Windows.Forms.GroupBox
@@ -63,7 +63,7 @@ Me.chkGlobalGroup = New System.Windows.Forms.CheckBox
 Me.Label9 = New System.Windows.Forms.Label
 Me.Label3 = New System.Windows.Forms.Label
 Me.frFolders = New System.Windows.Forms.Panel
-Me.BrowseButton = New System.Windows.Forms.Button
+Me.cmdShareProfileInfo = New System.Windows.Forms.Button
 Me.Label10 = New System.Windows.Forms.Label
 Me.ProfileComboBox = New System.Windows.Forms.ComboBox
 Me.RemoveFolderButton = New System.Windows.Forms.Button
@@ -81,11 +81,11 @@ Me.Label1 = New System.Windows.Forms.Label
 Me.lblInfo = New System.Windows.Forms.Label
 Me.fraReportSelection = New System.Windows.Forms.Panel
 Me.ReportGroupBox = New System.Windows.Forms.GroupBox
-Me.FolderPathBox = New System.Windows.Forms.TextBox
+Me.txtDescription = New System.Windows.Forms.TextBox
 Me.tvwBuiltinReport = New System.Windows.Forms.TreeView
 Me.HelpToolTip = New System.Windows.Forms.ToolTip(Me._components)
 Me.HintToolTip = New System.Windows.Forms.ToolTip(Me._components)
-Me.SkipButton = New System.Windows.Forms.Button
+Me.cmdEditAccountProf = New System.Windows.Forms.Button
 Me.FooterPictureBox = New System.Windows.Forms.PictureBox
 Me.HeaderPictureBox = New System.Windows.Forms.PictureBox
 Me.WizardToolTip = New System.Windows.Forms.ToolTip(Me._components)
@@ -194,14 +194,14 @@ Me.frUserListServerSelection.BackColor = System.Drawing.SystemColors.Control
 Me.frUserListServerSelection.Controls.Add(Me.DetailLabel)
 Me.frUserListServerSelection.Controls.Add(Me.DomainComboBox)
 Me.frUserListServerSelection.Controls.Add(Me.ActionToolStrip)
-Me.frUserListServerSelection.Controls.Add(Me.BrowseButton2)
+Me.frUserListServerSelection.Controls.Add(Me.cmdAddDomain)
 Me.frUserListServerSelection.Controls.Add(Me.InstructionLabel)
-Me.frUserListServerSelection.Controls.Add(Me.PreviousButton)
-Me.frUserListServerSelection.Controls.Add(Me.DomainRadioButton)
+Me.frUserListServerSelection.Controls.Add(Me.cmdNewAccountProf)
+Me.frUserListServerSelection.Controls.Add(Me.optProfUserGroup)
 Me.frUserListServerSelection.Controls.Add(Me.cmdEditProfile)
 Me.frUserListServerSelection.Controls.Add(Me.cmdNewProfile)
-Me.frUserListServerSelection.Controls.Add(Me.AllUsersRadioButton)
-Me.frUserListServerSelection.Controls.Add(Me.LocalRadioButton)
+Me.frUserListServerSelection.Controls.Add(Me.optProfComputer)
+Me.frUserListServerSelection.Controls.Add(Me.optSelectServer)
 Me.frUserListServerSelection.Controls.Add(Me.tvwUserListServers)
 Me.frUserListServerSelection.Controls.Add(Me.tvwSelected)
 Me.frUserListServerSelection.Controls.Add(Me.lblUserSelection)
@@ -238,34 +238,34 @@ Me.ActionToolStrip.AutoSize = False
 Me.ActionToolStrip.CanOverflow = False
 Me.ActionToolStrip.Dock = System.Windows.Forms.DockStyle.None
 Me.ActionToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-Me.ActionToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RefreshToolStripButton})
+Me.ActionToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsbAddDomain})
 Me.ActionToolStrip.Location = New System.Drawing.Point(457, 27)
 Me.ActionToolStrip.Name = "tsAdd"
 Me.ActionToolStrip.Size = New System.Drawing.Size(91, 20)
 Me.ActionToolStrip.TabIndex = 104
 Me.ActionToolStrip.Text = "ToolStrip1"
 '
-'RefreshToolStripButton
+'tsbAddDomain
 '
-Me.RefreshToolStripButton.Image = CType(resources.GetObject("tsbAddDomain.Image"), System.Drawing.Image)
-Me.RefreshToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta
-Me.RefreshToolStripButton.Name = "tsbAddDomain"
-Me.RefreshToolStripButton.Size = New System.Drawing.Size(89, 17)
-Me.RefreshToolStripButton.Text = "Add Domains"
+Me.tsbAddDomain.Image = CType(resources.GetObject("tsbAddDomain.Image"), System.Drawing.Image)
+Me.tsbAddDomain.ImageTransparentColor = System.Drawing.Color.Magenta
+Me.tsbAddDomain.Name = "tsbAddDomain"
+Me.tsbAddDomain.Size = New System.Drawing.Size(89, 17)
+Me.tsbAddDomain.Text = "Add Domains"
 '
-'BrowseButton2
+'cmdAddDomain
 '
-Me.BrowseButton2.Image = CType(resources.GetObject("cmdAddDomain.Image"), System.Drawing.Image)
-Me.BrowseButton2.ImageAlign = System.Drawing.ContentAlignment.TopLeft
-Me.BrowseButton2.Location = New System.Drawing.Point(661, 192)
-Me.BrowseButton2.Name = "cmdAddDomain"
-Me.BrowseButton2.Size = New System.Drawing.Size(10, 19)
-Me.BrowseButton2.TabIndex = 103
-Me.BrowseButton2.Text = "Add Domains"
-Me.BrowseButton2.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
-Me.BrowseButton2.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-Me.BrowseButton2.UseVisualStyleBackColor = True
-Me.BrowseButton2.Visible = False
+Me.cmdAddDomain.Image = CType(resources.GetObject("cmdAddDomain.Image"), System.Drawing.Image)
+Me.cmdAddDomain.ImageAlign = System.Drawing.ContentAlignment.TopLeft
+Me.cmdAddDomain.Location = New System.Drawing.Point(661, 192)
+Me.cmdAddDomain.Name = "cmdAddDomain"
+Me.cmdAddDomain.Size = New System.Drawing.Size(10, 19)
+Me.cmdAddDomain.TabIndex = 103
+Me.cmdAddDomain.Text = "Add Domains"
+Me.cmdAddDomain.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+Me.cmdAddDomain.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+Me.cmdAddDomain.UseVisualStyleBackColor = True
+Me.cmdAddDomain.Visible = False
 '
 'InstructionLabel
 '
@@ -276,27 +276,27 @@ Me.InstructionLabel.TabIndex = 102
 Me.InstructionLabel.Text = "Profile Name:"
 Me.InstructionLabel.Visible = False
 '
-'PreviousButton
+'cmdNewAccountProf
 '
-Me.PreviousButton.Image = CType(resources.GetObject("cmdNewAccountProf.Image"), System.Drawing.Image)
-Me.PreviousButton.Location = New System.Drawing.Point(668, 295)
-Me.PreviousButton.Name = "cmdNewAccountProf"
-Me.PreviousButton.Size = New System.Drawing.Size(10, 10)
-Me.PreviousButton.TabIndex = 99
-Me.HintToolTip.SetToolTip(Me.PreviousButton, "New Profile")
-Me.PreviousButton.UseVisualStyleBackColor = True
-Me.PreviousButton.Visible = False
+Me.cmdNewAccountProf.Image = CType(resources.GetObject("cmdNewAccountProf.Image"), System.Drawing.Image)
+Me.cmdNewAccountProf.Location = New System.Drawing.Point(668, 295)
+Me.cmdNewAccountProf.Name = "cmdNewAccountProf"
+Me.cmdNewAccountProf.Size = New System.Drawing.Size(10, 10)
+Me.cmdNewAccountProf.TabIndex = 99
+Me.HintToolTip.SetToolTip(Me.cmdNewAccountProf, "New Profile")
+Me.cmdNewAccountProf.UseVisualStyleBackColor = True
+Me.cmdNewAccountProf.Visible = False
 '
-'DomainRadioButton
+'optProfUserGroup
 '
-Me.DomainRadioButton.Location = New System.Drawing.Point(660, 254)
-Me.DomainRadioButton.Name = "optProfUserGroup"
-Me.DomainRadioButton.Size = New System.Drawing.Size(11, 18)
-Me.DomainRadioButton.TabIndex = 97
-Me.DomainRadioButton.TabStop = True
-Me.DomainRadioButton.Text = "Select a Scan Profile (Users / Groups)"
-Me.DomainRadioButton.UseVisualStyleBackColor = True
-Me.DomainRadioButton.Visible = False
+Me.optProfUserGroup.Location = New System.Drawing.Point(660, 254)
+Me.optProfUserGroup.Name = "optProfUserGroup"
+Me.optProfUserGroup.Size = New System.Drawing.Size(11, 18)
+Me.optProfUserGroup.TabIndex = 97
+Me.optProfUserGroup.TabStop = True
+Me.optProfUserGroup.Text = "Select a Scan Profile (Users / Groups)"
+Me.optProfUserGroup.UseVisualStyleBackColor = True
+Me.optProfUserGroup.Visible = False
 '
 'cmdEditProfile
 '
@@ -320,27 +320,27 @@ Me.HintToolTip.SetToolTip(Me.cmdNewProfile, "New Profile")
 Me.cmdNewProfile.UseVisualStyleBackColor = True
 Me.cmdNewProfile.Visible = False
 '
-'AllUsersRadioButton
+'optProfComputer
 '
-Me.AllUsersRadioButton.Location = New System.Drawing.Point(664, 217)
-Me.AllUsersRadioButton.Name = "optProfComputer"
-Me.AllUsersRadioButton.Size = New System.Drawing.Size(10, 18)
-Me.AllUsersRadioButton.TabIndex = 87
-Me.AllUsersRadioButton.Text = "Select a Scan Profile (Computers)"
-Me.AllUsersRadioButton.UseVisualStyleBackColor = True
-Me.AllUsersRadioButton.Visible = False
+Me.optProfComputer.Location = New System.Drawing.Point(664, 217)
+Me.optProfComputer.Name = "optProfComputer"
+Me.optProfComputer.Size = New System.Drawing.Size(10, 18)
+Me.optProfComputer.TabIndex = 87
+Me.optProfComputer.Text = "Select a Scan Profile (Computers)"
+Me.optProfComputer.UseVisualStyleBackColor = True
+Me.optProfComputer.Visible = False
 '
-'LocalRadioButton
+'optSelectServer
 '
-Me.LocalRadioButton.Checked = True
-Me.LocalRadioButton.Location = New System.Drawing.Point(659, 36)
-Me.LocalRadioButton.Name = "optSelectServer"
-Me.LocalRadioButton.Size = New System.Drawing.Size(10, 10)
-Me.LocalRadioButton.TabIndex = 86
-Me.LocalRadioButton.TabStop = True
-Me.LocalRadioButton.Text = "Select a server to view all the available accounts"
-Me.LocalRadioButton.UseVisualStyleBackColor = True
-Me.LocalRadioButton.Visible = False
+Me.optSelectServer.Checked = True
+Me.optSelectServer.Location = New System.Drawing.Point(659, 36)
+Me.optSelectServer.Name = "optSelectServer"
+Me.optSelectServer.Size = New System.Drawing.Size(10, 10)
+Me.optSelectServer.TabIndex = 86
+Me.optSelectServer.TabStop = True
+Me.optSelectServer.Text = "Select a server to view all the available accounts"
+Me.optSelectServer.UseVisualStyleBackColor = True
+Me.optSelectServer.Visible = False
 '
 'tvwUserListServers
 '
@@ -452,25 +452,25 @@ Me.lblUserSelection.TabIndex = 85
 Me.lblUserSelection.Text = "Select a server to view all the available accounts"
 Me.lblUserSelection.Visible = False
 '
-'ReportComboBox
+'cboSavedAccProfile
 '
-Me.ReportComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-Me.ReportComboBox.FormattingEnabled = True
-Me.ReportComboBox.Location = New System.Drawing.Point(193, 428)
-Me.ReportComboBox.Name = "cboSavedAccProfile"
-Me.ReportComboBox.Size = New System.Drawing.Size(10, 21)
-Me.ReportComboBox.TabIndex = 98
-Me.ReportComboBox.Visible = False
+Me.cboSavedAccProfile.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+Me.cboSavedAccProfile.FormattingEnabled = True
+Me.cboSavedAccProfile.Location = New System.Drawing.Point(193, 428)
+Me.cboSavedAccProfile.Name = "cboSavedAccProfile"
+Me.cboSavedAccProfile.Size = New System.Drawing.Size(10, 21)
+Me.cboSavedAccProfile.TabIndex = 98
+Me.cboSavedAccProfile.Visible = False
 '
-'ServerComboBox
+'cboSavedProfiles
 '
-Me.ServerComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-Me.ServerComboBox.FormattingEnabled = True
-Me.ServerComboBox.Location = New System.Drawing.Point(161, 421)
-Me.ServerComboBox.Name = "cboSavedProfiles"
-Me.ServerComboBox.Size = New System.Drawing.Size(10, 21)
-Me.ServerComboBox.TabIndex = 88
-Me.ServerComboBox.Visible = False
+Me.cboSavedProfiles.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+Me.cboSavedProfiles.FormattingEnabled = True
+Me.cboSavedProfiles.Location = New System.Drawing.Point(161, 421)
+Me.cboSavedProfiles.Name = "cboSavedProfiles"
+Me.cboSavedProfiles.Size = New System.Drawing.Size(10, 21)
+Me.cboSavedProfiles.TabIndex = 88
+Me.cboSavedProfiles.Visible = False
 '
 'frShareListServerSelection
 '
@@ -514,12 +514,12 @@ Me.lblShareSelection.Text = "Select one or more server(s) to enumerate shared fo
 '
 Me.frSelectAccounts.BackColor = System.Drawing.SystemColors.Control
 Me.frSelectAccounts.Controls.Add(Me.ClearSelectionButton)
-Me.frSelectAccounts.Controls.Add(Me.HelpButton)
+Me.frSelectAccounts.Controls.Add(Me.cmdReset)
 Me.frSelectAccounts.Controls.Add(Me.TipLabel)
 Me.frSelectAccounts.Controls.Add(Me.StatusLabel)
 Me.frSelectAccounts.Controls.Add(Me.AccountProfileComboBox)
 Me.frSelectAccounts.Controls.Add(Me.cmdBrowse)
-Me.frSelectAccounts.Controls.Add(Me.ResetButton)
+Me.frSelectAccounts.Controls.Add(Me.cmdInfoHelp)
 Me.frSelectAccounts.Controls.Add(Me.cmdSpecifyAccountName)
 Me.frSelectAccounts.Controls.Add(Me.SearchTextBox)
 Me.frSelectAccounts.Controls.Add(Me.StatusLabel2)
@@ -552,14 +552,14 @@ Me.ClearSelectionButton.Size = New System.Drawing.Size(22, 22)
 Me.ClearSelectionButton.TabIndex = 164
 Me.ClearSelectionButton.UseVisualStyleBackColor = False
 '
-'HelpButton
+'cmdReset
 '
-Me.HelpButton.Location = New System.Drawing.Point(615, 150)
-Me.HelpButton.Name = "cmdReset"
-Me.HelpButton.Size = New System.Drawing.Size(70, 25)
-Me.HelpButton.TabIndex = 163
-Me.HelpButton.Text = "Re&set"
-Me.HelpButton.UseVisualStyleBackColor = True
+Me.cmdReset.Location = New System.Drawing.Point(615, 150)
+Me.cmdReset.Name = "cmdReset"
+Me.cmdReset.Size = New System.Drawing.Size(70, 25)
+Me.cmdReset.TabIndex = 163
+Me.cmdReset.Text = "Re&set"
+Me.cmdReset.UseVisualStyleBackColor = True
 '
 'TipLabel
 '
@@ -597,21 +597,21 @@ Me.cmdBrowse.TabIndex = 92
 Me.cmdBrowse.Text = "B&rowse and Select"
 Me.cmdBrowse.UseVisualStyleBackColor = True
 '
-'ResetButton
+'cmdInfoHelp
 '
-Me.ResetButton.AutoSize = True
-Me.ResetButton.BackColor = System.Drawing.SystemColors.Control
-Me.ResetButton.Cursor = System.Windows.Forms.Cursors.Hand
-Me.ResetButton.FlatAppearance.BorderSize = 0
-Me.ResetButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-Me.ResetButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-Me.ResetButton.Image = CType(resources.GetObject("cmdInfoHelp.Image"), System.Drawing.Image)
-Me.ResetButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-Me.ResetButton.Location = New System.Drawing.Point(557, 10)
-Me.ResetButton.Name = "cmdInfoHelp"
-Me.ResetButton.Size = New System.Drawing.Size(22, 22)
-Me.ResetButton.TabIndex = 91
-Me.ResetButton.UseVisualStyleBackColor = False
+Me.cmdInfoHelp.AutoSize = True
+Me.cmdInfoHelp.BackColor = System.Drawing.SystemColors.Control
+Me.cmdInfoHelp.Cursor = System.Windows.Forms.Cursors.Hand
+Me.cmdInfoHelp.FlatAppearance.BorderSize = 0
+Me.cmdInfoHelp.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+Me.cmdInfoHelp.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+Me.cmdInfoHelp.Image = CType(resources.GetObject("cmdInfoHelp.Image"), System.Drawing.Image)
+Me.cmdInfoHelp.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+Me.cmdInfoHelp.Location = New System.Drawing.Point(557, 10)
+Me.cmdInfoHelp.Name = "cmdInfoHelp"
+Me.cmdInfoHelp.Size = New System.Drawing.Size(22, 22)
+Me.cmdInfoHelp.TabIndex = 91
+Me.cmdInfoHelp.UseVisualStyleBackColor = False
 '
 'cmdSpecifyAccountName
 '
@@ -680,16 +680,16 @@ Me.Label6.Size = New System.Drawing.Size(145, 18)
 Me.Label6.TabIndex = 78
 Me.Label6.Text = "Selected Accounts:"
 '
-'ShowHiddenCheckBox
+'chkUsethisEnum
 '
-Me.ShowHiddenCheckBox.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-Me.ShowHiddenCheckBox.Location = New System.Drawing.Point(48, 421)
-Me.ShowHiddenCheckBox.Name = "chkUsethisEnum"
-Me.ShowHiddenCheckBox.Size = New System.Drawing.Size(10, 10)
-Me.ShowHiddenCheckBox.TabIndex = 87
-Me.ShowHiddenCheckBox.Text = "&Use this enumeration for future use"
-Me.ShowHiddenCheckBox.UseVisualStyleBackColor = False
-Me.ShowHiddenCheckBox.Visible = False
+Me.chkUsethisEnum.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+Me.chkUsethisEnum.Location = New System.Drawing.Point(48, 421)
+Me.chkUsethisEnum.Name = "chkUsethisEnum"
+Me.chkUsethisEnum.Size = New System.Drawing.Size(10, 10)
+Me.chkUsethisEnum.TabIndex = 87
+Me.chkUsethisEnum.Text = "&Use this enumeration for future use"
+Me.chkUsethisEnum.UseVisualStyleBackColor = False
+Me.chkUsethisEnum.Visible = False
 '
 'lvwAccountsList
 '
@@ -825,7 +825,7 @@ Me.Label3.Visible = False
 'frFolders
 '
 Me.frFolders.BackColor = System.Drawing.SystemColors.Control
-Me.frFolders.Controls.Add(Me.BrowseButton)
+Me.frFolders.Controls.Add(Me.cmdShareProfileInfo)
 Me.frFolders.Controls.Add(Me.Label10)
 Me.frFolders.Controls.Add(Me.ProfileComboBox)
 Me.frFolders.Controls.Add(Me.RemoveFolderButton)
@@ -850,21 +850,21 @@ Me.frFolders.Size = New System.Drawing.Size(691, 329)
 Me.frFolders.TabIndex = 87
 Me.frFolders.Text = "Domains/Servers: "
 '
-'BrowseButton
+'cmdShareProfileInfo
 '
-Me.BrowseButton.AutoSize = True
-Me.BrowseButton.BackColor = System.Drawing.SystemColors.Control
-Me.BrowseButton.Cursor = System.Windows.Forms.Cursors.Hand
-Me.BrowseButton.FlatAppearance.BorderSize = 0
-Me.BrowseButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-Me.BrowseButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-Me.BrowseButton.Image = CType(resources.GetObject("cmdShareProfileInfo.Image"), System.Drawing.Image)
-Me.BrowseButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-Me.BrowseButton.Location = New System.Drawing.Point(432, 44)
-Me.BrowseButton.Name = "cmdShareProfileInfo"
-Me.BrowseButton.Size = New System.Drawing.Size(22, 22)
-Me.BrowseButton.TabIndex = 165
-Me.BrowseButton.UseVisualStyleBackColor = False
+Me.cmdShareProfileInfo.AutoSize = True
+Me.cmdShareProfileInfo.BackColor = System.Drawing.SystemColors.Control
+Me.cmdShareProfileInfo.Cursor = System.Windows.Forms.Cursors.Hand
+Me.cmdShareProfileInfo.FlatAppearance.BorderSize = 0
+Me.cmdShareProfileInfo.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+Me.cmdShareProfileInfo.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+Me.cmdShareProfileInfo.Image = CType(resources.GetObject("cmdShareProfileInfo.Image"), System.Drawing.Image)
+Me.cmdShareProfileInfo.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+Me.cmdShareProfileInfo.Location = New System.Drawing.Point(432, 44)
+Me.cmdShareProfileInfo.Name = "cmdShareProfileInfo"
+Me.cmdShareProfileInfo.Size = New System.Drawing.Size(22, 22)
+Me.cmdShareProfileInfo.TabIndex = 165
+Me.cmdShareProfileInfo.UseVisualStyleBackColor = False
 '
 'Label10
 '
@@ -1079,7 +1079,7 @@ Me.fraReportSelection.Text = "Domains/Servers: "
 '
 'ReportGroupBox
 '
-Me.ReportGroupBox.Controls.Add(Me.FolderPathBox)
+Me.ReportGroupBox.Controls.Add(Me.txtDescription)
 Me.ReportGroupBox.ForeColor = System.Drawing.SystemColors.ControlText
 Me.ReportGroupBox.Location = New System.Drawing.Point(522, 9)
 Me.ReportGroupBox.Name = "grpDescription"
@@ -1088,16 +1088,16 @@ Me.ReportGroupBox.TabIndex = 27
 Me.ReportGroupBox.TabStop = False
 Me.ReportGroupBox.Text = "Description"
 '
-'FolderPathBox
+'txtDescription
 '
-Me.FolderPathBox.BackColor = System.Drawing.SystemColors.Window
-Me.FolderPathBox.Dock = System.Windows.Forms.DockStyle.Fill
-Me.FolderPathBox.Location = New System.Drawing.Point(3, 16)
-Me.FolderPathBox.Multiline = True
-Me.FolderPathBox.Name = "txtDescription"
-Me.FolderPathBox.ReadOnly = True
-Me.FolderPathBox.Size = New System.Drawing.Size(150, 297)
-Me.FolderPathBox.TabIndex = 26
+Me.txtDescription.BackColor = System.Drawing.SystemColors.Window
+Me.txtDescription.Dock = System.Windows.Forms.DockStyle.Fill
+Me.txtDescription.Location = New System.Drawing.Point(3, 16)
+Me.txtDescription.Multiline = True
+Me.txtDescription.Name = "txtDescription"
+Me.txtDescription.ReadOnly = True
+Me.txtDescription.Size = New System.Drawing.Size(150, 297)
+Me.txtDescription.TabIndex = 26
 '
 'tvwBuiltinReport
 '
@@ -1110,16 +1110,16 @@ Me.tvwBuiltinReport.Name = "tvwBuiltinReport"
 Me.tvwBuiltinReport.Size = New System.Drawing.Size(506, 313)
 Me.tvwBuiltinReport.TabIndex = 25
 '
-'SkipButton
+'cmdEditAccountProf
 '
-Me.SkipButton.Image = CType(resources.GetObject("cmdEditAccountProf.Image"), System.Drawing.Image)
-Me.SkipButton.Location = New System.Drawing.Point(125, 432)
-Me.SkipButton.Name = "cmdEditAccountProf"
-Me.SkipButton.Size = New System.Drawing.Size(10, 10)
-Me.SkipButton.TabIndex = 100
-Me.HintToolTip.SetToolTip(Me.SkipButton, "Edit Profile")
-Me.SkipButton.UseVisualStyleBackColor = True
-Me.SkipButton.Visible = False
+Me.cmdEditAccountProf.Image = CType(resources.GetObject("cmdEditAccountProf.Image"), System.Drawing.Image)
+Me.cmdEditAccountProf.Location = New System.Drawing.Point(125, 432)
+Me.cmdEditAccountProf.Name = "cmdEditAccountProf"
+Me.cmdEditAccountProf.Size = New System.Drawing.Size(10, 10)
+Me.cmdEditAccountProf.TabIndex = 100
+Me.HintToolTip.SetToolTip(Me.cmdEditAccountProf, "Edit Profile")
+Me.cmdEditAccountProf.UseVisualStyleBackColor = True
+Me.cmdEditAccountProf.Visible = False
 '
 'FooterPictureBox
 '
@@ -1161,15 +1161,15 @@ Me.Controls.Add(Me.fraReportSelection)
 Me.Controls.Add(Me.MainLayoutPanel)
 Me.Controls.Add(Me.frUserListServerSelection)
 Me.Controls.Add(Me.ServerLabel)
-Me.Controls.Add(Me.ReportComboBox)
+Me.Controls.Add(Me.cboSavedAccProfile)
 Me.Controls.Add(Me.frShareListServerSelection)
-Me.Controls.Add(Me.SkipButton)
+Me.Controls.Add(Me.cmdEditAccountProf)
 Me.Controls.Add(Me.lvwAccountsList)
 Me.Controls.Add(Me.cmdAddAccntToList)
-Me.Controls.Add(Me.ShowHiddenCheckBox)
+Me.Controls.Add(Me.chkUsethisEnum)
 Me.Controls.Add(Me.lblBanner)
 Me.Controls.Add(Me.lblInfo)
-Me.Controls.Add(Me.ServerComboBox)
+Me.Controls.Add(Me.cboSavedProfiles)
 Me.Controls.Add(Me.cmdClose)
 Me.Controls.Add(Me.cmdOK)
 Me.Controls.Add(Me.cmdCancel)

@@ -487,7 +487,7 @@ Partial Public Class frmBRWizardForPermission
             MsgBox("Select an account type", MsgBoxStyle.Exclamation, "NTFS Security Auditor")
             Exit Sub
         End If
-        If LocalRadioButton.Checked Then
+        If optSelectServer.Checked Then
             If tvwSelected.Nodes("dc").GetNodeCount(False) > 0 Then
                 ' The first "dc" child is used, and the click handler lets at most one server be
                 ' there.
@@ -500,11 +500,11 @@ Partial Public Class frmBRWizardForPermission
                 ' whatever the backend is.
                 Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
             End If
-        ElseIf AllUsersRadioButton.Checked Then
+        ElseIf optProfComputer.Checked Then
 
-            If Not CStr(ServerComboBox.SelectedItem.ToString()) = "--Select a Profile--" Then
+            If Not CStr(cboSavedProfiles.SelectedItem.ToString()) = "--Select a Profile--" Then
                 ''''fill the list''''
-                DatabaseHelper.GetComputerListView(ServerComboBox.SelectedItem.ToString(), arrList)
+                DatabaseHelper.GetComputerListView(cboSavedProfiles.SelectedItem.ToString(), arrList)
                 Dim arrViewedServers As List(Of String) = New List(Of String)
                 FindHostsWithoutStatus(arrList, "Reports-Enumeration-UserGroups", IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")), arrViewedServers)
                 ' The enumeration report is started only when the host check returned at least one
@@ -518,7 +518,7 @@ Partial Public Class frmBRWizardForPermission
 
         ' In Local mode with no server picked, sCopiedCollection is still empty when the filter is
         ' built here.
-        If LocalRadioButton.Checked Then
+        If optSelectServer.Checked Then
             Call BuildAccountTypeFilter(lvwAccountsList, sCopiedCollection, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))
         Else
             Call BuildAccountTypeFilter(lvwAccountsList, arrList, IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator")))

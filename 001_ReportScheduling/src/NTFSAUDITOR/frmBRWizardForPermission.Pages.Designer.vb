@@ -44,26 +44,26 @@ Partial Class frmBRWizardForPermission
     Public WithEvents tvwBuiltinReport As System.Windows.Forms.TreeView
     Friend WithEvents AddServer As System.Windows.Forms.Button
     Public WithEvents lvwAccountsList As System.Windows.Forms.ListView
-    Friend WithEvents AllUsersRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents LocalRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents optProfComputer As System.Windows.Forms.RadioButton
+    Friend WithEvents optSelectServer As System.Windows.Forms.RadioButton
     Friend WithEvents cmdEditProfile As System.Windows.Forms.Button
     Friend WithEvents cmdNewProfile As System.Windows.Forms.Button
-    Friend WithEvents ServerComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents ResetButton As System.Windows.Forms.Button
+    Friend WithEvents cboSavedProfiles As System.Windows.Forms.ComboBox
+    Friend WithEvents cmdInfoHelp As System.Windows.Forms.Button
     Friend WithEvents cmdSpecifyAccountName As System.Windows.Forms.Button
     Friend WithEvents SearchTextBox As System.Windows.Forms.TextBox
     Friend WithEvents StatusLabel2 As System.Windows.Forms.Label
-    Friend WithEvents ShowHiddenCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents chkUsethisEnum As System.Windows.Forms.CheckBox
     Friend WithEvents HelpToolTip As System.Windows.Forms.ToolTip
-    Friend WithEvents SkipButton As System.Windows.Forms.Button
-    Friend WithEvents PreviousButton As System.Windows.Forms.Button
-    Friend WithEvents ReportComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents DomainRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents cmdEditAccountProf As System.Windows.Forms.Button
+    Friend WithEvents cmdNewAccountProf As System.Windows.Forms.Button
+    Friend WithEvents cboSavedAccProfile As System.Windows.Forms.ComboBox
+    Friend WithEvents optProfUserGroup As System.Windows.Forms.RadioButton
     Friend WithEvents InstructionLabel As System.Windows.Forms.Label
     Friend WithEvents HintToolTip As System.Windows.Forms.ToolTip
-    Friend WithEvents BrowseButton2 As System.Windows.Forms.Button
+    Friend WithEvents cmdAddDomain As System.Windows.Forms.Button
     Friend WithEvents ActionToolStrip As System.Windows.Forms.ToolStrip
-    Friend WithEvents RefreshToolStripButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbAddDomain As System.Windows.Forms.ToolStripButton
     Public WithEvents chkIncludeSID As System.Windows.Forms.CheckBox
     Public WithEvents chkIncludeMembership As System.Windows.Forms.CheckBox
     Friend WithEvents cmdBrowse As System.Windows.Forms.Button

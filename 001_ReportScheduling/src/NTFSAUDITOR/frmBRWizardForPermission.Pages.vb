@@ -13,17 +13,17 @@ Partial Public Class frmBRWizardForPermission
     Inherits System.Windows.Forms.Form
 
     Friend WithEvents ReportGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents FolderPathBox As System.Windows.Forms.TextBox
+    Friend WithEvents txtDescription As System.Windows.Forms.TextBox
     Friend WithEvents RemoveFolderButton As System.Windows.Forms.Button
     Friend WithEvents StatusLabel As System.Windows.Forms.Label
     Friend WithEvents AccountProfileComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents TipLabel As System.Windows.Forms.Label
-    Friend WithEvents HelpButton As System.Windows.Forms.Button
+    Friend WithEvents cmdReset As System.Windows.Forms.Button
     Friend WithEvents ClearSelectionButton As System.Windows.Forms.Button
     Friend WithEvents WizardToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents ProfileComboBox As System.Windows.Forms.ComboBox
     Public WithEvents Label10 As System.Windows.Forms.Label
-    Friend WithEvents BrowseButton As System.Windows.Forms.Button
+    Friend WithEvents cmdShareProfileInfo As System.Windows.Forms.Button
     Friend WithEvents ServerLabel As System.Windows.Forms.Label
     Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
 
@@ -206,7 +206,7 @@ Partial Public Class frmBRWizardForPermission
         chkUser.CheckState = CheckState.Checked
         chkLocalGroup.CheckState = CheckState.Checked
         chkGlobalGroup.CheckState = CheckState.Checked
-        ShowHiddenCheckBox.Checked = My.Settings.ReuseEnumeration
+        chkUsethisEnum.Checked = My.Settings.ReuseEnumeration
         ' The folder list is configured before PopulateServerTree and before the action-pane jump
         ' to Next, which reads lvwFolders.
         ConfigureFolderListView(lvwFolders)
@@ -233,7 +233,7 @@ Partial Public Class frmBRWizardForPermission
             End If
 
             Me.Text = "Built-in Report Wizard (" & _selectedReport.ReportName & ")"
-            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboSavedProfiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
 
             ' Report selection is skipped by advancing straight to step 2. Any error raised by
@@ -256,20 +256,20 @@ Partial Public Class frmBRWizardForPermission
             Me.tvwBuiltinReport.SelectedNode = tvwBuiltinReport.Nodes.Item(0)
             UpdateStepBanner()
 
-            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(ServerComboBox, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
-            DatabaseHelper.LoadSavedAccountProfiles(ReportComboBox)
+            DomainTreeForms.DomainScanFunctions.LoadSavedProfiles(cboSavedProfiles, NTFSAuditorCommon.mGlob.CurrentPath("NTFSSecurityAuditorErrorLog.Log", True), NTFSAuditorCommon.mGlob.CurrentPathNew("", True))
+            DatabaseHelper.LoadSavedAccountProfiles(cboSavedAccProfile)
             DatabaseHelper.LoadSavedAccountProfiles(AccountProfileComboBox)
         End If
 
         If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
 
-            If (LocalRadioButton.Checked = True) Then
-                RefreshToolStripButton.Visible = True
+            If (optSelectServer.Checked = True) Then
+                tsbAddDomain.Visible = True
             Else
-                RefreshToolStripButton.Visible = False
+                tsbAddDomain.Visible = False
             End If
         Else
-            RefreshToolStripButton.Visible = False
+            tsbAddDomain.Visible = False
 
         End If
 

@@ -158,7 +158,7 @@ Partial Public Class frmBRWizardForPermission
 #End Region
 
 #Region "03-08-2013 Event : To reset group/user profile"
-    Private Sub OnResetClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
+    Private Sub OnResetClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdReset.Click
         Try
             If (Me.lvwSelectedAccounts.Items.Count > 0) Then
                 Me.lvwSelectedAccounts.Items.Clear()
@@ -174,11 +174,11 @@ Partial Public Class frmBRWizardForPermission
 #End Region
 
 #Region "Show Tips for user/group profile"
-    Private Sub OnShowProfileTip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ResetButton.Click
+    Private Sub OnShowProfileTip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdInfoHelp.Click
         ReportScheduling.DatabaseHelper.ShowTipForUserProfile(Me.WizardToolTip, Me.AccountProfileComboBox, Me.AccountProfileComboBox)
     End Sub
 
-    Private Sub OnShowShareProfileTip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BrowseButton.Click
+    Private Sub OnShowShareProfileTip(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdShareProfileInfo.Click
         ReportScheduling.DatabaseHelper.ShowTipForUserProfile(Me.WizardToolTip, Me.AccountProfileComboBox, Me.ProfileComboBox)
     End Sub
 #End Region

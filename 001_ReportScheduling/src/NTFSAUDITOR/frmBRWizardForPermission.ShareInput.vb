@@ -101,7 +101,7 @@ ErrHandler:
         ' Only nodes whose image key is "Report" enable cmdCancel; group nodes disable it.
         If e.Node.ImageKey = "Report" Then
             HeaderLabel.Text = "Select a report from the available Built-in Reports."
-            FolderPathBox.Text = e.Node.Tag
+            txtDescription.Text = e.Node.Tag
             Me.Text = "Built-in Reports - " & e.Node.Text
             cmdCancel.Enabled = True
             _selectedReport.ReportName = e.Node.Text
@@ -110,7 +110,7 @@ ErrHandler:
             HeaderLabel.Text = Space(13) & e.Node.Text & vbCrLf & "        ......Select any of the child reports to proceed"
             cmdCancel.Enabled = False
             Me.Text = "Built-in Reports"
-            FolderPathBox.Text = "Select a report from the available Built-in Reports."
+            txtDescription.Text = "Select a report from the available Built-in Reports."
         End If
     End Sub
 
