@@ -28,7 +28,7 @@ Namespace NTFSAUDITOR
         Me.ReportNameColumn = New System.Windows.Forms.ColumnHeader
         Me.HeaderPanel = New System.Windows.Forms.Panel
         Me.MessageLabel = New System.Windows.Forms.Label
-        Me.CancelButton = New System.Windows.Forms.Button
+        Me.cmdCancel = New System.Windows.Forms.Button
         Me.ReportListPanel.SuspendLayout()
         Me.HeaderPanel.SuspendLayout()
         Me.SuspendLayout()
@@ -88,15 +88,15 @@ Namespace NTFSAUDITOR
         Me.MessageLabel.Text = "The following reports are not common among the selected compared archive(s).These " & _
             "reports will be left out during the comparison process."
         '
-        'CancelButton
+        'cmdCancel
         '
-        Me.CancelButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.CancelButton.Location = New System.Drawing.Point(365, 233)
-        Me.CancelButton.Name = "cmdCancel"
-        Me.CancelButton.Size = New System.Drawing.Size(67, 23)
-        Me.CancelButton.TabIndex = 3
-        Me.CancelButton.Text = "&Cancel"
-        Me.CancelButton.UseVisualStyleBackColor = True
+        Me.cmdCancel.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdCancel.Location = New System.Drawing.Point(365, 233)
+        Me.cmdCancel.Name = "cmdCancel"
+        Me.cmdCancel.Size = New System.Drawing.Size(67, 23)
+        Me.cmdCancel.TabIndex = 3
+        Me.cmdCancel.Text = "&Cancel"
+        Me.cmdCancel.UseVisualStyleBackColor = True
         '
         'ValidationDialog
         '
@@ -104,7 +104,7 @@ Namespace NTFSAUDITOR
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(435, 262)
         Me.ControlBox = False
-        Me.Controls.Add(Me.CancelButton)
+        Me.Controls.Add(Me.cmdCancel)
         Me.Controls.Add(Me.OkButton)
         Me.Controls.Add(Me.HeaderPanel)
         Me.Controls.Add(Me.ReportListPanel)
@@ -126,6 +126,6 @@ Namespace NTFSAUDITOR
     Friend WithEvents ReportNameColumn As System.Windows.Forms.ColumnHeader
     Friend WithEvents HeaderPanel As System.Windows.Forms.Panel
     Friend WithEvents MessageLabel As System.Windows.Forms.Label
-    Friend Shadows WithEvents CancelButton As System.Windows.Forms.Button
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
 End Class
 End Namespace

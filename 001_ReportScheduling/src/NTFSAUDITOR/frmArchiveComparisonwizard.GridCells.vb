@@ -464,7 +464,7 @@ Partial Public Class frmArchiveComparisonwizard
                 validationdlg.Text = "Report list"
                 validationdlg.ReportListView.Items.Clear()
                 ' The dialog only reports, so the only way out is to acknowledge it.
-                validationdlg.CancelButton.Visible = False
+                validationdlg.cmdCancel.Visible = False
                 For Each item As String In reportlist
                     validationdlg.ReportListView.Items.Add(item)
                 Next
