@@ -23,7 +23,7 @@ Partial Class frmServerSelection
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.CancelButton = New System.Windows.Forms.Button
+        Me.cmdCancel = New System.Windows.Forms.Button
         Me.OkButton = New System.Windows.Forms.Button
         Me.HolderPanel = New System.Windows.Forms.Panel
         Me.ControlsGroupBox = New System.Windows.Forms.GroupBox
@@ -35,14 +35,14 @@ Partial Class frmServerSelection
         Me.ControlsGroupBox.SuspendLayout()
         Me.SuspendLayout()
         '
-        'CancelButton
+        'cmdCancel
         '
-        Me.CancelButton.Location = New System.Drawing.Point(384, 201)
-        Me.CancelButton.Name = "cmdCancel"
-        Me.CancelButton.Size = New System.Drawing.Size(70, 23)
-        Me.CancelButton.TabIndex = 0
-        Me.CancelButton.Text = "&Cancel"
-        Me.CancelButton.UseVisualStyleBackColor = True
+        Me.cmdCancel.Location = New System.Drawing.Point(384, 201)
+        Me.cmdCancel.Name = "cmdCancel"
+        Me.cmdCancel.Size = New System.Drawing.Size(70, 23)
+        Me.cmdCancel.TabIndex = 0
+        Me.cmdCancel.Text = "&Cancel"
+        Me.cmdCancel.UseVisualStyleBackColor = True
         '
         'OkButton
         '
@@ -59,7 +59,7 @@ Partial Class frmServerSelection
         Me.HolderPanel.Controls.Add(Me.ClearAllButton)
         Me.HolderPanel.Controls.Add(Me.SelectAllButton)
         Me.HolderPanel.Controls.Add(Me.ApplyAllButton)
-        Me.HolderPanel.Controls.Add(Me.CancelButton)
+        Me.HolderPanel.Controls.Add(Me.cmdCancel)
         Me.HolderPanel.Controls.Add(Me.OkButton)
         Me.HolderPanel.Dock = System.Windows.Forms.DockStyle.Fill
         Me.HolderPanel.Location = New System.Drawing.Point(0, 0)
@@ -133,7 +133,7 @@ Partial Class frmServerSelection
         Me.ResumeLayout(False)
 
     End Sub
-    Friend Shadows WithEvents CancelButton As System.Windows.Forms.Button
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
     Friend WithEvents OkButton As System.Windows.Forms.Button
     Friend WithEvents ApplyAllButton As System.Windows.Forms.Button
     Friend WithEvents ClearAllButton As System.Windows.Forms.Button

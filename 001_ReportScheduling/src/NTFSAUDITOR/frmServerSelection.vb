@@ -16,7 +16,7 @@ Public Class frmServerSelection
         'Add any initialization after the InitializeComponent() call.
 
     End Sub
-    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CancelButton.Click
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         Try
 
 
