@@ -26,7 +26,7 @@ Partial Class frmShareFolderSelection
         Me.ShareTree = New System.Windows.Forms.TreeView
         Me.SelectAllCheckBox = New System.Windows.Forms.CheckBox
         Me.OkButton = New System.Windows.Forms.Button
-        Me.CancelButton = New System.Windows.Forms.Button
+        Me.cmdCancel = New System.Windows.Forms.Button
         Me.SeparatorGroupBox = New System.Windows.Forms.GroupBox
         Me.AddServerButton = New System.Windows.Forms.Button
         Me.RefreshSharesButton = New System.Windows.Forms.Button
@@ -64,15 +64,15 @@ Partial Class frmShareFolderSelection
         Me.OkButton.Text = "OK"
         Me.OkButton.UseVisualStyleBackColor = True
         '
-        'CancelButton
+        'cmdCancel
         '
-        Me.CancelButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.CancelButton.Location = New System.Drawing.Point(403, 296)
-        Me.CancelButton.Name = "cmdCancel"
-        Me.CancelButton.Size = New System.Drawing.Size(75, 23)
-        Me.CancelButton.TabIndex = 3
-        Me.CancelButton.Text = "Cancel"
-        Me.CancelButton.UseVisualStyleBackColor = True
+        Me.cmdCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.cmdCancel.Location = New System.Drawing.Point(403, 296)
+        Me.cmdCancel.Name = "cmdCancel"
+        Me.cmdCancel.Size = New System.Drawing.Size(75, 23)
+        Me.cmdCancel.TabIndex = 3
+        Me.cmdCancel.Text = "Cancel"
+        Me.cmdCancel.UseVisualStyleBackColor = True
         '
         'SeparatorGroupBox
         '
@@ -150,7 +150,7 @@ Partial Class frmShareFolderSelection
         Me.Controls.Add(Me.RefreshSharesButton)
         Me.Controls.Add(Me.AddServerButton)
         Me.Controls.Add(Me.SeparatorGroupBox)
-        Me.Controls.Add(Me.CancelButton)
+        Me.Controls.Add(Me.cmdCancel)
         Me.Controls.Add(Me.OkButton)
         Me.Controls.Add(Me.SelectAllCheckBox)
         Me.Controls.Add(Me.ShareTree)
@@ -171,7 +171,7 @@ Partial Class frmShareFolderSelection
     Friend WithEvents ShareTree As System.Windows.Forms.TreeView
     Friend WithEvents SelectAllCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents OkButton As System.Windows.Forms.Button
-    Friend Shadows WithEvents CancelButton As System.Windows.Forms.Button
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
     Friend WithEvents SeparatorGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents AddServerButton As System.Windows.Forms.Button
     Friend WithEvents RefreshSharesButton As System.Windows.Forms.Button

@@ -885,7 +885,7 @@ Public Class frmShareFolderSelection
     ''' </summary>
     Private Sub ProcessShareModule(ByVal lstServerNames As List(Of String), ByVal blnIsServerListRefesh As Boolean)
 
-        Dim million As NTFSAuditorManager.Enumerator
+        Dim objEnumerator As NTFSAuditorManager.Enumerator
 
         Dim arrComputerFolderNames() As String = Nothing
         Dim lstDomainNameUserNamePassword As List(Of NTFSAuditorCommon.DomainUserNameandPasswordInfo)
@@ -894,8 +894,8 @@ Public Class frmShareFolderSelection
         StartupHelpers.GObj_DataHandler.GStr_Resource = "Reports"
         StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-Shares"
 
-        million = New NTFSAuditorManager.Enumerator
-        million.GObj_DataHandler = StartupHelpers.GObj_DataHandler
+        objEnumerator = New NTFSAuditorManager.Enumerator
+        objEnumerator.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
         ' A Nothing list collects nothing. An empty list still runs the store check and calls
         ' CollectFolderWithDictionary with no entries.
@@ -939,11 +939,11 @@ Public Class frmShareFolderSelection
                 StartupHelpers.GObj_DataHandler.CheckSQLDBTables("Enumerator")
             End If
 
-            Call million.CollectFolderWithDictionary(lstDomainNameUserNamePassword, blnIsServerListRefesh)
+            Call objEnumerator.CollectFolderWithDictionary(lstDomainNameUserNamePassword, blnIsServerListRefesh)
 
         End If
 
-        million = Nothing
+        objEnumerator = Nothing
         arrComputerFolderNames = Nothing
 
     End Sub
@@ -1041,7 +1041,7 @@ Public Class frmShareFolderSelection
 
 #End Region
 
-    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CancelButton.Click
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         DialogResult = Windows.Forms.DialogResult.Cancel
         Me.Close()
     End Sub
