@@ -26,7 +26,7 @@ Partial Class frmAccountFilter
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmAccountFilter))
         Me.ButtonsLayoutPanel = New System.Windows.Forms.TableLayoutPanel
         Me.OkButton = New System.Windows.Forms.Button
-        Me.CancelButton = New System.Windows.Forms.Button
+        Me.Cancel_Button = New System.Windows.Forms.Button
         Me.OuterSplitContainer = New System.Windows.Forms.SplitContainer
         Me.InnerSplitContainer = New System.Windows.Forms.SplitContainer
         Me.PromptLabel = New System.Windows.Forms.Label
@@ -59,7 +59,7 @@ Partial Class frmAccountFilter
         Me.ButtonsLayoutPanel.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
         Me.ButtonsLayoutPanel.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
         Me.ButtonsLayoutPanel.Controls.Add(Me.OkButton, 0, 0)
-        Me.ButtonsLayoutPanel.Controls.Add(Me.CancelButton, 1, 0)
+        Me.ButtonsLayoutPanel.Controls.Add(Me.Cancel_Button, 1, 0)
         Me.ButtonsLayoutPanel.Location = New System.Drawing.Point(277, 287)
         Me.ButtonsLayoutPanel.Name = "TableLayoutPanel1"
         Me.ButtonsLayoutPanel.RowCount = 1
@@ -77,15 +77,15 @@ Partial Class frmAccountFilter
         Me.OkButton.TabIndex = 0
         Me.OkButton.Text = "OK"
         '
-        'CancelButton
+        'Cancel_Button
         '
-        Me.CancelButton.Anchor = System.Windows.Forms.AnchorStyles.None
-        Me.CancelButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.CancelButton.Location = New System.Drawing.Point(76, 3)
-        Me.CancelButton.Name = "Cancel_Button"
-        Me.CancelButton.Size = New System.Drawing.Size(67, 23)
-        Me.CancelButton.TabIndex = 1
-        Me.CancelButton.Text = "Cancel"
+        Me.Cancel_Button.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.Cancel_Button.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.Cancel_Button.Location = New System.Drawing.Point(76, 3)
+        Me.Cancel_Button.Name = "Cancel_Button"
+        Me.Cancel_Button.Size = New System.Drawing.Size(67, 23)
+        Me.Cancel_Button.TabIndex = 1
+        Me.Cancel_Button.Text = "Cancel"
         '
         'OuterSplitContainer
         '
@@ -263,7 +263,7 @@ Partial Class frmAccountFilter
     End Sub
     Friend WithEvents ButtonsLayoutPanel As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents OkButton As System.Windows.Forms.Button
-    Friend WithEvents CancelButton As System.Windows.Forms.Button
+    Friend WithEvents Cancel_Button As System.Windows.Forms.Button
     Friend WithEvents OuterSplitContainer As System.Windows.Forms.SplitContainer
     Friend WithEvents InnerSplitContainer As System.Windows.Forms.SplitContainer
     Friend WithEvents MainToolStrip As System.Windows.Forms.ToolStrip
