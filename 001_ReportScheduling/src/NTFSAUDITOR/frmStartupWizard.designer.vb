@@ -37,7 +37,7 @@ Partial Class frmStartupWizard
         Me.EmptyDetailsLabel = New System.Windows.Forms.Label()
         Me.FooterSeparator = New System.Windows.Forms.GroupBox()
         Me.ShowAtStartupCheckBox = New System.Windows.Forms.CheckBox()
-        Me.CancelButton = New System.Windows.Forms.Button()
+        Me.cmdCancel = New System.Windows.Forms.Button()
         Me.FinishButton = New System.Windows.Forms.Button()
         Me.NextButton = New System.Windows.Forms.Button()
         Me.BackButton = New System.Windows.Forms.Button()
@@ -222,15 +222,15 @@ Partial Class frmStartupWizard
         Me.ShowAtStartupCheckBox.Text = "Show at startup"
         Me.ShowAtStartupCheckBox.UseVisualStyleBackColor = True
         '
-        'CancelButton
+        'cmdCancel
         '
-        Me.CancelButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.CancelButton.Location = New System.Drawing.Point(496, 20)
-        Me.CancelButton.Name = "cmdCancel"
-        Me.CancelButton.Size = New System.Drawing.Size(75, 24)
-        Me.CancelButton.TabIndex = 3
-        Me.CancelButton.Text = "Clos&e"
-        Me.CancelButton.UseVisualStyleBackColor = True
+        Me.cmdCancel.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdCancel.Location = New System.Drawing.Point(496, 20)
+        Me.cmdCancel.Name = "cmdCancel"
+        Me.cmdCancel.Size = New System.Drawing.Size(75, 24)
+        Me.cmdCancel.TabIndex = 3
+        Me.cmdCancel.Text = "Clos&e"
+        Me.cmdCancel.UseVisualStyleBackColor = True
         '
         'FinishButton
         '
@@ -826,7 +826,7 @@ Partial Class frmStartupWizard
         '
         'FooterPanel
         '
-        Me.FooterPanel.Controls.Add(Me.CancelButton)
+        Me.FooterPanel.Controls.Add(Me.cmdCancel)
         Me.FooterPanel.Controls.Add(Me.ShowAtStartupCheckBox)
         Me.FooterPanel.Controls.Add(Me.FinishButton)
         Me.FooterPanel.Controls.Add(Me.FooterSeparator)
@@ -879,7 +879,7 @@ Partial Class frmStartupWizard
         Me.ResumeLayout(False)
 
     End Sub
-    Friend Shadows WithEvents CancelButton As System.Windows.Forms.Button
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
     Friend WithEvents FinishButton As System.Windows.Forms.Button
     Friend WithEvents NextButton As System.Windows.Forms.Button
     Friend WithEvents BackButton As System.Windows.Forms.Button

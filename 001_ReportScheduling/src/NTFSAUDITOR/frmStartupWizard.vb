@@ -158,7 +158,7 @@ Public Class frmStartupWizard
 
 
 #Region "cmdcancel_Click"
-    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CancelButton.Click
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         Try
             ' Close also reports OK, the same as Finish, so a caller cannot tell the two apart by
             ' DialogResult.
@@ -245,7 +245,7 @@ Public Class frmStartupWizard
             Me.BackButton.Enabled = False
             Me.NextButton.Enabled = True
             Me.FinishButton.Enabled = False
-            Me.CancelButton.Enabled = True
+            Me.cmdCancel.Enabled = True
 
             If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                 m_uiMaxSteps = 4
