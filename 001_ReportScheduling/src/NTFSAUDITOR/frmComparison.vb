@@ -317,10 +317,10 @@ Public Class frmComparison
                 ' skipped.
                 Itemdictionary.Add(compareditemName, comparedreportname)
             Next
-            Dim someInt As Integer = CompareParmater.CompareArchive.Count
+            Dim comparedArchiveCount As Integer = CompareParmater.CompareArchive.Count
             ' This is true only when there are two or more compared archives. A single archive
             ' gets no "Compare all" entry.
-            If (someInt >= 1 And someInt <> 1) Then
+            If (comparedArchiveCount >= 1 And comparedArchiveCount <> 1) Then
                 ComparedArchivesComboBox.Items.Add("Compare all")
                 ' The key and value are both "Compare all". TranslateComparedArchive therefore
                 ' returns that same text, and the export code tests for it to list every compared
