@@ -83,7 +83,7 @@ Partial Class frmConfigurationSettings
         Me.SqlServerNameTextBox = New System.Windows.Forms.TextBox()
         Me.SqlServerExampleLabel = New System.Windows.Forms.Label()
         Me.SqlServerLabel = New System.Windows.Forms.Label()
-        Me.AuthPanel = New System.Windows.Forms.Panel()
+        Me.DatabaseTypePanel = New System.Windows.Forms.Panel()
         Me.MdbRadio = New System.Windows.Forms.RadioButton()
         Me.SqlRadio = New System.Windows.Forms.RadioButton()
         Me.ForestPanel = New System.Windows.Forms.Panel()
@@ -136,7 +136,7 @@ Partial Class frmConfigurationSettings
         Me.SqlPanel.SuspendLayout()
         Me.DatabaseGroup.SuspendLayout()
         CType(Me.AuthPictureBox, System.ComponentModel.ISupportInitialize).BeginInit()
-        Me.AuthPanel.SuspendLayout()
+        Me.DatabaseTypePanel.SuspendLayout()
         Me.ForestPanel.SuspendLayout()
         CType(Me.ForestGrid, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.ForestToolStrip.SuspendLayout()
@@ -555,7 +555,7 @@ Partial Class frmConfigurationSettings
         'SqlPanel
         '
         Me.SqlPanel.Controls.Add(Me.DatabaseGroup)
-        Me.SqlPanel.Controls.Add(Me.AuthPanel)
+        Me.SqlPanel.Controls.Add(Me.DatabaseTypePanel)
         Me.SqlPanel.Dock = System.Windows.Forms.DockStyle.Fill
         Me.SqlPanel.Location = New System.Drawing.Point(0, 0)
         Me.SqlPanel.Name = "pnlSQL"
@@ -693,14 +693,14 @@ Partial Class frmConfigurationSettings
         Me.SqlServerLabel.Text = "SQL Server:"
         Me.SqlServerLabel.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
-        'AuthPanel
+        'DatabaseTypePanel
         '
-        Me.AuthPanel.Controls.Add(Me.MdbRadio)
-        Me.AuthPanel.Controls.Add(Me.SqlRadio)
-        Me.AuthPanel.Location = New System.Drawing.Point(5, 5)
-        Me.AuthPanel.Name = "Panel2"
-        Me.AuthPanel.Size = New System.Drawing.Size(417, 55)
-        Me.AuthPanel.TabIndex = 48
+        Me.DatabaseTypePanel.Controls.Add(Me.MdbRadio)
+        Me.DatabaseTypePanel.Controls.Add(Me.SqlRadio)
+        Me.DatabaseTypePanel.Location = New System.Drawing.Point(5, 5)
+        Me.DatabaseTypePanel.Name = "Panel2"
+        Me.DatabaseTypePanel.Size = New System.Drawing.Size(417, 55)
+        Me.DatabaseTypePanel.TabIndex = 48
         '
         'MdbRadio
         '
@@ -1082,8 +1082,8 @@ Partial Class frmConfigurationSettings
         Me.DatabaseGroup.ResumeLayout(False)
         Me.DatabaseGroup.PerformLayout()
         CType(Me.AuthPictureBox, System.ComponentModel.ISupportInitialize).EndInit()
-        Me.AuthPanel.ResumeLayout(False)
-        Me.AuthPanel.PerformLayout()
+        Me.DatabaseTypePanel.ResumeLayout(False)
+        Me.DatabaseTypePanel.PerformLayout()
         Me.ForestPanel.ResumeLayout(False)
         Me.ForestPanel.PerformLayout()
         CType(Me.ForestGrid, System.ComponentModel.ISupportInitialize).EndInit()
@@ -1149,7 +1149,7 @@ Partial Class frmConfigurationSettings
     Friend WithEvents FieldToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents SqlPanel As System.Windows.Forms.Panel
     Friend WithEvents DatabaseGroup As System.Windows.Forms.GroupBox
-    Friend WithEvents AuthPanel As System.Windows.Forms.Panel
+    Friend WithEvents DatabaseTypePanel As System.Windows.Forms.Panel
     Friend WithEvents MdbRadio As System.Windows.Forms.RadioButton
     Friend WithEvents SqlRadio As System.Windows.Forms.RadioButton
     Friend WithEvents SqlPasswordTextBox As System.Windows.Forms.TextBox
