@@ -173,7 +173,7 @@ Public Class ConfigArchiveTests
                       wizard.cmdNext.PerformClick()
                       CloseMessageBox(shown)
                       wizard.cmdNext.PerformClick() ' Next with no archive ticked
-                      stepAfter = wizard.StatusLabel.Text
+                      stepAfter = wizard.lblStep.Text
                       wizard.Close()
                   End Sub)
         wizard.ShowDialog()
@@ -195,7 +195,7 @@ Public Class ConfigArchiveTests
                       wizard.cmdNext.PerformClick()
                       CloseMessageBox(shown)
                       wizard.cmdNext.PerformClick()
-                      stepAfter = wizard.StatusLabel.Text
+                      stepAfter = wizard.lblStep.Text
                       wizard.Close()
                   End Sub)
         wizard.ShowDialog()
@@ -421,7 +421,7 @@ Public Class ConfigArchiveTests
                       wizard.cmdAddComparedTimeByreports.PerformClick() ' "Add" compared time periods
                       wizard.cmdNext.PerformClick()
                       wizard.cmdNext.PerformClick()
-                      summary = wizard.DetailsTextBox.Text
+                      summary = wizard.SummaryRichTextBox.Text
                       wizard.cmdFinish.PerformClick() ' "Finish"
                   End Sub)
         wizard.ShowDialog()

@@ -120,7 +120,7 @@ Partial Public Class frmArchiveComparisonwizard
             ' The status strip takes the place of the collapsed comparison panel.
             ' ShowComparisonPanel reverses both steps.
             RightSplitContainer.Panel2Collapsed = True
-            StatusToolStrip.Visible = True
+            toolstripShowReport.Visible = True
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "ToolStripButton3_Click")
         End Try
@@ -130,7 +130,7 @@ Partial Public Class frmArchiveComparisonwizard
     Private Sub ShowComparisonPanel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolstripShow.Click
         Try
             RightSplitContainer.Panel2Collapsed = False
-            StatusToolStrip.Visible = False
+            toolstripShowReport.Visible = False
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "toolstripShowReports_Click")
         End Try

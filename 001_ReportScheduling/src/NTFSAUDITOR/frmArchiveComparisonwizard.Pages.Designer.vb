@@ -3,8 +3,6 @@ Partial Class frmArchiveComparisonwizard
     Inherits System.Windows.Forms.Form
 
     Friend WithEvents TopPanel As System.Windows.Forms.Panel
-    Friend WithEvents TitleLabel As Label
-    Friend WithEvents StatusLabel As Label
     Friend WithEvents LogoPictureBox As PictureBox
     Friend WithEvents WizardPagePanel As Panel
     Friend WithEvents MainSplitContainer As SplitContainer
@@ -14,12 +12,11 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents TargetPanel As Panel
     Friend WithEvents OptionsGroupBox As GroupBox
     Friend WithEvents SummaryPanel As Panel
-    Friend WithEvents DetailsTextBox As RichTextBox
     Friend WithEvents ByDateDescriptionLabel As Label
     Friend WithEvents ByReportDescriptionLabel As Label
     Friend WithEvents TreeImageList As ImageList
     Friend WithEvents DetailsSplitContainer As SplitContainer
-    Friend WithEvents ArchiveLabel As Label
+    Friend WithEvents CategoryLabel As Label
     Friend WithEvents ArchiveSplitContainer As SplitContainer
     Friend WithEvents MainToolStrip As ToolStrip
     Friend WithEvents ReportNameColumn As DataGridViewTextBoxColumn
@@ -29,11 +26,10 @@ Partial Class frmArchiveComparisonwizard
     Friend WithEvents NameColumnHeader As ColumnHeader
     Friend WithEvents SecondaryToolStrip As ToolStrip
     Friend WithEvents ReportsTitleLabel As ToolStripLabel
-    Friend WithEvents StatusToolStrip As ToolStrip
     Friend WithEvents FirstToolStripSeparator As ToolStripSeparator
     Friend WithEvents SecondToolStripSeparator As ToolStripSeparator
     Friend WithEvents OuterSplitContainer As SplitContainer
-    Friend WithEvents SizeColumnHeader As ColumnHeader
+    Friend WithEvents ArchivesByDateColumnHeader As ColumnHeader
     Friend WithEvents NavigationToolStrip As ToolStrip
     Friend WithEvents CompReportsToolStrip As ToolStrip
     Friend WithEvents CompReportsTitleButton As ToolStripButton

@@ -138,7 +138,7 @@ Partial Public Class frmArchiveComparisonwizard
 
 
             'Setting Report toolstrip
-            StatusToolStrip.Visible = False
+            toolstripShowReport.Visible = False
             ToolStripShowCompReports.Visible = False
 
             'initializing the trees
@@ -163,12 +163,12 @@ Partial Public Class frmArchiveComparisonwizard
             ' "By Date" shows the total from _reportStep, and any other category uses _resultStep.
             ' For example, step 3 with a total of 5 reads "Step 3 of 5".
             If ReportScheduling.DatabaseHelper.SelectedCategory = "By Date" Then
-                StatusLabel.Text = "Step" & Space(1) & strstepno & Space(1) & "of" & Space(1) & _reportStep
+                lblStep.Text = "Step" & Space(1) & strstepno & Space(1) & "of" & Space(1) & _reportStep
             Else
-                StatusLabel.Text = "Step" & Space(1) & strstepno & Space(1) & "of" & Space(1) & _resultStep
+                lblStep.Text = "Step" & Space(1) & strstepno & Space(1) & "of" & Space(1) & _resultStep
             End If
             'Step Title
-            TitleLabel.Text = GetStepDescription("STEP" & strstepno)
+            lblStepDescription.Text = GetStepDescription("STEP" & strstepno)
 
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, MODULE_NAME, "SetStepDetails")

@@ -305,23 +305,23 @@ Partial Public Class frmArchiveComparisonwizard
         Dim listIndexNumber As Integer = 1
 
         Try
-            DetailsTextBox.Clear()
-            DatabaseHelper.MakeUnderline("Summary" & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold("Selected category:" & Space(2) & DatabaseHelper.SelectedCategory & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold("Reference archive" & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeNormal(DatabaseHelper.GetArchiveFormatDetails(ReferenceArchivePath) & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold("Compared archive(s)" & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
+            SummaryRichTextBox.Clear()
+            DatabaseHelper.MakeUnderline("Summary" & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold("Selected category:" & Space(2) & DatabaseHelper.SelectedCategory & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold("Reference archive" & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeNormal(DatabaseHelper.GetArchiveFormatDetails(ReferenceArchivePath) & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold("Compared archive(s)" & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
 
 
             For Each comparedArchivesname As String In CompareArchiveList
 
-                DatabaseHelper.MakeNormal(listIndexNumber & "." & Space(1) & DatabaseHelper.GetArchiveFormatDetails(comparedArchivesname) & vbNewLine, DetailsTextBox)
-                DatabaseHelper.MakeNormal(vbNewLine, DetailsTextBox)
+                DatabaseHelper.MakeNormal(listIndexNumber & "." & Space(1) & DatabaseHelper.GetArchiveFormatDetails(comparedArchivesname) & vbNewLine, SummaryRichTextBox)
+                DatabaseHelper.MakeNormal(vbNewLine, SummaryRichTextBox)
                 listIndexNumber = listIndexNumber + 1
 
             Next
@@ -337,23 +337,23 @@ Partial Public Class frmArchiveComparisonwizard
         Dim listIndexNumber As Integer = 1
 
         Try
-            DetailsTextBox.Clear()
-            DatabaseHelper.MakeUnderline("Summary" & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold("Selected category:" & Space(2) & DatabaseHelper.SelectedCategory & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold("Reference archive" & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeNormal(DatabaseHelper.GetArchiveFormatDetails(ReferenceArchiveForReports) & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold("Compared archive(s)" & vbNewLine, DetailsTextBox)
-            DatabaseHelper.MakeBold(vbNewLine, DetailsTextBox)
+            SummaryRichTextBox.Clear()
+            DatabaseHelper.MakeUnderline("Summary" & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold("Selected category:" & Space(2) & DatabaseHelper.SelectedCategory & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold("Reference archive" & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeNormal(DatabaseHelper.GetArchiveFormatDetails(ReferenceArchiveForReports) & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold("Compared archive(s)" & vbNewLine, SummaryRichTextBox)
+            DatabaseHelper.MakeBold(vbNewLine, SummaryRichTextBox)
 
 
             For Each comparedArchivesname As String In CompareArchiveForReports
 
-                DatabaseHelper.MakeNormal(listIndexNumber & "." & Space(1) & DatabaseHelper.GetArchiveFormatDetails(comparedArchivesname) & vbNewLine, DetailsTextBox)
-                DatabaseHelper.MakeNormal(vbNewLine, DetailsTextBox)
+                DatabaseHelper.MakeNormal(listIndexNumber & "." & Space(1) & DatabaseHelper.GetArchiveFormatDetails(comparedArchivesname) & vbNewLine, SummaryRichTextBox)
+                DatabaseHelper.MakeNormal(vbNewLine, SummaryRichTextBox)
                 listIndexNumber = listIndexNumber + 1
 
             Next

@@ -12,8 +12,8 @@ Partial Class frmArchiveComparisonwizard
         Dim DataGridViewCellStyle1 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Me.TopPanel = New System.Windows.Forms.Panel()
         Me.LogoPictureBox = New System.Windows.Forms.PictureBox()
-        Me.TitleLabel = New System.Windows.Forms.Label()
-        Me.StatusLabel = New System.Windows.Forms.Label()
+        Me.lblStepDescription = New System.Windows.Forms.Label()
+        Me.lblStep = New System.Windows.Forms.Label()
         Me.cmdClose = New System.Windows.Forms.Button()
         Me.cmdFinish = New System.Windows.Forms.Button()
         Me.cmdNext = New System.Windows.Forms.Button()
@@ -36,7 +36,7 @@ Partial Class frmArchiveComparisonwizard
         Me.SecondaryToolStrip = New System.Windows.Forms.ToolStrip()
         Me.ReportsTitleLabel = New System.Windows.Forms.ToolStripLabel()
         Me.TlbutHide = New System.Windows.Forms.ToolStripButton()
-        Me.StatusToolStrip = New System.Windows.Forms.ToolStrip()
+        Me.toolstripShowReport = New System.Windows.Forms.ToolStrip()
         Me.FirstToolStripSeparator = New System.Windows.Forms.ToolStripSeparator()
         Me.toolstripShow = New System.Windows.Forms.ToolStripButton()
         Me.SecondToolStripSeparator = New System.Windows.Forms.ToolStripSeparator()
@@ -55,7 +55,7 @@ Partial Class frmArchiveComparisonwizard
         Me.OuterSplitContainer = New System.Windows.Forms.SplitContainer()
         Me.ChkSelallCompSelByArchives = New System.Windows.Forms.CheckBox()
         Me.lstvArchiveNameCompSelByArchives = New System.Windows.Forms.ListView()
-        Me.SizeColumnHeader = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
+        Me.ArchivesByDateColumnHeader = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
         Me.NavigationToolStrip = New System.Windows.Forms.ToolStrip()
         Me.trvReportListCompSelByArchives = New System.Windows.Forms.TreeView()
         Me.CompReportsToolStrip = New System.Windows.Forms.ToolStrip()
@@ -66,10 +66,10 @@ Partial Class frmArchiveComparisonwizard
         Me.ShowCompReportsButton = New System.Windows.Forms.ToolStripButton()
         Me.SecondSeparator = New System.Windows.Forms.ToolStripSeparator()
         Me.SummaryPanel = New System.Windows.Forms.Panel()
-        Me.DetailsTextBox = New System.Windows.Forms.RichTextBox()
+        Me.SummaryRichTextBox = New System.Windows.Forms.RichTextBox()
         Me.PnlRepSelByReports = New System.Windows.Forms.Panel()
         Me.DetailsSplitContainer = New System.Windows.Forms.SplitContainer()
-        Me.ArchiveLabel = New System.Windows.Forms.Label()
+        Me.CategoryLabel = New System.Windows.Forms.Label()
         Me.CboRepSelByreports = New System.Windows.Forms.ComboBox()
         Me.trvRepSelByreports = New System.Windows.Forms.TreeView()
         Me.PnlServerSelByreports = New System.Windows.Forms.Panel()
@@ -103,7 +103,7 @@ Partial Class frmArchiveComparisonwizard
         Me.RightSplitContainer.Panel2.SuspendLayout()
         Me.RightSplitContainer.SuspendLayout()
         Me.SecondaryToolStrip.SuspendLayout()
-        Me.StatusToolStrip.SuspendLayout()
+        Me.toolstripShowReport.SuspendLayout()
         Me.pnlExportSettings.SuspendLayout()
         Me.OptionsGroupBox.SuspendLayout()
         Me.TargetPanel.SuspendLayout()
@@ -142,8 +142,8 @@ Partial Class frmArchiveComparisonwizard
         '
         Me.TopPanel.BackColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.TopPanel.Controls.Add(Me.LogoPictureBox)
-        Me.TopPanel.Controls.Add(Me.TitleLabel)
-        Me.TopPanel.Controls.Add(Me.StatusLabel)
+        Me.TopPanel.Controls.Add(Me.lblStepDescription)
+        Me.TopPanel.Controls.Add(Me.lblStep)
         Me.TopPanel.Dock = System.Windows.Forms.DockStyle.Top
         Me.TopPanel.Location = New System.Drawing.Point(0, 0)
         Me.TopPanel.Name = "pnlBanner"
@@ -164,23 +164,23 @@ Partial Class frmArchiveComparisonwizard
         Me.LogoPictureBox.TabIndex = 3
         Me.LogoPictureBox.TabStop = False
         '
-        'TitleLabel
+        'lblStepDescription
         '
-        Me.TitleLabel.Location = New System.Drawing.Point(12, 38)
-        Me.TitleLabel.Name = "lblStepDescription"
-        Me.TitleLabel.Size = New System.Drawing.Size(555, 20)
-        Me.TitleLabel.TabIndex = 2
-        Me.TitleLabel.Text = "This is a sample"
+        Me.lblStepDescription.Location = New System.Drawing.Point(12, 38)
+        Me.lblStepDescription.Name = "lblStepDescription"
+        Me.lblStepDescription.Size = New System.Drawing.Size(555, 20)
+        Me.lblStepDescription.TabIndex = 2
+        Me.lblStepDescription.Text = "This is a sample"
         '
-        'StatusLabel
+        'lblStep
         '
-        Me.StatusLabel.BackColor = System.Drawing.Color.White
-        Me.StatusLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.StatusLabel.Location = New System.Drawing.Point(12, 9)
-        Me.StatusLabel.Name = "lblStep"
-        Me.StatusLabel.Size = New System.Drawing.Size(522, 21)
-        Me.StatusLabel.TabIndex = 1
-        Me.StatusLabel.Text = "Step"
+        Me.lblStep.BackColor = System.Drawing.Color.White
+        Me.lblStep.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblStep.Location = New System.Drawing.Point(12, 9)
+        Me.lblStep.Name = "lblStep"
+        Me.lblStep.Size = New System.Drawing.Size(522, 21)
+        Me.lblStep.TabIndex = 1
+        Me.lblStep.Text = "Step"
         '
         'cmdClose
         '
@@ -321,7 +321,7 @@ Partial Class frmArchiveComparisonwizard
         'MainSplitContainer.Panel2
         '
         Me.MainSplitContainer.Panel2.Controls.Add(Me.RightSplitContainer)
-        Me.MainSplitContainer.Panel2.Controls.Add(Me.StatusToolStrip)
+        Me.MainSplitContainer.Panel2.Controls.Add(Me.toolstripShowReport)
         Me.MainSplitContainer.Size = New System.Drawing.Size(709, 326)
         Me.MainSplitContainer.SplitterDistance = 204
         Me.MainSplitContainer.TabIndex = 0
@@ -427,20 +427,20 @@ Partial Class frmArchiveComparisonwizard
         Me.TlbutHide.Text = "ToolStripButton3"
         Me.TlbutHide.ToolTipText = "Hide "
         '
-        'StatusToolStrip
+        'toolstripShowReport
         '
-        Me.StatusToolStrip.AutoSize = False
-        Me.StatusToolStrip.CanOverflow = False
-        Me.StatusToolStrip.Dock = System.Windows.Forms.DockStyle.Right
-        Me.StatusToolStrip.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
-        Me.StatusToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FirstToolStripSeparator, Me.toolstripShow, Me.SecondToolStripSeparator})
-        Me.StatusToolStrip.LayoutStyle = System.Windows.Forms.ToolStripLayoutStyle.VerticalStackWithOverflow
-        Me.StatusToolStrip.Location = New System.Drawing.Point(477, 0)
-        Me.StatusToolStrip.Name = "toolstripShowReport"
-        Me.StatusToolStrip.Size = New System.Drawing.Size(24, 326)
-        Me.StatusToolStrip.TabIndex = 5
-        Me.StatusToolStrip.Text = "ToolStrip5"
-        Me.StatusToolStrip.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
+        Me.toolstripShowReport.AutoSize = False
+        Me.toolstripShowReport.CanOverflow = False
+        Me.toolstripShowReport.Dock = System.Windows.Forms.DockStyle.Right
+        Me.toolstripShowReport.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
+        Me.toolstripShowReport.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FirstToolStripSeparator, Me.toolstripShow, Me.SecondToolStripSeparator})
+        Me.toolstripShowReport.LayoutStyle = System.Windows.Forms.ToolStripLayoutStyle.VerticalStackWithOverflow
+        Me.toolstripShowReport.Location = New System.Drawing.Point(477, 0)
+        Me.toolstripShowReport.Name = "toolstripShowReport"
+        Me.toolstripShowReport.Size = New System.Drawing.Size(24, 326)
+        Me.toolstripShowReport.TabIndex = 5
+        Me.toolstripShowReport.Text = "ToolStrip5"
+        Me.toolstripShowReport.TextDirection = System.Windows.Forms.ToolStripTextDirection.Vertical90
         '
         'FirstToolStripSeparator
         '
@@ -639,7 +639,7 @@ Partial Class frmArchiveComparisonwizard
         'lstvArchiveNameCompSelByArchives
         '
         Me.lstvArchiveNameCompSelByArchives.CheckBoxes = True
-        Me.lstvArchiveNameCompSelByArchives.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.SizeColumnHeader})
+        Me.lstvArchiveNameCompSelByArchives.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ArchivesByDateColumnHeader})
         Me.lstvArchiveNameCompSelByArchives.Dock = System.Windows.Forms.DockStyle.Fill
         Me.lstvArchiveNameCompSelByArchives.FullRowSelect = True
         Me.lstvArchiveNameCompSelByArchives.HideSelection = False
@@ -650,10 +650,10 @@ Partial Class frmArchiveComparisonwizard
         Me.lstvArchiveNameCompSelByArchives.UseCompatibleStateImageBehavior = False
         Me.lstvArchiveNameCompSelByArchives.View = System.Windows.Forms.View.Details
         '
-        'SizeColumnHeader
+        'ArchivesByDateColumnHeader
         '
-        Me.SizeColumnHeader.Text = "Archives by date"
-        Me.SizeColumnHeader.Width = 363
+        Me.ArchivesByDateColumnHeader.Text = "Archives by date"
+        Me.ArchivesByDateColumnHeader.Width = 363
         '
         'NavigationToolStrip
         '
@@ -745,22 +745,22 @@ Partial Class frmArchiveComparisonwizard
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         Me.SummaryPanel.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-        Me.SummaryPanel.Controls.Add(Me.DetailsTextBox)
+        Me.SummaryPanel.Controls.Add(Me.SummaryRichTextBox)
         Me.SummaryPanel.Location = New System.Drawing.Point(1, 70)
         Me.SummaryPanel.Name = "SummaryPanel"
         Me.SummaryPanel.Size = New System.Drawing.Size(711, 327)
         Me.SummaryPanel.TabIndex = 8
         '
-        'DetailsTextBox
+        'SummaryRichTextBox
         '
-        Me.DetailsTextBox.AutoWordSelection = True
-        Me.DetailsTextBox.BackColor = System.Drawing.SystemColors.ButtonFace
-        Me.DetailsTextBox.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.DetailsTextBox.Location = New System.Drawing.Point(0, 0)
-        Me.DetailsTextBox.Name = "SummaryRichTextBox"
-        Me.DetailsTextBox.Size = New System.Drawing.Size(707, 323)
-        Me.DetailsTextBox.TabIndex = 0
-        Me.DetailsTextBox.Text = resources.GetString("SummaryRichTextBox.Text")
+        Me.SummaryRichTextBox.AutoWordSelection = True
+        Me.SummaryRichTextBox.BackColor = System.Drawing.SystemColors.ButtonFace
+        Me.SummaryRichTextBox.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SummaryRichTextBox.Location = New System.Drawing.Point(0, 0)
+        Me.SummaryRichTextBox.Name = "SummaryRichTextBox"
+        Me.SummaryRichTextBox.Size = New System.Drawing.Size(707, 323)
+        Me.SummaryRichTextBox.TabIndex = 0
+        Me.SummaryRichTextBox.Text = resources.GetString("SummaryRichTextBox.Text")
         '
         'PnlRepSelByReports
         '
@@ -784,7 +784,7 @@ Partial Class frmArchiveComparisonwizard
         '
         'DetailsSplitContainer.Panel1
         '
-        Me.DetailsSplitContainer.Panel1.Controls.Add(Me.ArchiveLabel)
+        Me.DetailsSplitContainer.Panel1.Controls.Add(Me.CategoryLabel)
         Me.DetailsSplitContainer.Panel1.Controls.Add(Me.CboRepSelByreports)
         '
         'DetailsSplitContainer.Panel2
@@ -795,15 +795,15 @@ Partial Class frmArchiveComparisonwizard
         Me.DetailsSplitContainer.TabIndex = 2
         Me.DetailsSplitContainer.TabStop = False
         '
-        'ArchiveLabel
+        'CategoryLabel
         '
-        Me.ArchiveLabel.AutoSize = True
-        Me.ArchiveLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.ArchiveLabel.Location = New System.Drawing.Point(115, 5)
-        Me.ArchiveLabel.Name = "Label5"
-        Me.ArchiveLabel.Size = New System.Drawing.Size(111, 13)
-        Me.ArchiveLabel.TabIndex = 0
-        Me.ArchiveLabel.Text = "Select a category:"
+        Me.CategoryLabel.AutoSize = True
+        Me.CategoryLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.CategoryLabel.Location = New System.Drawing.Point(115, 5)
+        Me.CategoryLabel.Name = "Label5"
+        Me.CategoryLabel.Size = New System.Drawing.Size(111, 13)
+        Me.CategoryLabel.TabIndex = 0
+        Me.CategoryLabel.Text = "Select a category:"
         '
         'CboRepSelByreports
         '
@@ -1104,8 +1104,8 @@ Partial Class frmArchiveComparisonwizard
         Me.RightSplitContainer.ResumeLayout(False)
         Me.SecondaryToolStrip.ResumeLayout(False)
         Me.SecondaryToolStrip.PerformLayout()
-        Me.StatusToolStrip.ResumeLayout(False)
-        Me.StatusToolStrip.PerformLayout()
+        Me.toolstripShowReport.ResumeLayout(False)
+        Me.toolstripShowReport.PerformLayout()
         Me.pnlExportSettings.ResumeLayout(False)
         Me.pnlExportSettings.PerformLayout()
         Me.OptionsGroupBox.ResumeLayout(False)
