@@ -84,9 +84,9 @@ Partial Class frmPowerSearchWizard
 		Me.ButtonLayoutPanel = New System.Windows.Forms.TableLayoutPanel
 		Me.pnlAccountsSelection = New System.Windows.Forms.Panel
 		Me.ProfileTipButton = New System.Windows.Forms.Button
-		Me.TitleLabel = New System.Windows.Forms.Label
-		Me.SubtitleLabel = New System.Windows.Forms.Label
-		Me.NoteLabel = New System.Windows.Forms.Label
+		Me.ServerAccountsLabel = New System.Windows.Forms.Label
+		Me.AccountNameLabel = New System.Windows.Forms.Label
+		Me.ProfileAccountsLabel = New System.Windows.Forms.Label
 		Me.cmdReset = New System.Windows.Forms.Button
 		Me.cmdBrowse = New System.Windows.Forms.Button
 		Me.AccountComboBox = New System.Windows.Forms.ComboBox
@@ -103,7 +103,7 @@ Partial Class frmPowerSearchWizard
 		Me.HintToolTip = New System.Windows.Forms.ToolTip(Me._components)
 		Me.pnlSACL = New System.Windows.Forms.Panel
 		Me.chkShowExactSACL = New System.Windows.Forms.CheckBox
-		Me.HeaderPanel = New System.Windows.Forms.Panel
+		Me.AuditOptionsPanel = New System.Windows.Forms.Panel
 		Me.grpAuditType = New System.Windows.Forms.GroupBox
 		Me.chkAll = New System.Windows.Forms.CheckBox
 		Me.optSaclExplicit = New System.Windows.Forms.RadioButton
@@ -123,7 +123,7 @@ Partial Class frmPowerSearchWizard
 		CType(Me.PreviewPictureRight, System.ComponentModel.ISupportInitialize).BeginInit()
 		CType(Me.PreviewPictureLeft, System.ComponentModel.ISupportInitialize).BeginInit()
 		Me.pnlSACL.SuspendLayout()
-		Me.HeaderPanel.SuspendLayout()
+		Me.AuditOptionsPanel.SuspendLayout()
 		Me.grpAuditType.SuspendLayout()
 		Me.grpPermissions.SuspendLayout()
 		Me.SuspendLayout()
@@ -682,9 +682,9 @@ Partial Class frmPowerSearchWizard
 		'
 		Me.pnlAccountsSelection.BackColor = System.Drawing.SystemColors.Control
 		Me.pnlAccountsSelection.Controls.Add(Me.ProfileTipButton)
-		Me.pnlAccountsSelection.Controls.Add(Me.TitleLabel)
-		Me.pnlAccountsSelection.Controls.Add(Me.SubtitleLabel)
-		Me.pnlAccountsSelection.Controls.Add(Me.NoteLabel)
+		Me.pnlAccountsSelection.Controls.Add(Me.ServerAccountsLabel)
+		Me.pnlAccountsSelection.Controls.Add(Me.AccountNameLabel)
+		Me.pnlAccountsSelection.Controls.Add(Me.ProfileAccountsLabel)
 		Me.pnlAccountsSelection.Controls.Add(Me.cmdReset)
 		Me.pnlAccountsSelection.Controls.Add(Me.cmdBrowse)
 		Me.pnlAccountsSelection.Controls.Add(Me.AccountComboBox)
@@ -722,32 +722,32 @@ Partial Class frmPowerSearchWizard
 		Me.ProfileTipButton.TabIndex = 171
 		Me.ProfileTipButton.UseVisualStyleBackColor = False
 		'
-		'TitleLabel
+		'ServerAccountsLabel
 		'
-		Me.TitleLabel.AutoSize = True
-		Me.TitleLabel.Location = New System.Drawing.Point(92, 40)
-		Me.TitleLabel.Name = "Label5"
-		Me.TitleLabel.Size = New System.Drawing.Size(154, 14)
-		Me.TitleLabel.TabIndex = 170
-		Me.TitleLabel.Text = "Accounts from domain\server:"
+		Me.ServerAccountsLabel.AutoSize = True
+		Me.ServerAccountsLabel.Location = New System.Drawing.Point(92, 40)
+		Me.ServerAccountsLabel.Name = "Label5"
+		Me.ServerAccountsLabel.Size = New System.Drawing.Size(154, 14)
+		Me.ServerAccountsLabel.TabIndex = 170
+		Me.ServerAccountsLabel.Text = "Accounts from domain\server:"
 		'
-		'SubtitleLabel
+		'AccountNameLabel
 		'
-		Me.SubtitleLabel.AutoSize = True
-		Me.SubtitleLabel.Location = New System.Drawing.Point(137, 9)
-		Me.SubtitleLabel.Name = "Label7"
-		Me.SubtitleLabel.Size = New System.Drawing.Size(109, 14)
-		Me.SubtitleLabel.TabIndex = 169
-		Me.SubtitleLabel.Text = "Enter account name :"
+		Me.AccountNameLabel.AutoSize = True
+		Me.AccountNameLabel.Location = New System.Drawing.Point(137, 9)
+		Me.AccountNameLabel.Name = "Label7"
+		Me.AccountNameLabel.Size = New System.Drawing.Size(109, 14)
+		Me.AccountNameLabel.TabIndex = 169
+		Me.AccountNameLabel.Text = "Enter account name :"
 		'
-		'NoteLabel
+		'ProfileAccountsLabel
 		'
-		Me.NoteLabel.AutoSize = True
-		Me.NoteLabel.Location = New System.Drawing.Point(21, 70)
-		Me.NoteLabel.Name = "lblSpecifyAccountName"
-		Me.NoteLabel.Size = New System.Drawing.Size(228, 14)
-		Me.NoteLabel.TabIndex = 168
-		Me.NoteLabel.Text = "Accounts from Scan Profiles (Users/Groups):"
+		Me.ProfileAccountsLabel.AutoSize = True
+		Me.ProfileAccountsLabel.Location = New System.Drawing.Point(21, 70)
+		Me.ProfileAccountsLabel.Name = "lblSpecifyAccountName"
+		Me.ProfileAccountsLabel.Size = New System.Drawing.Size(228, 14)
+		Me.ProfileAccountsLabel.TabIndex = 168
+		Me.ProfileAccountsLabel.Text = "Accounts from Scan Profiles (Users/Groups):"
 		'
 		'cmdReset
 		'
@@ -893,7 +893,7 @@ Partial Class frmPowerSearchWizard
 		'pnlSACL
 		'
 		Me.pnlSACL.Controls.Add(Me.chkShowExactSACL)
-		Me.pnlSACL.Controls.Add(Me.HeaderPanel)
+		Me.pnlSACL.Controls.Add(Me.AuditOptionsPanel)
 		Me.pnlSACL.Location = New System.Drawing.Point(0, 87)
 		Me.pnlSACL.Name = "pnlSACL"
 		Me.pnlSACL.Size = New System.Drawing.Size(674, 371)
@@ -910,14 +910,14 @@ Partial Class frmPowerSearchWizard
 		Me.chkShowExactSACL.Text = "Show exact match (folders/files that have exactly these permissions)"
 		Me.chkShowExactSACL.UseVisualStyleBackColor = True
 		'
-		'HeaderPanel
+		'AuditOptionsPanel
 		'
-		Me.HeaderPanel.Controls.Add(Me.grpAuditType)
-		Me.HeaderPanel.Controls.Add(Me.grpPermissions)
-		Me.HeaderPanel.Location = New System.Drawing.Point(8, 13)
-		Me.HeaderPanel.Name = "Panel2"
-		Me.HeaderPanel.Size = New System.Drawing.Size(657, 328)
-		Me.HeaderPanel.TabIndex = 166
+		Me.AuditOptionsPanel.Controls.Add(Me.grpAuditType)
+		Me.AuditOptionsPanel.Controls.Add(Me.grpPermissions)
+		Me.AuditOptionsPanel.Location = New System.Drawing.Point(8, 13)
+		Me.AuditOptionsPanel.Name = "Panel2"
+		Me.AuditOptionsPanel.Size = New System.Drawing.Size(657, 328)
+		Me.AuditOptionsPanel.TabIndex = 166
 		'
 		'grpAuditType
 		'
@@ -1104,7 +1104,7 @@ Partial Class frmPowerSearchWizard
 		CType(Me.PreviewPictureLeft, System.ComponentModel.ISupportInitialize).EndInit()
 		Me.pnlSACL.ResumeLayout(False)
 		Me.pnlSACL.PerformLayout()
-		Me.HeaderPanel.ResumeLayout(False)
+		Me.AuditOptionsPanel.ResumeLayout(False)
 		Me.grpAuditType.ResumeLayout(False)
 		Me.grpAuditType.PerformLayout()
 		Me.grpPermissions.ResumeLayout(False)

@@ -45,13 +45,13 @@ Partial Public Class frmPowerSearchWizard
     Public WithEvents Label4 As System.Windows.Forms.Label
     Friend WithEvents PermissionsGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents ProfileTipButton As System.Windows.Forms.Button
-    Friend WithEvents TitleLabel As System.Windows.Forms.Label
-    Friend WithEvents SubtitleLabel As System.Windows.Forms.Label
-    Friend WithEvents NoteLabel As System.Windows.Forms.Label
+    Friend WithEvents ServerAccountsLabel As System.Windows.Forms.Label
+    Friend WithEvents AccountNameLabel As System.Windows.Forms.Label
+    Friend WithEvents ProfileAccountsLabel As System.Windows.Forms.Label
     Friend WithEvents HintToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents ContentPanel As System.Windows.Forms.Panel
     Public WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents HeaderPanel As System.Windows.Forms.Panel
+    Friend WithEvents AuditOptionsPanel As System.Windows.Forms.Panel
 #End Region
 
     ''' <summary>
