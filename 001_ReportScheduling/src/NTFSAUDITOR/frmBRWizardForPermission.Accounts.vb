@@ -329,7 +329,7 @@ Partial Public Class frmBRWizardForPermission
         Dim sAddAccount As String
         Dim sTemp As String = String.Empty
 
-        sAddAccount = Trim(SearchTextBox.Text)
+        sAddAccount = Trim(txtSpecifyAccountName.Text)
 
         ' Empty input leaves bValidName False, so the format message is shown.
         If (Not String.IsNullOrEmpty(sAddAccount)) Then
@@ -340,7 +340,7 @@ Partial Public Class frmBRWizardForPermission
             If Not DatabaseHelper.ListItemPresent(lvwSelectedAccounts, sAddAccount) Then
                 ' The key is the lower-cased name, while the shown text keeps the typed case.
                 lvwSelectedAccounts.Items.Add(Microsoft.VisualBasic.LCase(sAddAccount), sAddAccount, "")
-                SearchTextBox.Text = String.Empty
+                txtSpecifyAccountName.Text = String.Empty
             Else
                 System.Windows.Forms.MessageBox.Show(NTFSAuditorCommon.mGlob.Quotes(sAddAccount) & " already exists in the list.", "NTFS Security Auditor", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
             End If
@@ -356,8 +356,8 @@ Partial Public Class frmBRWizardForPermission
             cmdRemoveAccntFromList.Enabled = False
         End If
 
-        If SearchTextBox.Enabled = True Then
-            SearchTextBox.Focus()
+        If txtSpecifyAccountName.Enabled = True Then
+            txtSpecifyAccountName.Focus()
         End If
 
         UpdateSelectedAccountButtons()
@@ -365,9 +365,9 @@ Partial Public Class frmBRWizardForPermission
         cmdCancel.Enabled = If(lvwSelectedAccounts.Items.Count > 0, True, False)
     End Sub
 
-    Private Sub ShowAccountTooltip(ByVal sender As Object, ByVal e As System.EventArgs) Handles ClearSelectionButton.Click
-        ShowTooltip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", SearchTextBox, "Specify User/Group Accounts", System.Windows.Forms.ToolTipIcon.Info)
-        ShowTooltip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", SearchTextBox, "Specify User/Group Accounts", System.Windows.Forms.ToolTipIcon.Info)
+    Private Sub ShowAccountTooltip(ByVal sender As Object, ByVal e As System.EventArgs) Handles AccountTipButton.Click
+        ShowTooltip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", txtSpecifyAccountName, "Specify User/Group Accounts", System.Windows.Forms.ToolTipIcon.Info)
+        ShowTooltip("Enter user or group account names for which you" & vbCrLf & "would like to view permissions on files/folders. " & vbCrLf & vbCrLf & "Example. " & vbCrLf & "For Builtin account, BUILTIN\Administrators" & vbCrLf & "For domain account, <Domain Name>\<account Name>" & vbCrLf & "For Local account, <Server Name>\<Account name>", txtSpecifyAccountName, "Specify User/Group Accounts", System.Windows.Forms.ToolTipIcon.Info)
     End Sub
 
     Private Sub ShowTooltip(ByVal tooltext As String, ByRef ShowOnControl As System.Windows.Forms.IWin32Window, Optional ByVal DisplayHeaderText As String = "", Optional ByRef ToolTipIcon As System.Windows.Forms.ToolTipIcon = System.Windows.Forms.ToolTipIcon.None)
@@ -388,14 +388,14 @@ Partial Public Class frmBRWizardForPermission
         ' A click anywhere on the form hides any open balloon.
         HelpToolTip.RemoveAll()
     End Sub
-    Private Sub AccountTextKeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles SearchTextBox.KeyDown
+    Private Sub AccountTextKeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtSpecifyAccountName.KeyDown
         If eventArgs.KeyValue = Keys.Enter Then
             ' Enter runs the same path as the add button.
             AddAccountClick(cmdSpecifyAccountName, New System.EventArgs())
         End If
     End Sub
 
-    Private Sub AccountTextMouseDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles SearchTextBox.MouseDown
+    Private Sub AccountTextMouseDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles txtSpecifyAccountName.MouseDown
         HelpToolTip.RemoveAll()
     End Sub
 

@@ -22,7 +22,7 @@ Me.DomainComboBox = New System.Windows.Forms.ComboBox
 Me.ActionToolStrip = New System.Windows.Forms.ToolStrip
 Me.tsbAddDomain = New System.Windows.Forms.ToolStripButton
 Me.cmdAddDomain = New System.Windows.Forms.Button
-Me.InstructionLabel = New System.Windows.Forms.Label
+Me.ProfileNameLabel = New System.Windows.Forms.Label
 Me.cmdNewAccountProf = New System.Windows.Forms.Button
 Me.optProfUserGroup = New System.Windows.Forms.RadioButton
 Me.cmdEditProfile = New System.Windows.Forms.Button
@@ -39,16 +39,16 @@ Me.frShareListServerSelection = New System.Windows.Forms.Panel
 Me.tvwSharedFolderListServers = New System.Windows.Forms.TreeView
 Me.lblShareSelection = New System.Windows.Forms.Label
 Me.frSelectAccounts = New System.Windows.Forms.Panel
-Me.ClearSelectionButton = New System.Windows.Forms.Button
+Me.AccountTipButton = New System.Windows.Forms.Button
 Me.cmdReset = New System.Windows.Forms.Button
-Me.TipLabel = New System.Windows.Forms.Label
-Me.StatusLabel = New System.Windows.Forms.Label
+Me.ServerAccountsLabel = New System.Windows.Forms.Label
+Me.AccountNameLabel = New System.Windows.Forms.Label
 Me.AccountProfileComboBox = New System.Windows.Forms.ComboBox
 Me.cmdBrowse = New System.Windows.Forms.Button
 Me.cmdInfoHelp = New System.Windows.Forms.Button
 Me.cmdSpecifyAccountName = New System.Windows.Forms.Button
-Me.SearchTextBox = New System.Windows.Forms.TextBox
-Me.StatusLabel2 = New System.Windows.Forms.Label
+Me.txtSpecifyAccountName = New System.Windows.Forms.TextBox
+Me.ProfileAccountsLabel = New System.Windows.Forms.Label
 Me.cmdRemoveAccntFromList = New System.Windows.Forms.Button
 Me.lvwSelectedAccounts = New System.Windows.Forms.ListView
 Me.Label6 = New System.Windows.Forms.Label
@@ -89,7 +89,7 @@ Me.cmdEditAccountProf = New System.Windows.Forms.Button
 Me.FooterPictureBox = New System.Windows.Forms.PictureBox
 Me.HeaderPictureBox = New System.Windows.Forms.PictureBox
 Me.WizardToolTip = New System.Windows.Forms.ToolTip(Me._components)
-Me.ServerLabel = New System.Windows.Forms.Label
+Me.HiddenProfileNameLabel = New System.Windows.Forms.Label
 Me.frUserListServerSelection.SuspendLayout()
 Me.ActionToolStrip.SuspendLayout()
 Me.frShareListServerSelection.SuspendLayout()
@@ -195,7 +195,7 @@ Me.frUserListServerSelection.Controls.Add(Me.DetailLabel)
 Me.frUserListServerSelection.Controls.Add(Me.DomainComboBox)
 Me.frUserListServerSelection.Controls.Add(Me.ActionToolStrip)
 Me.frUserListServerSelection.Controls.Add(Me.cmdAddDomain)
-Me.frUserListServerSelection.Controls.Add(Me.InstructionLabel)
+Me.frUserListServerSelection.Controls.Add(Me.ProfileNameLabel)
 Me.frUserListServerSelection.Controls.Add(Me.cmdNewAccountProf)
 Me.frUserListServerSelection.Controls.Add(Me.optProfUserGroup)
 Me.frUserListServerSelection.Controls.Add(Me.cmdEditProfile)
@@ -267,14 +267,14 @@ Me.cmdAddDomain.TextImageRelation = System.Windows.Forms.TextImageRelation.Image
 Me.cmdAddDomain.UseVisualStyleBackColor = True
 Me.cmdAddDomain.Visible = False
 '
-'InstructionLabel
+'ProfileNameLabel
 '
-Me.InstructionLabel.Location = New System.Drawing.Point(664, 229)
-Me.InstructionLabel.Name = "Label4"
-Me.InstructionLabel.Size = New System.Drawing.Size(10, 10)
-Me.InstructionLabel.TabIndex = 102
-Me.InstructionLabel.Text = "Profile Name:"
-Me.InstructionLabel.Visible = False
+Me.ProfileNameLabel.Location = New System.Drawing.Point(664, 229)
+Me.ProfileNameLabel.Name = "Label4"
+Me.ProfileNameLabel.Size = New System.Drawing.Size(10, 10)
+Me.ProfileNameLabel.TabIndex = 102
+Me.ProfileNameLabel.Text = "Profile Name:"
+Me.ProfileNameLabel.Visible = False
 '
 'cmdNewAccountProf
 '
@@ -513,16 +513,16 @@ Me.lblShareSelection.Text = "Select one or more server(s) to enumerate shared fo
 'frSelectAccounts
 '
 Me.frSelectAccounts.BackColor = System.Drawing.SystemColors.Control
-Me.frSelectAccounts.Controls.Add(Me.ClearSelectionButton)
+Me.frSelectAccounts.Controls.Add(Me.AccountTipButton)
 Me.frSelectAccounts.Controls.Add(Me.cmdReset)
-Me.frSelectAccounts.Controls.Add(Me.TipLabel)
-Me.frSelectAccounts.Controls.Add(Me.StatusLabel)
+Me.frSelectAccounts.Controls.Add(Me.ServerAccountsLabel)
+Me.frSelectAccounts.Controls.Add(Me.AccountNameLabel)
 Me.frSelectAccounts.Controls.Add(Me.AccountProfileComboBox)
 Me.frSelectAccounts.Controls.Add(Me.cmdBrowse)
 Me.frSelectAccounts.Controls.Add(Me.cmdInfoHelp)
 Me.frSelectAccounts.Controls.Add(Me.cmdSpecifyAccountName)
-Me.frSelectAccounts.Controls.Add(Me.SearchTextBox)
-Me.frSelectAccounts.Controls.Add(Me.StatusLabel2)
+Me.frSelectAccounts.Controls.Add(Me.txtSpecifyAccountName)
+Me.frSelectAccounts.Controls.Add(Me.ProfileAccountsLabel)
 Me.frSelectAccounts.Controls.Add(Me.cmdRemoveAccntFromList)
 Me.frSelectAccounts.Controls.Add(Me.lvwSelectedAccounts)
 Me.frSelectAccounts.Controls.Add(Me.Label6)
@@ -536,21 +536,21 @@ Me.frSelectAccounts.Size = New System.Drawing.Size(691, 329)
 Me.frSelectAccounts.TabIndex = 86
 Me.frSelectAccounts.Text = "Domains/Servers: "
 '
-'ClearSelectionButton
+'AccountTipButton
 '
-Me.ClearSelectionButton.AutoSize = True
-Me.ClearSelectionButton.BackColor = System.Drawing.SystemColors.Control
-Me.ClearSelectionButton.Cursor = System.Windows.Forms.Cursors.Hand
-Me.ClearSelectionButton.FlatAppearance.BorderSize = 0
-Me.ClearSelectionButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
-Me.ClearSelectionButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-Me.ClearSelectionButton.Image = CType(resources.GetObject("Button1.Image"), System.Drawing.Image)
-Me.ClearSelectionButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-Me.ClearSelectionButton.Location = New System.Drawing.Point(465, 80)
-Me.ClearSelectionButton.Name = "Button1"
-Me.ClearSelectionButton.Size = New System.Drawing.Size(22, 22)
-Me.ClearSelectionButton.TabIndex = 164
-Me.ClearSelectionButton.UseVisualStyleBackColor = False
+Me.AccountTipButton.AutoSize = True
+Me.AccountTipButton.BackColor = System.Drawing.SystemColors.Control
+Me.AccountTipButton.Cursor = System.Windows.Forms.Cursors.Hand
+Me.AccountTipButton.FlatAppearance.BorderSize = 0
+Me.AccountTipButton.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent
+Me.AccountTipButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+Me.AccountTipButton.Image = CType(resources.GetObject("Button1.Image"), System.Drawing.Image)
+Me.AccountTipButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+Me.AccountTipButton.Location = New System.Drawing.Point(465, 80)
+Me.AccountTipButton.Name = "Button1"
+Me.AccountTipButton.Size = New System.Drawing.Size(22, 22)
+Me.AccountTipButton.TabIndex = 164
+Me.AccountTipButton.UseVisualStyleBackColor = False
 '
 'cmdReset
 '
@@ -561,23 +561,23 @@ Me.cmdReset.TabIndex = 163
 Me.cmdReset.Text = "Re&set"
 Me.cmdReset.UseVisualStyleBackColor = True
 '
-'TipLabel
+'ServerAccountsLabel
 '
-Me.TipLabel.AutoSize = True
-Me.TipLabel.Location = New System.Drawing.Point(90, 47)
-Me.TipLabel.Name = "Label8"
-Me.TipLabel.Size = New System.Drawing.Size(154, 14)
-Me.TipLabel.TabIndex = 162
-Me.TipLabel.Text = "Accounts from domain\server:"
+Me.ServerAccountsLabel.AutoSize = True
+Me.ServerAccountsLabel.Location = New System.Drawing.Point(90, 47)
+Me.ServerAccountsLabel.Name = "Label8"
+Me.ServerAccountsLabel.Size = New System.Drawing.Size(154, 14)
+Me.ServerAccountsLabel.TabIndex = 162
+Me.ServerAccountsLabel.Text = "Accounts from domain\server:"
 '
-'StatusLabel
+'AccountNameLabel
 '
-Me.StatusLabel.AutoSize = True
-Me.StatusLabel.Location = New System.Drawing.Point(135, 12)
-Me.StatusLabel.Name = "Label7"
-Me.StatusLabel.Size = New System.Drawing.Size(109, 14)
-Me.StatusLabel.TabIndex = 161
-Me.StatusLabel.Text = "Enter account name :"
+Me.AccountNameLabel.AutoSize = True
+Me.AccountNameLabel.Location = New System.Drawing.Point(135, 12)
+Me.AccountNameLabel.Name = "Label7"
+Me.AccountNameLabel.Size = New System.Drawing.Size(109, 14)
+Me.AccountNameLabel.TabIndex = 161
+Me.AccountNameLabel.Text = "Enter account name :"
 '
 'AccountProfileComboBox
 '
@@ -625,21 +625,21 @@ Me.cmdSpecifyAccountName.Text = "A&dd to list"
 Me.cmdSpecifyAccountName.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
 Me.cmdSpecifyAccountName.UseVisualStyleBackColor = True
 '
-'SearchTextBox
+'txtSpecifyAccountName
 '
-Me.SearchTextBox.Location = New System.Drawing.Point(250, 8)
-Me.SearchTextBox.Name = "txtSpecifyAccountName"
-Me.SearchTextBox.Size = New System.Drawing.Size(199, 20)
-Me.SearchTextBox.TabIndex = 89
+Me.txtSpecifyAccountName.Location = New System.Drawing.Point(250, 8)
+Me.txtSpecifyAccountName.Name = "txtSpecifyAccountName"
+Me.txtSpecifyAccountName.Size = New System.Drawing.Size(199, 20)
+Me.txtSpecifyAccountName.TabIndex = 89
 '
-'StatusLabel2
+'ProfileAccountsLabel
 '
-Me.StatusLabel2.AutoSize = True
-Me.StatusLabel2.Location = New System.Drawing.Point(16, 80)
-Me.StatusLabel2.Name = "lblSpecifyAccountName"
-Me.StatusLabel2.Size = New System.Drawing.Size(228, 14)
-Me.StatusLabel2.TabIndex = 88
-Me.StatusLabel2.Text = "Accounts from Scan Profiles (Users/Groups):"
+Me.ProfileAccountsLabel.AutoSize = True
+Me.ProfileAccountsLabel.Location = New System.Drawing.Point(16, 80)
+Me.ProfileAccountsLabel.Name = "lblSpecifyAccountName"
+Me.ProfileAccountsLabel.Size = New System.Drawing.Size(228, 14)
+Me.ProfileAccountsLabel.TabIndex = 88
+Me.ProfileAccountsLabel.Text = "Accounts from Scan Profiles (Users/Groups):"
 '
 'cmdRemoveAccntFromList
 '
@@ -1141,14 +1141,14 @@ Me.HeaderPictureBox.Size = New System.Drawing.Size(691, 76)
 Me.HeaderPictureBox.TabIndex = 12
 Me.HeaderPictureBox.TabStop = False
 '
-'ServerLabel
+'HiddenProfileNameLabel
 '
-Me.ServerLabel.Location = New System.Drawing.Point(145, 419)
-Me.ServerLabel.Name = "Label2"
-Me.ServerLabel.Size = New System.Drawing.Size(10, 10)
-Me.ServerLabel.TabIndex = 101
-Me.ServerLabel.Text = "Profile Name:"
-Me.ServerLabel.Visible = False
+Me.HiddenProfileNameLabel.Location = New System.Drawing.Point(145, 419)
+Me.HiddenProfileNameLabel.Name = "Label2"
+Me.HiddenProfileNameLabel.Size = New System.Drawing.Size(10, 10)
+Me.HiddenProfileNameLabel.TabIndex = 101
+Me.HiddenProfileNameLabel.Text = "Profile Name:"
+Me.HiddenProfileNameLabel.Visible = False
 '
 'frmBRWizardForPermission
 '
@@ -1160,7 +1160,7 @@ Me.Controls.Add(Me.frSelectAccounts)
 Me.Controls.Add(Me.fraReportSelection)
 Me.Controls.Add(Me.MainLayoutPanel)
 Me.Controls.Add(Me.frUserListServerSelection)
-Me.Controls.Add(Me.ServerLabel)
+Me.Controls.Add(Me.HiddenProfileNameLabel)
 Me.Controls.Add(Me.cboSavedAccProfile)
 Me.Controls.Add(Me.frShareListServerSelection)
 Me.Controls.Add(Me.cmdEditAccountProf)

@@ -51,15 +51,15 @@ Partial Class frmBRWizardForPermission
     Friend WithEvents cboSavedProfiles As System.Windows.Forms.ComboBox
     Friend WithEvents cmdInfoHelp As System.Windows.Forms.Button
     Friend WithEvents cmdSpecifyAccountName As System.Windows.Forms.Button
-    Friend WithEvents SearchTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents StatusLabel2 As System.Windows.Forms.Label
+    Friend WithEvents txtSpecifyAccountName As System.Windows.Forms.TextBox
+    Friend WithEvents ProfileAccountsLabel As System.Windows.Forms.Label
     Friend WithEvents chkUsethisEnum As System.Windows.Forms.CheckBox
     Friend WithEvents HelpToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents cmdEditAccountProf As System.Windows.Forms.Button
     Friend WithEvents cmdNewAccountProf As System.Windows.Forms.Button
     Friend WithEvents cboSavedAccProfile As System.Windows.Forms.ComboBox
     Friend WithEvents optProfUserGroup As System.Windows.Forms.RadioButton
-    Friend WithEvents InstructionLabel As System.Windows.Forms.Label
+    Friend WithEvents ProfileNameLabel As System.Windows.Forms.Label
     Friend WithEvents HintToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents cmdAddDomain As System.Windows.Forms.Button
     Friend WithEvents ActionToolStrip As System.Windows.Forms.ToolStrip

@@ -15,16 +15,16 @@ Partial Public Class frmBRWizardForPermission
     Friend WithEvents ReportGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents txtDescription As System.Windows.Forms.TextBox
     Friend WithEvents RemoveFolderButton As System.Windows.Forms.Button
-    Friend WithEvents StatusLabel As System.Windows.Forms.Label
+    Friend WithEvents AccountNameLabel As System.Windows.Forms.Label
     Friend WithEvents AccountProfileComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents TipLabel As System.Windows.Forms.Label
+    Friend WithEvents ServerAccountsLabel As System.Windows.Forms.Label
     Friend WithEvents cmdReset As System.Windows.Forms.Button
-    Friend WithEvents ClearSelectionButton As System.Windows.Forms.Button
+    Friend WithEvents AccountTipButton As System.Windows.Forms.Button
     Friend WithEvents WizardToolTip As System.Windows.Forms.ToolTip
     Friend WithEvents ProfileComboBox As System.Windows.Forms.ComboBox
     Public WithEvents Label10 As System.Windows.Forms.Label
     Friend WithEvents cmdShareProfileInfo As System.Windows.Forms.Button
-    Friend WithEvents ServerLabel As System.Windows.Forms.Label
+    Friend WithEvents HiddenProfileNameLabel As System.Windows.Forms.Label
     Private WithEvents mobjProcessingDialog As NTFSAuditorDomainScanner.ProcessingDialog
 
 #Region "Properties"
