@@ -17,13 +17,13 @@ Partial Module DatabaseHelper
     ''' </summary>
     Public Sub SaveSelectedItems(ByVal mainitem As String, ByVal subitems As List(Of String), Optional ByVal IsPresentAlready As Boolean = False)
         Dim datas As DataSet = New DataSet("ReferenceSelection")
-        Dim select1 As DataTable = New DataTable("Selecteddetails")
+        Dim selectionTable As DataTable = New DataTable("Selecteddetails")
         Dim dr As DataRow
         Dim subcount, count As Integer
-        Dim frsd As String
-        Dim dre As DataRow()
-        Dim editdr, co2 As DataRow
-        Dim cou, co As Integer
+        Dim rowFilter As String
+        Dim matchingRows As DataRow()
+        Dim matchingRow, newRow As DataRow
+        Dim itemNumber, itemIndex As Integer
         Dim ex As Exception
         Try
             If Not IsPresentAlready = True Then
@@ -32,22 +32,22 @@ Partial Module DatabaseHelper
                     ' The whole file is read and written back, so the SelectedReportdetails table
                     ' kept in the same file survives a save of item picks.
                     datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
-                    If Not select1.Columns.Contains("mainitem") = True Then
-                        select1.Columns.Add("mainitem")
+                    If Not selectionTable.Columns.Contains("mainitem") = True Then
+                        selectionTable.Columns.Add("mainitem")
                     End If
-                    If Not select1.Columns.Contains("itemcount") = True Then
-                        select1.Columns.Add("itemcount")
+                    If Not selectionTable.Columns.Contains("itemcount") = True Then
+                        selectionTable.Columns.Add("itemcount")
                     End If
                     ' Column names start at selecteditem2 so they line up with row indexes; with 3
                     ' subitems the row is mainitem, itemcount, selecteditem2, selecteditem3,
                     ' selecteditem4 at indexes 0 to 4. Values are written and read by index, so
                     ' mainitem and itemcount must stay the first two columns.
                     For count = 1 To subitems.Count
-                        If Not select1.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
-                            select1.Columns.Add("selecteditem" + (count + 1).ToString())
+                        If Not selectionTable.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
+                            selectionTable.Columns.Add("selecteditem" + (count + 1).ToString())
                         End If
                     Next
-                    dr = select1.NewRow()
+                    dr = selectionTable.NewRow()
                     dr(0) = mainitem
                     ' Columns added by name are string columns, so the count is stored and read
                     ' back as text.
@@ -55,61 +55,61 @@ Partial Module DatabaseHelper
                     For subcount = 0 To subitems.Count - 1
                         dr(subcount + 2) = subitems(subcount).ToString()
                     Next
-                    select1.Rows.Add(dr)
+                    selectionTable.Rows.Add(dr)
                     dr = Nothing
-                    If datas.Tables.Contains(select1.TableName) = False Then
-                        datas.Tables.Add(select1)
+                    If datas.Tables.Contains(selectionTable.TableName) = False Then
+                        datas.Tables.Add(selectionTable)
                     Else
                         ' Merge appends the new row to the Selecteddetails table read from the
                         ' file and adds any selecteditem columns that table lacks. With no primary
                         ' key, an existing row for the same mainitem is kept, so a second save
                         ' here leaves two rows that are both read back.
-                        datas.Merge(select1)
+                        datas.Merge(selectionTable)
                     End If
                     datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
                 End If
             Else
 
-                frsd = String.Empty
+                rowFilter = String.Empty
                 datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
 
                 ' Single quotes are doubled for the DataTable.Select filter, so a'b gives
                 ' [mainitem] ='a''b' and matches the text a'b exactly.
-                frsd = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
-                dre = datas.Tables("Selecteddetails").[Select](frsd)
+                rowFilter = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
+                matchingRows = datas.Tables("Selecteddetails").[Select](rowFilter)
                 ' Earlier rows for this mainitem are dropped before the new list is added, so a
                 ' re-save replaces the previous picks instead of adding another row.
-                For Each editdr In dre
-                    datas.Tables("Selecteddetails").Rows.Remove(editdr)
+                For Each matchingRow In matchingRows
+                    datas.Tables("Selecteddetails").Rows.Remove(matchingRow)
                 Next
                 datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
 
                 If Not subitems.Count = 0 Then
                     CheckCreateTempFileForReference()
 
-                    If Not select1.Columns.Contains("mainitem") = True Then
-                        select1.Columns.Add("mainitem")
+                    If Not selectionTable.Columns.Contains("mainitem") = True Then
+                        selectionTable.Columns.Add("mainitem")
                     End If
-                    If Not select1.Columns.Contains("itemcount") = True Then
-                        select1.Columns.Add("itemcount")
+                    If Not selectionTable.Columns.Contains("itemcount") = True Then
+                        selectionTable.Columns.Add("itemcount")
                     End If
-                    For cou = 1 To subitems.Count
-                        If Not select1.Columns.Contains("selecteditem" + (cou + 1).ToString()) = True Then
-                            select1.Columns.Add("selecteditem" + (cou + 1).ToString())
+                    For itemNumber = 1 To subitems.Count
+                        If Not selectionTable.Columns.Contains("selecteditem" + (itemNumber + 1).ToString()) = True Then
+                            selectionTable.Columns.Add("selecteditem" + (itemNumber + 1).ToString())
                         End If
                     Next
-                    co2 = select1.NewRow()
-                    co2(0) = mainitem
-                    co2(1) = subitems.Count
-                    For co = 0 To subitems.Count - 1
-                        co2(co + 2) = subitems(co).ToString
+                    newRow = selectionTable.NewRow()
+                    newRow(0) = mainitem
+                    newRow(1) = subitems.Count
+                    For itemIndex = 0 To subitems.Count - 1
+                        newRow(itemIndex + 2) = subitems(itemIndex).ToString
                     Next
-                    select1.Rows.Add(co2)
-                    co2 = Nothing
-                    If datas.Tables.Contains(select1.TableName) = False Then
-                        datas.Tables.Add(select1)
+                    selectionTable.Rows.Add(newRow)
+                    newRow = Nothing
+                    If datas.Tables.Contains(selectionTable.TableName) = False Then
+                        datas.Tables.Add(selectionTable)
                     Else
-                        datas.Merge(select1)
+                        datas.Merge(selectionTable)
                     End If
                     datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
                 End If
@@ -219,16 +219,16 @@ Partial Module DatabaseHelper
     Public Sub GetArchiveRootCategory(ByRef grp As List(Of String))
         Dim ds As New DataSet("Test")
         Dim path As String = String.Empty
-        Dim dre As DataRow()
+        Dim settingsRows As DataRow()
         Dim dr As DataRow
         Dim rootgroup As String
         Dim ex As Exception
         Try
             grp.Clear()
             ds.ReadXml(NTFSAuditorCommon.mGlob.CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True))
-            dre = ds.Tables(0).[Select]()
+            settingsRows = ds.Tables(0).[Select]()
 
-            For Each dr In dre
+            For Each dr In settingsRows
                 rootgroup = String.Empty
                 GetRootCategoryForStandardReports(dr(1).ToString, rootgroup)
                 If Not grp.Contains(rootgroup) Then
@@ -246,16 +246,16 @@ Partial Module DatabaseHelper
     Public Sub GetArchiveReports(ByRef grp As List(Of String))
         Dim ds As New DataSet("Test")
         Dim path As String = String.Empty
-        Dim dre As DataRow()
+        Dim settingsRows As DataRow()
         Dim dr As DataRow
         Dim rootgroup As String
         Dim ex As Exception
         Try
             grp.Clear()
             ds.ReadXml(NTFSAuditorCommon.mGlob.CurrentPath("NTFSAUDITOREXPORTSETTINGS.XML", True))
-            dre = ds.Tables(0).[Select]()
+            settingsRows = ds.Tables(0).[Select]()
 
-            For Each dr In dre
+            For Each dr In settingsRows
                 rootgroup = String.Empty
                 If Not grp.Contains(dr(1).ToString) Then
                     grp.Add(dr(1).ToString)
@@ -270,42 +270,42 @@ Partial Module DatabaseHelper
     ''' </summary>
     Public Sub SaveSelectedItemsbyreports(ByVal mainitem As String, ByVal subitems As List(Of String), Optional ByVal IsPresentAlready As Boolean = False)
         Dim datas As DataSet = New DataSet("ReferenceReportSelection")
-        Dim select1 As DataTable = New DataTable("SelectedReportdetails")
+        Dim selectionTable As DataTable = New DataTable("SelectedReportdetails")
         Dim dr As DataRow
         Dim subcount, count As Integer
-        Dim frsd As String
-        Dim dre As DataRow()
-        Dim editdr, co2 As DataRow
-        Dim cou, co As Integer
+        Dim rowFilter As String
+        Dim matchingRows As DataRow()
+        Dim matchingRow, newRow As DataRow
+        Dim itemNumber, itemIndex As Integer
         Dim ex As Exception
         Try
             If Not IsPresentAlready = True Then
                 If Not subitems.Count = 0 Then
                     CheckCreateTempFileForReference()
                     datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
-                    If Not select1.Columns.Contains("mainitem") = True Then
-                        select1.Columns.Add("mainitem")
+                    If Not selectionTable.Columns.Contains("mainitem") = True Then
+                        selectionTable.Columns.Add("mainitem")
                     End If
-                    If Not select1.Columns.Contains("itemcount") = True Then
-                        select1.Columns.Add("itemcount")
+                    If Not selectionTable.Columns.Contains("itemcount") = True Then
+                        selectionTable.Columns.Add("itemcount")
                     End If
                     For count = 1 To subitems.Count
-                        If Not select1.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
-                            select1.Columns.Add("selecteditem" + (count + 1).ToString())
+                        If Not selectionTable.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
+                            selectionTable.Columns.Add("selecteditem" + (count + 1).ToString())
                         End If
                     Next
-                    dr = select1.NewRow()
+                    dr = selectionTable.NewRow()
                     dr(0) = mainitem
                     dr(1) = subitems.Count
                     For subcount = 0 To subitems.Count - 1
                         dr(subcount + 2) = subitems(subcount).ToString()
                     Next
-                    select1.Rows.Add(dr)
+                    selectionTable.Rows.Add(dr)
                     dr = Nothing
-                    If datas.Tables.Contains(select1.TableName) = False Then
-                        datas.Tables.Add(select1)
+                    If datas.Tables.Contains(selectionTable.TableName) = False Then
+                        datas.Tables.Add(selectionTable)
                     Else
-                        datas.Merge(select1)
+                        datas.Merge(selectionTable)
                     End If
                     ' This table shares ReferenceSelecteddetails.xml with Selecteddetails; reading
                     ' the whole file first keeps the item picks when report picks are written.
@@ -313,42 +313,42 @@ Partial Module DatabaseHelper
                 End If
             Else
 
-                frsd = String.Empty
+                rowFilter = String.Empty
                 datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
 
-                frsd = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
-                dre = datas.Tables("SelectedReportdetails").[Select](frsd)
-                For Each editdr In dre
-                    datas.Tables("SelectedReportdetails").Rows.Remove(editdr)
+                rowFilter = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
+                matchingRows = datas.Tables("SelectedReportdetails").[Select](rowFilter)
+                For Each matchingRow In matchingRows
+                    datas.Tables("SelectedReportdetails").Rows.Remove(matchingRow)
                 Next
                 datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
 
                 If Not subitems.Count = 0 Then
                     CheckCreateTempFileForReference()
 
-                    If Not select1.Columns.Contains("mainitem") = True Then
-                        select1.Columns.Add("mainitem")
+                    If Not selectionTable.Columns.Contains("mainitem") = True Then
+                        selectionTable.Columns.Add("mainitem")
                     End If
-                    If Not select1.Columns.Contains("itemcount") = True Then
-                        select1.Columns.Add("itemcount")
+                    If Not selectionTable.Columns.Contains("itemcount") = True Then
+                        selectionTable.Columns.Add("itemcount")
                     End If
-                    For cou = 1 To subitems.Count
-                        If Not select1.Columns.Contains("selecteditem" + (cou + 1).ToString()) = True Then
-                            select1.Columns.Add("selecteditem" + (cou + 1).ToString())
+                    For itemNumber = 1 To subitems.Count
+                        If Not selectionTable.Columns.Contains("selecteditem" + (itemNumber + 1).ToString()) = True Then
+                            selectionTable.Columns.Add("selecteditem" + (itemNumber + 1).ToString())
                         End If
                     Next
-                    co2 = select1.NewRow()
-                    co2(0) = mainitem
-                    co2(1) = subitems.Count
-                    For co = 0 To subitems.Count - 1
-                        co2(co + 2) = subitems(co).ToString
+                    newRow = selectionTable.NewRow()
+                    newRow(0) = mainitem
+                    newRow(1) = subitems.Count
+                    For itemIndex = 0 To subitems.Count - 1
+                        newRow(itemIndex + 2) = subitems(itemIndex).ToString
                     Next
-                    select1.Rows.Add(co2)
-                    co2 = Nothing
-                    If datas.Tables.Contains(select1.TableName) = False Then
-                        datas.Tables.Add(select1)
+                    selectionTable.Rows.Add(newRow)
+                    newRow = Nothing
+                    If datas.Tables.Contains(selectionTable.TableName) = False Then
+                        datas.Tables.Add(selectionTable)
                     Else
-                        datas.Merge(select1)
+                        datas.Merge(selectionTable)
                     End If
                     datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ReferenceSelecteddetails.xml"))
                 End If
@@ -374,83 +374,83 @@ Partial Module DatabaseHelper
     ''' </summary>
     Public Sub SaveSelectedItems_Compared(ByVal mainitem As String, ByVal subitems As List(Of String), Optional ByVal IsPresentAlready As Boolean = False)
         Dim datas As DataSet = New DataSet("ComparedSelection")
-        Dim select1 As DataTable = New DataTable("Selecteddetails")
+        Dim selectionTable As DataTable = New DataTable("Selecteddetails")
         Dim dr As DataRow
         Dim subcount, count As Integer
-        Dim frsd As String
-        Dim dre As DataRow()
-        Dim editdr, co2 As DataRow
-        Dim cou, co As Integer
+        Dim rowFilter As String
+        Dim matchingRows As DataRow()
+        Dim matchingRow, newRow As DataRow
+        Dim itemNumber, itemIndex As Integer
         Dim ex As Exception
         Try
             If Not IsPresentAlready = True Then
                 If Not subitems.Count = 0 Then
                     CheckCreateTempFileForCompared()
                     datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
-                    If Not select1.Columns.Contains("mainitem") = True Then
-                        select1.Columns.Add("mainitem")
+                    If Not selectionTable.Columns.Contains("mainitem") = True Then
+                        selectionTable.Columns.Add("mainitem")
                     End If
-                    If Not select1.Columns.Contains("itemcount") = True Then
-                        select1.Columns.Add("itemcount")
+                    If Not selectionTable.Columns.Contains("itemcount") = True Then
+                        selectionTable.Columns.Add("itemcount")
                     End If
                     For count = 1 To subitems.Count
-                        If Not select1.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
-                            select1.Columns.Add("selecteditem" + (count + 1).ToString())
+                        If Not selectionTable.Columns.Contains("selecteditem" + (count + 1).ToString()) = True Then
+                            selectionTable.Columns.Add("selecteditem" + (count + 1).ToString())
                         End If
                     Next
-                    dr = select1.NewRow()
+                    dr = selectionTable.NewRow()
                     dr(0) = mainitem
                     dr(1) = subitems.Count
                     For subcount = 0 To subitems.Count - 1
                         dr(subcount + 2) = subitems(subcount).ToString()
                     Next
-                    select1.Rows.Add(dr)
+                    selectionTable.Rows.Add(dr)
                     dr = Nothing
-                    If datas.Tables.Contains(select1.TableName) = False Then
-                        datas.Tables.Add(select1)
+                    If datas.Tables.Contains(selectionTable.TableName) = False Then
+                        datas.Tables.Add(selectionTable)
                     Else
-                        datas.Merge(select1)
+                        datas.Merge(selectionTable)
                     End If
                     datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
                 End If
             Else
 
-                frsd = String.Empty
+                rowFilter = String.Empty
                 datas.ReadXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
 
-                frsd = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
-                dre = datas.Tables("Selecteddetails").[Select](frsd)
-                For Each editdr In dre
-                    datas.Tables("Selecteddetails").Rows.Remove(editdr)
+                rowFilter = "[mainitem] ='" + Replace(mainitem, "'", "''") + "'"
+                matchingRows = datas.Tables("Selecteddetails").[Select](rowFilter)
+                For Each matchingRow In matchingRows
+                    datas.Tables("Selecteddetails").Rows.Remove(matchingRow)
                 Next
                 datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
 
                 If Not subitems.Count = 0 Then
                     CheckCreateTempFileForReference()
 
-                    If Not select1.Columns.Contains("mainitem") = True Then
-                        select1.Columns.Add("mainitem")
+                    If Not selectionTable.Columns.Contains("mainitem") = True Then
+                        selectionTable.Columns.Add("mainitem")
                     End If
-                    If Not select1.Columns.Contains("itemcount") = True Then
-                        select1.Columns.Add("itemcount")
+                    If Not selectionTable.Columns.Contains("itemcount") = True Then
+                        selectionTable.Columns.Add("itemcount")
                     End If
-                    For cou = 1 To subitems.Count
-                        If Not select1.Columns.Contains("selecteditem" + (cou + 1).ToString()) = True Then
-                            select1.Columns.Add("selecteditem" + (cou + 1).ToString())
+                    For itemNumber = 1 To subitems.Count
+                        If Not selectionTable.Columns.Contains("selecteditem" + (itemNumber + 1).ToString()) = True Then
+                            selectionTable.Columns.Add("selecteditem" + (itemNumber + 1).ToString())
                         End If
                     Next
-                    co2 = select1.NewRow()
-                    co2(0) = mainitem
-                    co2(1) = subitems.Count
-                    For co = 0 To subitems.Count - 1
-                        co2(co + 2) = subitems(co).ToString
+                    newRow = selectionTable.NewRow()
+                    newRow(0) = mainitem
+                    newRow(1) = subitems.Count
+                    For itemIndex = 0 To subitems.Count - 1
+                        newRow(itemIndex + 2) = subitems(itemIndex).ToString
                     Next
-                    select1.Rows.Add(co2)
-                    co2 = Nothing
-                    If datas.Tables.Contains(select1.TableName) = False Then
-                        datas.Tables.Add(select1)
+                    selectionTable.Rows.Add(newRow)
+                    newRow = Nothing
+                    If datas.Tables.Contains(selectionTable.TableName) = False Then
+                        datas.Tables.Add(selectionTable)
                     Else
-                        datas.Merge(select1)
+                        datas.Merge(selectionTable)
                     End If
                     datas.WriteXml(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ComparedSelecteddetails.xml"))
                 End If
@@ -466,7 +466,7 @@ Partial Module DatabaseHelper
         Dim SelectionsFromXml As New DataSet("ComparedSelection")
         Dim selectcriteria As String = String.Empty
         Dim isSelected As Boolean = False
-        Dim dre As DataRow()
+        Dim matchingRows As DataRow()
         Dim dr As DataRow
         Dim ex As Exception
         Try
@@ -474,8 +474,8 @@ Partial Module DatabaseHelper
             selectcriteria = "[mainitem]='" + Replace(mainitem, "'", "''") + "'"
             ' A file holding only its root element reads back with no tables.
             If SelectionsFromXml.Tables.Count > 0 Then
-                dre = SelectionsFromXml.Tables("Selecteddetails").[Select](selectcriteria)
-                For Each dr In dre
+                matchingRows = SelectionsFromXml.Tables("Selecteddetails").[Select](selectcriteria)
+                For Each dr In matchingRows
                     isSelected = True
                 Next
                 If Not isSelected Then
