@@ -55,7 +55,7 @@ Partial Friend Class MainForm
             End Select
 
         Else
-            Dim fL2Ml As Object = Nothing
+            Dim wizardForm As Object = Nothing
             ' Only leaf nodes open a wizard. Any node with children is ignored here.
             If (TvwActionStandard.SelectedNode.GetNodeCount(True) > 0) Then Exit Sub
             _actionBusy = False
@@ -74,15 +74,15 @@ Partial Friend Class MainForm
             ' as permission reports. Every other category uses the general wizard.
             If TvwActionStandard.SelectedNode.Parent.Name = "permissions" Then
                 MObjReportInfo.IspermissionReport = True
-                fL2Ml = New frmBRWizardForPermission
+                wizardForm = New frmBRWizardForPermission
 
 
 
-                fL2Ml.BRSelectionInfoObject = MObjReportInfo
-                fL2Ml.IsInputFromActionPane = True
-                fL2Ml.ShowDialog()
-                fL2Ml.Dispose()
-                fL2Ml = Nothing
+                wizardForm.BRSelectionInfoObject = MObjReportInfo
+                wizardForm.IsInputFromActionPane = True
+                wizardForm.ShowDialog()
+                wizardForm.Dispose()
+                wizardForm = Nothing
                 If MObjReportInfo.IsDialogCancelled Then
                 Else
                     frmsearchmain = New frmBuiltinReport
@@ -98,12 +98,12 @@ Partial Friend Class MainForm
 
             Else
                 MObjReportInfo.IspermissionReport = False
-                fL2Ml = New frmBRWizard
-                fL2Ml.BRSelectionInfoObject = MObjReportInfo
-                fL2Ml.IsInputFromActionPane = True
-                fL2Ml.ShowDialog()
-                fL2Ml.Dispose()
-                fL2Ml = Nothing
+                wizardForm = New frmBRWizard
+                wizardForm.BRSelectionInfoObject = MObjReportInfo
+                wizardForm.IsInputFromActionPane = True
+                wizardForm.ShowDialog()
+                wizardForm.Dispose()
+                wizardForm = Nothing
 
                 If MObjReportInfo.IsDialogCancelled Then
                 Else
@@ -119,7 +119,7 @@ Partial Friend Class MainForm
             End If
             MObjReportInfo = Nothing
             frmsearchmain = Nothing
-            fL2Ml = Nothing
+            wizardForm = Nothing
 
 
         End If
@@ -165,11 +165,11 @@ Partial Friend Class MainForm
         ' For an empty array UBound is -1 and the loop is skipped. Int16 counters cap each list at
         ' 32767 entries.
         For GInt_ReportCategoryCount = 0 To UBound(arrReportCategories)
-            Dim trnode As TreeNode
+            Dim categoryNode As TreeNode
             ' Each category node is keyed by its lower-cased name and tagged "BR", so selecting it
             ' opens nothing.
-            trnode = TvwActionStandard.Nodes(0).Nodes.Add(arrReportCategories(GInt_ReportCategoryCount).ToLower, arrReportCategories(GInt_ReportCategoryCount), arrReportCategories(GInt_ReportCategoryCount), arrReportCategories(GInt_ReportCategoryCount))
-            trnode.Tag = "BR"
+            categoryNode = TvwActionStandard.Nodes(0).Nodes.Add(arrReportCategories(GInt_ReportCategoryCount).ToLower, arrReportCategories(GInt_ReportCategoryCount), arrReportCategories(GInt_ReportCategoryCount), arrReportCategories(GInt_ReportCategoryCount))
+            categoryNode.Tag = "BR"
             ' GStr_Tab must be set before GetReportTitles, because the titles are read for
             ' whichever category the data handler currently points at.
             GObj_DataHandler.GStr_Tab = "Reports" & "-" & arrReportCategories(GInt_ReportCategoryCount)
@@ -185,12 +185,12 @@ Partial Friend Class MainForm
                 GStr_ReportKey = arrReportTitles(GInt_ReportCount)
 
                 GStr_ReportCategoryDisplayName = Mid$(GStr_ReportKey, InStr(arrReportTitles(GInt_ReportCount), ";") + 1)
-                Dim trnode2 As TreeNode
-                trnode2 = trnode.Nodes.Add(GStr_ReportCategoryDisplayName, retvalue, "Report", "Report")
+                Dim reportNode As TreeNode
+                reportNode = categoryNode.Nodes.Add(GStr_ReportCategoryDisplayName, retvalue, "Report", "Report")
                 ' The report description goes into Tag, and OnActionNodeSelected tests Tag against
                 ' "SR", "BR" and "". An empty description therefore makes the report node do
                 ' nothing when selected.
-                trnode2.Tag = MObj_Reports.GetReportDescription(GStr_ReportCategoryDisplayName)
+                reportNode.Tag = MObj_Reports.GetReportDescription(GStr_ReportCategoryDisplayName)
             Next
 
         Next
@@ -336,14 +336,14 @@ Partial Friend Class MainForm
 
 
         Dim blnret As Boolean
-        Dim tob As NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum
+        Dim scanProfileResult As NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum
         Dim strCDName As String = ""
         Dim strDomainName As String = ""
-        Dim intNodeType As Int32 = 2
+        Dim intNodeType As Int32 = DatabaseHelper.DialogStyle.ScanProfile
         Dim objDomainNode As ComboBox = Nothing
         Dim strIsDCMissing As String = "IsMissing"
         Dim strToolbarSignature As String = "IsMissing"
-        blnret = InvokeScanProfileMgr(intNodeType, tob, objDomainNode, strIsDCMissing, strToolbarSignature)
+        blnret = InvokeScanProfileMgr(intNodeType, scanProfileResult, objDomainNode, strIsDCMissing, strToolbarSignature)
 
     End Sub
     Private Sub FindNextInActionTree(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFind.Click
@@ -657,14 +657,14 @@ Partial Friend Class MainForm
 
         Dim blnret As Boolean
 
-        Dim tob As NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum
+        Dim scanProfileResult As NTFSAuditorCommon.mVariables.ScanProfileDialogResultEnum
         Dim strCDName As String = ""
         Dim strDomainName As String = ""
-        Dim intNodeType As Int32 = 2
+        Dim intNodeType As Int32 = DatabaseHelper.DialogStyle.ScanProfile
         Dim objDomainNode As ComboBox = Nothing
         Dim strIsDCMissing As String = "IsMissing"
         Dim strToolbarSignature As String = "IsMissing"
-        blnret = InvokeScanProfileMgr(intNodeType, tob, objDomainNode, strIsDCMissing, strToolbarSignature)
+        blnret = InvokeScanProfileMgr(intNodeType, scanProfileResult, objDomainNode, strIsDCMissing, strToolbarSignature)
 
 
     End Sub
