@@ -18,16 +18,16 @@ Partial Friend Class CriteriaSettingsForm
     ''' </summary>
     Private Sub GetReportsCriteria1(ByRef nReportName As String)
         Dim StartPos As Short
-        Dim XVal As Object
+        Dim reportManager As Object
         Dim MyArr() As String
         Dim GrobjTreeNode As System.Windows.Forms.TreeNode
         Dim Result As Boolean
         Dim Res As Boolean
-        Dim XRS As Object
-        Dim XCon As Object
+        Dim customListRecordset As Object
+        Dim customListConnection As Object
         Dim ParentNode As System.Windows.Forms.TreeView
-        XCon = Nothing
-        XRS = Nothing
+        customListConnection = Nothing
+        customListRecordset = Nothing
 
         Dim bIsCriteriaRequired As Boolean
         Dim nReportNo As Int16
@@ -40,19 +40,19 @@ Partial Friend Class CriteriaSettingsForm
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         Me.tvwCriteria1.Nodes.Clear()
 
-        XVal = New NTFSAuditorManager.Reports
-        XVal.GObj_DataHandler = StartupHelpers.GObj_DataHandler
+        reportManager = New NTFSAuditorManager.Reports
+        reportManager.GObj_DataHandler = StartupHelpers.GObj_DataHandler
         StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-" & nReportName
 
-        txtReportName.Text = XVal.GetReportName(gReportSettings.ReportName)
-        MyArr = CType(VB6.CopyArray(XVal.GetCriteria1), String())
+        txtReportName.Text = reportManager.GetReportName(gReportSettings.ReportName)
+        MyArr = CType(VB6.CopyArray(reportManager.GetCriteria1), String())
         For StartPos = 0 To CShort(UBound(MyArr))
             Me.tvwCriteria1.Nodes.Add(VB.LCase(MyArr(StartPos)), MyArr(StartPos))
         Next StartPos
         MyArr = Nothing
-        Me.lblCriteria1.Text = XVal.GetCriteria1Caption
+        Me.lblCriteria1.Text = reportManager.GetCriteria1Caption
 
-        bIsCriteriaRequired = XVal.IsCriteria2Required(nReportName)
+        bIsCriteriaRequired = reportManager.IsCriteria2Required(nReportName)
         ' The report number comes from the name, e.g. "Report105" gives 105. CShort raises an
         ' error if anything other than digits is left.
         nReportNo = CShort(Replace(nReportName, "Report", ""))
@@ -81,13 +81,13 @@ Partial Friend Class CriteriaSettingsForm
 
 
         If bIsCriteriaRequired Then
-            MyArr = CType(VB6.CopyArray(XVal.GetCriteria2), String())
+            MyArr = CType(VB6.CopyArray(reportManager.GetCriteria2), String())
             For StartPos = 0 To CShort(UBound(MyArr))
                 Dim gvTempStr As String = VB.LCase(MyArr(StartPos))
                 ParentNode.Nodes.Add(gvTempStr, MyArr(StartPos))
             Next StartPos
-            fraCriteria2.Text = XVal.GetCriteria2Caption
-            lblCriteria2.Text = XVal.GetCriteria2Caption
+            fraCriteria2.Text = reportManager.GetCriteria2Caption
+            lblCriteria2.Text = reportManager.GetCriteria2Caption
         End If
 
         ' Only the 101 to 299 range loads saved custom groups. Each node's Tag holds its NodeTag,
@@ -95,48 +95,48 @@ Partial Friend Class CriteriaSettingsForm
         If IsCriteria2Treeview Then
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 
-                XCon = CreateObject("ADODB.Connection")
-                XRS = CreateObject("ADODB.Recordset")
+                customListConnection = CreateObject("ADODB.Connection")
+                customListRecordset = CreateObject("ADODB.Recordset")
 
-                Result = NTFSAuditorCommon.mGlob.OpenConnection(XCon, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+                Result = NTFSAuditorCommon.mGlob.OpenConnection(customListConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
                 If Result Then
-                    Res = NTFSAuditorCommon.mGlob.OpenRecordSet(XRS, "Select * from tbltCustomList where ReportID = " & NTFSAuditorCommon.mGlob.Quotes(nReportName), XCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
+                    Res = NTFSAuditorCommon.mGlob.OpenRecordSet(customListRecordset, "Select * from tbltCustomList where ReportID = " & NTFSAuditorCommon.mGlob.Quotes(nReportName), customListConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
                 End If
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                Result = DatabaseHelper.OpenDBConnectionEx(XCon, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
+                Result = DatabaseHelper.OpenDBConnectionEx(customListConnection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
                 Dim TableResName As String = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
                 ' On SQL Server the table name is prefixed with the resolved table name for
                 ' TempScheduleInfo.
-                If Result Then Res = mGlob.OpenRecordsetEx(XCon, XRS, ("Select * from [" & TableResName & "tbltCustomList") & "] where ReportID = " & NTFSAuditorCommon.mGlob.Quotes(nReportName))
+                If Result Then Res = mGlob.OpenRecordsetEx(customListConnection, customListRecordset, ("Select * from [" & TableResName & "tbltCustomList") & "] where ReportID = " & NTFSAuditorCommon.mGlob.Quotes(nReportName))
             End If
 
             If Result Then
                 If Res Then
                     Dim gvTempStr As String
 
-                    Do While Not XRS.EOF
-                        gvTempStr = VB.LCase(XRS("NodeText").value)
+                    Do While Not customListRecordset.EOF
+                        gvTempStr = VB.LCase(customListRecordset("NodeText").value)
                         ' Rows with an empty NodeText are skipped rather than added as blank
                         ' nodes.
-                        If Not DatabaseHelper.ISEmpty(XRS("NodeText").value) Then
-                            GrobjTreeNode = ParentNode.Nodes.Add(gvTempStr, (XRS("NodeText").value))
-                            GrobjTreeNode.Tag = XRS("NodeTag").value
+                        If Not DatabaseHelper.ISEmpty(customListRecordset("NodeText").value) Then
+                            GrobjTreeNode = ParentNode.Nodes.Add(gvTempStr, (customListRecordset("NodeText").value))
+                            GrobjTreeNode.Tag = customListRecordset("NodeTag").value
                         End If
-                        XRS.MoveNext()
+                        customListRecordset.MoveNext()
                     Loop
                     If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                        NTFSAuditorCommon.mGlob.CloseRecordset(XRS)
+                        NTFSAuditorCommon.mGlob.CloseRecordset(customListRecordset)
                     ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                        DatabaseHelper.CloseRecordsetEx(XRS)
+                        DatabaseHelper.CloseRecordsetEx(customListRecordset)
                     End If
                 End If
 
                 ' The connection is closed only when it opened, using the close helper for the
                 ' active backend.
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    NTFSAuditorCommon.mGlob.CloseConnection(XCon)
+                    NTFSAuditorCommon.mGlob.CloseConnection(customListConnection)
                 ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                    DatabaseHelper.CloseDBConnectionEx(XCon)
+                    DatabaseHelper.CloseDBConnectionEx(customListConnection)
                 End If
             End If
         End If
@@ -254,9 +254,9 @@ Partial Friend Class CriteriaSettingsForm
         Dim TempResult As Boolean
         Dim CheckedItems As Short
         Dim TreeView As System.Windows.Forms.TreeView
-        Dim CHKITMS As Short
+        Dim CheckedCriteria2Items As Short
         TreeView = Nothing
-        CheckedItems = 0 : CHKITMS = 0
+        CheckedItems = 0 : CheckedCriteria2Items = 0
         For i = 0 To CShort(tvwCriteria1.Nodes.Count - 1)
             If tvwCriteria1.Nodes.Item(i).Checked Then
                 CheckedItems = CheckedItems + 1
@@ -275,7 +275,7 @@ Partial Friend Class CriteriaSettingsForm
 
         For i = 0 To CShort(If(TreeView Is Nothing, 0, TreeView.Nodes.Count) - 1)
             If TreeView.Nodes.Item(i).Checked Then
-                CHKITMS = CHKITMS + 1
+                CheckedCriteria2Items = CheckedCriteria2Items + 1
                 Exit For
             End If
         Next i
@@ -288,7 +288,7 @@ Partial Friend Class CriteriaSettingsForm
             If TempResult Then
                 If Not TreeView Is Nothing Then
                     If TreeView.Visible Then
-                        TempResult = CheckedItems > 0 And CHKITMS > 0
+                        TempResult = CheckedItems > 0 And CheckedCriteria2Items > 0
                         If Not TempResult Then 'No criteria2 values are selected
                             MsgBox("The selected criteria is invalid for " & VB.Left(lblCriteria2.Text, VB.Len(lblCriteria2.Text) - 1), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "NTFS Security Auditor")
                         End If
@@ -343,22 +343,22 @@ Partial Friend Class CriteriaSettingsForm
         Dim ParentTreeView As System.Windows.Forms.TreeView
         Dim RetVal As Object
         Dim Criteria2 As Object
-        Dim XVal As Object
+        Dim reportManager As Object
         ParentTreeView = Nothing
-        XVal = Nothing : Criteria2 = Nothing : RetVal = Nothing
+        reportManager = Nothing : Criteria2 = Nothing : RetVal = Nothing
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
-        XVal = New NTFSAuditorManager.Reports
-        XVal.GObj_DataHandler = StartupHelpers.GObj_DataHandler
+        reportManager = New NTFSAuditorManager.Reports
+        reportManager.GObj_DataHandler = StartupHelpers.GObj_DataHandler
         StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-" & nReportName
 
-        bIsCriteriaRequired = XVal.IsCriteria2Required(nReportName)
+        bIsCriteriaRequired = reportManager.IsCriteria2Required(nReportName)
         If bIsCriteriaRequired Then
             DatabaseHelper.GetCriteriaSettings(nReportName, RetVal, Criteria2, "")
         Else
             DatabaseHelper.GetCriteriaSettings(nReportName, RetVal, Nothing, "2")
         End If
-        XVal = Nothing
+        reportManager = Nothing
 
         '--- Load Report's Criteria1 Info into Temp tvwCriteries1,tvwCriteria2 treeviews
         For ReportNo = 0 To CShort(UBound(RetVal))
