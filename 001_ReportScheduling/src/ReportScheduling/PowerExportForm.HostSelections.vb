@@ -207,7 +207,7 @@ ErrHandler:
         End If
         Call GetSelectedServers(tvwUserListServers)
         Dim key As String
-        Dim SWk As String
+        Dim workstationDomain As String
         ' On Access strTableResName stays empty, so the table name is used bare. On SQL Server it
         ' prefixes the table name.
         If CheckedTag Then
@@ -218,8 +218,8 @@ ErrHandler:
             loConn.Execute("Delete from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sStyle), , adExecuteNoRecords)
             For Each key In SelectedDC.Keys
                 strReportName = strSetValueDCInfo
-                Dim lProfileName As String = String.Empty
-                SelectedDC.TryGetValue(key, lProfileName)
+                Dim controllerDomain As String = String.Empty
+                SelectedDC.TryGetValue(key, controllerDomain)
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRS = CreateObject("ADODB.Recordset")
                     ' The "1=2" filter returns no rows and only supplies the table's columns, so
@@ -234,7 +234,7 @@ ErrHandler:
                     ' Host Name is stored as "<domain>\<host>", for example "CORP" and "DC01" give
                     ' "CORP\DC01". LoadHostSelections splits it at the first backslash, so the
                     ' domain part must not contain one.
-                    objRS("Host Name") = lProfileName & "\" & key
+                    objRS("Host Name") = controllerDomain & "\" & key
                     objRS("Report Name") = strReportName
                     objRS("Enum Object Type") = "Reports-Enumeration-UserGroups"
                     objRS("HostOption") = 0
@@ -250,8 +250,8 @@ ErrHandler:
             ' strReportName was set before the domain controller loop, so it also holds when
             ' SelectedDC is empty.
             For Each key In SelectedWk.Keys
-                SWk = ""
-                SelectedWk.TryGetValue(key, SWk)
+                workstationDomain = ""
+                SelectedWk.TryGetValue(key, workstationDomain)
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     objRS = CreateObject("ADODB.Recordset")
                     OpenTag = NTFSAuditorCommon.mGlob.OpenRecordSet(objRS, "Select * from tblHostsListForObjectEnum where 1=2", loConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic)
@@ -261,7 +261,7 @@ ErrHandler:
                 If OpenTag Then
                     strSQL = Nothing
                     objRS.AddNew()
-                    objRS("Host Name") = SWk & "\" & key
+                    objRS("Host Name") = workstationDomain & "\" & key
                     objRS("Report Name") = strReportName
                     objRS("Enum Object Type") = "Reports-Enumeration-UserGroups"
                     objRS("HostOption") = 0
@@ -295,8 +295,8 @@ ErrHandler:
         Dim loRs As Object = Nothing
         Dim OpenTag As Boolean
         Dim strSQL As String
-        Dim GDC As String
-        Dim GWK As String
+        Dim hostEntry As String
+        Dim hostName As String
         Dim strProfileName As String
         Dim strTableResName As String = String.Empty
         CheckedTag = False
@@ -323,19 +323,19 @@ ErrHandler:
                 Foundtag = loRs.EOF
                 Do While loRs.EOF = False
                     strProfileName = CStr(loRs("ProfileName").Value).ToString
-                    GDC = CStr(loRs("Host Name").Value)
-                    ' Splits at the first backslash: "CORP\DC01" gives GWK "DC01" and GDomain
+                    hostEntry = CStr(loRs("Host Name").Value)
+                    ' Splits at the first backslash: "CORP\DC01" gives hostName "DC01" and hostDomain
                     ' "CORP". Without a backslash InStr returns 0 and the Mid length on the next
                     ' line becomes -1, which raises an error that On Error Resume Next passes
                     ' over.
-                    GWK = Mid(GDC, InStr(GDC, "\") + 1)
-                    Dim GDomain As String = Mid(GDC, 1, InStr(GDC, "\") - 1)
+                    hostName = Mid(hostEntry, InStr(hostEntry, "\") + 1)
+                    Dim hostDomain As String = Mid(hostEntry, 1, InStr(hostEntry, "\") - 1)
                     If strProfileName = "DC" Then
                         ' The key is the host and the value is the domain, the same layout
                         ' SaveHostSelections reads back when it builds "<domain>\<host>".
-                        If Not SelectedDC.ContainsKey(GWK) And Not String.IsNullOrEmpty(GWK) Then SelectedDC.Add(GWK, GDomain)
+                        If Not SelectedDC.ContainsKey(hostName) And Not String.IsNullOrEmpty(hostName) Then SelectedDC.Add(hostName, hostDomain)
                     ElseIf strProfileName = "WKC" Then
-                        If Not SelectedWk.ContainsKey(GWK) And Not String.IsNullOrEmpty(GWK) Then SelectedWk.Add(GWK, GDomain)
+                        If Not SelectedWk.ContainsKey(hostName) And Not String.IsNullOrEmpty(hostName) Then SelectedWk.Add(hostName, hostDomain)
                     End If
                     loRs.MoveNext()
                 Loop
