@@ -18,10 +18,10 @@ Partial Friend Class PowerExportForm
 
 
     Private Sub LoadTaskSettings(ByRef strTaskName As String)
-        Dim statwatus As Boolean
+        Dim connectionOpened As Boolean
         Dim pObjConn As Object = Nothing
         Dim pObjRS As Object = Nothing
-        statwatus = False
+        connectionOpened = False
         Dim bStat As Boolean = False
         Dim strTable As String = String.Empty
 
@@ -34,17 +34,17 @@ Partial Friend Class PowerExportForm
 
             pObjConn = CreateObject("ADODB.Connection")
             'Open Database connection 
-            statwatus = NTFSAuditorCommon.mGlob.OpenConnection(pObjConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            connectionOpened = NTFSAuditorCommon.mGlob.OpenConnection(pObjConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
 
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-            statwatus = DatabaseHelper.OpenDBConnectionEx(pObjConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
+            connectionOpened = DatabaseHelper.OpenDBConnectionEx(pObjConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             ' For the single SQL database the table name gets this prefix inside the brackets. For
             ' backend 0 it stays empty, so the plain table name is used.
             strTable = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
 
 
-        If statwatus = True Then
+        If connectionOpened = True Then
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 pObjRS = CreateObject("ADODB.Recordset")
                 'Open the recordset containing the values
