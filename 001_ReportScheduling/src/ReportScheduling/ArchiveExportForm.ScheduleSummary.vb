@@ -282,34 +282,34 @@ Partial Friend Class ArchiveExportForm
         lblCaption.Height = 15
         lblCaption.Width = p_grdSummary.Columns(4).Width
 
-        Dim recp As String = String.Empty
+        Dim recipients As String = String.Empty
         Dim objList As New List(Of String)()
-        Dim ch As String
+        Dim address As String
         objList = GetEmailAddress(_exportOptions.SentAddress)
 
         ' Recipients are joined with ";" and the leading separator is removed. If the address
         ' cannot be split into a list, the stored SentAddress is shown unchanged.
         If objList.Count > 0 Then
-          For Each ch In objList
-            recp &= ";" & ch
+          For Each address In objList
+            recipients &= ";" & address
           Next
 
-          If recp.EndsWith(";") Then
-            recp = recp.Remove(recp.Length - 1, 1)
+          If recipients.EndsWith(";") Then
+            recipients = recipients.Remove(recipients.Length - 1, 1)
           End If
 
-          If recp.StartsWith(";") Then
-            recp = recp.Remove(0, 1)
+          If recipients.StartsWith(";") Then
+            recipients = recipients.Remove(0, 1)
           End If
 
         Else
 
-          recp = _exportOptions.SentAddress
+          recipients = _exportOptions.SentAddress
 
 
         End If
 
-        p_grdSummary.Rows(p_grdSummary.RowCount - 1).Cells(5).Value = recp
+        p_grdSummary.Rows(p_grdSummary.RowCount - 1).Cells(5).Value = recipients
 
       End If
 
