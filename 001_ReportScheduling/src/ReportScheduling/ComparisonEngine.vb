@@ -1494,7 +1494,7 @@ Module ComparisonEngine
         Dim rowCounter As Integer
         Dim settingsFilePath As String
         Dim keys As List(Of String) = New List(Of String)
-        Dim XDS As DataSet = New DataSet
+        Dim settingsData As DataSet = New DataSet
         Dim srcRows() As DataRow
         Dim row As DataRow
 
@@ -1504,10 +1504,10 @@ Module ComparisonEngine
             settingsFilePath = Path.Combine(AppDataPath, "applicationsettings.xml")
 
             If File.Exists(settingsFilePath) Then
-                XDS.ReadXml(settingsFilePath)
+                settingsData.ReadXml(settingsFilePath)
                 ' Single quotes are doubled so report names with an apostrophe stay inside the
                 ' filter literal.
-                srcRows = XDS.Tables(Productname).Select("[Report]='" & Replace(reportName, "'", "''") & "'")
+                srcRows = settingsData.Tables(Productname).Select("[Report]='" & Replace(reportName, "'", "''") & "'")
 
                 If srcRows.Length > 0 Then
                     For Each row In srcRows
@@ -1521,7 +1521,7 @@ Module ComparisonEngine
         Catch exc As Exception
             WriteToLog(Err().Number, Err().Description, ClassName, "GetPrimarykeysFromSettingsFile")
         Finally
-            XDS = Nothing
+            settingsData = Nothing
         End Try
 
         GetPrimarykeys = keys

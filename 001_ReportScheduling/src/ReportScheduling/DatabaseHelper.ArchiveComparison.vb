@@ -162,29 +162,28 @@ Partial Module DatabaseHelper
     ''' empty lookup leaves it empty. The list must not be Nothing.
     ''' </summary>
     Private Sub GetPrimaryKeyList(ByVal ReportName As String, ByRef listprimarykey As List(Of String))
-        Dim psconn As Object = New Object()
-        Dim psrs As Object = New Object()
+        Dim keyListConnection As Object = New Object()
+        Dim keyListRecordset As Object = New Object()
         Dim sqlstring As String = String.Empty
         listprimarykey.Clear()
         Try
-            Dim pdbNAme As String = "ARKInfo.src"
-            If OpenConnection(psconn, NTFSAuditorCommon.mGlob.CurrentPath(pdbNAme, True)) Then
+            If OpenConnection(keyListConnection, NTFSAuditorCommon.mGlob.CurrentPath("ARKInfo.src", True)) Then
                 sqlstring = "Select * from [tblPrimaryKeyList] where [Report Name]=" & Quotes(ReportName)
-                If (OpenRecordSet(psrs, sqlstring, psconn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
+                If (OpenRecordSet(keyListRecordset, sqlstring, keyListConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then
                     ' Only the first matching row is read. More rows for the same report are
                     ' ignored.
-                    If Not (psrs.Eof) Then
+                    If Not (keyListRecordset.Eof) Then
                         For i As Integer = 1 To 7
                             ' Blank key columns are skipped, so the list can hold fewer than seven
                             ' entries.
-                            If Not (psrs("Key" & i).value = "") Then
-                                listprimarykey.Add(psrs("Key" & i).value)
+                            If Not (keyListRecordset("Key" & i).value = "") Then
+                                listprimarykey.Add(keyListRecordset("Key" & i).value)
                             End If
                         Next
                     End If
-                    psrs.Close()
+                    keyListRecordset.Close()
                 End If
-                psconn.Close()
+                keyListConnection.Close()
             End If
         Catch ex As Exception
             listprimarykey.Clear()
