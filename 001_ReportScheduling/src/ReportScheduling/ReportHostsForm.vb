@@ -135,7 +135,7 @@ ErrHandler:
         Dim rsFillGroupDetail As Object = Nothing
         Dim CntConnectionID As Boolean = False
         Dim strSQLStatement, strSQLDomains As String
-        Dim To2 As Object = Nothing
+        Dim connection As Object = Nothing
         Dim Rst As Object = Nothing
         Dim blnOpenRecordSet As Boolean = False
         Dim blnOpenRecordSetDomain As Boolean = False
@@ -163,12 +163,12 @@ ErrHandler:
 
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
-            To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
+            connection = CreateObject("ADODB.Connection")
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(connection, strDBPath)
 
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
-            CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
+            CntConnectionID = DatabaseHelper.OpenDBConnectionEx(connection, strDBPath)
 
         End If
 
@@ -176,9 +176,9 @@ ErrHandler:
 
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 rsFillGroupDetail = CreateObject("ADODB.Recordset")
-                blnOpenRecordSet = NTFSAuditorCommon.mGlob.OpenRecordSet(rsFillGroupDetail, strSQLStatement, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
+                blnOpenRecordSet = NTFSAuditorCommon.mGlob.OpenRecordSet(rsFillGroupDetail, strSQLStatement, connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                blnOpenRecordSet = mGlob.OpenRecordsetEx(To2, rsFillGroupDetail, strSQLStatement)
+                blnOpenRecordSet = mGlob.OpenRecordsetEx(connection, rsFillGroupDetail, strSQLStatement)
             End If
 
             If blnOpenRecordSet Then
@@ -246,9 +246,9 @@ ErrHandler:
                                         Rst = CreateObject("ADODB.Recordset")
                                         ' Host rows are read once front to back, so a forward-only
                                         ' read-only cursor is enough.
-                                        blnOpenRecordSetDomain = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLDomains, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+                                        blnOpenRecordSetDomain = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLDomains, connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                                     Else
-                                        blnOpenRecordSetDomain = mGlob.OpenRecordsetEx(To2, Rst, strSQLDomains)
+                                        blnOpenRecordSetDomain = mGlob.OpenRecordsetEx(connection, Rst, strSQLDomains)
                                     End If
 
                                     If blnOpenRecordSetDomain Then
@@ -301,9 +301,9 @@ ErrHandler:
 
 
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                NTFSAuditorCommon.mGlob.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
-                DatabaseHelper.CloseDBConnectionEx(To2)
+                DatabaseHelper.CloseDBConnectionEx(connection)
             End If
 
         End If ' CntID
@@ -352,9 +352,9 @@ CloseObjects:
         End If
         If CntConnectionID Then
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                NTFSAuditorCommon.mGlob.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
-                DatabaseHelper.CloseDBConnectionEx(To2)
+                DatabaseHelper.CloseDBConnectionEx(connection)
             End If
         End If
 
@@ -549,7 +549,7 @@ CloseObjects:
 
         Dim Rst As Object = Nothing
         Dim CntConnectionID As Boolean = False
-        Dim To2 As Object = Nothing
+        Dim connection As Object = Nothing
         Dim strSQLAccount As String
         Dim blnOpenRecordSetAccount As Boolean = False
 
@@ -568,20 +568,20 @@ CloseObjects:
         End If
 
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-            To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
+            connection = CreateObject("ADODB.Connection")
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(connection, strDBPath)
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
-            CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
+            CntConnectionID = DatabaseHelper.OpenDBConnectionEx(connection, strDBPath)
         End If
 
         If CntConnectionID Then
 
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Rst = CreateObject("ADODB.Recordset")
-                blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLAccount, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
+                blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLAccount, connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(To2, Rst, strSQLAccount)
+                blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(connection, Rst, strSQLAccount)
             End If
 
             If blnOpenRecordSetAccount Then
@@ -600,9 +600,9 @@ CloseObjects:
             End If
 
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                NTFSAuditorCommon.mGlob.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
-                DatabaseHelper.CloseDBConnectionEx(To2)
+                DatabaseHelper.CloseDBConnectionEx(connection)
             End If
         End If
 
@@ -614,7 +614,7 @@ ErrHandler:
         Resume CloseObjects
 CloseObjects:
         On Error Resume Next
-        NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Rst, To2)
+        NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Rst, connection)
         Call DatabaseHelper.LockWindowUpdate(0)
 #End If
 
@@ -626,7 +626,7 @@ CloseObjects:
 
         Dim Rst As Object = Nothing
         Dim CntConnectionID As Boolean = False
-        Dim To2 As Object = Nothing
+        Dim connection As Object = Nothing
         Dim strSQLFolders As String
         Dim blnOpenRecordSetAccount As Boolean = False
 
@@ -645,19 +645,19 @@ CloseObjects:
 
 
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-            To2 = CreateObject("ADODB.Connection")
-            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(To2, strDBPath)
+            connection = CreateObject("ADODB.Connection")
+            CntConnectionID = NTFSAuditorCommon.mGlob.OpenConnection(connection, strDBPath)
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 
-            CntConnectionID = DatabaseHelper.OpenDBConnectionEx(To2, strDBPath)
+            CntConnectionID = DatabaseHelper.OpenDBConnectionEx(connection, strDBPath)
         End If
 
         If CntConnectionID Then
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Rst = CreateObject("ADODB.Recordset")
-                blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLFolders, To2, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
+                blnOpenRecordSetAccount = NTFSAuditorCommon.mGlob.OpenRecordSet(Rst, strSQLFolders, connection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic)
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(To2, Rst, strSQLFolders)
+                blnOpenRecordSetAccount = mGlob.OpenRecordsetEx(connection, Rst, strSQLFolders)
             End If
 
             If blnOpenRecordSetAccount Then
@@ -697,9 +697,9 @@ CloseObjects:
             End If
 
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
-                NTFSAuditorCommon.mGlob.CloseConnection(To2)
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
-                DatabaseHelper.CloseDBConnectionEx(To2)
+                DatabaseHelper.CloseDBConnectionEx(connection)
             End If
         End If
 
@@ -711,7 +711,7 @@ ErrHandler:
         Resume CloseObjects
 CloseObjects:
         On Error Resume Next
-        NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Rst, To2)
+        NTFSAuditorCommon.mGlob.CloseRecordsetAndConnection(Rst, connection)
         Call DatabaseHelper.LockWindowUpdate(0)
 
     End Sub
