@@ -64,14 +64,14 @@ Partial Module DatabaseHelper
 
     Public Function GetTaskBarHeight(ByRef TaskBarHeight As Integer) As Boolean
         On Error GoTo ErrExit
-        Dim typ As AppBarData
+        Dim taskbarData As AppBarData
         ' The API needs cbSize set to the structure size before the call.
-        typ.cbSize = Len(typ)
-        ' Message 5 is ABM_GETTASKBARPOS, which fills typ.rc with the taskbar bounds.
-        If SHAppBarMessage(5, typ) = 1 Then
+        taskbarData.cbSize = Len(taskbarData)
+        ' ABM_GETTASKBARPOS fills taskbarData.rc with the taskbar bounds.
+        If SHAppBarMessage(ABM_GETTASKBARPOS, taskbarData) = 1 Then
             GetTaskBarHeight = True
             ' E.g. Top 1040 and Bottom 1080 give 40.
-            TaskBarHeight = typ.rc.Bottom - typ.rc.Top
+            TaskBarHeight = taskbarData.rc.Bottom - taskbarData.rc.Top
             Exit Function
         End If
 ErrExit:
