@@ -248,8 +248,8 @@ Friend Class FilterForm
     End Sub
 
     Private Sub GetValues(ByVal cb_FLD As String)
-        Dim spc As Short
-        Dim gId As Short
+        Dim pos As Short
+        Dim dotPos As Short
         Dim SQ_STR As String
         Try
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
@@ -261,18 +261,18 @@ Friend Class FilterForm
             ' This builds the table qualifier for the chosen column from mDefaultQuery. It uses
             ' the first occurrence of the bare name, then the last '.' before it. '[' is swapped
             ' for a space so string positions stay the same.
-            spc = InStr(mDefaultQuery, Replace(Replace(cb_FLD, "[", ""), ("]"), ""))
-            gId = InStrRev(Replace(mDefaultQuery, ("["), " "), ".", (spc))
-            If gId Then
-                spc = InStrRev(mDefaultQuery, ",", (gId))
-                If spc Then
+            pos = InStr(mDefaultQuery, Replace(Replace(cb_FLD, "[", ""), ("]"), ""))
+            dotPos = InStrRev(Replace(mDefaultQuery, ("["), " "), ".", (pos))
+            If dotPos Then
+                pos = InStrRev(mDefaultQuery, ",", (dotPos))
+                If pos Then
                     ' Example: for "Select T.Name, T.Size From T" and "[Size]", the name is at 18,
                     ' the dot at 17 and the comma at 14, giving " T.[Size]".
-                    cb_FLD = Mid(mDefaultQuery, spc + 1, gId - spc - 1) & "." & cb_FLD
+                    cb_FLD = Mid(mDefaultQuery, pos + 1, dotPos - pos - 1) & "." & cb_FLD
                 Else
                     ' When there is no comma, the column is the first in the list. For "[Name]" in
                     ' the same query, Left(q, 8) is "Select T", so the result is " T.[Name]".
-                    cb_FLD = Replace(VB.Left(mDefaultQuery, (gId - 1)), "Select", "") & "." & cb_FLD
+                    cb_FLD = Replace(VB.Left(mDefaultQuery, (dotPos - 1)), "Select", "") & "." & cb_FLD
                 End If
             End If
             If cb_FLD = "[Capacity (MB)]" Then
