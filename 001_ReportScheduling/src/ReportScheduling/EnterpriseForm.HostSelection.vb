@@ -43,15 +43,15 @@ Partial Friend Class EnterpriseForm
 					' Hstring is passed ByRef to SetReportHostInputOption just above, so whatever
 					' it holds after that call is what gets stored.
 					objAdoRS("Src Name") = Hstring
-					Dim btmpStr As String
+					Dim reportLevel As String
 					' RLevel is the report name up to the first "-": "Weekly-2" gives "Weekly"; a
 					' name with no "-" is stored whole.
 					If strFrom.Contains("-") Then
-						btmpStr = Mid(strFrom, 1, (InStr(strFrom, "-") - 1))
+						reportLevel = Mid(strFrom, 1, (InStr(strFrom, "-") - 1))
 					Else
-						btmpStr = strFrom
+						reportLevel = strFrom
 					End If
-					objAdoRS("RLevel") = btmpStr
+					objAdoRS("RLevel") = reportLevel
 					objAdoRS("STab") = strFrom
 					objAdoRS("Host Input Option") = htype
 					objAdoRS.Update()
