@@ -14,7 +14,7 @@ Partial Friend Class PowerExportForm
         On Error Resume Next
         Dim DBConn, RS As Object
         Dim RowsInserted, IsConnected As Boolean
-        Dim TANode7 As TreeNode
+        Dim reportNode As TreeNode
         Dim TablePrefix As String = String.Empty
 
         DBConn = Nothing
@@ -46,13 +46,13 @@ Partial Friend Class PowerExportForm
                 Do While Not RS.EOF
                     ' Find matches the node Name, not its Text, at every depth; only the first
                     ' match is ticked. The stored report name must equal the node key.
-                    TANode7 = Nothing
-                    TANode7 = tvwReports.Nodes.Find(RS("Report Name").Value, True)(0)
-                    If Not TANode7 Is Nothing Then
-                        TANode7.Checked = True
+                    reportNode = Nothing
+                    reportNode = tvwReports.Nodes.Find(RS("Report Name").Value, True)(0)
+                    If Not reportNode Is Nothing Then
+                        reportNode.Checked = True
                         ' Passes a click with no button at 0,0 so each restored report runs through
                         ' the same path as a user click.
-                        tvwReports_NodeMouseClick(tvwReports, New TreeNodeMouseClickEventArgs(TANode7, MouseButtons.None, 0, 0, 0))
+                        tvwReports_NodeMouseClick(tvwReports, New TreeNodeMouseClickEventArgs(reportNode, MouseButtons.None, 0, 0, 0))
                     End If
                     RS.MoveNext()
                 Loop
