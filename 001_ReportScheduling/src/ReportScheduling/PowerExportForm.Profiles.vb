@@ -214,14 +214,14 @@ Namespace ReportScheduling
         End Sub
 
         Private Sub InitializeHostList(ByVal lstServers As List(Of String))
-            Dim lc As NTFSAuditorManager.Enumerator
+            Dim enumerator As NTFSAuditorManager.Enumerator
             Dim strServerName() As String = Nothing
             Dim strServerList As String = String.Empty
             Dim x As String
             GObj_DataHandler.GStr_Resource = "Reports"
             GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
-            lc = New NTFSAuditorManager.Enumerator
-            lc.GObj_DataHandler = GObj_DataHandler
+            enumerator = New NTFSAuditorManager.Enumerator
+            enumerator.GObj_DataHandler = GObj_DataHandler
             Dim i As Int16 = 0
             If lstServers.Count > 0 Then
                 ReDim strServerName(lstServers.Count - 1)
@@ -248,7 +248,7 @@ Namespace ReportScheduling
                     GObj_DataHandler.CheckSQLDBTables("Enumerator")
                 End If
             End If
-            lc = Nothing
+            enumerator = Nothing
             strServerName = Nothing
         End Sub
         Private Sub BuildAccountTypeFilter(ByRef objListView As ListView, ByRef arrList As List(Of String), ByRef strFilter As String)
