@@ -206,10 +206,10 @@ Partial Module DatabaseHelper
         Dim blnFlag As Boolean = False
         Dim varObj As New Object
         Dim oScheduler As Object
-        Dim arrobj() As Object
+        Dim savedTasks() As Object
 
-        Dim varobj1 As String
-        Dim varobj2 As Object
+        Dim savedTaskName As String
+        Dim savedTask As Object
         Dim lCount As Integer
         Dim strTaskVal As String = String.Empty
 
@@ -217,16 +217,16 @@ Partial Module DatabaseHelper
             blnFlag = True
             oScheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
             oScheduler.ScheduleHandle = "NTFSSecAudScheduleMgrLIB_1286"
-            arrobj = oScheduler.GetTasks(varObj)
+            savedTasks = oScheduler.GetTasks(varObj)
             strTaskVal = strtaskname.ToString()
-            For Each varobj2 In arrobj
-                varobj1 = String.Empty
-                varobj1 = CType(varobj2, String)
-                varobj1 = Trim(varobj1.Replace(".job", ""))
-                varobj1 = varobj1.ToLower()
+            For Each savedTask In savedTasks
+                savedTaskName = String.Empty
+                savedTaskName = CType(savedTask, String)
+                savedTaskName = Trim(savedTaskName.Replace(".job", ""))
+                savedTaskName = savedTaskName.ToLower()
                 strTaskVal = strTaskVal.ToLower()
                 lCount = 0
-                lCount = String.Compare(strTaskVal, varobj1, True)
+                lCount = String.Compare(strTaskVal, savedTaskName, True)
                 If lCount = 0 Then
                     blnFlag = False
                     Exit For
