@@ -218,7 +218,7 @@ Partial Class ArchiveExportForm
 
     Private Sub CollectEnumerationHosts(ByVal ServerList As List(Of String))
         Dim lCount As Short
-        Dim Enum1 As Object
+        Dim enumerator As Object
         Dim lpPath As String
         Dim strSourceFolder As String = String.Empty
         Dim arr3() As String = Nothing
@@ -228,8 +228,8 @@ Partial Class ArchiveExportForm
         StartupHelpers.GObj_DataHandler.GStr_Tab = "Reports-Enumeration-UserGroups"
 
 
-        Enum1 = New Enumerator
-        Enum1.GObj_DataHandler = StartupHelpers.GObj_DataHandler
+        enumerator = New Enumerator
+        enumerator.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
         lCount = 0
         If ServerList.Count > 0 Then ReDim arr3(ServerList.Count - 1)
@@ -248,9 +248,9 @@ Partial Class ArchiveExportForm
             ' This runs before Collect and only when there is at least one server.
             Call StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
             ' No user names or passwords: the servers are enumerated with the current credentials.
-            Enum1.Collect(arr3, New String(UBound(arr3)) {}, New String(UBound(arr3)) {}, False)
+            enumerator.Collect(arr3, New String(UBound(arr3)) {}, New String(UBound(arr3)) {}, False)
         End If
-        Enum1 = Nothing
+        enumerator = Nothing
 
         arr3 = Nothing
     End Sub
