@@ -37,7 +37,7 @@ Partial Friend Class ArchiveExportForm
             ' Client-side cursor (3 is adUseClient in ADO) so RecordCount returns the real row
             ' count, which sizes ArrComputerName below. A server-side forward-only cursor would
             ' not give a usable count.
-            objRS1.CursorLocation = 3
+            objRS1.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
             'open a recordset of temp table to get the hostnames..
             If (OpenRecordSet(objRS1, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(ReportName) & _
                 " And [Enum Object Type] = " & Quotes(EnumObjType), ObjDBConn, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)) Then

@@ -105,7 +105,7 @@ Partial Friend Class ArchiveExportForm
             objADORecordSet1 = CreateObject("ADODB.Recordset")
             ' Client-side cursor (adUseClient), so RecordCount is known before the loop. A
             ' forward-only server cursor reports -1 and could not size hostsArray.
-            objADORecordSet1.CursorLocation = 3
+            objADORecordSet1.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
             If NTFSAuditorCommon.mGlob.OpenRecordSet(objADORecordSet1, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(ReportName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares"), objADOConnection1, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly) = True Then
                 ' EOF right after opening means the report has no share hosts, and the folder
                 ' collection further down is then skipped.

@@ -414,7 +414,7 @@ errHandler:
                 vtempRecordset = CreateObject("ADODB.Recordset")
                 ' CursorLocation 3 is ADO's adUseClient; a client cursor gives a real RecordCount,
                 ' which sizes tempArray below. A server-side forward-only cursor can report -1.
-                vtempRecordset.CursorLocation = 3
+                vtempRecordset.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
                 iRecordsetLoaded = OpenRecordSet(vtempRecordset, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), vtempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 iRecordsetLoaded = OpenRecordsetEx_WithLocation(vtempConnection, vtempRecordset, "Select * from [" & sTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)

@@ -130,7 +130,7 @@ Partial Friend Class PowerExportForm
                 ' 3 is adUseClient. A client-side cursor lets RecordCount return the real row
                 ' count, which the array size below depends on. A forward-only server cursor can
                 ' report -1 instead.
-                RsReportsSRs.CursorLocation = 3
+                RsReportsSRs.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
                 blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 blnTableFound = OpenRecordsetEx_WithLocation(ConnTempScheduleInfo, RsReportsSRs, "Select * from [" & strTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient)
