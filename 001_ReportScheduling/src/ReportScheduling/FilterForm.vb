@@ -116,12 +116,12 @@ Friend Class FilterForm
         Dim StrCondition As String
         Dim n_Open As Short
         Dim n_Close As Short
-        Dim nSts As Short
-        For nSts = 0 To lbConditions.Items.Count - 1
-            StrCondition = VB6.GetItemString(lbConditions, nSts)
+        Dim conditionIndex As Short
+        For conditionIndex = 0 To lbConditions.Items.Count - 1
+            StrCondition = VB6.GetItemString(lbConditions, conditionIndex)
             ' The first condition has no connector. Later ones drop their four-character "AND
             ' "/"OR  " prefix before brackets are counted.
-            If nSts Then StrCondition = Mid(StrCondition, 5)
+            If conditionIndex Then StrCondition = Mid(StrCondition, 5)
 
             ' Only leading '(' and trailing ')' are counted, because those are the only places the
             ' toolbar puts brackets. Only the totals are compared, not where each bracket sits.
@@ -133,7 +133,7 @@ Friend Class FilterForm
                 n_Close = n_Close + 1
                 StrCondition = VB.Left(StrCondition, Len(StrCondition) - 1)
             End While
-        Next nSts
+        Next conditionIndex
         If n_Open <> n_Close Then
             MsgBox("Missing brackets'()' in the expression", MsgBoxStyle.Exclamation, "NTFSSecurityAuditor - Error")
             IsValid = False
@@ -553,7 +553,7 @@ subexit:
             Me.cbnAdd1.Enabled = False
             Me.cbnAdd0.Text = "&Add to Filter"
         End If
-        Dim CNB As String
+        Dim selectedCondition As String
         Toolbar1.Items("clear").Enabled = lbConditions.Items.Count > 0
         Toolbar1.Items("delete").Enabled = lbConditions.Items.Count > 0
         Toolbar1.Items("open").Enabled = lbConditions.Items.Count > 0
@@ -562,15 +562,15 @@ subexit:
             Toolbar1.Items("delclose").Enabled = False
             Toolbar1.Items("delopen").Enabled = False
         Else
-            CNB = If(lbConditions.SelectedIndex = -1, VB6.GetItemString(lbConditions, 0), VB6.GetItemString(lbConditions, lbConditions.SelectedIndex))
+            selectedCondition = If(lbConditions.SelectedIndex = -1, VB6.GetItemString(lbConditions, 0), VB6.GetItemString(lbConditions, lbConditions.SelectedIndex))
             If lbConditions.SelectedIndex <= 0 Then
-                Toolbar1.Items("delopen").Enabled = (VB.Left(CNB, 1) = "(")
+                Toolbar1.Items("delopen").Enabled = (VB.Left(selectedCondition, 1) = "(")
             Else
                 ' For rows after the first, an opening bracket can only be at position 5, just
                 ' after the connector.
-                Toolbar1.Items("delopen").Enabled = (Mid(CNB, 5, 1) = "(")
+                Toolbar1.Items("delopen").Enabled = (Mid(selectedCondition, 5, 1) = "(")
             End If
-            Toolbar1.Items("delclose").Enabled = (VB.Right(CNB, 1) = ")")
+            Toolbar1.Items("delclose").Enabled = (VB.Right(selectedCondition, 1) = ")")
         End If
     End Sub
 
