@@ -14,11 +14,11 @@ Partial Friend Class AccountSelectionForm
         Dim strAccounts() As String
         Dim strDummy As Object : strDummy = Nothing
         Dim strSID As String
-        Dim inx As Short
-        Dim jnx As Short
-        Dim Nnx As Short
-        Dim tnx As TreeNode
-        Dim mnx As TreeNode
+        Dim i As Short
+        Dim j As Short
+        Dim nReportNo As Short
+        Dim domainNode As TreeNode
+        Dim serverNode As TreeNode
         Dim Ret As Boolean
         Dim InpNodes As Object : InpNodes = Nothing
         Dim strDomain As String
@@ -41,51 +41,51 @@ Partial Friend Class AccountSelectionForm
             Call DatabaseHelper.Zap("tblReportConfig", StartupHelpers.GObj_DataHandler.DbName("Reports"), "[TaskName] is null")
             ' A node name such as "Report250" gives 250. Values under 300 pass True to
             ' SaveReportEntries.
-            Nnx = CShort(Replace(tvwInput.SelectedNode.Name, "Report", ""))
-            SaveReportEntries(tvwInput.SelectedNode.Name, Nnx < 300, InpNodes)
+            nReportNo = CShort(Replace(tvwInput.SelectedNode.Name, "Report", ""))
+            SaveReportEntries(tvwInput.SelectedNode.Name, nReportNo < 300, InpNodes)
         ElseIf optDomServers1.Checked = True Then
             _selectedDomainCount = 0
             _accountCount = 0
             ReDim InpNodes(_accountCount)
             ReDim strDummy(_selectedDomainCount)
-            tnx = tvwDomServers.Nodes(0)
-            jnx = 0
-            inx = 0
-            Do While Not tnx Is Nothing
-                mnx = tnx.FirstNode
+            domainNode = tvwDomServers.Nodes(0)
+            j = 0
+            i = 0
+            Do While Not domainNode Is Nothing
+                serverNode = domainNode.FirstNode
                 ' A checked domain is taken whole and its servers are not checked one by one.
                 ' Otherwise only the checked child servers are gathered.
-                If tnx.ImageKey = "checked" Then
+                If domainNode.ImageKey = "checked" Then
                     _selectedDomainCount = _selectedDomainCount + 1
                     ' Each ReDim Preserve adds one slot and keeps the existing entries.
                     ReDim Preserve strDummy(_selectedDomainCount)
-                    strDummy(_selectedDomainCount - 1) = tnx.Text : inx = inx + 1
+                    strDummy(_selectedDomainCount - 1) = domainNode.Text : i = i + 1
                 Else
-                    Do While Not mnx Is Nothing
-                        If mnx.ImageKey = "checked" Then
+                    Do While Not serverNode Is Nothing
+                        If serverNode.ImageKey = "checked" Then
                             _accountCount = _accountCount + 1
                             ReDim Preserve InpNodes(_accountCount)
-                            InpNodes(_accountCount - 1) = "\\" & mnx.Text : jnx = jnx + 1
+                            InpNodes(_accountCount - 1) = "\\" & serverNode.Text : j = j + 1
                         End If
-                        mnx = mnx.NextNode
+                        serverNode = serverNode.NextNode
                     Loop
                 End If
-                tnx = tnx.NextNode
+                domainNode = domainNode.NextNode
             Loop
         Else 'Report Domain/WorkGroup Node
             _accountCount = 0
             _selectedDomainCount = 0
-            tnx = tvwDomServers.Nodes(0)
+            domainNode = tvwDomServers.Nodes(0)
             ' Every top-level node is taken here, whether it is ticked or not.
-            Do While Not tnx Is Nothing
+            Do While Not domainNode Is Nothing
                 _selectedDomainCount = _selectedDomainCount + 1
                 ReDim Preserve strDummy(_selectedDomainCount)
-                strDummy(_selectedDomainCount - 1) = tnx.Text
-                tnx = tnx.NextNode
+                strDummy(_selectedDomainCount - 1) = domainNode.Text
+                domainNode = domainNode.NextNode
             Loop
             Call DatabaseHelper.Zap("tblReportConfig", StartupHelpers.GObj_DataHandler.DbName("Reports"), "TaskName is null")
-            Nnx = CShort(Replace(tvwInput.SelectedNode.Name, "Report", ""))
-            If _selectedDomainCount > 0 Then SaveReportEntries(tvwInput.SelectedNode.Name, Nnx < 300, strDummy)
+            nReportNo = CShort(Replace(tvwInput.SelectedNode.Name, "Report", ""))
+            If _selectedDomainCount > 0 Then SaveReportEntries(tvwInput.SelectedNode.Name, nReportNo < 300, strDummy)
         End If
         objReport = New NTFSAuditorManager.Reports()
 
@@ -95,17 +95,17 @@ Partial Friend Class AccountSelectionForm
         ' collection per account.
         Ret = objReport.IsCriteriaRequiredToCollect(tvwInput.SelectedNode.Name)
         If Ret = True Then
-            inx = 0
-            For jnx = 0 To tvwAccounts.Nodes.Count - 1
+            i = 0
+            For j = 0 To tvwAccounts.Nodes.Count - 1
                 strDomain = ""
-                If tvwAccounts.Nodes(jnx).Checked = True Then
+                If tvwAccounts.Nodes(j).Checked = True Then
                     ReDim strAccounts(1)
                     strAccounts(0) = ""
-                    strSID = tvwAccounts.Nodes(jnx).Tag
+                    strSID = tvwAccounts.Nodes(j).Tag
                     If strSID = "" Then
-                        strDomain = tvwAccounts.Nodes(jnx).Text
+                        strDomain = tvwAccounts.Nodes(j).Text
                     Else
-                        strDomain = Mid(tvwAccounts.Nodes(jnx).Text, InStr(tvwAccounts.Nodes(jnx).Text, "\") + 1)
+                        strDomain = Mid(tvwAccounts.Nodes(j).Text, InStr(tvwAccounts.Nodes(j).Text, "\") + 1)
                     End If
                     ' An empty Tag gives ".." plus the name. Otherwise the SID is put in front of
                     ' the name.
@@ -116,7 +116,7 @@ Partial Friend Class AccountSelectionForm
                     If VB.Left(strSID, CInt("1")) = "D" Then
                         _selectedDomainCount = 0
                         _accountCount = 0
-                        strDomains(0) = Mid(tvwAccounts.Nodes(jnx).Text, 1, InStr(tvwAccounts.Nodes(jnx).Text, "\") - 1)
+                        strDomains(0) = Mid(tvwAccounts.Nodes(j).Text, 1, InStr(tvwAccounts.Nodes(j).Text, "\") - 1)
                         strDomains(0) = GetDomainController(strDomains(0))
                         ' If a domain controller was found, it is collected as a server. Otherwise
                         ' the domain name itself is saved.
@@ -128,21 +128,21 @@ Partial Friend Class AccountSelectionForm
                             ' The counts are reset so that RunCollectReport picks the domain-only
                             ' branch.
                             _selectedDomainCount = 1 : _accountCount = 0 : ReDim strDummy(_selectedDomainCount)
-                            strDummy(0) = Mid(tvwAccounts.Nodes(jnx).Text, 1, InStr(tvwAccounts.Nodes(jnx).Text, "\") - 1)
+                            strDummy(0) = Mid(tvwAccounts.Nodes(j).Text, 1, InStr(tvwAccounts.Nodes(j).Text, "\") - 1)
                             SaveReportEntries(tvwInput.SelectedNode.Name, False, strDummy)
                         End If
                     ElseIf VB.Left(strSID, CInt("1")) = "S" Then
                         _selectedDomainCount = 0
                         _accountCount = 1
                         ReDim InpNodes(0)
-                        InpNodes(0) = "\\" & Mid(tvwAccounts.Nodes(jnx).Text, 1, InStr(tvwAccounts.Nodes(jnx).Text, "\") - 1)
+                        InpNodes(0) = "\\" & Mid(tvwAccounts.Nodes(j).Text, 1, InStr(tvwAccounts.Nodes(j).Text, "\") - 1)
                         SaveReportEntries(tvwInput.SelectedNode.Name, False, InpNodes)
                     End If
 
-                    inx = inx + 1
+                    i = i + 1
                     If strAccounts(0) <> "" Then RunCollectReport(True, strDummy, InpNodes, strAccounts)
                 End If
-            Next jnx
+            Next j
         Else
             RunCollectReport(False, strDummy, InpNodes)
         End If
