@@ -521,7 +521,7 @@ Errorhandler:
                 Dim tmpcomputer As String = String.Empty
                 tmpcomputer = CompName
 
-                Dim dtcm As New DomainUserNameandPasswordInfo
+                Dim computerCredentials As New DomainUserNameandPasswordInfo
 
                 ' "CORP\PC1" gives computer "PC1" and domain "CORP". Without a backslash the
                 ' domain stays empty.
@@ -535,8 +535,8 @@ Errorhandler:
                     DomName = Mid(tmpcomputer, 1, InStr(tmpcomputer, "\") - 1)
                 End If
 
-                dtcm = GetComputerDomainNameUserNamePasswordList(CompName, Handle.ToInt32, DomName)
-                CollectedMachinesList.Add(dtcm)
+                computerCredentials = GetComputerDomainNameUserNamePasswordList(CompName, Handle.ToInt32, DomName)
+                CollectedMachinesList.Add(computerCredentials)
             Next
             ' Makes sure the Enumerator storage exists before collecting. Backend values other
             ' than 0 and 1 skip this check.

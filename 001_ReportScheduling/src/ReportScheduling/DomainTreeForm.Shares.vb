@@ -32,9 +32,9 @@ Partial Friend Class DomainTreeForm
         Dim isSucessful As Boolean = False
         Dim blnShowDCShares As Boolean = False
 
-        Dim vvcon, vvrs As Object
-        vvcon = Nothing
-        vvrs = Nothing
+        Dim connection, recordset As Object
+        connection = Nothing
+        recordset = Nothing
 
         Dim strServerName As String
         Dim strSQL = String.Empty
@@ -71,41 +71,41 @@ Partial Friend Class DomainTreeForm
                 colSharedFoldersInfo = New Collection
 
                 If ADConnectionManager.BackEndDatabase = GetBackendType.Access Then
-                    vvcon = CreateObject("ADODB.Connection")
+                    connection = CreateObject("ADODB.Connection")
 
-                    If OpenConnection(vvcon, strBEFolderPath) = True Then
+                    If OpenConnection(connection, strBEFolderPath) = True Then
 
-                        vvrs = CreateObject("ADODB.Recordset")
+                        recordset = CreateObject("ADODB.Recordset")
                         ' The Access query has no table prefix, unlike the SQL Server query.
                         strSQL = "Select * from [tblShares] where [ServerName] in (" & strToken & ")"
-                        If OpenRecordSet(vvrs, strSQL, vvcon, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
-                            Do While Not vvrs.EOF
-                                Call AddSharedFolderNode(vvrs("DomainName").Value, vvrs("ServerName").Value, vvrs("Share Path").Value, RootNode, iOnlyShareSecurity, ShowInheritedPermissions)
+                        If OpenRecordSet(recordset, strSQL, connection, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly) Then
+                            Do While Not recordset.EOF
+                                Call AddSharedFolderNode(recordset("DomainName").Value, recordset("ServerName").Value, recordset("Share Path").Value, RootNode, iOnlyShareSecurity, ShowInheritedPermissions)
                                 ' Forward-only recordset: without MoveNext the loop never reaches
                                 ' EOF.
-                                vvrs.MoveNext()
+                                recordset.MoveNext()
                             Loop
-                            Call CloseRecordset(vvrs, True)
+                            Call CloseRecordset(recordset, True)
                         End If
 
                         ' The connection is closed whether or not the recordset opened.
-                        Call CloseConnection(vvcon)
+                        Call CloseConnection(connection)
                     End If
                 ElseIf ADConnectionManager.BackEndDatabase = GetBackendType.SQLServer Then
-                    If OpenDBConnectionEx(vvcon, strBEFolderPath) = True Then
+                    If OpenDBConnectionEx(connection, strBEFolderPath) = True Then
                         ' The "]" in strBETable is doubled so the prefix stays inside the one
                         ' bracketed table name in front of tblShares.
                         Dim strquery As String = "Select * from [" & Replace(strBETable, "]", "]]") & "tblShares] where [ServerName] in (" & strToken & ")"
-                        If mGlob.OpenRecordsetEx(vvcon, vvrs, strquery) Then
-                            While Not vvrs.EOF
-                                Call AddSharedFolderNode(vvrs("DomainName").Value, vvrs("ServerName").Value, vvrs("Share Path").Value, RootNode, iOnlyShareSecurity, ShowInheritedPermissions)
-                                vvrs.MoveNext()
+                        If mGlob.OpenRecordsetEx(connection, recordset, strquery) Then
+                            While Not recordset.EOF
+                                Call AddSharedFolderNode(recordset("DomainName").Value, recordset("ServerName").Value, recordset("Share Path").Value, RootNode, iOnlyShareSecurity, ShowInheritedPermissions)
+                                recordset.MoveNext()
                             End While
 
-                            Call CloseRecordsetEx(vvrs)
+                            Call CloseRecordsetEx(recordset)
                         End If
 
-                        Call CloseDBConnectionEx(vvcon)
+                        Call CloseDBConnectionEx(connection)
                     End If
 
                 End If
@@ -115,8 +115,8 @@ Partial Friend Class DomainTreeForm
             isSucessful = True
         Catch ex As Exception
             Call mGlob.WriteToLog(Err.Number, Err.Description, "NTFSAUDITOR-Main-frmEnterpriseWithShare", "LoadSharesToTreeView")
-            If vvrs IsNot Nothing AndAlso vvrs.State <> 0 Then vvrs.Close()
-            If vvcon IsNot Nothing AndAlso vvcon.State <> 0 Then vvcon.Close()
+            If recordset IsNot Nothing AndAlso recordset.State <> 0 Then recordset.Close()
+            If connection IsNot Nothing AndAlso connection.State <> 0 Then connection.Close()
         End Try
         Return isSucessful
     End Function
