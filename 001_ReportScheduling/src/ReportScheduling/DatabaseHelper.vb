@@ -11,8 +11,8 @@ Namespace ReportScheduling
         Public Function GetDomains(ByRef ATree As Windows.Forms.TreeView, ByRef ABOnlyDomains As Boolean, ByRef ABWithRoot As Boolean, ByRef AStr_SelPict As String, ByRef ABForced As Boolean) As Boolean
             'This function gets the domains and constructs the tree
             On Error GoTo L1
-            Dim localOpenConnection As Object = Nothing
-            Dim localFindRecordSet As Object = Nothing
+            Dim domainsRecordset As Object = Nothing
+            Dim domainListConnection As Object = Nothing
             Dim arkInfo As Object
             Dim dbStarted As Boolean
             Dim rsExist As Boolean
@@ -84,37 +84,35 @@ Namespace ReportScheduling
             'Open the db now. Use the same database to  populate the tree as well
             'as used for other stuff
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                ' From here on, localFindRecordSet holds the connection and localOpenConnection
-                ' holds the recordset, and they are passed that way to every call below.
-                localFindRecordSet = CreateObject("ADODB.Connection")
-                localOpenConnection = CreateObject("ADODB.Recordset")
+                domainListConnection = CreateObject("ADODB.Connection")
+                domainsRecordset = CreateObject("ADODB.Recordset")
 
                 'Call OpenConnection for Connection ONLY
-                dbStarted = OpenConnection(localFindRecordSet, GObj_DataHandler.DbName("DomainList"))
+                dbStarted = OpenConnection(domainListConnection, GObj_DataHandler.DbName("DomainList"))
 
                 If dbStarted Then
-                    rsExist = OpenRecordSet(localOpenConnection, NTFS_MDB_DOMAIN_QUERY, localFindRecordSet, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
+                    rsExist = OpenRecordSet(domainsRecordset, NTFS_MDB_DOMAIN_QUERY, domainListConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
                 End If
 
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
-                dbStarted = OpenDBConnectionEx(localFindRecordSet, GObj_DataHandler.SingleSQLDbName("DomainList"))
-                If dbStarted Then rsExist = OpenRecordsetEx(localFindRecordSet, localOpenConnection, "Select * from [MainDBtblDomains]")
+                dbStarted = OpenDBConnectionEx(domainListConnection, GObj_DataHandler.SingleSQLDbName("DomainList"))
+                If dbStarted Then rsExist = OpenRecordsetEx(domainListConnection, domainsRecordset, "Select * from [MainDBtblDomains]")
             End If
 
             'Do only if db is connected
             If dbStarted Then
                 If rsExist Then
-                    Do While localOpenConnection.EOF = False
+                    Do While domainsRecordset.EOF = False
                         ' With a root, the tree must already have a node at index 0; otherwise the
                         ' error handler takes over.
                         If ABWithRoot Then
                             ' If the domain is already present, TempNode keeps the node from an
                             ' earlier row (or the initial unattached node), and the steps below
                             ' act on that node.
-                            If ATree.Nodes.Item(0).Nodes.ContainsKey(localOpenConnection("Domain Name").Value) = False Then TempNode = ATree.Nodes.Item(0).Nodes.Add(localOpenConnection("Domain Name").Value, localOpenConnection("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                            If ATree.Nodes.Item(0).Nodes.ContainsKey(domainsRecordset("Domain Name").Value) = False Then TempNode = ATree.Nodes.Item(0).Nodes.Add(domainsRecordset("Domain Name").Value, domainsRecordset("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                         Else
                             ' Without a root, the node is added with the domain name as its key.
-                            If ATree.Nodes.ContainsKey(localOpenConnection("Domain Name").Value) = False Then TempNode = ATree.Nodes.Add(localOpenConnection("Domain Name").Value, localOpenConnection("Domain Name").Value, AStr_SelPict, AStr_SelPict)
+                            If ATree.Nodes.ContainsKey(domainsRecordset("Domain Name").Value) = False Then TempNode = ATree.Nodes.Add(domainsRecordset("Domain Name").Value, domainsRecordset("Domain Name").Value, AStr_SelPict, AStr_SelPict)
                         End If
                         If ABOnlyDomains = False Then
                             ' A placeholder child gives the domain node an expand marker.
@@ -125,21 +123,21 @@ Namespace ReportScheduling
                         Else
                             TempNode.Name = TempNode.Text
                         End If
-                        localOpenConnection.MoveNext()
+                        domainsRecordset.MoveNext()
                     Loop
                 End If
             End If
 
 L0:
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                Call CloseRecordset(localOpenConnection, True)
-                Call CloseConnection(localFindRecordSet)
+                Call CloseRecordset(domainsRecordset, True)
+                Call CloseConnection(domainListConnection)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 'Close RecordSet
-                Call CloseRecordsetEx(localOpenConnection)
+                Call CloseRecordsetEx(domainsRecordset)
 
                 'Close Connection
-                Call CloseDBConnectionEx(localFindRecordSet)
+                Call CloseDBConnectionEx(domainListConnection)
 
                 'Close the temporary recordset and connection if still open
                 If Not tempRecordset Is Nothing Then Call CloseRecordsetEx(tempRecordset)
