@@ -131,7 +131,7 @@ Partial Friend Class ArchiveExportForm
     Private Sub OnCriteriaClick(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdCriteriaSettings.Click
         Dim IsCriteria2 As Boolean
         Dim nReportId As Short
-        Dim objRpts As Object = Nothing
+        Dim connection As Object = Nothing
         If Not tvwCriteriaSettings.SelectedNode Is Nothing Then
             ' A node with children is a category rather than a report, so the button does nothing
             ' for it.
@@ -149,8 +149,8 @@ Partial Friend Class ArchiveExportForm
         CriteriaSettingsForm = Nothing
         ' Criteria are saved only if the criteria dialog marked the report dirty.
         If _currentReport.IsDirty Then
-            objRpts = CreateObject("ADODB.Connection")
-            If OpenBackEndStore(objRpts, "TempScheduleInfo") = False Then Exit Sub
+            connection = CreateObject("ADODB.Connection")
+            If OpenBackEndStore(connection, "TempScheduleInfo") = False Then Exit Sub
             Dim strReportname As String = _currentReport.ReportName
             Dim objReports As Object = New NTFSAuditorManager.Reports
             objReports.GObj_DataHandler = StartupHelpers.GObj_DataHandler
@@ -164,7 +164,7 @@ Partial Friend Class ArchiveExportForm
             stringValue = Split(_currentReport.Criteria1, "|")
             If IsCriteria2 = False Then
                 strDesc = objReports.GetCriteriaDescription(strReportname, stringValue, , False)
-                SaveReportCriteria(objRpts, strReportname, stringValue, False, strDesc, Nothing, Nothing)
+                SaveReportCriteria(connection, strReportname, stringValue, False, strDesc, Nothing, Nothing)
             Else
                 stringValue1 = Split(_currentReport.Criteria2, "|")
                 strDesc = objReports.GetCriteriaDescription(strReportname, stringValue, stringValue1, False)
@@ -173,16 +173,16 @@ Partial Friend Class ArchiveExportForm
                 ' Ids below 100 save no group list, and ids 101 to 299 also save CustomGroupsList.
                 ' Id 100 saves nothing. Ids above 200 were already rejected above.
                 If nRptId < 100 Then
-                    SaveReportCriteria(objRpts, strReportname, stringValue, False, strDesc, stringValue1, Nothing)
+                    SaveReportCriteria(connection, strReportname, stringValue, False, strDesc, stringValue1, Nothing)
                 ElseIf nRptId > 100 And nRptId < 300 Then
                     Value = Split(_currentReport.CustomGroupsList, ",")
-                    SaveReportCriteria(objRpts, strReportname, stringValue, False, strDesc, stringValue1, Value)
+                    SaveReportCriteria(connection, strReportname, stringValue, False, strDesc, stringValue1, Value)
                 End If
             End If
             stringValue = Nothing
             stringValue1 = Nothing
             Value = Nothing
-            NTFSAuditorCommon.mGlob.CloseConnection(objRpts)
+            NTFSAuditorCommon.mGlob.CloseConnection(connection)
             objReports = Nothing
             ' The node click is raised again so the criteria view shows the newly saved values.
             OnCriteriaNodeClick(tvwCriteriaSettings, New System.Windows.Forms.TreeNodeMouseClickEventArgs(tvwCriteriaSettings.SelectedNode, System.Windows.Forms.MouseButtons.None, 0, 0, 0))

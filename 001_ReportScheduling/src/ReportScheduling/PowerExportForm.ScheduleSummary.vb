@@ -293,7 +293,7 @@ Partial Friend Class PowerExportForm
 
         Dim NodCount As Short
         Dim StrReportID As String = ""
-        Dim objDbCommand As Object = Nothing
+        Dim connection As Object = Nothing
         Dim IsInsertIntoTable As Boolean = False
         Dim strTableRes As String = String.Empty
 
@@ -315,11 +315,11 @@ Partial Friend Class PowerExportForm
         ' helper plus a resource prefix. Any other value leaves IsInsertIntoTable False, so
         ' nothing is deleted.
         If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
-            objDbCommand = CreateObject("ADODB.Connection")
+            connection = CreateObject("ADODB.Connection")
 
-            IsInsertIntoTable = NTFSAuditorCommon.mGlob.OpenConnection(objDbCommand, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
+            IsInsertIntoTable = NTFSAuditorCommon.mGlob.OpenConnection(connection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
         ElseIf ((NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL)) Then
-            IsInsertIntoTable = DatabaseHelper.OpenDBConnectionEx(objDbCommand, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
+            IsInsertIntoTable = DatabaseHelper.OpenDBConnectionEx(connection, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             strTableRes = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
 
@@ -329,11 +329,11 @@ Partial Friend Class PowerExportForm
             ' filtering applies across every task in the table.
             If Not DatabaseHelper.ISEmpty(strTaskName) Then
                 ' 128 is the ADO adExecuteNoRecords option, since these deletes return no rows.
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                connection.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                connection.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , adExecuteNoRecords)
             Else
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
-                objDbCommand.Execute("Delete from [" & strTableRes & "tblSchedules] where [STab] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                connection.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                connection.Execute("Delete from [" & strTableRes & "tblSchedules] where [STab] not in (" & StrReportID & ")", , adExecuteNoRecords)
             End If
 
 
@@ -342,31 +342,31 @@ Partial Friend Class PowerExportForm
             If isStandardReport = True Then
 
                 If Not DatabaseHelper.ISEmpty(strTaskName) Then
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    connection.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    connection.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 Else
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    connection.Execute("Delete from [" & strTableRes & "tblDomainScanOption] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    connection.Execute("Delete from [" & strTableRes & "tblDomainSummaryHostsList] where [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 End If
             Else
                 If Not DatabaseHelper.ISEmpty(strTaskName) Then
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    connection.Execute("Delete from [" & strTableRes & "tblCriteria1] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    connection.Execute("Delete from [" & strTableRes & "tblCriteria2] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 Else
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria1] where [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
-                    objDbCommand.Execute("Delete from [" & strTableRes & "tblCriteria2] where [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    connection.Execute("Delete from [" & strTableRes & "tblCriteria1] where [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
+                    connection.Execute("Delete from [" & strTableRes & "tblCriteria2] where [ReportID] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 End If
 
             End If
 
             ' The connection is closed with the helper that matches how it was opened.
             If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
-                NTFSAuditorCommon.mGlob.CloseConnection(objDbCommand)
+                NTFSAuditorCommon.mGlob.CloseConnection(connection)
             Else
-                DatabaseHelper.CloseDBConnectionEx(objDbCommand)
+                DatabaseHelper.CloseDBConnectionEx(connection)
             End If
         End If
-        objDbCommand = Nothing
+        connection = Nothing
     End Sub
 
 End Class
