@@ -584,9 +584,9 @@ Partial Friend Class MainForm
     Private Sub ShowHistoryWindow(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HistoryToolStripMenuItem.Click
 
         ' A new window is created on each click, so several history windows can be open at once.
-        Dim frmbackante As New frmHistoryWindow
-        frmbackante.MdiParent = Me
-        frmbackante.Show()
+        Dim historyWindow As New frmHistoryWindow
+        historyWindow.MdiParent = Me
+        historyWindow.Show()
     End Sub
 
     Private Sub OnPlaceholderClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
