@@ -1268,7 +1268,6 @@ Module ComparisonEngine
     ''' tables.
     ''' </summary>
     Private Sub CollectComparedData(ByVal objResults As DataTable, ByVal enumComparingType As Integer)
-        Dim certainRowCounter As Integer
         Dim dsNextRecord As DataRow
         Dim strParentFileName As String
 
@@ -1291,8 +1290,7 @@ Module ComparisonEngine
 
             End If
 
-            certainRowCounter = enumComparingType
-            Select Case certainRowCounter
+            Select Case enumComparingType
 
 
                 Case ComparisonType.Added
