@@ -103,7 +103,7 @@ Partial Friend Class ArchiveExportForm
                                     oListItem.SubItems.Insert(2, New Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "All"))
                                 End If
 
-                                oSharedFolder.SubFolderLevel = CShort(0)
+                                oSharedFolder.SubFolderLevel = 0
                             End If
                         ElseIf oListItem.SubItems.Count > 2 Then
                             oListItem.SubItems(2).Text = "Not Applicable"

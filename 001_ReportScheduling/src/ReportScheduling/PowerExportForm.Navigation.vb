@@ -115,7 +115,7 @@ Namespace ReportScheduling
                 End If
 
                 Dim lngRetVal As Integer
-                lngRetVal = LockWindowUpdate(CInt(0))
+                lngRetVal = LockWindowUpdate(0)
                 ' Set before Me.Close() so it is already True when the close events run.
                 _closeConfirmed = True
 
