@@ -228,15 +228,15 @@ ErrHandler:
     End Sub
 
     ''' <summary>
-    ''' tvwSelected is rebuilt from scratch on each call. tvwse must have at least one root node.
+    ''' tvwSelected is rebuilt from scratch on each call. sourceTree must have at least one root node.
     ''' Only root nodes and their direct children are walked.
     ''' </summary>
-    Private Sub PopulateSelectedNodes(ByRef tvwse As Object, ByRef EnterpriseOption As Boolean)
+    Private Sub PopulateSelectedNodes(ByRef sourceTree As Object, ByRef EnterpriseOption As Boolean)
         'Fill the selected treeview when all the reports are selected
         Dim x As Windows.Forms.TreeNode
         Dim strEnterpriseNode As String
         tvwSelected.Nodes.Clear()
-        x = tvwse.Nodes(0)
+        x = sourceTree.Nodes(0)
         If gobjReportInfo.IsDomainReport = True Then
             While Not x Is Nothing
                 If EnterpriseOption = True Then
@@ -258,7 +258,7 @@ ErrHandler:
             End While
 
         Else
-            'if tvwse.MaximumServerSelection = 1 then means which node is clicked that node will be added
+            'if sourceTree.MaximumServerSelection = 1 then means which node is clicked that node will be added
             If gobjReportInfo.MaximumServerSelection = -1 Then
                 While Not x Is Nothing
                     If x.Checked = True Then
@@ -267,7 +267,7 @@ ErrHandler:
                             ' key. SetChildNodes then gives the loaded children the parent's check
                             ' state before they are collected.
                             If x.FirstNode.ImageKey = "torch" Then
-                                'tvwse.MaximumServerSelection = True filling host to treeview
+                                'sourceTree.MaximumServerSelection = True filling host to treeview
                                 strEnterpriseNode = "unchecked"
                                 DatabaseHelper.FillTreeWithComputersForEnterPrise(tvwEnterprise, x, False, strEnterpriseNode, "", True)
                                 DatabaseHelper.SetChildNodes(x, x.Checked)
