@@ -8,8 +8,8 @@ Namespace ReportScheduling
 Partial Friend Class ArchiveExportForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub SaveScheduledReport(ByRef mszHandMString As String, ByRef blnSend As Boolean, ByRef blnisBothReports As Boolean, Optional ByRef mszFileName As String = "", Optional ByRef mvTitle As Object = Nothing)
-        DatabaseHelper.SaveScheduledReport(Me, _exportOptions, _defaultPrinter, mszHandMString, blnSend, blnisBothReports, mszFileName, mvTitle)
+    Private Sub SaveScheduledReport(ByRef mszReportName As String, ByRef blnSend As Boolean, ByRef blnisBothReports As Boolean, Optional ByRef mszFileName As String = "", Optional ByRef mvTitle As Object = Nothing)
+        DatabaseHelper.SaveScheduledReport(Me, _exportOptions, _defaultPrinter, mszReportName, blnSend, blnisBothReports, mszFileName, mvTitle)
     End Sub
     Private Function LoadDefaultSchedule(ByRef o As ScheduledTaskSettings) As Boolean
         Dim blnDefaults As Boolean

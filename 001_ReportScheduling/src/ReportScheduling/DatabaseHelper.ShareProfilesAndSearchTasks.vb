@@ -97,7 +97,7 @@ Partial Module DatabaseHelper
     ''' One report of a task into tblScheduledReports of TempScheduleInfo (its prefixed table on SQL Server) with the export settings of
     ''' the wizard objForm (Power Export or Archive Export: its GetEmailAddress resolves the addresses).
     ''' </summary>
-    Friend Sub SaveScheduledReport(ByVal objForm As Object, ByVal objSettings As ReportExportSettings, ByVal strDefaultPrinter As String, ByRef mszHandMString As String, ByRef blnSend As Boolean, ByRef blnisBothReports As Boolean, Optional ByRef mszFileName As String = "", Optional ByRef mvTitle As Object = Nothing)
+    Friend Sub SaveScheduledReport(ByVal objForm As Object, ByVal objSettings As ReportExportSettings, ByVal strDefaultPrinter As String, ByRef mszReportName As String, ByRef blnSend As Boolean, ByRef blnisBothReports As Boolean, Optional ByRef mszFileName As String = "", Optional ByRef mvTitle As Object = Nothing)
         Dim adoCon As Object = Nothing
         Dim adoRs As Object = Nothing
         ' On SQL Server the rows go to the TempScheduleInfo database's prefixed table ([InfotblScheduledReports]).
@@ -112,12 +112,12 @@ Partial Module DatabaseHelper
             If NTFSAuditorCommon.mGlob.OpenRecordSet(adoRs, "Select * from " & strTable & " where 1=2", adoCon, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenDynamic, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockPessimistic) Then
                 If blnisBothReports Then
                     Dim strsql As String
-                    strsql = "Select [Report Name] from " & strTable & " where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszHandMString)
+                    strsql = "Select [Report Name] from " & strTable & " where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszReportName)
                     ' The shared-report row is inserted only when none exists by that name, so
                     ' existing settings for it are left untouched.
                     If Not DatabaseHelper.HasData(strsql, strDb) Then
                         adoRs.AddNew()
-                        adoRs("Report Name") = mszHandMString
+                        adoRs("Report Name") = mszReportName
                         adoRs("Export") = "Y"
                         adoRs("Export Path") = mGlob.CurrentPath("Export", True)
                         adoRs("Export Format") = "HTML"
@@ -142,9 +142,9 @@ Partial Module DatabaseHelper
                     ArryAddresses = objForm.GetEmailAddress(objSettings.SentAddress)
                     ' Delete-then-insert keeps exactly one row per report name with the current
                     ' export options.
-                    adoCon.Execute("Delete from " & strTable & " where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszHandMString))
+                    adoCon.Execute("Delete from " & strTable & " where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(mszReportName))
                     adoRs.AddNew()
-                    adoRs("Report Name") = mszHandMString
+                    adoRs("Report Name") = mszReportName
                     adoRs("Export") = IIf(objSettings.ExportReport = True, "Y", "N")
                     adoRs("Print") = IIf(objSettings.PrintReport = True, "Y", "N")
                     adoRs("Export Path") = objSettings.ExportPath

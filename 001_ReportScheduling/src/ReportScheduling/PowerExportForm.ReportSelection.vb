@@ -213,8 +213,8 @@ Partial Friend Class PowerExportForm
         ReplaceAllReportsInTask(objTree, blnIsStandard, blnIsBothReports)
     End Sub
 
-    Private Sub SaveScheduledReport(ByRef mszHandMString As String, ByRef blnSend As Boolean, ByRef blnisBothReports As Boolean, Optional ByRef mszFileName As String = "", Optional ByRef mvTitle As Object = Nothing)
-        DatabaseHelper.SaveScheduledReport(Me, _deliveryOptions, _defaultPrinter, mszHandMString, blnSend, blnisBothReports, mszFileName, mvTitle)
+    Private Sub SaveScheduledReport(ByRef mszReportName As String, ByRef blnSend As Boolean, ByRef blnisBothReports As Boolean, Optional ByRef mszFileName As String = "", Optional ByRef mvTitle As Object = Nothing)
+        DatabaseHelper.SaveScheduledReport(Me, _deliveryOptions, _defaultPrinter, mszReportName, blnSend, blnisBothReports, mszFileName, mvTitle)
     End Sub
 
     Private Sub SaveReportSettingsToDatabase(ByRef ConnectionObject As Object, ByRef ReportID As String, ByRef Criteria As Object, ByRef UseCriteria As Boolean, ByRef CriteriaDesc As String, ByVal table As String, Optional ByRef Criteria2 As Object = Nothing, Optional ByRef CustomList As Object = Nothing)
