@@ -231,16 +231,16 @@ Partial Friend Class PowerExportForm
 
     End Function
 
-    Private Sub SetGridColumns(ByRef olvScan As Object, ByRef optOpt As Boolean, Optional ByRef HeaderText As String = "")
-        With olvScan
+    Private Sub SetGridColumns(ByRef grid As Object, ByRef isDomainGrid As Boolean, Optional ByRef HeaderText As String = "")
+        With grid
             ' Dropping to 0 first discards whatever columns an earlier load built before the
             ' single fresh column is made.
             .ColumnCount = 0
             .ColumnCount = 1
-            ' An explicit header wins; otherwise optOpt True gives the domain header and False the
+            ' An explicit header wins; otherwise isDomainGrid True gives the domain header and False the
             ' server header.
             If DatabaseHelper.ISEmpty(HeaderText) Then
-                If optOpt Then
+                If isDomainGrid Then
                     .Columns(0).HeaderText = "Domain Name"
                 Else
                     .Columns(0).HeaderText = "Server Name"
