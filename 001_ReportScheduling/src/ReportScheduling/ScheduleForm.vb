@@ -495,9 +495,9 @@ LoadErr:
 
     Dim blnTaskFound As Boolean
     Dim nStartPOS As Short
-    Dim SchDT As Object
+    Dim job As Object
     Dim m_oSchedule As Object = Nothing
-    SchDT = Nothing
+    job = Nothing
     Dim conTemp As Object = Nothing
     Dim rsTemp As Object = Nothing
     Dim strTempReportName As String
@@ -555,21 +555,21 @@ LoadErr:
 
       ' A job that cannot be opened is skipped here without touching the database.
       ' FillTreeWithTasks is where such rows are purged.
-      SchDT = m_oSchedule.Job(rsTemp("TaskName").value)
+      job = m_oSchedule.Job(rsTemp("TaskName").value)
 
       If Err.Number <> 0 Then
         'this happens when the task is deleted from the 'Tasks' folder and only '\tblScheduleMain' entry is left !
         Err.Clear()
       Else
         strTaskName = rsTemp("TaskName").Value
-        strRunAs = SchDT.Account
+        strRunAs = job.Account
 
         ' A failed Account read is logged, but the row is still added with an empty Run As.
         If Err.Number <> 0 Then
           Call mGlob.WriteToLog(Err.Number, Err.Description, "frmSchedule", "LoadTaskDetails")
         End If
 
-        varSchedules = SchDT.GetSchedules(clsSchedule)
+        varSchedules = job.GetSchedules(clsSchedule)
         ' Only the first schedule of the job is shown.
         strSchedule = varSchedules(0)
 
@@ -613,7 +613,7 @@ LoadErr:
     Call DisableTaskButtons(flxSchDetails.RowCount = 0)
 
     m_oSchedule = Nothing
-    SchDT = Nothing
+    job = Nothing
     If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       Call NTFSAuditorCommon.mGlob.CloseRecordset(rsTemp, True)
       Call NTFSAuditorCommon.mGlob.CloseConnection(conTemp)
@@ -727,21 +727,21 @@ LoadErr:
 
   Private Sub DeleteTaskRecords(ByRef p_strTaskName As String)
     On Error Resume Next
-    Dim clsSch As Object
+    Dim scheduler As Object
     With flxSchDetails
-      clsSch = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
+      scheduler = CreateObject("NTFSSecAudScheduleMgr.JobScheduler")
 
-      clsSch.ScheduleHandle = "NTFSSecAudScheduleMgrLIB_1286"
+      scheduler.ScheduleHandle = "NTFSSecAudScheduleMgrLIB_1286"
 
       ' Scheduler errors are cleared so the database rows are still removed when the job is
       ' already gone.
-      clsSch.DeleteTask(p_strTaskName)
+      scheduler.DeleteTask(p_strTaskName)
 
       If Err.Number <> 0 Then
         Err.Clear()
       End If
 
-      clsSch = Nothing
+      scheduler = Nothing
       If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
         Call NTFSAuditorCommon.mGlob.Zap("tblScheduleMain", mGlob.CurrentPath("ARKInfo.src", True), "[TaskName]=" & NTFSAuditorCommon.mGlob.Quotes(p_strTaskName))
 
@@ -788,7 +788,7 @@ LoadErr:
       ' The caller sets the buttons again from the refreshed tree.
       Call DisableTaskButtons(flxSchDetails.RowCount <= 1)
     End With
-    clsSch = Nothing
+    scheduler = Nothing
   End Sub
 
   ''' <summary>
