@@ -48,8 +48,7 @@ Partial Public Class ADConnectionManager
         If ABForced Then
 
 
-            ' BackEndDatabase 0 is the local database file and 1 is SQL Server. Any other value
-            ' opens no connection and adds no nodes.
+            ' Any other BackEndDatabase value opens no connection and adds no nodes.
             If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 mGlob.Zap("tblADDomains", mGlob.CurrentPath("ARKMain.lst", True), "")
                 mGlob.Zap("tblADServers", mGlob.CurrentPath("ARKMain.lst", True), "")

@@ -76,8 +76,8 @@ Partial Public Class DataHandler
 			' Every table in this store carries TaskName, and the name is not in the early-return
 			' list, so an existing file is never reused.
 			Case "TempScheduleInfo"
-				' 128 is adExecuteNoRecords. DDL returns no rows, so ADO is told not to build a
-				' recordset; every Execute below passes it.
+				' DDL returns no rows, so ADO is told not to build a recordset; every Execute below
+				' passes adExecuteNoRecords.
 				AConn.execute("Create Table [tblScheduledReports]  ([TaskName] Text(255), [Report Name] Text(55), [Export] Text(1), [Export Path] Text(255), [Export Format] Text(25), [Print] Text(1), [Printer] Text(255), [File Name] Text(255), [Report Title] Text(255),[Email] text(6),[Email Format] text(6),[To Address] memo,[From Address] memo,[Mail Subject] Text(255),[Mail Body] memo,[SMTP Server] text(50),[Is Zip] text(6),[Display Name] memo)", , adExecuteNoRecords)
 				AConn.execute("Create Table [tblSchedules]     ([TaskName] Text(255), [Src Name] Text(255), [RLevel] Text(25), [STab] Text(50), [Option] Text(50), [Host Input Option] Number)", , adExecuteNoRecords)
 				AConn.execute("Create table tblCriteria1 (TaskName Text(255), ReportID Text(50), [Criteria1] Text (255))", , adExecuteNoRecords)

@@ -72,10 +72,9 @@ Partial Public Class DataHandler
                 Select Case AStr_Resource
                     Case "DomainList", "ServerList"
                         If ResourceTableExists(lCon_DBConnection, lStr_TableRes) = False Then
-                            ' The 128 option is ADO adExecuteNoRecords, so the DDL statement
-                            ' builds no recordset. Each table name is the resource prefix joined
-                            ' to a fixed name. The brackets are needed because many table and
-                            ' column names hold spaces, hyphens, slashes or parentheses.
+                            ' Each table name is the resource prefix joined to a fixed name. The
+                            ' brackets are needed because many table and column names hold spaces,
+                            ' hyphens, slashes or parentheses.
                             lCon_DBConnection.Execute("Create Table [" & lStr_TableRes & "tblDomains]([Domain Name] nvarchar(255))", , mGlob.adExecuteNoRecords)
                             lCon_DBConnection.Execute("Create Table [" & lStr_TableRes & "tblServers]([Domain Name] nvarchar(255), [Host Name] nvarchar(255), [Server Type] nvarchar(255))", , mGlob.adExecuteNoRecords)
                             lCon_DBConnection.Execute("Create Table [" & lStr_TableRes & "tblADDomains]([Domain Name] nvarchar(255),[Forest Name] nvarchar(100))", , mGlob.adExecuteNoRecords)

@@ -20,7 +20,7 @@ Partial Public Class DataHandler
         End If
         ' EOF and BOF are both true only when the recordset has no rows.
         If rs.EOF And rs.bof Then
-            ' 128 is adExecuteNoRecords, so the insert returns no recordset.
+            ' The insert returns no recordset (adExecuteNoRecords).
             DBObject.execute("insert into [tblTipSetting] values ('Y')", , adExecuteNoRecords)
         End If
         rs.Close()

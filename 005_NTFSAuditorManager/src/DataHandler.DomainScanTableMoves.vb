@@ -35,8 +35,7 @@ Partial Public Class DataHandler
             OpenRecordsetExWithLocation(rs1, objTable, "Select [TaskName], [Domain Name], [Option Number] from " & mysourcetable & " Where [TaskName] = " & DatabaseHelpers.Quotes("summary") & " And [Option Number] = " & lngCount, mGlob.CursorLocationEnum.adUseClient)
             While objTable.State <> 0 AndAlso Not objTable.EOF
                 s_innerSQL = s_SQLQuery & ") Values(" & DatabaseHelpers.Quotes((objTable("Domain Name").Value)) & ", " & lngCount & ", " & DatabaseHelpers.Quotes("Domains-Summary") & ")"
-                ' 128 is the ADO adExecuteNoRecords option, so no recordset is built for an
-                ' insert.
+                ' No recordset is built for an insert (adExecuteNoRecords).
                 rs1.execute(s_innerSQL, , mGlob.adExecuteNoRecords)
                 objTable.MoveNext()
             End While

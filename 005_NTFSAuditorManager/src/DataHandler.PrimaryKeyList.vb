@@ -29,9 +29,8 @@ Partial Public Class DataHandler
         If rspk.EOF And rspk.bof Then
             ' Each insert gives twelve values with no column list: report name, category, then ten
             ' key-column slots with unused slots left as ''. The statements depend on the table
-            ' having exactly twelve columns in this order. 128 is adExecuteNoRecords, which tells
-            ' ADO the command returns no rows, so no recordset is built for it. The values are
-            ' literal SQL text, so any apostrophe in a new name must be doubled.
+            ' having exactly twelve columns in this order. The values are literal SQL text, so any
+            ' apostrophe in a new name must be doubled.
             rsprimarykeydb.execute("insert into tblPrimaryKeyList values ('Domains-Summary','Standard','Host Name','','','','','','','','','')", , adExecuteNoRecords)
             rsprimarykeydb.execute("insert into tblPrimaryKeyList values ('Domains-Trust','Standard','Domain Names','','','','','','','','','')", , adExecuteNoRecords)
             ' Worked example of the slot layout: this report fills five key columns (Host Name,

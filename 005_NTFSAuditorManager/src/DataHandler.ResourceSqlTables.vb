@@ -40,7 +40,7 @@ Partial Public Class DataHandler
             ' Doubling "]" keeps the resource name inside one bracketed identifier, so a name
             ' containing "]" cannot end the identifier early.
             Dim stTableName As String = Replace(strResourceName, "]", "]]")
-            ' Option 128 is adExecuteNoRecords, so no recordset is built for the DDL.
+            ' No recordset is built for the DDL (adExecuteNoRecords).
             For Each stCreate As String In New String() {"Create Table [" & stTableName & "tblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber bigint, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", "Create Table [" & stTableName & "tblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", "Create Table [" & stTableName & "tblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)"}
                 ' Each Create Table is tried on its own, so one failing does not skip the others.
                 Try

@@ -17,8 +17,7 @@ Partial Public Class DataHandler
                 If (sDBType = "DomainList" Or sDBType = "ServerList") = True Then
                     If TableExists2(sDB, "tblServers") = True Then
                         If CanReadColumns(sDB, "tblServers", "[Server Type]") = False Then
-                            ' 128 is ADO's adExecuteNoRecords, so no recordset is built for DDL
-                            ' statements.
+                            ' No recordset is built for DDL statements (adExecuteNoRecords).
                             ObjConnection.execute("alter table tblServers Add [Server Type] nvarchar(15)", , adExecuteNoRecords)
                         End If
                     End If

@@ -87,7 +87,7 @@ ERRORHANDLER:
 
             If eR = True Then
 
-                ' Option 128 is adExecuteNoRecords: the statement returns no recordset.
+                ' The statement returns no recordset (adExecuteNoRecords).
                 conn.execute("Create Table [tblSelectedAuditTypes]    ([TaskName] Text(255), [Name] Text(25))", , adExecuteNoRecords)
 
             End If

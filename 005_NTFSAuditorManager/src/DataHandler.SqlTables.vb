@@ -50,8 +50,7 @@ Partial Public Class DataHandler
         ' and a table holding even one row is never topped up.
         If ObjRecordset.EOF And ObjRecordset.bof Then
             ' Each row has twelve values: the report or category name, its kind, then ten key
-            ' columns padded with empty strings. 128 is ADO's adExecuteNoRecords, since these
-            ' inserts return no rows.
+            ' columns padded with empty strings.
             ObjSqlConnection.execute("insert into tblPrimaryKeyList values ('Domains-Shares','Standard','Host Name','Share Name','Path','User Name','Security','','','','','')", , mGlob.adExecuteNoRecords)
             ObjSqlConnection.execute("insert into tblPrimaryKeyList values ('Shares and Resources-Shares','Server','Share Name','Path','','','','','','','','')", , mGlob.adExecuteNoRecords)
             ObjSqlConnection.execute("insert into tblPrimaryKeyList values ('Shares and Resources-Current Sessions','Server','Client','User','','','','','','','','')", , mGlob.adExecuteNoRecords)

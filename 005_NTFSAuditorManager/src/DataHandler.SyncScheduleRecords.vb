@@ -97,7 +97,7 @@ Partial Public Class DataHandler
                         If ISEmpty(STab) Then rLevel = rsSchedules("RLevel").Value
                         If Not ISEmpty(STab) Then
                             ' Swaps the two columns, so Src Name X with STab Y becomes Src Name Y
-                            ' with STab X. 128 is adExecuteNoRecords.
+                            ' with STab X.
                             cnSchedules.execute("Update [" & TablePref & "tblSchedules] Set [Src Name] = " & Quotes(STab) _
                                          & ", [STab] = " & Quotes(SourceName) & " Where [TaskName] = " & Quotes(TaskName) & " And [Src Name] = " & Quotes(SourceName) _
                                          & "And [STab] = " & Quotes(STab),

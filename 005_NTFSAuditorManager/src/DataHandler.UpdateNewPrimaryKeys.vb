@@ -47,7 +47,6 @@ Partial Public Class DataHandler
                     ' defaults are added.
                     If adoManagerRes.EOF And adoManagerRes.bof Then
 
-                        ' 128 is ADO's adExecuteNoRecords, so each insert returns no recordset.
                         ' The statements give no column list, so values are matched by position.
                         ' Each row must supply exactly twelve values in the table's column order,
                         ' and adding, removing or reordering a table column breaks every insert

@@ -129,7 +129,7 @@ ErrLine:
             rds.Open("Select [TaskName], [Domain Name], [Option Number] from " & strSourceTable & " Where [TaskName] = " & Quotes("summary") & " And [Option Number] = " & lngCnt, conADO, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
             While rds.State <> 0 AndAlso Not rds.EOF
                 strSQL = strSubSQL & ") Values(" & Quotes(rds("Domain Name").Value) & ", " & lngCnt & ", " & Quotes("Domains-Summary") & ")"
-                ' 128 is the ADO adExecuteNoRecords option: the insert returns no recordset.
+                ' The insert returns no recordset (adExecuteNoRecords).
                 conADO.execute(strSQL, , adExecuteNoRecords)
                 rds.MoveNext()
             End While

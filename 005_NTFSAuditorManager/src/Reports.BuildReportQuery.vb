@@ -221,11 +221,10 @@ Partial Public Class Reports
                   "ReportID = 'Report15'"
 
             ElseIf strLayout = "Report16" Then
-                ' BackEndDatabase = 1 means SQL Server. Names there are fully qualified against
-                ' the per-machine database "NTFSSecurityAuditor-" plus the computer name. Each
-                ' table name is prefixed with .Gstr_TableTimeStamp, so that value decides which
-                ' run's tables are read. Square brackets are required because the names contain
-                ' hyphens, spaces and slashes.
+                ' Names are fully qualified against the per-machine database "NTFSSecurityAuditor-"
+                ' plus the computer name. Each table name is prefixed with .Gstr_TableTimeStamp, so
+                ' that value decides which run's tables are read. Square brackets are required
+                ' because the names contain hyphens, spaces and slashes.
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     'SQL SERVER TYPE OF DATABASE
                     strFromQuery = " From [NTFSSecurityAuditor-" & My.Computer.Name & "].dbo.[" & .Gstr_TableTimeStamp & "tblShare] where " &

@@ -59,7 +59,7 @@ Partial Public Class Reports
             ' for this ReportId. Nothing is cleared unless Folders is an array with at least one
             ' nonblank entry.
             If ClearPrevious Then
-                ' Backend 0 is the MDB file (IsMDB is set True below). Any other value takes the
+                ' For the MDB file, IsMDB is set True below. Any other value takes the
                 ' SQL path here.
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     If Not IsNothing(Folders) And IsArray(Folders) Then

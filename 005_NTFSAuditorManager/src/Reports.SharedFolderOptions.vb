@@ -68,8 +68,7 @@ Err_Handler:
             bIncludeSubFolders = False
             iLevel = 0
 
-            ' 0 means Access through Jet and 1 means SQL Server. Any other value reads nothing and
-            ' leaves the defaults.
+            ' Any other BackEndDatabase value reads nothing and leaves the defaults.
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then   'Access database
 
                 DB = CreateObject("ADODB.Connection")
@@ -277,8 +276,7 @@ ErrHandler:
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then       'ACCESS DATABASE
 
             If DatabaseHelpers.OpenConnection(DB, strConnectionName) Then
-                ' Single quotes are doubled to keep the values inside their SQL literals. 128 is
-                ' ADO's adExecuteNoRecords, so no recordset is built for the insert.
+                ' Single quotes are doubled to keep the values inside their SQL literals.
                 DB.Execute("insert into tblstatus ([Folder Path], [ReportName], [ReportStatus],[CurrentWindowHandle],[ReportDate])  values('" & Replace(strFolder, "'", "''") & "','" & Replace(strReportName, "'", "''") & "','" & Replace(sStatus, "'", "''") & "','" & Replace(strCurrentWindowHandle, "'", "''") & "'," & DatabaseHelpers.Quotes(dtReportDate) & ")", , mGlob.adExecuteNoRecords)
                 DatabaseHelpers.CloseConnection(DB)
             End If

@@ -42,7 +42,7 @@ Partial Public Class Reports
                 tmppath1 = ReportName
 
                 tmpsql = "insert into tblstatus ([Src], [ReportName], [ReportStatus],[ReportDate]) values('" & Replace(Convert.ToString(Src), "'", "''") & "','" & Replace(tmppath1, "'", "''") & "','D','" & Replace(Date_Renamed, "'", "''") & "')"
-                ' 128 is the ADO adExecuteNoRecords option, so the insert builds no recordset.
+                ' The insert builds no recordset (adExecuteNoRecords).
                 dbCon2.Execute(tmpsql, , mGlob.adExecuteNoRecords)
 
                 dbCon2.Close()

@@ -25,8 +25,7 @@ Partial Friend Class ReportExportForm
         controllers = CreateObject("ADODB.Recordset")
         serversConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & My.Application.Info.DirectoryPath & "\" & "ArkMain.lst")
         If serversConnection.State Then
-            ' Cursor type 0 and lock type 1 give a forward-only, read-only recordset, which is
-            ' enough for reading one row.
+            ' A forward-only, read-only recordset is enough for reading one row.
             controllers.Open("Select * from tblServers where [Domain Name]='" & Replace(domainName, "'", "''") & "' and [Server Type] = " & "'" & "DC" & "'", serversConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
             If controllers.State Then
                 ' Only the first controller row is used. If the domain has none, an empty string
@@ -44,7 +43,7 @@ Partial Friend Class ReportExportForm
     End Function
     ''' <summary>
     ''' Copies the host rows stored for the current _taskName and domain into the report's own
-    ''' database. A BackEndDatabase of 0 means Jet files are used; any other value means SQL Server,
+    ''' database. The MDB back end uses Jet files; any other value means SQL Server,
     ''' where the target table name carries the Gstr_TableTimeStamp prefix.
     ''' </summary>
     Private Sub SaveDomainSummaryHosts(ByVal domainName As String, ByVal reportName As String)

@@ -28,7 +28,7 @@ Partial Friend Class ReportExportForm
         ' reads it itself from the copy WriteFolderPermOptions made in the report store.
         Call GetFolderPermBuiltinReportLevelOptions(astr_Domain, Callingmodule, blnPermitted, _dataHandler.Gstr_TableTimeStamp, IncludeMembership, IncludeSID, Astr_FormNameStr)
         If PrepareSharedFoldersList(Callingmodule, Astr_FormNameStr, astr_Domain, tmpDbPath, astrSubFldIncluded) Then
-            ' BackEndDatabase 0 selects Access. Any other value selects SQL Server, both here
+            ' Any BackEndDatabase value other than MDB selects SQL Server, both here
             ' and for the database name below.
             If ScheduleHelpers.BackEndDatabase = DatabaseKind.MDB Then
                 _dataHandler.CheckDb("Reports")
@@ -342,7 +342,7 @@ ExitFunction:
                 gobj_ADOConnection = CreateObject("ADODB.Connection")
                 gobj_ADORecordset = CreateObject("ADODB.RecordSet")
                 If OpenConnection(gobj_ADOConnection, strDBPath) Then
-                    ' 128 is adExecuteNoRecords. The CREATE TABLE returns no rows.
+                    ' The CREATE TABLE returns no rows (adExecuteNoRecords).
                     gobj_ADOConnection.execute(rname, , adExecuteNoRecords)
                     ' WHERE 1=2 opens an empty recordset that carries only the schema, ready
                     ' for AddNew.

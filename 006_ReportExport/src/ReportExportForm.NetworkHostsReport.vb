@@ -48,7 +48,7 @@ Partial Friend Class ReportExportForm
         With _dataHandler
             .GFrm.ReportGrid.ColumnCount = 0
             .GStr_Resource = "Reports"
-            ' A value of 0 means the Jet database file. Any other value means SQL Server, where
+            ' The MDB back end is the Jet database file. Any other value means SQL Server, where
             ' table names carry the Gstr_TableTimeStamp prefix.
             If BackEndDatabase = DatabaseKind.MDB Then
                 .CheckDb(".")

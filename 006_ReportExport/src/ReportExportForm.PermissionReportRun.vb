@@ -178,8 +178,7 @@ Partial Friend Class ReportExportForm
 		End If
 		' ADO State is 1 when open, so this And is nonzero only if both connections opened.
 		If objInfoConnection.State And objReportsConnection.State Then
-			' 0 and 1 open a forward-only, read-only cursor, which is enough for the single pass
-			' below.
+			' A forward-only, read-only cursor is enough for the single pass below.
 			objAccountsRecordset.Open("Select * from [" & strSqlServerTablePrefix & "tblAccountsList] where TaskName = " & ScheduleHelpers.Quotes(_taskName) & " and ReportID = " & ScheduleHelpers.Quotes(_dbRecordset("Report Name").value), objInfoConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly)
 			If objAccountsRecordset.State Then
 				Do While Not objAccountsRecordset.EOF

@@ -40,8 +40,7 @@ Partial Friend Class MyApplication
                 NTFSAuditorCommon.mGlob.IsFirstTimeLoad = True
             End If
             Dim useWindowsAuth As Boolean = False
-            ' Only the "MDB" result selects the local database (0); any other value selects SQL
-            ' Server (1).
+            ' Only the "MDB" result selects the local database; any other value selects SQL Server.
             Select Case StartupHelpers.FindDatabase(Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml"), useWindowsAuth, ADConnectionManager.SQLServerName, ADConnectionManager.SQLServerUserName)
                 Case "MDB"
                     ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB

@@ -79,8 +79,7 @@ Public Class frmAccountFilter
             ObjEnum.GObj_DataHandler = StartupHelpers.GObj_DataHandler
             ObjEnum.ConnectionMGRObject = NTFSAuditorCommon.mVariables.gobjConnectionMGR
             ObjEnum.PermissionsReportFolderNameWindowHandle = Me.Handle.ToInt32
-            ' BackEndDatabase 0 is the OLE DB store and 1 is SQL Server, as the adapters below
-            ' show. Any other value skips the table check.
+            ' Any other BackEndDatabase value skips the table check.
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

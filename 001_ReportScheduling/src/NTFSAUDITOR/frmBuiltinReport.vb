@@ -741,7 +741,7 @@ L2:
 
                 If NTFSAuditorCommon.mGlob.OpenConnection(objSource, strDBName) Then
 
-                    ' 128 is adExecuteNoRecords, so the CREATE TABLE returns no recordset.
+                    ' The CREATE TABLE returns no recordset (adExecuteNoRecords).
                     objSource.execute(SQL, , adExecuteNoRecords)
 
                     ' WHERE 1=2 opens an empty recordset that carries the table's schema, so

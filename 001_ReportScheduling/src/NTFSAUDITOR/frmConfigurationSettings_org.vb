@@ -145,8 +145,6 @@ Public Class frmConfigurationSettings_org
                             optSQLAuth_CheckedChanged(New System.Object, New System.EventArgs)
                         End If
                         If AccessDatabaseRadioButton.Checked Then
-                            ' BackEndDatabase 0 is Access and 1 is SQL Server throughout this
-                            ' form. InitializeSQLDB branches on the same values.
                             ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
                         ElseIf SqlDatabaseRadioButton.Checked Then
                             ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
@@ -309,9 +307,8 @@ Public Class frmConfigurationSettings_org
                 EnumerationPanel.BringToFront()
                 HeaderLabel.Text = "Computer Enumeration"
                 HeaderDescriptionLabel.Text = "Select an option for enumerating computers in your domain. In order to automatically enumerate computers in your network, the application may be configured to use either the Computer Browser Service (uses Windows Network APIs) or your Active Directory (queries your AD for Computer Accounts)."
-                ' Mode 0 is the browser service and 1 is Active Directory. Setting Checked raises
-                ' optAD_CheckedChanged, so opening this node writes the mode back through
-                ' SetEnumerationSetting. Any other mode value checks neither radio.
+                ' Setting Checked raises optAD_CheckedChanged, so opening this node writes the mode
+                ' back through SetEnumerationSetting. Any other mode value checks neither radio.
                 If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                     BrowserServiceRadioButton.Checked = True
                 ElseIf ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
@@ -320,7 +317,7 @@ Public Class frmConfigurationSettings_org
                 MakeButtonChanges(False)
                 DatabaseHelper.InitializeEnumSettings()
             ElseIf e.Node.Tag = CONNECTION_NODE Then
-                ' The domain grid is shown only for Active Directory enumeration (mode 1).
+                ' The domain grid is shown only for Active Directory enumeration.
                 ' Otherwise the empty panel covers it with an explanation.
                 If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
                     ConnectionManagerPanel.BringToFront()

@@ -669,8 +669,7 @@ L2:
                 cnInsight = CreateObject("ADODB.Connection")
                 rsInsight = CreateObject("ADODB.RecordSet")
                 If OpenConnection(cnInsight, strCurrentMDBName) Then
-                    ' 128 is ADO's adExecuteNoRecords, which runs the DDL without building a
-                    ' recordset.
+                    ' The DDL runs without building a recordset (adExecuteNoRecords).
                     cnInsight.execute(strsql, , adExecuteNoRecords)
                     ' The false condition "1=2" opens an empty recordset used only to append rows.
                     If OpenRecordSet(rsInsight, "SELECT * FROM [tblPermissions] WHERE 1=2", cnInsight, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockOptimistic) Then

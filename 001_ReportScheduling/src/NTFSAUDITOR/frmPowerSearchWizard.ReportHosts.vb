@@ -44,7 +44,6 @@ Partial Public Class frmPowerSearchWizard
             If blnFileOpenStatus = True Then
                 strReportName = strReportID
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-                    ' 128 is ADO's adExecuteNoRecords, so the delete returns no recordset.
                     ' Deleting first makes a re-save replace this task's rows for the category
                     ' instead of duplicating them. It also removes rows written by the other
                     ' methods here under the same task and category.

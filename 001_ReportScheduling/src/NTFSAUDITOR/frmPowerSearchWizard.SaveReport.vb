@@ -269,8 +269,7 @@ L1:
         Dim objRecordSet As Object = Nothing
         Dim blnRecordSetOpen As Boolean = False
 
-        ' Access is used when BackEndDatabase is 0, otherwise SQL Server. Existing rows for the
-        ' task are deleted before the list is written again.
+        ' Existing rows for the task are deleted before the list is written again.
         If BackEndDatabase = mGlob.DatabaseOption.MDB Then
             Call Zap("tblAccountsList", strDBName, "[TaskName] = " & Quotes(strTaskName))
             objConnection = CreateObject("ADODB.Connection")

@@ -593,8 +593,6 @@ Public Class frmStartupWizard
         Try
 
             If NetBrowserRadioButton.Checked = True Then
-                ' EnumerationMode 0 is the browser service and 1 is Active Directory. The same
-                ' codes are read in Load, ToggleFrames and the settings tree.
                 ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
                 strMode = "Browser Service"
                 m_uiMaxSteps = 4

@@ -169,8 +169,6 @@ Public Class frmStartupWizard_temp
             End If
 
 
-            ' EnumerationMode 1 is Active Directory and 0 is the browser service, as
-            ' optAD_CheckedChanged sets them.
             If (NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory) Then
                 NTFSAuditorCommon.ADConnectionManager.ShowStatusForExistingBindings()
             End If
@@ -392,7 +390,7 @@ Public Class frmStartupWizard_temp
 
     ''' <summary>
     ''' Runs when a "SQLDB" process starts. It checks or creates the starting tables for the current
-    ''' back end: 1 for SQL Server and 0 for Access. Any other value only posts the status messages.
+    ''' back end, SQL Server or Access. Any other value only posts the status messages.
     ''' </summary>
     Public Sub InitializeSQLDB()
         statusupdater.OnProcessStatusUpdate("Creating databases.....")

@@ -334,7 +334,7 @@ Partial Friend Class AccountSelectionForm
                 myCurrentNode = myCurrentNode.NextNode
                 siIndex = siIndex + 1
             End While
-            ' The enumerator tables are checked for the active back end (0 or 1) before Collect
+            ' The enumerator tables are checked for the active back end before Collect
             ' writes to them.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")

@@ -34,9 +34,9 @@ Partial Friend Class ArchiveExportForm
             '*******Open a recordset for temp report host names
             'Create the object for resultset
             objRS1 = CreateObject("ADODB.Recordset")
-            ' Client-side cursor (3 is adUseClient in ADO) so RecordCount returns the real row
-            ' count, which sizes ArrComputerName below. A server-side forward-only cursor would
-            ' not give a usable count.
+            ' Client-side cursor so RecordCount returns the real row count, which sizes
+            ' ArrComputerName below. A server-side forward-only cursor would not give a usable
+            ' count.
             objRS1.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
             'open a recordset of temp table to get the hostnames..
             If (OpenRecordSet(objRS1, "Select * from [" & BackEndTablePrefix("TempScheduleInfo") & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(ReportName) & _

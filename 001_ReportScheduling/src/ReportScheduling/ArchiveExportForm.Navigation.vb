@@ -250,7 +250,7 @@ Namespace ReportScheduling
                 ' rejects a variable-length parameter of size zero.
                 objCmd.Parameters.Append(objCmd.CreateParameter("TaskName", 202, 1, Math.Max(1, Len(strTaskName)), strTaskName))
                 objCmd.Parameters.Append(objCmd.CreateParameter("TaskType", 202, 1, Len(strTaskType), strTaskType))
-                ' 128 is adExecuteNoRecords, since the insert returns no rows.
+                ' The insert returns no rows (adExecuteNoRecords).
                 objCmd.Execute(, , adExecuteNoRecords)
                 objCmd = Nothing
                 NTFSAuditorCommon.mGlob.CloseConnection(objConn)

@@ -151,8 +151,7 @@ Partial Class ArchiveExportForm
         Dim strTable As String = BackEndTablePrefix("TempScheduleInfo")
         If OpenBackEndStore(objDB, "TempScheduleInfo") Then
             ' Earlier rows for this report and tab are deleted first, so saving again replaces the
-            ' host list instead of adding duplicates. 128 is the ADO option for a command that
-            ' returns no records.
+            ' host list instead of adding duplicates.
             objDB.Execute("Delete from [" & strTable & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " and [Enum Object Type] = " & Quotes(strTabName), , adExecuteNoRecords)
             objRS = CreateObject("ADODB.Recordset")
             ' The 1=2 condition matches no rows. The recordset is opened only to get an updatable,

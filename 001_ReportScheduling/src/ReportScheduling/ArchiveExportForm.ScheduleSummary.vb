@@ -347,8 +347,7 @@ Partial Friend Class ArchiveExportForm
     'Open database connection to delete the unchecked report information
     If OpenBackEndStore(objDBConnection, "TempScheduleInfo") = True Then
       ' With a task name, deletes are limited to that task. Without one, rows for all tasks that
-      ' are not in the list are deleted. The 128 option is ADO's adExecuteNoRecords, so no
-      ' recordset is returned.
+      ' are not in the list are deleted.
       If DatabaseHelper.ISEmpty(strTaskName) = False Then
         ' Delete unchecked reports in report info table
         objDBConnection.Execute("Delete from [" & strTable & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & strTabIds & ")", , adExecuteNoRecords)

@@ -58,7 +58,7 @@ Friend Class CustomViewForm
             stritem = "[" & strIniResField & "], " & stritem
         End If
 FillOnly:
-        ' Only backend 0 (local) or 1 (SQL Server) opens a connection. For any other value nothing
+        ' Only the local or SQL Server back end opens a connection. For any other value nothing
         ' is saved and the form just closes.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             bConnStat = NTFSAuditorCommon.mGlob.OpenConnection(pConnectionD, StartupHelpers.GObj_DataHandler.DbName("CustomView"))

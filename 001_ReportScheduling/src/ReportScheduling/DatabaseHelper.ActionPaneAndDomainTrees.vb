@@ -24,8 +24,7 @@ Partial Module DatabaseHelper
                 If OpenConnection(ConnectionObj, GObj_DataHandler.DbName("Filter")) = False Then
                     Exit Sub
                 End If
-                ' The option value 128 is ADO's adExecuteNoRecords, so the update builds no
-                ' recordset. The setting is stored as "Y" or "N".
+                ' The setting is stored as "Y" or "N".
                 ConnectionObj.Execute("Update tblCustomPropertySettings set [Property Value] = '" _
                                       & IIf(blnActionPaneAlertSetting, "Y", "N") _
                                       & "' WHERE [Property Name] = 'ActionPaneAlertMSG'", , adExecuteNoRecords)

@@ -32,7 +32,7 @@ If success = True Then
             tableName = "[InfotblScheduledReports]"
             sourceTableName = tableName
             strSelectSourceTable = "Select * from " & tableName & " Where [TaskName] = " & Quotes(TaskName)
-            ' 128 is the ADO adExecuteNoRecords option, so the delete builds no recordset.
+            ' The delete builds no recordset (adExecuteNoRecords).
             cnObj.Execute("Delete from " & sourceTableName & "", , adExecuteNoRecords)
         Else
             tableName = "[InfotblScheduledReports]"

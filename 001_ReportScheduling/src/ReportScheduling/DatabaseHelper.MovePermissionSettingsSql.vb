@@ -60,8 +60,7 @@ Partial Module DatabaseHelper
                     sharedFoldersQuery = "Select * from " & objTable1 & " Where [TaskName] = " & Quotes(taskName)
                     hostsQuery = "Select * from " & objTable2 & " Where [TaskName] = " & Quotes(taskName)
                     reportOptionsQuery = "SELECT * FROM " & hostReporttable & " WHERE [TaskName] = " & Quotes(taskName)
-                    ' Option 128 is ADO's adExecuteNoRecords, so no recordset is built for these
-                    ' statements.
+                    ' No recordset is built for these statements (adExecuteNoRecords).
                     targetConnection.Execute("Delete from " & LvReportType, , adExecuteNoRecords)
                     targetConnection.Execute("Delete from " & objTable1, , adExecuteNoRecords)
                     targetConnection.Execute("Delete from " & objTable2, , adExecuteNoRecords)

@@ -50,8 +50,7 @@ Partial Module DatabaseHelper
                     strInsertIntoReportParamsTable = "SELECT * FROM " & Const_FolderPermReportParams & _
                     " WHERE [TaskName] = " & Quotes(strTaskName)
 
-                    ' The value 128 is ADO's adExecuteNoRecords, so no recordset is built for the
-                    ' delete. Deleting before the inserts below makes the copy replace the task's
+                    ' Deleting before the inserts below makes the copy replace the task's
                     ' settings rather than add to them.
                     NewConn.Execute("Delete from " & Const_AccountsList, , adExecuteNoRecords)
                     NewConn.Execute("Delete from " & Const_SharedFoldersList, , adExecuteNoRecords)

@@ -237,8 +237,7 @@ PROC_ERR1:
             blnConOpen = OpenDBConnectionEx(adoCon, strMSAccessDBFullPath)
         End If
         If blnConOpen Then
-            ' 128 is ADO's adExecuteNoRecords, so the delete builds no recordset. The delete runs
-            ' before the insert so each key is left with a single row.
+            ' The delete runs before the insert so each key is left with a single row.
             adoCon.Execute(strSQL, , adExecuteNoRecords)
 
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then

@@ -25,7 +25,6 @@ Partial Module DatabaseHelper
                     schedulesSource = "[InfotblSchedules]"
                     schedulesTarget = schedulesSource
                     selectSql = "Select * from " & schedulesSource & " Where [TaskName] = " & Quotes(taskName)
-                    ' 128 tells ADO to run the statement without returning records.
                     targetConnection.Execute("Delete from " & schedulesTarget, , adExecuteNoRecords)
                 Else
                     schedulesSource = "[InfotblSchedules]"

@@ -132,7 +132,7 @@ ErrHandler:
             objConn = CreateObject("ADODB.Connection")
             objRs = CreateObject("ADODB.Recordset")
             If OpenConnection(objConn, GObj_DataHandler.DbName("Filter")) Then
-                ' 128 is adExecuteNoRecords: the statement returns no rows.
+                ' The statement returns no rows (adExecuteNoRecords).
                 objConn.Execute("Update [tblTipSetting] set ShowTips = '" & IIf(blnTipSetting, "Y", "N") & "'", , adExecuteNoRecords)
                 CloseConnection(objConn)
             End If

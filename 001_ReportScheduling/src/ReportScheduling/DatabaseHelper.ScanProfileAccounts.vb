@@ -414,8 +414,7 @@ ErrHandler:
                 rsTemp = CreateObject("ADODB.Recordset")
 
                 If OpenConnection(cnDB, StartupHelpers.GObj_DataHandler.DbName("Filter")) Then
-                    ' The setting is stored as "Y" or "N". 128 is the ADO adExecuteNoRecords
-                    ' option, so no recordset is built for the update.
+                    ' The setting is stored as "Y" or "N".
                     cnDB.Execute("Update tblCustomPropertySettings set [Property Value] = '" & IIf(blnActionPaneAlertSetting, "Y", "N") & "' WHERE [Property Name] = 'ShowConfigPane'", , adExecuteNoRecords)
                     Call CloseConnection(cnDB)
                 End If

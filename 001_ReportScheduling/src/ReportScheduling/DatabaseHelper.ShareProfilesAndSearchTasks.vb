@@ -219,7 +219,7 @@ Partial Module DatabaseHelper
             If Not IsNothing(Criteria2) Then
                 Cnt2Max = UBound(Criteria2)
             End If
-            ' 128 is adExecuteNoRecords, since these statements return no rows.
+            ' These statements return no rows (adExecuteNoRecords).
             ConnectionObject.Execute("Delete from [" & table & "tblCriteria1] where [ReportID] = " & Quotes(ReportID), , adExecuteNoRecords)
             ConnectionObject.Execute("Delete from [" & table & "tblCriteria2] where [ReportID] = " & Quotes(ReportID), , adExecuteNoRecords)
         End If

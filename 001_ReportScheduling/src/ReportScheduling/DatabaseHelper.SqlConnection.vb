@@ -275,8 +275,7 @@ Partial Module DatabaseHelper
         Dim m_objConnection As Object = Nothing
         Try
             If OpenDBConnectionEx(m_objConnection, Astr_DbName) Then
-                ' An empty condition deletes every row. Option 128 is ADO's adExecuteNoRecords, so
-                ' no recordset is built for the delete.
+                ' An empty condition deletes every row.
                 m_objConnection.Execute("Delete from " & Astr_TableName & IIf(Len(astrCondition) > 0, " Where " & astrCondition, ""), , adExecuteNoRecords)
                 m_blnStatus = True
             End If

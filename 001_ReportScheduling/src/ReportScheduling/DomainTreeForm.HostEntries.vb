@@ -47,9 +47,8 @@ Partial Friend Class DomainTreeForm
 
                 strTempReportNameEnum = varTree.Nodes(nodIndex).name
 
-                ' 128 is ADO adExecuteNoRecords, because the delete returns no rows. The delete
-                ' runs before the recordset opens, so if the open fails this report is left with
-                ' no host rows.
+                ' The delete runs before the recordset opens, so if the open fails this report is
+                ' left with no host rows.
                 objConnenumobj.Execute("Delete from [" & strDBTableName & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportNameEnum) & " and [Enum Object Type] = " & Quotes(varHostInputOption), , adExecuteNoRecords)
 
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then

@@ -35,8 +35,7 @@ Namespace ReportScheduling
                     strApplyToReportName = tvwSelectedNodes.Nodes(i).Name
 
                     ' Clearing this report's schedule rows first means the insert below leaves one
-                    ' row per report instead of adding a duplicate each time. 128 is ADO's
-                    ' adExecuteNoRecords, so no result set is built.
+                    ' row per report instead of adding a duplicate each time.
                     conTemp.Execute("Delete from tblSchedules where [STab] = " & DatabaseHelper.Quotes(strApplyToReportName), , adExecuteNoRecords)
 
                     Call DatabaseHelper.SetReportHostInputOption(strApplyToReportName, Nothing, True, HostInputOption, ScheduleName, bHerited)

@@ -203,8 +203,7 @@ Partial Friend Class DomainTreeForm
             For reportIndex = 0 To reportTree.Nodes.Count - 1
                 reportName = reportTree.Nodes(reportIndex).name
                 ' Old rows for this report and object type are deleted first, so saving again
-                ' replaces the host list instead of adding duplicates. Option 128 is
-                ' adExecuteNoRecords, since a delete returns no rows.
+                ' replaces the host list instead of adding duplicates.
                 connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " + DatabaseHelper.Quotes(reportName) + " and [Enum Object Type] = " + DatabaseHelper.Quotes(enumObjectType), , adExecuteNoRecords)
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorManager.BackEndDBType.MsAccess Then

@@ -54,8 +54,7 @@ Namespace ReportScheduling
 
                     If bLoadWithDomains = True Then
                         ' Deleting before inserting means a second save replaces the tab's rows
-                        ' instead of duplicating them. 128 is ADO's adExecuteNoRecords, since the
-                        ' delete returns no rows.
+                        ' instead of duplicating them.
                         conSelSer.Execute("Delete from [" + mTbl + "tblSchedules] where [STab] = " + DatabaseHelper.Quotes(strVal), , adExecuteNoRecords)
                     End If
                     DatabaseHelper.SaveReportHostInputOption(strVal, , True, p_HostInputOption, p_sportSpeed, p_TabType)

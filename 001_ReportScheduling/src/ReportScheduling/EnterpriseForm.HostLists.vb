@@ -35,8 +35,7 @@ Namespace ReportScheduling
                 For reportIndex = 0 To reportTree.Nodes.Count - 1
                     reportName = reportTree.Nodes(reportIndex).name 'The report name
                     ' Existing rows for this report and object type are deleted first, so the
-                    ' inserts below replace the list rather than add to it. 128 is the ADO
-                    ' adExecuteNoRecords option, since the delete returns no rows. The delete has
+                    ' inserts below replace the list rather than add to it. The delete has
                     ' already run if the recordset then fails to open, which leaves this report
                     ' with no hosts for this object type.
                     connection.Execute("Delete from [" + tablePrefix + "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(reportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(enumObjectType), , adExecuteNoRecords)

@@ -45,8 +45,7 @@ Partial Friend Class EnterpriseForm
                 End If
                 If blnSaveTab Then
                     ' Existing rows for the tab are removed first so the save replaces the host
-                    ' list rather than appending to it. The value 128 is ADO's adExecuteNoRecords,
-                    ' since the delete returns no rows.
+                    ' list rather than appending to it.
                     objConnection.Execute("Delete from [" & strTablePrefix & "tblSchedules] where [STab] = " & NTFSAuditorCommon.mGlob.Quotes(strTab), , adExecuteNoRecords)
                 End If
                 ' This runs for every tab, including a trust tab skipped above, so that tab's host

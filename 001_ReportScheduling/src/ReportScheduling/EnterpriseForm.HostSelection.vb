@@ -9,7 +9,6 @@ Partial Friend Class EnterpriseForm
 	''' <summary>
 	''' For each report node in tvwReports, this replaces that report's schedule row: the old row
 	''' with the same STab is deleted before the new one is added, so one row per report remains.
-	''' Execute option 128 is ADO adExecuteNoRecords.
 	''' </summary>
 	Private Sub ApplyScanProfileToSelectedReports2(ByRef tvwReports As Object, ByRef htype As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByRef Hstring As String, _
 							ByRef stringHostOption As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum)

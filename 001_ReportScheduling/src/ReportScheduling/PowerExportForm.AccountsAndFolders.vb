@@ -412,8 +412,8 @@ errHandler:
         If bRecordsetLoaded Then
             If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 vtempRecordset = CreateObject("ADODB.Recordset")
-                ' CursorLocation 3 is ADO's adUseClient; a client cursor gives a real RecordCount,
-                ' which sizes tempArray below. A server-side forward-only cursor can report -1.
+                ' A client cursor gives a real RecordCount, which sizes tempArray below. A
+                ' server-side forward-only cursor can report -1.
                 vtempRecordset.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
                 iRecordsetLoaded = OpenRecordSet(vtempRecordset, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes((reportName)) & " And [Enum Object Type] = " & Quotes("Reports-Enumeration-Shares"), vtempConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then

@@ -18,7 +18,7 @@ Partial Friend Class PowerExportForm
         GetReportCategory = String.Empty
         Dim tableresname As String = String.Empty
 		
-		' Only 0 (Access) and 1 (SQL Server) are handled. Any other value leaves connectionOpened
+		' Only Access and SQL Server are handled. Any other value leaves connectionOpened
 		' False and the function returns an empty string.
 		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 			'Access

@@ -127,9 +127,8 @@ Partial Friend Class PowerExportForm
         If blnOpenObj Then
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 RsReportsSRs = CreateObject("ADODB.Recordset")
-                ' 3 is adUseClient. A client-side cursor lets RecordCount return the real row
-                ' count, which the array size below depends on. A forward-only server cursor can
-                ' report -1 instead.
+                ' A client-side cursor lets RecordCount return the real row count, which the array
+                ' size below depends on. A forward-only server cursor can report -1 instead.
                 RsReportsSRs.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
                 blnTableFound = OpenRecordSet(RsReportsSRs, "Select * from [tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strReportName) & " And [Enum Object Type] = " & Quotes(strGUI), ConnTempScheduleInfo, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

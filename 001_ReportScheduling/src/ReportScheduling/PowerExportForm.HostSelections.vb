@@ -214,7 +214,6 @@ ErrHandler:
             strReportName = strSetValueDCInfo
             ' Rows are written below with the fixed type "Reports-Enumeration-UserGroups", so this
             ' delete clears the report's earlier rows only when sStyle holds that same value.
-            ' Option 128 is adExecuteNoRecords, so no recordset is built for the delete.
             loConn.Execute("Delete from [" & strTableResName & "tblHostsListForObjectEnum] where [Report Name] = " & NTFSAuditorCommon.mGlob.Quotes(strReportName) & " and [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes(sStyle), , adExecuteNoRecords)
             For Each key In SelectedDC.Keys
                 strReportName = strSetValueDCInfo

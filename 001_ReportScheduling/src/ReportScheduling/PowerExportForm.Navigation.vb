@@ -97,7 +97,6 @@ Namespace ReportScheduling
                 If bnlsuccess = True Then
 
                     strBackEndDatabase = String.Empty
-                    ' BackEndDatabase 0 is the MDB back end and 1 is SQL.
                     If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         strBackEndDatabase = "MDB"
                     ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
@@ -350,7 +349,6 @@ Namespace ReportScheduling
                 ' "Built-in" gets 8.
                 cmd.Parameters.Append(cmd.CreateParameter("TaskName", AD_VAR_WCHAR, AD_PARAM_INPUT, Math.Max(1, Len(strTaskName)), strTaskName))
                 cmd.Parameters.Append(cmd.CreateParameter("Category", AD_VAR_WCHAR, AD_PARAM_INPUT, Math.Max(1, Len(strCategory)), strCategory))
-                ' 128 is the ADO option for executing without returning records.
                 cmd.Execute(, , adExecuteNoRecords)
                 cmd = Nothing
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then

@@ -91,8 +91,7 @@ Partial Friend Class PowerExportForm
             If blnConnected Then
                 strTempReportName = strReportName
                 ' Deleting before the insert stops repeated saves from stacking rows for the same
-                ' report and type. 128 is the ADO adExecuteNoRecords option, because no rows are
-                ' returned.
+                ' report and type.
                 objTempConnection.Execute("Delete from [" & strHstTbl & "tblHostsListForObjectEnum] where [Report Name] = " & Quotes(strTempReportName) & " and [Enum Object Type] = " & Quotes(strEnumObject), , adExecuteNoRecords)
 
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then

@@ -328,7 +328,7 @@ Partial Friend Class PowerExportForm
             ' With no task name these deletes are not limited to one task, so selected-report
             ' filtering applies across every task in the table.
             If Not DatabaseHelper.ISEmpty(strTaskName) Then
-                ' 128 is the ADO adExecuteNoRecords option, since these deletes return no rows.
+                ' These deletes return no rows (adExecuteNoRecords).
                 connection.Execute("Delete from [" & strTableRes & "tblScheduledReports] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and  [Report Name] not in (" & StrReportID & ")", , adExecuteNoRecords)
                 connection.Execute("Delete from [" & strTableRes & "tblSchedules] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " and [STab] not in (" & StrReportID & ")", , adExecuteNoRecords)
             Else

@@ -349,8 +349,6 @@ PROC_ERR:
 		dataHandle.CheckDb("TempScheduleInfo")
 		dataHandle.CheckDb("EvalSettings")
 		
-		' BackEndDatabase is 0 for Access and 1 for SQL Server, as InitializeForAppChanges sets
-		' it.
 		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
 			' IIf passes True for Windows authentication and False for SQL Server authentication.
 			If IsValidDBInputs(ADConnectionManager.SQLServerName, IIf(ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication, True, False), ADConnectionManager.SQLServerUserName, ADConnectionManager.SQLServerUserPassword) Then
@@ -792,7 +790,7 @@ PROC_ERR:
         ADConnectionManager.SQLServerUserName = strSQLUSER
         ADConnectionManager.SQLServerName = strSQLSERVER
 
-        ' Only the exact text "MDB" selects Access (0). Any other value selects SQL Server (1),
+        ' Only the exact text "MDB" selects Access. Any other value selects SQL Server,
         ' including the empty string returned for a missing or unreadable file.
         Select Case strBackEndDatabaseType
             Case "MDB"

@@ -6,9 +6,9 @@ Partial Public Class DomainTreeForm
 
     ''' <summary>
     ''' Fills the tree with the hosts of one domain, read from the MDB or SQL cache selected by
-    ''' ADConnectionManager.BackEndDatabase (0 = MDB, 1 = SQL). If the cache has no rows for the
-    ''' domain, it runs discovery first and then reads the stored rows. The return value is set to
-    ''' True before the cache check and is set to False only when a runtime error occurs.
+    ''' ADConnectionManager.BackEndDatabase. If the cache has no rows for the domain, it runs
+    ''' discovery first and then reads the stored rows. The return value is set to True before the
+    ''' cache check and is set to False only when a runtime error occurs.
     ''' </summary>
     Private Function PopulateDomainNodes(ByRef tvTreeViewP As System.Windows.Forms.TreeView, ByRef tndNode As System.Windows.Forms.TreeNode, ByRef blnLoadIcons As Boolean, ByRef strStatus As String, Optional ByRef strDomainNameP As String = "", Optional ByRef blnForceLoad As Boolean = True) As Boolean
 

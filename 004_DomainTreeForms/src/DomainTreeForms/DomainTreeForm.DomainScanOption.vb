@@ -112,7 +112,7 @@ Partial Public Class DomainTreeForm
             End If
         End If
         If isConnected Then
-            ' 128 is ADO's adExecuteNoRecords, so the delete builds no recordset.
+            ' The delete builds no recordset (adExecuteNoRecords).
             Conn.Execute(strSQL, , adExecuteNoRecords)
             If isOpen Then
                 Rs.AddNew()

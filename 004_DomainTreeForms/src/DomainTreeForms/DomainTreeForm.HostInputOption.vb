@@ -70,8 +70,7 @@ Partial Public Class DomainTreeForm
 
         If blnOK Then
 
-            ' Option 128 is ADO's adExecuteNoRecords, so the delete runs without building a result
-            ' set. The old row is removed before the insert below, so each report keeps at most
+            ' The old row is removed before the insert below, so each report keeps at most
             ' one settings row.
             cnTemp.Execute(strSQL, , adExecuteNoRecords)
 

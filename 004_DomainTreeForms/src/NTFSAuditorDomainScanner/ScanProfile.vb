@@ -1834,8 +1834,7 @@ ErrorHandler:
         End If
 
         If blnResult2 = True Then
-            ' Option 128 is ADO adExecuteNoRecords, so no recordset is built for the DELETE. The
-            ' header row goes first and the detail rows second.
+            ' The header row goes first and the detail rows second.
             conn.Execute("DELETE FROM " & ProfileTblNme & " WHERE [Profile Name]=" & SqlLiteral(strProfileName), , mGlob.adExecuteNoRecords)
             conn.Execute("DELETE FROM " & ProfileDetTblNme & " WHERE [Profile Name]=" & SqlLiteral(strProfileName), , mGlob.adExecuteNoRecords)
             blnResult = True

@@ -266,8 +266,7 @@ Public Class ShareProfile
                 If Len(Dir(strDBPath, FileAttribute.Hidden Or FileAttribute.ReadOnly)) = 0 Then
                     If DomainScanFunctions.CreateMDB(strDBPath, mstrErrorLogFileName) Then
                         If mGlob.OpenConnection(oConnection, strDBPath) Then
-                            ' 128 is the ADO option for commands that return no records, which
-                            ' fits DDL. Column names match the SQL Server branch; only the table
+                            ' Column names match the SQL Server branch; only the table
                             ' prefixes and the types differ.
                             oConnection.execute(("Create Table [tblAllAccounts] ([DomainName] Text(255),[ServerName] Text(255), [Account Name] Text(255), [Account Type] Text(25),[Account SID] Text(255))"), , mGlob.adExecuteNoRecords)
                             oConnection.execute(("Create Table [tblShares]      ([DomainName] Text(255), [ServerName] Text(255), [Share Name] Text(255), [Share Path] Text(255))"), , mGlob.adExecuteNoRecords)

@@ -39,8 +39,8 @@ Partial Public Class frmAccLoadDlg
         bReturn = False
         bIsDomainController = False
 
-        ' Backend 0 is the Access file ARKMain.lst. Backend 1 is the SQL Server database named
-        ' "NTFSSecurityAuditor-" plus this machine's name.
+        ' The MDB back end is the Access file ARKMain.lst. The SQL back end is the SQL Server
+        ' database named "NTFSSecurityAuditor-" plus this machine's name.
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             strSelect = "Select * from [tblServers]"
         Else

@@ -244,8 +244,7 @@ Public Class frmShareProfileManager
 
         If bConnectionOpen Then
             ' Every row with this profile name is removed. The name goes through Quotes before it
-            ' is placed in the SQL text. 128 is ADO's adExecuteNoRecords option, so no recordset
-            ' is built.
+            ' is placed in the SQL text.
             cnObjADO.Execute("DELETE FROM " & sTableName & " WHERE [Profile Name] = " & DomainTreeForms.DomainScanFunctions.Quotes(strProfileName), , NTFSAuditorCommon.mGlob.adExecuteNoRecords)
 
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
