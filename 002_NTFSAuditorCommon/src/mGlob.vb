@@ -1956,7 +1956,8 @@ ErrHandler:
         blnConnectionOpened = OpenConnection(objCn, CurrentPath("ARKevn.dat"))
         If blnConnectionOpened Then
             objRs = CreateObject("ADODB.Recordset")
-            objRs.CursorLocation = CursorLocationEnum.adUseClient
+            ' 3 is adUseClient, the same as the location OpenRecordSet applies.
+            objRs.CursorLocation = 3
             blnRecordsetOpened = OpenRecordSet(objRs, "SELECT * FROM [tblEvalInfo]", objCn, mGlob.CursorTypeEnum.adOpenForwardOnly, mGlob.LockTypeEnum.adLockReadOnly, mGlob.CursorLocationEnum.adUseClient)
             If blnRecordsetOpened Then
                 If Not objRs.EOF And Not objRs.Bof Then

@@ -27,7 +27,7 @@ Partial Friend Class ReportExportForm
         blnFoundRecs = OpenConnection(ScanConnection, CurrentPathNew("ARKevn.dat", True))
         If blnFoundRecs Then
             Rst = CreateObject("ADODB.Recordset")
-            Rst.CursorLocation = CursorLocation.adUseClient
+            Rst.CursorLocation = 3
             blnFoundRecs = OpenRecordSet(Rst, "SELECT * FROM [tblEvalInfo]", ScanConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseServer)
             If blnFoundRecs = True Then
                 ctr = 0
@@ -70,7 +70,7 @@ ErrFailed:
 
         If blnFoundRecs Then
             Rst = CreateObject("ADODB.Recordset")
-            Rst.CursorLocation = CursorLocation.adUseClient
+            Rst.CursorLocation = 3
             blnFoundRecs = OpenRecordSet(Rst, "SELECT * FROM [tblEvalComputerInfo]", ScanConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseServer)
             If blnFoundRecs = True Then
                 ctr = 0
@@ -118,7 +118,7 @@ ErrFailed:
 
         If blnFoundRecs Then
             Rst = CreateObject("ADODB.Recordset")
-            Rst.CursorLocation = CursorLocation.adUseClient
+            Rst.CursorLocation = 3
             blnFoundRecs = OpenRecordSet(Rst, "SELECT * FROM [tblEvalComputerInfo]", ScanConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseServer)
             If blnFoundRecs = True Then
                 ctr = 0
