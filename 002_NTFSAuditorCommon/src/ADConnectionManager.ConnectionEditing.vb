@@ -157,8 +157,8 @@ Partial Public Class ADConnectionManager
                         Else
                             DBname = String.Empty
                         End If
-                        ' A nonzero state means the connection is open. 128 is ADO's
-                        ' adExecuteNoRecords, so no recordset is built for the insert.
+                        ' A nonzero state means the connection is open. No recordset is built for
+                        ' the insert (adExecuteNoRecords).
                         If Connection.state Then
                             Connection.Execute("Insert into [" & DBname & "tblDomainSummaryHostsList] (" _
                                                   & "[Domain Name]," _
@@ -168,7 +168,7 @@ Partial Public Class ADConnectionManager
                                                   & mGlob.Quotes(strDomainName) _
                                                   & "," _
                                                   & mGlob.Quotes(strComputerName) _
-                                                  & ")", , CShort(128))
+                                                  & ")", , mGlob.adExecuteNoRecords)
                         End If
 
                     Next

@@ -174,9 +174,8 @@ ErrorHandler:
             'Open Connection
             LObj_Connection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & LStr_FileName)
             If LObj_Connection.State Then
-                ' &H80 is ADO's adExecuteNoRecords. Create Table returns no rows, so no recordset
-                ' is built.
-                LObj_Connection.execute(LStr_SQL, , CShort(&H80))
+                ' Create Table returns no rows, so no recordset is built.
+                LObj_Connection.execute(LStr_SQL, , NTFSAuditorCommon.mGlob.adExecuteNoRecords)
             End If
         End If
 ' Both the normal path and DuplicateError end here, so the connection is closed whether or not the

@@ -278,9 +278,9 @@ Partial Friend Class ReportExportForm
             ' A CurrentAuthMode of 1 uses a SQL Server login and 0 uses integrated Windows
             ' security. Any other value leaves the connection string empty, so Open throws,
             ' the error is logged and False is returned.
-            If (CurrentAuthMode = 1) Then
+            If (CurrentAuthMode = AuthenticationMode.SQLAuthentication) Then
                 strConnectionString = "Data Source=" & SQLServerName & ";Initial Catalog=" & strDatabaseName & ";User ID=" & SQLServerUserName & ";Password=" & SQLServerUserPassword
-            ElseIf (CurrentAuthMode = 0) Then
+            ElseIf (CurrentAuthMode = AuthenticationMode.WindowsAuthentication) Then
                 strConnectionString = "Data Source=" & SQLServerName & ";Initial Catalog=" & strDatabaseName & ";Integrated Security=SSPI"
             End If
 

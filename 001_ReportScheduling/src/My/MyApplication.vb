@@ -47,13 +47,13 @@ Partial Friend Class MyApplication
                 Case Else
                     ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
             End Select
-            ' SQL Server authentication (mode 1) takes the password stored for the user's profile;
-            ' Windows authentication (mode 0) needs no password.
+            ' SQL Server authentication takes the password stored for the user's profile;
+            ' Windows authentication needs no password.
             If Not useWindowsAuth Then
-                ADConnectionManager.CurrentAuthMode = 1
+                ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication
                 ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(ADConnectionManager.SQLServerUserName)
             Else
-                ADConnectionManager.CurrentAuthMode = 0
+                ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication
             End If
             ' With SQL Server authentication, an empty server name, user name or password sends
             ' the user back through first-time setup.

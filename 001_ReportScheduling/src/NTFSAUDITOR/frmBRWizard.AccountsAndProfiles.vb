@@ -34,8 +34,7 @@ Partial Public Class frmBRWizard
         oConn = CreateObject("ADODB.Connection")
         oRecordset = CreateObject("ADODB.Recordset")
         NTFSAuditorCommon.mGlob.OpenConnection(oConn, ReportScheduling.StartupHelpers.GObj_DataHandler.DbName("Schedule"))
-        ' 3 is the ADO value for adUseClient, a client-side cursor.
-        oRecordset.CursorLocation = 3
+        oRecordset.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
 
         ' Only custom entries whose TaskName is null are loaded, which leaves out entries tied to
         ' a task.

@@ -302,13 +302,13 @@ Partial Public Class frmBRWizard
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 ConnectionObject = CreateObject("ADODB.Connection")
                 If OpenConnection(ConnectionObject, GObj_DataHandler.DbName("Schedule")) Then
-                    ' 128 is ADO's adExecuteNoRecords, so no recordset is returned. The node is
+                    ' No recordset is returned (adExecuteNoRecords). The node is
                     ' already in the tree, so if the connection does not open, the entry stays
                     ' listed but unsaved.
                     ConnectionObject.Execute("insert into tbltCustomList (ReportID,NodeText,NodeTag) values (" & _
                     "" & Quotes(_reportSelection.ReportKey) & "," & _
                     "" & Quotes(nodekey) & "," & _
-                    "" & Quotes(nodetag) & ")", , CShort(128))
+                    "" & Quotes(nodetag) & ")", , adExecuteNoRecords)
                     CloseConnection(ConnectionObject)
                 End If
             Else
@@ -317,7 +317,7 @@ Partial Public Class frmBRWizard
                     ConnectionObject.Execute("insert into [" & GObj_DataHandler.GetTableResName("Schedule") & "tbltCustomList] (ReportID,NodeText,NodeTag) values (" & _
                     "" & Quotes(_reportSelection.ReportKey) & "," & _
                     "" & Quotes(nodekey) & "," & _
-                    "" & Quotes(nodetag) & ")", , CShort(128))
+                    "" & Quotes(nodetag) & ")", , adExecuteNoRecords)
                     NTFSAuditorCommon.mGlob.CloseDBConnectionEx(ConnectionObject)
                 End If
             End If

@@ -149,10 +149,9 @@ Public Class frmConfigurationSettings_org
                         ElseIf SqlDatabaseRadioButton.Checked Then
                             ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                                ' CurrentAuthMode 0 is Windows authentication. ValidateSQLSettings
-                                ' stores 1 for SQL authentication, and any non-zero value selects
-                                ' it here.
-                                If ADConnectionManager.CurrentAuthMode <> 0 Then
+                                ' ValidateSQLSettings stores SQLAuthentication, and any mode other
+                                ' than WindowsAuthentication selects it here.
+                                If ADConnectionManager.CurrentAuthMode <> mGlob.AuthenticationMode.WindowsAuthentication Then
                                     SqlAuthRadioButton.Checked = True
                                     SqlUserNameComboBox.Text = ADConnectionManager.SQLServerUserName
                                 Else
@@ -227,7 +226,7 @@ Public Class frmConfigurationSettings_org
 
             SqlServerNameTextBox.Text = ADConnectionManager.SQLServerName
 
-            If ADConnectionManager.CurrentAuthMode <> 0 Then
+            If ADConnectionManager.CurrentAuthMode <> mGlob.AuthenticationMode.WindowsAuthentication Then
                 SqlAuthRadioButton.Checked = True
                 SqlUserNameComboBox.Text = ADConnectionManager.SQLServerUserName
             Else
@@ -338,9 +337,9 @@ Public Class frmConfigurationSettings_org
                 ' optSQLAuth_CheckedChanged.
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseRadioButton.Checked = True
-                    If ADConnectionManager.CurrentAuthMode = 0 Then
+                    If ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication Then
                         WindowsAuthRadioButton.Checked = True
-                    ElseIf ADConnectionManager.CurrentAuthMode = 1 Then
+                    ElseIf ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.SQLAuthentication Then
                         SqlAuthRadioButton.Checked = True
                         LoadUserCreatedProfiles(SqlUserNameComboBox, ADConnectionManager.SQLServerUserName)
                     End If
@@ -1019,7 +1018,7 @@ Public Class frmConfigurationSettings_org
                                         ADConnectionManager.SQLServerName = SqlServerName
                                         ADConnectionManager.SQLServerUserName = SqlServerUsername
                                         ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(SqlServerUsername)
-                                        ADConnectionManager.CurrentAuthMode = 1
+                                        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.SQLAuthentication
 
                                         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                         SourceDBExists = True
@@ -1055,7 +1054,7 @@ Public Class frmConfigurationSettings_org
                                 ' This branch leaves SQLServerUserName as it was and does not
                                 ' start the SQLDB step.
                                 ADConnectionManager.SQLServerName = SqlServerName
-                                ADConnectionManager.CurrentAuthMode = 0
+                                ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
                                 ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
 
                                 SourceDBExists = True
@@ -1173,7 +1172,7 @@ Public Class frmConfigurationSettings_org
                             ' already the stored back end. Switching from a saved Access setting
                             ' leaves the radios as they are.
                             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                                If ADConnectionManager.CurrentAuthMode <> 0 Then
+                                If ADConnectionManager.CurrentAuthMode <> mGlob.AuthenticationMode.WindowsAuthentication Then
                                     SqlAuthRadioButton.Checked = True
                                     SqlUserNameComboBox.Text = ADConnectionManager.SQLServerUserName
                                 Else

@@ -454,10 +454,9 @@ Herr:
         If blnIsOpen Then
             If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 objRecordset = CreateObject("ADODB.Recordset")
-                ' 3 is the ADO adUseClient value. A client cursor makes RecordCount return the
-                ' real row count, which sizes strComputerList below; a forward-only server cursor
-                ' would report -1.
-                objRecordset.CursorLocation = 3
+                ' A client cursor makes RecordCount return the real row count, which sizes
+                ' strComputerList below; a forward-only server cursor would report -1.
+                objRecordset.CursorLocation = NTFSAuditorCommon.mGlob.CursorLocationEnum.adUseClient
                 blnIsRsOpen = NTFSAuditorCommon.mGlob.OpenRecordSet(objRecordset, "Select * from [tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares"), objConnection, NTFSAuditorCommon.mGlob.CursorTypeEnum.adOpenForwardOnly, NTFSAuditorCommon.mGlob.LockTypeEnum.adLockReadOnly)
             ElseIf ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 strSql = "Select * from [" & strResName & "tblHostsListForObjectEnum] where [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strTaskName) & " And [Enum Object Type] = " & NTFSAuditorCommon.mGlob.Quotes("Reports-Enumeration-Shares")

@@ -138,7 +138,7 @@ Public Class frmStartupWizard
                 ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                 ' This test always holds, because the line above has just set the value to 1.
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                    If ADConnectionManager.CurrentAuthMode <> 0 Then
+                    If ADConnectionManager.CurrentAuthMode <> NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                         'SQL AUTH
                         SqlAuthRadioButton.Checked = True
                         SqlUserNameComboBox.Text = ADConnectionManager.SQLServerUserName
@@ -231,7 +231,7 @@ Public Class frmStartupWizard
             Me.LoadUserCreatedProfiles(Me.SqlUserNameComboBox, ADConnectionManager.SQLServerUserName)
             Me.SqlServerNameTextBox.Text = ADConnectionManager.SQLServerName
 
-            If ADConnectionManager.CurrentAuthMode <> 0 Then
+            If ADConnectionManager.CurrentAuthMode <> NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                 Me.SqlAuthRadioButton.Checked = True
                 Me.SqlUserNameComboBox.Text = ADConnectionManager.SQLServerUserName
             Else
@@ -329,9 +329,9 @@ Public Class frmStartupWizard
                 ' list is reloaded to select the saved user.
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseRadioButton.Checked = True
-                    If ADConnectionManager.CurrentAuthMode = 0 Then
+                    If ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                         WindowsAuthRadioButton.Checked = True
-                    ElseIf ADConnectionManager.CurrentAuthMode = 1 Then
+                    ElseIf ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication Then
                         SqlAuthRadioButton.Checked = True
                         Me.LoadUserCreatedProfiles(Me.SqlUserNameComboBox, ADConnectionManager.SQLServerUserName)
                     End If
@@ -766,7 +766,7 @@ Public Class frmStartupWizard
                                         ADConnectionManager.SQLServerName = strSqlserverName
                                         ADConnectionManager.SQLServerUserName = strUserName
                                         ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strUserName)
-                                        ADConnectionManager.CurrentAuthMode = 1
+                                        ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication
                                         ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                         bIscreateDb = True
                                     End If
@@ -785,7 +785,7 @@ Public Class frmStartupWizard
                                 ' send the sql settings
                                 DatabaseHelper.CheckandCreateDatabaseSettings(strSQLFile, "SQL", bIsNTAuth, strSqlserverName, strUserName, ADConnectionManager.EnumerationMode)
                                 ADConnectionManager.SQLServerName = strSqlserverName
-                                ADConnectionManager.CurrentAuthMode = 0 'windows auth
+                                ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication 'windows auth
                                 ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                 bIscreateDb = True
                             End If
@@ -893,7 +893,7 @@ Public Class frmStartupWizard
             ElseIf SqlDatabaseRadioButton.Checked Then
                 'sql option
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                    If ADConnectionManager.CurrentAuthMode <> 0 Then
+                    If ADConnectionManager.CurrentAuthMode <> NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                         'sql auth
                         SqlAuthRadioButton.Checked = True
                         SqlUserNameComboBox.Text = ADConnectionManager.SQLServerUserName
@@ -1093,9 +1093,9 @@ Public Class frmStartupWizard
                 Me.HeaderDescriptionLabel.Text = "Select an option for storing the application data either in MS Access or SQL server. If you choose SQL server, enter a SQL server running SQL Server 2005 / 2008 (Enterprise / Standard / Express) edition and the user credential having sufficient privileges to connect, create and delete database in the specified SQL server."
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseRadioButton.Checked = True
-                    If ADConnectionManager.CurrentAuthMode = 0 Then
+                    If ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                         WindowsAuthRadioButton.Checked = True
-                    ElseIf ADConnectionManager.CurrentAuthMode = 1 Then
+                    ElseIf ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication Then
                         SqlAuthRadioButton.Checked = True
                         Me.LoadUserCreatedProfiles(Me.SqlUserNameComboBox, ADConnectionManager.SQLServerUserName)
                     End If
@@ -1186,10 +1186,10 @@ Public Class frmStartupWizard
                 strUserName = Me.SqlUserNameComboBox.Text.Trim()
                 strPassword = Me.SqlPasswordTextBox.Text.Trim()
                 If WindowsAuthRadioButton.Checked Then
-                    ADConnectionManager.CurrentAuthMode = 0
+                    ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication
                     bIsNTAuth = True
                 Else
-                    ADConnectionManager.CurrentAuthMode = 1
+                    ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication
                 End If
                 strSQLFilePath = System.IO.Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
                 DatabaseHelper.CheckandCreateDatabaseSettings(strSQLFilePath, "SQL", bIsNTAuth, strSqlserverName, strUserName, ADConnectionManager.EnumerationMode)
@@ -1240,10 +1240,10 @@ Public Class frmStartupWizard
                 strUserName = Me.SqlUserNameComboBox.Text.Trim()
                 strPassword = Me.SqlPasswordTextBox.Text.Trim()
                 If WindowsAuthRadioButton.Checked Then
-                    ADConnectionManager.CurrentAuthMode = 0
+                    ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication
                     bIsNTAuth = True
                 Else
-                    ADConnectionManager.CurrentAuthMode = 1
+                    ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication
                 End If
                 strSQLFilePath = System.IO.Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
                 DatabaseHelper.CheckandCreateDatabaseSettings(strSQLFilePath, "SQL", bIsNTAuth, strSqlserverName, strUserName, ADConnectionManager.EnumerationMode)

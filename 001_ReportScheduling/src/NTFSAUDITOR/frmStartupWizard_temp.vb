@@ -107,7 +107,7 @@ Public Class frmStartupWizard_temp
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     ' Restores the stored authentication choice. A nonzero CurrentAuthMode means
                     ' SQL authentication.
-                    If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode <> 0 Then 'SQL related
+                    If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode <> mGlob.AuthenticationMode.WindowsAuthentication Then 'SQL related
                         SqlAuthOption.Checked = True
                         SqlUserNameBox.Text = NTFSAuditorCommon.ADConnectionManager.SQLServerUserName
                     Else
@@ -182,7 +182,7 @@ Public Class frmStartupWizard_temp
             ' set.
             LoadUserCreatedProfiles(SqlUserNameBox, NTFSAuditorCommon.ADConnectionManager.SQLServerUserName)
             SqlServerNameBox.Text = NTFSAuditorCommon.ADConnectionManager.SQLServerName
-            If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode <> 0 Then 'SQL related
+            If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode <> mGlob.AuthenticationMode.WindowsAuthentication Then 'SQL related
                 SqlAuthOption.Checked = True
                 SqlUserNameBox.Text = NTFSAuditorCommon.ADConnectionManager.SQLServerUserName
             Else
@@ -287,9 +287,9 @@ Public Class frmStartupWizard_temp
                 HeaderDescriptionLabel.Text = "Select an option for storing the application data either in MS Access or SQL server. If you choose SQL server, enter a SQL server running SQL Server 2005 / 2008 (Enterprise / Standard / Express) edition and the user credential having sufficient privileges to connect, create and delete database in the specified SQL server."
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseOption.Checked = True
-                    If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication Then
                         WindowsAuthOption.Checked = True
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.SQLAuthentication Then
                         SqlAuthOption.Checked = True
                         LoadUserCreatedProfiles(SqlUserNameBox, NTFSAuditorCommon.ADConnectionManager.SQLServerUserName)
                     End If
@@ -709,10 +709,9 @@ Public Class frmStartupWizard_temp
                                         ' The stored password is read back from the profile store
                                         ' after AddProfile, not taken from the text box.
                                         NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword = ProfileManagment.GetPasswordForProfile(strSQLUserName)
-                                        ' CurrentAuthMode 1 means SQL authentication and 0 means
-                                        ' Windows authentication. The other methods treat any
-                                        ' nonzero value as SQL authentication.
-                                        NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1
+                                        ' The other methods treat any mode other than
+                                        ' WindowsAuthentication as SQL authentication.
+                                        NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.SQLAuthentication
                                         NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                         bValidate = True
                                     End If
@@ -729,7 +728,7 @@ Public Class frmStartupWizard_temp
                             If DatabaseHelper.CheckSQLExistence(strSQLServerName, "NTFSSecurityAuditor-" + My.Computer.Name, 0, strSQLUserName, strSQLUserPassword) Then
                                 DatabaseHelper.CheckandCreateDatabaseSettings(strFilePath, "SQL", bIsWindowsAuth, strSQLServerName, strSQLUserName, NTFSAuditorCommon.ADConnectionManager.EnumerationMode)
                                 NTFSAuditorCommon.ADConnectionManager.SQLServerName = strSQLServerName
-                                NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0
+                                NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
                                 NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
                                 bValidate = True
                             End If
@@ -820,7 +819,7 @@ Public Class frmStartupWizard_temp
             If MdbDatabaseOption.Checked = True Then
             ElseIf SqlDatabaseOption.Checked = True Then
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
-                    If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode <> 0 Then 'SQL related
+                    If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode <> mGlob.AuthenticationMode.WindowsAuthentication Then 'SQL related
                         SqlAuthOption.Checked = True
                         SqlUserNameBox.Text = NTFSAuditorCommon.ADConnectionManager.SQLServerUserName
                     Else
@@ -1048,9 +1047,9 @@ Public Class frmStartupWizard_temp
                 HeaderDescriptionLabel.Text = "Select an option for storing the application data either in MS Access or SQL server. If you choose SQL server, enter a SQL server running SQL Server 2005 / 2008 (Enterprise / Standard / Express) edition and the user credential having sufficient privileges to connect, create and delete database in the specified SQL server."
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     SqlDatabaseOption.Checked = True
-                    If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0 Then
+                    If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication Then
                         WindowsAuthOption.Checked = True
-                    ElseIf NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1 Then
+                    ElseIf NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.SQLAuthentication Then
                         SqlAuthOption.Checked = True
                         LoadUserCreatedProfiles(SqlUserNameBox, NTFSAuditorCommon.ADConnectionManager.SQLServerUserName)
                     End If
@@ -1135,9 +1134,9 @@ Public Class frmStartupWizard_temp
 
                 If WindowsAuthOption.Checked = True Then
                     bIsWindowsAuth = True
-                    NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0
+                    NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
                 Else
-                    NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1
+                    NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.SQLAuthentication
                 End If
                 strFilePath = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
                 DatabaseHelper.CheckandCreateDatabaseSettings(strFilePath, "SQL", bIsWindowsAuth, strSQLServerName, strSQLUserName, NTFSAuditorCommon.ADConnectionManager.EnumerationMode)
@@ -1204,9 +1203,9 @@ Public Class frmStartupWizard_temp
 
                 If WindowsAuthOption.Checked = True Then
                     bIsWindowsAuth = True
-                    NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0
+                    NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
                 Else
-                    NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1
+                    NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.SQLAuthentication
                 End If
                 strFilePath = Path.Combine(mGlob.CurrentPath("Settings", True), "SQLServerDetails.xml")
                 DatabaseHelper.CheckandCreateDatabaseSettings(strFilePath, "SQL", bIsWindowsAuth, strSQLServerName, strSQLUserName, NTFSAuditorCommon.ADConnectionManager.EnumerationMode)

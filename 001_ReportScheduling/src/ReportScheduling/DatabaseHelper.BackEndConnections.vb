@@ -85,11 +85,11 @@ ErrorHandler1:
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 objCnSrc = CreateObject("ADODB.Connection")
 
-                ' Auth mode 1 signs in with the stored SQL user name and password, and mode 0 uses
-                ' Windows integrated security.
-                If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 1 Then
+                ' SQL authentication signs in with the stored SQL user name and password, and Windows
+                ' authentication uses Windows integrated security.
+                If NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.SQLAuthentication Then
                     objCnSrc.ConnectionString = "Provider=sqloledb;Data Source=" & NTFSAuditorCommon.ADConnectionManager.SQLServerName & ";Initial Catalog=" & strDestDBId & ";User ID=" & NTFSAuditorCommon.ADConnectionManager.SQLServerUserName & ";Password=" & NTFSAuditorCommon.ADConnectionManager.SQLServerUserPassword
-                ElseIf NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = 0 Then
+                ElseIf NTFSAuditorCommon.ADConnectionManager.CurrentAuthMode = NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                     objCnSrc.ConnectionString = "Provider=sqloledb;Data Source=" & NTFSAuditorCommon.ADConnectionManager.SQLServerName & ";Initial Catalog=" & strDestDBId & ";Integrated Security=SSPI"
                 End If
 

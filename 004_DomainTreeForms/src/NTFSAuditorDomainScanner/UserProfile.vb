@@ -437,18 +437,18 @@ Public Class UserProfile
                         'Create a connection
                         If OpenConnection(objDBConn, p_strDBPath) Then
                             'Table to store Enterprise users
-                            objDBConn.execute("Create Table [tblAllAccounts] ([DomainName] Text(255),[ServerName] Text(255), [Account Name] Text(255), [Account Type] Text(25),[Account SID] Text(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblAllAccounts] ([DomainName] Text(255),[ServerName] Text(255), [Account Name] Text(255), [Account Type] Text(25),[Account SID] Text(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store Shares
-                            objDBConn.execute("Create Table [tblShares]      ([DomainName] Text(255), [ServerName] Text(255), [Share Name] Text(255), [Share Path] Text(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblShares]      ([DomainName] Text(255), [ServerName] Text(255), [Share Name] Text(255), [Share Path] Text(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the error log
-                            objDBConn.execute("Create Table [tblError]  (Src Text(255), ReportName Text(255), ErrorNumber Long, ErrorItemName Text(255), ErrorMessage Memo)", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblError]  (Src Text(255), ReportName Text(255), ErrorNumber Long, ErrorItemName Text(255), ErrorMessage Memo)", , mGlob.adExecuteNoRecords)
 
                             'Table to store the status
-                            objDBConn.execute("Create Table [tblStatus] (Src Text(255), ReportName Text(255), ReportStatus Text(2),[ReportDate] Text(100))", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblStatus] (Src Text(255), ReportName Text(255), ReportStatus Text(2),[ReportDate] Text(100))", , mGlob.adExecuteNoRecords)
 
-                            objDBConn.execute("Create Table [tblComparison] (Category Text(255), Property Text(255), Value1 Memo, Value2 Memo, Value3 Memo, Value4 Memo, Value5 Memo, Value6 Memo, Sno Integer)", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblComparison] (Category Text(255), Property Text(255), Value1 Memo, Value2 Memo, Value3 Memo, Value4 Memo, Value5 Memo, Value6 Memo, Sno Integer)", , mGlob.adExecuteNoRecords)
 
                             'Sets the value True if successful
                             CreateAccountEnumerationDatabase = True
@@ -464,18 +464,18 @@ Public Class UserProfile
                         'Create a connection
                         If OpenDBConnectionEx(objDBConn, p_strDBPath) Then
                             'Table to store Enterprise users
-                            objDBConn.execute("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store Shares
-                            objDBConn.execute("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the error log
-                            objDBConn.execute("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the status
-                            objDBConn.execute("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", , mGlob.adExecuteNoRecords)
 
-                            objDBConn.execute("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , mGlob.adExecuteNoRecords)
 
                             'Sets the value True if successful
                             CreateAccountEnumerationDatabase = True
@@ -490,18 +490,18 @@ Public Class UserProfile
                         ' set.
                         If Not ResourceTableExistsSQL(objDBConn, "EnumerationtblAllAccounts", ErrorLogFileName) Then
                             'Table to store Enterprise users
-                            objDBConn.execute("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store Shares
-                            objDBConn.execute("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the error log
-                            objDBConn.execute("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the status
-                            objDBConn.execute("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2),[ReportDate] nvarchar(100))", , mGlob.adExecuteNoRecords)
 
-                            objDBConn.execute("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , mGlob.adExecuteNoRecords)
 
                             CloseDBConnectionEx(objDBConn)
 
@@ -549,18 +549,18 @@ Public Class UserProfile
                         'Create a connection
                         If OpenConnection(objDBConn, p_strDBPath) Then
                             'Table to store Enterprise users
-                            objDBConn.execute("Create Table [tblAllAccounts] ([DomainName] Text(255),[ServerName] Text(255), [Account Name] Text(255), [Account Type] Text(25),[Account SID] Text(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblAllAccounts] ([DomainName] Text(255),[ServerName] Text(255), [Account Name] Text(255), [Account Type] Text(25),[Account SID] Text(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store Shares
-                            objDBConn.execute("Create Table [tblShares]      ([DomainName] Text(255), [ServerName] Text(255), [Share Name] Text(255), [Share Path] Text(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblShares]      ([DomainName] Text(255), [ServerName] Text(255), [Share Name] Text(255), [Share Path] Text(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the error log
-                            objDBConn.execute("Create Table [tblError]  (Src Text(255), ReportName Text(255), ErrorNumber Long, ErrorItemName Text(255), ErrorMessage Memo)", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblError]  (Src Text(255), ReportName Text(255), ErrorNumber Long, ErrorItemName Text(255), ErrorMessage Memo)", , mGlob.adExecuteNoRecords)
 
                             'Table to store the status
-                            objDBConn.execute("Create Table [tblStatus] (Src Text(255), ReportName Text(255), ReportStatus Text(2))", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblStatus] (Src Text(255), ReportName Text(255), ReportStatus Text(2))", , mGlob.adExecuteNoRecords)
 
-                            objDBConn.execute("Create Table [tblComparison] (Category Text(255), Property Text(255), Value1 Memo, Value2 Memo, Value3 Memo, Value4 Memo, Value5 Memo, Value6 Memo, Sno Integer)", , CShort(&H80))
+                            objDBConn.execute("Create Table [tblComparison] (Category Text(255), Property Text(255), Value1 Memo, Value2 Memo, Value3 Memo, Value4 Memo, Value5 Memo, Value6 Memo, Sno Integer)", , mGlob.adExecuteNoRecords)
 
                             'Sets the value True if successful
                             CreateSQLEnumerationDatabase = True
@@ -576,18 +576,18 @@ Public Class UserProfile
                         'Create a connection
                         If OpenDBConnectionEx(objDBConn, p_strDBPath) Then
                             'Table to store Enterprise users
-                            objDBConn.execute("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store Shares
-                            objDBConn.execute("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the error log
-                            objDBConn.execute("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the status
-                            objDBConn.execute("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2))", , mGlob.adExecuteNoRecords)
 
-                            objDBConn.execute("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , mGlob.adExecuteNoRecords)
 
                             'Sets the value True if successful
                             CreateSQLEnumerationDatabase = True
@@ -599,18 +599,18 @@ Public Class UserProfile
                     If OpenDBConnectionEx(objDBConn, p_strDBPath) Then
                         If Not ResourceTableExistsSQL(objDBConn, "EnumerationtblAllAccounts", ErrorLogFileName) Then
                             'Table to store Enterprise users
-                            objDBConn.execute("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblAllAccounts] ([DomainName] nvarchar(255),[ServerName] nvarchar(255), [Account Name] nvarchar(255), [Account Type] nvarchar(25),[Account SID] nvarchar(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store Shares
-                            objDBConn.execute("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblShares]([DomainName] nvarchar(255), [ServerName] nvarchar(255), [Share Name] nvarchar(255), [Share Path] nvarchar(255))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the error log
-                            objDBConn.execute("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblError]  (Src nvarchar(255), ReportName nvarchar(255), ErrorNumber Integer, ErrorItemName nvarchar(255), ErrorMessage nvarchar(max))", , mGlob.adExecuteNoRecords)
 
                             'Table to store the status
-                            objDBConn.execute("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2))", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblStatus] (Src nvarchar(255), ReportName nvarchar(255), ReportStatus nvarchar(2))", , mGlob.adExecuteNoRecords)
 
-                            objDBConn.execute("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , CShort(&H80))
+                            objDBConn.execute("Create Table [EnumerationtblComparison] (Category nvarchar(255), Property nvarchar(255), Value1 nvarchar(max), Value2 nvarchar(max), Value3 nvarchar(max), Value4 nvarchar(max), Value5 nvarchar(max), Value6 nvarchar(max), Sno Integer)", , mGlob.adExecuteNoRecords)
 
                             CloseDBConnectionEx(objDBConn)
 

@@ -651,8 +651,8 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
             End Select
 
             blnDBRetVal = True
-            ' Auth mode 0 means integrated Windows login; 1 means SQL login with the user name and
-            ' password; OpenSQLConnection builds its string on exactly these two values.
+            ' Windows authentication is the integrated Windows login, SQL authentication the SQL login
+            ' with the user name and password; OpenSQLConnection builds its string on exactly these two.
             If blnIsWindows Then
                 ADConnectionManager.CurrentAuthMode = DatabaseAccess.AuthenticationType.WindowsAuthentication
             Else
