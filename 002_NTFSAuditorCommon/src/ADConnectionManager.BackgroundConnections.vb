@@ -35,9 +35,9 @@ Partial Public Class ADConnectionManager
             ' Clean-up empties the domain table first, so afterwards it holds only the domains
             ' found in this run.
             If blnCleanUp = True Then
-                ' BackEndDatabase 0 selects the local ARKMain.lst file through ADODB, and 1
-                ' selects the SQL database named after this computer. No other value opens a
-                ' connection.
+                ' BackEndDatabase MDB selects the local ARKMain.lst file through ADODB, and
+                ' SQL selects the SQL database named after this computer. No other value
+                ' opens a connection.
                 If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Zap("tblADDomains", CurrentPath("ARKMain.lst", True), "")
                 Else

@@ -616,8 +616,8 @@ Partial Public Class ADConnectionManager
         Dim strPrefixTableName As String = String.Empty
         Try
 
-            ' When BackEndDatabase is 1, the table name gets the "MainDB" prefix. For example,
-            ' the query reads [MainDBtblADServers] instead of [tblADServers].
+            ' When BackEndDatabase is SQL, the table name gets the "MainDB" prefix. For
+            ' example, the query reads [MainDBtblADServers] instead of [tblADServers].
             If BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 strPrefixTableName = "MainDB"
             End If

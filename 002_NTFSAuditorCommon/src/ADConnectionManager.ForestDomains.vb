@@ -41,8 +41,8 @@ Partial Public Class ADConnectionManager
         If BackEndDatabase = mGlob.DatabaseOption.SQL Then
             strmainDBName = "MainDB"
         End If
-        ' The table name gets the MainDB prefix only for the SQL Server back end. Back end 0 reads
-        ' [tblADDomains] and back end 1 reads [MainDBtblADDomains].
+        ' The table name gets the MainDB prefix only for the SQL Server back end. Back end MDB
+        ' reads [tblADDomains] and back end SQL reads [MainDBtblADDomains].
         If Not HasData("Select * from [" & strmainDBName & "tblADDomains]", IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), ("NTFSSecurityAuditor-" & My.Computer.Name))) Then
             LoadADDomainList()
         End If

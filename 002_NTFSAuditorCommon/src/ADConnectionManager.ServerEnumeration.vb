@@ -29,9 +29,9 @@ Partial Public Class ADConnectionManager
         Dim blnNoDataBase As Boolean = False
         Dim blnOpenRecordSet As Boolean = False
         Try
-            ' BackEndDatabase 0 uses the local ARKMain.lst file through ADODB. 1 uses the
-            ' server database named NTFSSecurityAuditor- plus the machine name, whose table
-            ' names carry the MainDB prefix.
+            ' BackEndDatabase MDB uses the local ARKMain.lst file through ADODB. SQL uses
+            ' the server database named NTFSSecurityAuditor- plus the machine name, whose
+            ' table names carry the MainDB prefix.
             If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 cnMain = CreateObject("ADODB.Connection")
                 rcMain = CreateObject("ADODB.Recordset")
@@ -114,7 +114,7 @@ Partial Public Class ADConnectionManager
             If GetBindingOptions(strDomainName, blnWithAlternateCredentials, ProcessUpdater.UpdaterUI) Then
                 ' Single quotes are doubled to keep the literal valid. For example, O'Neil
                 ' becomes 'O''Neil'. The table name gets the MainDB prefix only when
-                ' BackEndDatabase is 1.
+                ' BackEndDatabase is SQL.
                 strSQLQuery = "Select * from [" & strDBName & "tblADServers] where [Domain Name]='" & Replace(strDomainName, "'", "''") & "'"
                 strLstName = IIf(BackEndDatabase = mGlob.DatabaseOption.MDB, CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)
                 ' The cache decides the source. If the table holds no rows for this domain,

@@ -588,8 +588,8 @@ Partial Public Class ADConnectionManager
         GetDomainsAD = True
 
         ' A forced load empties both the domain and server tables first, so the tree is rebuilt
-        ' only from what is loaded now. BackEndDatabase 0 uses the local list file, and 1 uses the
-        ' SQL Server database named after this computer.
+        ' only from what is loaded now. BackEndDatabase MDB uses the local list file, and SQL uses
+        ' the SQL Server database named after this computer.
         If ABForced Then
             If (BackEndDatabase = mGlob.DatabaseOption.MDB) Then
                 mGlob.Zap("tblADDomains", mGlob.CurrentPath("ARKMain.lst", True), "")

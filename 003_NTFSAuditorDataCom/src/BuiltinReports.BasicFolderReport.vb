@@ -19,8 +19,8 @@ Partial Public Class BuiltinReports
         Dim strLocalPath As String = String.Empty
 
         Try
-            ' BackEndDatabase 0 writes to the local report file ARKBR.ark through ADO. Any other
-            ' value sends the row to SQL Server.
+            ' BackEndDatabase MDB writes to the local report file ARKBR.ark through ADO. Any
+            ' other value sends the row to SQL Server.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 GetSharePathFromUNCPathForStoring(strFolderPath, strLocalPath)
                 If mGlob.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then
@@ -126,8 +126,8 @@ Partial Public Class BuiltinReports
         Dim strLocalPath As String = String.Empty
 
         Try
-            ' Same back-end switch as StoreBasicFolderProperties: 0 writes to the local report
-            ' file, anything else goes to SQL Server.
+            ' Same back-end switch as StoreBasicFolderProperties: MDB writes to the local
+            ' report file, anything else goes to SQL Server.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = modGlobal.DatabaseType.MDB Then
                 GetSharePathFromUNCPathForStoring(strFolderPath, strLocalPath)
                 If mGlob.OpenConnection(objConnection, Me.CurrentPath("ARKBR.ark")) Then

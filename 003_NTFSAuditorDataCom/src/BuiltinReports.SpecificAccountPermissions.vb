@@ -10,9 +10,9 @@ Partial Public Class BuiltinReports
 #Region "Get Selected Accounts"
     ''' <summary>
     ''' Loads the accounts chosen for ReportId, keyed by account name, each with a list holding one
-    ''' server name. When BackEndDatabase is 0, a local file is read (PowerSearch.dat for Report255,
-    ''' ARKBR.ark otherwise). When it is 1, the per-computer database is read. Any other value gives
-    ''' an empty dictionary.
+    ''' server name. When BackEndDatabase is MDB, a local file is read (PowerSearch.dat for
+    ''' Report255, ARKBR.ark otherwise). When it is SQL, the per-computer database is read. Any
+    ''' other value gives an empty dictionary.
     ''' </summary>
     Private Function GetSelectedAccounts() As Dictionary(Of String, List(Of String))
         Dim conn As Object = Nothing

@@ -22,8 +22,8 @@ Partial Public Class DataHandler
             strTableRes = GetTableResName(strFileName)
             If String.IsNullOrEmpty(strTableRes) Then Exit Sub
 
-            ' Only a BackEndDatabase value of 1 is updated; any other back end leaves the method
-            ' without touching the database.
+            ' Only a BackEndDatabase value of SQL is updated; any other back end leaves the
+            ' method without touching the database.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 If Not NTFSAuditorCommon.mGlob.OpenDBConnectionEx(objRs, pszCS) Then Exit Sub
                 ' Power Search uses its own set of tables and returns early, so none of the

@@ -2,8 +2,8 @@ Partial Public Class DataHandler
 
 #Region "Insert NewTable TblDomScanoption & tblDomSummaryHostList"
     ''' <summary>
-    ''' Brings an existing database up to the current schema. It acts only when BackEndDatabase is 1
-    ''' and does nothing otherwise. Each step is guarded by an existence check or only widens a
+    ''' Brings an existing database up to the current schema. It acts only when BackEndDatabase is
+    ''' SQL and does nothing otherwise. Each step is guarded by an existence check or only widens a
     ''' column, so the method can run on every start. Statements already run stay applied if a later
     ''' one fails.
     ''' </summary>

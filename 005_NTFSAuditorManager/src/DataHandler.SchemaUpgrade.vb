@@ -16,8 +16,8 @@ Partial Public Class DataHandler
         ' present".
         ColumnExists = True
 
-        ' The empty-path shortcut applies only when BackEndDatabase is 0; with any other value the
-        ' Jet connection is still attempted with the path as given.
+        ' The empty-path shortcut applies only when BackEndDatabase is MDB; with any other value
+        ' the Jet connection is still attempted with the path as given.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             If Len(CurrentDatabasePath) = 0 Then Exit Function
         End If

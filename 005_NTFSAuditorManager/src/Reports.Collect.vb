@@ -603,7 +603,7 @@ Partial Public Class Reports
                         If Trim(VarSrcLocalGroup(VarCtr)) <> "" Then
                             ' IIf evaluates both arguments, so DbName() and SingleSQLDbName() are
                             ' both called. The file database name is used only when
-                            ' BackEndDatabase is 0.
+                            ' BackEndDatabase is MDB.
                             WriteReportStatus(VarSrcLocalGroup(VarCtr), strReportID, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, DataHandler.DbName(), DataHandler.SingleSQLDbName()), Nothing, Nothing)
                         End If
                     Next VarCtr

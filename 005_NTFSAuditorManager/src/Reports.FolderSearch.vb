@@ -49,8 +49,8 @@ Partial Public Class Reports
             enumeratorDbName = .DbName("Enumerator")
 
             If purgeData Then
-                ' Back end 0 keeps results in the file database from DbName("."). Otherwise it
-                ' uses the SQL database named "NTFSSecurityAuditor-" plus the computer name.
+                ' Back end MDB keeps results in the file database from DbName("."). Otherwise
+                ' it uses the SQL database named "NTFSSecurityAuditor-" plus the computer name.
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     ' IsArray is False for Nothing, so a missing folder list skips the purge.
                     If Not IsNothing(sharedFolders) And IsArray(sharedFolders) Then

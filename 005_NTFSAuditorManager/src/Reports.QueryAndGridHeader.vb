@@ -101,7 +101,7 @@ Partial Public Class Reports
             Select Case Replace(_dataHandler.GStr_Tab, "Reports-", "")
                 Case "Report16" 'Share
                     ReDim arrTables(0)
-                    ' When BackEndDatabase is 1, each table name is prefixed with
+                    ' When BackEndDatabase is SQL, each table name is prefixed with
                     ' Gstr_TableTimeStamp inside the brackets. A stamp of "T1" gives
                     ' "[T1tblShare]". For any other value, the plain table name is used.
                     If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

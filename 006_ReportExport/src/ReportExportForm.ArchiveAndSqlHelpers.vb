@@ -275,9 +275,10 @@ Partial Friend Class ReportExportForm
         OpenSQLConnection = False
 
         Try
-            ' A CurrentAuthMode of 1 uses a SQL Server login and 0 uses integrated Windows
-            ' security. Any other value leaves the connection string empty, so Open throws,
-            ' the error is logged and False is returned.
+            ' A CurrentAuthMode of SQL authentication uses a SQL Server login and Windows
+            ' authentication uses integrated Windows security. Any other value leaves the
+            ' connection string empty, so Open throws, the error is logged and False is
+            ' returned.
             If (CurrentAuthMode = AuthenticationMode.SQLAuthentication) Then
                 strConnectionString = "Data Source=" & SQLServerName & ";Initial Catalog=" & strDatabaseName & ";User ID=" & SQLServerUserName & ";Password=" & SQLServerUserPassword
             ElseIf (CurrentAuthMode = AuthenticationMode.WindowsAuthentication) Then
@@ -417,7 +418,7 @@ Partial Friend Class ReportExportForm
 
         ' Either value lets the read go ahead, but strReportID never enters the query.
         If Not ISEmpty(strReportID) Or Not ISEmpty(strTaskName) Then
-            ' With BackEndDatabase 0, the local ADO database is used and strResName is
+            ' With BackEndDatabase MDB, the local ADO database is used and strResName is
             ' cleared, so the table name has no prefix. Otherwise strResName is prepended
             ' inside the brackets, so "X_" gives "[X_tblFolderPermReportLevelOptions]".
             If (ADConnectionManager.BackEndDatabase = DatabaseKind.MDB) Then

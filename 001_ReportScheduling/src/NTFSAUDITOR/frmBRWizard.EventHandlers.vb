@@ -430,8 +430,8 @@ Partial Public Class frmBRWizard
             End If
         End If
 
-        ' This runs on every change, checked or not. The enumeration button shows only in mode 1
-        ' and is enabled only with optDomServers1.
+        ' This runs on every change, checked or not. The enumeration button shows only in
+        ' ActiveDirectory mode and is enabled only with optDomServers1.
         If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
             Me.tsAdDomain.Visible = True
             If optDomServers1.Checked Then

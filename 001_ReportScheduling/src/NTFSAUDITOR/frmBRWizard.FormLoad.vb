@@ -190,8 +190,8 @@ Partial Public Class frmBRWizard
 
             UpdateStepDescription()
         End If
-        ' optDomServers0 was checked earlier in this method, so in enumeration mode 1 the button
-        ' normally starts visible but disabled.
+        ' optDomServers0 was checked earlier in this method, so in ActiveDirectory enumeration
+        ' mode the button normally starts visible but disabled.
         If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory Then
             tsAdDomain.Visible = True
             If optDomServers1.Checked = True Then

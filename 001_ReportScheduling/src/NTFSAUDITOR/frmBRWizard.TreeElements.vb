@@ -298,7 +298,8 @@ Partial Public Class frmBRWizard
                 Node = Node.NextNode
             Loop
 
-            ' In mode 0, tables are prepared only for lists that received at least one entry.
+            ' In BrowserService mode, tables are prepared only for lists that received at
+            ' least one entry.
             If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                 If _checkedServerCount > 0 Then
                     ADTableZap(GArrDomainName)

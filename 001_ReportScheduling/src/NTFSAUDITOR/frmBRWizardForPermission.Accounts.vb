@@ -8,7 +8,7 @@ Partial Public Class frmBRWizardForPermission
     ''' <summary>
     ''' Binds the grid to the accounts of one server. When strFilter is not empty, it is a quoted,
     ''' comma-separated list of account types such as 'User', inserted into the query as is. With a
-    ''' BackEndDatabase value other than 0 or 1, no query runs and the grid is left empty.
+    ''' BackEndDatabase value other than MDB or SQL, no query runs and the grid is left empty.
     ''' </summary>
     Public Sub LoadAllAccountsListToListView(ByRef objgrdview As DataGridView, ByRef strServerName As String, ByRef strFilter As String, ByRef strDBName As String)
         On Error Resume Next

@@ -458,8 +458,8 @@ ErrGoToHandler:
                 Else
                     strSelectedNode = VB.Mid(m_child.Text, 2)
                 End If
-                ' BackEndDatabase 0 reads tblStatus and 1 reads BRtblStatus. Any other value
-                ' leaves the query empty.
+                ' BackEndDatabase MDB reads tblStatus and SQL reads BRtblStatus. Any other
+                ' value leaves the query empty.
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     ' Src is stored with a leading "\\", e.g. "\\SRV1".
                     m_strsql = "Select * from tblStatus where [Src] = " & NTFSAuditorCommon.mGlob.Quotes("\\" & strSelectedNode) & "  And [ReportName] = " & NTFSAuditorCommon.mGlob.Quotes(strShareFolder)

@@ -134,9 +134,9 @@ ErrorHandler:
                 ' selected accounts.
                 If reportNumber > 200 And reportNumber < 300 Then
                     If reportNumber > 220 Then
-                        ' BackEndDatabase 0 writes to the local "Reports" database, and 1 writes
-                        ' to the SQL Server database named after this computer. Any other value
-                        ' saves nothing.
+                        ' BackEndDatabase MDB writes to the local "Reports" database, and SQL
+                        ' writes to the SQL Server database named after this computer. Any other
+                        ' value saves nothing.
                         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                             DatabaseHelper.SaveAccountsListForScanProfile(lvwSelectedAccounts, String.Empty, _selectedReport.ReportKey, StartupHelpers.GObj_DataHandler.DbName("Reports"))
                         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

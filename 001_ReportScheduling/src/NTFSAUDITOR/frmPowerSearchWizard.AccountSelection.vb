@@ -36,8 +36,9 @@ Partial Public Class frmPowerSearchWizard
         If NTFSAuditorCommon.mGlob.ISEmpty(ServersList) = False Then
             ServersList = Strings.Left(ServersList, Len(ServersList) - 1)
         End If
-        ' BackEndDatabase 0 reads tblAllAccounts through OLE DB, 1 reads EnumerationtblAllAccounts
-        ' on SQL Server; any other value leaves strSQL empty and no query runs.
+        ' BackEndDatabase MDB reads tblAllAccounts through OLE DB, SQL reads
+        ' EnumerationtblAllAccounts on SQL Server; any other value leaves strSQL empty and no query
+        ' runs.
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If NTFSAuditorCommon.mGlob.ISEmpty(strFilter) = True Then
                 strSQL = "Select distinct [Account Name],[Account Type],[ServerName] from [tblAllAccounts] where [ServerName] in ( " & ServersList & ")"

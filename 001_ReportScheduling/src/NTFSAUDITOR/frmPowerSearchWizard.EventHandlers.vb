@@ -45,8 +45,8 @@ Partial Public Class frmPowerSearchWizard
         ' An empty server list skips the database entirely. The first list item is still selected
         ' below.
         If Not DatabaseHelper.ISEmpty(strServerNameEx) Then
-            ' BackEndDatabase 0 uses an ADODB connection and recordset. 1 uses the Ex helpers and
-            ' prefixes the table name with strDBName. Any other value opens nothing.
+            ' BackEndDatabase MDB uses an ADODB connection and recordset. SQL uses the Ex helpers
+            ' and prefixes the table name with strDBName. Any other value opens nothing.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 objConn = CreateObject("ADODB.Connection")
                 blnOpen = NTFSAuditorCommon.mGlob.OpenConnection(objConn, strComputer)

@@ -248,8 +248,8 @@ Namespace NTFSAUDITOR
                 End If
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                 If DatabaseHelper.OpenDBConnectionEx(vAdoCn, strDBFullPath) Then
-                    ' Backend 1 reads a table name with the PowerSearch prefix; the columns read
-                    ' are the same.
+                    ' Backend SQL reads a table name with the PowerSearch prefix; the columns
+                    ' read are the same.
                     If mGlob.OpenRecordsetEx(vAdoCn, vAdoRs, "SELECT * FROM [PowerSearchtblFolderPermReportLevelOptions] WHERE [TaskName] = " & NTFSAuditorCommon.mGlob.Quotes(strReportID)) Then
                         If vAdoRs.EOF = False Then
                             blnHideIdenticalPermissions = IIf(vAdoRs("Hide Identical Permissions").Value = "Y", True, False)

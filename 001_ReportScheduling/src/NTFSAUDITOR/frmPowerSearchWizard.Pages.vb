@@ -271,8 +271,8 @@ Partial Public Class frmPowerSearchWizard : Inherits System.Windows.Forms.Form
             End If
             cmdAddFolder.Enabled = False
 
-            ' BackEndDatabase 0 takes the CheckDb path and 1 takes the SQL table path; any other
-            ' value skips the table checks.
+            ' BackEndDatabase MDB takes the CheckDb path and SQL takes the SQL table path; any
+            ' other value skips the table checks.
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

@@ -30,8 +30,8 @@ Partial Public Class frmPowerSearchWizard
         Dim blnRecordSetOpen As Boolean = False
 
         Try
-            ' A BackEndDatabase of 0 uses the Access table tblSearchReports. Any other value uses
-            ' the SQL Server table with the PowerSearch prefix.
+            ' A BackEndDatabase of MDB uses the Access table tblSearchReports. Any other value
+            ' uses the SQL Server table with the PowerSearch prefix.
             If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 ' The old row for this task is deleted before the new one is written, so saving
                 ' again replaces the task instead of adding a duplicate. If the insert below

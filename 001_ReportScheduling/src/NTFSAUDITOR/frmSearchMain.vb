@@ -212,7 +212,7 @@ Public Class frmSearchMain
             BRSelectionInfoobject.IsBasic = False
         End If
   
-        ' Backend 0 uses the local database name, any other value uses the SQL database name.
+        ' Backend MDB uses the local database name, any other value uses the SQL database name.
         GetSearchPermReportLevelOptions(CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Power Search"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Power Search"))), Strtaskname, blnHideIdenticalPermissions, blnIncludeFiles, blnExactpermissions)
         DatabaseHelper.GetSavedShareFolderList(strBasic, Strtaskname, WhereClauseDictionary, PSearchpermissionselectioninfo)
         DatabaseHelper.GetSelectedAceList(strTableName, Strtaskname, lstStrcollection)
@@ -313,7 +313,7 @@ L1:
     ''' Reads the three per-search display options for one task. Only a stored "Y" counts as True,
     ''' and only the first matching row is read. When no row is found, only
     ''' blnHideIdenticalPermissions is reset. The other two keep the caller's values. A backend
-    ''' value other than 0 or 1 reads nothing.
+    ''' value other than MDB or SQL reads nothing.
     ''' </summary>
     Public Sub GetSearchPermReportLevelOptions(ByVal strDBFullPath As String, ByVal strReportID As String, ByRef blnHideIdenticalPermissions As Boolean, ByRef blnIncludeFiles As Boolean, ByRef blnExactpermissions As Boolean)
 

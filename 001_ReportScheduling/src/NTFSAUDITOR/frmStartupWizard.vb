@@ -136,7 +136,7 @@ Public Class frmStartupWizard
 
                 'SQL OPTION
                 ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
-                ' This test always holds, because the line above has just set the value to 1.
+                ' This test always holds, because the line above has just set the value to SQL.
                 If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
                     If ADConnectionManager.CurrentAuthMode <> NTFSAuditorCommon.mGlob.AuthenticationMode.WindowsAuthentication Then
                         'SQL AUTH

@@ -119,8 +119,8 @@ Partial Friend Class ArchiveExportForm
 
                     objFolderPaths.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
-                    ' The table check depends on the back-end value: 0 and 1 each run their own
-                    ' check, and any other value runs neither.
+                    ' The table check depends on the back-end value: MDB and SQL each run their
+                    ' own check, and any other value runs neither.
                     If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                         StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
                     ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

@@ -18,8 +18,8 @@ Partial Friend Class ArchiveExportForm
 
 		cmdAddFolder.Enabled = False
 
-		' 0 checks the schedule tables in the local database and 1 checks them in SQL Server; any
-		' other value checks nothing.
+		' MDB checks the schedule tables in the local database and SQL checks them in SQL Server;
+		' any other value checks nothing.
 		If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 			StartupHelpers.GObj_DataHandler.CheckDb("TempScheduleInfo")
 			StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")

@@ -80,8 +80,8 @@ ErrorHandler1:
 
         Try
 
-            ' Only BackEndDatabase = 1 is handled; for any other value the function returns False
-            ' and objCnSrc stays Nothing.
+            ' Only BackEndDatabase = SQL is handled; for any other value the function returns
+            ' False and objCnSrc stays Nothing.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 objCnSrc = CreateObject("ADODB.Connection")
 

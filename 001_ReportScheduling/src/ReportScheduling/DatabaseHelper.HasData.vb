@@ -16,7 +16,7 @@ Partial Module DatabaseHelper
         'For trapping errors.
         On Error GoTo ERR_TRAP
 
-        ' A value of 0 selects the plain ADO helpers; any other value uses the Ex helpers.
+        ' A value of MDB selects the plain ADO helpers; any other value uses the Ex helpers.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             lObj_Connection = CreateObject("ADODB.Connection")
             lObj_RecordSet = CreateObject("ADODB.Recordset")

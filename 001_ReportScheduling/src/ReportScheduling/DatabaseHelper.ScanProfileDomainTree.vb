@@ -134,7 +134,7 @@ Partial Module DatabaseHelper
         bConnected = False
         Dim bOpened As Boolean = False
         Try
-            ' BackEndDatabase 0 uses late-bound ADODB objects; any other value uses the Ex helpers
+            ' BackEndDatabase MDB uses late-bound ADODB objects; any other value uses the Ex helpers
             ' and a table name prefixed with strResName, e.g. "R1" gives [R1tblAccountsList].
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 conn = CreateObject("ADODB.Connection")
@@ -194,8 +194,8 @@ Partial Module DatabaseHelper
     End Sub
 
     ''' <summary>
-    ''' EnumerationMode 0 enumerates directly, 1 first looks up binding options and credentials for
-    ''' the domain, and any other value only adds the nodes.
+    ''' EnumerationMode BrowserService enumerates directly, ActiveDirectory first looks up binding
+    ''' options and credentials for the domain, and any other value only adds the nodes.
     ''' </summary>
     Public Sub FillTreeWithComputersEXForUSERS(ByRef ATTreeView As TreeView, ByRef ANodeDomain As TreeNode, Optional ByRef ABWithSelectedPicture As Boolean = True, Optional ByRef AStr_SelPict As String = "greencomputer", Optional ByRef AStr_DomainName As String = "", Optional ByRef ABWithRoot As Boolean = True)
         Cursor.Current = Cursors.WaitCursor

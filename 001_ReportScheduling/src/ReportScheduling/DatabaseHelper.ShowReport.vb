@@ -106,8 +106,8 @@ Namespace ReportScheduling
                             strCommand7 = "Select ReportStatus from tblStatus Where Src=" & Quotes(ocn.GStr_Domain) & " And ReportName = " & Quotes(TableNameR)
                             strCommand8 = "Select ReportStatus,ReportDate from tblStatus Where Src=" & Quotes(ocn.GStr_Domain) & " And ReportName = " & Quotes(TableNameR)
                         Else
-                            ' Only BackEndDatabase 1 builds these queries. Any other non-zero
-                            ' value leaves strCommand7 empty.
+                            ' Only BackEndDatabase SQL builds these queries. Any other
+                            ' non-MDB value leaves strCommand7 empty.
                             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                                 strCommand7 = "Select ReportStatus from [DomtblStatus] Where Src=" & Quotes(ocn.GStr_Domain) & " And ReportName = " & Quotes(TableNameR)
                                 strCommand8 = "Select ReportStatus,ReportDate from [DomtblStatus] Where Src=" & Quotes(ocn.GStr_Domain) & " And ReportName = " & Quotes(TableNameR)
@@ -254,9 +254,10 @@ Namespace ReportScheduling
                 isWanted = True
 
                 If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then StartupHelpers.GObj_DataHandler.Gstr_TableTimeStamp = DOM_DB
-                ' In enumeration mode 1, a first-time whole-domain scan (ScanConfiguration 0)
-                ' saves the domain's computer list before collecting. It then passes
-                ' ScanConfiguration 1 to Collect. This only happens after a confirmed dialog.
+                ' In ActiveDirectory enumeration mode, a first-time whole-domain scan
+                ' (ScanConfiguration 0) saves the domain's computer list before collecting.
+                ' It then passes ScanConfiguration 1 to Collect. This only happens after a
+                ' confirmed dialog.
                 If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                     If ScanConfiguration = 0 Then
                         If ocn.GStr_Tab <> "Domains-Trust" Then

@@ -105,8 +105,9 @@ Partial Module DatabaseHelper
             ' Only an exact "Y" takes this branch. Any other value, including one left unset
             ' because no row was found, takes the Else branch.
             If IIf(strShowActionPane = "Y", True, False) Then
-                ' intEnumMode starts at 0, and any nonzero mode read from the file is stored as 1,
-                ' so EnumerationMode is only ever 0 or 1 here.
+                ' intEnumMode starts at 0, and any nonzero mode read from the file is stored as
+                ' ActiveDirectory, so EnumerationMode is only ever BrowserService or
+                ' ActiveDirectory here.
                 If intEnumMode = 0 Then
                     ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService
                 Else

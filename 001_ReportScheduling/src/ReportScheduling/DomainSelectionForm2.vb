@@ -79,9 +79,9 @@ Partial Friend Class DomainSelectionForm2
         ' Window redraw is frozen while the tree is reloaded. It must be released with
         ' LockWindowUpdate(0) below.
         DatabaseHelper.LockWindowUpdate(Me.Handle.ToInt32)
-        ' When BackEndDatabase is 0, the local ARKMain.lst file is used. Any other value uses
-        ' "NTFSSecurityAuditor-" plus this computer's name, the same name LoadAllDomains opens
-        ' through OpenDBConnectionEx.
+        ' When BackEndDatabase is MDB, the local ARKMain.lst file is used. Any other value
+        ' uses "NTFSSecurityAuditor-" plus this computer's name, the same name LoadAllDomains
+        ' opens through OpenDBConnectionEx.
         DatabaseHelper.GetDomainList(CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)), True)
         LoadAllDomains(CStr(IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath("ARKMain.lst", True), "NTFSSecurityAuditor-" & My.Computer.Name)))
         DatabaseHelper.LockWindowUpdate(0)
@@ -144,7 +144,7 @@ PROC_ERR:
         sSQLString = String.Empty
         lcl_sAppName = String.Empty
 
-        ' With BackEndDatabase 1, table names get the "MainDB" prefix, for example
+        ' With BackEndDatabase SQL, table names get the "MainDB" prefix, for example
         ' [MainDBtblDomains].
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             lcl_sAppName = "MainDB"
@@ -159,7 +159,8 @@ PROC_ERR:
 
             'open the database first
             If bSucceed Then
-                ' EnumerationMode 0 reads tblDomains; any other value reads tblADDomains.
+                ' EnumerationMode BrowserService reads tblDomains; any other value reads
+                ' tblADDomains.
                 If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
                     bMDBSucceed = DatabaseHelper.OpenRecordSet(objADOR, "Select * from [tblDomains]", objADOC, DatabaseHelper.CursorType.adOpenForwardOnly, DatabaseHelper.LockType.adLockReadOnly)
                 Else

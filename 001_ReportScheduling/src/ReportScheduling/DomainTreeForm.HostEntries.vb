@@ -25,13 +25,13 @@ Partial Friend Class DomainTreeForm
         Dim strHostName As String
         Dim strTempReportName As String
         Dim strCopy As String
-        ' Stays empty on backend 0, so the bracketed name becomes just
-        ' [tblHostsListForObjectEnum]. Backend 1 adds the table prefix from GetTableResName.
+        ' Stays empty on backend MDB, so the bracketed name becomes just
+        ' [tblHostsListForObjectEnum]. Backend SQL adds the table prefix from GetTableResName.
         Dim strDBTableName As String = String.Empty
 
 
-        ' Only 0 and 1 are handled. With any other value no connection opens and the method does
-        ' nothing.
+        ' Only MDB and SQL are handled. With any other value no connection opens and the method
+        ' does nothing.
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objConnenumobj = CreateObject("ADODB.Connection")
             blnConnectionOpenEnumObj = OpenConnection(objConnenumobj, GObj_DataHandler.DbName("TempScheduleInfo"))

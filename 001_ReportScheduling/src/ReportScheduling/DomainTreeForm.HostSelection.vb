@@ -25,8 +25,8 @@ Partial Friend Class DomainTreeForm
         ' Stops the form repainting while nodes change. It must stay paired with
         ' LockWindowUpdate(0) below, or the window stays frozen.
         Call LockWindowUpdate(Me.Handle.ToInt32)
-        ' Backend 0 uses the ADO file database with no table prefix (Tabname stays empty). Any
-        ' other value uses the SQL database and a per-resource table prefix.
+        ' Backend MDB uses the ADO file database with no table prefix (Tabname stays empty).
+        ' Any other value uses the SQL database and a per-resource table prefix.
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             connection = CreateObject("ADODB.Connection")
             isConnected = OpenConnection(connection, GObj_DataHandler.DbName("Power Search"))
@@ -539,7 +539,7 @@ Errorhandler:
                 CollectedMachinesList.Add(computerCredentials)
             Next
             ' Makes sure the Enumerator storage exists before collecting. Backend values other
-            ' than 0 and 1 skip this check.
+            ' than MDB and SQL skip this check.
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 GObj_DataHandler.CheckDb("Enumerator")
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

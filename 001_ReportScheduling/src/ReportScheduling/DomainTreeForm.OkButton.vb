@@ -155,8 +155,8 @@ Partial Friend Class DomainTreeForm
                                 Exit Sub
                             End If
 
-                            ' Only BackEndDatabase values 0 and 1 apply the profile. Any other
-                            ' value applies nothing, yet the dialog still closes with OK.
+                            ' Only BackEndDatabase values MDB and SQL apply the profile. Any
+                            ' other value applies nothing, yet the dialog still closes with OK.
                             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                                 Call ApplyScanProfileToSelectedReports(tvwApplyToReports, _hostInputOption, strscanprofile, scanProfileType)
                             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

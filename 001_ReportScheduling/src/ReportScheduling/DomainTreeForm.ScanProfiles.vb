@@ -358,8 +358,8 @@ ErrHnd:
 
             blnRecordsetopen = False
 
-            ' Only BackEndDatabase values 0 and 1 are handled. Any other value leaves
-            ' blnTargetHasChildren False and nothing is written.
+            ' Only BackEndDatabase values MDB and SQL are handled. Any other value
+            ' leaves blnTargetHasChildren False and nothing is written.
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
 
                 objADOConnection = CreateObject("ADODB.Connection")

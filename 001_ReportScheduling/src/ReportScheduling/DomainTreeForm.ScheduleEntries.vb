@@ -6,8 +6,8 @@ Namespace ReportScheduling
 
         ''' <summary>
         ''' For each child of p_Node, whose Name is the STab key, deletes that tab's tblSchedules
-        ''' rows and inserts one row per node of objTreeView. Backend values other than 0 and 1
-        ''' leave the connection unopened, so nothing is saved.
+        ''' rows and inserts one row per node of objTreeView. Backend values other than MDB and
+        ''' SQL leave the connection unopened, so nothing is saved.
         ''' </summary>
         Private Sub SaveScheduleEntries(ByRef p_Node As Object, ByRef objTreeView As Object, ByRef p_SaveHostInputOption As Boolean, ByRef p_HostInputOption As ReportConstants.HostInputOption2, Optional ByVal p_sportSpeed As String = "", Optional ByVal p_TabType As ReportConstants.HostListType = ReportConstants.HostListType.spTypeUnknown)
 
@@ -34,7 +34,7 @@ Namespace ReportScheduling
                 bConnected = DatabaseHelper.OpenConnection(conSelSer, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
             ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.SQL Then
                 bConnected = DatabaseHelper.OpenDBConnectionEx(conSelSer, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
-                ' mTbl stays empty for backend 0, so there the table name is plain tblSchedules.
+                ' mTbl stays empty for backend MDB, so there the table name is plain tblSchedules.
                 mTbl = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
             End If
             '-----------------------------------------------------------------------------------------------------------------------------------

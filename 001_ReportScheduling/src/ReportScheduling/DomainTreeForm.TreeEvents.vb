@@ -54,8 +54,8 @@ Partial Friend Class DomainTreeForm
             optScanOption1.Checked = True
         End If
 
-        ' The add strip shows only for enumeration mode 1 with the network option. The same rule
-        ' is repeated in OnScanOptionChanged and both must stay in step.
+        ' The add strip shows only for ActiveDirectory enumeration mode with the network option.
+        ' The same rule is repeated in OnScanOptionChanged and both must stay in step.
         If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And optScanOption0.Checked = True Then
             addstrip.Visible = True
         Else

@@ -250,8 +250,8 @@ Friend Class DomainsForm
 
         Me.Refresh()
 
-        ' Mode 1 is the only mode that cmdAddDomain_Click acts on. For other modes the strip is
-        ' hidden.
+        ' ActiveDirectory is the only mode that cmdAddDomain_Click acts on. For other modes the
+        ' strip is hidden.
         If (ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory) Then
             'Case 0 'Via ADS
             AddDomainButton.Visible = True
@@ -623,7 +623,7 @@ ErrHand:
 
         Try
             ' This matches the Load check, so the button does nothing except show a message
-            ' outside mode 1.
+            ' outside ActiveDirectory mode.
             If ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory Then
                 Dim strComputerName As String = ""
                 Dim blnWithCancelOption As Boolean = False

@@ -25,8 +25,8 @@ Partial Friend Class EnterpriseForm
         ' The user is asked once, before any tab is processed. The answer decides whether the
         ' "Domains-Trust" tab is rewritten.
         blnIncludeTrusts = WarnAboutTrustedDomains(tvwApplyToReports, gobjReportInfo.IsDomainReport)
-        ' Only back ends 0 and 1 open a connection. Any other value leaves blnConnected False, and
-        ' nothing is saved.
+        ' Only back ends MDB and SQL open a connection. Any other value leaves blnConnected False,
+        ' and nothing is saved.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             objConnection = CreateObject("ADODB.Connection")
             blnConnected = NTFSAuditorCommon.mGlob.OpenConnection(objConnection, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
@@ -354,7 +354,8 @@ ErrHandler:
         Else
             optScanOption1.Checked = True
         End If
-        ' The add toolbar appears only in enumeration mode 1 with the network option selected.
+        ' The add toolbar appears only in ActiveDirectory enumeration mode with the network
+        ' option selected.
         If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.ActiveDirectory And optScanOption0.Checked = True Then
             addstrip.Visible = True
         Else

@@ -168,8 +168,8 @@ L0:
             mObjEnum = New NTFSAuditorManager.Enumerator
             mObjEnum.GObj_DataHandler = StartupHelpers.GObj_DataHandler
 
-            ' Only values 0 and 1 run a table check; any other value goes straight to collection
-            ' with no check.
+            ' Only values MDB and SQL run a table check; any other value goes straight to
+            ' collection with no check.
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 StartupHelpers.GObj_DataHandler.CheckDb("Enumerator")
             ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

@@ -96,8 +96,8 @@ Partial Friend Class PowerExportForm
         If lvwSelectedAccounts.Items.Count > 0 Then
 
             If lvwSelectedAccounts.SelectedItems.Count > 0 Then
-                ' Only the values 0 and 1 delete from the database. Any other value still removes
-                ' the list item.
+                ' Only the values MDB and SQL delete from the database. Any other value still
+                ' removes the list item.
                 If BackEndDatabase = mGlob.DatabaseOption.MDB Then
                     Zap("tblAccountsList", StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"), "[ReportID] = " & Quotes(tvwReports.SelectedNode.Name) & " And [Account Name] = " & Quotes(lvwSelectedAccounts.SelectedItems(0).Text))
                 ElseIf BackEndDatabase = mGlob.DatabaseOption.SQL Then

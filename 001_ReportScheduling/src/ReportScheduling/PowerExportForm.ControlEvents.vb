@@ -147,8 +147,8 @@ Partial Friend Class PowerExportForm
             LoadHostNamesForEnumeration(Me.tvwReports.SelectedNode.Name, "Reports-Enumeration-UserGroups")
 
 
-            ' Backend 0 uses DbName for the enumerator database, every other backend uses
-            ' SingleSQLDbName. The same choice is repeated below.
+            ' Backend MDB uses DbName for the enumerator database, every other backend
+            ' uses SingleSQLDbName. The same choice is repeated below.
             LoadAccountTypeFilter(Me.lvwAccountsList, Me.tvwReports.SelectedNode.Name, CStr(IIf(NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, StartupHelpers.GObj_DataHandler.DbName("Enumerator"), StartupHelpers.GObj_DataHandler.SingleSQLDbName("Enumerator"))))
 
 
@@ -471,8 +471,8 @@ Partial Friend Class PowerExportForm
         ' Nothing is written unless the criteria dialog marked the cached settings as changed.
         If _accountCache.IsDirty = True Then
 
-            ' Backend 0 opens an ADODB connection and leaves the table name empty. Backend 1 opens
-            ' the SQL connection and resolves its table name. Any other backend value leaves
+            ' Backend MDB opens an ADODB connection and leaves the table name empty. Backend SQL
+            ' opens the SQL connection and resolves its table name. Any other backend value leaves
             ' DBOpen False.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 Dbs = CreateObject("ADODB.Connection")

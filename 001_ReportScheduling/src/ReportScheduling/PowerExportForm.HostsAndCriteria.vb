@@ -30,8 +30,8 @@ Partial Friend Class PowerExportForm
         End If
 
 
-        ' A BackEndDatabase value other than 0 or 1 leaves IsConnected False, so nothing is loaded
-        ' or closed.
+        ' A BackEndDatabase value other than MDB or SQL leaves IsConnected False, so nothing is
+        ' loaded or closed.
         If IsConnected Then
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 RS = CreateObject("ADODB.Recordset")

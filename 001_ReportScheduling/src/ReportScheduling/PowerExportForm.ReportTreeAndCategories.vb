@@ -36,8 +36,8 @@ Partial Friend Class PowerExportForm
         ' it.
         DatabaseHelper.LockWindowUpdate(objListView.Handle.ToInt32)
 
-        ' Backend 0 opens a connection by database name and uses bare table names. Backend 1 uses
-        ' the Ex helpers and prefixes table names with strDBPath. For any other value no
+        ' Backend MDB opens a connection by database name and uses bare table names. Backend SQL
+        ' uses the Ex helpers and prefixes table names with strDBPath. For any other value no
         ' connection opens and nothing is loaded.
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             objTempConnection = CreateObject("ADODB.Connection")

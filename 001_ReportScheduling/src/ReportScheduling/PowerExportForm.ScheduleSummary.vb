@@ -311,9 +311,9 @@ Partial Friend Class PowerExportForm
 
         StrReportID = VB.Left(StrReportID, Len(StrReportID) - 1)
 
-        ' Backend 0 opens an ADODB connection with no table prefix, and backend 1 uses the SQL
-        ' helper plus a resource prefix. Any other value leaves IsInsertIntoTable False, so
-        ' nothing is deleted.
+        ' Backend MDB opens an ADODB connection with no table prefix, and backend SQL uses the
+        ' SQL helper plus a resource prefix. Any other value leaves IsInsertIntoTable False,
+        ' so nothing is deleted.
         If (NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB) Then
             connection = CreateObject("ADODB.Connection")
 

@@ -53,8 +53,8 @@ Partial Friend Class PowerExportForm
         mblnRSOpened = False
         strQuery = String.Empty
 
-        ' BackEndDatabase 0 uses the ADODB path and 1 uses the SQL path. Any other value opens
-        ' nothing and yields an empty string.
+        ' BackEndDatabase MDB uses the ADODB path and SQL uses the SQL path. Any other value
+        ' opens nothing and yields an empty string.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             mCn = CreateObject("ADODB.Connection")
             mblnCNOpened = (NTFSAuditorCommon.mGlob.OpenConnection(mCn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")))

@@ -39,7 +39,7 @@ Partial Friend Class PowerExportForm
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then
             connectionOpened = DatabaseHelper.OpenDBConnectionEx(pObjConn, StartupHelpers.GObj_DataHandler.SingleSQLDbName("TempScheduleInfo"))
             ' For the single SQL database the table name gets this prefix inside the brackets. For
-            ' backend 0 it stays empty, so the plain table name is used.
+            ' backend MDB it stays empty, so the plain table name is used.
             strTable = StartupHelpers.GObj_DataHandler.GetTableResName("TempScheduleInfo")
         End If
 
@@ -131,7 +131,7 @@ Partial Friend Class PowerExportForm
             pObjConn = CreateObject("ADODB.Connection")
             'Open Database connection 
             bStat = NTFSAuditorCommon.mGlob.OpenConnection(pObjConn, StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo"))
-            ' For backend 0 this object is replaced by the result of Execute inside the loop.
+            ' For backend MDB this object is replaced by the result of Execute inside the loop.
             pObjRS = CreateObject("ADODB.Recordset")
 
         ElseIf ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

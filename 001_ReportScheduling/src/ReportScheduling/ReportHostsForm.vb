@@ -408,8 +408,8 @@ CloseObjects:
         End If
 
         ' Scheduled dialogs read the TempScheduleInfo store, others the Schedule store. Only the
-        ' BackEndDatabase 1 branch sets strTableName; with 0 it stays empty and the queries use
-        ' bare table names.
+        ' BackEndDatabase SQL branch sets strTableName; with MDB it stays empty and the queries
+        ' use bare table names.
         If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             If gblnIsForSchdule = True Then
                 dbPath = StartupHelpers.GObj_DataHandler.DbName("TempScheduleInfo")

@@ -119,8 +119,8 @@ Partial Friend Class ResourcesForm
             StatusLayout.Visible = False
         End If
         SetDataHandler(Me, ComponentName)
-        ' A value of 0 checks the local database and 1 checks the SQL tables. Any other value
-        ' skips both checks.
+        ' A value of MDB checks the local database and SQL checks the SQL tables. Any other
+        ' value skips both checks.
         If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
             StartupHelpers.GObj_DataHandler.CheckDb(".")
         ElseIf NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL Then

@@ -44,8 +44,8 @@ Friend Class ScheduleForm
     strExportPath = Nothing
     Dim strTabName As String = String.Empty
 
-    ' Back end 0 opens the schedule database by name. Back end 1 opens the single SQL database and
-    ' prefixes each table with GetTableResName("Schedule").
+    ' Back end MDB opens the schedule database by name. Back end SQL opens the single SQL database
+    ' and prefixes each table with GetTableResName("Schedule").
     If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
       con = CreateObject("ADODB.Connection")
       bResult = NTFSAuditorCommon.mGlob.OpenConnection(con, StartupHelpers.GObj_DataHandler.DbName("Schedule"))

@@ -1224,7 +1224,7 @@ Err_Init:
                 If Not (objConnectionObject Is Nothing) Then
                     ' The function returns True only when it actually closed an open connection.
                     ' Otherwise it does nothing unless the backend is SQL Server (BackEndDatabase
-                    ' = 1).
+                    ' = SQL).
                     If objConnectionObject.State = ConnectionState.Open Then
                         objConnectionObject.Close()
                         CloseSQLConnection = True

@@ -26,9 +26,9 @@ ByRef ABWithSelectedPicture As Boolean, ByRef AStr_SelPict As String, Optional B
             Else
                 lDomainName = AStr_DomainName
             End If
-            ' BackEndDatabase 0 selects the local ARKMain.lst file opened through ADO; any other
-            ' value uses the per-machine named connection. The recordset and close calls below
-            ' must follow the same choice.
+            ' BackEndDatabase MDB selects the local ARKMain.lst file opened through ADO; any
+            ' other value uses the per-machine named connection. The recordset and close calls
+            ' below must follow the same choice.
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                 lConn = CreateObject("ADODB.Connection")
                 lRSet = CreateObject("ADODB.Recordset")

@@ -129,7 +129,8 @@ ErrHandler1:
         Else
             optScanOption1.Checked = True
         End If
-        ' The add strip is shown only when EnumerationMode is 1 and the tree option is selected.
+        ' The add strip is shown only when EnumerationMode is ActiveDirectory and the tree
+        ' option is selected.
         If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory And optScanOption0.Checked = True Then
             addstrip.Visible = True
         Else

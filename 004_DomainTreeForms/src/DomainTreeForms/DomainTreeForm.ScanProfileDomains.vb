@@ -170,8 +170,8 @@ Partial Public Class DomainTreeForm
             ATTreeView.Nodes.Clear()
         End If
         ATTreeView.ImageList = Me.img16by16
-        ' Mode 0 fills from PopulateDomainTree and mode 1 from the connection manager. Any other
-        ' mode leaves the tree as cleared or as it was.
+        ' BrowserService mode fills from PopulateDomainTree and ActiveDirectory mode from the
+        ' connection manager. Any other mode leaves the tree as cleared or as it was.
         If NTFSAuditorCommon.ADConnectionManager.EnumerationMode = NTFSAuditorCommon.mGlob.ServerEnumeration.BrowserService Then
 
             PopulateDomainTree(ATTreeView, ABOnlyDomains, ABWithRoot, AStr_SelPict, AB_Forced)

@@ -27,8 +27,8 @@ Partial Public Class DomainTreeForm
 		' Redraw is frozen while many nodes change. Resume Next lets execution always reach the
 		' LockWindowUpdate(0) call below, which releases it.
 		LockWindowUpdate(Me.Handle.ToInt32)
-		' The value 0 selects the ADODB path. Other values use the Ex helpers, which also need the
-		' table-name prefix kept in stDB.
+		' The value MDB selects the ADODB path. Other values use the Ex helpers, which also need
+		' the table-name prefix kept in stDB.
 		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			connection = CreateObject("ADODB.Connection")
 			isConnected = NTFSAuditorCommon.mGlob.OpenConnection(connection, _dataHandler.DbName("TempScheduleInfo"))

@@ -26,8 +26,8 @@ Partial Public Class DomainTreeForm
 		ProfileType = NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown
 		Dim strResourceName As String = String.Empty
 
-		' BackEndDatabase 0 uses DbName with ADODB objects created here. Any other value uses the
-		' Ex helpers and a table resource name.
+		' BackEndDatabase MDB uses DbName with ADODB objects created here. Any other value uses
+		' the Ex helpers and a table resource name.
 		If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
 			strConnection = _dataHandler.DbName("Reports")
 		Else
@@ -35,7 +35,7 @@ Partial Public Class DomainTreeForm
 			strResourceName = _dataHandler.GetTableResName("Reports")
 		End If
 		
-		' strResourceName is filled only on the non-zero path, where it prefixes the table name
+		' strResourceName is filled only on the non-MDB path, where it prefixes the table name
 		' inside the brackets.
 		strTableName = "[" & strResourceName & "tblReportHostInputSettings]"
 		sSQL = " WHERE [Report Name] = " & DomainScanFunctions.Quotes(strReportName)

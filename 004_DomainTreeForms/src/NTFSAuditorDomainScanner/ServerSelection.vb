@@ -192,8 +192,8 @@ LoadErrHandler:
 
                 If oCompNode IsNot Nothing Then
 
-                    ' EnumerationMode 0 loads from the hosts list or database named below. Any
-                    ' other value goes through LoadComputersToTreeForAD.
+                    ' EnumerationMode BrowserService loads from the hosts list or database
+                    ' named below. Any other value goes through LoadComputersToTreeForAD.
                     If ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService Then
 
                         Dim nBackEndDatabase As Boolean
@@ -754,8 +754,8 @@ CheckExit:
     End Sub
 
     ''' <summary>
-    ''' Add Domains is offered only when EnumerationMode is 1 and the server option is chosen.
-    ''' optServers_CheckedChanged keeps this in step afterwards.
+    ''' Add Domains is offered only when EnumerationMode is ActiveDirectory and the server
+    ''' option is chosen. optServers_CheckedChanged keeps this in step afterwards.
     ''' </summary>
     Public Overrides Sub Load()
 
@@ -1338,8 +1338,9 @@ AddRootTreeNodeErrorHandler:
 
     End Sub
     ''' <summary>
-    ''' EnumerationMode 0 reads the host list or database. Mode 1 goes through directory binding and
-    ''' then reads the cached rows with AddNodes. Any other mode reads the cached rows directly.
+    ''' EnumerationMode BrowserService reads the host list or database. ActiveDirectory goes through
+    ''' directory binding and then reads the cached rows with AddNodes. Any other mode reads the
+    ''' cached rows directly.
     ''' Drawing stays locked for the whole fill, and the form is re-enabled at the end.
     ''' </summary>
     Public Sub FillTreeWithComputersEX(ByRef ATTreeView As TreeView, ByRef ANodeDomain As TreeNode, Optional ByRef ABWithSelectedPicture As Boolean = True, Optional ByRef AStr_SelPict As String = "greencomputer", Optional ByRef AStr_DomainName As String = "", Optional ByRef ABWithRoot As Boolean = True)
@@ -1836,8 +1837,8 @@ ByMeErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' This button is hidden in the designer. In mode 1, it refreshes the domains after a
-    ''' successful forest enumeration, without clearing the tree first.
+    ''' This button is hidden in the designer. In ActiveDirectory mode, it refreshes the
+    ''' domains after a successful forest enumeration, without clearing the tree first.
     ''' </summary>
     Private Sub cmdNewDirectoryContext_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNewContext.Click
         Try
@@ -1871,8 +1872,8 @@ ByMeErrorHandler:
 
     ''' <summary>
     ''' Clears the tree only when AB_Forced is set; otherwise domain nodes are appended to what is
-    ''' already there. EnumerationMode 0 lists domains from the user profile, and 1 lists them from
-    ''' the directory.
+    ''' already there. EnumerationMode BrowserService lists domains from the user profile, and
+    ''' ActiveDirectory lists them from the directory.
     ''' </summary>
     Public Sub FillTreeWithDomainsEX(ByRef ATTreeView As TreeView, ByRef ABOnlyDomains As Boolean, Optional ByRef ABWithRoot As Boolean = True, Optional ByRef AStr_SelPict As String = "computers", Optional ByRef AB_Forced As Boolean = False)
         Dim rootNode As TreeNode = Nothing
@@ -1916,8 +1917,8 @@ ByMeErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' In mode 1, calls GetBindingOptions with no domain, then refills the domains. Existing nodes
-    ''' are kept because AB_Forced is False.
+    ''' In ActiveDirectory mode, calls GetBindingOptions with no domain, then refills the domains.
+    ''' Existing nodes are kept because AB_Forced is False.
     ''' </summary>
     Private Sub tspAdd_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tspAdd.Click
         Try

@@ -95,8 +95,8 @@ Partial Public Class frmAccLoadDlg
                             ServerName = computername
                             ReferenceTreeNode = aNode
                             ISScanProfile = False
-                            ' Backend 0 stores results in the local ENUMERATION file; any other
-                            ' backend uses a database named after this machine, e.g.
+                            ' Backend MDB stores results in the local ENUMERATION file; any
+                            ' other backend uses a database named after this machine, e.g.
                             ' "NTFSSecurityAuditor-AUDIT01" on a machine called AUDIT01.
                             AddAllWksAccountsListToListView(aNode, computername, IIf(ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB, mGlob.CurrentPath(ENUMERATION, True), "NTFSSecurityAuditor-" & My.Computer.Name), False)
                         Else

@@ -701,8 +701,8 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
         Return retValue
     End Function
     ''' <summary>
-    ''' Connects to Master unless a database is named. An auth mode other than 0 or 1 leaves the
-    ''' connection string empty, so Open throws and the result is False.
+    ''' Connects to Master unless a database is named. An auth mode other than Windows or SQL
+    ''' authentication leaves the connection string empty, so Open throws and the result is False.
     ''' </summary>
     Function OpenSQLConnection(ByRef objConnectionObject As SqlConnection, Optional ByVal strDatabaseName As String = "Master") As Boolean
         Dim Ret As Boolean = False
@@ -808,7 +808,7 @@ Friend Class CleanupView : Inherits Pelvera.Office.Application.UI.FormView
     ''' <summary>
     ''' Disposes any connection passed in before replacing it, so the caller's old object must not
     ''' be reused. Returns False without an exception when no server name is set or the auth mode is
-    ''' neither 0 nor 1.
+    ''' neither Windows nor SQL authentication.
     ''' </summary>
     Public Shared Function NewOpenSQLConnection(ByVal databaseName As String, ByRef SQLCn As SqlConnection, Optional ByVal callingFunction As String = "") As Boolean
         Dim blnRetValue As Boolean = False
