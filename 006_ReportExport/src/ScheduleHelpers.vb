@@ -416,7 +416,7 @@ Friend Module ScheduleHelpers
             mSQLServerUserName = value
         End Set
     End Property
-    'Current Authentication Mode: Windows or SQL Authentication.
+    'Current Authentication Mode 0 - Windows , 1 - SQL Authentication.
 
     Public Property CurrentAuthMode() As Integer
         Get
