@@ -154,4 +154,15 @@ Public Class DataComTests
         Assert.Contains("Everyone", audited)
     End Sub
 
+    ' An inherit-only entry (Windows' "Subfolders and files only") does not apply to the folder itself.
+    <Fact>
+    Public Sub ApplyTo_InheritOnlyEntry_IsSubfoldersAndFilesOnly()
+        Dim rule As New System.Security.AccessControl.FileSystemAccessRule(New System.Security.Principal.SecurityIdentifier(AliceSid), System.Security.AccessControl.FileSystemRights.Modify,
+            System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit,
+            System.Security.AccessControl.PropagationFlags.InheritOnly, System.Security.AccessControl.AccessControlType.Allow)
+        Dim appliesTo As String = Nothing
+        Call New NTFSAuditorDataCom.BuiltinReports().GetObjectNameToWhichACLApplies(rule, appliesTo)
+        Assert.Equal("subfolders and files only", appliesTo.Trim())
+    End Sub
+
 End Class

@@ -599,7 +599,7 @@ Partial Public Class BuiltinReports
             ' Cleared first so that a value passed in by the caller never carries into the result.
             strAppliesTo = String.Empty
             'Check to see what is set for the APPLIES TO COMBO as the Propagation check value is dependent on the inheritance checks value
-            If (objAce.InheritanceFlags And InheritanceFlags.None) <> 0 Then
+            If (objAce.PropagationFlags And PropagationFlags.InheritOnly) <> 0 Then
                 bNoneChecked = True
             End If
 
@@ -612,11 +612,11 @@ Partial Public Class BuiltinReports
             End If
 
 
-            ' Worked results from the inheritance flags alone. With ContainerInherit and
+            ' Worked results without InheritOnly. With ContainerInherit and
             ' ObjectInherit set, the text is "This folder, subfolders and files". With
             ' ContainerInherit only, it is "This folder, subfolders". With ObjectInherit only, it
-            ' is "This folder, and files". With neither, it is "This folder only".
-            ' PropagationFlags are not consulted.
+            ' is "This folder, and files". With neither, it is "This folder only". An inherit-only
+            ' entry (PropagationFlags.InheritOnly) leaves out "This folder" and ends in "only".
             If bNoneChecked = False Then
 
                 If bOICIChecked = True Or bOIChecked = True Then
