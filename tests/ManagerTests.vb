@@ -201,6 +201,17 @@ Public Class ManagerTests
     End Sub
 
     <Fact>
+    Public Sub OpenExport_CsvOverAnExistingFile_FailsAsForMdb_AndKeepsTheFile()
+        Dim file As String = Path.Combine(folder, "Shares.CSV")
+        System.IO.File.WriteAllText(file, "old")
+        handler.Gstr_ExportPath = folder
+        handler.GStr_FileName = "Shares"
+        handler.Gstr_ExportFormat = "CSV"
+        Assert.False(handler.OpenExport())
+        Assert.Equal("old", System.IO.File.ReadAllText(file))
+    End Sub
+
+    <Fact>
     Public Sub ResourceCollect_Shares_StoresTheHostsSharesAndIsDone()
         handler.GStr_Resource = "Resources"
         handler.CheckDb("Resources")

@@ -208,10 +208,12 @@ DuplicateError:
         LStr_FileName = Me.Gstr_ExportPath & "\" & Me.GStr_FileName & "." & Me.Gstr_ExportFormat
 
         ' Output mode truncates, so the file is only opened when Dir finds no file of that name,
-        ' including read-only, hidden and system ones.
+        ' including read-only, hidden and system ones. An existing file stops the export with
+        ' False, as for MDB.
         If Len(Dir(LStr_FileName, FileAttribute.ReadOnly + FileAttribute.Hidden + FileAttribute.System)) = 0 Then
             FileOpen(LnIn_FileHandler, LStr_FileName, OpenMode.Output)
         Else
+            WriteCsvReport = False
             Exit Function
         End If
         Print(LnIn_FileHandler, DatabaseHelpers.DoubleQuotes(DisplayTab) & ",")
