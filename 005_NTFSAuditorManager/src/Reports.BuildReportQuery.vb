@@ -30,14 +30,14 @@ Partial Public Class Reports
 
             If strLayout = "Report1" Then
                 strFromQuery = " From tblTrust Where " & _
-                    "DomainName in  (Select detail1 from tblReportConfig Where detail1 <> null)"
+                    "DomainName in  (Select detail1 from tblReportConfig Where detail1 is not null)"
             ElseIf strLayout = "Report2" Then
                 ' Joins tblDomainMaster on both DomainName and ServerName to reach OSType. Each
                 ' detail row pairs only with the master row of its own domain and server.
                 strFromQuery = " From tblOSDetails,tblDomainMaster Where " & _
                     "tblOSDetails.DomainName = tblDomainMaster.DomainName  And " & _
                     "tblOSDetails.ServerName = tblDomainMaster.ServerName  And " & _
-                    "tblOSDetails.DomainName in  (Select detail1 from tblReportConfig Where detail1 <> null)"
+                    "tblOSDetails.DomainName in  (Select detail1 from tblReportConfig Where detail1 is not null)"
             ElseIf strLayout = "Report3" Then
                 ' Machines whose OSType begins with "Error" are kept even when that type was not
                 ' selected. The parentheses keep them inside the domain filter.
@@ -57,14 +57,14 @@ Partial Public Class Reports
                 strFromQuery = " From tblAppServers,tblDomainMaster Where " & _
                    "tblAppServers.DomainName = tblDomainMaster.DomainName  And " & _
                    "tblAppServers.ServerName = tblDomainMaster.ServerName  And ( " & _
-                   "OSType in (Select Name from tblReportConfig Where Name <> null) or OSType like 'Error%') And " & _
-                   "tblAppServers.DomainName in  (Select detail1 from tblReportConfig Where detail1 <> null)"
+                   "OSType in (Select Name from tblReportConfig Where Name is not null) or OSType like 'Error%') And " & _
+                   "tblAppServers.DomainName in  (Select detail1 from tblReportConfig Where detail1 is not null)"
             ElseIf strLayout = "Report6" Then
                 strFromQuery = " From tblService,tblDomainMaster Where " & _
                    "tblService.DomainName = tblDomainMaster.DomainName  And " & _
                    "tblService.ServerName = tblDomainMaster.ServerName And ( " & _
-                   "OSType in (Select Name from tblReportConfig Where Name <> null) or OSType like 'Error%') And " & _
-                   "tblService.DomainName in (Select detail1 from tblReportConfig Where detail1 <> null)"
+                   "OSType in (Select Name from tblReportConfig Where Name is not null) or OSType like 'Error%') And " & _
+                   "tblService.DomainName in (Select detail1 from tblReportConfig Where detail1 is not null)"
             ElseIf strLayout = "Report7" Then
                 ' A row passes the status test if its AuditStatus is selected, or if either
                 ' AuditStatus or OSType begins with "Error". The OS-type test separately lets
@@ -72,10 +72,10 @@ Partial Public Class Reports
                 strFromQuery = " From tblAudit,tblDomainMaster Where " & _
                 "tblAudit.DomainName = tblDomainMaster.DomainName And " & _
                  "tblAudit.ServerName = tblDomainMaster.ServerName And " & _
-                 "tblAudit.DomainName in (Select detail1 from tblReportConfig Where detail1 <> null) And " & _
-                 "(Auditstatus in (Select detail from tblreportconfig where detail <> null) Or " & _
+                 "tblAudit.DomainName in (Select detail1 from tblReportConfig Where detail1 is not null) And " & _
+                 "(Auditstatus in (Select detail from tblreportconfig where detail is not null) Or " & _
                   "AuditStatus like 'Error%' or ostype like 'Error%') And " & _
-                  "(OSType in (Select name from tblreportconfig where name <> null) or ostype like 'Error%')"
+                  "(OSType in (Select name from tblreportconfig where name is not null) or ostype like 'Error%')"
             ElseIf strLayout = "Report8" Then
 
                 Dim strTypesRep8 As String = "", strTYPE As String = "", iRep8 As Short, Criteria1() As String
@@ -117,10 +117,10 @@ Partial Public Class Reports
                 ' server name. Every tbluser, share and Report3xx branch repeats this pattern, so
                 ' any edit has to keep the grouping the same.
                 strFromQuery = " From tbluser where " & _
-                  "(type in (Select name from tblReportConfig where name <> null)" & If(strTYPE = "", "", " or " & strTYPE) & ") And " & _
+                  "(type in (Select name from tblReportConfig where name is not null)" & If(strTYPE = "", "", " or " & strTYPE) & ") And " & _
                   "ReportID = 'Report8' And " & _
-                  "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                  "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                  "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                  "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
 
 
             ElseIf strLayout = "Report9" Then
@@ -128,11 +128,11 @@ Partial Public Class Reports
                 ' apart. Each branch's ReportID must stay equal to its layout name, or the report
                 ' reads another report's rows.
                 strFromQuery = " From tbluser where " & _
-                  "(type in (Select name from tblReportConfig where name <> null) or " & _
+                  "(type in (Select name from tblReportConfig where name is not null) or " & _
                   "UserName like 'Error:%') And " & _
                   "ReportID = 'Report9' And " & _
-                  "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                  "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                  "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                  "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
 
             ElseIf strLayout = "Report10" Then
 
@@ -156,11 +156,11 @@ Partial Public Class Reports
                 strType = If(strTypesRep10 = "", "(Null)", "(" & strTypesRep10 & ")")
 
                 strFromQuery = " From tbluser where " & _
-                  "(type in (Select name from tblReportConfig where name <> null) or " & _
+                  "(type in (Select name from tblReportConfig where name is not null) or " & _
                   "(GroupName like 'Error%' and Type in " & strType & ")) And " & _
                   "ReportID = 'Report10' And " & _
-                  "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                  "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                  "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                  "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
 
             ElseIf strLayout = "Report11" Then
                 ' And binds tighter than Or, so this reads (type And Status) Or UserName like
@@ -168,19 +168,19 @@ Partial Public Class Reports
                 ' test and ReportID 'Report11'. Report12 and Report15 follow the same shape with
                 ' AccountStatus and Privilege.
                 strFromQuery = " From tbluser where " & _
-                  "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                  "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ') and " & _
-                  "(type in (Select name from tblReportConfig where name <> null) And " & _
-                  "Status in (Select detail from tblReportConfig where detail <> null) or " & _
+                  "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                  "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ') and " & _
+                  "(type in (Select name from tblReportConfig where name is not null) And " & _
+                  "Status in (Select detail from tblReportConfig where detail is not null) or " & _
                   "UserName like 'Error%') And " & _
                   "ReportID = 'Report11'"
 
             ElseIf strLayout = "Report12" Then
                 strFromQuery = " From tbluser where " & _
-                   "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                  "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ') And " & _
-                   "(type in (Select name from tblReportConfig where name <> null) And " & _
-                   "AccountStatus in (Select detail from tblReportConfig where detail <> null) or " & _
+                   "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                  "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ') And " & _
+                   "(type in (Select name from tblReportConfig where name is not null) And " & _
+                   "AccountStatus in (Select detail from tblReportConfig where detail is not null) or " & _
                    "UserName like 'Error%') And " & _
                    "ReportID = 'Report12'"
             ElseIf strLayout = "Report13" Then
@@ -189,34 +189,34 @@ Partial Public Class Reports
                 ' are not filtered by type or PwdStatus.
                 strFromQuery = " From tbluser where " & _
                     "(UserName like 'Error%' and ReportID = 'Report13' and " & _
-                   "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                  "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')) or " & _
-                   "((DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                  "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ') And " & _
-                   "type in (Select name from tblReportConfig where name <> null) And " & _
-                   "(PwdStatus in (Select detail from tblReportConfig where detail <> null) And ReportID = 'Report13'))"
+                   "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                  "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')) or " & _
+                   "((DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                  "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ') And " & _
+                   "type in (Select name from tblReportConfig where name is not null) And " & _
+                   "(PwdStatus in (Select detail from tblReportConfig where detail is not null) And ReportID = 'Report13'))"
             ElseIf strLayout = "Report114" Then
                 ' There are three Or'd groups: rows with 'No members found', error rows, and rows
                 ' with a selected type. All three require ReportID 'Report114', the scope test and
                 ' a trimmed GroupName found in detail. Trimming lets padded group names still
                 ' match the configured values.
                 strFromQuery = " From tbluser where " & _
-                    "(UserName = 'No members found' and ReportID = 'Report114' And trim(GroupName) in (Select detail from tblReportConfig where detail <> null) and " & _
-                    "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                    "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')) or " & _
-                     "(UserName like 'Error%' and ReportID = 'Report114' And trim(GroupName) in (Select detail from tblReportConfig where detail <> null) and " & _
-                    "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                    "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')) or " & _
-                    "((DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                    "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ') And " & _
-                    "type in (Select name from tblReportConfig where name <> null) And " & _
-                    "(trim(GroupName) in (Select detail from tblReportConfig where detail <> null) And ReportID = 'Report114'))"
+                    "(UserName = 'No members found' and ReportID = 'Report114' And trim(GroupName) in (Select detail from tblReportConfig where detail is not null) and " & _
+                    "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                    "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')) or " & _
+                     "(UserName like 'Error%' and ReportID = 'Report114' And trim(GroupName) in (Select detail from tblReportConfig where detail is not null) and " & _
+                    "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                    "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')) or " & _
+                    "((DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                    "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ') And " & _
+                    "type in (Select name from tblReportConfig where name is not null) And " & _
+                    "(trim(GroupName) in (Select detail from tblReportConfig where detail is not null) And ReportID = 'Report114'))"
             ElseIf strLayout = "Report15" Then
                 strFromQuery = " From tbluser where " & _
-                   "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) or " & _
-                  "ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ') And " & _
-                  "(type in (Select name from tblReportConfig where name <> null) And " & _
-                  "Privilege in (Select detail from tblReportConfig where detail <> null) or " & _
+                   "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) or " & _
+                  "ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ') And " & _
+                  "(type in (Select name from tblReportConfig where name is not null) And " & _
+                  "Privilege in (Select detail from tblReportConfig where detail is not null) or " & _
                   "UserName like 'Error%') And " & _
                   "ReportID = 'Report15'"
 
@@ -428,28 +428,28 @@ Partial Public Class Reports
 
             ElseIf strLayout = "Report301" Then
                 strFromQuery = " From tblLoggedOnUsers where " & _
-                "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) " & _
-                " or ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) " & _
+                " or ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
             ElseIf strLayout = "Report302" Then
                 strFromQuery = " From tblPrinter where " & _
-                "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) " & _
-                " or ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) " & _
+                " or ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
             ElseIf strLayout = "Report303" Then
                 strFromQuery = " From tblDrive where " & _
-                "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) " & _
-                " or ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) " & _
+                " or ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
             ElseIf strLayout = "Report304" Then
                 strFromQuery = " From tblScheduledTasks where " & _
-                "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) " & _
-                " or ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) " & _
+                " or ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
             ElseIf strLayout = "Report305" Then
                 strFromQuery = " From tblInstalledApps where " & _
-                "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) " & _
-                " or ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) " & _
+                " or ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
             ElseIf strLayout = "Report318" Then
                 strFromQuery = " From tblPrivileges where " & _
-                "(DomainName in (Select detail1 from tblReportConfig where detail1 <> null) " & _
-                " or ServerName in (Select detail1 from tblReportConfig where detail1 <> null) and DomainName = ' ')"
+                "(DomainName in (Select detail1 from tblReportConfig where detail1 is not null) " & _
+                " or ServerName in (Select detail1 from tblReportConfig where detail1 is not null) and DomainName = ' ')"
             ElseIf IsSearchReport Then
                 ' Search reports always filter on [Folder Path], whatever columns the property
                 ' table joins on.

@@ -167,7 +167,7 @@ Partial Public Class Reports
         dbs = CreateObject("ADODB.Connection")
 
         dbs.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _dataHandler.DbName("Reports"))
-        rs.Open("Select detail from tblReportConfig where detail <> null", dbs, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
+        rs.Open("Select detail from tblReportConfig where detail is not null", dbs, DatabaseHelpers.AdoCursorType.adOpenForwardOnly, DatabaseHelpers.AdoLockType.adLockReadOnly)
         BuildAccountCriteria = " ("
         Do While Not rs.EOF
             ' The IIf treats the text " (" as the sign that this is the first term, so " or " goes
@@ -238,7 +238,7 @@ Partial Public Class Reports
             From = " From tblOSDetails,tblDomainMaster Where tblOSDetails.DomainName = tblDomainMaster.DomainName " & _
                             " And tblOSDetails.ServerName = tblDomainMaster.ServerName " & _
                             " And tblOSDetails.ServerName in " & _
-                            " (Select detail1 from tblReportConfig Where detail1 <> null)"
+                            " (Select detail1 from tblReportConfig Where detail1 is not null)"
 
 
         Else
@@ -260,9 +260,9 @@ Partial Public Class Reports
 
                     From = " From tblAppServers,tblDomainMaster Where tblAppServers.DomainName = tblDomainMaster.DomainName " & _
                                     " And tblAppServers.ServerName = tblDomainMaster.ServerName " & _
-                                    " And ( OSType in (Select Name from tblReportConfig Where Name <> null) or OSType like 'Error%')" & _
+                                    " And ( OSType in (Select Name from tblReportConfig Where Name is not null) or OSType like 'Error%')" & _
                                     " And tblAppServers.ServerName in " & _
-                                    " (Select detail1 from tblReportConfig Where detail1 <> null)"
+                                    " (Select detail1 from tblReportConfig Where detail1 is not null)"
 
                 Else
                     Report6 = String.Equals(Replace(_dataHandler.GStr_Tab, "Reports-", ""), "Report6")
@@ -272,9 +272,9 @@ Partial Public Class Reports
 
                         From = " From tblService,tblDomainMaster Where tblService.DomainName = tblDomainMaster.DomainName " & _
                                         " And tblService.ServerName = tblDomainMaster.ServerName" & _
-                                        " And ( OSType in (Select Name from tblReportConfig Where Name <> null) or OSType like 'Error%')" & _
+                                        " And ( OSType in (Select Name from tblReportConfig Where Name is not null) or OSType like 'Error%')" & _
                                         " And tblService.ServerName in" & _
-                                        " (Select detail1 from tblReportConfig Where detail1 <> null)"
+                                        " (Select detail1 from tblReportConfig Where detail1 is not null)"
 
                     Else
                         Report7 = String.Equals(Replace(_dataHandler.GStr_Tab, "Reports-", ""), "Report7")
@@ -285,9 +285,9 @@ Partial Public Class Reports
                             From = " From tblAudit,tblDomainMaster Where tblAudit.DomainName = tblDomainMaster.DomainName" & _
                                             " And tblAudit.ServerName = tblDomainMaster.ServerName" & _
                                             " And tblAudit.ServerName in" & _
-                                            " (Select detail1 from tblReportConfig Where detail1 <> null)" & _
-                                            " And (Auditstatus in (Select detail from tblreportconfig where detail <> null) Or AuditStatus like 'Error%' or ostype like 'Error%')" & _
-                                            " And (OSType in (Select name from tblreportconfig where name <> null) or ostype like 'Error%')"
+                                            " (Select detail1 from tblReportConfig Where detail1 is not null)" & _
+                                            " And (Auditstatus in (Select detail from tblreportconfig where detail is not null) Or AuditStatus like 'Error%' or ostype like 'Error%')" & _
+                                            " And (OSType in (Select name from tblreportconfig where name is not null) or ostype like 'Error%')"
 
                         End If
 
