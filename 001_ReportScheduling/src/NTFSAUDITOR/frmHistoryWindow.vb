@@ -150,8 +150,8 @@ Public Class frmHistoryWindow
                     Dim fparent As String = String.Empty
                     If HistoryGrid.RowCount > 0 Then
                         fparent = HistoryGrid.Rows(e.RowIndex).Cells("ExportPath").Value
-                        HistoryGrid.Rows.RemoveAt(e.RowIndex)
-                        Call ShowProcessingDialog("CleanItemHistory")
+                        ' DoCleanUp removes the clicked row (the click selected it), its folder and its records.
+                        Call ShowProcessingDialog("ClearItemHistory")
                     End If
                 End If
             End If
