@@ -86,7 +86,7 @@ Partial Friend Class ArchiveExportForm
 
     Private Sub LoadHostsForReport(ByRef ReportName As String)
 
-        Dim RSfoundERROR As Boolean
+        Dim RSfoundERROR As Boolean = True ' stays True, so no folders are collected, when the store or its host list does not open
         Dim icount As Short
         Dim objADOConnection1 As Object
         Dim objFolderPaths As Object = Nothing
