@@ -99,4 +99,24 @@ Public Class MailerTests
         End Try
     End Sub
 
+    ''' <summary>A built-in report's E-mail (001): the dialog filled in and Send, the mail goes out and the call says it was sent.</summary>
+    <Fact>
+    Public Sub ReportMailedFromItsDialog_IsReportedAsSent()
+        Dim server As New SmtpListener
+        Try
+            ConfigArchiveTests.WhenShown(Function(f) f.Text = "E-mail Report",
+                                         Sub(f)
+                                             Dim boxes = f.Controls.OfType(Of Windows.Forms.TextBox)().ToArray() ' SMTP server, from, to
+                                             boxes(0).Text = "127.0.0.1" : boxes(1).Text = "auditor@corp.example" : boxes(2).Text = "admin@corp.example"
+                                             f.Controls.OfType(Of Windows.Forms.Button)().First(Function(b) b.Text = "Send").PerformClick()
+                                         End Sub)
+            Dim report As New NTFSAUDITOR.frmBuiltinReport With {.ReportHeaderName = "Share Permissions"}
+            Assert.True(ReportScheduling.DatabaseHelper.EmailReportViewerDataEXForPermissionData(report, ReportTable(), "", "Nothing", "Nothing", False, True))
+            Assert.Equal(1, server.Messages.Count)
+            report.Dispose()
+        Finally
+            server.Stop()
+        End Try
+    End Sub
+
 End Class

@@ -155,6 +155,8 @@ Partial Module DatabaseHelper
             End If
             LockWindowUpdate(0)
             intDialogResult = ObjMailer.ShowEmailDialog(Ds1.Tables("ResultTable"))
+            ' Only a mail sent from the dialog counts as success.
+            If intDialogResult = EMailStaus.Success Then shRetVal = 1
             ' Settings are stored only for dialog results 2 or 0, and only when a sender address
             ' was entered.
             If (intDialogResult = 2 Or intDialogResult = 0) AndAlso Not String.IsNullOrEmpty(ObjMailer.FromAddress) Then
@@ -252,6 +254,8 @@ Partial Module DatabaseHelper
 
             LockWindowUpdate(0)
             intDialogResult = ObjMailer.ShowEmailDialog(DtResultTable)
+            ' Only a mail sent from the dialog counts as success.
+            If intDialogResult = EMailStaus.Success Then shRetVal = 1
             If (intDialogResult = 2 Or intDialogResult = 0) AndAlso Not String.IsNullOrEmpty(ObjMailer.FromAddress) Then
                 StoreConfigSettings(ObjMailer.SMTPServerName, ObjMailer.FromAddress)
             End If
