@@ -153,6 +153,26 @@ Public Class PowerSearchTests
         wizard.Close()
     End Sub
 
+    ''' <summary>A saved search whose stored row includes users, local and global groups, opened for editing: the wizard has all three account types.</summary>
+    <Fact>
+    Public Sub SavedSearchOfUsersAndGroups_OpenedForEditing_KeepsTheAccountTypes()
+        Dim name As String = "i24 types " & Guid.NewGuid().ToString("N").Substring(0, 4)
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & StartupHelpers.GObj_DataHandler.DbName("Power Search").Replace("\", "/"))
+            cn.Open()
+            Using cmd As New Mono.Data.Sqlite.SqliteCommand("INSERT INTO tblSearchReports (TaskName, Type, [Inheritance Mode], [User], LocalGroup, GlobalGroup, ReportType) VALUES (@p, 'N', 0, 'Y', 'Y', 'Y', 'DACL')", cn)
+                cmd.Parameters.AddWithValue("@p", name)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim wizard As New frmPowerSearchWizard("DACL")
+        wizard.BRSelectionInfoObject = New BuiltinReportSelectionInfo With {.ReportCategory = "Power Search", .IspermissionReport = True, .IsSearchReport = True, .IsDialogCancelled = True}
+        wizard.ASACLInfo = New AuditInfoSelection
+        wizard.Show()
+        wizard.LoadExistingSearch(name)
+        Assert.Equal({True, True, True}, {wizard.IsUser, wizard.IsLocalGroup, wizard.IsGlobalGroup})
+        wizard.Close()
+    End Sub
+
     Private Shared Function Controls(ByVal owner As Control) As IEnumerable(Of Control)
         Return owner.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
     End Function

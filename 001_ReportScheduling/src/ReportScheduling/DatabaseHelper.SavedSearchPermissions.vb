@@ -189,7 +189,7 @@ Partial Module DatabaseHelper
     ''' Only the first matching row is read. Inside this method ReportName is the parameter, which
     ''' hides the module field of the same name.
     ''' </summary>
-    Public Sub GetReportDetails(ByVal ReportName As String, ByRef blnIsAllUsers As Boolean, ByRef iInheritanceMode As Integer, ByRef UserProfileName As String, Optional ByRef Description As String = Nothing, Optional ByRef User As Boolean = True, Optional ByVal LocalGroup As Boolean = True, Optional ByRef GlobalGroup As Boolean = True, Optional ByRef ReportType As String = "DACL", Optional ByRef IsBasic As String = Nothing)
+    Public Sub GetReportDetails(ByVal ReportName As String, ByRef blnIsAllUsers As Boolean, ByRef iInheritanceMode As Integer, ByRef UserProfileName As String, Optional ByRef Description As String = Nothing, Optional ByRef User As Boolean = True, Optional ByRef LocalGroup As Boolean = True, Optional ByRef GlobalGroup As Boolean = True, Optional ByRef ReportType As String = "DACL", Optional ByRef IsBasic As String = Nothing)
         Dim oConnection As Object = Nothing, oRecordset As Object = Nothing, blnOpencon As Boolean = False, Rst As Boolean = False
         Dim strTemp As String = String.Empty
         Dim strUser As String = String.Empty
@@ -225,6 +225,9 @@ Partial Module DatabaseHelper
                         ' Only a Type of "Y" marks an all-users report; any other value, including
                         ' empty, gives False.
                         blnIsAllUsers = IIf(strTemp = "Y", True, False)
+                        strUser = oRecordset("User").value.ToString
+                        strLocalGroup = oRecordset("LocalGroup").value.ToString
+                        strGlobalGroup = oRecordset("GlobalGroup").value.ToString
                         User = IIf(strUser = "Y", True, False)
                         LocalGroup = IIf(strLocalGroup = "Y", True, False)
                         GlobalGroup = IIf(strGlobalGroup = "Y", True, False)
