@@ -6,8 +6,8 @@ Partial Module DatabaseHelper
     ''' <summary>
     ''' Fills the tree with the servers stored for one domain. When ABWithRoot is set and
     ''' ANodeDomain is given, rows are grouped under DC_KEY and WK_KEY headings below the domain
-    ''' node. Otherwise the whole tree is cleared first. Any exception is caught and swallowed, so
-    ''' nodes added before a failure remain in the tree.
+    ''' node. Otherwise the whole tree is cleared first when no node is given. Any exception is
+    ''' caught and swallowed, so nodes added before a failure remain in the tree.
     ''' </summary>
     Public Sub AddNodesForUSERS(ByRef ATree As TreeView, _
                                 ByRef ANodeDomain As TreeNode, _
@@ -149,8 +149,9 @@ Partial Module DatabaseHelper
                             Loop
                         End If
                     Else
-                        ' This clears every node in the tree, not just the nodes of this domain.
-                        ATree.Nodes.Clear()
+                        ' Without a domain node this clears every node in the tree, not just this domain's.
+                        ' A domain node given stays, so the groups added under it are seen.
+                        If ANodeDomain Is Nothing Then ATree.Nodes.Clear()
 
                         If oRs.EOF Then
                             ATree.Nodes.Add("", "No Servers/Workstations found", "domainerror")

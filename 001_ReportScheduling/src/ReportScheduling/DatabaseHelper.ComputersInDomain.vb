@@ -179,7 +179,8 @@ Partial Module DatabaseHelper
             End If
         Else
             'Tree View Old Methods
-            ATree.Nodes.Clear()
+            ' A domain node given stays in the tree, so the groups added under it below are seen.
+            If ANodeDomain Is Nothing Then ATree.Nodes.Clear()
             If lObjRecordSet.EOF Then
                 ' When no computers are found, the tree gets a single node with an empty key.
                 ATree.Nodes.Add("", "No Servers/Workstations found", "domainerror")

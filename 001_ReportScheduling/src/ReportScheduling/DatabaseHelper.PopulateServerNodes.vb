@@ -86,8 +86,8 @@ Partial Module DatabaseHelper
                 mGlob.OpenRecordsetEx(CN, rs, "Select * from [MainDBtblServers] where [Domain Name]='" & Replace(sLocalDomainName, "'", "''") & "'")
             End If
         End If
-        ' Node mode groups computers under AlterNode. The other mode clears the whole tree first
-        ' and, when no node is given, lists computers at the top level without groups.
+        ' Node mode groups computers under AlterNode. The other mode, when no node is given,
+        ' clears the whole tree first and lists computers at the top level without groups.
         If DontApplySettingsCheck = True And Not AlterNode Is Nothing Then
             If rs.EOF Then
                 AlterNode.FirstNode.Text = "No Servers/Workstations found"
@@ -161,9 +161,9 @@ Partial Module DatabaseHelper
                 Loop
             End If
         Else
-            ' Every existing node is removed, including any domain nodes, before results are
-            ' shown.
-            theTreeview.Nodes.Clear()
+            ' Without a node every existing node is removed before results are shown. A node
+            ' given stays in the tree, so the groups added under it below are seen.
+            If AlterNode Is Nothing Then theTreeview.Nodes.Clear()
             If rs.EOF Then
                 ' An empty key is used because this message node never needs to be looked up.
                 theTreeview.Nodes.Add("", "No Servers/Workstations found", "domainerror")
