@@ -100,13 +100,12 @@ Partial Friend Class DomainTreeForm
                 If InStr(gobjReportInfo.ReportName, "|") <> 0 Then
                     Dim strmain, strsub As String
                     ' ReportName is split at the first "|". For "Main|Sub", the node gets key
-                    ' "Sub" and text "Main". Without a "|", the node is added by text only and its
-                    ' Name stays empty.
+                    ' "Sub" and text "Main". Without a "|", the report name is both key and text.
                     strmain = Mid(gobjReportInfo.ReportName, 1, InStr(gobjReportInfo.ReportName, "|") - 1)
                     strsub = Mid(gobjReportInfo.ReportName, InStr(gobjReportInfo.ReportName, "|") + 1)
                     tvwApplyToReports.Nodes.Add(strsub, strmain)
                 Else
-                    tvwApplyToReports.Nodes.Add(gobjReportInfo.ReportName)
+                    tvwApplyToReports.Nodes.Add(gobjReportInfo.ReportName, gobjReportInfo.ReportName)
                 End If
 
             End If
@@ -255,13 +254,13 @@ Partial Friend Class DomainTreeForm
                                     If gobjReportInfo.IsPermissionsReport = True Then
                                         Dim rptname As String = String.Empty
                                         Dim itr As Integer
-                                        ' After the loop rptname holds the Name of the last node,
-                                        ' or stays empty when the tree has none.
+                                        Dim strrptname As String = Nothing
+                                        ' Saves the option under the Name of every node, as the hosts
+                                        ' above are saved.
                                         For itr = 0 To tvwApplyToReports.Nodes.Count - 1
                                             rptname = tvwApplyToReports.Nodes(itr).Name
+                                            Call DatabaseHelper.SaveReportHostInputOption(rptname, strrptname, True, _hostInputOption, strscanprofile, scanProfileType)
                                         Next
-                                        Dim strrptname As String = Nothing
-                                        Call DatabaseHelper.SaveReportHostInputOption(rptname, strrptname, True, _hostInputOption, strscanprofile, scanProfileType)
                                     End If
                                 End If
                             End If
