@@ -49,7 +49,7 @@ Partial Public Class ADConnectionManager
                 ' Credentials are passed only when both user name and password are non-empty.
                 ' Otherwise the bind uses the current process identity.
                 If Not String.IsNullOrEmpty(UserName) AndAlso Not String.IsNullOrEmpty(Password) Then
-                    DirectoryEntries = New DirectoryEntry("LDAP://" & ServerName & "/RootDSE", UserName, Password, AuthenticationTypes.ServerBind)
+                    DirectoryEntries = New DirectoryEntry("LDAP://" & ServerName & "/RootDSE", UserName, Password, AuthenticationTypes.Secure Or AuthenticationTypes.ServerBind)
                 Else
                     DirectoryEntries = New DirectoryEntry("LDAP://" & ServerName & "/RootDSE")
                 End If
@@ -170,7 +170,7 @@ Partial Public Class ADConnectionManager
             If Not IsLocal Then
                 If Not String.IsNullOrEmpty(strDCName) Then
                     If Not String.IsNullOrEmpty(Username) AndAlso Not String.IsNullOrEmpty(Password) Then
-                        ForestdomainEntry = New DirectoryEntry("LDAP://" & strDCName & "/RootDSE", Username, Password, AuthenticationTypes.ServerBind)
+                        ForestdomainEntry = New DirectoryEntry("LDAP://" & strDCName & "/RootDSE", Username, Password, AuthenticationTypes.Secure Or AuthenticationTypes.ServerBind)
                     Else
                         ForestdomainEntry = New DirectoryEntry("LDAP://" & strDCName & "/RootDSE")
                     End If

@@ -196,7 +196,7 @@ ErrLabs:
                     If Not String.IsNullOrEmpty(Username) AndAlso Not String.IsNullOrEmpty(Password) Then
                         ' ServerBind is used only when both a user name and a password are given,
                         ' because the path names one specific DC.
-                        RootDSE = New DirectoryEntry("LDAP://" & strDCName & "/RootDSE", Username, Password, AuthenticationTypes.ServerBind)
+                        RootDSE = New DirectoryEntry("LDAP://" & strDCName & "/RootDSE", Username, Password, AuthenticationTypes.Secure Or AuthenticationTypes.ServerBind)
                     Else
                         RootDSE = New DirectoryEntry("LDAP://" & strDCName & "/RootDSE")
                     End If
