@@ -256,7 +256,7 @@ Err_Handler:
             End If
             conn.Close()
         End If
-        reportConn.Close()
+        If reportConn IsNot Nothing Then reportConn.Close()
         conn = Nothing
         rs = Nothing
         reportConn = Nothing
