@@ -309,4 +309,28 @@ Public Class DomainScannerTests
         Assert.True(profiles.GetProfileDetails(name, shares))
         Assert.Equal({"\\FS01\Finance"}, shares.Select(Function(x) x.SharePath).ToArray())
     End Sub
+
+    ' The program's start: its stores and the network's domains.
+    Private Shared Sub StartProgramStores()
+        Assert.True(ReportScheduling.StartupHelpers.CheckRequiredDlls())
+        ReportScheduling.StartupHelpers.CheckMDAC()
+        ReportScheduling.StartupHelpers.Initialize()
+    End Sub
+
+    ' Active Directory mode, the connection manager cancelled for the domain, which is given by name with no domain node.
+    <Fact>
+    Public Sub SharePicker_DomainByNameWithoutBinding_ListsNoComputers_AndEndsItsWork()
+        StartProgramStores()
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.ActiveDirectory
+        Dim picker As New DomainTreeForms.DomainTreeForm()
+        WhenShown(Function(f) f.Name = "frmConnectionManager", Sub(f) f.Close())
+        Try
+            picker.FillTreeWithComputersEXForShares(picker.tvwEnterprise, Nothing, False, "unchecked", "LAB", True)
+        Finally
+            ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+            picker.Dispose()
+        End Try
+        Assert.Equal({"No Servers/Workstations found"}, picker.tvwEnterprise.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+        Assert.False(mGlob.Processing)
+    End Sub
 End Class

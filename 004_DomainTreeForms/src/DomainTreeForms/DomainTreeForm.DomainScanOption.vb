@@ -266,9 +266,9 @@ ErrHandler1:
                 Call AddNodesForShares(ATTreeView, _
                             ANodeDomain, ABWithSelectedPicture, AStr_SelPict, _
                             AStr_DomainName, ABWithRoot)
-                ' Needs ANodeDomain and at least one child node; the first child is relabelled to
-                ' show the domain has no computers.
-                If ANodeDomain.ImageKey = "domainerror" Then
+                ' Only with a domain node, which then has at least one child node; the first child
+                ' is relabelled to show the domain has no computers.
+                If Not ANodeDomain Is Nothing AndAlso ANodeDomain.ImageKey = "domainerror" Then
                     ANodeDomain.FirstNode.Text = "No Servers/Workstations found"
                     ANodeDomain.ImageKey = "domainerror"
                     ANodeDomain.FirstNode.ImageKey = "computererror"

@@ -289,7 +289,7 @@ Namespace NTFSAuditorDomainScanner
 
                     DomainTreeForm.AddNodesForShares(ATTreeView, ANodeDomain, ABWithSelectedPicture, AStr_SelPict, AStr_DomainName, ABWithRoot)
 
-                    If ANodeDomain.ImageKey = "domainerror" Then
+                    If Not ANodeDomain Is Nothing AndAlso ANodeDomain.ImageKey = "domainerror" Then
                         ' When the domain node is marked "domainerror", its first child is
                         ' relabelled and shown as a computer error. A first child is expected to
                         ' exist in that state.
