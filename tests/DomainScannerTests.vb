@@ -333,4 +333,23 @@ Public Class DomainScannerTests
         Assert.Equal({"No Servers/Workstations found"}, picker.tvwEnterprise.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
         Assert.False(mGlob.Processing)
     End Sub
+
+    ' The share picker saving a Power Search task's hosts as a scan profile: the option is kept with the task, where the task reads it.
+    <Fact>
+    Public Sub SharePicker_SearchTaskOnAScanProfile_KeepsTheProfileWithTheTask()
+        StartProgramStores()
+        ReportScheduling.StartupHelpers.GObj_DataHandler.CheckDb("Power Search")
+        Dim task As String = "Search " & unique
+        Dim picker As New DomainTreeForms.DomainTreeForm()
+        picker.SavePermissionReportHostInputOption("Report213", mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile, "Profile " & unique, mVariables.ScanProfileTypeEnum.spTypeSelectedComputerList, 0, True, task)
+        picker.Dispose()
+        Dim profile As String = Nothing, type As mVariables.ScanProfileTypeEnum
+        ReportScheduling.DatabaseHelper.IsSearchReport = True
+        Try
+            Assert.Equal(CShort(mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile), ReportScheduling.DatabaseHelper.GetPermissionReportHostInputOption(task, profile, type))
+        Finally
+            ReportScheduling.DatabaseHelper.IsSearchReport = False
+        End Try
+        Assert.Equal("Profile " & unique, profile)
+    End Sub
 End Class

@@ -166,15 +166,16 @@ ResumeHandler:
         End If
 
         If ReportHostInputOption = NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromScanProfile Then
-            SetPermissionReportHostInputOption(strReportName, ReportHostInputOption, strProfileName, ScanProfileType, strSearchReportName)
+            SetPermissionReportHostInputOption(strReportName, ReportHostInputOption, strProfileName, ScanProfileType, strSearchReportName, IsSearchReport)
         End If
 
     End Sub
 
     ''' <summary>
-    ''' Always writes to the Reports store, replacing any row with the same Report Name.
+    ''' Writes to the Reports store, replacing any row with the same Report Name; a search report
+    ''' goes to the Power Search store, replacing the row with the same TaskName.
     ''' </summary>
-    Public Sub SetPermissionReportHostInputOption(ByVal strReportName As String, ByVal HostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByVal strProfileName As String, ByVal ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum, ByVal strSearchReportName As String)
+    Public Sub SetPermissionReportHostInputOption(ByVal strReportName As String, ByVal HostInputOption As NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum, ByVal strProfileName As String, ByVal ProfileType As NTFSAuditorCommon.mVariables.ScanProfileTypeEnum, ByVal strSearchReportName As String, Optional ByVal IsSearchReport As Boolean = False)
 
         On Error GoTo ResumeHandler
         Dim blnOK As Boolean
@@ -189,15 +190,15 @@ ResumeHandler:
 
         strTableResName = String.Empty
         If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-            strDBName = _dataHandler.DbName("Reports")
+            strDBName = _dataHandler.DbName(IIf(IsSearchReport, "Power Search", "Reports"))
         Else
-            strDBName = _dataHandler.SingleSQLDbName("Reports")
-            strTableResName = _dataHandler.GetTableResName("Reports")
+            strDBName = _dataHandler.SingleSQLDbName(IIf(IsSearchReport, "Power Search", "Reports"))
+            strTableResName = _dataHandler.GetTableResName(IIf(IsSearchReport, "Power Search", "Reports"))
         End If
 
         strResTblQry = "[" & strTableResName & "tblReportHostInputSettings]"
 
-        strSQL = "Delete from " & strResTblQry & " WHERE " & "[Report Name] = " & DomainScanFunctions.Quotes(strReportName)
+        strSQL = "Delete from " & strResTblQry & " WHERE " & IIf(IsSearchReport, "[TaskName] = " & DomainScanFunctions.Quotes(strSearchReportName), "[Report Name] = " & DomainScanFunctions.Quotes(strReportName))
 
         If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             cnTemp = CreateObject("ADODB.Connection")
@@ -209,7 +210,7 @@ ResumeHandler:
         If blnOK Then
 
             ' The delete runs before the empty recordset opens, so only the one new row remains
-            ' for this report name.
+            ' for this report name or task.
             cnTemp.Execute(strSQL, , adExecuteNoRecords)
 
             If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
@@ -224,6 +225,7 @@ ResumeHandler:
                 rsData.AddNew()
 
                 rsData("Report Name") = strReportName
+                If IsSearchReport Then rsData("TaskName") = strSearchReportName
                 rsData("Host Input Option") = HostInputOption
                 rsData("Profile Name") = strProfileName
                 rsData("Profile Type") = ProfileType
