@@ -86,8 +86,8 @@ Partial Public Class DomainTreeForm
                 Dim strKey As String = Mid(gobjReportInfo.ReportName, InStr(gobjReportInfo.ReportName, "|") + 1)
                 tvwApplyToReports.Nodes.Add(strKey, strNodename)
             Else
-                ' Without a "|" the node gets text only, so its Name (key) stays empty.
-                tvwApplyToReports.Nodes.Add((gobjReportInfo.ReportName))
+                ' Without a "|" the report name is both key and text.
+                tvwApplyToReports.Nodes.Add(gobjReportInfo.ReportName, gobjReportInfo.ReportName)
             End If
         End If
 
