@@ -157,7 +157,7 @@ ResumeHandler:
         End If
 
         strSql = strSql
-        ' Clears the old rows first. Only UserEnteredHosts writes a new row, so any other option
+        ' Clears the old rows first. Only the scan-profile option writes a new row, so any other option
         ' leaves no row for this report.
         If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
             Zap(strTblResName, strDBName, strSql)
