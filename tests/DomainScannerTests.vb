@@ -233,9 +233,7 @@ Public Class DomainScannerTests
     <Fact>
     Public Sub ComputerProfile_DomainTickedInTheBrowseTree_HoldsOnlyItsComputers()
         ' The program's start (the stores the directory's domains are listed in).
-        Assert.True(ReportScheduling.StartupHelpers.CheckRequiredDlls())
-        ReportScheduling.StartupHelpers.CheckMDAC()
-        ReportScheduling.StartupHelpers.Initialize()
+        StartProgramStores()
         ADConnectionManager.SaveInConnectionTable(Nothing, "CORP", "corp.example.local", 0, False, "CORP\Administrator", False, "Connected", "P@ssw0rd", True)
         ADConnectionManager.SaveInTempTable("CORP", "CORP\Administrator", "P@ssw0rd", False)
         For Each mode In {mGlob.ServerEnumeration.BrowserService, mGlob.ServerEnumeration.ActiveDirectory}
@@ -274,9 +272,7 @@ Public Class DomainScannerTests
     Public Sub ShareProfile_ShareChosenInTheTree_IsSavedAsItsUncPath()
         ' The program's start (the network's domains, which the picker shows) and its main window's report store.
         Directory.CreateDirectory(mGlob.CurrentPath("Settings", True))
-        Assert.True(ReportScheduling.StartupHelpers.CheckRequiredDlls())
-        ReportScheduling.StartupHelpers.CheckMDAC()
-        ReportScheduling.StartupHelpers.Initialize()
+        StartProgramStores()
         ReportScheduling.StartupHelpers.GObj_DataHandler.CheckDb("Reports")
         Dim profiles As New ShareProfile With {.AppPath = mGlob.CurrentPath("", False), .ErrorLogFileName = logFile}
         Dim name As String = "Tree " & unique
