@@ -187,13 +187,14 @@ ResumeHandler:
         Dim strDBName As String
         Dim strTableResName As String
         Dim strResTblQry As String
+        Dim strStore As String = IIf(IsSearchReport, "Power Search", "Reports")
 
         strTableResName = String.Empty
         If BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
-            strDBName = _dataHandler.DbName(IIf(IsSearchReport, "Power Search", "Reports"))
+            strDBName = _dataHandler.DbName(strStore)
         Else
-            strDBName = _dataHandler.SingleSQLDbName(IIf(IsSearchReport, "Power Search", "Reports"))
-            strTableResName = _dataHandler.GetTableResName(IIf(IsSearchReport, "Power Search", "Reports"))
+            strDBName = _dataHandler.SingleSQLDbName(strStore)
+            strTableResName = _dataHandler.GetTableResName(strStore)
         End If
 
         strResTblQry = "[" & strTableResName & "tblReportHostInputSettings]"
