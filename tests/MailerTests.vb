@@ -86,14 +86,16 @@ Public Class MailerTests
     End Sub
 
     <Fact>
-    Public Sub NoMailIsSentWithoutAnSmtpServer()
+    Public Sub NoMailIsSentWithoutAnSmtpServer_OrWhenTheSendFails_AndTheCallSaysFailure()
         Dim exportPath As String = Path.Combine(Path.GetTempPath(), "p002-mail-none")
         Dim server As New SmtpListener
         Try
             Dim mailer As New Mailer("NTFS Security Auditor", "NTFSSecurityAuditor", "2.0", "Share Permissions", exportPath, Path.Combine(exportPath, "error.log"), False, -1, "", "auditor@corp.example")
-            mailer.SendMailInScheduleMode(ReportTable(), "admin@corp.example", "Share Permissions", "Report attached.", "csv", False)
+            Assert.Equal(EMailStaus.Failure, mailer.SendMailInScheduleMode(ReportTable(), "admin@corp.example", "Share Permissions", "Report attached.", "csv", False))
             Assert.Empty(server.Messages)
             Assert.Contains("SMTP server name cannot be empty.", File.ReadAllText(Path.Combine(exportPath, "error.log")))
+            mailer.SMTPServerName = "smtp.invalid"
+            Assert.Equal(EMailStaus.Failure, mailer.SendMailInScheduleMode(ReportTable(), "admin@corp.example", "Share Permissions", "Report attached.", "csv", False))
         Finally
             server.Stop()
         End Try

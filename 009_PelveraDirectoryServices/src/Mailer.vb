@@ -214,11 +214,12 @@ Public Class Mailer
 
 	''' <summary>
 	''' Exports the table to a time-stamped folder under ExportPath, mails the export (zipped if
-	''' asked), then deletes that folder. Success is returned whenever no exception escapes,
-	''' including the branches that only log an empty server, empty address or failed send.
+	''' asked), then deletes that folder. Success is returned only when the mail was sent; an
+	''' empty server, empty address or failed send is logged and returns Failure.
 	''' </summary>
 	Public Function SendMailInScheduleMode(ByVal SourceDataTable As DataTable, ByVal ToAddress As String, ByVal MailSubject As String, ByVal MailBodyText As String, ByVal AttachmentFormat As String, ByVal IsZipNeed As Boolean) As EMailStaus
 		Dim AttachmentEx As String = String.Empty
+		SendMailInScheduleMode = EMailStaus.Failure
 		Try
 			Dim AttachmentFormatPath As String
 			Dim sExportPath As String
@@ -272,6 +273,7 @@ Public Class Mailer
 					If SendEmail(Me.m_FromAddress, ToAddress, MailSubject, MailBodyText, AttachmentFormat, Me.SMTPServerName, AttachmentFormatPath, IsZipNeed, sExportPath, AttachmentEx, Me.m_FromAddress) Then
 						Me.m_SMTPServerName = Me.SMTPServerName
 						Me.m_FromAddress = Me.m_FromAddress
+						SendMailInScheduleMode = EMailStaus.Success
 					ElseIf Not String.IsNullOrEmpty(AttachmentEx) Then
 						ReportViewerManager.I2CLB.WriteToLogFile(Mailer.ClassName, "SendMailInScheduleMode", AttachmentEx, Me.ErrorLogFileName, 0)
 					End If
@@ -286,7 +288,7 @@ Public Class Mailer
 			Else
 				ReportViewerManager.I2CLB.WriteToLogFile(Mailer.ClassName, "SendMailInScheduleMode", "SMTP server name cannot be empty.", Me.ErrorLogFileName, 0)
 			End If
-			Return EMailStaus.Success
+			Return SendMailInScheduleMode
 		Catch ex As Exception
 			ReportViewerManager.I2CLB.WriteToLogFile(Mailer.ClassName, "SendMailInScheduleMode", ex.Message, Me.ErrorLogFileName, 0)
 			Return EMailStaus.Failure
