@@ -77,8 +77,10 @@ Partial Public Class BuiltinReports
                     End If
                 End If
             Else
-                If nBuffPtr <> IntPtr.Zero Then NetApiBufferFree(nBuffPtr)
-                lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, -1, iEntriesRead, iTotalEntries)
+                If lRet <> 0 Then
+                    If nBuffPtr <> IntPtr.Zero Then NetApiBufferFree(nBuffPtr)
+                    lRet = NetUserGetLocalGroups(strServername, strUserName, 0, 1, nBuffPtr, -1, iEntriesRead, iTotalEntries)
+                End If
                 If lRet = 0 Then
                     intLoopEnder = iEntriesRead - 1
                     For i = 0 To intLoopEnder
@@ -462,8 +464,10 @@ Partial Public Class BuiltinReports
             Else
                 Dim i As Integer
                 Dim NextStructureOffset As Integer = 0
-                If nBuffPtr <> IntPtr.Zero Then NetApiBufferFree(nBuffPtr)
-                lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
+                If lRet <> 0 Then
+                    If nBuffPtr <> IntPtr.Zero Then NetApiBufferFree(nBuffPtr)
+                    lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
+                End If
                 If lRet = 0 Then
                     Dim intLoopEnder As Integer = iEntriesRead - 1
                     For i = 0 To intLoopEnder

@@ -223,9 +223,11 @@ Partial Public Class BuiltinReports
             Else
                 ' Any result other than 0 leaves Isuser False.
                 totalitr = 0
-                If bufptr <> IntPtr.Zero Then NetApiBufferFree(bufptr)
-                result = NetGroupGetUsers(ServerName, GroupName, 0, _
-                bufptr, -1, entriesread, totalentries, resumeHandle)
+                If result <> 0 Then
+                    If bufptr <> IntPtr.Zero Then NetApiBufferFree(bufptr)
+                    result = NetGroupGetUsers(ServerName, GroupName, 0, _
+                    bufptr, -1, entriesread, totalentries, resumeHandle)
+                End If
                 If result = 0 Then
                     For i As Integer = 0 To entriesread - 1 Step 1
                         iptr = New System.IntPtr(bufptr.ToInt64 + totalitr)
@@ -302,9 +304,11 @@ Partial Public Class BuiltinReports
                     End If
                 End If
             Else
-                If bufptr <> IntPtr.Zero Then NetApiBufferFree(bufptr)
-                result = NetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
-                -1, entriesRead, totalEntries)
+                If result <> 0 Then
+                    If bufptr <> IntPtr.Zero Then NetApiBufferFree(bufptr)
+                    result = NetUserGetLocalGroups(Servername, username, 0, 1, bufptr, _
+                    -1, entriesRead, totalEntries)
+                End If
                 If result = 0 Then
                     If tempgroupname = "Users" Then
                         Isuser = True
