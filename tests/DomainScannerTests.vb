@@ -348,4 +348,21 @@ Public Class DomainScannerTests
         End Try
         Assert.Equal("Profile " & unique, profile)
     End Sub
+
+    ' The account picker's fills with their defaults: a forced fill of domains only, under the root it adds,
+    ' and scan profiles with the default ShowLine, under their header.
+    <Fact>
+    Public Sub AccountPicker_FillsWithTheirDefaults_AddTheirRootNodes()
+        StartProgramStores()
+        ADConnectionManager.EnumerationMode = mGlob.ServerEnumeration.BrowserService
+        Dim dlg As New frmAccLoadDlg
+        Try
+            dlg.FillTreeWithDomainsEXWithSeperator(dlg.tvwUserListServers, True, True, "computers", True)
+            Assert.Equal({"Domains", "CORP", "LAB"}, dlg.tvwUserListServers.Nodes(0).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+            dlg.FillTreeWithScanProfileComputersWithDomains(dlg.tvwUserListServers, False, False)
+            Assert.True(dlg.tvwUserListServers.Nodes.ContainsKey("SCANROOTSlash"))
+        Finally
+            dlg.Dispose()
+        End Try
+    End Sub
 End Class

@@ -172,6 +172,7 @@ Partial Public Class frmAccLoadDlg
         End If
         ATTreeView.ImageList = img16by16
         If ABWithRoot Then
+            AddRootTreeNode(ATTreeView, "Users", tNode)
         End If
 
         ' Any other enumeration mode leaves the tree untouched.

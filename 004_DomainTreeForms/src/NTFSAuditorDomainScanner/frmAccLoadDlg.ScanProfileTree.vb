@@ -10,7 +10,7 @@ Namespace NTFSAuditorDomainScanner
                                                     Optional ByRef ABWithRoot As Boolean = True, _
                                                     Optional ByRef AStr_SelPict As String = "computers", _
                                                     Optional ByRef AB_Forced As Boolean = False, _
-                                                    Optional ByRef ShowLine As Boolean = False)
+                                                    Optional ByRef ShowLine As Boolean = True)
 
             Dim vnI As Short
 
