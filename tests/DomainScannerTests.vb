@@ -365,4 +365,38 @@ Public Class DomainScannerTests
             dlg.Dispose()
         End Try
     End Sub
+
+    ' A store whose account table lacks its columns, so the profile's accounts cannot be written: Finish does not report it saved.
+    <Fact>
+    Public Sub UserProfile_AccountsNotWritten_IsNotReportedSaved()
+        Dim profiles As New UserProfile With {.AppPath = mGlob.CurrentPath("", False), .ErrorLogFileName = logFile}
+        Dim store As String = Path.Combine(profiles.AppPath, UserProfile.ENTERPRISE_USER_PROFILE_DATABASE)
+        Dim saved As Boolean
+        WhenShown(Function(f) TypeOf f Is frmUserProfiles,
+                  Sub(manager)
+                      WhenShown(Function(f) TypeOf f Is frmAccountProfile,
+                                Sub(wizard)
+                                    Dim cn As Object = Nothing
+                                    mGlob.OpenConnection(cn, store)
+                                    cn.Execute("DROP TABLE [tblUserSavedProfileDetails]")
+                                    cn.Execute("Create table [tblUserSavedProfileDetails] ([Profile Name] Text(150))")
+                                    mGlob.CloseConnection(cn)
+                                    Find(Of TextBox)(wizard, "txtProfileName").Text = "Unsaved " & unique
+                                    Find(Of TextBox)(wizard, "txtSpecifyAccountName").Text = "CORP\alice"
+                                    Find(Of Button)(wizard, "cmdAddAccount").PerformClick()
+                                    Find(Of Button)(wizard, "cmdFinish").PerformClick()
+                                    saved = wizard.DialogResult = DialogResult.OK
+                                    If saved Then CloseMessageBox() Else wizard.Close()
+                                End Sub)
+                      Find(Of Button)(manager, "CmdNew").PerformClick()
+                      manager.Close()
+                  End Sub)
+        Try
+            profiles.InvokeUserProfileDialog()
+        Finally
+            ' The next profile test makes the store anew.
+            File.Delete(store)
+        End Try
+        Assert.False(saved)
+    End Sub
 End Class

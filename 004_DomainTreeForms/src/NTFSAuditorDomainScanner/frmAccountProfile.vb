@@ -53,6 +53,7 @@ Public Class frmAccountProfile
         ' Nothing is written unless the navigator accepts the finish step, so DialogResult stays
         ' unset when it refuses.
         If _navigator.Navigate("finish") Then
+            Dim bSaved As Boolean = True
 
             'Save profile name and location in database
             SaveProfileNameAndLocation(UserProfInfoObject.ProfileName, UserProfInfoObject.DatabasePath, UserProfInfoObject.ErrorLogFileName)
@@ -64,12 +65,12 @@ Public Class frmAccountProfile
                 Dim sDomainName As String = String.Empty
                 UserProfInfoObject.SelectedServers.TryGetValue(sServer, sDomainName)
                 If (Not String.IsNullOrEmpty(sDomainName)) Then
-                    SaveProfileInDB(UserProfInfoObject, sDomainName, sServer)
+                    If Not SaveProfileInDB(UserProfInfoObject, sDomainName, sServer) Then bSaved = False
                 End If
             Next
 
             ''===================== Insert account names =====================
-            SaveProfileInDB(UserProfInfoObject, "", "")
+            If Not SaveProfileInDB(UserProfInfoObject, "", "") Then bSaved = False
 
             For Each sAccName As String In UserProfInfoObject.SelectedUserAccounts.Keys
                 Dim arrAccountTypeAndName As New List(Of String)
@@ -82,11 +83,12 @@ Public Class frmAccountProfile
                     If (arrAccountTypeAndName.Count > 0) Then
                         sDomain = arrAccountTypeAndName.Item(0).ToString
                     End If
-                    SaveUserProfileDetails(UserProfInfoObject.ProfileName, UserProfInfoObject, sAccName, arrAccountTypeAndName)
+                    If Not SaveUserProfileDetails(UserProfInfoObject.ProfileName, UserProfInfoObject, sAccName, arrAccountTypeAndName) Then bSaved = False
                 End If
             Next
 
-            Me.DialogResult = DialogResult.OK
+            ' A row that was not written keeps the dialog open, so the profile is not reported saved.
+            If bSaved Then Me.DialogResult = DialogResult.OK
         End If
     End Sub
 
