@@ -140,11 +140,11 @@ Public Class frmAccountProfile
         sMsg = "Step " & (e.CurrentStep + 1) & " of " & (e.MaxStep + 1) & ": "
 
         formView = CType(e.View, Pelvera.Office.Application.UI.FormView)
-        lblStep.Text = formView.Title
-        lblDescription.Text = formView.Description
         sMsg = String.Empty
 
         If (Not formView Is Nothing) Then
+            lblStep.Text = formView.Title
+            lblDescription.Text = formView.Description
 
             Dim transition As Pelvera.Office.Application.UI.IWizardViewTransition
             transition = CType(e.View, Pelvera.Office.Application.UI.IWizardViewTransition)
