@@ -260,6 +260,18 @@ Public Class ManagerTests
         Assert.Contains("CORP\Finance", Query(file, "SELECT [User Name] FROM [" & securityTable & "]"))
         Assert.Equal({"D"}, Query(file, "SELECT ReportStatus FROM tblStatus WHERE ReportName = @p0", reportId))
     End Sub
+
+    <Fact>
+    Public Sub ReportsCollect_AuditSearchOnFolders_StoresTheFoldersInTheSearchStore()
+        handler.CheckDb("Power Search")
+        handler.GStr_Resource = "Power Search"
+        handler.GGrid = New System.Windows.Forms.DataGridView()
+        Dim reports As New Reports() With {.IsSearchReport = True, .IsAuditReport = True}
+        reports.GObj_DataHandler = handler
+        handler.GStr_Tab = "Reports-Report255"
+        reports.Collect("Report255", 0, True, Nothing, Nothing, Nothing, New Object() {"\\FS01\Finance"}, Nothing, Nothing, True)
+        Assert.Contains("\\FS01\Finance", Query(Path.Combine(folder, "PowerSearch.dat"), "SELECT [Folder/File Path] FROM [tblFolders-PowerSearch-Property]"))
+    End Sub
 End Class
 
 ''' <summary>Reads the first column of a query on an SQLite store; values go in as @p0, @p1, ...</summary>

@@ -210,6 +210,11 @@ Partial Public Class Reports
                             builtinReport.SearchShareFilePermissions(folders, folderFlags, folderLevels, tableNames(0), tableNames(1), includeSubFolders, folderDetailsList)
                         End If
                     ElseIf IsSearchReport And IsAuditReport Then
+                        builtinReport.AppPath = DatabaseHelpers.GStr_AppPath
+                        builtinReport.ReportId = reportId
+                        builtinReport.ConnectionMGRObject = _connectionManager
+                        builtinReport.ErrorLogFileName = _dataHandler.GStr_Path & "NTFSSecurityAuditorErrorLog.Log"
+                        builtinReport.MainWindowHandle = PermissionsReportFolderNameWindowHandle
                         If windowHandle <> 0 Then
                             builtinReport.IsInteractive = "Y"
                             builtinReport.PermissionReportFolderTexboxORG = PermissionReportFolderTexbox
