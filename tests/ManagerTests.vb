@@ -272,6 +272,32 @@ Public Class ManagerTests
         reports.Collect("Report255", 0, True, Nothing, Nothing, Nothing, New Object() {"\\FS01\Finance"}, Nothing, Nothing, True)
         Assert.Contains("\\FS01\Finance", Query(Path.Combine(folder, "PowerSearch.dat"), "SELECT [Folder/File Path] FROM [tblFolders-PowerSearch-Property]"))
     End Sub
+
+    <Fact>
+    Public Sub ReportsCollect_FolderPermissions_OnSqlServer_TakesTheStoredMembershipAndSidOptions()
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        ADConnectionManager.SQLServerName = "."
+        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
+        Try
+            handler.CheckSQLDBTables("Reports")
+            handler.GStr_Resource = "Reports"
+            handler.Gstr_TableTimeStamp = "BR"
+            handler.GGrid = New System.Windows.Forms.DataGridView()
+            Dim file As String = Path.Combine(folder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db")
+            Query(file, "INSERT INTO [BRtblSharedFoldersList] ([Folder Path], [Folder Level], [Include subFolders], ReportID) VALUES ('\\FS01\Finance', 0, 1, 'Report211')")
+            Query(file, "INSERT INTO [BRtblFolderPermReportLevelOptions] (ReportID, [Hide Identical Permissions], [Include Membership], [Include SID]) VALUES ('Report211', 'No', 'Y', 'Y')")
+            Dim reports As New Reports()
+            reports.GObj_DataHandler = handler
+            handler.GStr_Tab = "Reports-Report211"
+            reports.Collect("Report211", 0, True, Nothing, Nothing, Nothing, New Object() {"\\FS01\Finance"})
+            Assert.Contains("CN=Domain Users", Query(file, "SELECT [Member of] FROM [BRtblFolders-UserGroups-FolderSecurity] WHERE [User Name] = 'CORP\alice'")(0))
+            Assert.Contains("[SID],[Account Type],[Member of]", reports.Query)
+        Finally
+            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+            Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", Nothing)
+        End Try
+    End Sub
 End Class
 
 ''' <summary>Reads the first column of a query on an SQLite store; values go in as @p0, @p1, ...</summary>

@@ -214,14 +214,17 @@ Err_Handler:
                     strSQL = "SELECT * FROM [" & _dataHandler.Gstr_TableTimeStamp & "tblFolderPermReportLevelOptions] " & " WHERE [ReportID] = " & DatabaseHelpers.Quotes(strRepID)
                 End If
 
-                ' On SQL Server only Hide Identical Permissions and Include Files are read.
-                ' Membership and SID keep the caller's values.
+                ' The Power Search store's table has no Membership or SID columns, so on SQL
+                ' Server search reports keep the caller's values for them.
                 If mGlob.OpenRecordsetEx(DB, rs, strSQL) Then
                     If Not rs.EOF Then
 
                         bAppendAll = IIf(rs("Hide Identical Permissions").Value = "Y", True, False)
                         If IsSearchReport Then
                             bIncludeFiles = IIf(rs("Include Files").Value = "Y", True, False)
+                        Else
+                            bIncludeMembership = IIf(rs("Include Membership").Value = "Y", True, False)
+                            bIncludeSID = IIf(rs("Include SID").Value = "Y", True, False)
                         End If
 
                     End If
