@@ -204,8 +204,9 @@ Partial Public Class Reports
             End If
         Catch ex As Exception
             ' No transaction is opened here, so deletes already issued before an error stay done.
-            ' The error is neither logged nor rethrown, so the caller cannot tell the purge
-            ' stopped partway.
+            ' The error is logged but not rethrown, so the caller cannot tell the purge stopped
+            ' partway.
+            WriteToLog(Err.Number, Err.Description, "reports", "PurgeReportEntries")
             If ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB Then
                 If Not CN_Access Is Nothing Then
                     If CN_Access.State Then CN_Access.Close()
