@@ -11,9 +11,9 @@ Partial Friend Class ReportExportForm
 
 #Region "Methods"
     Private Sub RunReportExport(ByVal sendMail As String, ByVal attachmentFormat As String, ByVal mailTo As String, ByVal mailFrom As String, ByVal mailSubject As String, ByVal mailBody As String, ByVal smtpServer As String, ByVal zipFlag As String)
-        ' Any failing statement is skipped and execution continues with the next one, so a failure
-        ' here never stops the task or reaches the caller.
-        On Error Resume Next
+        ' A failing statement ends the report, skipping the steps after it (export, mail), and the
+        ' error is written to the log file.
+        On Error GoTo ErrHandler
         Dim criteriaRequired As Boolean
         Dim printerFound As Boolean
         Dim rsCriteria As Object, conn As Object, report As Object, rsSchedule As Object, printer As Object
@@ -246,6 +246,9 @@ Partial Friend Class ReportExportForm
             rsSchedule.Close()
             rsSchedule = Nothing
         End With
+        Exit Sub
+ErrHandler:
+        WriteToLogFile(ReportExportFolderPath("NTFSSecurityAuditorErrorLog.Log"), Err.Number, Err.Description, "Schedule", "RunReportExport", _taskName)
     End Sub
 #End Region
 End Class
