@@ -147,6 +147,22 @@ Public Class ScheduleTests
         Assert.Equal({"""Folder"",""Account""", """\\FS01\Finance"",""CORP\Finance"""}, lines.Skip(lines.Length - 2))
     End Sub
 
+    ' The runner's three report outputs (from a query, a recordset, a DataTable) answer True once they have exported.
+    <Fact>
+    Public Sub ReportOutputs_AnswerTrue_WhenTheyHaveExported()
+        Dim table As New DataTable("ResultTable")
+        table.Columns.Add("TaskName") : table.Rows.Add(taskName)
+        Dim query As String = "SELECT TaskName FROM tblScheduleMain", store As String = Path.Combine(dataFolder, "ARKInfo.src")
+        Using form As New ReportExport.ReportExportForm()
+            For Each args In {New Object() {"FromQuery", query, store}, New Object() {"FromRecordset", query, store}, New Object() {"FromDataTable", table}}
+                Dim all As New List(Of Object)(args) : all.AddRange({exportFolder, "CSV", "", "N", "", ""})
+                Dim output = GetType(ReportExport.ReportExportForm).GetMethod("ShowReport" & CStr(args(0)), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                Assert.True(CBool(output.Invoke(form, all.ToArray())), CStr(args(0)))
+                Assert.True(System.IO.File.Exists(Path.Combine(exportFolder, args(0) & ".csv")), CStr(args(0)))
+            Next
+        End Using
+    End Sub
+
     <Fact>
     Public Sub TaskTheSchedulerDoesNotKnow_EndsWithItsLoggedError_AndExportsNothing()
         SaveTask("CSV", scheduled:=False)

@@ -360,7 +360,7 @@ ErrFailed:
 
             If report.CreateReportUsingDataTable(adoDs.Tables("ResultTable")) Then
                 If report.LoadReportViewer Then
-                    report.Export(exportPath, reportTitle, exportFormat, True, "")
+                    Ret = report.Export(exportPath, reportTitle, exportFormat, True, "")
                     If exportFormat = "Archive" Then SaveArchiveHistory(reportTitle, exportPath, reportTitle, _taskType, GetArchive_FormatDetails(exportPath), srcTable)
                 End If
                 ' Printing depends only on the report being created; it runs even when the viewer
@@ -488,21 +488,21 @@ Ex_Proc:
                                         l_DataAdapter = New OleDb.OleDbDataAdapter(strQuery, Connection_Open_OleDB)
                                         l_Dateset = New DataSet
                                         l_DataAdapter.Fill(l_Dateset, "ResultTable")
-                                        ExportasCSVUsingdatatable(reportTitle, exportPath, l_Dateset.Tables("ResultTable"))
+                                        Ret = ExportasCSVUsingdatatable(reportTitle, exportPath, l_Dateset.Tables("ResultTable"))
                                         CloseOLEDBConnection(Connection_Open_OleDB)
                                     End If
 
                                 Else
                                     ' Every other archived report is exported by the viewer with
                                     ' the type forced to "CSV".
-                                    report.Export(exportPath, reportTitle, "CSV", True, "")
+                                    Ret = report.Export(exportPath, reportTitle, "CSV", True, "")
                                 End If
                                 ' Archive history is recorded after either branch, including when
                                 ' the OLE DB connection above fails to open.
                                 SaveArchiveHistory(reportTitle, exportPath, reportTitle, _taskType, GetArchive_FormatDetails(exportPath), srcTable)
 
                             Else
-                                report.Export(exportPath, reportTitle, exportFormat, True, "")
+                                Ret = report.Export(exportPath, reportTitle, exportFormat, True, "")
                             End If
                         End If
                         If strPrint = "Y" Then
@@ -590,7 +590,7 @@ Ex_Proc:
                     reportTitle = reportTitle.Replace("=", "-")
                     If report.CreateReportUsingDataTable(strDt) Then
                         If report.LoadReportViewer = True Then
-                            report.Export(exportPath, reportTitle, exportFormat, True, "")
+                            Ret = report.Export(exportPath, reportTitle, exportFormat, True, "")
                             If exportFormat = "Archive" Then SaveArchiveHistory(reportTitle, exportPath, reportTitle, _taskType, GetArchive_FormatDetails(exportPath), srcTable)
                         End If
                         If strPrint = "Y" Then
