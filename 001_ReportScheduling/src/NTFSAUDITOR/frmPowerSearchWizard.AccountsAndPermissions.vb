@@ -384,7 +384,7 @@ Partial Public Class frmPowerSearchWizard
         End If
         For Each n In e.Nodes
             CollectNodePermissions(n, blnChecked)
-            If blnChecked = True Then
+            If n.Checked = True Then
                 strPermission = n.Text
                 If strPermission.StartsWith("b", StringComparison.InvariantCultureIgnoreCase) Then
                     If Not BasicPermissions.Contains(strPermission) Then
