@@ -544,7 +544,7 @@ Error_Handler:
 						' The name after the first backslash is kept: "corp\srv1" gives "srv1".
 						' With no backslash, InStr is 0 and the whole name is kept.
 						If Not colNodeName.Contains(Mid(ChildNode.Name, InStr(ChildNode.Name, "\") + 1)) Then
-							colNodeName.Add(Mid(ChildNode.Name, InStr(ChildNode.Name, "\") + 1))
+							colNodeName.Add(Mid(ChildNode.Name, InStr(ChildNode.Name, "\") + 1), Mid(ChildNode.Name, InStr(ChildNode.Name, "\") + 1))
 						End If
 					End If
 				End If
