@@ -92,7 +92,7 @@ Public Class PowerExportTests
     End Sub
 
     ''' <summary>Acts on the form of that Name (or of one of the names "a|b") once it is shown (a modal dialog the program opens).</summary>
-    Private Shared Sub WhenShown(ByVal name As String, ByVal action As Action(Of Form))
+    Private Shared Function WhenShown(ByVal name As String, ByVal action As Action(Of Form)) As Timer
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) o.Visible AndAlso name.Split("|"c).Contains(o.Name))
@@ -101,7 +101,8 @@ Public Class PowerExportTests
                                    action(f)
                                End Sub
         timer.Start()
-    End Sub
+        Return timer
+    End Function
 
     ''' <summary>Power Export > Standard Reports (with a category: Built-in Reports > that category), as MainForm opens it.</summary>
     Friend Shared Function OpenPowerExport(Optional ByVal category As PowerExportForm.ReportCategory = PowerExportForm.ReportCategory.BuiltinReportCategory_Unknown, Optional ByVal builtinName As String = Nothing) As PowerExportForm
@@ -148,14 +149,19 @@ Public Class PowerExportTests
         nextButton.PerformClick()
         Find(Of TextBox)(wizard, "TxtTaskName").Text = name
         Find(Of TextBox)(wizard, "txtRunas").Text = "CORP\alice"
-        WhenShown("frmPassword", Sub(f)
-                                     CType(f, frmPassword).txtPassword.Text = "secret"
-                                     CType(f, frmPassword).txtConfirm.Text = "secret"
-                                     CType(f, frmPassword).cmdOK.PerformClick()
-                                 End Sub)
+        AnswerPassword()
         If schedule IsNot Nothing Then schedule()
         nextButton.PerformClick()
     End Sub
+
+    ''' <summary>The run-as password dialog (frmPassword), when it shows: the password typed twice, OK.</summary>
+    Private Shared Function AnswerPassword() As Timer
+        Return WhenShown("frmPassword", Sub(f)
+                                            CType(f, frmPassword).txtPassword.Text = "secret"
+                                            CType(f, frmPassword).txtConfirm.Text = "secret"
+                                            CType(f, frmPassword).cmdOK.PerformClick()
+                                        End Sub)
+    End Function
 
     <Fact>
     Public Sub PowerExport_SavedAsTask_IsListedInScheduledTasks_EditedAndDeleted()
@@ -232,6 +238,34 @@ Public Class PowerExportTests
         Assert.Contains("MARCH", CStr(saved.m_varMonthsSel))
         Assert.True(saved.m_blnRepeat)
         Assert.Equal(1, saved.m_lRepeatFlag)
+    End Sub
+
+    ''' <summary>Six steps (a domain and a server report), the schedule given advanced options, Back from the Summary and on again: the task keeps them.</summary>
+    <Fact>
+    Public Sub SixStepPowerExport_BackFromTheSummary_KeepsTheScheduleOptions()
+        AnswerMessageBoxes("Yes")
+        Dim wizard = OpenPowerExport()
+        ClickNode(Find(Of TreeView)(wizard, "tvwReports").Nodes.Find("Shares and Resources-Shares", True)(0))
+        PickReportAndDomain(wizard)
+        Find(Of Button)(wizard, "cmdNext").PerformClick()
+        ChooseFS01WhenHostsDialogShows()
+        Find(Of Button)(wizard, "cmdDomainList1").PerformClick()
+        FillDeliveryAndSchedule(wizard, taskName, Sub()
+                                                      WhenShown("frmAdvanced", Sub(f)
+                                                                                   CType(f, frmAdvanced).chkRepeat.Checked = True
+                                                                                   CType(f, frmAdvanced).cmdOK.PerformClick()
+                                                                               End Sub)
+                                                      wizard.cmdAdvanced.PerformClick()
+                                                  End Sub)
+        Find(Of Button)(wizard, "cmdBack").PerformClick()
+        Using again = AnswerPassword() ' asked again only if the schedule was dropped
+            Find(Of Button)(wizard, "cmdNext").PerformClick()
+            Find(Of Button)(wizard, "cmdNext").PerformClick()
+        End Using
+        Assert.Contains("Task created successfully.", messages)
+        Dim saved As New ScheduledTaskSettings
+        Assert.True(PowerExportForm.ReadTaskDetails(taskName, saved))
+        Assert.True(saved.m_blnRepeat)
     End Sub
 
     ''' <summary>Once, on the 15th: an edit in a day-first locale reads the same day back.</summary>

@@ -256,10 +256,8 @@ Namespace ReportScheduling
                         ''**************** If server report is there then look for schedule settings
                         ''**************** else summary
                         If _domainReportsSelected And Me._hasCriteriaStep Then
-                            ' Unlike the 5-step path, a new AdvancedTaskInfo is created here
-                            ' before the SelectedIndex check.
-                            _advancedTaskInfo = New ScheduledTaskSettings
                             If cboScheduleTask.SelectedIndex = -1 Then
+                                _advancedTaskInfo = New ScheduledTaskSettings
                                 If gTaskSettings.Mode = "Create" Then
                                     InitializeTaskInfo(_advancedTaskInfo)
                                 Else
