@@ -262,7 +262,7 @@ Partial Public Class frmPowerSearchWizard
                     End If
                     boolOperationStatus = True
                 End If
-            Else
+            ElseIf (Not AccountComboBox.SelectedItem.ToString() = "--Select a Profile--") And (Not AccountComboBox.SelectedItem.ToString() = String.Empty) Then
                 Call DatabaseHelper.GetComputerListView(AccountComboBox.SelectedItem.ToString(), objListOfServers)
                 If objListOfServers.Count > 0 Then
                     Call StoreHostsForProfile(strTaskName, "Reports-Enumeration-UserGroups", objListOfServers, AccountComboBox.SelectedItem.ToString())

@@ -109,7 +109,7 @@ Partial Class ArchiveExportForm
         Try
 
             ' In the evaluation build, the profile's domains are checked, and the placeholder or
-            ' an empty name saves nothing and returns False. The full build skips both checks.
+            ' an empty name saves nothing and returns False. The full build skips the domain check.
             If GB_FullVersion = False Then
                 If cboSavedProfiles.SelectedItem.ToString <> "--Select a Profile--" And cboSavedProfiles.SelectedItem.ToString <> String.Empty Then
                     If IsValidScanProfileDomainList(cboSavedProfiles.SelectedItem.ToString) = False Then
@@ -125,7 +125,7 @@ Partial Class ArchiveExportForm
                     End If
                     blnResult = True
                 End If
-            Else
+            ElseIf cboSavedProfiles.SelectedItem.ToString <> "--Select a Profile--" And cboSavedProfiles.SelectedItem.ToString <> String.Empty Then
                 GetComputerListView(cboSavedProfiles.SelectedItem.ToString, ServerList)
                 If ServerList.Count > 0 Then
                     SaveHostList(strReportName, "Reports-Enumeration-UserGroups", ServerList, cboSavedProfiles.SelectedItem.ToString)

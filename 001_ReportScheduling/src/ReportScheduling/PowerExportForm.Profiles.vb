@@ -81,7 +81,7 @@ Namespace ReportScheduling
                             blnRetValue = True
                         End If
                     End If
-                Else
+                ElseIf cboSavedProfiles.SelectedItem.ToString() <> "--Select a Profile--" And cboSavedProfiles.SelectedItem.ToString() <> String.Empty Then
                     GetComputerListView(cboSavedProfiles.SelectedItem.ToString(), lstServerNames)
                     If lstServerNames.Count > 0 Then
                         Call SaveHostsForObjectEnum(strReportName, "Reports-Enumeration-UserGroups", lstServerNames, cboSavedProfiles.SelectedItem.ToString())
