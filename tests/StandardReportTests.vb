@@ -222,6 +222,27 @@ Public Class StandardReportTests
         Assert.True(report.Grd1.RowCount > 0, String.Join(",", report.Grd1.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText)))
     End Sub
 
+    ''' <summary>The Folders tab's share dialog: the arrow keys moved through the shares, then a share clicked with the mouse: it is ticked.</summary>
+    <Fact>
+    Public Sub FoldersShareDialog_ShareClickedAfterTheArrowKeys_IsTicked()
+        Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
+        Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
+        report.tvwEnterprise.Nodes(0).Nodes("CORP").Expand()
+        ClickNode(report.tvwEnterprise.Nodes(0).Nodes("CORP").Nodes("FS01"))
+        Dim ticked As String = Nothing
+        WhenShown(Function(f) f.Name = "frmFolder",
+                  Sub(f)
+                      Activate(f)
+                      Dim shares = Find(Of TreeView)(f, "tvwShares")
+                      GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(shares, {New KeyEventArgs(Keys.Down)})
+                      ClickNode(shares.Nodes(0))
+                      ticked = shares.Nodes(0).ImageKey
+                      Find(Of Button)(f, "cmdOK").PerformClick()
+                  End Sub)
+        report.tabMode.SelectedTab = report.tabMode.TabPages("folders")
+        Assert.Equal("checkednew", ticked)
+    End Sub
+
     <Fact>
     Public Sub Filter_KeepsOnlyTheRowsOfItsCondition()
         Dim report As DomainsForm = OpenDomainsReport()

@@ -467,7 +467,8 @@ Friend Class FolderPermissionsForm
     Private Sub tvwShares_NodeMouseClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvwShares.NodeMouseClick
         Dim Node As System.Windows.Forms.TreeNode
         Node = eventArgs.Node
-        If bIsNavigationKey Then
+        ' The arrow keys' flag holds back only a call with no mouse button, never a click of the mouse.
+        If bIsNavigationKey And eventArgs.Button = System.Windows.Forms.MouseButtons.None Then
             Exit Sub
         End If
 
