@@ -205,6 +205,26 @@ Public Class StandardReportTests
     End Sub
 
     <Fact>
+    Public Sub ResourcesReport_CollectionFails_ShowsNoReport()
+        Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
+        Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
+        Dim domain As TreeNode = report.tvwEnterprise.Nodes(0).Nodes("CORP")
+        domain.Expand()
+        ClickNode(domain.Nodes("FS01"))
+        WhenShown(Function(f) f.Name = "frmFolder",
+                  Sub(f)
+                      Activate(f)
+                      ' The collector then cannot read the network.
+                      Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(Path.GetTempPath(), "missing.xml"))
+                      Find(Of Button)(f, "cmdOK").PerformClick()
+                  End Sub)
+        report.tabMode.SelectedTab = report.tabMode.TabPages("folders")
+
+        ' No empty folders table shown as if collected.
+        Assert.Equal(0, report.Grd1.ColumnCount)
+    End Sub
+
+    <Fact>
     Public Sub ResourcesReport_FoldersTab_ListsTheFoldersOfTheHostsShares()
         Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
         Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()

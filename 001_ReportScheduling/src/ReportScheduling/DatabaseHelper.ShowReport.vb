@@ -330,15 +330,16 @@ Namespace ReportScheduling
 
                 isWanted = objMCO.Collect(s, ABForced, ReportGenerated)
             End If
-
+            ' A collection that raised an error (skipped by Resume Next) has not succeeded.
+            If Err.Number <> 0 Then isWanted = False
 
             LockWindowUpdate(0)
             ocn.GFrm.BringToFront()
             ocn.GFrm.Refresh()
             Application.DoEvents()
 
-            ' When Collect returns False, the grid stays empty and the report fields are not
-            ' updated.
+            ' When Collect returns False or raises an error, the grid stays empty and the
+            ' report fields are not updated.
             If isWanted = False Then
 
             Else
