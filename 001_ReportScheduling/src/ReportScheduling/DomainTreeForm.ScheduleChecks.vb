@@ -229,15 +229,15 @@ Partial Friend Class DomainTreeForm
                         DatabaseHelper.CloseRecordsetEx(hostRs)
                     End If
                 End If
+                ' Saves the option under the Name of every report node, as the hosts above are
+                ' saved.
+                DatabaseHelper.SaveReportHostInputOption(reportName, Nothing, True, ReportConstants.HostInputOption2.HostInputOptionFromNetwork, Nothing, Nothing)
             Next reportIndex
             If NTFSAuditorCommon.ADConnectionManager.BackEndDatabase = NTFSAuditorManager.BackEndDBType.MsAccess Then
                 DatabaseHelper.CloseConnection(connection)
             Else
                 DatabaseHelper.CloseDBConnectionEx(connection)
             End If
-            ' This runs once after the loop, so reportName is the last report's name, or
-            ' String.Empty when reportTree has no nodes.
-            DatabaseHelper.SaveReportHostInputOption(reportName, Nothing, True, ReportConstants.HostInputOption2.HostInputOptionFromNetwork, Nothing, Nothing)
         End If
     End Sub
 End Class
