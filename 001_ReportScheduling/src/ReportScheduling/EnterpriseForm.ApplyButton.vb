@@ -364,13 +364,11 @@ Partial Friend Class EnterpriseForm
 
                                     lstrDomainList = String.Empty
 
-                                    ' After the loop this holds the Name of the last target node,
-                                    ' or String.Empty when there are none.
+                                    ' The option is saved under the Name of every target node.
                                     For llngCount = 0 To tvwApplyToReports.Nodes.Count - 1
                                         lstrDomainList = tvwApplyToReports.Nodes(llngCount).Name
+                                        Call DatabaseHelper.SaveReportHostInputOption(lstrDomainList, Nothing, True, _hostInputOption, strTemp, lenumProfileType)
                                     Next
-
-                                    Call DatabaseHelper.SaveReportHostInputOption(lstrDomainList, Nothing, True, _hostInputOption, strTemp, lenumProfileType)
 
                                 End If
 

@@ -70,16 +70,14 @@ Namespace ReportScheduling
                             DatabaseHelper.CloseRecordsetEx(recordset)
                         End If
                     End If
+                    ' Saved under the Name of every report node, as its hosts are.
+                    DatabaseHelper.SaveReportHostInputOption(reportName, Nothing, True, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, Nothing, 0)
                 Next
                 If ADConnectionManager.BackEndDatabase = NTFSAuditorCommon.mGlob.DatabaseOption.MDB Then
                     NTFSAuditorCommon.mGlob.CloseConnection(connection)
                 Else
                     DatabaseHelper.CloseDBConnectionEx(connection)
                 End If
-
-                ' This runs once after the loop, so reportName holds the name of the last report
-                ' node. With no report nodes it is still String.Empty.
-                DatabaseHelper.SaveReportHostInputOption(reportName, Nothing, True, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, Nothing, 0)
 
             End If
         End Sub

@@ -104,6 +104,9 @@ Partial Public Class DomainTreeForm
                     End If
                     End Try
                 End If
+                ' Saved under the Name of every report node, as its hosts are; skipped entirely when
+                ' the connection failed.
+                SaveReportHostInputOption(reportName, Nothing, True, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, String.Empty, NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
             Next
 
             Finally
@@ -117,10 +120,6 @@ Partial Public Class DomainTreeForm
 
             End If
             End Try
-
-            ' Receives the name of the last report node only, or an empty string when reportTree
-            ' has no nodes; skipped entirely when the connection failed.
-            SaveReportHostInputOption(reportName, Nothing, True, NTFSAuditorCommon.mVariables.ReportHostInputOptionEnum.HostInputOptionFromNetwork, String.Empty, NTFSAuditorCommon.mVariables.ScanProfileTypeEnum.spTypeUnknown)
         End If
     End Sub
     ''' <summary>
