@@ -204,40 +204,33 @@ Public Class StandardReportTests
         Assert.Contains("Finance department", Column(report.Grd1, "Comment"))
     End Sub
 
-    <Fact>
-    Public Sub ResourcesReport_CollectionFails_ShowsNoReport()
+    ''' <summary>Standard > Shares and Resources, CORP\FS01, its Folders tab: the shares dialog given to that action, then OK.</summary>
+    Private Function OpenFoldersOfFS01(ByVal inDialog As Action(Of Form)) As ResourcesForm
         Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
         Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
-        Dim domain As TreeNode = report.tvwEnterprise.Nodes(0).Nodes("CORP")
-        domain.Expand()
-        ClickNode(domain.Nodes("FS01"))
+        report.tvwEnterprise.Nodes(0).Nodes("CORP").Expand()
+        ClickNode(report.tvwEnterprise.Nodes(0).Nodes("CORP").Nodes("FS01"))
         WhenShown(Function(f) f.Name = "frmFolder",
                   Sub(f)
                       Activate(f)
-                      ' The collector then cannot read the network.
-                      Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(Path.GetTempPath(), "missing.xml"))
+                      inDialog(f)
                       Find(Of Button)(f, "cmdOK").PerformClick()
                   End Sub)
         report.tabMode.SelectedTab = report.tabMode.TabPages("folders")
+        Return report
+    End Function
 
-        ' No empty folders table shown as if collected.
+    ''' <summary>The network file gone once the dialog has listed the shares, so the collection fails: no empty folders table is shown as if collected.</summary>
+    <Fact>
+    Public Sub ResourcesReport_CollectionFails_ShowsNoReport()
+        Dim report = OpenFoldersOfFS01(Sub(f) Environment.SetEnvironmentVariable("SECURITY_NETWORK_FILE", Path.Combine(Path.GetTempPath(), "missing.xml")))
         Assert.Equal(0, report.Grd1.ColumnCount)
     End Sub
 
     <Fact>
     Public Sub ResourcesReport_FoldersTab_ListsTheFoldersOfTheHostsShares()
-        Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
-        Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
-        Dim domain As TreeNode = report.tvwEnterprise.Nodes(0).Nodes("CORP")
-        domain.Expand()
-        ClickNode(domain.Nodes("FS01"))
-        WhenShown(Function(f) f.Name = "frmFolder",
-                  Sub(f)
-                      Activate(f)
-                      Find(Of Button)(f, "cmdOK").PerformClick()
-                  End Sub)
-        report.tabMode.SelectedTab = report.tabMode.TabPages("folders")
-
+        Dim report = OpenFoldersOfFS01(Sub(f)
+                                       End Sub)
         Assert.Equal("Resources-Folders", StartupHelpers.GObj_DataHandler.GStr_Tab)
         Assert.True(report.Grd1.RowCount > 0, String.Join(",", report.Grd1.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText)))
     End Sub
@@ -245,21 +238,13 @@ Public Class StandardReportTests
     ''' <summary>The Folders tab's share dialog: the arrow keys moved through the shares, then a share clicked with the mouse: it is ticked.</summary>
     <Fact>
     Public Sub FoldersShareDialog_ShareClickedAfterTheArrowKeys_IsTicked()
-        Main.MnuNewResources_Click(Main.MnuNewResources, EventArgs.Empty)
-        Dim report As ResourcesForm = Main.MdiChildren.OfType(Of ResourcesForm)().Last()
-        report.tvwEnterprise.Nodes(0).Nodes("CORP").Expand()
-        ClickNode(report.tvwEnterprise.Nodes(0).Nodes("CORP").Nodes("FS01"))
         Dim ticked As String = Nothing
-        WhenShown(Function(f) f.Name = "frmFolder",
-                  Sub(f)
-                      Activate(f)
-                      Dim shares = Find(Of TreeView)(f, "tvwShares")
-                      GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(shares, {New KeyEventArgs(Keys.Down)})
-                      ClickNode(shares.Nodes(0))
-                      ticked = shares.Nodes(0).ImageKey
-                      Find(Of Button)(f, "cmdOK").PerformClick()
-                  End Sub)
-        report.tabMode.SelectedTab = report.tabMode.TabPages("folders")
+        OpenFoldersOfFS01(Sub(f)
+                              Dim shares = Find(Of TreeView)(f, "tvwShares")
+                              GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(shares, {New KeyEventArgs(Keys.Down)})
+                              ClickNode(shares.Nodes(0))
+                              ticked = shares.Nodes(0).ImageKey
+                          End Sub)
         Assert.Equal("checkednew", ticked)
     End Sub
 
