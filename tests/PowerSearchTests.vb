@@ -157,13 +157,7 @@ Public Class PowerSearchTests
     <Fact>
     Public Sub SavedSearchOfUsersAndGroups_OpenedForEditing_KeepsTheAccountTypes()
         Dim name As String = "i24 types " & Guid.NewGuid().ToString("N").Substring(0, 4)
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & StartupHelpers.GObj_DataHandler.DbName("Power Search").Replace("\", "/"))
-            cn.Open()
-            Using cmd As New Mono.Data.Sqlite.SqliteCommand("INSERT INTO tblSearchReports (TaskName, Type, [Inheritance Mode], [User], LocalGroup, GlobalGroup, ReportType) VALUES (@p, 'N', 0, 'Y', 'Y', 'Y', 'DACL')", cn)
-                cmd.Parameters.AddWithValue("@p", name)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Query(StartupHelpers.GObj_DataHandler.DbName("Power Search").Replace("\", "/"), "INSERT INTO tblSearchReports (TaskName, Type, [Inheritance Mode], [User], LocalGroup, GlobalGroup, ReportType) VALUES (@p0, 'N', 0, 'Y', 'Y', 'Y', 'DACL')", name)
         Dim wizard As New frmPowerSearchWizard("DACL")
         wizard.BRSelectionInfoObject = New BuiltinReportSelectionInfo With {.ReportCategory = "Power Search", .IspermissionReport = True, .IsSearchReport = True, .IsDialogCancelled = True}
         wizard.ASACLInfo = New AuditInfoSelection
