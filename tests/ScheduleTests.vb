@@ -147,7 +147,8 @@ Public Class ScheduleTests
         Assert.Equal({"""Folder"",""Account""", """\\FS01\Finance"",""CORP\Finance"""}, lines.Skip(lines.Length - 2))
     End Sub
 
-    ' The runner's three report outputs (from a query, a recordset, a DataTable) answer True once they have exported.
+    ' The runner's three report outputs (from a query, a recordset, a DataTable) answer True once they have exported;
+    ' the recordset's answers False when an archive's second read of its query (a table name, which the recordset opens) fails.
     <Fact>
     Public Sub ReportOutputs_AnswerTrue_WhenTheyHaveExported()
         Dim table As New DataTable("ResultTable")
@@ -160,6 +161,8 @@ Public Class ScheduleTests
                 Assert.True(CBool(output.Invoke(form, all.ToArray())), CStr(args(0)))
                 Assert.True(System.IO.File.Exists(Path.Combine(exportFolder, args(0) & ".csv")), CStr(args(0)))
             Next
+            Dim failed = GetType(ReportExport.ReportExportForm).GetMethod("ShowReportFromRecordset", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            Assert.False(CBool(failed.Invoke(form, {"List of effective permissions for users and groups on folders", "tblScheduleMain", store, exportFolder, "Archive", "", "N", "", ""})))
         End Using
     End Sub
 

@@ -536,7 +536,7 @@ Ex_Proc:
             report = Nothing
             ' The Finally block closes the recordset and connection again when they are still set,
             ' covering exits caused by an exception.
-            If Not recordset = Nothing Then
+            If recordset IsNot Nothing Then
                 If BackEndDatabase = DatabaseKind.MDB Then
 
                     CloseRecordset(recordset, True)
