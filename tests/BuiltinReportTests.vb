@@ -304,8 +304,8 @@ Public Class BuiltinReportTests
     ' i23: a network file of its own, \\FS9\Data on a real folder: Finance may modify and bob reads the root; Sub gives
     ' alice Full Control and denies bob; Sub\own.txt has its own entry for bob; Deep and the other files inherit.
     ' FS9's local Administrators (BUILTIN\Administrators, Full Control everywhere) holds carol, a domain user in no other
-    ' group, and dave, a user of FS9, who may modify Sub\own.txt. Ticks "Include group membership information"
-    ' on the folder page.
+    ' group, and dave, a user of FS9, who may modify Sub\own.txt; FS9's own local group Editors holds dave and may read
+    ' Sub (that folder only). Ticks "Include group membership information" on the folder page.
     Private Shared membership As Boolean
     Private Shared Function OwnNetworkReport(ByVal key As String, ByVal name As String, ParamArray accounts() As String) As frmBuiltinReport
         Dim root As String = Path.Combine(Path.GetTempPath(), "i23-" & Guid.NewGuid().ToString("N"))
@@ -320,9 +320,10 @@ Public Class BuiltinReportTests
             "<Account type=""Global Group"" name=""Finance"" sid=""" & D & "1108""><Member>alice</Member><Member>bob</Member></Account>" &
             "<Account type=""User"" name=""carol"" sid=""" & D & "1106"" />" &
             "<Computer name=""FS9"" role=""Member"" sid=""S-1-5-21-9000-9000-9000""><Account type=""User"" name=""dave"" sid=""S-1-5-21-9000-9000-9000-1001"" />" &
-            "<Account type=""Local Group"" name=""Administrators"" sid=""S-1-5-32-544""><Member>CORP\carol</Member><Member>dave</Member></Account><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
+            "<Account type=""Local Group"" name=""Administrators"" sid=""S-1-5-32-544""><Member>CORP\carol</Member><Member>dave</Member></Account>" &
+            "<Account type=""Local Group"" name=""Editors"" sid=""S-1-5-21-9000-9000-9000-1002""><Member>dave</Member></Account><Share name=""Data"" path=""D:\Data"" folder=""share"">" &
             "<Security path="""" sddl=""O:BAG:SYD:PAI(A;OICI;FA;;;BA)(A;OICI;0x1301bf;;;" & D & "1108)(A;OICI;0x1200a9;;;" & D & "1105)S:(AU;OICISAFA;FA;;;" & D & "1104)"" />" &
-            "<Security path=""Sub"" sddl=""O:BAG:SYD:AI(A;OICI;FA;;;" & D & "1104)(D;OICI;FA;;;" & D & "1105)(A;OICIID;FA;;;BA)(A;OICIID;0x1301bf;;;" & D & "1108)"" />" &
+            "<Security path=""Sub"" sddl=""O:BAG:SYD:AI(A;OICI;FA;;;" & D & "1104)(D;OICI;FA;;;" & D & "1105)(A;;0x1200a9;;;S-1-5-21-9000-9000-9000-1002)(A;OICIID;FA;;;BA)(A;OICIID;0x1301bf;;;" & D & "1108)"" />" &
             "<Security path=""Sub\own.txt"" sddl=""O:BAG:SYD:AI(A;;0x1200a9;;;" & D & "1105)(A;;0x1301bf;;;S-1-5-21-9000-9000-9000-1001)(A;ID;FA;;;BA)(A;ID;FA;;;" & D & "1104)"" />" &
             "</Share></Computer></Domain></Network>")
         Dim previous As String = Environment.GetEnvironmentVariable("SECURITY_NETWORK_FILE")
@@ -400,6 +401,15 @@ Public Class BuiltinReportTests
         report.Close()
     End Sub
 
+    ' dave is in FS9's custom local group Editors (netapi32 lists its members), so Sub's row names it as a source.
+    <Fact>
+    Public Sub BuiltinEffectiveSpecificFolderPermissions_RightsThroughTheComputersCustomLocalGroup()
+        Dim report = OwnNetworkReport("Report224", "List of effective permissions for specific users and groups on folders", "FS9\dave")
+        Dim folders = Column(report.Grd1, "Sub-Folders"), types = Column(report.Grd1, "Type (Inherited & Explicit)")
+        Assert.Equal({"Sub"}, Enumerable.Range(0, types.Count).Where(Function(i) types(i).Contains("Inherited from: FS9\Editors")).Select(Function(i) folders(i)).ToArray())
+        report.Close()
+    End Sub
+
     ' Only the chosen accounts, on the folders and on the file with its own entry.
     <Fact>
     Public Sub BuiltinEffectiveSpecificFilePermissions_TheChosenAccountsFilesAndFolders()
@@ -409,13 +419,13 @@ Public Class BuiltinReportTests
         report.Close()
     End Sub
 
-    ' With group membership, FS9's own dave's row on own.txt has FS9's local group he is in as Member of.
+    ' With group membership, FS9's own dave's row on own.txt has FS9's local groups he is in as Member of.
     <Fact>
     Public Sub BuiltinSpecificFilePermissions_MemberOfShowsTheComputersLocalGroups()
         membership = True
         Try
             Dim report = OwnNetworkReport("Report223", "List of permissions for specific users and groups on files", "FS9\dave")
-            Assert.Equal({"Administrators"}, Column(report.Grd1, "Member of").Where(Function(m) m <> "").Select(Function(m) m.Trim()).Distinct().ToArray())
+            Assert.Equal({"Administrators" & vbCrLf & "Editors"}, Column(report.Grd1, "Member of").Where(Function(m) m <> "").Select(Function(m) m.Trim()).Distinct().ToArray())
             report.Close()
         Finally
             membership = False

@@ -433,7 +433,7 @@ Partial Public Class BuiltinReports
             End If
             ' -1 (MAX_PREFERRED_LENGTH) lets the API allocate enough for every member in one call,
             ' so ResumeHandle is never passed back.
-            lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
+            lRet = NetLocalGroupGetMembers(ServerName, sGroup, 3, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
             If lRet = 5 Then
 
                 Dim blnIsServiceRunning As Boolean
@@ -444,7 +444,7 @@ Partial Public Class BuiltinReports
                     If RegAdvapi32_Accessible Then
                         Dim i As Integer
                         Dim NextStructureOffset As Integer = 0
-                        lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
+                        lRet = NetLocalGroupGetMembers(ServerName, sGroup, 3, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
                         If lRet = 0 Then
                             Dim intLoopEnder As Integer = iEntriesRead - 1
                             For i = 0 To intLoopEnder
@@ -466,7 +466,7 @@ Partial Public Class BuiltinReports
                 Dim NextStructureOffset As Integer = 0
                 If lRet <> 0 Then
                     If nBuffPtr <> IntPtr.Zero Then NetApiBufferFree(nBuffPtr)
-                    lRet = NetGroupGetUsers(ServerName, sGroup, 0, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
+                    lRet = NetLocalGroupGetMembers(ServerName, sGroup, 3, nBuffPtr, -1, iEntriesRead, iTotalEntries, ResumeHandle)
                 End If
                 If lRet = 0 Then
                     Dim intLoopEnder As Integer = iEntriesRead - 1

@@ -188,7 +188,11 @@ Partial Public Class BuiltinReports
         Dim totalitr As Integer
         Dim Isuser As Boolean = False
         Try
-            result = NetGroupGetUsers(ServerName, GroupName, 0, _
+            ' The members come as "DOMAIN\name": a bare UserName (a local machine user) is taken as
+            ' an account of ServerName, and "SERVER/name" as "SERVER\name".
+            UserName = UserName.Replace("/", "\")
+            If Not UserName.Contains("\") Then UserName = ServerName & "\" & UserName
+            result = NetLocalGroupGetMembers(ServerName, GroupName, 3, _
             bufptr, -1, entriesread, totalentries, resumeHandle)
             ' Result 5 triggers one retry with the same arguments, but only when both the session
             ' check and the registry access check on the server pass; otherwise the method returns
@@ -197,7 +201,7 @@ Partial Public Class BuiltinReports
                 If CheckSessionStatus(ServerName, Me.IsInteractive) Then
                     If New CredentialManager.CredUI().IsRegistryAccessAllowed(ServerName, "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall") Then
                         itr = 0
-                        result = NetGroupGetUsers(ServerName, GroupName, 0, _
+                        result = NetLocalGroupGetMembers(ServerName, GroupName, 3, _
                         bufptr, -1, entriesread, totalentries, resumeHandle)
                         If result = 0 Then
                             ' Entries sit back to back in the buffer, so each step advances by the
@@ -208,9 +212,8 @@ Partial Public Class BuiltinReports
                                 PtrToStructure(iptr, GetType(LOCALGROUP_MEMBERS_INFO_3)), _
                                 LOCALGROUP_MEMBERS_INFO_3)
                                 itr = itr + System.Runtime.InteropServices.Marshal.SizeOf(GetType(LOCALGROUP_MEMBERS_INFO_3))
-                                ' String.Equals with two strings is ordinal, so the name must
-                                ' match exactly, including case.
-                                If String.Equals(groupinfo.strname, UserName) Then
+                                ' Account names match without regard to case, as on Windows.
+                                If String.Equals(groupinfo.strname, UserName, StringComparison.OrdinalIgnoreCase) Then
                                     Isuser = True
                                     Exit For
                                 End If
@@ -225,7 +228,7 @@ Partial Public Class BuiltinReports
                 totalitr = 0
                 If result <> 0 Then
                     If bufptr <> IntPtr.Zero Then NetApiBufferFree(bufptr)
-                    result = NetGroupGetUsers(ServerName, GroupName, 0, _
+                    result = NetLocalGroupGetMembers(ServerName, GroupName, 3, _
                     bufptr, -1, entriesread, totalentries, resumeHandle)
                 End If
                 If result = 0 Then
@@ -235,7 +238,7 @@ Partial Public Class BuiltinReports
                             PtrToStructure(iptr, GetType(LOCALGROUP_MEMBERS_INFO_3)), _
                             LOCALGROUP_MEMBERS_INFO_3)
                         totalitr = totalitr + System.Runtime.InteropServices.Marshal.SizeOf(GetType(LOCALGROUP_MEMBERS_INFO_3))
-                        If String.Equals(groupinfo.strname, UserName) Then
+                        If String.Equals(groupinfo.strname, UserName, StringComparison.OrdinalIgnoreCase) Then
                             Isuser = True
                             Exit For
                         End If
