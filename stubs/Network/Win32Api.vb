@@ -89,7 +89,6 @@ Public Module Netapi32
 
     Public Const NERR_Success As Integer = 0
     Private Const ERROR_BAD_NETPATH As Integer = 53
-    Private Const NERR_GroupNotFound As Integer = 2220
     Private Const NERR_UserNotFound As Integer = 2221
     Private Const ERROR_NO_SUCH_DOMAIN As Integer = 1355
     Private Const ERROR_NO_SUCH_ALIAS As Integer = 1376
@@ -163,18 +162,6 @@ Public Module Netapi32
             Return ERROR_BAD_NETPATH
         End If
         BufPtr = NativeBuffers.Build(New List(Of Object()) From {New Object() {500, name, group, 6, 1}})
-        Return NERR_Success
-    End Function
-
-    ''' <summary>Level 0: GROUP_USERS_INFO_0 (name) of the members of a global group of the server's domain (or of the server); a local group is not found, as on Windows.</summary>
-    Public Function NetGroupGetUsers(ByVal ServerName As String, ByVal GroupName As String, ByVal Level As Integer, ByRef BufPtr As IntPtr, ByVal PrefMaxLen As Integer, ByRef EntriesRead As Integer, ByRef TotalEntries As Integer, ByVal ResumeHandle As IntPtr) As Integer
-        Dim c As XElement = Server(ServerName)
-        Dim context As String = If(c Is Nothing, NetworkHost.BareName(ServerName), If(NetworkHost.ServerType(c) = "DC", NetworkHost.Attr(NetworkHost.DomainOf(c), "name"), NetworkHost.Attr(c, "name")))
-        Dim g As XElement = NetworkHost.Accounts(context).FirstOrDefault(Function(a) NetworkHost.IsGroup(a) AndAlso String.Equals(NetworkHost.Attr(a, "name"), GroupName, StringComparison.OrdinalIgnoreCase))
-        If g Is Nothing OrElse NTFSSecurityAuditorSupport.ARKInfo.AccountType(g, g.Parent.Name.LocalName = "Domain") <> "Global Group" Then Return NERR_GroupNotFound
-        Dim records As List(Of Object()) = NetworkHost.Members(g).Select(Function(m) New Object() {NetworkHost.Attr(m, "name")}).ToList()
-        BufPtr = NativeBuffers.Build(records)
-        EntriesRead = records.Count : TotalEntries = records.Count
         Return NERR_Success
     End Function
 
