@@ -20,6 +20,20 @@ Public Class ManagerTests
         Directory.Delete(folder, True)
     End Sub
 
+    ''' <summary>Runs a case on the SQL Server back end (the stand-in's store in this class's folder, whose file it hands on), then goes back to Access.</summary>
+    Private Sub OnSqlServer(ByVal body As Action(Of String))
+        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
+        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
+        ADConnectionManager.SQLServerName = "."
+        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
+        Try
+            body(Path.Combine(folder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db"))
+        Finally
+            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
+            Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", Nothing)
+        End Try
+    End Sub
+
     Private Shared Function Tables(ByVal file As String) As List(Of String)
         Return Query(file, "SELECT name FROM sqlite_master WHERE type = 'table'")
     End Function
@@ -108,14 +122,9 @@ Public Class ManagerTests
 
     <Fact>
     Public Sub CheckSQLDBTables_CreatesTheResourceTablesInTheOneDatabase_AndASecondRunKeepsThem()
-        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
-        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
-        ADConnectionManager.SQLServerName = "."
-        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
-        Try
+        OnSqlServer(Sub(file)
             handler.CheckSQLDBTables("Reports")
             handler.CheckSQLDBTables("Filter")
-            Dim file As String = Path.Combine(folder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db")
             Dim created = Tables(file)
             For Each table In {"BRtblStatus", "BRtblShare", "InfotblFilter", "InfotblScheduleMain", "InfotblTipSetting"}
                 Assert.Contains(table, created)
@@ -128,10 +137,7 @@ Public Class ManagerTests
             Assert.Equal(created.Count, Tables(file).Count)
             Assert.Equal({"nightly"}, Query(file, "SELECT TaskName FROM [InfotblScheduleMain]"))
             Assert.Equal({"Y"}, Query(file, "SELECT ShowTips FROM [InfotblTipSetting]"))
-        Finally
-            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
-            Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", Nothing)
-        End Try
+                    End Sub)
     End Sub
 
     <Theory>
@@ -275,16 +281,11 @@ Public Class ManagerTests
 
     <Fact>
     Public Sub ReportsCollect_FolderPermissions_OnSqlServer_TakesTheStoredMembershipAndSidOptions()
-        Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", folder)
-        ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.SQL
-        ADConnectionManager.SQLServerName = "."
-        ADConnectionManager.CurrentAuthMode = mGlob.AuthenticationMode.WindowsAuthentication
-        Try
+        OnSqlServer(Sub(file)
             handler.CheckSQLDBTables("Reports")
             handler.GStr_Resource = "Reports"
             handler.Gstr_TableTimeStamp = "BR"
             handler.GGrid = New System.Windows.Forms.DataGridView()
-            Dim file As String = Path.Combine(folder, "NTFSSecurityAuditor-" & Environment.MachineName & ".db")
             Query(file, "INSERT INTO [BRtblSharedFoldersList] ([Folder Path], [Folder Level], [Include subFolders], ReportID) VALUES ('\\FS01\Finance', 0, 1, 'Report211')")
             Query(file, "INSERT INTO [BRtblFolderPermReportLevelOptions] (ReportID, [Hide Identical Permissions], [Include Membership], [Include SID]) VALUES ('Report211', 'No', 'Y', 'Y')")
             Dim reports As New Reports()
@@ -293,10 +294,7 @@ Public Class ManagerTests
             reports.Collect("Report211", 0, True, Nothing, Nothing, Nothing, New Object() {"\\FS01\Finance"})
             Assert.Contains("CN=Domain Users", Query(file, "SELECT [Member of] FROM [BRtblFolders-UserGroups-FolderSecurity] WHERE [User Name] = 'CORP\alice'")(0))
             Assert.Contains("[SID],[Account Type],[Member of]", reports.Query)
-        Finally
-            ADConnectionManager.BackEndDatabase = mGlob.DatabaseOption.MDB
-            Environment.SetEnvironmentVariable("SECURITY_SQLSERVER_FOLDER", Nothing)
-        End Try
+                    End Sub)
     End Sub
 End Class
 
